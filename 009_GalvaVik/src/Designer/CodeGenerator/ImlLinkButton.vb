@@ -1,0 +1,41 @@
+Namespace Designer.CodeGenerator
+Friend Class ImlLinkButton
+    Inherits ImlBaseComponent
+
+    Friend Sub New()
+        MyBase.New()
+        Me.BaseClassType = "LinkButton"
+    End Sub
+
+    Protected Overrides Sub RenderPrimaryTag()
+        RenderPredecessor()
+        RenderChildTags()
+        RenderSuccessor()
+    End Sub
+
+
+    ''' <summary>
+    ''' A link with no CommandName in the CDF gets CommandName="Redirect", added before the base
+    ''' call so it lands on this tag. redirectURL is kept off the tag. The exclusions argument is
+    ''' ignored.
+    ''' </summary>
+    Friend Overrides Sub RenderPredecessor(Optional ByVal exlcusions() As String = Nothing, Optional ByVal generateRecordControl As Boolean = True)
+        If Not (Me.cdfAttributes.IsPropertyExists("CommandName", True)) Then
+            Me.uiWriter.AddAttribute("CommandName", "Redirect", False)
+        End If
+
+        Dim passThroughExclusions() As String = Nothing
+        Try
+            Dim passThroughExclusionList As New ArrayList
+            passThroughExclusionList.Add("redirectURL")
+            passThroughExclusions = CType(passThroughExclusionList.ToArray(GetType(String)), String())
+        Catch ex As Exception
+        End Try
+        MyBase.RenderPredecessor(passThroughExclusions, True)
+    End Sub
+
+    Friend Overrides Sub RenderSuccessor(Optional ByVal generateRecordControl As Boolean = True)
+        MyBase.RenderSuccessor(True)
+    End Sub
+End Class
+End Namespace

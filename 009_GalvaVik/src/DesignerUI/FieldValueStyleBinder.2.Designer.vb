@@ -1,0 +1,6 @@
+Namespace DesignerUI
+Partial Class FieldValueStyleBinder
+    Inherits TagBinderBase
+
+End Class
+End Namespace

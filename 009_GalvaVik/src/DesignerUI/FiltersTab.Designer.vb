@@ -1,0 +1,29 @@
+Namespace DesignerUI
+Partial Class FiltersTab
+
+    Private Sub InitializeComponent()
+        Me.trFields = New System.Windows.Forms.TreeView
+        Me.SuspendLayout()
+        '
+        'trFields
+        '
+        Me.trFields.BorderStyle = System.Windows.Forms.BorderStyle.None
+        Me.trFields.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.trFields.LineColor = System.Drawing.Color.Empty
+        Me.trFields.Location = New System.Drawing.Point(0, 0)
+        Me.trFields.Name = "trFields"
+        Me.trFields.TabIndex = 0
+        Me.Controls.Add(Me.trFields)
+        '
+        'FiltersTab
+        '
+        Me.Location = New System.Drawing.Point(0, 22)
+        Me.Name = "Filters"
+        Me.Padding = New System.Windows.Forms.Padding(0)
+        Me.Text = "Filters && Sort" ' used in the tooltip.
+        Me.ResumeLayout(False)
+    End Sub
+
+End Class
+
+End Namespace

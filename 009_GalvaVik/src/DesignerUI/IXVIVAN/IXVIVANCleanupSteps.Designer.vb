@@ -1,0 +1,247 @@
+Namespace DesignerUI.IXVIVAN
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class ConvertToRedirect
+    Inherits GalvaVik.DesignerUI.IXVIVAN.GenericSelectStep
+
+    'UserControl overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+    Friend WithEvents URLFilter As GalvaVik.DesignerUI.IXVIVAN.TextboxFilterControl
+    Friend WithEvents ControlNameFilter As GalvaVik.DesignerUI.IXVIVAN.TextboxFilterControl
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.ControlNameFilter = New GalvaVik.DesignerUI.IXVIVAN.TextboxFilterControl()
+        Me.URLFilter = New GalvaVik.DesignerUI.IXVIVAN.TextboxFilterControl()
+        Me.ControlTypeFilter = New GalvaVik.DesignerUI.IXVIVAN.CheckBoxListFilterControl()
+        Me.pnlFilter.SuspendLayout()
+        Me.pnlResult.SuspendLayout()
+        Me.pnlStepDescription.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'pnlFilter
+        '
+        Me.pnlFilter.Controls.Add(Me.ControlTypeFilter)
+        Me.pnlFilter.Controls.Add(Me.URLFilter)
+        Me.pnlFilter.Controls.Add(Me.ControlNameFilter)
+        Me.pnlFilter.Size = New System.Drawing.Size(785, 211)
+        Me.pnlFilter.Controls.SetChildIndex(Me.ControlNameFilter, 0)
+        Me.pnlFilter.Controls.SetChildIndex(Me.URLFilter, 0)
+        Me.pnlFilter.Controls.SetChildIndex(Me.ControlTypeFilter, 0)
+        '
+        'pnlResult
+        '
+        Me.pnlResult.Location = New System.Drawing.Point(0, 211)
+        Me.pnlResult.Size = New System.Drawing.Size(785, 144)
+        '
+        'ControlNameFilter
+        '
+        Me.ControlNameFilter.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
+                    Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.ControlNameFilter.FilterLabel = "&Control name:"
+        Me.ControlNameFilter.Location = New System.Drawing.Point(24, 85)
+        Me.ControlNameFilter.MaximumSize = New System.Drawing.Size(10526, 22)
+        Me.ControlNameFilter.MinimumSize = New System.Drawing.Size(226, 22)
+        Me.ControlNameFilter.Name = "ControlNameFilter"
+        Me.ControlNameFilter.Size = New System.Drawing.Size(569, 22)
+        Me.ControlNameFilter.TabIndex = 3
+        '
+        'URLFilter
+        '
+        Me.URLFilter.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
+                    Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.URLFilter.FilterLabel = "Redirect &URL:"
+        Me.URLFilter.Location = New System.Drawing.Point(24, 110)
+        Me.URLFilter.MaximumSize = New System.Drawing.Size(10526, 22)
+        Me.URLFilter.MinimumSize = New System.Drawing.Size(226, 22)
+        Me.URLFilter.Name = "URLFilter"
+        Me.URLFilter.Size = New System.Drawing.Size(569, 22)
+        Me.URLFilter.TabIndex = 4
+        '
+        'ControlTypeFilter
+        '
+        Me.ControlTypeFilter.FilterLabel = "Control &type:"
+        Me.ControlTypeFilter.Location = New System.Drawing.Point(24, 135)
+        Me.ControlTypeFilter.MaximumSize = New System.Drawing.Size(10000, 68)
+        Me.ControlTypeFilter.MinimumSize = New System.Drawing.Size(314, 68)
+        Me.ControlTypeFilter.Name = "ControlTypeFilter"
+        Me.ControlTypeFilter.Size = New System.Drawing.Size(614, 68)
+        Me.ControlTypeFilter.TabIndex = 5
+        '
+        'ConvertToRedirect
+        '
+        Me.Name = "ConvertToRedirect"
+        Me.pnlFilter.ResumeLayout(False)
+        Me.pnlResult.ResumeLayout(False)
+        Me.pnlResult.PerformLayout()
+        Me.pnlStepDescription.ResumeLayout(False)
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+
+    End Sub
+    Friend WithEvents ControlTypeFilter As GalvaVik.DesignerUI.IXVIVAN.CheckBoxListFilterControl
+
+End Class
+
+Partial Class ConvertToPopup
+
+    Private Sub InitializeComponent()
+        Me.pnlResult.SuspendLayout()
+        Me.pnlStepDescription.SuspendLayout()
+        Me.SuspendLayout()
+        ' 
+        ' ConvertToPopup
+        ' 
+        Me.Name = "ConvertToPopup"
+        Me.pnlResult.ResumeLayout(False)
+        Me.pnlResult.PerformLayout()
+        Me.pnlStepDescription.ResumeLayout(False)
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+
+    End Sub
+End Class
+
+Partial Class ValidateFormulaStep
+
+    Friend WithEvents cbxStrings As System.Windows.Forms.CheckedListBox
+    Friend WithEvents btnAdd As Button
+    Friend WithEvents Label1 As Label
+    Friend WithEvents btnEdit As Button
+    Friend WithEvents lblMessage As Label
+    Friend WithEvents btnDelete As Button
+
+    Private components As System.ComponentModel.IContainer
+
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    Friend WithEvents errProvider As System.Windows.Forms.ErrorProvider
+
+    'Note: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container
+        Me.errProvider = New System.Windows.Forms.ErrorProvider(Me.components)
+
+
+        Me.btnAdd = New System.Windows.Forms.Button
+        Me.btnDelete = New System.Windows.Forms.Button
+        Me.cbxStrings = New System.Windows.Forms.CheckedListBox()
+        Me.btnEdit = New System.Windows.Forms.Button()
+        Me.lblMessage = New System.Windows.Forms.Label()
+        Me.pnlStepDescription.SuspendLayout()
+        CType(Me.errProvider, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.SuspendLayout()
+        '
+        'pnlStepDescription
+        '
+        Me.pnlStepDescription.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
+                    Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.pnlStepDescription.Size = New System.Drawing.Size(629, 45)
+        '
+        'lblStepDescription
+        '
+        Me.lblStepDescription.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
+                    Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.lblStepDescription.Font = New System.Drawing.Font("Microsoft Sans Serif", 15.0!)
+        Me.lblStepDescription.Location = New System.Drawing.Point(0, 3)
+        Me.lblStepDescription.Size = New System.Drawing.Size(611, 42)
+        Me.lblStepDescription.Text = " Select or edit the formulas to apply"
+        '
+        'errProvider
+        '
+        Me.errProvider.ContainerControl = Me
+        '
+        'btnAdd
+        '
+        Me.btnAdd.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btnAdd.Location = New System.Drawing.Point(464, 34)
+        Me.btnAdd.Name = "btnAdd"
+        Me.btnAdd.Size = New System.Drawing.Size(100, 23)
+        Me.btnAdd.TabIndex = 15
+        Me.btnAdd.Text = "&Add..."
+        Me.btnAdd.UseVisualStyleBackColor = True
+        '
+        'btnDelete
+        '
+        Me.btnDelete.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btnDelete.Location = New System.Drawing.Point(464, 92)
+        Me.btnDelete.Name = "btnDelete"
+        Me.btnDelete.Size = New System.Drawing.Size(100, 23)
+        Me.btnDelete.TabIndex = 17
+        Me.btnDelete.Text = "&Delete"
+        Me.btnDelete.UseVisualStyleBackColor = True
+        '
+        'cbxStrings
+        '
+        Me.cbxStrings.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
+                    Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.cbxStrings.FormattingEnabled = True
+        Me.cbxStrings.HorizontalScrollbar = True
+        Me.cbxStrings.Location = New System.Drawing.Point(10, 34)
+        Me.cbxStrings.Name = "cbxStrings"
+        Me.cbxStrings.Size = New System.Drawing.Size(426, 184)
+        Me.cbxStrings.TabIndex = 14
+        '
+        'btnEdit
+        '
+        Me.btnEdit.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btnEdit.Location = New System.Drawing.Point(464, 63)
+        Me.btnEdit.Name = "btnEdit"
+        Me.btnEdit.Size = New System.Drawing.Size(100, 23)
+        Me.btnEdit.TabIndex = 16
+        Me.btnEdit.Text = "&Edit..."
+        Me.btnEdit.UseVisualStyleBackColor = True
+        '
+        'lblMessage
+        '
+        Me.lblMessage.AutoSize = True
+        Me.lblMessage.Location = New System.Drawing.Point(10, 233)
+        Me.lblMessage.Name = "lblMessage"
+        Me.lblMessage.Size = New System.Drawing.Size(291, 13)
+        Me.lblMessage.TabIndex = 18
+        Me.lblMessage.Text = "Code will be generated only for checked (selected) formulas."
+        '
+        'ValidateFormulaStep
+        '
+        Me.Controls.Add(Me.btnAdd)
+        Me.Controls.Add(Me.lblMessage)
+        Me.Controls.Add(Me.btnEdit)
+        Me.Controls.Add(Me.cbxStrings)
+        Me.Controls.Add(Me.btnDelete)
+        Me.MinimumSize = New System.Drawing.Size(413, 211)
+        Me.Name = "ValidateFormulaStep"
+        Me.Size = New System.Drawing.Size(629, 330)
+        Me.StepDescription = " Select or edit the formulas to apply"
+        Me.Controls.SetChildIndex(Me.pnlStepDescription, 0)
+        Me.Controls.SetChildIndex(Me.btnDelete, 0)
+        Me.Controls.SetChildIndex(Me.cbxStrings, 0)
+        Me.Controls.SetChildIndex(Me.btnEdit, 0)
+        Me.Controls.SetChildIndex(Me.lblMessage, 0)
+        Me.Controls.SetChildIndex(Me.btnAdd, 0)
+        Me.pnlStepDescription.ResumeLayout(False)
+        CType(Me.errProvider, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+
+    End Sub
+End Class
+End Namespace

@@ -1,0 +1,17 @@
+Namespace DesignerUI
+Partial Class PageBuilderLayoutWizard
+
+  Private Sub InitializeComponent()
+    Me.SuspendLayout()
+    '
+    'PageBuilderLayoutWizard
+    '
+    Me.AllowUserToResizeColumns = False
+    Me.AllowUserToResizeRows = False
+    Me.Name = "PageBuilderLayoutWizard"
+    Me.ResumeLayout(False)
+
+  End Sub
+
+End Class
+End Namespace

@@ -1,0 +1,6 @@
+Namespace DesignerUI
+Partial Class QueryWizardOrderByStep
+
+End Class
+
+End Namespace

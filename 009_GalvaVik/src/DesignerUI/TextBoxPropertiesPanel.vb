@@ -1,0 +1,7 @@
+Namespace DesignerUI
+
+    Partial Friend Class TextBoxPropertiesPanel
+
+    End Class
+
+End Namespace

@@ -1,0 +1,6 @@
+''' <summary>
+''' User control shell with no child controls or logic yet.
+''' </summary>
+Friend Class FilterWizard
+
+End Class

@@ -1,0 +1,2 @@
+Namespace Data
+End Namespace

@@ -1,0 +1,3 @@
+Namespace Data
+
+End Namespace

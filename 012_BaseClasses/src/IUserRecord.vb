@@ -1,0 +1,10 @@
+Imports BaseClasses.Data
+
+Public Interface IUserRecord
+	Inherits IRecord
+
+	''' <summary>
+	''' The user id is returned as a String, not as a KeyValue.
+	''' </summary>
+	Function GetUserId() As String
+End Interface
