@@ -1,6 +1,8 @@
 Option Explicit On
 Option Strict On
 
+Imports GalvaVik.Designer
+
 ''' <summary>
 ''' AddEditUrl and its code-behind form allow a user to edit a list of SharePoint site URLs.
 ''' </summary>

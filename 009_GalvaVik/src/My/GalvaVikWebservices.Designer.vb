@@ -42,7 +42,7 @@ Namespace Tools
         
         Public Sub New()
             MyBase.New
-            Me.Url = "http://acs.vendor.example/AcS/Activate/ActivationServer.asmx"
+            Me.Url = Global.GalvaVik.My.MySettings.Default.GalvaVik_Tools_ac
         End Sub
         
         Public Event TRCompleted As TRCompletedEventHandler

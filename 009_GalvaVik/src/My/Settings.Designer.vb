@@ -43,6 +43,26 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.SpecialSettingAttribute(Global.System.Configuration.SpecialSetting.WebServiceUrl),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://localhost/AcS/Activate/ActivationServer.asmx")>  _
+        Public ReadOnly Property GalvaVik_Tools_ac() As String
+            Get
+                Return CType(Me("GalvaVik_Tools_ac"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.SpecialSettingAttribute(Global.System.Configuration.SpecialSetting.WebServiceUrl),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://localhost/_vti_bin/SiteData.asmx")>  _
+        Public ReadOnly Property DesignerLib_SiteData_SiteData() As String
+            Get
+                Return CType(Me("DesignerLib_SiteData_SiteData"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 

@@ -155,20 +155,20 @@ Partial Friend Class ActivationClient
                 Dim dbList As DatabaseConnectionList = New DatabaseConnectionList
                 dbName = dbList.GetDefault.DatabaseName
                 Select Case dbList.GetDefault.TypeOfServer
-                    Case DBTypes.ANSI
+                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.ANSI_STD
                         dbType = "ANSI"
-                    Case DBTypes.Access
+                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS
                         dbType = "Access"
-                    Case DBTypes.ActiveSQLServer
+                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER
                         dbType = "SQL Server"
-                    Case DBTypes.SqlAzure
+                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_AZURE
                         dbType = "SQL Azure"
-                    Case DBTypes.MySQL
+                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.MYSQL
                         dbType = "MySQL"
-                    Case DBTypes.ActiveOracle
+                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.ORACLE
                         dbType = "Oracle"
                     ' A server type not listed here leaves dbType empty.
-                    Case DBTypes.NoValue
+                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.UNKNOWN
                         dbType = "Unknown"
                 End Select
 
@@ -363,6 +363,58 @@ Partial Friend Class ActivationClient
 
         Return RetCode
     End Function
+    '++++++++++++++++++++++++++++++++++++++
+    ' Sends the licence details and web request ID to the service's A operation. A successful
+    ' reply activates the local serial number; every reply counts towards the failure limit as
+    ' in ActivateTrial. Exceptions go to the caller.
+    Friend Shared Function Activate(ByVal licInfo As LicenseInformation, ByVal webRequestID As Integer) As sRC
+        Dim server As New ac
+        ServerSetup(server, DesignerSettings.Current.ConnectionType)
+        Dim RetCode As sRC = server.A(GetRequestInfo(licInfo, webRequestID))
+        SaveNexusKey(RetCode)
+        If RetCode.[BC] > 0 Then
+            BuildNum = RetCode.[BC]
+        End If
+        If RetCode.[S] Then
+            LicenseManager.ActivateSerialNumber(True)
+        End If
+        CheckActivateFailure(RetCode.[S])
+        Return RetCode
+    End Function
+
+    '++++++++++++++++++++++++++++++++++++++
+    ' Asks the service's AV operation whether the activation still holds. Exceptions go to the
+    ' caller.
+    Friend Shared Function ActivateVerify(ByVal forBuild As Boolean, ByVal serialNumber As String) As sRC
+        Dim server As New ac
+        ServerSetup(server, DesignerSettings.Current.ConnectionType)
+        Dim RetCode As sRC = server.AV(GetVerifyRequest(forBuild, serialNumber))
+        SaveNexusKey(RetCode)
+        If RetCode.[BC] > 0 Then
+            BuildNum = RetCode.[BC]
+        End If
+        Return RetCode
+    End Function
+
+    ' The same request through the service's CE operation, whose reply is only yes or no.
+    Friend Shared Function BuildVerify(ByVal forBuild As Boolean, ByVal serialNumber As String) As Boolean
+        Dim server As New ac
+        ServerSetup(server, DesignerSettings.Current.ConnectionType)
+        Return server.CE(GetVerifyRequest(forBuild, serialNumber))
+    End Function
+
+    ' BD marks a check made for a build. An empty serial number sends the current licence's.
+    Private Shared Function GetVerifyRequest(ByVal forBuild As Boolean, ByVal serialNumber As String) As sTR
+        Dim licInfo As LicenseInformation = Nothing
+        If Not String.IsNullOrEmpty(serialNumber) Then
+            licInfo = New LicenseInformation
+            licInfo.SerialNumber = serialNumber
+        End If
+        Dim request As sTR = GetRequestInfo(licInfo, 0)
+        request.[BD] = forBuild
+        Return request
+    End Function
+
     '++++++++++++++++++++++++++++++++++++++
     Private Shared Property LastActivateVerify() As Date = DateAdd(DateInterval.Hour, -1, Now)
 
