@@ -1093,11 +1093,11 @@ Public Class ApplicationSettings
 
 #Region "Connection Strings"
 
-    Public Function GetUserIdentityTable() As BaseClasses.Data.IUserTable
+    Public Function GetUserIdentityTable() As BaseClasses.IUserTable
         If Not IsNothing(_UserIdentityTable) Then
             Try
-                Dim Table As BaseClasses.Data.IUserTable = Nothing
-                Table = CType(BaseClasses.Data.BaseTable.CreateInstance(_UserIdentityTable), BaseClasses.Data.IUserTable)
+                Dim Table As BaseClasses.IUserTable = Nothing
+                Table = CType(BaseClasses.Data.BaseTable.CreateInstance(_UserIdentityTable), BaseClasses.IUserTable)
                 Return Table
             Catch
                 Return Nothing

@@ -248,7 +248,7 @@ Namespace Data
                 End If
             End If
 
-            Dim baseDataTable As Data.IRelationalDataAdapter
+            Dim baseDataTable As BaseClasses.IRelationalDataAdapter
             Dim bIsSearchOperator As Boolean = False
 
             ' Full-text search applies only to Contains, Starts_With and their negations on a
@@ -561,7 +561,7 @@ Namespace Data
                   ByVal bSqlEncodeRightOperand As Boolean, _
                   ByRef generationArgs As BaseClasses.Data.SqlProvider.SqlGenerationArgs) As FilterExpression
 
-            Dim baseDataTable As Data.IRelationalDataAdapter
+            Dim baseDataTable As BaseClasses.IRelationalDataAdapter
             Dim bIsSearchOperator As Boolean
             Dim encode As IAdapterSqlFragmentEncoder
             bIsSearchOperator = False
@@ -812,7 +812,7 @@ Namespace Data
          ByVal rightOperand As ColumnValue, _
          ByRef generationArgs As BaseClasses.Data.SqlProvider.SqlGenerationArgs) As FilterExpression
 
-            Dim baseDataTable As Data.IRelationalDataAdapter
+            Dim baseDataTable As BaseClasses.IRelationalDataAdapter
             Dim bIsSearchOperator As Boolean
             Dim encode As IAdapterSqlFragmentEncoder
             bIsSearchOperator = False
@@ -1009,7 +1009,7 @@ Namespace Data
         End Function
 
         ' create a filter based on user Id
-        Public Shared Function CreateUserIdFilter(ByVal userTable As BaseClasses.Data.IUserTable, ByVal userId As String) As ColumnValueFilter
+        Public Shared Function CreateUserIdFilter(ByVal userTable As BaseClasses.IUserTable, ByVal userId As String) As ColumnValueFilter
 
             ' if there is no user specified, then return nothing
             If IsNothing(userId) Then
@@ -1022,7 +1022,7 @@ Namespace Data
         End Function
 
         ' create a filter based on user field
-        Public Shared Function CreateUserNameFilter(ByVal userTable As BaseClasses.Data.IUserIdentityTable, ByVal userName As String) As ColumnValueFilter
+        Public Shared Function CreateUserNameFilter(ByVal userTable As BaseClasses.IUserIdentityTable, ByVal userName As String) As ColumnValueFilter
 
             ' if there is no user specified, then return nothing
             If IsNothing(userName) Then
@@ -1035,7 +1035,7 @@ Namespace Data
         End Function
 
         ' create a filter based on password field
-        Public Shared Function CreateUserPasswordFilter(ByVal userTable As BaseClasses.Data.IUserIdentityTable, ByVal userPassword As String) As ColumnValueFilter
+        Public Shared Function CreateUserPasswordFilter(ByVal userTable As BaseClasses.IUserIdentityTable, ByVal userPassword As String) As ColumnValueFilter
 
             ' if there is no password specified, then return nothing
             If IsNothing(userPassword) Then
@@ -1048,7 +1048,7 @@ Namespace Data
         End Function
 
         ' create an authentication filter based on username and password
-        Public Shared Function CreateUserAuthenticationFilter(ByVal userTable As BaseClasses.Data.IUserIdentityTable, ByVal userName As String, ByVal userPassword As String) As BaseFilter
+        Public Shared Function CreateUserAuthenticationFilter(ByVal userTable As BaseClasses.IUserIdentityTable, ByVal userName As String, ByVal userPassword As String) As BaseFilter
 
             ' If only one of the two values is given, the result filters on that column alone. If
             ' neither is given, the result is Nothing.

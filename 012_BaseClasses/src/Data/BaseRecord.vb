@@ -290,6 +290,19 @@ Namespace Data
         End Sub
 
         ''' <summary>
+        ''' Inserts the record's values through the table's adapter; the key the adapter returns
+        ''' becomes the record's key.
+        ''' </summary>
+        Protected Overridable Sub InsertRecordData()
+            Dim cr As ICacheableRecord = CType(Me, ICacheableRecord)
+            Dim id As KeyValue = Me.TableAccess.DataAdapter.InsertRecord(Me.TableAccess.TableDefinition, cr.RecordValue, cr.ValuesChanged)
+            If id IsNot Nothing Then
+                Me.PrimaryKeyValue = id
+            End If
+            Me.IsSaved = True
+        End Sub
+
+        ''' <summary>
         ''' Updates the record in the given table with the given criteria.
         ''' </summary>
         ''' <exception cref="InvalidOperationException">If the record is read-only.</exception>
@@ -363,6 +376,51 @@ Namespace Data
         End Property
 
         Private _ColumnChanged As Boolean()
+
+        ''' <summary>
+        ''' The key under which the transaction caches this record: its primary key once it is in
+        ''' the database, else its temporary id.
+        ''' </summary>
+        Public Function GetCacheHashKey() As RecordCacheHashKey Implements ICacheableRecord.GetCacheHashKey
+            Dim recordId As KeyValue = Nothing
+            If _IsExistsInDatabase Then
+                recordId = Me.PrimaryKeyValue
+            End If
+            Dim hashKey As RecordCacheHashKey = CreateHashKey(Of KeyValue)(Me.TableAccess, recordId, _IsWritable)
+            hashKey.VirtualId = _TemporaryId
+            Return hashKey
+        End Function
+
+        ''' <summary>
+        ''' Change flags follow TableAccess.SelectedColumns, like the values.
+        ''' </summary>
+        Public Function IsValueChanged(col As BaseColumn) As Boolean Implements ICacheableRecord.IsValueChanged
+            Dim index As Integer = Me.GetColumnIndex(col)
+            Return index >= 0 AndAlso _ColumnChanged IsNot Nothing AndAlso index < _ColumnChanged.Length AndAlso _ColumnChanged(index)
+        End Function
+
+        Public Sub SetIsValueChanged(col As BaseColumn, bIsChanged As Boolean) Implements ICacheableRecord.SetIsValueChanged
+            Dim index As Integer = Me.GetColumnIndex(col)
+            If index < 0 Then
+                Return
+            End If
+            If _ColumnChanged Is Nothing OrElse _ColumnChanged.Length < Me.TableAccess.SelectedColumns.Count Then
+                ReDim Preserve _ColumnChanged(Me.TableAccess.SelectedColumns.Count - 1)
+            End If
+            _ColumnChanged(index) = bIsChanged
+        End Sub
+
+        Public ReadOnly Property IsAnyValueChanged() As Boolean Implements ICacheableRecord.IsAnyValueChanged
+            Get
+                Return _ColumnChanged IsNot Nothing AndAlso Array.IndexOf(_ColumnChanged, True) >= 0
+            End Get
+        End Property
+
+        Public Sub ClearValuesChanged() Implements ICacheableRecord.ClearValuesChanged
+            If _ColumnChanged IsNot Nothing Then
+                Array.Clear(_ColumnChanged, 0, _ColumnChanged.Length)
+            End If
+        End Sub
 
         Private Property ICacheableRecord_IsValid() As Boolean Implements ICacheableRecord.IsValid
             Get
@@ -1284,8 +1342,8 @@ Namespace Data
 
 #Region "Hash Key Generator Method"
 
-        Protected Friend Shared Function CreateHashKey(t As BaseTable,
-                                                         recordID As KeyValue,
+        Protected Friend Shared Function CreateHashKey(Of TKey As KeyValue)(t As BaseTable,
+                                                         recordID As TKey,
                                                          bIsWritable As Boolean) As RecordCacheHashKey
 
             Dim hashKey As RecordCacheHashKey

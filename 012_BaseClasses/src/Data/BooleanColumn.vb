@@ -244,12 +244,12 @@ Namespace Data
             Throw New ArgumentNullException("generationArgs")
         End If
 
-        Dim adapter As BaseClasses.Data.SqlProvider.IRelationalDataAdapter = generationArgs.Adapter
+        Dim adapter As BaseClasses.IRelationalDataAdapter = generationArgs.Adapter
         If adapter Is Nothing Then
             Throw New ArgumentNullException("The adapter is nothing.")
         End If
 
-        Dim encoder As BaseClasses.Data.SqlProvider.IAdapterSqlFragmentEncoder = generationArgs.Encoder
+        Dim encoder As BaseClasses.IAdapterSqlFragmentEncoder = generationArgs.Encoder
         If encoder Is Nothing Then
             Throw New ArgumentNullException("The adapter encoder is nothing.")
         End If
@@ -285,8 +285,8 @@ Namespace Data
         Try
             If DataTypes.IsTypeCodeBoolean(Me.DbDataSystemType) Or DataTypes.IsTypeCodeNumeric(Me.DbDataSystemType) Then
 
-                Dim adapter As BaseClasses.Data.SqlProvider.IRelationalDataAdapter = generationArgs.Adapter
-                Dim encoder As BaseClasses.Data.SqlProvider.IAdapterSqlFragmentEncoder = generationArgs.Encoder
+                Dim adapter As BaseClasses.IRelationalDataAdapter = generationArgs.Adapter
+                Dim encoder As BaseClasses.IAdapterSqlFragmentEncoder = generationArgs.Encoder
 
                 ' The string form of the value is compared case-insensitively with TrueValues, so
                 ' Boolean True ("True") matches "TRUE".

@@ -312,7 +312,7 @@ Public Class GroupBy
     ''' <summary>
     ''' Two Nothing values are equal. Nothing against an instance is not equal.
     ''' </summary>
-    Public Shared Function Equals(obj1 As GroupBy, obj2 As GroupBy) As Boolean
+    Public Overloads Shared Function Equals(obj1 As GroupBy, obj2 As GroupBy) As Boolean
         If IsNothing(obj1) AndAlso IsNothing(obj2) Then Return True
         If IsNothing(obj1) Then Return False
         Return obj1.Equals(obj2)

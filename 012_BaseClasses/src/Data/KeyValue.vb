@@ -208,7 +208,7 @@ Namespace Data
         ''' <param name="childKey"></param>
         ''' <param name="parentRecord"></param>
         ''' <remarks></remarks>
-        Public Sub AddElementsFromChildKey(ByVal childKey As Data.ForeignKey, ByVal parentRecord As Data.IRecord)
+        Public Sub AddElementsFromChildKey(ByVal childKey As Data.ForeignKey, ByVal parentRecord As BaseClasses.IRecord)
             If IsNothing(childKey) Then
                 Throw New ArgumentNullException("k")
             End If

@@ -172,7 +172,7 @@ Namespace Data
         End Function
 
 
-        Public Function GetWritableRecord() As Data.IRecord
+        Public Function GetWritableRecord() As BaseClasses.IRecord
             ' A writable record is returned as it is. A read-only record that was never created
             ' has no ID to load a writable copy by.
             If IsReadOnly = False Then
@@ -359,7 +359,7 @@ Namespace Data
 
                 ' The query is filtered to this record's primary key, and only the first returned
                 ' row is used.
-                Dim formSpecificFilter As Data.SqlFilter = New PrimaryKeyValueFilter(TableAccess.TableDefinition.PrimaryKey, PrimaryKeyValue)
+                Dim formSpecificFilter As BaseFilter = New PrimaryKeyValueFilter(TableAccess.TableDefinition.PrimaryKey, PrimaryKeyValue)
                 Dim rowCount As Integer = 1
 
                 Dim l_Array As ArrayList

@@ -118,7 +118,7 @@ Namespace Data
             End If
         End Sub
 
-        Public Sub PostDeleteOneRecord(ByVal id As KeyValue)
+        Public Sub PostDeleteOneRecord(ByVal id As KeyValue) Implements IPrimaryKeyTable.PostDeleteOneRecord
 
             ' prepare posting parameters
             Dim Params As New List(Of KeyValuePair(Of String, String))

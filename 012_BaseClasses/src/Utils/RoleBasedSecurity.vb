@@ -222,7 +222,7 @@ Namespace Utils
                 Return True
             Else
                 [raiseEvent] = New LogInEventArgs(Events.LoggedIn, "", userName, False)
-                LogOut()
+                Logout(Nothing)
                 Return False
             End If
 
@@ -382,6 +382,28 @@ Namespace Utils
                 ClearLoginInfo()
             End If
             Return False
+        End Function
+
+        ''' <summary>
+        ''' Raises LoggingOut (a cancel keeps the user signed in), clears the login information and
+        ''' raises LoggedOut.
+        ''' </summary>
+        Public Function Logout(ByVal page As BaseClasses.Web.UI.BasePage) As Boolean Implements ISecurity.Logout
+            Dim [raiseEvent] As LogInEventArgs
+            Dim userID As String = GetUserID()
+            Dim userName As String = GetUserName()
+            If userID = "" Then
+                [raiseEvent] = New LogInEventArgs(Events.LoggingOut)
+            Else
+                [raiseEvent] = New LogInEventArgs(Events.LoggingOut, userID, userName, True)
+            End If
+            _loggingInDelegate([raiseEvent])
+            If [raiseEvent].Cancel Then
+                Return False
+            End If
+            ClearLoginInfo()
+            _loggingInDelegate(New LogInEventArgs(Events.LoggedOut, userID, userName, False))
+            Return True
         End Function
 
         Private Sub ClearLoginInfo()

@@ -1,14 +1,14 @@
 Imports Microsoft.VisualBasic
 Namespace Utils
 	Public Class SharePointGroups
-		Implements BaseClasses.Utils.IRolesManagement
+		Implements BaseClasses.IRolesManagement
 
 #Region "IRolesManagement Members"
 		''' <summary>
 		''' Checks run in this order: security off or no required roles, then the public "All Sites"
 		''' keywords, then a per-site comparison. Any exception denies access.
 		''' </summary>
-		Public Function ValidateUserRoles(ByVal roles As String) As SecurityControls.ValidationResults Implements BaseClasses.Utils.IRolesManagement.ValidateUserRoles
+		Public Function ValidateUserRoles(ByVal roles As String) As SecurityControls.ValidationResults Implements BaseClasses.IRolesManagement.ValidateUserRoles
 			Dim _ValidationResult As SecurityControls.ValidationResults
 			Try
 				' Any AuthenticationType other than "None" counts as security on.
@@ -182,7 +182,7 @@ Namespace Utils
 		''' All arguments are ignored. Roles come from the SharePoint functions, or "" when none are
 		''' configured.
 		''' </summary>
-		Public Function GetUserRoles(ByVal userName As String, ByVal password As String, ByVal providerCS As String, ByVal domains() As String) As String Implements BaseClasses.Utils.IRolesManagement.GetUserRoles
+		Public Function GetUserRoles(ByVal userName As String, ByVal password As String, ByVal providerCS As String, ByVal domains() As String) As String Implements BaseClasses.IRolesManagement.GetUserRoles
 			Dim _sp_roles As String = ""
 			If Not BaseClasses.Configuration.ApplicationSettings.Current.CurrentSharePointFunctions Is Nothing Then
 				_sp_roles = BaseClasses.Configuration.ApplicationSettings.Current.CurrentSharePointFunctions.GetUserRoles()
@@ -195,7 +195,7 @@ Namespace Utils
 		''' Otherwise returns the text between the first "&lt;SP&gt;" and the first "&lt;/SP&gt;",
 		''' e.g. "a&lt;SP&gt;S1|Admin&lt;/SP&gt;" gives "S1|Admin".
 		''' </summary>
-		Public Function GetMatchingRoles(ByVal requiredRoles As String) As String Implements BaseClasses.Utils.IRolesManagement.GetMatchingRoles
+		Public Function GetMatchingRoles(ByVal requiredRoles As String) As String Implements BaseClasses.IRolesManagement.GetMatchingRoles
 			If requiredRoles Is Nothing Then Return Nothing 'no check required
 			If requiredRoles = "" Then Return "" 'user does not have any required roles
 			Dim _startPos As Integer = requiredRoles.IndexOf("<SP>", StringComparison.InvariantCulture)

@@ -194,7 +194,7 @@ Namespace Utils
 
 				End Try
 			End If
-			Dim _rolesManagement As BaseClasses.Utils.IRolesManagement = BaseClasses.Configuration.ApplicationSettings.Current.CurrentRoleManagement
+			Dim _rolesManagement As BaseClasses.IRolesManagement = BaseClasses.Configuration.ApplicationSettings.Current.CurrentRoleManagement
 			Return (_rolesManagement.ValidateUserRoles(appRoles))
 		End Function
 

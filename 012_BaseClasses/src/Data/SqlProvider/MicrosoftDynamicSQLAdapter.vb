@@ -12,7 +12,7 @@ Namespace Data.SqlProvider
   ''' rethrown as the exception returned by ConvertDBException.
   ''' </summary>
   Public MustInherit Class MicrosoftDynamicSQLAdapter
-    Implements BaseClasses.Data.IRelationalDataAdapter
+    Implements BaseClasses.IRelationalDataAdapter
 
 #Region "SQL Statement Templates"
 
@@ -63,7 +63,7 @@ Namespace Data.SqlProvider
 
     Private _DisableStoredProcedure As Boolean = False
 
-    Public Property DisableStoredProcedures() As Boolean Implements BaseClasses.Data.IRelationalDataAdapter.DisableStoredProcedures
+    Public Property DisableStoredProcedures() As Boolean Implements BaseClasses.IRelationalDataAdapter.DisableStoredProcedures
       Get
         Return _DisableStoredProcedure
       End Get
@@ -175,7 +175,7 @@ Namespace Data.SqlProvider
 
     Private _AdapterMetaData As AdapterMetaData
 
-    Public Overridable ReadOnly Property AdapterMetaData As AdapterMetaData Implements BaseClasses.Data.IRelationalDataAdapter.AdapterMetaData
+    Public Overridable ReadOnly Property AdapterMetaData As AdapterMetaData Implements BaseClasses.IRelationalDataAdapter.AdapterMetaData
       Get
         Return Me._AdapterMetaData
       End Get
@@ -191,7 +191,7 @@ Namespace Data.SqlProvider
     ''' </summary>
     Public Overridable Function GetCount(table As TableDefinition, _
       selection As SqlBuilderColumnSelection, join As BaseFilter, filter As BaseFilter) As Long _
-      Implements BaseClasses.Data.IRelationalDataAdapter.GetCount
+      Implements BaseClasses.IRelationalDataAdapter.GetCount
 
       Dim strSql As String ' non parameterized query to fill
       Dim strTableAlias As String ' table alias for outer select clause
@@ -354,7 +354,7 @@ Namespace Data.SqlProvider
       groupBy As GroupBy, sortOrder As OrderBy, _
       startIndex As Integer, count As Integer, ByRef totalCount As Integer, fromdataSource As Boolean) _
       As System.Collections.ArrayList _
-      Implements BaseClasses.Data.IRelationalDataAdapter.GetRecordValues
+      Implements BaseClasses.IRelationalDataAdapter.GetRecordValues
 
       Dim getCount As Boolean = False
 
@@ -1868,7 +1868,7 @@ Jump:
       groupBy As GroupBy, sortOrder As OrderBy, _
       startIndex As Integer, count As Integer, _
       ByRef totalCount As Integer) As ArrayList _
-      Implements BaseClasses.Data.IRelationalDataAdapter.GetColumnValues
+      Implements BaseClasses.IRelationalDataAdapter.GetColumnValues
 
       Dim result As ArrayList = Me.GetRecordValues(table, requestedSelection, workingSelection, distinctSelection, join, filter, groupBy, sortOrder, startIndex, count, totalCount, False)
 
@@ -1888,7 +1888,7 @@ Jump:
                                              groupBy As GroupBy, sortOrder As OrderBy, _
                                              startIndex As Integer, count As Integer, _
                                              ByRef totalCount As Integer) As RecordValue _
-      Implements BaseClasses.Data.IRelationalDataAdapter.GetStatistic
+      Implements BaseClasses.IRelationalDataAdapter.GetStatistic
 
       Dim result As ArrayList = Me.GetRecordValues(table, requestedSelection, _
                                                    workingSelection, distinctSelection, join, filter, groupBy, sortOrder, startIndex, count, totalCount, False)
@@ -1916,7 +1916,7 @@ Jump:
       distinctSelection As SqlBuilderColumnSelection, join As BaseFilter, filter As BaseFilter, _
       groupBy As GroupBy, sortOrder As OrderBy, _
       startIndex As Integer, count As Integer, ByRef totalCount As Integer, format As String) As String _
-      Implements BaseClasses.Data.IRelationalDataAdapter.ExportRecordData
+      Implements BaseClasses.IRelationalDataAdapter.ExportRecordData
 
       If table Is Nothing Then Throw New ArgumentNullException("table")
       If requestedSelection Is Nothing Then Throw New ArgumentNullException("selection")
@@ -2043,7 +2043,7 @@ Jump:
     'Insert record
     ' the recvalue parameter contains the values to register ordered by the column Number of table.ColumnList
     Public Overridable Function InsertRecord(table As TableDefinition, recVal As RecordValue, columnsChanged As Boolean()) As KeyValue _
-      Implements BaseClasses.Data.IRelationalDataAdapter.InsertRecord
+      Implements BaseClasses.IRelationalDataAdapter.InsertRecord
 
 
       ' Inserts one record on the current transaction and returns its key, built from returned
@@ -2213,7 +2213,7 @@ Jump:
     ''' </summary>
     Public Overridable Sub UpdateRecord(table As TableDefinition, _
         recordId As KeyValue, recValue As RecordValue, columnsChanged() As Boolean) _
-        Implements BaseClasses.Data.IRelationalDataAdapter.UpdateRecord
+        Implements BaseClasses.IRelationalDataAdapter.UpdateRecord
 
 
       'update sql statement
@@ -2284,7 +2284,7 @@ Jump:
     Public Overridable Sub DeleteRecords(table As TableDefinition, _
                                          filter As BaseFilter, sortOrder As OrderBy, _
       startIndex As Integer, count As Integer, ByRef totalCount As Integer) _
-      Implements BaseClasses.Data.IRelationalDataAdapter.DeleteRecords
+      Implements BaseClasses.IRelationalDataAdapter.DeleteRecords
 
       Dim requestPageIndex As Integer = startIndex + 1 ' index of 1 sucks, action is right here before we need to adjust count.
 

@@ -115,7 +115,7 @@ Namespace Web.UI.WebControls
 
 	  End Sub
 
-	  Protected Overridable Function IPostBackDataHandler_LoadPostData(ByVal postDataKey As String, ByVal postCollection As System.Collections.Specialized.NameValueCollection) As Boolean Implements System.Web.UI.IPostBackDataHandler.LoadPostData
+	  Protected Overridable Function LoadPostData(ByVal postDataKey As String, ByVal postCollection As System.Collections.Specialized.NameValueCollection) As Boolean Implements System.Web.UI.IPostBackDataHandler.LoadPostData
 
 		 ' If the key was posted more than once, only the first value is used.
 		 Dim currentValue As String = postCollection.GetValues(postDataKey)(0)
