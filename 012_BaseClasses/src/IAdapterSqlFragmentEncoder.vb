@@ -31,6 +31,7 @@ Public Interface IAdapterSqlFragmentEncoder
 	''' it.
 	''' </summary>
 	Function ConvertDBException(e As Exception, msg As String, adapter As IRelationalDataAdapter) As Exception
+	ReadOnly Property IsEmptyStringEqualsNull(adapter As IRelationalDataAdapter) As Boolean
 	Function GetConcatOperator(adapter As IRelationalDataAdapter) As String
 	''' <summary>
 	''' True and false literals come from the encoder because they differ per adapter call.

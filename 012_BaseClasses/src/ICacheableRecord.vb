@@ -11,6 +11,7 @@ Public Interface ICacheableRecord
 	Property IsWritable() As Boolean
 	Property IsExistsInDatabase() As Boolean
 	Property IsAutoSaveEnabled() As Boolean
+	Property IsSaved() As Boolean
 	Property VirtualID() As String
 	Property RecordValue() As RecordValue
 	''' <summary>
@@ -40,4 +41,5 @@ Public Interface ICacheableRecord
 
 	ReadOnly Property IsAnyValueChanged() As Boolean
 	Sub ClearValuesChanged()
+	Sub OnReadRecord(e As EventArgs)
 End Interface

@@ -3,6 +3,7 @@ Imports BaseClasses.Data
 Public Interface IRecord
 	ReadOnly Property IsReadOnly() As Boolean
 	ReadOnly Property IsCreated() As Boolean
+	Property TableAccess() As BaseTable
 
 	Function GetValue(col As BaseColumn) As ColumnValue
 	''' <summary>

@@ -704,7 +704,7 @@ Namespace Data
                 Case BaseFilter.ComparisonOperator.EqualsTo, BaseFilter.ComparisonOperator.Not_Equals
                     ' When searching a string column for NULL, a test against '' is OR-ed in, so
                     ' empty strings match too.
-                    If StringUtils.InvariantUCase(adjustedRightOperand) = "NULL" AndAlso leftOperand.IsColumnValueTypeString AndAlso encode(baseDataTable) Then
+                    If StringUtils.InvariantUCase(adjustedRightOperand) = "NULL" AndAlso leftOperand.IsColumnValueTypeString AndAlso encode.IsEmptyStringEqualsNull(baseDataTable) Then
                         ' Handling the case where we are searching a string column for Null.
                         ' technically Null = Null
                         ' but in SQL Null <> Null

@@ -60,7 +60,7 @@ Namespace Data
         ''' Called by a DBVTable after it has read this record
         '''   from the database.
         ''' </summary>
-        Public Overridable Sub OnReadRecord(e As EventArgs)
+        Public Overridable Sub OnReadRecord(e As EventArgs) Implements ICacheableRecord.OnReadRecord
             RaiseEvent ReadRecord(Me, e)
         End Sub
 #End Region
@@ -131,7 +131,7 @@ Namespace Data
         ''' <summary>
         ''' Most members read TableAccess.TableDefinition and assume it is set.
         ''' </summary>
-        Public Property TableAccess As BaseTable
+        Public Property TableAccess As BaseTable Implements IRecord.TableAccess
 
         Public Overridable ReadOnly Property IsReadOnly() As Boolean _
             Implements IRecord.IsReadOnly
@@ -158,6 +158,29 @@ Namespace Data
         ''' </summary>
         Public Sub New(ByVal ta As BaseTable)
             Me.New(ta, Nothing)
+        End Sub
+
+        ''' <summary>
+        ''' Creates a record of the table; with rec, a copy of rec's values, change flags, key and
+        ''' state, so the copy can be changed without touching rec. Without rec the record has an
+        ''' empty value for each selected column.
+        ''' </summary>
+        Protected Sub New(ByVal ta As BaseTable, ByVal rec As BaseRecord)
+            Me.TableAccess = ta
+            If rec Is Nothing Then
+                Dim count As Integer = 0
+                If ta IsNot Nothing AndAlso ta.SelectedColumns IsNot Nothing Then count = ta.SelectedColumns.Count
+                Me.RecordValue = New RecordValue(count)
+                Return
+            End If
+            Me.RecordValue = New RecordValue(CType(rec.RecordValue.ColumnValues.Clone(), ColumnValue()), rec.RecordValue.CheckSumValue)
+            If rec._ColumnChanged IsNot Nothing Then _ColumnChanged = CType(rec._ColumnChanged.Clone(), Boolean())
+            Me.PrimaryKeyValue = rec.PrimaryKeyValue
+            _TemporaryId = rec._TemporaryId
+            _IsValid = rec._IsValid
+            _IsSaved = rec._IsSaved
+            _IsExistsInDatabase = rec._IsExistsInDatabase
+            _IsAutoSaveEnabled = rec._IsAutoSaveEnabled
         End Sub
 
 #End Region
@@ -326,6 +349,48 @@ Namespace Data
 
 #End Region
 
+#Region "REST serialization"
+
+        ''' <summary>
+        ''' The record as the web service takes it: an element named name holding the table name,
+        ''' the record's key, state, change flags and values.
+        ''' </summary>
+        Public Function SerializeXML(ByVal name As String) As XmlElement
+            Dim myElement As XmlElement = XmlDataObjectDefinition.MakeXmlElementNode(name)
+            myElement.AppendChild(XmlDataObjectDefinition.MakeXmlElementNode(XmlDataObjectDefinition.IML_TAG_TABLEACCESS, Me.TableAccess.TableDefinition.TableCodeName))
+            If Me.PrimaryKeyValue IsNot Nothing Then
+                myElement.AppendChild(XmlDataObjectDefinition.MakeXmlElementNode(XmlDataObjectDefinition.IML_TAG_PRIMARY_KEY_VALUE, Me.PrimaryKeyValue.ToXmlString()))
+            End If
+            myElement.AppendChild(XmlDataObjectDefinition.MakeXmlElementNode(XmlDataObjectDefinition.IML_TAG_IS_EXISTING_IN_DATABASE, CStr(_IsExistsInDatabase)))
+            If _ColumnChanged IsNot Nothing Then
+                myElement.AppendChild(XmlDataObjectDefinition.SerializeBooleansToXmlElement(_ColumnChanged, XmlDataObjectDefinition.IML_TAG_COLUMNS_CHANGED, XmlDataObjectDefinition.IML_TAG_COLUMN_CHANGED))
+            End If
+            myElement.AppendChild(XmlDataObjectDefinition.SerializeRecordValueToXmlElement(Me.RecordValue))
+            Return myElement
+        End Function
+
+        ''' <summary>
+        ''' Reads the values, key and state written by SerializeXML back into this record.
+        ''' </summary>
+        Public Sub DeSerializeFromXml(ByVal myElementStr As String)
+            Dim myElement As XmlElement = XmlDataObjectDefinition.MakeXmlElementFromString(myElementStr)
+            Me.RecordValue = XmlDataObjectDefinition.DeserializeRecordValueFromXmlElement(myElement, XmlDataObjectDefinition.IML_TAG_RECORDVALUE)
+            Dim key As String = XmlDataObjectDefinition.DeserializeElementNode(myElement, XmlDataObjectDefinition.IML_TAG_PRIMARY_KEY_VALUE)
+            If Not String.IsNullOrEmpty(key) Then
+                Me.PrimaryKeyValue = KeyValue.XmlToKey(key)
+            End If
+            Dim exists As String = XmlDataObjectDefinition.DeserializeElementNode(myElement, XmlDataObjectDefinition.IML_TAG_IS_EXISTING_IN_DATABASE)
+            If Not String.IsNullOrEmpty(exists) Then
+                _IsExistsInDatabase = CBool(exists)
+            End If
+            If myElement(XmlDataObjectDefinition.IML_TAG_COLUMNS_CHANGED) IsNot Nothing Then
+                _ColumnChanged = XmlDataObjectDefinition.DeserializeBooleansFromXmlElement(myElement, XmlDataObjectDefinition.IML_TAG_COLUMNS_CHANGED, XmlDataObjectDefinition.IML_TAG_COLUMN_CHANGED)
+            End If
+            _IsValid = True
+        End Sub
+
+#End Region
+
 #Region "Primary Record State"
 
         ''' <summary>
@@ -355,7 +420,7 @@ Namespace Data
 
         Private _TemporaryId As String
 
-        Private Property ICacheableRecord_RecordValue() As RecordValue Implements ICacheableRecord.RecordValue
+        Public Property RecordValue() As RecordValue Implements ICacheableRecord.RecordValue
             Get
                 Return _RecordValue
             End Get
@@ -422,7 +487,7 @@ Namespace Data
             End If
         End Sub
 
-        Private Property ICacheableRecord_IsValid() As Boolean Implements ICacheableRecord.IsValid
+        Public Property IsValid() As Boolean Implements ICacheableRecord.IsValid
             Get
                 Return _IsValid
             End Get
@@ -448,7 +513,7 @@ Namespace Data
         ''' <remarks>If the underlying database is no longer available when performing a Save(),
         ''' then a timeout will occur. If the user resolves the database issue and attempts to 
         ''' perform a Save() again, IsSaved could potentially be True again.</remarks>
-        Protected Overridable Property IsSaved As Boolean
+        Protected Overridable Property IsSaved As Boolean Implements ICacheableRecord.IsSaved
             Get
                 ' A record not yet in the database always reports unsaved, whatever _IsSaved
                 ' holds. Save on a new record therefore never returns early.
@@ -481,7 +546,7 @@ Namespace Data
 
         End Sub
 
-        Private Property ICacheableRecord_IsWritable() As Boolean Implements ICacheableRecord.IsWritable
+        Public Property IsWritable() As Boolean Implements ICacheableRecord.IsWritable
             Get
                 Return _IsWritable
             End Get
@@ -533,7 +598,7 @@ Namespace Data
         End Sub
 
 
-        Private Property ICacheableRecord_IsAutoSaveEnabled() As Boolean Implements ICacheableRecord.IsAutoSaveEnabled
+        Public Property IsAutoSaveEnabled() As Boolean Implements ICacheableRecord.IsAutoSaveEnabled
             Get
                 Return _IsAutoSaveEnabled
             End Get
@@ -554,7 +619,7 @@ Namespace Data
         ''' <summary>
         ''' Gets the "internal" value. Namely, this does not go through the Table select pipeline.
         ''' </summary>
-        Private Function ICacheableRecord_GetInternalValue(col As BaseColumn) As ColumnValue Implements ICacheableRecord.GetInternalValue
+        Public Function GetInternalValue(col As BaseColumn) As ColumnValue Implements ICacheableRecord.GetInternalValue
 
             Dim index As Integer =
                     Me.GetColumnIndex(col)
@@ -572,7 +637,7 @@ Namespace Data
         ''' <summary>
         ''' Sets the "internal", non-parsed value from the result set.
         ''' </summary>
-        Private Sub ICacheableRecord_SetInternalValue(col As BaseColumn, val As ColumnValue) Implements ICacheableRecord.SetInternalValue
+        Public Sub SetInternalValue(col As BaseColumn, val As ColumnValue) Implements ICacheableRecord.SetInternalValue
 
             Dim index As Integer =
                     Me.GetColumnIndex(col)
@@ -642,7 +707,7 @@ Namespace Data
         ''' <summary>
         ''' Gets the "internal", non-parsed value from the result set.
         ''' </summary>
-        Private Function ICacheableRecord_GetInternalValue(key As ForeignKey) As KeyValue Implements ICacheableRecord.GetInternalValue
+        Public Function GetInternalValue(key As ForeignKey) As KeyValue Implements ICacheableRecord.GetInternalValue
 
             If IsNothing(key) Then
                 Throw New ArgumentNullException("key")
@@ -674,7 +739,7 @@ Namespace Data
         ''' <summary>
         ''' Sets the "internal", non-parsed value from the result set.
         ''' </summary>
-        Private Sub ICacheableRecord_SetInternalValue(key As ForeignKey, val As KeyValue) Implements ICacheableRecord.SetInternalValue
+        Public Sub SetInternalValue(key As ForeignKey, val As KeyValue) Implements ICacheableRecord.SetInternalValue
 
             If IsNothing(key) Then
                 Throw New ArgumentNullException("key")
@@ -702,7 +767,7 @@ Namespace Data
         ''' <summary>
         ''' Gets the "internal", non-parsed value from the result set.
         ''' </summary>
-        Private Function ICacheableRecord_GetInternalValue(key As PrimaryKey) As KeyValue Implements ICacheableRecord.GetInternalValue
+        Public Function GetInternalValue(key As PrimaryKey) As KeyValue Implements ICacheableRecord.GetInternalValue
 
             If IsNothing(key) Then
                 Throw New ArgumentNullException("key")
@@ -734,7 +799,7 @@ Namespace Data
         ''' <summary>
         ''' Sets the "internal", non-parsed value from the result set.
         ''' </summary>
-        Private Sub ICacheableRecord_SetInternalValue(key As PrimaryKey, val As KeyValue) Implements ICacheableRecord.SetInternalValue
+        Public Sub SetInternalValue(key As PrimaryKey, val As KeyValue) Implements ICacheableRecord.SetInternalValue
 
             If IsNothing(key) Then
                 Throw New ArgumentNullException("key")
@@ -758,7 +823,7 @@ Namespace Data
 
 #Region "CheckSum Get/Set"
 
-        Private Sub ICacheableRecord_SetInternalValue(val As CheckSumValue) Implements ICacheableRecord.SetInternalValue
+        Public Sub SetInternalValue(val As CheckSumValue) Implements ICacheableRecord.SetInternalValue
             Me.RecordValue.CheckSumValue = val
         End Sub
 

@@ -325,6 +325,16 @@ Namespace Data
         End Sub
 
 #Region "Data Access and Manipulation"
+        ''' <summary>
+        ''' Takes the record's key from its primary key columns (their internal values, so no
+        ''' reload is triggered).
+        ''' </summary>
+        Protected Overridable Sub InitializeId()
+            Dim id As New KeyValue()
+            id.AddElements(TableAccess.TableDefinition.PrimaryKey, Me, True)
+            PrimaryKeyValue = id
+        End Sub
+
         Protected Overridable Sub EnsureIsValid()
             If DirectCast(Me, ICacheableRecord).IsValid = False Then
                 LoadDataFromDatabase()

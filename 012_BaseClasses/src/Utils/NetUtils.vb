@@ -1090,7 +1090,7 @@ Namespace Utils
 			End If
 
 			Try
-				Dim resolver As New Xml.XmlUrlResolver
+				Dim resolver As New System.Xml.XmlUrlResolver
 				' Resolving the request url against itself gives a Uri built the same way as the
 				' other side.
 				Dim rursl As Uri = resolver.ResolveUri(r.Url, r.Url.ToString())

@@ -74,11 +74,7 @@ Namespace Data.SqlProvider
             Return RDbAdapterUtils.ExplicitlyCastExpression(operand, toType, adapter.AdapterMetaData.AdapterType)
         End Function
 
-        ''' <summary>
-        ''' Not declared with Implements, so code holding only an IAdapterSqlFragmentEncoder cannot
-        ''' reach this property.
-        ''' </summary>
-        ReadOnly Property IsEmptyStringEqualsNull(ByVal adapter As IRelationalDataAdapter) As Boolean
+        ReadOnly Property IsEmptyStringEqualsNull(ByVal adapter As IRelationalDataAdapter) As Boolean Implements IAdapterSqlFragmentEncoder.IsEmptyStringEqualsNull
             Get
                 Return RDbAdapterUtils.IsEmptyStringEqualsNull(adapter.AdapterMetaData.AdapterType)
             End Get
