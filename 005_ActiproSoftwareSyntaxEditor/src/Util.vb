@@ -22,6 +22,7 @@ Public Class SyntaxEditorUtils
         VBDotNet
         XML
         CustomDynamic
+        ASPNET
     End Enum
 
     Public Shared Sub LoadLanguageDefinition(ByVal language As Language, ByVal languagePath As String, ByRef editor As SyntaxEditor)
