@@ -51,7 +51,7 @@ Partial Friend Class AddEditUrl
             Dim lines() As String = url.Split(delimiter, StringSplitOptions.RemoveEmptyEntries)
 
             ' If the user editing a particular URL attempts to submit multiple lines, flag an error.
-            If lines.Length > 1 AndAlso SPWebServicesGroup.UrlToEdit() <> "" Then
+            If lines.Length > 1 AndAlso SPWebServicesGroup.UrlToEdit <> "" Then
                 errString = "Only one URL is allowed when editing."
                 Return errString
             End If
@@ -88,8 +88,8 @@ Partial Friend Class AddEditUrl
 
         ' UrlToEdit must be set or cleared before construction, because it picks edit or add mode
         ' here and in ValidateUrl.
-        If SPWebServicesGroup.UrlToEdit() <> "" Then
-            tbxUrls.Text = SPWebServicesGroup.UrlToEdit()
+        If SPWebServicesGroup.UrlToEdit <> "" Then
+            tbxUrls.Text = SPWebServicesGroup.UrlToEdit
             Me.Name = "Edit the SharePoint site URL"
             Me.Text = "Edit the SharePoint site URL"
         Else
