@@ -174,7 +174,7 @@ Public Class SPUpdateLib
         ' file name is chosen.
         If Not Directory.Exists(spSitePath) Then Exit Sub
 
-        Dim resPath As String = Path.Combine(spSitePath, "resources\" & appName)
+        Dim resPath As String = Path.Combine(spSitePath, "resources", appName)
         If Not Directory.Exists(resPath) Then
             Exit Sub
         End If
@@ -192,7 +192,7 @@ Public Class SPUpdateLib
         MystrErr = ""
 
         ' ---- Deal with the web-config
-        sXmlFilePath = Path.Combine(resPath, "config\" & appName & "_Menu.config")
+        sXmlFilePath = Path.Combine(resPath, "config", appName & "_Menu.config")
         If File.Exists(sXmlFilePath) Then
             Try
                 If Not IsNothing(webApp) Then
@@ -290,7 +290,7 @@ Public Class SPUpdateLib
             For Each sourceTheme In themes
                 ' Removing the root plus a backslash leaves the theme folder name, e.g.
                 ' "...\App_Themes\Blue" gives "Blue".
-                siteDir = sourceTheme.Replace(sourceThemesRoot & "\", "")
+                siteDir = sourceTheme.Replace(sourceThemesRoot & Path.DirectorySeparatorChar, "")
                 siteTheme = Path.Combine(siteThemesRoot, siteDir)
                 ' Files are copied only into theme folders created in this run. A theme folder
                 ' that already exists on the site is skipped completely, even if it lacks some

@@ -1,0 +1,79 @@
+Imports System.Xml
+
+''' <summary>
+''' Job H1: the SharePoint feature (010) activated on a web application, with SPForDesignerHost doing
+''' SharePoint's part.
+''' </summary>
+Public Class SharePointTests
+    Implements IDisposable
+
+    Private ReadOnly _site As String = Path.Combine(Path.GetTempPath(), "spsite_" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly _res As String
+
+    Public Sub New()
+        _res = Path.Combine(_site, "resources", "MyApp")
+        Directory.CreateDirectory(Path.Combine(_res, "config"))
+        Directory.CreateDirectory(Path.Combine(_res, "App_GlobalResources"))
+        Directory.CreateDirectory(Path.Combine(_res, "App_Themes", "Blue"))
+        File.WriteAllText(Path.Combine(_site, "web.config"),
+            "<configuration><appSettings /><system.web><trust level=""WSS_Minimal"" /><httpModules /><httpHandlers /></system.web>" &
+            "<system.webServer><modules /><handlers /></system.webServer></configuration>")
+        File.WriteAllText(Path.Combine(_res, "config", "MyApp_Menu.config"),
+            "<configuration><appSettings><add key=""MenuFile"" value=""MyApp.menu"" /></appSettings></configuration>")
+        File.WriteAllText(Path.Combine(_res, "App_GlobalResources", "MyApp.resx"), "<root/>")
+        File.WriteAllText(Path.Combine(_res, "App_GlobalResources", "WssCore.resx"), "<root/>")
+        File.WriteAllText(Path.Combine(_res, "App_Themes", "Blue", "Style.css"), "a{}")
+        File.WriteAllText(Path.Combine(_res, "App_Themes", "Blue", "_Core.css"), "b{}")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(_site, True)
+    End Sub
+
+    Private Function WebConfig() As XmlDocument
+        Dim doc As New XmlDocument()
+        doc.Load(Path.Combine(_site, "web.config"))
+        Return doc
+    End Function
+
+    <Fact>
+    Public Sub FeatureActivatedWritesMenuConfigIntoWebConfigAndCopiesResourcesAndThemes()
+        SPForDesignerHost.SPHost.Activate(_site, "MyApp_Deploy")
+
+        Dim doc As XmlDocument = WebConfig()
+        Assert.Equal("MyApp.menu", doc.SelectSingleNode("configuration/appSettings/add[@key='MenuFile']/@value").Value)
+        Assert.Equal("WSS_Medium", doc.SelectSingleNode("configuration/system.web/trust/@level").Value)
+        Assert.NotNull(doc.SelectSingleNode("configuration/system.web/httpModules/add[@name='Session']"))
+        Assert.NotNull(doc.SelectSingleNode("configuration/system.web/httpHandlers/add[@path='ChartImg.axd']"))
+        Assert.NotNull(doc.SelectSingleNode("configuration/system.webServer/handlers/add[@name='ChartImageHandler']"))
+        Assert.True(File.Exists(Path.Combine(_site, "App_GlobalResources", "MyApp.resx")))
+        Assert.False(File.Exists(Path.Combine(_site, "App_GlobalResources", "WssCore.resx")))
+        Assert.True(File.Exists(Path.Combine(_site, "App_Themes", "Blue", "Style.css")))
+        Assert.False(File.Exists(Path.Combine(_site, "App_Themes", "Blue", "_Core.css")))
+    End Sub
+
+    <Fact>
+    Public Sub MissingMenuConfigLeavesWebConfigAsItWasAndStillCopiesFiles()
+        File.Delete(Path.Combine(_res, "config", "MyApp_Menu.config"))
+        Dim before As String = File.ReadAllText(Path.Combine(_site, "web.config"))
+
+        SPForDesignerHost.SPHost.Activate(_site, "MyApp_Deploy")
+
+        Assert.Equal(before, File.ReadAllText(Path.Combine(_site, "web.config")))
+        Assert.True(File.Exists(Path.Combine(_site, "App_Themes", "Blue", "Style.css")))
+    End Sub
+
+    <Fact>
+    Public Sub MissingThemesFailsTheActivationAndLogsTheStep()
+        Directory.Delete(Path.Combine(_res, "App_Themes"), True)
+
+        Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Sub() SPForDesignerHost.SPHost.Activate(_site, "MyApp_Deploy"))
+
+        Dim marker As String = "Please see the log file at "
+        Assert.Contains(marker, ex.Message)
+        Dim log As String = ex.Message.Substring(ex.Message.IndexOf(marker) + marker.Length)
+        Assert.Contains("copy .theme files failed", File.ReadAllText(log))
+        Assert.True(File.Exists(Path.Combine(_site, "App_GlobalResources", "MyApp.resx")))
+    End Sub
+
+End Class
