@@ -8,10 +8,6 @@ Namespace Microsoft.SharePoint.Administration
 
     Public Enum SPUrlZone
         [Default]
-        Intranet
-        Internet
-        Custom
-        Extranet
     End Enum
 
     Public Class SPIisSettings
@@ -124,6 +120,7 @@ Namespace Microsoft.SharePoint.Administration
         Public Sub ApplyWebConfigModifications()
             For Each webApp As SPWebApplication In WebApplications
                 Dim mods = webApp.StoredModifications.OrderBy(Function(m) m.Sequence).ToList()
+                If mods.Count = 0 Then Continue For
                 For Each zone As SPIisSettings In webApp.IisSettings.Values
                     Dim configPath As String = Path.Combine(zone.Path.FullName, "web.config")
                     Dim doc As New Xml.XmlDocument()

@@ -53,6 +53,27 @@ Public Class SharePointTests
     End Sub
 
     <Fact>
+    Public Sub FeatureOnTheWebServiceDeploysToTheWebApplicationThatHasIt()
+        Dim service = Microsoft.SharePoint.Administration.SPWebService.ContentService
+        Dim otherFolder As String = _site & "_other"
+        Directory.CreateDirectory(otherFolder)
+        Dim other As New Microsoft.SharePoint.Administration.SPWebApplication(service, otherFolder)
+        Dim webApp As New Microsoft.SharePoint.Administration.SPWebApplication(service, _site)
+        Dim feature As New Microsoft.SharePoint.SPFeature(New Microsoft.SharePoint.SPFeatureDefinition("MyApp_Deploy"), service)
+        webApp.Features.Add(feature)
+        Try
+            Call New SPForDesigner.FinishDesignerDeployment().FeatureActivated(New Microsoft.SharePoint.SPFeatureReceiverProperties(feature))
+        Finally
+            service.WebApplications.Remove(other)
+            service.WebApplications.Remove(webApp)
+        End Try
+
+        Assert.NotNull(WebConfig().SelectSingleNode("configuration/appSettings/add[@key='MenuFile']"))
+        Assert.Empty(Directory.GetFileSystemEntries(otherFolder))
+        Directory.Delete(otherFolder)
+    End Sub
+
+    <Fact>
     Public Sub MissingMenuConfigLeavesWebConfigAsItWasAndStillCopiesFiles()
         File.Delete(Path.Combine(_res, "config", "MyApp_Menu.config"))
         Dim before As String = File.ReadAllText(Path.Combine(_site, "web.config"))
