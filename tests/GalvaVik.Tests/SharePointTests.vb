@@ -85,15 +85,20 @@ Public Class SharePointTests
     End Sub
 
     <Fact>
-    Public Sub MissingThemesFailsTheActivationAndLogsTheStep()
+    Public Sub FailedStepsFailTheActivationAndAreLoggedAfterTheOtherStepsRan()
+        ' A web.config without system.webServer cannot take the module and handler entries.
+        File.WriteAllText(Path.Combine(_site, "web.config"),
+            "<configuration><appSettings /><system.web><trust level=""WSS_Minimal"" /><httpModules /><httpHandlers /></system.web></configuration>")
         Directory.Delete(Path.Combine(_res, "App_Themes"), True)
 
         Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Sub() SPForDesignerHost.SPHost.Activate(_site, "MyApp_Deploy"))
 
         Dim marker As String = "Please see the log file at "
         Assert.Contains(marker, ex.Message)
-        Dim log As String = ex.Message.Substring(ex.Message.IndexOf(marker) + marker.Length)
-        Assert.Contains("copy .theme files failed", File.ReadAllText(log))
+        Dim log As String = File.ReadAllText(ex.Message.Substring(ex.Message.IndexOf(marker) + marker.Length))
+        Assert.Contains("update web.config failed", log)
+        Assert.Contains("copy .theme files failed", log)
+        Assert.Null(WebConfig().SelectSingleNode("configuration/appSettings/add"))
         Assert.True(File.Exists(Path.Combine(_site, "App_GlobalResources", "MyApp.resx")))
     End Sub
 
