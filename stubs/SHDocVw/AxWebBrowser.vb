@@ -35,7 +35,7 @@ Namespace AxSHDocVw
 
     Public Class AxWebBrowser
         Inherits Control
-        Implements SHDocVw.WebBrowser
+        Implements SHDocVw.WebBrowser, System.ComponentModel.ISupportInitialize
 
         Private Const INET_E_INVALID_URL As Integer = &H800C0002
         Private Const INET_E_CANNOT_CONNECT As Integer = &H800C0004
@@ -44,6 +44,8 @@ Namespace AxSHDocVw
 
         Private ReadOnly _history As New Stack(Of String)
         Private _locationURL As String = ""
+        Private _initializing As Boolean
+        Private _pendingURL As String
 
         Public Event DocumentComplete As DWebBrowserEvents2_DocumentCompleteEventHandler
         Public Event NavigateError As DWebBrowserEvents2_NavigateErrorEventHandler
@@ -65,6 +67,11 @@ Namespace AxSHDocVw
 
         Public Sub Navigate(ByVal URL As String, Optional ByVal Flags As Object = Nothing, Optional ByVal TargetFrameName As Object = Nothing,
                             Optional ByVal PostData As Object = Nothing, Optional ByVal Headers As Object = Nothing) Implements SHDocVw.WebBrowser.Navigate
+            If _initializing Then
+                ' Held until EndInit: the control is not ready while the form sets it up.
+                _pendingURL = URL
+                Return
+            End If
             Busy = True
             Try
                 Dim text As String = Nothing
@@ -82,6 +89,19 @@ Namespace AxSHDocVw
                 Busy = False
             End Try
             RaiseEvent DocumentComplete(Me, New DWebBrowserEvents2_DocumentCompleteEvent(Me, URL))
+        End Sub
+
+        Public Sub BeginInit() Implements System.ComponentModel.ISupportInitialize.BeginInit
+            _initializing = True
+        End Sub
+
+        Public Sub EndInit() Implements System.ComponentModel.ISupportInitialize.EndInit
+            _initializing = False
+            If _pendingURL IsNot Nothing Then
+                Dim url As String = _pendingURL
+                _pendingURL = Nothing
+                Navigate(url)
+            End If
         End Sub
 
         Public Sub GoBack()
