@@ -38,7 +38,7 @@ Public Class SharePointTests
 
     <Fact>
     Public Sub FeatureActivatedWritesMenuConfigIntoWebConfigAndCopiesResourcesAndThemes()
-        SPForDesignerHost.SPHost.Activate(_site, "MyApp_Deploy")
+        Assert.Equal(0, SPForDesignerHost.SPHost.Main({_site, "MyApp_Deploy"}))
 
         Dim doc As XmlDocument = WebConfig()
         Assert.Equal("MyApp.menu", doc.SelectSingleNode("configuration/appSettings/add[@key='MenuFile']/@value").Value)
