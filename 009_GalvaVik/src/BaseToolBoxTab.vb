@@ -105,7 +105,7 @@ Friend MustInherit Class BaseToolBoxTab
         lstrTreeViewNodeName = lstrTreeViewNodeName & node.Text
         lstrTreeViewNodeName = ";" & lstrTreeViewNodeName.ToLowerInvariant() & ";"
         Select Case deviceSize
-            Case GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop
+            Case GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large
                 If panelType = "Add One Record" Then
                     If lstrUnsupportedItemsForNewOne.IndexOf(lstrTreeViewNodeName) >= 0 Then
                         Return True
@@ -131,7 +131,7 @@ Friend MustInherit Class BaseToolBoxTab
             ' For a non-desktop argument the result inverts. It is True when the tab's stored size
             ' is desktop; otherwise listed items give False and all others True.
             Case Else
-                If Me.GetDeviceSize = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop Then
+                If Me.GetDeviceSize = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large Then
                     Return True
                 End If
                 If lstrUnsupportedItemsAjaxOn.IndexOf(lstrTreeViewNodeName) >= 0 Then
@@ -198,8 +198,8 @@ Friend MustInherit Class BaseToolBoxTab
         Select Case deviceSize
             ' If the tab's size is not desktop, every item is greyed; otherwise only the mobile
             ' whitelist items are.
-            Case GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop 'Disable the Mobile items
-                If Me.GetDeviceSize = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop Then
+            Case GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large 'Disable the Mobile items
+                If Me.GetDeviceSize = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large Then
                     If lstrMobileWhiteList.IndexOf(lstrTreeViewNodeName) >= 0 Then
                         lfltEnabled = False
                     End If
@@ -208,7 +208,7 @@ Friend MustInherit Class BaseToolBoxTab
                 End If
             ' A desktop tab greys every item here; a mobile tab greys only blacklisted ones.
             Case Else
-                If Me.GetDeviceSize = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop Then
+                If Me.GetDeviceSize = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large Then
                     lfltEnabled = False
                 Else
                     'Blacklisted mobile items

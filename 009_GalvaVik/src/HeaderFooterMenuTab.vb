@@ -116,7 +116,7 @@ Friend Class HeaderFooterMenuTab
                         Dim Header As New HeaderTreeObject(relPath, True)
                         treenode.Tag = Header
                         Dim te As Constants.DeviceSizeEnum
-                        te = DeviceSizeEnum.None
+                        te = DeviceSizeEnum.Large
                         ' Only a DeviceSize of "Small", in any case, changes the mark. Any other
                         ' value, or none, leaves None.
                         If temCD.IsSelfAttributeExisting("DeviceSize") AndAlso temCD.GetSelfAttribute("DeviceSize", Nothing).Equals("Small", System.StringComparison.CurrentCultureIgnoreCase) Then
@@ -154,7 +154,7 @@ Friend Class HeaderFooterMenuTab
                         Dim Footer As New FooterTreeObject(relPath, True)
                         treenode.Tag = Footer
                         Dim te As Constants.DeviceSizeEnum
-                        te = DeviceSizeEnum.None
+                        te = DeviceSizeEnum.Large
                         If temCD.IsSelfAttributeExisting("DeviceSize") AndAlso temCD.GetSelfAttribute("DeviceSize", Nothing).Equals("Small", System.StringComparison.CurrentCultureIgnoreCase) Then
                             te = DeviceSizeEnum.Small
                         End If
@@ -279,7 +279,7 @@ Friend Class HeaderFooterMenuTab
                     Dim Menu As New MenuTreeObject(relPath.Replace(".xml", ".ascx"), Nothing, True)
                     treenode.Tag = Menu
                     Dim component As New Cdf.ComponentDefinition(FI.FullName) ' temporary keep the files in 'old' format
-                    Dim te As Constants.DeviceSizeEnum = Constants.DeviceSizeEnum.None
+                    Dim te As Constants.DeviceSizeEnum = Constants.DeviceSizeEnum.Large
                     ' A missing Type reads as "", and the comparison is case-sensitive, so only
                     ' exactly "Menu" keeps the node.
                     If component.GetSelfAttribute("Type", "") <> "Menu" Then

@@ -252,9 +252,9 @@ Public Class MigrationNewPageTransformCodeGen
         ' Returns "$" for NET11, NET35, NET40 and NET45, and ":" for any other framework value.
         Dim wichframework As DesignerSettings.WhichFrameworkVersion = AppInfoSettings.Current.GetFrameworkFromString()
         Select Case wichframework
-            Case DesignerSettings.WhichFrameworkVersion.NET11
+            Case DesignerSettings.WhichFrameworkVersion.v1_1
                 Return enterkeybind_1_1
-            Case DesignerSettings.WhichFrameworkVersion.NET35, DesignerSettings.WhichFrameworkVersion.NET40, DesignerSettings.WhichFrameworkVersion.NET45
+            Case DesignerSettings.WhichFrameworkVersion.v3_5, DesignerSettings.WhichFrameworkVersion.v4_0, DesignerSettings.WhichFrameworkVersion.v4_5
                 Return enterkeybind
             Case Else
                 Return enterKeyBindPrevious
@@ -344,9 +344,9 @@ Public Class MigrationNewPageTransformCodeGen
         ' Returns "$_" for NET11, NET35, NET40 and NET45, and ":" for any other framework value.
         Dim wichframework As DesignerSettings.WhichFrameworkVersion = AppInfoSettings.Current.GetFrameworkFromString()
         Select Case wichframework
-            Case DesignerSettings.WhichFrameworkVersion.NET35, DesignerSettings.WhichFrameworkVersion.NET40, DesignerSettings.WhichFrameworkVersion.NET45
+            Case DesignerSettings.WhichFrameworkVersion.v3_5, DesignerSettings.WhichFrameworkVersion.v4_0, DesignerSettings.WhichFrameworkVersion.v4_5
                 Return enterKeyBind
-            Case DesignerSettings.WhichFrameworkVersion.NET11
+            Case DesignerSettings.WhichFrameworkVersion.v1_1
                 Return enterKeyBind1x
             Case Else
                 Return enterKeyBind_Previous
@@ -406,7 +406,7 @@ Public Class MigrationNewPageTransformCodeGen
 
 
     Public Function GetCurrentAppName() As String
-        Return AppInfoSettings.Current.GetOptionString("Name", Nothing, "", Cdf.Constants.DeviceSizeEnum.Desktop)
+        Return AppInfoSettings.Current.GetOptionString("Name", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
     End Function
 
     ''' <summary>
@@ -493,7 +493,7 @@ Public Class MigrationNewPageTransformCodeGen
     End Function
 
     Public Function IsMobile() As Boolean
-        If Me.CurrentPanel.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Handheld Then
+        If Me.CurrentPanel.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Small Then
             Return True
         End If
         Return False

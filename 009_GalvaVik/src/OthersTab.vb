@@ -394,7 +394,7 @@ Friend Class OthersTab
       ' The GEN root is added before its children, so an empty folder or a failed read still
       ' leaves an empty "GEN" node.
       Dim tf As TreeNode = trFields.Nodes.Add("GEN")
-      Dim deviceSize As DeviceSizeEnum = DeviceSizeEnum.Desktop
+      Dim deviceSize As DeviceSizeEnum = DeviceSizeEnum.Large
       ' GenType and inputVal are declared once for the whole loop and are not reset per file. A
       ' template whose tag has no colon, or whose type matches no case, keeps the values of the
       ' previous file. The Panel Title entry below also receives whatever inputVal the last file
@@ -466,7 +466,7 @@ Friend Class OthersTab
                     ' The image button sample follows the device size of the page open in the
                     ' designer. The node itself is always marked below with the Desktop value set
                     ' at the top of this method.
-                    If (MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DeviceSize() = DeviceSizeEnum.Mobile) Then
+                    If (MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DeviceSize() = DeviceSizeEnum.Small) Then
                       inputVal = "../Images/MobileButtonOK.gif"
                     Else
                       inputVal = "../Images/ButtonBarNew.gif"
@@ -672,17 +672,17 @@ Friend Class OthersTab
       linkTo = linkTo.Replace(" ", "")
       If StringUtils.InvariantUCase(linkTo).Equals("SHOWRECORDPAGE") Then
         'modified the following code to append the "PanelName" before row object.
-        redirectURL = PageDefinitionPopulator.GetLinkButtonRedirectURL(columnDef, "Show", BEditor.CurrentPanelName, True, BEditor.SchemaManager, DeviceSizeEnum.Desktop)
+        redirectURL = PageDefinitionPopulator.GetLinkButtonRedirectURL(columnDef, "Show", BEditor.CurrentPanelName, True, BEditor.SchemaManager, DeviceSizeEnum.Large)
       ElseIf StringUtils.InvariantUCase(linkTo).Equals("EDITRECORDPAGE") Then
         'modified the following code to append the "PanelName" before row object.
-        redirectURL = PageDefinitionPopulator.GetLinkButtonRedirectURL(columnDef, "Edit", BEditor.CurrentPanelName, True, BEditor.SchemaManager, DeviceSizeEnum.Desktop)
+        redirectURL = PageDefinitionPopulator.GetLinkButtonRedirectURL(columnDef, "Edit", BEditor.CurrentPanelName, True, BEditor.SchemaManager, DeviceSizeEnum.Large)
       End If
     Else
-      Dim linkTo As String = AppInfoSettings.Current.GetPageOptionValue("LinkShowRecord", formLayoutPath, DeviceSizeEnum.Desktop).ToString()
+      Dim linkTo As String = AppInfoSettings.Current.GetPageOptionValue("LinkShowRecord", formLayoutPath, DeviceSizeEnum.Large).ToString()
       If StringUtils.InvariantUCase(linkTo).Equals("SHOW RECORD PAGE") Then
-        redirectURL = PageDefinitionPopulator.GetRedirectURL(columnDef.TableDef.TableName, "Show", DeviceSizeEnum.Desktop, False, Nothing, Nothing, False, Nothing)
+        redirectURL = PageDefinitionPopulator.GetRedirectURL(columnDef.TableDef.TableName, "Show", DeviceSizeEnum.Large, False, Nothing, Nothing, False, Nothing)
       ElseIf StringUtils.InvariantUCase(linkTo).Equals("EDIT RECORD PAGE") Then
-        redirectURL = PageDefinitionPopulator.GetRedirectURL(columnDef.TableDef.TableName, "Edit", DeviceSizeEnum.Desktop, False, Nothing, Nothing, False, Nothing)
+        redirectURL = PageDefinitionPopulator.GetRedirectURL(columnDef.TableDef.TableName, "Edit", DeviceSizeEnum.Large, False, Nothing, Nothing, False, Nothing)
       End If
     End If
     Return redirectURL
@@ -1151,7 +1151,7 @@ Friend Class OthersTab
         ' Placeholders are substituted before parsing, so the identifier and the stored HTML both
         ' carry the panel and project names.
         strHTML = strHTML.Replace("{PanelName}", BEditor.CurrentPanelName)
-        strHTML = strHTML.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", DeviceSizeEnum.Desktop))
+        strHTML = strHTML.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", DeviceSizeEnum.Large))
         _parser.Parse(strHTML)
 
         Dim identifier As String
@@ -1193,7 +1193,7 @@ Friend Class OthersTab
         End If
 
         ' Mobility related change
-        If deviceSize = DeviceSizeEnum.Mobile Then
+        If deviceSize = DeviceSizeEnum.Small Then
 
           ' Mobile rewrites are plain text replacements. Each takes effect only where the template
           ' has exactly this text, attribute order and case included.
@@ -1308,7 +1308,7 @@ Friend Class OthersTab
       Dim genObject As DragNDropObject = CType(e.TreeNode.Tag, DragNDropObject)
 
       'If there's no datasource in the right click menu then deviceSize requested is different from that of the node being dropped.
-      Dim deviceSize As DeviceSizeEnum = DeviceSizeEnum.Desktop
+      Dim deviceSize As DeviceSizeEnum = DeviceSizeEnum.Large
       ' Falls back to Desktop when no design page is open.
       If Not IsNothing(MainForm.Instance) AndAlso Not IsNothing(MainForm.Instance.CurrentDesignAndPreviewPage) Then
         deviceSize = MainForm.Instance.CurrentDesignAndPreviewPage.GetDeviceSize

@@ -85,14 +85,14 @@ Public Class LayoutTransformCodeGen
 
     Public Function IsSharePoint2010() As Boolean
         Dim SharePointType As SharedUtils.SharePointType = AppInfoSettings.Current.GetSPType()
-        If SharePointType = SharedUtils.SharePointType.SharePoint2010 Then
+        If SharePointType = SharedUtils.SharePointType.SP2010 Then
             Return True
         End If
         Return False
     End Function
     Public Function IsSharePoint() As Boolean
         Dim appType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType
-        If appType = SharedUtils.ApplicationProjectType.SharePoint Then
+        If appType = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
             Return True
         End If
         Return False
@@ -170,7 +170,7 @@ Public Class LayoutTransformCodeGen
     End Function
 
     Friend Shared Function IsMobilePanel(ByVal panelCtrl As PanelControl) As Boolean
-        Return panelCtrl.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Mobile
+        Return panelCtrl.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Small
     End Function
 
     Public Function IsManyToManyPanel(ByVal panelType As String) As Boolean
@@ -505,9 +505,9 @@ Public Class LayoutTransformCodeGen
             ' The layout comes from the first panel in the page with a Mobile or Web device size:
             ' Mobile forces an accordion, and Web reads the ChildPanelLayout option.
             If childLayout = "" Then
-                If subPanel.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Mobile Then
+                If subPanel.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Small Then
                     childLayout = "Accordion"
-                ElseIf subPanel.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Web Then
+                ElseIf subPanel.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large Then
                     childLayout = AppInfoSettings.Current.GetOptionString("ChildPanelLayout")
                 End If
             End If
@@ -546,7 +546,7 @@ Public Class LayoutTransformCodeGen
                                 & "          </asp:accordionpane>"
                                     ' Replace runs over all html built so far, so header anchors
                                     ' of earlier panes are rewritten too.
-                                    If subPanel.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Mobile Then
+                                    If subPanel.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Small Then
                                         html = html.Replace("<a href="""">", "<table border=""0"" cellpadding=""0"" cellspacing=""0"" style=""width: 100%;""><tr><td class=""mobileAccordionHeader""><span class=""mobileAccordionHeaderTitle"">&nbsp;&nbsp;")
                                         html = html.Replace("</a>", "</span></td></tr></table>")
                                     End If
@@ -578,7 +578,7 @@ Public Class LayoutTransformCodeGen
                                 & "              <header>" & paddingOrNot & "<a href="""">" & CommonUtils.ConvertDBNameToUIName(subPanel.TableName, True) & "</a></header>" & vbCrLf _
                                 & "              <content><GEN:TABLE NAME=""" & subPanel.Name & """/></content>" & vbCrLf _
                                 & "          </asp:accordionpane>"
-                            If subPanel.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Mobile Then
+                            If subPanel.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Small Then
                                 html = html.Replace("<a href="""">", "<table border=""0"" cellpadding=""0"" cellspacing=""0"" style=""width: 100%;""><tr><td class=""mobileAccordionHeader""><span class=""mobileAccordionHeaderTitle"">&nbsp;&nbsp;")
                                 html = html.Replace("</a>", "</span></td></tr></table>")
                             End If
