@@ -1,0 +1,22 @@
+<?xml version="1.0" encoding="utf-8"?>
+<!-- Menu transform (MenuTransform: compiled at start; run on Menu.xml with OutputType CBF or LAYOUTDEF, gCheckSum, gMenuType
+     and the menu code generator under urn:MenuTransformCodeGen). Plainest form: the menu's component definition with no
+     contained components, and a layout definition with no layouts. -->
+<xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform">
+  <xsl:output method="xml" indent="yes" omit-xml-declaration="yes" />
+  <xsl:param name="OutputType" select="'CBF'" />
+  <xsl:param name="gCheckSum" select="''" />
+  <xsl:param name="gMenuType" select="'Menu'" />
+  <xsl:template match="/">
+    <xsl:choose>
+      <xsl:when test="$OutputType = 'LAYOUTDEF'">
+        <LayoutDefinition />
+      </xsl:when>
+      <xsl:otherwise>
+        <ComponentDefinition xmlns="http://www.galvavik.com/designer">
+          <Generator>GalvaVik Designer</Generator>
+        </ComponentDefinition>
+      </xsl:otherwise>
+    </xsl:choose>
+  </xsl:template>
+</xsl:stylesheet>
