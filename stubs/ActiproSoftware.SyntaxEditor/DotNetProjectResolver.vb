@@ -121,11 +121,6 @@ Namespace ActiproSoftware.SyntaxEditor.Addons.DotNet.Dom
 
     ''' <summary>The background parser of open documents; the stand-in parses on demand, so it only records its state.</summary>
     Public Class SemanticParserService
-        Public Shared ReadOnly Property IsRunning As Boolean
-            Get
-                Return _running
-            End Get
-        End Property
         Private Shared _running As Boolean
 
         Public Shared Sub Start()

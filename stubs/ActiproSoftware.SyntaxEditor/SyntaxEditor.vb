@@ -33,6 +33,8 @@ Namespace ActiproSoftware.SyntaxEditor
 
         Public Sub New()
             Multiline = True
+            AcceptsReturn = True
+            MaxLength = Integer.MaxValue
             WordWrap = False
             AcceptsTab = True
             ScrollBars = System.Windows.Forms.ScrollBars.Both
