@@ -1,0 +1,15 @@
+' Stand-in for Genghis.Windows.Forms.CoolMainMenu: the form's menu bar that holds CoolMenuItems; a
+' Windows Forms MainMenu.
+
+Namespace Windows.Forms
+
+    Public Class CoolMainMenu
+        Inherits MainMenu
+
+        Public Sub New()
+            MyBase.New()
+        End Sub
+
+    End Class
+
+End Namespace

@@ -1,0 +1,20 @@
+' Stand-in for Genghis.Windows.Forms.CustomStateTreeView: a TreeView whose node state images
+' (check states) come from an image list of the caller's, handed on to TreeView.StateImageList.
+
+Namespace Windows.Forms
+
+    Public Class CustomStateTreeView
+        Inherits TreeView
+
+        Public Property CheckStateImageList() As ImageList
+            Get
+                Return StateImageList
+            End Get
+            Set(ByVal value As ImageList)
+                StateImageList = value
+            End Set
+        End Property
+
+    End Class
+
+End Namespace
