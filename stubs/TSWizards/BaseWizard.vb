@@ -12,6 +12,8 @@ Public Class BaseWizard
         Forwards
         Backward
         Jump
+        jumpToSpecifiedStep
+        GoToSelf
     End Enum
 
     Protected WithEvents panelStep As Panel
