@@ -303,7 +303,7 @@ Namespace Docking
                 Case State.DockBottom : Dock = DockStyle.Bottom
                 Case Else : Dock = DockStyle.Fill
             End Select
-            Splitter.Dock = Dock
+            If state <> State.Floating Then Splitter.Dock = Dock
         End Sub
 
         Friend ReadOnly Property State() As State

@@ -272,6 +272,7 @@ Namespace Controls
         Private _positionTop As Boolean = True
         Private _normalItemSize As Size
         Private _autoScroll As Boolean
+        Private _headersHidden As Boolean
 
         Public Event SelectionChanging As SelectionChangeHandler
         Public Event SelectionChanged As SelectionChangeHandler
@@ -399,11 +400,13 @@ Namespace Controls
         Friend Sub UpdateHeaders()
             Dim hide As Boolean = _hideTabsMode = HideTabsModes.HideAlways OrElse _
                 (_hideTabsMode = HideTabsModes.HideUsingLogic AndAlso MyBase.TabPages.Count <= 1)
+            If hide = _headersHidden Then Return
+            _headersHidden = hide
             If hide Then
-                If SizeMode <> TabSizeMode.Fixed Then _normalItemSize = ItemSize
+                _normalItemSize = ItemSize
                 SizeMode = TabSizeMode.Fixed
                 ItemSize = New Size(0, 1)
-            ElseIf SizeMode = TabSizeMode.Fixed Then
+            Else
                 SizeMode = TabSizeMode.Normal
                 ItemSize = _normalItemSize
             End If
@@ -412,11 +415,10 @@ Namespace Controls
         Protected Overrides Sub OnControlAdded(ByVal e As ControlEventArgs)
             MyBase.OnControlAdded(e)
             If _autoScroll AndAlso TypeOf e.Control Is ScrollableControl Then CType(e.Control, ScrollableControl).AutoScroll = True
-            UpdateHeaders()
         End Sub
 
-        Protected Overrides Sub OnControlRemoved(ByVal e As ControlEventArgs)
-            MyBase.OnControlRemoved(e)
+        Protected Overrides Sub OnHandleCreated(ByVal e As EventArgs)
+            MyBase.OnHandleCreated(e)
             UpdateHeaders()
         End Sub
 

@@ -20,8 +20,9 @@ Namespace Controls
                 image.Save(ms, Imaging.ImageFormat.Png)
                 data = ms.ToArray()
             End Using
-            Dim twipsW As Integer = CInt(image.Width * 1440 / image.HorizontalResolution)
-            Dim twipsH As Integer = CInt(image.Height * 1440 / image.VerticalResolution)
+            ' Twips at the image's resolution (96 dpi when it states none).
+            Dim twipsW As Integer = CInt(image.Width * 1440 / If(image.HorizontalResolution > 0, image.HorizontalResolution, 96))
+            Dim twipsH As Integer = CInt(image.Height * 1440 / If(image.VerticalResolution > 0, image.VerticalResolution, 96))
             Dim rtf As New StringBuilder("{\rtf1\ansi {\pict\pngblip")
             rtf.Append("\picw").Append(image.Width).Append("\pich").Append(image.Height)
             rtf.Append("\picwgoal").Append(twipsW).Append("\pichgoal").Append(twipsH).Append(" ")

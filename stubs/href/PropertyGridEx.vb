@@ -1,7 +1,7 @@
 ' Stand-in for href.Controls.PropGridEx.PropertyGridEx: a Windows Forms PropertyGrid that can hide
-' properties by name (HiddenProperties) and draw a flat toolbar (DrawFlat). A hidden property is
-' left out by showing the object through a type descriptor that lists the other properties and
-' reads and writes them on the object itself.
+' properties by name (HiddenProperties) and draw a flat toolbar (DrawFlat). While an object is
+' shown, a type description provider registered for that object alone leaves the hidden
+' properties out of its property list.
 
 Namespace Controls.PropGridEx
 
@@ -10,6 +10,7 @@ Namespace Controls.PropGridEx
 
         Private _hiddenProperties As String() = New String() {}
         Private _selectedObject As Object
+        Private _provider As HidingProvider
 
         Public Property DrawFlat() As Boolean
             Get
@@ -27,39 +28,57 @@ Namespace Controls.PropGridEx
             End Get
             Set(ByVal value As String())
                 _hiddenProperties = If(value, New String() {})
-                ShowSelected()
+                ShowSelected(_selectedObject)
             End Set
         End Property
 
-        ''' <summary>The object shown (not the descriptor that hides its properties).</summary>
         Public Shadows Property SelectedObject() As Object
             Get
                 Return _selectedObject
             End Get
             Set(ByVal value As Object)
-                _selectedObject = value
-                ShowSelected()
+                ShowSelected(value)
             End Set
         End Property
 
-        Private Sub ShowSelected()
-            If _selectedObject Is Nothing OrElse _hiddenProperties.Length = 0 Then
-                MyBase.SelectedObject = _selectedObject
-            Else
-                MyBase.SelectedObject = New HidingDescriptor(_selectedObject, _hiddenProperties)
+        ''' <summary>Moves the hiding provider to the object shown and shows it.</summary>
+        Private Sub ShowSelected(ByVal value As Object)
+            If _provider IsNot Nothing Then
+                TypeDescriptor.RemoveProvider(_provider, _selectedObject)
+                _provider = Nothing
             End If
+            _selectedObject = value
+            If value IsNot Nothing AndAlso _hiddenProperties.Length > 0 Then
+                _provider = New HidingProvider(TypeDescriptor.GetProvider(value), _hiddenProperties)
+                TypeDescriptor.AddProvider(_provider, value)
+            End If
+            MyBase.SelectedObject = value
+            Refresh()
         End Sub
 
-        ''' <summary>Lists the object's properties but the hidden ones.</summary>
+        Private Class HidingProvider
+            Inherits TypeDescriptionProvider
+
+            Private ReadOnly _hidden As String()
+
+            Public Sub New(ByVal parent As TypeDescriptionProvider, ByVal hidden As String())
+                MyBase.New(parent)
+                _hidden = hidden
+            End Sub
+
+            Public Overrides Function GetTypeDescriptor(ByVal objectType As Type, ByVal instance As Object) As ICustomTypeDescriptor
+                Return New HidingDescriptor(MyBase.GetTypeDescriptor(objectType, instance), _hidden)
+            End Function
+
+        End Class
+
         Private Class HidingDescriptor
             Inherits CustomTypeDescriptor
 
-            Friend ReadOnly Owner As Object
             Private ReadOnly _hidden As String()
 
-            Public Sub New(ByVal owner As Object, ByVal hidden As String())
-                MyBase.New(TypeDescriptor.GetProvider(owner).GetTypeDescriptor(owner))
-                Me.Owner = owner
+            Public Sub New(ByVal parent As ICustomTypeDescriptor, ByVal hidden As String())
+                MyBase.New(parent)
                 _hidden = hidden
             End Sub
 
@@ -71,82 +90,12 @@ Namespace Controls.PropGridEx
                 Return Filter(MyBase.GetProperties(attributes))
             End Function
 
-            Public Overrides Function GetPropertyOwner(ByVal pd As PropertyDescriptor) As Object
-                Return Owner
-            End Function
-
             Private Function Filter(ByVal properties As PropertyDescriptorCollection) As PropertyDescriptorCollection
                 Dim shown As New List(Of PropertyDescriptor)
                 For Each pd As PropertyDescriptor In properties
-                    If Array.IndexOf(_hidden, pd.Name) < 0 Then shown.Add(New OwnerPropertyDescriptor(pd))
+                    If Array.IndexOf(_hidden, pd.Name) < 0 Then shown.Add(pd)
                 Next
                 Return New PropertyDescriptorCollection(shown.ToArray(), True)
-            End Function
-
-        End Class
-
-        ''' <summary>A property read and written on the object behind a HidingDescriptor.</summary>
-        Private Class OwnerPropertyDescriptor
-            Inherits PropertyDescriptor
-
-            Private ReadOnly _inner As PropertyDescriptor
-
-            Public Sub New(ByVal inner As PropertyDescriptor)
-                MyBase.New(inner)
-                _inner = inner
-            End Sub
-
-            Private Shared Function OwnerOf(ByVal component As Object) As Object
-                Dim descriptor As HidingDescriptor = TryCast(component, HidingDescriptor)
-                Return If(descriptor Is Nothing, component, descriptor.Owner)
-            End Function
-
-            Public Overrides ReadOnly Property ComponentType() As Type
-                Get
-                    Return _inner.ComponentType
-                End Get
-            End Property
-
-            Public Overrides ReadOnly Property IsReadOnly() As Boolean
-                Get
-                    Return _inner.IsReadOnly
-                End Get
-            End Property
-
-            Public Overrides ReadOnly Property PropertyType() As Type
-                Get
-                    Return _inner.PropertyType
-                End Get
-            End Property
-
-            Public Overrides ReadOnly Property Converter() As TypeConverter
-                Get
-                    Return _inner.Converter
-                End Get
-            End Property
-
-            Public Overrides Function GetEditor(ByVal editorBaseType As Type) As Object
-                Return _inner.GetEditor(editorBaseType)
-            End Function
-
-            Public Overrides Function CanResetValue(ByVal component As Object) As Boolean
-                Return _inner.CanResetValue(OwnerOf(component))
-            End Function
-
-            Public Overrides Function GetValue(ByVal component As Object) As Object
-                Return _inner.GetValue(OwnerOf(component))
-            End Function
-
-            Public Overrides Sub ResetValue(ByVal component As Object)
-                _inner.ResetValue(OwnerOf(component))
-            End Sub
-
-            Public Overrides Sub SetValue(ByVal component As Object, ByVal value As Object)
-                _inner.SetValue(OwnerOf(component), value)
-            End Sub
-
-            Public Overrides Function ShouldSerializeValue(ByVal component As Object) As Boolean
-                Return _inner.ShouldSerializeValue(OwnerOf(component))
             End Function
 
         End Class
