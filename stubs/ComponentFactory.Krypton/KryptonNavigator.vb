@@ -309,6 +309,18 @@ Public Class KryptonNavigator
             If _paletteMode = PaletteMode.Custom AndAlso _palette IsNot Nothing Then back = _palette.TabStyles.TabCommon.StateNormal.Back.Color1
             tab.BackColor = If(back.IsEmpty, SystemColors.Control, back)
         Next
+        ' A bar at the left or right gives its tabs one width, the widest tab's.
+        Dim vertical As Boolean = _bar.FlowDirection = FlowDirection.TopDown
+        Dim widest As Integer = 0
+        For Each tab As CheckBox In _tabs.Values
+            tab.AutoSize = Not vertical
+            widest = Math.Max(widest, tab.PreferredSize.Width)
+        Next
+        If vertical Then
+            For Each tab As CheckBox In _tabs.Values
+                tab.Width = widest
+            Next
+        End If
         _bar.ResumeLayout()
     End Sub
 
