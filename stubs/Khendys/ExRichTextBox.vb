@@ -1,5 +1,6 @@
 ' Stand-in for Khendys.Controls.ExRichTextBox: a RichTextBox that appends RTF fragments and inserts
-' images at the caret. An image goes into the document as an RTF picture (PNG data).
+' images at the caret. A fragment is read by a second rich text box and its text appended run by
+' run with each run's font and colour; an image goes in as an RTF picture (PNG data).
 
 Namespace Controls
 
@@ -8,8 +9,29 @@ Namespace Controls
 
         ''' <summary>Appends an RTF fragment (e.g. "{\b text}") at the end of the document.</summary>
         Public Sub AppendTextAsRtf(ByVal rtf As String)
+            Using parsed As New RichTextBox()
+                parsed.Rtf = "{\rtf1\ansi " & rtf & "}"
+                Dim text As String = parsed.Text.TrimEnd(Microsoft.VisualBasic.ControlChars.Lf)
+                Dim runStart As Integer = 0
+                While runStart < text.Length
+                    parsed.Select(runStart, 1)
+                    Dim runFont As Font = parsed.SelectionFont
+                    Dim runColor As Color = parsed.SelectionColor
+                    Dim runEnd As Integer = runStart + 1
+                    While runEnd < text.Length
+                        parsed.Select(runEnd, 1)
+                        If Not Object.Equals(parsed.SelectionFont, runFont) OrElse parsed.SelectionColor <> runColor Then Exit While
+                        runEnd += 1
+                    End While
+                    Dim at As Integer = TextLength
+                    AppendText(text.Substring(runStart, runEnd - runStart))
+                    [Select](at, runEnd - runStart)
+                    If runFont IsNot Nothing Then SelectionFont = runFont
+                    SelectionColor = runColor
+                    runStart = runEnd
+                End While
+            End Using
             [Select](TextLength, 0)
-            SelectedRtf = "{\rtf1\ansi " & rtf & "}"
         End Sub
 
         ''' <summary>Inserts an image at the caret.</summary>
