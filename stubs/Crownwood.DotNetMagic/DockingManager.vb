@@ -22,7 +22,7 @@ Namespace Docking
         Private ReadOnly _zones As New List(Of Zone)
         Private _innerControl As Control
         Private _outerControl As Control
-        Private _captionFont As Font = New Font(SystemFonts.MenuFont, FontStyle.Regular)
+        Private _captionFont As Font = Control.DefaultFont
         Private _inactiveTextColor As Color = SystemColors.ControlText
         Private _autoResize As Boolean = True
 
