@@ -11,9 +11,6 @@ Namespace Common
 
     Public NotInheritable Class ResourceHelper
 
-        Private Sub New()
-        End Sub
-
         ''' <summary>
         ''' Loads the bitmap resource <paramref name="resourceName"/> of the assembly that holds
         ''' <paramref name="assemblyType"/> (looked up beside the type, else by its file name) and

@@ -5,11 +5,6 @@ Namespace Windows.Forms
 
     Public Class CoolMainMenu
         Inherits MainMenu
-
-        Public Sub New()
-            MyBase.New()
-        End Sub
-
     End Class
 
 End Namespace
