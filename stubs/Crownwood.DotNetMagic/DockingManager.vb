@@ -17,7 +17,6 @@ Namespace Docking
     Public Class DockingManager
 
         Private ReadOnly _host As ScrollableControl
-        Private ReadOnly _style As VisualStyle
         Private ReadOnly _contents As New ContentCollection()
         Private ReadOnly _zones As New List(Of Zone)
         Private _innerControl As Control
@@ -33,7 +32,6 @@ Namespace Docking
 
         Public Sub New(ByVal host As ScrollableControl, ByVal style As VisualStyle)
             _host = host
-            _style = style
         End Sub
 
         Public ReadOnly Property Contents() As ContentCollection
@@ -101,7 +99,7 @@ Namespace Docking
         ''' <summary>Puts a content in a new zone of the given state and shows it.</summary>
         Public Function AddContentWithState(ByVal c As Content, ByVal state As State) As WindowContent
             Detach(c)
-            Dim z As New Zone(Me, state)
+            Dim z As New Zone(state)
             _zones.Add(z)
             PlaceZone(z, c)
             Return AddToZone(c, z, 0)
@@ -287,14 +285,12 @@ Namespace Docking
     Public Class Zone
         Inherits Panel
 
-        Private ReadOnly _manager As DockingManager
         Private ReadOnly _state As State
         Friend ReadOnly Windows As New List(Of WindowContent)
         Friend ReadOnly Splitter As New Splitter()
         Friend FloatingForm As Form
 
-        Friend Sub New(ByVal manager As DockingManager, ByVal state As State)
-            _manager = manager
+        Friend Sub New(ByVal state As State)
             _state = state
             Select Case state
                 Case State.DockLeft : Dock = DockStyle.Left
