@@ -8,10 +8,6 @@ Public Class KryptonPage
     Private _tabVisible As Boolean = True
     Friend Navigator As KryptonNavigator
 
-    Public Sub New()
-        Dock = DockStyle.Fill
-    End Sub
-
     ''' <summary>Whether the page has a tab in its navigator.</summary>
     Public Shadows Property Visible() As Boolean
         Get

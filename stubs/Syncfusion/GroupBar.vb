@@ -245,6 +245,7 @@ Namespace Windows.Forms.Tools
                 If client Is Nothing Then Continue For
                 If i = _selectedItem Then
                     If client.Parent IsNot Me Then Controls.Add(client)
+                    client.Dock = DockStyle.None
                     Dim top As Integer = HeaderBounds(i).Bottom
                     Dim bottom As Integer = ClientRectangle.Bottom - (_items.Count - 1 - i) * HeaderHeight
                     client.SetBounds(0, top, ClientRectangle.Width, Math.Max(0, bottom - top))
