@@ -125,14 +125,14 @@ Namespace Controls
             End Set
         End Property
 
-        ''' <summary>Background of the page while it is selected.</summary>
+        ''' <summary>Background of the tab while the page is selected.</summary>
         Public Property SelectBackColor() As Color
             Get
                 Return _selectBackColor
             End Get
             Set(ByVal value As Color)
                 _selectBackColor = value
-                If Not value.IsEmpty Then BackColor = value
+                Redraw()
             End Set
         End Property
 
@@ -167,7 +167,7 @@ Namespace Controls
             End Set
         End Property
 
-        ''' <summary>Background of the tab while the page is selected.</summary>
+        ''' <summary>Background of the tab text while the page is selected.</summary>
         Public Property SelectTextBackColor() As Color
             Get
                 Return _selectTextBackColor
@@ -447,6 +447,7 @@ Namespace Controls
             Dim fore As Color = SystemColors.ControlText
             If page IsNot Nothing Then
                 Dim pageBack As Color = If(selected, page.SelectTextBackColor, page.InactiveTextBackColor)
+                If pageBack.IsEmpty Then pageBack = If(selected, page.SelectBackColor, page.InactiveBackColor)
                 Dim pageFore As Color = If(selected, page.SelectTextColor, page.InactiveTextColor)
                 If Not pageBack.IsEmpty Then back = pageBack
                 If Not pageFore.IsEmpty Then fore = pageFore
