@@ -61,6 +61,7 @@ Public Class BaseClassesSqlTests
     <InlineData("MySQL", DatabaseConnection.ConnectionType.MYSQLCLIENT, "INSERT INTO `Orders` (`OrderID`,`CustomerID`,`Amount`,`OrderDate`,`Note`)  VALUES(?p_OrderID,?p_CustomerID,?p_Amount,?p_OrderDate,?p_Note) ", "UPDATE `Orders` SET `CustomerID` = ?p_CustomerID, `Amount` = ?p_Amount, `Note` = ?p_Note  WHERE `OrderID` = ?pk_OrderID", "DELETE FROM `Orders` WHERE ((`Amount` > 10) AND (UPPER(`Note`) LIKE CONCAT('%',  'RUSH',  '%')))")>
     <InlineData("Oracle", DatabaseConnection.ConnectionType.ORACLECLIENT, "INSERT INTO ""Orders"" (""OrderID"",""CustomerID"",""Amount"",""OrderDate"",""Note"")  VALUES(:p_OrderID,:p_CustomerID,:p_Amount,:p_OrderDate,:p_Note) ", "UPDATE ""Orders"" SET ""CustomerID"" = :p_CustomerID, ""Amount"" = :p_Amount, ""Note"" = :p_Note  WHERE ""OrderID"" = :pk_OrderID", "DELETE FROM ""Orders"" WHERE ((""Amount"" > 10) AND (UPPER(""Note"") LIKE ('%' || 'RUSH' || '%')))")>
     Public Sub InsertUpdateDeleteSql(ByVal dialect As String, ByVal connectionType As DatabaseConnection.ConnectionType, ByVal insertSql As String, ByVal updateSql As String, ByVal deleteSql As String)
+        UseProgramSettings()
         Dim g As SqlGenerationArgs = GenArgs(dialect)
         Dim orders As TableDefinition = OrdersFor(dialect)
         Dim conn As IDbConnection = SqlProvider.GetConnection(connectionType, "")

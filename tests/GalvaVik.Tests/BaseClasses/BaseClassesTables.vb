@@ -85,23 +85,21 @@ Public Module BaseClassesTables
         Dim td As New TableDefinition()
         td.TableClassName = t.AssemblyQualifiedName
         Dim def As New XmlTableDefinition(xml)
-        KeepProgramSettings(Sub() def.InitializeTableDefinition(td))
+        def.InitializeTableDefinition(td)
+        UseProgramSettings()
         Return td
     End Function
 
+    Private ReadOnly ConfigFlags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static
+    Private ReadOnly ProgramConfigSystem As Object = GetType(System.Configuration.ConfigurationManager).GetProperty("ConfigurationSystem", ConfigFlags).GetValue(Nothing)
+
     ''' <summary>
     ''' Under Mono, System.Web's first use in a process that is no web application puts its own
-    ''' configuration in place of the program's (App.config), so the settings BaseClasses reads
-    ''' vanish; the program's configuration is put back afterwards.
+    ''' configuration in place of the program's (App.config), and the settings BaseClasses reads
+    ''' (ApplicationNamespace, ApplicationName) vanish; this puts the program's back.
     ''' </summary>
-    Public Sub KeepProgramSettings(ByVal action As Action)
-        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static
-        Dim configSystem As Object = GetType(System.Configuration.ConfigurationManager).GetProperty("ConfigurationSystem", flags).GetValue(Nothing)
-        Try
-            action()
-        Finally
-            GetType(System.Configuration.ConfigurationManager).GetMethod("ChangeConfigurationSystem", flags).Invoke(Nothing, New Object() {configSystem})
-        End Try
+    Public Sub UseProgramSettings()
+        GetType(System.Configuration.ConfigurationManager).GetMethod("ChangeConfigurationSystem", ConfigFlags).Invoke(Nothing, New Object() {ProgramConfigSystem})
     End Sub
 
     Public ReadOnly Property Orders As TableDefinition
