@@ -1,0 +1,105 @@
+' Stand-in for href.Controls.PropGridEx.PropertyGridEx: a Windows Forms PropertyGrid that can hide
+' properties by name (HiddenProperties) and draw a flat toolbar (DrawFlat). While an object is
+' shown, a type description provider registered for that object alone leaves the hidden
+' properties out of its property list.
+
+Namespace Controls.PropGridEx
+
+    Public Class PropertyGridEx
+        Inherits PropertyGrid
+
+        Private _hiddenProperties As String() = New String() {}
+        Private _selectedObject As Object
+        Private _provider As HidingProvider
+
+        Public Property DrawFlat() As Boolean
+            Get
+                Return DrawFlatToolbar
+            End Get
+            Set(ByVal value As Boolean)
+                DrawFlatToolbar = value
+            End Set
+        End Property
+
+        ''' <summary>Names of the properties the grid leaves out.</summary>
+        Public Property HiddenProperties() As String()
+            Get
+                Return _hiddenProperties
+            End Get
+            Set(ByVal value As String())
+                _hiddenProperties = If(value, New String() {})
+                ShowSelected(_selectedObject)
+            End Set
+        End Property
+
+        Public Shadows Property SelectedObject() As Object
+            Get
+                Return _selectedObject
+            End Get
+            Set(ByVal value As Object)
+                ShowSelected(value)
+            End Set
+        End Property
+
+        ''' <summary>Moves the hiding provider to the object shown and shows it.</summary>
+        Private Sub ShowSelected(ByVal value As Object)
+            If _provider IsNot Nothing Then
+                TypeDescriptor.RemoveProvider(_provider, _selectedObject)
+                _provider = Nothing
+            End If
+            _selectedObject = value
+            If value IsNot Nothing AndAlso _hiddenProperties.Length > 0 Then
+                _provider = New HidingProvider(TypeDescriptor.GetProvider(value), _hiddenProperties)
+                TypeDescriptor.AddProvider(_provider, value)
+            End If
+            MyBase.SelectedObject = value
+            Refresh()
+        End Sub
+
+        Private Class HidingProvider
+            Inherits TypeDescriptionProvider
+
+            Private ReadOnly _hidden As String()
+
+            Public Sub New(ByVal parent As TypeDescriptionProvider, ByVal hidden As String())
+                MyBase.New(parent)
+                _hidden = hidden
+            End Sub
+
+            Public Overrides Function GetTypeDescriptor(ByVal objectType As Type, ByVal instance As Object) As ICustomTypeDescriptor
+                Return New HidingDescriptor(MyBase.GetTypeDescriptor(objectType, instance), _hidden)
+            End Function
+
+        End Class
+
+        Private Class HidingDescriptor
+            Inherits CustomTypeDescriptor
+
+            Private ReadOnly _hidden As String()
+
+            Public Sub New(ByVal parent As ICustomTypeDescriptor, ByVal hidden As String())
+                MyBase.New(parent)
+                _hidden = hidden
+            End Sub
+
+            Public Overrides Function GetProperties() As PropertyDescriptorCollection
+                Return Filter(MyBase.GetProperties())
+            End Function
+
+            Public Overrides Function GetProperties(ByVal attributes As Attribute()) As PropertyDescriptorCollection
+                Return Filter(MyBase.GetProperties(attributes))
+            End Function
+
+            Private Function Filter(ByVal properties As PropertyDescriptorCollection) As PropertyDescriptorCollection
+                Dim shown As New List(Of PropertyDescriptor)
+                For Each pd As PropertyDescriptor In properties
+                    If Array.IndexOf(_hidden, pd.Name) < 0 Then shown.Add(pd)
+                Next
+                Return New PropertyDescriptorCollection(shown.ToArray(), True)
+            End Function
+
+        End Class
+
+    End Class
+
+End Namespace
