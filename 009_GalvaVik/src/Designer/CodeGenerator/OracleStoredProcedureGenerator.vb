@@ -3,6 +3,7 @@ Imports BaseClasses.Data.SqlProvider
 Imports GalvaVik.Designer.SchemaManagement.Common
 Imports GalvaVik.Designer.SchemaManagement
 Imports GalvaVik.Designer.CodeGenerator
+Imports GalvaVik.Designer.CodeGenerator.DBDeploymentTools
 
 Namespace Designer.CodeGenerator
 Friend Class OracleStoredProcedureGenerator
