@@ -7,6 +7,7 @@ Imports GalvaVik.DesignerUI
 Imports GalvaVik.Layout
 Imports GalvaVik.Designer
 Imports BaseClasses.Data
+Imports XmlTableDefinition = GalvaVik.Designer.SchemaManagement.XmlTableDefinition
 Imports System.Reflection.Assembly
 Imports System.Management
 Imports BaseClasses

@@ -7,6 +7,7 @@ Imports System.Collections.Generic
 Imports GalvaVik.Designer
 Imports GalvaVik.Designer.SchemaManagement
 Imports BaseClasses.Data
+Imports XmlTableDefinition = GalvaVik.Designer.SchemaManagement.XmlTableDefinition
 Imports BaseClasses.Utils
 Imports System.Windows.Forms
 Imports System.Web.UI

@@ -2,6 +2,7 @@ Imports System.Management
 Imports BaseClasses
 Imports BaseClasses.Configuration
 Imports BaseClasses.Data
+Imports XmlTableDefinition = GalvaVik.Designer.SchemaManagement.XmlTableDefinition
 Imports BaseClasses.Data.SqlProvider
 Imports BaseClasses.Utils
 Imports BaseClasses.Web.UI.WebControls

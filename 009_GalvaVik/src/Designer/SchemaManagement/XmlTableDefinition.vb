@@ -760,7 +760,7 @@ Namespace Designer.SchemaManagement
 
         Private Function IsParentInUse(ByVal schemaMgr As SchemaManager, ByVal fk As ForeignKey) As Boolean
             If schemaMgr Is Nothing Then Return False
-            Dim parentDef As XmlTableDefinition = schemaMgr.GetCurrentlyLinkedTableDefinition(fk.ParentTable, Me.ConnectionName)
+            Dim parentDef As XmlTableDefinition = schemaMgr.GetCurrentlyLinkedTableDefinition(fk.ParentTable)
             Return parentDef IsNot Nothing AndAlso parentDef.InUse
         End Function
 

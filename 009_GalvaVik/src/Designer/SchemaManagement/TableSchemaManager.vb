@@ -1,0 +1,253 @@
+Namespace Designer.SchemaManagement
+
+    ''' <summary>
+    ''' One table under the schema manager: the definition the application has linked (its file
+    ''' in the data access folder), the definition read from the database now, and what differs
+    ''' between them: the table action and the per-column changes.
+    ''' </summary>
+    Friend Class TableSchemaManager
+
+        <System.Reflection.Obfuscation(Exclude:=True, ApplyToMembers:=True)> _
+        Friend Enum MigrationAction
+            None
+            Automatic
+            Link
+            UnLink
+            ReLink
+            Invalid
+            NotSupported
+        End Enum
+
+        Private _TableName As String
+        Private _Connection As BaseClasses.Configuration.DatabaseConnection
+        Private _Linked As XmlTableDefinition
+        Private _InDatabase As XmlTableDefinition
+        Private _Action As MigrationAction = MigrationAction.None
+        Private _ColumnChanges As New ArrayList
+        Private _FKChanges As New ArrayList
+        Private _Scanned As Boolean = False
+
+        Friend Sub New(ByVal tableName As String, ByVal connection As BaseClasses.Configuration.DatabaseConnection, ByVal linkedTableDefinition As XmlTableDefinition)
+            _TableName = tableName
+            _Connection = connection
+            _Linked = linkedTableDefinition
+        End Sub
+
+#Region " Properties "
+
+        Friend ReadOnly Property TableName() As String
+            Get
+                Return _TableName
+            End Get
+        End Property
+
+        Friend ReadOnly Property Connection() As BaseClasses.Configuration.DatabaseConnection
+            Get
+                Return _Connection
+            End Get
+        End Property
+
+        Friend ReadOnly Property ConnectionName() As String
+            Get
+                If _Connection IsNot Nothing Then Return _Connection.ConnectionName
+                If _Linked IsNot Nothing Then Return _Linked.ConnectionName
+                Return ""
+            End Get
+        End Property
+
+        Friend ReadOnly Property DatabaseName() As String
+            Get
+                If _Connection Is Nothing Then Return ""
+                Return _Connection.DatabaseName
+            End Get
+        End Property
+
+        ''' <summary>The definition the application has linked; Nothing for a table not linked.</summary>
+        Friend Property CurrentlyLinkedTableDefintion() As XmlTableDefinition
+            Get
+                Return _Linked
+            End Get
+            Set(ByVal value As XmlTableDefinition)
+                _Linked = value
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' The definition read from the database by the last scan; Nothing when the table is gone.
+        ''' With scanIfNeeded a table not scanned yet is scanned first.
+        ''' </summary>
+        Friend ReadOnly Property TableDefintionAccordingToSchema(Optional ByVal scanIfNeeded As Boolean = False) As XmlTableDefinition
+            Get
+                If scanIfNeeded AndAlso Not _Scanned Then ScanForChanges()
+                Return _InDatabase
+            End Get
+        End Property
+
+        Friend ReadOnly Property TableDefinitionInDatabase() As XmlTableDefinition
+            Get
+                Return _InDatabase
+            End Get
+        End Property
+
+        ''' <summary>The linked definition when there is one, else the one from the database.</summary>
+        Friend ReadOnly Property TableDefinition() As XmlTableDefinition
+            Get
+                If _Linked IsNot Nothing Then Return _Linked
+                Return _InDatabase
+            End Get
+        End Property
+
+        Friend ReadOnly Property MyTableDef() As XmlTableDefinition
+            Get
+                Return TableDefinition
+            End Get
+        End Property
+
+        Friend Function GetCurrentlyLinkedTableDefinition() As XmlTableDefinition
+            Return _Linked
+        End Function
+
+        Friend Property TableMigrationAction() As MigrationAction
+            Get
+                Return _Action
+            End Get
+            Set(ByVal value As MigrationAction)
+                _Action = value
+            End Set
+        End Property
+
+        ''' <summary>ColumnSchemaChanges of the columns that differ, from the last scan.</summary>
+        Friend ReadOnly Property ColumnChanges() As ArrayList
+            Get
+                Return _ColumnChanges
+            End Get
+        End Property
+
+        ''' <summary>ForeignKeyChange entries of the last scan.</summary>
+        Friend ReadOnly Property FKChanges() As ArrayList
+            Get
+                Return _FKChanges
+            End Get
+        End Property
+
+        Friend Function GetColumns() As ColumnDefinition()
+            If TableDefinition Is Nothing Then Return New ColumnDefinition() {}
+            Return TableDefinition.GetColumns()
+        End Function
+
+#End Region
+
+#Region " Scanning "
+
+        ''' <summary>
+        ''' Reads the table from the database and compares it with the linked definition: a table
+        ''' only in the database is to be linked, one only linked is to be unlinked, and one in
+        ''' both is relinked when a column was added, dropped or changed.
+        ''' </summary>
+        Friend Sub ScanForChanges()
+            _Scanned = True
+            _ColumnChanges.Clear()
+            _FKChanges.Clear()
+            If _Connection Is Nothing Then
+                _InDatabase = Nothing
+            Else
+                _InDatabase = SchemaLookup.GetTableSchema(_TableName, _Connection, False)
+            End If
+
+            If _InDatabase Is Nothing AndAlso _Linked Is Nothing Then
+                _Action = MigrationAction.Invalid
+            ElseIf _InDatabase Is Nothing Then
+                _Action = MigrationAction.UnLink
+            ElseIf _Linked Is Nothing Then
+                _Action = MigrationAction.Link
+            Else
+                CompareColumns()
+                If _ColumnChanges.Count > 0 Then
+                    _Action = MigrationAction.ReLink
+                Else
+                    _Action = MigrationAction.None
+                End If
+            End If
+        End Sub
+
+        Private Sub CompareColumns()
+            For Each linkedCol As ColumnDefinition In _Linked.GetColumns()
+                If linkedCol.TableAliasName IsNot Nothing AndAlso linkedCol.TableAliasName <> "" Then Continue For
+                Dim dbCol As ColumnDefinition = _InDatabase.GetColumnByDisplayName(linkedCol.DisplayName)
+                Dim change As New ColumnSchemaChanges(linkedCol.DisplayName)
+                If dbCol Is Nothing Then
+                    change.ColumnMigrationAction = ColumnSchemaChanges.MigrationAction.Delete
+                ElseIf linkedCol.DatabaseType <> dbCol.DatabaseType OrElse linkedCol.LengthSet <> dbCol.LengthSet _
+                    OrElse linkedCol.PrimaryKey <> dbCol.PrimaryKey OrElse linkedCol.NotNull <> dbCol.NotNull _
+                    OrElse linkedCol.Identity <> dbCol.Identity OrElse linkedCol.DBDefaultValue <> dbCol.DBDefaultValue Then
+                    change.ColumnMigrationAction = ColumnSchemaChanges.MigrationAction.Change
+                Else
+                    Continue For
+                End If
+                _ColumnChanges.Add(change)
+            Next
+            For Each dbCol As ColumnDefinition In _InDatabase.GetColumns()
+                If _Linked.GetColumnByDisplayName(dbCol.DisplayName) Is Nothing Then
+                    Dim change As New ColumnSchemaChanges(dbCol.DisplayName)
+                    change.ColumnMigrationAction = ColumnSchemaChanges.MigrationAction.Add
+                    _ColumnChanges.Add(change)
+                End If
+            Next
+        End Sub
+
+        Friend Function GetColumnSchemaChanges(ByVal columnName As String) As ColumnSchemaChanges
+            For Each change As ColumnSchemaChanges In _ColumnChanges
+                If String.Equals(change.ColumnName, columnName, StringComparison.InvariantCultureIgnoreCase) Then Return change
+            Next
+            Return Nothing
+        End Function
+
+        ''' <summary>What the last scan found for the column; None when it is unchanged.</summary>
+        Friend Function GetColumnAction(ByVal columnName As String) As ColumnSchemaChanges.MigrationAction
+            Dim change As ColumnSchemaChanges = GetColumnSchemaChanges(columnName)
+            If change Is Nothing Then Return ColumnSchemaChanges.MigrationAction.None
+            Return change.ColumnMigrationAction
+        End Function
+
+        Friend Function GetColumnAction(ByVal col As ColumnDefinition) As ColumnSchemaChanges.MigrationAction
+            Return GetColumnAction(col.DisplayName)
+        End Function
+
+#End Region
+
+#Region " Name checks "
+
+        Private Const InvalidNameChars As String = "[]""'`;"
+
+        ''' <summary>A table name is usable when it is not blank and holds no quote, bracket or semicolon.</summary>
+        Friend Shared Function IsValidTableName(ByVal tableName As String, Optional ByRef errorMessage As String = Nothing) As Boolean
+            If tableName Is Nothing OrElse tableName.Trim() = "" Then
+                errorMessage = "The table name cannot be blank."
+                Return False
+            End If
+            If tableName.IndexOfAny(InvalidNameChars.ToCharArray()) >= 0 Then
+                errorMessage = "The table name " & tableName & " contains one of the characters " & InvalidNameChars & " which are not supported."
+                Return False
+            End If
+            errorMessage = ""
+            Return True
+        End Function
+
+        Friend Shared Function IsValidColumnName(ByVal columnName As String) As Boolean
+            Return columnName IsNot Nothing AndAlso columnName.Trim() <> "" AndAlso columnName.IndexOfAny(InvalidNameChars.ToCharArray()) < 0
+        End Function
+
+        Friend Shared Function IsValidDatabaseName(ByVal databaseName As String) As Boolean
+            Return databaseName Is Nothing OrElse databaseName.IndexOfAny(InvalidNameChars.ToCharArray()) < 0
+        End Function
+
+        ''' <summary>A database file path (Access, SQL CE) must name an existing file.</summary>
+        Friend Shared Function IsValidDatabasePath(ByVal path As String) As Boolean
+            Return path IsNot Nothing AndAlso path.Trim() <> "" AndAlso System.IO.File.Exists(path)
+        End Function
+
+#End Region
+
+    End Class
+
+End Namespace
