@@ -9,6 +9,7 @@ Imports GalvaVik.UI.Common
 Imports GalvaVik.DesignerUI.Main
 Imports GalvaVik.DesignerUI.PageBuilder
 Imports GalvaVik.DesignerUI
+Imports BaseClasses.Utils
 Imports GalvaVik.Designer.CDF.ComponentDefinitionTypes
 Imports System.Linq
 Imports System.Text.RegularExpressions

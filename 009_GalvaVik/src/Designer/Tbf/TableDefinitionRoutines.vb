@@ -10,6 +10,7 @@ Option Strict On
 Imports System
 Imports System.IO
 Imports Microsoft.VisualBasic
+Imports Generated = GalvaVik.Designer.V.Generated
 
 #End Region 'Imports
 
@@ -394,7 +395,7 @@ Friend Class TableDefinitionRoutines
     ''' </summary>
     Private Shared Sub validateQueryDef(ByVal xmlReader As System.Xml.XmlTextReader)
         Dim xmlValReader As System.Xml.XmlValidatingReader = New System.Xml.XmlValidatingReader(xmlReader)
-        xmlValReader.ValidationType = Xml.ValidationType.Schema
+        xmlValReader.ValidationType = System.Xml.ValidationType.Schema
         If (IsNothing(_QueryDefSchema)) Then
             ' The schema file is read only on this first call. Later calls add the cached schema
             ' object instead.
