@@ -60,7 +60,7 @@ Namespace Data
         ''' Called by a DBVTable after it has read this record
         '''   from the database.
         ''' </summary>
-        Public Overridable Sub OnReadRecord(e As EventArgs)
+        Public Overridable Sub OnReadRecord(e As EventArgs) Implements ICacheableRecord.OnReadRecord
             RaiseEvent ReadRecord(Me, e)
         End Sub
 #End Region
@@ -131,7 +131,7 @@ Namespace Data
         ''' <summary>
         ''' Most members read TableAccess.TableDefinition and assume it is set.
         ''' </summary>
-        Public Property TableAccess As BaseTable
+        Public Property TableAccess As BaseTable Implements IRecord.TableAccess
 
         Public Overridable ReadOnly Property IsReadOnly() As Boolean _
             Implements IRecord.IsReadOnly
@@ -158,6 +158,29 @@ Namespace Data
         ''' </summary>
         Public Sub New(ByVal ta As BaseTable)
             Me.New(ta, Nothing)
+        End Sub
+
+        ''' <summary>
+        ''' Creates a record of the table; with rec, a copy of rec's values, change flags, key and
+        ''' state, so the copy can be changed without touching rec. Without rec the record has an
+        ''' empty value for each selected column.
+        ''' </summary>
+        Protected Sub New(ByVal ta As BaseTable, ByVal rec As BaseRecord)
+            Me.TableAccess = ta
+            If rec Is Nothing Then
+                Dim count As Integer = 0
+                If ta IsNot Nothing AndAlso ta.SelectedColumns IsNot Nothing Then count = ta.SelectedColumns.Count
+                Me.RecordValue = New RecordValue(count)
+                Return
+            End If
+            Me.RecordValue = New RecordValue(CType(rec.RecordValue.ColumnValues.Clone(), ColumnValue()), rec.RecordValue.CheckSumValue)
+            If rec._ColumnChanged IsNot Nothing Then _ColumnChanged = CType(rec._ColumnChanged.Clone(), Boolean())
+            Me.PrimaryKeyValue = rec.PrimaryKeyValue
+            _TemporaryId = rec._TemporaryId
+            _IsValid = rec._IsValid
+            _IsSaved = rec._IsSaved
+            _IsExistsInDatabase = rec._IsExistsInDatabase
+            _IsAutoSaveEnabled = rec._IsAutoSaveEnabled
         End Sub
 
 #End Region
@@ -290,6 +313,19 @@ Namespace Data
         End Sub
 
         ''' <summary>
+        ''' Inserts the record's values through the table's adapter; the key the adapter returns
+        ''' becomes the record's key.
+        ''' </summary>
+        Protected Overridable Sub InsertRecordData()
+            Dim cr As ICacheableRecord = CType(Me, ICacheableRecord)
+            Dim id As KeyValue = Me.TableAccess.DataAdapter.InsertRecord(Me.TableAccess.TableDefinition, cr.RecordValue, cr.ValuesChanged)
+            If id IsNot Nothing Then
+                Me.PrimaryKeyValue = id
+            End If
+            Me.IsSaved = True
+        End Sub
+
+        ''' <summary>
         ''' Updates the record in the given table with the given criteria.
         ''' </summary>
         ''' <exception cref="InvalidOperationException">If the record is read-only.</exception>
@@ -309,6 +345,48 @@ Namespace Data
         Public Sub Create() Implements IRecord.Create
             ' This forwards to Save(), so the same transaction and permission rules apply.
             Me.Save()
+        End Sub
+
+#End Region
+
+#Region "REST serialization"
+
+        ''' <summary>
+        ''' The record as the web service takes it: an element named name holding the table name,
+        ''' the record's key, state, change flags and values.
+        ''' </summary>
+        Public Function SerializeXML(ByVal name As String) As XmlElement
+            Dim myElement As XmlElement = XmlDataObjectDefinition.MakeXmlElementNode(name)
+            myElement.AppendChild(XmlDataObjectDefinition.MakeXmlElementNode(XmlDataObjectDefinition.IML_TAG_TABLEACCESS, Me.TableAccess.TableDefinition.TableCodeName))
+            If Me.PrimaryKeyValue IsNot Nothing Then
+                myElement.AppendChild(XmlDataObjectDefinition.MakeXmlElementNode(XmlDataObjectDefinition.IML_TAG_PRIMARY_KEY_VALUE, Me.PrimaryKeyValue.ToXmlString()))
+            End If
+            myElement.AppendChild(XmlDataObjectDefinition.MakeXmlElementNode(XmlDataObjectDefinition.IML_TAG_IS_EXISTING_IN_DATABASE, CStr(_IsExistsInDatabase)))
+            If _ColumnChanged IsNot Nothing Then
+                myElement.AppendChild(XmlDataObjectDefinition.SerializeBooleansToXmlElement(_ColumnChanged, XmlDataObjectDefinition.IML_TAG_COLUMNS_CHANGED, XmlDataObjectDefinition.IML_TAG_COLUMN_CHANGED))
+            End If
+            myElement.AppendChild(XmlDataObjectDefinition.SerializeRecordValueToXmlElement(Me.RecordValue))
+            Return myElement
+        End Function
+
+        ''' <summary>
+        ''' Reads the values, key and state written by SerializeXML back into this record.
+        ''' </summary>
+        Public Sub DeSerializeFromXml(ByVal myElementStr As String)
+            Dim myElement As XmlElement = XmlDataObjectDefinition.MakeXmlElementFromString(myElementStr)
+            Me.RecordValue = XmlDataObjectDefinition.DeserializeRecordValueFromXmlElement(myElement, XmlDataObjectDefinition.IML_TAG_RECORDVALUE)
+            Dim key As String = XmlDataObjectDefinition.DeserializeElementNode(myElement, XmlDataObjectDefinition.IML_TAG_PRIMARY_KEY_VALUE)
+            If Not String.IsNullOrEmpty(key) Then
+                Me.PrimaryKeyValue = KeyValue.XmlToKey(key)
+            End If
+            Dim exists As String = XmlDataObjectDefinition.DeserializeElementNode(myElement, XmlDataObjectDefinition.IML_TAG_IS_EXISTING_IN_DATABASE)
+            If Not String.IsNullOrEmpty(exists) Then
+                _IsExistsInDatabase = CBool(exists)
+            End If
+            If myElement(XmlDataObjectDefinition.IML_TAG_COLUMNS_CHANGED) IsNot Nothing Then
+                _ColumnChanged = XmlDataObjectDefinition.DeserializeBooleansFromXmlElement(myElement, XmlDataObjectDefinition.IML_TAG_COLUMNS_CHANGED, XmlDataObjectDefinition.IML_TAG_COLUMN_CHANGED)
+            End If
+            _IsValid = True
         End Sub
 
 #End Region
@@ -342,7 +420,7 @@ Namespace Data
 
         Private _TemporaryId As String
 
-        Private Property ICacheableRecord_RecordValue() As RecordValue Implements ICacheableRecord.RecordValue
+        Public Property RecordValue() As RecordValue Implements ICacheableRecord.RecordValue
             Get
                 Return _RecordValue
             End Get
@@ -364,7 +442,52 @@ Namespace Data
 
         Private _ColumnChanged As Boolean()
 
-        Private Property ICacheableRecord_IsValid() As Boolean Implements ICacheableRecord.IsValid
+        ''' <summary>
+        ''' The key under which the transaction caches this record: its primary key once it is in
+        ''' the database, else its temporary id.
+        ''' </summary>
+        Public Function GetCacheHashKey() As RecordCacheHashKey Implements ICacheableRecord.GetCacheHashKey
+            Dim recordId As KeyValue = Nothing
+            If _IsExistsInDatabase Then
+                recordId = Me.PrimaryKeyValue
+            End If
+            Dim hashKey As RecordCacheHashKey = CreateHashKey(Of KeyValue)(Me.TableAccess, recordId, _IsWritable)
+            hashKey.VirtualId = _TemporaryId
+            Return hashKey
+        End Function
+
+        ''' <summary>
+        ''' Change flags follow TableAccess.SelectedColumns, like the values.
+        ''' </summary>
+        Public Function IsValueChanged(col As BaseColumn) As Boolean Implements ICacheableRecord.IsValueChanged
+            Dim index As Integer = Me.GetColumnIndex(col)
+            Return index >= 0 AndAlso _ColumnChanged IsNot Nothing AndAlso index < _ColumnChanged.Length AndAlso _ColumnChanged(index)
+        End Function
+
+        Public Sub SetIsValueChanged(col As BaseColumn, bIsChanged As Boolean) Implements ICacheableRecord.SetIsValueChanged
+            Dim index As Integer = Me.GetColumnIndex(col)
+            If index < 0 Then
+                Return
+            End If
+            If _ColumnChanged Is Nothing OrElse _ColumnChanged.Length < Me.TableAccess.SelectedColumns.Count Then
+                ReDim Preserve _ColumnChanged(Me.TableAccess.SelectedColumns.Count - 1)
+            End If
+            _ColumnChanged(index) = bIsChanged
+        End Sub
+
+        Public ReadOnly Property IsAnyValueChanged() As Boolean Implements ICacheableRecord.IsAnyValueChanged
+            Get
+                Return _ColumnChanged IsNot Nothing AndAlso Array.IndexOf(_ColumnChanged, True) >= 0
+            End Get
+        End Property
+
+        Public Sub ClearValuesChanged() Implements ICacheableRecord.ClearValuesChanged
+            If _ColumnChanged IsNot Nothing Then
+                Array.Clear(_ColumnChanged, 0, _ColumnChanged.Length)
+            End If
+        End Sub
+
+        Public Property IsValid() As Boolean Implements ICacheableRecord.IsValid
             Get
                 Return _IsValid
             End Get
@@ -390,7 +513,7 @@ Namespace Data
         ''' <remarks>If the underlying database is no longer available when performing a Save(),
         ''' then a timeout will occur. If the user resolves the database issue and attempts to 
         ''' perform a Save() again, IsSaved could potentially be True again.</remarks>
-        Protected Overridable Property IsSaved As Boolean
+        Protected Overridable Property IsSaved As Boolean Implements ICacheableRecord.IsSaved
             Get
                 ' A record not yet in the database always reports unsaved, whatever _IsSaved
                 ' holds. Save on a new record therefore never returns early.
@@ -423,7 +546,7 @@ Namespace Data
 
         End Sub
 
-        Private Property ICacheableRecord_IsWritable() As Boolean Implements ICacheableRecord.IsWritable
+        Public Property IsWritable() As Boolean Implements ICacheableRecord.IsWritable
             Get
                 Return _IsWritable
             End Get
@@ -475,7 +598,7 @@ Namespace Data
         End Sub
 
 
-        Private Property ICacheableRecord_IsAutoSaveEnabled() As Boolean Implements ICacheableRecord.IsAutoSaveEnabled
+        Public Property IsAutoSaveEnabled() As Boolean Implements ICacheableRecord.IsAutoSaveEnabled
             Get
                 Return _IsAutoSaveEnabled
             End Get
@@ -496,7 +619,7 @@ Namespace Data
         ''' <summary>
         ''' Gets the "internal" value. Namely, this does not go through the Table select pipeline.
         ''' </summary>
-        Private Function ICacheableRecord_GetInternalValue(col As BaseColumn) As ColumnValue Implements ICacheableRecord.GetInternalValue
+        Public Function GetInternalValue(col As BaseColumn) As ColumnValue Implements ICacheableRecord.GetInternalValue
 
             Dim index As Integer =
                     Me.GetColumnIndex(col)
@@ -514,7 +637,7 @@ Namespace Data
         ''' <summary>
         ''' Sets the "internal", non-parsed value from the result set.
         ''' </summary>
-        Private Sub ICacheableRecord_SetInternalValue(col As BaseColumn, val As ColumnValue) Implements ICacheableRecord.SetInternalValue
+        Public Sub SetInternalValue(col As BaseColumn, val As ColumnValue) Implements ICacheableRecord.SetInternalValue
 
             Dim index As Integer =
                     Me.GetColumnIndex(col)
@@ -584,7 +707,7 @@ Namespace Data
         ''' <summary>
         ''' Gets the "internal", non-parsed value from the result set.
         ''' </summary>
-        Private Function ICacheableRecord_GetInternalValue(key As ForeignKey) As KeyValue Implements ICacheableRecord.GetInternalValue
+        Public Function GetInternalValue(key As ForeignKey) As KeyValue Implements ICacheableRecord.GetInternalValue
 
             If IsNothing(key) Then
                 Throw New ArgumentNullException("key")
@@ -616,7 +739,7 @@ Namespace Data
         ''' <summary>
         ''' Sets the "internal", non-parsed value from the result set.
         ''' </summary>
-        Private Sub ICacheableRecord_SetInternalValue(key As ForeignKey, val As KeyValue) Implements ICacheableRecord.SetInternalValue
+        Public Sub SetInternalValue(key As ForeignKey, val As KeyValue) Implements ICacheableRecord.SetInternalValue
 
             If IsNothing(key) Then
                 Throw New ArgumentNullException("key")
@@ -644,7 +767,7 @@ Namespace Data
         ''' <summary>
         ''' Gets the "internal", non-parsed value from the result set.
         ''' </summary>
-        Private Function ICacheableRecord_GetInternalValue(key As PrimaryKey) As KeyValue Implements ICacheableRecord.GetInternalValue
+        Public Function GetInternalValue(key As PrimaryKey) As KeyValue Implements ICacheableRecord.GetInternalValue
 
             If IsNothing(key) Then
                 Throw New ArgumentNullException("key")
@@ -676,7 +799,7 @@ Namespace Data
         ''' <summary>
         ''' Sets the "internal", non-parsed value from the result set.
         ''' </summary>
-        Private Sub ICacheableRecord_SetInternalValue(key As PrimaryKey, val As KeyValue) Implements ICacheableRecord.SetInternalValue
+        Public Sub SetInternalValue(key As PrimaryKey, val As KeyValue) Implements ICacheableRecord.SetInternalValue
 
             If IsNothing(key) Then
                 Throw New ArgumentNullException("key")
@@ -700,7 +823,7 @@ Namespace Data
 
 #Region "CheckSum Get/Set"
 
-        Private Sub ICacheableRecord_SetInternalValue(val As CheckSumValue) Implements ICacheableRecord.SetInternalValue
+        Public Sub SetInternalValue(val As CheckSumValue) Implements ICacheableRecord.SetInternalValue
             Me.RecordValue.CheckSumValue = val
         End Sub
 
@@ -1284,8 +1407,8 @@ Namespace Data
 
 #Region "Hash Key Generator Method"
 
-        Protected Friend Shared Function CreateHashKey(t As BaseTable,
-                                                         recordID As KeyValue,
+        Protected Friend Shared Function CreateHashKey(Of TKey As KeyValue)(t As BaseTable,
+                                                         recordID As TKey,
                                                          bIsWritable As Boolean) As RecordCacheHashKey
 
             Dim hashKey As RecordCacheHashKey
