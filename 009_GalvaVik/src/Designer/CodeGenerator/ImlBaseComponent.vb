@@ -539,13 +539,13 @@ Namespace Designer.CodeGenerator
             ' Customers.
             Dim tableUniqueName As String = cdfAttributes.GetPropertyString("InternalUse:PopulateFrom", True, "")
             If tableUniqueName = "" Then
-                Dim tableDef As SchemaManagement.XmlTableDefinition = Designer.SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(cdfAttributes.TableName)
+                Dim tableDef As SchemaManagement.XmlTableDefinition = GalvaVik.Designer.SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(cdfAttributes.TableName)
                 If Not tableDef Is Nothing Then
                     Dim col As SchemaManagement.ColumnDefinition = tableDef.GetColumnByAnyName(cdfAttributes.FieldName)
                     If Not col Is Nothing Then
                         Dim fks As IList = col.GetInUsedFKs(SchemaManagement.Common.SchemaMgr, False, SchemaManagement.ForeignKey.ForeignKeyType.Explicit)
                         If fks.Count > 0 Then
-                            tableDef = Designer.SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(col.ForeignKeyTable)
+                            tableDef = GalvaVik.Designer.SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(col.ForeignKeyTable)
                         End If
                         tableUniqueName = tableDef.TableName
                     End If
@@ -794,7 +794,7 @@ Namespace Designer.CodeGenerator
         ''' change the result. Otherwise it returns a new array with the component exclusions first
         ''' and the given ones after, keeping duplicates.
         ''' </summary>
-        Protected Function GetFinalExlusions(ByVal exclusionList() As String) As String()
+        Protected Function GetFinalExlusions(ByVal ParamArray exclusionList() As String) As String()
             ' complete the list of exclusions with the ones for teh component
             If exclusionList Is Nothing Then
                 Return Exclusions

@@ -3,6 +3,7 @@ Option Explicit On
 
 Imports System.Security.Cryptography
 Imports System.IO
+Imports System.Linq
 Imports CustomDataGridView
 Imports GalvaVik.Designer.Cdf
 Imports BaseClasses.Data

@@ -2,6 +2,7 @@
 
 Imports System.Collections.Generic
 Imports System.Management
+Imports System.Linq
 Imports GalvaVik.Designer
 Imports GalvaVik.Designer.CodeGenerator
 Imports GalvaVik.Designer.Cdf

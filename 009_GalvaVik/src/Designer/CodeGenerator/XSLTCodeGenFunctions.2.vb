@@ -8,6 +8,7 @@ Imports GalvaVik.Layout
 Imports GalvaVik.Designer
 Imports BaseClasses.Data
 Imports XmlTableDefinition = GalvaVik.Designer.SchemaManagement.XmlTableDefinition
+Imports ForeignKey = GalvaVik.Designer.SchemaManagement.ForeignKey
 Imports System.Reflection.Assembly
 Imports System.Management
 Imports BaseClasses

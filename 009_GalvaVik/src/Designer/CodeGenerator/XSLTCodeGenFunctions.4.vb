@@ -26,7 +26,7 @@ Namespace Designer.CodeGenerator
             Try
                 Dim tableDefinition As GalvaVik.Designer.SchemaManagement.XmlTableDefinition = _
                     SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(tableName)
-                If Not tableDefinition.HasPrimayKey OrElse tableDefinition.Type = SchemaManagement.Definition.TABLETYPES.VIRTUAL Then
+                If Not tableDefinition.HasPrimayKey OrElse tableDefinition.Type = Definition.TABLETYPES.VIRTUAL Then
                     Return False
                 End If
                 ' By default we enable the checksum functionality only for SQLServer.
@@ -59,7 +59,7 @@ Namespace Designer.CodeGenerator
                 SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(tablename)
             ' Uses the same rule as the first check in SupportsCheckSum. Tables with no primary
             ' key and virtual tables are addressed by UniqueName, and all others by InternalName.
-            If Not mainTableDef.HasPrimayKey OrElse mainTableDef.Type = SchemaManagement.Definition.TABLETYPES.VIRTUAL Then
+            If Not mainTableDef.HasPrimayKey OrElse mainTableDef.Type = Definition.TABLETYPES.VIRTUAL Then
                 Return "UniqueName"
             Else
                 Return "InternalName"
@@ -104,7 +104,7 @@ Namespace Designer.CodeGenerator
         ''' string. Lines follow tableDef.ColumnList order, not the order of controls on the page.
         ''' </summary>
         Public Function GetAddColumnForReport(ByVal tableSafeClassName As String, ByVal showTablePageWithExt As String, ByVal tableName As String, ByVal cbfFolder As String, ByVal insideControl As String) As String
-            Dim showTableCBFFullPath As String = Layout.SharedUtils.GetCombinedPath(cbfFolder, "", showTablePageWithExt + ".xml")
+            Dim showTableCBFFullPath As String = SharedUtils.GetCombinedPath(cbfFolder, "", showTablePageWithExt + ".xml")
             Dim cDef As Cdf.ComponentDefinition = GetCBF(showTableCBFFullPath)
             Dim colCodeNames As Hashtable
             Dim sb As Text.StringBuilder
@@ -209,7 +209,7 @@ Namespace Designer.CodeGenerator
         ''' here, yet a group still needs all three to match.
         ''' </summary>
         Public Function GetAddColumnForWordReport(ByVal tableSafeClassName As String, ByVal showTablePageWithExt As String, ByVal tableName As String, ByVal cbfFolder As String, ByVal insideControl As String) As String
-            Dim showTableCBFFullPath As String = Layout.SharedUtils.GetCombinedPath(cbfFolder, "", showTablePageWithExt + ".xml")
+            Dim showTableCBFFullPath As String = SharedUtils.GetCombinedPath(cbfFolder, "", showTablePageWithExt + ".xml")
             Dim cDef As Cdf.ComponentDefinition = GetCBF(showTableCBFFullPath)
             Dim colCodeNames As Hashtable
             Dim sb As Text.StringBuilder
@@ -287,7 +287,7 @@ Namespace Designer.CodeGenerator
         ''' "A{LANRODEX_FIELD_SEP}B{LANRODEX_FIELD_CTRL_SEP}C1{LANRODEX_CTRL_SEP}C2".
         ''' </summary>
         Public Function GetColumnNameWithPossibleDupValues(ByVal showTablePageWithoutExt As String, ByVal insideItemTemplate As String, ByVal cbfFolder As String, ByVal insideControl As String) As String
-            Dim showTableCBFFullPath As String = Layout.SharedUtils.GetCombinedPath(cbfFolder, "", showTablePageWithoutExt + ".xml")
+            Dim showTableCBFFullPath As String = SharedUtils.GetCombinedPath(cbfFolder, "", showTablePageWithoutExt + ".xml")
             Dim cDef As Cdf.ComponentDefinition = GetCBF(showTableCBFFullPath)
             Dim ade As IEnumerator = cDef.subComponentAttributeGroups.GetEnumerator
             Dim de As DictionaryEntry
@@ -352,7 +352,7 @@ Namespace Designer.CodeGenerator
         ''' template. Example in C#: "OrdersTable.OrderDate," then "null};".
         ''' </summary>
         Public Function GetAddColumnForExport(ByVal tableSafeClassName As String, ByVal showTablePageWithExt As String, ByVal tableName As String, ByVal cbfFolder As String, ByVal insideControl As String) As String
-            Dim showTableCBFFullPath As String = Layout.SharedUtils.GetCombinedPath(cbfFolder, "", showTablePageWithExt + ".xml")
+            Dim showTableCBFFullPath As String = SharedUtils.GetCombinedPath(cbfFolder, "", showTablePageWithExt + ".xml")
             Dim cDef As Cdf.ComponentDefinition = GetCBF(showTableCBFFullPath)
             Dim colCounter As Integer
             Dim colCodeNames As Hashtable

@@ -582,7 +582,7 @@ Namespace Designer.MigrationCodeGenerator
         ''' Otherwise a new array holds Exclusions followed by the extra names, with duplicates
         ''' kept.
         ''' </summary>
-        Protected Function GetFinalExlusions(ByVal exclusionList As String()) As String()
+        Protected Function GetFinalExlusions(ByVal ParamArray exclusionList As String()) As String()
             If exclusionList Is Nothing Then
                 Return Exclusions
             End If

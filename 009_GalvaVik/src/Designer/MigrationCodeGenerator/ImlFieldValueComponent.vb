@@ -1,6 +1,7 @@
 Imports BaseClasses
 Imports BaseClasses.Utils
 Imports System
+Imports System.Linq
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.MigrationBaseForm
 Imports System.Collections

@@ -3,6 +3,7 @@ Imports BaseClasses
 Imports BaseClasses.Configuration
 Imports BaseClasses.Data
 Imports XmlTableDefinition = GalvaVik.Designer.SchemaManagement.XmlTableDefinition
+Imports ForeignKey = GalvaVik.Designer.SchemaManagement.ForeignKey
 Imports BaseClasses.Data.SqlProvider
 Imports BaseClasses.Utils
 Imports BaseClasses.Web.UI.WebControls
@@ -2686,11 +2687,11 @@ Namespace Designer.MigrationCodeGenerator
             ' size. Example: the sign-in page "Security/SignIn.aspx" is looked for as
             ' Security\SignIn.xml under the application directory.
             Dim isSignIn As Boolean = False
-            Dim signInMobile As String = Server.Common.SharedUtils.GetApplicationDirectory() & "\" & System.IO.Path.GetDirectoryName(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.smallSize)) & "\" & IO.Path.GetFileNameWithoutExtension(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.smallSize)) & ".xml"
+            Dim signInMobile As String = SharedUtils.GetApplicationDirectory() & "\" & System.IO.Path.GetDirectoryName(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.smallSize)) & "\" & IO.Path.GetFileNameWithoutExtension(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.smallSize)) & ".xml"
             If signInMobile IsNot Nothing AndAlso signInMobile.Trim <> "" Then
                 isSignIn = System.IO.File.Exists(signInMobile)
             End If
-            Dim signInDesktop As String = Server.Common.SharedUtils.GetApplicationDirectory() & "\" & System.IO.Path.GetDirectoryName(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.standardSize)) & "\" & IO.Path.GetFileNameWithoutExtension(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.standardSize)) & ".xml"
+            Dim signInDesktop As String = SharedUtils.GetApplicationDirectory() & "\" & System.IO.Path.GetDirectoryName(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.standardSize)) & "\" & IO.Path.GetFileNameWithoutExtension(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.standardSize)) & ".xml"
             If signInDesktop IsNot Nothing AndAlso signInDesktop.Trim <> "" Then
                 isSignIn = (isSignIn OrElse System.IO.File.Exists(signInDesktop))
             End If
@@ -2868,7 +2869,7 @@ Namespace Designer.MigrationCodeGenerator
         End Function
 
         Public Function Edition() As String
-            Dim bEdition As String = Server.Common.LicenseFeatures.GetProductLevel
+            Dim bEdition As String = LicenseFeatures.GetProductLevel
 
             'we do not want to show trial edition in any generated html anymore 
             If bEdition = "Trial" Then
@@ -2879,8 +2880,8 @@ Namespace Designer.MigrationCodeGenerator
         End Function
 
         Public Function FeatureMessage(ByVal feature As String) As String
-            Dim feat As Server.Common.LicenseFeatures.Features = Server.Common.LicenseFeatures.GetFeatureNum(feature)
-            Return Server.Common.LicenseFeatures.FeatureMessageForCodeGen(feat, True)
+            Dim feat As LicenseFeatures.Features = LicenseFeatures.GetFeatureNum(feature)
+            Return LicenseFeatures.FeatureMessageForCodeGen(feat, True)
         End Function
 
 
@@ -3355,7 +3356,7 @@ Namespace Designer.MigrationCodeGenerator
             If menuFilePath Is Nothing OrElse menuFilePath.Trim.Equals("") Then
                 Return False
             End If
-            menuFilePath = CombinePath(Server.Common.SharedUtils.GetApplicationDirectory(), menuFilePath).Replace("/", "\")
+            menuFilePath = CombinePath(SharedUtils.GetApplicationDirectory(), menuFilePath).Replace("/", "\")
             Dim ptmp As PanelTemplate = PanelTemplateManager.GetTemplateByApplicationPath(menuFilePath)
             If ptmp.IsMultiLevelMenuPanel Then
                 Return True

@@ -408,7 +408,7 @@ Namespace Designer.SchemaManagement
                         ' applied here. Each NewValue must be an array of exactly the matching
                         ' generated type, or CType throws InvalidCastException and the Finally
                         ' block runs without the file being written.
-                        If StringUtils.InvariantEquals(cdfChangeUniversal.ElementNameToBeModified, "Joins") Then
+                        If StringUtils.InvariantEquals(cdfChangeUniversal.ElementNameToBeModified, "Joins", False) Then
                             StatusMessage.Show( _
                                             StatusMessage.MessageLevel.Information, _
                                             GetPageFilePath(FilePath) & _
@@ -416,7 +416,7 @@ Namespace Designer.SchemaManagement
                                             " used by " & String.Join(",", CalculateAffectedCompositors(cdfChangeUniversal.CompositorName)))
                             compositor.Joins = CType(cdfChangeUniversal.NewValue, Generated.JoinsListType())
                         End If
-                        If StringUtils.InvariantEquals(cdfChangeUniversal.ElementNameToBeModified, "Selects") Then
+                        If StringUtils.InvariantEquals(cdfChangeUniversal.ElementNameToBeModified, "Selects", False) Then
                             StatusMessage.Show( _
                                             StatusMessage.MessageLevel.Information, _
                                             GetPageFilePath(FilePath) & _
@@ -424,7 +424,7 @@ Namespace Designer.SchemaManagement
                                             " used by " & String.Join(",", CalculateAffectedCompositors(cdfChangeUniversal.CompositorName)))
                             compositor.Selects = CType(cdfChangeUniversal.NewValue, Generated.SelectType())
                         End If
-                        If StringUtils.InvariantEquals(cdfChangeUniversal.ElementNameToBeModified, "OrderBys") Then
+                        If StringUtils.InvariantEquals(cdfChangeUniversal.ElementNameToBeModified, "OrderBys", False) Then
                             StatusMessage.Show( _
                                                 StatusMessage.MessageLevel.Information, _
                                                 GetPageFilePath(FilePath) & _
@@ -432,7 +432,7 @@ Namespace Designer.SchemaManagement
                                                 " used by " & String.Join(",", CalculateAffectedCompositors(cdfChangeUniversal.CompositorName)))
                             compositor.OrderBys = CType(cdfChangeUniversal.NewValue, Generated.OrderByType())
                         End If
-                        If StringUtils.InvariantEquals(cdfChangeUniversal.ElementNameToBeModified, "ControlsToFilter") Then
+                        If StringUtils.InvariantEquals(cdfChangeUniversal.ElementNameToBeModified, "ControlsToFilter", False) Then
                             StatusMessage.Show( _
                                             StatusMessage.MessageLevel.Information, _
                                             GetPageFilePath(FilePath) & _
@@ -477,7 +477,7 @@ Namespace Designer.SchemaManagement
 
                     If comp.ControlsToFilter IsNot Nothing Then
                         For Each controlTofilter As Generated.ControlToFilterType In comp.ControlsToFilter
-                            If StringUtils.InvariantEquals(controlTofilter.ControlName, dataSourceName) Then
+                            If StringUtils.InvariantEquals(controlTofilter.ControlName, dataSourceName, False) Then
                                 filtersListAffected.Add(comp)
 
                                 If comp.Name IsNot Nothing AndAlso comp.Name.Length <= 0 Then

@@ -1,5 +1,6 @@
 Imports BaseClasses.Data
 Imports GalvaVik.Designer.Cdf.Generated
+Imports GalvaVik.Designer.SchemaManagement.Common
 
 Namespace Designer.SchemaManagement
 

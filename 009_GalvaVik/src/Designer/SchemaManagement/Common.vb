@@ -22,10 +22,10 @@ Namespace Designer.SchemaManagement
         ''' </summary>
         Public Shared ReadOnly Property SchemaMgr() As SchemaManager
             Get
-                Dim s As SchemaManager = CType(SessionState(AppVariableName), SchemaManager)
+                Dim s As SchemaManager = CType(SessionState.Item(AppVariableName), SchemaManager)
                 If IsNothing(s) Then
                     s = New SchemaManager()
-                    SessionState(AppVariableName) = s
+                    SessionState.Item(AppVariableName) = s
                 End If
                 Return s
             End Get
@@ -36,18 +36,18 @@ Namespace Designer.SchemaManagement
         ''' </summary>
         Public Shared ReadOnly Property SchemaMgrLoaded() As Boolean
             Get
-                Dim s As SchemaManager = CType(SessionState(AppVariableName), SchemaManager)
+                Dim s As SchemaManager = CType(SessionState.Item(AppVariableName), SchemaManager)
                 Return Not IsNothing(s)
             End Get
         End Property
 
         Friend Shared Function UnloadSchemaManager() As SchemaManager
-            Dim s As SchemaManager = CType(SessionState(AppVariableName), SchemaManager)
+            Dim s As SchemaManager = CType(SessionState.Item(AppVariableName), SchemaManager)
             If s IsNot Nothing Then
                 s.Dispose()
             End If
             ' Cleared after Dispose so the next SchemaMgr access builds a fresh manager.
-            SessionState(AppVariableName) = Nothing
+            SessionState.Item(AppVariableName) = Nothing
         End Function
 
 #End Region

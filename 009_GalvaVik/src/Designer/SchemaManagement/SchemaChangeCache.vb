@@ -57,7 +57,7 @@ Namespace Designer.SchemaManagement
             Get
                 ' The cast assumes every entry was stored through this Add; an entry of another
                 ' type throws InvalidCastException.
-                Return CType(MyBase.Item(key), ColumnSchemaChanges)
+                Return CType(MyBase.GetObject(key), ColumnSchemaChanges)
             End Get
         End Property
 
@@ -78,7 +78,7 @@ Namespace Designer.SchemaManagement
             Get
                 ' The cast assumes every entry is a ForeignKeyChange; any other type throws
                 ' InvalidCastException.
-                Return CType(MyBase.Item(key), ForeignKeyChange)
+                Return CType(MyBase.GetObject(key), ForeignKeyChange)
             End Get
         End Property
 
