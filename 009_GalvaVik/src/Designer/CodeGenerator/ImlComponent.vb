@@ -400,7 +400,7 @@ Namespace Designer.CodeGenerator
                             Dim file As String = strControlsPageInterfaceFile
                             ' A write-protected interface file is recorded in ReadOnlyFiles, and
                             ' the method returns without adding it to the project.
-                            If Not PageBuilder.PageUtils.IsWriteAllowed(file, False) Then
+                            If Not DesignerUI.PageBuilder.PageUtils.IsWriteAllowed(file, False) Then
                                 DeploymentTools.ReadOnlyFiles.Add(file)
                                 Exit Sub
                             End If
@@ -802,7 +802,7 @@ SkipLogic:
                 If newFileContent.Trim.Length <= 0 Then
                     If IO.File.Exists(filename) Then
                         Dim file As String = filename
-                        If Not PageBuilder.PageUtils.DeleteFileConditionally(file) Then
+                        If Not DesignerUI.PageBuilder.PageUtils.DeleteFileConditionally(file) Then
                             DeploymentTools.ReadOnlyFiles.Add(file)
                         End If
                     End If
@@ -827,7 +827,7 @@ SkipLogic:
 
                 If Not bMerge Then
                     Dim file As String = filename
-                    If Not PageBuilder.PageUtils.IsWriteAllowed(file) Then
+                    If Not DesignerUI.PageBuilder.PageUtils.IsWriteAllowed(file) Then
                         DeploymentTools.ReadOnlyFiles.Add(file)
                         Exit Sub
                     End If
@@ -845,7 +845,7 @@ SkipLogic:
                         DeploymentTools.AddFileToProject(filename)
                         Return
                     End If
-                    If Not PageBuilder.PageUtils.IsWriteAllowed(filename) Then
+                    If Not DesignerUI.PageBuilder.PageUtils.IsWriteAllowed(filename) Then
                         DeploymentTools.ReadOnlyFiles.Add(filename)
                         Exit Sub
                     End If
@@ -972,7 +972,7 @@ SkipLogic:
                     ' The new file has culled the class out to the point where we shouldn't make this empty file.
                     If IO.File.Exists(filename) Then
                         ' If the new file is empty, but we already had a file we created, then delete the old file.
-                        If Not PageBuilder.PageUtils.DeleteFileConditionally(filename) Then
+                        If Not DesignerUI.PageBuilder.PageUtils.DeleteFileConditionally(filename) Then
                             DeploymentTools.ReadOnlyFiles.Add(filename)
                         Else
                             VS2005SolutionFile.RemoveFileFromSolution(filename)
@@ -999,7 +999,7 @@ SkipLogic:
                 If Not bMerge Then
 
                     Dim file As String = filename
-                    If Not PageBuilder.PageUtils.IsWriteAllowed(file) Then
+                    If Not DesignerUI.PageBuilder.PageUtils.IsWriteAllowed(file) Then
                         DeploymentTools.ReadOnlyFiles.Add(file)
                         Exit Sub
                     End If
@@ -1018,7 +1018,7 @@ SkipLogic:
                         DeploymentTools.AddFileToProject(filename)
                         Return
                     End If
-                    If Not PageBuilder.PageUtils.IsWriteAllowed(filename) Then
+                    If Not DesignerUI.PageBuilder.PageUtils.IsWriteAllowed(filename) Then
                         DeploymentTools.ReadOnlyFiles.Add(filename)
                         Exit Sub
                     End If
@@ -1233,7 +1233,7 @@ SkipLogic:
                     ' project. A write-protected file is recorded and returned before it is added.
                     If String.CompareOrdinal(OldContent, contents) <> 0 Then
                         Dim file As String = incodeFrontPageRelPath
-                        If Not PageBuilder.PageUtils.IsWriteAllowed(file) Then
+                        If Not DesignerUI.PageBuilder.PageUtils.IsWriteAllowed(file) Then
                             DeploymentTools.ReadOnlyFiles.Add(file)
                             Exit Sub
                         End If

@@ -221,7 +221,7 @@ Namespace Designer.CodeGenerator
         Public Function GetForeignKeyColumnIndexField(ByVal showTablePageWithExt As String, ByVal tableName As String, ByVal cbfFolder As String, ByVal ctrlName As String) As String
             ' The component definition file is the page name with ".xml" appended, so
             ' "Show-Table.aspx" maps to "Show-Table.aspx.xml" under cbfFolder.
-            Dim relativecbfPath As String = GalvaVik.SharedUtils.GetCombinedPath(cbfFolder, "", showTablePageWithExt & ".xml")
+            Dim relativecbfPath As String = SharedUtils.GetCombinedPath(cbfFolder, "", showTablePageWithExt & ".xml")
             Dim cdf As ComponentDefinition = GetCBF(relativecbfPath)
 
             Dim tblDef As BaseClasses.Data.TableDefinition = CacheUtils.GetTableDefinitionLoader("primary").GetTableDefinition(tableName)

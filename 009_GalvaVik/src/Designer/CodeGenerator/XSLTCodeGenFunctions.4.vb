@@ -109,7 +109,7 @@ Namespace Designer.CodeGenerator
             Dim colCodeNames As Hashtable
             Dim sb As Text.StringBuilder
 
-            Dim tableLoader As SchemaManagement.TableDefinitionLoader = CacheUtils.GetTableDefinitionLoader("primary")
+            Dim tableLoader As TableDefinitionLoader = CacheUtils.GetTableDefinitionLoader("primary")
             Dim tableDef As BaseClasses.Data.TableDefinition = tableLoader.GetTableDefinition(tableName)
             Dim linkedTableDef As SchemaManagement.XmlTableDefinition = _
                 SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(tableName)
@@ -183,7 +183,7 @@ Namespace Designer.CodeGenerator
                                 End If
 
                                 ' Only C# needs the statement terminator; the VB line ends bare.
-                                If AppInfoSettings.Current.GetCodeLanguageFromString = Management.CodeLanguage.CSharp Then
+                                If AppInfoSettings.Current.GetCodeLanguageFromString = System.Management.CodeLanguage.CSharp Then
                                     sb.Append(";")
                                 End If
 
@@ -214,7 +214,7 @@ Namespace Designer.CodeGenerator
             Dim colCodeNames As Hashtable
             Dim sb As Text.StringBuilder
 
-            Dim tableLoader As SchemaManagement.TableDefinitionLoader = CacheUtils.GetTableDefinitionLoader("primary")
+            Dim tableLoader As TableDefinitionLoader = CacheUtils.GetTableDefinitionLoader("primary")
             Dim tableDef As BaseClasses.Data.TableDefinition = tableLoader.GetTableDefinition(tableName)
             Dim linkedTableDef As SchemaManagement.XmlTableDefinition = _
                 SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(tableName)
@@ -258,7 +258,7 @@ Namespace Designer.CodeGenerator
                                             If Not IsNothing(field) Then
                                                 If field.Equals(linkedCol.UniqueName) Then
                                                     sb.Append("                 wordDoc.AddColumn(" + tableSafeClassName + "." + colCodeName + ".Name," + colJustification + "," + colJustification + ", " + colWidth.ToString + ")")
-                                                    If AppInfoSettings.Current.GetCodeLanguageFromString = Management.CodeLanguage.CSharp Then
+                                                    If AppInfoSettings.Current.GetCodeLanguageFromString = System.Management.CodeLanguage.CSharp Then
                                                         sb.Append(";")
                                                     End If
                                                     sb.AppendLine()
@@ -358,7 +358,7 @@ Namespace Designer.CodeGenerator
             Dim colCodeNames As Hashtable
             Dim sb As Text.StringBuilder
 
-            Dim tableLoader As SchemaManagement.TableDefinitionLoader = CacheUtils.GetTableDefinitionLoader("primary")
+            Dim tableLoader As TableDefinitionLoader = CacheUtils.GetTableDefinitionLoader("primary")
             Dim tableDef As BaseClasses.Data.TableDefinition = tableLoader.GetTableDefinition(tableName)
             Dim linkedTableDef As SchemaManagement.XmlTableDefinition = _
                 SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(tableName)
@@ -404,7 +404,7 @@ Namespace Designer.CodeGenerator
                                                     sb.Append("             " + tableSafeClassName + "." + colCodeName)
                                                     ' A VB array literal spread over lines needs the "
                                                     ' _" continuation after each comma.
-                                                    If AppInfoSettings.Current.GetCodeLanguageFromString = Management.CodeLanguage.VB Then
+                                                    If AppInfoSettings.Current.GetCodeLanguageFromString = System.Management.CodeLanguage.VB Then
                                                         sb.Append(", _ ")
                                                     Else
                                                         sb.Append(",")
@@ -428,7 +428,7 @@ Namespace Designer.CodeGenerator
                 End If
             Next baseCol
 
-            If AppInfoSettings.Current.GetCodeLanguageFromString = Management.CodeLanguage.CSharp Then
+            If AppInfoSettings.Current.GetCodeLanguageFromString = System.Management.CodeLanguage.CSharp Then
                 sb.Append("             null};")
             Else
                 sb.Append("             Nothing}")
@@ -441,7 +441,7 @@ Namespace Designer.CodeGenerator
         ''' Emits the boolean literal in the casing of the target language.
         ''' </summary>
         Public Function _BoolValue(ByVal b As Boolean) As String
-            If AppInfoSettings.Current.GetCodeLanguageFromString = Management.CodeLanguage.CSharp Then
+            If AppInfoSettings.Current.GetCodeLanguageFromString = System.Management.CodeLanguage.CSharp Then
                 If b Then
                     Return "true"
                 Else
@@ -461,7 +461,7 @@ Namespace Designer.CodeGenerator
         ''' </summary>
         Public Function _EndOfLineAndNewLine() As String
             Dim ls As String = ""
-            If AppInfoSettings.Current.GetCodeLanguageFromString = Management.CodeLanguage.CSharp Then
+            If AppInfoSettings.Current.GetCodeLanguageFromString = System.Management.CodeLanguage.CSharp Then
                 ls = ";"
             End If
             ls += vbCrLf
@@ -469,35 +469,35 @@ Namespace Designer.CodeGenerator
         End Function
 
         Public Function _NotNothing() As String
-            If AppInfoSettings.Current.GetCodeLanguageFromString = Management.CodeLanguage.CSharp Then
+            If AppInfoSettings.Current.GetCodeLanguageFromString = System.Management.CodeLanguage.CSharp Then
                 Return " != null"
             End If
             Return " IsNot Nothing"
         End Function
 
         Public Function _IsNothing() As String
-            If AppInfoSettings.Current.GetCodeLanguageFromString = Management.CodeLanguage.CSharp Then
+            If AppInfoSettings.Current.GetCodeLanguageFromString = System.Management.CodeLanguage.CSharp Then
                 Return " == null"
             End If
             Return " Is Nothing"
         End Function
 
         Public Function _NotEqual() As String
-            If AppInfoSettings.Current.GetCodeLanguageFromString = Management.CodeLanguage.CSharp Then
+            If AppInfoSettings.Current.GetCodeLanguageFromString = System.Management.CodeLanguage.CSharp Then
                 Return " != null"
             End If
             Return " Is Nothing"
         End Function
 
         Public Function _Nothing() As String
-            If AppInfoSettings.Current.GetCodeLanguageFromString = Management.CodeLanguage.CSharp Then
+            If AppInfoSettings.Current.GetCodeLanguageFromString = System.Management.CodeLanguage.CSharp Then
                 Return "null"
             End If
             Return "Nothing"
         End Function
 
         Public Function _Not() As String
-            If AppInfoSettings.Current.GetCodeLanguageFromString = Management.CodeLanguage.CSharp Then
+            If AppInfoSettings.Current.GetCodeLanguageFromString = System.Management.CodeLanguage.CSharp Then
                 'This can also be translated as ! before the object.
                 Return ""
             End If
@@ -506,7 +506,7 @@ Namespace Designer.CodeGenerator
 
 
         Public Function _If() As String
-            If AppInfoSettings.Current.GetCodeLanguageFromString = Management.CodeLanguage.CSharp Then
+            If AppInfoSettings.Current.GetCodeLanguageFromString = System.Management.CodeLanguage.CSharp Then
                 Return "if ("
             End If
             Return "If "
@@ -518,7 +518,7 @@ Namespace Designer.CodeGenerator
         ''' </summary>
         Public Function _EndOfIf() As String
             Dim ls As String = ""
-            If AppInfoSettings.Current.GetCodeLanguageFromString = Management.CodeLanguage.CSharp Then
+            If AppInfoSettings.Current.GetCodeLanguageFromString = System.Management.CodeLanguage.CSharp Then
                 ls = "}"
             Else
                 ls = "End If"
@@ -528,7 +528,7 @@ Namespace Designer.CodeGenerator
         End Function
 
         Public Function _AndAlso() As String
-            If AppInfoSettings.Current.GetCodeLanguageFromString = Management.CodeLanguage.CSharp Then
+            If AppInfoSettings.Current.GetCodeLanguageFromString = System.Management.CodeLanguage.CSharp Then
                 Return " && "
             End If
             Return " AndAlso "
@@ -539,14 +539,14 @@ Namespace Designer.CodeGenerator
         ''' _EndOfIf closes.
         ''' </summary>
         Public Function _Then() As String
-            If AppInfoSettings.Current.GetCodeLanguageFromString = Management.CodeLanguage.CSharp Then
+            If AppInfoSettings.Current.GetCodeLanguageFromString = System.Management.CodeLanguage.CSharp Then
                 Return "){" + vbCrLf
             End If
             Return " Then" + vbCrLf
         End Function
 
         Public Function _Else() As String
-            If AppInfoSettings.Current.GetCodeLanguageFromString = Management.CodeLanguage.CSharp Then
+            If AppInfoSettings.Current.GetCodeLanguageFromString = System.Management.CodeLanguage.CSharp Then
                 Return "}else{" + vbCrLf
             End If
             Return "Else " + vbCrLf
@@ -627,7 +627,7 @@ Namespace Designer.CodeGenerator
         ''' </summary>
         Public Sub AddNotNullDataToExcel(ByRef sb As Text.StringBuilder, ByRef baseCol As BaseClasses.Data.BaseColumn, ByVal propName As String)
             Dim excelColumnVariableName As String = "columnCounter++"
-            If AppInfoSettings.Current.GetCodeLanguageFromString = Management.CodeLanguage.VB Then
+            If AppInfoSettings.Current.GetCodeLanguageFromString = System.Management.CodeLanguage.VB Then
                 excelColumnVariableName = "columnCounter"
                 sb.Append("                    columnCounter += 1" & _EndOfLineAndNewLine)
             End If
@@ -648,7 +648,7 @@ Namespace Designer.CodeGenerator
             Dim linkedColumnDef As SchemaManagement.ColumnDefinition = _
                 tableDefinition.GetColumnByAnyName(baseCol.InternalName)
             Dim excelColumnVariableName As String = "columnCounter++"
-            If AppInfoSettings.Current.GetCodeLanguageFromString = Management.CodeLanguage.VB Then
+            If AppInfoSettings.Current.GetCodeLanguageFromString = System.Management.CodeLanguage.VB Then
                 excelColumnVariableName = "columnCounter"
                 sb.Append("                    columnCounter += 1" & _EndOfLineAndNewLine)
             End If
@@ -679,7 +679,7 @@ Namespace Designer.CodeGenerator
             Dim fieldString As String
             Dim excelDataType As String = "String"
             Dim excelColumnVariableName = "columnCounter++"
-            If AppInfoSettings.Current.GetCodeLanguageFromString = Management.CodeLanguage.VB Then
+            If AppInfoSettings.Current.GetCodeLanguageFromString = System.Management.CodeLanguage.VB Then
                 excelColumnVariableName = "columnCounter"
                 sb.Append("                    columnCounter += 1" & _EndOfLineAndNewLine)
             End If

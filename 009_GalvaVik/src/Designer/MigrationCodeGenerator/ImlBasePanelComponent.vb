@@ -356,9 +356,9 @@ Friend Class ImlBasePanelComponent
         ' Only VB and C# are substituted; any other language leaves ${CodeLanguage} in the
         ' directive.
         Select Case Me.AppCodeLanguage
-            Case Management.CodeLanguage.VB
+            Case System.Management.CodeLanguage.VB
                 builder.Replace("${CodeLanguage}", "vb")
-            Case Management.CodeLanguage.CSharp
+            Case System.Management.CodeLanguage.CSharp
                 builder.Replace("${CodeLanguage}", "C#")
         End Select
 
@@ -581,7 +581,7 @@ Friend Class ImlBasePanelComponent
         Dim codeBehindControlPath As String = CommonUtils.GetCodeBehindControlPath(codeBehindGenerator.UIFile)
 
         Dim codeBehindPath As String
-        If AppInfoSettings.Current.GetCodeLanguageFromString = Management.CodeLanguage.CSharp Then
+        If AppInfoSettings.Current.GetCodeLanguageFromString = System.Management.CodeLanguage.CSharp Then
             codeBehindPath = codeBehindGenerator.UIFile & ".cs"
         Else
             codeBehindPath = codeBehindGenerator.UIFile & ".vb"
@@ -789,9 +789,9 @@ Friend Class ImlBasePanelComponent
                 Dim compositeRoleString As String = rolesStr.Replace("""", """""")
                 retStr.Append(vbCrLf)
                 Select Case Me.AppCodeLanguage
-                    Case Management.CodeLanguage.VB
+                    Case System.Management.CodeLanguage.VB
                         retStr.AppendFormat("Me.RequiredRoles = ""{0}""", compositeRoleString)
-                    Case Management.CodeLanguage.CSharp
+                    Case System.Management.CodeLanguage.CSharp
                         retStr.AppendFormat("this.RequiredRoles = @""{0}"";", compositeRoleString)
                 End Select
             End If
@@ -799,8 +799,8 @@ Friend Class ImlBasePanelComponent
         ' Only C# gets an explicit hookup line; for VB nothing is added.
         If bIsApplicationEventConnector Then
             Select Case Me.AppCodeLanguage
-                Case Management.CodeLanguage.VB
-                Case Management.CodeLanguage.CSharp
+                Case System.Management.CodeLanguage.VB
+                Case System.Management.CodeLanguage.CSharp
                     retStr.Append(vbCrLf)
                     retStr.Append("base.Init += new System.EventHandler(this.MyBaseEventHookups);")
             End Select

@@ -18,7 +18,7 @@ Friend Class XSLTGenerator
     Friend Shared _AppName As String
     Friend Shared _AppNamespace As String
     Friend Shared _AppDir As String
-    Friend Shared _CodeLang As Management.CodeLanguage
+    Friend Shared _CodeLang As System.Management.CodeLanguage
     Friend Shared _FrameworkVersion As DesignerSettings.WhichFrameworkVersion
     Friend Shared _LANRODEXEdtion As LANRODEXEditionEnum
     Friend Shared _dbAccessType As DataAccessTypeEnum
@@ -31,7 +31,7 @@ Friend Class XSLTGenerator
     Friend Shared _CodeGenFuncs As XSLTCodeGenFunctions
     Friend Shared _SharedUIFile As String
 
-    Private _CodeLanguage As Management.CodeLanguage
+    Private _CodeLanguage As System.Management.CodeLanguage
     Private _ApplicationFolder As String
     Private _DotNetFramework As DesignerSettings.WhichFrameworkVersion
     Private _LanrodexEdition As LANRODEXEditionEnum
@@ -65,11 +65,11 @@ Friend Class XSLTGenerator
 
 #Region " Properties "
 
-    Private Property CodeLanguage() As Management.CodeLanguage
+    Private Property CodeLanguage() As System.Management.CodeLanguage
         Get
             Return Me._CodeLanguage
         End Get
-        Set(ByVal Value As Management.CodeLanguage)
+        Set(ByVal Value As System.Management.CodeLanguage)
             Me._CodeLanguage = Value
         End Set
     End Property
@@ -192,7 +192,7 @@ Friend Class XSLTGenerator
     ''' versions outside the listed ones are rejected before any field is set. lanrodexEdition and
     ''' dataAccessType are not checked.
     ''' </summary>
-    Friend Sub New(ByVal applicationFolder As String, ByVal applicationName As String, ByVal applicationNameSpace As String, ByVal codeLanguage As Management.CodeLanguage, ByVal dotNetFramework As DesignerSettings.WhichFrameworkVersion, ByVal lanrodexEdition As LANRODEXEditionEnum, ByVal dataAccessType As DataAccessTypeEnum, ByVal generationTemplatesFolder As String)
+    Friend Sub New(ByVal applicationFolder As String, ByVal applicationName As String, ByVal applicationNameSpace As String, ByVal codeLanguage As System.Management.CodeLanguage, ByVal dotNetFramework As DesignerSettings.WhichFrameworkVersion, ByVal lanrodexEdition As LANRODEXEditionEnum, ByVal dataAccessType As DataAccessTypeEnum, ByVal generationTemplatesFolder As String)
         If ((applicationFolder Is Nothing) OrElse (applicationFolder.Trim() = "")) Then
             Throw New Exception("The application folder " & applicationFolder & " cannot be empty or nothing.")
         ElseIf Not (System.IO.Directory.Exists(applicationFolder)) Then
@@ -208,7 +208,7 @@ Friend Class XSLTGenerator
         End If
 
         Select Case codeLanguage
-            Case Management.CodeLanguage.VB, Management.CodeLanguage.CSharp
+            Case System.Management.CodeLanguage.VB, System.Management.CodeLanguage.CSharp
             Case Else
                 Throw New Exception("The language " & codeLanguage.ToString() & " is not supported.")
         End Select
@@ -320,7 +320,7 @@ Friend Class XSLTGenerator
     ''' fields. Instance properties and the shared ascx prefix are left as they are, so it does not
     ''' prepare an instance for generation.
     ''' </summary>
-    Public Shared Sub initalizedInformation(ByVal applicationFolder As String, ByVal applicationName As String, ByVal applicationNameSpace As String, ByVal codeLanguage As Management.CodeLanguage, ByVal dotNetFramework As DesignerSettings.WhichFrameworkVersion, ByVal lanrodexEdition As XSLTGenerator.LANRODEXEditionEnum, ByVal dataAccessType As XSLTGenerator.DataAccessTypeEnum, ByVal generationTemplatesFolder As String)
+    Public Shared Sub initalizedInformation(ByVal applicationFolder As String, ByVal applicationName As String, ByVal applicationNameSpace As String, ByVal codeLanguage As System.Management.CodeLanguage, ByVal dotNetFramework As DesignerSettings.WhichFrameworkVersion, ByVal lanrodexEdition As XSLTGenerator.LANRODEXEditionEnum, ByVal dataAccessType As XSLTGenerator.DataAccessTypeEnum, ByVal generationTemplatesFolder As String)
         If ((applicationFolder Is Nothing) OrElse (applicationFolder.Trim() = "")) Then
             Throw New Exception("The application folder " & applicationFolder & " cannot be empty or nothing.")
         ElseIf Not (System.IO.Directory.Exists(applicationFolder)) Then
@@ -336,7 +336,7 @@ Friend Class XSLTGenerator
         End If
 
         Select Case codeLanguage
-            Case Management.CodeLanguage.VB, Management.CodeLanguage.CSharp
+            Case System.Management.CodeLanguage.VB, System.Management.CodeLanguage.CSharp
             Case Else
                 Throw New Exception("The language " & codeLanguage.ToString() & " is not supported.")
         End Select
@@ -379,11 +379,11 @@ Friend Class XSLTGenerator
             Dim lUIFilePath As String = _AppDir + "\" + cbf.GetSelfAttribute("Layout", Nothing)
             Dim lcbfFolder As String = Path.GetDirectoryName(lUIFilePath)
             Select Case CodeLanguage
-                Case Management.CodeLanguage.CSharp
+                Case System.Management.CodeLanguage.CSharp
                     ' The constructor admits only C# and VB, so the empty prefix in Case Else is
                     ' not reached through it.
                     _XslArguments.AddParam("gCommentPrefix", "", "//")
-                Case Management.CodeLanguage.VB
+                Case System.Management.CodeLanguage.VB
                     _XslArguments.AddParam("gCommentPrefix", "", "'")
                 Case Else
                     _XslArguments.AddParam("gCommentPrefix", "", "")
@@ -489,18 +489,18 @@ Friend Class XSLTGenerator
     ''' first for the matching language, since the shared transform is passed as it is.
     ''' </summary>
     Friend Function GeneratePageCodeBehind(ByVal cbf As Cdf.ComponentDefinition) As String
-        If (Me._CodeLanguage = Management.CodeLanguage.CSharp) Then
+        If (Me._CodeLanguage = System.Management.CodeLanguage.CSharp) Then
             Return Me.GenerateCodeFile(XSLTGenerator._CSCodeXSLCT, PAGE, cbf)
-        ElseIf (Me._CodeLanguage = Management.CodeLanguage.VB) Then
+        ElseIf (Me._CodeLanguage = System.Management.CodeLanguage.VB) Then
             Return Me.GenerateCodeFile(XSLTGenerator._VBCodeXSLCT, PAGE, cbf)
         End If
         Return Nothing
     End Function
 
     Friend Function GeneratePageAllControls(ByVal cbf As Cdf.ComponentDefinition) As String
-        If (Me._CodeLanguage = Management.CodeLanguage.CSharp) Then
+        If (Me._CodeLanguage = System.Management.CodeLanguage.CSharp) Then
             Return Me.GenerateCodeFile(XSLTGenerator._CSCodeXSLCT, PAGECONTROLS, cbf)
-        ElseIf (Me._CodeLanguage = Management.CodeLanguage.VB) Then
+        ElseIf (Me._CodeLanguage = System.Management.CodeLanguage.VB) Then
             Return Me.GenerateCodeFile(XSLTGenerator._VBCodeXSLCT, PAGECONTROLS, cbf)
         End If
         Return Nothing
@@ -509,9 +509,9 @@ Friend Class XSLTGenerator
     Friend Function GeneratePageBaseControls(ByVal cbf As Cdf.ComponentDefinition) As String
         Me._XslArguments.RemoveParam("gClassType", "")
         Me._XslArguments.AddParam("gClassType", "", "base")
-        If (Me._CodeLanguage = Management.CodeLanguage.CSharp) Then
+        If (Me._CodeLanguage = System.Management.CodeLanguage.CSharp) Then
             Return Me.GenerateCodeFile(XSLTGenerator._CSCodeXSLCT, PAGECONTROLS, cbf)
-        ElseIf (Me._CodeLanguage = Management.CodeLanguage.VB) Then
+        ElseIf (Me._CodeLanguage = System.Management.CodeLanguage.VB) Then
             Return Me.GenerateCodeFile(XSLTGenerator._VBCodeXSLCT, PAGECONTROLS, cbf)
         End If
         Return Nothing
@@ -520,27 +520,27 @@ Friend Class XSLTGenerator
     Friend Function GeneratePageSafeControls(ByVal cbf As Cdf.ComponentDefinition) As String
         Me._XslArguments.RemoveParam("gClassType", "")
         Me._XslArguments.AddParam("gClassType", "", "safe")
-        If (Me._CodeLanguage = Management.CodeLanguage.CSharp) Then
+        If (Me._CodeLanguage = System.Management.CodeLanguage.CSharp) Then
             Return Me.GenerateCodeFile(XSLTGenerator._CSCodeXSLCT, PAGECONTROLS, cbf)
-        ElseIf (Me._CodeLanguage = Management.CodeLanguage.VB) Then
+        ElseIf (Me._CodeLanguage = System.Management.CodeLanguage.VB) Then
             Return Me.GenerateCodeFile(XSLTGenerator._VBCodeXSLCT, PAGECONTROLS, cbf)
         End If
         Return Nothing
     End Function
 
     Friend Function GenerateUserControlCodeBehind(ByVal cbf As Cdf.ComponentDefinition) As String
-        If (Me._CodeLanguage = Management.CodeLanguage.CSharp) Then
+        If (Me._CodeLanguage = System.Management.CodeLanguage.CSharp) Then
             Return Me.GenerateCodeFile(XSLTGenerator._CSCodeXSLCT, USERCONTROL, cbf)
-        ElseIf (Me._CodeLanguage = Management.CodeLanguage.VB) Then
+        ElseIf (Me._CodeLanguage = System.Management.CodeLanguage.VB) Then
             Return Me.GenerateCodeFile(XSLTGenerator._VBCodeXSLCT, USERCONTROL, cbf)
         End If
         Return Nothing
     End Function
 
     Friend Function GenerateUserControlAllControls(ByVal cbf As Cdf.ComponentDefinition) As String
-        If (Me._CodeLanguage = Management.CodeLanguage.CSharp) Then
+        If (Me._CodeLanguage = System.Management.CodeLanguage.CSharp) Then
             Return Me.GenerateCodeFile(XSLTGenerator._CSCodeXSLCT, USERCTRLCONTROLS, cbf)
-        ElseIf (Me._CodeLanguage = Management.CodeLanguage.VB) Then
+        ElseIf (Me._CodeLanguage = System.Management.CodeLanguage.VB) Then
             Return Me.GenerateCodeFile(XSLTGenerator._VBCodeXSLCT, USERCTRLCONTROLS, cbf)
         End If
         Return Nothing
@@ -549,9 +549,9 @@ Friend Class XSLTGenerator
     Friend Function GenerateUserControlBaseControls(ByVal cbf As Cdf.ComponentDefinition) As String
         Me._XslArguments.RemoveParam("gClassType", "")
         Me._XslArguments.AddParam("gClassType", "", "base")
-        If (Me._CodeLanguage = Management.CodeLanguage.CSharp) Then
+        If (Me._CodeLanguage = System.Management.CodeLanguage.CSharp) Then
             Return Me.GenerateCodeFile(XSLTGenerator._CSCodeXSLCT, USERCTRLCONTROLS, cbf)
-        ElseIf (Me._CodeLanguage = Management.CodeLanguage.VB) Then
+        ElseIf (Me._CodeLanguage = System.Management.CodeLanguage.VB) Then
             Return Me.GenerateCodeFile(XSLTGenerator._VBCodeXSLCT, USERCTRLCONTROLS, cbf)
         End If
         Return Nothing
@@ -560,18 +560,18 @@ Friend Class XSLTGenerator
     Friend Function GenerateUserControlSafeControls(ByVal cbf As Cdf.ComponentDefinition) As String
         Me._XslArguments.RemoveParam("gClassType", "")
         Me._XslArguments.AddParam("gClassType", "", "safe")
-        If (Me._CodeLanguage = Management.CodeLanguage.CSharp) Then
+        If (Me._CodeLanguage = System.Management.CodeLanguage.CSharp) Then
             Return Me.GenerateCodeFile(XSLTGenerator._CSCodeXSLCT, USERCTRLCONTROLS, cbf)
-        ElseIf (Me._CodeLanguage = Management.CodeLanguage.VB) Then
+        ElseIf (Me._CodeLanguage = System.Management.CodeLanguage.VB) Then
             Return Me.GenerateCodeFile(XSLTGenerator._VBCodeXSLCT, USERCTRLCONTROLS, cbf)
         End If
         Return Nothing
     End Function
 
     Friend Function GenerateUserControlInterface(ByVal cbf As Cdf.ComponentDefinition) As String
-        If (Me._CodeLanguage = Management.CodeLanguage.CSharp) Then
+        If (Me._CodeLanguage = System.Management.CodeLanguage.CSharp) Then
             Return Me.GenerateCodeFile(XSLTGenerator._CSCodeXSLCT, IUSERCCONTROL, cbf)
-        ElseIf (Me._CodeLanguage = Management.CodeLanguage.VB) Then
+        ElseIf (Me._CodeLanguage = System.Management.CodeLanguage.VB) Then
             Return Me.GenerateCodeFile(XSLTGenerator._VBCodeXSLCT, IUSERCCONTROL, cbf)
         End If
         Return Nothing
