@@ -19,6 +19,7 @@ Interface ISchemaReader
     Function IsOpen() As Boolean
 
     Function GetDatabaseVersion() As String
+    Function IsSql2005OrGreater() As Boolean
     Function IsReadOnlyDatabase() As Boolean
     Function GetDatabases() As ArrayList
 
@@ -47,6 +48,11 @@ Interface ISchemaReader
     Sub GetPrimaryKeys(ByVal schemaName As String, ByVal tableName As String, ByRef xmlDef As XmlTableDefinition)
     Sub GetForeignKeys(ByVal schemaName As String, ByVal tableName As String, ByRef xmlDef As XmlTableDefinition)
     Function GetForeignKeyList(ByVal schemaName As String, ByVal tableName As String) As DataTable
+    ' Names of the GetForeignKeyList columns: key name, child column, parent table, parent column.
+    ReadOnly Property ColumnFkName() As String
+    ReadOnly Property ColumnFkColumnName() As String
+    ReadOnly Property ColumnPkTableName() As String
+    ReadOnly Property ColumnPkColumnName() As String
     Sub GetIndexes(ByVal schemaName As String, ByVal tableName As String, ByRef xmlDef As XmlTableDefinition)
     Sub GetAutonumber(ByVal schemaName As String, ByVal tableName As String, ByRef xmlDef As XmlTableDefinition)
     Sub GetConstraints(ByVal schemaName As String, ByVal tableName As String, ByRef xmlDef As XmlTableDefinition)
