@@ -105,7 +105,7 @@ Namespace Designer.CodeGenerator
             Dim tableName As String = BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier( _
                    TableDefinition.Owner, _
                    TableNamingManager.GetTableNameFromTableUniqueName(TableDefinition.TableName), _
-                   AdapterMetaData.SQLAdapterType.OleDb)
+                   AdapterMetaData.SQLAdapterType.SQLServer)
 
             Dim result As New System.Text.StringBuilder
             Dim column As GalvaVik.Designer.SchemaManagement.ColumnDefinition
@@ -131,9 +131,9 @@ Namespace Designer.CodeGenerator
                 For Each column In TableDefinition.GetColumns
                     Dim displayName As String = column.DisplayName
                     Dim forSQLName As String = BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier( _
-                         displayName, AdapterMetaData.SQLAdapterType.OleDb)
+                         displayName, AdapterMetaData.SQLAdapterType.SQLServer)
                     Dim sqlParam As String = BaseClasses.Data.SqlProvider.RDbAdapterUtils.GetSqlParameterName( _
-                            displayName, i, AdapterMetaData.SQLAdapterType.OleDb)
+                            displayName, i, AdapterMetaData.SQLAdapterType.SQLServer)
                     Dim dbType As String = ConvertDbType(column.DatabaseType)
                     Dim dbDefault As String = column.DBDefaultValue
                     Dim isIdentity As Boolean = column.Identity
@@ -176,9 +176,9 @@ Namespace Designer.CodeGenerator
             For Each column In TableDefinition.GetColumns
                 Dim displayName As String = column.DisplayName
                 Dim forSQLName As String = BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier( _
-                     displayName, AdapterMetaData.SQLAdapterType.OleDb)
+                     displayName, AdapterMetaData.SQLAdapterType.SQLServer)
                 Dim sqlParam As String = BaseClasses.Data.SqlProvider.RDbAdapterUtils.GetSqlParameterName( _
-                        displayName, i, AdapterMetaData.SQLAdapterType.OleDb)
+                        displayName, i, AdapterMetaData.SQLAdapterType.SQLServer)
                 Dim dbType As String = ConvertDbType(column.DatabaseType)
                 Dim dbDefault As String = column.DBDefaultValue
                 Dim dbLength As String = column.LengthSet
@@ -355,7 +355,7 @@ Namespace Designer.CodeGenerator
             Dim tableName As String = BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier( _
                    TableDefinition.Owner, _
                    TableNamingManager.GetTableNameFromTableUniqueName(TableDefinition.TableName), _
-                   AdapterMetaData.SQLAdapterType.OleDb)
+                   AdapterMetaData.SQLAdapterType.SQLServer)
             Dim result As New System.Text.StringBuilder
             Dim column As GalvaVik.Designer.SchemaManagement.ColumnDefinition
             Dim i As Integer
@@ -368,7 +368,7 @@ Namespace Designer.CodeGenerator
                 Dim displayName As String = column.DisplayName
                 Dim isPK As Boolean = column.PrimaryKey
                 Dim sqlParam As String = BaseClasses.Data.SqlProvider.RDbAdapterUtils.GetSqlParameterName( _
-                        displayName, i, AdapterMetaData.SQLAdapterType.OleDb)
+                        displayName, i, AdapterMetaData.SQLAdapterType.SQLServer)
                 Dim dbType As String = ConvertDbType(column.DatabaseType)
                 Dim dbLength As String = column.LengthSet
 
@@ -386,7 +386,7 @@ Namespace Designer.CodeGenerator
 
                     whereClause.Append(DBDeploymentTools.pFormat(0, _
                         BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier( _
-                        displayName, AdapterMetaData.SQLAdapterType.OleDb) & " = @pk_" & sqlParam, 0))
+                        displayName, AdapterMetaData.SQLAdapterType.SQLServer) & " = @pk_" & sqlParam, 0))
 
                 End If
 
@@ -416,7 +416,7 @@ Namespace Designer.CodeGenerator
             Dim tableName As String = BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier( _
                    TableDefinition.Owner, _
                    TableNamingManager.GetTableNameFromTableUniqueName(TableDefinition.TableName), _
-                   AdapterMetaData.SQLAdapterType.OleDb)
+                   AdapterMetaData.SQLAdapterType.SQLServer)
             Dim result As New System.Text.StringBuilder(1024000) 'This should eliminate the need for the StringBuild to assign bigger buffer in run-time
             Dim retrieveSelectColumns As New System.Text.StringBuilder
             Dim updateNames As New System.Text.StringBuilder
@@ -445,7 +445,7 @@ Namespace Designer.CodeGenerator
             For Each column In TableDefinition.GetColumns
                 columnName = column.DisplayName
                 Dim forSQLName As String = BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier( _
-                        columnName, AdapterMetaData.SQLAdapterType.OleDb)
+                        columnName, AdapterMetaData.SQLAdapterType.SQLServer)
                 isPK = column.PrimaryKey
                 columnDbType = ConvertDbType(column.DatabaseType)
                 columnLengthSet = column.LengthSet
@@ -475,7 +475,7 @@ Namespace Designer.CodeGenerator
                         retrieveWhereColumns.Append(DBDeploymentTools.pFormat(0, " AND ", 0))
                     End If
 
-                    retrieveSelectColumns.Append(GetParameter("", BaseClasses.Data.SqlProvider.RDbAdapterUtils.CleanSQLIdentifier(columnName, AdapterMetaData.SQLAdapterType.OleDb), _
+                    retrieveSelectColumns.Append(GetParameter("", BaseClasses.Data.SqlProvider.RDbAdapterUtils.CleanSQLIdentifier(columnName, AdapterMetaData.SQLAdapterType.SQLServer), _
                         columnDbType, columnLengthSet))
                     If Not IsNothing(column.Collation) AndAlso column.Collation.Length > 0 Then
                         retrieveSelectColumns.Append(" COLLATE ")
@@ -486,10 +486,10 @@ Namespace Designer.CodeGenerator
                     updateNames.Append(DBDeploymentTools.pFormat(0, forSQLName, 0))
 
                     If hasTimestampColumn Then
-                        updateValues.Append(GetParameter("", BaseClasses.Data.SqlProvider.RDbAdapterUtils.CleanSQLIdentifier(columnName, AdapterMetaData.SQLAdapterType.OleDb), _
+                        updateValues.Append(GetParameter("", BaseClasses.Data.SqlProvider.RDbAdapterUtils.CleanSQLIdentifier(columnName, AdapterMetaData.SQLAdapterType.SQLServer), _
                             "varbinary", "8"))
                     Else
-                        updateValues.Append(GetParameter("", BaseClasses.Data.SqlProvider.RDbAdapterUtils.CleanSQLIdentifier(columnName, AdapterMetaData.SQLAdapterType.OleDb), _
+                        updateValues.Append(GetParameter("", BaseClasses.Data.SqlProvider.RDbAdapterUtils.CleanSQLIdentifier(columnName, AdapterMetaData.SQLAdapterType.SQLServer), _
                                     columnDbType, columnLengthSet))
                     End If
 
@@ -507,10 +507,10 @@ Namespace Designer.CodeGenerator
                     selectColumnsWithoutAlias.Append(DBDeploymentTools.pFormat(0, ",", 1))
                 End If
                 If hasTimestampColumn Then
-                    selectColumnsWithoutAlias.Append(GetParameter("", BaseClasses.Data.SqlProvider.RDbAdapterUtils.CleanSQLIdentifier(columnName, AdapterMetaData.SQLAdapterType.OleDb), _
+                    selectColumnsWithoutAlias.Append(GetParameter("", BaseClasses.Data.SqlProvider.RDbAdapterUtils.CleanSQLIdentifier(columnName, AdapterMetaData.SQLAdapterType.SQLServer), _
                         "varbinary", 8))
                 Else
-                    selectColumnsWithoutAlias.Append(GetParameter("", BaseClasses.Data.SqlProvider.RDbAdapterUtils.CleanSQLIdentifier(columnName, AdapterMetaData.SQLAdapterType.OleDb), _
+                    selectColumnsWithoutAlias.Append(GetParameter("", BaseClasses.Data.SqlProvider.RDbAdapterUtils.CleanSQLIdentifier(columnName, AdapterMetaData.SQLAdapterType.SQLServer), _
                         columnDbType, columnLengthSet))
                 End If
 
@@ -520,7 +520,7 @@ Namespace Designer.CodeGenerator
 
                 fkSelectColumnsWithoutAlias.Append(GetParameter("", _
                        BaseClasses.Data.SqlProvider.RDbAdapterUtils.CleanSQLIdentifier _
-                            (columnName, AdapterMetaData.SQLAdapterType.OleDb), columnDbType, columnLengthSet))
+                            (columnName, AdapterMetaData.SQLAdapterType.SQLServer), columnDbType, columnLengthSet))
 
                 If Not IsNothing(column.Collation) AndAlso column.Collation.Length > 0 Then
                     fkSelectColumnsWithoutAlias.Append(" COLLATE ")
@@ -825,7 +825,7 @@ Namespace Designer.CodeGenerator
             Dim tableName As String = BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier( _
                         TableDefinition.Owner, _
                         TableNamingManager.GetTableNameFromTableUniqueName(TableDefinition.TableName), _
-                        AdapterMetaData.SQLAdapterType.OleDb)
+                        AdapterMetaData.SQLAdapterType.SQLServer)
 
             Dim result As New System.Text.StringBuilder
 
@@ -873,7 +873,7 @@ Namespace Designer.CodeGenerator
             Dim tableName As String = BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier( _
                            TableDefinition.Owner, _
                            TableNamingManager.GetTableNameFromTableUniqueName(TableDefinition.TableName), _
-                           AdapterMetaData.SQLAdapterType.OleDb)
+                           AdapterMetaData.SQLAdapterType.SQLServer)
             Dim result As New System.Text.StringBuilder(1024000) 'this should eliminate the need assign bigger buffer for the StringBuffer in run-time
             Dim selectParams As New ArrayList
             Dim paramValueList As New ArrayList
@@ -1073,7 +1073,7 @@ Namespace Designer.CodeGenerator
             Dim tableName As String = BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier( _
                    TableDefinition.Owner, _
                    TableNamingManager.GetTableNameFromTableUniqueName(TableDefinition.TableName), _
-                   AdapterMetaData.SQLAdapterType.OleDb)
+                   AdapterMetaData.SQLAdapterType.SQLServer)
             Dim result As New System.Text.StringBuilder
             Dim column As GalvaVik.Designer.SchemaManagement.ColumnDefinition
             Dim i As Integer
@@ -1092,7 +1092,7 @@ Namespace Designer.CodeGenerator
                 Dim dbType As String = ConvertDbType(column.DatabaseType)
                 Dim dbLength As String = column.LengthSet
                 Dim sqlParam As String = BaseClasses.Data.SqlProvider.RDbAdapterUtils.GetSqlParameterName( _
-                    displayName, i, AdapterMetaData.SQLAdapterType.OleDb)
+                    displayName, i, AdapterMetaData.SQLAdapterType.SQLServer)
 
                 If isPK = True Then
                     hasPK = True
@@ -1105,20 +1105,20 @@ Namespace Designer.CodeGenerator
                         retrieveWhereColumns.Append(DBDeploymentTools.pFormat(0, " and ", 0))
                     End If
                     retrieveWhereColumns.Append(DBDeploymentTools.pFormat(0, BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier( _
-                        displayName, AdapterMetaData.SQLAdapterType.OleDb) & " =@pk_" & sqlParam, 0))
+                        displayName, AdapterMetaData.SQLAdapterType.SQLServer) & " =@pk_" & sqlParam, 0))
                 End If
 
                 If retrieveSelectColumns.Length > 0 Then
                     retrieveSelectColumns.Append(DBDeploymentTools.pFormat(0, ",", 1))
                 End If
                 retrieveSelectColumns.Append(DBDeploymentTools.pFormat(2, BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier( _
-                    displayName, AdapterMetaData.SQLAdapterType.OleDb), 0))
+                    displayName, AdapterMetaData.SQLAdapterType.SQLServer), 0))
                 If column.ComputedInDataBase = False Or column.Identity Then
                     If retrieveSelectColumnsWithoutAlias.Length > 0 Then
                         retrieveSelectColumnsWithoutAlias.Append(",")
                     End If
                     retrieveSelectColumnsWithoutAlias.Append(BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier( _
-                        displayName, AdapterMetaData.SQLAdapterType.OleDb))
+                        displayName, AdapterMetaData.SQLAdapterType.SQLServer))
                 End If
 
                 i += 1
@@ -1217,7 +1217,7 @@ Namespace Designer.CodeGenerator
                 dbType = ConvertDbType(column.DatabaseType)
                 dbLength = column.LengthSet
                 sqlParam = BaseClasses.Data.SqlProvider.RDbAdapterUtils.GetSqlParameterName( _
-                    displayName, paramCount, AdapterMetaData.SQLAdapterType.OleDb)
+                    displayName, paramCount, AdapterMetaData.SQLAdapterType.SQLServer)
 
                 If isPk Then
                     hasPk = True
@@ -1233,7 +1233,7 @@ Namespace Designer.CodeGenerator
                     End If
 
                     paramList &= DBDeploymentTools.pFormat(0, BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier( _
-                        displayName, AdapterMetaData.SQLAdapterType.OleDb) & " =@pk_" & sqlParam, 0)
+                        displayName, AdapterMetaData.SQLAdapterType.SQLServer) & " =@pk_" & sqlParam, 0)
 
 
                 End If
@@ -1297,7 +1297,7 @@ Namespace Designer.CodeGenerator
             Dim tableName As String = BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier( _
                    TableDefinition.Owner, _
                    TableNamingManager.GetTableNameFromTableUniqueName(TableDefinition.TableName), _
-                   AdapterMetaData.SQLAdapterType.OleDb)
+                   AdapterMetaData.SQLAdapterType.SQLServer)
             Dim result As New System.Text.StringBuilder
             Dim column As GalvaVik.Designer.SchemaManagement.ColumnDefinition
             Dim i As Integer
@@ -1322,7 +1322,7 @@ Namespace Designer.CodeGenerator
                 Dim isPK As Boolean = column.PrimaryKey
                 Dim isReadOnly As Boolean = column.ReadOnlyColumn
                 Dim sqlParam As String = BaseClasses.Data.SqlProvider.RDbAdapterUtils.GetSqlParameterName( _
-                        displayName, i, AdapterMetaData.SQLAdapterType.OleDb)
+                        displayName, i, AdapterMetaData.SQLAdapterType.SQLServer)
                 Dim isNewGuidFunc As Integer
                 Dim isNewSequentialIdFunc As Integer
                 If isPK AndAlso BaseClasses.Utils.StringUtils.InvariantUCase(dbType) = "UNIQUEIDENTIFIER" _
@@ -1356,7 +1356,7 @@ Namespace Designer.CodeGenerator
                         End If
                         paramValues.Append(DBDeploymentTools.pFormat(3, _
                                 BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier( _
-                                displayName, AdapterMetaData.SQLAdapterType.OleDb) & " = @p_" & sqlParam, 0))
+                                displayName, AdapterMetaData.SQLAdapterType.SQLServer) & " = @p_" & sqlParam, 0))
 
                         If retrieveSelectColumns.Length > 0 Then
 
@@ -1364,7 +1364,7 @@ Namespace Designer.CodeGenerator
                         End If
                         retrieveSelectColumns.Append(DBDeploymentTools.pFormat(5, _
                                 BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier( _
-                                displayName, AdapterMetaData.SQLAdapterType.OleDb) & " = @p_" & sqlParam, 0))
+                                displayName, AdapterMetaData.SQLAdapterType.SQLServer) & " = @p_" & sqlParam, 0))
 
                     End If
 
@@ -1376,7 +1376,7 @@ Namespace Designer.CodeGenerator
                         End If
 
                         retrieveWhereColumns.Append(DBDeploymentTools.pFormat(0, BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier( _
-                                displayName, AdapterMetaData.SQLAdapterType.OleDb) & " = @pk_" & sqlParam, 0))
+                                displayName, AdapterMetaData.SQLAdapterType.SQLServer) & " = @pk_" & sqlParam, 0))
 
                         If params.Length > 0 Then
                             params.Append(DBDeploymentTools.pFormat(0, ",", 1))
@@ -1389,7 +1389,7 @@ Namespace Designer.CodeGenerator
                             selectCols.Append(",")
                         End If
                         selectCols.Append(BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier( _
-                                displayName, AdapterMetaData.SQLAdapterType.OleDb))
+                                displayName, AdapterMetaData.SQLAdapterType.SQLServer))
                     End If
 
                     i += 1
@@ -1525,7 +1525,7 @@ Namespace Designer.CodeGenerator
             Dim tableName As String = BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier( _
                   TableDefinition.Owner, _
                   TableNamingManager.GetTableNameFromTableUniqueName(TableDefinition.TableName), _
-                  AdapterMetaData.SQLAdapterType.OleDb)
+                  AdapterMetaData.SQLAdapterType.SQLServer)
             Dim result As New System.Text.StringBuilder
             Dim column As GalvaVik.Designer.SchemaManagement.ColumnDefinition
             Dim orderBy As New System.Text.StringBuilder
@@ -1544,7 +1544,7 @@ Namespace Designer.CodeGenerator
             For Each column In TableDefinition.GetColumns
                 displayName = column.DisplayName
                 forSQLName = BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier( _
-                            displayName, AdapterMetaData.SQLAdapterType.OleDb)
+                            displayName, AdapterMetaData.SQLAdapterType.SQLServer)
                 isPK = column.PrimaryKey
                 dbType = ConvertDbType(column.DatabaseType)
                 dbLength = column.LengthSet
@@ -1692,7 +1692,7 @@ Namespace Designer.CodeGenerator
             Dim tableName As String = BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier( _
                    TableDefinition.Owner, _
                    TableNamingManager.GetTableNameFromTableUniqueName(TableDefinition.TableName), _
-                   AdapterMetaData.SQLAdapterType.OleDb)
+                   AdapterMetaData.SQLAdapterType.SQLServer)
             Dim result As New System.Text.StringBuilder(1024000) 'this should eliminate the need to assign large buffer for the StringBuilder in run-time
             Dim titles As New System.Text.StringBuilder
             Dim columns As New System.Text.StringBuilder
@@ -1765,7 +1765,7 @@ Namespace Designer.CodeGenerator
                 fkTitles = ""
                 fkColumns = ""
                 joinClause = ""
-                isExportable = BaseClasses.Data.BaseColumn.IsColumnValuesExportable(columnDbType, columnSqlTypeName, AdapterMetaData.SQLAdapterType.OleDb)
+                isExportable = BaseClasses.Data.BaseColumn.IsColumnValuesExportable(columnDbType, columnSqlTypeName, AdapterMetaData.SQLAdapterType.SQLServer)
                 If isExportable Then
                     select_col_info = True
                     If titles.Length > 0 Then
@@ -1780,7 +1780,7 @@ Namespace Designer.CodeGenerator
                     title = title.Replace("""", """""")
                     title = """" & title & """"
                     titles.Append(DBDeploymentTools.pFormat(4, "N'" & title & "' + ", 0))
-                    sqlName = BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier(colBaseName, AdapterMetaData.SQLAdapterType.OleDb)
+                    sqlName = BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier(colBaseName, AdapterMetaData.SQLAdapterType.SQLServer)
                     columnEncodedName = String.Format("{0}.{1}", TableDefinition.TableAliasName, sqlName)
                     If BaseClasses.Data.DataTypes.IsTypeCodeDateTime(columnTypeCode) Then
                         valueFormat = "IsNULL(Convert(nvarchar, {0}, 21), '')"
@@ -1803,9 +1803,9 @@ Namespace Designer.CodeGenerator
                         End If
                         joinClause = joinClause & "LEFT OUTER JOIN " & _
                             BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier(parentTableOwner, _
-                                TableNamingManager.GetTableNameFromTableUniqueName(parentTable), AdapterMetaData.SQLAdapterType.OleDb) & _
+                                TableNamingManager.GetTableNameFromTableUniqueName(parentTable), AdapterMetaData.SQLAdapterType.SQLServer) & _
                             " t" & CStr(joinIndex) & " ON (" & columnEncodedName & " = " & titleTableAlias & _
-                            BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier(parentColumnName, AdapterMetaData.SQLAdapterType.OleDb) & ")"
+                            BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier(parentColumnName, AdapterMetaData.SQLAdapterType.SQLServer) & ")"
                         joinIndex += 1
                         displayColumns = displayAs.Split(","c)
                         linkedTable = GalvaVik.Designer.SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(parentTable)
@@ -1816,7 +1816,7 @@ Namespace Designer.CodeGenerator
                             linkedTitle = title & " " & linkedColumn.DisplayName
                             linkedTypeCode = BaseClasses.Data.DataTypes.SqlDbTypeToSystemTypeCode(linkedDbType)
                             linkedColumnType = CType([Enum].Parse(GetType(BaseClasses.Data.BaseColumn.ColumnTypes), linkedTypeName.Replace(" ", "_"), True), BaseClasses.Data.BaseColumn.ColumnTypes)
-                            isExportable = BaseClasses.Data.BaseColumn.IsColumnValuesExportable(columnDbType, linkedDbType, AdapterMetaData.SQLAdapterType.OleDb)
+                            isExportable = BaseClasses.Data.BaseColumn.IsColumnValuesExportable(columnDbType, linkedDbType, AdapterMetaData.SQLAdapterType.SQLServer)
                             If isExportable Then
                                 For displayIndex = 0 To UBound(displayColumns)
                                     If linkedName.Equals(displayColumns(displayIndex)) Then
@@ -1828,7 +1828,7 @@ Namespace Designer.CodeGenerator
                                         linkedTitle = DBDeploymentTools.replaceCharByString(linkedTitle, """"c, """""")
                                         linkedTitle = """" & linkedTitle & """"
                                         fkTitles &= DBDeploymentTools.pFormat(4, "N'" & linkedTitle.Replace("'", "''") & "' + ", 0)
-                                        linkedEncodedName = BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier(linkedName, AdapterMetaData.SQLAdapterType.OleDb)
+                                        linkedEncodedName = BaseClasses.Data.SqlProvider.RDbAdapterUtils.EncodeIdentifier(linkedName, AdapterMetaData.SQLAdapterType.SQLServer)
                                         If BaseClasses.Data.DataTypes.IsTypeCodeDateTime(linkedTypeCode) Then
                                             valueFormat = "IsNULL(Convert(nvarchar, {0}, 21), '')"
                                         ElseIf BaseClasses.Data.DataTypes.IsTypeCodeString(linkedTypeCode) Then

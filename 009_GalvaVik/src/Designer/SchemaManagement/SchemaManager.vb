@@ -281,6 +281,204 @@ Namespace Designer.SchemaManagement
 
 #End Region
 
+#Region " Scanning the linked tables "
+
+        ''' <summary>Scans every linked table against its database; returns the error messages.</summary>
+        Friend Function ScanAllTables() As ArrayList
+            Dim errors As New ArrayList
+            For Each def As XmlTableDefinition In GetCurrentlyLinkedTableDefinitions(False)
+                If def.Connection Is Nothing OrElse def.Type = Definition.TABLETYPES.VIRTUAL Then Continue For
+                Try
+                    GetTableSchemaManager(def.TableName, def.Connection).ScanForChanges()
+                Catch ex As Exception
+                    errors.Add(ex.Message)
+                End Try
+            Next
+            Return errors
+        End Function
+
+        ''' <summary>Scans every linked table and reports what could not be read.</summary>
+        Friend Sub ScanForSchemaChanges()
+            For Each message As String In ScanAllTables()
+                ReportStatus(New StatusMessage(message, StatusMessage.MessageType.InternalError))
+            Next
+        End Sub
+
+        ''' <summary>Forgets the earlier scans of these tables and scans them again.</summary>
+        Friend Sub RefreshScannedTables(ByVal tablesToManage As ICollection)
+            For Each table As TableToManage In tablesToManage
+                Dim key As String = GetKey(table.Connection.DatabaseServer, table.Connection.DatabaseName, table.TableName)
+                Dim mgr As TableSchemaManager = Nothing
+                If _ManagerKeys.TryGetValue(key, mgr) Then
+                    _Managers.Remove(mgr.GetHashCode())
+                    _ManagerKeys.Remove(key)
+                End If
+            Next
+            ScanTables(tablesToManage)
+        End Sub
+
+        ''' <summary>A warning for each scanned table the designer cannot use.</summary>
+        Friend Function GetNotSupportWarning() As List(Of String)
+            Dim warnings As New List(Of String)
+            For Each mgr As TableSchemaManager In _ManagerKeys.Values
+                If mgr.TableMigrationAction = TableSchemaManager.MigrationAction.NotSupported Then
+                    warnings.Add("Table " & mgr.TableName & " in database " & mgr.DatabaseName & " is not supported and was not linked.")
+                End If
+            Next
+            Return warnings
+        End Function
+
+        ''' <summary>Carries out the actions the last scan found for every scanned table.</summary>
+        Friend Function Process() As Boolean
+            Dim tables As New ArrayList
+            For Each mgr As TableSchemaManager In _ManagerKeys.Values
+                If mgr.TableMigrationAction <> TableSchemaManager.MigrationAction.None Then
+                    tables.Add(New TableToManage(mgr.TableName, mgr.Connection, mgr.TableMigrationAction, False))
+                End If
+            Next
+            Return PerformChanges(tables)
+        End Function
+
+        Friend Function Process(ByVal tablesToManage As ICollection) As Boolean
+            Return PerformChanges(tablesToManage)
+        End Function
+
+        ''' <summary>Links the table when it is not linked yet; False when linking failed.</summary>
+        Friend Function EnsureTableIsLinked(ByVal connection As BaseClasses.Configuration.DatabaseConnection, ByVal tableName As String, ByVal inUse As Boolean, ByVal owner As IWin32Window) As Boolean
+            If GetCurrentlyLinkedTableDefinition(tableName) IsNot Nothing Then Return True
+            Dim tables As New ArrayList
+            tables.Add(New TableToManage(tableName, connection, TableSchemaManager.MigrationAction.Link, inUse))
+            If PerformChanges(tables) Then Return True
+            MessageBox.Show(owner, "The table " & tableName & " could not be added to the application.", ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Return False
+        End Function
+
+        ''' <summary>Advances the progress of the build dialog that follows the work.</summary>
+        Friend Property IncrementCounter() As BuildStatusDialog.IncrementCounterDelegate
+            Get
+                Return _IncrementCounter
+            End Get
+            Set(ByVal value As BuildStatusDialog.IncrementCounterDelegate)
+                _IncrementCounter = value
+            End Set
+        End Property
+        Private _IncrementCounter As BuildStatusDialog.IncrementCounterDelegate
+
+#End Region
+
+#Region " Columns of linked tables "
+
+        ''' <summary>A rich text editor can edit text columns only.</summary>
+        Friend Function IsValidDataTypeForRTE(ByVal tableName As String, ByVal columnName As String) As Boolean
+            Dim col As ColumnDefinition = GetCurrentlyLinkedColumnDefinition(tableName, columnName)
+            Return col IsNot Nothing AndAlso (col.Type = "String" OrElse col.Type = "Very Large String")
+        End Function
+
+        Friend Function IsPrimaryKeyColumn(ByVal tableName As String, ByVal columnName As String) As Boolean
+            Dim col As ColumnDefinition = GetCurrentlyLinkedColumnDefinition(tableName, columnName)
+            Return col IsNot Nothing AndAlso (col.PrimaryKey OrElse col.VirtualPrimayKey)
+        End Function
+
+        Friend Function GetColumnLengthSet(ByVal tableName As String, ByVal columnName As String) As String
+            Dim col As ColumnDefinition = GetCurrentlyLinkedColumnDefinition(tableName, columnName)
+            If col Is Nothing Then Return ""
+            Return col.LengthSet
+        End Function
+
+        ''' <summary>The designer type of the column ("String", "Number", ...), "" when unknown.</summary>
+        Friend Function GetColumnType(ByVal tableName As String, ByVal columnName As String) As String
+            Dim col As ColumnDefinition = GetCurrentlyLinkedColumnDefinition(tableName, columnName)
+            If col Is Nothing Then Return ""
+            Return col.Type
+        End Function
+
+        ''' <summary>"Orders.Total" and "[Orders].[Total]" give "Orders"; a bare field gives "".</summary>
+        Friend Shared Function ExtractTableAliasFromLeftOperand(ByVal leftOperand As String) As String
+            Dim plain As String = leftOperand.Replace("[", "").Replace("]", "")
+            Dim i As Integer = plain.LastIndexOf("."c)
+            If i < 0 Then Return ""
+            Return plain.Substring(0, i)
+        End Function
+
+        ''' <summary>"Orders.Total" and "[Orders].[Total]" give "Total".</summary>
+        Friend Shared Function ExtractFieldFromLeftOperand(ByVal leftOperand As String) As String
+            Dim plain As String = leftOperand.Replace("[", "").Replace("]", "")
+            Return plain.Substring(plain.LastIndexOf("."c) + 1)
+        End Function
+
+        ''' <summary>The field of a "[Alias].[Field]" operand value (see ImlUtils).</summary>
+        Friend Shared Function ExtractFieldValueFromOperandValue(ByVal operandValue As String) As String
+            Return CodeGenerator.ImlUtils.ExtractFieldValueFromOperandValue(operandValue)
+        End Function
+
+        ''' <summary>The alias of a "[Alias].[Field]" operand value (see ImlUtils).</summary>
+        Friend Shared Function ExtractUniqueFieldValueAliasFromOperandValue(ByVal operandValue As String) As String
+            Return CodeGenerator.ImlUtils.ExtractUniqueFieldValueAliasFromOperandValue(operandValue)
+        End Function
+
+#End Region
+
+#Region " Foreign keys between linked tables "
+
+        ''' <summary>The explicit foreign keys of linked tables in use that point at the table.</summary>
+        Friend Function GetInUseTableLinkedForeignKeyReferences(ByVal databaseServer As String, ByVal databaseName As String, ByVal tableName As String) As ForeignKey()
+            Dim refs As New ArrayList
+            For Each fk As ForeignKey In GetTableLinkedForeignKeyReferences(databaseServer, databaseName, tableName)
+                If fk.ChildTable IsNot Nothing AndAlso fk.ChildTable.InUse Then refs.Add(fk)
+            Next
+            Return CType(refs.ToArray(GetType(ForeignKey)), ForeignKey())
+        End Function
+
+        ''' <summary>
+        ''' The foreign keys of the junction tables in use that join the table to another table
+        ''' (tables with explicit keys to the table and to at least one other). With
+        ''' includeKeysToTable the junction tables' keys to the table itself are listed as well.
+        ''' </summary>
+        Friend Function GetInUseTableLinkedManyToManyKeyReferences(ByVal databaseServer As String, ByVal databaseName As String, ByVal tableName As String, ByVal includeKeysToTable As Boolean) As ArrayList
+            Dim refs As New ArrayList
+            For Each toTable As ForeignKey In GetInUseTableLinkedForeignKeyReferences(databaseServer, databaseName, tableName)
+                For Each fk As ForeignKey In toTable.ChildTable.GetForeignKeys(True, ForeignKey.ForeignKeyType.Explicit)
+                    Dim isToTable As Boolean = String.Equals(fk.ParentTable, tableName, StringComparison.InvariantCultureIgnoreCase)
+                    If (includeKeysToTable OrElse Not isToTable) AndAlso Not refs.Contains(fk) AndAlso IsJunction(toTable.ChildTable, tableName) Then refs.Add(fk)
+                Next
+            Next
+            Return refs
+        End Function
+
+        Private Shared Function IsJunction(ByVal def As XmlTableDefinition, ByVal tableName As String) As Boolean
+            For Each fk As ForeignKey In def.GetForeignKeys(True, ForeignKey.ForeignKeyType.Explicit)
+                If Not String.Equals(fk.ParentTable, tableName, StringComparison.InvariantCultureIgnoreCase) Then Return True
+            Next
+            Return False
+        End Function
+
+        ''' <summary>Every foreign key in the database that points at the table, linked or not.</summary>
+        Friend Function GetTableAllForeignKeyReferences(ByVal tableName As String, ByVal connection As BaseClasses.Configuration.DatabaseConnection) As ForeignKey()
+            Return SchemaLookup.GetChildTablesInfo(tableName, connection)
+        End Function
+
+        ''' <summary>
+        ''' The child table of the key can take records added with its parent: it has a primary
+        ''' key and the key's columns can be written.
+        ''' </summary>
+        Friend Function CanBeUsedInOneToManyWithoutProblems(ByVal fk As ForeignKey) As Boolean
+            Dim child As XmlTableDefinition = fk.ChildTable
+            If child Is Nothing Then child = GetCurrentlyLinkedTableDefinition(fk.ChildTableName)
+            If child Is Nothing OrElse Not child.HasPrimayKey() Then Return False
+            For Each fkc As ForeignKeyColumn In fk.Columns
+                Dim col As ColumnDefinition = child.GetColumnByAnyName(fkc.InternalName)
+                If col Is Nothing OrElse col.ReadOnlyColumn Then Return False
+            Next
+            Return True
+        End Function
+
+        ''' <summary>The other parent of a many-to-many join has a primary key and can be viewed.</summary>
+        Friend Function CanBeUsedInManyToManyWithoutProblems(ByVal otherParent As XmlTableDefinition) As Boolean
+            Return otherParent IsNot Nothing AndAlso otherParent.HasPrimayKey() AndAlso otherParent.CanViewRecords
+        End Function
+
+#End Region
+
 #Region " Performing changes "
 
         ''' <summary>
@@ -291,10 +489,11 @@ Namespace Designer.SchemaManagement
         Friend Function PerformChanges(ByVal tablesToManage As ICollection) As Boolean
             Dim ok As Boolean = True
             For Each table As TableToManage In tablesToManage
-                Dim mgr As TableSchemaManager = GetTableSchemaManager(table.TableName, table.Connection)
-                Dim action As TableSchemaManager.MigrationAction = table.Action
-                If action = TableSchemaManager.MigrationAction.Automatic Then action = mgr.TableMigrationAction
                 Try
+                    If table.Connection Is Nothing Then Throw New Exception("Table " & table.TableName & " has no database connection.")
+                    Dim mgr As TableSchemaManager = GetTableSchemaManager(table.TableName, table.Connection)
+                    Dim action As TableSchemaManager.MigrationAction = table.Action
+                    If action = TableSchemaManager.MigrationAction.Automatic Then action = mgr.TableMigrationAction
                     Select Case action
                         Case TableSchemaManager.MigrationAction.Link, TableSchemaManager.MigrationAction.ReLink
                             If mgr.TableDefintionAccordingToSchema Is Nothing Then mgr.ScanForChanges()
@@ -302,9 +501,10 @@ Namespace Designer.SchemaManagement
                             If def Is Nothing Then Throw New Exception("Table " & table.TableName & " was not found in database " & mgr.DatabaseName & ".")
                             Dim path As String = DefinitionFilePath(table.TableName, mgr.CurrentlyLinkedTableDefintion)
                             def.InUse = table.InUse OrElse (mgr.CurrentlyLinkedTableDefintion IsNot Nothing AndAlso mgr.CurrentlyLinkedTableDefintion.InUse)
+                            If mgr.CurrentlyLinkedTableDefintion IsNot Nothing Then KeepUserSettings(mgr.CurrentlyLinkedTableDefintion, def, mgr)
                             def.SaveXML(path)
                             mgr.CurrentlyLinkedTableDefintion = def
-                            ReportStatus(New StatusMessage("Linked table " & table.TableName & ".", StatusMessage.MessageType.Success))
+                            ReportStatus(New StatusMessage(action.ToString() & " table " & table.TableName & ".", StatusMessage.MessageType.Success))
                         Case TableSchemaManager.MigrationAction.UnLink
                             Dim linked As XmlTableDefinition = mgr.CurrentlyLinkedTableDefintion
                             If linked IsNot Nothing AndAlso linked.FilePath <> "" AndAlso File.Exists(linked.FilePath) Then File.Delete(linked.FilePath)
@@ -323,6 +523,45 @@ Namespace Designer.SchemaManagement
             _IsNeedsRefresh = True
             Return ok
         End Function
+
+        ''' <summary>
+        ''' A relinked table keeps what the user set on the linked one: its names, menu and folder,
+        ''' concurrency, and for each column still there (or renamed) its label, format, width,
+        ''' default, formulas and a virtual primary key.
+        ''' </summary>
+        Private Shared Sub KeepUserSettings(ByVal linked As XmlTableDefinition, ByVal fresh As XmlTableDefinition, ByVal mgr As TableSchemaManager)
+            fresh.TableCodeName = linked.TableCodeName
+            fresh.TableAliasName = linked.TableAliasName
+            fresh.TableStoredProcPrefix = linked.TableStoredProcPrefix
+            fresh.FolderName = linked.FolderName
+            fresh.MenuName = linked.MenuName
+            fresh.QSPath = linked.QSPath
+            fresh.ConcurrencyMethod = linked.ConcurrencyMethod
+            For Each col As ColumnDefinition In fresh.GetColumns()
+                Dim oldName As String = mgr.GetRenamedFrom(col.DisplayName)
+                If oldName Is Nothing Then oldName = col.DisplayName
+                Dim was As ColumnDefinition = linked.GetColumnByDisplayName(oldName)
+                If was Is Nothing Then Continue For
+                col.DefaultUiName = was.DefaultUiName
+                col.ApplyLabelText = was.ApplyLabelText
+                col.Format = was.Format
+                col.VisibleWidth = was.VisibleWidth
+                col.DefaultValue = was.DefaultValue
+                col.ApplyDefaultValue = was.ApplyDefaultValue
+                col.ExcludeFromPage = was.ExcludeFromPage
+                col.ApplyInitializeReadingRecord = was.ApplyInitializeReadingRecord
+                col.ApplyInitializeInsertingRecord = was.ApplyInitializeInsertingRecord
+                col.ApplyInitializeUpdatingRecord = was.ApplyInitializeUpdatingRecord
+                col.ApplyValidateInsertingRecord = was.ApplyValidateInsertingRecord
+                col.ApplyValidateUpdatingRecord = was.ApplyValidateUpdatingRecord
+                col.InitializeReadingRecordFormula = was.InitializeReadingRecordFormula
+                col.InitializeInsertingRecordFormula = was.InitializeInsertingRecordFormula
+                col.InitializeUpdatingRecordFormula = was.InitializeUpdatingRecordFormula
+                col.ValidateInsertingRecordFormula = was.ValidateInsertingRecordFormula
+                col.ValidateUpdatingRecordFormula = was.ValidateUpdatingRecordFormula
+                If was.VirtualPrimayKey AndAlso Not col.PrimaryKey Then col.VirtualPrimayKey(XmlDefinition.DataSources.User) = True
+            Next
+        End Sub
 
         Private Shared Function DefinitionFilePath(ByVal tableName As String, ByVal linked As XmlTableDefinition) As String
             If linked IsNot Nothing AndAlso linked.FilePath <> "" Then Return linked.FilePath

@@ -26,6 +26,7 @@ Namespace Designer.SchemaManagement
         Private _ColumnChanges As New ArrayList
         Private _FKChanges As New ArrayList
         Private _Scanned As Boolean = False
+        Private _Renamed As New Hashtable
 
         Friend Sub New(ByVal tableName As String, ByVal connection As BaseClasses.Configuration.DatabaseConnection, ByVal linkedTableDefinition As XmlTableDefinition)
             _TableName = tableName
@@ -80,6 +81,13 @@ Namespace Designer.SchemaManagement
             Get
                 If scanIfNeeded AndAlso Not _Scanned Then ScanForChanges()
                 Return _InDatabase
+            End Get
+        End Property
+
+        ''' <summary>manager(scanIfNeeded) reads TableDefintionAccordingToSchema.</summary>
+        Default Friend ReadOnly Property Item(ByVal scanIfNeeded As Boolean) As XmlTableDefinition
+            Get
+                Return TableDefintionAccordingToSchema(scanIfNeeded)
             End Get
         End Property
 
@@ -148,6 +156,7 @@ Namespace Designer.SchemaManagement
             _Scanned = True
             _ColumnChanges.Clear()
             _FKChanges.Clear()
+            _Renamed.Clear()
             If _Connection Is Nothing Then
                 _InDatabase = Nothing
             Else
@@ -211,6 +220,86 @@ Namespace Designer.SchemaManagement
 
         Friend Function GetColumnAction(ByVal col As ColumnDefinition) As ColumnSchemaChanges.MigrationAction
             Return GetColumnAction(col.DisplayName)
+        End Function
+
+        ''' <summary>
+        ''' Records that the new column newName is the dropped column oldName renamed: the new
+        ''' column's change becomes a rename from oldName, and the drop of oldName is withdrawn.
+        ''' </summary>
+        Friend Sub RenameColumn(ByVal oldName As String, ByVal newName As String)
+            Dim added As ColumnSchemaChanges = GetColumnSchemaChanges(newName)
+            Dim dropped As ColumnSchemaChanges = GetColumnSchemaChanges(oldName)
+            If added Is Nothing OrElse dropped Is Nothing Then Return
+            added.ColumnMigrationAction = ColumnSchemaChanges.MigrationAction.Rename
+            added.IsColumnRenamed = True
+            added.DisplayName = New SchemaChange(oldName, newName, "")
+            _ColumnChanges.Remove(dropped)
+            _Renamed(newName) = dropped
+        End Sub
+
+        ''' <summary>Turns a recorded rename back into an added column and a dropped one.</summary>
+        Friend Sub UndoColumnRename(ByVal newName As String)
+            Dim renamed As ColumnSchemaChanges = GetColumnSchemaChanges(newName)
+            Dim dropped As ColumnSchemaChanges = CType(_Renamed(newName), ColumnSchemaChanges)
+            If renamed Is Nothing OrElse dropped Is Nothing Then Return
+            renamed.ColumnMigrationAction = ColumnSchemaChanges.MigrationAction.Add
+            renamed.IsColumnRenamed = False
+            renamed.DisplayName = Nothing
+            _ColumnChanges.Add(dropped)
+            _Renamed.Remove(newName)
+        End Sub
+
+        ''' <summary>The old name of a column renamed with RenameColumn, or Nothing.</summary>
+        Friend Function GetRenamedFrom(ByVal newName As String) As String
+            Dim dropped As ColumnSchemaChanges = CType(_Renamed(newName), ColumnSchemaChanges)
+            If dropped Is Nothing Then Return Nothing
+            Return dropped.ColumnName
+        End Function
+
+        ''' <summary>
+        ''' Gives the column's foreign key to parentTable a display column (DFKA): the first text
+        ''' column of the parent outside its key, as the parent's columns are ordered.
+        ''' </summary>
+        Friend Sub UpdateColumnDisplayForeignKeyAs(ByVal col As ColumnDefinition, ByVal parentTable As String, ByVal parentOwner As String)
+            Dim parentDef As XmlTableDefinition = Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(parentTable)
+            If parentDef Is Nothing Then Return
+            For Each parentCol As ColumnDefinition In parentDef.GetColumns()
+                If parentCol.Type = "String" AndAlso Not parentCol.PrimaryKey Then
+                    For Each fk As ForeignKey In col.GetForeignKeys()
+                        For Each fkc As ForeignKeyColumn In fk.Columns
+                            If fkc.InternalName = col.InternalName Then fkc.DisplayAs = parentCol.DisplayName
+                        Next
+                    Next
+                    col.ForeignKeyColumnDisplay = parentCol.DisplayName
+                    col.ForeignKeyTableOwner = parentOwner
+                    Return
+                End If
+            Next
+        End Sub
+
+        ''' <summary>Every column with a foreign key but no display formula gets one.</summary>
+        Friend Sub UpdateTableDisplayForeignKeyAs()
+            If _Linked Is Nothing Then Return
+            For Each col As ColumnDefinition In _Linked.GetColumns()
+                Dim fk As ForeignKey = col.ForeignKey
+                If fk Is Nothing Then Continue For
+                Dim display As String = col.ForeignKeyColumnDisplay
+                If display Is Nothing OrElse display.Trim() = "" Then UpdateColumnDisplayForeignKeyAs(col, fk.ParentTable, fk.ParentTableOwner)
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' The display name of the first column whose name equals searchString, ignoring case;
+        ''' with contains, the first whose name contains it. "" when none does.
+        ''' </summary>
+        Friend Shared Function FindColumnMatch(ByVal columns() As ColumnDefinition, ByVal searchString As String, Optional ByVal contains As Boolean = False) As String
+            If columns Is Nothing OrElse searchString Is Nothing Then Return ""
+            Dim search As String = searchString.ToUpperInvariant()
+            For Each col As ColumnDefinition In columns
+                Dim name As String = col.DisplayName.ToUpperInvariant()
+                If name = search OrElse (contains AndAlso name.Contains(search)) Then Return col.DisplayName
+            Next
+            Return ""
         End Function
 
 #End Region
