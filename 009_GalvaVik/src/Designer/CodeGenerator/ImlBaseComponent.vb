@@ -567,7 +567,7 @@ Namespace Designer.CodeGenerator
                     DeploymentTools.InsertErrorMessage(errorMessage, TableNamingManager.GetDatabaseAndTableDisplayText(tableUniqueName))
                 Else
                     errorMessage = "Page file names must be unique in your application.  Please select unique Quick Selector page file names in the Properties sheet for these controls:"
-                    DeploymentTools.InsertErrorMessage(errorMessage, CurrentTag.Identifier & " in " & CompDef.GetSelfAttribute("Layout", Nothing).Replace(".html", ".aspx"))
+                    DeploymentTools.InsertErrorMessage(errorMessage, CurrentTag.Identifier & " in " & InstanceDefinition.GetSelfAttribute("Layout", Nothing).Replace(".html", ".aspx"))
                 End If
                 Exit Sub
             End Try

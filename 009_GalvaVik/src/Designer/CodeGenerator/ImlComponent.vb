@@ -648,6 +648,14 @@ SkipLogic:
             End If
         End Function
 
+        ''' <summary>
+        ''' On .NET 2.0 the asp ScriptManager comes from the ASP.NET AJAX 1.0 extensions, which a
+        ''' page registers under the asp prefix.
+        ''' </summary>
+        Friend Overridable Function GetScriptManagerTemplate() As String
+            Return "<%@ Register Assembly=""System.Web.Extensions, Version=1.0.61025.0, Culture=neutral, PublicKeyToken=31bf3856ad364e35"" Namespace=""System.Web.UI"" TagPrefix=""asp"" %>"
+        End Function
+
         Friend Overridable Function GetAjaxControlToolKitRegisterDirective() As String
 
             Dim fx As DesignerSettings.WhichFrameworkVersion = AppInfoSettings.Current.GetFrameworkFromString
@@ -1359,7 +1367,7 @@ SkipLogic:
             ' Without the closed tag only the begin tag is written, and RenderSuccessor must write
             ' the end tag. Both use GetPageClassName, so the names match.
             If withClosedTag Then
-                Me.uiWriter.RenderBeginAndEndTags(tmpApplicationName & ":" & tmpClassName)
+                Me.uiWriter.RenderBeginAndEndTags(tmpApplicationName & ":" & tmpClassName, False)
             Else
                 Me.uiWriter.RenderBeginTag(tmpApplicationName & ":" & tmpClassName)
             End If

@@ -50,7 +50,7 @@ Namespace Designer.CodeGenerator
                     tableRowName = baseTableName + "Row"
                 End If
                 ' The tag prefix is the application name, for example MyApp:OrdersRow.
-                Me.uiWriter.WriteLine("</" + Generators.ApplicationFunctions.GetApplicationName() + ":" + tableRowName + ">")
+                Me.uiWriter.WriteLine("</" + ApplicationFunctions.GetApplicationName() + ":" + tableRowName + ">")
             End If
 
             Me.uiWriter.WriteLine("</ITEMTEMPLATE>")
@@ -66,7 +66,7 @@ Namespace Designer.CodeGenerator
             End If
             Me.AddIdAndRunat(rowControlName)
             ProcessPassthroughAttributes(rowControlName, Me.Exclusions, Nothing)
-            Me.uiWriter.RenderBeginTag(Generators.ApplicationFunctions.GetApplicationName() + ":" + rowControlName, False)
+            Me.uiWriter.RenderBeginTag(ApplicationFunctions.GetApplicationName() + ":" + rowControlName, False)
         End Sub
 
     End Class

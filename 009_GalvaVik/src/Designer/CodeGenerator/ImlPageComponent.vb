@@ -76,7 +76,7 @@ Namespace Designer.CodeGenerator
                     ' Only a LITERAL title that has a Text property reaches the directive. Every
                     ' other title type leaves the placeholder empty here.
                     If pageTitleComp.IsAttributePresent("Type") AndAlso StringUtils.InvariantUCase(pageTitleComp.GetAttribute("Type", Nothing)).Equals("LITERAL") AndAlso pageTitleComp.IsPropertyExists("Text", True) Then
-                        Dim pageTitle As String = CommonUtils.GetResolvedValue(pageTitleComp.GetProperty("Text", True))
+                        Dim pageTitle As String = CommonUtils.GetResolvedValue(pageTitleComp.GetProperty("Text", True), False)
                         Dim isExpression As String = pageTitleComp.GetPropertyString("Text", True)
                         ' The title is encoded because it ends up inside a directive attribute.
                         ' For example, "Q&A <new>" becomes "Q&amp;A &lt;new&gt;", so quotes and

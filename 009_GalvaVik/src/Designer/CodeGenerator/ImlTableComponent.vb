@@ -49,7 +49,7 @@ Namespace Designer.CodeGenerator
                 ' This strips the relative folder prefix. For example, "../Master
                 ' Pages/Small.master" becomes "Small.master".
                 Dim justMasterName As String = masterPageName.Replace("../Master Pages/", "")
-                Dim viewConstant As Cdf.Constants.DeviceSizeEnum = DesignerUI.PageBuilder.PageUtils.GetMasterPageDeviceSize(justMasterName)
+                Dim viewConstant As Cdf.Constants.DeviceSizeEnum = DesignerUI.PageBuilder.PageUtils.GetMasterPageDeviceSize(justMasterName, False)
                 If viewConstant = Cdf.Constants.DeviceSizeEnum.Mobile Then
                     ' reset the pagePanelUpdate for mobile
                     pagePanelUpdate = CType(AppInfoSettings.Current.GetOptionValue("SmoothPanelUpdate", "GeneralAppOptions/MobilePageOptions/PageControls"), Boolean)
@@ -111,7 +111,7 @@ Namespace Designer.CodeGenerator
                 masterPageName = InstanceDefinition.GetSelfAttribute("MasterLayout")
                 masterPageName.Replace("/", "\")
                 Dim justMasterName As String = masterPageName.Replace("../Master Pages/", "")
-                Dim viewConstant As Cdf.Constants.DeviceSizeEnum = DesignerUI.PageBuilder.PageUtils.GetMasterPageDeviceSize(justMasterName)
+                Dim viewConstant As Cdf.Constants.DeviceSizeEnum = DesignerUI.PageBuilder.PageUtils.GetMasterPageDeviceSize(justMasterName, False)
                 If viewConstant = Cdf.Constants.DeviceSizeEnum.Mobile Then
                     ' reset the pagePanelUpdate for mobile
                     pagePanelUpdate = CType(AppInfoSettings.Current.GetOptionValue("SmoothPanelUpdate", "GeneralAppOptions/MobilePageOptions/PageControls"), Boolean)

@@ -90,7 +90,7 @@ Namespace Designer.CodeGenerator
                 Dim tblDef As XmlTableDefinition = Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(tableName)
                 Dim colDef As ColumnDefinition = tblDef.GetColumnByAnyName(columnName)
 
-                Return colDef.ForeignKeyTable(Common.SchemaMgr)
+                Return colDef.InUsedFKTable(Common.SchemaMgr)
 
             Catch e As Exception
                 Return ""

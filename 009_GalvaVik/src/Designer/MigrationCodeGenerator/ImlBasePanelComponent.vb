@@ -161,7 +161,7 @@ Friend Class ImlBasePanelComponent
 				End If
 
 				Try
-					PanelDefinition = ComponentDefinitionCache.GetComponentDefinition(defPath, False)
+					PanelDefinition = CodeGenerator.ComponentDefinitionCache.GetComponentDefinition(defPath, False)
 				Catch ex As Exception
 					' A parse failure is reported with the definition path as a possible version
 					' mismatch.

@@ -2215,7 +2215,7 @@ datatypeSet:
             Case "User ID", "Workflow ID"
                 vw = "15"
             Case "Number", "Latitude", "Longitude"
-                Select Case DataTypes.DbTypeToOleDbType(column.DatabaseType, column.TableDef.Connection.TypeOfServer)
+                Select Case BaseClasses.Data.DataTypes.DbTypeToOleDbType(column.DatabaseType, column.TableDef.Connection.TypeOfServer)
                     Case System.Data.OleDb.OleDbType.BigInt, System.Data.OleDb.OleDbType.UnsignedBigInt
                         vw = "25"
                     Case System.Data.OleDb.OleDbType.Integer, System.Data.OleDb.OleDbType.UnsignedInt

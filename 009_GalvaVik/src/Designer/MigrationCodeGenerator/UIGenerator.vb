@@ -257,7 +257,7 @@ Namespace Designer.MigrationCodeGenerator
 			' Errors are collected, not thrown. An empty list on return means no error was
 			' reported for this component.
 			Dim errorMessageList As IList = New ArrayList
-			Dim componentDef As ComponentDefinition = ComponentDefinitionCache.GetComponentDefinition(cdfPath, False)
+			Dim componentDef As ComponentDefinition = CodeGenerator.ComponentDefinitionCache.GetComponentDefinition(cdfPath, False)
 			' The Layout attribute is resolved to a full path. If that file is missing, the run
 			' ends with a single message and no files are generated.
 			Dim layoutPath As String = SharedUtils.GetApplicationPath(componentDef.GetSelfAttribute("Layout", Nothing), "")
@@ -332,7 +332,7 @@ Namespace Designer.MigrationCodeGenerator
 		Friend Shared Function NumberOfFilesToGenerateForComponent(ByVal cdfPath As String, ByVal regenerateFilesOlderThan As Date) As Integer
 			' Reading the component definition is outside the Try, so exceptions from it still
 			' reach the caller.
-			Dim componentDef As ComponentDefinition = ComponentDefinitionCache.GetComponentDefinition(cdfPath, False)
+			Dim componentDef As ComponentDefinition = CodeGenerator.ComponentDefinitionCache.GetComponentDefinition(cdfPath, False)
 			Dim layoutPath As String = SharedUtils.GetApplicationPath(componentDef.GetSelfAttribute("Layout", Nothing), "")
 			Try
 				Dim layoutDefinition As XmlElement = GalvaVik.Designer.LayoutDefinitionCache.GetLayoutDefinition(layoutPath, False)

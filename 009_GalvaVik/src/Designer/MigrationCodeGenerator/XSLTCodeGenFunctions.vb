@@ -2384,7 +2384,7 @@ Namespace Designer.MigrationCodeGenerator
 
             cbfFile = appPath & cbfFile.Replace("/", "\")
 
-            If Not IO.File.Exists(cbfFile) Then
+            If Not System.IO.File.Exists(cbfFile) Then
                 Return False
             End If
 
@@ -2687,11 +2687,11 @@ Namespace Designer.MigrationCodeGenerator
             ' size. Example: the sign-in page "Security/SignIn.aspx" is looked for as
             ' Security\SignIn.xml under the application directory.
             Dim isSignIn As Boolean = False
-            Dim signInMobile As String = SharedUtils.GetApplicationDirectory() & "\" & System.IO.Path.GetDirectoryName(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.smallSize)) & "\" & IO.Path.GetFileNameWithoutExtension(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.smallSize)) & ".xml"
+            Dim signInMobile As String = SharedUtils.GetApplicationDirectory() & "\" & System.IO.Path.GetDirectoryName(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.smallSize)) & "\" & System.IO.Path.GetFileNameWithoutExtension(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.smallSize)) & ".xml"
             If signInMobile IsNot Nothing AndAlso signInMobile.Trim <> "" Then
                 isSignIn = System.IO.File.Exists(signInMobile)
             End If
-            Dim signInDesktop As String = SharedUtils.GetApplicationDirectory() & "\" & System.IO.Path.GetDirectoryName(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.standardSize)) & "\" & IO.Path.GetFileNameWithoutExtension(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.standardSize)) & ".xml"
+            Dim signInDesktop As String = SharedUtils.GetApplicationDirectory() & "\" & System.IO.Path.GetDirectoryName(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.standardSize)) & "\" & System.IO.Path.GetFileNameWithoutExtension(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.standardSize)) & ".xml"
             If signInDesktop IsNot Nothing AndAlso signInDesktop.Trim <> "" Then
                 isSignIn = (isSignIn OrElse System.IO.File.Exists(signInDesktop))
             End If

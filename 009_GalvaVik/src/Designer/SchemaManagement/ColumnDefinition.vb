@@ -1,6 +1,7 @@
 Imports BaseClasses.Data
 Imports GalvaVik.Designer.Cdf.Generated
 Imports GalvaVik.Designer.SchemaManagement.Common
+Imports System.Linq
 
 Namespace Designer.SchemaManagement
 
