@@ -576,7 +576,7 @@ Namespace Designer.MigrationCodeGenerator
                 Dim tableDefinition As XmlTableDefinition
                 tableDefinition = SchemaMgr.GetCurrentlyLinkedTableDefinition(tableName)
                 _colDef = tableDefinition.GetColumnByAnyName(columnName)
-                Dim fks As ForeignKeys
+                Dim fks As ArrayList
                 ' Only explicit foreign keys are counted here.
                 fks = _colDef.GetForeignKeys(False, ForeignKey.ForeignKeyType.Explicit)
                 Return fks.Count > 0

@@ -500,7 +500,6 @@ Namespace Designer.SchemaManagement
                 columnDef.InternalName = NextInternalName()
             End If
             Dim count As Integer = Integer.Parse(columnDef.InternalName)
-            _Definition.CreateOrUpdateColumn(Definition.columnTags.INTERNAL_NAME, count, columnDef.InternalName)
             For Each tag As Definition.columnTags In _columnTagsWritten
                 _Definition.CreateOrUpdateColumn(tag, count, ColumnValue(columnDef, tag))
             Next
