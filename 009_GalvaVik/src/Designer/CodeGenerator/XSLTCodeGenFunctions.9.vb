@@ -475,7 +475,7 @@ Namespace Designer.CodeGenerator
             fullLayoutFilePath = fullLayoutFilePath.Replace(".html", ".xml")
             Dim cdef As ComponentDefinition = GetCBF(fullLayoutFilePath)
 
-            Dim CompositeControlInstance As Cdf.ComponentDefinitionTypes.Compositor = cdef.GetCompositor(controlName, False)
+            Dim CompositeControlInstance As Cdf.ComponentAttributeGroup = cdef.GetCompositor(controlName, False)
             Dim queryDefinition As Cdf.ComponentDefinitionTypes.QueryDefinition = CompositeControlInstance.GetQueryDefinition()
 
             If Not queryDefinition.whereClauses Is Nothing Then
