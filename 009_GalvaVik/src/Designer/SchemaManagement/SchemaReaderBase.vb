@@ -139,9 +139,10 @@ Namespace Designer.SchemaManagement
         ''' </summary>
         Protected MustOverride Function ReadTables(ByVal schemaName As String, ByVal tableName As String) As DataTable
 
+        ''' <summary>The table list, read once until Flush; callers get their own copy to prune.</summary>
         Friend Function GetTables() As DataTable Implements ISchemaReader.GetTables
             If _Tables Is Nothing Then _Tables = ReadTables(Nothing, Nothing)
-            Return _Tables
+            Return _Tables.Copy()
         End Function
 
         Friend Function GetTables(ByVal schemaName As String, ByVal tableName As String) As DataTable Implements ISchemaReader.GetTables
