@@ -156,8 +156,12 @@ Namespace Designer.SchemaManagement
         ''' </summary>
         Protected MustOverride Function ReadColumns(ByVal schemaName As String, ByVal tableName As String) As DataTable
 
+        ''' <summary>The column rows in table order.</summary>
         Friend Function GetColumns(ByVal schemaName As String, ByVal tableName As String) As DataRow() Implements ISchemaReader.GetColumns
-            Return ReadColumns(schemaName, PlainTableName(tableName)).Select()
+            Dim columns As DataTable = ReadColumns(schemaName, PlainTableName(tableName))
+            Dim rows(columns.Rows.Count - 1) As DataRow
+            columns.Rows.CopyTo(rows, 0)
+            Return rows
         End Function
 
         ''' <summary>Types the designer cannot handle read as "unsupported" and are skipped.</summary>
