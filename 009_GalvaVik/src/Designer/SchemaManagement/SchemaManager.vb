@@ -205,6 +205,18 @@ Namespace Designer.SchemaManagement
             Return mgr
         End Function
 
+        ''' <summary>
+        ''' The manager of a table named by its server and database; the connection is the one the
+        ''' application has for that database. Nothing when it has none.
+        ''' </summary>
+        Friend Function GetTableSchemaManager(ByVal databaseServer As String, ByVal databaseName As String, ByVal tableName As String) As TableSchemaManager
+            Dim mgr As TableSchemaManager = GetCachedTableSchemaManager(databaseServer, databaseName, tableName)
+            If mgr IsNot Nothing Then Return mgr
+            Dim connection As BaseClasses.Configuration.DatabaseConnection = New DatabaseConnectionList().Item(databaseServer, databaseName)
+            If connection Is Nothing Then Return Nothing
+            Return GetTableSchemaManager(databaseServer, databaseName, tableName, connection)
+        End Function
+
         Friend Function GetTableSchemaManager(ByVal tableName As String, ByVal connection As BaseClasses.Configuration.DatabaseConnection) As TableSchemaManager
             Return GetTableSchemaManager(connection.DatabaseServer, connection.DatabaseName, tableName, connection)
         End Function

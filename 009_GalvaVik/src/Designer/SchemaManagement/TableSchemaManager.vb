@@ -211,6 +211,10 @@ Namespace Designer.SchemaManagement
             Return Nothing
         End Function
 
+        Friend Function GetColumnSchemaChanges(ByVal col As ColumnDefinition) As ColumnSchemaChanges
+            Return GetColumnSchemaChanges(col.DisplayName)
+        End Function
+
         ''' <summary>What the last scan found for the column; None when it is unchanged.</summary>
         Friend Function GetColumnAction(ByVal columnName As String) As ColumnSchemaChanges.MigrationAction
             Dim change As ColumnSchemaChanges = GetColumnSchemaChanges(columnName)

@@ -61,6 +61,12 @@ Namespace Designer.SchemaManagement
             End Get
         End Property
 
+        Friend ReadOnly Property TableDefinition() As Definition
+            Get
+                Return _Definition
+            End Get
+        End Property
+
         Friend ReadOnly Property User() As Definition
             Get
                 Return _Definition
@@ -560,6 +566,10 @@ Namespace Designer.SchemaManagement
             _Definition.RemoveElement(_Definition.ColumnDefinition, internalName)
             _Columns.Remove(col)
             col.Dispose()
+        End Sub
+
+        Friend Sub DeleteColumn(ByVal col As ColumnDefinition)
+            DeleteColumn(col.InternalName)
         End Sub
 
         Friend Function GetColumns() As ColumnDefinition()
