@@ -256,12 +256,19 @@ Namespace Designer.SchemaManagement
             End Get
         End Property
 
-        ''' <summary>The table type; a file without one reads as GENERIC.</summary>
+        ''' <summary>
+        ''' The table type; a file without one, or with another value in the Type attribute (the
+        ''' table function type shares it), reads as GENERIC.
+        ''' </summary>
         Friend Property Type() As Definition.TABLETYPES
             Get
                 Dim t As String = _Definition.GetTableType()
-                If t Is Nothing OrElse t.Trim() = "" Then Return Definition.TABLETYPES.GENERIC
-                Return CType([Enum].Parse(GetType(Definition.TABLETYPES), t, True), Definition.TABLETYPES)
+                For Each name As String In [Enum].GetNames(GetType(Definition.TABLETYPES))
+                    If String.Equals(name, t, StringComparison.InvariantCultureIgnoreCase) Then
+                        Return CType([Enum].Parse(GetType(Definition.TABLETYPES), name), Definition.TABLETYPES)
+                    End If
+                Next
+                Return Definition.TABLETYPES.GENERIC
             End Get
             Set(ByVal value As Definition.TABLETYPES)
                 _Definition.SetTableType(value)
