@@ -130,7 +130,7 @@ Namespace Designer.MigrationCodeGenerator
             Return ""
         End Function
 
-        Protected Overrides Sub CreateOrUpdate20CodeBehind(ByVal messages As System.Collections.IList, ByVal codeBehindGenerator As XSLTGenerator, ByVal messageDelegate As StatusMessageEventHandler, ByVal incrementDelegate As BaseClasses.Web.BuildStatusDialog.IncrementCounterDelegate)
+        Protected Overrides Sub CreateOrUpdate20CodeBehind(ByVal messages As System.Collections.IList, ByVal codeBehindGenerator As XSLTGenerator, ByVal messageDelegate As StatusMessageEventHandler, ByVal incrementDelegate As BuildStatusDialog.IncrementCounterDelegate)
             ' Only regenerates when ShouldRegenerate allows it and the definition's Type is
             ' "Page", compared ignoring case.
             Dim isPageComponent As Boolean = (ShouldRegenerate() AndAlso PanelDefinition.GetSelfAttribute("Type", Nothing).Equals("Page", StringComparison.OrdinalIgnoreCase))
@@ -150,7 +150,7 @@ Namespace Designer.MigrationCodeGenerator
             End If
         End Sub
 
-        Protected Overrides Sub Create20ControlsCodeBehind(ByVal messages As System.Collections.IList, ByVal codeBehindGenerator As XSLTGenerator, ByVal messageDelegate As StatusMessageEventHandler, ByVal incrementDelegate As BaseClasses.Web.BuildStatusDialog.IncrementCounterDelegate)
+        Protected Overrides Sub Create20ControlsCodeBehind(ByVal messages As System.Collections.IList, ByVal codeBehindGenerator As XSLTGenerator, ByVal messageDelegate As StatusMessageEventHandler, ByVal incrementDelegate As BuildStatusDialog.IncrementCounterDelegate)
             Dim controlsCodeBehind As String = Me.GetCodeBehindControlsFile()
             Dim generate As Boolean = ShouldRegenerate()
             If generate Then
@@ -172,7 +172,7 @@ Namespace Designer.MigrationCodeGenerator
         ''' Left empty because pages generate no controls interfaces; GetControlsInterfaceFile
         ''' likewise returns an empty name.
         ''' </summary>
-        Protected Overrides Sub Create20ControlsInterfaces(ByVal messages As IList, ByVal codeBehindGenerator As XSLTGenerator, ByVal messageDelegate As StatusMessageEventHandler, ByVal incrementDelegate As BaseClasses.Web.BuildStatusDialog.IncrementCounterDelegate)
+        Protected Overrides Sub Create20ControlsInterfaces(ByVal messages As IList, ByVal codeBehindGenerator As XSLTGenerator, ByVal messageDelegate As StatusMessageEventHandler, ByVal incrementDelegate As BuildStatusDialog.IncrementCounterDelegate)
         End Sub
 
         Friend Overrides Function GetControlsInterfaceFile() As String

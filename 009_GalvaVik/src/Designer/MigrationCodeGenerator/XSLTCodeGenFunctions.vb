@@ -2136,7 +2136,7 @@ Namespace Designer.MigrationCodeGenerator
                     attGrp = cbf.GetCompositor(controlName, True)
                     If attGrp IsNot Nothing Then
                         Dim order As String
-                        Dim orderBy As Designer.Cdf.Generated.OrderByType() = Nothing
+                        Dim orderBy As Cdf.Generated.OrderByType() = Nothing
                         ' A sort order stored on the compositor wins; otherwise the order is taken
                         ' from the query panel.
                         If attGrp.OrderBys IsNot Nothing AndAlso attGrp.OrderBys.Length > 0 Then
@@ -2157,7 +2157,7 @@ Namespace Designer.MigrationCodeGenerator
                         ' No sort order gives an empty string.
                         If orderBy Is Nothing Then Return ""
 
-                        For Each pair As Designer.Cdf.Generated.OrderByType In orderBy
+                        For Each pair As Cdf.Generated.OrderByType In orderBy
                             ' Each pair becomes one orderBy.Add line built from the table class,
                             ' the column code name and the direction name from pair.Direction.
                             order = "              orderBy.Add(" & GetTableClassName(tableName) & "." & GetColumnCodeName(tableName, pair.ColumnName) & ", OrderByItem.OrderDir." & pair.Direction & ")"
