@@ -150,7 +150,7 @@ Namespace Designer.SchemaManagement
         ''' <summary>
         ''' Reads the table from the database and compares it with the linked definition: a table
         ''' only in the database is to be linked, one only linked is to be unlinked, and one in
-        ''' both is relinked when a column was added, dropped or changed.
+        ''' both is relinked when a column or an explicit foreign key was added, dropped or changed.
         ''' </summary>
         Friend Sub ScanForChanges()
             _Scanned = True
@@ -171,7 +171,8 @@ Namespace Designer.SchemaManagement
                 _Action = MigrationAction.Link
             Else
                 CompareColumns()
-                If _ColumnChanges.Count > 0 Then
+                CompareForeignKeys()
+                If _ColumnChanges.Count > 0 OrElse _FKChanges.Count > 0 Then
                     _Action = MigrationAction.ReLink
                 Else
                     _Action = MigrationAction.None
@@ -203,6 +204,46 @@ Namespace Designer.SchemaManagement
                 End If
             Next
         End Sub
+
+        ''' <summary>
+        ''' The database's explicit keys against the linked ones: a key of the same name with other
+        ''' columns or parent changed, a key gone under its name but found under another renamed,
+        ''' otherwise deleted; a key only in the database added.
+        ''' </summary>
+        Private Sub CompareForeignKeys()
+            Dim dbKeys As ArrayList = _InDatabase.GetForeignKeys(True, ForeignKey.ForeignKeyType.Explicit)
+            Dim matched As New ArrayList
+            For Each linkedKey As ForeignKey In _Linked.GetForeignKeys(True, ForeignKey.ForeignKeyType.Explicit)
+                Dim sameName As ForeignKey = _InDatabase.GetForeignKey(linkedKey.Name)
+                If sameName IsNot Nothing Then
+                    matched.Add(sameName)
+                    If Not SameKey(linkedKey, sameName) Then
+                        _FKChanges.Add(New ForeignKeyChange(linkedKey.Name, ForeignKeyChange.Action.Change, linkedKey, sameName))
+                    End If
+                    Continue For
+                End If
+                Dim renamed As ForeignKey = Nothing
+                For Each dbKey As ForeignKey In dbKeys
+                    If Not matched.Contains(dbKey) AndAlso _Linked.GetForeignKey(dbKey.Name) Is Nothing AndAlso SameKey(linkedKey, dbKey) Then
+                        renamed = dbKey
+                        Exit For
+                    End If
+                Next
+                If renamed IsNot Nothing Then
+                    matched.Add(renamed)
+                    _FKChanges.Add(New ForeignKeyChange(linkedKey.Name, ForeignKeyChange.Action.Rename, linkedKey, renamed))
+                Else
+                    _FKChanges.Add(New ForeignKeyChange(linkedKey.Name, ForeignKeyChange.Action.Delete, linkedKey, Nothing))
+                End If
+            Next
+            For Each dbKey As ForeignKey In dbKeys
+                If Not matched.Contains(dbKey) Then _FKChanges.Add(New ForeignKeyChange(dbKey.Name, ForeignKeyChange.Action.Add, Nothing, dbKey))
+            Next
+        End Sub
+
+        Private Shared Function SameKey(ByVal a As ForeignKey, ByVal b As ForeignKey) As Boolean
+            Return String.Equals(a.ParentTable, b.ParentTable, StringComparison.InvariantCultureIgnoreCase) AndAlso a.ColumnsEqual(b)
+        End Function
 
         Friend Function GetColumnSchemaChanges(ByVal columnName As String) As ColumnSchemaChanges
             For Each change As ColumnSchemaChanges In _ColumnChanges
