@@ -187,14 +187,21 @@ Namespace Designer.SchemaManagement
                 Dim change As New ColumnSchemaChanges(linkedCol.DisplayName)
                 If dbCol Is Nothing Then
                     change.ColumnMigrationAction = ColumnSchemaChanges.MigrationAction.Delete
-                ElseIf linkedCol.DatabaseType <> dbCol.DatabaseType OrElse linkedCol.LengthSet <> dbCol.LengthSet _
-                    OrElse linkedCol.PrimaryKey <> dbCol.PrimaryKey OrElse linkedCol.NotNull <> dbCol.NotNull _
-                    OrElse linkedCol.Identity <> dbCol.Identity OrElse linkedCol.DBDefaultValue <> dbCol.DBDefaultValue Then
-                    change.ColumnMigrationAction = ColumnSchemaChanges.MigrationAction.Change
-                Else
+                    _ColumnChanges.Add(change)
                     Continue For
                 End If
-                _ColumnChanges.Add(change)
+                ' Each setting the database changed is kept as its linked and its database value.
+                If linkedCol.DatabaseType <> dbCol.DatabaseType Then change.DatabaseType = New SchemaChange(linkedCol.DatabaseType, dbCol.DatabaseType, "")
+                If linkedCol.LengthSet <> dbCol.LengthSet Then change.Length = New SchemaChange(linkedCol.LengthSet, dbCol.LengthSet, "")
+                If linkedCol.PrimaryKey <> dbCol.PrimaryKey Then change.PrimaryKey = New SchemaChange(CStr(linkedCol.PrimaryKey), CStr(dbCol.PrimaryKey), "")
+                If linkedCol.NotNull <> dbCol.NotNull Then change.NotNull = New SchemaChange(CStr(linkedCol.NotNull), CStr(dbCol.NotNull), "")
+                If linkedCol.Identity <> dbCol.Identity Then change.Identity = New SchemaChange(CStr(linkedCol.Identity), CStr(dbCol.Identity), "")
+                If linkedCol.DBDefaultValue <> dbCol.DBDefaultValue Then change.DatabaseDefaultValue = New SchemaChange(linkedCol.DBDefaultValue, dbCol.DBDefaultValue, "")
+                If change.DatabaseType IsNot Nothing OrElse change.Length IsNot Nothing OrElse change.PrimaryKey IsNot Nothing _
+                    OrElse change.NotNull IsNot Nothing OrElse change.Identity IsNot Nothing OrElse change.DatabaseDefaultValue IsNot Nothing Then
+                    change.ColumnMigrationAction = ColumnSchemaChanges.MigrationAction.Change
+                    _ColumnChanges.Add(change)
+                End If
             Next
             For Each dbCol As ColumnDefinition In _InDatabase.GetColumns()
                 If _Linked.GetColumnByDisplayName(dbCol.DisplayName) Is Nothing Then
