@@ -1,6 +1,6 @@
 Option Strict On
 
-Namespace Designer.h.Generated
+Namespace h.Generated
         <System.Serializable(), _
          System.CodeDom.Compiler.GeneratedCode("xsd", "2.0.50727.42")> _
         Public Enum CompareDFKAType

@@ -1,7 +1,7 @@
 Imports System.Xml.Serialization
 Imports System.Xml
 
-Namespace Designer.V.Generated
+Namespace V.Generated
 
     <System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "2.0.50727.42")> _
     <System.SerializableAttribute()> _

@@ -14,7 +14,7 @@ Imports System.Runtime.InteropServices
 
 #End Region
 
-Namespace Designer
+Namespace Global.GalvaVik.Designer
 Partial Public Class AppInfoSettings
 
     ' include extra code here to add functionality beyond that which is in the Designer auto-generated class

@@ -4,7 +4,7 @@ Imports GalvaVik.Designer.Cdf
 Imports GalvaVik.Designer.SchemaManagement
 Imports GalvaVik.DesignerUI
 
-Namespace Designer
+Namespace Global.GalvaVik.Designer
 
     <System.Serializable()> _
     <System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "2.0.50727.42")> _
