@@ -1,21 +1,43 @@
 Imports Microsoft.Web.Administration
 
-Public Class IIS7Utilities
+Public Class IIS7ApplicationManager
 
     Private Shared ServerManagerObj As ServerManager
     Private Shared siteCollectionObj As SiteCollection
     Private Const DEFAULT_SITE As String = "Default Web Site"
     Private Const DEFAULTSITE As String = "DefaultWebSite"
+    Private Const APPPOOL_32BIT As String = "ASP.NET v4.0 32bit"
     Private Shared _iis7Init As Boolean = False
 
 
-    Public Shared Function CreateVirtualDirIIS7(ByVal vdirname As String, ByVal physicalPath As String) As Boolean
+    ''' <summary>
+    ''' True when the IIS 7 configuration can be opened.
+    ''' </summary>
+    Public Shared Function IsIIS7Loaded() As Boolean
+        Try
+            If Not _iis7Init Then
+                init()
+            End If
+            Return Not IsNothing(siteCollectionObj)
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The IIS 7 API is used where it loads and the IIS 6 metabase compatibility is not installed.
+    ''' </summary>
+    Public Shared Function ShouldUseIIS7() As Boolean
+        Return IsIIS7Loaded() AndAlso Not IsIIS6CompatibilityInstalled()
+    End Function
+
+    Public Shared Function CreateVirtualDir(ByVal vdirname As String, ByVal physicalPath As String, ByVal require32bitPool As Boolean) As Boolean
         ' init runs outside the Try here, so a ServerManager construction failure on the first
         ' call reaches the caller instead of returning False.
         If Not _iis7Init Then
             init()
         End If
-        CreateVirtualDirIIS7 = False
+        CreateVirtualDir = False
         Try
             ' Step 1: Check if the virtual directory exists.
             Dim siteObj As Site = GetSiteObjectByName(DEFAULT_SITE)
@@ -47,18 +69,21 @@ Public Class IIS7Utilities
                     Return False
                 End If
             End If
+            If require32bitPool Then
+                applicationObj.ApplicationPoolName = APPPOOL_32BIT
+            End If
 
             ServerManagerObj.CommitChanges()
-            CreateVirtualDirIIS7 = True
+            CreateVirtualDir = True
             ' Replaces the ServerManager after committing, so the next call starts from a fresh
             ' copy of the configuration instead of the committed one.
             init()
         Catch ex As Exception
-            CreateVirtualDirIIS7 = False
+            CreateVirtualDir = False
         End Try
     End Function
 
-    Public Shared Function VirtualDirectoryExistsIIS7(ByVal vdirname As String, ByVal physicalPath As String) As Boolean
+    Public Shared Function VirtualDirectoryExists(ByVal vdirname As String, ByVal physicalPath As String) As Boolean
         Try
             If Not _iis7Init Then
                 init()
@@ -83,7 +108,7 @@ Public Class IIS7Utilities
 
             Dim dir As String = virDirObj.PhysicalPath
             ' Unlike the create path, this ignores case. "C:\Site" and "c:\site" match here, while
-            ' CreateVirtualDirIIS7 would replace the application.
+            ' CreateVirtualDir would replace the application.
             If Not dir.Equals(physicalPath, StringComparison.InvariantCultureIgnoreCase) Then
                 Return False
             End If
@@ -92,9 +117,31 @@ Public Class IIS7Utilities
             Return True
 
         Catch ex As Exception
-            VirtualDirectoryExistsIIS7 = False
+            VirtualDirectoryExists = False
         End Try
 
+    End Function
+
+    ''' <summary>
+    ''' Removes the application of that name when it points at physicalPath (case ignored, as in
+    ''' VirtualDirectoryExists). False when there is none or it points elsewhere.
+    ''' </summary>
+    Public Shared Function RemoveVirtualDir(ByVal vdirname As String, ByVal physicalPath As String) As Boolean
+        Try
+            If Not VirtualDirectoryExists(vdirname, physicalPath) Then
+                Return False
+            End If
+            If Not vdirname.StartsWith("/") Then
+                vdirname = "/" + vdirname
+            End If
+            Dim applicationCollectionObj As ApplicationCollection = GetSiteObjectByName(DEFAULT_SITE).Applications
+            applicationCollectionObj.Remove(GetApplicationByVirtualDirectory(applicationCollectionObj, vdirname))
+            ServerManagerObj.CommitChanges()
+            init()
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
     End Function
 
     Private Shared Sub init()
