@@ -2,6 +2,7 @@ Option Strict On
 Option Explicit On
 
 Imports System.Xml.Serialization
+Imports GalvaVik.Designer.h.Generated
 
 Namespace Cdf.Generated
     
