@@ -4,7 +4,7 @@ Option Strict On
 Imports System.Xml
 Imports System.Xml.Serialization
 Imports System.IO
-Imports CAF = BaseClasses.AppInfoSettings
+Imports CAF = GalvaVik.Designer.AppInfoSettings
 
 ''' <summary>
 ''' The XML holds repeated &lt;option&gt; and &lt;optiongroup&gt; elements, and groups nest

@@ -149,8 +149,8 @@ Public Class PropertyTable
         End Set
     End Property
     Protected Overrides Sub OnGetValue(ByVal e As PropertySpecEventArgs)
-        ' Search for the property in the Hashtable.
-        e.value = ht(e.Property.Name)
+        ' Search for the property in the Hashtable: the table keeps each value in its entry.
+        If Not IsNothing(Item(e.Property.Name)) Then e.value = Item(e.Property.Name).Value
 
         ' Set e.value to Nothing (null) if !Found
         MyBase.OnGetValue(e)
@@ -160,8 +160,8 @@ Public Class PropertyTable
 
 
     Protected Overrides Sub OnSetValue(ByVal e As PropertySpecEventArgs)
-        ' Add or update the property in the Hashtable.
-        ht(e.Property.Name) = e.value
+        ' Update the property's entry in the Hashtable.
+        If Not IsNothing(Item(e.Property.Name)) Then Item(e.Property.Name).Value = e.value
         MyBase.OnSetValue(e)
     End Sub
 
