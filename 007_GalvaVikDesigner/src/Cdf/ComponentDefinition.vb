@@ -177,16 +177,20 @@ Namespace Cdf
             Return _definition.LayoutDefinition
         End Function
 
-        Public Sub SetLayoutDefinition(ByVal layoutDefinition As String, Optional ByVal replace As Boolean = True)
-            If replace OrElse String.IsNullOrEmpty(_definition.LayoutDefinition) Then _definition.LayoutDefinition = layoutDefinition
+        ''' <summary>
+        ''' Replaces the layout definition. The callers' second argument does not change what is
+        ''' stored.
+        ''' </summary>
+        Public Sub SetLayoutDefinition(ByVal layoutDefinition As String, Optional ByVal changed As Boolean = True)
+            _definition.LayoutDefinition = layoutDefinition
         End Sub
 
         Public Function GetPageDefinition() As String
             Return _definition.PageDefinition
         End Function
 
-        Public Sub SetPageDefinition(ByVal pageDefinition As String, Optional ByVal replace As Boolean = True)
-            If replace OrElse String.IsNullOrEmpty(_definition.PageDefinition) Then _definition.PageDefinition = pageDefinition
+        Public Sub SetPageDefinition(ByVal pageDefinition As String, Optional ByVal changed As Boolean = True)
+            _definition.PageDefinition = pageDefinition
         End Sub
 
 #End Region
