@@ -204,7 +204,7 @@ Public Class VirtualDirectoryManager
             ' as Root.
             childVdir = childrenVdirs.Add(sVirDirName, rootVdir.SchemaClassName.ToString())
 
-            If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Framework4 Then
+            If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v4_0 Then
                 ' AppPoolId is set before the first commit, so the node is created in that pool.
                 childVdir.Properties("AppPoolId").Value = "ASP.NET v4.0"
             End If

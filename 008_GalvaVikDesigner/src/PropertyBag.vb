@@ -191,8 +191,11 @@ Public Class PropertySpec
     Public Sub New(ByVal name As String, ByVal type As Type, Optional ByVal category As String = Nothing, Optional ByVal description As String = Nothing, _
                    Optional ByVal defaultValue As Object = Nothing, Optional ByVal value As Object = Nothing, _
                    Optional ByVal editorTypeName As String = Nothing, Optional ByVal converterType As Type = Nothing)
-        Me.New(name, type.AssemblyQualifiedName, category, description, defaultValue, value, editorTypeName, _
-               If(converterType Is Nothing, Nothing, converterType.AssemblyQualifiedName))
+        Me.New(name, type.AssemblyQualifiedName, category, description)
+        Me.DefaultValue = defaultValue
+        Me.Value = If(value, defaultValue)
+        Me.EditorTypeName = editorTypeName
+        If converterType IsNot Nothing Then Me.ConverterTypeName = converterType.AssemblyQualifiedName
     End Sub
 
     Public Sub New(ByVal name As String, ByVal type As Type, ByVal category As String, ByVal description As String, _
