@@ -1,0 +1,101 @@
+Imports GalvaVik.Designer
+Imports GalvaVik.Designer.Cdf
+
+' L6: component definition files (007): read through the component definition cache, and the query
+' definition of a contained component.
+Public Class DesignerLibraryCdfTests
+
+    Private Const OrdersPage As String =
+        "<?xml version=""1.0"" encoding=""utf-8""?>" &
+        "<ComponentDefinition xmlns=""http://www.galvavik.com/designer"">" &
+        "<Generator>GalvaVik Designer</Generator><Version>10.2.1</Version>" &
+        "<Self><Name>ShowOrdersTable</Name><Type>Page</Type><SubType>Family</SubType><MasterLayout>Master.html</MasterLayout>" &
+        "<Layout>ShowOrdersTable.html</Layout><DisplayName>Orders</DisplayName><ReadOnly>false</ReadOnly></Self>" &
+        "<ComposedOf>" &
+        "<ContainedComponent><Name>OrdersTableControl</Name><Type>Table</Type>" &
+        "<QueryDefinition><Description>Open orders of a city</Description>" &
+        "<WhereClause><Position>1</Position><TableAlias>O</TableAlias><Field>City</Field><Operator>=</Operator>" &
+        "<Operand><Type>PageParameter</Type><Value>City</Value></Operand></WhereClause>" &
+        "<WhereClause><Position>2</Position><TableAlias>O</TableAlias><Field>Status</Field><Operator>!=</Operator>" &
+        "<Operand><Type>TextConstant</Type><Value>Closed</Value></Operand><CompareDFKA>Yes</CompareDFKA></WhereClause>" &
+        "<Operators><Operator><Position>1</Position><Operatr>OR</Operatr></Operator></Operators>" &
+        "<TableAliases><Alias><AliasName>O</AliasName><TableName>Orders</TableName></Alias></TableAliases>" &
+        "</QueryDefinition></ContainedComponent>" &
+        "<ContainedComponent><Name>OrdersTitle</Name><Type>Label</Type><ParentControlName>OrdersTableControl</ParentControlName></ContainedComponent>" &
+        "</ComposedOf></ComponentDefinition>"
+
+    Private Shared Function WriteDefinition(xml As String) As String
+        Dim file As String = Path.Combine(Path.GetTempPath(), "galvavik-cdf-" & Guid.NewGuid().ToString("N") & ".xml")
+        IO.File.WriteAllText(file, xml)
+        Return file
+    End Function
+
+    <Fact>
+    Public Sub ADefinitionIsLoadedAndThenReadFromTheCache()
+        Dim file As String = WriteDefinition(OrdersPage)
+
+        Dim definition As ComponentDefinition = CacheUtilsCdf.GetComponentDefinition(file)
+        Assert.Equal("Page", definition.GetSelfAttribute("Type", Nothing))
+        Assert.Equal("Orders", definition.GetSelfAttribute("DisplayName"))
+        Assert.Equal(New Version(10, 2, 1), definition.GetVersion())
+        Assert.True(definition.IsCompositorExisting("orderstablecontrol"))
+        Assert.Same(definition, CacheUtilsCdf.GetComponentDefinition(file))
+
+        ' A changed file is read again.
+        IO.File.WriteAllText(file, OrdersPage.Replace("<DisplayName>Orders</DisplayName>", "<DisplayName>All orders</DisplayName>"))
+        IO.File.SetLastWriteTime(file, DateTime.Now.AddMinutes(1))
+        Dim reread As ComponentDefinition = CacheUtilsCdf.GetComponentDefinition(file)
+        Assert.NotSame(definition, reread)
+        Assert.Equal("All orders", reread.GetSelfAttribute("DisplayName"))
+
+        CacheUtilsCdf.RemoveComponentDefinition(file)
+        Assert.NotSame(reread, CacheUtilsCdf.GetComponentDefinition(file))
+    End Sub
+
+    <Fact>
+    Public Sub AQueryDefinitionIsBuiltFromAContainedComponent()
+        Dim definition As New ComponentDefinition(WriteDefinition(OrdersPage))
+
+        Dim query As ComponentDefinitionTypes.QueryDefinition = definition.GetQueryDefinition("OrdersTableControl")
+
+        Assert.Equal("Open orders of a city", query.Description)
+        Assert.Equal("Orders", query.tableAliases("O"))
+        Assert.Equal(2, query.whereClauses.Count)
+        Dim second As Collections.IDictionary = query.GetWhereClause(2)
+        Assert.Equal("Status", second("Field"))
+        Assert.Equal("!=", second("Operator"))
+        Assert.Equal("TextConstant", second("Operand.Type"))
+        Assert.Equal("Yes", second("CompareDFKA"))
+        Assert.Equal("OR", query.GetOperator(1))
+        Assert.Null(definition.GetQueryDefinition("OrdersTitle"))
+    End Sub
+
+    <Fact>
+    Public Sub SelfAttributesAndComponentsAreChangedAndWrittenBack()
+        Dim definition As New ComponentDefinition(WriteDefinition(OrdersPage))
+
+        definition.CreateOrUpdateSelfAttribute("Type", "master")
+        definition.CreateOrUpdateSelfAttribute("GenerateDirectory", "Orders")
+        Assert.False(definition.UpdateSelfAttribute("MenuType", "Menu"))
+        definition.RemoveSelfAttribute("DisplayName")
+        Assert.True(definition.RemoveCompositor("OrdersTableControl", True))
+        Assert.False(definition.RemoveCompositor("OrdersTableControl", True))
+        Dim saved As String = WriteDefinition("")
+        definition.PrintToFile(saved)
+
+        Dim reread As New ComponentDefinition(saved)
+        Assert.Equal("Master", reread.GetSelfAttribute("Type"))
+        Assert.Equal("Orders", reread.GetSelfAttribute("GenerateDirectory"))
+        Assert.False(reread.IsSelfAttributeExisting("DisplayName"))
+        Assert.False(reread.IsCompositorExisting("OrdersTitle"))
+        Assert.Throws(Of ArgumentException)(Sub() reread.CreateOrUpdateSelfAttribute("NoSuchAttribute", "x"))
+    End Sub
+
+    <Fact>
+    Public Sub AFileThatIsNoDefinitionIsNotOK()
+        Assert.True(ComponentDefinition.IsFileOK(New FileInfo(WriteDefinition(OrdersPage))))
+        Assert.False(ComponentDefinition.IsFileOK(New FileInfo(WriteDefinition("<Layout><Row/></Layout>"))))
+        Assert.False(ComponentDefinition.IsFileOK(New FileInfo(Path.Combine(Path.GetTempPath(), "galvavik-missing.xml"))))
+    End Sub
+
+End Class
