@@ -1,0 +1,157 @@
+Imports System.Collections
+Imports System.ComponentModel
+Imports System.Windows.Forms
+Imports System.Xml
+Imports GalvaVik.Designer
+
+' L7: common support (008): an application's settings (AppInfo.xml) read, changed in the property
+' grid and saved; the web.config appSettings editor. Needs DISPLAY and MONO_IOMAP=all (.ci/run):
+' the library writes Windows paths.
+Public Class DesignerLibrarySettingsTests
+
+    Private Const AppInfo As String =
+        "<?xml version=""1.0"" encoding=""utf-8""?><AppwizardOptions>" &
+        "<style name=""ShowTable""><option name=""ModernLabelsInRepeaters""><value>Modern Fixed Width</value></option></style>" &
+        "<option name=""Name""><value>Orders</value></option>" &
+        "<option name=""FrameworkVersion""><value>v4_5</value></option>" &
+        "<option name=""CodeLanguage""><value>VB</value></option>" &
+        "<option name=""Version""><value>10.2.1</value></option>" &
+        "<optiongroup name=""GeneralAppOptions""><displayname>General</displayname><optiongroup name=""WebPageOptions"">" &
+        "<option name=""PageSize""><value>10</value><datatype>System.String</datatype><defaultvalue>10</defaultvalue><displayname>Page size</displayname></option>" &
+        "<option name=""CalendarControl""><value>jq</value><defaultvalue>jq</defaultvalue><displayname>Calendar</displayname><valuedescriptor><optionlist>" &
+        "<optionitem value=""jq""><displayname>jQuery calendar</displayname></optionitem>" &
+        "<optionitem value=""ajax""><displayname>Ajax calendar</displayname></optionitem></optionlist></valuedescriptor></option>" &
+        "</optiongroup></optiongroup>" &
+        "<optiongroup name=""NewPageOptions""><optiongroup name=""WebPageOptions""><optiongroup name=""DataEntryForms""><panelstyle stylename=""ShowTable"" /></optiongroup></optiongroup></optiongroup>" &
+        "</AppwizardOptions>"
+
+    ' A temporary file or folder, written as the library writes paths.
+    Private Shared Function WindowsTempPath(name As String) As String
+        Return Path.GetTempPath().TrimEnd("/"c, "\"c) & "\" & name & Guid.NewGuid().ToString("N")
+    End Function
+
+    Private Shared Function NewApplication() As String
+        Dim dir As String = WindowsTempPath("galvavik-appinfo-")
+        Directory.CreateDirectory(dir)
+        File.WriteAllText(Path.Combine(dir, "AppInfo.xml"), AppInfo)
+        Return dir
+    End Function
+
+    Private Shared Function OpenApplication(dir As String) As AppInfoSettings
+        AppInfoSettings.Reset()
+        Return AppInfoSettings.GetApplicationSettings(dir, False)
+    End Function
+
+    Private Shared Function FindItem(items As GridItemCollection, label As String) As GridItem
+        For Each item As GridItem In items
+            If item.Label = label Then Return item
+            Dim inner As GridItem = FindItem(item.GridItems, label)
+            If inner IsNot Nothing Then Return inner
+        Next
+        Return Nothing
+    End Function
+
+    <Fact>
+    Public Sub AnOptionChangedInThePropertyGridIsSavedToAppInfo()
+        Dim dir As String = NewApplication()
+        Dim settings As AppInfoSettings = OpenApplication(dir)
+        Assert.Same(settings, AppInfoSettings.Current)
+
+        Using form As New Form(), grid As New PropertyGridControl()
+            form.Controls.Add(grid)
+            form.Show()
+            grid.SelectedObject = settings.PropertyTable
+            grid.ExpandAllGridItems()
+            Dim root As GridItem = grid.SelectedGridItem
+            While root.Parent IsNot Nothing
+                root = root.Parent
+            End While
+
+            Dim pageSize As GridItem = FindItem(root.GridItems, "Page size")
+            Assert.Equal("10", pageSize.Value)
+            pageSize.PropertyDescriptor.SetValue(grid.SelectedObject, "25")
+
+            Dim calendar As GridItem = FindItem(root.GridItems, "Calendar")
+            Assert.Equal("jQuery calendar", calendar.Value)
+            Dim choices As TypeConverter.StandardValuesCollection = calendar.PropertyDescriptor.Converter.GetStandardValues(CType(calendar, ITypeDescriptorContext))
+            Assert.Equal({"jQuery calendar", "Ajax calendar"}, choices.Cast(Of String)().ToArray())
+            calendar.PropertyDescriptor.SetValue(grid.SelectedObject, "Ajax calendar")
+            form.Close()
+        End Using
+        Assert.True(settings.SaveAppSettings())
+
+        Dim reread As AppInfoSettings = OpenApplication(dir)
+        Assert.Equal(25, reread.GetOptionInteger("PageSize", "GeneralAppOptions/WebPageOptions", 0))
+        Assert.Equal("ajax", reread.GetOptionString("CalendarControl", "GeneralAppOptions/WebPageOptions"))
+        ' The style group joined into the page groups on reading is not written back there.
+        Assert.Equal(1, Text.RegularExpressions.Regex.Matches(File.ReadAllText(Path.Combine(dir, "AppInfo.xml")), "ModernLabelsInRepeaters").Count)
+    End Sub
+
+    <Fact>
+    Public Sub OptionsAreReadByNameAndPathAndTyped()
+        Dim settings As AppInfoSettings = OpenApplication(NewApplication())
+
+        Assert.Equal("Orders", settings.GetOptionString("Name"))
+        Assert.Equal("10", settings.GetOptionValue("PageSize", Nothing))
+        Assert.Null(settings.GetOptionValue("PageSize", "NewPageOptions"))
+        Assert.Equal("none", settings.GetOptionString("Theme", Nothing, "none"))
+        Assert.True(settings.GetOptionBoolean("GenerateEntityFramework", Nothing, True))
+        Assert.Equal(DesignerSettings.WhichFrameworkVersion.v4_5, settings.GetFrameworkFromString())
+        Assert.Equal("v4.5", settings.GetFrameworkFromStringForProjectFile())
+        Assert.Equal(Management.CodeLanguage.VB, settings.GetCodeLanguageFromString())
+        Assert.Equal(New Version(10, 2, 1), settings.GetOriginalVersionAsVersion())
+        Assert.Equal(SharedUtils.ApplicationProjectType.WebSite, settings.GetAppType())
+        Assert.True(settings.IsOptionItemPresent("CalendarControl", "ajax", "GeneralAppOptions/WebPageOptions"))
+        Assert.False(settings.IsOptionItemPresent("CalendarControl", "FCKEditor", "GeneralAppOptions/WebPageOptions"))
+
+        Dim stylePath As String = settings.GetPanelOptionPath("ShowTable")
+        Assert.Equal("WebPageOptions/DataEntryForms/ShowTable", stylePath)
+        Assert.Equal("Modern Fixed Width", settings.GetOptionString("ModernLabelsInRepeaters", "NewPageOptions/" & stylePath))
+        Assert.Null(settings.GetPanelOptionPath("NoSuchStyle"))
+        Assert.Equal("NewPageOptions/Table/ShowTable/Parent", settings.GetPageOptionPath("Table\ShowTable/Parent"))
+    End Sub
+
+    <Fact>
+    Public Sub OptionsAreSetAddedCopiedAndRemoved()
+        Dim dir As String = NewApplication()
+        Dim settings As AppInfoSettings = OpenApplication(dir)
+        Dim now As Date = Date.Now
+
+        Assert.True(settings.SetOptionValue("RegenerateFilesOlderThan", now.ToBinary(), Nothing))
+        Assert.True(settings.SetOptionValue("VersionCode", "1", "GeneralAppOptions/AndroidAppProperties"))
+        Assert.False(settings.SetOptionValue("", "x"))
+        Dim copied As ArrayList = settings.CopyOptionsToNewPath("GeneralAppOptions/WebPageOptions", "GeneralAppOptions/MobilePageOptions")
+        Assert.Equal({"PageSize", "CalendarControl"}, copied.Cast(Of String)().ToArray())
+        Assert.Null(settings.CopyOptionsToNewPath("NoSuchGroup", "GeneralAppOptions/MobilePageOptions"))
+        settings.RemoveOptionGroup("NewPageOptions")
+        settings.SaveAppSettings()
+
+        Dim reread As AppInfoSettings = OpenApplication(dir)
+        Assert.Equal(now, reread.GetOptionDate("RegenerateFilesOlderThan", Nothing, Date.MinValue))
+        Assert.True(reread.HasOption("VersionCode", "GeneralAppOptions/AndroidAppProperties"))
+        Assert.Equal("10", reread.GetOptionString("PageSize", "GeneralAppOptions/MobilePageOptions"))
+        Assert.Null(reread.GetPanelOptionPath("ShowTable"))
+        Assert.Equal(Date.MinValue, reread.GetOptionDate("Name", Nothing, Date.MinValue))
+    End Sub
+
+    <Fact>
+    Public Sub TheAppSettingsEditorAddsAndChangesKeysInAWebConfig()
+        Dim webConfig As String = WindowsTempPath("galvavik-web-") & ".config"
+        File.WriteAllText(webConfig, "<?xml version=""1.0"" encoding=""utf-8""?><configuration><appSettings><add key=""Theme"" value=""Classic"" /></appSettings><system.web><compilation debug=""true"" /></system.web></configuration>")
+
+        Dim editor As New AppSettingsEditor(webConfig)
+        editor.Item("Theme").Value = "Modern"
+        Assert.NotNull(editor.Add("PageSize", "25"))
+        Assert.Null(editor.Add("PageSize", "50"))
+        editor.Save()
+
+        Dim doc As New XmlDocument()
+        doc.Load(webConfig)
+        Assert.Equal("Modern", doc.SelectSingleNode("/configuration/appSettings/add[@key='Theme']/@value").Value)
+        Assert.Equal("25", doc.SelectSingleNode("/configuration/appSettings/add[@key='PageSize']/@value").Value)
+        Assert.Equal(2, doc.SelectNodes("/configuration/appSettings/add").Count)
+        Assert.NotNull(doc.SelectSingleNode("/configuration/system.web/compilation"))
+        Assert.Equal("25", New AppSettingsEditor(webConfig).Item("PageSize").Value)
+    End Sub
+
+End Class
