@@ -345,9 +345,9 @@ Public Module SharedUtils
     ''' <remarks></remarks>
     Public Sub WriteTextFile(ByVal filename As String, ByVal text As String, Optional ByVal append As Boolean = False, Optional ByVal canOverride As Boolean = True,
                                     Optional ByVal encodingString As String = "UTF8")
-        ' The filename must contain a backslash. Otherwise dir is empty and CreateDirectory
-        ' throws before anything is written.
-        Dim dir As String = Left(filename, InStrRev(filename, "\"))
+        ' The folder is what precedes the last separator, \ or /. A bare file name gives an empty
+        ' dir, and CreateDirectory throws before anything is written.
+        Dim dir As String = Left(filename, Math.Max(InStrRev(filename, "\"), InStrRev(filename, "/")))
         If Not Directory.Exists(dir) Then
             Directory.CreateDirectory(dir)
         End If
@@ -422,7 +422,7 @@ Public Module SharedUtils
     ''' <param name="xmlDoc"></param>
     ''' <remarks></remarks>
     Public Sub WriteXmlFile(ByVal filename As String, ByVal xmlDoc As XmlDocument)
-        Dim dir As String = Left(filename, InStrRev(filename, "\"))
+        Dim dir As String = Left(filename, Math.Max(InStrRev(filename, "\"), InStrRev(filename, "/")))
         If Not Directory.Exists(dir) Then
             Directory.CreateDirectory(dir)
         End If
@@ -464,7 +464,7 @@ Public Module SharedUtils
     ''' <param name="xmlDoc"></param>
     ''' <remarks></remarks>
     Public Sub WriteXmlFile(ByVal filename As String, ByVal xmlDoc As XmlDocument, ByVal enc As System.Text.Encoding)
-        Dim dir As String = Left(filename, InStrRev(filename, "\"))
+        Dim dir As String = Left(filename, Math.Max(InStrRev(filename, "\"), InStrRev(filename, "/")))
         If Not Directory.Exists(dir) Then
             Directory.CreateDirectory(dir)
         End If

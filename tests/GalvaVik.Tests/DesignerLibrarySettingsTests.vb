@@ -155,3 +155,51 @@ Public Class DesignerLibrarySettingsTests
     End Sub
 
 End Class
+
+' L7: the designer's own settings (Designer.config) and install paths, in an install folder laid out as
+' SharedUtils.GetCodePath expects it (<install>\<studio>\Bin), loaded into an AppDomain of its own.
+Public Class DesignerLibraryInstallTests
+
+    Public Class InstallFolderProbe
+        Inherits MarshalByRefObject
+
+        Public Function CombinedPath(mainDirectory As String, subDirectory As String, fileName As String) As String
+            Return SharedUtils.GetCombinedPath(mainDirectory, subDirectory, fileName)
+        End Function
+
+        Public Function SaveAndReadBack(framework As String, compiler As String) As String
+            DesignerSettings.Current.FrameworkVersion = CType([Enum].Parse(GetType(DesignerSettings.WhichFrameworkVersion), framework), DesignerSettings.WhichFrameworkVersion)
+            DesignerSettings.Current.CompilerValue = CType([Enum].Parse(GetType(DesignerSettings.WhichCompilerValue), compiler), DesignerSettings.WhichCompilerValue)
+            DesignerSettings.ReInitialize(Nothing)
+            Return DesignerSettings.Current.FrameworkVersion.ToString() & " " & DesignerSettings.Current.CompilerValue.ToString()
+        End Function
+    End Class
+
+    Private Shared Function InstallFolder(ByRef probe As InstallFolderProbe) As String
+        Dim install As String = Path.Combine(Path.GetTempPath(), "galvavik-install-" & Guid.NewGuid().ToString("N"))
+        Dim bin As String = Path.Combine(install, "Studio", "Bin")
+        Directory.CreateDirectory(bin)
+        Directory.CreateDirectory(Path.Combine(install, "Designer"))
+        For Each dll As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll")
+            File.Copy(dll, Path.Combine(bin, Path.GetFileName(dll)))
+        Next
+        Dim domain As AppDomain = AppDomain.CreateDomain("install", Nothing, New AppDomainSetup With {.ApplicationBase = bin})
+        probe = CType(domain.CreateInstanceFromAndUnwrap(Path.Combine(bin, "GalvaVik.Tests.dll"), GetType(InstallFolderProbe).FullName), InstallFolderProbe)
+        Return install
+    End Function
+
+    <Fact>
+    Public Sub DesignerSettingsAreSavedAndReadBackUnderTheInstallFolder()
+        Dim probe As InstallFolderProbe = Nothing
+        Dim install As String = InstallFolder(probe)
+
+        Assert.Equal(Path.Combine(install, "Designer", "Themes", "Theme.xml"), probe.CombinedPath("Designer", "\Themes\", "Theme.xml"))
+        Assert.Equal(Path.Combine(install, "Designer"), probe.CombinedPath("Designer", Nothing, ""))
+
+        Assert.Equal("v4_5 Framework", probe.SaveAndReadBack("v4_5", "Framework"))
+        Dim config As String = File.ReadAllText(Path.Combine(install, "Designer", "Designer.config"))
+        Assert.Contains("key=""FrameworkVersion"" value=""v4_5""", config)
+        Assert.Equal("v2_0 DEVENV", probe.SaveAndReadBack("v2_0", "DEVENV"))
+    End Sub
+
+End Class
