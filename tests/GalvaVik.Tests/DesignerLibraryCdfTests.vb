@@ -74,12 +74,17 @@ Public Class DesignerLibraryCdfTests
     Public Sub SelfAttributesAndComponentsAreChangedAndWrittenBack()
         Dim definition As New ComponentDefinition(WriteDefinition(OrdersPage))
 
-        definition.CreateOrUpdateSelfAttribute("Type", "master")
+        definition.CreateOrUpdateSelfAttribute("Type", "Master")
         definition.CreateOrUpdateSelfAttribute("GenerateDirectory", "Orders")
         Assert.False(definition.UpdateSelfAttribute("MenuType", "Menu"))
         definition.RemoveSelfAttribute("DisplayName")
-        Assert.True(definition.RemoveCompositor("OrdersTableControl", True))
-        Assert.False(definition.RemoveCompositor("OrdersTableControl", True))
+        Dim button As New ComponentAttributeGroup("SearchButton", "Button")
+        button.CreateOrUpdateAttribute("FieldDisplayStyle", "Editable")
+        button.CreateOrUpdatePassthroughAttribute("Text", "Txt:Search", Generated.PassThroughValueType.Resource)
+        button.CreateOrUpdatePassthroughAttribute("CssClass", "button")
+        definition.AddCompositor(button.Name, button)
+        definition.CreateOrUpdateCompositorPassthroughAttribute("OrdersTitle", "Text", "Orders")
+        Assert.Throws(Of ArgumentException)(Sub() definition.CreateOrUpdateCompositorAttribute("NoSuchControl", "Table", "Orders"))
         Dim saved As String = WriteDefinition("")
         definition.PrintToFile(saved)
 
@@ -87,8 +92,18 @@ Public Class DesignerLibraryCdfTests
         Assert.Equal("Master", reread.GetSelfAttribute("Type"))
         Assert.Equal("Orders", reread.GetSelfAttribute("GenerateDirectory"))
         Assert.False(reread.IsSelfAttributeExisting("DisplayName"))
-        Assert.False(reread.IsCompositorExisting("OrdersTitle"))
-        Assert.Throws(Of ArgumentException)(Sub() reread.CreateOrUpdateSelfAttribute("NoSuchAttribute", "x"))
+        Assert.Equal({"OrdersTableControl", "OrdersTitle", "SearchButton"}, reread.GetCompositors("").Select(Function(g) g.Name).ToArray())
+        Dim searchButton As ComponentAttributeGroup = reread.GetCompositors("button").Single()
+        Assert.Equal("Editable", reread.GetCompositorAttribute("SearchButton", "FieldDisplayStyle"))
+        Assert.Equal("Resource", searchButton.GetProperty("text", True).Type)
+        Assert.Null(searchButton.GetProperty("text", False))
+        Assert.Equal("InlineHtmlEncoded", searchButton.GetProperty("CssClass").Type)
+        Assert.Equal("Orders", reread.GetCompositor("OrdersTitle").GetPropertyString("Text", False, Nothing))
+        Assert.Equal(2, reread.GetCompositor("OrdersTableControl").GetQueryDefinition().whereClauses.Count)
+
+        Assert.True(reread.RemoveCompositor("OrdersTableControl", True))
+        Assert.False(reread.RemoveCompositor("OrdersTableControl", True))
+        Assert.False(ComponentDefinition.GetCompDefFromXMLStr(reread.ToStrXml()).IsCompositorExisting("OrdersTitle"))
     End Sub
 
     <Fact>

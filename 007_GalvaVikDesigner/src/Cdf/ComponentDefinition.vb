@@ -1,34 +1,49 @@
 Imports System.IO
 Imports System.Xml
-Imports System.Xml.Serialization
 
 Namespace Cdf
 
     ''' <summary>
-    ''' A component definition file (CDF): the generated ComponentDefinition read from and written to
-    ''' its XML, with access to the Self attributes and the contained components (compositors) by
-    ''' name. Self attributes are the properties of Generated.SelfType, read and written as text.
+    ''' A component definition file (CDF), the document of Generated.ComponentDefinition: its Self
+    ''' attributes and its contained components (compositors), each a ComponentAttributeGroup, kept
+    ''' by name in file order. Elements it does not know are kept as they are.
     ''' </summary>
     Public Class ComponentDefinition
 
-        Private Shared ReadOnly Serializer As New XmlSerializer(GetType(Generated.ComponentDefinition))
+        Private Shared ReadOnly RootOrder As String() = {"Generator", "Version", "Self", "ComposedOf", "LayoutDefinition", "PageDefinition"}
 
-        Private _definition As Generated.ComponentDefinition
+        Private _doc As XmlDocument
+        Private _self As ComponentAttributeGroup
+        Private _groups As Specialized.OrderedDictionary
         Private _cdfPath As String
 
         Public Sub New()
-            _definition = New Generated.ComponentDefinition
-            _definition.Self = New Generated.SelfType
+            FromStrXml("<ComponentDefinition xmlns=""" & ComponentAttributeGroup.CdfNamespace & """><Generator>GalvaVik Designer</Generator><Self /></ComponentDefinition>")
         End Sub
 
         ''' <summary>
         ''' Reads the definition from the file; a missing file throws FileNotFoundException.
         ''' </summary>
         Public Sub New(ByVal filePath As String)
-            Me.New()
             FromStrXml(File.ReadAllText(filePath))
             _cdfPath = filePath
         End Sub
+
+        ''' <summary>
+        ''' A new definition whose Self holds the given attributes.
+        ''' </summary>
+        Public Sub New(ByVal selfAttributes As ComponentAttributeGroup)
+            Me.New()
+            selfAttributes.MoveTo(_doc, "Self")
+            _doc.DocumentElement.ReplaceChild(selfAttributes.Element, _self.Element)
+            _self = selfAttributes
+        End Sub
+
+        Friend ReadOnly Property Document() As XmlDocument
+            Get
+                Return _doc
+            End Get
+        End Property
 
         Public Shared Function FromFile(ByVal filePath As String) As ComponentDefinition
             Return New ComponentDefinition(filePath)
@@ -41,29 +56,54 @@ Namespace Cdf
         End Function
 
         ''' <summary>
-        ''' True when the file exists and reads as a component definition.
+        ''' True when the file exists and holds a component definition.
         ''' </summary>
         Public Shared Function IsFileOK(ByVal file As FileInfo) As Boolean
             If file Is Nothing OrElse Not file.Exists Then Return False
             Try
-                Using reader As XmlReader = XmlReader.Create(file.FullName)
-                    Return Serializer.CanDeserialize(reader) AndAlso New ComponentDefinition(file.FullName) IsNot Nothing
-                End Using
+                Return New ComponentDefinition(file.FullName) IsNot Nothing
             Catch ex As Exception
                 Return False
             End Try
         End Function
 
+        ''' <summary>
+        ''' Reads the definition from its XML; XML that is no component definition throws
+        ''' XmlException.
+        ''' </summary>
         Public Sub FromStrXml(ByVal xml As String)
-            Using reader As New StringReader(xml)
-                _definition = CType(Serializer.Deserialize(reader), Generated.ComponentDefinition)
-            End Using
-            If _definition.Self Is Nothing Then _definition.Self = New Generated.SelfType
+            Dim doc As New XmlDocument()
+            doc.XmlResolver = Nothing
+            doc.LoadXml(xml)
+            If doc.DocumentElement.LocalName <> "ComponentDefinition" OrElse doc.DocumentElement.NamespaceURI <> ComponentAttributeGroup.CdfNamespace Then
+                Throw New XmlException("Not a component definition: " & doc.DocumentElement.Name)
+            End If
+            _doc = doc
+            _self = New ComponentAttributeGroup(RootChild("Self", True))
+            _groups = New Specialized.OrderedDictionary(StringComparer.OrdinalIgnoreCase)
+            Dim composedOf As XmlElement = RootChild("ComposedOf", False)
+            If composedOf IsNot Nothing Then
+                For Each element As XmlElement In composedOf.ChildNodes.OfType(Of XmlElement)()
+                    Dim group As New ComponentAttributeGroup(element)
+                    If group.Name IsNot Nothing AndAlso Not _groups.Contains(group.Name) Then _groups.Add(group.Name, group)
+                Next
+            End If
         End Sub
 
         Public Function ToStrXml() As String
+            Dim composedOf As XmlElement = RootChild("ComposedOf", _groups.Count > 0)
+            If composedOf IsNot Nothing Then
+                composedOf.RemoveAll()
+                For Each group As ComponentAttributeGroup In _groups.Values
+                    If group.Element.OwnerDocument IsNot _doc Then group.MoveTo(_doc, "ContainedComponent")
+                    composedOf.AppendChild(group.Element)
+                Next
+                If _groups.Count = 0 Then _doc.DocumentElement.RemoveChild(composedOf)
+            End If
             Using writer As New Utf8StringWriter
-                Serializer.Serialize(writer, _definition)
+                Using xw As XmlWriter = XmlWriter.Create(writer, New XmlWriterSettings With {.Indent = True})
+                    _doc.Save(xw)
+                End Using
                 Return writer.ToString()
             End Using
         End Function
@@ -86,6 +126,25 @@ Namespace Cdf
             Return copy
         End Function
 
+        ''' <summary>
+        ''' The root's child of that name; made in schema order where create is set.
+        ''' </summary>
+        Private Function RootChild(ByVal name As String, ByVal create As Boolean) As XmlElement
+            Dim root As XmlElement = _doc.DocumentElement
+            Dim found As XmlElement = root.ChildNodes.OfType(Of XmlElement)().FirstOrDefault(Function(e) e.LocalName = name)
+            If found IsNot Nothing OrElse Not create Then Return found
+            found = _doc.CreateElement(name, ComponentAttributeGroup.CdfNamespace)
+            Dim rank As Integer = Array.IndexOf(RootOrder, name)
+            Dim before As XmlElement = root.ChildNodes.OfType(Of XmlElement)().FirstOrDefault(Function(e) Array.IndexOf(RootOrder, e.LocalName) > rank)
+            If before Is Nothing Then root.AppendChild(found) Else root.InsertBefore(found, before)
+            Return found
+        End Function
+
+        Private Function RootText(ByVal name As String) As String
+            Dim element As XmlElement = RootChild(name, False)
+            Return If(element Is Nothing, Nothing, element.InnerText)
+        End Function
+
 #Region " Version "
 
         ''' <summary>
@@ -93,7 +152,7 @@ Namespace Cdf
         ''' </summary>
         Public Function GetVersion() As Version
             Dim v As Version = Nothing
-            If Version.TryParse(_definition.Version, v) Then Return v
+            If Version.TryParse(RootText("Version"), v) Then Return v
             Return New Version(0, 0)
         End Function
 
@@ -103,70 +162,46 @@ Namespace Cdf
         End Function
 
         Public Sub SetVersion(ByVal ver As Version)
-            _definition.Version = ver.ToString()
+            RootChild("Version", True).InnerText = ver.ToString()
         End Sub
 
 #End Region
 
 #Region " Self attributes "
 
-        Private Shared Function SelfProperty(ByVal name As String) As Reflection.PropertyInfo
-            Return GetType(Generated.SelfType).GetProperty(name, Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.IgnoreCase)
-        End Function
-
-        ''' <summary>
-        ''' The attribute's text, or defaultValue when the Self element does not hold it.
-        ''' </summary>
         Public Function GetSelfAttribute(ByVal name As String, Optional ByVal defaultValue As String = "") As String
-            If Not IsSelfAttributeExisting(name) Then Return defaultValue
-            Return SelfProperty(name).GetValue(_definition.Self, Nothing).ToString()
+            Return _self.GetAttribute(name, defaultValue)
         End Function
 
         Public Function IsSelfAttributeExisting(ByVal name As String) As Boolean
-            Dim pi As Reflection.PropertyInfo = SelfProperty(name)
-            Return pi IsNot Nothing AndAlso pi.GetValue(_definition.Self, Nothing) IsNot Nothing
+            Return _self.IsAttributePresent(name)
         End Function
 
-        ''' <summary>
-        ''' Sets the attribute from its text: enum attributes by member name, Boolean ones as
-        ''' True/False. An unknown name throws ArgumentException.
-        ''' </summary>
         Public Sub CreateOrUpdateSelfAttribute(ByVal name As String, ByVal value As String)
-            Dim pi As Reflection.PropertyInfo = SelfProperty(name)
-            If pi Is Nothing Then Throw New ArgumentException("Unknown Self attribute: " & name)
-            Dim typed As Object = value
-            If pi.PropertyType.IsEnum Then
-                typed = [Enum].Parse(pi.PropertyType, value, True)
-            ElseIf pi.PropertyType Is GetType(Boolean) Then
-                typed = Boolean.Parse(value)
-            End If
-            pi.SetValue(_definition.Self, typed, Nothing)
+            _self.CreateOrUpdateAttribute(name, value)
         End Sub
 
         ''' <summary>
         ''' Changes an attribute the Self element already holds; False when it holds none.
         ''' </summary>
         Public Function UpdateSelfAttribute(ByVal name As String, ByVal value As String) As Boolean
-            If Not IsSelfAttributeExisting(name) Then Return False
-            CreateOrUpdateSelfAttribute(name, value)
-            Return True
+            Return _self.UpdateAttribute(name, value)
         End Function
 
         Public Sub RemoveSelfAttribute(ByVal name As String)
-            Dim pi As Reflection.PropertyInfo = SelfProperty(name)
-            If pi IsNot Nothing AndAlso Not pi.PropertyType.IsValueType Then pi.SetValue(_definition.Self, Nothing, Nothing)
+            _self.RemoveAttribute(name)
         End Sub
 
         Public Function GetMasterLayout() As String
-            Return _definition.Self.MasterLayout
+            Return _self.GetAttribute("MasterLayout", Nothing)
         End Function
 
         Public Function GetLayoutPath() As String
-            Return _definition.Self.Layout
+            Return _self.GetAttribute("Layout", Nothing)
         End Function
 
         Public Function GetDeviceSize() As String
-            Return _definition.Self.DeviceSize
+            Return _self.GetAttribute("DeviceSize", Nothing)
         End Function
 
 #End Region
@@ -174,7 +209,7 @@ Namespace Cdf
 #Region " Layout and page definitions "
 
         Public Function GetLayoutDefinition() As String
-            Return _definition.LayoutDefinition
+            Return RootText("LayoutDefinition")
         End Function
 
         ''' <summary>
@@ -182,32 +217,61 @@ Namespace Cdf
         ''' stored.
         ''' </summary>
         Public Sub SetLayoutDefinition(ByVal layoutDefinition As String, Optional ByVal changed As Boolean = True)
-            _definition.LayoutDefinition = layoutDefinition
+            RootChild("LayoutDefinition", True).InnerText = If(layoutDefinition, "")
         End Sub
 
         Public Function GetPageDefinition() As String
-            Return _definition.PageDefinition
+            Return RootText("PageDefinition")
         End Function
 
         Public Sub SetPageDefinition(ByVal pageDefinition As String, Optional ByVal changed As Boolean = True)
-            _definition.PageDefinition = pageDefinition
+            RootChild("PageDefinition", True).InnerText = If(pageDefinition, "")
         End Sub
 
 #End Region
 
 #Region " Contained components "
 
-        Private Function FindContained(ByVal name As String) As Generated.ContainedComponentType
-            If _definition.ComposedOf Is Nothing Then Return Nothing
-            For Each component As Generated.ContainedComponentType In _definition.ComposedOf
-                If String.Equals(component.Name, name, StringComparison.OrdinalIgnoreCase) Then Return component
-            Next
-            Return Nothing
+        ''' <summary>
+        ''' The contained components by name (case ignored), in file order. Groups added here are
+        ''' written with the definition.
+        ''' </summary>
+        Public Function GetAttributeGroups() As IDictionary
+            Return _groups
         End Function
 
+        Public ReadOnly Property subComponentAttributeGroups() As IDictionary
+            Get
+                Return _groups
+            End Get
+        End Property
+
         Public Function IsCompositorExisting(ByVal name As String) As Boolean
-            Return FindContained(name) IsNot Nothing
+            Return name IsNot Nothing AndAlso _groups.Contains(name)
         End Function
+
+        ''' <summary>
+        ''' The named component, or Nothing. Names are matched without case either way.
+        ''' </summary>
+        Public Function GetCompositor(ByVal name As String, Optional ByVal ignoreCase As Boolean = False) As ComponentAttributeGroup
+            If Not IsCompositorExisting(name) Then Return Nothing
+            Return CType(_groups(name), ComponentAttributeGroup)
+        End Function
+
+        ''' <summary>
+        ''' The components of that Type (case ignored); all of them for an empty type.
+        ''' </summary>
+        Public Function GetCompositors(ByVal type As String) As ComponentAttributeGroup()
+            Return _groups.Values.Cast(Of ComponentAttributeGroup)().Where(Function(g) String.IsNullOrEmpty(type) OrElse String.Equals(g.Type, type, StringComparison.OrdinalIgnoreCase)).ToArray()
+        End Function
+
+        ''' <summary>
+        ''' Adds the component under the name, replacing one of that name.
+        ''' </summary>
+        Public Sub AddCompositor(ByVal name As String, ByVal group As ComponentAttributeGroup)
+            If _groups.Contains(name) Then _groups.Remove(name)
+            _groups.Add(name, group)
+        End Sub
 
         ''' <summary>
         ''' Removes the named component; with includeChildren, also those whose ParentControlName
@@ -215,66 +279,53 @@ Namespace Cdf
         ''' </summary>
         Public Function RemoveCompositor(ByVal name As String, ByVal includeChildren As Boolean) As Boolean
             If Not IsCompositorExisting(name) Then Return False
-            Dim kept As New List(Of Generated.ContainedComponentType)
-            For Each component As Generated.ContainedComponentType In _definition.ComposedOf
-                Dim isTarget As Boolean = String.Equals(component.Name, name, StringComparison.OrdinalIgnoreCase)
-                Dim isChild As Boolean = includeChildren AndAlso String.Equals(component.ParentControlName, name, StringComparison.OrdinalIgnoreCase)
-                If Not isTarget AndAlso Not isChild Then kept.Add(component)
-            Next
-            _definition.ComposedOf = kept.ToArray()
+            _groups.Remove(name)
+            If includeChildren Then
+                For Each child As ComponentAttributeGroup In GetCompositors("")
+                    If String.Equals(child.ParentControlName, name, StringComparison.OrdinalIgnoreCase) Then _groups.Remove(child.Name)
+                Next
+            End If
             Return True
         End Function
 
-        ''' <summary>
-        ''' The query of the named component as a QueryDefinition: its table aliases, where clauses
-        ''' (keyed by position, with the attribute names the query editors use; the operator as its
-        ''' XML text) and the operators between them. Nothing when the component has no query.
-        ''' </summary>
-        Public Function GetQueryDefinition(ByVal name As String) As ComponentDefinitionTypes.QueryDefinition
-            Dim component As Generated.ContainedComponentType = FindContained(name)
-            If component Is Nothing OrElse component.QueryDefinition Is Nothing Then Return Nothing
-            Dim source As Generated.QueryDefinitionType = component.QueryDefinition
-            Dim query As New ComponentDefinitionTypes.QueryDefinition
-            query.Description = source.Description
-            If source.TableAliases IsNot Nothing Then
-                For Each tableAlias As Generated.AliasType In source.TableAliases
-                    query.AddTableAlias(tableAlias.AliasName, tableAlias.TableName)
-                Next
-            End If
-            If source.WhereClause IsNot Nothing Then
-                For Each clause As Generated.WhereClauseType In source.WhereClause
-                    Dim attributes As New Hashtable
-                    If clause.Field IsNot Nothing Then attributes("Field") = clause.Field
-                    If clause.Position IsNot Nothing Then attributes("Position") = clause.Position
-                    attributes("Operator") = XmlText(clause.Operator)
-                    If clause.TableAlias IsNot Nothing Then attributes("TableAlias") = clause.TableAlias
-                    If clause.Operand IsNot Nothing Then
-                        attributes("Operand.Type") = clause.Operand.Type.ToString()
-                        attributes("Operand.Value") = clause.Operand.Value
-                    End If
-                    If clause.ForeignKey IsNot Nothing Then attributes("ForeignKey") = clause.ForeignKey
-                    attributes("CompareDFKA") = clause.CompareDFKA.ToString()
-                    attributes("IgnoreBlankString") = clause.IgnoreBlankString.ToString()
-                    query.AddWhereClause(Int32.Parse(clause.Position), attributes, True)
-                Next
-            End If
-            If source.Operators IsNot Nothing Then
-                For Each op As Generated.OperatorsType In source.Operators
-                    query.AddOperator(Int32.Parse(op.Position), op.Operatr)
-                Next
-            End If
-            query.UpdateSortedList()
-            Return query
+        Public Function IsCompositorAttributeExisting(ByVal compositorName As String, ByVal attributeName As String) As Boolean
+            Return IsCompositorExisting(compositorName) AndAlso GetCompositor(compositorName).IsAttributePresent(attributeName)
         End Function
 
         ''' <summary>
-        ''' An enum member's text in the XML: its XmlEnum name where it has one.
+        ''' The component's attribute, "" when the component or the attribute is missing.
         ''' </summary>
-        Private Shared Function XmlText(ByVal value As [Enum]) As String
-            Dim field As Reflection.FieldInfo = value.GetType().GetField(value.ToString())
-            Dim xmlEnum() As Object = field.GetCustomAttributes(GetType(XmlEnumAttribute), False)
-            If xmlEnum.Length > 0 Then Return CType(xmlEnum(0), XmlEnumAttribute).Name
-            Return value.ToString()
+        Public Function GetCompositorAttribute(ByVal compositorName As String, ByVal attributeName As String) As String
+            If Not IsCompositorExisting(compositorName) Then Return ""
+            Return GetCompositor(compositorName).GetAttribute(attributeName)
+        End Function
+
+        ''' <summary>
+        ''' Sets the component's attribute; a missing component throws ArgumentException.
+        ''' </summary>
+        Public Sub CreateOrUpdateCompositorAttribute(ByVal compositorName As String, ByVal attributeName As String, ByVal value As String)
+            ExistingCompositor(compositorName).CreateOrUpdateAttribute(attributeName, value)
+        End Sub
+
+        Public Sub CreateOrUpdateCompositorPassthroughAttribute(ByVal compositorName As String, ByVal attributeName As String, ByVal value As String, Optional ByVal type As String = Nothing)
+            ExistingCompositor(compositorName).CreateOrUpdatePassthroughAttribute(attributeName, value, type)
+        End Sub
+
+        Public Sub RemoveCompositorPassthroughAttribute(ByVal compositorName As String, ByVal attributeName As String, ByVal ignoreCase As Boolean)
+            If IsCompositorExisting(compositorName) Then GetCompositor(compositorName).RemoveProperty(attributeName, ignoreCase)
+        End Sub
+
+        Private Function ExistingCompositor(ByVal name As String) As ComponentAttributeGroup
+            If Not IsCompositorExisting(name) Then Throw New ArgumentException("No component named " & name)
+            Return GetCompositor(name)
+        End Function
+
+        ''' <summary>
+        ''' The query of the named component as a QueryDefinition; Nothing when there is none.
+        ''' </summary>
+        Public Function GetQueryDefinition(ByVal name As String) As ComponentDefinitionTypes.QueryDefinition
+            If Not IsCompositorExisting(name) Then Return Nothing
+            Return GetCompositor(name).GetQueryDefinition()
         End Function
 
 #End Region

@@ -1,0 +1,411 @@
+Imports System.Xml
+Imports System.Xml.Serialization
+
+Namespace Cdf
+
+    ''' <summary>
+    ''' The attributes of one part of a component definition: the Self element or one contained
+    ''' component (compositor). Attributes are its child elements by name; properties are its
+    ''' passthrough attributes (PassthroughAttributes/Attribute with Name, Value and Type). The group
+    ''' works on its element, so a group taken from a definition changes that definition.
+    ''' </summary>
+    Public Class ComponentAttributeGroup
+
+        Friend Const CdfNamespace As String = "http://www.galvavik.com/designer"
+        Private Const PassthroughElement As String = "PassthroughAttributes"
+
+        Private _element As XmlElement
+
+        Friend Sub New(ByVal element As XmlElement)
+            _element = element
+        End Sub
+
+        ''' <summary>
+        ''' An empty group, made in the definition's document when one is given.
+        ''' </summary>
+        Public Sub New(ByVal owner As ComponentDefinition)
+            Dim doc As XmlDocument = If(owner Is Nothing, New XmlDocument(), owner.Document)
+            _element = doc.CreateElement("ContainedComponent", CdfNamespace)
+        End Sub
+
+        Public Sub New(ByVal name As String, ByVal type As String)
+            Me.New(CType(Nothing, ComponentDefinition))
+            CreateOrUpdateAttribute("Name", name)
+            CreateOrUpdateAttribute("Type", type)
+        End Sub
+
+        Friend ReadOnly Property Element() As XmlElement
+            Get
+                Return _element
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Moves the group's element into another document (the definition it is added to).
+        ''' </summary>
+        Friend Sub MoveTo(ByVal doc As XmlDocument, ByVal elementName As String)
+            Dim moved As XmlElement = doc.CreateElement(elementName, CdfNamespace)
+            For Each child As XmlNode In _element.ChildNodes
+                moved.AppendChild(doc.ImportNode(child, True))
+            Next
+            _element = moved
+        End Sub
+
+        Public Function Clone() As ComponentAttributeGroup
+            Return New ComponentAttributeGroup(CType(_element.CloneNode(True), XmlElement))
+        End Function
+
+#Region " Attributes "
+
+        Private Function Child(ByVal name As String) As XmlElement
+            For Each node As XmlNode In _element.ChildNodes
+                If node.NodeType = XmlNodeType.Element AndAlso node.LocalName = name Then Return CType(node, XmlElement)
+            Next
+            Return Nothing
+        End Function
+
+        Public Function IsAttributePresent(ByVal name As String) As Boolean
+            Return Child(name) IsNot Nothing
+        End Function
+
+        ''' <summary>
+        ''' The attribute's text, or defaultValue when the group does not hold it.
+        ''' </summary>
+        Public Function GetAttribute(ByVal name As String, Optional ByVal defaultValue As String = "") As String
+            Dim attr As XmlElement = Child(name)
+            If attr Is Nothing Then Return defaultValue
+            Return attr.InnerText
+        End Function
+
+        Public Sub CreateOrUpdateAttribute(ByVal name As String, ByVal value As String)
+            Dim attr As XmlElement = Child(name)
+            If attr Is Nothing Then
+                attr = _element.OwnerDocument.CreateElement(name, CdfNamespace)
+                _element.AppendChild(attr)
+            End If
+            attr.InnerText = If(value, "")
+        End Sub
+
+        ''' <summary>
+        ''' Changes an attribute the group holds; False when it holds none.
+        ''' </summary>
+        Public Function UpdateAttribute(ByVal name As String, ByVal value As String) As Boolean
+            If Not IsAttributePresent(name) Then Return False
+            CreateOrUpdateAttribute(name, value)
+            Return True
+        End Function
+
+        Public Sub RemoveAttribute(ByVal name As String)
+            Dim attr As XmlElement = Child(name)
+            If attr IsNot Nothing Then _element.RemoveChild(attr)
+        End Sub
+
+        ''' <summary>
+        ''' The attributes that hold text (not the structured ones such as a query), by name.
+        ''' </summary>
+        Public Function GetAttributes() As IDictionary
+            Dim result As New Specialized.OrderedDictionary
+            For Each node As XmlNode In _element.ChildNodes
+                If node.NodeType = XmlNodeType.Element AndAlso Not node.ChildNodes.OfType(Of XmlElement)().Any() AndAlso Not result.Contains(node.LocalName) Then
+                    result.Add(node.LocalName, node.InnerText)
+                End If
+            Next
+            Return result
+        End Function
+
+        Public Property Name() As String
+            Get
+                Return GetAttribute("Name", Nothing)
+            End Get
+            Set(ByVal value As String)
+                CreateOrUpdateAttribute("Name", value)
+            End Set
+        End Property
+
+        Public Property Type() As String
+            Get
+                Return GetAttribute("Type", Nothing)
+            End Get
+            Set(ByVal value As String)
+                CreateOrUpdateAttribute("Type", value)
+            End Set
+        End Property
+
+        Public Property TableName() As String
+            Get
+                Return GetAttribute("Table", Nothing)
+            End Get
+            Set(ByVal value As String)
+                CreateOrUpdateAttribute("Table", value)
+            End Set
+        End Property
+
+        Public Property FieldName() As String
+            Get
+                Return GetAttribute("Field", Nothing)
+            End Get
+            Set(ByVal value As String)
+                CreateOrUpdateAttribute("Field", value)
+            End Set
+        End Property
+
+        Public ReadOnly Property InsideControl() As String
+            Get
+                Return GetAttribute("InsideControl", Nothing)
+            End Get
+        End Property
+
+        Public ReadOnly Property ParentControlName() As String
+            Get
+                Return GetAttribute("ParentControlName", Nothing)
+            End Get
+        End Property
+
+#End Region
+
+#Region " Passthrough attributes (properties) "
+
+        Private Function PassthroughEntries() As List(Of XmlElement)
+            Dim list As New List(Of XmlElement)
+            Dim container As XmlElement = Child(PassthroughElement)
+            If container IsNot Nothing Then list.AddRange(container.ChildNodes.OfType(Of XmlElement)())
+            Return list
+        End Function
+
+        Private Shared Function EntryPart(ByVal entry As XmlElement, ByVal part As String) As String
+            Dim node As XmlElement = entry.ChildNodes.OfType(Of XmlElement)().FirstOrDefault(Function(e) e.LocalName = part)
+            Return If(node Is Nothing, Nothing, node.InnerText)
+        End Function
+
+        Private Function FindEntry(ByVal name As String, ByVal ignoreCase As Boolean) As XmlElement
+            Dim comparison As StringComparison = If(ignoreCase, StringComparison.OrdinalIgnoreCase, StringComparison.Ordinal)
+            Return PassthroughEntries().FirstOrDefault(Function(e) String.Equals(EntryPart(e, "Name"), name, comparison))
+        End Function
+
+        Private Shared Function ValueOf(ByVal entry As XmlElement) As PassthroughValue
+            Return New PassthroughValue(EntryPart(entry, "Value"), If(EntryPart(entry, "Type"), Generated.PassThroughValueType.InlineHtmlEncoded.ToString()))
+        End Function
+
+        ''' <summary>
+        ''' The properties by name, in file order.
+        ''' </summary>
+        Public ReadOnly Property PassthroughList() As IDictionary
+            Get
+                Dim result As New Specialized.OrderedDictionary
+                For Each entry As XmlElement In PassthroughEntries()
+                    Dim key As String = EntryPart(entry, "Name")
+                    If key IsNot Nothing AndAlso Not result.Contains(key) Then result.Add(key, ValueOf(entry))
+                Next
+                Return result
+            End Get
+        End Property
+
+        Public Function GetPropertyNames() As String()
+            Return PassthroughEntries().Select(Function(e) EntryPart(e, "Name")).ToArray()
+        End Function
+
+        Public Function IsPropertyExists(ByVal name As String, Optional ByVal ignoreCase As Boolean = False) As Boolean
+            Return FindEntry(name, ignoreCase) IsNot Nothing
+        End Function
+
+        ''' <summary>
+        ''' The property's value and type, or Nothing when the group has no such property.
+        ''' </summary>
+        Public Function GetProperty(ByVal name As String, Optional ByVal ignoreCase As Boolean = False) As PassthroughValue
+            Dim entry As XmlElement = FindEntry(name, ignoreCase)
+            If entry Is Nothing Then Return Nothing
+            Return ValueOf(entry)
+        End Function
+
+        Public Function GetPropertyString(ByVal name As String, ByVal ignoreCase As Boolean, ByVal defaultValue As String) As String
+            Dim value As PassthroughValue = GetProperty(name, ignoreCase)
+            If value Is Nothing Then Return defaultValue
+            Return value.GetRawValue()
+        End Function
+
+        ''' <summary>
+        ''' Sets the property's value and type (the default type, InlineHtmlEncoded, is not
+        ''' written), adding the property when the group has none of that name.
+        ''' </summary>
+        Public Sub CreateOrUpdatePassthroughAttribute(ByVal name As String, ByVal value As String, Optional ByVal type As String = Nothing)
+            Dim doc As XmlDocument = _element.OwnerDocument
+            Dim entry As XmlElement = FindEntry(name, False)
+            If entry Is Nothing Then
+                Dim container As XmlElement = Child(PassthroughElement)
+                If container Is Nothing Then
+                    container = doc.CreateElement(PassthroughElement, CdfNamespace)
+                    _element.AppendChild(container)
+                End If
+                entry = doc.CreateElement("Attribute", CdfNamespace)
+                container.AppendChild(entry)
+                entry.AppendChild(doc.CreateElement("Name", CdfNamespace)).InnerText = name
+                entry.AppendChild(doc.CreateElement("Value", CdfNamespace))
+            End If
+            Dim valueNode As XmlElement = entry.ChildNodes.OfType(Of XmlElement)().First(Function(e) e.LocalName = "Value")
+            valueNode.InnerText = If(value, "")
+            Dim typeNode As XmlElement = entry.ChildNodes.OfType(Of XmlElement)().FirstOrDefault(Function(e) e.LocalName = "Type")
+            If String.IsNullOrEmpty(type) OrElse type = Generated.PassThroughValueType.InlineHtmlEncoded.ToString() Then
+                If typeNode IsNot Nothing Then entry.RemoveChild(typeNode)
+            Else
+                If typeNode Is Nothing Then typeNode = CType(entry.AppendChild(doc.CreateElement("Type", CdfNamespace)), XmlElement)
+                typeNode.InnerText = type
+            End If
+        End Sub
+
+        Public Sub CreateOrUpdatePassthroughAttribute(ByVal name As String, ByVal value As String, ByVal type As Generated.PassThroughValueType)
+            CreateOrUpdatePassthroughAttribute(name, value, type.ToString())
+        End Sub
+
+        ''' <summary>
+        ''' Sets the property under the name it is found by (case ignored with ignoreCase), keeping
+        ''' its type.
+        ''' </summary>
+        Public Sub AddOrModifyProperty(ByVal name As String, ByVal value As String, ByVal ignoreCase As Boolean)
+            Dim existing As XmlElement = FindEntry(name, ignoreCase)
+            If existing Is Nothing Then
+                CreateOrUpdatePassthroughAttribute(name, value)
+            Else
+                CreateOrUpdatePassthroughAttribute(EntryPart(existing, "Name"), value, EntryPart(existing, "Type"))
+            End If
+        End Sub
+
+        Public Sub AddOrModifyProperty(ByVal name As String, ByVal value As String, ByVal type As Generated.PassThroughValueType, ByVal ignoreCase As Boolean)
+            Dim existing As XmlElement = FindEntry(name, ignoreCase)
+            CreateOrUpdatePassthroughAttribute(If(existing Is Nothing, name, EntryPart(existing, "Name")), value, type.ToString())
+        End Sub
+
+        Public Sub RemoveProperty(ByVal name As String, ByVal ignoreCase As Boolean)
+            Dim entry As XmlElement = FindEntry(name, ignoreCase)
+            If entry IsNot Nothing Then entry.ParentNode.RemoveChild(entry)
+        End Sub
+
+#End Region
+
+#Region " Query "
+
+        Public Function HasQueryDefinition() As Boolean
+            Return IsAttributePresent("QueryDefinition")
+        End Function
+
+        ''' <summary>
+        ''' The group's query as the generated type, Nothing when it has none.
+        ''' </summary>
+        Public Property QueryDefinition() As Generated.QueryDefinitionType
+            Get
+                Dim node As XmlElement = Child("QueryDefinition")
+                If node Is Nothing Then Return Nothing
+                Dim serializer As New XmlSerializer(GetType(Generated.QueryDefinitionType), New XmlRootAttribute("QueryDefinition") With {.Namespace = CdfNamespace})
+                Using reader As New XmlNodeReader(node)
+                    Return CType(serializer.Deserialize(reader), Generated.QueryDefinitionType)
+                End Using
+            End Get
+            Set(ByVal value As Generated.QueryDefinitionType)
+                RemoveAttribute("QueryDefinition")
+                If value Is Nothing Then Return
+                Dim serializer As New XmlSerializer(GetType(Generated.QueryDefinitionType), New XmlRootAttribute("QueryDefinition") With {.Namespace = CdfNamespace})
+                Dim doc As New XmlDocument()
+                Using writer As XmlWriter = doc.CreateNavigator().AppendChild()
+                    serializer.Serialize(writer, value)
+                End Using
+                _element.AppendChild(_element.OwnerDocument.ImportNode(doc.DocumentElement, True))
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' The group's query as a QueryDefinition: its table aliases, where clauses (keyed by
+        ''' position, with the attribute names the query editors use; the operator as its XML text)
+        ''' and the operators between them. Nothing when the group has no query.
+        ''' </summary>
+        Public Function GetQueryDefinition() As ComponentDefinitionTypes.QueryDefinition
+            Dim source As Generated.QueryDefinitionType = QueryDefinition
+            If source Is Nothing Then Return Nothing
+            Dim query As New ComponentDefinitionTypes.QueryDefinition
+            query.Description = source.Description
+            If source.TableAliases IsNot Nothing Then
+                For Each tableAlias As Generated.AliasType In source.TableAliases
+                    query.AddTableAlias(tableAlias.AliasName, tableAlias.TableName)
+                Next
+            End If
+            If source.WhereClause IsNot Nothing Then
+                For Each clause As Generated.WhereClauseType In source.WhereClause
+                    Dim attributes As New Hashtable
+                    If clause.Field IsNot Nothing Then attributes("Field") = clause.Field
+                    If clause.Position IsNot Nothing Then attributes("Position") = clause.Position
+                    attributes("Operator") = XmlText(clause.Operator)
+                    If clause.TableAlias IsNot Nothing Then attributes("TableAlias") = clause.TableAlias
+                    If clause.Operand IsNot Nothing Then
+                        attributes("Operand.Type") = clause.Operand.Type.ToString()
+                        attributes("Operand.Value") = clause.Operand.Value
+                    End If
+                    If clause.ForeignKey IsNot Nothing Then attributes("ForeignKey") = clause.ForeignKey
+                    attributes("CompareDFKA") = clause.CompareDFKA.ToString()
+                    attributes("IgnoreBlankString") = clause.IgnoreBlankString.ToString()
+                    query.AddWhereClause(Int32.Parse(clause.Position), attributes, True)
+                Next
+            End If
+            If source.Operators IsNot Nothing Then
+                For Each op As Generated.OperatorsType In source.Operators
+                    query.AddOperator(Int32.Parse(op.Position), op.Operatr)
+                Next
+            End If
+            query.UpdateSortedList()
+            Return query
+        End Function
+
+        ''' <summary>
+        ''' An enum member's text in the XML: its XmlEnum name where it has one.
+        ''' </summary>
+        Private Shared Function XmlText(ByVal value As [Enum]) As String
+            Dim field As Reflection.FieldInfo = value.GetType().GetField(value.ToString())
+            Dim xmlEnum() As Object = field.GetCustomAttributes(GetType(XmlEnumAttribute), False)
+            If xmlEnum.Length > 0 Then Return CType(xmlEnum(0), XmlEnumAttribute).Name
+            Return value.ToString()
+        End Function
+
+#End Region
+
+    End Class
+
+    ''' <summary>
+    ''' A property value with its type (a PassThroughValueType name).
+    ''' </summary>
+    Public Class PassthroughValue
+
+        Private ReadOnly _value As String
+        Private ReadOnly _type As String
+
+        Public Sub New(ByVal value As String, ByVal type As String)
+            _value = value
+            _type = type
+        End Sub
+
+        Public Sub New(ByVal value As String, ByVal type As Generated.PassThroughValueType)
+            Me.New(value, type.ToString())
+        End Sub
+
+        Public ReadOnly Property Value() As String
+            Get
+                Return _value
+            End Get
+        End Property
+
+        Public ReadOnly Property Type() As String
+            Get
+                Return _type
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The value as the file holds it.
+        ''' </summary>
+        Public Function GetRawValue() As String
+            Return _value
+        End Function
+
+        Public Overrides Function ToString() As String
+            Return _value
+        End Function
+
+    End Class
+
+End Namespace
