@@ -1,3 +1,4 @@
+Imports System.Collections
 Imports GalvaVik.Designer
 Imports GalvaVik.Designer.Cdf
 
@@ -104,6 +105,31 @@ Public Class DesignerLibraryCdfTests
         Assert.True(reread.RemoveCompositor("OrdersTableControl", True))
         Assert.False(reread.RemoveCompositor("OrdersTableControl", True))
         Assert.False(ComponentDefinition.GetCompDefFromXMLStr(reread.ToStrXml()).IsCompositorExisting("OrdersTitle"))
+    End Sub
+
+    <Fact>
+    Public Sub StructuredPartsAndEventBindingsGoThroughTheGeneratedTypes()
+        Dim definition As New ComponentDefinition(WriteDefinition(OrdersPage))
+        Dim table As ComponentAttributeGroup = definition.GetCompositor("OrdersTableControl")
+        table.Selects = {New Generated.SelectType With {.Position = "1", .Table = "Orders", .Field = "Total", .SQLOperation = Generated.SQLOperationType.Sum}}
+        table.InsideItemTemplate = True
+        definition.GetCompositor("OrdersTitle").CreateOrUpdatePassthroughAttribute("DataSourceName", "OrdersTableControl")
+        Dim bindings As New ArrayList From {New ComponentDefinitionTypes.ProducerConsumerPair("SearchButton", "OrdersTableControl")}
+        definition.setEventBindingsInSelf(bindings)
+
+        Dim reread As ComponentDefinition = ComponentDefinition.GetCompDefFromXMLStr(definition.ToStrXml())
+        Dim rereadTable As ComponentAttributeGroup = reread.GetCompositor("OrdersTableControl")
+        Assert.Equal(Generated.SQLOperationType.Sum, rereadTable.Selects.Single().SQLOperation)
+        Assert.True(rereadTable.InsideItemTemplate)
+        Assert.Null(rereadTable.Joins)
+        Assert.Equal("Open orders of a city", rereadTable.QueryDefinition.Description)
+        Dim selected As IList = reread.SelectCompositors(New ArrayList From {New ComponentDefinitionTypes.NameValuePair("DataSourceName", "OrdersTableControl")})
+        Assert.Equal("OrdersTitle", CType(selected(0), ComponentAttributeGroup).Name)
+        Assert.Equal(1, selected.Count)
+        Assert.Equal(2, reread.SelectCompositors(Nothing).Count)
+        Dim pair As ComponentDefinitionTypes.ProducerConsumerPair = CType(reread.GetEventBindingsForSelf()(0), ComponentDefinitionTypes.ProducerConsumerPair)
+        Assert.Equal("SearchButton", pair.Producer)
+        Assert.Equal("OrdersTableControl", pair.Consumer)
     End Sub
 
     <Fact>

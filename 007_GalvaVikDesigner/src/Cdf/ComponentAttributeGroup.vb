@@ -281,6 +281,149 @@ Namespace Cdf
 
 #End Region
 
+#Region " Structured parts (joins, selects, order, filters, queries, events) "
+
+        ''' <summary>
+        ''' The generated type whose elements this group holds: SelfType for Self, otherwise
+        ''' ContainedComponentType.
+        ''' </summary>
+        Private Function Schema() As System.Type
+            Return If(_element.LocalName = "Self", GetType(Generated.SelfType), GetType(Generated.ContainedComponentType))
+        End Function
+
+        ''' <summary>
+        ''' The element names a property of the generated type is written under.
+        ''' </summary>
+        Private Function ElementNames(ByVal propertyName As String) As String()
+            Dim pi As Reflection.PropertyInfo = Schema().GetProperty(propertyName)
+            Dim elements() As Object = pi.GetCustomAttributes(GetType(XmlElementAttribute), False)
+            If elements.Length = 0 Then Return New String() {pi.Name}
+            Return elements.Cast(Of XmlElementAttribute)().Select(Function(e) If(String.IsNullOrEmpty(e.ElementName), pi.Name, e.ElementName)).ToArray()
+        End Function
+
+        Private Function Serializer() As XmlSerializer
+            Return New XmlSerializer(Schema(), New XmlRootAttribute(_element.LocalName) With {.Namespace = CdfNamespace})
+        End Function
+
+        ''' <summary>
+        ''' Reads one structured part through the generated type; Nothing when the group lacks it.
+        ''' </summary>
+        Private Function ReadPart(ByVal propertyName As String) As Object
+            Dim names() As String = ElementNames(propertyName)
+            Dim part As XmlElement = _element.OwnerDocument.CreateElement(_element.LocalName, CdfNamespace)
+            For Each node As XmlElement In _element.ChildNodes.OfType(Of XmlElement)().Where(Function(e) names.Contains(e.LocalName))
+                part.AppendChild(node.CloneNode(True))
+            Next
+            If Not part.HasChildNodes Then Return Nothing
+            Using reader As New XmlNodeReader(part)
+                Return Schema().GetProperty(propertyName).GetValue(Serializer().Deserialize(reader), Nothing)
+            End Using
+        End Function
+
+        ''' <summary>
+        ''' Replaces one structured part with the value written through the generated type;
+        ''' Nothing removes it.
+        ''' </summary>
+        Private Sub WritePart(ByVal propertyName As String, ByVal value As Object)
+            Dim names() As String = ElementNames(propertyName)
+            For Each node As XmlElement In _element.ChildNodes.OfType(Of XmlElement)().Where(Function(e) names.Contains(e.LocalName)).ToList()
+                _element.RemoveChild(node)
+            Next
+            If value Is Nothing Then Return
+            Dim holder As Object = Activator.CreateInstance(Schema())
+            Schema().GetProperty(propertyName).SetValue(holder, value, Nothing)
+            Dim written As New XmlDocument()
+            Using writer As XmlWriter = written.CreateNavigator().AppendChild()
+                Serializer().Serialize(writer, holder)
+            End Using
+            For Each node As XmlElement In written.DocumentElement.ChildNodes.OfType(Of XmlElement)().Where(Function(e) names.Contains(e.LocalName))
+                _element.AppendChild(_element.OwnerDocument.ImportNode(node, True))
+            Next
+        End Sub
+
+        Public Property Joins() As Generated.JoinsListType()
+            Get
+                Return CType(ReadPart("Joins"), Generated.JoinsListType())
+            End Get
+            Set(ByVal value As Generated.JoinsListType())
+                WritePart("Joins", value)
+            End Set
+        End Property
+
+        Public Property Selects() As Generated.SelectType()
+            Get
+                Return CType(ReadPart("Selects"), Generated.SelectType())
+            End Get
+            Set(ByVal value As Generated.SelectType())
+                WritePart("Selects", value)
+            End Set
+        End Property
+
+        Public Property OrderBys() As Generated.OrderByType()
+            Get
+                Return CType(ReadPart("OrderBys"), Generated.OrderByType())
+            End Get
+            Set(ByVal value As Generated.OrderByType())
+                WritePart("OrderBys", value)
+            End Set
+        End Property
+
+        Public Property ControlsToFilter() As Generated.ControlToFilterType()
+            Get
+                Return CType(ReadPart("ControlsToFilter"), Generated.ControlToFilterType())
+            End Get
+            Set(ByVal value As Generated.ControlToFilterType())
+                WritePart("ControlsToFilter", value)
+            End Set
+        End Property
+
+        Public Property Cluster() As Generated.ClusterType
+            Get
+                Return CType(ReadPart("Cluster"), Generated.ClusterType)
+            End Get
+            Set(ByVal value As Generated.ClusterType)
+                WritePart("Cluster", value)
+            End Set
+        End Property
+
+        Public Property Querys() As Generated.QueryType()
+            Get
+                Return CType(ReadPart("Querys"), Generated.QueryType())
+            End Get
+            Set(ByVal value As Generated.QueryType())
+                WritePart("Querys", value)
+            End Set
+        End Property
+
+        Public Function HasQuerys() As Boolean
+            Dim q As Generated.QueryType() = Querys
+            Return q IsNot Nothing AndAlso q.Length > 0
+        End Function
+
+        Public Property EventBindings() As Generated.EventBindingType()
+            Get
+                Return CType(ReadPart("EventBindings"), Generated.EventBindingType())
+            End Get
+            Set(ByVal value As Generated.EventBindingType())
+                WritePart("EventBindings", value)
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' Whether the component sits in a repeater's item template (xs:boolean text).
+        ''' </summary>
+        Public Property InsideItemTemplate() As Boolean
+            Get
+                Dim result As Boolean
+                Return Boolean.TryParse(GetAttribute("InsideItemTemplate"), result) AndAlso result
+            End Get
+            Set(ByVal value As Boolean)
+                CreateOrUpdateAttribute("InsideItemTemplate", value.ToString().ToLowerInvariant())
+            End Set
+        End Property
+
+#End Region
+
 #Region " Query "
 
         Public Function HasQueryDefinition() As Boolean
@@ -292,22 +435,10 @@ Namespace Cdf
         ''' </summary>
         Public Property QueryDefinition() As Generated.QueryDefinitionType
             Get
-                Dim node As XmlElement = Child("QueryDefinition")
-                If node Is Nothing Then Return Nothing
-                Dim serializer As New XmlSerializer(GetType(Generated.QueryDefinitionType), New XmlRootAttribute("QueryDefinition") With {.Namespace = CdfNamespace})
-                Using reader As New XmlNodeReader(node)
-                    Return CType(serializer.Deserialize(reader), Generated.QueryDefinitionType)
-                End Using
+                Return CType(ReadPart("QueryDefinition"), Generated.QueryDefinitionType)
             End Get
             Set(ByVal value As Generated.QueryDefinitionType)
-                RemoveAttribute("QueryDefinition")
-                If value Is Nothing Then Return
-                Dim serializer As New XmlSerializer(GetType(Generated.QueryDefinitionType), New XmlRootAttribute("QueryDefinition") With {.Namespace = CdfNamespace})
-                Dim doc As New XmlDocument()
-                Using writer As XmlWriter = doc.CreateNavigator().AppendChild()
-                    serializer.Serialize(writer, value)
-                End Using
-                _element.AppendChild(_element.OwnerDocument.ImportNode(doc.DocumentElement, True))
+                WritePart("QueryDefinition", value)
             End Set
         End Property
 

@@ -321,6 +321,47 @@ Namespace Cdf
         End Function
 
         ''' <summary>
+        ''' The components whose attributes (or, lacking the attribute, properties) hold every
+        ''' name/value pair of the query; all of them for Nothing.
+        ''' </summary>
+        Public Function SelectCompositors(ByVal query As IList) As IList
+            Dim result As New ArrayList
+            For Each group As ComponentAttributeGroup In GetCompositors("")
+                Dim matches As Boolean = True
+                If query IsNot Nothing Then
+                    For Each pair As ComponentDefinitionTypes.NameValuePair In query
+                        Dim value As String = If(group.IsAttributePresent(pair.Name), group.GetAttribute(pair.Name), group.GetPropertyString(pair.Name, False, Nothing))
+                        If value <> pair.Value Then matches = False
+                    Next
+                End If
+                If matches Then result.Add(group)
+            Next
+            Return result
+        End Function
+
+        ''' <summary>
+        ''' The Self event bindings as producer/consumer pairs.
+        ''' </summary>
+        Public Function GetEventBindingsForSelf() As ArrayList
+            Dim result As New ArrayList
+            Dim bindings As Generated.EventBindingType() = _self.EventBindings
+            If bindings IsNot Nothing Then
+                For Each binding As Generated.EventBindingType In bindings
+                    result.Add(New ComponentDefinitionTypes.ProducerConsumerPair(binding.Producer, binding.Consumer))
+                Next
+            End If
+            Return result
+        End Function
+
+        Public Sub setEventBindingsInSelf(ByVal bindings As ArrayList)
+            If bindings Is Nothing OrElse bindings.Count = 0 Then
+                _self.EventBindings = Nothing
+                Return
+            End If
+            _self.EventBindings = bindings.Cast(Of ComponentDefinitionTypes.ProducerConsumerPair)().Select(Function(p) New Generated.EventBindingType With {.Producer = p.Producer, .Consumer = p.Consumer}).ToArray()
+        End Sub
+
+        ''' <summary>
         ''' The query of the named component as a QueryDefinition; Nothing when there is none.
         ''' </summary>
         Public Function GetQueryDefinition(ByVal name As String) As ComponentDefinitionTypes.QueryDefinition
