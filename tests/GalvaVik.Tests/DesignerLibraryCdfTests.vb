@@ -102,9 +102,14 @@ Public Class DesignerLibraryCdfTests
         Assert.Equal("Orders", reread.GetCompositor("OrdersTitle").GetPropertyString("Text", False, Nothing))
         Assert.Equal(2, reread.GetCompositor("OrdersTableControl").GetQueryDefinition().whereClauses.Count)
 
+        Assert.True(reread.RenameCompositor("OrdersTitle", "Title"))
+        Assert.False(reread.RenameCompositor("OrdersTitle", "Title"))
+        Assert.Equal({"OrdersTableControl", "Title", "SearchButton"}, reread.GetCompositors("").Select(Function(g) g.Name).ToArray())
+        Assert.True(reread.UpdateCompositorAttribute("Title", "ParentControlName", "OrdersTableControl"))
+        Assert.False(reread.UpdateCompositorAttribute("Title", "Layout", "x.ascx"))
         Assert.True(reread.RemoveCompositor("OrdersTableControl", True))
         Assert.False(reread.RemoveCompositor("OrdersTableControl", True))
-        Assert.False(ComponentDefinition.GetCompDefFromXMLStr(reread.ToStrXml()).IsCompositorExisting("OrdersTitle"))
+        Assert.Equal({"SearchButton"}, ComponentDefinition.GetCompDefFromXMLStr(reread.ToStrXml()).GetCompositors("").Select(Function(g) g.Name).ToArray())
     End Sub
 
     <Fact>

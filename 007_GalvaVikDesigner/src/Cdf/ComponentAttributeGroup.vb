@@ -217,6 +217,17 @@ Namespace Cdf
             Return ValueOf(entry)
         End Function
 
+        Public Function GetRawPassthroughAttributeValueWithType(ByVal name As String, ByVal ignoreCase As Boolean) As PassthroughValue
+            Return GetProperty(name, ignoreCase)
+        End Function
+
+        ''' <summary>
+        ''' The properties by name, sorted by name.
+        ''' </summary>
+        Public Function GetSortedProperties() As IDictionary
+            Return New SortedList(PassthroughList)
+        End Function
+
         Public Function GetPropertyString(ByVal name As String, ByVal ignoreCase As Boolean, ByVal defaultValue As String) As String
             Dim value As PassthroughValue = GetProperty(name, ignoreCase)
             If value Is Nothing Then Return defaultValue

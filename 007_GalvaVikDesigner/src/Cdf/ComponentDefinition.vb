@@ -274,6 +274,64 @@ Namespace Cdf
         End Sub
 
         ''' <summary>
+        ''' Puts the component under the name, in the place of one of that name if there is one.
+        ''' </summary>
+        Public Sub AddOrUpdateCompositor(ByVal name As String, ByVal group As ComponentAttributeGroup)
+            If Not _groups.Contains(name) Then
+                _groups.Add(name, group)
+                Return
+            End If
+            Dim index As Integer = _groups.Keys.Cast(Of String)().ToList().FindIndex(Function(k) String.Equals(k, name, StringComparison.OrdinalIgnoreCase))
+            _groups.RemoveAt(index)
+            _groups.Insert(index, name, group)
+        End Sub
+
+        ''' <summary>
+        ''' Gives a component another name in its place; False when there is none of the old name
+        ''' or one of the new name.
+        ''' </summary>
+        Public Function RenameCompositor(ByVal oldName As String, ByVal newName As String) As Boolean
+            If Not IsCompositorExisting(oldName) OrElse IsCompositorExisting(newName) Then Return False
+            Dim group As ComponentAttributeGroup = GetCompositor(oldName)
+            group.Name = newName
+            Dim index As Integer = _groups.Keys.Cast(Of String)().ToList().FindIndex(Function(k) String.Equals(k, oldName, StringComparison.OrdinalIgnoreCase))
+            _groups.RemoveAt(index)
+            _groups.Insert(index, newName, group)
+            Return True
+        End Function
+
+        ''' <summary>
+        ''' Changes an attribute the component holds; False when it or the attribute is missing.
+        ''' </summary>
+        Public Function UpdateCompositorAttribute(ByVal compositorName As String, ByVal attributeName As String, ByVal value As String) As Boolean
+            Return IsCompositorExisting(compositorName) AndAlso GetCompositor(compositorName).UpdateAttribute(attributeName, value)
+        End Function
+
+        Public Sub RemoveCompositorAttribute(ByVal compositorName As String, ByVal attributeName As String)
+            If IsCompositorExisting(compositorName) Then GetCompositor(compositorName).RemoveAttribute(attributeName)
+        End Sub
+
+        Public Function IsCompositorPassThroughAttributeExisting(ByVal compositorName As String, ByVal attributeName As String) As Boolean
+            Return IsCompositorExisting(compositorName) AndAlso GetCompositor(compositorName).IsPropertyExists(attributeName)
+        End Function
+
+        ''' <summary>
+        ''' The component's property value, "" when the component or the property is missing.
+        ''' </summary>
+        Public Function GetCompositorPassthroughAttribute(ByVal compositorName As String, ByVal attributeName As String) As String
+            If Not IsCompositorExisting(compositorName) Then Return ""
+            Return GetCompositor(compositorName).GetPropertyString(attributeName, False, "")
+        End Function
+
+        ''' <summary>
+        ''' The attribute from the first component that holds it; Nothing when none does.
+        ''' </summary>
+        Public Function GetAttributValueFromAttributeGroup(ByVal attributeName As String) As String
+            Dim holder As ComponentAttributeGroup = GetCompositors("").FirstOrDefault(Function(g) g.IsAttributePresent(attributeName))
+            Return If(holder Is Nothing, Nothing, holder.GetAttribute(attributeName))
+        End Function
+
+        ''' <summary>
         ''' Removes the named component; with includeChildren, also those whose ParentControlName
         ''' names it. False when there is no such component.
         ''' </summary>
