@@ -10,6 +10,18 @@ Public Class DesignerSettings
     ''' placed after _Current would run after the constructor and set the editor back to Nothing.
     ''' </summary>
     Private Shared _appSettingsEditor As AppSettingsEditor = Nothing
+
+    ' Names of the application options (AppInfo.xml) the designer's settings correspond to.
+    Public Const OptionFrameworkVersion As String = AppInfoConstants.o_FrameworkVersion
+    Public Const OptionSolutionFileValue As String = AppInfoConstants.o_SolutionFileValue
+    Public Const OptionSharePointType As String = AppInfoConstants.o_SharePointType
+    Public Const OptionCodeLanguage As String = AppInfoConstants.o_CodeLanguage
+    Public Const OptionApplicationType As String = AppInfoConstants.o_ApplicationType
+    Public Const OptionEncryptURL As String = AppInfoConstants.o_EncryptURL
+    Public Const OptionCompilerValue As String = AppInfoConstants.o_CompilerValue
+    Public Const OptionGenerateStoredProcedures As String = AppInfoConstants.o_GenerateStoredProcedures
+    Public Const OptionGenerateEntityFramework As String = AppInfoConstants.o_GenerateEntityFramework
+    Public Const SectionGeneralAppOptions As String = AppInfoConstants.p_GeneralAppOptions
     ''' <summary>
     ''' Shared like the editor, so every instance, old or new, reads and writes the same path.
     ''' </summary>

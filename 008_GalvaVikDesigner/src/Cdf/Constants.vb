@@ -363,6 +363,26 @@ Namespace Cdf
             Public Const TotalPages As String = "TotalPages"
         End Class
 
+        ''' <summary>
+        ''' The component types a Use element can stand for; the same text as ComponentType.
+        ''' </summary>
+        Public Class UseStyleType
+            Public Const Header As String = ComponentType.Header
+            Public Const Footer As String = ComponentType.Footer
+            Public Const Menu As String = ComponentType.Menu
+            Public Const Button As String = ComponentType.Button
+            Public Const ImageButton As String = ComponentType.ImageButton
+            Public Const LinkButton As String = ComponentType.LinkButton
+            Public Const PushButton As String = ComponentType.PushButton
+            Public Const Pagination As String = ComponentType.Pagination
+            Public Const DatePagination As String = ComponentType.DatePagination
+        End Class
+
+        ''' <summary>
+        ''' The application option naming the default deployment folder.
+        ''' </summary>
+        Public Const DefaultDeploymentFolder As String = AppInfoConstants.o_DefaultDeploymentFolder
+
         Public Class DeviceSize
             Public Const Small As String = "Small"
             Public Const Large As String = "Large"
