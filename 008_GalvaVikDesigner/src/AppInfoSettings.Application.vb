@@ -164,6 +164,19 @@ Partial Public Class AppInfoSettings
         End Get
     End Property
 
+    ''' <summary>
+    ''' The property table of the option group at the path, Nothing when there is no such group.
+    ''' </summary>
+    Public Function GetOptionGroup(ByVal path As String) As PropertyTable
+        Dim table As PropertyTable = PropertyTable
+        For Each part As String In PathParts(path)
+            Dim spec As PropertySpec = table(part)
+            If spec Is Nothing OrElse Not TypeOf spec.Value Is PropertyTable Then Return Nothing
+            table = CType(spec.Value, PropertyTable)
+        Next
+        Return table
+    End Function
+
     Private Sub FoldPropertyTable(ByVal drop As Boolean)
         If _propertyTable Is Nothing Then Return
         _options.UpdateAppwizardOptions(_propertyTable)

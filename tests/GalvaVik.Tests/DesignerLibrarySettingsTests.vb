@@ -109,6 +109,8 @@ Public Class DesignerLibrarySettingsTests
         Assert.Equal("Modern Fixed Width", settings.GetOptionString("ModernLabelsInRepeaters", "NewPageOptions/" & stylePath))
         Assert.Null(settings.GetPanelOptionPath("NoSuchStyle"))
         Assert.Equal("NewPageOptions/Table/ShowTable/Parent", settings.GetPageOptionPath("Table\ShowTable/Parent"))
+        Assert.Equal("10", settings.GetOptionGroup("GeneralAppOptions/WebPageOptions")("PageSize").Value)
+        Assert.Null(settings.GetOptionGroup("GeneralAppOptions/NoSuchGroup"))
     End Sub
 
     <Fact>
