@@ -118,6 +118,7 @@ Public Class DesignerLibraryCdfTests
         Dim table As ComponentAttributeGroup = definition.GetCompositor("OrdersTableControl")
         table.Selects = {New Generated.SelectType With {.Position = "1", .Table = "Orders", .Field = "Total", .SQLOperation = Generated.SQLOperationType.Sum}}
         table.InsideItemTemplate = True
+        table.AddQuery("FK_Orders_Customers", "Orders", "CustomerID", "CustomersRecord", "ID")
         definition.GetCompositor("OrdersTitle").CreateOrUpdatePassthroughAttribute("DataSourceName", "OrdersTableControl")
         Dim bindings As New ArrayList From {New ComponentDefinitionTypes.ProducerConsumerPair("SearchButton", "OrdersTableControl")}
         definition.setEventBindingsInSelf(bindings)
@@ -127,6 +128,13 @@ Public Class DesignerLibraryCdfTests
         Assert.Equal(Generated.SQLOperationType.Sum, rereadTable.Selects.Single().SQLOperation)
         Assert.True(rereadTable.InsideItemTemplate)
         Assert.Null(rereadTable.Joins)
+        Assert.Equal("CustomersRecord", rereadTable.GetQueryControlName())
+        Dim left As Hashtable = CType(CType(rereadTable.GetQuerys()(0), Hashtable)("LeftQueryContent"), Hashtable)
+        Assert.Equal("TableField Orders CustomerID", left("Type") & " " & left("Prefix") & " " & left("Suffix"))
+        Assert.True(reread.HasTableControl())
+        Assert.False(reread.HasRecordControl())
+        rereadTable.RemoveQuerys()
+        Assert.False(rereadTable.HasQuerys())
         Assert.Equal("Open orders of a city", rereadTable.QueryDefinition.Description)
         Dim selected As IList = reread.SelectCompositors(New ArrayList From {New ComponentDefinitionTypes.NameValuePair("DataSourceName", "OrdersTableControl")})
         Assert.Equal("OrdersTitle", CType(selected(0), ComponentAttributeGroup).Name)

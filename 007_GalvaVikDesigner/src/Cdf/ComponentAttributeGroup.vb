@@ -411,6 +411,72 @@ Namespace Cdf
             Return q IsNot Nothing AndAlso q.Length > 0
         End Function
 
+        ''' <summary>
+        ''' Adds a query joining a field of this component's table (the left side: table and
+        ''' column) to a field of another control (the right side: control and column), over the
+        ''' named foreign key.
+        ''' </summary>
+        Public Sub AddQuery(ByVal foreignKeyName As String, ByVal tableName As String, ByVal columnName As String, ByVal parentControlName As String, ByVal parentColumnName As String)
+            Dim list As New List(Of Generated.QueryType)
+            If Querys IsNot Nothing Then list.AddRange(Querys)
+            list.Add(New Generated.QueryType With {
+                .ForeignKeyName = foreignKeyName,
+                .LeftQueryContent = New Generated.QueryContentType With {.Type = QueryContentTypeType.TableField, .Prefix = tableName, .Suffix = columnName},
+                .RightQueryContent = New Generated.QueryContentType With {.Type = QueryContentTypeType.Control, .Prefix = parentControlName, .Suffix = parentColumnName}})
+            Querys = list.ToArray()
+        End Sub
+
+        Public Sub RemoveQuerys()
+            Querys = Nothing
+        End Sub
+
+        ''' <summary>
+        ''' The queries as tables of ForeignKeyName, LeftQueryContent and RightQueryContent, each
+        ''' side a table of Type, Prefix and Suffix.
+        ''' </summary>
+        Public Function GetQuerys() As ArrayList
+            Dim result As New ArrayList
+            If Querys Is Nothing Then Return result
+            For Each query As Generated.QueryType In Querys
+                Dim entry As New Hashtable
+                entry("ForeignKeyName") = query.ForeignKeyName
+                If query.LeftQueryContent IsNot Nothing Then entry("LeftQueryContent") = ContentTable(query.LeftQueryContent)
+                If query.RightQueryContent IsNot Nothing Then entry("RightQueryContent") = ContentTable(query.RightQueryContent)
+                result.Add(entry)
+            Next
+            Return result
+        End Function
+
+        Private Shared Function ContentTable(ByVal content As Generated.QueryContentType) As Hashtable
+            Dim table As New Hashtable
+            table("Type") = content.Type.ToString()
+            table("Prefix") = content.Prefix
+            table("Suffix") = content.Suffix
+            Return table
+        End Function
+
+        ''' <summary>
+        ''' The control the component's queries point at, Nothing without queries.
+        ''' </summary>
+        Public Function GetQueryControlName() As String
+            If Not HasQuerys() Then Return Nothing
+            Dim right As Generated.QueryContentType = Querys.Select(Function(q) q.RightQueryContent).FirstOrDefault(Function(c) c IsNot Nothing AndAlso c.Type = QueryContentTypeType.Control)
+            Return If(right Is Nothing, Nothing, right.Prefix)
+        End Function
+
+        ''' <summary>
+        ''' The component's event bindings as producer/consumer pairs.
+        ''' </summary>
+        Public Function GetAllEventBindings() As ArrayList
+            Dim result As New ArrayList
+            If EventBindings IsNot Nothing Then
+                For Each binding As Generated.EventBindingType In EventBindings
+                    result.Add(New ComponentDefinitionTypes.ProducerConsumerPair(binding.Producer, binding.Consumer))
+                Next
+            End If
+            Return result
+        End Function
+
         Public Property EventBindings() As Generated.EventBindingType()
             Get
                 Return CType(ReadPart("EventBindings"), Generated.EventBindingType())

@@ -378,6 +378,52 @@ Namespace Cdf
             Return GetCompositor(name)
         End Function
 
+        Private Function CompositorsOfTypes(ByVal ParamArray types() As String) As ComponentAttributeGroup()
+            Return GetCompositors("").Where(Function(g) types.Any(Function(t) String.Equals(g.Type, t, StringComparison.OrdinalIgnoreCase))).ToArray()
+        End Function
+
+        ''' <summary>
+        ''' The components placed inside the named control; with insideItemTemplate given, only
+        ''' those whose InsideItemTemplate equals it.
+        ''' </summary>
+        Public Function GetInsideControls(ByVal controlName As String) As ComponentAttributeGroup()
+            Return GetCompositors("").Where(Function(g) String.Equals(g.InsideControl, controlName, StringComparison.OrdinalIgnoreCase)).ToArray()
+        End Function
+
+        Public Function GetInsideControls(ByVal controlName As String, ByVal insideItemTemplate As Boolean) As ComponentAttributeGroup()
+            Return GetInsideControls(controlName).Where(Function(g) g.InsideItemTemplate = insideItemTemplate).ToArray()
+        End Function
+
+        Public Function HasRecordControl() As Boolean
+            Return CompositorsOfTypes(Constants.ComponentType.Record).Length > 0
+        End Function
+
+        Public Function HasTableControl() As Boolean
+            Return CompositorsOfTypes(Constants.ComponentType.Table).Length > 0
+        End Function
+
+        Public Function GetAllDataSources() As ComponentAttributeGroup()
+            Return CompositorsOfTypes(Constants.ComponentType.DataSource)
+        End Function
+
+        ''' <summary>
+        ''' The filter controls: category, date, field, range and search filters.
+        ''' </summary>
+        Public Function GetAllFilters() As ComponentAttributeGroup()
+            Return CompositorsOfTypes(Constants.ComponentType.CategoryFilter, Constants.ComponentType.DateFilter, Constants.ComponentType.FieldFilter, Constants.ComponentType.RangeFilter, Constants.ComponentType.SearchFilter)
+        End Function
+
+        Public Function GetAllTablesWithJoins() As ComponentAttributeGroup()
+            Return GetCompositors("").Where(Function(g) g.Joins IsNot Nothing AndAlso g.Joins.Length > 0).ToArray()
+        End Function
+
+        ''' <summary>
+        ''' The file upload fields: components of that type or shown in that style.
+        ''' </summary>
+        Public Function GetFileUploadFields() As ComponentAttributeGroup()
+            Return GetCompositors("").Where(Function(g) String.Equals(g.Type, Constants.ComponentType.FileUpload, StringComparison.OrdinalIgnoreCase) OrElse g.GetAttribute("FieldValueStyle") = Constants.FieldValueType.FileUpload).ToArray()
+        End Function
+
         ''' <summary>
         ''' The components whose attributes (or, lacking the attribute, properties) hold every
         ''' name/value pair of the query; all of them for Nothing.
