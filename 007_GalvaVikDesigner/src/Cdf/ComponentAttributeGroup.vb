@@ -477,6 +477,59 @@ Namespace Cdf
             Return result
         End Function
 
+        Public Sub UpdateQueryLeftSuffix(ByVal suffix As String)
+            UpdateQuerySuffix(suffix, True)
+        End Sub
+
+        Public Sub UpdateQueryRightSuffix(ByVal suffix As String)
+            UpdateQuerySuffix(suffix, False)
+        End Sub
+
+        ''' <summary>
+        ''' Sets the column (suffix) of the left or right side of every query.
+        ''' </summary>
+        Private Sub UpdateQuerySuffix(ByVal suffix As String, ByVal leftSide As Boolean)
+            Dim q As Generated.QueryType() = Querys
+            If q Is Nothing Then Return
+            For Each query As Generated.QueryType In q
+                Dim side As Generated.QueryContentType = If(leftSide, query.LeftQueryContent, query.RightQueryContent)
+                If side IsNot Nothing Then side.Suffix = suffix
+            Next
+            Querys = q
+        End Sub
+
+        ''' <summary>
+        ''' The foreign key of the first query, "" without queries.
+        ''' </summary>
+        Public Function GetQueryFK() As String
+            If Not HasQuerys() Then Return ""
+            Return Querys(0).ForeignKeyName
+        End Function
+
+        Public Property SubstitutionVariables() As Generated.SubstitutionsTypeVariable()
+            Get
+                Return CType(ReadPart("Substitutions"), Generated.SubstitutionsTypeVariable())
+            End Get
+            Set(ByVal value As Generated.SubstitutionsTypeVariable())
+                WritePart("Substitutions", value)
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' Whether one of the component's event bindings has it as the producer.
+        ''' </summary>
+        Public ReadOnly Property IsEventProducer() As Boolean
+            Get
+                Return EventBindings IsNot Nothing AndAlso EventBindings.Any(Function(b) String.Equals(b.Producer, Name, StringComparison.OrdinalIgnoreCase))
+            End Get
+        End Property
+
+        Public ReadOnly Property IsEventConsumer() As Boolean
+            Get
+                Return EventBindings IsNot Nothing AndAlso EventBindings.Any(Function(b) String.Equals(b.Consumer, Name, StringComparison.OrdinalIgnoreCase))
+            End Get
+        End Property
+
         Public Property EventBindings() As Generated.EventBindingType()
             Get
                 Return CType(ReadPart("EventBindings"), Generated.EventBindingType())

@@ -425,6 +425,48 @@ Namespace Cdf
         End Function
 
         ''' <summary>
+        ''' The panels: components with a panel style, or of type Panel.
+        ''' </summary>
+        Public Function GetPanels() As ComponentAttributeGroup()
+            Return GetCompositors("").Where(Function(g) g.IsAttributePresent("PanelStyle") OrElse String.Equals(g.Type, Constants.ComponentType.Panel, StringComparison.OrdinalIgnoreCase)).ToArray()
+        End Function
+
+        ''' <summary>
+        ''' The filter controls inside the named panel.
+        ''' </summary>
+        Public Function GetFilters(ByVal panelName As String) As ComponentAttributeGroup()
+            Return GetAllFilters().Where(Function(g) String.Equals(g.InsideControl, panelName, StringComparison.OrdinalIgnoreCase)).ToArray()
+        End Function
+
+        Public Function GetSearchFilters(ByVal panelName As String) As ComponentAttributeGroup()
+            Return GetFilters(panelName).Where(Function(g) String.Equals(g.Type, Constants.ComponentType.SearchFilter, StringComparison.OrdinalIgnoreCase)).ToArray()
+        End Function
+
+        Public Function GetFieldValues() As ComponentAttributeGroup()
+            Return CompositorsOfTypes(Constants.ComponentType.FieldValue)
+        End Function
+
+        Public Sub setEventBindingsInCompositor(ByVal compositorName As String, ByVal bindings As ArrayList)
+            Dim group As ComponentAttributeGroup = ExistingCompositor(compositorName)
+            If bindings Is Nothing OrElse bindings.Count = 0 Then
+                group.EventBindings = Nothing
+            Else
+                group.EventBindings = bindings.Cast(Of ComponentDefinitionTypes.ProducerConsumerPair)().Select(Function(p) New Generated.EventBindingType With {.Producer = p.Producer, .Consumer = p.Consumer}).ToArray()
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' Removes every property of the named component.
+        ''' </summary>
+        Public Sub RemoveCompositorPassthroughAttributes(ByVal compositorName As String)
+            If Not IsCompositorExisting(compositorName) Then Return
+            Dim group As ComponentAttributeGroup = GetCompositor(compositorName)
+            For Each name As String In group.GetPropertyNames()
+                group.RemoveProperty(name, False)
+            Next
+        End Sub
+
+        ''' <summary>
         ''' The components whose attributes (or, lacking the attribute, properties) hold every
         ''' name/value pair of the query; all of them for Nothing.
         ''' </summary>
