@@ -4,9 +4,7 @@
 Namespace Microsoft.Practices.EnterpriseLibrary.Caching
 
     Public Enum CacheItemPriority
-        Low = 1
         Normal = 2
-        High = 3
     End Enum
 
     Public Interface ICacheItemExpiration

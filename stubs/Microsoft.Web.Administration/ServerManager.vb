@@ -21,7 +21,7 @@ Namespace Microsoft.Web.Administration
             _sites = New SiteCollection(doc)
         End Sub
 
-        Public Shared Function ConfigPath() As String
+        Private Shared Function ConfigPath() As String
             Dim path As String = Environment.GetEnvironmentVariable("GALVAVIK_IIS_CONFIG")
             If String.IsNullOrEmpty(path) Then
                 path = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "GalvaVik", "applicationHost.xml")
