@@ -7,6 +7,7 @@ Imports GalvaVik.Designer.CustomDataGrid
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.Main
 Imports BaseClasses.Utils
+Imports AppWizardUtils = GalvaVik.Designer.AppWizardUtils
 
 ''' <summary>
 ''' Toolbox tab listing GEN tag templates, ASPX templates from the themes folders and, for gallery

@@ -283,13 +283,13 @@ Public Class LayoutTransformCodeGen
         Dim EnterKeyBinderNoColon As String = "$"
 
         Select Case AppInfoSettings.Current.GetFrameworkFromString()
-            Case DesignerSettings.WhichFrameworkVersion.ASPNET20
+            Case DesignerSettings.WhichFrameworkVersion.v2_0
                 Return EnterKeyBinderNoColon
-            Case DesignerSettings.WhichFrameworkVersion.ASPNET35
+            Case DesignerSettings.WhichFrameworkVersion.v3_5
                 Return EnterKeyBinder
-            Case DesignerSettings.WhichFrameworkVersion.ASPNET40
+            Case DesignerSettings.WhichFrameworkVersion.v4_0
                 Return EnterKeyBinder
-            Case DesignerSettings.WhichFrameworkVersion.ASPNET45
+            Case DesignerSettings.WhichFrameworkVersion.v4_5
                 Return EnterKeyBinder
             Case Else
                 Return ":"

@@ -11,6 +11,8 @@ Imports System.Collections.Generic
 Imports System.Drawing
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.Designer.ApplicationFunctions
+Imports AppWizardUtils = GalvaVik.Designer.AppWizardUtils
+Imports XmlTableDefinition = GalvaVik.Designer.SchemaManagement.XmlTableDefinition
 
 
 
