@@ -193,9 +193,9 @@ Friend Class DatabaseConnectionList
 			connectionStringSetting.ConnectionString = connectionString
 			connectionStringSetting.Name = connection.ConnectionName
 			Select Case connection.TypeOfServer
-				Case BaseClasses.Configuration.DatabaseConnection.ServerType.Access
+				Case BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS
 					connectionStringSetting.ProviderName = "System.Data.OleDb"
-				Case BaseClasses.Configuration.DatabaseConnection.ServerType.SQLServer
+				Case BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER
 					If connection.UsesEntityFramework Then
 						connectionStringSetting.ProviderName = "System.Data.EntityClient"
 					Else

@@ -78,7 +78,7 @@ Namespace GalvaVik.Installer
 				Return
 			End If
 			Select Case Me._currentConnection.TypeOfServer
-				Case DatabaseConnection.ServerType.OleDb, DatabaseConnection.ServerType.SqlServer
+				Case DatabaseConnection.ServerType.ORACLE, DatabaseConnection.ServerType.MS_SQL_SERVER
 					' Checking one radio button also raises CheckedChanged on the one it unchecks.
 					' This branch reacts only when its own button becomes checked.
 					If (Not rbtnAuth1.Checked) Then
@@ -92,7 +92,7 @@ Namespace GalvaVik.Installer
 					tbxPassword.Enabled = False
 					tbxPassword.Text = ""
 
-				Case DatabaseConnection.ServerType.MSAccess, DatabaseConnection.ServerType.MSSQLCE
+				Case DatabaseConnection.ServerType.MS_ACCESS, DatabaseConnection.ServerType.MS_SQL_SERVER_CE
 					If (rbtnAuth1.Checked) Then
 						lblUser.Enabled = False
 						tbxUser.Enabled = False
@@ -113,7 +113,7 @@ Namespace GalvaVik.Installer
 				Return
 			End If
 			Select Case Me._currentConnection.TypeOfServer
-				Case DatabaseConnection.ServerType.OleDb, DatabaseConnection.ServerType.SqlServer
+				Case DatabaseConnection.ServerType.ORACLE, DatabaseConnection.ServerType.MS_SQL_SERVER
 					If (Not rbtnAuth2.Checked) Then
 						Return
 					End If
@@ -137,7 +137,7 @@ Namespace GalvaVik.Installer
 
 				' For file databases and MySQL, this option means a single database password with
 				' no user name.
-				Case DatabaseConnection.ServerType.MSAccess, DatabaseConnection.ServerType.MSSQLCE, DatabaseConnection.ServerType.MySQL
+				Case DatabaseConnection.ServerType.MS_ACCESS, DatabaseConnection.ServerType.MS_SQL_SERVER_CE, DatabaseConnection.ServerType.MySQL
 					If (rbtnAuth2.Checked) Then
 						lblUser.Enabled = False
 						tbxUser.Enabled = False
@@ -161,7 +161,7 @@ Namespace GalvaVik.Installer
 			End If
 
 			Select Case Me._currentConnection.TypeOfServer
-				Case DatabaseConnection.ServerType.MSAccess
+				Case DatabaseConnection.ServerType.MS_ACCESS
 					If (rbtnAuth3.Checked) Then
 						lblUser.Enabled = True
 						tbxUser.Enabled = True
@@ -211,10 +211,10 @@ Namespace GalvaVik.Installer
 			' The browse button is shown only for MSAccess and MSSQLCE, so the other types never
 			' get here with a title or filter unset.
 			Select Case Me._currentConnection.TypeOfServer
-				Case DatabaseConnection.ServerType.MSAccess
+				Case DatabaseConnection.ServerType.MS_ACCESS
 					osfd.Title = "Select Microsoft Access Database File"
 					osfd.Filter = "Microsoft Access Databases (*.mdb)|*.mdb"
-				Case DatabaseConnection.ServerType.MSSQLCE
+				Case DatabaseConnection.ServerType.MS_SQL_SERVER_CE
 					osfd.Title = "Select Microsoft SQL CE File"
 					osfd.Filter = "Microsoft SQL CE (*.sdf)|*.sdf"
 			End Select
@@ -258,7 +258,7 @@ Namespace GalvaVik.Installer
 			End If
 			conn = Me._currentConnection
 			Select Case conn.TypeOfServer
-				Case DatabaseConnection.ServerType.SqlServer
+				Case DatabaseConnection.ServerType.MS_SQL_SERVER
 					lblDatabase.Enabled = True
 					lblDatabase.Visible = True
 					lblDatabase.Text = "Database:"
@@ -303,7 +303,7 @@ Namespace GalvaVik.Installer
 						rbtnAuth2.Checked = True
 					End If
 
-				Case DatabaseConnection.ServerType.SqlServerCe
+				Case DatabaseConnection.ServerType.MS_SQL_AZURE
 					lblDatabase.Enabled = True
 					lblDatabase.Visible = True
 					lblDatabase.Text = "Database:"
@@ -344,7 +344,7 @@ Namespace GalvaVik.Installer
 					rbtnAuth2.Checked = False
 					btnTestConnection.Visible = True
 
-				Case DatabaseConnection.ServerType.MSAccess
+				Case DatabaseConnection.ServerType.MS_ACCESS
 					lblDatabase.Enabled = False
 					lblDatabase.Visible = False
 					tbxDatabase.Enabled = False
@@ -381,7 +381,7 @@ Namespace GalvaVik.Installer
 						rbtnAuth1.Checked = True
 					End If
 
-				Case DatabaseConnection.ServerType.MSSQLCE
+				Case DatabaseConnection.ServerType.MS_SQL_SERVER_CE
 					lblDatabase.Enabled = False
 					lblDatabase.Visible = False
 					tbxDatabase.Enabled = False
@@ -416,7 +416,7 @@ Namespace GalvaVik.Installer
 						rbtnAuth1.Checked = True
 					End If
 
-				Case DatabaseConnection.ServerType.OleDb
+				Case DatabaseConnection.ServerType.ORACLE
 					lblDatabase.Enabled = False
 					lblDatabase.Visible = False
 					tbxDatabase.Enabled = False
@@ -515,7 +515,7 @@ Namespace GalvaVik.Installer
 			End If
 			conn = Me._currentConnection
 			Select Case conn.TypeOfServer
-				Case DatabaseConnection.ServerType.SqlServer
+				Case DatabaseConnection.ServerType.MS_SQL_SERVER
 					If (tbxDatabase.Text.Length = 0) Or (tbxServer.Text.Length = 0) Then
 						MessageBox.Show("Please enter values for both the Database and Server names.", _
 							"Missing Values", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -534,7 +534,7 @@ Namespace GalvaVik.Installer
 						conn.Password = tbxPassword.Text
 					End If
 
-				Case DatabaseConnection.ServerType.SqlServerCe
+				Case DatabaseConnection.ServerType.MS_SQL_AZURE
 					If (tbxDatabase.Text.Length = 0) Or (tbxServer.Text.Length = 0) Then
 						MessageBox.Show("Please enter values for both the Database and Server names.", _
 							"Missing Values", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -546,7 +546,7 @@ Namespace GalvaVik.Installer
 					conn.UserName = tbxUser.Text
 					conn.Password = tbxPassword.Text
 
-				Case DatabaseConnection.ServerType.MSAccess
+				Case DatabaseConnection.ServerType.MS_ACCESS
 					If (tbxServer.Text.Length = 0) Then
 						MessageBox.Show("Please select a database file.", _
 							"Select Database File", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -591,7 +591,7 @@ Namespace GalvaVik.Installer
 						conn.SystemDatabase = tbxWorkgroupSecurity.Text
 					End If
 
-				Case DatabaseConnection.ServerType.MSSQLCE
+				Case DatabaseConnection.ServerType.MS_SQL_SERVER_CE
 					If (tbxServer.Text.Length = 0) Then
 						MessageBox.Show("Please select a database file.", _
 							"Select Database File", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -617,7 +617,7 @@ Namespace GalvaVik.Installer
 						conn.SystemDatabase = Nothing
 					End If
 
-				Case DatabaseConnection.ServerType.OleDb
+				Case DatabaseConnection.ServerType.ORACLE
 					If (tbxServer.Text.Length = 0) Then
 						MessageBox.Show("Please enter a Server name.", _
 							"Missing Values", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -750,7 +750,7 @@ Namespace GalvaVik.Installer
 
 			Try
 				'Check to see if file exists for Microsoft Access connection
-				If connection.TypeOfServer = DatabaseConnection.ServerType.MSAccess AndAlso Not System.IO.File.Exists(connection.DatabaseServer) Then
+				If connection.TypeOfServer = DatabaseConnection.ServerType.MS_ACCESS AndAlso Not System.IO.File.Exists(connection.DatabaseServer) Then
 					Dim errorString As String = "Unable to connect to database " & connection.DatabaseServer & ".  The file does not exist."
 					MessageBox.Show(errorString & message, "Unable to verify connection", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 					Me.Cursor = previousCursor
@@ -780,7 +780,7 @@ Namespace GalvaVik.Installer
 				errorString = ""
 				' For SQL Server without a database name, the login's default database is used,
 				' hence the extra hint about access to it.
-				If connection.TypeOfServer = DatabaseConnection.ServerType.SqlServer Then
+				If connection.TypeOfServer = DatabaseConnection.ServerType.MS_SQL_SERVER Then
 					If connection.DatabaseName Is Nothing OrElse connection.DatabaseName.Trim() = "" Then
 						errorString = "Unable to connect to " & connection.DatabaseServer & " server.  Error: " & ex.Message & _
 							 vbCrLf & vbCrLf & "Please make sure your database is running and your database account is still valid.  In addition, make sure that the database user has access to its default database.  Also, the SQL Server name could either be " & _

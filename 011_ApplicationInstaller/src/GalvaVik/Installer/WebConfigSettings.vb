@@ -9,6 +9,7 @@ Imports System.Xml
 
 Imports BaseClasses
 Imports BaseClasses.Utils
+Imports GalvaVik.Designer
 Imports System.Windows.Forms
 Namespace GalvaVik.Installer
 ''' <summary>
