@@ -115,7 +115,7 @@ Friend Class DatabaseConnectionList
 				'translate it into a database connection size
 				If nextConnectionStringSetting.Name.ToLower(System.Globalization.CultureInfo.InvariantCulture).StartsWith(ConnectionKeyPrefix.ToLower(System.Globalization.CultureInfo.InvariantCulture)) Then
 
-					Dim dc As BaseClasses.Configuration.DatabaseConnection = BaseClasses.Configuration.DatabaseConnection.Parse(nextConnectionStringSetting.Name, nextConnectionStringSetting.ConnectionString, WebConfigSettings.InstalledPath, "")
+					Dim dc As BaseClasses.Configuration.DatabaseConnection = BaseClasses.Configuration.DatabaseConnection.Parse(nextConnectionStringSetting.Name, nextConnectionStringSetting.ConnectionString, nextConnectionStringSetting.ProviderName, WebConfigSettings.InstalledPath)
 					If Not IsNothing(dc) Then
 						al.Add(dc)
 					End If
@@ -155,7 +155,7 @@ Friend Class DatabaseConnectionList
 				'translate it into a database connection size
 				If nextConnectionStringSetting.Name.ToLower(System.Globalization.CultureInfo.InvariantCulture).StartsWith(ConnectionKeyPrefix.ToLower(System.Globalization.CultureInfo.InvariantCulture)) Then
 
-					Dim dc As BaseClasses.Configuration.DatabaseConnection = BaseClasses.Configuration.DatabaseConnection.Parse(nextConnectionStringSetting.Name, nextConnectionStringSetting.ConnectionString, WebConfigSettings.InstalledPath, "")
+					Dim dc As BaseClasses.Configuration.DatabaseConnection = BaseClasses.Configuration.DatabaseConnection.Parse(nextConnectionStringSetting.Name, nextConnectionStringSetting.ConnectionString, nextConnectionStringSetting.ProviderName, WebConfigSettings.InstalledPath)
 					' See if it is the right one
 
 					If (Not IsNothing(dc)) AndAlso BaseClasses.Utils.StringUtils.InvariantUCase(dc.DatabaseServer) = BaseClasses.Utils.StringUtils.InvariantUCase(databaseServer) AndAlso BaseClasses.Utils.StringUtils.InvariantUCase(dc.DatabaseName) = BaseClasses.Utils.StringUtils.InvariantUCase(databaseName) Then
@@ -286,7 +286,7 @@ Friend Class DatabaseConnectionList
 			'translate it into a database connection size
 			If nextConnectionStringSetting.Name.ToLower(System.Globalization.CultureInfo.InvariantCulture).StartsWith(ConnectionKeyPrefix.ToLower(System.Globalization.CultureInfo.InvariantCulture)) Then
 
-				Dim dc As BaseClasses.Configuration.DatabaseConnection = BaseClasses.Configuration.DatabaseConnection.Parse(nextConnectionStringSetting.Name, nextConnectionStringSetting.ConnectionString, WebConfigSettings.InstalledPath, "")
+				Dim dc As BaseClasses.Configuration.DatabaseConnection = BaseClasses.Configuration.DatabaseConnection.Parse(nextConnectionStringSetting.Name, nextConnectionStringSetting.ConnectionString, nextConnectionStringSetting.ProviderName, WebConfigSettings.InstalledPath)
 				If Not IsNothing(dc) Then
 					retValue = dc
 				End If

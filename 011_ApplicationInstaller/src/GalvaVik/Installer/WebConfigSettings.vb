@@ -572,6 +572,8 @@ Friend Class WebConfigSettings
         Dim tmp As String = InstalledPath
         Dim m_vdm As System.Web.Configuration.VirtualDirectoryMapping = New System.Web.Configuration.VirtualDirectoryMapping(tmp, true)
         Config.VirtualDirectories.Add(VIRTUAL_DIRECTORY_NAME, m_vdm)
+        ' Mono's configuration host maps every parent of the virtual path, "/" too: the folder above the application.
+        Config.VirtualDirectories.Add("/", New System.Web.Configuration.VirtualDirectoryMapping(Path.GetDirectoryName(tmp.TrimEnd("/"c, "\"c)), False))
         Return Config
     End Function
     
