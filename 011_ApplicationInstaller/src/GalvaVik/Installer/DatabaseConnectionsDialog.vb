@@ -113,7 +113,7 @@ Namespace GalvaVik.Installer
 				Return
 			End If
 			Select Case Me._currentConnection.TypeOfServer
-				Case DatabaseConnection.ServerType.ORACLE, DatabaseConnection.ServerType.MS_SQL_SERVER
+				Case DatabaseConnection.ServerType.ORACLE, DatabaseConnection.ServerType.MS_SQL_SERVER, DatabaseConnection.ServerType.MySQL
 					If (Not rbtnAuth2.Checked) Then
 						Return
 					End If
@@ -135,9 +135,9 @@ Namespace GalvaVik.Installer
 						tbxPassword.Text = ""
 					End If
 
-				' For file databases and MySQL, this option means a single database password with
-				' no user name.
-				Case DatabaseConnection.ServerType.MS_ACCESS, DatabaseConnection.ServerType.MS_SQL_SERVER_CE, DatabaseConnection.ServerType.MySQL
+				' For file databases, this option means a single database password with no user
+				' name.
+				Case DatabaseConnection.ServerType.MS_ACCESS, DatabaseConnection.ServerType.MS_SQL_SERVER_CE
 					If (rbtnAuth2.Checked) Then
 						lblUser.Enabled = False
 						tbxUser.Enabled = False
