@@ -640,7 +640,11 @@ Friend Class WebConfigSettings
                 If Not (ConnectionStrings Is Nothing) Then
                     Dim cs As ConnectionStringSettings
                     For Each cs In ConnectionStrings.ConnectionStrings
-                        Dim index As Integer = newConnectionStringsSection.ConnectionStrings.IndexOf(cs)
+                        ' The entry is found by its name, as .NET's IndexOf does (Mono's compares every value).
+                        Dim index As Integer = -1
+                        If newConnectionStringsSection.ConnectionStrings(cs.Name) IsNot Nothing Then
+                            index = newConnectionStringsSection.ConnectionStrings.IndexOf(newConnectionStringsSection.ConnectionStrings(cs.Name))
+                        End If
                         ' Only matching entries whose name starts with "Database" (case-sensitive)
                         ' are updated in place. For example, "DatabaseMain" keeps its position and
                         ' gets the new string and provider, while "Reports" is added.
