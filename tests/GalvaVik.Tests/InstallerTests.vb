@@ -4,8 +4,8 @@ Imports System.Windows.Forms
 
 ''' <summary>
 ''' Job H2: the application installer (011) run as its user runs it, through ApplicationInstallerHost with
-''' /Dir /Vdir /Framework, for an application folder with a Web.config holding a MySQL connection. The test
-''' plays the user in the database connections dialog (needs DISPLAY and the MariaDB of GALVAVIK_TEST_MYSQL).
+''' /Dir /Vdir /Framework (or /SP), for an application folder with a Web.config. The test plays the user in
+''' the installer's dialogs (needs DISPLAY, and the MariaDB of GALVAVIK_TEST_MYSQL).
 ''' </summary>
 Public Class InstallerTests
     Implements IDisposable
@@ -17,11 +17,6 @@ Public Class InstallerTests
         _db.ConnectionString = If(Environment.GetEnvironmentVariable("GALVAVIK_TEST_MYSQL"),
             "Server=127.0.0.1;Port=3306;Database=galvavik_test;Uid=galvavik;Pwd=galvavik;")
         Directory.CreateDirectory(_app)
-        File.WriteAllText(Path.Combine(_app, "Web.config"),
-            "<?xml version=""1.0"" encoding=""utf-8""?><configuration>" &
-            "<appSettings><add key=""ApplicationName"" value=""Shop"" /><add key=""DefaultPageUrl"" value=""/Shop/Default.aspx"" /></appSettings>" &
-            "<connectionStrings><add name=""DatabaseShop1"" providerName=""MySql.Data.MySqlClient"" connectionString=""Server=" & _db("server").ToString() & ";Port=" & _db("port").ToString() & ";Database=" & _db("database").ToString() & ";Uid=" & _db("uid").ToString() & ";Pwd=wrong"" /></connectionStrings>" &
-            "<system.web><compilation debug=""false"" /></system.web></configuration>")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -30,6 +25,12 @@ Public Class InstallerTests
 
     <Fact>
     Public Sub InstallRewritesAppPathAndTheDialogTestsAndSavesTheMySqlConnection()
+        File.WriteAllText(Path.Combine(_app, "Web.config"),
+            "<?xml version=""1.0"" encoding=""utf-8""?><configuration>" &
+            "<appSettings><add key=""ApplicationName"" value=""Shop"" /><add key=""DefaultPageUrl"" value=""/Shop/Default.aspx"" /></appSettings>" &
+            "<connectionStrings><add name=""DatabaseShop1"" providerName=""MySql.Data.MySqlClient"" connectionString=""Server=" & _db("server").ToString() &
+            ";Port=" & _db("port").ToString() & ";Database=" & _db("database").ToString() & ";Uid=" & _db("uid").ToString() & ";Pwd=wrong"" /></connectionStrings>" &
+            "<system.web><compilation debug=""false"" /></system.web></configuration>")
         Dim captions As New List(Of String)
         Dim steps As New Queue(Of Action(Of Form))
         ' The user tests the connection as found (wrong password), types the right password, tests again and
@@ -41,6 +42,62 @@ Public Class InstallerTests
                       End Sub)
         steps.Enqueue(Sub(f) Click(f, "btnOK"))
 
+        Assert.Equal(0, RunInstaller(steps, captions, "/Dir=" & _app, "/Vdir=Store", "/Framework=v4_0"))
+
+        Assert.Equal({"Unable to verify connection", "Connection verified"}, captions.ToArray())
+        Dim config As String = File.ReadAllText(Path.Combine(_app, "Web.config"))
+        Assert.Contains("/Store/Default.aspx", config)
+        Dim doc As New Xml.XmlDocument()
+        doc.LoadXml(config)
+        Dim saved As New DbConnectionStringBuilder() With {
+            .ConnectionString = doc.SelectSingleNode("configuration/connectionStrings/add[@name='DatabaseShop1']/@connectionString").Value}
+        Assert.Equal(_db("pwd").ToString(), saved("pwd").ToString())
+    End Sub
+
+    <Fact>
+    Public Sub SharePointInstallTrimsWebConfigAndCopiesNewAssembliesThemesAndResources()
+        Dim sp As String = _app & "_sp"
+        File.WriteAllText(Path.Combine(_app, "Web.config"),
+            "<configuration><appSettings><add key=""ApplicationName"" value=""Shop"" /><add key=""WebServer"" value=""http://localhost/Shop"" /></appSettings>" &
+            "<system.web><siteMap defaultProvider=""Menu""><providers><add name=""Menu"" type=""MenuXmlSiteMapProvider"" /></providers></siteMap>" &
+            "<roleManager enabled=""true"" /><authentication mode=""Forms"" /><customErrors mode=""On"" /><pages /></system.web></configuration>")
+        For Each f As String In {"Bin/Shop.dll", "Bin/Microsoft.SharePoint.dll", "Bin/Old.dll", "App_Themes/Blue/Style.css", "App_Themes/Blue/core.css",
+                                 "App_GlobalResources/Shop.resx", "App_GlobalResources/Shop.txt"}
+            For Each root As String In If(f.EndsWith("Old.dll"), {_app, sp}, {_app})
+                Dim target As String = Path.Combine(root, f)
+                Directory.CreateDirectory(Path.GetDirectoryName(target))
+                File.WriteAllText(target, root & f)
+            Next
+        Next
+        Directory.CreateDirectory(Path.Combine(sp, "App_Themes"))
+        File.WriteAllText(Path.Combine(sp, "Web.config"), "<configuration><appSettings /><system.web /></configuration>")
+        Dim steps As New Queue(Of Action(Of Form))
+        steps.Enqueue(Sub(f) Click(f, "btnOK")) ' the SharePoint paths dialog, filled from /Dir and /Vdir
+
+        Try
+            Assert.Equal(0, RunInstaller(steps, New List(Of String), "/Dir=" & _app, "/Vdir=" & sp, "/SP=true"))
+
+            Dim doc As New Xml.XmlDocument()
+            doc.Load(Path.Combine(_app, "Web.config"))
+            Assert.Equal("newPath", doc.SelectSingleNode("configuration/appSettings/add[@key='WebServer']/@value").Value)
+            Assert.Equal("true", doc.SelectSingleNode("configuration/system.web/pages/@enableViewState").Value)
+            For Each removed As String In {"siteMap", "roleManager", "authentication", "customErrors"}
+                Assert.Null(doc.SelectSingleNode("configuration/system.web/" & removed))
+            Next
+            Assert.Equal({"Old.dll", "Shop.dll"}, Names(Path.Combine(sp, "Bin")))
+            Assert.Equal(sp & "Bin/Old.dll", File.ReadAllText(Path.Combine(sp, "Bin", "Old.dll")))
+            Assert.Equal({"Style.css"}, Names(Path.Combine(sp, "App_Themes", "Blue")))
+            Assert.Equal({"Shop.resx"}, Names(Path.Combine(sp, "App_GlobalResources")))
+        Finally
+            Directory.Delete(sp, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Runs the installer through its host with the parameters on a UI thread. Each step is the user's action
+    ''' in the dialog open at that time; each message box shown is closed and its caption collected.
+    ''' </summary>
+    Private Shared Function RunInstaller(ByVal steps As Queue(Of Action(Of Form)), ByVal captions As List(Of String), ParamArray parameters() As String) As Integer
         Dim result As Integer = -1
         Dim ui As New Thread(
             Sub()
@@ -54,7 +111,7 @@ Public Class InstallerTests
                             captions.Add(box.Text)
                             box.Close()
                         ElseIf Not busy AndAlso steps.Count > 0 Then
-                            Dim dialog As Form = forms.FirstOrDefault(Function(f) f.GetType().Name = "DatabaseConnectionsDialog")
+                            Dim dialog As Form = forms.FirstOrDefault(Function(f) f.Visible)
                             If dialog IsNot Nothing Then
                                 ' Run outside the tick: Mono's timer does not tick again while its handler runs.
                                 busy = True
@@ -67,23 +124,18 @@ Public Class InstallerTests
                         End If
                     End Sub
                 timer.Start()
-                result = ApplicationInstallerHost.InstallHost.Main({Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ApplicationInstaller.dll"), "/Dir=" & _app, "/Vdir=Store", "/Framework=v4_0"})
+                result = ApplicationInstallerHost.InstallHost.Main({Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ApplicationInstaller.dll")}.Concat(parameters).ToArray())
                 timer.Stop()
             End Sub)
         ui.SetApartmentState(ApartmentState.STA)
         ui.Start()
         Assert.True(ui.Join(TimeSpan.FromMinutes(2)), "the installer is still waiting for its user")
+        Return result
+    End Function
 
-        Assert.Equal(0, result)
-        Assert.Equal({"Unable to verify connection", "Connection verified"}, captions.ToArray())
-        Dim config As String = File.ReadAllText(Path.Combine(_app, "Web.config"))
-        Assert.Contains("/Store/Default.aspx", config)
-        Dim doc As New Xml.XmlDocument()
-        doc.LoadXml(config)
-        Dim saved As New DbConnectionStringBuilder() With {
-            .ConnectionString = doc.SelectSingleNode("configuration/connectionStrings/add[@name='DatabaseShop1']/@connectionString").Value}
-        Assert.Equal(_db("pwd").ToString(), saved("pwd").ToString())
-    End Sub
+    Private Shared Function Names(ByVal folder As String) As String()
+        Return Directory.GetFiles(folder).Select(Function(x) Path.GetFileName(x)).OrderBy(Function(x) x).ToArray()
+    End Function
 
     Private Shared Function Field(ByVal f As Form, ByVal name As String) As Control
         Return f.Controls.Find(name, True)(0)

@@ -351,7 +351,7 @@ Public Class ApplicationInstaller
 
         Dim dirName As String, themeDir As String, theme As String
         For Each dirName In themes
-            theme = dirName.Replace(designPath & "\", "")
+            theme = dirName.Replace(designPath & IO.Path.DirectorySeparatorChar, "")
             themeDir = IO.Path.Combine(themesPath, theme)
 
             ' A theme folder that already exists in the target is skipped as a whole, including
