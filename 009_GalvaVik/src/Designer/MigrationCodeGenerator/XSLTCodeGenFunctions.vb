@@ -2,6 +2,8 @@ Imports System.Management
 Imports BaseClasses
 Imports BaseClasses.Configuration
 Imports BaseClasses.Data
+Imports XmlTableDefinition = GalvaVik.Designer.SchemaManagement.XmlTableDefinition
+Imports ForeignKey = GalvaVik.Designer.SchemaManagement.ForeignKey
 Imports BaseClasses.Data.SqlProvider
 Imports BaseClasses.Utils
 Imports BaseClasses.Web.UI.WebControls
@@ -574,7 +576,7 @@ Namespace Designer.MigrationCodeGenerator
                 Dim tableDefinition As XmlTableDefinition
                 tableDefinition = SchemaMgr.GetCurrentlyLinkedTableDefinition(tableName)
                 _colDef = tableDefinition.GetColumnByAnyName(columnName)
-                Dim fks As ForeignKeys
+                Dim fks As ArrayList
                 ' Only explicit foreign keys are counted here.
                 fks = _colDef.GetForeignKeys(False, ForeignKey.ForeignKeyType.Explicit)
                 Return fks.Count > 0
@@ -2134,7 +2136,7 @@ Namespace Designer.MigrationCodeGenerator
                     attGrp = cbf.GetCompositor(controlName, True)
                     If attGrp IsNot Nothing Then
                         Dim order As String
-                        Dim orderBy As Designer.Cdf.Generated.OrderByType() = Nothing
+                        Dim orderBy As Cdf.Generated.OrderByType() = Nothing
                         ' A sort order stored on the compositor wins; otherwise the order is taken
                         ' from the query panel.
                         If attGrp.OrderBys IsNot Nothing AndAlso attGrp.OrderBys.Length > 0 Then
@@ -2155,7 +2157,7 @@ Namespace Designer.MigrationCodeGenerator
                         ' No sort order gives an empty string.
                         If orderBy Is Nothing Then Return ""
 
-                        For Each pair As Designer.Cdf.Generated.OrderByType In orderBy
+                        For Each pair As Cdf.Generated.OrderByType In orderBy
                             ' Each pair becomes one orderBy.Add line built from the table class,
                             ' the column code name and the direction name from pair.Direction.
                             order = "              orderBy.Add(" & GetTableClassName(tableName) & "." & GetColumnCodeName(tableName, pair.ColumnName) & ", OrderByItem.OrderDir." & pair.Direction & ")"
@@ -2382,7 +2384,7 @@ Namespace Designer.MigrationCodeGenerator
 
             cbfFile = appPath & cbfFile.Replace("/", "\")
 
-            If Not IO.File.Exists(cbfFile) Then
+            If Not System.IO.File.Exists(cbfFile) Then
                 Return False
             End If
 
@@ -2685,11 +2687,11 @@ Namespace Designer.MigrationCodeGenerator
             ' size. Example: the sign-in page "Security/SignIn.aspx" is looked for as
             ' Security\SignIn.xml under the application directory.
             Dim isSignIn As Boolean = False
-            Dim signInMobile As String = Server.Common.SharedUtils.GetApplicationDirectory() & "\" & System.IO.Path.GetDirectoryName(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.smallSize)) & "\" & IO.Path.GetFileNameWithoutExtension(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.smallSize)) & ".xml"
+            Dim signInMobile As String = SharedUtils.GetApplicationDirectory() & "\" & System.IO.Path.GetDirectoryName(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.smallSize)) & "\" & System.IO.Path.GetFileNameWithoutExtension(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.smallSize)) & ".xml"
             If signInMobile IsNot Nothing AndAlso signInMobile.Trim <> "" Then
                 isSignIn = System.IO.File.Exists(signInMobile)
             End If
-            Dim signInDesktop As String = Server.Common.SharedUtils.GetApplicationDirectory() & "\" & System.IO.Path.GetDirectoryName(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.standardSize)) & "\" & IO.Path.GetFileNameWithoutExtension(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.standardSize)) & ".xml"
+            Dim signInDesktop As String = SharedUtils.GetApplicationDirectory() & "\" & System.IO.Path.GetDirectoryName(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.standardSize)) & "\" & System.IO.Path.GetFileNameWithoutExtension(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.standardSize)) & ".xml"
             If signInDesktop IsNot Nothing AndAlso signInDesktop.Trim <> "" Then
                 isSignIn = (isSignIn OrElse System.IO.File.Exists(signInDesktop))
             End If
@@ -2867,7 +2869,7 @@ Namespace Designer.MigrationCodeGenerator
         End Function
 
         Public Function Edition() As String
-            Dim bEdition As String = Server.Common.LicenseFeatures.GetProductLevel
+            Dim bEdition As String = LicenseFeatures.GetProductLevel
 
             'we do not want to show trial edition in any generated html anymore 
             If bEdition = "Trial" Then
@@ -2878,8 +2880,8 @@ Namespace Designer.MigrationCodeGenerator
         End Function
 
         Public Function FeatureMessage(ByVal feature As String) As String
-            Dim feat As Server.Common.LicenseFeatures.Features = Server.Common.LicenseFeatures.GetFeatureNum(feature)
-            Return Server.Common.LicenseFeatures.FeatureMessageForCodeGen(feat, True)
+            Dim feat As LicenseFeatures.Features = LicenseFeatures.GetFeatureNum(feature)
+            Return LicenseFeatures.FeatureMessageForCodeGen(feat, True)
         End Function
 
 
@@ -3354,7 +3356,7 @@ Namespace Designer.MigrationCodeGenerator
             If menuFilePath Is Nothing OrElse menuFilePath.Trim.Equals("") Then
                 Return False
             End If
-            menuFilePath = CombinePath(Server.Common.SharedUtils.GetApplicationDirectory(), menuFilePath).Replace("/", "\")
+            menuFilePath = CombinePath(SharedUtils.GetApplicationDirectory(), menuFilePath).Replace("/", "\")
             Dim ptmp As PanelTemplate = PanelTemplateManager.GetTemplateByApplicationPath(menuFilePath)
             If ptmp.IsMultiLevelMenuPanel Then
                 Return True
