@@ -1,10 +1,11 @@
 Imports System.Windows.Forms.DataVisualization.Charting
 
-Imports BlockEditor
+Imports GalvaVik.DesignerUI.BlockEditor
 Imports GalvaVik.Designer
 Imports TSWizards
 
 Imports GalvaVik.Designer.SchemaManagement
+Imports XmlTableDefinition = GalvaVik.Designer.SchemaManagement.XmlTableDefinition
 
 Imports cdfGen = GalvaVik.Designer.Cdf.Generated
 Imports BaseClasses.Data

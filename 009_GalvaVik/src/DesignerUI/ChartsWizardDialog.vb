@@ -1,6 +1,7 @@
 Imports GalvaVik.Designer
 Imports GalvaVik.Designer.ProjectManagement
 Imports GalvaVik.Designer.SchemaManagement
+Imports StatusMessage = GalvaVik.Designer.StatusMessage
 Imports GalvaVik.Designer.Cdf
 Imports GalvaVik.DesignerUI.Main
 Imports Genghis
