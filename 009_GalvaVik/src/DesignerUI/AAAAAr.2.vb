@@ -4,7 +4,7 @@ Namespace DesignerUI
 ''' <summary>
 ''' Print settings for database tables: orientation, fit to page, page break count, title and bands.
 ''' </summary>
-Friend Class AAAAAr
+Friend Class AAAAAr2
     Inherits Global.t
 
     Friend IsLandscape As Boolean

@@ -1,5 +1,5 @@
 Namespace DesignerUI
-Friend Class AAAAv
+Friend Class AAAAv2
 
     Friend isLists As Hashtable
 

@@ -1,5 +1,5 @@
 Namespace DesignerUI
-Friend Class AAAAb
+Friend Class AAAAb2
 #Region "Constants"
     ''' <summary>
     ''' Display names of the page types, in the same order as the enum below. There are 28 strings
