@@ -167,8 +167,8 @@ Friend Class ApplicationType
                 Case SharedUtils.ApplicationProjectType.Web, SharedUtils.ApplicationProjectType.SharedDb
                     'shared db app is really is an app type of web
                     If AppWizEditMode Then
-                        If SharedUtils.IsModernFamily(AppWiz.Step2.SelectedTheme) OrElse _
-                                    SharedUtils.IsModernGrid(AppWiz.Step2.SelectedTheme) OrElse _
+                        If SharedUtils.IsModernFamily(AppWiz.Step1.SelectedTheme) OrElse _
+                                    SharedUtils.IsModernGrid(AppWiz.Step1.SelectedTheme) OrElse _
                                     DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.Bootstrap1 OrElse _
                                     DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.Bootstrap3 Then
                             'cannot change apptype with layout changes
@@ -224,7 +224,7 @@ Friend Class ApplicationType
         Dim AW As AppWizard = DirectCast(Wizard, AppWizard)
         ' Only a REST choice needs extra checks. On failure the wizard is re-enabled and brought
         ' back to this step so the user can change the type.
-        If Not IsNothing(AW) AndAlso AW.Step7.UseRestfulAPI AndAlso Not ValidateForRestful(AW) Then
+        If Not IsNothing(AW) AndAlso AW.Step6.UseRestfulAPI AndAlso Not ValidateForRestful(AW) Then
             Me.IsValidated = False
             e.Cancel = True
             AW.Enabled = True
@@ -245,8 +245,8 @@ Friend Class ApplicationType
         ' Once the trust check passes, this instance does not ask again. It is asked for new apps,
         ' or when REST is chosen but not yet enabled in the application settings.
         If (Not fullTrustAcceptedForRestful AndAlso appWiz.CreatingNewApp) OrElse _
-                (Not fullTrustAcceptedForRestful AndAlso Not BaseClasses.Configuration.ApplicationSettings.Current.RestfulEnabled AndAlso appWiz.Step7.UseRestfulAPI) Then
-            If Not appWiz.Step3.userDatabaseServerSelection1.VerifyTrust(appWiz.Step7.UseRestfulAPI) Then
+                (Not fullTrustAcceptedForRestful AndAlso Not BaseClasses.Configuration.ApplicationSettings.Current.RestfulEnabled AndAlso appWiz.Step6.UseRestfulAPI) Then
+            If Not appWiz.Step2.userDatabaseServerSelection1.VerifyTrust(appWiz.Step6.UseRestfulAPI) Then
                 Return False
             End If
             fullTrustAcceptedForRestful = True
@@ -335,20 +335,20 @@ Friend Class ApplicationType
                     Return
                 ElseIf e.Node.Text = RESTfulAPI Then
                     ' Unchecking REST also clears both SharePoint versions and turns off and
-                    ' disables the REST checkbox on Step7.
+                    ' disables the REST checkbox on Step6.
                     MSsharept07.Checked = False
                     MSsharept10.Checked = False
-                    If AppWiz.Step7.cbxRESTful.Checked Then
-                        AppWiz.Step7.cbxRESTful.Enabled = False
-                        AppWiz.Step7.cbxRESTful.Checked = False
-                        AppWiz.Step7.UseRestfulAPI = False
-                        AppWiz.Step7.TypeForceChange = True
+                    If AppWiz.Step6.cbxRESTful.Checked Then
+                        AppWiz.Step6.cbxRESTful.Enabled = False
+                        AppWiz.Step6.cbxRESTful.Checked = False
+                        AppWiz.Step6.UseRestfulAPI = False
+                        AppWiz.Step6.TypeForceChange = True
                         If AppWizEditModeCheck Then
                             'in edit mode and restful yes was selected in storedb page
                             'get back in sync...turn off restful 
-                            AppWiz.Step7.ShouldValidate = True
-                            AppWiz.Step7._shouldGreyOutSomeFields = True
-                            AppWiz.Step7._UIFieldsInitialized = False
+                            AppWiz.Step6.ShouldValidate = True
+                            AppWiz.Step6._shouldGreyOutSomeFields = True
+                            AppWiz.Step6._UIFieldsInitialized = False
                             ' In edit mode the framework goes back to the value stored in the app
                             ' settings; checking REST had forced Bootstrap3.
                             DesignerSettings.Current.FrameworkVersion = AppInfoSettings.Current.GetFrameworkFromString
@@ -408,23 +408,23 @@ Friend Class ApplicationType
                             MSsharept10.Checked = False
                             MSsharept07.Checked = False
                         End If
-                        If Not AppWiz.Step7.cbxRESTful.Checked Then
+                        If Not AppWiz.Step6.cbxRESTful.Checked Then
                             'click on the restxml it was not selected
-                            AppWiz.Step7.cbxRESTful.Enabled = True
-                            AppWiz.Step7.cbxRESTful.Checked = True
+                            AppWiz.Step6.cbxRESTful.Enabled = True
+                            AppWiz.Step6.cbxRESTful.Checked = True
                             ' The checkbox is read again because setting it may not stick. If it
                             ' did not stay checked, the tree check is cancelled too.
-                            If Not AppWiz.Step7.cbxRESTful.Checked Then
+                            If Not AppWiz.Step6.cbxRESTful.Checked Then
                                 e.Cancel = True
                                 Return
                             Else
-                                AppWiz.Step7.UseRestfulAPI = True
-                                AppWiz.Step7.TypeForceChange = True
+                                AppWiz.Step6.UseRestfulAPI = True
+                                AppWiz.Step6.TypeForceChange = True
                                 If AppWizEditModeCheck Then
                                     'in edit mode and restful no was selected in storedb page
-                                    AppWiz.Step7.ShouldValidate = True
-                                    AppWiz.Step7._shouldGreyOutSomeFields = True
-                                    AppWiz.Step7._UIFieldsInitialized = False
+                                    AppWiz.Step6.ShouldValidate = True
+                                    AppWiz.Step6._shouldGreyOutSomeFields = True
+                                    AppWiz.Step6._UIFieldsInitialized = False
                                 End If
                             End If
                         End If
@@ -454,30 +454,30 @@ Friend Class ApplicationType
                             MSsharept07.Checked = False
                         End If
 
-                        If AppWiz.Step7.cbxRESTful.Checked Then
+                        If AppWiz.Step6.cbxRESTful.Checked Then
                             'unclick on restful when version is set to 2010
-                            AppWiz.Step7.cbxRESTful.Enabled = False
-                            AppWiz.Step7.cbxRESTful.Checked = False
-                            AppWiz.Step7.UseRestfulAPI = False
-                            AppWiz.Step7.TypeForceChange = True
+                            AppWiz.Step6.cbxRESTful.Enabled = False
+                            AppWiz.Step6.cbxRESTful.Checked = False
+                            AppWiz.Step6.UseRestfulAPI = False
+                            AppWiz.Step6.TypeForceChange = True
                             If AppWizEditModeCheck Then
                                 'in edit mode and restful no was selected in storedb page
-                                AppWiz.Step7.ShouldValidate = True
-                                AppWiz.Step7._shouldGreyOutSomeFields = True
-                                AppWiz.Step7._UIFieldsInitialized = False
+                                AppWiz.Step6.ShouldValidate = True
+                                AppWiz.Step6._shouldGreyOutSomeFields = True
+                                AppWiz.Step6._UIFieldsInitialized = False
                             End If
                         End If
 
                         ChangesMade = True
                         If AppWizEditModeCheck Then
                             'in edit mode and sp2010 was selected...   force a change in sharepoint type info
-                            AppWiz.Step7.ShouldValidate = True
-                            AppWiz.Step7.AppTypeForceChange = True
-                            AppWiz.Step7._UIFieldsInitialized = False
+                            AppWiz.Step6.ShouldValidate = True
+                            AppWiz.Step6.AppTypeForceChange = True
+                            AppWiz.Step6._UIFieldsInitialized = False
                         End If
-                        ' Each SharePoint version sets its own theme on Step2: "Inherited2010"
+                        ' Each SharePoint version sets its own theme on Step1: "Inherited2010"
                         ' here, "Inherited" for 2007.
-                        AppWiz.Step2.SelectedTheme = "Inherited2010"
+                        AppWiz.Step1.SelectedTheme = "Inherited2010"
 
                     End If
 
@@ -495,27 +495,27 @@ Friend Class ApplicationType
                             MSsharept10.Checked = False
                         End If
 
-                        If AppWiz.Step7.cbxRESTful.Checked Then
-                            AppWiz.Step7.cbxRESTful.Enabled = False
-                            AppWiz.Step7.cbxRESTful.Checked = False
-                            AppWiz.Step7.UseRestfulAPI = False
-                            AppWiz.Step7.TypeForceChange = True
+                        If AppWiz.Step6.cbxRESTful.Checked Then
+                            AppWiz.Step6.cbxRESTful.Enabled = False
+                            AppWiz.Step6.cbxRESTful.Checked = False
+                            AppWiz.Step6.UseRestfulAPI = False
+                            AppWiz.Step6.TypeForceChange = True
                             If AppWizEditModeCheck Then
                                 'in edit mode and restful no was selected in storedb page
-                                AppWiz.Step7.ShouldValidate = True
-                                AppWiz.Step7._shouldGreyOutSomeFields = True
-                                AppWiz.Step7._UIFieldsInitialized = False
+                                AppWiz.Step6.ShouldValidate = True
+                                AppWiz.Step6._shouldGreyOutSomeFields = True
+                                AppWiz.Step6._UIFieldsInitialized = False
                             End If
                         End If
 
                         ChangesMade = True
                         If AppWizEditModeCheck Then
                             'in edit mode and sp2007 was selected...   force a change in sharepoint type info
-                            AppWiz.Step7.ShouldValidate = True
-                            AppWiz.Step7.AppTypeForceChange = True
-                            AppWiz.Step7._UIFieldsInitialized = False
+                            AppWiz.Step6.ShouldValidate = True
+                            AppWiz.Step6.AppTypeForceChange = True
+                            AppWiz.Step6._UIFieldsInitialized = False
                         End If
-                        AppWiz.Step2.SelectedTheme = "Inherited"
+                        AppWiz.Step1.SelectedTheme = "Inherited"
                     End If
                 ElseIf e.Node.Text = MSSharepnt Then
                     ' The parent can only be checked from here when no version is checked. It then
@@ -536,16 +536,16 @@ Friend Class ApplicationType
                             ElseIf MSsharept10.ForeColor <> Color.Gray Then
                                 MSsharept10.Checked = True
                             End If
-                            If AppWiz.Step7.cbxRESTful.Checked Then
-                                AppWiz.Step7.cbxRESTful.Enabled = False
-                                AppWiz.Step7.cbxRESTful.Checked = False
-                                AppWiz.Step7.UseRestfulAPI = False
-                                AppWiz.Step7.TypeForceChange = True
+                            If AppWiz.Step6.cbxRESTful.Checked Then
+                                AppWiz.Step6.cbxRESTful.Enabled = False
+                                AppWiz.Step6.cbxRESTful.Checked = False
+                                AppWiz.Step6.UseRestfulAPI = False
+                                AppWiz.Step6.TypeForceChange = True
                                 If AppWizEditModeCheck Then
                                     'in edit mode and restful no was selected in storedb page
-                                    AppWiz.Step7.ShouldValidate = True
-                                    AppWiz.Step7._shouldGreyOutSomeFields = True
-                                    AppWiz.Step7._UIFieldsInitialized = False
+                                    AppWiz.Step6.ShouldValidate = True
+                                    AppWiz.Step6._shouldGreyOutSomeFields = True
+                                    AppWiz.Step6._UIFieldsInitialized = False
                                 End If
                             End If
 
