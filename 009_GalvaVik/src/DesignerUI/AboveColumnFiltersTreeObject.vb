@@ -336,6 +336,18 @@ Partial Class AboveColumnFiltersTreeObject
 
         Return returnTreeObject
     End Function
+#Region "Private Members"
+    Private _tableCodename As String
+    Private _name As String
+    Private _filterStyle As String
+    Private _filterName As String
+    Private _canDrop As Boolean
+    Private _buttonName As String
+    Private _fieldName As String
+    Private _tableName As String
+    Private _tableAliasName As String
+    Private _databaseTable As GalvaVik.Designer.DatabaseTable
+#End Region
 End Class
 
 End Namespace

@@ -145,6 +145,12 @@ Partial Friend Class ChartsTab
                 Return _targetField
             End Get
         End Property
+        Private _name As String
+        Private _canDrop As Boolean
+        Private _toTableName As String
+        Private _tablesCodeName As String
+        Private _targetField As String
+        Private _panelType As String
         Private _fk As GalvaVik.Designer.SchemaManagement.ForeignKey
         Friend Property FK() As GalvaVik.Designer.SchemaManagement.ForeignKey
             Get
