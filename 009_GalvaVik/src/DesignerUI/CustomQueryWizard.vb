@@ -86,18 +86,18 @@ Partial Class CustomQueryWizard
     ''' gets an empty PreviousStep.
     ''' </summary>
     Friend Sub OnLoadSteps(ByVal sender As Object, ByVal e As EventArgs)
-        Dim themeImage As Image = MainForm.LoadImageResource("ThemeSelection.gif")
-        Dim disabledThemeImage As Image = MainForm.LoadImageResource("ThemeSelectionDisabled.gif")
-        Dim databaseImage As Image = MainForm.LoadImageResource("DatabaseSelection.gif")
-        Dim disabledDatabaseImage As Image = MainForm.LoadImageResource("DatabaseSelectionDisabled.gif")
-        Dim tableImage As Image = MainForm.LoadImageResource("TableSelection.gif")
-        Dim disabledTableImage As Image = MainForm.LoadImageResource("TableSelectionDisabled.gif")
-        Dim fieldsImage As Image = MainForm.LoadImageResource("fields.gif")
-        Dim disabledFieldsImage As Image = MainForm.LoadImageResource("fieldsDisabled.gif")
-        Dim queryImage As Image = MainForm.LoadImageResource("panelwizard_query.png")
-        Dim disabledQueryImage As Image = MainForm.LoadImageResource("panelwizard_queryDisabled.jpg")
-        Dim finishImage As Image = MainForm.LoadImageResource("FinishStep.gif")
-        Dim disabledFinishImage As Image = MainForm.LoadImageResource("FinishStepDisabled.gif")
+        Dim themeImage As System.Drawing.Image = MainForm.LoadImageResource("ThemeSelection.gif")
+        Dim disabledThemeImage As System.Drawing.Image = MainForm.LoadImageResource("ThemeSelectionDisabled.gif")
+        Dim databaseImage As System.Drawing.Image = MainForm.LoadImageResource("DatabaseSelection.gif")
+        Dim disabledDatabaseImage As System.Drawing.Image = MainForm.LoadImageResource("DatabaseSelectionDisabled.gif")
+        Dim tableImage As System.Drawing.Image = MainForm.LoadImageResource("TableSelection.gif")
+        Dim disabledTableImage As System.Drawing.Image = MainForm.LoadImageResource("TableSelectionDisabled.gif")
+        Dim fieldsImage As System.Drawing.Image = MainForm.LoadImageResource("fields.gif")
+        Dim disabledFieldsImage As System.Drawing.Image = MainForm.LoadImageResource("fieldsDisabled.gif")
+        Dim queryImage As System.Drawing.Image = MainForm.LoadImageResource("panelwizard_query.png")
+        Dim disabledQueryImage As System.Drawing.Image = MainForm.LoadImageResource("panelwizard_queryDisabled.jpg")
+        Dim finishImage As System.Drawing.Image = MainForm.LoadImageResource("FinishStep.gif")
+        Dim disabledFinishImage As System.Drawing.Image = MainForm.LoadImageResource("FinishStepDisabled.gif")
 
         Dim editMode As Boolean = Me.IsEditMode
 
