@@ -25,6 +25,13 @@ Partial Friend Class BlockEditor
     Friend Property ColumnDefs() As ArrayList
     Friend Property DBTables() As Hashtable
 
+    ''' <summary>The tab page last selected, kept across block editors (RefreshTabs reads it).</summary>
+    Friend Shared ReadOnly Property SelectedTabPageName() As String
+        Get
+            Return _selectedTabPageName
+        End Get
+    End Property
+
     ''' <summary>The component definition of the page open in the designer.</summary>
     Friend ReadOnly Property CompDef() As Cdf.ComponentDefinition
         Get
