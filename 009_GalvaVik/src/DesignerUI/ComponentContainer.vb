@@ -11,6 +11,8 @@ Namespace DesignerUI
 Partial Class ComponentContainer
     Implements System.ComponentModel.IContainer
 
+    Private componentList As ArrayList
+
     Friend Sub New()
         Me.componentList = New ArrayList()
     End Sub
