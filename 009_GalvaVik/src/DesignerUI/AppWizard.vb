@@ -21,7 +21,7 @@ Friend Class AppWizard
     Friend Delegate Sub FinalWorkDelegate(ByVal predefinedMgr As PredefinedPageManger, ByVal startPage As Integer, _
         ByVal keepProcessing As Boolean, ByVal createAppEndSuccessfully As Boolean, ByVal runApp As Boolean, _
         ByVal pagesProcessed As Boolean, ByVal buildDlg As BuildStatusDialog, ByVal done As Threading.AutoResetEvent)
-    Friend Delegate Sub ShowErrorMsgDelegate(ByVal errors As ArrayList, ByVal owner As IWin32Window)
+    Friend Delegate Sub ShowErrorMsgDelegate(ByVal errors As ArrayList, ByVal owner As Control)
     Friend Delegate Sub UpdateAppInfoForEditModeDelegate(ByVal languageChanged As Boolean, ByVal frameworkChanged As Boolean)
 
     ''' <summary>Raised when Finish starts the processing; the dialog closes on it.</summary>
@@ -62,7 +62,6 @@ Friend Class AppWizard
         Me.FirstStepName = If(String.IsNullOrEmpty(initialVisibleStep), "Step0", initialVisibleStep)
         CreateOptionControls()
         CreateSteps()
-        If createNewConnection Then Step2.MenuHandler(True)
     End Sub
 
     Friend ReadOnly Property CreatingNewApp() As Boolean
@@ -222,7 +221,8 @@ Friend Class AppWizard
 
     ''' <summary>
     ''' Shows a step by name; "Step2" with createNewConnection opens the new-connection form of the
-    ''' database server step first.
+    ''' database server step first. The dialog calls it when it becomes visible, with the step and
+    ''' flag it was given.
     ''' </summary>
     Friend Sub ViewStep(ByVal stepName As String, ByVal createNewConnection As Boolean)
         Dim s As TSWizards.BaseStep = GetStep(stepName)
@@ -310,13 +310,6 @@ Friend Class AppWizard
         OnCancelClicked(EventArgs.Empty)
     End Sub
 
-    Protected Overrides Sub OnCancelClicked(ByVal e As EventArgs)
-        If IsFinishRunning Then Return
-        MyBase.OnCancelClicked(e)
-        Dim form As Form = FindForm()
-        If form IsNot Nothing AndAlso form.Modal Then form.Close()
-    End Sub
-
     ''' <summary>
     ''' Finish: the current step validates itself, then the values of the steps go to a
     ''' FinishProcessor, and the dialog closes while it runs.
@@ -368,7 +361,7 @@ Friend Class AppWizard
         End If
     End Sub
 
-    Friend Sub ShowErrorMsg(ByVal errors As ArrayList, ByVal owner As IWin32Window)
+    Friend Sub ShowErrorMsg(ByVal errors As ArrayList, ByVal owner As Control)
         FinishProcessing = False
         IsFinishRunning = False
         Cursor = Cursors.Default
