@@ -10,10 +10,6 @@ Namespace DesignerUI
 Partial Friend Class codeTelescopeUserControl
     Inherits System.Windows.Forms.UserControl
 
-    Friend ReadOnly Telescope As Telescope
-    Friend ComponentDefinition As GalvaVik.Designer.Cdf.ComponentDefinition
-    Friend EditedFilePath As String
-
     ''' <summary>
     ''' Returns True for every selection type not listed here. OverridesTableControl and
     ''' OverridesRecordControl are not listed, so they count as needing substitution.
