@@ -18,6 +18,10 @@ Partial Friend Class BlockEditor
     Friend Property CurrentDBConnection() As DatabaseConnection
     Friend Property SchemaManager() As SchemaManager
     Friend Property TableDefinition() As XmlTableDefinition
+    ''' <summary>The layout table whose tables and columns InitializeDBTablesAndFields read.</summary>
+    Friend Property IncomingTableName() As String
+    ''' <summary>The query of a virtual layout table, read when a clone is validated in the property sheet.</summary>
+    Friend Property QueryDef() As Cdf.ComponentDefinitionTypes.QueryDefinition
     ''' <summary>The query name when the layout table is a virtual table (IncomingTableWasVirtual).</summary>
     Friend Property QueryName() As String
     Friend Property IncomingTableWasVirtual() As Boolean
