@@ -249,7 +249,7 @@ Namespace DesignerUI
         ''' Invalid, and callers skip Invalid nodes.
         ''' </summary>
         Private Function GetNodeType(ByVal baseType As String, ByVal classType As TelescopeShared.NodeTypes, ByVal hasPrimaryKey As Boolean) As TelescopeShared.NodeTypes
-            If baseType.ToUpper(Globalization.CultureInfo.InvariantCulture).Equals("TABLES") Then
+            If baseType.ToUpper(System.Globalization.CultureInfo.InvariantCulture).Equals("TABLES") Then
                 If classType = TelescopeShared.NodeTypes.Table Then
                     If hasPrimaryKey Then
                         Return TelescopeShared.NodeTypes.DATableClassWithPK
@@ -271,7 +271,7 @@ Namespace DesignerUI
                 Else
                     Return TelescopeShared.NodeTypes.Invalid
                 End If
-            ElseIf baseType.ToUpper(Globalization.CultureInfo.InvariantCulture).Equals("VIEWS") Then
+            ElseIf baseType.ToUpper(System.Globalization.CultureInfo.InvariantCulture).Equals("VIEWS") Then
                 If classType = TelescopeShared.NodeTypes.View Then
                     If hasPrimaryKey Then
                         Return TelescopeShared.NodeTypes.DAViewTableClassWithPK

@@ -182,7 +182,7 @@ Partial Friend Class codeTelescopeUserControl
     End Function
 
     Private Function IsItemTemplateParent(ByVal elementName As String) As Boolean
-        If elementName.ToUpper(Globalization.CultureInfo.InvariantCulture).Equals("GEN:ITEMTEMPLATE") Then
+        If elementName.ToUpper(System.Globalization.CultureInfo.InvariantCulture).Equals("GEN:ITEMTEMPLATE") Then
             Return True
         End If
         Return False
@@ -190,7 +190,7 @@ Partial Friend Class codeTelescopeUserControl
 
     Private Function IsParentFound(ByVal elementName As String) As Boolean
         If Not IsNothing(elementName) Then
-            If elementName.ToUpper(Globalization.CultureInfo.InvariantCulture).Equals("GEN:TABLE") OrElse elementName.ToUpper(Globalization.CultureInfo.InvariantCulture).Equals("GEN:RECORD") Then
+            If elementName.ToUpper(System.Globalization.CultureInfo.InvariantCulture).Equals("GEN:TABLE") OrElse elementName.ToUpper(System.Globalization.CultureInfo.InvariantCulture).Equals("GEN:RECORD") Then
                 Return True
             End If
             Return False
