@@ -868,7 +868,7 @@ Namespace DesignerUI.Main
 				If (Not BuildMenuHandler.BuildApplication(False, False, False, False, Nothing, DesignerSettings.Current.UsePreCompilation, Me.AppWizDialog, buildDlg, wait, False, True, False)) Then
 					If MainForm.Instance IsNot Nothing AndAlso BuildProgressEventHandler.BuildInProgress Then
 						' Invoke blocks this thread until the UI thread has raised the event.
-						MainForm.Instance.Invoke(MainForm.Instance.RaiseBuildCompleteEvent, New Object() {Nothing, New CustomEventArgs.BuildCompleteEventArgs(False, False)})
+						MainForm.Instance.Invoke(MainForm.Instance.RaiseBuildCompleteEvent, New Object() {Nothing, New BuildCompleteEventArgs(False, False)})
 					End If
 				End If
 			Else
@@ -881,7 +881,7 @@ Namespace DesignerUI.Main
 						Instance.Invoke(Instance.UnLockDesignerUI)
 					End If
 					If MainForm.Instance IsNot Nothing AndAlso BuildProgressEventHandler.BuildInProgress Then
-						MainForm.Instance.Invoke(MainForm.Instance.RaiseBuildCompleteEvent, New Object() {Nothing, New CustomEventArgs.BuildCompleteEventArgs(False, False)})
+						MainForm.Instance.Invoke(MainForm.Instance.RaiseBuildCompleteEvent, New Object() {Nothing, New BuildCompleteEventArgs(False, False)})
 					End If
 				End If
 			End If

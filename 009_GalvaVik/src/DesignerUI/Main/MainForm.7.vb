@@ -487,7 +487,7 @@ Namespace DesignerUI.Main
 
         End Sub
 
-        Private Sub tbbTableAndFields_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbbTableAndFields.Click
+        Private Sub tbbTableAndFields_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbbTableAndFields.Click, miView_TablesAndFields.Click
 
             If ContextManager.IsUILocked Then
                 Return

@@ -631,6 +631,14 @@ Partial Friend Class MainForm
 		LaunchVisualStudio()
 	End Sub
 
+	Private Sub miCustomize_Tutorial_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miCustomize_Tutorial.Click
+		HelpMenuHandler.OnlineCodeCustomizationTutorial()
+	End Sub
+
+	Private Sub miCustomize_AdditionalExamples_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miCustomize_AdditionalExamples.Click
+		HelpMenuHandler.OnlineCodeCustomizationExamples()
+	End Sub
+
 #End Region
 
 #Region "Window Menu"

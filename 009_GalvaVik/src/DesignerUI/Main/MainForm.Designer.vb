@@ -27,6 +27,23 @@ Partial Friend Class MainForm
 
         _instance = Me
         _currentStateManager = New StateManager
+        _MainEntityChangeHandler = New EntityChangeEventHandler
+        _MainBuildProgressEventHandler = New BuildProgressEventHandler
+        _richTextMutex = New Mutex
+        _lockDesignerUI = AddressOf HandleLockDesignerUI
+        _unLockDesignerUI = AddressOf HandleUnLockDesignerUI
+        _refreshTree = AddressOf HandleRefreshTree
+        _runApplication = AddressOf HandleRunApplication
+        _subscriptionRenewalSub = AddressOf HandleSubscriptionRenewal
+        _runCurrentPage = AddressOf HandleRunCurrentPage
+        _buildApplication = AddressOf HandleBuildApplication
+        _addStatusMessage = AddressOf HandleAddStatusMessage
+        _statusMessageShow = AddressOf HandleStatusMessageShow
+        _ProcessingDone = AddressOf HandleProcessingDone
+        _CloseStatusDialog = AddressOf RaiseCloseStatusDialogEventHandle
+        _RaiseBuildCompleteEvent = AddressOf RaiseBuildCompleteEventHandle
+        _RaiseBuildStartEvent = AddressOf RaiseBuildStartEventHandle
+        _EndOpenApplication = AddressOf FileMenuHandler.EndOpenApplication
 
         'This call is required by the Windows Form Designer.
         InitializeComponent()

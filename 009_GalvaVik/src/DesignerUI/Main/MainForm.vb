@@ -138,10 +138,7 @@ Partial Friend Class MainForm
     ''' </summary>
     Friend Shadows Event BuildComplete As BuildCompleteEventHandler
     Friend Shadows Event BuildStart As BuildStartEventHandler
-    ''' <summary>
-    ''' These delegate fields are Nothing until assigned. Invoking one before then throws a
-    ''' NullReferenceException.
-    ''' </summary>
+    ' These delegate fields are set in the constructor.
     Private _CloseStatusDialog As CloseStatusDialogDelegate
     Private _RaiseBuildCompleteEvent As RaiseBuildCompleteEventDelegate
     Private _RaiseBuildStartEvent As RaiseBuildStartEventDelegate
