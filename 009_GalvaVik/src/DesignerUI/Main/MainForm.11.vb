@@ -222,7 +222,7 @@ Namespace DesignerUI.Main
 				'kick off the thread which waits to kill the splash screen
 				threadKiller = New ThreadStart(AddressOf MainForm.FindAndKillSplashScreen)
 
-				Dim timerThread As New TimeoutThread
+				Dim timerThread As New BaseClasses.Utils.ThreadWithTimeout
 				'wait for up to 20 secs for the splash screen to be killed
 				timerThread.Run(threadKiller, 20, System.Threading.ThreadPriority.Lowest)
 			End If

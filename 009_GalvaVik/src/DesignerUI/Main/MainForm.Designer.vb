@@ -157,25 +157,25 @@ Partial Friend Class MainForm
     Private Sub StartInternetConnectionCheckingThread()
         _isInternetAvailable = False
         Dim theThread As New System.Threading.ThreadStart(AddressOf CheckForInternetAvailability)
-        Dim t As New TimeoutThread()
+        Dim t As New BaseClasses.Utils.ThreadWithTimeout()
         t.Run(theThread, 20, ThreadPriority.Lowest)
     End Sub
 
     Private Sub LoadPageXSLCompilerThread()
         Dim threadPageXSLCompile As New System.Threading.ThreadStart(AddressOf Me.PageXSLCompileTransfrom)
-        Dim t As New TimeoutThread()
+        Dim t As New BaseClasses.Utils.ThreadWithTimeout()
         t.Run(threadPageXSLCompile, 200, ThreadPriority.Normal)
     End Sub
 
     Private Sub LoadMenuXSLCompilerThread()
         Dim threadMenuXSLCompile As New System.Threading.ThreadStart(AddressOf Me.MenuXSLCompileTransform)
-        Dim t As New TimeoutThread()
+        Dim t As New BaseClasses.Utils.ThreadWithTimeout()
         t.Run(threadMenuXSLCompile, 200, ThreadPriority.Normal)
     End Sub
 
     Private Sub LoadASPXSLCompilerThread()
         Dim threadASPXSLCompile As New System.Threading.ThreadStart(AddressOf Me.ASPXSLCompileTransfrom)
-        Dim t As New TimeoutThread()
+        Dim t As New BaseClasses.Utils.ThreadWithTimeout()
         t.Run(threadASPXSLCompile, 200, ThreadPriority.Normal)
     End Sub
 
