@@ -73,7 +73,7 @@ Namespace DesignerUI.PageBuilder
         ''' flag that silences this warning for every instance from then on.
         ''' </summary>
         Friend Overridable Function InitializingCheck(ByVal functionName As String) As Boolean
-            If Not PageInfo._exempt AndAlso Not _suppressWarning AndAlso Not Initializing Then
+            If Not Designer.PageBuilder.PageInfo._exempt AndAlso Not _suppressWarning AndAlso Not Initializing Then
                 If IsNothing(Me.ParentRecord) Then
                     MessageBox.Show("The _parentRecord property is missing.", "Missing Parent", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 ElseIf IsNothing(Me.ParentRecord.ParentPage) Then

@@ -16,6 +16,9 @@ Namespace DesignerUI.PageBuilder
 #Region " Const "
         '** Initial capacity of the layout builder.
         Private Const DefaultLayoutBuilderSize As Integer = 50000
+        '** The GEN tags whose simple close tags are dropped and whose open tags are made
+        '** self-closing, each between ";" so that ";" & tagName & ";" finds one whole name.
+        Friend Const TagsToConsolidate As String = ";GEN:FIELDLABEL;GEN:FIELDVALUE;GEN:BUTTON;GEN:LINKBUTTON;GEN:IMAGEBUTTON;GEN:PUSHBUTTON;GEN:RECORD;GEN:TABLE;GEN:FIELDSTATISTIC;GEN:FIELDFILTER;GEN:SEARCHFILTER;GEN:TEMPLATE;GEN:IMAGE;GEN:INSERT;GEN:HEADER;GEN:FOOTER;GEN:MENU;GEN:PAGINGCONTROL;GEN:PAGINATION;GEN:HTML;GEN:TEXT;GEN:CATEGORYFILTER;GEN:SELECTION;GEN:LITERAL;GEN:USE;GEN:LABEL;GEN:HYPERLINK;"
 #End Region
 
 #Region " Find Corresponding Items "

@@ -220,7 +220,7 @@ Namespace DesignerUI.PageBuilder
 
                 ' Insert item
 
-                Dim pageInfo As PageInfo = Me.GetPageInfo()
+                Dim pageInfo As Designer.PageBuilder.PageInfo = Me.GetPageInfo()
 
                 Dim targetItem As HTMLItem = New HTMLItem(Me, targetCell, "LANRODEX" & NewID().ToString(), tag, True, html)
 

@@ -24,7 +24,7 @@ Namespace DesignerUI.PageBuilder
 
 #Region "PAGEDICTIONARY support"
 
-        Friend Function GetPageInfo() As PageInfo
+        Friend Function GetPageInfo() As Designer.PageBuilder.PageInfo
             ' Reentry guard: code run while the model is being built can call back in here, and it
             ' gets the previous model (Nothing on the first build) instead of starting a second
             ' rebuild.
@@ -51,7 +51,7 @@ Namespace DesignerUI.PageBuilder
 
                 ' The model is built in a fresh object and only assigned to _pageinfo at the end,
                 ' so a failure part way through never leaves a half-built model in the cache.
-                Dim newPageInfo As New PageInfo(FullFilePath)
+                Dim newPageInfo As New Designer.PageBuilder.PageInfo(FullFilePath)
                 Dim currentItemsList As ArrayList = LookupList()
                 'currentItemsList is list of all items on this page
                 Dim currentder As BaseItem

@@ -258,7 +258,7 @@ Partial Friend Class HTMLEditor
         Get
             Dim index As Integer
             Dim foundRecord As RecordInfo
-            Dim currentPageInfo As PageInfo = _pageinfo
+            Dim currentPageInfo As Designer.PageBuilder.PageInfo = _pageinfo
             If IsNothing(currentPageInfo) Then
                 currentPageInfo = GetPageInfo()
             End If

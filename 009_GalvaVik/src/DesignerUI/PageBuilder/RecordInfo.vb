@@ -169,8 +169,8 @@ Namespace DesignerUI.PageBuilder
             End Set
         End Property
 
-        Private _parentPage As PageInfo
-        Friend ReadOnly Property ParentPage() As PageInfo
+        Private _parentPage As Designer.PageBuilder.PageInfo
+        Friend ReadOnly Property ParentPage() As Designer.PageBuilder.PageInfo
             Get
                 Return _parentPage
             End Get
@@ -257,7 +257,7 @@ Namespace DesignerUI.PageBuilder
         ''' cases it shows a warning, and the call still goes ahead whichever button is pressed.
         ''' </summary>
         Friend Overrides Function InitializingCheck(ByVal functionName As String) As Boolean
-            If PageInfo._exempt Then
+            If Designer.PageBuilder.PageInfo._exempt Then
                 Return True
             End If
 
@@ -1100,7 +1100,7 @@ Namespace DesignerUI.PageBuilder
         ''' neither marks the record dirty nor passes through InitializingCheck or the PanelType
         ''' rules.
         ''' </summary>
-        Friend Sub New(ByRef parentPage As PageInfo, ByVal recordName As String, ByVal panelType As String, _
+        Friend Sub New(ByRef parentPage As Designer.PageBuilder.PageInfo, ByVal recordName As String, ByVal panelType As String, _
                    ByVal panelPath As String, ByVal QueryDef As ComponentDefinitionTypes.QueryDefinition, _
                            ByVal startingID As String, ByRef item As HTMLEditor.BaseItem, ByVal index As Long, _
                                    ByVal isNewPanel As Boolean, ByVal isFirstPanelOnPage As Boolean, _
