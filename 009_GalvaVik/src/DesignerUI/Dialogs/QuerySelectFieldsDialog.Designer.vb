@@ -32,7 +32,7 @@ Partial Class QuerySelectFieldsDialog
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Dim resources As System.Resources.ResourceManager = New System.Resources.ResourceManager(GetType(QuerySelectFieldsDialog))
         Me.pnlBasic = New System.Windows.Forms.Panel()
-        Me.tableStepInfo = New GalvaVik.DesignerUI.Dialogs.InfoTip()
+        Me.tableStepInfo = New GalvaVik.DesignerUI.InfoTip()
         Me.tvSelectedFields = New GalvaVik.CSharpUtilities.CustomControls.MultiSelectTreeView()
         Me.tvAvailableTables = New GalvaVik.CSharpUtilities.CustomControls.MultiSelectTreeView()
         Me.btnDeleteAlias = New System.Windows.Forms.Button()
@@ -255,6 +255,6 @@ Partial Class QuerySelectFieldsDialog
     Friend WithEvents lblDatabases As System.Windows.Forms.Label
     Friend WithEvents tvSelectedFields As MultiSelectTreeView
     Friend WithEvents tvAvailableTables As MultiSelectTreeView
-    Friend WithEvents tableStepInfo As GalvaVik.DesignerUI.Dialogs.InfoTip
+    Friend WithEvents tableStepInfo As GalvaVik.DesignerUI.InfoTip
 End Class
 End Namespace

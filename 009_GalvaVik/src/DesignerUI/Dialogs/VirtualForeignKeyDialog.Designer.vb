@@ -41,8 +41,8 @@ Partial Class VirtualForeignKeyDialog
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(VirtualForeignKeyDialog))
         Me.pnlBasic = New System.Windows.Forms.Panel
-        Me.InfoTipPointToField = New GalvaVik.DesignerUI.Dialogs.InfoTip
-        Me.InfoTipPointToTable = New GalvaVik.DesignerUI.Dialogs.InfoTip
+        Me.InfoTipPointToField = New GalvaVik.DesignerUI.InfoTip
+        Me.InfoTipPointToTable = New GalvaVik.DesignerUI.InfoTip
         Me.Label1 = New System.Windows.Forms.Label
         Me.DBFTGroup = New Global.DatabaseTableFieldGroup
         Me.lblWarning = New System.Windows.Forms.Label

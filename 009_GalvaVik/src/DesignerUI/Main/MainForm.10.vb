@@ -88,13 +88,7 @@ Partial Friend Class MainForm
 
   Private Sub miDeploy_RunTroubleShootingWizard_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miDeploy_RunTroubleShootingWizard.Click
     If DialogIsOpen Then Exit Sub
-    Dim troubleShootingDialog As New DesignerUI.Dialogs.Troubleshooting
-    Try
-      troubleShootingDialog.ShowDialog()
-    Finally
-      troubleShootingDialog.Close()
-      troubleShootingDialog.Dispose()
-    End Try
+    WebBrowserUtils.RunTroubleShootingWizard()
   End Sub
 
   Private Sub miDeploy_DeployToProduction_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miDeploy_DeployToProduction.Click

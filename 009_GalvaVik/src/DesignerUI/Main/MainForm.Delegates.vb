@@ -32,6 +32,12 @@ Partial Friend Class MainForm
     Friend Delegate Sub CBFHasChangedEventHandler()
 #End Region
 
+    ' Which of the Save and Delete commands EnableOrDisableButtons turns on.
+    Friend Structure ToolbarEnableState
+        Friend Save As Boolean
+        Friend Delete As Boolean
+    End Structure
+
     Friend ReadOnly Property EndOpenApplication() As EndOpenApplicationDelegate
         Get
             Return _EndOpenApplication

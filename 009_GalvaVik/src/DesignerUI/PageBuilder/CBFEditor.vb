@@ -6,7 +6,7 @@ Namespace DesignerUI.PageBuilder
 	''' name.
 	''' </summary>
 	Friend Class CBFEditor
-		Private WithEvents PanelBinderObj As PanelBinder
+		Private WithEvents PanelBinderObj As Designer.PanelBinder
 		Private WithEvents RecInfo As RecordInfo
 		''' <summary>
 		''' RecInfo supplies the table definition used to resolve field names, as well as the record
@@ -17,7 +17,7 @@ Namespace DesignerUI.PageBuilder
 				Throw New ArgumentNullException("The component definition cannot be nothing.")
 			End If
 
-			PanelBinderObj = New PanelBinder(definition)
+			PanelBinderObj = New Designer.PanelBinder(definition)
 			Me.RecInfo = recordInfo
 		End Sub
 
@@ -31,7 +31,7 @@ Namespace DesignerUI.PageBuilder
 				Throw New ArgumentNullException("The component definition cannot be nothing.")
 			End If
 
-			PanelBinderObj = New PanelBinder(definition)
+			PanelBinderObj = New Designer.PanelBinder(definition)
 		End Sub
 
 		Friend Sub AddFieldValue(ByVal fieldValue As FieldValueInfo)

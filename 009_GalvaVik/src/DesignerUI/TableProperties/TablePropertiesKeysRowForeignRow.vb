@@ -212,7 +212,7 @@ Friend Class TablePropertiesKeysRowForeignRow
 
         Dim keyName As String = _fk.KeyName
         Dim DialogResultValue As Dialogs.VFKDialogInfo = New Dialogs.VFKDialogInfo(_keysInfo, _fk, _fki, _connectionName, _tableName, _tableOwner, _uniqueFieldname, _fieldname)
-        Dim vfkDialog As New Dialogs.iSelfJoinDialog(DialogResultValue)
+        Dim vfkDialog As New Dialogs.VirtualForeignKeyDialog(DialogResultValue)
         vfkDialog.ShowDialog()
 
         ' ShowDialog is modal, so the result is read only after the dialog closes.
@@ -227,7 +227,7 @@ Friend Class TablePropertiesKeysRowForeignRow
         End If
 
         Dim DialogResultValue As Dialogs.VFKDialogInfo = New Dialogs.VFKDialogInfo(_keysInfo, _fk, _fki, _connectionName, _tableName, _tableOwner, _uniqueFieldname, _fieldname)
-        Dim vfkDialog As New Dialogs.iSelfJoinDialog(DialogResultValue)
+        Dim vfkDialog As New Dialogs.VirtualForeignKeyDialog(DialogResultValue)
         vfkDialog.ShowDialog()
 
         If vfkDialog.DialogResult = Windows.Forms.DialogResult.OK Then
