@@ -328,7 +328,7 @@ Partial Public Class ValidateFormulaStep
 
     Private Sub cbxStrings_ItemCheck(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ItemCheckEventArgs) Handles cbxStrings.ItemCheck
         Dim itemText As String = cbxStrings.Items.Item(e.Index).ToString
-        Dim checkedCurrent As WebConfigDataAccessLayerWhereClauseSection.Formula = ValidateFormulaCache.Item(itemText)
+        Dim checkedCurrent As WebConfigDataAccessLayerWhereClauseSection.Formula = ValidateFormulaCache(itemText)
 
         Dim Newcheck As Boolean = False
         If e.NewValue = CheckState.Checked Then

@@ -40,7 +40,7 @@ Namespace DesignerUI.IXVIVAN
         Dim strSelectedItem As String = cbxStrings.Items(e.Index).ToString()
         ' The lookup uses the displayed text, so that text must stay in step with how the cache
         ' finds entries.
-        Dim entry As Designer.WebConfigDataAccessLayerWhereClauseSection.Formula = InitializeFormulaCache.Item(strSelectedItem)
+        Dim entry As Designer.WebConfigDataAccessLayerWhereClauseSection.Formula = InitializeFormulaCache(strSelectedItem)
         Dim newCheckChecked As Boolean = False
         If (e.NewValue = CheckState.Checked) Then newCheckChecked = True Else newCheckChecked = False
         ' ItemCheck fires before the state changes, so NewValue is compared with Apply to mark the

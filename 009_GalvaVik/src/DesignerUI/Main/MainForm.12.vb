@@ -38,6 +38,36 @@ Partial Friend Class MainForm
         Friend Delete As Boolean
     End Structure
 
+    ' The page views of the View menu; MWRefreshState restores the view the settings hold.
+    Friend Enum ViewMenuStateEnum
+        DesignModeState = 1
+        TablesAndFieldsState = 2
+        LivePreviewState = 3
+        MWRefreshState = 4
+    End Enum
+
+    ''' <summary>
+    ''' Checks the View menu item of the given view, and only that one of the three, and has the
+    ''' toolbar buttons mirror the menu.
+    ''' </summary>
+    Friend Sub SetTabAndViewMenuState(ByVal state As ViewMenuStateEnum)
+        If state = ViewMenuStateEnum.MWRefreshState Then
+            If DesignerSettings.Current.ViewTablesAndFields Then
+                state = ViewMenuStateEnum.TablesAndFieldsState
+            ElseIf DesignerSettings.Current.ViewLivePreview Then
+                state = ViewMenuStateEnum.LivePreviewState
+            Else
+                state = ViewMenuStateEnum.DesignModeState
+            End If
+        End If
+        miView_DesignMode.Checked = (state = ViewMenuStateEnum.DesignModeState)
+        miView_TablesAndFields.Checked = (state = ViewMenuStateEnum.TablesAndFieldsState)
+        miView_LivePreview.Checked = (state = ViewMenuStateEnum.LivePreviewState)
+        tbbDesignMode.Checked = tbbDesignMode.Enabled And miView_DesignMode.Checked
+        tbbTableAndFields.Checked = tbbTableAndFields.Enabled And miView_TablesAndFields.Checked
+        tbbLivePreview.Checked = tbbLivePreview.Enabled And miView_LivePreview.Checked
+    End Sub
+
     Friend ReadOnly Property EndOpenApplication() As EndOpenApplicationDelegate
         Get
             Return _EndOpenApplication
