@@ -68,6 +68,78 @@ Partial Friend Class MainForm
         tbbLivePreview.Checked = tbbLivePreview.Enabled And miView_LivePreview.Checked
     End Sub
 
+    ' Size and location of the property dialog and of the floating code tabs, kept while the
+    ' designer runs, as for the other dialogs (PageBuilderTableWizardSize...).
+    Private _propertyDialogTableWizardSize As Size
+    Private _propertyDialogWizardLocation As Point
+    Private _codeTabsFloatTableWizardSize As Size
+    Private _codeTabsFloatWizardLocation As Point
+
+    Friend Property PropertyDialogTableWizardSize() As Size
+        Get
+            Return _propertyDialogTableWizardSize
+        End Get
+        Set(ByVal Value As Size)
+            _propertyDialogTableWizardSize = Value
+        End Set
+    End Property
+
+    Friend Property PropertyDialogWizardLocation() As Point
+        Get
+            Return _propertyDialogWizardLocation
+        End Get
+        Set(ByVal Value As Point)
+            _propertyDialogWizardLocation = Value
+        End Set
+    End Property
+
+    Friend Property CodeTabsFloatTableWizardSize() As Size
+        Get
+            Return _codeTabsFloatTableWizardSize
+        End Get
+        Set(ByVal Value As Size)
+            _codeTabsFloatTableWizardSize = Value
+        End Set
+    End Property
+
+    Friend Property CodeTabsFloatWizardLocation() As Point
+        Get
+            Return _codeTabsFloatWizardLocation
+        End Get
+        Set(ByVal Value As Point)
+            _codeTabsFloatWizardLocation = Value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Shows the given HTML as the browser's document.
+    ''' </summary>
+    Friend Shared Sub WriteToIEDoc(ByVal browser As AxSHDocVw.AxWebBrowser, ByVal html As String)
+        browser.DocumentText = html
+    End Sub
+
+    ''' <summary>
+    ''' Drops the script that prints a documentation page as soon as it is loaded.
+    ''' </summary>
+    Friend Shared Function RemovePrintScript(ByVal html As String) As String
+        Return html.Replace("jQuery(document).ready(function() { window.print(); });", "")
+    End Function
+
+    ''' <summary>
+    ''' Empties the output area.
+    ''' </summary>
+    Friend Sub ClearMessage()
+        CType(objOutputArea, System.Windows.Forms.TextBoxBase).Clear()
+    End Sub
+
+    ''' <summary>
+    ''' The Code Customization Wizard needs the definition file of the node selected in the tree.
+    ''' </summary>
+    Friend Sub EnableOrDisableCustomizationWizardButton()
+        Dim node As DesignerTreeNode = TryCast(objTreeView.CurrentSelectedNode, DesignerTreeNode)
+        miCustomize_CodeCustomizationWizard.Enabled = node IsNot Nothing AndAlso System.IO.File.Exists(node.CBFFile)
+    End Sub
+
     Friend ReadOnly Property EndOpenApplication() As EndOpenApplicationDelegate
         Get
             Return _EndOpenApplication
