@@ -952,7 +952,7 @@ Partial Friend Class FieldPropertiesDialog
         ' column is no physical primary key and has neither explicit foreign keys nor virtual key
         ' rows.
         If controlCount + 1 <> pnlVirtualForeignKeys.Controls.Count AndAlso Not _ignoreNotifications AndAlso Not TableProperties.FieldProperties.TrimSpaces_ReadOnly Then
-            fieldProps.TrimSpaces = TablePropertiesDisplay.Yesify(Not ((myColumn.PrimaryKey AndAlso Not myColumn.VirtualPrimayKey) OrElse ConvertYesNoToBoolean(primaryKeyText) OrElse myColumn.GetForeignKeys(False, ForeignKey.ForeignKeyType.Explicit).Count <> 0 OrElse pnlVirtualForeignKeys.Controls.Count > 1))
+            fieldProps.TrimSpaces = TablePropertiesDisplay.Yesify(Not ((myColumn.PrimaryKey AndAlso Not myColumn.VirtualPrimayKey) OrElse ConvertYesNoToBoolean(primaryKeyText) OrElse myColumn.GetForeignKeys(False, Designer.SchemaManagement.ForeignKey.ForeignKeyType.Explicit).Count <> 0 OrElse pnlVirtualForeignKeys.Controls.Count > 1))
             _previousTrimSpacesSet = ConvertYesNoToBoolean(fieldProps.TrimSpaces)
         End If
         ' The baseline is refreshed whether or not TrimSpaces changed.
@@ -1629,7 +1629,7 @@ Partial Friend Class FieldPropertiesDialog
             Dim saveKey As TabUtils.FKInfo
             Dim schemaColumns() As ColumnDefinition
             Dim applyDfka As Boolean
-            Dim keyType As ForeignKey.ForeignKeyType
+            Dim keyType As Designer.SchemaManagement.ForeignKey.ForeignKeyType
 
             ' First pass: among this table's keys on this column, pick the one whose target table
             ' name occurs earliest in the display-as text. The earliest position wins, and ties
@@ -1769,9 +1769,9 @@ Partial Friend Class FieldPropertiesDialog
                                     End If
                                 End If
                             Else
-                                keyType = ForeignKey.ForeignKeyType.Explicit
+                                keyType = Designer.SchemaManagement.ForeignKey.ForeignKeyType.Explicit
                                 If saveKey.Virtual Then
-                                    keyType = ForeignKey.ForeignKeyType.Implicit
+                                    keyType = Designer.SchemaManagement.ForeignKey.ForeignKeyType.Implicit
                                 End If
                                 ' ApplyDFKA is saved and put back, so SetForeignKey leaves that
                                 ' setting as it was.
@@ -2219,7 +2219,7 @@ Partial Friend Class FieldPropertiesDialog
                     ' comparison below is late-bound.
                     keyCount = myFieldProperties.VirtualForegionKeys.Split(",").Length
                 End If
-                If myColumn.PrimaryKey OrElse myFieldProperties.VitualPrimaryKey.Equals("Yes") OrElse myColumn.GetForeignKeys(False, ForeignKey.ForeignKeyType.Explicit).Count > 0 OrElse keyCount > 1 Then
+                If myColumn.PrimaryKey OrElse myFieldProperties.VitualPrimaryKey.Equals("Yes") OrElse myColumn.GetForeignKeys(False, Designer.SchemaManagement.ForeignKey.ForeignKeyType.Explicit).Count > 0 OrElse keyCount > 1 Then
                     myFieldProperties.TrimSpaces = "No"
                 Else
                     myFieldProperties.TrimSpaces = TablePropertiesDisplay.Yesify(myColumn.ColumnFunction.IndexOf("notrim") < 0)
@@ -2260,7 +2260,7 @@ Partial Friend Class FieldPropertiesDialog
             End If
             ' Only turning trimming on is checked. For key columns the user must confirm, and
             ' Cancel sets it back to No.
-            If (myColumn.PrimaryKey AndAlso Not myColumn.VirtualPrimayKey) OrElse myFieldProperties.PrimaryKey.Trim().Equals("Yes") OrElse myColumn.GetForeignKeys(False, ForeignKey.ForeignKeyType.Explicit).Count > 0 OrElse keyCount > 1 Then
+            If (myColumn.PrimaryKey AndAlso Not myColumn.VirtualPrimayKey) OrElse myFieldProperties.PrimaryKey.Trim().Equals("Yes") OrElse myColumn.GetForeignKeys(False, Designer.SchemaManagement.ForeignKey.ForeignKeyType.Explicit).Count > 0 OrElse keyCount > 1 Then
                 If MessageBox.Show("Trimming spaces on fields with primary or foreign keys (physical or virtual) can cause problems.  Are you sure you want to turn on Trim spaces?", "Trim Spaces Not Recommended", MessageBoxButtons.OKCancel, MessageBoxIcon.Asterisk) = System.Windows.Forms.DialogResult.Cancel Then
                     myFieldProperties.TrimSpaces = "No"
                 End If

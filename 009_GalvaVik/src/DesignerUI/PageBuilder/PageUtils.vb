@@ -20,7 +20,6 @@ Imports GalvaVik.Designer.SchemaManagement
 Imports BaseClasses.Utils
 Imports BaseClasses.Utils.StringUtils
 Imports GalvaVik.Designer.Cdf
-Imports GalvaVik.DesignerUI.BindingWizard
 
 Namespace DesignerUI.PageBuilder
     ''' <summary>
