@@ -1053,7 +1053,7 @@ ignoreThis:
                 End If
 
                 For Each child As BaseItem In Me._itemList
-                    If child.IsText AndAlso child.IsEmpty = False Then
+                    If child.IsText AndAlso child.IsWhiteSpace = False Then
                         Return True
                     End If
                 Next

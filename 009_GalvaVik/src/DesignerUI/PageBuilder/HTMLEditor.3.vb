@@ -155,7 +155,7 @@ Namespace DesignerUI.PageBuilder
                     isSingleItem = True
                 End If
 
-                Dim selectedItem As BaseItem = Me.SelectedItem(False)
+                Dim selectedItem As BaseItem = Me.MostRecentlySelectedItem(False)
 
                 ' A Hashtable lookup with a Nothing key throws, so an empty key is used instead.
                 If IsNothing(_lastToolboxTarget) Then

@@ -157,10 +157,10 @@ Namespace DesignerUI.PageBuilder
 
                 FieldPropertiesDialog.TurnOnCurrentCulture()
 
-                If IsNothing(Me.Item(False)) Then
+                If IsNothing(Me.MostRecentlySelectedItem(False)) Then
                     UpdateSourceText(Nothing)
                 Else
-                    UpdateSourceText(Me.Item(False).ID)
+                    UpdateSourceText(Me.MostRecentlySelectedItem(False).ID)
                 End If
 
 

@@ -799,7 +799,7 @@ Namespace DesignerUI.PageBuilder
             _selected = value
           End If
           If value Then
-            Me.Editor(False) = Me
+            Me.Editor.MostRecentlySelectedItem(False) = Me
           End If
         End Set
       End Property

@@ -286,7 +286,7 @@ Namespace DesignerUI.PageBuilder
                         ' New cells are selected unless the caller keeps the current selection.
                         ' The first new nested cell fills Editor(False) only if it is empty.
                         If Not preserveSelection Then newCell.Selected = True
-                        If IsNothing(Editor(False)) Then Editor(False) = newCell
+                        If IsNothing(Editor.MostRecentlySelectedItem(False)) Then Editor.MostRecentlySelectedItem(False) = newCell
                         Dim newNestedCell As NestedHTMLItem
                         newNestedCell = CType(newCell, NestedHTMLItem)
                         ' Dropping ROWSPAN makes each copied cell one row high, whatever the model
@@ -351,8 +351,8 @@ Namespace DesignerUI.PageBuilder
                         modelItem = CType(modelCell, NestedHTMLItem)
                         If Not IsNothing(newItem) AndAlso newItem.IsNested Then
                             If Not preserveSelection Then newItem.Selected = True
-                            If IsNothing(Me.Editor(False)) Then
-                                Me.Editor(False) = newItem
+                            If IsNothing(Me.Editor.MostRecentlySelectedItem(False)) Then
+                                Me.Editor.MostRecentlySelectedItem(False) = newItem
                             End If
                             ' The copy is one column wide even when the model cell spans several.
                             newItem.RemoveAttribute("COLSPAN")

@@ -252,7 +252,7 @@ Namespace DesignerUI.PageBuilder
                     If renderIt Then
                         ' The call to render the html below should do the "ShowSelectedItems"
                         ' based on attributes on the items themselves.
-                        SelectedItem(False) = Nothing
+                        MostRecentlySelectedItem(False) = Nothing
                     Else
                         ' Forget the most recently selected item without rendering.
                         _mostRecentlySelectedItem = Nothing
@@ -333,7 +333,7 @@ Namespace DesignerUI.PageBuilder
                     ' empty goalLabelText matches such items.
                     labText = ""
                     gt = CType(theItem, HTMLItem)
-                    Dim fieldLabel As String = gt.Item("NAME")
+                    Dim fieldLabel As String = gt("NAME")
                     If fieldLabel <> "" Then
                         Dim compositor As ComponentAttributeGroup = PagePropertiesPageUtils.GetCompositor(Me.ComponentBinding, fieldLabel)
                         If (Not IsNothing(compositor)) AndAlso compositor.IsPropertyExists(PrefixTextDateFilter, True) Then
@@ -429,7 +429,7 @@ Namespace DesignerUI.PageBuilder
                     ' the reload the panel is found again by NAME and its collapsed state is
                     ' reapplied.
                     startTag = CType(_lookupTable(panelStartTagID), HTMLItem)
-                    startTagName = startTag.Item("NAME")
+                    startTagName = startTag("NAME")
                     itemWasInCollapsedState = startTag.IsTagCollapsed
 
                     ' Retrieve the list of items that needs to be removed.
@@ -598,7 +598,7 @@ Namespace DesignerUI.PageBuilder
                             ' by default.
                             Dim theTexty As Boolean
                             Dim textTextItem As TextItem = CType(item, TextItem)
-                            theTexty = textTextItem.Texty(True)
+                            theTexty = Not textTextItem.IsWhiteSpace(True)
                             Return theTexty
                         End If
                     Else
@@ -610,7 +610,7 @@ Namespace DesignerUI.PageBuilder
                         Else
                             ' Regardless of which case it is, figure out if this thing is texty.
                             Dim textTextItem As TextItem = CType(item, TextItem)
-                            If textTextItem.Texty(True) Then
+                            If Not textTextItem.IsWhiteSpace(True) Then
                                 Return True
                             End If
                         End If
@@ -824,7 +824,7 @@ Namespace DesignerUI.PageBuilder
 
             ' Get the item (if no item is passed in, assume we want to toggle the selected item).
             If IsNothing(item) Then
-                item = SelectedItem(False)
+                item = MostRecentlySelectedItem(False)
             End If
 
             ' Find the start tag of the panel containing the item.

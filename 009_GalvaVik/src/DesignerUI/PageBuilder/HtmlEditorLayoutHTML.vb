@@ -33,7 +33,7 @@ Partial Friend Class HTMLEditor
                     ' when they are included.
                     If result <> "" Then result &= ";"
                     nextHTMLObject = DirectCast(nextObject, HTMLItem)
-                    Dim name As String = nextHTMLObject.NameInHTMLObject
+                    Dim name As String = nextHTMLObject("NAME")
                     If name <> "" Then
                         result &= name
                     Else
@@ -67,7 +67,7 @@ Partial Friend Class HTMLEditor
             If nextObject.IsAPanel Then
                 If nextObject.IsTagCollapsed Then
                     Dim nextHTMLObject As HTMLItem = DirectCast(dictionaryEntry.Value, HTMLItem)
-                    Dim name As String = nextHTMLObject.NameInHTMLObject
+                    Dim name As String = nextHTMLObject("NAME")
                     If name <> "" Then
                         If result <> "" Then result &= ";"
                         result &= name
@@ -347,7 +347,7 @@ Partial Friend Class HTMLEditor
         Dim pageOrGrandText As String
         Dim remainingCount As Integer = 0
         Dim htmlTotalItem As HTMLItem = DirectCast(totalItem, HTMLItem)
-        If htmlTotalItem.ScopeInHTMLObject = "CurrentPage" Then
+        If htmlTotalItem("SCOPE") = "CurrentPage" Then
             pageOrGrandText = pageTotalLabel
             remainingCount = totalItem.RecordPanel.HowManyPageTotalsRemain(Not _finishProcessingInProgress)
         Else
@@ -370,8 +370,8 @@ Partial Friend Class HTMLEditor
         Dim tableName As String = ""
         Dim fieldName As String = ""
         Dim filterFormat As FilterInfo.FilterFormatType = FilterInfo.FilterFormatType.AboveTable
-        GetTableName(filterItem.NameInHTMLObject, tableName)
-        GetFieldName(filterItem.NameInHTMLObject, fieldName)
+        GetTableName(filterItem("NAME"), tableName)
+        GetFieldName(filterItem("NAME"), fieldName)
         Dim filterFieldItem As BaseItem = Nothing
         Dim corrFVFLItem As BaseItem = FindCorrespondingFieldValue(filterItem.RecordPanel, tableName, fieldName)
         If Not IsNothing(corrFVFLItem) Then
@@ -432,13 +432,13 @@ Partial Friend Class HTMLEditor
                             End If
                         Case "GEN:BUTTON"
                             Dim corrHTMLItem As HTMLItem = DirectCast(corrItem, HTMLItem)
-                            If corrHTMLItem.NameInHTMLObject.IndexOf("FilterButton", StringComparison.InvariantCulture) >= 0 Then
+                            If corrHTMLItem("NAME").IndexOf("FilterButton", StringComparison.InvariantCulture) >= 0 Then
                                 corrItem.Selected = True
                             End If
                         Case "DIV"
                             If corrItem.IsStartTag Then
                                 Dim corrHTMLItem As HTMLItem = DirectCast(corrItem, HTMLItem)
-                                If corrHTMLItem.ClassInHTMLObject = "columnHeaderFilterPadding" Then
+                                If corrHTMLItem("CLASS") = "columnHeaderFilterPadding" Then
                                     corrItem.Selected = True
                                 End If
                             Else
@@ -488,12 +488,12 @@ Partial Friend Class HTMLEditor
                 ' the whole lookup table for each selected GEN item.
                 If nextObject.TagName.StartsWith("GEN:") Then
                     Dim nextHTMLObject As HTMLItem = DirectCast(nextObject, HTMLItem)
-                    Dim name As String = nextHTMLObject.NameInHTMLObject
+                    Dim name As String = nextHTMLObject("NAME")
                     For Each nextEntry As DictionaryEntry In _lookupTable
                         Dim testObject As BaseItem = DirectCast(nextEntry.Value, BaseItem)
                         If testObject.TagName.StartsWith("GEN:") Then
                             Dim testHTMLObject As HTMLItem = DirectCast(testObject, HTMLItem)
-                            If testHTMLObject.ID <> nextHTMLObject.ID AndAlso testHTMLObject.NameInHTMLObject = name Then
+                            If testHTMLObject.ID <> nextHTMLObject.ID AndAlso testHTMLObject("NAME") = name Then
                                 testHTMLObject.IsDirty = True
                             End If
                         End If
