@@ -577,7 +577,7 @@ Namespace DesignerUI.PageBuilder
         ''' <summary>
         ''' Decides whether a neighbour is pulled into the selection regardless of what lies beyond
         ''' it. The walk passes acceptNonWhitespace as True until it has passed a BR on that side.
-        ''' After that, a text item is bundled only if Texty(True) is True.
+        ''' After that, a text item is bundled only if it holds text other than white space.
         ''' </summary>
         Private Function IsTagAlwaysBundled(ByVal item As BaseItem, ByVal startingItem As BaseItem, ByVal acceptNonWhitespace As Boolean) As Boolean
 
