@@ -719,7 +719,7 @@ ignoreThis:
 
 
                         If isSelectable = True Then
-                            Dim findRecord As BaseClasses.Data.RecordInfo = MyBase.Editor.FindRecordFromItemID(ID)
+                            Dim findRecord As RecordInfo = MyBase.Editor.FindRecordFromItemID(ID)
                             ' The panel test comes first, so a panel outside a hidden special
                             ' group stays selectable even in a placeholder record.
                             If IsAPanel AndAlso Not IsGroupAHiddenSpecialOne Then
