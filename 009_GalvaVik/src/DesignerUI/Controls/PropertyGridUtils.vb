@@ -488,6 +488,20 @@ Public Module PropertyGridUtils
             End If
         End If
     End Sub
+
+    ''' <summary>
+    ''' The dictionary behind one expandable group row of the property grid: each descriptor of
+    ''' the group under its own name, in order, so that a nested DictionaryPropertyGridAdapter
+    ''' lists them as they are. groupName is the row the group is shown under.
+    ''' </summary>
+    Function CreateExpandableObject(ByVal descriptors As ArrayList, ByVal groupName As String) As IDictionary
+        Dim expandable As New Specialized.OrderedDictionary()
+        For Each descriptor As PropertyDescriptor In descriptors
+            expandable(descriptor.Name) = descriptor
+        Next
+        Return expandable
+    End Function
+
 End Module
 
 ''' <summary>

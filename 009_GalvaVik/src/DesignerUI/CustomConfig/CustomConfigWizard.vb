@@ -397,10 +397,10 @@ Friend Class CustomConfigWizard
                     iddefault = idname
                 End If
 
-                Dim uniqueId As String = PageBuilder.HTMLEditor.GetUniqueCustomName(1, iddefault, MasterDict, "")
+                Dim uniqueId As String = PageBuilder.PageUtils.GetUniqueCustomName(1, iddefault, MasterDict, "")
                 ' The name is reserved at once so the next id in this loop cannot receive the same
                 ' name.
-                PageBuilder.HTMLEditor.AddToCustomNames(uniqueId, MasterDict)
+                PageBuilder.PageUtils.AddToCustomNames(uniqueId, MasterDict)
 
                 ' A duplicate default only raises a message; the first mapping is kept and the
                 ' loop goes on.
@@ -462,8 +462,8 @@ Friend Class CustomConfigWizard
         Dim myID As String = myGroup
 
         For Each ccCode As CodeFragment In codes
-            myID = PageBuilder.HTMLEditor.GetUniqueCustomName(1, myID, MasterDict, "")
-            PageBuilder.HTMLEditor.AddToCustomNames(myID, MasterDict)
+            myID = PageBuilder.PageUtils.GetUniqueCustomName(1, myID, MasterDict, "")
+            PageBuilder.PageUtils.AddToCustomNames(myID, MasterDict)
 
             Dim cb As CodeBlock = New CodeBlock(myID, gr, flname, oldIDmap, True)
             ' The first block is given no group, and each later block reuses the group of the
@@ -738,8 +738,8 @@ Friend Class CustomConfigWizard
         Dim idmap As New Hashtable
 
         Dim myID As String = NamingPolicy.GetCustomDefaultName(flname)
-        myID = PageBuilder.HTMLEditor.GetUniqueCustomName(1, myID, MasterDict, "")
-        PageBuilder.HTMLEditor.AddToCustomNames(myID, MasterDict)
+        myID = PageBuilder.PageUtils.GetUniqueCustomName(1, myID, MasterDict, "")
+        PageBuilder.PageUtils.AddToCustomNames(myID, MasterDict)
 
         flname = FileUtils.GetRelativePathFromFullPath(SharedUtils.GetDesignerPath("", ""), flname)
         Dim cb As CodeBlock = New CodeBlock(myID, mygroup, flname, PanelIDmap, visible)

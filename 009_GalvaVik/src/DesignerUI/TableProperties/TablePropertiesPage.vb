@@ -1351,7 +1351,6 @@ Friend Class TablePropertiesPage
         Try
             Dim selectedTable As String = ""
             Dim tableAdded As Boolean = False
-            Dim myApp As XmlApplicationDefinition
 
             ' An invalid table name only warns. Validation still continues into ValidateDialog,
             ' and that result is what gets returned.
