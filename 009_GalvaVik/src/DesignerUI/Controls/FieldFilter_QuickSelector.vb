@@ -125,7 +125,7 @@ Namespace DesignerUI.Controls
                         fieldName = comp.FieldName
                     End If
                     If tableName <> "" AndAlso fieldName <> "" Then
-                        Dim parentTable As XmlTableDefinition = SchemaMgr.GetCurrentlyLinkedTableDefinition(tableName)
+                        Dim parentTable As XmlTableDefinition = Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(tableName)
                         If Not parentTable Is Nothing Then
                             Dim col As ColumnDefinition = parentTable.GetColumnByAnyName(fieldName)
                             If Not col Is Nothing Then
@@ -133,8 +133,8 @@ Namespace DesignerUI.Controls
                                 ' comes from the referenced table, not the table holding the key
                                 ' column. For example, a customer id field in an orders table
                                 ' yields the customers table's quick selector path.
-                                If col.GetInUsedFKs(SchemaMgr, False, ForeignKey.ForeignKeyType.Explicit).Count > 0 Then
-                                    parentTable = SchemaMgr.GetCurrentlyLinkedTableDefinition(col.ForeignKeyTable)
+                                If col.GetInUsedFKs(Common.SchemaMgr, False, ForeignKey.ForeignKeyType.Explicit).Count > 0 Then
+                                    parentTable = Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(col.ForeignKeyTable)
                                 End If
                                 Return parentTable.QSPath
                             End If
@@ -168,7 +168,7 @@ Namespace DesignerUI.Controls
                 Dim colDef As ColumnDefinition
                 ' The query wizard helper resolves the table and column from the attribute group.
                 ' If either is missing, the row is left empty rather than showing the placeholder.
-                QueryWizardFieldStep.GetSelectedTableDefAndColDef(tableDef, colDef, comp, SchemaMgr)
+                QueryWizardFieldStep.GetSelectedTableDefAndColDef(tableDef, colDef, comp, Common.SchemaMgr)
                 If (tableDef Is Nothing OrElse colDef Is Nothing) Then
                     Return ""
                 Else
