@@ -35,7 +35,6 @@ Namespace DesignerUI.Main
 
 #End Region
 
-		Private Const WM_SYSCOMMAND As Integer = &H112
 
 
 #Region "Exit"

@@ -64,7 +64,7 @@ Partial Friend Class MainForm
         End If
         strDesignerName = SharedUtils.GetCodePath()
 
-        Dim strVersion As String = SharedUtils.GetVersion()
+        Dim strVersion As String = SharedUtils.GetVersion().ToString()
 
         'Load images (must be before InitializeMainToolBar and others),
         'initialize the toolbar, menus, tab control and output area
