@@ -401,7 +401,7 @@ Namespace DesignerUI
             SaveTrack(myLocation, "AddVFK", "Clicked")
 
             Dim connectionlist() As DatabaseConnection = GetConnectionList()
-            Dim dlg As New GalvaVik.DesignerUI.Dialogs.AddVFKAdvancedSelection(appwiz.SchemaMgr, connectionlist, _tableDefinitionMap)
+            Dim dlg As New GalvaVik.DesignerUI.Dialogs.VirtualForeignKeyDialog(appwiz.SchemaMgr, connectionlist, _tableDefinitionMap)
             dlg.ShowDialog()
 
             If dlg.DialogResult = Windows.Forms.DialogResult.OK Then
