@@ -1,11 +1,12 @@
 Imports System.ComponentModel
+Imports PropertyGridValues = GalvaVik.Designer.Cdf.Constants.PropertyGridValues
 
 Namespace DesignerUI.Controls
 
 ''' <summary>
-''' "Default" leaves the setting to the application generation options; True and False set it.
+''' A drop-down of the property grid that offers only the values GetValues gives.
 ''' </summary>
-Public Class AdvanceBooleanConverter
+Public MustInherit Class FixedListConverter
    Inherits StringConverter
 
    Public Overrides Function GetStandardValuesSupported(ByVal context As System.ComponentModel.ITypeDescriptorContext) As Boolean
@@ -17,7 +18,19 @@ Public Class AdvanceBooleanConverter
    End Function
 
    Public Overrides Function GetStandardValues(ByVal context As System.ComponentModel.ITypeDescriptorContext) As StandardValuesCollection
-      Return New StandardValuesCollection(New String() {"Default", "True", "False"})
+      Return New StandardValuesCollection(GetValues())
+   End Function
+
+   Protected MustOverride Function GetValues() As String()
+End Class
+
+''' <summary>
+''' "Default" leaves the setting to the application generation options; True and False set it.
+''' </summary>
+Public Class AdvanceBooleanConverter
+   Inherits FixedListConverter
+   Protected Overrides Function GetValues() As String()
+      Return New String() {"Default", "True", "False"}
    End Function
 End Class
 
@@ -25,34 +38,84 @@ End Class
 ''' The display behaviours of an ASP.NET validator.
 ''' </summary>
 Public Class RequiredValidatorDisplayConverter
-   Inherits StringConverter
-
-   Public Overrides Function GetStandardValuesSupported(ByVal context As System.ComponentModel.ITypeDescriptorContext) As Boolean
-      Return True
-   End Function
-
-   Public Overrides Function GetStandardValuesExclusive(ByVal context As System.ComponentModel.ITypeDescriptorContext) As Boolean
-      Return True
-   End Function
-
-   Public Overrides Function GetStandardValues(ByVal context As System.ComponentModel.ITypeDescriptorContext) As StandardValuesCollection
-      Return New StandardValuesCollection([Enum].GetNames(GetType(System.Web.UI.WebControls.ValidatorDisplay)))
+   Inherits FixedListConverter
+   Protected Overrides Function GetValues() As String()
+      Return [Enum].GetNames(GetType(System.Web.UI.WebControls.ValidatorDisplay))
    End Function
 End Class
 
 Public Class InitialRowDisplayStyleConverter
-   Inherits StringConverter
-
-   Public Overrides Function GetStandardValuesSupported(ByVal context As System.ComponentModel.ITypeDescriptorContext) As Boolean
-      Return True
+   Inherits FixedListConverter
+   Protected Overrides Function GetValues() As String()
+      Return [Enum].GetNames(GetType(Designer.InitialRowDisplayStyleType))
    End Function
+End Class
 
-   Public Overrides Function GetStandardValuesExclusive(ByVal context As System.ComponentModel.ITypeDescriptorContext) As Boolean
-      Return True
+''' <summary>
+''' Single or multiple selection of a list, as ConvertToListControl reads it.
+''' </summary>
+Public Class SelectorModeConverter
+   Inherits FixedListConverter
+   Protected Overrides Function GetValues() As String()
+      Return [Enum].GetNames(GetType(System.Web.UI.WebControls.ListSelectionMode))
    End Function
+End Class
 
-   Public Overrides Function GetStandardValues(ByVal context As System.ComponentModel.ITypeDescriptorContext) As StandardValuesCollection
-      Return New StandardValuesCollection([Enum].GetNames(GetType(Designer.InitialRowDisplayStyleType)))
+''' <summary>
+''' The choices of the charts wizard for what a bar shows.
+''' </summary>
+Public Class ShowInsideBarConverter
+   Inherits FixedListConverter
+   Protected Overrides Function GetValues() As String()
+      Return New String() {"Label inside bar", "Value at bar end", "Nothing"}
+   End Function
+End Class
+
+''' <summary>
+''' The statistics a table statistic computes (TableStatisticStyleBinder).
+''' </summary>
+Public Class TableStatisticQueryFunctionConverter
+   Inherits FixedListConverter
+   Protected Overrides Function GetValues() As String()
+      Return New String() {"Count", "Sum"}
+   End Function
+End Class
+
+''' <summary>
+''' The operators of a search filter, as the search step stores them.
+''' </summary>
+Public Class SearchOperatorConverter
+   Inherits FixedListConverter
+   Protected Overrides Function GetValues() As String()
+      Return New String() {"Contains", "Equals", "Starts_With", "Ends_With"}
+   End Function
+End Class
+
+''' <summary>
+''' How child panels are laid out (the tab container generator knows Tabbed and Stacked).
+''' </summary>
+Public Class TabConverter
+   Inherits FixedListConverter
+   Protected Overrides Function GetValues() As String()
+      Return New String() {"Tabbed", "Stacked"}
+   End Function
+End Class
+
+Public Class AutoTypeAheadSearchConverter
+   Inherits FixedListConverter
+   Protected Overrides Function GetValues() As String()
+      Dim values As New List(Of String)({"Default"})
+      values.AddRange(PropertyGridValues.AutoTypeAheadSearchValueList)
+      Return values.ToArray()
+   End Function
+End Class
+
+Public Class AutoTypeAheadDisplayFoundTextConverter
+   Inherits FixedListConverter
+   Protected Overrides Function GetValues() As String()
+      Dim values As New List(Of String)({"Default"})
+      values.AddRange(PropertyGridValues.AutoTypeAheadDisplayFoundTextValueList)
+      Return values.ToArray()
    End Function
 End Class
 
@@ -60,7 +123,7 @@ End Class
 ''' The data sources of the chart's container, as the chart last set them (Chart.New).
 ''' </summary>
 Public Class DataSouceListConverter
-   Inherits StringConverter
+   Inherits FixedListConverter
 
    Private Shared _dataSources As String() = New String() {}
 
@@ -68,16 +131,8 @@ Public Class DataSouceListConverter
       _dataSources = dataSources
    End Sub
 
-   Public Overrides Function GetStandardValuesSupported(ByVal context As System.ComponentModel.ITypeDescriptorContext) As Boolean
-      Return True
-   End Function
-
-   Public Overrides Function GetStandardValuesExclusive(ByVal context As System.ComponentModel.ITypeDescriptorContext) As Boolean
-      Return True
-   End Function
-
-   Public Overrides Function GetStandardValues(ByVal context As System.ComponentModel.ITypeDescriptorContext) As StandardValuesCollection
-      Return New StandardValuesCollection(_dataSources)
+   Protected Overrides Function GetValues() As String()
+      Return _dataSources
    End Function
 End Class
 
@@ -85,7 +140,7 @@ End Class
 ''' The chart controls of the chart's container that may consume it, as the chart last set them.
 ''' </summary>
 Public Class ConsumerListConverter
-   Inherits StringConverter
+   Inherits FixedListConverter
 
    Private Shared _consumers As String() = New String() {}
 
@@ -93,16 +148,8 @@ Public Class ConsumerListConverter
       _consumers = consumers
    End Sub
 
-   Public Overrides Function GetStandardValuesSupported(ByVal context As System.ComponentModel.ITypeDescriptorContext) As Boolean
-      Return True
-   End Function
-
-   Public Overrides Function GetStandardValuesExclusive(ByVal context As System.ComponentModel.ITypeDescriptorContext) As Boolean
-      Return True
-   End Function
-
-   Public Overrides Function GetStandardValues(ByVal context As System.ComponentModel.ITypeDescriptorContext) As StandardValuesCollection
-      Return New StandardValuesCollection(_consumers)
+   Protected Overrides Function GetValues() As String()
+      Return _consumers
    End Function
 End Class
 
