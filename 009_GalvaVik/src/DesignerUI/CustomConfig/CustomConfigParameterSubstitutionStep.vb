@@ -439,7 +439,7 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
       Return _resourceList
     Catch ex As Exception
       ex = New Exception("Error initializing resource list for application " & ApplicationFunctions.GetApplicationName, ex)
-      Designer.CommonUtils.LogException(ex, , "CustomConfigParameterSubstitutionStep.GetResourceList()")
+      Designer.CommonUtils.LogException(ex, "", "CustomConfigParameterSubstitutionStep.GetResourceList()")
     End Try
 
   End Function
@@ -1793,7 +1793,7 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
 
     Catch ex As Exception
       ex = New Exception("Error initializing resource list for application " & ApplicationFunctions.GetApplicationName, ex)
-      Designer.CommonUtils.LogException(ex, , "ResourcePickerDropDownList.InitializeResourceList()")
+      Designer.CommonUtils.LogException(ex, "", "ResourcePickerDropDownList.InitializeResourceList()")
     End Try
   End Sub
 
