@@ -434,7 +434,7 @@ Namespace Designer
                     ' BeginInvoke posts the batch to the main form's UI thread and returns without
                     ' waiting, so this method can run off that thread. It throws if the main
                     ' form's window handle has not been created yet.
-                    MainForm.Instance.BeginInvoke(New MainForm.AddStatusMessageDelegate(AddressOf MainForm.Instance.AddStatusMessage), New Object() {statusMessageList.ToArray})
+                    MainForm.Instance.BeginInvoke(MainForm.Instance.AddStatusMessage, New Object() {statusMessageList.ToArray})
                 End If
                 ' An empty result is returned as Nothing rather than an empty dictionary. The same
                 ' happens for a missing folder, so callers must test for Nothing.

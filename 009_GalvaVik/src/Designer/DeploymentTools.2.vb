@@ -274,7 +274,7 @@ Namespace Designer
                     GC.Collect()
                     ' Invoke runs RefreshTree on the main form's UI thread and waits for it to
                     ' finish.
-                    MainForm.Instance.Invoke(CType(AddressOf MainForm.Instance.RefreshTree, System.Windows.Forms.MethodInvoker))
+                    MainForm.Instance.Invoke(MainForm.Instance.RefreshTree)
                 Catch ex As Exception
                 End Try
                 ApplicationFunctions.TestForBuildReset()

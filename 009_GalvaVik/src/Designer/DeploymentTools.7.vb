@@ -125,7 +125,7 @@ Namespace Designer
                     ' BeginInvoke posts the message to the UI thread without waiting, so the build
                     ' thread never blocks on the form. It throws if the form's handle is gone, and
                     ' then this warning is dropped.
-                    mainWindow.BeginInvoke(New MainForm.AddStatusMessageDelegate(AddressOf mainWindow.AddStatusMessage), New Object() {New StatusMessageEventArgs() {statArgs}})
+                    mainWindow.BeginInvoke(mainWindow.AddStatusMessage, New Object() {New StatusMessageEventArgs() {statArgs}})
                 Catch ex As Exception
                     'Can ignore because we can lose one message in an obvious case
                 End Try

@@ -111,7 +111,7 @@ Namespace DesignerUI
             End If
             ' Invoke marshals the unlock onto the UI thread, so this can be called from the worker
             ' as well.
-            mainWindow.Invoke(New MainForm.UnLockDesignerUIDelegate(AddressOf mainWindow.UnLockDesignerUI))
+            mainWindow.Invoke(mainWindow.UnLockDesignerUI)
         End Sub
 
         ''' <summary>
@@ -458,12 +458,12 @@ Namespace DesignerUI
                 Else
                     If runAfterBuild Then
                         If IsNothing(startPageUrl) OrElse startPageUrl = "" Then
-                            MainForm.Instance.Invoke(New MainForm.RunApplicationDelegate(AddressOf MainForm.Instance.RunApplication))
+                            MainForm.Instance.Invoke(MainForm.Instance.RunApplication)
                         Else
                             ' RunCurrentPage takes no argument, so the page URL is handed over
                             ' through the shared _gotoPageUrl field.
                             _gotoPageUrl = startPageUrl
-                            MainForm.Instance.Invoke(New MainForm.RunCurrentPageDelegate(AddressOf MainForm.Instance.RunCurrentPage))
+                            MainForm.Instance.Invoke(MainForm.Instance.RunCurrentPage)
                         End If
                     End If
                     If Not IsNothing(wait) Then
@@ -478,7 +478,7 @@ Namespace DesignerUI
                             buildDlg.Close()
                         End If
                     End If
-                    MainForm.Instance.Invoke(New MainForm.RaiseBuildCompleteEventDelegate(AddressOf MainForm.Instance.RaiseBuildCompleteEvent), Nothing, New BuildCompleteEventArgs(True, buildCurrentPage))
+                    MainForm.Instance.Invoke(MainForm.Instance.RaiseBuildCompleteEvent, Nothing, New BuildCompleteEventArgs(True, buildCurrentPage))
                 End If
                 ' True means the checks passed and the build was started or not needed. The
                 ' build's own success is reported through BuildCompleteEventArgs.
@@ -494,7 +494,7 @@ Namespace DesignerUI
         ''' foreground thread, so the process stays alive until it ends.
         ''' </summary>
         Friend Shared Sub StartCompileThread(ByVal wait As AutoResetEvent, ByVal runAfterBuild As Boolean, ByVal messageDelegate As GalvaVik.Designer.StatusMessageEventHandler, ByVal incrementDelegate As GalvaVik.Designer.BuildStatusDialog.IncrementCounterDelegate)
-            MainForm.Instance.Invoke(New MainForm.RaiseBuildStartEventDelegate(AddressOf MainForm.Instance.RaiseBuildStartEvent), Nothing)
+            MainForm.Instance.Invoke(MainForm.Instance.RaiseBuildStartEvent, Nothing)
             _wait = wait
             _messageDelegate = messageDelegate
             _incrementDelegate = incrementDelegate
@@ -509,7 +509,7 @@ Namespace DesignerUI
         End Sub
 
         Friend Shared Sub StartBuildThread(ByVal wait As AutoResetEvent, ByVal buildAll As Boolean, ByVal generateDeploymentInstaller As Boolean, ByVal runAfterBuild As Boolean, ByVal startPageUrl As String, ByVal usePreCompilation As Boolean, ByVal messageDelegate As GalvaVik.Designer.StatusMessageEventHandler, ByVal incrementDelegate As GalvaVik.Designer.BuildStatusDialog.IncrementCounterDelegate, ByVal enableCancelButtonDelegate As GalvaVik.Designer.BuildStatusDialog.EnableCancelButtonDelegate, Optional ByVal buildCurrentPage As Boolean = False)
-            MainForm.Instance.Invoke(New MainForm.RaiseBuildStartEventDelegate(AddressOf MainForm.Instance.RaiseBuildStartEvent), Nothing)
+            MainForm.Instance.Invoke(MainForm.Instance.RaiseBuildStartEvent, Nothing)
             _wait = wait
             _buildAll = buildAll
             _buildCurrentPage = buildCurrentPage
@@ -615,7 +615,7 @@ Namespace DesignerUI
                 CancelableThread = Nothing
                 ' Invoke blocks the worker until RunApplication returns on the UI thread.
                 If success AndAlso _runAfterBuild Then
-                    mainWindow.Invoke(New MainForm.RunApplicationDelegate(AddressOf mainWindow.RunApplication))
+                    mainWindow.Invoke(mainWindow.RunApplication)
                 End If
                 If Not IsNothing(_wait) Then
                     If Not _wait.SafeWaitHandle Is Nothing AndAlso Not _wait.SafeWaitHandle.IsClosed Then
@@ -624,7 +624,7 @@ Namespace DesignerUI
                 End If
                 ' prevent a fun problem that occurs between from re to in progess...
                 If Not MainForm.Instance Is Nothing AndAlso Not MainForm.Exiting Then
-                    MainForm.Instance.Invoke(New MainForm.RaiseBuildCompleteEventDelegate(AddressOf MainForm.Instance.RaiseBuildCompleteEvent), Nothing, New BuildCompleteEventArgs(success, True))
+                    MainForm.Instance.Invoke(MainForm.Instance.RaiseBuildCompleteEvent, Nothing, New BuildCompleteEventArgs(success, True))
                 End If
                 ' Errors go to the status window only when no build dialog was shown.
                 ' BuildDialogShown is reset only in this branch.
@@ -668,7 +668,7 @@ Namespace DesignerUI
                 CacheUtils.EnabledCachingForBuild = False
                 CancelableThread = Nothing
                 If success AndAlso _runAfterBuild Then
-                    mainWindow.Invoke(New MainForm.RunApplicationDelegate(AddressOf mainWindow.RunApplication))
+                    mainWindow.Invoke(mainWindow.RunApplication)
                 End If
                 If Not IsNothing(_wait) Then
                     If Not _wait.SafeWaitHandle Is Nothing AndAlso Not _wait.SafeWaitHandle.IsClosed Then
@@ -677,7 +677,7 @@ Namespace DesignerUI
                 End If
                 ' prevent a fun problem that occurs between from re to in progess...
                 If Not MainForm.Instance Is Nothing AndAlso Not MainForm.Exiting Then
-                    MainForm.Instance.Invoke(New MainForm.RaiseBuildCompleteEventDelegate(AddressOf MainForm.Instance.RaiseBuildCompleteEvent), Nothing, New BuildCompleteEventArgs(success, _buildCurrentPage))
+                    MainForm.Instance.Invoke(MainForm.Instance.RaiseBuildCompleteEvent, Nothing, New BuildCompleteEventArgs(success, _buildCurrentPage))
                 End If
                 If Not success AndAlso Not BuildDialogShown Then
                     For Each str As String In Errors

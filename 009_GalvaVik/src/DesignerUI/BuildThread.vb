@@ -29,8 +29,7 @@ Namespace DesignerUI
                 args(1) = _appwiz
                 args(2) = handle
                 GalvaVik.DesignerUI.Main.MainForm.Instance.Invoke( _
-                    New GalvaVik.DesignerUI.Main.MainForm.ProcessBuildApplicationOnAppwizPropDelegate( _
-                    AddressOf GalvaVik.DesignerUI.Main.MainForm.Instance.ProcessBuildApplicationOnAppwizProp), _
+                    GalvaVik.DesignerUI.Main.MainForm.Instance.ProcessBuildApplicationOnAppwizProp, _
                     args)
 
                 ' Blocks until the handle passed in args(2) is signaled. If nothing sets it, this
@@ -44,8 +43,7 @@ Namespace DesignerUI
                 Dim args1(0) As Object
                 args1(0) = _buildDlg
                 GalvaVik.DesignerUI.Main.MainForm.Instance.Invoke( _
-                    New GalvaVik.DesignerUI.Main.MainForm.ProcessingDoneDelegate( _
-                    AddressOf GalvaVik.DesignerUI.Main.MainForm.Instance.ProcessingDone), args1)
+                    GalvaVik.DesignerUI.Main.MainForm.Instance.ProcessingDone, args1)
             End Try
         End Sub
     End Class

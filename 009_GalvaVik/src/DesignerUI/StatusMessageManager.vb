@@ -84,7 +84,7 @@ Friend Class StatusMessageManager
             ' CObj passes the array as one argument; otherwise BeginInvoke would treat it as its
             ' own argument list and spread the messages out. BeginInvoke queues the call on the UI
             ' thread without blocking the raising thread.
-            _mf.BeginInvoke(New MainForm.AddStatusMessageDelegate(AddressOf _mf.AddStatusMessage), CObj(filtered.ToArray))
+            _mf.BeginInvoke(_mf.AddStatusMessage, CObj(filtered.ToArray))
         Catch ex As Exception
 
         End Try

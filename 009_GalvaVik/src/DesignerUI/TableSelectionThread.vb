@@ -49,7 +49,7 @@ Namespace DesignerUI
                     ' BeginInvoke posts the warning to the main form without waiting. Any
                     ' exception from posting is ignored, so a warning cannot abort page creation.
                     Try
-                        Main.MainForm.Instance.BeginInvoke(New Main.MainForm.AddStatusMessageDelegate(AddressOf Main.MainForm.Instance.AddStatusMessage), New Object() {New Designer.StatusMessageEventArgs() {statusMsg}})
+                        Main.MainForm.Instance.BeginInvoke(Main.MainForm.Instance.AddStatusMessage, New Object() {New Designer.StatusMessageEventArgs() {statusMsg}})
                     Catch ex As Exception
                     End Try
                 Next
