@@ -61,7 +61,7 @@ Namespace DesignerUI.Controls
         System.ComponentModel.DisplayName(PropertyGridConstant.SecurityDisplay), _
         System.ComponentModel.Editor(GetType(GalvaVik.DesignerUI.PropertyUITypeEditor), GetType(System.Drawing.Design.UITypeEditor))> Public Property Security() As Object
             Get
-                Return GalvaVik.DesignerUI.PropertyGridUtils.GetSecurityText(comp)
+                Return GalvaVik.DesignerUI.Controls.PropertyGridUtils.GetSecurityText(comp)
             End Get
             Set(ByVal value As Object)
                 'We've delegated the functionality of this property to the PropertyUITypeEditor

@@ -41,7 +41,7 @@ Public ReadOnly Property ControlType() As Object
     System.ComponentModel.Editor(GetType(GalvaVik.DesignerUI.PropertyUITypeEditor), GetType(System.Drawing.Design.UITypeEditor))> _
   Public Property Security() As Object
         Get
-            Return GalvaVik.DesignerUI.PropertyGridUtils.GetSecurityText(av)
+            Return GalvaVik.DesignerUI.Controls.PropertyGridUtils.GetSecurityText(av)
         End Get
         Set(ByVal Value As Object)
             'No real get since that happens in vb in control builder.

@@ -22,7 +22,7 @@ Partial Friend Class MainForm
 
     WebServerUtils.SetIIS(DesignerSettings.Current.RunUsingIIS)
 
-    If DesignerUI.Main.TabInterface.IsDesignAndPreviewTabSelected(False) Then
+    If TabInterface.IsDesignAndPreviewTabSelected(False) Then
       If DesignerUI.Main.MainForm.Instance.CurrentDesignAndPreviewPage Is Nothing Then
         DesignerUI.Main.MainForm.Instance.objPagePropertiesTabControl.RefreshDesignAndPreviewTab(False)
       End If
