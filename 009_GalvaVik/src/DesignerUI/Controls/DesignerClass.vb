@@ -106,7 +106,7 @@ DisplayName("Control type"), Description("The type of control to display.")> Pub
     ''' Always displays the literal "SELECT ..."; assigned values are discarded.
     ''' </summary>
     <Category("[Application generation]"), _
-     Editor(GetType(GalvaVik.DesignerUI.PropertyUITypeEditor), GetType(System.Drawing.Design.UITypeEditor)), _
+     Editor(GetType(GalvaVik.DesignerUI.Controls.PropertyUITypeEditor), GetType(System.Drawing.Design.UITypeEditor)), _
      Description("The SQL query used to generate the panel’s displayed results."), _
      DisplayName("SQL query")> _
      Public Property WhereClause() As Object

@@ -345,7 +345,7 @@ Page:
                 ' Ready-made descriptors are listed as they are, without grouping or added
                 ' attributes.
                 If entry.Value.GetType().Name = "DictionaryPropertyDescriptor" Then
-                    myPropertyInnerList = DirectCast(entry.Value, Global.DictionaryPropertyDescriptor)
+                    myPropertyInnerList = DirectCast(entry.Value, DictionaryPropertyDescriptor)
                 ElseIf entry.Value.GetType().Name = "Boolean" Then
                     ActionsInnerDescription = GetDescription(CType(entry.Key, String))
                     Dim attrs74(1) As Attribute

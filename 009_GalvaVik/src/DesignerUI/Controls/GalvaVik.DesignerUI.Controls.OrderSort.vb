@@ -59,7 +59,7 @@ Namespace DesignerUI.Controls
         <System.ComponentModel.Category(PropertyGridConstant.AttributeCategory), _
         System.ComponentModel.Description(PropertyGridConstant.SecurityDesc), _
         System.ComponentModel.DisplayName(PropertyGridConstant.SecurityDisplay), _
-        System.ComponentModel.Editor(GetType(GalvaVik.DesignerUI.PropertyUITypeEditor), GetType(System.Drawing.Design.UITypeEditor))> Public Property Security() As Object
+        System.ComponentModel.Editor(GetType(GalvaVik.DesignerUI.Controls.PropertyUITypeEditor), GetType(System.Drawing.Design.UITypeEditor))> Public Property Security() As Object
             Get
                 Return GalvaVik.DesignerUI.Controls.PropertyGridUtils.GetSecurityText(comp)
             End Get

@@ -38,7 +38,7 @@ Public ReadOnly Property ControlType() As Object
     <System.ComponentModel.DisplayName("Security"), _
     System.ComponentModel.Description("A semi-colon (';') separated list of permitted security role names."), _
     System.ComponentModel.Category("[Application generation]"), _
-    System.ComponentModel.Editor(GetType(GalvaVik.DesignerUI.PropertyUITypeEditor), GetType(System.Drawing.Design.UITypeEditor))> _
+    System.ComponentModel.Editor(GetType(GalvaVik.DesignerUI.Controls.PropertyUITypeEditor), GetType(System.Drawing.Design.UITypeEditor))> _
   Public Property Security() As Object
         Get
             Return GalvaVik.DesignerUI.Controls.PropertyGridUtils.GetSecurityText(av)
@@ -55,7 +55,7 @@ Public ReadOnly Property ControlType() As Object
     <System.ComponentModel.DisplayName("Custom properties"), _
     System.ComponentModel.Description("Additional user-defined properties passed through to the generated ASP.NET controls."), _
     System.ComponentModel.Category("[Application generation]"), _
-    System.ComponentModel.Editor(GetType(GalvaVik.DesignerUI.PropertyUITypeEditor), GetType(System.Drawing.Design.UITypeEditor))> _
+    System.ComponentModel.Editor(GetType(GalvaVik.DesignerUI.Controls.PropertyUITypeEditor), GetType(System.Drawing.Design.UITypeEditor))> _
     Public Property CustomAttributes() As Object
         Get
             Return ""
@@ -72,7 +72,7 @@ Public ReadOnly Property ControlType() As Object
     <System.ComponentModel.DisplayName("ASCX file path"), _
 System.ComponentModel.Description("Specifies the location of the associated ASCX control to include."), _
 System.ComponentModel.Category("[Application generation]"), _
-    System.ComponentModel.Editor(GetType(GalvaVik.DesignerUI.PropertyUITypeEditor), GetType(System.Drawing.Design.UITypeEditor))> _
+    System.ComponentModel.Editor(GetType(GalvaVik.DesignerUI.Controls.PropertyUITypeEditor), GetType(System.Drawing.Design.UITypeEditor))> _
 Public Property ASCXControlFile() As Object
         Get
             Return av.GetAttribute("Layout", "")

@@ -572,7 +572,7 @@ Friend Class CustomConfigWizard
             ' linking fails, the wizard stays open with nothing changed.
             If _parameterSubstitutionStep.CheckIfTableIsLinked AndAlso
                _parameterSubstitutionStep.DatabaseTableFieldGroup1.tblDBGroup.IsSelectedTableLinked = False Then
-                Dim selectedTable As Global.RichListItem = CType(_parameterSubstitutionStep.DatabaseTableFieldGroup1.tblDBGroup.cmbTable.SelectedItem, Global.RichListItem)
+                Dim selectedTable As RichListItem = CType(_parameterSubstitutionStep.DatabaseTableFieldGroup1.tblDBGroup.cmbTable.SelectedItem, RichListItem)
 
                 ' Link the new server
                 If _parameterSubstitutionStep.DatabaseTableFieldGroup1.tblDBGroup.LinkNewServer(True) = False Then

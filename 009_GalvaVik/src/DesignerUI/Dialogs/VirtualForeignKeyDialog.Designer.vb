@@ -44,7 +44,7 @@ Partial Class VirtualForeignKeyDialog
         Me.InfoTipPointToField = New GalvaVik.DesignerUI.InfoTip
         Me.InfoTipPointToTable = New GalvaVik.DesignerUI.InfoTip
         Me.Label1 = New System.Windows.Forms.Label
-        Me.DBFTGroup = New Global.DatabaseTableFieldGroup
+        Me.DBFTGroup = New DatabaseTableFieldGroup
         Me.lblWarning = New System.Windows.Forms.Label
         Me.btnAdvanced = New Genghis.Windows.Forms.ThemedButton
         Me.cmbFieldName = New GalvaVik.Designer.ComboBoxToolTip

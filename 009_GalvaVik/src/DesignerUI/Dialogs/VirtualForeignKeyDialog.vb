@@ -129,10 +129,10 @@ Friend Class VirtualForeignKeyDialog
         ' The source side is fixed in this mode. Each source combo gets exactly one item, which is
         ' selected and then disabled.
         If Not tblDef Is Nothing Then
-            DBFTGroup.tblDBGroup.cmbServers.Items.Add(New Global.RichListItem(tblDef.Connection.DatabaseServer, tblDef.Connection.DatabaseServer, Nothing))
-            DBFTGroup.tblDBGroup.cmbDatabase.Items.Add(New Global.RichListItem(tblDef.Connection.DatabaseName, tblDef.Connection.DatabaseName, Nothing))
-            DBFTGroup.tblDBGroup.cmbTable.Items.Add(New Global.RichListItem(_dlgInfo.TableName, _dlgInfo.TableName, Nothing))
-            DBFTGroup.cmbField.Items.Add(New Global.RichListItem(_dlgInfo.FieldName, _dlgInfo.TableName, Nothing))
+            DBFTGroup.tblDBGroup.cmbServers.Items.Add(New RichListItem(tblDef.Connection.DatabaseServer, tblDef.Connection.DatabaseServer, Nothing))
+            DBFTGroup.tblDBGroup.cmbDatabase.Items.Add(New RichListItem(tblDef.Connection.DatabaseName, tblDef.Connection.DatabaseName, Nothing))
+            DBFTGroup.tblDBGroup.cmbTable.Items.Add(New RichListItem(_dlgInfo.TableName, _dlgInfo.TableName, Nothing))
+            DBFTGroup.cmbField.Items.Add(New RichListItem(_dlgInfo.FieldName, _dlgInfo.TableName, Nothing))
 
             DBFTGroup.tblDBGroup.cmbDatabase.SelectedIndex = 0
             DBFTGroup.tblDBGroup.cmbServers.SelectedIndex = 0
@@ -249,11 +249,11 @@ Friend Class VirtualForeignKeyDialog
         ' Index 0 is the placeholder entry, so only a real field selection rebuilds the dialog
         ' state.
         If dblKeyName.SelectedIndex > 0 Then 'selection the Please select from the Database drop down
-            Dim conn As BaseClasses.Configuration.DatabaseConnection = CType(DBFTGroup.tblDBGroup.cmbDatabase.SelectedItem, Global.RichListItem).Info
-            Dim ltTableName As String = CType(DBFTGroup.tblDBGroup.cmbTable.SelectedItem, Global.RichListItem).Value
-            Dim ltFieldName As String = CType(DBFTGroup.cmbField.SelectedItem, Global.RichListItem).Text
-            Dim ltDatabaseServer As String = CType(DBFTGroup.tblDBGroup.cmbServers.SelectedItem, Global.RichListItem).Text
-            Dim ltDatabaseName As String = CType(DBFTGroup.tblDBGroup.cmbDatabase.SelectedItem, Global.RichListItem).Text
+            Dim conn As BaseClasses.Configuration.DatabaseConnection = CType(DBFTGroup.tblDBGroup.cmbDatabase.SelectedItem, RichListItem).Info
+            Dim ltTableName As String = CType(DBFTGroup.tblDBGroup.cmbTable.SelectedItem, RichListItem).Value
+            Dim ltFieldName As String = CType(DBFTGroup.cmbField.SelectedItem, RichListItem).Text
+            Dim ltDatabaseServer As String = CType(DBFTGroup.tblDBGroup.cmbServers.SelectedItem, RichListItem).Text
+            Dim ltDatabaseName As String = CType(DBFTGroup.tblDBGroup.cmbDatabase.SelectedItem, RichListItem).Text
             Dim tblDef As XmlTableDefinition = Nothing
             If Not _TableDefMap Is Nothing Then
                 tblDef = CType(_TableDefMap(ltTableName), XmlTableDefinition)
@@ -493,7 +493,7 @@ Friend Class VirtualForeignKeyDialog
 
         cmbTableName.SuspendLayout()
         cmbTableName.Items.Clear()
-        Dim rlistItem As Global.RichListItem
+        Dim rlistItem As RichListItem
         rlistItem = DBFTGroup.tblDBGroup.cmbDatabase.SelectedItem
         Dim dbconnection As BaseClasses.Configuration.DatabaseConnection = rlistItem.Info
         ' A database entry without connection info sends the list build to the linked-tables
@@ -722,7 +722,7 @@ Friend Class VirtualForeignKeyDialog
                 Dim tableSchemaManager As TableSchemaManager = schemaManager.GetTableSchemaManager(sTableName, _dlgInfo.ConnectionName)
                 mytbl = tableSchemaManager.TableDefintionAccordingToSchema(True)
             Else
-                Dim rlistItem As Global.RichListItem
+                Dim rlistItem As RichListItem
                 rlistItem = DBFTGroup.tblDBGroup.cmbDatabase.SelectedItem
                 Dim dbconnection As BaseClasses.Configuration.DatabaseConnection = rlistItem.Info
                 If Not _TableDefMap Is Nothing Then
@@ -832,7 +832,7 @@ Friend Class VirtualForeignKeyDialog
                 Dim tableSchemaManager As TableSchemaManager = schemaManager.GetTableSchemaManager(_dlgInfo.TableName, _dlgInfo.ConnectionName)
                 tblSourceDefinitionToCompareTo = tableSchemaManager.TableDefintionAccordingToSchema(True)
             Else
-                Dim rlistItem As Global.RichListItem
+                Dim rlistItem As RichListItem
                 rlistItem = DBFTGroup.tblDBGroup.cmbDatabase.SelectedItem
                 Dim dbconnection As BaseClasses.Configuration.DatabaseConnection = rlistItem.Info
                 If Not _TableDefMap Is Nothing Then
@@ -1033,7 +1033,7 @@ Friend Class VirtualForeignKeyDialog
         ' The connection is read from the database combo, but only when a server is selected.
         ' Nothing makes PopulateFieldList use the schema manager.
         If Not (DBFTGroup.tblDBGroup.cmbServers.SelectedItem Is Nothing) Then
-            connection = CType(DBFTGroup.tblDBGroup.cmbDatabase.SelectedItem, Global.RichListItem).Info
+            connection = CType(DBFTGroup.tblDBGroup.cmbDatabase.SelectedItem, RichListItem).Info
         End If
         ' Skipped during the first constructor's setup, so InitializeControls' own table selection
         ' does not repopulate the fields twice.

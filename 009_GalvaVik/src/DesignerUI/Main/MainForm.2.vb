@@ -783,7 +783,7 @@ Namespace DesignerUI.Main
 		''' LockDesignerUI is called with a Nothing status dialog.
 		''' </summary>
 		Friend Sub HandleLockDesignerUI()
-			Dim status As GalvaVik.Designer.StatusDialog = Nothing
+			Dim status As StatusDialog = Nothing
 			ContextManager.LockDesignerUI(status)
 		End Sub
 

@@ -44,7 +44,7 @@ Partial Class TablePropertiesKeysRowForeignRow
         Me.btnDelete = New System.Windows.Forms.Button
         Me.btnEdit = New System.Windows.Forms.Button
         Me.lnkKey = New System.Windows.Forms.LinkLabel
-        Me.tipNew = New GalvaVik.DesignerUI.TableProperties.InfoTip
+        Me.tipNew = New GalvaVik.DesignerUI.InfoTip
         Me.lblCompositeKey = New System.Windows.Forms.Label
         Me.ttButtons = New System.Windows.Forms.ToolTip
         Me.PropertiesPageTabPanel.SuspendLayout()
