@@ -49,7 +49,7 @@ Namespace DesignerUI.PageBuilder
         ''' Returns the first element that matches both alias and field name, or Nothing. The
         ''' comparison is case-sensitive VB string equality.
         ''' </summary>
-        Friend Shared Function GetItem(ByVal list As ArrayList, ByVal tableAlias As String, ByVal fieldName As String) As BaseDataInfo
+        Friend Overloads Shared Function GetItem(ByVal list As ArrayList, ByVal tableAlias As String, ByVal fieldName As String) As BaseDataInfo
             For Each att As BaseDataInfo In list
                 If att.TableAlias = tableAlias AndAlso att.FieldName = fieldName Then
                     Return att
