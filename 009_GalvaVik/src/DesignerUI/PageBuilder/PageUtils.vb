@@ -2845,7 +2845,7 @@ Namespace DesignerUI.PageBuilder
 
             Dim directoryName As String = Path.GetDirectoryName(folderPath)
             For Each dirName As String In IgnoreReadOnlyFolders
-                If String.Compare(dirName, directoryName, True, Globalization.CultureInfo.InvariantCulture) = 0 Then
+                If String.Compare(dirName, directoryName, True, System.Globalization.CultureInfo.InvariantCulture) = 0 Then
                     IsDirectoryWritable(folderPath, True, True, False, "save", False)
                     Return True
                 End If
@@ -2869,7 +2869,7 @@ Namespace DesignerUI.PageBuilder
 
             Dim fileExtension As String = Path.GetExtension(filePath)
             For Each fileExt As String In IgnoreReadOnlyFilesExtensions
-                If String.Compare(fileExtension, fileExt, True, Globalization.CultureInfo.InvariantCulture) = 0 Then
+                If String.Compare(fileExtension, fileExt, True, System.Globalization.CultureInfo.InvariantCulture) = 0 Then
                     ' Source control files are always made writable.
                     BaseClasses.Utils.FileUtils.SetFileReadOnly(filePath, False)
                     Return True

@@ -1694,9 +1694,9 @@ Friend Class TablePropertiesPage
                 ' regular expression lists. We SHOULD have disabled the case conversion setting
                 ' for validation types that are case sensitive, such as regular expression but
                 ' better to be safe and not alter the constraint values (list) without being asked to
-                constraintValue = constraintValue.ToLower(Globalization.CultureInfo.InvariantCulture)
+                constraintValue = constraintValue.ToLower(System.Globalization.CultureInfo.InvariantCulture)
             Case "upper"
-                constraintValue = constraintValue.ToUpper(Globalization.CultureInfo.InvariantCulture)
+                constraintValue = constraintValue.ToUpper(System.Globalization.CultureInfo.InvariantCulture)
             Case "title", "capitalize_sentence"
         End Select
         fieldProperties.PermittedValues = constraintValue
