@@ -400,7 +400,7 @@ Namespace Designer.CodeGenerator
                             Dim file As String = strControlsPageInterfaceFile
                             ' A write-protected interface file is recorded in ReadOnlyFiles, and
                             ' the method returns without adding it to the project.
-                            If Not PageBuilder.PageUtils.IsWriteAllowed(file, False) Then
+                            If Not DesignerUI.PageBuilder.PageUtils.IsWriteAllowed(file, False) Then
                                 DeploymentTools.ReadOnlyFiles.Add(file)
                                 Exit Sub
                             End If
@@ -648,6 +648,14 @@ SkipLogic:
             End If
         End Function
 
+        ''' <summary>
+        ''' On .NET 2.0 the asp ScriptManager comes from the ASP.NET AJAX 1.0 extensions, which a
+        ''' page registers under the asp prefix.
+        ''' </summary>
+        Friend Overridable Function GetScriptManagerTemplate() As String
+            Return "<%@ Register Assembly=""System.Web.Extensions, Version=1.0.61025.0, Culture=neutral, PublicKeyToken=31bf3856ad364e35"" Namespace=""System.Web.UI"" TagPrefix=""asp"" %>"
+        End Function
+
         Friend Overridable Function GetAjaxControlToolKitRegisterDirective() As String
 
             Dim fx As DesignerSettings.WhichFrameworkVersion = AppInfoSettings.Current.GetFrameworkFromString
@@ -802,7 +810,7 @@ SkipLogic:
                 If newFileContent.Trim.Length <= 0 Then
                     If IO.File.Exists(filename) Then
                         Dim file As String = filename
-                        If Not PageBuilder.PageUtils.DeleteFileConditionally(file) Then
+                        If Not DesignerUI.PageBuilder.PageUtils.DeleteFileConditionally(file) Then
                             DeploymentTools.ReadOnlyFiles.Add(file)
                         End If
                     End If
@@ -827,7 +835,7 @@ SkipLogic:
 
                 If Not bMerge Then
                     Dim file As String = filename
-                    If Not PageBuilder.PageUtils.IsWriteAllowed(file) Then
+                    If Not DesignerUI.PageBuilder.PageUtils.IsWriteAllowed(file) Then
                         DeploymentTools.ReadOnlyFiles.Add(file)
                         Exit Sub
                     End If
@@ -845,7 +853,7 @@ SkipLogic:
                         DeploymentTools.AddFileToProject(filename)
                         Return
                     End If
-                    If Not PageBuilder.PageUtils.IsWriteAllowed(filename) Then
+                    If Not DesignerUI.PageBuilder.PageUtils.IsWriteAllowed(filename) Then
                         DeploymentTools.ReadOnlyFiles.Add(filename)
                         Exit Sub
                     End If
@@ -972,7 +980,7 @@ SkipLogic:
                     ' The new file has culled the class out to the point where we shouldn't make this empty file.
                     If IO.File.Exists(filename) Then
                         ' If the new file is empty, but we already had a file we created, then delete the old file.
-                        If Not PageBuilder.PageUtils.DeleteFileConditionally(filename) Then
+                        If Not DesignerUI.PageBuilder.PageUtils.DeleteFileConditionally(filename) Then
                             DeploymentTools.ReadOnlyFiles.Add(filename)
                         Else
                             VS2005SolutionFile.RemoveFileFromSolution(filename)
@@ -999,7 +1007,7 @@ SkipLogic:
                 If Not bMerge Then
 
                     Dim file As String = filename
-                    If Not PageBuilder.PageUtils.IsWriteAllowed(file) Then
+                    If Not DesignerUI.PageBuilder.PageUtils.IsWriteAllowed(file) Then
                         DeploymentTools.ReadOnlyFiles.Add(file)
                         Exit Sub
                     End If
@@ -1018,7 +1026,7 @@ SkipLogic:
                         DeploymentTools.AddFileToProject(filename)
                         Return
                     End If
-                    If Not PageBuilder.PageUtils.IsWriteAllowed(filename) Then
+                    If Not DesignerUI.PageBuilder.PageUtils.IsWriteAllowed(filename) Then
                         DeploymentTools.ReadOnlyFiles.Add(filename)
                         Exit Sub
                     End If
@@ -1233,7 +1241,7 @@ SkipLogic:
                     ' project. A write-protected file is recorded and returned before it is added.
                     If String.CompareOrdinal(OldContent, contents) <> 0 Then
                         Dim file As String = incodeFrontPageRelPath
-                        If Not PageBuilder.PageUtils.IsWriteAllowed(file) Then
+                        If Not DesignerUI.PageBuilder.PageUtils.IsWriteAllowed(file) Then
                             DeploymentTools.ReadOnlyFiles.Add(file)
                             Exit Sub
                         End If
@@ -1359,7 +1367,7 @@ SkipLogic:
             ' Without the closed tag only the begin tag is written, and RenderSuccessor must write
             ' the end tag. Both use GetPageClassName, so the names match.
             If withClosedTag Then
-                Me.uiWriter.RenderBeginAndEndTags(tmpApplicationName & ":" & tmpClassName)
+                Me.uiWriter.RenderBeginAndEndTags(tmpApplicationName & ":" & tmpClassName, False)
             Else
                 Me.uiWriter.RenderBeginTag(tmpApplicationName & ":" & tmpClassName)
             End If

@@ -9,6 +9,7 @@ Imports System.Xml
 
 Imports BaseClasses
 Imports BaseClasses.Utils
+Imports GalvaVik.Designer
 Imports System.Windows.Forms
 Namespace GalvaVik.Installer
 ''' <summary>
@@ -571,6 +572,8 @@ Friend Class WebConfigSettings
         Dim tmp As String = InstalledPath
         Dim m_vdm As System.Web.Configuration.VirtualDirectoryMapping = New System.Web.Configuration.VirtualDirectoryMapping(tmp, true)
         Config.VirtualDirectories.Add(VIRTUAL_DIRECTORY_NAME, m_vdm)
+        ' Mono's configuration host maps every parent of the virtual path, "/" too: the folder above the application.
+        Config.VirtualDirectories.Add("/", New System.Web.Configuration.VirtualDirectoryMapping(Path.GetDirectoryName(tmp.TrimEnd("/"c, "\"c)), False))
         Return Config
     End Function
     
@@ -637,7 +640,11 @@ Friend Class WebConfigSettings
                 If Not (ConnectionStrings Is Nothing) Then
                     Dim cs As ConnectionStringSettings
                     For Each cs In ConnectionStrings.ConnectionStrings
-                        Dim index As Integer = newConnectionStringsSection.ConnectionStrings.IndexOf(cs)
+                        ' The entry is found by its name, as .NET's IndexOf does (Mono's compares every value).
+                        Dim index As Integer = -1
+                        If newConnectionStringsSection.ConnectionStrings(cs.Name) IsNot Nothing Then
+                            index = newConnectionStringsSection.ConnectionStrings.IndexOf(newConnectionStringsSection.ConnectionStrings(cs.Name))
+                        End If
                         ' Only matching entries whose name starts with "Database" (case-sensitive)
                         ' are updated in place. For example, "DatabaseMain" keeps its position and
                         ' gets the new string and provider, while "Reports" is added.
