@@ -26,7 +26,7 @@ Namespace DesignerUI.Controls
         'Description: used to check whether the attribute is present or not
         '*****************************************************************************/
         Public Function IsAttributePresent(ByVal name As String) As Boolean
-            Return Me.comp.PassthroughList.ContainsKey(name)
+            Return Me.comp.PassthroughList.Contains(name)
         End Function
 
         '/*****************************************************************************
@@ -37,7 +37,7 @@ Namespace DesignerUI.Controls
             ' Only an existing entry is changed. A missing name stays absent, and True is returned
             ' either way.
             If Me.IsAttributePresent(name) Then
-                DirectCast(Me.comp.PassthroughList(name), PassthroughValue).Value = value
+                Me.comp.CreateOrUpdatePassthroughAttribute(name, value, DirectCast(Me.comp.PassthroughList(name), PassthroughValue).Type)
             End If
             Return True
         End Function
@@ -111,7 +111,7 @@ Namespace DesignerUI.Controls
                         ' priority not already in use gets saved.
                         If value > 0 Then
                             'set the PriorityNo into the comp.
-                            DirectCast(dealDe.Value, PassthroughValue).Value = value
+                            comp.CreateOrUpdatePassthroughAttribute("PriorityNo", CStr(value), DirectCast(dealDe.Value, PassthroughValue).Type)
                         End If
                     End If
                 Next

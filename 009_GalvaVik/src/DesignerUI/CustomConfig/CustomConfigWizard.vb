@@ -629,14 +629,14 @@ Friend Class CustomConfigWizard
                             ccAttrGroup.CreateOrUpdateAttribute("InsideControl", ctrl.InsideControl)
                         Else
                             If ccAttrGroup.IsAttributePresent("InsideControl") Then
-                                ccAttrGroup.RemoveAttribute("InsideControl", False)
+                                ccAttrGroup.RemoveAttribute("InsideControl")
                             End If
                         End If
                         If ctrl.InsideItemTemplate Then
                             ccAttrGroup.CreateOrUpdateAttribute("InsideItemTemplate", Boolean.TrueString)
                         Else
                             If ccAttrGroup.IsAttributePresent("InsideItemTemplate") Then
-                                ccAttrGroup.RemoveAttribute("InsideItemTemplate", False)
+                                ccAttrGroup.RemoveAttribute("InsideItemTemplate")
                             End If
                         End If
                     End If

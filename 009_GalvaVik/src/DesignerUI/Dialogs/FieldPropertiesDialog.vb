@@ -25,6 +25,7 @@ Imports GalvaVik.Designer.SchemaManagement.XmlTableDefinition
 Imports System.Runtime.InteropServices
 
 Imports System.Threading
+Imports XmlTableDefinition = GalvaVik.Designer.SchemaManagement.XmlTableDefinition
 
 Namespace DesignerUI.Dialogs
 Partial Friend Class FieldPropertiesDialog

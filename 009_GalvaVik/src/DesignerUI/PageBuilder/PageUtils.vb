@@ -20,6 +20,7 @@ Imports GalvaVik.Designer.SchemaManagement
 Imports BaseClasses.Utils
 Imports BaseClasses.Utils.StringUtils
 Imports GalvaVik.Designer.Cdf
+Imports ComponentDefinition = GalvaVik.Designer.Cdf.ComponentDefinition
 
 Namespace DesignerUI.PageBuilder
     ''' <summary>
