@@ -111,7 +111,7 @@ Namespace DesignerUI.Dialogs
 			For Each table In linkedTables
 				t = table.TableName
 				If t.ToUpper(CultureInfo.InvariantCulture) = queryName.ToUpper(CultureInfo.InvariantCulture) Then
-					If table.Type = Definition.TABLETYPES.VIRTUAL Then
+					If table.Type = Designer.Definition.TABLETYPES.VIRTUAL Then
 						If showMessage Then MessageBox.Show("There is already a query named '" & queryName & "' in this application.", _
 							"Duplicate Name", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
 					Else
@@ -126,7 +126,7 @@ Namespace DesignerUI.Dialogs
 			For Each unlinkedTable In unlinkedTables
 				t = unlinkedTable.TableName
 				If t.ToUpper(CultureInfo.InvariantCulture) = queryName.ToUpper(CultureInfo.InvariantCulture) Then
-					If unlinkedTable.Type = Definition.TABLETYPES.VIRTUAL Then
+					If unlinkedTable.Type = Designer.Definition.TABLETYPES.VIRTUAL Then
 						' A removed query still holds its name until the application is rebuilt.
 						If showMessage Then MessageBox.Show("Previously, a query named '" & queryName & "' was removed from this application." & _
 							"  You will be able to reuse that query's name after rebuilding the application.", _

@@ -384,7 +384,7 @@ Namespace DesignerUI.PageBuilder
             If ComponentBinding.IsCompositorExisting(recordName) Then
                 Dim componentAttributeGroup As ComponentAttributeGroup = _
                     PagePropertiesPageUtils.GetCompositor(ComponentBinding, recordName)
-                queryDef = componentAttributeGroup.QueryDefinition
+                queryDef = componentAttributeGroup.GetQueryDefinition()
             End If
         End Sub
 
