@@ -1,7 +1,7 @@
 Option Strict On
 
 Namespace DesignerUI
-Friend Class EntityChangedEventArgs
+Friend Class EntityChangeEventArgs
     Inherits EventArgs
 
 #Region "Member Variables"
@@ -13,6 +13,42 @@ Friend Class EntityChangedEventArgs
     Friend changeAction As EntityAction
     Friend entityName As String
     Friend handled As Boolean
+
+    Private _defer As Boolean
+
+    ''' <summary>
+    ''' defer asks the receivers to leave their refresh until they are shown.
+    ''' </summary>
+    Friend Sub New(ByVal type As EntityType, ByVal action As EntityAction, Optional ByVal name As String = "", Optional ByVal defer As Boolean = False)
+        changedType = type
+        changeAction = action
+        entityName = name
+        _defer = defer
+    End Sub
+
+    Friend ReadOnly Property Type() As EntityType
+        Get
+            Return changedType
+        End Get
+    End Property
+
+    Friend ReadOnly Property Action() As EntityAction
+        Get
+            Return changeAction
+        End Get
+    End Property
+
+    Friend ReadOnly Property Name() As String
+        Get
+            Return entityName
+        End Get
+    End Property
+
+    Friend ReadOnly Property Defer() As Boolean
+        Get
+            Return _defer
+        End Get
+    End Property
 
 #End Region
 
@@ -46,6 +82,7 @@ Friend Class EntityChangedEventArgs
         All
         Culture
         SelectorControl
+        CalculatedFields
     End Enum
 
 #End Region
