@@ -488,13 +488,13 @@ Namespace DesignerUI.PageBuilder
                                             casesensitive = False
                                             If Not IsNothing(compositor) Then
                                                 If compositor.IsPropertyExists("Fields") Then
-                                                    temptablefield = compositor.GetPropertyString("Fields")
+                                                    temptablefield = compositor.GetPropertyString("Fields", False, "")
                                                 End If
                                                 If compositor.IsPropertyExists("FilterOperator") Then
-                                                    searchoper = compositor.GetPropertyString("FilterOperator")
+                                                    searchoper = compositor.GetPropertyString("FilterOperator", False, "")
                                                 End If
                                                 If compositor.IsPropertyExists("CaseSensitive") Then
-                                                    Dim temp As String = compositor.GetPropertyString("CaseSensitive")
+                                                    Dim temp As String = compositor.GetPropertyString("CaseSensitive", False, "")
                                                     ' Only "true" in any letter case turns case
                                                     ' sensitivity on. Any other value leaves it off.
                                                     If temp.ToUpper(CultureInfo.InvariantCulture) = "TRUE" Then
@@ -570,7 +570,7 @@ Namespace DesignerUI.PageBuilder
                                             'I default to page if compositor is not present
                                             defaultToPage = True
                                         ElseIf compositor.IsPropertyExists("P_Button-Consumers") Then
-                                            Dim ComboValue As String = (compositor.GetPropertyString("P_Button-Consumers").ToUpper(CultureInfo.InvariantCulture))
+                                            Dim ComboValue As String = (compositor.GetPropertyString("P_Button-Consumers", False, "").ToUpper(CultureInfo.InvariantCulture))
                                             defaultToPage = Not (ComboValue = "page")
                                         End If
 

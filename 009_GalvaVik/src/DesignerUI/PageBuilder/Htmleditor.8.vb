@@ -308,7 +308,7 @@ Namespace DesignerUI.PageBuilder
                         compositor.CreateOrUpdateAttribute("InsideControl", parentControlName)
                     Else
                         If compositor.IsAttributePresent("InsideControl") Then
-                            compositor.RemoveAttribute("InsideControl", False)
+                            compositor.RemoveAttribute("InsideControl")
                         End If
                     End If
                     If isInsideItemTemplate Then
@@ -317,7 +317,7 @@ Namespace DesignerUI.PageBuilder
                         compositor.CreateOrUpdateAttribute("InsideItemTemplate", InvariantLCase([Boolean].TrueString))
                     Else
                         If compositor.IsAttributePresent("InsideItemTemplate") Then
-                            compositor.RemoveAttribute("InsideItemTemplate", False)
+                            compositor.RemoveAttribute("InsideItemTemplate")
                         End If
                     End If
                 End If
