@@ -643,6 +643,12 @@ Partial Friend Class MainForm
 
 #Region "Window Menu"
 
+	Private Sub miTools_MenuWizard_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miTools_MenuWizard.Click
+		' The same command as Configure Menu in the application explorer, for the current page's menu.
+		If DialogIsOpen = True Then Exit Sub
+		objTreeView.miConfigure.PerformClick()
+	End Sub
+
 	Private Sub miTools_ConfigureStartPage_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miTools_ConfigureStartPage.Click
 		ToolsMenuHandler.ConfigureStartPage()
 	End Sub
