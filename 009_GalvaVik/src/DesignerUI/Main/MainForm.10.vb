@@ -22,7 +22,7 @@ Partial Friend Class MainForm
 
     WebServerUtils.SetIIS(DesignerSettings.Current.RunUsingIIS)
 
-    If DesignerUI.Main.TabInterface.IsDesignAndPreviewTabSelected(False) Then
+    If TabInterface.IsDesignAndPreviewTabSelected(False) Then
       If DesignerUI.Main.MainForm.Instance.CurrentDesignAndPreviewPage Is Nothing Then
         DesignerUI.Main.MainForm.Instance.objPagePropertiesTabControl.RefreshDesignAndPreviewTab(False)
       End If
@@ -88,13 +88,7 @@ Partial Friend Class MainForm
 
   Private Sub miDeploy_RunTroubleShootingWizard_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miDeploy_RunTroubleShootingWizard.Click
     If DialogIsOpen Then Exit Sub
-    Dim troubleShootingDialog As New DesignerUI.Dialogs.Troubleshooting
-    Try
-      troubleShootingDialog.ShowDialog()
-    Finally
-      troubleShootingDialog.Close()
-      troubleShootingDialog.Dispose()
-    End Try
+    WebBrowserUtils.RunTroubleShootingWizard()
   End Sub
 
   Private Sub miDeploy_DeployToProduction_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miDeploy_DeployToProduction.Click
