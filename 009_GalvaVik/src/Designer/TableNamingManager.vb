@@ -14,7 +14,7 @@ Friend Class TableNamingManager
         If myTableNamingPolicy Is Nothing Then
             myTableNamingPolicy = New TableNamingPolicy
         End If
-        myTableNamingPolicy.Restart()
+        myTableNamingPolicy.Restart(Nothing)
     End Sub
 #End Region
 

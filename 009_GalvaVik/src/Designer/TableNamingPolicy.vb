@@ -6,6 +6,7 @@ Imports BaseClasses.Data
 Imports BaseClasses.Configuration
 Imports BaseClasses.Utils
 Imports GalvaVik.Designer.SchemaManagement
+Imports XmlTableDefinition = GalvaVik.Designer.SchemaManagement.XmlTableDefinition
 Imports System.Collections.Generic
 Imports System.IO
 Imports System.Linq
@@ -14,6 +15,22 @@ Imports System.Runtime.CompilerServices
 Namespace Designer
 Partial Friend Class TableNamingPolicy
     Implements ITableNamingPolicy
+
+    Friend Const _SchemaColumn As String = "SchemaName"
+    Friend Const _TableColumn As String = "TableName"
+    Friend Const _FileNameColumn As String = "FileName"
+    Friend Const _ConnectionNameColumn As String = "ConnectionName"
+    Friend Const _TableCodeNameColumn As String = "TableCodeName"
+    Friend Const _FolderNameColumn As String = "FolderName"
+    Friend Const _QSPathColumn As String = "QSPath"
+    Friend Const _QSLowerCaseFileNameColumn As String = "QSLowerCaseFileName"
+    Friend Const _QSPathColumnWithParams As String = "QSPathColumnWithParams"
+    Friend Const _MenuNameColumn As String = "MenuName"
+    Friend Const _TableUniqueNameColumn As String = "TableUniqueName"
+    Private Const _ServerColumn As String = "ServerName"
+    Private Const _DatabaseColumn As String = "DatabaseName"
+    Private Const _ServerTypeColumn As String = "ServerType"
+    Friend Const _TypeColumn As String = "Type"
 
     ''' <summary>
     ''' These are shared, so every instance reads and writes the same connection and naming data.
@@ -68,7 +85,7 @@ Partial Friend Class TableNamingPolicy
         ' Here we get all TableDefintion. Since when app is closed, we pass in the flag app is closed,
         ' GetTableDefinitionsFromFileSystem will handle it correctly by reading in the files in the
         ' apptabledata folder and ignore all xx.dd.xx.Prod files and xx.tbf.xx files.
-        Dim tableDefs As Dictionary(Of String, XmlTableDefinition) = ApplicationFunctions.GetTableDefinitionsFromFileSystem(True, errs)
+        Dim tableDefs As Dictionary(Of String, XmlTableDefinition) = ApplicationFunctions.GetTableDefinitionsFromFileSystem(True)
 
         '***********************
         'TypeColumn
@@ -236,7 +253,7 @@ Partial Friend Class TableNamingPolicy
         Dim table As String = Me.GetTableNameFromTableUniqueName(tableUniqueName)
         ' InvalidValue means no connection is created here. A pair that has no connection yet, or
         ' one with either part empty, throws "Unknown server type!".
-        Dim connName As String = TableNamingPolicy._ConnectionNamingDT.GetConnectionName(server, database, DatabaseConnection.ServerType.InvalidValue)
+        Dim connName As String = TableNamingPolicy._ConnectionNamingDT.GetConnectionName(server, database, DatabaseConnection.ServerType.UNKNOWN)
         ' The filter names columns literally, so these strings must match the values of the
         ' column-name constants.
         Dim drs As System.Data.DataRow() = _NamingDT.Select("ConnectionName='" & SharedUtils.CorrectSQL(connName) & "' and " & _
@@ -258,7 +275,7 @@ Partial Friend Class TableNamingPolicy
     ''' schema and table.
     ''' </summary>
     Friend Function GetTbfFileName(ByVal server As String, ByVal database As String, ByVal schema As String, ByVal table As String) As String Implements ITableNamingPolicy.GetTbfFileName
-        Dim connName As String = TableNamingPolicy._ConnectionNamingDT.GetConnectionName(server, database, DatabaseConnection.ServerType.InvalidValue)
+        Dim connName As String = TableNamingPolicy._ConnectionNamingDT.GetConnectionName(server, database, DatabaseConnection.ServerType.UNKNOWN)
         Dim drs As System.Data.DataRow() = TableNamingPolicy._NamingDT.Select("ConnectionName='" & SharedUtils.CorrectSQL(connName) & "' and " & _
                                                                 "SchemaName='" & SharedUtils.CorrectSQL(schema) & "' and " & _
                                                                 "TableName='" & SharedUtils.CorrectSQL(table) & "'")
@@ -311,7 +328,7 @@ Partial Friend Class TableNamingPolicy
     Friend Function GetTableUniqueName(ByVal server As String, ByVal database As String, ByVal schema As String, ByVal table As String) As String Implements ITableNamingPolicy.GetTableUniqueName
         ' Throws for a server and database pair that has no connection yet, because InvalidValue
         ' blocks creating one.
-        Return Me.GetTableUniqueName(_ConnectionNamingDT.GetConnectionName(server, database, DatabaseConnection.ServerType.InvalidValue), schema, table)
+        Return Me.GetTableUniqueName(_ConnectionNamingDT.GetConnectionName(server, database, DatabaseConnection.ServerType.UNKNOWN), schema, table)
     End Function
 
     ''' <summary>
@@ -614,7 +631,7 @@ Partial Friend Class TableNamingPolicy
 
     Friend Function GetServerTypeFromConnectionName(ByVal connectionName As String) As BaseClasses.Configuration.DatabaseConnection.ServerType Implements ITableNamingPolicy.GetServerTypeFromConnectionName
         If connectionName = "" Then
-            Return BaseClasses.Configuration.DatabaseConnection.ServerType.InvalidValue
+            Return BaseClasses.Configuration.DatabaseConnection.ServerType.UNKNOWN
         End If
         Return _ConnectionNamingDT.GetServerType(connectionName)
     End Function
@@ -622,7 +639,7 @@ Partial Friend Class TableNamingPolicy
     Friend Function GetServerTypeFromTableUniqueName(ByVal tableUniqueName As String) As DatabaseConnection.ServerType Implements ITableNamingPolicy.GetServerTypeFromTableUniqueName
         Dim connectionName As String = Me.GetConnectionNameFromTableUniqueName(tableUniqueName)
         If connectionName = "" Then
-            Return BaseClasses.Configuration.DatabaseConnection.ServerType.InvalidValue
+            Return BaseClasses.Configuration.DatabaseConnection.ServerType.UNKNOWN
         End If
         Return _ConnectionNamingDT.GetServerType(connectionName)
     End Function
@@ -635,7 +652,7 @@ Partial Friend Class TableNamingPolicy
     Friend Function GetDatabaseAndServerDisplayText(ByVal server As String, ByVal database As String) As String Implements ITableNamingPolicy.GetDatabaseAndServerDisplayText
         Dim connectionNames As String() = _ConnectionNamingDT.GetConnectionNames()
         Dim serverNames As String() = _ConnectionNamingDT.GetServerNames()
-        Dim connectionName As String = _ConnectionNamingDT.GetConnectionName(server, database, BaseClasses.Configuration.DatabaseConnection.ServerType.InvalidValue)
+        Dim connectionName As String = _ConnectionNamingDT.GetConnectionName(server, database, BaseClasses.Configuration.DatabaseConnection.ServerType.UNKNOWN)
         Dim serverName As String = _ConnectionNamingDT.GetServerName(connectionName)
         Dim databaseName As String = _ConnectionNamingDT.GetDatabaseName(connectionName)
         Dim multDBsInSameDB As Boolean = False
@@ -909,7 +926,7 @@ Partial Friend Class TableNamingPolicy
         Dim database As String = If(databaseNeeded, GetDatabaseNameFromTableUniqueName(tableUniqueName), "")
         Dim schema As String = If(schemaNeeded, GetSchemaNameFromTableUniqueName(tableUniqueName), "")
         Dim table As String = GetTableNameFromTableUniqueName(tableUniqueName)
-        Dim connectionName As String = _ConnectionNamingDT.GetConnectionName(GetServerNameFromTableUniqueName(tableUniqueName), GetDatabaseNameFromTableUniqueName(tableUniqueName), BaseClasses.Configuration.DatabaseConnection.ServerType.InvalidValue)
+        Dim connectionName As String = _ConnectionNamingDT.GetConnectionName(GetServerNameFromTableUniqueName(tableUniqueName), GetDatabaseNameFromTableUniqueName(tableUniqueName), BaseClasses.Configuration.DatabaseConnection.ServerType.UNKNOWN)
         ' Oracle never shows a schema.
         If _ConnectionNamingDT.GetServerType(connectionName) = DatabaseConnection.ServerType.Oracle Then
             schema = ""
@@ -923,7 +940,7 @@ Partial Friend Class TableNamingPolicy
     ''' </summary>
     Friend Function GetDatabaseAndTableDisplayText(ByVal tableUniqueName As String) As String Implements ITableNamingPolicy.GetDatabaseAndTableDisplayText
         Dim showSchema As Boolean = _MultiDBInfoMgr.ShowSchema
-        Dim connectionName As String = _ConnectionNamingDT.GetConnectionName(GetServerNameFromTableUniqueName(tableUniqueName), GetDatabaseNameFromTableUniqueName(tableUniqueName), BaseClasses.Configuration.DatabaseConnection.ServerType.InvalidValue)
+        Dim connectionName As String = _ConnectionNamingDT.GetConnectionName(GetServerNameFromTableUniqueName(tableUniqueName), GetDatabaseNameFromTableUniqueName(tableUniqueName), BaseClasses.Configuration.DatabaseConnection.ServerType.UNKNOWN)
         If _ConnectionNamingDT.GetServerType(connectionName) = DatabaseConnection.ServerType.Oracle Then
             showSchema = False
         End If
@@ -976,7 +993,7 @@ Partial Friend Class TableNamingPolicy
         If tableUniqueName = "" Then
             Return ""
         End If
-        Dim connectionName As String = _ConnectionNamingDT.GetConnectionName(GetServerNameFromTableUniqueName(tableUniqueName), GetDatabaseNameFromTableUniqueName(tableUniqueName), BaseClasses.Configuration.DatabaseConnection.ServerType.InvalidValue)
+        Dim connectionName As String = _ConnectionNamingDT.GetConnectionName(GetServerNameFromTableUniqueName(tableUniqueName), GetDatabaseNameFromTableUniqueName(tableUniqueName), BaseClasses.Configuration.DatabaseConnection.ServerType.UNKNOWN)
         Dim showSchema As Boolean = _MultiDBInfoMgr.ShowSchema
         If _ConnectionNamingDT.GetServerType(connectionName) = DatabaseConnection.ServerType.Oracle Then
             showSchema = False
@@ -1030,7 +1047,7 @@ Partial Friend Class TableNamingPolicy
 
     Friend Function GetFieldsDisplayText(ByVal tableUniqueName As String, ByVal fields As String()) As NameAndDisplay() Implements ITableNamingPolicy.GetFieldsDisplayText
         Dim showSchema As Boolean = _MultiDBInfoMgr.ShowSchema
-        Dim connectionName As String = _ConnectionNamingDT.GetConnectionName(GetServerNameFromTableUniqueName(tableUniqueName), GetDatabaseNameFromTableUniqueName(tableUniqueName), BaseClasses.Configuration.DatabaseConnection.ServerType.InvalidValue)
+        Dim connectionName As String = _ConnectionNamingDT.GetConnectionName(GetServerNameFromTableUniqueName(tableUniqueName), GetDatabaseNameFromTableUniqueName(tableUniqueName), BaseClasses.Configuration.DatabaseConnection.ServerType.UNKNOWN)
         If _ConnectionNamingDT.GetServerType(connectionName) = DatabaseConnection.ServerType.Oracle Then
             showSchema = False
         End If
@@ -1375,7 +1392,7 @@ Partial Friend Class TableNamingPolicy
             End If
 
             ' here we make name for connection
-            If type = BaseClasses.Configuration.DatabaseConnection.ServerType.InvalidValue Then
+            If type = BaseClasses.Configuration.DatabaseConnection.ServerType.UNKNOWN Then
                 Throw New System.Exception("Unknown server type!")
             Else
 
@@ -1440,7 +1457,7 @@ Partial Friend Class TableNamingPolicy
             If connectionName <> "" AndAlso _ServerTypeHT.ContainsKey(connectionName) Then
                 Return _ServerTypeHT(connectionName)
             End If
-            Return BaseClasses.Configuration.DatabaseConnection.ServerType.InvalidValue
+            Return BaseClasses.Configuration.DatabaseConnection.ServerType.UNKNOWN
         End Function
 
         Public Function Rows() As System.Data.DataRowCollection
