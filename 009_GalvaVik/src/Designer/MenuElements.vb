@@ -136,12 +136,12 @@ Class MenuElements
             If parent Is Nothing AndAlso Not IsNothing(AppInfoSettings.Current) Then
                 Dim moreHoriz As Boolean = AppInfoSettings.Current.GetOptionBoolean("MenuMoreHorizontal", "NewAppOptions/WebPageControls", True)
                 Dim moreVerti As Boolean = AppInfoSettings.Current.GetOptionBoolean("MenuMoreVertical", "NewAppOptions/WebPageControls", True)
-                Dim moreVertMaxForLayout As Integer = AppInfoSettings.Current.GetOptionInteger("MenuMoreVerticalMaximum", "NewAppOptions/WebPageControls", 0, Cdf.Constants.DeviceSizeEnum.Desktop)
+                Dim moreVertMaxForLayout As Integer = AppInfoSettings.Current.GetOptionInteger("MenuMoreVerticalMaximum", "NewAppOptions/WebPageControls", 0, Cdf.Constants.DeviceSizeEnum.Large)
                 ' Item returns the first child element named siteMapNode, which is the root node
                 ' holding the top-level items. If AppInfoSettings.Current is Nothing, parent stays
                 ' Nothing and the function returns Nothing through the catch.
                 parent = DocRoot.Item(SITE_MAP_NODE)
-                If deviceSize = Cdf.Constants.DeviceSizeEnum.Desktop Then
+                If deviceSize = Cdf.Constants.DeviceSizeEnum.Large Then
                     ' If we are inserting into the top level, let's see if we need to put it under "More" node.
                     ' But only when we are editing for the desktop, as we are creating mobile version of the menu whenever
                     ' top level menu is changed. We want to create "More" menu only if the total title length is more than the 
@@ -226,7 +226,7 @@ Class MenuElements
 
                                     Dim themename As String = ""
                                     If Not IsNothing(AppInfoSettings.Current) Then
-                                        themename = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop))
+                                        themename = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
                                     End If
 
                                     ' Normal standard themes have font-size set to 13. If we are one of them...
@@ -331,7 +331,7 @@ Class MenuElements
                 ' With application name App1, "../Orders/Show.aspx" becomes
                 ' "~/_layouts/App1/Orders/Show.aspx". URLs already starting with ~/_layouts are
                 ' left as they are.
-                If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.SharepointList AndAlso Not url.Trim().StartsWith("~/_layouts") Then
+                If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint AndAlso Not url.Trim().StartsWith("~/_layouts") Then
                     If url.StartsWith("..") Then
                         url = url.Replace("..", "~/_layouts/" & ApplicationFunctions.GetApplicationName())
                     ElseIf url.StartsWith("~") AndAlso Not url.ToLowerInvariant().Contains("_layouts") Then
@@ -350,13 +350,13 @@ Class MenuElements
                         imageUrl = imageUrl.Replace("~", "..")
                     End If
 
-                    If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.SharepointList Then
+                    If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
                         imageUrl = imageUrl.Replace("..", "~/_layouts/" & ApplicationFunctions.GetApplicationName())
                     End If
                 End If
 
                 ' For SharePoint projects, the first item gets no image unless it is forced.
-                If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.SharepointList AndAlso order = 0 AndAlso Not forceImage Then
+                If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint AndAlso order = 0 AndAlso Not forceImage Then
                     ' Do not add image
                 Else
                     SetAttribute(element, ATTRIBUTE_IMAGE_URL, imageUrl)
@@ -482,7 +482,7 @@ Class MenuElements
         Dim absoluteUrl1 As String = "../" & directoryName & "/" & fileName
         Dim absoluteUrl2 As String = "~/" & directoryName & "/" & fileName
 
-        If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.SharepointList Then
+        If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
             ' For SharePoint projects, images are in the "layouts" folder.
             ' Modify the url to have "layouts" in it.
             If url.StartsWith("..") Then
@@ -592,7 +592,7 @@ Class MenuElements
 
         ' Only app types other than NoSharepoint add the file to the main project. When there is
         ' no solution instance, this step is skipped.
-        If AppInfoSettings.Current.GetAppType() <> SharedUtils.ApplicationProjectType.NoSharepoint Then
+        If AppInfoSettings.Current.GetAppType() <> SharedUtils.ApplicationProjectType.WebSite Then
             ' Add .sitemap to the project file.
             Dim vs2005Solution As VS2005SolutionFile = VS2005SolutionFile.Instance("")
             If Not IsNothing(vs2005Solution) Then

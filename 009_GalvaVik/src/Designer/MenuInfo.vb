@@ -176,7 +176,7 @@ Public Class MenuInfo
         '___________ Section Element  _________
         IsPresentInMenu = _TCtrl.IsPresentInMenu
         '___________ Section Element  _________
-        Layout = "..\" & AppInfoSettings.Current.GetOptionString("DefaultMenuLocation", Nothing, "", Cdf.Constants.DeviceSizeEnum.Desktop)
+        Layout = "..\" & AppInfoSettings.Current.GetOptionString("DefaultMenuLocation", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
         '___________ Section Element  _________
         Level = _TCtrl.Level
         '___________ Section Element  _________
@@ -205,12 +205,12 @@ Public Class MenuInfo
     ''' </summary>
     Public Function GetMenuStyle() As String
         Dim menuStyle As String = StringUtils.InvariantUCase("Horizontal")
-            menuStyle = StringUtils.InvariantUCase(AppInfoSettings.Current.GetOptionString("MenuStyle", "NewAppOptions/WebPageControls", "", Cdf.Constants.DeviceSizeEnum.Desktop))
+            menuStyle = StringUtils.InvariantUCase(AppInfoSettings.Current.GetOptionString("MenuStyle", "NewAppOptions/WebPageControls", "", Cdf.Constants.DeviceSizeEnum.Large))
 
             ' The option is upper-cased before this comparison, so the match ignores the case of
             ' the stored option.
             If menuStyle.Equals(StringUtils.InvariantUCase("DefaultToTheme")) Then
-                Dim menuBuilder As PredefinedMenuBuilder = New PredefinedMenuBuilder(AppWizardUtils.GetCurrentMenuLayoutFullPath(Cdf.Constants.DeviceSizeEnum.Desktop, Nothing), "", "", Cdf.Constants.DeviceSizeEnum.Desktop)
+                Dim menuBuilder As PredefinedMenuBuilder = New PredefinedMenuBuilder(AppWizardUtils.GetCurrentMenuLayoutFullPath(Cdf.Constants.DeviceSizeEnum.Large, Nothing), "", "", Cdf.Constants.DeviceSizeEnum.Large)
                 If Not menuBuilder Is Nothing Then
                     menuStyle = StringUtils.InvariantUCase("Horizontal")
                     If Not menuBuilder.MenuTemplate.IsHorizontalMenu Then
@@ -244,11 +244,11 @@ Public Class MenuInfo
             IsPresentInMenu = True
 
             ' The "..\" prefix makes the configured menu location relative to the parent folder.
-            Layout = "..\" & AppInfoSettings.Current.GetOptionString("DefaultMenuLocation", Nothing, "", Cdf.Constants.DeviceSizeEnum.Desktop)
+            Layout = "..\" & AppInfoSettings.Current.GetOptionString("DefaultMenuLocation", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
             Level = 2
             Order = 10
             Orientation = StringUtils.InvariantUCase("Horizontal")
-            Dim menuBuilder As PredefinedMenuBuilder = New PredefinedMenuBuilder(AppWizardUtils.GetCurrentMenuLayoutFullPath(Cdf.Constants.DeviceSizeEnum.Desktop, Nothing), "", "", Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim menuBuilder As PredefinedMenuBuilder = New PredefinedMenuBuilder(AppWizardUtils.GetCurrentMenuLayoutFullPath(Cdf.Constants.DeviceSizeEnum.Large, Nothing), "", "", Cdf.Constants.DeviceSizeEnum.Large)
             If Not menuBuilder Is Nothing Then
                 If Not menuBuilder.MenuTemplate.IsHorizontalMenu Then
                     Orientation = StringUtils.InvariantUCase("Vertical")

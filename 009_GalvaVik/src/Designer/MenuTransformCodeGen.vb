@@ -222,7 +222,7 @@ Public Class MenuTransformCodeGen
 
         ' Only URLs of at least three characters are checked against the signed-out pages.
         If CBFPageURL IsNot Nothing AndAlso CBFPageURL.Length - 1 >= 2 Then
-            Dim SignedOutPageMobile As String = ApplicationFunctions.GetSignedOutPage(Cdf.Constants.DeviceSizeEnum.Mobile)
+            Dim SignedOutPageMobile As String = ApplicationFunctions.GetSignedOutPage(Cdf.Constants.DeviceSizeEnum.Small)
             ' The match is case-insensitive and also finds the signed-out page as a substring of a
             ' longer URL.
             If SignedOutPageMobile IsNot Nothing AndAlso StringUtils.InvariantUCase(CBFPageURL).IndexOf(StringUtils.InvariantUCase(SignedOutPageMobile), StringComparison.InvariantCulture) >= 0 Then
@@ -230,7 +230,7 @@ Public Class MenuTransformCodeGen
                 NetUtils.AddUrlParam(CBFPageURL, "usnh", "n")
             End If
 
-            Dim SignedOutPageClassic As String = ApplicationFunctions.GetSignedOutPage(Cdf.Constants.DeviceSizeEnum.Classic)
+            Dim SignedOutPageClassic As String = ApplicationFunctions.GetSignedOutPage(Cdf.Constants.DeviceSizeEnum.Large)
             If SignedOutPageClassic IsNot Nothing AndAlso StringUtils.InvariantUCase(CBFPageURL).IndexOf(StringUtils.InvariantUCase(SignedOutPageClassic), StringComparison.InvariantCulture) >= 0 Then
                 CBFMenuCommandName = "LogOut"
                 NetUtils.AddUrlParam(CBFPageURL, "usnh", "n")
@@ -271,7 +271,7 @@ Public Class MenuTransformCodeGen
         Dim MenuProviderName As String = ""
         ' Requires the predefined menu to be set.
         Dim uniqueFileName As String = AppWizardUtils.GenerateUniqueMenuItemsFileFullPath(Me.preDefinedMenu.MenuDestinationFullPathName)
-        If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.SharePointDeclarative Then
+        If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
             ' SharePoint declarative apps get the application name in front. For example, app
             ' "Sales" and file "Menu2" give "SalesMenu2ElementsProvider".
             MenuProviderName = ApplicationFunctions.GetApplicationName() & Path.GetFileNameWithoutExtension(uniqueFileName) + "ElementsProvider"
@@ -288,7 +288,7 @@ Public Class MenuTransformCodeGen
     ''' <remarks></remarks>
     Public Function IsSharePoint2010() As Boolean
         Dim SharepointType As SharedUtils.SharePointType = AppInfoSettings.Current.GetSPType
-        If SharepointType = SharedUtils.SharePointType.SharePoint2010 Then
+        If SharepointType = SharedUtils.SharePointType.SP2010 Then
             Return True
         End If
         Return False
@@ -336,12 +336,12 @@ Public Class MenuTransformCodeGen
 
     Public Function GetNumOfMenuItems() As Integer
         ' Reads the mobile setting and defaults to 0 when it is absent.
-        Return AppInfoSettings.Current.GetOptionInteger("MenuItemNumber", "NewAppOptions/WebPageControls", 0, Cdf.Constants.DeviceSizeEnum.Mobile)
+        Return AppInfoSettings.Current.GetOptionInteger("MenuItemNumber", "NewAppOptions/WebPageControls", 0, Cdf.Constants.DeviceSizeEnum.Small)
     End Function
 
     Public Function IsSharePoint() As Boolean
         Dim projectType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType
-        If projectType = SharedUtils.ApplicationProjectType.SharePointDeclarative Then
+        If projectType = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
             Return True
         End If
         Return False

@@ -408,7 +408,7 @@ Namespace Designer
             DeleteFile(_appPath & "\Shared\ShowCrystalReport.aspx", True)
             DeleteFile(_appPath & "\Shared\ShowCrystalReport.aspx" & fileType, True)
 
-            Dim themeFolder As String = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop))
+            Dim themeFolder As String = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
             ' Copy the modified .js and .css files
             Dim readOnlyThemeFiles As List(Of String) = AppWizardUtils.CopyThemeFiles(_appPath, themeFolder, True, True, True, True, _appVersion, False, TestMode, "", True)
             ' ReadOnlyFiles must already be a list here, since it is added to without a null
@@ -443,7 +443,7 @@ Namespace Designer
 
             ' Stores the migration time as DateTime.ToBinary(), so a reader needs
             ' DateTime.FromBinary to get it back.
-            AppInfoSettings.Current.SetOptionValue("RegenerateFilesOlderThan", System.DateTime.Now.ToBinary(), Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+            AppInfoSettings.Current.SetOptionValue("RegenerateFilesOlderThan", System.DateTime.Now.ToBinary(), Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 
         End Sub
 
@@ -675,7 +675,7 @@ Namespace Designer
             Dim fileType As String = GetFileExtension()
             DeleteFile(_appPath & "\ApplicationWebForm.js", True)
 
-            AppInfoSettings.Current.SetOptionValue("RegenerateFilesOlderThan", System.DateTime.Now.ToBinary(), Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+            AppInfoSettings.Current.SetOptionValue("RegenerateFilesOlderThan", System.DateTime.Now.ToBinary(), Nothing, Cdf.Constants.DeviceSizeEnum.Large)
         End Sub
 
 
@@ -689,7 +689,7 @@ Namespace Designer
             DeleteFile(_appPath & "\ApplicationWebUIValidation.js", True)
             MigrateWebConfig4_3()
 
-            AppInfoSettings.Current.SetOptionValue("RegenerateFilesOlderThan", System.DateTime.Now.ToBinary(), Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+            AppInfoSettings.Current.SetOptionValue("RegenerateFilesOlderThan", System.DateTime.Now.ToBinary(), Nothing, Cdf.Constants.DeviceSizeEnum.Large)
         End Sub
 
 

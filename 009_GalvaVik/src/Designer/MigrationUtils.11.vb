@@ -35,7 +35,7 @@ Namespace Designer
             MigrateControls()
 
             'Updating the copied theme files if any
-            Dim currentTheme As String = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim currentTheme As String = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Large)
             'Copy 5.0 themes from the designer installation location into the target application.
             'We simply overwrite existing theme files here because the older versions of theme files
             'have problems and are not compatible with the 5.0 start page. 
@@ -154,17 +154,17 @@ Namespace Designer
             'Set "RegenerateFilesOlderThan" to DateTime.Now
             'We do this so that files won't be regenerated next time when user does a Save All after having migrated from earlier app.
 
-            AppInfoSettings.Current.SetOptionValue("RegenerateFilesOlderThan", DateTime.Now.ToBinary, Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+            AppInfoSettings.Current.SetOptionValue("RegenerateFilesOlderThan", DateTime.Now.ToBinary, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
         End Sub
         Private Sub MigrateAppInfoXML()
             'because of FeatureBank work
-            AppInfoSettings.Current.SetOptionValue("MenuItemNumber", "50", "NewAppOptions/WebPageControls", Cdf.Constants.DeviceSizeEnum.Desktop)
+            AppInfoSettings.Current.SetOptionValue("MenuItemNumber", "50", "NewAppOptions/WebPageControls", Cdf.Constants.DeviceSizeEnum.Large)
 
 
             Dim theCustomHtmlFileMenuLayout As String = "Horizontal"
             ' The menu style is Horizontal unless the current menu layout's template is not
             ' horizontal, in which case it is Vertical.
-            Dim theMenuCustomHtmlFileMenuLayout As PredefinedMenuBuilder = New PredefinedMenuBuilder(AppWizardUtils.GetCurrentMenuLayoutFullPath(Cdf.Constants.DeviceSizeEnum.Desktop, Nothing), "", "", Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim theMenuCustomHtmlFileMenuLayout As PredefinedMenuBuilder = New PredefinedMenuBuilder(AppWizardUtils.GetCurrentMenuLayoutFullPath(Cdf.Constants.DeviceSizeEnum.Large, Nothing), "", "", Cdf.Constants.DeviceSizeEnum.Large)
             If (Not theMenuCustomHtmlFileMenuLayout Is Nothing) Then
                 theCustomHtmlFileMenuLayout = "Horizontal"
                 If Not theMenuCustomHtmlFileMenuLayout.MenuTemplate.IsHorizontalMenu Then
@@ -178,7 +178,7 @@ Namespace Designer
                     theCustomHtmlFileMenuLayout = ThemeSettings.Current.MenuOrientation
                 End If
             End If
-            AppInfoSettings.Current.SetOptionValue("MenuStyle", theCustomHtmlFileMenuLayout, "NewAppOptions/WebPageControls", Cdf.Constants.DeviceSizeEnum.Desktop)
+            AppInfoSettings.Current.SetOptionValue("MenuStyle", theCustomHtmlFileMenuLayout, "NewAppOptions/WebPageControls", Cdf.Constants.DeviceSizeEnum.Large)
         End Sub
         ''' <summary>
         ''' Copies old application settings into AppInfo. Text values that are empty or Nothing are
@@ -192,54 +192,54 @@ Namespace Designer
                 'if it throws next error then just reinitialize.
                 OldDesignerApplicationSettings.ReInitialize()
 
-                AppInfoSettings.Current.SetOptionValue("CodeLanguage", OldDesignerApplicationSettings.Current.CodeLanguage, Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+                AppInfoSettings.Current.SetOptionValue("CodeLanguage", OldDesignerApplicationSettings.Current.CodeLanguage, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 
                 ' VB string "=" treats Nothing as "", so the first test already covers Nothing.
                 If (OldDesignerApplicationSettings.Current.Theme = "" Or OldDesignerApplicationSettings.Current.Theme Is Nothing) Then
                     ' Do Nothing
                 Else
-                    AppInfoSettings.Current.SetOptionValue("Theme", OldDesignerApplicationSettings.Current.Theme, Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+                    AppInfoSettings.Current.SetOptionValue("Theme", OldDesignerApplicationSettings.Current.Theme, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
                 End If
 
                 Dim newVersion As New Version(3, 2, 0)
                 ' FrameworkVersion and CompilerValue are copied only for apps at version 3.2.0 or
                 ' later.
                 If Not (_appVersion < newVersion) Then
-                    AppInfoSettings.Current.SetOptionValue("FrameworkVersion", DesignerSettings.GetFrameworkString(OldDesignerApplicationSettings.Current.FrameworkVersion), Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
-                    AppInfoSettings.Current.SetOptionValue("CompilerValue", OldDesignerApplicationSettings.Current.CompilerValue, Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+                    AppInfoSettings.Current.SetOptionValue("FrameworkVersion", DesignerSettings.GetFrameworkString(OldDesignerApplicationSettings.Current.FrameworkVersion), Nothing, Cdf.Constants.DeviceSizeEnum.Large)
+                    AppInfoSettings.Current.SetOptionValue("CompilerValue", OldDesignerApplicationSettings.Current.CompilerValue, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
                 End If
 
                 If (OldDesignerApplicationSettings.Current.StdPages = "" Or OldDesignerApplicationSettings.Current.StdPages Is Nothing) Then
                     'Do Nothing
                 Else
-                    AppInfoSettings.Current.SetOptionValue("StdPages", OldDesignerApplicationSettings.Current.StdPages, Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+                    AppInfoSettings.Current.SetOptionValue("StdPages", OldDesignerApplicationSettings.Current.StdPages, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
                 End If
 
-                AppInfoSettings.Current.SetOptionValue("CreateStdPagesOnLink", OldDesignerApplicationSettings.Current.CreateStdPagesOnLink, Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+                AppInfoSettings.Current.SetOptionValue("CreateStdPagesOnLink", OldDesignerApplicationSettings.Current.CreateStdPagesOnLink, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 
-                AppInfoSettings.Current.SetOptionValue("DatabaseType", OldDesignerApplicationSettings.Current.DatabaseType, Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+                AppInfoSettings.Current.SetOptionValue("DatabaseType", OldDesignerApplicationSettings.Current.DatabaseType, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 
                 If (OldDesignerApplicationSettings.Current.DefaultDeploymentFolder = "" Or OldDesignerApplicationSettings.Current.DefaultDeploymentFolder Is Nothing) Then
                     'Do Nothing
                 Else
-                    AppInfoSettings.Current.SetOptionValue("DefaultDeploymentFolder", OldDesignerApplicationSettings.Current.DefaultDeploymentFolder, Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+                    AppInfoSettings.Current.SetOptionValue("DefaultDeploymentFolder", OldDesignerApplicationSettings.Current.DefaultDeploymentFolder, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
                 End If
 
                 If (OldDesignerApplicationSettings.Current.DefaultMenuLocation = "" Or OldDesignerApplicationSettings.Current.DefaultMenuLocation Is Nothing) Then
                     'Do Nothing
                 Else
-                    AppInfoSettings.Current.SetOptionValue("DefaultMenuLocation", OldDesignerApplicationSettings.Current.DefaultMenuLocation, Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+                    AppInfoSettings.Current.SetOptionValue("DefaultMenuLocation", OldDesignerApplicationSettings.Current.DefaultMenuLocation, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
                 End If
 
                 ' Field filters are turned on above the table if either the old
                 ' search-and-one-to-many default or Filterable was set. Show and edit tables
                 ' always get the same value.
                 If OldDesignerApplicationSettings.Current.DefaultSearchAndOneToMany Or OldDesignerApplicationSettings.Current.Filterable Then
-                    AppInfoSettings.Current.SetOptionValue("FieldFilters", "Above Table", "NewPageOptions/Table/EditTable/Parent/Filters", Cdf.Constants.DeviceSizeEnum.Desktop)
-                    AppInfoSettings.Current.SetOptionValue("FieldFilters", "Above Table", "NewPageOptions/Table/ShowTable/Parent/Filters", Cdf.Constants.DeviceSizeEnum.Desktop)
+                    AppInfoSettings.Current.SetOptionValue("FieldFilters", "Above Table", "NewPageOptions/Table/EditTable/Parent/Filters", Cdf.Constants.DeviceSizeEnum.Large)
+                    AppInfoSettings.Current.SetOptionValue("FieldFilters", "Above Table", "NewPageOptions/Table/ShowTable/Parent/Filters", Cdf.Constants.DeviceSizeEnum.Large)
                 Else
-                    AppInfoSettings.Current.SetOptionValue("FieldFilters", "None", "NewPageOptions/Table/EditTable/Parent/Filters", Cdf.Constants.DeviceSizeEnum.Desktop)
-                    AppInfoSettings.Current.SetOptionValue("FieldFilters", "None", "NewPageOptions/Table/ShowTable/Parent/Filters", Cdf.Constants.DeviceSizeEnum.Desktop)
+                    AppInfoSettings.Current.SetOptionValue("FieldFilters", "None", "NewPageOptions/Table/EditTable/Parent/Filters", Cdf.Constants.DeviceSizeEnum.Large)
+                    AppInfoSettings.Current.SetOptionValue("FieldFilters", "None", "NewPageOptions/Table/ShowTable/Parent/Filters", Cdf.Constants.DeviceSizeEnum.Large)
                 End If
 
                 ' The calendar setting is text: "Automatic Pop-up" when the date selector was
@@ -248,49 +248,49 @@ Namespace Designer
                 If OldDesignerApplicationSettings.Current.GenerateDateSelector Then
                     s = "Automatic Pop-up"
                 End If
-                AppInfoSettings.Current.SetOptionValue("CalendarControl", s, "GeneralAppOptions/WebPageOptions/PageControls", Cdf.Constants.DeviceSizeEnum.Desktop)
+                AppInfoSettings.Current.SetOptionValue("CalendarControl", s, "GeneralAppOptions/WebPageOptions/PageControls", Cdf.Constants.DeviceSizeEnum.Large)
 
-                AppInfoSettings.Current.SetOptionValue("IncrementDecrementButton", OldDesignerApplicationSettings.Current.GenerateIncrementDecrementButtons, "GeneralAppOptions/WebPageOptions/PageControls", Cdf.Constants.DeviceSizeEnum.Desktop)
+                AppInfoSettings.Current.SetOptionValue("IncrementDecrementButton", OldDesignerApplicationSettings.Current.GenerateIncrementDecrementButtons, "GeneralAppOptions/WebPageOptions/PageControls", Cdf.Constants.DeviceSizeEnum.Large)
 
                 'Booting the Global LargeListSelector
-                AppInfoSettings.Current.SetOptionValue("DisplayLargeListSelector", OldDesignerApplicationSettings.Current.GenerateLargeListSelector, "GeneralAppOptions/WebPageOptions/LargeListSelectorControls", Cdf.Constants.DeviceSizeEnum.Desktop)
+                AppInfoSettings.Current.SetOptionValue("DisplayLargeListSelector", OldDesignerApplicationSettings.Current.GenerateLargeListSelector, "GeneralAppOptions/WebPageOptions/LargeListSelectorControls", Cdf.Constants.DeviceSizeEnum.Large)
 
-                AppInfoSettings.Current.SetOptionValue("GenerateMSIInstaller", OldDesignerApplicationSettings.Current.GenerateMSIInstaller, Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
-                AppInfoSettings.Current.SetOptionValue("GenerateStoredProcedures", OldDesignerApplicationSettings.Current.GenerateStoredProcedures, Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+                AppInfoSettings.Current.SetOptionValue("GenerateMSIInstaller", OldDesignerApplicationSettings.Current.GenerateMSIInstaller, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
+                AppInfoSettings.Current.SetOptionValue("GenerateStoredProcedures", OldDesignerApplicationSettings.Current.GenerateStoredProcedures, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 
                 If (OldDesignerApplicationSettings.Current.LayoutFileLocation = "" Or OldDesignerApplicationSettings.Current.LayoutFileLocation Is Nothing) Then
                     'Do Nothing
                 Else
-                    AppInfoSettings.Current.SetOptionValue("LayoutFileLocation", OldDesignerApplicationSettings.Current.LayoutFileLocation, Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+                    AppInfoSettings.Current.SetOptionValue("LayoutFileLocation", OldDesignerApplicationSettings.Current.LayoutFileLocation, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
                 End If
 
                 ' ToBinary keeps the DateTime Kind along with the ticks, so the value read back
                 ' matches the original local or UTC time.
-                AppInfoSettings.Current.SetOptionValue("RegenerateFilesOlderThan", OldDesignerApplicationSettings.Current.RegenerateFilesOlderThan.ToBinary(), Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+                AppInfoSettings.Current.SetOptionValue("RegenerateFilesOlderThan", OldDesignerApplicationSettings.Current.RegenerateFilesOlderThan.ToBinary(), Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 
                 If (OldDesignerApplicationSettings.Current.RolesTable = "" Or OldDesignerApplicationSettings.Current.RolesTable Is Nothing) Then
                     'Do Nothing
                 Else
-                    AppInfoSettings.Current.SetOptionValue("RolesTable", OldDesignerApplicationSettings.Current.RolesTable, Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+                    AppInfoSettings.Current.SetOptionValue("RolesTable", OldDesignerApplicationSettings.Current.RolesTable, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
                 End If
 
                 ' When the search-and-one-to-many default is set, the search control is turned on
                 ' from it. Otherwise the old Searchable value decides.
                 If OldDesignerApplicationSettings.Current.DefaultSearchAndOneToMany Then
-                    AppInfoSettings.Current.SetOptionValue("SearchControl", OldDesignerApplicationSettings.Current.DefaultSearchAndOneToMany, "NewPageOptions/Table/ShowTable/Parent/Filters", Cdf.Constants.DeviceSizeEnum.Desktop)
-                    AppInfoSettings.Current.SetOptionValue("SearchControl", OldDesignerApplicationSettings.Current.DefaultSearchAndOneToMany, "NewPageOptions/Table/EditTable/Parent/Filters", Cdf.Constants.DeviceSizeEnum.Desktop)
+                    AppInfoSettings.Current.SetOptionValue("SearchControl", OldDesignerApplicationSettings.Current.DefaultSearchAndOneToMany, "NewPageOptions/Table/ShowTable/Parent/Filters", Cdf.Constants.DeviceSizeEnum.Large)
+                    AppInfoSettings.Current.SetOptionValue("SearchControl", OldDesignerApplicationSettings.Current.DefaultSearchAndOneToMany, "NewPageOptions/Table/EditTable/Parent/Filters", Cdf.Constants.DeviceSizeEnum.Large)
                 Else
-                    AppInfoSettings.Current.SetOptionValue("SearchControl", OldDesignerApplicationSettings.Current.Searchable, "NewPageOptions/Table/ShowTable/Parent/Filters", Cdf.Constants.DeviceSizeEnum.Desktop)
-                    AppInfoSettings.Current.SetOptionValue("SearchControl", OldDesignerApplicationSettings.Current.Searchable, "NewPageOptions/Table/EditTable/Parent/Filters", Cdf.Constants.DeviceSizeEnum.Desktop)
+                    AppInfoSettings.Current.SetOptionValue("SearchControl", OldDesignerApplicationSettings.Current.Searchable, "NewPageOptions/Table/ShowTable/Parent/Filters", Cdf.Constants.DeviceSizeEnum.Large)
+                    AppInfoSettings.Current.SetOptionValue("SearchControl", OldDesignerApplicationSettings.Current.Searchable, "NewPageOptions/Table/EditTable/Parent/Filters", Cdf.Constants.DeviceSizeEnum.Large)
                 End If
 
-                AppInfoSettings.Current.SetOptionValue("ColumnSorting", OldDesignerApplicationSettings.Current.Sortable, "NewPageOptions/Table/ShowTable/Parent", Cdf.Constants.DeviceSizeEnum.Desktop)
-                AppInfoSettings.Current.SetOptionValue("ColumnSorting", OldDesignerApplicationSettings.Current.Sortable, "NewPageOptions/Table/EditTable/Parent", Cdf.Constants.DeviceSizeEnum.Desktop)
+                AppInfoSettings.Current.SetOptionValue("ColumnSorting", OldDesignerApplicationSettings.Current.Sortable, "NewPageOptions/Table/ShowTable/Parent", Cdf.Constants.DeviceSizeEnum.Large)
+                AppInfoSettings.Current.SetOptionValue("ColumnSorting", OldDesignerApplicationSettings.Current.Sortable, "NewPageOptions/Table/EditTable/Parent", Cdf.Constants.DeviceSizeEnum.Large)
 
                 If (OldDesignerApplicationSettings.Current.SQLServerSPCompatibility = "" Or OldDesignerApplicationSettings.Current.SQLServerSPCompatibility Is Nothing) Then
                     'Do Nothing
                 Else
-                    AppInfoSettings.Current.SetOptionValue("SQLServerSPCompatibility", OldDesignerApplicationSettings.Current.SQLServerSPCompatibility, Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+                    AppInfoSettings.Current.SetOptionValue("SQLServerSPCompatibility", OldDesignerApplicationSettings.Current.SQLServerSPCompatibility, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
                 End If
 
             Catch ex As System.Exception

@@ -49,20 +49,20 @@ Namespace Designer
         Private Function IsButtonEligibleToAdd(ByVal buttonName As String, ByVal tableControl As String, ByVal tableType As String, ByRef cbf As Cdf.ComponentDefinition) As Boolean
             Dim result As Boolean
             Dim showTDB_copyButton As Boolean = AppInfoSettings.Current.GetOptionValue("CopyButton", _
-                                                    "NewPageOptions/Table/ShowTable/Parent/TableButtons", Cdf.Constants.DeviceSizeEnum.Desktop)
+                                                    "NewPageOptions/Table/ShowTable/Parent/TableButtons", Cdf.Constants.DeviceSizeEnum.Large)
             Dim showIRG_copyButton As Boolean = AppInfoSettings.Current.GetOptionValue("RowCopyButton", _
-                                                    "NewPageOptions/Table/ShowTable/Parent/TableButtons", Cdf.Constants.DeviceSizeEnum.Desktop)
-            Dim showDeleteButton As Boolean = AppInfoSettings.Current.GetOptionValue("DeleteButton", "NewPageOptions/Table/ShowTable/Parent/TableButtons", Cdf.Constants.DeviceSizeEnum.Desktop)
+                                                    "NewPageOptions/Table/ShowTable/Parent/TableButtons", Cdf.Constants.DeviceSizeEnum.Large)
+            Dim showDeleteButton As Boolean = AppInfoSettings.Current.GetOptionValue("DeleteButton", "NewPageOptions/Table/ShowTable/Parent/TableButtons", Cdf.Constants.DeviceSizeEnum.Large)
             Dim showExportExcelButton As Boolean = AppInfoSettings.Current.GetOptionValue("ExportExcelButton", _
                                                                           "NewPageOptions/Table/ShowTable/Parent/TableButtons", _
-                                                                          Cdf.Constants.DeviceSizeEnum.Desktop)
-            Dim showPDFbutton As Boolean = AppInfoSettings.Current.GetOptionValue("PDFButton", "NewPageOptions/Table/ShowTable/Parent/TableButtons", Cdf.Constants.DeviceSizeEnum.Desktop)
+                                                                          Cdf.Constants.DeviceSizeEnum.Large)
+            Dim showPDFbutton As Boolean = AppInfoSettings.Current.GetOptionValue("PDFButton", "NewPageOptions/Table/ShowTable/Parent/TableButtons", Cdf.Constants.DeviceSizeEnum.Large)
             Dim showRefreshButton As Boolean = AppInfoSettings.Current.GetOptionValue("RefreshButton", _
                                                                           "NewPageOptions/Table/ShowTable/Parent/TableButtons", _
-                                                                          Cdf.Constants.DeviceSizeEnum.Desktop)
+                                                                          Cdf.Constants.DeviceSizeEnum.Large)
             Dim showResetButton As Boolean = AppInfoSettings.Current.GetOptionValue("ResetButton", _
                                                                           "NewPageOptions/Table/ShowTable/Parent/TableButtons", _
-                                                                          Cdf.Constants.DeviceSizeEnum.Desktop)
+                                                                          Cdf.Constants.DeviceSizeEnum.Large)
 
             ' An exact, case-sensitive match. Any other spelling of the table type makes every
             ' branch of the first chain return nothing.
@@ -124,13 +124,13 @@ Namespace Designer
             ' the QuickButtons feature.
             showRefreshButton = AppInfoSettings.Current.GetOptionValue("RefreshButton", _
                                                                    "NewPageOptions/Table/EditTable/Parent/TableButtons", _
-                                                                   Cdf.Constants.DeviceSizeEnum.Desktop)
+                                                                   Cdf.Constants.DeviceSizeEnum.Large)
             showResetButton = AppInfoSettings.Current.GetOptionValue("ResetButton", _
                                                                    "NewPageOptions/Table/EditTable/Parent/TableButtons", _
-                                                                   Cdf.Constants.DeviceSizeEnum.Desktop)
+                                                                   Cdf.Constants.DeviceSizeEnum.Large)
             showDeleteButton = AppInfoSettings.Current.GetOptionValue("DeleteButton", _
                                                                      "NewPageOptions/Table/EditTable/Parent/TableButtons", _
-                                                                     Cdf.Constants.DeviceSizeEnum.Desktop)
+                                                                     Cdf.Constants.DeviceSizeEnum.Large)
 
             If (tableType = "Edit Multiple Records" And _
                    ((LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.RefreshButton) And _
@@ -481,8 +481,8 @@ Namespace Designer
                 Dim netFramework As DesignerSettings.WhichFrameworkVersion = AppInfoSettings.Current.GetFrameworkFromString
                 ' Only apps built on framework 1.0 or 1.1 have their 2003 solution and project
                 ' files merged.
-                If netFramework = DesignerSettings.WhichFrameworkVersion.NetFx10 OrElse _
-                        netFramework = DesignerSettings.WhichFrameworkVersion.NetFx11 Then
+                If netFramework = DesignerSettings.WhichFrameworkVersion.v1_0 OrElse _
+                        netFramework = DesignerSettings.WhichFrameworkVersion.v1_1 Then
                     'Capture the .vs2003.sln and .vs2003.csproj confirmation message
                     Dim confirmationMsg As New System.Text.StringBuilder("This application is migrated from framework 1.1 to framework 2.0." & vbCrLf & vbCrLf)
 
@@ -502,7 +502,7 @@ Namespace Designer
 
                 'BEGIN - CopyTheme file
                 'Basically to migrate Zen to Blue theme from "Zen to Blue migration"
-                Dim themeName As String = CType(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop), String)
+                Dim themeName As String = CType(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Large), String)
                 'Copy the theme based files.
 
                 Dim copiedThemeFiles As List(Of String) = AppWizardUtils.CopyThemeFiles(_appPath, themeName, True, True, True, True, _appVersion, False, _
@@ -517,9 +517,9 @@ Namespace Designer
                 Dim fileDeleteMessage As String = " is replaced with new file. If any code customization is added then, copy it manually to the new file."
 
                 '' Old Stuff
-                AppInfoSettings.Current.SetOptionValue("MenuType", "Classic", "NewAppOptions/WebPageControls", Cdf.Constants.DeviceSizeEnum.Desktop)
+                AppInfoSettings.Current.SetOptionValue("MenuType", "Classic", "NewAppOptions/WebPageControls", Cdf.Constants.DeviceSizeEnum.Large)
 
-                AppInfoSettings.Current.SetOptionValue("RTEType", "ASP Multi-line", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+                AppInfoSettings.Current.SetOptionValue("RTEType", "ASP Multi-line", Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 
                 ' Delete the old report.dll present in Bin folder. a better report.dll is copied from the latest update.
                 If File.Exists(_appPath & "\Bin\report.dll") = True Then

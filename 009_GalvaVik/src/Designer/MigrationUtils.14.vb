@@ -183,7 +183,7 @@ Namespace Designer
 
             'copy theme files
             Dim theme As String
-            theme = AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", DeviceSizeEnum.All)
+            theme = AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", DeviceSizeEnum.Large)
             Dim retileAllList As List(Of String)
             retileAllList = AppWizardUtils.CopyThemeFiles(_appPath, theme, True, True, True, True, _appVersion, False, TestMode, "", True)
             ' The theme copy returns the files it could not write; a null or empty list adds
@@ -294,10 +294,10 @@ Namespace Designer
                     ' An option the new settings do not define is kept under its old name at the
                     ' root path. It is also reported to the main form.
                     If newSettings.HasOption(newName, newPath) Then
-                        newSettings.SetOptionValue(newName, newval, newPath, DeviceSizeEnum.All)
+                        newSettings.SetOptionValue(newName, newval, newPath, DeviceSizeEnum.Large)
                     Else
                         undefOptions.Add(optName)
-                        newSettings.SetOptionValue(optName, newval, Nothing, DeviceSizeEnum.All)
+                        newSettings.SetOptionValue(optName, newval, Nothing, DeviceSizeEnum.Large)
                     End If
                 Next
 
@@ -591,7 +591,7 @@ Namespace Designer
             Dim theme As String
             ' The theme is read after the option migration, so it reflects any converted Theme
             ' option.
-            theme = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, DeviceSizeEnum.All)
+            theme = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, DeviceSizeEnum.Large)
             AddEmailAndPrintHeaderFiles(theme)
 
             ProcessCbfFiles_6_0_0()
@@ -672,7 +672,7 @@ Namespace Designer
                 oldpath = attrs("oldpath").Value
                 newpath = attrs("newpath").Value
                 'We need to get the old path option if it is exists, but do not add if path is undefined
-                val = AppInfoSettings.Current.GetOptionValue(oldname, oldpath, DeviceSizeEnum.All)
+                val = AppInfoSettings.Current.GetOptionValue(oldname, oldpath, DeviceSizeEnum.Large)
 
                 'if item with old name path pair is not defined, continue then next item
                 If IsNothing(val) Then
@@ -680,7 +680,7 @@ Namespace Designer
                     Continue For
                 End If
 
-                existing = AppInfoSettings.Current.GetOptionValue(newname, newpath, DeviceSizeEnum.All)
+                existing = AppInfoSettings.Current.GetOptionValue(newname, newpath, DeviceSizeEnum.Large)
 
                 'if item with new name path pair is not yet defined, add it.
 
@@ -695,7 +695,7 @@ Namespace Designer
                     Continue For
                 End If
                 ' A failed set is recorded the same way as a new option.
-                If AppInfoSettings.Current.SetOptionValue(newname, val, newpath, DeviceSizeEnum.All) = False Then
+                If AppInfoSettings.Current.SetOptionValue(newname, val, newpath, DeviceSizeEnum.Large) = False Then
                     'setting had problem
                     newOptions.Add(newname)
                 End If

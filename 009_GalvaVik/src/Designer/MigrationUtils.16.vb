@@ -208,8 +208,8 @@ Partial Friend Class MigrationUtils
         If _appVersion < targetVersion Then
             Dim appVersion As DesignerSettings.WhichFrameworkVersion = _
                    AppInfoSettings.Current.GetFrameworkFromString()
-            If appVersion = DesignerSettings.WhichFrameworkVersion.vs2003 _
-                OrElse appVersion = DesignerSettings.WhichFrameworkVersion.Undefined Then
+            If appVersion = DesignerSettings.WhichFrameworkVersion.v1_1 _
+                OrElse appVersion = DesignerSettings.WhichFrameworkVersion.v1_0 Then
                 MigrateVS2003ToVS2005()
             End If
             ' The schema manager is unloaded both before and after the connection move.
@@ -289,7 +289,7 @@ Partial Friend Class MigrationUtils
             End If
         Else
             Dim webConfig As New WebConfigSettings(False)
-            Dim themeName As String = AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim themeName As String = AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
             webConfig.SetSystemSetting("pages", "theme", themeName)
             webConfig.Save(False)
 
@@ -309,38 +309,38 @@ Partial Friend Class MigrationUtils
         ' Filled only when the option is missing or empty. If the menu style is neither horizontal
         ' nor vertical, an empty string is stored.
         If AppInfoSettings.Current.GetOptionValue( _
-            "DefaultMasterPage", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop) Is Nothing _
+            "DefaultMasterPage", Nothing, Cdf.Constants.DeviceSizeEnum.Large) Is Nothing _
             OrElse CStr(AppInfoSettings.Current.GetOptionValue( _
-                "DefaultMasterPage", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)) _
+                "DefaultMasterPage", Nothing, Cdf.Constants.DeviceSizeEnum.Large)) _
                 = "" Then
             Dim masterPage As String = ""
 
             Dim menuStyle As String = GetMenuStyle_6_2_0()
             If StringUtils.InvariantUCase(menuStyle) _
                 .Equals("HORIZONTAL") Then
-                masterPage = CommonUtils.GetMasterPageFilePath("HorizontalMenu", Cdf.Constants.DeviceSizeEnum.Desktop, "Master Pages")
+                masterPage = CommonUtils.GetMasterPageFilePath("HorizontalMenu", Cdf.Constants.DeviceSizeEnum.Large, "Master Pages")
             ElseIf StringUtils.InvariantUCase(menuStyle) _
                 .Equals("VERTICAL") Then
-                masterPage = CommonUtils.GetMasterPageFilePath("VerticalMenu", Cdf.Constants.DeviceSizeEnum.Desktop, "Master Pages")
+                masterPage = CommonUtils.GetMasterPageFilePath("VerticalMenu", Cdf.Constants.DeviceSizeEnum.Large, "Master Pages")
             End If
-            AppInfoSettings.Current.SetOptionValue("DefaultMasterPage", masterPage, Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+            AppInfoSettings.Current.SetOptionValue("DefaultMasterPage", masterPage, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
         End If
 
         If AppInfoSettings.Current.GetOptionValue( _
-            "GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop) Is Nothing _
+            "GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Large) Is Nothing _
             OrElse CStr(AppInfoSettings.Current.GetOptionValue( _
-                "GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)) _
+                "GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Large)) _
                 = "" Then
-            AppInfoSettings.Current.SetOptionValue("GenerateEntityFramework", Boolean.FalseString, Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+            AppInfoSettings.Current.SetOptionValue("GenerateEntityFramework", Boolean.FalseString, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
         End If
 
 
         ' Every ".html" in the value becomes ".xml", for example "Menu Panels\Menu.html" becomes
         ' "Menu Panels\Menu.xml". An empty value stays empty and is written back.
         Dim defaultMenuLocation As String = AppInfoSettings.Current.GetOptionString( _
-            "DefaultMenuLocation", Nothing, "", Cdf.Constants.DeviceSizeEnum.Desktop)
+            "DefaultMenuLocation", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
         defaultMenuLocation = defaultMenuLocation.Replace(".html", ".xml")
-        AppInfoSettings.Current.SetOptionValue("DefaultMenuLocation", defaultMenuLocation, Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+        AppInfoSettings.Current.SetOptionValue("DefaultMenuLocation", defaultMenuLocation, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 
         AppInfoSettings.Current.RemoveOptionGroup("NewPageOptions")
     End Sub
@@ -354,17 +354,17 @@ Partial Friend Class MigrationUtils
         menuStyle = StringUtils.InvariantUCase("Horizontal")
 
         If Not IsNothing(AppInfoSettings.Current.GetOptionValue("MenuStyle", _
-                                                                "NewAppOptions/MenuControls", Cdf.Constants.DeviceSizeEnum.Desktop)) Then
+                                                                "NewAppOptions/MenuControls", Cdf.Constants.DeviceSizeEnum.Large)) Then
 
             menuStyle = AppInfoSettings.Current.GetOptionString("MenuStyle", _
-                                                                "NewAppOptions/MenuControls", "", Cdf.Constants.DeviceSizeEnum.Desktop)
+                                                                "NewAppOptions/MenuControls", "", Cdf.Constants.DeviceSizeEnum.Large)
         End If
 
         ' This comparison is case-sensitive. In that case the direction comes from the current
         ' menu layout template.
         If menuStyle.Equals("DefaultToTheme") Then
             Dim menuBuilder As New PredefinedMenuBuilder _
-            (AppWizardUtils.GetCurrentMenuLayoutFullPath(Cdf.Constants.DeviceSizeEnum.Desktop, Nothing), "", "", Cdf.Constants.DeviceSizeEnum.Desktop)
+            (AppWizardUtils.GetCurrentMenuLayoutFullPath(Cdf.Constants.DeviceSizeEnum.Large, Nothing), "", "", Cdf.Constants.DeviceSizeEnum.Large)
 
             If Not menuBuilder Is Nothing Then
                 menuStyle = StringUtils.InvariantUCase("Horizontal")
@@ -381,7 +381,7 @@ Partial Friend Class MigrationUtils
     Private Sub MigrateThemeFile_6_2_0()
         Dim designthemePath As String
 
-        Dim themeName As String = AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", Cdf.Constants.DeviceSizeEnum.Desktop)
+        Dim themeName As String = AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
         designthemePath = _appPath & "\App_Themes\" & themeName
         ' Only the folder creation is skipped in TestMode.
         If Not TestMode AndAlso Not Directory.Exists(designthemePath) Then
@@ -410,7 +410,7 @@ Partial Friend Class MigrationUtils
                     prevRtl = True
                 End If
             End If
-            Dim themeName As String = AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim themeName As String = AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
             ' Each path in the returned list that exists is deleted.
             Dim newFiles As List(Of String) = ProjectUtils.CopyStyleSheets(TestMode, _appPath, themeName, prevRtl, True, False)
             For Each filepath As String In newFiles
@@ -443,7 +443,7 @@ Partial Friend Class MigrationUtils
                    ApplicationFunctions.GetApplicationCodeLanguage(), visualStudioVersion)
 
         shareXmlFileList = Directory.GetFiles(_appPath & "\Shared\", "*.xml")
-        themeName = AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", Cdf.Constants.DeviceSizeEnum.Desktop)
+        themeName = AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
         appCodeLanguage = AppInfoSettings.Current.GetCodeLanguageFromString()
         filesPath = New ArrayList
 
@@ -635,7 +635,7 @@ Partial Friend Class MigrationUtils
                             ReadOnlyFiles.Add(xmlFilePath)
                         End If
                     Else
-                        Dim builder As New PredefinedMenuBuilder(menuFile.FullName, "", "", Cdf.Constants.DeviceSizeEnum.Desktop)
+                        Dim builder As New PredefinedMenuBuilder(menuFile.FullName, "", "", Cdf.Constants.DeviceSizeEnum.Large)
 
                         ' The .html file is deleted only after the menu has been rebuilt from the
                         ' template.

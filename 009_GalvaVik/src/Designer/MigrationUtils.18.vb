@@ -54,14 +54,14 @@ Partial Friend Class MigrationUtils
 
         '9.0.0
         'the project is deleted by the .NET developer, so add the file reference in fsproj file back
-        If frameworkVersion = DesignerSettings.WhichFrameworkVersion.V35 Then
+        If frameworkVersion = DesignerSettings.WhichFrameworkVersion.v3_5 Then
             ' For framework 3.5, references point at copies in the application's Bin folder
             ' through HintPath.
             Dim sdvRef As String = "<Reference Include=""System.Web.DataVisualization""><HintPath>Bin\System.Web.DataVisualization.dll</HintPath></Reference>"
             Dim sdvDesignRef As String = "<Reference Include=""System.Web.DataVisualization.Design""><HintPath>Bin\System.Web.DataVisualization.Design.dll</HintPath></Reference>"
             AddToFileReferenceAndSave(projFileName, sdvRef)
             AddToFileReferenceAndSave(projFileName, sdvDesignRef)
-        ElseIf frameworkVersion = DesignerSettings.WhichFrameworkVersion.V40 Then
+        ElseIf frameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0 Then
             ' For 4.0, references name the assembly by its full strong name with no HintPath. Any
             ' other framework version gets neither reference.
             Dim sdvRef4 As String = "<Reference Include=""System.Web.DataVisualization, Version=4.0.0.0, Culture=neutral, PublicKeyToken=31bf3856ad364e35, processorArchitecture=MSIL"" />"
@@ -372,7 +372,7 @@ Partial Friend Class MigrationUtils
         If TestMode = False Then
             ' Website projects return here with nothing changed. In TestMode the whole step is
             ' skipped, so it adds nothing to ReadOnlyFiles.
-            If appType = SharedUtils.ApplicationProjectType.WebsiteProject Then
+            If appType = SharedUtils.ApplicationProjectType.WebSite Then
                 Return
             End If
             'add NPOI and Recaptcha along with other dlls
@@ -591,10 +591,10 @@ Partial Friend Class MigrationUtils
         Dim frameworkVersion As DesignerSettings.WhichFrameworkVersion = AppInfoSettings.Current.GetFrameworkFromString()
 
         ' if a pre 9.0 - framework is 2.0, then upgrade to 3.5
-        If frameworkVersion = DesignerSettings.WhichFrameworkVersion.V20 Then
+        If frameworkVersion = DesignerSettings.WhichFrameworkVersion.v2_0 Then
 
             ' upgrade to 3.5 - note that the DynamicTagsManager class reads from the Web."NewFramework.config" file (aka template) - so you need the new template ready to go
-            MigrateFramework(DesignerSettings.WhichFrameworkVersion.V35)
+            MigrateFramework(DesignerSettings.WhichFrameworkVersion.v3_5)
 
         Else
 

@@ -277,7 +277,7 @@ Partial Friend Class MigrationUtils
                 ShowMigrationMessage("Moved the content of " & SourcePath & " to " & _appPath)
             End If
 
-            theme = CType(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.WEB), String)
+            theme = CType(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Large), String)
             themeName = theme
             ' themeName keeps the project's old theme name, which is used to find old files such
             ' as Style<name>.css and Images\<name>. theme is the name whose files are copied in
@@ -600,7 +600,7 @@ Partial Friend Class MigrationUtils
                 ' The theme option is still the old value here, because the new one is saved only
                 ' after this loop. Moving that save earlier would change which "-" and "_"
                 ' suffixes are removed.
-                currentTheme = CType(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.WEB), String)
+                currentTheme = CType(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Large), String)
                 theSearch = "-" + currentTheme
                 If sb.ToString.IndexOf(theSearch, StringComparison.InvariantCulture) > 0 Then
                     sb.Replace(theSearch, "")
@@ -706,7 +706,7 @@ Partial Friend Class MigrationUtils
 
             ' The new theme is saved only after every page has been rewritten, because the loop
             ' above reads the old value.
-            AppInfoSettings.Current.SetOptionValue("Theme", theme, Nothing, Cdf.Constants.DeviceSizeEnum.WEB)
+            AppInfoSettings.Current.SetOptionValue("Theme", theme, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 
             ShowMigrationMessage("Preparing to rebuild standard pages...")
 
@@ -733,8 +733,8 @@ Partial Friend Class MigrationUtils
 
             pageManager.RebuildPages(pageManager.GetSelectedTableDefinitions(sm), sm)
 
-            pageManager.MenuBuilder(Cdf.Constants.DeviceSizeEnum.WEB).OverwriteReadonly = True
-            pageManager.MenuBuilder(Cdf.Constants.DeviceSizeEnum.WEBNOJAVA).OverwriteReadonly = True
+            pageManager.MenuBuilder(Cdf.Constants.DeviceSizeEnum.Large).OverwriteReadonly = True
+            pageManager.MenuBuilder(Cdf.Constants.DeviceSizeEnum.Large).OverwriteReadonly = True
         End If
     End Sub
 

@@ -30,15 +30,15 @@ Partial Friend Class MigrationUtils
 
         Dim appSettings = AppInfoSettings.GetApplicationSettings(listOfAppWizardOptions)
 
-        shortName = appSettings.GetOptionString("Short_Name", Nothing, "", Cdf.Constants.DeviceSizeEnum.External)
+        shortName = appSettings.GetOptionString("Short_Name", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
         'android
-        appSettings.SetOptionValue("AndroidAppName", shortName, "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.External)
-        appSettings.SetOptionValue("VersionCode", "1", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.External)
-        appSettings.SetOptionValue("VersionName", "1.0", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.External)
-        appSettings.SetOptionValue("TargetSDKVersion", "19", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.External)
+        appSettings.SetOptionValue("AndroidAppName", shortName, "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.Large)
+        appSettings.SetOptionValue("VersionCode", "1", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.Large)
+        appSettings.SetOptionValue("VersionName", "1.0", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.Large)
+        appSettings.SetOptionValue("TargetSDKVersion", "19", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.Large)
 
 
-        appSettings.SetOptionValue("AndroidURL", "", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.External)
+        appSettings.SetOptionValue("AndroidURL", "", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.Large)
 
         'android
         Dim index As Integer
@@ -65,10 +65,10 @@ Partial Friend Class MigrationUtils
             ' builder instead of replacing it.
             sb.Append("MyApp1")
         End Try
-        appSettings.SetOptionValue("Password", sb.ToString(), "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", Cdf.Constants.DeviceSizeEnum.External)
-        appSettings.SetOptionValue("KeyAlias", shortName, "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", Cdf.Constants.DeviceSizeEnum.External)
+        appSettings.SetOptionValue("Password", sb.ToString(), "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", Cdf.Constants.DeviceSizeEnum.Large)
+        appSettings.SetOptionValue("KeyAlias", shortName, "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", Cdf.Constants.DeviceSizeEnum.Large)
 
-        appSettings.SetOptionValue("iOSAppName", shortName, "GeneralAppOptions/iOSAppProperties", Cdf.Constants.DeviceSizeEnum.External)
+        appSettings.SetOptionValue("iOSAppName", shortName, "GeneralAppOptions/iOSAppProperties", Cdf.Constants.DeviceSizeEnum.Large)
         ' Saving, resetting and reloading from AppInfo.xml makes AppInfoSettings.Current match the
         ' file for the steps that follow.
         appSettings.SaveAppSettings(_appPath)
@@ -343,7 +343,7 @@ Partial Friend Class MigrationUtils
                     Dim appType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType()
                     ' Phonegap apps are skipped completely outside test mode, including the
                     ' version stamp.
-                    If appType <> SharedUtils.ApplicationProjectType.Phonegap Then
+                    If appType <> SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
                         'here is code want to do, we move the <script language="JavaScript" type="text/javascript">avoidTabFocused();</script> from page to master
                         If componentDef.GetSelfAttribute("Type", "") = "Master" Then
                             If componentDef.GetSelfAttribute("DeviceSize", "") <> "Small" Then
@@ -417,10 +417,10 @@ Partial Friend Class MigrationUtils
         ' before.
         language = DesignerSettings.GetCompilerString(DesignerSettings.WhichCompilerValue.VB) 'Language change from .Net2003 to .Net2005
 
-        framework = DesignerSettings.GetFrameworkString(DesignerSettings.WhichFrameworkVersion.Framework2) ' Framework change from .Net2003 to .Net2005
+        framework = DesignerSettings.GetFrameworkString(DesignerSettings.WhichFrameworkVersion.v2_0) ' Framework change from .Net2003 to .Net2005
 
-        AppInfoSettings.Current.SetOptionValue("CompilerValue", language, Nothing, Cdf.Constants.DeviceSizeEnum.External)
-        AppInfoSettings.Current.SetOptionValue("FrameworkVersion", framework, Nothing, Cdf.Constants.DeviceSizeEnum.External)
+        AppInfoSettings.Current.SetOptionValue("CompilerValue", language, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
+        AppInfoSettings.Current.SetOptionValue("FrameworkVersion", framework, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 
 #End Region
 
@@ -474,7 +474,7 @@ Partial Friend Class MigrationUtils
 #End Region
 
 #Region "Theme "
-        Dim themeName As String = CType(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.External), String)
+        Dim themeName As String = CType(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Large), String)
         ' The target directory comes from the AppDirectory session value, not from _appPath.
         Dim modifiedFiles As List(Of String) = AppWizardUtils.CopyThemeReportDefaultsFile(CType(SessionState.Item("AppDirectory"), String), themeName, False, TestMode)
         If Not modifiedFiles Is Nothing AndAlso modifiedFiles.Count > 0 Then
@@ -484,7 +484,7 @@ Partial Friend Class MigrationUtils
 
         ' Date.MinValue is stored in ToBinary form, so readers must convert it back with
         ' Date.FromBinary.
-        AppInfoSettings.Current.SetOptionValue("RegenerateFilesOlderThan", Date.MinValue.ToBinary(), Nothing, Cdf.Constants.DeviceSizeEnum.External)
+        AppInfoSettings.Current.SetOptionValue("RegenerateFilesOlderThan", Date.MinValue.ToBinary(), Nothing, Cdf.Constants.DeviceSizeEnum.Large)
     End Sub
 
 End Class

@@ -34,7 +34,7 @@ Partial Class MigrationUtils
     ''' </summary>
     Friend Sub MigrateSolutionFile(ByVal vsForSolutionFile As String)
         If Not TestMode Then
-            AppInfoSettings.Current.SetOptionValue("SolutionFileValue", vsForSolutionFile, Nothing, Cdf.Constants.DeviceSizeEnum.desktop)
+            AppInfoSettings.Current.SetOptionValue("SolutionFileValue", vsForSolutionFile, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
         End If
 
 
@@ -53,8 +53,8 @@ Partial Class MigrationUtils
         End If
 
         Dim appTypeExisting As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType
-        If appTypeExisting = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-            appTypeExisting = SharedUtils.ApplicationProjectType.ComponentLibrary Then
+        If appTypeExisting = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+            appTypeExisting = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
             VS2005SolutionFile.CloseSolution(False)
             ' Delete the project files.
             Dim projectFilePath As String = _appPath & "\" & ApplicationFunctions.GetApplicationName() & fileEnd & "proj"
@@ -79,10 +79,10 @@ Partial Class MigrationUtils
         End If
 
         If Not TestMode Then
-            ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.desktop)
+            ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Large)
             ' Migration for mobile if there is any mobile page
             If DesignerTreeView.HasMobile Then
-                ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.mobile)
+                ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Small)
             End If
 
             ' Recreate the VS2005SolutionFile from the component definition.
@@ -98,7 +98,7 @@ Partial Class MigrationUtils
 
             ' Reset this registry setting so files changed since the last migration will
             ' get migrated again. 
-            AppInfoSettings.Current.SetOptionValue("RegenerateFilesOlderThan", DateTime.Now.ToBinary(), Nothing, Cdf.Constants.DeviceSizeEnum.desktop)
+            AppInfoSettings.Current.SetOptionValue("RegenerateFilesOlderThan", DateTime.Now.ToBinary(), Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 
             ShowMigrationMessage(solutionFilePath)
         End If
@@ -117,10 +117,10 @@ Partial Class MigrationUtils
             Dim compiler As String = DesignerSettings.GetCompilerString(DesignerSettings.WhichCompilerValue.CSC)
             Dim frameworkValue As String = DesignerSettings.GetFrameworkString(framework)
 
-            AppInfoSettings.Current.SetOptionValue("CompilerValue", compiler, Nothing, Cdf.Constants.DeviceSizeEnum.desktop)
-            AppInfoSettings.Current.SetOptionValue("FrameworkVersion", frameworkValue, Nothing, Cdf.Constants.DeviceSizeEnum.desktop)
+            AppInfoSettings.Current.SetOptionValue("CompilerValue", compiler, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
+            AppInfoSettings.Current.SetOptionValue("FrameworkVersion", frameworkValue, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
             ' The MSI installer option is turned off on every framework migration.
-            AppInfoSettings.Current.SetOptionValue("GenerateMSIInstaller", False, Nothing, Cdf.Constants.DeviceSizeEnum.desktop)
+            AppInfoSettings.Current.SetOptionValue("GenerateMSIInstaller", False, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
         End If
 
         If Not TestMode Then
@@ -150,12 +150,12 @@ Partial Class MigrationUtils
         If Not TestMode Then
             ' Reset this registry setting so files changed since the last migration will
             ' get migrated again. 
-            AppInfoSettings.Current.SetOptionValue("RegenerateFilesOlderThan", DateTime.Now.ToBinary(), Nothing, Cdf.Constants.DeviceSizeEnum.desktop)
+            AppInfoSettings.Current.SetOptionValue("RegenerateFilesOlderThan", DateTime.Now.ToBinary(), Nothing, Cdf.Constants.DeviceSizeEnum.Large)
         End If
 
         ' For any target other than 2.0, the web server is stopped, and under IIS the virtual
         ' directory is removed.
-        If framework <> DesignerSettings.WhichFrameworkVersion.Framework2_0 Then
+        If framework <> DesignerSettings.WhichFrameworkVersion.v2_0 Then
             WebServerUtils.WebServerStop()
 
             ' Remove VD

@@ -54,7 +54,7 @@ Partial Friend Class MigrationUtils
 
         Dim appType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType
 
-        If appType = SharedUtils.ApplicationProjectType.Web_project OrElse appType = SharedUtils.ApplicationProjectType.Windows_Project Then
+        If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
             '-----------------------------
             'Delete very out-dated project files
             'NOTE: We must ensure that files are not broken before working on them in the designer
@@ -98,7 +98,7 @@ Partial Friend Class MigrationUtils
             DeleteFile(baseClassesFileLibFullName)
 
 
-            If AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.WindowsFramework Then
+            If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebSite Then
                 Dim baseAppPageFileFullName As String = _appPath & "\Shared\" & "BaseApplicationPage" & codeExt
                 DeleteFile(baseAppPageFileFullName)
             End If
@@ -157,12 +157,12 @@ Partial Friend Class MigrationUtils
 
             ' These settings are written before CopyMissingProjectFiles runs, so that step sees
             ' the new compiler and framework values.
-            AppInfoSettings.Current.SetOptionValue("CompilerValue", newCompiler, Nothing, Cdf.Constants.DeviceSizeEnum.eSizeUndefined)
-            AppInfoSettings.Current.SetOptionValue("FrameworkVersion", newFramework, Nothing, Cdf.Constants.DeviceSizeEnum.eSizeUndefined)
+            AppInfoSettings.Current.SetOptionValue("CompilerValue", newCompiler, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
+            AppInfoSettings.Current.SetOptionValue("FrameworkVersion", newFramework, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 
-            ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.eSizeUndefined)
+            ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Large)
             If DesignerTreeView.HasMobile() Then
-                ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.eSizeSmall)
+                ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Small)
             End If
 
             Dim solFile As VS2005SolutionFile = VS2005SolutionFile.Instance()
@@ -182,7 +182,7 @@ Partial Friend Class MigrationUtils
             ' passed to the scan when it is off.
             Dim transientSourceFilesToBeRemoved As List(Of String) = Nothing
 
-            Dim generateEfv2 As Boolean = CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.eSizeUndefined))
+            Dim generateEfv2 As Boolean = CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
             If Not generateEfv2 Then
                 transientSourceFilesToBeRemoved = New List(Of String)
                 transientSourceFilesToBeRemoved.AddRange(sourceFilesToBeRemoved)
@@ -198,7 +198,7 @@ Partial Friend Class MigrationUtils
             Next
             ' Saves in one call all project changes made during the scan above.
             solFile.SaveAllProjectsChanged()
-        ElseIf appType = SharedUtils.ApplicationProjectType.Web_site Then
+        ElseIf appType = SharedUtils.ApplicationProjectType.WebSite Then
             ' Web sites get the same library cleanup without closing the solution and without the
             ' layer project files. Their settings are not touched.
             projFile = _appPath & "\" & ApplicationFunctions.GetApplicationName & codeExt & "proj"
@@ -222,7 +222,7 @@ Partial Friend Class MigrationUtils
             DeleteFile(baseClassesFileLibFullName)
 
 
-            If AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.WindowsFramework Then
+            If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebSite Then
                 ' In a web site, shared code lives under App_Code, so BaseApplicationPage is
                 ' looked for there.
                 Dim baseAppPageFileFullName As String = _appPath & "\App_Code\Shared\" & "BaseApplicationPage" & codeExt
@@ -737,7 +737,7 @@ Partial Friend Class MigrationUtils
                     End If
                 ElseIf projFile.IsDllReferenceExist("BaseClasses", Nothing) Then
                     projFile.RemoveDllReference("BaseClasses", Nothing)
-                    If AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.DotNet45 Then
+                    If AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v4_5 Then
                         projFile.AddBuildReference("BaseClasses, Version=7.0.2.1000, Culture=neutral, processorArchitecture=MSIL", "", False, "..\Bin\BaseClasses.dll", True)
                     Else
                         projFile.AddBuildReference("BaseClasses, Version=7.0.2.1000, Culture=neutral, processorArchitecture=MSIL", "", False, "..\Bin\BaseClasses.dll", False)
@@ -750,17 +750,17 @@ Partial Friend Class MigrationUtils
     Private Function AddToFileReferenceAndSave(ByVal fileName As String, ByVal tag As String) As Boolean
         Dim fldrName As String
         Dim type As SharedUtils.ApplicationProjectType
-        fldrName = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.eSizeUndefined)
+        fldrName = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
         type = SharedUtils.GetAppTypeNum(fldrName)
         Dim appCode As String = ""
-        If type = SharedUtils.ApplicationProjectType.Web_site Then
+        If type = SharedUtils.ApplicationProjectType.WebSite Then
             appCode = "App_Code\"
         End If
         Dim result As Boolean = False
 
         ' Only project-type applications have a project file; for web sites the result stays
         ' False. TestMode also returns False.
-        If (type = SharedUtils.ApplicationProjectType.Web_project OrElse type = SharedUtils.ApplicationProjectType.Windows_Project) Then
+        If (type = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse type = SharedUtils.ApplicationProjectType.WebApplicationForDotNet) Then
             Dim projFile As VS2005ProjectFile
             Dim solFile As VS2005SolutionFile = VS2005SolutionFile.Instance()
             projFile = solFile.SelectProjectForFile(fileName)
@@ -781,15 +781,15 @@ Partial Friend Class MigrationUtils
     Private Function AddToProjectFileAndSave(ByVal projFilePath As String, ByVal fileName As String, ByVal hintPath As String, ByVal isPrivate As Boolean) As Boolean
         Dim fldrName As String
         Dim type As SharedUtils.ApplicationProjectType
-        fldrName = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.eSizeUndefined)
+        fldrName = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
         type = SharedUtils.GetAppTypeNum(fldrName)
         Dim appCode As String = ""
-        If type = SharedUtils.ApplicationProjectType.Web_site Then
+        If type = SharedUtils.ApplicationProjectType.WebSite Then
             appCode = "App_Code\"
         End If
         Dim result As Boolean = False
 
-        If (type = SharedUtils.ApplicationProjectType.Web_project OrElse type = SharedUtils.ApplicationProjectType.Windows_Project) Then
+        If (type = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse type = SharedUtils.ApplicationProjectType.WebApplicationForDotNet) Then
             Dim projFile As VS2005ProjectFile
             Dim solFile As VS2005SolutionFile = VS2005SolutionFile.Instance()
             projFile = solFile.SelectProjectForFile(projFilePath)

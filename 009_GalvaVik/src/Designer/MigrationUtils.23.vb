@@ -177,24 +177,24 @@ Namespace Designer
             ' A framework other than v3_5, v4_0 or v4_5 leaves the option unchanged.
             If String.IsNullOrEmpty(vsVer) Then
                 Select Case frameworkVer.ToString()
-                    Case "v3_5" : AppInfoSettings.Current.SetOptionValue("SolutionFileValue", "VS2008", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
-                    Case "v4_0" : AppInfoSettings.Current.SetOptionValue("SolutionFileValue", "VS2010", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                    Case "v3_5" : AppInfoSettings.Current.SetOptionValue("SolutionFileValue", "VS2008", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
+                    Case "v4_0" : AppInfoSettings.Current.SetOptionValue("SolutionFileValue", "VS2010", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                     Case "v4_5"
                         ' For .NET 4.5, VS2013 is preferred when it is installed, with VS2012 as
                         ' the fallback.
                         If SharedUtils.IsVS2013Installed Then
-                            AppInfoSettings.Current.SetOptionValue("SolutionFileValue", "VS2013", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                            AppInfoSettings.Current.SetOptionValue("SolutionFileValue", "VS2013", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                         Else
-                            AppInfoSettings.Current.SetOptionValue("SolutionFileValue", "VS2012", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                            AppInfoSettings.Current.SetOptionValue("SolutionFileValue", "VS2012", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                         End If
                 End Select
             Else
                 ' An unrecognised VS version string leaves SolutionFileValue as it was.
                 Select Case vsVer
-                    Case "VS2008" : AppInfoSettings.Current.SetOptionValue("SolutionFileValue", "VS2008", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
-                    Case "VS2010" : AppInfoSettings.Current.SetOptionValue("SolutionFileValue", "VS2010", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
-                    Case "VS2012" : AppInfoSettings.Current.SetOptionValue("SolutionFileValue", "VS2012", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
-                    Case "VS2013" : AppInfoSettings.Current.SetOptionValue("SolutionFileValue", "VS2013", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                    Case "VS2008" : AppInfoSettings.Current.SetOptionValue("SolutionFileValue", "VS2008", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
+                    Case "VS2010" : AppInfoSettings.Current.SetOptionValue("SolutionFileValue", "VS2010", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
+                    Case "VS2012" : AppInfoSettings.Current.SetOptionValue("SolutionFileValue", "VS2012", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
+                    Case "VS2013" : AppInfoSettings.Current.SetOptionValue("SolutionFileValue", "VS2013", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                 End Select
             End If
         End Sub

@@ -46,7 +46,7 @@ Partial Class MigrationUtils
             FrameworkVersion = "\bin"
             ' Frameworks 2.0 and 3.0 keep the application resx files in App_GlobalResources. Every
             ' other version reads them from bin.
-            If version = DesignerSettings.WhichFrameworkVersion.Framework20 OrElse version = DesignerSettings.WhichFrameworkVersion.Framework30 Then
+            If version = DesignerSettings.WhichFrameworkVersion.v2_0 OrElse version = DesignerSettings.WhichFrameworkVersion.v3_5 Then
                 'In .Net 2.0 resx files located in App_GlobalResources
                 FrameworkVersion = "\App_GlobalResources"
             End If

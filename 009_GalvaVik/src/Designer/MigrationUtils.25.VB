@@ -249,7 +249,7 @@ Namespace Designer
             Dim fileEntries As String()
             Dim ext As String = GetFileExtension()
             fileEntries = Directory.GetFiles(targetDirectory, "*" & ext)
-            appType = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Desktop)
+            appType = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
             Dim fileName, subdirectory As String
             Dim subdirectoryEntries As String()
             Dim originalFileName, shortFileName, designFileName, xmlFileName, controlsPath, pagePath, xmlName, appCodePath, appCodeXmlName As String
@@ -264,13 +264,13 @@ Namespace Designer
                 ElseIf fileName.EndsWith(".ascx" & ext, StringComparison.InvariantCultureIgnoreCase) Then
                     xmlFileName = fileName.Replace(".ascx" & ext, ".xml")
                 ElseIf fileName.EndsWith(".controls" & ext, StringComparison.InvariantCultureIgnoreCase) Then
-                    If appType = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.WebApplicationProject) OrElse appType = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.SharePointProject) Then
+                    If appType = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.WebApplicationForDotNet) OrElse appType = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.WebApplicationForSharePoint) Then
                         xmlFileName = fileName.Replace(".controls" & ext, ".xml")
                     ElseIf fileName.IndexOf("\app_code\", StringComparison.InvariantCultureIgnoreCase) > -1 Then
                         controlsPath = fileName.Replace("\app_code\", "\")
                         xmlFileName = controlsPath.Replace(".controls" & ext, ".xml")
                     End If
-                ElseIf appType = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.WebApplicationProject) OrElse appType = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.SharePointProject) Then
+                ElseIf appType = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.WebApplicationForDotNet) OrElse appType = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.WebApplicationForSharePoint) Then
                     If shortFileName.StartsWith("i", StringComparison.InvariantCultureIgnoreCase) Then
                         xmlName = shortFileName.Substring(1)
                         xmlName = xmlName.Replace(ext, ".xml")
@@ -376,8 +376,8 @@ Namespace Designer
             Dim fileEntries As String()
             Dim fileName As String
             Dim layerDirectory As String = ""
-            appType = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Desktop)
-            If appType = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.WebApplicationProject) OrElse appType = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.SharePointProject) Then
+            appType = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
+            If appType = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.WebApplicationForDotNet) OrElse appType = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.WebApplicationForSharePoint) Then
                 layerDirectory = targetDirectory & "\Data Access Layer"
             Else
                 layerDirectory = targetDirectory & "\App_Code\Data Access Layer"
@@ -387,8 +387,8 @@ Namespace Designer
             For Each fileName In fileEntries
                 filesList.Add(fileName)
             Next
-            If frameworkVersion = DesignerSettings.WhichFrameworkVersion.Net45 OrElse frameworkVersion = DesignerSettings.WhichFrameworkVersion.Net40 Then
-                If appType = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.WebApplicationProject) OrElse appType = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.SharePointProject) Then
+            If frameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_5 OrElse frameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0 Then
+                If appType = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.WebApplicationForDotNet) OrElse appType = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.WebApplicationForSharePoint) Then
                     layerDirectory = targetDirectory & "\Business Layer"
                 Else
                     layerDirectory = targetDirectory & "\App_Code\Business Layer"

@@ -469,7 +469,7 @@ CreatePageSizeText:
       Dim arrayForNameReplacement As New ArrayList(5)
 
       ' get theme name
-      theme = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, DeviceSizeEnum.Desktop))
+      theme = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, DeviceSizeEnum.Large))
 
       ' Target folders are created first so every move below has a destination.
       Dim newFolder As String = IO.Path.Combine(_appPath, "Header & Footer")
@@ -657,7 +657,7 @@ CreatePageSizeText:
 
             If isDefaultMenu = True Then
               ' set DefaultMenuLocation option value to be this value
-              AppInfoSettings.Current.SetOptionValue("DefaultMenuLocation", BaseClasses.Utils.FileUtils.GetRelativePathFromFullPath(_appPath, newFilename), Nothing, DeviceSizeEnum.Desktop)
+              AppInfoSettings.Current.SetOptionValue("DefaultMenuLocation", BaseClasses.Utils.FileUtils.GetRelativePathFromFullPath(_appPath, newFilename), Nothing, DeviceSizeEnum.Large)
             End If
 
             Dim oldString As String
@@ -816,7 +816,7 @@ CreatePageSizeText:
         ' It is a menu component 
         Dim menuTemplateString As String = "<GEN:TEMPLATE DESCRIPTION=""Standard menu panel."" TYPE=""Menu"" FILE=""Menu Panels\{0}.html"" />" & vbCrLf
         Dim thisValue As String
-        Dim theme As String = CType(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, DeviceSizeEnum.Desktop), String)
+        Dim theme As String = CType(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, DeviceSizeEnum.Large), String)
         ' A missing, blank or "K2" theme falls back to "Everest" for the menu lookup.
         If theme Is Nothing OrElse _
            theme.Trim = "" OrElse _
@@ -824,7 +824,7 @@ CreatePageSizeText:
           theme = "Everest"
         End If
 
-        thisValue = ThemeSettings.Current.Menu(theme, DeviceSizeEnum.Desktop)
+        thisValue = ThemeSettings.Current.Menu(theme, DeviceSizeEnum.Large)
         If thisValue IsNot Nothing AndAlso _
            thisValue.Trim <> "" Then
           ' Only the base name is kept, so "VerticalMenu.html" gives FILE="Menu

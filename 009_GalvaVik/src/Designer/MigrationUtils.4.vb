@@ -36,7 +36,7 @@ Namespace Designer
                 Return
             End If
 
-            Dim theme As String = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim theme As String = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Large)
             ' "K2" is mapped to "Everest" here and in every helper. Template lookups and the
             ' GEN:FILE relative path must resolve against the same theme folder.
             If theme = "K2" Then theme = "Everest"
@@ -137,7 +137,7 @@ Namespace Designer
 
                 ' The menu path is written one level up by prefixing "..\" to the configured
                 ' location.
-                Dim defaultPath As String = CType(AppInfoSettings.Current.GetOptionValue("DefaultMenuLocation", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop), String)
+                Dim defaultPath As String = CType(AppInfoSettings.Current.GetOptionValue("DefaultMenuLocation", Nothing, Cdf.Constants.DeviceSizeEnum.Large), String)
                 If FindElement(layoutFileRoot, "Menu", "Menu", nameSpaceMgr) IsNot Nothing Then
                     ' An existing binding for this menu is never overwritten. "Menu" and "MenuV"
                     ' are checked independently.
@@ -180,7 +180,7 @@ Namespace Designer
                 Return Nothing
             End If
 
-            Dim theme As String = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim theme As String = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Large)
             If theme = "K2" Then theme = "Everest"
 
             Dim recordBindingGroup As ComponentAttributeGroup = component.GetCompositor(recordName, False)
@@ -210,7 +210,7 @@ Namespace Designer
                 Return Nothing
             End If
 
-            Dim theme As String = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim theme As String = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Large)
             If theme = "K2" Then theme = "Everest"
 
             Dim isEditableTable As Boolean = Me.IsComponentEditable(table, component, nameSpaceMgr)
@@ -231,7 +231,7 @@ Namespace Designer
                 Return Nothing
             End If
 
-            Dim theme As String = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim theme As String = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Large)
             If theme = "K2" Then theme = "Everest"
 
             ' File is using old template definition
@@ -265,7 +265,7 @@ Namespace Designer
                 Return Nothing
             End If
 
-            Dim theme As String = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim theme As String = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Large)
             If theme = "K2" Then theme = "Everest"
 
             ' File is using old template definition
@@ -302,7 +302,7 @@ Namespace Designer
             templateNode = rootNode.OwnerDocument.CreateNode(XmlNodeType.Element, ImlNameSpace, "Template", LanrodexXmlSerializer.NameSpaceUri)
             templateNode.SetAttribute("GEN:DESCRIPTION", template.Description)
             templateNode.SetAttribute("GEN:TYPE", template.PanelType)
-            Dim theme As String = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim theme As String = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Large)
             If theme = "K2" Then theme = "Everest"
             templateNode.SetAttribute("GEN:FILE", BaseClasses.Utils.FileUtils.GetRelativePathFromFullPath(SharedUtils.GetDesignThemesPath(theme, ""), template.FilePath))
 

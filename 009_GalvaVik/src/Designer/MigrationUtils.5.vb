@@ -514,7 +514,7 @@ Partial Class MigrationUtils
     ''' either.
     ''' </summary>
     Private Sub CopyNewPaginationLayout()
-        Dim theme As String = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop))
+        Dim theme As String = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
         Dim shareFileOnDisk As String = SharedUtils.GetDesignThemesPath(theme, "\Shared\Pagination.html")
         If File.Exists(shareFileOnDisk) = False Then
             Return
@@ -532,7 +532,7 @@ Partial Class MigrationUtils
             Global.PanelBinder.CreateOrUpdateCompositorAttribute("TotalItems", "PaginationType", "TotalItems", componentDefintion)
 
             Global.PanelBinder.CreateCompositor("TotalItemsText", "Text", componentDefintion)
-            Global.PanelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute("TotalItemsText", "Text", "Txt:TotalItems", Cdf.Generated.PassThroughValueType.TextString, componentDefintion)
+            Global.PanelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute("TotalItemsText", "Text", "Txt:TotalItems", Cdf.Generated.PassThroughValueType.Text, componentDefintion)
         End If
     End Sub
 
@@ -750,7 +750,7 @@ Partial Class MigrationUtils
     End Sub
 
     Private Sub FixHighlightedMenuItem()
-        Dim theme As String = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop))
+        Dim theme As String = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
         Dim themesWithMenuImages As String = "[McKinley][Kilimanjaro][Sinai]"
         ' The brackets make the match whole-name only. A theme "Sin" looks for "[SIN]" and is not
         ' found, though "SIN" is a substring of "SINAI". The comparison is case-insensitive.

@@ -104,7 +104,7 @@ Partial Friend Class MigrationUtils
 
         CopySelectors()
 
-        Dim theme As String = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, DeviceSizeEnum.Desktop))
+        Dim theme As String = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, DeviceSizeEnum.Large))
         ' CopyThemeFiles may return Nothing. Any files it lists are recorded as read-only.
         newFiles = AppWizardUtils.CopyThemeFiles(_appPath, theme, True, True, True, False, _appVersion, False, TestMode, "", True)
 

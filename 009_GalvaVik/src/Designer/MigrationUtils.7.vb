@@ -382,7 +382,7 @@ Namespace Designer
                 MigrateControlsFile(controlFile)
             Next
 
-            Dim theme As String = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Normal)
+            Dim theme As String = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
             ' Copy the 4.0 theme's images and css file
             If (Not _ThemeUpdated) Then
                 ' force copy
@@ -545,7 +545,7 @@ Namespace Designer
 
         Friend Sub MigrateSignInPage()
             Dim signInPagePath As String
-            signInPagePath = StringUtils.InvariantLCase(ApplicationFunctions.GetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Normal)).Replace("/", "\").Replace(".aspx", ".html")
+            signInPagePath = StringUtils.InvariantLCase(ApplicationFunctions.GetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)).Replace("/", "\").Replace(".aspx", ".html")
             MigrateOneSignInPage(signInPagePath)
         End Sub
 
@@ -564,7 +564,7 @@ Namespace Designer
 
             ' The configured URL is turned into a lower-case, backslash-separated .html path under
             ' the application folder.
-            signInPagePath = StringUtils.InvariantLCase(ApplicationFunctions.GetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Normal)).Replace("/", "\").Replace(".aspx", ".html")
+            signInPagePath = StringUtils.InvariantLCase(ApplicationFunctions.GetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)).Replace("/", "\").Replace(".aspx", ".html")
             appName = ApplicationFunctions.GetApplicationName()
             signInPagePath = signInPagePath.Replace("\" & appName, "")
             webConfigFilePath = _appPath & "\" & "Web.Config"
@@ -616,16 +616,16 @@ Namespace Designer
                     def.UpdateSelfAttribute("GenerateDirectory", "Security")
                     def.PrintToFile(webConfigXMLFilePath)
                     ' update the sign in page path
-                    Dim signInPage As New FileInfo(ApplicationFunctions.GetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Normal))
+                    Dim signInPage As New FileInfo(ApplicationFunctions.GetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
                     Dim newPath As String = "Security/" & signInPage.Name
                     ' The stored sign-in URL is pointed at Security so that later lookups such as
                     ' MigrateSignInPage find the moved page.
-                    ApplicationFunctions.SetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Normal, newPath)
+                    ApplicationFunctions.SetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large, newPath)
 
                     migrated = True
                 End If
             End If
-            signedOutPagePath = StringUtils.InvariantLCase(ApplicationFunctions.GetSignedOutPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Normal)).Replace("/", "\").Replace(".aspx", ".html")
+            signedOutPagePath = StringUtils.InvariantLCase(ApplicationFunctions.GetSignedOutPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)).Replace("/", "\").Replace(".aspx", ".html")
             If (StringUtils.InvariantLCase(signedOutPagePath).IndexOf(StringUtils.InvariantLCase("shared\"), StringComparison.InvariantCulture) > -1) Then
                 Dim upgradeFileInfo As FileInfo
                 Dim sharedFilePath As String
@@ -664,9 +664,9 @@ Namespace Designer
                     def.UpdateSelfAttribute("GenerateDirectory", "Security")
                     def.PrintToFile(webConfigXMLFilePath)
 
-                    Dim signedOutPage As New FileInfo(ApplicationFunctions.GetSignedOutPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Normal))
+                    Dim signedOutPage As New FileInfo(ApplicationFunctions.GetSignedOutPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
                     Dim newPath As String = "Security/" & signedOutPage.Name
-                    ApplicationFunctions.SetSignedOutPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Normal, newPath)
+                    ApplicationFunctions.SetSignedOutPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large, newPath)
 
                     migrated = True
                 End If
@@ -796,7 +796,7 @@ Namespace Designer
             namespasceStr = ApplicationFunctions.GetApplicationNamespace()
             appRelativePath = SharedUtils.GetApplicationDirectory()
             ArtifactsTemplatePath = CommonUtils.GetProjectTemplatePath(appLanguage, ProjectUtils.GetVisualStudioVersion())
-            Dim enableLinqValue As Boolean = AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Normal)
+            Dim enableLinqValue As Boolean = AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
             appProjectType = AppInfoSettings.Current.GetAppType()
             Dim spType As SharedUtils.SharePointType
             spType = AppInfoSettings.[Current].GetSPType()

@@ -286,12 +286,12 @@ Namespace Designer
             Dim suffix As String = ""
             Dim theme As String
 
-            If deviceSize = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Mobile Then
+            If deviceSize = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small Then
                 suffix = "Mobile"
             End If
             ' The theme is always read with the Desktop size, so mobile pagination also comes from
             ' the desktop theme's folder.
-            theme = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop))
+            theme = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
 
             paginationHtmlPath_Template = SharedUtils.GetDesignThemesPath(theme, "\Shared\Pagination" + suffix + ".html")
             paginationXmlPath = _appPath + "\Shared\Pagination" + suffix + ".xml"
@@ -310,9 +310,9 @@ Namespace Designer
         ''' </summary>
         Private Sub ReplacePaginationFiles()
 
-            ReplacePaginationFilesForSize(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+            ReplacePaginationFilesForSize(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
 
-            ReplacePaginationFilesForSize(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Mobile)
+            ReplacePaginationFilesForSize(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small)
 
         End Sub
 
@@ -396,7 +396,7 @@ Namespace Designer
             ' The sign-in page URL becomes a relative html file path. For example,
             ' "/Shared/SignIn.aspx" becomes "shared\signin.html". The leading backslash is
             ' stripped so that joining with _appPath gives a single separator.
-            Dim appPageSignIn As String = InvariantLCase(ApplicationFunctions.GetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)).Replace("/", "\").Replace(".aspx", ".html")
+            Dim appPageSignIn As String = InvariantLCase(ApplicationFunctions.GetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)).Replace("/", "\").Replace(".aspx", ".html")
             If appPageSignIn.StartsWith("\", StringComparison.InvariantCulture) Then
                 appPageSignIn = appPageSignIn.Substring(1)
             End If
@@ -585,7 +585,7 @@ Namespace Designer
                                     If (buttonCommand = "DeleteRecord") Then
                                         ' "DeleteConfirm" is stored with the Language value type
                                         ' name rather than as plain text.
-                                        buttonComp.CreateOrUpdatePassthroughAttribute("ConfirmMessage", "DeleteConfirm", [Enum].GetName(GetType(PassThroughValueType), PassThroughValueType.Language))
+                                        buttonComp.CreateOrUpdatePassthroughAttribute("ConfirmMessage", "DeleteConfirm", [Enum].GetName(GetType(PassThroughValueType), PassThroughValueType.DependsOnLanguage))
                                     End If
                                 End If
                             End If

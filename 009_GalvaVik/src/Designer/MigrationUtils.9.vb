@@ -146,8 +146,8 @@ Namespace Designer
             If signInPagesMoved Then
                 Dim contentLower As String = StringUtils.InvariantLCase(content.ToString())
 
-                Dim signInPage As String = ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.Full)
-                Dim signOutPage As String = ApplicationFunctions.GetSignedOutPage(Cdf.Constants.DeviceSizeEnum.Full)
+                Dim signInPage As String = ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.Large)
+                Dim signOutPage As String = ApplicationFunctions.GetSignedOutPage(Cdf.Constants.DeviceSizeEnum.Large)
 
                 Dim baseNameSignIn As String = signInPage.Replace("Security/", "Shared/")
                 Dim baseNameSignOut As String = signOutPage.Replace("Security/", "Shared/")
@@ -842,7 +842,7 @@ Namespace Designer
 
             '2. Copy stylesheet.css
             'Copy the old stylesheet
-            Dim theme As String = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Full))
+            Dim theme As String = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
             ' The returned list names files that could not be written. It is merged into
             ' ReadOnlyFiles so that test mode reports them together.
             Dim reason As List(Of String) = AppWizardUtils.CopyThemeFiles(_appPath, theme, True, True, True, False, _appVersion, False, TestMode, "", True)
@@ -864,13 +864,13 @@ Namespace Designer
             'The path is App_Directory\App_code\Shared\BaseApplicationPage.vb/cs
             Dim appTypePath As String = ""
 
-            Dim AppType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Full)
+            Dim AppType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
             ' For Framework 2.0 and 3.5, MasterPage and FramesPage applications keep this class in
             ' Shared, and other types keep it in App_Code\Shared. Other frameworks always use
             ' Shared.
             If ApplicationFunctions.IsFrameWork20() OrElse ApplicationFunctions.IsFrameWork35() Then
-                If AppType = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.MasterPage) OrElse _
-                   AppType = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.FramesPage) Then
+                If AppType = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.WebApplicationForDotNet) OrElse _
+                   AppType = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.WebApplicationForSharePoint) Then
                     appTypePath = SharedUtils.GetApplicationDirectory & "\" & "Shared\"
                 Else
                     appTypePath = SharedUtils.GetApplicationDirectory & "\" & "App_Code\Shared\"
@@ -898,9 +898,9 @@ Namespace Designer
 
         Private Sub DeleteSPFilesFor701()
             Dim appTypePath As String
-            Dim AppType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Full)
+            Dim AppType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
             ' Only MasterPage applications have these two code files removed.
-            If Not AppType = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.MasterPage) Then
+            If Not AppType = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.WebApplicationForDotNet) Then
 
                 Exit Sub
 

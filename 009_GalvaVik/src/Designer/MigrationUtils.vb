@@ -445,7 +445,7 @@ Namespace Designer
                 ' Before 3.2.0 the settings held no framework or compiler values, so the Framework
                 ' 1.1 and VS2003 strings are written.
                 If _appVersion < myTempVersion Then
-                    FrameworkVersion = DesignerSettings.GetFrameworkString(DesignerSettings.WhichFrameworkVersion.Framework_1_1)
+                    FrameworkVersion = DesignerSettings.GetFrameworkString(DesignerSettings.WhichFrameworkVersion.v1_1)
                     compiler = DesignerSettings.GetCompilerString(DesignerSettings.WhichCompilerValue.VS2003)
                     AppInfoSettings.Current.SetOptionValue("FrameworkVersion", FrameworkVersion)
                     AppInfoSettings.Current.SetOptionValue("CompilerValue", compiler)

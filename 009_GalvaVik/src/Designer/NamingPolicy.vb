@@ -501,9 +501,9 @@ Namespace Designer
             Dim appType As SharedUtils.ApplicationProjectType
             Dim projtype = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, String.Empty, Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
             appType = SharedUtils.GetAppTypeNum(projtype)
-            If AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.Framework_45 OrElse _
-                AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.Framework_40 OrElse _
-                AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.Framework_35 OrElse AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.Framework_20 Then
+            If AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v4_5 OrElse _
+                AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v4_0 OrElse _
+                AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v3_5 OrElse AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v2_0 Then
                 ' Website projects on these framework versions compile business classes into
                 ' App_Code. Every other case uses "<application name>.Business" as the assembly.
                 If (appType = SharedUtils.ApplicationProjectType.WebSite) Then
@@ -989,7 +989,7 @@ Namespace Designer
             Dim AppName As String = ApplicationFunctions.GetApplicationName()
             Dim prefix As String
             Select Case connection.TypeOfServer
-                Case DatabaseConnection.ServerType.MsSqlServer, DatabaseConnection.ServerType.MsSql2005
+                Case DatabaseConnection.ServerType.MS_SQL_SERVER, DatabaseConnection.ServerType.MS_SQL_SERVER
                     prefix = DesignerSettings.Current.StoredProcedurePrefix
                     ' SQL Server names are prefix + application name + class name, with no length
                     ' limit; a Nothing prefix or application name is skipped.
@@ -1034,15 +1034,15 @@ Namespace Designer
         Friend Shared Function GetFrameworkFileExtension() As String
             Dim fmversion = AppInfoSettings.Current.GetFrameworkFromString
             Select Case fmversion
-                Case DesignerSettings.WhichFrameworkVersion.Framework_11
+                Case DesignerSettings.WhichFrameworkVersion.v1_1
                     Return "11"
-                Case DesignerSettings.WhichFrameworkVersion.Framework_20
+                Case DesignerSettings.WhichFrameworkVersion.v2_0
                     Return "20"
-                Case DesignerSettings.WhichFrameworkVersion.Framework_35
+                Case DesignerSettings.WhichFrameworkVersion.v3_5
                     Return "35"
-                Case DesignerSettings.WhichFrameworkVersion.Framework_40
+                Case DesignerSettings.WhichFrameworkVersion.v4_0
                     Return "40"
-                Case DesignerSettings.WhichFrameworkVersion.Framework_45
+                Case DesignerSettings.WhichFrameworkVersion.v4_5
                     Return "45"
             End Select
             ' Any unrecognized framework version falls back to "11".

@@ -266,13 +266,13 @@ Namespace Designer
             Dim lineEnterKeyBinder As String = "$"
 
             Select Case GalvaVik.Designer.AppInfoSettings.Current.GetFrameworkFromString()
-                Case DesignerSettings.WhichFrameworkVersion.net2
+                Case DesignerSettings.WhichFrameworkVersion.v2_0
                     Return lineEnterKeyBinder
-                Case DesignerSettings.WhichFrameworkVersion.net35
+                Case DesignerSettings.WhichFrameworkVersion.v3_5
                     Return dollarEnterKeyBinder
-                Case DesignerSettings.WhichFrameworkVersion.net4main
+                Case DesignerSettings.WhichFrameworkVersion.v4_0
                     Return dollarEnterKeyBinder
-                Case DesignerSettings.WhichFrameworkVersion.Net40dotNet5
+                Case DesignerSettings.WhichFrameworkVersion.v4_5
                     Return dollarEnterKeyBinder
                 Case Else
                     Return ":"
@@ -453,13 +453,13 @@ Namespace Designer
             Dim lineEnterKeyBinder As String = ":"
 
             Select Case GalvaVik.Designer.AppInfoSettings.Current.GetFrameworkFromString()
-                Case DesignerSettings.WhichFrameworkVersion.net35
+                Case DesignerSettings.WhichFrameworkVersion.v3_5
                     Return dollarPageButtonEnterBinder
-                Case DesignerSettings.WhichFrameworkVersion.net4main
+                Case DesignerSettings.WhichFrameworkVersion.v4_0
                     Return dollarPageButtonEnterBinder
-                Case DesignerSettings.WhichFrameworkVersion.Net40dotNet5
+                Case DesignerSettings.WhichFrameworkVersion.v4_5
                     Return dollarPageButtonEnterBinder
-                Case DesignerSettings.WhichFrameworkVersion.net2
+                Case DesignerSettings.WhichFrameworkVersion.v2_0
                     Return colonPageButtonEnterKeyBinder
                 Case Else
                     Return lineEnterKeyBinder
@@ -573,7 +573,7 @@ Namespace Designer
         End Function
 
         Public Function GetCurrentAppName() As String
-            Return GalvaVik.Designer.AppInfoSettings.Current.GetOptionString("Name", Nothing, "", Cdf.Constants.DeviceSizeEnum.Regular)
+            Return GalvaVik.Designer.AppInfoSettings.Current.GetOptionString("Name", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
         End Function
 
         ''' <summary>
@@ -868,7 +868,7 @@ Namespace Designer
 
         Public Function IsSharePoint() As Boolean
             Select Case AppInfoSettings.Current.GetAppType()
-                Case SharedUtils.ApplicationProjectType.SharePoint
+                Case SharedUtils.ApplicationProjectType.WebApplicationForSharePoint
                     Return True
                 Case Else
                     Return False
@@ -913,12 +913,12 @@ Namespace Designer
             If (IsMobile(masterLayout)) Then
                 smoothPanelUpdate = False
                 'Turn on "Smooth Panel Update" only if the option was explicitly turned on in the property grid.
-                If AppInfoSettings.Current.GetOptionValue("SmoothPanelUpdate", "GeneralAppOptions/MobilePageOptions/PageControls", Cdf.Constants.DeviceSizeEnum.Regular) IsNot Nothing Then
+                If AppInfoSettings.Current.GetOptionValue("SmoothPanelUpdate", "GeneralAppOptions/MobilePageOptions/PageControls", Cdf.Constants.DeviceSizeEnum.Large) IsNot Nothing Then
                     smoothPanelUpdate = AppInfoSettings.Current.GetOptionBoolean("SmoothPanelUpdate", "GeneralAppOptions/MobilePageOptions/PageControls", True)
                 End If
 
             Else
-                If AppInfoSettings.Current.GetOptionValue("SmoothPanelUpdate", "GeneralAppOptions/WebPageOptions/PageControls", Cdf.Constants.DeviceSizeEnum.Regular) IsNot Nothing Then
+                If AppInfoSettings.Current.GetOptionValue("SmoothPanelUpdate", "GeneralAppOptions/WebPageOptions/PageControls", Cdf.Constants.DeviceSizeEnum.Large) IsNot Nothing Then
                     smoothPanelUpdate = AppInfoSettings.Current.GetOptionBoolean("SmoothPanelUpdate", "GeneralAppOptions/WebPageOptions/PageControls", True)
                 End If
             End If
@@ -1516,7 +1516,7 @@ Namespace Designer
         Function ProcessFilters(ByVal Value As String, ByVal panelName As String) As String
             Dim modifiedText As String = ""
             Dim mobilePostfix As String = ""
-            Dim aDevice As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Regular
+            Dim aDevice As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large
             Dim aPanel As PanelControl = Me.GetCurrentPanel(panelName)
             If Not IsNothing(aPanel) Then
                 aDevice = aPanel.DeviceSizeEnum

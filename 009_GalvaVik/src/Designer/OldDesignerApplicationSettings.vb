@@ -512,7 +512,7 @@ Namespace Designer
                 UpdateSetting(DesignerSettings.ConfigurationKey.FrameworkVersion, value.ToString())
             End Set
         End Property
-        Private _FrameworkVersion As DesignerSettings.WhichFrameworkVersion = DesignerSettings.WhichFrameworkVersion.Framework4
+        Private _FrameworkVersion As DesignerSettings.WhichFrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0
 
         Friend Property CompilerValue As DesignerSettings.WhichCompilerValue
             Get

@@ -599,14 +599,14 @@ Namespace Designer
                         Select Case deviceSize
                             Case Cdf.Constants.DeviceSizeEnum.Small
                                 .DeviceSize = "Small"
-                                If applicationType = SharedUtils.ApplicationProjectType.WebApplicationProject Then
+                                If applicationType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                                     .TopMasterLayout = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPageMobile", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
                                 End If
                             ' Only Large pages get the popup and new-window masters; Small pages
                             ' keep the template's values.
                             Case Else
                                 .DeviceSize = "Large"
-                                If applicationType = SharedUtils.ApplicationProjectType.WebApplicationProject Then
+                                If applicationType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                                     .TopMasterLayout = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPage", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
                                 End If
                                 'modal forms 
@@ -656,7 +656,7 @@ Namespace Designer
                     Dim tagToMatchInTemplate As String = ""
                     Dim tempString As String = ""
                     Select Case applicationType
-                        Case SharedUtils.ApplicationProjectType.WebApplicationProject
+                        Case SharedUtils.ApplicationProjectType.WebApplicationForSharePoint
                             tagPlaceHolderMain = "PlaceHolderMain"
                             getContentPlaceHolderId = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderMain", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
                             ' Each placeholder id falls back to its default name when its option
@@ -682,7 +682,7 @@ Namespace Designer
                             tempString = "{ContentPlaceHolderId_PlaceHolderPageTitle}"
                             tagToMatchInTemplate = "{ContentPlaceHolderID}"
                             tagPlaceHolderScriptManager = "{PlaceHolderScriptManager}"
-                            If DesignerSettings.Current.ApplicationType = SharedUtils.ApplicationProjectType.WebApplicationProject Then
+                            If DesignerSettings.Current.ApplicationType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                                 tagPlaceHolderScriptMobile = "&amp;lt;asp:ScriptManager ID=""scriptManager1"" runat=""server"" EnablePartialRendering=""True"" EnablePageMethods=""True"" EnableScriptGlobalization=""True"" EnableScriptLocalization=""True"" /&amp;gt;"
                             End If
                             tagPlaceHolderScriptMobile = "&amp;lt;asp:ToolkitScriptManager ID=""scriptManager1"" runat=""server"" EnablePartialRendering=""True"" EnablePageMethods=""True"" EnableScriptGlobalization=""True"" EnableScriptLocalization=""True"" /&amp;gt;"
@@ -690,13 +690,13 @@ Namespace Designer
                             ' The script manager token is emptied only when AddScriptManager is
                             ' off and the SharePoint type is Full; otherwise it receives the tag
                             ' set above.
-                            If Not addScriptManager AndAlso AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.Full Then
+                            If Not addScriptManager AndAlso AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SP2010 Then
                                 tagPlaceHolderScriptMobile = ""
                             End If
 
                         ' These deployment types replace only {ContentPlaceHolderID}. The other
                         ' tokens stay empty, and the checks further down skip their Replace calls.
-                        Case SharedUtils.ApplicationProjectType.EmptyDeploy, SharedUtils.ApplicationProjectType.SharePointDeploy
+                        Case SharedUtils.ApplicationProjectType.WebApplicationForDotNet, SharedUtils.ApplicationProjectType.WebSite
                             tagPlaceHolderContent = "PageContent"
                             getContentPlaceHolderId = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderID", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
                             If Not IsNothing(getContentPlaceHolderId) AndAlso getContentPlaceHolderId.Trim <> "" Then
@@ -799,7 +799,7 @@ Namespace Designer
                         If masterPageTempCDF.IsSelfAttributeExisting("DisplayName") Then
                             masterPageTempCDF.UpdateSelfAttribute("DisplayName", filenameBase)
                         End If
-                        If applicationType = SharedUtils.ApplicationProjectType.WebApplicationProject Then
+                        If applicationType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                             Select Case deviceSize
                                 Case Cdf.Constants.DeviceSizeEnum.Small
                                     Dim masterPageMobile As String = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPageMobile", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)

@@ -538,21 +538,21 @@ Namespace Designer
                         .Type = "UserControl"
                     End If
                     .RootLayout = .Type
-                    If (Not AppInfoSettings.Current.GetOptionString("DefaultMasterPage", Nothing, "", Constants.DeviceSizeEnum.FullSize) Is Nothing) Then
-                        .MasterLayout = AppInfoSettings.Current.GetOptionString("DefaultMasterPage", Nothing, "", Constants.DeviceSizeEnum.FullSize)
+                    If (Not AppInfoSettings.Current.GetOptionString("DefaultMasterPage", Nothing, "", Constants.DeviceSizeEnum.Large) Is Nothing) Then
+                        .MasterLayout = AppInfoSettings.Current.GetOptionString("DefaultMasterPage", Nothing, "", Constants.DeviceSizeEnum.Large)
                     End If
 
                     ' Only mobile pages get fixed popup and new-window master pages. Full-size
                     ' pages keep the SelfControl defaults for those two.
-                    If deviceSize = Constants.DeviceSizeEnum.MobileSize Then
-                        If (Not AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPageMobile", "NewPageOptions/MasterPages", "", Constants.DeviceSizeEnum.FullSize) Is Nothing) Then
-                            .TopMasterLayout = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPageMobile", "NewPageOptions/MasterPages", "", Constants.DeviceSizeEnum.FullSize)
+                    If deviceSize = Constants.DeviceSizeEnum.Small Then
+                        If (Not AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPageMobile", "NewPageOptions/MasterPages", "", Constants.DeviceSizeEnum.Large) Is Nothing) Then
+                            .TopMasterLayout = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPageMobile", "NewPageOptions/MasterPages", "", Constants.DeviceSizeEnum.Large)
                         End If
                         .PopupMasterLayout = "../Master Pages/Popup.master"
                         .NewWindowMasterLayout = "../Master Pages/Blank.master"
                     Else
-                        If (Not AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPage", "NewPageOptions/MasterPages", "", Constants.DeviceSizeEnum.FullSize) Is Nothing) Then
-                            .TopMasterLayout = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPage", "NewPageOptions/MasterPages", "", Constants.DeviceSizeEnum.FullSize)
+                        If (Not AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPage", "NewPageOptions/MasterPages", "", Constants.DeviceSizeEnum.Large) Is Nothing) Then
+                            .TopMasterLayout = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPage", "NewPageOptions/MasterPages", "", Constants.DeviceSizeEnum.Large)
                         End If
                         'We do not set popup and newwindow master pages here
                         'anyway they will be at default values.
@@ -669,7 +669,7 @@ Namespace Designer
             ' Mobile buttons point to "..\Shared\ThemeButtonMobile.html". Every other size uses
             ' "..\Shared\ThemeButton.html".
             Select Case deviceSize
-                Case Constants.DeviceSizeEnum.MobileSize
+                Case Constants.DeviceSizeEnum.Small
                     strButtonSizeStr = "Mobile"
                 Case Else
             End Select

@@ -1324,13 +1324,13 @@ Friend Class PanelBinder
             End If
 
             ' set popup attributes with defaults
-            Dim defPopupThreshold As String = Designer.AppInfoSettings.Current.GetOptionString("DisplayPopupThreshold", "GeneralAppOptions/TextControls", "", Cdf.Constants.DeviceSizeEnum.All)
+            Dim defPopupThreshold As String = Designer.AppInfoSettings.Current.GetOptionString("DisplayPopupThreshold", "GeneralAppOptions/TextControls", "", Cdf.Constants.DeviceSizeEnum.Large)
             Dim defFieldMaxLength As String = ""
             Dim mobileDefFieldMaxLength As String
-            If DeviceSize = Cdf.Constants.DeviceSizeEnum.Mobile Then
-                mobileDefFieldMaxLength = AppInfoSettings.Current.GetOptionString("LimitTextOnPage", "GeneralAppOptions/MobileTextControls", "", Cdf.Constants.DeviceSizeEnum.All)
+            If DeviceSize = Cdf.Constants.DeviceSizeEnum.Small Then
+                mobileDefFieldMaxLength = AppInfoSettings.Current.GetOptionString("LimitTextOnPage", "GeneralAppOptions/MobileTextControls", "", Cdf.Constants.DeviceSizeEnum.Large)
             Else
-                defFieldMaxLength = AppInfoSettings.Current.GetOptionString("LimitTextOnPage", "GeneralAppOptions/TextControls", "", Cdf.Constants.DeviceSizeEnum.All)
+                defFieldMaxLength = AppInfoSettings.Current.GetOptionString("LimitTextOnPage", "GeneralAppOptions/TextControls", "", Cdf.Constants.DeviceSizeEnum.Large)
             End If
 
 

@@ -73,7 +73,7 @@ Partial Class PanelBuilder
 
 				' The confirm message is also written as a typed string pass-through on the delete
 				' button compositor, keyed by the same "DeleteConfirm" name passed to BindButton.
-				PanelBinderObj.CreateOrUpdateCompositorTypedPassThroughAttribute(buttonId, "ConfirmMessage", "DeleteConfirm", PassThroughValueType.string_type)
+				PanelBinderObj.CreateOrUpdateCompositorTypedPassThroughAttribute(buttonId, "ConfirmMessage", "DeleteConfirm", PassThroughValueType.String)
 				' Only the delete button gets a confirmation. Clearing it here keeps the buttons
 				' bound after this one from inheriting it, because they are all passed the same
 				' confirm variable.
@@ -346,7 +346,7 @@ Partial Class PanelBuilder
 	Friend Shared Sub CreatePaginationComponent(ByVal sourceLayoutFullPath As String, ByVal destinationLayoutFullPath As String,
 	 ByVal deviceSize As Cdf.Constants.DeviceSizeEnum)
 		Dim projectConfigurationName As String = ""
-		If deviceSize = DeviceSizeEnum.Mobile Then
+		If deviceSize = DeviceSizeEnum.Small Then
 			projectConfigurationName = "Mobile"
 		End If
 
@@ -437,11 +437,11 @@ Partial Class PanelBuilder
 			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(go, ComponentAttributeCommandName, "PageSize", pCmp)
 			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(go, ComponentAttributeCommandName, "PageSize", pCmp)
 			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(go, ComponentAttributeCssClass, LinkButtonCssClass, pCmp)
-			pCmp.CreateOrUpdateCompositorPassthroughAttribute(go, ComponentAttributeButtonText, GoButtonText, PassThroughValueType.string_type)
+			pCmp.CreateOrUpdateCompositorPassthroughAttribute(go, ComponentAttributeButtonText, GoButtonText, PassThroughValueType.String)
 
 			'create the label
 			Global.PanelBinder.CreateCompositor(ComponentNamePageText, ComponentAttributeButtonText, pCmp)
-			Global.PanelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute(ComponentNamePageText, ComponentAttributeButtonText, PageText, PassThroughValueType.string_type, pCmp)
+			Global.PanelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute(ComponentNamePageText, ComponentAttributeButtonText, PageText, PassThroughValueType.String, pCmp)
 
 			'create the current page text box
 			Dim currentPageText As String = "CurrentPage"
@@ -455,12 +455,12 @@ Partial Class PanelBuilder
 
 			'create of text
 			Global.PanelBinder.CreateCompositor(ComponentNameOfText, ComponentAttributeButtonText, pCmp)
-			Global.PanelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute(ComponentNameOfText, ComponentAttributeButtonText, OfText, PassThroughValueType.string_type, pCmp)
+			Global.PanelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute(ComponentNameOfText, ComponentAttributeButtonText, OfText, PassThroughValueType.String, pCmp)
 			Global.PanelBinder.CreateCompositor("TotalPages", ComponentNameFieldLabelSuffix, pCmp)
 
 			'create page size text
 			Global.PanelBinder.CreateCompositor(ComponentNamePageSizeText, ComponentAttributeButtonText, pCmp)
-			Global.PanelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute(ComponentNamePageSizeText, ComponentAttributeButtonText, PageSizeText, PassThroughValueType.string_type, pCmp)
+			Global.PanelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute(ComponentNamePageSizeText, ComponentAttributeButtonText, PageSizeText, PassThroughValueType.String, pCmp)
 			Global.PanelBinder.CreateCompositor("PageSize", "TextBox", pCmp)
 			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("PageSize", "MaxLength", "3", pCmp)
 			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("PageSize", ComponentAttributeCssClass, PaginationPageSizeCssClass, pCmp)
@@ -471,7 +471,7 @@ Partial Class PanelBuilder
 			Global.PanelBinder.CreateCompositor(ComponentNameTotalItemsText, ComponentAttributeButtonText, pCmp)
 			Global.PanelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute(ComponentNameTotalItemsText, ComponentAttributeButtonText, _
 			  TotalItemsText, _
-			  PassThroughValueType.string_type, pCmp)
+			  PassThroughValueType.String, pCmp)
 			Global.PanelBinder.CreateCompositor(ComponentNameTotalItems, ComponentNameFieldLabelSuffix, pCmp)
 
 			' The definition file is written before the layout update, so a failed layout write
@@ -532,13 +532,13 @@ Partial Class PanelBuilder
 		Dim signInPresent As Boolean = False
 
 		'check for sign in page of regular app
-		Dim signInPage As String = SharedUtils.GetApplicationDirectory() & "\" & Path.GetDirectoryName(ApplicationFunctions.GetSignInPage(DeviceSizeEnum.Desktop)) & "\" & Path.GetFileNameWithoutExtension(ApplicationFunctions.GetSignInPage(DeviceSizeEnum.Desktop)) & ".html"
+		Dim signInPage As String = SharedUtils.GetApplicationDirectory() & "\" & Path.GetDirectoryName(ApplicationFunctions.GetSignInPage(DeviceSizeEnum.Large)) & "\" & Path.GetFileNameWithoutExtension(ApplicationFunctions.GetSignInPage(DeviceSizeEnum.Large)) & ".html"
 		If Not signInPage Is Nothing AndAlso signInPage.Trim() <> "" Then
 			signInPresent = File.Exists(signInPage)
 		End If
 
 		'check for sign in page of mobile app
-		Dim signInPageMobile As String = SharedUtils.GetApplicationDirectory() & "\" & Path.GetDirectoryName(ApplicationFunctions.GetSignInPage(DeviceSizeEnum.Mobile)) & "\" & Path.GetFileNameWithoutExtension(ApplicationFunctions.GetSignInPage(DeviceSizeEnum.Mobile)) & ".html"
+		Dim signInPageMobile As String = SharedUtils.GetApplicationDirectory() & "\" & Path.GetDirectoryName(ApplicationFunctions.GetSignInPage(DeviceSizeEnum.Small)) & "\" & Path.GetFileNameWithoutExtension(ApplicationFunctions.GetSignInPage(DeviceSizeEnum.Small)) & ".html"
 		If Not signInPageMobile Is Nothing AndAlso signInPageMobile.Trim() <> "" Then
 			' The mobile check is ORed with the desktop result, so a missing mobile page never
 			' clears a found desktop page.

@@ -287,7 +287,7 @@ Partial Friend Class PanelBuilder
         Dim templateElement As XmlElement = FindTemplateElement(RootNode)
         If templateElement IsNot Nothing Then
             Dim relativePath As String
-            Dim themesPath As String = SharedUtils.GetDesignThemesPath(AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", Cdf.Constants.DeviceSizeEnum.Desktop), "")
+            Dim themesPath As String = SharedUtils.GetDesignThemesPath(AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large), "")
             relativePath = FileUtils.GetRelativePathFromFullPath(themesPath, PanelProps.PanelTemplateObj.FilePath)
             ' FILE is stored relative to the design themes folder and with forward slashes.
             templateElement.SetAttribute("FILE", relativePath.Replace("\", "/"))

@@ -69,7 +69,7 @@ Namespace Designer
 				panelPageProps.PanelTemplateObj.PanelType = recInfo.PanelType
 				panelPageProps.PanelTemplateObj.Theme = _
 					AppInfoSettings.Current.GetOptionString( _
-					"Theme", Nothing, "", Cdf.Constants.DeviceSizeEnum.Desktop)
+					"Theme", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
 			End If
 
 			panelPageProps.SecondarySortOrder = recInfo.SecondarySortOrder
@@ -498,7 +498,7 @@ Namespace Designer
 					templateToFix.PanelTemplateObj.FilePath.Trim() = "" Then
 
 				For Each template In _
-					PanelTemplateManager.GetTemplatesByTheme(AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", Cdf.Constants.DeviceSizeEnum.Desktop))
+					PanelTemplateManager.GetTemplatesByTheme(AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large))
 					If template.PanelType = templateToFix.PanelTemplateObj.PanelType _
 					AndAlso template.Printable = templateToFix.PanelTemplateObj.Printable Then
 

@@ -68,7 +68,7 @@ Friend Class PanelTemplateManager
         ' Only menu, header and footer components are cached. Anything else, or a file
         ' ResolveComponent rejects, gives Nothing.
         If Not IsNothing(panel) AndAlso IsComponentFileVisible(panel) Then
-            Dim appDir As String = SharedUtils.GetApplicationDirectory.InvariantUCase
+            Dim appDir As String = InvariantUCase(SharedUtils.GetApplicationDirectory)
 
             ' The cached array is never changed in place; a new array with the extra panel
             ' replaces it, so a caller holding the old array keeps its copy. With nothing cached
@@ -98,7 +98,7 @@ Friend Class PanelTemplateManager
     ' Removes from component cache
     Friend Shared Function RemoveComponent(ByVal fullPath As String) As PanelTemplate
         Dim panel As PanelTemplate = Nothing
-        Dim appDir As String = SharedUtils.GetApplicationDirectory.InvariantUCase
+        Dim appDir As String = InvariantUCase(SharedUtils.GetApplicationDirectory)
         If (PanelTemplateManager._ComponentCache.Contains(appDir)) Then
             Dim components As PanelTemplate() = PanelTemplateManager._ComponentCache.Item(appDir)
 
@@ -133,9 +133,9 @@ Friend Class PanelTemplateManager
     ' Returns panel templates for a particular theme.
     Friend Shared Function GetTemplatesByTheme(ByVal themeName As String) As PanelTemplate()
         'id is Theme's name
-        If PanelTemplateManager._Cache.Contains(themeName.InvariantUCase) Then
+        If PanelTemplateManager._Cache.Contains(InvariantUCase(themeName)) Then
             ' Keys are upper-cased theme names, so lookups ignore case.
-            Return PanelTemplateManager._Cache.Item(themeName.InvariantUCase)
+            Return PanelTemplateManager._Cache.Item(InvariantUCase(themeName))
         End If
 
         ' If the information couldn't be found, ensure a thread safe lookup
@@ -143,8 +143,8 @@ Friend Class PanelTemplateManager
         SyncLock PanelTemplateManager._SynchObj
             ' Checked again under the lock because another thread may have filled the entry while
             ' this one waited, and Hashtable.Add throws on a duplicate key.
-            If PanelTemplateManager._Cache.Contains(themeName.InvariantUCase) Then
-                Return PanelTemplateManager._Cache.Item(themeName.InvariantUCase)
+            If PanelTemplateManager._Cache.Contains(InvariantUCase(themeName)) Then
+                Return PanelTemplateManager._Cache.Item(InvariantUCase(themeName))
             End If
 
             Dim _panelTemplates As New ArrayList(10)
@@ -173,11 +173,11 @@ Friend Class PanelTemplateManager
                 _panelTemplates.Sort(_sortPanel)
             End If
 
-            PanelTemplateManager._Cache.Add(themeName.InvariantUCase, _panelTemplates.ToArray(GetType(PanelTemplate)))
+            PanelTemplateManager._Cache.Add(InvariantUCase(themeName), _panelTemplates.ToArray(GetType(PanelTemplate)))
         End SyncLock
 
         ' Read back from the cache, so every caller after the build gets the same array instance.
-        Return CType(_Cache.Item(themeName.InvariantUCase), PanelTemplate())
+        Return CType(_Cache.Item(InvariantUCase(themeName)), PanelTemplate())
     End Function
 
     Private Shared Sub AddtoTemplateList(ByVal ThemeName As String, ByVal toolboxDirectory As String, ByVal panelTemplates As ArrayList)
@@ -204,13 +204,13 @@ Friend Class PanelTemplateManager
     Friend Shared Function GetComponentsForApplication(ByVal applicationDirectory As String, Optional ByVal panelType As String = Nothing) As PanelTemplate()
         ' Cached per upper-cased application directory, the same key form AddComponent and
         ' RemoveComponent use.
-        If PanelTemplateManager._ComponentCache.Contains(applicationDirectory.InvariantUCase) Then
-            Return PanelTemplateManager._ComponentCache.Item(applicationDirectory.InvariantUCase)
+        If PanelTemplateManager._ComponentCache.Contains(InvariantUCase(applicationDirectory)) Then
+            Return PanelTemplateManager._ComponentCache.Item(InvariantUCase(applicationDirectory))
         End If
 
         SyncLock PanelTemplateManager._SynchObj
-            If PanelTemplateManager._ComponentCache.Contains(applicationDirectory.InvariantUCase) Then
-                Return PanelTemplateManager._ComponentCache.Item(applicationDirectory.InvariantUCase)
+            If PanelTemplateManager._ComponentCache.Contains(InvariantUCase(applicationDirectory)) Then
+                Return PanelTemplateManager._ComponentCache.Item(InvariantUCase(applicationDirectory))
             End If
 
             Dim _panelTemplates As New ArrayList(10)
@@ -241,16 +241,16 @@ Friend Class PanelTemplateManager
                     End If
                 End If
             Next
-            PanelTemplateManager._ComponentCache.Add(applicationDirectory.InvariantUCase, _panelTemplates.ToArray(GetType(PanelTemplate)))
+            PanelTemplateManager._ComponentCache.Add(InvariantUCase(applicationDirectory), _panelTemplates.ToArray(GetType(PanelTemplate)))
         End SyncLock
 
-        Return CType(_ComponentCache.Item(applicationDirectory.InvariantUCase), PanelTemplate())
+        Return CType(_ComponentCache.Item(InvariantUCase(applicationDirectory)), PanelTemplate())
     End Function
 
     ' Returns a template by name
     Friend Shared Function GetTemplateByName(ByVal templateName As String) As PanelTemplate
         Dim selectedTemplate As PanelTemplate = Nothing
-        Dim panels As PanelTemplate() = GetTemplatesByTheme(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Constants.DeviceSizeEnum.NormalWeb))
+        Dim panels As PanelTemplate() = GetTemplatesByTheme(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Constants.DeviceSizeEnum.Large))
         For Each panel As PanelTemplate In panels
             ' Exact, case-sensitive match on DisplayName in the current theme. The first hit wins,
             ' and the result is Nothing if none matches.
@@ -269,7 +269,7 @@ Friend Class PanelTemplateManager
         End If
 
         ' Compute the relative path
-        Dim themePath As String = SharedUtils.GetDesignThemesPath(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Constants.DeviceSizeEnum.NormalWeb), "")
+        Dim themePath As String = SharedUtils.GetDesignThemesPath(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Constants.DeviceSizeEnum.Large), "")
         ' The path is made relative to the current theme folder and then resolved again through
         ' GetTemplateByRelativePath.
         Dim relPath As String = FileUtils.GetRelativePathFromFullPath(themePath, fullPathFileName)
@@ -279,7 +279,7 @@ Friend Class PanelTemplateManager
     End Function
 
     Friend Shared Function GetTemplateByRelativePath(ByVal relativeFileName As String) As PanelTemplate
-        Return PanelTemplateManager.GetTemplateByRelativePath(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Constants.DeviceSizeEnum.NormalWeb), relativeFileName)
+        Return PanelTemplateManager.GetTemplateByRelativePath(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Constants.DeviceSizeEnum.Large), relativeFileName)
     End Function
 
     Friend Shared Function GetTemplateByRelativePath(ByVal themeName As String, ByVal relativeFileName As String, Optional ByVal lookInTemplateFile As Boolean = True) As PanelTemplate
@@ -333,12 +333,12 @@ Friend Class PanelTemplateManager
             Throw New System.InvalidOperationException("The the template [" & fullPath & "] file does not exist.")
         End If
 
-        Return PanelTemplateManager.InstantiatePanel(fullPath, AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Constants.DeviceSizeEnum.NormalWeb))
+        Return PanelTemplateManager.InstantiatePanel(fullPath, AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Constants.DeviceSizeEnum.Large))
     End Function
 
     ' Based on a particular directory
     Friend Shared Function GetTemplatesOrganizedByDirectory() As SortedList
-        Dim lst As SortedList = GetTemplatesByThemeOrganizedByDirectory(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Constants.DeviceSizeEnum.NormalWeb))
+        Dim lst As SortedList = GetTemplatesByThemeOrganizedByDirectory(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Constants.DeviceSizeEnum.Large))
         ' Components are added after the theme templates and join the same group when their folder
         ' names match.
         AddByDirectory(GetComponentsForApplication(SharedUtils.GetApplicationDirectory), lst)
@@ -367,7 +367,7 @@ Friend Class PanelTemplateManager
         ' ...\Forms\Edit.html goes under "Forms".
         For Each panel As PanelTemplate In panels
             Dim textDir As String = Path.GetFileName(Path.GetDirectoryName(panel.FilePath))
-            If Not "Shared".InvariantUCase().Equals(textDir.InvariantUCase()) AndAlso Not panel.IsPagePanel AndAlso (Not panel.IsFooterPanel OrElse panel.IsComponent) AndAlso (Not panel.IsHeaderPanel OrElse panel.IsComponent) Then
+            If Not InvariantUCase("Shared").Equals(InvariantUCase(textDir)) AndAlso Not panel.IsPagePanel AndAlso (Not panel.IsFooterPanel OrElse panel.IsComponent) AndAlso (Not panel.IsHeaderPanel OrElse panel.IsComponent) Then
                 Dim curDir As String = Path.GetFileName(Path.GetDirectoryName(panel.FilePath))
                 Dim _panels As ArrayList
                 If list.Contains(curDir) Then
@@ -402,7 +402,7 @@ Friend Class PanelTemplateManager
         For Each panel As PanelTemplate In panels
             ' There is no Exit For, so the last page panel whose file name contains
             ' EmptyPagePrefix, ignoring case, is returned. The result is Nothing when none does.
-            If panel.IsPagePanel AndAlso panel.FileName.InvariantUCase.IndexOf(EmptyPagePrefix.InvariantUCase, StringComparison.InvariantCulture) >= 0 Then
+            If panel.IsPagePanel AndAlso InvariantUCase(panel.FileName).IndexOf(InvariantUCase(EmptyPagePrefix), StringComparison.InvariantCulture) >= 0 Then
                 selectedTemplate = panel
             End If
         Next
@@ -420,7 +420,7 @@ Friend Class PanelTemplateManager
         For Each panel As PanelTemplate In panels
             If panel.IsPagePanel Then
                 Dim pageNoMenu As String = SharedUtils.GetDesignThemesPath(theme, ThemeSettings.Current.PageNoMenu(theme))
-                If pageNoMenu.InvariantUCase.Equals(panel.FilePath.InvariantUCase) Then
+                If InvariantUCase(pageNoMenu).Equals(InvariantUCase(panel.FilePath)) Then
                     selectedTemplate = panel
                     Exit For
                 ElseIf Not IsNothing(selectedTemplate) Then
@@ -489,12 +489,12 @@ Friend Class PanelTemplateManager
                     ' Keyed by upper-cased file name, so one template per name survives. A theme
                     ' default replaces any earlier entry of that name, while a non-default only
                     ' fills an empty slot.
-                    If templateHash.Contains(panel.FileName.InvariantUCase) Then
-                        templateHash.Remove(panel.FileName.InvariantUCase)
+                    If templateHash.Contains(InvariantUCase(panel.FileName)) Then
+                        templateHash.Remove(InvariantUCase(panel.FileName))
                     End If
-                    templateHash.Add(panel.FileName.InvariantUCase, panel)
-                ElseIf Not templateHash.Contains(panel.FileName.InvariantUCase) Then
-                    templateHash.Add(panel.FileName.InvariantUCase, panel)
+                    templateHash.Add(InvariantUCase(panel.FileName), panel)
+                ElseIf Not templateHash.Contains(InvariantUCase(panel.FileName)) Then
+                    templateHash.Add(InvariantUCase(panel.FileName), panel)
                 End If
             End If
         Next
@@ -623,7 +623,7 @@ Friend Class PanelTemplateManager
                 ' The option must exist at the template's option path and be true, and
                 ' LicenseFeatures must also enable the page type. A missing option excludes the
                 ' template, and a value CBool cannot convert raises an exception.
-                Dim valueBool = appInfoSetting.GetOptionValue(thisTemplate.PageType.TrimSpaces(), thisTemplateValidityPath, Constants.DeviceSizeEnum.NormalWeb)
+                Dim valueBool = appInfoSetting.GetOptionValue(TrimSpaces(thisTemplate.PageType), thisTemplateValidityPath, Constants.DeviceSizeEnum.Large)
                 If Not IsNothing(valueBool) Then
                     Dim isPageTypeValid As Boolean = LicenseFeatures.IsPageTypeEnabled(thisTemplate.PageType)
                     isPanelValid = isPageTypeValid And CBool(valueBool)
@@ -728,9 +728,9 @@ Friend Class PanelTemplateManager
         ' "NewPageOptions/WebPageOptions/PagesToCreate/Web/Record". Mobile templates share one
         ' fixed path without the folder. Any other size keeps the bare folder path.
         Select Case panelTemp.DeviceSize
-            Case Constants.DeviceSizeEnum.NormalWeb
+            Case Constants.DeviceSizeEnum.Large
                 appInfoOptionPath = "NewPageOptions/WebPageOptions/PagesToCreate/" & appInfoOptionPath
-            Case Constants.DeviceSizeEnum.Mobile
+            Case Constants.DeviceSizeEnum.Small
                 appInfoOptionPath = "NewPageOptions/MobilePageOptions/PagesToCreate"
         End Select
 
@@ -763,7 +763,7 @@ Friend Class PanelTemplateManager
             If Not IsNothing(thisTemplate.PageType) Then
                 ' Same rule as the new-app variant, but the options come from
                 ' AppInfoSettings.Current.
-                Dim valueBool = appInfoSetting.GetOptionValue(thisTemplate.PageType.TrimSpaces(), thisTemplateValidityPath, Constants.DeviceSizeEnum.NormalWeb)
+                Dim valueBool = appInfoSetting.GetOptionValue(TrimSpaces(thisTemplate.PageType), thisTemplateValidityPath, Constants.DeviceSizeEnum.Large)
                 If Not IsNothing(valueBool) Then
                     Dim isPageTypeValid As Boolean = LicenseFeatures.IsPageTypeEnabled(thisTemplate.PageType)
                     isPanelValid = isPageTypeValid And CBool(valueBool)
@@ -795,7 +795,7 @@ Friend Class PanelTemplateManager
         Dim panels As PanelTemplate() = GetTemplatesByTheme(theme)
         For Each panel As PanelTemplate In panels
             ' For Mobile, multi-level menus count as menus too.
-            If panel.IsMenuPanel OrElse (deviceSize = Constants.DeviceSizeEnum.Mobile AndAlso panel.IsMultiLevelMenuPanel) Then
+            If panel.IsMenuPanel OrElse (deviceSize = Constants.DeviceSizeEnum.Small AndAlso panel.IsMultiLevelMenuPanel) Then
                 If PanelTemplateManager.IsMenuPanelThemeDefault(panel, theme, deviceSize) Then
                     selectedTemplate = panel
                     Exit For
@@ -821,7 +821,7 @@ Friend Class PanelTemplateManager
         Dim ext As String = System.IO.Path.GetExtension(panelFilePath)
         ' The brackets make the match whole: ".HTM" is looked up as "[.HTM]", so a partial
         ' extension such as ".HT" is rejected, and so is a file with no extension ("[]").
-        If ext Is Nothing OrElse PanelTemplateManager.SupportedFileExtensions.IndexOf("[" & ext.InvariantUCase & "]", StringComparison.InvariantCulture) < 0 Then
+        If ext Is Nothing OrElse PanelTemplateManager.SupportedFileExtensions.IndexOf("[" & InvariantUCase(ext) & "]", StringComparison.InvariantCulture) < 0 Then
             Return False
         End If
 
@@ -932,7 +932,7 @@ Friend Class PanelTemplateManager
 
         'Marking panels whose file name ends with Mobile.html as mobile panels
         If Not IsNothing(item) AndAlso item.FilePath.EndsWith("Mobile.html") Then
-            item.DeviceSize = Constants.DeviceSizeEnum.Mobile
+            item.DeviceSize = Constants.DeviceSizeEnum.Small
         End If
 
         Return item
@@ -951,10 +951,10 @@ Friend Class PanelTemplateManager
         Dim _lstTemplateTags As New System.Collections.ArrayList(5)
         ' Both markers are upper-cased because the search runs over an upper-cased copy of the
         ' file.
-        Dim _beginTemplateTag As String = "<Gen:Template".InvariantUCase()
-        Dim _endTemplateTag As String = "</Gen:Template>".InvariantUCase()
+        Dim _beginTemplateTag As String = InvariantUCase("<Gen:Template")
+        Dim _endTemplateTag As String = InvariantUCase("</Gen:Template>")
         Dim _fileContent As String = CommonUtils.ReadTextFile(templateFilePath)
-        Dim _upperFileContent As String = _fileContent.InvariantUCase
+        Dim _upperFileContent As String = InvariantUCase(_fileContent)
 
         ' Walk the file.
         _indexPosition = _upperFileContent.IndexOf(_beginTemplateTag, _startIndex, StringComparison.InvariantCulture)
@@ -998,7 +998,7 @@ Friend Class PanelTemplateManager
     ' Determines the attribute value
     Private Shared Function GetAttributeValue(ByVal fileContent As String, ByVal upperFileContent As String, ByVal startIndex As Integer, ByVal endIndex As Integer, ByVal attribute As String) As String
         Dim attrValue As String = ""
-        Dim searchAttr As String = (attribute & "=").InvariantUCase
+        Dim searchAttr As String = InvariantUCase(attribute & "=")
         If startIndex > -1 Then
             Dim attrIndex As Integer = upperFileContent.IndexOf(searchAttr, startIndex, StringComparison.InvariantCulture)
             ' An attribute only counts when it starts before the end of the current template tag,
@@ -1420,7 +1420,7 @@ Friend Class PanelTemplateManager
         ' The component's properties live in an .xml file beside it with the same base name.
         Dim propFilePath As String = Path.GetDirectoryName(componentFilePath) & "\" & Path.GetFileNameWithoutExtension(componentFilePath) & ".xml"
         Dim fileContent As String = CommonUtils.ReadTextFile(propFilePath)
-        Dim upperFileContent As String = fileContent.InvariantUCase()
+        Dim upperFileContent As String = InvariantUCase(fileContent)
         ' Takes the text between the first <TYPE> and the first </TYPE>, found ignoring case. The
         ' original casing is kept and nothing is trimmed. A missing tag gives Nothing.
         Dim indexPos As Integer = upperFileContent.IndexOf("<TYPE>", StringComparison.InvariantCulture)
@@ -1433,7 +1433,7 @@ Friend Class PanelTemplateManager
             Return Nothing
         End If
         Dim compType As String = fileContent.Substring(indexPos, endIndexPos - indexPos)
-        Dim panelTemplate As PanelTemplate = PanelTemplateManager.InstantiatePanel(componentFilePath, AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Constants.DeviceSizeEnum.NormalWeb))
+        Dim panelTemplate As PanelTemplate = PanelTemplateManager.InstantiatePanel(componentFilePath, AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Constants.DeviceSizeEnum.Large))
         If Not IsNothing(panelTemplate) Then
             ' The type from the properties file overrides the type read from the template tags.
             panelTemplate.PanelType = compType
@@ -1533,9 +1533,9 @@ Friend Class PanelTemplateManager
     End Function
 
     Friend Shared Function IsRecordPanel(ByVal panelType As String) As Boolean
-        If panelType.InvariantUCase().Equals("Add One Record".InvariantUCase()) _
-            OrElse panelType.InvariantUCase().Equals("Edit One Record".InvariantUCase()) _
-            OrElse panelType.InvariantUCase().Equals("Show One Record".InvariantUCase()) Then
+        If InvariantUCase(panelType).Equals(InvariantUCase("Add One Record")) _
+            OrElse InvariantUCase(panelType).Equals(InvariantUCase("Edit One Record")) _
+            OrElse InvariantUCase(panelType).Equals(InvariantUCase("Show One Record")) Then
             Return True
         End If
 
@@ -1543,10 +1543,10 @@ Friend Class PanelTemplateManager
     End Function
 
     Friend Shared Function IsTablePanel(ByVal panelType As String) As Boolean
-        If panelType.InvariantUCase().Equals("Edit Multiple Records".InvariantUCase()) _
-            OrElse panelType.InvariantUCase().Equals("Show Multiple Records".InvariantUCase()) _
-            OrElse panelType.InvariantUCase().Equals("Show Gallery".InvariantUCase()) _
-            OrElse panelType.InvariantUCase().Equals("View And Edit Multiple Records".InvariantUCase()) Then
+        If InvariantUCase(panelType).Equals(InvariantUCase("Edit Multiple Records")) _
+            OrElse InvariantUCase(panelType).Equals(InvariantUCase("Show Multiple Records")) _
+            OrElse InvariantUCase(panelType).Equals(InvariantUCase("Show Gallery")) _
+            OrElse InvariantUCase(panelType).Equals(InvariantUCase("View And Edit Multiple Records")) Then
             Return True
         End If
 
@@ -1554,7 +1554,7 @@ Friend Class PanelTemplateManager
     End Function
 
     Friend Shared Function IsManyToManyPanel(ByVal panelType As String) As Boolean
-        If panelType.InvariantUCase().Equals("View And Edit Multiple Records".InvariantUCase()) Then
+        If InvariantUCase(panelType).Equals(InvariantUCase("View And Edit Multiple Records")) Then
             Return True
         End If
 
@@ -1574,7 +1574,7 @@ Friend Class PanelTemplateManager
         ' We set the default panel location of TableTable templates from AltRow to InColumn (as one column).
         ' Default panel location of all TableTable templates : StackRow except TableTable_DSepRow_Parent template whose default panel location : AltRow
 
-        If Not SharedUtils.IsModernFamily AndAlso panelCtrl.DeviceSizeEnum <> Constants.DeviceSizeEnum.Mobile AndAlso
+        If Not SharedUtils.IsModernFamily AndAlso panelCtrl.DeviceSizeEnum <> Constants.DeviceSizeEnum.Small AndAlso
             PanelTemplateManager.IsTablePanel(panelCtrl.PanelType) AndAlso childDefaultLocation = PanelsLocationType.AltRow AndAlso
             panelCtrl.StyleName <> StyleNameEnum.TableTable_DSepRow_Parent Then
             childDefaultLocation = PanelsLocationType.InColumn
@@ -1595,7 +1595,7 @@ Friend Class PanelTemplateManager
 
 
     Friend Shared Function IsBlankPanel(ByVal panelType As String) As Boolean
-        If panelType.InvariantUCase().Equals("Blank Panel".InvariantUCase()) Then
+        If InvariantUCase(panelType).Equals(InvariantUCase("Blank Panel")) Then
             Return True
         End If
 
@@ -1620,10 +1620,10 @@ Friend Class PanelTemplateManager
     End Function
 
     Friend Shared Function IsPanelEditable(ByVal panelType As String) As Boolean
-        If panelType.InvariantUCase().Equals("Add One Record".InvariantUCase()) _
-            OrElse panelType.InvariantUCase().Equals("Edit One Record".InvariantUCase()) _
-            OrElse panelType.InvariantUCase().Equals("Edit Multiple Records".InvariantUCase()) _
-            OrElse panelType.InvariantUCase().Equals("View And Edit Multiple Records".InvariantUCase()) Then
+        If InvariantUCase(panelType).Equals(InvariantUCase("Add One Record")) _
+            OrElse InvariantUCase(panelType).Equals(InvariantUCase("Edit One Record")) _
+            OrElse InvariantUCase(panelType).Equals(InvariantUCase("Edit Multiple Records")) _
+            OrElse InvariantUCase(panelType).Equals(InvariantUCase("View And Edit Multiple Records")) Then
             Return True
         End If
 
@@ -1631,7 +1631,7 @@ Friend Class PanelTemplateManager
     End Function
 
     Friend Shared Function IsInformationDisplayPanel(ByVal panelType As String) As Boolean
-        If panelType.InvariantUCase().Equals("Information Display".InvariantUCase()) Then
+        If InvariantUCase(panelType).Equals(InvariantUCase("Information Display")) Then
             Return True
         End If
 
@@ -1648,7 +1648,7 @@ Friend Class PanelTemplateManager
         Dim item As String = SharedUtils.GetDesignThemesPath(theme, ThemeSettings.Current.AddRecord(theme))
         Dim stylesheet As Boolean = ThemeSettings.Current.AddRecord(theme).EndsWith(".xsl")
 
-        If item.InvariantUCase().Equals(template.FilePath.InvariantUCase()) Then
+        If InvariantUCase(item).Equals(InvariantUCase(template.FilePath)) Then
             Return True
         End If
 
@@ -1656,7 +1656,7 @@ Friend Class PanelTemplateManager
         item = SharedUtils.GetDesignThemesPath(theme, ThemeSettings.Current.EditRecord(theme))
         stylesheet = ThemeSettings.Current.EditRecord(theme).EndsWith(".xsl")
 
-        If item.InvariantUCase().Equals(template.FilePath.InvariantUCase()) Then
+        If InvariantUCase(item).Equals(InvariantUCase(template.FilePath)) Then
             Return True
         End If
 
@@ -1664,7 +1664,7 @@ Friend Class PanelTemplateManager
         item = SharedUtils.GetDesignThemesPath(theme, ThemeSettings.Current.ShowRecord(theme))
         stylesheet = ThemeSettings.Current.ShowRecord(theme).EndsWith(".xsl")
 
-        If item.InvariantUCase().Equals(template.FilePath.InvariantUCase()) Then
+        If InvariantUCase(item).Equals(InvariantUCase(template.FilePath)) Then
             Return True
         End If
 
@@ -1681,7 +1681,7 @@ Friend Class PanelTemplateManager
         Dim item As String = SharedUtils.GetDesignThemesPath(theme, ThemeSettings.Current.EditTable(theme))
         Dim stylesheet As Boolean = ThemeSettings.Current.EditTable(theme).EndsWith(".xsl")
 
-        If item.InvariantUCase().Equals(template.FilePath.InvariantUCase()) Then
+        If InvariantUCase(item).Equals(InvariantUCase(template.FilePath)) Then
             Return True
         End If
 
@@ -1689,7 +1689,7 @@ Friend Class PanelTemplateManager
         item = SharedUtils.GetDesignThemesPath(theme, ThemeSettings.Current.ShowTable(theme))
         stylesheet = ThemeSettings.Current.ShowTable(theme).EndsWith(".xsl")
 
-        If item.InvariantUCase().Equals(template.FilePath.InvariantUCase()) Then
+        If InvariantUCase(item).Equals(InvariantUCase(template.FilePath)) Then
             Return True
         End If
 
@@ -1697,7 +1697,7 @@ Friend Class PanelTemplateManager
     End Function
 
     Friend Shared Function IsPagePanel(ByVal panelType As String) As Boolean
-        If panelType.InvariantUCase().Equals("Page".InvariantUCase()) Then
+        If InvariantUCase(panelType).Equals(InvariantUCase("Page")) Then
             Return True
         End If
 
@@ -1714,7 +1714,7 @@ Friend Class PanelTemplateManager
 
         Dim item As String = SharedUtils.GetDesignThemesPath(theme, ThemeSettings.Current.Page(theme))
 
-        If item.InvariantUCase.Equals(template.FilePath.InvariantUCase()) Then
+        If InvariantUCase(item).Equals(InvariantUCase(template.FilePath)) Then
             Return True
         End If
 
@@ -1722,7 +1722,7 @@ Friend Class PanelTemplateManager
     End Function
 
     Friend Shared Function IsMenuPanel(ByVal panelType As String) As Boolean
-        If panelType.InvariantUCase().Equals("Menu".InvariantUCase()) Then
+        If InvariantUCase(panelType).Equals(InvariantUCase("Menu")) Then
             Return True
         End If
 
@@ -1732,15 +1732,15 @@ Friend Class PanelTemplateManager
     Friend Shared Function PanelDeviceSize(ByVal filename As String) As Constants.DeviceSizeEnum
         ' Only a name ending in "MenuMobile", in any case, counts as Mobile: "TopMenuMobile" is
         ' Mobile, "TopMenuMobile.html" is not.
-        If filename.InvariantUCase().EndsWith("MenuMobile".InvariantUCase()) Then
-            Return Constants.DeviceSizeEnum.Mobile
+        If InvariantUCase(filename).EndsWith(InvariantUCase("MenuMobile")) Then
+            Return Constants.DeviceSizeEnum.Small
         Else
-            Return Constants.DeviceSizeEnum.NormalWeb
+            Return Constants.DeviceSizeEnum.Large
         End If
     End Function
 
     Friend Shared Function IsMultiLevelMenuPanel(ByVal panelType As String) As Boolean
-        If panelType.InvariantUCase().Equals("MultiLevelMenu".InvariantUCase()) Then
+        If InvariantUCase(panelType).Equals(InvariantUCase("MultiLevelMenu")) Then
             Return True
         End If
 
@@ -1748,7 +1748,7 @@ Friend Class PanelTemplateManager
     End Function
 
     Friend Shared Function IsHeaderPanel(ByVal panelType As String) As Boolean
-        If panelType.InvariantUCase().Equals("Header".InvariantUCase()) Then
+        If InvariantUCase(panelType).Equals(InvariantUCase("Header")) Then
             Return True
         End If
 
@@ -1756,7 +1756,7 @@ Friend Class PanelTemplateManager
     End Function
 
     Friend Shared Function IsFooterPanel(ByVal panelType As String) As Boolean
-        If panelType.InvariantUCase().Equals("Footer".InvariantUCase()) Then
+        If InvariantUCase(panelType).Equals(InvariantUCase("Footer")) Then
             Return True
         End If
 
@@ -1765,7 +1765,7 @@ Friend Class PanelTemplateManager
 
     ' Determines if a menu is the default menu.
     Friend Shared Function IsMenuPanelThemeDefault(ByVal template As PanelTemplate, ByVal theme As String, ByVal deviceSize As Constants.DeviceSizeEnum) As Boolean
-        If Not template.IsMenuPanel AndAlso deviceSize <> Constants.DeviceSizeEnum.NormalWeb AndAlso Not template.IsMultiLevelMenuPanel AndAlso deviceSize = Constants.DeviceSizeEnum.Mobile Then
+        If Not template.IsMenuPanel AndAlso deviceSize <> Constants.DeviceSizeEnum.Large AndAlso Not template.IsMultiLevelMenuPanel AndAlso deviceSize = Constants.DeviceSizeEnum.Small Then
             Return False
         End If
 
@@ -1778,15 +1778,15 @@ Friend Class PanelTemplateManager
         ' The configured menu is resolved under the Common theme folder, not the given theme. The
         ' device size must also match the template's PanelDeviceSize, checked above.
         Dim menufilePath As String = SharedUtils.GetDesignThemesPath("Common", ThemeSettings.Current.Menu(theme, deviceSize))
-        If menufilePath.InvariantUCase().Equals(template.FilePath.InvariantUCase()) Then
+        If InvariantUCase(menufilePath).Equals(InvariantUCase(template.FilePath)) Then
             Return True
         End If
         Return False
     End Function
 
     Friend Shared Function IsSecurityPanel(ByVal panelType As String) As Boolean
-        If panelType.InvariantUCase().Equals("Sign In".InvariantUCase()) _
-        OrElse panelType.InvariantUCase().Equals("Sign Out".InvariantUCase()) Then
+        If InvariantUCase(panelType).Equals(InvariantUCase("Sign In")) _
+        OrElse InvariantUCase(panelType).Equals(InvariantUCase("Sign Out")) Then
             Return True
         End If
 
@@ -1794,7 +1794,7 @@ Friend Class PanelTemplateManager
     End Function
 
     Friend Shared Function IsMultipleTemplates(ByVal panelType As String) As Boolean
-        If panelType.InvariantUCase().Equals("Multiple Templates".InvariantUCase()) Then
+        If InvariantUCase(panelType).Equals(InvariantUCase("Multiple Templates")) Then
             Return True
         End If
 
@@ -1802,9 +1802,9 @@ Friend Class PanelTemplateManager
     End Function
 
     Friend Shared Function IsHorizontalMenu(ByVal panelType As String, ByVal orientation As String) As Boolean
-        If (panelType.InvariantUCase().Equals("Menu".InvariantUCase()) _
-          Or panelType.InvariantUCase().Equals("MultiLevelMenu".InvariantUCase())) _
-          AndAlso orientation.InvariantUCase().Equals("Horizontal".InvariantUCase()) Then
+        If (InvariantUCase(panelType).Equals(InvariantUCase("Menu")) _
+          Or InvariantUCase(panelType).Equals(InvariantUCase("MultiLevelMenu"))) _
+          AndAlso InvariantUCase(orientation).Equals(InvariantUCase("Horizontal")) Then
             Return True
         End If
 
@@ -1827,12 +1827,12 @@ Friend Class PanelTemplateManager
             If templateFullPath.EndsWith(".xsl") OrElse templateFullPath.EndsWith(".xml") Then
                 Dim filePathList As String() = templateFullPath.Split("\"c)
                 If templateTheme Is Nothing OrElse templateTheme.Trim = "" Then
-                    allTheme = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Constants.DeviceSizeEnum.NormalWeb)
+                    allTheme = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Constants.DeviceSizeEnum.Large)
                 Else
                     allTheme = templateTheme
                 End If
                 If templateTheme = "" AndAlso Not IsNothing(AppInfoSettings.Current) Then
-                    templateTheme = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Constants.DeviceSizeEnum.NormalWeb)
+                    templateTheme = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Constants.DeviceSizeEnum.Large)
                 End If
                 ' A template whose parent folder is "Panels" takes thumbnails from Common.
                 ' Otherwise the theme family picks Modern, ModernGrid or Classic.
@@ -1869,14 +1869,14 @@ Friend Class PanelTemplateManager
         If Not System.IO.File.Exists(noImagePath) Then
             If templateFullPath <> "" Then
                 If templateFullPath.EndsWith(".html") Then
-                    Dim allThemes As String = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Constants.DeviceSizeEnum.NormalWeb)
+                    Dim allThemes As String = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Constants.DeviceSizeEnum.Large)
                     readLayoutThumbNailPath = SharedUtils.GetDesignThemesPath(allThemes, System.IO.Path.GetDirectoryName(templateFullPath)) & "\Thumbnails\" & System.IO.Path.GetFileNameWithoutExtension(templateFullPath) & ".png"
                     Return readLayoutThumbNailPath
                 End If
             End If
             If templateFullPath <> "" Then
                 If templateFullPath.EndsWith(".html") Then
-                    Dim allThemes As String = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Constants.DeviceSizeEnum.NormalWeb)
+                    Dim allThemes As String = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Constants.DeviceSizeEnum.Large)
                     readLayoutThumbNailPath = SharedUtils.GetDesignThemesPath(allThemes, System.IO.Path.GetDirectoryName(templateFullPath)) & "\Thumbnails\" & System.IO.Path.GetFileNameWithoutExtension(templateFullPath) & ".gif"
                     Return readLayoutThumbNailPath
                 End If
@@ -1895,7 +1895,7 @@ Friend Class PanelTemplateManager
                 Dim filePathList As String() = templateFullPath.Split("\"c)
                 ' Unlike GetImageThumbnailPath, this uses the current theme as it is, with no
                 ' family mapping; only "Panels" switches to Common.
-                Dim allTheme As String = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Constants.DeviceSizeEnum.NormalWeb)
+                Dim allTheme As String = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Constants.DeviceSizeEnum.Large)
                 If filePathList.GetValue(filePathList.Length - 2).Equals("Panels") Then
                     allTheme = "Common"
                 End If

@@ -5,7 +5,7 @@ Namespace Designer
       Friend Property DestinationLayoutPageName As String
 	  Friend Property DestinationLayoutPageNumberAtTheEnd As Integer
       Friend Property DestinationDirectory As String  ' Not including page name    
-      Friend Property DeviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.None
+      Friend Property DeviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large
       Private _ApplicationSourcePath As String
 
       Friend Property ApplicationSourceDirectory() As String

@@ -65,7 +65,7 @@ Namespace Designer
         ''' </summary>
         Private UsedMenuIndexesMap As New Hashtable(100)
         Private NameSpaceMgr As XmlNamespaceManager
-        Private _deviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Normal
+        Private _deviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large
 
         Friend Property OverwriteReadonly() As Boolean
             Get
@@ -100,9 +100,9 @@ Namespace Designer
         ''' </summary>
         Friend Shared ReadOnly Property MaxMenus() As Integer
             Get
-                Dim maxMenusValue As Object = AppInfoSettings.Current.GetOptionValue("MenuItemNumber", "NewAppOptions/WebPageControls", Cdf.Constants.DeviceSizeEnum.Normal)
+                Dim maxMenusValue As Object = AppInfoSettings.Current.GetOptionValue("MenuItemNumber", "NewAppOptions/WebPageControls", Cdf.Constants.DeviceSizeEnum.Large)
                 If maxMenusValue Is Nothing Then
-                    maxMenusValue = AppInfoSettings.Current.GetOptionValue("MenuItemNumber", "NewAppOptions/MenuControls", Cdf.Constants.DeviceSizeEnum.Normal)
+                    maxMenusValue = AppInfoSettings.Current.GetOptionValue("MenuItemNumber", "NewAppOptions/MenuControls", Cdf.Constants.DeviceSizeEnum.Large)
                 End If
                 Return Integer.Parse(CStr(maxMenusValue))
             End Get
@@ -251,14 +251,14 @@ Namespace Designer
         ''' DefaultMenuLocation setting, if it exists. Else the theme's standard menu template at a
         ''' newly generated unique path.
         ''' </summary>
-        Friend Sub New(ByVal menuDestinationFullPath As String, ByVal menuComponentName As String, ByVal layoutFilePath As String, Optional ByVal deviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Normal)
+        Friend Sub New(ByVal menuDestinationFullPath As String, ByVal menuComponentName As String, ByVal layoutFilePath As String, Optional ByVal deviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large)
             Try
                 Dim OriginalPathName As Object
                 Dim layoutTemplate As PanelTemplate = Nothing
                 Dim menuLayoutFullPath As String = ""
-                Dim themeName As String = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Normal))
+                Dim themeName As String = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
 
-                OriginalPathName = AppInfoSettings.Current.GetOptionValue("DefaultMenuLocation", Nothing, Cdf.Constants.DeviceSizeEnum.Normal)
+                OriginalPathName = AppInfoSettings.Current.GetOptionValue("DefaultMenuLocation", Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 
                 If Not File.Exists(menuDestinationFullPath) Then
                     Dim relPath As String = BaseClasses.Utils.FileUtils.GetRelativePathFromFullPath(SharedUtils.GetApplicationDirectory, menuDestinationFullPath)
@@ -277,7 +277,7 @@ Namespace Designer
 
                 If menuLayoutFullPath = "" Then
                     If layoutTemplate Is Nothing Then
-                        layoutTemplate = PanelTemplateManager.GetStandardMenuTemplate(CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Normal)), deviceSize)
+                        layoutTemplate = PanelTemplateManager.GetStandardMenuTemplate(CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Large)), deviceSize)
                     End If
                     menuLayoutFullPath = AppWizardUtils.GenerateUniqueMenuLayoutFullPath(layoutTemplate, deviceSize)
                 ElseIf menuLayoutFullPath.EndsWith(".html") AndAlso File.Exists(menuLayoutFullPath) Then
@@ -536,7 +536,7 @@ Namespace Designer
                         ' ConvertApplications.ProcessSiteMapNode; other project types get a plain
                         ' copy. File.Copy does not overwrite, and the enclosing existence check
                         ' guarantees there is nothing to overwrite.
-                        If AppInfoSettings.Current.GetAppType <> SharedUtils.ApplicationProjectType.ASP2 Then
+                        If AppInfoSettings.Current.GetAppType <> SharedUtils.ApplicationProjectType.WebSite Then
                             File.Copy(defaultThemeSiteMapPath, siteMapFullPath)
                         Else
                             Dim aspxParser As New Parser.ASPXParser
@@ -551,7 +551,7 @@ Namespace Designer
                         End If
                         ' The new site map is added to the solution's main project for every
                         ' project type except Web1, and only in the run that creates it.
-                        If AppInfoSettings.Current.GetAppType <> SharedUtils.ApplicationProjectType.Web1 Then
+                        If AppInfoSettings.Current.GetAppType <> SharedUtils.ApplicationProjectType.WebSite Then
                             Dim vs2005Solution As VS2005SolutionFile = VS2005SolutionFile.Instance("")
                             ' Add file references in VS.NET solution file
                             If Not IsNothing(vs2005Solution) Then
@@ -707,13 +707,13 @@ Namespace Designer
                     ' ExpandMenu may have assigned new names, so the used index map is rebuilt
                     ' from the current names.
                     CleanUsedMenuIndexesMap()
-                    Dim menuPath As String = CStr(AppInfoSettings.Current.GetOptionValue("DefaultMenuLocation", Nothing, Cdf.Constants.DeviceSizeEnum.Normal))
+                    Dim menuPath As String = CStr(AppInfoSettings.Current.GetOptionValue("DefaultMenuLocation", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
                     ' The first successful Process stores the menu location relative to the
                     ' application folder. The file-path constructor falls back to it when its
                     ' destination does not exist.
                     If menuPath Is Nothing OrElse menuPath = "" Then
                         Dim relativeMenuPath As String = BaseClasses.Utils.FileUtils.GetRelativePathFromFullPath(SharedUtils.GetApplicationDirectory, _MenuDestinationFullPathName)
-                        AppInfoSettings.Current.SetOptionValue("DefaultMenuLocation", relativeMenuPath, Nothing, Cdf.Constants.DeviceSizeEnum.Normal)
+                        AppInfoSettings.Current.SetOptionValue("DefaultMenuLocation", relativeMenuPath, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
                     End If
 
                 Catch ex As Exception
@@ -1153,7 +1153,7 @@ Namespace Designer
             Dim logOutConsumerType As String = ""
 
             If Not (menuProps.RedirectURL Is Nothing) AndAlso (menuProps.RedirectURL.Length - 1) >= 2 Then
-                Dim pageName As String = ApplicationFunctions.GetSignedOutPage(Cdf.Constants.DeviceSizeEnum.Normal)
+                Dim pageName As String = ApplicationFunctions.GetSignedOutPage(Cdf.Constants.DeviceSizeEnum.Large)
                 If Not pageName Is Nothing AndAlso BaseClasses.Utils.StringUtils.InvariantUCase(menuProps.RedirectURL).IndexOf(BaseClasses.Utils.StringUtils.InvariantUCase(pageName), StringComparison.InvariantCulture) >= 0 Then
                     menuAction = "LogOut"
                     redirectUrlType = "page"
@@ -1596,8 +1596,8 @@ Namespace Designer
             Private mobileSignOutURL As String = ""
 
             Friend Sub New()
-                signInURL = BaseClasses.Utils.StringUtils.InvariantUCase(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.Normal))
-                signOutURL = BaseClasses.Utils.StringUtils.InvariantUCase(ApplicationFunctions.GetSignedOutPage(Cdf.Constants.DeviceSizeEnum.Normal))
+                signInURL = BaseClasses.Utils.StringUtils.InvariantUCase(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.Large))
+                signOutURL = BaseClasses.Utils.StringUtils.InvariantUCase(ApplicationFunctions.GetSignedOutPage(Cdf.Constants.DeviceSizeEnum.Large))
                 If signInURL Is Nothing Then signInURL = ""
                 If signOutURL Is Nothing Then signOutURL = ""
 
@@ -1683,7 +1683,7 @@ Namespace Designer
 
                 Dim menuItem As XmlElement = Nothing
                 Dim ParentMenuItem As XmlElement = Nothing
-                Dim deviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Normal
+                Dim deviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large
 
                 For Each currentMenuItem In pageDef.Menus
                     If BaseClasses.Utils.StringUtils.InvariantUCase(pageDef.Self.DeviceSize).Equals(BaseClasses.Utils.StringUtils.InvariantUCase("Small")) Then
@@ -1704,7 +1704,7 @@ Namespace Designer
                                     ' other folters. if you have a menu address with 3 pages as follows, All Companies / Design Customer / North America  and All Companies was the first folder to be added
                                     ' when compoleting this page add product page, on Add Customer, its parent folder will also be All Companies, and when you select it from menu, you read
                                     ' redirected to the currently visible All Companies instead of selecting it from All Companies menu which is not visible in mobile PC
-                                    If (AppInfoSettings.Current.GetAppType = SharedUtils.ApplicationProjectType.ASP2) AndAlso (currentMenuNode.NodeLevel = 1) Then
+                                    If (AppInfoSettings.Current.GetAppType = SharedUtils.ApplicationProjectType.WebSite) AndAlso (currentMenuNode.NodeLevel = 1) Then
                                         ParentMenuItem = multiLevelMenuObj.FindElementByTitle(currentMenuNode.NodeName)
                                     Else
                                         ParentMenuItem = multiLevelMenuObj.FindElementByTitleAndImageUrl(currentMenuNode.NodeName, currentMenuNode.ImageURL)
@@ -1737,7 +1737,7 @@ Namespace Designer
                         ' Only pages for the Normal device add the page entry itself; Small pages
                         ' add only the folders. An existing entry with the same URL is reused
                         ' rather than added twice.
-                        If deviceSize = Cdf.Constants.DeviceSizeEnum.Normal Then
+                        If deviceSize = Cdf.Constants.DeviceSizeEnum.Large Then
                             ParentMenuItem = multiLevelMenuObj.FindElementByUrl(currentRedirectUrlForAnyNodeParent)
                             If Not (ParentMenuItem Is Nothing) Then
                                 menuItem = ParentMenuItem

@@ -290,7 +290,7 @@ Friend Class PredefinedPageInstantiator
 					' set up panel information for main panel (page panel)
 					' first one encountered
 
-					Dim theme As String = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop))
+					Dim theme As String = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
 					If PanelTemplateManager.IsPagePanel(compositorType) OrElse PanelTemplateManager.IsSecurityPanel(compositorType) Then
 						' A FilePath of Nothing marks the page panel as not yet filled, so only
 						' the first match is kept.

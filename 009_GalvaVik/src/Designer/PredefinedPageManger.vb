@@ -37,7 +37,7 @@ Namespace Designer
             Get
                 ' Any device size other than Mobile reads the desktop menu.
                 Select Case deviceSize
-                    Case Constants.DeviceSizeEnum.Mobile
+                    Case Constants.DeviceSizeEnum.Small
                         Return _MobileMultiLevelMenuObj
                     Case Else
                         Return _MultiLevelMenuObj
@@ -46,9 +46,9 @@ Namespace Designer
             Set(ByVal value As MenuElements)
                 ' The setter stores only Accessible and Mobile and ignores other sizes.
                 Select Case deviceSize
-                    Case Constants.DeviceSizeEnum.Accessible
+                    Case Constants.DeviceSizeEnum.Large
                         _MultiLevelMenuObj = value
-                    Case Constants.DeviceSizeEnum.Mobile
+                    Case Constants.DeviceSizeEnum.Small
                         _MobileMultiLevelMenuObj = value
                 End Select
             End Set
@@ -107,9 +107,9 @@ Namespace Designer
             Get
                 ' Any device size other than Mobile gets the desktop builder.
                 Select Case deviceSize
-                    Case Constants.DeviceSizeEnum.Accessible
+                    Case Constants.DeviceSizeEnum.Large
                         Return _MenuBuilder
-                    Case Constants.DeviceSizeEnum.Mobile
+                    Case Constants.DeviceSizeEnum.Small
                         Return _MobileMenuBuilder
                     Case Else
                         Return _MenuBuilder
@@ -118,9 +118,9 @@ Namespace Designer
             Set(ByVal Value As PredefinedMenuBuilder)
                 ' The setter stores only Accessible and Mobile and ignores other sizes.
                 Select Case deviceSize
-                    Case Constants.DeviceSizeEnum.Accessible
+                    Case Constants.DeviceSizeEnum.Large
                         _MenuBuilder = Value
-                    Case Constants.DeviceSizeEnum.Mobile
+                    Case Constants.DeviceSizeEnum.Small
                         _MobileMenuBuilder = Value
                     Case Else
                         Return
@@ -192,7 +192,7 @@ Namespace Designer
                 ApplicationSourcePath = SharedUtils.GetApplicationDirectory()
             End If
 
-            startPage = ApplicationFunctions.GetStartPage(Constants.DeviceSizeEnum.Accessible)
+            startPage = ApplicationFunctions.GetStartPage(Constants.DeviceSizeEnum.Large)
 
             If (Not (predefinedPages Is Nothing)) Then
                 For Each pageProps As PreDefinedPageProperties In predefinedPages
@@ -206,7 +206,7 @@ Namespace Designer
                 Next
             End If
 
-            themeName = AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", Constants.DeviceSizeEnum.Accessible)
+            themeName = AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", Constants.DeviceSizeEnum.Large)
             ' ApplicationTheme is still unset here, so the stored Theme option always applies.
             If (Me.ApplicationTheme Is Nothing) OrElse (Me.ApplicationTheme.Trim() = "") Then
                 Me.ApplicationTheme = themeName
@@ -214,15 +214,15 @@ Namespace Designer
 
             ' Both builders are created up front, because their destination paths seed the
             ' multi-level menu item files below.
-            Me.MenuBuilder(Constants.DeviceSizeEnum.Accessible) _
-                            = PredefinedMenuBuilder.CreateMenuBuilder(Me.ApplicationTheme, Me.ApplicationSourcePath, Constants.DeviceSizeEnum.Accessible)
-            Me.MenuBuilder(Constants.DeviceSizeEnum.Mobile) _
-                            = PredefinedMenuBuilder.CreateMenuBuilder(Me.ApplicationTheme, Me.ApplicationSourcePath, Constants.DeviceSizeEnum.Mobile)
+            Me.MenuBuilder(Constants.DeviceSizeEnum.Large) _
+                            = PredefinedMenuBuilder.CreateMenuBuilder(Me.ApplicationTheme, Me.ApplicationSourcePath, Constants.DeviceSizeEnum.Large)
+            Me.MenuBuilder(Constants.DeviceSizeEnum.Small) _
+                            = PredefinedMenuBuilder.CreateMenuBuilder(Me.ApplicationTheme, Me.ApplicationSourcePath, Constants.DeviceSizeEnum.Small)
 
-            Dim multiLevelMenuPath As String = AppWizardUtils.GenerateUniqueMenuItemsFileFullPath(MenuBuilder(Constants.DeviceSizeEnum.Accessible).MenuDestinationFullPathName)
-            Dim mobileMultiLevelMenuPath As String = AppWizardUtils.GenerateUniqueMenuItemsFileFullPath(MenuBuilder(Constants.DeviceSizeEnum.Mobile).MenuDestinationFullPathName)
-            MultiLevelMenuObj(Constants.DeviceSizeEnum.Accessible) = New MenuElements(multiLevelMenuPath, False)
-            MultiLevelMenuObj(Constants.DeviceSizeEnum.Mobile) = New MenuElements(mobileMultiLevelMenuPath, False)
+            Dim multiLevelMenuPath As String = AppWizardUtils.GenerateUniqueMenuItemsFileFullPath(MenuBuilder(Constants.DeviceSizeEnum.Large).MenuDestinationFullPathName)
+            Dim mobileMultiLevelMenuPath As String = AppWizardUtils.GenerateUniqueMenuItemsFileFullPath(MenuBuilder(Constants.DeviceSizeEnum.Small).MenuDestinationFullPathName)
+            MultiLevelMenuObj(Constants.DeviceSizeEnum.Large) = New MenuElements(multiLevelMenuPath, False)
+            MultiLevelMenuObj(Constants.DeviceSizeEnum.Small) = New MenuElements(mobileMultiLevelMenuPath, False)
         End Sub
 
 
@@ -562,9 +562,9 @@ Namespace Designer
         End Sub
 
         Friend Sub InitializeMenus(ByVal selectedTableDefinitions As List(Of XmlTableDefinition), ByVal themeName As String, ByVal schemaMgr As SchemaManager, Optional ByVal areMobilePagesNeeded As Boolean = True)
-            InitializeOneMenu(selectedTableDefinitions, themeName, schemaMgr, Constants.DeviceSizeEnum.Accessible)
+            InitializeOneMenu(selectedTableDefinitions, themeName, schemaMgr, Constants.DeviceSizeEnum.Large)
             If (areMobilePagesNeeded) Then
-                InitializeOneMenu(selectedTableDefinitions, themeName, schemaMgr, Constants.DeviceSizeEnum.Mobile)
+                InitializeOneMenu(selectedTableDefinitions, themeName, schemaMgr, Constants.DeviceSizeEnum.Small)
             End If
         End Sub
 
@@ -574,18 +574,18 @@ Namespace Designer
 
             ' Only single-level menus follow the theme; a multi-level menu builder is kept as it
             ' is.
-            If (Not MenuBuilder(Constants.DeviceSizeEnum.Accessible) Is Nothing) AndAlso (Not MenuBuilder(Constants.DeviceSizeEnum.Accessible).MenuTemplate Is Nothing) AndAlso (Not MenuBuilder(Constants.DeviceSizeEnum.Accessible).MenuTemplate.IsMultiLevelMenuPanel) Then
-                MenuBuilder(Constants.DeviceSizeEnum.Accessible).Update(themeName)
+            If (Not MenuBuilder(Constants.DeviceSizeEnum.Large) Is Nothing) AndAlso (Not MenuBuilder(Constants.DeviceSizeEnum.Large).MenuTemplate Is Nothing) AndAlso (Not MenuBuilder(Constants.DeviceSizeEnum.Large).MenuTemplate.IsMultiLevelMenuPanel) Then
+                MenuBuilder(Constants.DeviceSizeEnum.Large).Update(themeName)
                 ' If the new theme supplies no menu template, the builder is dropped.
                 ' InitializeOneMenu creates a new one on its next call.
-                If MenuBuilder(Constants.DeviceSizeEnum.Accessible).MenuTemplate Is Nothing Then
-                    MenuBuilder(Constants.DeviceSizeEnum.Accessible) = Nothing
+                If MenuBuilder(Constants.DeviceSizeEnum.Large).MenuTemplate Is Nothing Then
+                    MenuBuilder(Constants.DeviceSizeEnum.Large) = Nothing
                 End If
             End If
-            If (Not MenuBuilder(Constants.DeviceSizeEnum.Mobile) Is Nothing) AndAlso (Not MenuBuilder(Constants.DeviceSizeEnum.Mobile).MenuTemplate Is Nothing) AndAlso (Not MenuBuilder(Constants.DeviceSizeEnum.Mobile).MenuTemplate.IsMultiLevelMenuPanel) Then
-                MenuBuilder(Constants.DeviceSizeEnum.Mobile).Update(themeName)
-                If MenuBuilder(Constants.DeviceSizeEnum.Mobile).MenuTemplate Is Nothing Then
-                    MenuBuilder(Constants.DeviceSizeEnum.Mobile) = Nothing
+            If (Not MenuBuilder(Constants.DeviceSizeEnum.Small) Is Nothing) AndAlso (Not MenuBuilder(Constants.DeviceSizeEnum.Small).MenuTemplate Is Nothing) AndAlso (Not MenuBuilder(Constants.DeviceSizeEnum.Small).MenuTemplate.IsMultiLevelMenuPanel) Then
+                MenuBuilder(Constants.DeviceSizeEnum.Small).Update(themeName)
+                If MenuBuilder(Constants.DeviceSizeEnum.Small).MenuTemplate Is Nothing Then
+                    MenuBuilder(Constants.DeviceSizeEnum.Small) = Nothing
                 End If
             End If
         End Sub
@@ -676,8 +676,8 @@ Namespace Designer
         End Sub
 
         Friend Sub RefreshMenuBuilder()
-            Me.MenuBuilder(Constants.DeviceSizeEnum.Accessible) = PredefinedMenuBuilder.CreateMenuBuilder(Me.ApplicationTheme, Me.ApplicationSourcePath, Constants.DeviceSizeEnum.Accessible)
-            Me.MenuBuilder(Constants.DeviceSizeEnum.Mobile) = PredefinedMenuBuilder.CreateMenuBuilder(Me.ApplicationTheme, Me.ApplicationSourcePath, Constants.DeviceSizeEnum.Mobile)
+            Me.MenuBuilder(Constants.DeviceSizeEnum.Large) = PredefinedMenuBuilder.CreateMenuBuilder(Me.ApplicationTheme, Me.ApplicationSourcePath, Constants.DeviceSizeEnum.Large)
+            Me.MenuBuilder(Constants.DeviceSizeEnum.Small) = PredefinedMenuBuilder.CreateMenuBuilder(Me.ApplicationTheme, Me.ApplicationSourcePath, Constants.DeviceSizeEnum.Small)
         End Sub
 
         Friend Sub UpdatePageOneToMany(ByVal selectedTableDef As XmlTableDefinition, ByVal pageName As String, ByVal oneToManyForeignKeyName As String, _
@@ -1904,11 +1904,11 @@ SKIP_TABLE_PROPERTIES:
             Dim appPath As String = SharedUtils.GetApplicationDirectory()
             ' Each default is written only while the option is blank, so a value already chosen in
             ' the settings is never replaced. Settings are saved after every write.
-            If AppInfoSettings.Current.GetOptionValue("DefaultMenuLocation", Nothing, Constants.DeviceSizeEnum.Accessible) Is Nothing OrElse CStr(AppInfoSettings.Current.GetOptionValue("DefaultMenuLocation", Nothing, Constants.DeviceSizeEnum.Accessible)) = "" Then
-                If Not MenuBuilder(Constants.DeviceSizeEnum.Accessible) Is Nothing Then
-                    Dim path As String = MenuBuilder(Constants.DeviceSizeEnum.Accessible).MenuDestinationFullPathName
+            If AppInfoSettings.Current.GetOptionValue("DefaultMenuLocation", Nothing, Constants.DeviceSizeEnum.Large) Is Nothing OrElse CStr(AppInfoSettings.Current.GetOptionValue("DefaultMenuLocation", Nothing, Constants.DeviceSizeEnum.Large)) = "" Then
+                If Not MenuBuilder(Constants.DeviceSizeEnum.Large) Is Nothing Then
+                    Dim path As String = MenuBuilder(Constants.DeviceSizeEnum.Large).MenuDestinationFullPathName
                     Dim relativePath As String = BaseClasses.Utils.FileUtils.GetRelativePathFromFullPath(appPath, path)
-                    AppInfoSettings.Current.SetOptionValue("DefaultMenuLocation", relativePath, Nothing, Constants.DeviceSizeEnum.Accessible)
+                    AppInfoSettings.Current.SetOptionValue("DefaultMenuLocation", relativePath, Nothing, Constants.DeviceSizeEnum.Large)
                     AppInfoSettings.Current.SaveAppSettings()
                 End If
             End If
@@ -1916,41 +1916,41 @@ SKIP_TABLE_PROPERTIES:
             If addMobileToApp Then
                 ' The mobile options are read and written under the Accessible device size as
                 ' well; only their option names differ.
-                If AppInfoSettings.Current.GetOptionValue("DefaultMobileMenuLocation", Nothing, Constants.DeviceSizeEnum.Accessible) Is Nothing OrElse CStr(AppInfoSettings.Current.GetOptionValue("DefaultMobileMenuLocation", Nothing, Constants.DeviceSizeEnum.Accessible)) = "" Then
-                    If Not MenuBuilder(Constants.DeviceSizeEnum.Mobile) Is Nothing Then
-                        Dim path As String = MenuBuilder(Constants.DeviceSizeEnum.Mobile).MenuDestinationFullPathName
+                If AppInfoSettings.Current.GetOptionValue("DefaultMobileMenuLocation", Nothing, Constants.DeviceSizeEnum.Large) Is Nothing OrElse CStr(AppInfoSettings.Current.GetOptionValue("DefaultMobileMenuLocation", Nothing, Constants.DeviceSizeEnum.Large)) = "" Then
+                    If Not MenuBuilder(Constants.DeviceSizeEnum.Small) Is Nothing Then
+                        Dim path As String = MenuBuilder(Constants.DeviceSizeEnum.Small).MenuDestinationFullPathName
                         Dim relativePath As String = BaseClasses.Utils.FileUtils.GetRelativePathFromFullPath(appPath, path)
-                        AppInfoSettings.Current.SetOptionValue("DefaultMobileMenuLocation", relativePath, Nothing, Constants.DeviceSizeEnum.Accessible)
+                        AppInfoSettings.Current.SetOptionValue("DefaultMobileMenuLocation", relativePath, Nothing, Constants.DeviceSizeEnum.Large)
                         AppInfoSettings.Current.SaveAppSettings()
                     End If
                 End If
             End If
 
             ' A menu style that is neither horizontal nor vertical stores an empty master page.
-            If (AppInfoSettings.Current.GetOptionValue("DefaultMasterPage", Nothing, Constants.DeviceSizeEnum.Accessible) Is Nothing OrElse CStr(AppInfoSettings.Current.GetOptionValue("DefaultMasterPage", Nothing, Constants.DeviceSizeEnum.Accessible)) = "") Then
+            If (AppInfoSettings.Current.GetOptionValue("DefaultMasterPage", Nothing, Constants.DeviceSizeEnum.Large) Is Nothing OrElse CStr(AppInfoSettings.Current.GetOptionValue("DefaultMasterPage", Nothing, Constants.DeviceSizeEnum.Large)) = "") Then
                 Dim maserPageName As String = ""
-                Dim menuStyle As String = GalvaVik.DesignerUI.PageBuilder.PageUtils.GetMenuStyle(Cdf.Constants.DeviceSizeEnum.Accessible)
+                Dim menuStyle As String = GalvaVik.DesignerUI.PageBuilder.PageUtils.GetMenuStyle(Cdf.Constants.DeviceSizeEnum.Large)
 
                 If BaseClasses.Utils.StringUtils.InvariantUCase(menuStyle).Equals("HORIZONTAL") Then
-                    maserPageName = CommonUtils.GetMasterPageFilePath("HorizontalMenu", Constants.DeviceSizeEnum.Accessible, "Master Pages")
+                    maserPageName = CommonUtils.GetMasterPageFilePath("HorizontalMenu", Constants.DeviceSizeEnum.Large, "Master Pages")
                 ElseIf BaseClasses.Utils.StringUtils.InvariantUCase(menuStyle).Equals("VERTICAL") Then
-                    maserPageName = CommonUtils.GetMasterPageFilePath("VerticalMenu", Constants.DeviceSizeEnum.Accessible, "Master Pages")
+                    maserPageName = CommonUtils.GetMasterPageFilePath("VerticalMenu", Constants.DeviceSizeEnum.Large, "Master Pages")
                 End If
-                AppInfoSettings.Current.SetOptionValue("DefaultMasterPage", maserPageName, Nothing, Constants.DeviceSizeEnum.Accessible)
+                AppInfoSettings.Current.SetOptionValue("DefaultMasterPage", maserPageName, Nothing, Constants.DeviceSizeEnum.Large)
                 AppInfoSettings.Current.SaveAppSettings()
             End If
 
             If addMobileToApp Then
-                If (AppInfoSettings.Current.GetOptionValue("DefaultMobileMasterPage", Nothing, Constants.DeviceSizeEnum.Accessible) Is Nothing OrElse CStr(AppInfoSettings.Current.GetOptionValue("DefaultMobileMasterPage", Nothing, Constants.DeviceSizeEnum.Accessible)) = "") Then
+                If (AppInfoSettings.Current.GetOptionValue("DefaultMobileMasterPage", Nothing, Constants.DeviceSizeEnum.Large) Is Nothing OrElse CStr(AppInfoSettings.Current.GetOptionValue("DefaultMobileMasterPage", Nothing, Constants.DeviceSizeEnum.Large)) = "") Then
                     Dim maserPageName As String = ""
-                    Dim menuStyle As String = GalvaVik.DesignerUI.PageBuilder.PageUtils.GetMenuStyle(Cdf.Constants.DeviceSizeEnum.Mobile)
+                    Dim menuStyle As String = GalvaVik.DesignerUI.PageBuilder.PageUtils.GetMenuStyle(Cdf.Constants.DeviceSizeEnum.Small)
 
                     If BaseClasses.Utils.StringUtils.InvariantUCase(menuStyle).Equals("HORIZONTAL") Then
-                        maserPageName = CommonUtils.GetMasterPageFilePath("HorizontalMenu", Constants.DeviceSizeEnum.Mobile, "Master Pages")
+                        maserPageName = CommonUtils.GetMasterPageFilePath("HorizontalMenu", Constants.DeviceSizeEnum.Small, "Master Pages")
                     ElseIf BaseClasses.Utils.StringUtils.InvariantUCase(menuStyle).Equals("VERTICAL") Then
-                        maserPageName = CommonUtils.GetMasterPageFilePath("VerticalMenu", Constants.DeviceSizeEnum.Mobile, "Master Pages")
+                        maserPageName = CommonUtils.GetMasterPageFilePath("VerticalMenu", Constants.DeviceSizeEnum.Small, "Master Pages")
                     End If
-                    AppInfoSettings.Current.SetOptionValue("DefaultMobileMasterPage", maserPageName, Nothing, Constants.DeviceSizeEnum.Accessible)
+                    AppInfoSettings.Current.SetOptionValue("DefaultMobileMasterPage", maserPageName, Nothing, Constants.DeviceSizeEnum.Large)
                     AppInfoSettings.Current.SaveAppSettings()
                 End If
             End If
@@ -2018,7 +2018,7 @@ SKIP_TABLE_PROPERTIES:
                                 ' subViewName followed by "TABLEPAGE" or "-TABLE", or, for mobile
                                 ' pages, "-TABLE-MOBILE". When the table name has no TABLE suffix,
                                 ' subViewName is empty and these reduce to the bare endings.
-                                If (Not strippedString2.ToUpperInvariant().EndsWith(subViewName & "TABLEPAGE")) AndAlso Not ((predefiniedPageProp123.DeviceSize = Constants.DeviceSizeEnum.Mobile) AndAlso strippedString2.ToUpperInvariant.EndsWith(subViewName & hyp & "TABLE" & hyp & "MOBILE")) AndAlso Not (strippedString2.ToUpperInvariant().EndsWith(subViewName & hyp & "TABLE")) Then
+                                If (Not strippedString2.ToUpperInvariant().EndsWith(subViewName & "TABLEPAGE")) AndAlso Not ((predefiniedPageProp123.DeviceSize = Constants.DeviceSizeEnum.Small) AndAlso strippedString2.ToUpperInvariant.EndsWith(subViewName & hyp & "TABLE" & hyp & "MOBILE")) AndAlso Not (strippedString2.ToUpperInvariant().EndsWith(subViewName & hyp & "TABLE")) Then
                                     Continue For
                                 End If
                                 ' The path is application-relative and ends with "?". For example,
@@ -2050,7 +2050,7 @@ SKIP_TABLE_PROPERTIES:
                         For Each page2 In pageProps
                             strippedFirstString = ""
                             strippedString1 = page2.DestinationLayoutPageName.TrimEnd("1234567890".ToCharArray)
-                            If ((page2.DeviceSize = predefiniedPageProp123.DeviceSize) AndAlso (predefiniedPageProp123.DeviceSize = Constants.DeviceSizeEnum.Accessible)) Then
+                            If ((page2.DeviceSize = predefiniedPageProp123.DeviceSize) AndAlso (predefiniedPageProp123.DeviceSize = Constants.DeviceSizeEnum.Large)) Then
                                 If ((strippedString1.StartsWith("Select" & hyp)) OrElse (strippedString1.StartsWith("Search" & hyp))) Then
                                     locationPath = "~/" & page2.DestinationDirectory & "/" & page2.DestinationLayoutPageName & ".aspx?"
                                     Exit For
@@ -2105,19 +2105,19 @@ SKIP_TABLE_PROPERTIES:
             ' The menu items are saved for a new app, or for a missing menu file with the
             ' "Multi-level" menu type, or when the menu template is multi-level.
             If LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.MultiLevelMenu) And _
-                (((creatingNewApp Or (Not creatingNewApp And Not System.IO.File.Exists(MenuBuilder(Constants.DeviceSizeEnum.Accessible).MenuDestinationFullPathName))) AndAlso _
-                BaseClasses.Utils.StringUtils.InvariantUCase(AppInfoSettings.Current.GetOptionString("MenuType", "NewAppOptions/WebPageControls", "", Constants.DeviceSizeEnum.Accessible)).Equals(BaseClasses.Utils.StringUtils.InvariantUCase("Multi-level"))) _
-                Or MenuBuilder(Constants.DeviceSizeEnum.Accessible).MenuTemplate.IsMultiLevelMenuPanel) Then
-                MultiLevelMenuObj(Constants.DeviceSizeEnum.Accessible).Save()
+                (((creatingNewApp Or (Not creatingNewApp And Not System.IO.File.Exists(MenuBuilder(Constants.DeviceSizeEnum.Large).MenuDestinationFullPathName))) AndAlso _
+                BaseClasses.Utils.StringUtils.InvariantUCase(AppInfoSettings.Current.GetOptionString("MenuType", "NewAppOptions/WebPageControls", "", Constants.DeviceSizeEnum.Large)).Equals(BaseClasses.Utils.StringUtils.InvariantUCase("Multi-level"))) _
+                Or MenuBuilder(Constants.DeviceSizeEnum.Large).MenuTemplate.IsMultiLevelMenuPanel) Then
+                MultiLevelMenuObj(Constants.DeviceSizeEnum.Large).Save()
             End If
 
 
             If addMobileToApp Then
                 If LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.MultiLevelMenu) And _
-                    (((creatingNewApp Or (Not creatingNewApp And Not System.IO.File.Exists(MenuBuilder(Constants.DeviceSizeEnum.Mobile).MenuDestinationFullPathName))) AndAlso _
-                    BaseClasses.Utils.StringUtils.InvariantUCase(AppInfoSettings.Current.GetOptionString("MenuType", "NewAppOptions/WebPageControls", "", Constants.DeviceSizeEnum.Accessible)).Equals(BaseClasses.Utils.StringUtils.InvariantUCase("Multi-level"))) _
-                    Or MenuBuilder(Constants.DeviceSizeEnum.Mobile).MenuTemplate.IsMultiLevelMenuPanel) Then
-                    MultiLevelMenuObj(Constants.DeviceSizeEnum.Mobile).Save()
+                    (((creatingNewApp Or (Not creatingNewApp And Not System.IO.File.Exists(MenuBuilder(Constants.DeviceSizeEnum.Small).MenuDestinationFullPathName))) AndAlso _
+                    BaseClasses.Utils.StringUtils.InvariantUCase(AppInfoSettings.Current.GetOptionString("MenuType", "NewAppOptions/WebPageControls", "", Constants.DeviceSizeEnum.Large)).Equals(BaseClasses.Utils.StringUtils.InvariantUCase("Multi-level"))) _
+                    Or MenuBuilder(Constants.DeviceSizeEnum.Small).MenuTemplate.IsMultiLevelMenuPanel) Then
+                    MultiLevelMenuObj(Constants.DeviceSizeEnum.Small).Save()
                 End If
             End If
 
@@ -2125,16 +2125,16 @@ SKIP_TABLE_PROPERTIES:
             If (shouldRebuildMenu) Then
                 ' Menus are rebuilt only when both builders exist, even when mobile pages are not
                 ' being added.
-                If Not IsNothing(MenuBuilder(Constants.DeviceSizeEnum.Accessible)) AndAlso Not IsNothing(MenuBuilder(Constants.DeviceSizeEnum.Mobile)) Then
+                If Not IsNothing(MenuBuilder(Constants.DeviceSizeEnum.Large)) AndAlso Not IsNothing(MenuBuilder(Constants.DeviceSizeEnum.Small)) Then
 
-                    Dim menuDestinationDir As String = BaseClasses.Utils.FileUtils.GetSubDirectory(BaseClasses.Utils.FileUtils.GetRelativePathFromFullPath(SharedUtils.GetApplicationDirectory(), MenuBuilder(Constants.DeviceSizeEnum.Accessible).MenuDestinationFullPathName))
+                    Dim menuDestinationDir As String = BaseClasses.Utils.FileUtils.GetSubDirectory(BaseClasses.Utils.FileUtils.GetRelativePathFromFullPath(SharedUtils.GetApplicationDirectory(), MenuBuilder(Constants.DeviceSizeEnum.Large).MenuDestinationFullPathName))
                     Dim completeMenuDestinationDir As String = SharedUtils.GetApplicationDirectory() & "\" & menuDestinationDir
                     If Not System.IO.Directory.Exists(completeMenuDestinationDir) Then
                         System.IO.Directory.CreateDirectory(completeMenuDestinationDir)
                     End If
 
                     If addMobileToApp Then
-                        Dim menuDestinationDirectory As String = BaseClasses.Utils.FileUtils.GetSubDirectory(BaseClasses.Utils.FileUtils.GetRelativePathFromFullPath(SharedUtils.GetApplicationDirectory(), MenuBuilder(Constants.DeviceSizeEnum.Mobile).MenuDestinationFullPathName))
+                        Dim menuDestinationDirectory As String = BaseClasses.Utils.FileUtils.GetSubDirectory(BaseClasses.Utils.FileUtils.GetRelativePathFromFullPath(SharedUtils.GetApplicationDirectory(), MenuBuilder(Constants.DeviceSizeEnum.Small).MenuDestinationFullPathName))
                         Dim completeMenuDestinationDirectory As String = SharedUtils.GetApplicationDirectory() & "\" & menuDestinationDirectory
                         If Not System.IO.Directory.Exists(completeMenuDestinationDirectory) Then
                             System.IO.Directory.CreateDirectory(completeMenuDestinationDirectory)
@@ -2147,45 +2147,45 @@ SKIP_TABLE_PROPERTIES:
                     ' the MenuStyle option. "DefaultToTheme" follows the theme template,
                     ' "HORIZONTAL" and "VERTICAL" force it, and any other value keeps the default
                     ' of horizontal.
-                    If creatingNewApp Or ((Not creatingNewApp And Not System.IO.File.Exists(MenuBuilder(Constants.DeviceSizeEnum.Accessible).MenuDestinationFullPathName))) Then
+                    If creatingNewApp Or ((Not creatingNewApp And Not System.IO.File.Exists(MenuBuilder(Constants.DeviceSizeEnum.Large).MenuDestinationFullPathName))) Then
                         needHorizontalAccessibleMenu = True
-                        Dim menuStyle As String = CStr(AppInfoSettings.Current.GetOptionValue("MenuStyle", "NewAppOptions/WebPageControls", Constants.DeviceSizeEnum.Accessible))
+                        Dim menuStyle As String = CStr(AppInfoSettings.Current.GetOptionValue("MenuStyle", "NewAppOptions/WebPageControls", Constants.DeviceSizeEnum.Large))
                         If String.Equals(BaseClasses.Utils.StringUtils.InvariantUCase(menuStyle), BaseClasses.Utils.StringUtils.InvariantUCase("DefaultToTheme")) Then
-                            needHorizontalAccessibleMenu = MenuBuilder(Constants.DeviceSizeEnum.Accessible).MenuTemplate.IsHorizontalMenu
+                            needHorizontalAccessibleMenu = MenuBuilder(Constants.DeviceSizeEnum.Large).MenuTemplate.IsHorizontalMenu
                         ElseIf String.Equals(BaseClasses.Utils.StringUtils.InvariantUCase(menuStyle), "HORIZONTAL") Then
                             needHorizontalAccessibleMenu = True
                         ElseIf String.Equals(BaseClasses.Utils.StringUtils.InvariantUCase(menuStyle), "VERTICAL") Then
                             needHorizontalAccessibleMenu = False
                         End If
-                        menuBuilderToBuild = MenuBuilder(Constants.DeviceSizeEnum.Accessible)
-                        MenuTransform.BuildMenu(menuBuilderToBuild, Nothing, Nothing, needHorizontalAccessibleMenu, PagesMap.GetPageList(), CommonUtils.IsMultiLevelMenuAvailable(Constants.DeviceSizeEnum.Accessible), True)
-                    ElseIf Not MenuBuilder(Constants.DeviceSizeEnum.Accessible).MenuTemplate.IsMultiLevelMenuPanel Then
-                        menuBuilderToBuild = MenuBuilder(Constants.DeviceSizeEnum.Accessible)
-                        MenuTransform.BuildMenu(menuBuilderToBuild, Nothing, Nothing, MenuBuilder(Constants.DeviceSizeEnum.Accessible).MenuTemplate.IsHorizontalMenu, PagesMap.GetPageList(), MenuBuilder(Constants.DeviceSizeEnum.Accessible).MenuTemplate.IsMultiLevelMenuPanel, True)
+                        menuBuilderToBuild = MenuBuilder(Constants.DeviceSizeEnum.Large)
+                        MenuTransform.BuildMenu(menuBuilderToBuild, Nothing, Nothing, needHorizontalAccessibleMenu, PagesMap.GetPageList(), CommonUtils.IsMultiLevelMenuAvailable(Constants.DeviceSizeEnum.Large), True)
+                    ElseIf Not MenuBuilder(Constants.DeviceSizeEnum.Large).MenuTemplate.IsMultiLevelMenuPanel Then
+                        menuBuilderToBuild = MenuBuilder(Constants.DeviceSizeEnum.Large)
+                        MenuTransform.BuildMenu(menuBuilderToBuild, Nothing, Nothing, MenuBuilder(Constants.DeviceSizeEnum.Large).MenuTemplate.IsHorizontalMenu, PagesMap.GetPageList(), MenuBuilder(Constants.DeviceSizeEnum.Large).MenuTemplate.IsMultiLevelMenuPanel, True)
                     End If
 
                     If addMobileToApp Then
                         Dim needHorizontalMobileMenu As Boolean
-                        If creatingNewApp Or ((Not creatingNewApp And Not System.IO.File.Exists(MenuBuilder(Constants.DeviceSizeEnum.Mobile).MenuDestinationFullPathName))) Then
+                        If creatingNewApp Or ((Not creatingNewApp And Not System.IO.File.Exists(MenuBuilder(Constants.DeviceSizeEnum.Small).MenuDestinationFullPathName))) Then
                             ' The mobile default is vertical when MenuStyle holds no recognised
                             ' value.
                             needHorizontalMobileMenu = False
-                            Dim menuStyle As String = CStr(AppInfoSettings.Current.GetOptionValue("MenuStyle", "NewAppOptions/MobilePageControls", Constants.DeviceSizeEnum.Accessible))
+                            Dim menuStyle As String = CStr(AppInfoSettings.Current.GetOptionValue("MenuStyle", "NewAppOptions/MobilePageControls", Constants.DeviceSizeEnum.Large))
                             If String.Equals(BaseClasses.Utils.StringUtils.InvariantUCase(menuStyle), BaseClasses.Utils.StringUtils.InvariantUCase("DefaultToTheme")) Then
-                                needHorizontalMobileMenu = MenuBuilder(Constants.DeviceSizeEnum.Mobile).MenuTemplate.IsHorizontalMenu
+                                needHorizontalMobileMenu = MenuBuilder(Constants.DeviceSizeEnum.Small).MenuTemplate.IsHorizontalMenu
                             ElseIf String.Equals(BaseClasses.Utils.StringUtils.InvariantUCase(menuStyle), "HORIZONTAL") Then
                                 needHorizontalMobileMenu = True
                             ElseIf String.Equals(BaseClasses.Utils.StringUtils.InvariantUCase(menuStyle), "VERTICAL") Then
                                 needHorizontalMobileMenu = False
                             End If
-                            menuBuilderToBuild = MenuBuilder(Constants.DeviceSizeEnum.Mobile)
-                            MenuTransform.BuildMenu(menuBuilderToBuild, Nothing, Nothing, needHorizontalMobileMenu, PagesMap.GetPageList(), CommonUtils.IsMultiLevelMenuAvailable(Constants.DeviceSizeEnum.Mobile), True)
-                        ElseIf Not MenuBuilder(Constants.DeviceSizeEnum.Mobile).MenuTemplate.IsMultiLevelMenuPanel Then
-                            menuBuilderToBuild = MenuBuilder(Constants.DeviceSizeEnum.Mobile)
-                            MenuTransform.BuildMenu(menuBuilderToBuild, Nothing, Nothing, MenuBuilder(Constants.DeviceSizeEnum.Mobile).MenuTemplate.IsHorizontalMenu, PagesMap.GetPageList(), MenuBuilder(Constants.DeviceSizeEnum.Mobile).MenuTemplate.IsMultiLevelMenuPanel, True)
+                            menuBuilderToBuild = MenuBuilder(Constants.DeviceSizeEnum.Small)
+                            MenuTransform.BuildMenu(menuBuilderToBuild, Nothing, Nothing, needHorizontalMobileMenu, PagesMap.GetPageList(), CommonUtils.IsMultiLevelMenuAvailable(Constants.DeviceSizeEnum.Small), True)
+                        ElseIf Not MenuBuilder(Constants.DeviceSizeEnum.Small).MenuTemplate.IsMultiLevelMenuPanel Then
+                            menuBuilderToBuild = MenuBuilder(Constants.DeviceSizeEnum.Small)
+                            MenuTransform.BuildMenu(menuBuilderToBuild, Nothing, Nothing, MenuBuilder(Constants.DeviceSizeEnum.Small).MenuTemplate.IsHorizontalMenu, PagesMap.GetPageList(), MenuBuilder(Constants.DeviceSizeEnum.Small).MenuTemplate.IsMultiLevelMenuPanel, True)
                         End If
 
-                        ProjectUtils.CopyMissingProjectFiles(Constants.DeviceSizeEnum.Mobile)
+                        ProjectUtils.CopyMissingProjectFiles(Constants.DeviceSizeEnum.Small)
                     End If
                 End If
             End If
@@ -2250,13 +2250,13 @@ SKIP_TABLE_PROPERTIES:
 
                         ' A mobile page adds no multi-level menu entries when mobile pages are not
                         ' part of the app.
-                        If addMobileToApp OrElse predefinedPage.DeviceSize <> Constants.DeviceSizeEnum.Mobile Then
+                        If addMobileToApp OrElse predefinedPage.DeviceSize <> Constants.DeviceSizeEnum.Small Then
                             ' And and Or do not short-circuit, so the builder for this device size
                             ' and its MenuTemplate are read in every case. For any device size
                             ' other than Mobile, this is the desktop builder.
                             If LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.MultiLevelMenu) And _
                                 (((creatingNewApp Or (Not creatingNewApp And Not System.IO.File.Exists(MenuBuilder(predefinedPage.DeviceSize).MenuDestinationFullPathName))) AndAlso _
-                                BaseClasses.Utils.StringUtils.InvariantUCase(AppInfoSettings.Current.GetOptionString("MenuType", "NewAppOptions/WebPageControls", "", Constants.DeviceSizeEnum.Accessible)).Equals(BaseClasses.Utils.StringUtils.InvariantUCase("Multi-level"))) _
+                                BaseClasses.Utils.StringUtils.InvariantUCase(AppInfoSettings.Current.GetOptionString("MenuType", "NewAppOptions/WebPageControls", "", Constants.DeviceSizeEnum.Large)).Equals(BaseClasses.Utils.StringUtils.InvariantUCase("Multi-level"))) _
                                 Or MenuBuilder(predefinedPage.DeviceSize).MenuTemplate.IsMultiLevelMenuPanel) Then
                                 Dim menuItems As MenuElements = Me.MultiLevelMenuObj(predefinedPage.DeviceSize)
                                 Dim redirectPath As String = predefinedPage.RedirectURL
@@ -2493,7 +2493,7 @@ SKIP_TABLE_PROPERTIES:
                 directoryName &= 1
             End If
 
-            Dim path As String = CStr(AppInfoSettings.Current.GetOptionValue("LayoutFileLocation", Nothing, Constants.DeviceSizeEnum.Accessible))
+            Dim path As String = CStr(AppInfoSettings.Current.GetOptionValue("LayoutFileLocation", Nothing, Constants.DeviceSizeEnum.Large))
 
             ' A non-blank LayoutFileLocation option replaces the table folder for every table.
             If path IsNot Nothing AndAlso (Not path.Trim.Equals("")) Then
@@ -2550,7 +2550,7 @@ SKIP_TABLE_PROPERTIES:
                     ' pages.
                     recordType = "Edit Multiple Records"
                     Select Case pageProp.DeviceSize
-                        Case Cdf.Constants.DeviceSizeEnum.Mobile
+                        Case Cdf.Constants.DeviceSizeEnum.Small
                             'Checking if the new device type mobile
                             recordType = "Show Multiple Records"
                     End Select
@@ -2612,7 +2612,7 @@ SKIP_TABLE_PROPERTIES:
                     Dim recordType As String = "View And Edit Multiple Records"
 
                     Select Case pageProp.DeviceSize
-                        Case Cdf.Constants.DeviceSizeEnum.Mobile
+                        Case Cdf.Constants.DeviceSizeEnum.Small
                             'Checking if the new device type mobile
                             recordType = "Show Multiple Records"
                     End Select

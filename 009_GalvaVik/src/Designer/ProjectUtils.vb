@@ -289,7 +289,7 @@ Namespace Designer
         ''' from the project.
         ''' </summary>
         Friend Shared Sub CopyFilesForRestful(ByVal appType As SharedUtils.ApplicationProjectType, ByVal appCodeLang As CodeLanguage)
-            If AppInfoSettings.Current.GetFrameworkFromString <> DesignerSettings.WhichFrameworkVersion.WhichFramework45 Then
+            If AppInfoSettings.Current.GetFrameworkFromString <> DesignerSettings.WhichFrameworkVersion.v4_5 Then
                 Return
             End If
             ' deploy is True when REST services are off, and in that case it means remove.
@@ -486,11 +486,11 @@ Namespace Designer
             ' With framework 4 and a VS2012 or VS2013 solution, project file templates are read
             ' from the matching version folder instead of VS2010.
             If VS2005SolutionFile.GetVSVersion() = VS2012 Then
-                If AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.WhichFramework4 Then
+                If AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v4_0 Then
                     baseDir = VS2012
                 End If
             ElseIf VS2005SolutionFile.GetVSVersion() = VS2013 Then
-                If AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.WhichFramework4 Then
+                If AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v4_0 Then
                     baseDir = VS2013
                 End If
             End If
@@ -516,7 +516,7 @@ Namespace Designer
             Next
 
             Dim subDirsProjectTemplate As List(Of DirectoryInfo)
-            Dim currentThemeName As String = AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", DeviceSizeEnum.WebSize)
+            Dim currentThemeName As String = AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", DeviceSizeEnum.Large)
             Dim imageDirPath As String = SharedUtils.GetDesignThemesPath(currentThemeName & "\Master Pages", "")
             Dim headerDirPath As String = SharedUtils.GetDesignThemesPath(currentThemeName & "\Header and Footer", "")
 
@@ -620,8 +620,8 @@ Namespace Designer
             Dim templateProjSolutionFile As String
             Dim templateProjFileContent As String
 
-            If appType = SharedUtils.ApplicationProjectType.STANDALONE _
-               Or appType = SharedUtils.ApplicationProjectType.SHAREPOINT Then
+            If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet _
+               Or appType = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
 
                 templateProjSolutionFile = templateApplicationDir & "\ProjectTemplate." & CommonUtils.GetProjectFileExtension(applicationCodeLang)
 
@@ -1011,7 +1011,7 @@ Namespace Designer
                     File.Delete(filePath)
                 Else
                     ' The theme comes from the web-size Theme option, not from a parameter.
-                    ModifyProjectFile(filePath, applicationName, applicationType, applicationBusinessName, applicationDataName, applicationNameSpace, AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", DeviceSizeEnum.WebSize), projectApplicationPath, applicationVirtualDir, projectGuid, projectBusinessGuid, projectDataGuid, projectSolutionGuid, encryptionKeyGuid, oldProductVersion, newProductVersion, oldSchemaVersion, newSchemaVersion, GUIDdeployment, GUIDporductCode, GUIDpackageCode, GUIDupgradeCode, True, ffv, applicationCodeLang, vsForSolutionFile)
+                    ModifyProjectFile(filePath, applicationName, applicationType, applicationBusinessName, applicationDataName, applicationNameSpace, AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", DeviceSizeEnum.Large), projectApplicationPath, applicationVirtualDir, projectGuid, projectBusinessGuid, projectDataGuid, projectSolutionGuid, encryptionKeyGuid, oldProductVersion, newProductVersion, oldSchemaVersion, newSchemaVersion, GUIDdeployment, GUIDporductCode, GUIDpackageCode, GUIDupgradeCode, True, ffv, applicationCodeLang, vsForSolutionFile)
                 End If
             Next
 
@@ -1090,20 +1090,20 @@ Namespace Designer
         ''' </summary>
         Private Shared Sub GetFWSettings(ByRef fw As String, ByRef tfv As String, ByRef anv As String, ByRef tfw As String)
 
-            fw = AppInfoSettings.Current.GetOptionString("FrameworkVersion", Nothing, "", DeviceSizeEnum.WebSize)
+            fw = AppInfoSettings.Current.GetOptionString("FrameworkVersion", Nothing, "", DeviceSizeEnum.Large)
 
             Select Case AppInfoSettings.Current.GetFrameworkFromString
-                Case DesignerSettings.WhichFrameworkVersion.WhichFramework45
+                Case DesignerSettings.WhichFrameworkVersion.v4_5
 
                     tfv = "v4.5"
                     anv = "4.5.50709.0"
                     tfw = "4.5"
-                Case DesignerSettings.WhichFrameworkVersion.WhichFramework4
+                Case DesignerSettings.WhichFrameworkVersion.v4_0
 
                     tfv = "v4.0"
                     anv = "4.0.30319.0"
                     tfw = "4.0"
-                Case DesignerSettings.WhichFrameworkVersion.WhichFramework35
+                Case DesignerSettings.WhichFrameworkVersion.v3_5
 
                     tfv = "v3.5"
                     anv = "2.0.50727.0"
@@ -1205,7 +1205,7 @@ Namespace Designer
 
             ' The public page folder checked below is named "12", or "14" for SharePoint2010.
             Dim publicPageParentDirectory As String = "12"
-            If AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SharePoint2010 Then
+            If AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SP2010 Then
                 publicPageParentDirectory = "14"
             End If
 
@@ -1291,20 +1291,20 @@ Namespace Designer
             contentPlaceHolderMain = "PlaceHolderMain"
             ' Each place holder id comes from the master page options and falls back on its
             ' default when the option is blank.
-            placeHolderOption = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderMain", "NewPageOptions/MasterPages", "", DeviceSizeEnum.WebSize)
+            placeHolderOption = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderMain", "NewPageOptions/MasterPages", "", DeviceSizeEnum.Large)
             If Not IsNothing(placeHolderOption) AndAlso placeHolderOption.Trim <> "" Then
-                contentPlaceHolderMain = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderMain", "NewPageOptions/MasterPages", "", DeviceSizeEnum.WebSize)
+                contentPlaceHolderMain = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderMain", "NewPageOptions/MasterPages", "", DeviceSizeEnum.Large)
             End If
             contentPlaceHolderTitle = "PlaceHolderPageTitle"
-            placeHolderOption = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderPageTitle", "NewPageOptions/MasterPages", "", DeviceSizeEnum.WebSize)
+            placeHolderOption = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderPageTitle", "NewPageOptions/MasterPages", "", DeviceSizeEnum.Large)
             If Not IsNothing(placeHolderOption) AndAlso placeHolderOption.Trim <> "" Then
-                contentPlaceHolderTitle = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderPageTitle", "NewPageOptions/MasterPages", "", DeviceSizeEnum.WebSize)
+                contentPlaceHolderTitle = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderPageTitle", "NewPageOptions/MasterPages", "", DeviceSizeEnum.Large)
             End If
 
             contentPlaceHolderID = "PageContent"
-            placeHolderOption = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderID", "NewPageOptions/MasterPages", "", DeviceSizeEnum.WebSize)
+            placeHolderOption = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderID", "NewPageOptions/MasterPages", "", DeviceSizeEnum.Large)
             If Not IsNothing(placeHolderOption) AndAlso placeHolderOption.Trim <> "" Then
-                contentPlaceHolderID = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderID", "NewPageOptions/MasterPages", "", DeviceSizeEnum.WebSize)
+                contentPlaceHolderID = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderID", "NewPageOptions/MasterPages", "", DeviceSizeEnum.Large)
             End If
             mainPlaceHolderVar = "{ContentPlaceHolderId_PlaceHolderMain}"
             titlePlaceHolderVar = "{ContentPlaceHolderId_PlaceHolderPageTitle}"
@@ -1397,7 +1397,7 @@ Namespace Designer
             ElseIf filePath.Contains("CompileApplication.rsp") Then
                 'only want change project root's rsp file.
                 If filePath.Equals(SharedUtils.GetCombinedPath(projectApplicationPath, "", "CompileApplication.rsp")) _
-                    AndAlso applicationType = SharedUtils.ApplicationProjectType.STANDALONE AndAlso _
+                    AndAlso applicationType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet AndAlso _
                     ApplicationSettings.Current.RestfulEnabled Then
                     ' Only the root rsp of a standalone application is updated, and only with REST
                     ' services on. UpdateRspFile always edits the rsp in the current application
@@ -1764,7 +1764,7 @@ Namespace Designer
             Select Case appType
                 Case SharedUtils.ApplicationProjectType.WEBSITE
                     deploymentProjectFolder = appDirPath & "\App_Data"
-                Case SharedUtils.ApplicationProjectType.STANDALONE
+                Case SharedUtils.ApplicationProjectType.WebApplicationForDotNet
                     deploymentProjectFolder = appDirPath & "\My Project"
             End Select
             publishProfileFolder = deploymentProjectFolder & "\PublishProfiles"
@@ -2126,7 +2126,7 @@ Namespace Designer
                 fileContentBuilder = GetFileContentReplacement(Nothing, filePath, fileContents, fileContentBuilder, DEPLOY_SOLUTION_TARGET_FRAMEWORK, depSolutionTargetFramework, addFileReferenceForFileNeeded)
 
                 Dim spValue As String = "FALSE"
-                If appType = SharedUtils.ApplicationProjectType.SHAREPOINT Then
+                If appType = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
                     spValue = "TRUE"
                 End If
                 fileContentBuilder = GetFileContentReplacement(Nothing, filePath, fileContents, fileContentBuilder, PROJECT_SHAREPOINT, spValue, addFileReferenceForFileNeeded)
@@ -2334,20 +2334,20 @@ Namespace Designer
             ' Framework 1.0 to 4.5 map to VS2002 to VS2012. No framework maps to VS2013, and any
             ' other value throws.
             Select Case frameworkVersion
-                Case DesignerSettings.WhichFrameworkVersion.WhichFramework10
+                Case DesignerSettings.WhichFrameworkVersion.v1_0
                     vsVersion = ProjectFileFormatValue.VS2002
-                Case DesignerSettings.WhichFrameworkVersion.WhichFramework11
+                Case DesignerSettings.WhichFrameworkVersion.v1_1
                     vsVersion = ProjectFileFormatValue.VS2003
-                Case DesignerSettings.WhichFrameworkVersion.WhichFramework20
+                Case DesignerSettings.WhichFrameworkVersion.v2_0
                     vsVersion = ProjectFileFormatValue.VS2005
-                Case DesignerSettings.WhichFrameworkVersion.WhichFramework35
+                Case DesignerSettings.WhichFrameworkVersion.v3_5
                     vsVersion = ProjectFileFormatValue.VS2008
-                Case DesignerSettings.WhichFrameworkVersion.WhichFramework4
+                Case DesignerSettings.WhichFrameworkVersion.v4_0
                     vsVersion = ProjectFileFormatValue.VS2010
-                Case DesignerSettings.WhichFrameworkVersion.WhichFramework45
+                Case DesignerSettings.WhichFrameworkVersion.v4_5
                     vsVersion = ProjectFileFormatValue.VS2012
                 Case Else
-                    Dim fw As String = CStr(AppInfoSettings.Current.GetOptionValue("FrameworkVersion", Nothing, DeviceSizeEnum.WebSize))
+                    Dim fw As String = CStr(AppInfoSettings.Current.GetOptionValue("FrameworkVersion", Nothing, DeviceSizeEnum.Large))
                     Throw New Exception(fw & "is an invalid framework version.")
             End Select
 
@@ -2432,7 +2432,7 @@ Namespace Designer
             If ApplicationFunctions.IsFrameWork20() OrElse ApplicationFunctions.IsFrameWork35() OrElse ApplicationFunctions.IsFrameWork40() OrElse ApplicationFunctions.IsFrameWork45() Then
 
                 Dim currApplicationAppType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType
-                If currApplicationAppType = SharedUtils.ApplicationProjectType.STANDALONE OrElse currApplicationAppType = SharedUtils.ApplicationProjectType.SHAREPOINT Then
+                If currApplicationAppType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse currApplicationAppType = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
                     Return SharedUtils.GetApplicationDirectory & "\Shared\" & "BaseApplicationPage"
                 Else
                     Return SharedUtils.GetApplicationDirectory & "\App_Code\Shared\" & "BaseApplicationPage"
@@ -2454,10 +2454,10 @@ Namespace Designer
             ' Frameworks 3.5 and 2.0 give "<DefaultDeploymentFolder>\<setup
             ' folder>\Shop_setup.vdproj". Others give "<application folder>\Shop
             ' Deployment.vdproj".
-            If frameWorkVersion = DesignerSettings.WhichFrameworkVersion.WhichFramework35 OrElse frameWorkVersion = DesignerSettings.WhichFrameworkVersion.WhichFramework20 Then
+            If frameWorkVersion = DesignerSettings.WhichFrameworkVersion.v3_5 OrElse frameWorkVersion = DesignerSettings.WhichFrameworkVersion.v2_0 Then
                 Dim deplDir As String
                 Dim setupDir As String
-                deplDir = CStr(AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, DeviceSizeEnum.WebSize))
+                deplDir = CStr(AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, DeviceSizeEnum.Large))
                 setupDir = deplDir & "\" & CommonUtils.GetFramework20SetupFolderName
                 Return IO.Path.Combine(setupDir, appName & "_setup.vdproj")
             Else
@@ -2710,7 +2710,7 @@ Namespace Designer
             PageUtils.DeleteFileConditionally(fileName, True, False)
             ' The project type test uses the current application even when appDirPath points
             ' elsewhere.
-            If ApplicationFunctions.GetApplicationType = SharedUtils.ApplicationProjectType.STANDALONE Then
+            If ApplicationFunctions.GetApplicationType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                 PageUtils.DeleteFileConditionally(appDirPath & "\CompileApplication.rsp", True, False)
             End If
         End Sub
@@ -2767,14 +2767,14 @@ Namespace Designer
             Dim applicationDir As String
             projectTemplateAppPath = CommonUtils.GetProjectTemplatePath()
             ' Mobile uses the same template tree under ProjectTemplatesMobile.
-            If size = DeviceSizeEnum.Mobile Then
+            If size = DeviceSizeEnum.Small Then
                 projectTemplateAppPath = projectTemplateAppPath.Replace("ProjectTemplates", "ProjectTemplatesMobile")
             End If
             applicationDir = SharedUtils.GetApplicationDirectory()
-            Dim currentTheme As String = AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", DeviceSizeEnum.WebSize)
+            Dim currentTheme As String = AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", DeviceSizeEnum.Large)
             Dim vsVersion As String = GetVisualStudioVersion()
             CopyMissingProjectFiles(projectTemplateAppPath, applicationDir, vsVersion, Nothing)
-            If size = DeviceSizeEnum.WebSize Then
+            If size = DeviceSizeEnum.Large Then
                 CopyThemeFiles(applicationDir, currentTheme, currentTheme, False, True, MASTER_PAGES, MASTER_PAGES)
                 CopyThemeFiles(applicationDir, currentTheme, currentTheme, False, True, DESIGNER_HEADER_FOOTER, DESIGNER_HEADER_FOOTER)
             Else
@@ -2819,8 +2819,8 @@ Namespace Designer
             Dim deploymentSolutionFilePathTemplate As String = templateFolder & "\ProjectTemplate Deployment.sln"
             Dim deploymentVDProjFilePathTemplate As String = templateFolder & "\ProjectTemplate Deployment.vdproj"
 
-            Dim entityFramework As Boolean = CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, DeviceSizeEnum.WebSize))
-            Dim vsForSolutionFile As String = AppInfoSettings.Current.GetOptionValue("SolutionFileValue", Nothing, DeviceSizeEnum.WebSize).ToString()
+            Dim entityFramework As Boolean = CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, DeviceSizeEnum.Large))
+            Dim vsForSolutionFile As String = AppInfoSettings.Current.GetOptionValue("SolutionFileValue", Nothing, DeviceSizeEnum.Large).ToString()
             Dim appName As String = ApplicationFunctions.GetApplicationName()
 
             For Each templateFilePath In templateFileList
@@ -2943,8 +2943,8 @@ Namespace Designer
                         ' the mobile start page is empty or Shared/Default.aspx.
                         If BaseClasses.Utils.StringUtils.InvariantLCase(targetFile.Name) = BaseClasses.Utils.StringUtils.InvariantLCase("StartMobile.xml") Then
                             Dim sPage As String
-                            sPage = ApplicationFunctions.GetStartPage(DeviceSizeEnum.Mobile)
-                            If AppInfoSettings.Current.GetOptionString("DefaultMobileMenuLocation", Nothing, "", DeviceSizeEnum.WebSize) = "" Then
+                            sPage = ApplicationFunctions.GetStartPage(DeviceSizeEnum.Small)
+                            If AppInfoSettings.Current.GetOptionString("DefaultMobileMenuLocation", Nothing, "", DeviceSizeEnum.Large) = "" Then
                                 Continue For
                             ElseIf (sPage <> "" AndAlso sPage <> "Shared/Default.aspx") Then
                                 Continue For
@@ -2986,7 +2986,7 @@ Namespace Designer
                                             newBusinessLayerName, _
                                             newDataLayerName, _
                                             ApplicationFunctions.GetApplicationNamespace, _
-                                            AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", DeviceSizeEnum.WebSize), _
+                                            AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", DeviceSizeEnum.Large), _
                                             targetFolder, _
                                             ApplicationFunctions.GetApplicationVirtualDirectory, _
                                             newProjectGuid, _
@@ -3005,7 +3005,7 @@ Namespace Designer
                         ' Files copied into a Header and Footer folder also get the current theme
                         ' and language list written into them.
                         If targetFile.DirectoryName.ToLowerInvariant.Contains(ProjectUtils.DESIGNER_HEADER_FOOTER.ToLowerInvariant) Then
-                            AppWizardUtils.UpdateHeaderXML(AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", DeviceSizeEnum.WebSize), targetFile.FullName)
+                            AppWizardUtils.UpdateHeaderXML(AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", DeviceSizeEnum.Large), targetFile.FullName)
                             AppWizardUtils.UpdateHeaderXMLLanguages(targetFile.FullName)
                         End If
                         ApplicationFunctions.UpdateControlIDForMasterPage(targetFolder, targetFile.FullName)
@@ -3126,7 +3126,7 @@ Namespace Designer
             For Each nextCopiedFile As String In copiedFolderList
                 ' Every copied file passes through the control ID update with the SHAREPOINT
                 ' project type.
-                ApplicationFunctions.UpdateControlIDForMasterPage(applicationSourcePath, nextCopiedFile, SharedUtils.ApplicationProjectType.SHAREPOINT)
+                ApplicationFunctions.UpdateControlIDForMasterPage(applicationSourcePath, nextCopiedFile, SharedUtils.ApplicationProjectType.WebApplicationForSharePoint)
             Next
             Return nonWritableList
         End Function
@@ -3166,7 +3166,7 @@ Namespace Designer
             Dim appName As String
 
             Dim isAppNamePropertySp As Boolean
-            appName = AppInfoSettings.Current.GetOptionString("Name", Nothing, "", DeviceSizeEnum.WebSize)
+            appName = AppInfoSettings.Current.GetOptionString("Name", Nothing, "", DeviceSizeEnum.Large)
             isAppNamePropertySp = SharedUtils.IsCameleonTheme(themeName)
 
             colors = New List(Of String)
@@ -3272,7 +3272,7 @@ Namespace Designer
                 'copy sharepoint _Core.css
                 appType = AppInfoSettings.Current.GetAppType()
                 ' _Core.css is copied only for SharePoint projects using a SharePoint theme.
-                If appType = SharedUtils.ApplicationProjectType.SHAREPOINT AndAlso SharedUtils.IsSharePointTheme(currentColor) Then
+                If appType = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint AndAlso SharedUtils.IsSharePointTheme(currentColor) Then
                     sourceThemeSharePointFilePath = SharedUtils.GetDesignThemesPath(currentColor, "_Core.css")
                     targetSharepointStyleSheetFilePath = targetStylesDir & "\_Core.css"
 

@@ -1220,22 +1220,22 @@ Namespace Designer
                 Dim sqlAdapterType As BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType
                 Dim ConstAsKeyword As String
                 Select Case connection.TypeOfServer
-                    Case DatabaseConnection.ServerType.MsAccess
+                    Case DatabaseConnection.ServerType.MS_ACCESS
                         connectionString = connection.ToOleDBConnectionString()
                         sqlAdapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.MsAccess
                         ConstAsKeyword = " AS "
-                    Case DatabaseConnection.ServerType.SQLServer, DatabaseConnection.ServerType.SQLAzure, DatabaseConnection.ServerType.AF2011
+                    Case DatabaseConnection.ServerType.MS_SQL_SERVER, DatabaseConnection.ServerType.MS_SQL_AZURE, DatabaseConnection.ServerType.MS_SQL_SERVER_CE
                         connectionString = connection.ToOleDBConnectionString()
                         sqlAdapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.SqlServer
                         ConstAsKeyword = " AS "
-                    Case DatabaseConnection.ServerType.OracleServer
+                    Case DatabaseConnection.ServerType.ORACLE
                         connectionString = connection.ToOleDBConnectionString()
                         sqlAdapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.Oracle
                         ' Oracle does not accept AS before a table alias, so only a space
                         ' separates them.
                         ConstAsKeyword = " "
                     Case DatabaseConnection.ServerType.MySql
-                        connectionString = connection.ToConnectionString(DatabaseConnection.ConnectionType.MySql, False, False)
+                        connectionString = connection.ToConnectionString(DatabaseConnection.ConnectionType.MYSQLCLIENT, False, False)
                         sqlAdapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.MySql
                         ConstAsKeyword = " AS "
                 End Select
@@ -1800,14 +1800,14 @@ Namespace Designer
                     Dim databaseConnection As DatabaseConnection
                     databaseConnection = currentDatabase
                     Select Case databaseConnection.TypeOfServer
-                        Case DatabaseConnection.ServerType.AF2011, DatabaseConnection.ServerType.MsAccess
-                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.MsAccess, , generateEntityFx)
-                        Case DatabaseConnection.ServerType.SQLServer
-                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.SqlServer, , generateEntityFx)
+                        Case DatabaseConnection.ServerType.MS_SQL_SERVER_CE, DatabaseConnection.ServerType.MS_ACCESS
+                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.OLEDB, , generateEntityFx)
+                        Case DatabaseConnection.ServerType.MS_SQL_SERVER
+                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.SQLCLIENT, , generateEntityFx)
                         Case DatabaseConnection.ServerType.MySql
-                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.MySql, , generateEntityFx)
-                        Case DatabaseConnection.ServerType.OracleServer
-                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.Oracle, , generateEntityFx)
+                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.MYSQLCLIENT, , generateEntityFx)
+                        Case DatabaseConnection.ServerType.ORACLE
+                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.ORACLECLIENT, , generateEntityFx)
                         Case DatabaseConnection.ServerType.unknown
                             connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.unknown, , generateEntityFx)
                     End Select
@@ -1846,14 +1846,14 @@ Namespace Designer
                 Dim databaseConnection As DatabaseConnection
                 databaseConnection = CType(selectedDB.Info, DatabaseConnection)
                 Select Case databaseConnection.TypeOfServer
-                    Case DatabaseConnection.ServerType.AF2011, DatabaseConnection.ServerType.MsAccess
-                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.MsAccess, , generateEntityFx)
-                    Case DatabaseConnection.ServerType.SQLServer
-                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.SqlServer, , generateEntityFx)
+                    Case DatabaseConnection.ServerType.MS_SQL_SERVER_CE, DatabaseConnection.ServerType.MS_ACCESS
+                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.OLEDB, , generateEntityFx)
+                    Case DatabaseConnection.ServerType.MS_SQL_SERVER
+                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.SQLCLIENT, , generateEntityFx)
                     Case DatabaseConnection.ServerType.MySql
-                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.MySql, , generateEntityFx)
-                    Case DatabaseConnection.ServerType.OracleServer
-                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.Oracle, , generateEntityFx)
+                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.MYSQLCLIENT, , generateEntityFx)
+                    Case DatabaseConnection.ServerType.ORACLE
+                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.ORACLECLIENT, , generateEntityFx)
                     Case DatabaseConnection.ServerType.unknown
                         connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.unknown, , generateEntityFx)
                 End Select
@@ -1911,23 +1911,23 @@ Namespace Designer
             Dim providerName As String = ""
 
             Select Case connection.TypeOfServer
-                Case DatabaseConnection.ServerType.MsAccess
+                Case DatabaseConnection.ServerType.MS_ACCESS
                     providerName = "System.Data.OleDb"
 
-                Case DatabaseConnection.ServerType.SQLServer, DatabaseConnection.ServerType.SQLAzure
+                Case DatabaseConnection.ServerType.MS_SQL_SERVER, DatabaseConnection.ServerType.MS_SQL_AZURE
                     If connection.UsesEntityFramework Then
                         providerName = "System.Data.EntityClient"
                     Else
                         providerName = "System.Data.SqlClient"
                     End If
 
-                Case DatabaseConnection.ServerType.AF2011
+                Case DatabaseConnection.ServerType.MS_SQL_SERVER_CE
                     providerName = "System.Data.SqlServerCe"
 
                 Case DatabaseConnection.ServerType.MySql
                     providerName = "MySql.Data.MySqlClient"
 
-                Case DatabaseConnection.ServerType.OracleServer
+                Case DatabaseConnection.ServerType.ORACLE
                     providerName = "System.Data.OracleClient"
 
                 Case Else

@@ -52,12 +52,12 @@ Namespace Designer
 
 			Dim schReader As ISchemaReader = Nothing
 			' SqlServer and SqlServerNative share one reader type.
-			If connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServer Or _
-					connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServerNative Then
+			If connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER Or _
+					connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER Then
 				schReader = New SchemaReaderSqlServer(connection)
-			ElseIf connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServerCE Then
+			ElseIf connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER_CE Then
 				schReader = New SchemaReaderSqlServerCE(connection)
-			ElseIf connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MSAccess Then
+			ElseIf connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS Then
 				schReader = New SchemaReaderAccess(connection)
 			ElseIf connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.Oracle Then
 				schReader = New SchemaReaderOracle(connection)
@@ -278,13 +278,13 @@ Namespace Designer
 				End If
 
 				' don't need to verify connection if we know it works and we aren't forcing a reconnect.
-				If Not forceReconnect AndAlso Not connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MSAccess AndAlso Not connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServerCE AndAlso Not QuickVerifyConnection(connection) Then
+				If Not forceReconnect AndAlso Not connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS AndAlso Not connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER_CE AndAlso Not QuickVerifyConnection(connection) Then
 					errorMessage = "Unable to connect to database."
 					Return False
 				End If
 
-				If connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MSAccess Or _
-					 connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServerCE Then
+				If connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS Or _
+					 connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER_CE Then
 					' For Access and SQL CE, DatabaseServer holds the file path.
 					If Not File.Exists(connection.DatabaseServer) Then
 						errorMessage = "Unable to connect to database " & connection.DatabaseServer & _
@@ -320,7 +320,7 @@ Namespace Designer
 					_connectionStatus(key) = False
 				End If
 
-				If connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServer Then
+				If connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER Then
 
 					Dim dbConnectionString As String
 					Dim dbConnection As System.Data.SqlClient.SqlConnection
@@ -334,7 +334,7 @@ Namespace Designer
 					Dim dbConnectionString As String
 					Dim dbConnection As MySql.Data.MySqlClient.MySqlConnection
 
-					dbConnectionString = connection.ToConnectionString(BaseClasses.Configuration.DatabaseConnection.ConnectionType.MySQL, False, False)
+					dbConnectionString = connection.ToConnectionString(BaseClasses.Configuration.DatabaseConnection.ConnectionType.MYSQLCLIENT, False, False)
 
 					dbConnection = New MySql.Data.MySqlClient.MySqlConnection(dbConnectionString)
 					dbConnection.Open()
@@ -349,7 +349,7 @@ Namespace Designer
 					dbConnection.Open()
 					dbConnection.Close()
 
-				ElseIf connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServerCE Then
+				ElseIf connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER_CE Then
 					' Both installed CE versions are detected before any attempt. verify40 is
 					' passed as both the 4.0 connection flag and the 4.0 upgrade flag.
 					Dim verify40 As Boolean = CommonUtils.IsSqlCe40Installed()
@@ -408,8 +408,8 @@ Namespace Designer
 				' Formatted messages are built only when the caller supplied errorMessage.
 				If Not IsNothing(errorMessage) Then
 					' Login failed
-					If connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServerNative Or _
-						connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServer Then
+					If connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER Or _
+						connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER Then
 						If connection.DatabaseName Is Nothing OrElse _
 							connection.DatabaseName.Trim = "" Then
 							errorMessage = "Unable to connect to " & connection.DatabaseServer & _
@@ -419,9 +419,9 @@ Namespace Designer
 							errorMessage = "Unable to connect to " & connection.DatabaseName & " database on " & connection.DatabaseServer & " server.  Error: " & exe.Message & vbCrLf & vbCrLf & _
 							"Please make sure your database is running and your database account is still valid.  Also, the Microsoft SQL Server name could either be " & connection.DatabaseServer & " or " & connection.DatabaseServer & "\[instance name]."
 						End If
-					ElseIf connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServerCE Then
+					ElseIf connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER_CE Then
 						errorMessage = exe.Message
-					ElseIf connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MSAccess Then
+					ElseIf connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS Then
 						errorMessage = "Unable to connect to " & connection.DatabaseServer & " server.  Error: " & exe.Message
 						' Only this exact provider text gets the driver hint.
 						If exe.Message.Equals("The 'Microsoft.ACE.OLEDB.12.0' provider is not registered on the local machine.") Then
@@ -614,8 +614,8 @@ Namespace Designer
 
 		Friend Shared Function IsSql2000OrGreater(ByVal connection As BaseClasses.Configuration.DatabaseConnection) As Boolean
 
-			If Not connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServer And _
-					Not connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServerNative Then
+			If Not connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER And _
+					Not connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER Then
 				Return False
 			End If
 
@@ -655,8 +655,8 @@ Namespace Designer
 		End Function
 
 		Friend Shared Function IsSql2005OrGreater(ByVal connection As BaseClasses.Configuration.DatabaseConnection) As Boolean
-			If Not connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServer And _
-					Not connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServerNative Then
+			If Not connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER And _
+					Not connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER Then
 				Return False
 			End If
 
@@ -870,8 +870,8 @@ Namespace Designer
 
 				' get the actual table owner from the schema information
 				If LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.NonDboSQLserverDB) Then
-					If connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServerNative Or _
-							connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServer Then
+					If connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER Or _
+							connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER Then
 						Try
 							' Column 1 of the schema row is taken as the owner, and the column and
 							' key reads below use it. Any failure keeps the owner found earlier.
@@ -1020,9 +1020,9 @@ Namespace Designer
 							' Only string columns on SQL Server, SQL CE and MySQL take their data
 							' source from the database. Case sensitivity from ParseColumn applies
 							' to string columns only; all others are case-insensitive.
-							If (connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServerNative Or
-							   connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServer Or
-							   connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServerCE) Or
+							If (connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER Or
+							   connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER Or
+							   connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER_CE) Or
 							   connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MySQL Then
 								columnDef.DataSource = XmlDefinition.DataSources.Database
 							End If

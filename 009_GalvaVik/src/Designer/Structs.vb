@@ -221,7 +221,7 @@ Namespace Designer
 								Dim roleTableName As String = tableName
 								'update app info setting "Roles Table" with the found roles table
 								If roleTableName <> "" Then
-									AppInfoSettings.Current.SetOptionValue("RolesTable", roleTableName, Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+									AppInfoSettings.Current.SetOptionValue("RolesTable", roleTableName, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 								End If
 								rolesTableExists = True
 							End If

@@ -176,12 +176,12 @@ Friend Class TableNamingManager
             ' Tree nodes show status markers after the name. Stripping them and trimming the
             ' trailing space turns "Orders (added)" into "Orders".
             Dim tableName As String = tableNode.Text.Replace("(added)", "").Replace("(deleted)", "").TrimEnd()
-            If conn.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.Access Then
+            If conn.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS Then
                 ' Access tables have no schema, so the database name takes that place. Database
                 ' "Sales" with table "Orders" gives "Sales.Orders".
                 tableName = conn.DatabaseName & "." & tableName
-            ElseIf conn.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SQLServer OrElse _
-                conn.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SQLServerCE Then
+            ElseIf conn.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER OrElse _
+                conn.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER_CE Then
 
                 ' SQL Server and SQL Server CE tables and views without a schema get "dbo.".
                 ' Queries and names that already contain a dot are left as they are. Other server

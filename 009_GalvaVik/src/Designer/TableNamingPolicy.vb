@@ -1130,7 +1130,7 @@ Partial Friend Class TableNamingPolicy
         Dim fileNames As List(Of String)
         Dim i As Integer
 
-        Dim quickSelectorAstx As String = SharedUtils.GetCombinedPath("Design Themes", AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", Cdf.Constants.DeviceSizeEnum.Desktop), "QuickSelector.xml")
+        Dim quickSelectorAstx As String = SharedUtils.GetCombinedPath("Design Themes", AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large), "QuickSelector.xml")
 
         If Not System.IO.File.Exists(quickSelectorAstx) Then
             Throw New System.Exception(quickSelectorAstx + " is missing.")

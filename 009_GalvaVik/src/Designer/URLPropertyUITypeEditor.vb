@@ -66,7 +66,7 @@ Namespace Designer
 
                     ' SharePoint pages are served under _layouts, so "~/Page.aspx" becomes
                     ' "~/_layouts/<application name>/Page.aspx".
-                    If (AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.SharePoint) Then
+                    If (AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint) Then
                         If pageName.StartsWith("~/") AndAlso Not pageName.StartsWith("~/_layouts/") Then
                             pageName = pageName.Replace("~/", "~/_layouts/" + ApplicationFunctions.GetApplicationName() + "/")
                         End If

@@ -252,7 +252,7 @@ Namespace Designer
 			_CompileNodes = XMLDef.SelectSingleNode("/my:Project/my:ItemGroup[my:Compile]", mgr)
 			' The EntityDeploy group is looked up only when the option is on. Otherwise it stays
 			' Nothing, and adding an .edmx creates a new ItemGroup through CreateAndAddItemGroup.
-			If CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)) Then
+			If CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Large)) Then
 				_EntityDeployNodes = XMLDef.SelectSingleNode("/my:Project/my:ItemGroup[my:EntityDeploy]", mgr)
 			End If
 			_ProjectReferenceNodes = XMLDef.SelectNodes("/my:Project/my:ItemGroup[my:ProjectReference]", mgr)
@@ -1166,7 +1166,7 @@ Namespace Designer
                 End If
 
                 'theme image location fix
-                If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.WV35 Then
+                If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v3_5 Then
                     ' Themes and global resources are refreshed only for the WV35 framework
                     ' setting.
                     If contentThemesFound.Count > 0 Then

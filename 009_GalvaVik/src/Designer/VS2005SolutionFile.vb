@@ -27,7 +27,7 @@ Friend Class VS2005SolutionFile
                 If IsNothing(AppInfoSettings.Current) Then Return Nothing
                 If String.IsNullOrEmpty(AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)) Then Return Nothing
                 Dim appType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType
-                If appType = SharedUtils.ApplicationProjectType.WebApp OrElse appType = SharedUtils.ApplicationProjectType.Website Then
+                If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse appType = SharedUtils.ApplicationProjectType.Website Then
                     Try
                         If String.IsNullOrEmpty(appDirPath) Then
                             _instance = New VS2005SolutionFile
@@ -492,7 +492,7 @@ Friend Class VS2005SolutionFile
         Dim appType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType
         ' Only web application types have a solution file here. filePath must be relative; True
         ' means a containing project was found and the reference removed from it.
-        If appType = SharedUtils.ApplicationProjectType.WebApp OrElse appType = SharedUtils.ApplicationProjectType.Website Then
+        If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse appType = SharedUtils.ApplicationProjectType.Website Then
             Dim solutionFile As VS2005SolutionFile = VS2005SolutionFile.Instance
             Dim projectFile As VS2005ProjectFile = solutionFile.GetProjectContaining(filePath)
             If Not IsNothing(projectFile) Then

@@ -1130,7 +1130,7 @@ Namespace Designer
 
 				Dim providerName As String = ""
 
-				If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.Web Then
+				If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebSite Then
 					providerName = ApplicationFunctions.GetApplicationName & Path.GetFileNameWithoutExtension(FileUtils.GetFileName(menuSiteMapFilePath))
 				Else
 					providerName = Path.GetFileNameWithoutExtension(FileUtils.GetFileName(menuSiteMapFilePath))
@@ -1320,7 +1320,7 @@ Namespace Designer
 
 							Dim SourcePartialProviderName As String = ""
 							Dim DestPartialProviderName As String = ""
-							If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.Web Then
+							If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebSite Then
 								SourcePartialProviderName = ApplicationFunctions.GetApplicationName & Path.GetFileNameWithoutExtension(FileUtils.GetFileName(menuSiteMapFilePath)) + PARTIAL_PROVIDER_NAME
 								DestPartialProviderName = ApplicationFunctions.GetApplicationName & Path.GetFileNameWithoutExtension(FileUtils.GetFileName(destMenuSiteMapFilePath)) + PARTIAL_PROVIDER_NAME
 							Else
@@ -1542,7 +1542,7 @@ Namespace Designer
 		''' </summary>
 		Friend Shared Sub UpdateDefaultSP()
 			Dim appType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType()
-			If appType <> SharedUtils.ApplicationProjectType.Web Then
+			If appType <> SharedUtils.ApplicationProjectType.WebSite Then
 				'Restful sites do not use SiteNavigation nor the default site map provider.
 				Return
 			End If

@@ -140,9 +140,9 @@ Namespace Designer
 
                 ' 3.5 shares the 2.0 folder. The value is upper-cased to match the upper-cased
                 ' aspnet_regiis output.
-                If (DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet_2_0) OrElse _
-                   (DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet_3_5) Then
-                    Return (StringUtils.InvariantUCase(CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.DotNet_2_0, _Use64Bit)))
+                If (DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v2_0) OrElse _
+                   (DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v3_5) Then
+                    Return (StringUtils.InvariantUCase(CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v2_0, _Use64Bit)))
                 End If
 
 				Return (StringUtils.InvariantUCase(CommonUtils.GetFrameworkDirectory(DesignerSettings.Current.FrameworkVersion, _Use64Bit)))
@@ -154,11 +154,11 @@ Namespace Designer
             ' success with empty output.
             If Not IISInstalled() Then Return ""
 
-            Dim iisRootFolder As String = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.DotNet_2_0, True)
+            Dim iisRootFolder As String = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v2_0, True)
 
-            If DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet_4_0 OrElse _
-           DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet_4_5 Then
-                iisRootFolder = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.DotNet_4_0, False)
+            If DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0 OrElse _
+           DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_5 Then
+                iisRootFolder = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v4_0, False)
             End If
 
             If IsNothing(iisRootFolder) Then iisRootFolder = ""
@@ -175,10 +175,10 @@ Namespace Designer
                 Dim str As String
 
                 'Setup the options for the Process
-                str = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.DotNet_2_0, False)
-                If DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet_4_0 OrElse _
-                DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet_4_5 Then
-                    str = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.DotNet_4_0, False)
+                str = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v2_0, False)
+                If DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0 OrElse _
+                DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_5 Then
+                    str = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v4_0, False)
                 End If
                 If iisRootFolder <> "" Then str = iisRootFolder '7.5.8 override
 
@@ -252,12 +252,12 @@ Namespace Designer
                     Dim str2 As String
 
                     'Setup the options for the Process
-                    str2 = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.DotNet_2_0, use64bitDir)
-                    If DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet_4_0 Then
-                        str2 = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.DotNet_4_0, use64bitDir)
+                    str2 = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v2_0, use64bitDir)
+                    If DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0 Then
+                        str2 = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v4_0, use64bitDir)
                     End If
-                    If DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet_4_5 Then
-                        str2 = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.DotNet_4_5, use64bitDir)
+                    If DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_5 Then
+                        str2 = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v4_5, use64bitDir)
                     End If
 
                     ' If the other-bitness folder is not found, the first run's output and exit
@@ -570,12 +570,12 @@ Namespace Designer
 					aspnetvers = StringUtils.InvariantUCase(aspnetvers.Replace(" ", "").Replace(vbTab, ""))
 
 					Dim ret As Boolean
-					Dim frameWorkVersionString As String = CommonUtils.FrameworkVersionDisplayString(DesignerSettings.WhichFrameworkVersion.DotNet_2_0)
-					If DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet_4_0 Then
-						frameWorkVersionString = CommonUtils.FrameworkVersionDisplayString(DesignerSettings.WhichFrameworkVersion.DotNet_4_0)
+					Dim frameWorkVersionString As String = CommonUtils.FrameworkVersionDisplayString(DesignerSettings.WhichFrameworkVersion.v2_0)
+					If DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0 Then
+						frameWorkVersionString = CommonUtils.FrameworkVersionDisplayString(DesignerSettings.WhichFrameworkVersion.v4_0)
 					End If
-					If DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet_4_5 Then
-						frameWorkVersionString = CommonUtils.FrameworkVersionDisplayString(DesignerSettings.WhichFrameworkVersion.DotNet_4_5)
+					If DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_5 Then
+						frameWorkVersionString = CommonUtils.FrameworkVersionDisplayString(DesignerSettings.WhichFrameworkVersion.v4_5)
 					End If
 					Dim w3 As Boolean = aspnetvers.IndexOf("W3SVC") >= 0
 					Dim ver As Boolean = aspnetvers.IndexOf("W3SVC" + "/" + frameWorkVersionString) >= 0
@@ -608,12 +608,12 @@ Namespace Designer
                     aspnetvers = StringUtils.InvariantUCase(aspnetvers.Replace(" ", "").Replace(vbTab, ""))
 
                     Dim ret As Boolean
-                    Dim frameWorkVersionString As String = CommonUtils.FrameworkVersionDisplayString(DesignerSettings.WhichFrameworkVersion.DotNet_2_0)
-                    If DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet_4_0 Then
-                        frameWorkVersionString = CommonUtils.FrameworkVersionDisplayString(DesignerSettings.WhichFrameworkVersion.DotNet_4_0)
+                    Dim frameWorkVersionString As String = CommonUtils.FrameworkVersionDisplayString(DesignerSettings.WhichFrameworkVersion.v2_0)
+                    If DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0 Then
+                        frameWorkVersionString = CommonUtils.FrameworkVersionDisplayString(DesignerSettings.WhichFrameworkVersion.v4_0)
                     End If
-                    If DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet_4_5 Then
-                        frameWorkVersionString = CommonUtils.FrameworkVersionDisplayString(DesignerSettings.WhichFrameworkVersion.DotNet_4_5)
+                    If DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_5 Then
+                        frameWorkVersionString = CommonUtils.FrameworkVersionDisplayString(DesignerSettings.WhichFrameworkVersion.v4_5)
                     End If
                     ' The site root must be mapped to the selected framework version.
                     ret = aspnetvers.IndexOf("ROOT" + "/" + frameWorkVersionString) >= 0
@@ -892,9 +892,9 @@ Namespace Designer
             Dim vsversion As String = VS2005SolutionFile.GetVSVersion()
 
             If Not IsNothing(fw) Then
-                If fw = DesignerSettings.WhichFrameworkVersion.DotNet_4_0 Then
+                If fw = DesignerSettings.WhichFrameworkVersion.v4_0 Then
                     webServerExe = "WebDev.WebServer40.EXE"
-                ElseIf fw = DesignerSettings.WhichFrameworkVersion.DotNet_4_5 Then
+                ElseIf fw = DesignerSettings.WhichFrameworkVersion.v4_5 Then
                     webServerExe = "iisexpress.exe"
                 End If
             End If
@@ -902,7 +902,7 @@ Namespace Designer
             If Not String.IsNullOrEmpty(vsversion) Then
                 If vsversion = "VS2010" Then
                     versubfolder = "\Microsoft Shared\DevServer\10.0"
-                    If Not IsNothing(fw) AndAlso fw = DesignerSettings.WhichFrameworkVersion.DotNet_3_5 Then
+                    If Not IsNothing(fw) AndAlso fw = DesignerSettings.WhichFrameworkVersion.v3_5 Then
                         webServerExe = "WebDev.WebServer20.EXE"
                     Else
                         webServerExe = "WebDev.WebServer40.EXE"
@@ -917,11 +917,11 @@ Namespace Designer
 
             'If Visual studio or FW version is not set, go with 4.0 if available.
             If String.IsNullOrEmpty(vsversion) Then
-                If fw = DesignerSettings.WhichFrameworkVersion.DotNet_4_0 Then
+                If fw = DesignerSettings.WhichFrameworkVersion.v4_0 Then
                     versubfolder = "\Microsoft Shared\DevServer\10.0"
                     webServerExe = "WebDev.WebServer40.EXE"
                 End If
-                If fw = DesignerSettings.WhichFrameworkVersion.DotNet_4_5 Then
+                If fw = DesignerSettings.WhichFrameworkVersion.v4_5 Then
                     If IISExpressInstalled() Then
                         versubfolder = "\IIS Express"
                         webServerExe = "iisexpress.exe"
@@ -932,7 +932,7 @@ Namespace Designer
             ' The search order is the 32-bit 2.0 framework folder, the environment folders, the
             ' fixed Program Files paths, and then the application's WebServer folder. The first
             ' existing file wins.
-            For Each searchDir In {CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.DotNet_2_0, False), _
+            For Each searchDir In {CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v2_0, False), _
                                System.Environment.GetEnvironmentVariable("CommonProgramFiles") + versubfolder, _
                                System.Environment.GetEnvironmentVariable("ProgramFiles") + versubfolder, _
                                "C:\Program Files\Common Files" + versubfolder, _
@@ -947,7 +947,7 @@ Namespace Designer
                     Not String.IsNullOrEmpty(vsversion) AndAlso _
                     vsversion = "VS2010" AndAlso _
                     Not IsNothing(fw) AndAlso _
-                    fw = DesignerSettings.WhichFrameworkVersion.DotNet_3_5 Then
+                    fw = DesignerSettings.WhichFrameworkVersion.v3_5 Then
                     webServerExe = "WebDev.WebServer.EXE"
                 End If
                 Dim webServerExePath2 As String = Path.Combine(searchDir, webServerExe)
@@ -1354,7 +1354,7 @@ Namespace Designer
                 Dim dbli As ArrayList = dbconnlst.GetArrayList()
                 Dim bAccessFound As Boolean = False
                 For Each dbconn As BaseClasses.Configuration.DatabaseConnection In dbli
-                    If (dbconn.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.Access) Then
+                    If (dbconn.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS) Then
                         Return True
                     End If
                 Next
@@ -1395,9 +1395,9 @@ Namespace Designer
 																virtualDirectory, _
 																True, _
 																"", _
-																VirtualDirectoryManager.Trinary.True_Value, _
-																VirtualDirectoryManager.Trinary.True_Value, _
-																VirtualDirectoryManager.Trinary.False_Value) _
+																VirtualDirectoryManager.Trinary.[True], _
+																VirtualDirectoryManager.Trinary.[True], _
+																VirtualDirectoryManager.Trinary.[False]) _
 					) Then
 						retVal = True
 
@@ -1405,9 +1405,9 @@ Namespace Designer
 															virtualDirectory, _
 															True, _
 															"", _
-															VirtualDirectoryManager.Trinary.True_Value, _
-															VirtualDirectoryManager.Trinary.True_Value, _
-															VirtualDirectoryManager.Trinary.False_Value, _
+															VirtualDirectoryManager.Trinary.[True], _
+															VirtualDirectoryManager.Trinary.[True], _
+															VirtualDirectoryManager.Trinary.[False], _
 															user, _
 															domain, _
 															password, _
