@@ -222,7 +222,7 @@ Namespace Designer
                     Dim isNewCompositorAdded As Boolean = False
                     'If the button is not present in cbf file and previous migration code could not add the button.
                     If Not cbf.IsCompositorExisting(buttonName) And IsButtonEligibleToAdd(buttonName, tableControl, tableType, cbf) Then
-                        Global.PanelBinder.CreateCompositor(buttonName, "ImageButton", cbf)
+                        PanelBinder.CreateCompositor(buttonName, "ImageButton", cbf)
                         isNewCompositorAdded = True
                     End If
 

@@ -688,7 +688,7 @@ Namespace Designer
 
             ' The set holds the names of all GEN-tagged elements under RootNode, which is what
             ' CleanCompositors receives.
-            Global.PanelBinder.CleanCompositors(childIdentifier, cdfComponent)
+            PanelBinder.CleanCompositors(childIdentifier, cdfComponent)
         End Sub
 
 

@@ -141,13 +141,13 @@ Namespace Designer
                 If FindElement(layoutFileRoot, "Menu", "Menu", nameSpaceMgr) IsNot Nothing Then
                     ' An existing binding for this menu is never overwritten. "Menu" and "MenuV"
                     ' are checked independently.
-                    If Not Global.PanelBinder.CompositorExists("Menu", cbfFileDoc) Then ' dont add a Menu binding if another one exists.
-                        Global.PanelBinder.BindMenu("Menu", "..\" & defaultPath, Nothing, False, cbfFileDoc)
+                    If Not PanelBinder.CompositorExists("Menu", cbfFileDoc) Then ' dont add a Menu binding if another one exists.
+                        PanelBinder.BindMenu("Menu", "..\" & defaultPath, Nothing, False, cbfFileDoc)
                     End If
                 End If
                 If FindElement(layoutFileRoot, "Menu", "MenuV", nameSpaceMgr) IsNot Nothing Then
-                    If Not Global.PanelBinder.CompositorExists("MenuV", cbfFileDoc) Then ' dont add a Menu binding if another one exists.
-                        Global.PanelBinder.BindMenu("MenuV", "..\" & defaultPath, Nothing, False, cbfFileDoc)
+                    If Not PanelBinder.CompositorExists("MenuV", cbfFileDoc) Then ' dont add a Menu binding if another one exists.
+                        PanelBinder.BindMenu("MenuV", "..\" & defaultPath, Nothing, False, cbfFileDoc)
                     End If
                 End If
 

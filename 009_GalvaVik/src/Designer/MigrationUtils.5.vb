@@ -528,11 +528,11 @@ Partial Class MigrationUtils
             ' parse .xml and add the total items compositors
             Dim componentDefintion As New ComponentDefinition(pagnationXmlOnDisk)
 
-            Global.PanelBinder.CreateCompositor("TotalItems", "PagingControl", componentDefintion)
-            Global.PanelBinder.CreateOrUpdateCompositorAttribute("TotalItems", "PaginationType", "TotalItems", componentDefintion)
+            PanelBinder.CreateCompositor("TotalItems", "PagingControl", componentDefintion)
+            PanelBinder.CreateOrUpdateCompositorAttribute("TotalItems", "PaginationType", "TotalItems", componentDefintion)
 
-            Global.PanelBinder.CreateCompositor("TotalItemsText", "Text", componentDefintion)
-            Global.PanelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute("TotalItemsText", "Text", "Txt:TotalItems", Cdf.Generated.PassThroughValueType.Text, componentDefintion)
+            PanelBinder.CreateCompositor("TotalItemsText", "Text", componentDefintion)
+            PanelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute("TotalItemsText", "Text", "Txt:TotalItems", Cdf.Generated.PassThroughValueType.Text, componentDefintion)
         End If
     End Sub
 

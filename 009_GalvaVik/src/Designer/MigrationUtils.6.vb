@@ -651,8 +651,8 @@ Partial Friend Class MigrationUtils
 
                             Dim cmpDef As ComponentDefinition
                             cmpDef = New ComponentDefinition(xmlFilePath)
-                            Dim panelBinder As Global.PanelBinder
-                            panelBinder = New Global.PanelBinder(cmpDef)
+                            Dim panelBinder As PanelBinder
+                            panelBinder = New PanelBinder(cmpDef)
 
                             ' The link target "#StartOfPageContent" must match the anchor id
                             ' inserted below.

@@ -60,7 +60,7 @@ Friend Class NewPageTransform
     '''''' main caller ////////////////////////////
     Friend Shared Function BuildPage(ByVal pgDef As PageDefinition, ByVal htmPath As String, ByVal cdfPath As String, ByVal schemaMan As SchemaManagement.SchemaManager, Optional ByVal controlName As String = Nothing, Optional ByVal origCdf As ComponentDefinition = Nothing) As ComponentDefinition
         Dim ps As String
-        Dim codegenerator As Global.MigrationNewPageTransformCodeGen
+        Dim codegenerator As Global.GalvaVik.MigrationNewPageTransformCodeGen
 
         'set version
         Dim appVersion As New Version(AppInfoSettings.Current.GetOptionString("Version", Nothing, "", False))
@@ -91,7 +91,7 @@ Friend Class NewPageTransform
             ' file with hash -12345 gives "-12345-4210".
             Dim checksumbase As String = cnt.GetHashCode & "-" & cnt.Length
 
-            codegenerator = New Global.MigrationNewPageTransformCodeGen(pgDef, schemaMan)
+            codegenerator = New Global.GalvaVik.MigrationNewPageTransformCodeGen(pgDef, schemaMan)
 
             ps = BuildFromXSL(fname, PageType.Cbf, codegenerator, checksumbase)
 
@@ -142,7 +142,7 @@ Friend Class NewPageTransform
         Try
 
 
-            Dim codegenerator As Global.MigrationNewPageTransformCodeGen = New Global.MigrationNewPageTransformCodeGen(pgDef, schemaMan)
+            Dim codegenerator As Global.GalvaVik.MigrationNewPageTransformCodeGen = New Global.GalvaVik.MigrationNewPageTransformCodeGen(pgDef, schemaMan)
 
             ' No checksum is passed, so gCheckSum is an empty string for HTML output.
             htmlStr = BuildFromXSL(fname, PageType.Html, codegenerator)
@@ -622,7 +622,7 @@ Friend Class NewPageTransform
     End Sub
 
 
-    Private Shared Function BuildFromXSL(ByVal pageDefFilename As String, ByVal outputType As PageType, ByVal namingFns As Global.MigrationNewPageTransformCodeGen, Optional ByVal checkSum As String = "") As String
+    Private Shared Function BuildFromXSL(ByVal pageDefFilename As String, ByVal outputType As PageType, ByVal namingFns As Global.GalvaVik.MigrationNewPageTransformCodeGen, Optional ByVal checkSum As String = "") As String
         ' Execute the transform and output the results to a writer.
         Dim results As New StringWriter
 

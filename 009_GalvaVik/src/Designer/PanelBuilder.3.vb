@@ -573,8 +573,8 @@ Friend Partial Class PanelBuilder
 		' An existing logo compositor is left unchanged; only a missing one is created, with the
 		' default image.
 		If Not PanelBinderObj.CompositorExists(ComponentNameLogo) Then
-			Global.PanelBinder.CreateCompositor(ComponentNameLogo, "Image", parentComponent)
-			Global.PanelBinder.CreateOrUpdateCompositorAttribute(ComponentNameLogo, "ImageUrl", "../Images/Logo.gif", parentComponent)
+			PanelBinder.CreateCompositor(ComponentNameLogo, "Image", parentComponent)
+			PanelBinder.CreateOrUpdateCompositorAttribute(ComponentNameLogo, "ImageUrl", "../Images/Logo.gif", parentComponent)
 			Return
 		End If
 	End Sub

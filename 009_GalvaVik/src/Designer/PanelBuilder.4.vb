@@ -403,76 +403,76 @@ Partial Class PanelBuilder
 			GetButtonInfo(lanrodexDocument, "FirstPage", nsManager, button, mouse, disabledImage)
 			' Each navigation button uses its name as both compositor id and command name, with
 			' mouseover and mouseout scripts that swap its image.
-			Global.PanelBinder.BindButton("FirstPage", button, "",
+			PanelBinder.BindButton("FirstPage", button, "",
 										 "", "", FirstButtonMouse, Nothing, Boolean.FalseString, "FirstPage",
 										 True, "", Nothing, "", "", FirstPageText, True, rootName, False, mobilePath, Nothing, False, pCmp, Nothing, Nothing, Nothing)
-			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("FirstPage", "onmouseover", "this.src='../Images/ButtonBarFirstOver.gif'", pCmp)
-			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("FirstPage", "onmouseout", "this.src='../Images/ButtonBarFirst.gif'", pCmp)
+			PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("FirstPage", "onmouseover", "this.src='../Images/ButtonBarFirstOver.gif'", pCmp)
+			PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("FirstPage", "onmouseout", "this.src='../Images/ButtonBarFirst.gif'", pCmp)
 
 			GetButtonInfo(lanrodexDocument, "LastPage", nsManager, button, mouse, disabledImage)
-			Global.PanelBinder.BindButton("LastPage", button, "",
+			PanelBinder.BindButton("LastPage", button, "",
 									 "", "", LastButtonMouse, Nothing, Boolean.FalseString, "LastPage",
 									 True, "", Nothing, "", "", LastPageText, True, nextName, False, mobilePath, Nothing, False, pCmp, Nothing, Nothing, Nothing)
-			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("LastPage", "onmouseover", "this.src='../Images/ButtonBarLastOver.gif'", pCmp)
-			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("LastPage", "onmouseout", "this.src='../Images/ButtonBarLast.gif'", pCmp)
+			PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("LastPage", "onmouseover", "this.src='../Images/ButtonBarLastOver.gif'", pCmp)
+			PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("LastPage", "onmouseout", "this.src='../Images/ButtonBarLast.gif'", pCmp)
 
 			GetButtonInfo(lanrodexDocument, "NextPage", nsManager, button, mouse, disabledImage)
-			Global.PanelBinder.BindButton("NextPage", button, "",
+			PanelBinder.BindButton("NextPage", button, "",
 										 "", "", NextButtonMouse, Nothing, Boolean.FalseString, "NextPage",
 										 True, "", Nothing, "", "", NextPageText, True, totalName, False, mobilePath, Nothing, False, pCmp, Nothing, Nothing, Nothing)
-			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("NextPage", "onmouseover", "this.src='../Images/ButtonBarNextOver.gif'", pCmp)
-			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("NextPage", "onmouseout", "this.src='../Images/ButtonBarNext.gif'", pCmp)
+			PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("NextPage", "onmouseover", "this.src='../Images/ButtonBarNextOver.gif'", pCmp)
+			PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("NextPage", "onmouseout", "this.src='../Images/ButtonBarNext.gif'", pCmp)
 
 			GetButtonInfo(lanrodexDocument, "PreviousPage", nsManager, button, mouse, disabledImage)
-			Global.PanelBinder.BindButton("PreviousPage", button, "",
+			PanelBinder.BindButton("PreviousPage", button, "",
 										 "", "", PreviousButtonMouse, Nothing, Boolean.FalseString, "PreviousPage",
 										 True, "", Nothing, "", "", PreviousPageText, True, currentName, False, mobilePath, Nothing, False, pCmp, Nothing, Nothing, Nothing)
-			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("PreviousPage", "onmouseover", "this.src='../Images/ButtonBarPreviousOver.gif'", pCmp)
-			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("PreviousPage", "onmouseout", "this.src='../Images/ButtonBarPrevious.gif'", pCmp)
+			PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("PreviousPage", "onmouseover", "this.src='../Images/ButtonBarPreviousOver.gif'", pCmp)
+			PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("PreviousPage", "onmouseout", "this.src='../Images/ButtonBarPrevious.gif'", pCmp)
 
 			'create the go button
 			Dim go As String = ComponentNamePaginationPageSizeButton
-			Global.PanelBinder.CreateCompositor(go, "LinkButton", pCmp)
-			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(go, ComponentAttributeCausesValidation, "False", pCmp)
-			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(go, ComponentAttributeCommandName, "PageSize", pCmp)
-			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(go, ComponentAttributeCommandName, "PageSize", pCmp)
-			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(go, ComponentAttributeCssClass, LinkButtonCssClass, pCmp)
+			PanelBinder.CreateCompositor(go, "LinkButton", pCmp)
+			PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(go, ComponentAttributeCausesValidation, "False", pCmp)
+			PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(go, ComponentAttributeCommandName, "PageSize", pCmp)
+			PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(go, ComponentAttributeCommandName, "PageSize", pCmp)
+			PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(go, ComponentAttributeCssClass, LinkButtonCssClass, pCmp)
 			pCmp.CreateOrUpdateCompositorPassthroughAttribute(go, ComponentAttributeButtonText, GoButtonText, PassThroughValueType.String)
 
 			'create the label
-			Global.PanelBinder.CreateCompositor(ComponentNamePageText, ComponentAttributeButtonText, pCmp)
-			Global.PanelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute(ComponentNamePageText, ComponentAttributeButtonText, PageText, PassThroughValueType.String, pCmp)
+			PanelBinder.CreateCompositor(ComponentNamePageText, ComponentAttributeButtonText, pCmp)
+			PanelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute(ComponentNamePageText, ComponentAttributeButtonText, PageText, PassThroughValueType.String, pCmp)
 
 			'create the current page text box
 			Dim currentPageText As String = "CurrentPage"
-			Global.PanelBinder.CreateCompositor(currentPageText, "TextBox", pCmp)
+			PanelBinder.CreateCompositor(currentPageText, "TextBox", pCmp)
 			' MaxLength and Size of 3 limit the current page entry to three characters, for
 			' example page 999 at most. The page size box below has the same limit.
-			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(currentPageText, "MaxLength", "3", pCmp)
-			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(currentPageText, ComponentAttributeCssClass, PaginationPageSizeCssClass, pCmp)
-			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(currentPageText, "Size", "3", pCmp)
-			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(currentPageText, "EnableIncrementDecrementButtons", "True", pCmp)
+			PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(currentPageText, "MaxLength", "3", pCmp)
+			PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(currentPageText, ComponentAttributeCssClass, PaginationPageSizeCssClass, pCmp)
+			PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(currentPageText, "Size", "3", pCmp)
+			PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(currentPageText, "EnableIncrementDecrementButtons", "True", pCmp)
 
 			'create of text
-			Global.PanelBinder.CreateCompositor(ComponentNameOfText, ComponentAttributeButtonText, pCmp)
-			Global.PanelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute(ComponentNameOfText, ComponentAttributeButtonText, OfText, PassThroughValueType.String, pCmp)
-			Global.PanelBinder.CreateCompositor("TotalPages", ComponentNameFieldLabelSuffix, pCmp)
+			PanelBinder.CreateCompositor(ComponentNameOfText, ComponentAttributeButtonText, pCmp)
+			PanelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute(ComponentNameOfText, ComponentAttributeButtonText, OfText, PassThroughValueType.String, pCmp)
+			PanelBinder.CreateCompositor("TotalPages", ComponentNameFieldLabelSuffix, pCmp)
 
 			'create page size text
-			Global.PanelBinder.CreateCompositor(ComponentNamePageSizeText, ComponentAttributeButtonText, pCmp)
-			Global.PanelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute(ComponentNamePageSizeText, ComponentAttributeButtonText, PageSizeText, PassThroughValueType.String, pCmp)
-			Global.PanelBinder.CreateCompositor("PageSize", "TextBox", pCmp)
-			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("PageSize", "MaxLength", "3", pCmp)
-			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("PageSize", ComponentAttributeCssClass, PaginationPageSizeCssClass, pCmp)
-			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("PageSize", "Size", "3", pCmp)
-			Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("PageSize", "EnableIncrementDecrementButtons", "True", pCmp)
+			PanelBinder.CreateCompositor(ComponentNamePageSizeText, ComponentAttributeButtonText, pCmp)
+			PanelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute(ComponentNamePageSizeText, ComponentAttributeButtonText, PageSizeText, PassThroughValueType.String, pCmp)
+			PanelBinder.CreateCompositor("PageSize", "TextBox", pCmp)
+			PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("PageSize", "MaxLength", "3", pCmp)
+			PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("PageSize", ComponentAttributeCssClass, PaginationPageSizeCssClass, pCmp)
+			PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("PageSize", "Size", "3", pCmp)
+			PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("PageSize", "EnableIncrementDecrementButtons", "True", pCmp)
 
 			'create the total items | page text
-			Global.PanelBinder.CreateCompositor(ComponentNameTotalItemsText, ComponentAttributeButtonText, pCmp)
-			Global.PanelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute(ComponentNameTotalItemsText, ComponentAttributeButtonText, _
+			PanelBinder.CreateCompositor(ComponentNameTotalItemsText, ComponentAttributeButtonText, pCmp)
+			PanelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute(ComponentNameTotalItemsText, ComponentAttributeButtonText, _
 			  TotalItemsText, _
 			  PassThroughValueType.String, pCmp)
-			Global.PanelBinder.CreateCompositor(ComponentNameTotalItems, ComponentNameFieldLabelSuffix, pCmp)
+			PanelBinder.CreateCompositor(ComponentNameTotalItems, ComponentNameFieldLabelSuffix, pCmp)
 
 			' The definition file is written before the layout update, so a failed layout write
 			' still leaves the xml in place.

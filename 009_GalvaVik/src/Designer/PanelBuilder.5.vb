@@ -481,7 +481,7 @@ Partial Friend Class PanelBuilder
                                 ' The year is taken from the clock at the moment the component
                                 ' file is first created and is not refreshed afterwards, because
                                 ' this runs only when the file is missing.
-                                Global.PanelBinder.BindHTML(ComponentNameCopyright, "Copyright © " & System.DateTime.Now.ToString("yyyy") & " Your Company Name. All rights reserved.", False, Nothing, False, linkCompDef)
+                                PanelBinder.BindHTML(ComponentNameCopyright, "Copyright © " & System.DateTime.Now.ToString("yyyy") & " Your Company Name. All rights reserved.", False, Nothing, False, linkCompDef)
                                 linkCompDef.PrintToFile(componentPath)
 
                             End If
@@ -563,7 +563,7 @@ Partial Friend Class PanelBuilder
                     Dim labelElement As XmlElement = Me.FindElement(parent, ComponentNameFieldLabel, fieldLabelTagName)
                     If labelElement IsNot Nothing Then
                         Dim column As GalvaVik.Designer.SchemaManagement.ColumnDefinition = tablePropsList.TableDef.GetColumnByAnyName(tableProperty.FieldName)
-                        Dim displayName As String = Global.PanelBinder.GetDisplayName(column, tableProperty.DisplayName)
+                        Dim displayName As String = PanelBinder.GetDisplayName(column, tableProperty.DisplayName)
                         ' Sorting is offered only when the caller enables it and the field is
                         ' marked Sortable.
                         If enableSorting Then

@@ -130,7 +130,7 @@ Partial Friend Class PanelBuilder
     ''' Binds one button by its template name. A plain Button is tried first, then an ImageButton.
     ''' With neither present nothing is bound.
     ''' </summary>
-    Private Sub BindButton(ByVal parent As XmlElement, ByVal consumerName As String, ByVal consumerType As String, ByVal commonAncestorName As String, ByVal compositorButtonName As String, ByVal actualButtonName As String, ByVal causesValidation As String, ByVal commandName As String, ByVal commandArgument As String, ByVal consumers As ArrayList, ByVal redirectURL As String, ByVal redirectArgument As String, ByVal imageUrl As String, ByVal toolTip As String, ByVal isToolTipFromResource As Boolean, ByVal text As String, ByVal isTextFromResource As Boolean, ByVal cssClass As String, ByVal containerFilePath As String, ByVal createEvents As Boolean, ByVal ignoreEdit As Boolean, ByVal insideControlName As String, ByVal isInsideItemTemplate As Boolean, ByVal panel As Global.PanelBinder, Optional ByVal ConfirmMsg As String = Nothing, Optional ByVal onmouseover As String = Nothing, Optional ByVal onmouseout As String = Nothing)
+    Private Sub BindButton(ByVal parent As XmlElement, ByVal consumerName As String, ByVal consumerType As String, ByVal commonAncestorName As String, ByVal compositorButtonName As String, ByVal actualButtonName As String, ByVal causesValidation As String, ByVal commandName As String, ByVal commandArgument As String, ByVal consumers As ArrayList, ByVal redirectURL As String, ByVal redirectArgument As String, ByVal imageUrl As String, ByVal toolTip As String, ByVal isToolTipFromResource As Boolean, ByVal text As String, ByVal isTextFromResource As Boolean, ByVal cssClass As String, ByVal containerFilePath As String, ByVal createEvents As Boolean, ByVal ignoreEdit As Boolean, ByVal insideControlName As String, ByVal isInsideItemTemplate As Boolean, ByVal panel As PanelBinder, Optional ByVal ConfirmMsg As String = Nothing, Optional ByVal onmouseover As String = Nothing, Optional ByVal onmouseout As String = Nothing)
         Dim buttonElement As XmlElement
         Dim buttonType As String = "Button"
         buttonElement = Me.FindElement(parent, "Button", actualButtonName)
@@ -194,7 +194,7 @@ Partial Friend Class PanelBuilder
                         ' even if the layout changes.
                         If Not File.Exists(cdfFilePath) Then
                             Dim component As ComponentDefinition = CreateComponent(componentName, displayName, layout, generateDirectory, componentType, description)
-                            Global.PanelBinder.CreateCompositor("Button", "LinkButton", component)
+                            PanelBinder.CreateCompositor("Button", "LinkButton", component)
                             Dim buttonRoot As XmlNode
                             Dim linkButton As XmlElement
                             Dim lanrodexRoot As LanrodexRootElement
@@ -212,7 +212,7 @@ Partial Friend Class PanelBuilder
                                         cssClass = cssAttr.InnerText
                                     End If
                                 End If
-                                Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("Button", ComponentAttributeCssClass, cssClass, component)
+                                PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("Button", ComponentAttributeCssClass, cssClass, component)
                             End If
                             component.PrintToFile(cdfFilePath)
                             ' The shared layout is rewritten in serialized form only when this run

@@ -511,7 +511,7 @@ Partial Friend Class PanelBuilder
 
     Private _recordInformation As DesignerUI.PageBuilder.RecordInfo
 
-    Private _PanelBinderObj As Global.PanelBinder
+    Private _PanelBinderObj As PanelBinder
 
     ' hash table to keep track of control names used in panel builder
     Private _AccessedControlNamesTracker As New Hashtable(200, 0.75F)
@@ -575,11 +575,11 @@ Partial Friend Class PanelBuilder
         End Get
     End Property
 
-    Private Property PanelBinderObj() As Global.PanelBinder
+    Private Property PanelBinderObj() As PanelBinder
         Get
             Return _PanelBinderObj
         End Get
-        Set(ByVal Value As Global.PanelBinder)
+        Set(ByVal Value As PanelBinder)
             _PanelBinderObj = Value
         End Set
     End Property
@@ -749,7 +749,7 @@ Partial Friend Class PanelBuilder
         ' IsFirstPanel, UsedControlNames and CdfComponent through them.
         PanelProps = panelProperties
 
-        PanelBinderObj = New Global.PanelBinder(cdf)
+        PanelBinderObj = New PanelBinder(cdf)
 
         PanelBinderObj.IsPlaceHolder = isPlaceHolder
 

@@ -1222,7 +1222,7 @@ Namespace Designer
                         If Not menu Is Nothing Then
                             ' At the parsing time!
                             Dim menuCdf As New ComponentDefinition(componentArrayPathName)
-                            Global.PanelBinder.CreateCompositor(menuComponentName, ComponentNameMenuStart, menuCdf)
+                            PanelBinder.CreateCompositor(menuComponentName, ComponentNameMenuStart, menuCdf)
                             ' The path is relative to the application folder with "..\" in front:
                             ' a menu at App\Shared\Menu.html gives "..\Shared\Menu.html". The
                             ' layout attribute uses forward slashes and the Layout binding uses
@@ -1240,9 +1240,9 @@ Namespace Designer
                                 End If
                             End If
 
-                            Global.PanelBinder.CreateOrUpdateCompositorAttribute(menuComponentName, "Layout", pageRelativePath.Replace("/", "\"), menuCdf)
+                            PanelBinder.CreateOrUpdateCompositorAttribute(menuComponentName, "Layout", pageRelativePath.Replace("/", "\"), menuCdf)
                             If Not menuProps Is Nothing Then
-                                Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(Me.ComponentNameMenu, "HiliteSettings", menuProps.MenuItemName, menuCdf)
+                                PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(Me.ComponentNameMenu, "HiliteSettings", menuProps.MenuItemName, menuCdf)
                             End If
 
                             If PageUtils.AreFileAndStringIdentical(componentArrayPathName, menuCdf.ToStrXml) = False Then
@@ -1393,46 +1393,46 @@ Namespace Designer
             End If
             If Not button Is Nothing Then
                 Dim compoenntExists As Boolean = False
-                compoenntExists = Global.PanelBinder.CompositorExists(buttonName, component)
+                compoenntExists = PanelBinder.CompositorExists(buttonName, component)
                 If buttonType = "ImageButton" Then
 
-                    Global.PanelBinder.CreateCompositor(buttonName, "ImageButton", component)
+                    PanelBinder.CreateCompositor(buttonName, "ImageButton", component)
                     If Not imageUrl Is Nothing AndAlso Not imageUrl.Trim = "" Then
-                        Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, "ImageURL", imageUrl, component)
+                        PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, "ImageURL", imageUrl, component)
                     End If
 
                     If Not redirectURL Is Nothing AndAlso Not redirectURL.Trim = "" Then
-                        Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, "RedirectURL", redirectURL, component)
+                        PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, "RedirectURL", redirectURL, component)
                     End If
                     If Not compoenntExists Then
                         If Not causesValidation Is Nothing AndAlso Not causesValidation.Trim = "" Then
-                            Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, "CausesValidation", causesValidation, component)
+                            PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, "CausesValidation", causesValidation, component)
                         End If
 
                         If Not commandName Is Nothing AndAlso Not commandName.Trim = "" Then
-                            Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, "CommandName", commandName, component)
+                            PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, "CommandName", commandName, component)
 
                             If createEvents Then
-                                Global.PanelBinder.BindEvents(buttonName, "ImageButton", consumerName, consumerType, False, component)
+                                PanelBinder.BindEvents(buttonName, "ImageButton", consumerName, consumerType, False, component)
                             End If
                         End If
 
                         If Not consumers Is Nothing AndAlso Not consumers.Trim = "" Then
-                            Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, "Consumers", consumers, component)
+                            PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, "Consumers", consumers, component)
                         End If
 
                         ' Not used at all...
                         If Not redirectArgument Is Nothing AndAlso Not redirectArgument.Trim = "" Then
-                            Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, "RedirectArgument", redirectArgument, component)
+                            PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, "RedirectArgument", redirectArgument, component)
                         End If
 
                         If Not toolTip Is Nothing AndAlso Not toolTip.Trim = "" Then
-                            Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, "ToolTip", toolTip, component)
+                            PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, "ToolTip", toolTip, component)
                         End If
 
                         If Not visible Then
                             ' IDE -> Cannot distinguish between DNA/DRT compositor and others. Defer everything to procedural input/output code for now.
-                            Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, "Visible", Boolean.FalseString, component)
+                            PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, "Visible", Boolean.FalseString, component)
                         End If
                     End If
                 ElseIf buttonType = "Button" Then
@@ -1460,48 +1460,48 @@ Namespace Designer
 
                             ' New button , old button with file attribute 
                             ' Create compositor
-                            Global.PanelBinder.CreateCompositor(buttonName, "Button", component)
-                            Global.PanelBinder.CreateOrUpdateCompositorAttribute(buttonName, "Layout", menuItemLayoutPath.Replace("/", "\"), component)
+                            PanelBinder.CreateCompositor(buttonName, "Button", component)
+                            PanelBinder.CreateOrUpdateCompositorAttribute(buttonName, "Layout", menuItemLayoutPath.Replace("/", "\"), component)
 
                             ' If compositor exists, preserve user customizations, else add the properties from G4X 
                             ' Set with default values each time
                             If Not text Is Nothing AndAlso Not text.Trim = "" Then
-                                Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, String.Format("{0}-{1}", "Button", "Text"), text, component)
+                                PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, String.Format("{0}-{1}", "Button", "Text"), text, component)
                             End If
 
                             If Not redirectURL Is Nothing AndAlso Not redirectURL.Trim = "" Then
-                                Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, String.Format("{0}-{1}", "Button", "RedirectURL"), redirectURL, component)
+                                PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, String.Format("{0}-{1}", "Button", "RedirectURL"), redirectURL, component)
                             End If
 
                             If Not compoenntExists Then
                                 If Not causesValidation Is Nothing AndAlso Not causesValidation.Trim = "" Then
-                                    Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, String.Format("{0}-{1}", "Button", "CausesValidation"), causesValidation, component)
+                                    PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, String.Format("{0}-{1}", "Button", "CausesValidation"), causesValidation, component)
                                 End If
 
                                 If Not commandName Is Nothing AndAlso Not commandName.Trim = "" Then
-                                    Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, String.Format("{0}-{1}", "Button", "CommandName"), commandName, component)
+                                    PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, String.Format("{0}-{1}", "Button", "CommandName"), commandName, component)
 
                                     If createEvents Then
-                                        Global.PanelBinder.BindEvents(buttonName, "Button", consumerName, consumerType, False, component)
+                                        PanelBinder.BindEvents(buttonName, "Button", consumerName, consumerType, False, component)
                                     End If
                                 End If
 
                                 If Not consumers Is Nothing AndAlso Not consumers.Trim = "" Then
-                                    Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, String.Format("{0}-{1}", "Button", "Consumers"), consumers, component)
+                                    PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, String.Format("{0}-{1}", "Button", "Consumers"), consumers, component)
                                 End If
 
                                 ' Not used at all...
                                 If Not redirectArgument Is Nothing AndAlso Not redirectArgument.Trim = "" Then
-                                    Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, String.Format("{0}-{1}", "Button", "RedirectArgument"), redirectArgument, component)
+                                    PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, String.Format("{0}-{1}", "Button", "RedirectArgument"), redirectArgument, component)
                                 End If
 
                                 If Not toolTip Is Nothing AndAlso Not toolTip.Trim = "" Then
-                                    Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, String.Format("{0}-{1}", "Button", "ToolTip"), toolTip, component)
+                                    PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, String.Format("{0}-{1}", "Button", "ToolTip"), toolTip, component)
                                 End If
 
                                 If Not visible Then
                                     ' IDE -> Cannot distinguish between DNA/DRT compositor and others. Defer everything to procedural input/output code for now.
-                                    Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, "Visible", Boolean.FalseString, component)
+                                    PanelBinder.CreateOrUpdateCompositorPassthroughAttribute(buttonName, "Visible", Boolean.FalseString, component)
                                 End If
                             End If
 
@@ -1521,7 +1521,7 @@ Namespace Designer
                             If Not File.Exists(cdfPath) Then
                                 ' Create it
                                 Dim buttonCdf As ComponentDefinition = PanelBuilder.CreateComponent(baseName, pageName, applicationSubDirectory, directoryName, moduleName, description)
-                                Global.PanelBinder.CreateCompositor("Button", "LinkButton", buttonCdf)
+                                PanelBinder.CreateCompositor("Button", "LinkButton", buttonCdf)
 
                                 Dim rootButton As LanrodexRootElement
                                 Dim parserButton As FastImlParser
@@ -1541,7 +1541,7 @@ Namespace Designer
                                         End If
                                     End If
 
-                                    Global.PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("Button", "CssClass", cssClass, buttonCdf)
+                                    PanelBinder.CreateOrUpdateCompositorPassthroughAttribute("Button", "CssClass", cssClass, buttonCdf)
                                 End If
 
                                 buttonCdf.PrintToFile(cdfPath)

@@ -203,7 +203,7 @@ Class ReservedWords
                     localSuffix = suffixName.InnerText
                 End If
 
-                Dim w As New Global.Word(wordName.InnerText, localMapTo, localPrefix, localSuffix)
+                Dim w As New Global.GalvaVik.Word(wordName.InnerText, localMapTo, localPrefix, localSuffix)
                 ' Keys are invariant upper case, so lookups ignore case and a later duplicate
                 ' replaces the earlier one.
                 If WordList.ContainsKey(StringUtils.InvariantUCase(wordName.InnerText)) Then
@@ -233,7 +233,7 @@ Class ReservedWords
     Friend Function GetFinalName(ByVal wordName As String) As String
         Dim newWordName As String = wordName
         If (WordList.ContainsKey(StringUtils.InvariantUCase(newWordName))) Then
-            Dim foundWord As Global.Word = CType(WordList.Item(StringUtils.InvariantUCase(newWordName)), Global.Word)
+            Dim foundWord As Global.GalvaVik.Word = CType(WordList.Item(StringUtils.InvariantUCase(newWordName)), Global.GalvaVik.Word)
             ' A blank MapTo keeps the original name.
             If (Not foundWord.MapTo Is Nothing AndAlso foundWord.MapTo.Trim() <> "") Then
                 newWordName = foundWord.MapTo
