@@ -378,9 +378,9 @@ Public Class MenuTransformCodeGen
 
 
         Try
-            cbf = New Designer.Cdf.ComponentDefinition(CBFLayoutFile)
+            cbf = New GalvaVik.Designer.Cdf.ComponentDefinition(CBFLayoutFile)
             If cbf IsNot Nothing Then
-                Dim cbfNew As New Designer.Cdf.ComponentDefinition
+                Dim cbfNew As New GalvaVik.Designer.Cdf.ComponentDefinition
                 Dim compSubGrpList As IDictionary = cbfNew.GetSubComponentAttributeGroups(FileUtils.ReadTextFile(CBFLayoutFile, False))
                 Dim SubGroups As IEnumerator = compSubGrpList.Keys.GetEnumerator()
 

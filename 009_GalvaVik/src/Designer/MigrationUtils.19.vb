@@ -445,12 +445,12 @@ Partial Class MigrationUtils
     Friend Sub MigrateBusinessLayer_10_0_0()
         ' Only tables currently linked in the schema are processed; a missing class file is
         ' skipped.
-        Dim tables As List(Of Designer.SchemaManagement.XmlTableDefinition) = Designer.SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinitions(False)
+        Dim tables As List(Of GalvaVik.Designer.SchemaManagement.XmlTableDefinition) = GalvaVik.Designer.SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinitions(False)
         Dim codeLang As System.Management.CodeLanguage = AppInfoSettings.Current.GetCodeLanguageFromString()
         Dim tname As String
 
-        For Each t As Designer.SchemaManagement.XmlTableDefinition In tables
-            tname = Designer.DataAccessGenerator.GetBusinessLayerDir() & NamingPolicy.GetTableAccessClassFileName(t.TableName, codeLang)
+        For Each t As GalvaVik.Designer.SchemaManagement.XmlTableDefinition In tables
+            tname = GalvaVik.Designer.DataAccessGenerator.GetBusinessLayerDir() & NamingPolicy.GetTableAccessClassFileName(t.TableName, codeLang)
             If File.Exists(tname) Then
                 If TestMode Then
                     If Not PageUtils.IsWriteAllowed(tname, False, False, "saved", False) Then

@@ -311,8 +311,8 @@ Partial Friend Class MigrationUtils
         ShowCreatedMessage(globalResourcesDirectory)
 
         'Copy resx file to App_GlobalResources
-        Dim resxFiles() As IO.FileInfo = FileUtils.FindFiles(New DirectoryInfo(_appPath & "\Bin"), ApplicationFunctions.GetApplicationName & "*.resx", False)
-        Dim resxFile As IO.FileInfo
+        Dim resxFiles() As System.IO.FileInfo = FileUtils.FindFiles(New DirectoryInfo(_appPath & "\Bin"), ApplicationFunctions.GetApplicationName & "*.resx", False)
+        Dim resxFile As System.IO.FileInfo
         Dim sourceResxFile As String
         Dim destResxFile As String
 
@@ -543,13 +543,13 @@ Partial Friend Class MigrationUtils
     ''' Example: Orders.aspx gives fileName Orders and the controls file Orders.controls.vb. The
     ''' code-behind names go through GetSafeCodeBehindClassName.
     ''' </summary>
-    Private Sub MigrateLayoutClassFiles(ByVal htmlFilesToMigrate As IO.FileInfo())
+    Private Sub MigrateLayoutClassFiles(ByVal htmlFilesToMigrate As System.IO.FileInfo())
         ' No leading dot; the dots are added where the names are built.
         Dim expectedCodeExt As String = "vb"
         Dim codeLang As CodeLanguage = AppInfoSettings.Current.GetCodeLanguageFromString
         If codeLang = CodeLanguage.CSharp Then expectedCodeExt = "cs"
 
-        Dim fi As IO.FileInfo
+        Dim fi As System.IO.FileInfo
         Dim controlsFileName As String
         Dim controlsFilePath As String
         Dim controlsFileBkpPath As String
@@ -602,11 +602,11 @@ Partial Friend Class MigrationUtils
 #Region "Files/directories content modifications"
 
     'replacement for ":" should not occur in xmlfiles, and shouldn't occur in cs file because that is done by cdf. 
-    Private Sub MigrateHTMLFilesToVS2005(ByVal htmlFilesToMigrate() As IO.FileInfo)
+    Private Sub MigrateHTMLFilesToVS2005(ByVal htmlFilesToMigrate() As System.IO.FileInfo)
         ' Converts the key-capture tags in each page or control file. The begin tags and end tags
         ' are handled in two passes on the same builder, and the file is rewritten only when a
         ' pass reports a change.
-        Dim fi As IO.FileInfo
+        Dim fi As System.IO.FileInfo
         Dim xmlFilePath As String
         Dim changed As Boolean
         Dim fileContentBldr As System.Text.StringBuilder

@@ -3,6 +3,7 @@ Imports GalvaVik.Designer.Cdf
 Imports GalvaVik.Designer.Cdf.Constants
 Imports GalvaVik.Designer.Cdf.Generated
 Imports GalvaVik.Designer.Cdf.Utility
+Imports ComponentDefinition = GalvaVik.Designer.Cdf.ComponentDefinition
 
 Namespace Designer
 
@@ -472,23 +473,23 @@ CreatePageSizeText:
       theme = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, DeviceSizeEnum.Large))
 
       ' Target folders are created first so every move below has a destination.
-      Dim newFolder As String = IO.Path.Combine(_appPath, "Header & Footer")
-      If IO.Directory.Exists(newFolder) = False Then
-        IO.Directory.CreateDirectory(newFolder)
+      Dim newFolder As String = System.IO.Path.Combine(_appPath, "Header & Footer")
+      If System.IO.Directory.Exists(newFolder) = False Then
+        System.IO.Directory.CreateDirectory(newFolder)
       End If
 
-      newFolder = IO.Path.Combine(_appPath, "Menu Panels")
-      If IO.Directory.Exists(newFolder) = False Then
-        IO.Directory.CreateDirectory(newFolder)
+      newFolder = System.IO.Path.Combine(_appPath, "Menu Panels")
+      If System.IO.Directory.Exists(newFolder) = False Then
+        System.IO.Directory.CreateDirectory(newFolder)
       End If
 
-      newFolder = IO.Path.Combine(_appPath, "Shared")
-      If IO.Directory.Exists(newFolder) = False Then
-        IO.Directory.CreateDirectory(newFolder)
+      newFolder = System.IO.Path.Combine(_appPath, "Shared")
+      If System.IO.Directory.Exists(newFolder) = False Then
+        System.IO.Directory.CreateDirectory(newFolder)
       End If
 
       ' get all the files from folderToRenameIn
-      folderToRenameIn = IO.Directory.GetFiles(IO.Path.Combine(_appPath, "OtherComponents"))
+      folderToRenameIn = System.IO.Directory.GetFiles(System.IO.Path.Combine(_appPath, "OtherComponents"))
 
       For Each componentFile In folderToRenameIn
 
@@ -580,11 +581,11 @@ CreatePageSizeText:
             Dim newString As String
 
             'fix up the InputFileReplace.txt file
-            oldString = System.IO.Path.GetFileName(IO.Path.GetDirectoryName(componentFile)) & "\" & _
+            oldString = System.IO.Path.GetFileName(System.IO.Path.GetDirectoryName(componentFile)) & "\" & _
                         System.IO.Path.GetFileNameWithoutExtension(componentFile)
             ' newFilename now holds the moved layout path. This pair therefore maps, for example,
             ' "OtherComponents\Header-Blue" to "Header & Footer\Header".
-            newString = System.IO.Path.GetFileName(IO.Path.GetDirectoryName(newFilename)) & "\" & _
+            newString = System.IO.Path.GetFileName(System.IO.Path.GetDirectoryName(newFilename)) & "\" & _
                         System.IO.Path.GetFileNameWithoutExtension(newFilename)
             Dim replacement As New DictionaryEntry(oldString, newString)
             ' Pairs run from the most specific form (folder\name) to the shortest ("." & name).
@@ -664,9 +665,9 @@ CreatePageSizeText:
             Dim newString As String
 
             'fix up the InputFileReplace.txt file
-            oldString = System.IO.Path.GetFileName(IO.Path.GetDirectoryName(componentFile)) & "\" & _
+            oldString = System.IO.Path.GetFileName(System.IO.Path.GetDirectoryName(componentFile)) & "\" & _
                         System.IO.Path.GetFileNameWithoutExtension(componentFile)
-            newString = System.IO.Path.GetFileName(IO.Path.GetDirectoryName(newFilename)) & "\" & _
+            newString = System.IO.Path.GetFileName(System.IO.Path.GetDirectoryName(newFilename)) & "\" & _
                         System.IO.Path.GetFileNameWithoutExtension(newFilename)
             Dim replacement As New DictionaryEntry(oldString, newString)
             arrayForNameReplacement.Add(replacement)
@@ -745,12 +746,12 @@ CreatePageSizeText:
 
       Next componentFile
 
-      ShowMigrationMessage("Copied the content of " & IO.Path.Combine(_appPath, "OtherComponents") & " into " & IO.Path.Combine(_appPath, "Shared"))
+      ShowMigrationMessage("Copied the content of " & System.IO.Path.Combine(_appPath, "OtherComponents") & " into " & System.IO.Path.Combine(_appPath, "Shared"))
 
       ' The folder is deleted together with anything still in it, including files whose content
       ' came back as Nothing and so were not moved.
-      DeleteDirectory(IO.Path.Combine(_appPath, "OtherComponents"), True)
-      ShowMigrationMessage("Deleted the " & IO.Path.Combine(_appPath, "OtherComponents") & " directory.")
+      DeleteDirectory(System.IO.Path.Combine(_appPath, "OtherComponents"), True)
+      ShowMigrationMessage("Deleted the " & System.IO.Path.Combine(_appPath, "OtherComponents") & " directory.")
       Return arrayForNameReplacement
     End Function
 
@@ -759,13 +760,13 @@ CreatePageSizeText:
     ''' anything left, such as subfolders.
     ''' </summary>
     Private Sub CopyOtherPages()
-      Dim newFolder As String = IO.Path.Combine(_appPath, "Shared")
-      If IO.Directory.Exists(newFolder) = False Then
-        IO.Directory.CreateDirectory(newFolder)
+      Dim newFolder As String = System.IO.Path.Combine(_appPath, "Shared")
+      If System.IO.Directory.Exists(newFolder) = False Then
+        System.IO.Directory.CreateDirectory(newFolder)
       End If
 
       ' get all the files from OtherPages
-      Dim folderToRenameIn As String() = IO.Directory.GetFiles(IO.Path.Combine(_appPath, "OtherPages"))
+      Dim folderToRenameIn As String() = System.IO.Directory.GetFiles(System.IO.Path.Combine(_appPath, "OtherPages"))
 
       Dim componentFile As String
       For Each componentFile In folderToRenameIn
@@ -775,8 +776,8 @@ CreatePageSizeText:
 
       Next componentFile
 
-      ShowMigrationMessage("Copied the content of " & IO.Path.Combine(_appPath, "OtherPages") & " to " & IO.Path.Combine(_appPath, "Shared"))
-      DeleteDirectory(IO.Path.Combine(_appPath, "OtherPages"), True)
+      ShowMigrationMessage("Copied the content of " & System.IO.Path.Combine(_appPath, "OtherPages") & " to " & System.IO.Path.Combine(_appPath, "Shared"))
+      DeleteDirectory(System.IO.Path.Combine(_appPath, "OtherPages"), True)
     End Sub
 
 #End Region

@@ -21,6 +21,7 @@ Imports GalvaVik.Designer.Components
 Imports GalvaVik.Designer.Cdf.Generated
 Imports GalvaVik.Common
 Imports DotNetMagic.Controls
+Imports ComponentDefinition = GalvaVik.Designer.Cdf.ComponentDefinition
 
 Namespace Designer
 	Partial Class MigrationUtils

@@ -3,6 +3,7 @@ Imports System.IO
 Imports GalvaVik.Designer.Cdf
 Imports System.Collections.Generic
 Imports BaseClasses.Configuration
+Imports BaseClasses.Utils
 
 Namespace Designer
 
@@ -499,7 +500,7 @@ Namespace Designer
 
         Friend Shared Function GetTableAccessTypeName(ByVal tableName As String) As String
             Dim appType As SharedUtils.ApplicationProjectType
-            Dim projtype = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, String.Empty, Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim projtype = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, String.Empty, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
             appType = SharedUtils.GetAppTypeNum(projtype)
             If AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v4_5 OrElse _
                 AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v4_0 OrElse _
@@ -704,9 +705,9 @@ Namespace Designer
         Friend Shared Function GetColumnCodeName(ByVal tableName As String, ByVal columnName As String) As String
 
             Try
-                Dim column As Data.BaseColumn
+                Dim column As BaseClasses.Data.BaseColumn
                 Dim load As TableDefinitionLoader = CacheUtils.GetTableDefinitionLoader("primary")
-                Dim table As Data.TableDefinition = load.GetTableDefinition(tableName)
+                Dim table As BaseClasses.Data.TableDefinition = load.GetTableDefinition(tableName)
                 column = table.ColumnList.GetByAnyName(columnName)
                 Return GetColumnIdentifier(column)
             Catch ex As Exception
@@ -714,9 +715,9 @@ Namespace Designer
             End Try
         End Function
 
-        Friend Shared Function GetColumnCodeName(ByVal table As Data.TableDefinition, ByVal columnName As String) As String
+        Friend Shared Function GetColumnCodeName(ByVal table As BaseClasses.Data.TableDefinition, ByVal columnName As String) As String
             Try
-                Dim column As Data.BaseColumn
+                Dim column As BaseClasses.Data.BaseColumn
                 column = table.ColumnList.GetByAnyName(columnName)
                 Return GetColumnIdentifier(column)
             Catch ex As Exception
@@ -725,7 +726,7 @@ Namespace Designer
         End Function
 
 
-        Friend Shared Function GetColumnIdentifier(ByVal col As Data.BaseColumn) As String
+        Friend Shared Function GetColumnIdentifier(ByVal col As BaseClasses.Data.BaseColumn) As String
             ' Gets a column identifier that is one-to-one with the Column and has been
             ' cached against the table definition.
             Dim identifiers As Hashtable = GetColumnIdentifiers(col.TableDefinition)
@@ -735,13 +736,13 @@ Namespace Designer
             Return ident
         End Function
 
-        Friend Shared Function GetColumnIdentifiers(ByVal td As Data.TableDefinition) As Hashtable
+        Friend Shared Function GetColumnIdentifiers(ByVal td As BaseClasses.Data.TableDefinition) As Hashtable
             ' The initial capacity is 1.5 times the column count, e.g. 15 for 10 columns.
             Dim byCol As New Hashtable(CInt(1.5 * CDbl(td.ColumnList.Count)))
             'one hashtable for fast Column->ID lookup
             Dim byID As New Hashtable(CInt(1.5 * CDbl(td.ColumnList.Count)))
             'and another for fast ID->Column lookup (for detecting duplicates)
-            For Each col As Data.BaseColumn In td.ColumnList
+            For Each col As BaseClasses.Data.BaseColumn In td.ColumnList
                 Dim ident As String = DeriveSuggestedColumnIdentifier(col)
                 ' Each column is checked only against identifiers given to earlier columns. The
                 ' first column keeps the plain name and later ones get numbers, so reordering
@@ -758,12 +759,12 @@ Namespace Designer
             Return byCol
         End Function
 
-        Private Shared Function DeriveSuggestedColumnIdentifier(ByVal col As Data.BaseColumn) As String
+        Private Shared Function DeriveSuggestedColumnIdentifier(ByVal col As BaseClasses.Data.BaseColumn) As String
             If IsNothing(col) Then
                 Throw New ArgumentNullException("col")
             End If
 
-            Dim isVirtColumn As Boolean = (col.TableDefinition.TableType = Data.TableDefinition.TableTypes.VirtualTable)
+            Dim isVirtColumn As Boolean = (col.TableDefinition.TableType = BaseClasses.Data.TableDefinition.TableTypes.VirtualTable)
             Dim suggestedIdentifier As String
             If (isVirtColumn) Then
                 ' Virtual-table columns are suggested as internal name plus the table part of the
@@ -783,7 +784,7 @@ Namespace Designer
             Return internalName
         End Function
 
-        Private Shared Function DeriveColumnIdentifier(ByVal col As Data.BaseColumn) As String
+        Private Shared Function DeriveColumnIdentifier(ByVal col As BaseClasses.Data.BaseColumn) As String
             If IsNothing(col) Then
                 Throw New ArgumentNullException("col")
             End If
@@ -793,7 +794,7 @@ Namespace Designer
         End Function
 
         Private Shared Function DeriveColumnIdentifier(ByVal suggestedIdentifier As String) As String
-            Return Data.BaseColumn.GetVbName(suggestedIdentifier)
+            Return BaseClasses.Data.BaseColumn.GetVbName(suggestedIdentifier)
         End Function
 
         Private Shared Function DeriveColumnIdentifier(ByVal suggestedIdentifier As String, ByVal reservedIdentifiers As Hashtable, ByVal maxAttempts As Integer) As String

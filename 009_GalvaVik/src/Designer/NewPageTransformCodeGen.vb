@@ -8,6 +8,8 @@ Imports GalvaVik.Designer.SchemaManagement
 Imports GalvaVik.Designer
 
 Imports Parser
+Imports XmlTableDefinition = GalvaVik.Designer.SchemaManagement.XmlTableDefinition
+Imports ForeignKey = GalvaVik.Designer.SchemaManagement.ForeignKey
 
 Namespace Designer
     ''' <summary>

@@ -399,7 +399,7 @@ Namespace Designer
         ''' The list is set before Initialise, so names requested through this instance while it is
         ''' being built are checked against, and added to, the caller's table.
         ''' </summary>
-        Friend Sub New(ByVal pageInfo As DesignerUI.PageBuilder.PageInfo, ByVal compDefinition As GalvaVik.Designer.Cdf.ComponentDefinition, ByVal MasterDictionary As Hashtable, ByVal deviceSize As Constants.DeviceSizeEnum)
+        Friend Sub New(ByVal pageInfo As GalvaVik.Designer.PageBuilder.PageInfo, ByVal compDefinition As GalvaVik.Designer.Cdf.ComponentDefinition, ByVal MasterDictionary As Hashtable, ByVal deviceSize As Constants.DeviceSizeEnum)
             SetUniqueNameList(MasterDictionary)
             Initialise(pageInfo, compDefinition, deviceSize)
         End Sub
@@ -496,7 +496,7 @@ Namespace Designer
             Return Nothing
         End Function
         ' This is the constructor that does initialisation from the page info classes.
-        Friend Sub Initialise(ByVal pageInfo As DesignerUI.PageBuilder.PageInfo, ByVal compDefinition As GalvaVik.Designer.Cdf.ComponentDefinition, ByVal deviceSize As Constants.DeviceSizeEnum)
+        Friend Sub Initialise(ByVal pageInfo As GalvaVik.Designer.PageBuilder.PageInfo, ByVal compDefinition As GalvaVik.Designer.Cdf.ComponentDefinition, ByVal deviceSize As Constants.DeviceSizeEnum)
 
             If pageInfo Is Nothing Then
                 Exit Sub

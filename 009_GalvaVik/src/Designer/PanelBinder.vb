@@ -897,7 +897,7 @@ Friend Class PanelBinder
             End If
         Else
             ' set edit mode attributes
-            CreateOrUpdateCompositorPassthroughAttribute(name, "URL", Designer.NamingPolicy.GetClassName(tableName), component)
+            CreateOrUpdateCompositorPassthroughAttribute(name, "URL", GalvaVik.Designer.NamingPolicy.GetClassName(tableName), component)
 
             ' remove ModeId from edit panel
             If compositor.IsPropertyExists(ComponentAttributeVirtualId, False) Then
@@ -1159,7 +1159,7 @@ Friend Class PanelBinder
             Dim hasFKs As Boolean = False
 
             ' Only explicit foreign keys lead to a DropDownList.
-            hasFKs = colDef.GetForeignKeys(False, Designer.SchemaManagement.ForeignKey.ForeignKeyType.Explicit).Count > 0
+            hasFKs = colDef.GetForeignKeys(False, GalvaVik.Designer.SchemaManagement.ForeignKey.ForeignKeyType.Explicit).Count > 0
 
             existingDisplayStyle = GetFieldValueDisplayStyle(colDef.Type, hasFKs, colDef.Constraint, editable)
 
@@ -1324,7 +1324,7 @@ Friend Class PanelBinder
             End If
 
             ' set popup attributes with defaults
-            Dim defPopupThreshold As String = Designer.AppInfoSettings.Current.GetOptionString("DisplayPopupThreshold", "GeneralAppOptions/TextControls", "", Cdf.Constants.DeviceSizeEnum.Large)
+            Dim defPopupThreshold As String = GalvaVik.Designer.AppInfoSettings.Current.GetOptionString("DisplayPopupThreshold", "GeneralAppOptions/TextControls", "", Cdf.Constants.DeviceSizeEnum.Large)
             Dim defFieldMaxLength As String = ""
             Dim mobileDefFieldMaxLength As String
             If DeviceSize = Cdf.Constants.DeviceSizeEnum.Small Then
@@ -3473,8 +3473,8 @@ Friend Class PanelBinder
         '     If the display name has the same display name as the defaultTable.field name convert,
         '     then assign the default name
         ' Note that this is a dirty hack to avoid empty labels names when converting to Tabular layout.
-        If displayName Is Nothing OrElse (displayName.Equals(Designer.CommonUtils.ConvertDBNameToUIName(colDef.UniqueName, True)) OrElse displayName.Equals(colDef.DefaultUiName)) Then
-            Return "%LANRODEX_DEFAULT%" + Designer.NamingPolicy.SubstituteNonAlphaNumericSpace(colDef.TableDef.TableName, "_"c) + "%" + colDef.UniqueName
+        If displayName Is Nothing OrElse (displayName.Equals(GalvaVik.Designer.CommonUtils.ConvertDBNameToUIName(colDef.UniqueName, True)) OrElse displayName.Equals(colDef.DefaultUiName)) Then
+            Return "%LANRODEX_DEFAULT%" + GalvaVik.Designer.NamingPolicy.SubstituteNonAlphaNumericSpace(colDef.TableDef.TableName, "_"c) + "%" + colDef.UniqueName
         Else
             Return displayName
         End If

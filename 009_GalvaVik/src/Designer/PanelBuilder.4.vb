@@ -18,6 +18,7 @@ Imports SchemaUtils = GalvaVik.Designer.SchemaUtils
 Imports PageUtils = GalvaVik.DesignerUI.PageBuilder.PageUtils
 Imports SharedUtils = GalvaVik.Designer.SharedUtils
 Imports CommonUtils = GalvaVik.Designer.CommonUtils
+Imports ComponentDefinition = GalvaVik.Designer.Cdf.ComponentDefinition
 
 
 Namespace Designer

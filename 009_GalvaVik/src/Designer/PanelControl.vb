@@ -1114,7 +1114,7 @@ Namespace Designer
 #Region " Initialise "
 
         ' Populate the panelcontrol with information from the RecordInfo passed in
-        Friend Sub Initialise(ByVal recInfo As PageBuilder.RecordInfo, ByVal pgDef As PageDefinition, ByVal compDefinition As Cdf.ComponentDefinition)
+        Friend Sub Initialise(ByVal recInfo As DesignerUI.PageBuilder.RecordInfo, ByVal pgDef As PageDefinition, ByVal compDefinition As Cdf.ComponentDefinition)
             ' 1. if recInfo is Nothing return
             If recInfo Is Nothing OrElse recInfo.IsPlaceHolder Then
                 Return
@@ -1144,7 +1144,7 @@ Namespace Designer
 
                 ' Needs StyleName from the call above. When the panel path matched none of the
                 ' known names, StyleName keeps its earlier value, which is None for a new panel.
-                Dim panelPrototype As PanelControl = PageBuilder.PageUtils.GetPanelProtoTypeForStyle(Me.StyleName)
+                Dim panelPrototype As PanelControl = DesignerUI.PageBuilder.PageUtils.GetPanelProtoTypeForStyle(Me.StyleName)
 
                 Me.AboveTableFilterButtonName = recInfo.AboveTableFilterButtonName
                 ' Only a blank button name from the record gets a generated one; a non-blank name
@@ -1346,7 +1346,7 @@ Namespace Designer
 
         ' populate the panel header
         Private Function PopulatePanelHeader(ByVal tableDef As XmlTableDefinition, ByVal pageDef As PageDefinition, _
-            ByVal pnlHeaderProtoType As Designer.PanelHeader, ByVal recInfo As PageBuilder.RecordInfo) As PanelHeader
+            ByVal pnlHeaderProtoType As GalvaVik.Designer.PanelHeader, ByVal recInfo As DesignerUI.PageBuilder.RecordInfo) As PanelHeader
 
             ' 1. Get the panelheader respective to the prototype
 
@@ -1373,7 +1373,7 @@ Namespace Designer
         ' Initialises the Buttons that will go into this Panel From the PanelPrototype
         ' and the Recordinfo with which this Panel is being created
         '--------------------------------------------------------------------------------
-        Private Sub InitialiseButtons(ByVal buttonsProtoType As System.Array, ByVal recInfo As PageBuilder.RecordInfo, ByVal compDefinition As Designer.Cdf.ComponentDefinition, ByVal tableDef As XmlTableDefinition)
+        Private Sub InitialiseButtons(ByVal buttonsProtoType As System.Array, ByVal recInfo As DesignerUI.PageBuilder.RecordInfo, ByVal compDefinition As GalvaVik.Designer.Cdf.ComponentDefinition, ByVal tableDef As XmlTableDefinition)
 
             ' Builds Buttons by crossing the prototype buttons with the record's buttons. A record
             ' button is taken when three things hold: its action type text equals the prototype
@@ -1393,7 +1393,7 @@ Namespace Designer
                 For Each buttonCtrl As ButtonControl In buttonsProtoType
                     For iInd As Integer = 0 To recInfo.GetButtonsArray.Count - 1
 
-                        Dim btnInfo As PageBuilder.ButtonInfo = recInfo.GetButton(iInd)
+                        Dim btnInfo As DesignerUI.PageBuilder.ButtonInfo = recInfo.GetButton(iInd)
                         ' If button is not shown(in the dotnetproperties file) then do not add it to the button array
                         ' otherwise it will appear in all the html pages.
                         If Not (buttonCtrl.ButtonActionType.ToString().Equals(btnInfo.ButtonActionType.ToString())) _
@@ -1532,7 +1532,7 @@ Namespace Designer
 #Region " Initialise GrandTotals "
         ' Initialise GrandTotals information
         ' Need to do it separately because we need the FieldValues already populated
-        Private Sub InitialiseGrandTotals(ByVal recInfo As PageBuilder.RecordInfo)
+        Private Sub InitialiseGrandTotals(ByVal recInfo As DesignerUI.PageBuilder.RecordInfo)
             ' Emits one grand total per FieldValue in the same order, so totals line up with the
             ' value columns. A field without a configured total gets a "&nbsp;" placeholder.
             ' FieldValues must not be Nothing here, since Length is read directly. When the record
@@ -1549,11 +1549,11 @@ Namespace Designer
 
                 If recInfo.GetGrandTotalsArray.Count <> 0 Then
                     Dim grandTotals As New ArrayList
-                    For Each fieldValue As Designer.FieldValueControl In Me.FieldValues
-                        Dim grandTotal As New Designer.GrandTotalControl
+                    For Each fieldValue As GalvaVik.Designer.FieldValueControl In Me.FieldValues
+                        Dim grandTotal As New GalvaVik.Designer.GrandTotalControl
                         ' Matched by the field's table and field name. A found total stores its
                         ' own alias as the table, while the placeholder uses Me.TableName.
-                        Dim infoGrandTotal As PageBuilder.GrandTotalInfo = recInfo.GetGrandTotal(fieldValue.TableName, fieldValue.FieldName)
+                        Dim infoGrandTotal As DesignerUI.PageBuilder.GrandTotalInfo = recInfo.GetGrandTotal(fieldValue.TableName, fieldValue.FieldName)
                         If Not IsNothing(infoGrandTotal) Then
                             grandTotal.FieldName = infoGrandTotal.FieldName
                             grandTotal.Name = infoGrandTotal.Name
@@ -1568,7 +1568,7 @@ Namespace Designer
                     Next
 
                     If Not grandTotals Is Nothing AndAlso grandTotals.Count <> 0 Then
-                        Me.GrandTotals = CType(grandTotals.ToArray(GetType(Designer.GrandTotalControl)), Designer.GrandTotalControl())
+                        Me.GrandTotals = CType(grandTotals.ToArray(GetType(GalvaVik.Designer.GrandTotalControl)), GalvaVik.Designer.GrandTotalControl())
                         Me.HasGrandTotals = True
                     Else
                         Me.HasGrandTotals = False
@@ -1585,7 +1585,7 @@ Namespace Designer
 
         ' Initialise PageTotals information
         ' Need to do it separately because we need the FieldValues already populated
-        Private Sub InitialisePageTotals(ByVal recInfo As PageBuilder.RecordInfo)
+        Private Sub InitialisePageTotals(ByVal recInfo As DesignerUI.PageBuilder.RecordInfo)
             ' Same scheme as InitialiseGrandTotals: one entry per FieldValue in order, "&nbsp;"
             ' shells for fields without a page total, and no change when the record has none.
             If recInfo Is Nothing Then
@@ -1600,9 +1600,9 @@ Namespace Designer
 
                 If recInfo.GetPageTotalsArray.Count <> 0 Then
                     Dim pageTotals As New ArrayList
-                    For Each fieldValue As Designer.FieldValueControl In Me.FieldValues
-                        Dim pageTotal As New Designer.PageTotalControl
-                        Dim infoPageTotal As PageBuilder.PageTotalInfo = recInfo.GetPageTotal(fieldValue.TableName, fieldValue.FieldName)
+                    For Each fieldValue As GalvaVik.Designer.FieldValueControl In Me.FieldValues
+                        Dim pageTotal As New GalvaVik.Designer.PageTotalControl
+                        Dim infoPageTotal As DesignerUI.PageBuilder.PageTotalInfo = recInfo.GetPageTotal(fieldValue.TableName, fieldValue.FieldName)
                         If Not IsNothing(infoPageTotal) Then
                             pageTotal.FieldName = infoPageTotal.FieldName
                             pageTotal.Name = infoPageTotal.Name
@@ -1617,7 +1617,7 @@ Namespace Designer
                     Next
 
                     If Not pageTotals Is Nothing AndAlso pageTotals.Count <> 0 Then
-                        Me.PageTotals = CType(pageTotals.ToArray(GetType(Designer.PageTotalControl)), Designer.PageTotalControl())
+                        Me.PageTotals = CType(pageTotals.ToArray(GetType(GalvaVik.Designer.PageTotalControl)), GalvaVik.Designer.PageTotalControl())
                         Me.HasPageTotals = True
                     Else
                         Me.HasPageTotals = False
@@ -1644,7 +1644,7 @@ Namespace Designer
                 ' With no resolver, DTDs and external entities named in the text are not fetched
                 ' while reading.
                 reader.XmlResolver = Nothing
-                Dim xmlSerial As New XmlSerializer(GetType(Designer.PanelControl))
+                Dim xmlSerial As New XmlSerializer(GetType(GalvaVik.Designer.PanelControl))
                 Dim pgDef As PanelControl = CType(xmlSerial.Deserialize(reader), PanelControl)
                 Return pgDef
             Catch
@@ -1681,7 +1681,7 @@ Namespace Designer
         ''' Builds QueryDefinition from the record's alias list and where clauses. It is created
         ''' only when at least one of the two has entries, and left untouched otherwise.
         ''' </summary>
-        Private Sub InitialiseQueryDef(ByVal recInfo As PageBuilder.RecordInfo)
+        Private Sub InitialiseQueryDef(ByVal recInfo As DesignerUI.PageBuilder.RecordInfo)
 
             If recInfo Is Nothing Then
                 Return
@@ -1743,12 +1743,12 @@ Namespace Designer
 
                         ' Set WhereClause
                         If whereClauses.Count <> 0 Then
-                            Me.QueryDefinition.WhereClause = DirectCast(whereClauses.ToArray(GetType(Designer.WhereClauseType)), WhereClauseType())
+                            Me.QueryDefinition.WhereClause = DirectCast(whereClauses.ToArray(GetType(GalvaVik.Designer.WhereClauseType)), WhereClauseType())
                         End If
 
                         ' Set TableAliases
                         If tableAlias.Count <> 0 Then
-                            Me.QueryDefinition.TableAliases = DirectCast(tableAlias.ToArray(GetType(Designer.AliasType)), AliasType())
+                            Me.QueryDefinition.TableAliases = DirectCast(tableAlias.ToArray(GetType(GalvaVik.Designer.AliasType)), AliasType())
                         End If
 
                     End If
@@ -1815,7 +1815,7 @@ Namespace Designer
 
         End Function
 
-        Private Sub InitialiseParentControl(ByVal scmgr As SchemaManager, ByVal recInfo As PageBuilder.RecordInfo)
+        Private Sub InitialiseParentControl(ByVal scmgr As SchemaManager, ByVal recInfo As DesignerUI.PageBuilder.RecordInfo)
 
             If recInfo Is Nothing Then
                 Return
@@ -1835,17 +1835,17 @@ Namespace Designer
 
 #Region " Search Working now "
 
-        Private Sub InitialiseSearch(ByVal recInfo As PageBuilder.RecordInfo, ByVal tableDef As XmlTableDefinition, ByVal pageDef As PageDefinition)
+        Private Sub InitialiseSearch(ByVal recInfo As DesignerUI.PageBuilder.RecordInfo, ByVal tableDef As XmlTableDefinition, ByVal pageDef As PageDefinition)
 
             ' recInfo must not be Nothing here. A search is kept only when it has at least one
             ' non-blank field, and a search whose Fields is Nothing is dropped. When none is kept,
             ' HasSearch goes False but SearchControls keeps its earlier value.
             Dim searchs As New ArrayList
 
-            For Each srchInfo As PageBuilder.SearchInfo In recInfo.GetSearches()
+            For Each srchInfo As DesignerUI.PageBuilder.SearchInfo In recInfo.GetSearches()
 
                 ' Create a new PageSearchControl
-                Dim srchCtrlInformation As New Designer.PageSearchControl
+                Dim srchCtrlInformation As New GalvaVik.Designer.PageSearchControl
                 srchCtrlInformation.IsCaseSensitive = srchInfo.IsCaseSensitive
                 srchCtrlInformation.Name = srchInfo.Name
                 srchCtrlInformation.Operator = srchInfo.Operator
@@ -1881,7 +1881,7 @@ Namespace Designer
 
             Next
             If searchs.Count Then
-                Me.SearchControls = CType(searchs.ToArray(GetType(Designer.PageSearchControl)), Designer.PageSearchControl())
+                Me.SearchControls = CType(searchs.ToArray(GetType(GalvaVik.Designer.PageSearchControl)), GalvaVik.Designer.PageSearchControl())
                 Me.HasSearch = True
             Else
                 Me.HasSearch = False
@@ -1893,7 +1893,7 @@ Namespace Designer
 #Region " Initialise Filters General "
 
         'filter support for ref-param and ref-filter, xq filters
-        Private Sub InitialiseFilters(ByVal recInfo As PageBuilder.RecordInfo, ByVal TableDef As XmlTableDefinition, ByVal pageDef As PageDefinition)
+        Private Sub InitialiseFilters(ByVal recInfo As DesignerUI.PageBuilder.RecordInfo, ByVal TableDef As XmlTableDefinition, ByVal pageDef As PageDefinition)
 
             ' Each non-placeholder filter becomes a FilterControl. Style and type start as
             ' DropDownList and FieldFilter. A date column gives TextBox and DateFilter, and a
@@ -1901,10 +1901,10 @@ Namespace Designer
             ' case-sensitive text "PlaceholderFilter" anywhere in the name.
             Dim filterInfoList As New ArrayList
             Try
-                For Each fltrInfo As PageBuilder.FilterInfo In recInfo.GetFiltersArray
+                For Each fltrInfo As DesignerUI.PageBuilder.FilterInfo In recInfo.GetFiltersArray
                     ' skip all the place holder fields
                     If fltrInfo.Name.IndexOf("PlaceholderFilter") < 0 Then
-                        Dim flInfo As New Designer.FilterControl
+                        Dim flInfo As New GalvaVik.Designer.FilterControl
                         Dim ColDef As ColumnDefinition
 
                         If TableDef IsNot Nothing Then
@@ -1975,7 +1975,7 @@ Namespace Designer
                 ' When no filters were built, Filters keeps its earlier value and only HasFilter
                 ' is cleared.
                 If filterInfoList.Count Then
-                    Me.Filters = CType(filterInfoList.ToArray(GetType(Designer.FilterControl)), Designer.FilterControl())
+                    Me.Filters = CType(filterInfoList.ToArray(GetType(GalvaVik.Designer.FilterControl)), GalvaVik.Designer.FilterControl())
                     Me.HasFilter = True
                 Else
                     Me.HasFilter = False
@@ -2467,7 +2467,7 @@ Namespace Designer
             End If
             Dim panelName As String = System.IO.Path.GetFileNameWithoutExtension(FileUtils.GetFileName(PanelPath))
 
-            PageBuilder.PageUtils.ReplacePanelPath(panelName, pnlCtrl)
+            DesignerUI.PageBuilder.PageUtils.ReplacePanelPath(panelName, pnlCtrl)
             Select Case StringUtils.InvariantLCase(panelName)
                 Case "show table"
                     pnlCtrl.PanelPath = "Show Table.xml"
@@ -2540,7 +2540,7 @@ Namespace Designer
 
             'set PNC.StyleName
             Dim panelName As String = System.IO.Path.GetFileNameWithoutExtension(FileUtils.GetFileName(PanelPath))
-            PageBuilder.PageUtils.ReplacePanelPath(panelName, pnlCtrl)
+            DesignerUI.PageBuilder.PageUtils.ReplacePanelPath(panelName, pnlCtrl)
             Dim lowerPath As String = StringUtils.InvariantLCase(PanelPath)
             If lowerPath.IndexOf("show table - scrolling") >= 0 Then
                 pnlCtrl.StyleName = StyleNameEnum.ShowTable
@@ -2594,7 +2594,7 @@ Namespace Designer
         ''' Labels are looked up by Me.TableName, so TableName must be set before this runs. With no
         ''' field entries, FieldLabels, FieldValues and HasColumnHeaders are left as they were.
         ''' </summary>
-        Friend Sub InitialiseFields(ByVal recInfo As PageBuilder.RecordInfo, ByVal pgDef As PageDefinition, ByVal compDef As Cdf.ComponentDefinition, ByVal deviceSize As Designer.Cdf.Constants.DeviceSizeEnum)
+        Friend Sub InitialiseFields(ByVal recInfo As DesignerUI.PageBuilder.RecordInfo, ByVal pgDef As PageDefinition, ByVal compDef As Cdf.ComponentDefinition, ByVal deviceSize As GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum)
 
             If IsNothing(recInfo) Then
                 Return
@@ -2606,12 +2606,12 @@ Namespace Designer
             '  Iterate through all the fieldcolumns
             If recInfo.GetFieldValuesArray.Count() <> 0 Then
                 For i As Integer = 0 To recInfo.GetFieldValuesArray.Count() - 1
-                    Dim fldInfo As PageBuilder.FieldValueInfo = recInfo.GetFieldValueByIndex(i)
+                    Dim fldInfo As DesignerUI.PageBuilder.FieldValueInfo = recInfo.GetFieldValueByIndex(i)
                     If Not fldInfo Is Nothing Then
 
                         ' The defaults Literal, Default and Default stand unless the field's
                         ' compositor gives other values below.
-                        Dim fieldLabel As New Designer.FieldValueControl
+                        Dim fieldLabel As New GalvaVik.Designer.FieldValueControl
                         Dim schemaMgr As New SchemaManager(ApplicationFunctions.GetApplicationName())
                         Dim ptxTableDef As XmlTableDefinition = Nothing
                         Dim ptxColumnDef As ColumnDefinition = Nothing
@@ -2690,9 +2690,9 @@ Namespace Designer
 
                         FieldValueList.Add(fieldLabel)
 
-                        Dim lblInfo As PageBuilder.FieldLabelInfo = recInfo.GetFieldLabel(Me.TableName, fldInfo.FieldName)
+                        Dim lblInfo As DesignerUI.PageBuilder.FieldLabelInfo = recInfo.GetFieldLabel(Me.TableName, fldInfo.FieldName)
                         If Not lblInfo Is Nothing Then
-                            Dim fieldLabel2 As New Designer.FieldLabelControl
+                            Dim fieldLabel2 As New GalvaVik.Designer.FieldLabelControl
                             fieldLabel2.FieldName = lblInfo.FieldName
                             fieldLabel2.Hyperlink = lblInfo.Hyperlink
                             fieldLabel2.OrderSort = lblInfo.OrderSort
@@ -2701,7 +2701,7 @@ Namespace Designer
                             fieldLabel2.TableName = Me.TableName
                             FieldLabelList.Add(fieldLabel2)
                         Else
-                            Dim fieldLabel2 As New Designer.FieldLabelControl
+                            Dim fieldLabel2 As New GalvaVik.Designer.FieldLabelControl
                             fieldLabel2.FieldName = fldInfo.FieldName
                             fieldLabel2.Hyperlink = False
                             fieldLabel2.OrderSort = False
@@ -2716,14 +2716,14 @@ Namespace Designer
                     End If
                 Next
                 If FieldLabelList.Count() > 0 Then
-                    Me.FieldLabels = CType(FieldLabelList.ToArray(GetType(Designer.FieldLabelControl)), Designer.FieldLabelControl())
+                    Me.FieldLabels = CType(FieldLabelList.ToArray(GetType(GalvaVik.Designer.FieldLabelControl)), GalvaVik.Designer.FieldLabelControl())
                     Me.HasColumnHeaders = True
                 Else
                     Me.HasColumnHeaders = False
                 End If
 
                 If FieldValueList.Count() <> 0 Then
-                    Me.FieldValues = CType(FieldValueList.ToArray(GetType(Designer.FieldValueControl)), Designer.FieldValueControl())
+                    Me.FieldValues = CType(FieldValueList.ToArray(GetType(GalvaVik.Designer.FieldValueControl)), GalvaVik.Designer.FieldValueControl())
                 End If
             End If
         End Sub
@@ -2739,7 +2739,7 @@ Namespace Designer
         ' nested panels is the entire reverse from nested tables actually
         Friend Sub InitialiseFields(ByVal collst As ArrayList, ByVal pgDef As PageDefinition, ByVal panelPrototype As PanelControl, _
                                     ByVal AppInfoOptionPath As String, ByVal schemaMgr As SchemaManager, _
-                                    ByVal deviceSize As Designer.Cdf.Constants.DeviceSizeEnum, Optional ByVal useProtoFlg As Boolean = True)
+                                    ByVal deviceSize As GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum, Optional ByVal useProtoFlg As Boolean = True)
 
             ' Rebuilds labels and values for the given columns. Existing entries that match a
             ' column's UniqueName and table name are reused; the rest are built from the
@@ -2765,8 +2765,8 @@ Namespace Designer
 
             '  Prototypical elements [there is only one of these]
             '------------------------------
-            Dim fieldLabelPrototypeElement As Designer.FieldLabelControl
-            Dim FieldValuePrototypeElement As Designer.FieldValueControl
+            Dim fieldLabelPrototypeElement As GalvaVik.Designer.FieldLabelControl
+            Dim FieldValuePrototypeElement As GalvaVik.Designer.FieldValueControl
             If useProtoFlg Then
                 fieldLabelPrototypeElement = panelPrototype.FieldLabels(0)
                 FieldValuePrototypeElement = panelPrototype.FieldValues(0)
@@ -2779,7 +2779,7 @@ Namespace Designer
                 ' blanks.
                 Dim fieldInfo As ColumnDefinition = DirectCast(collst(0), ColumnDefinition)
                 For iCount As Integer = 1 To CInt(NumberOfColumns)
-                    Dim fieldLabel As New Designer.FieldLabelControl
+                    Dim fieldLabel As New GalvaVik.Designer.FieldLabelControl
                     fieldLabel.FieldName = ""
                     fieldLabel.Hyperlink = False
                     fieldLabel.OrderSort = False
@@ -2797,7 +2797,7 @@ Namespace Designer
                         Dim prototypeFldIndex As Integer = 0
                         Dim found As Boolean = False
                         While prototypeFldIndex < FieldLabels.Length
-                            Dim fldLabel As Designer.FieldLabelControl = FieldLabels(prototypeFldIndex)
+                            Dim fldLabel As GalvaVik.Designer.FieldLabelControl = FieldLabels(prototypeFldIndex)
                             ' If user unchecks the sort or hyperlink option in the popup menu then 
                             ' the option is changed in designed proto type and should not show up in the added record panel.
                             ' order sort NOT supported for mobile
@@ -2819,7 +2819,7 @@ Namespace Designer
                                 End If
                             End If
 
-                            Dim fieldLabel As New Designer.FieldLabelControl()
+                            Dim fieldLabel As New GalvaVik.Designer.FieldLabelControl()
                             ' For modern panels, HasSortableColumn is forced False only around the
                             ' Initialise call and restored afterwards, so the panel's own setting
                             ' is unchanged.
@@ -2857,7 +2857,7 @@ Namespace Designer
                     For Each fieldInfo As ColumnDefinition In collst
 
                         ' With FieldLabels Nothing, every label comes from the prototype.
-                        Dim pgFieldLabel As New Designer.FieldLabelControl
+                        Dim pgFieldLabel As New GalvaVik.Designer.FieldLabelControl
                         pgFieldLabel.Initialise(fieldInfo, Me, pgDef, fieldLabelPrototypeElement, useProtoFlg, True)
 
                         FieldLabelList.Add(pgFieldLabel)
@@ -2877,7 +2877,7 @@ Namespace Designer
                     Dim prototypeFldIndex As Integer = 0
                     Dim found As Boolean = False
                     While prototypeFldIndex < FieldValues.Length
-                        Dim fldValue As Designer.FieldValueControl = FieldValues(prototypeFldIndex)
+                        Dim fldValue As GalvaVik.Designer.FieldValueControl = FieldValues(prototypeFldIndex)
 
                         If fldValue.FieldName.Equals(fieldInfo.UniqueName) AndAlso fldValue.TableName.Equals(fieldInfo.TableDef.TableName) Then
                             FieldValueList.Add(fldValue)
@@ -2894,7 +2894,7 @@ Namespace Designer
                             ' while stepping through FieldValues, so with an empty FieldValues
                             ' array every column is created fresh.
                             If Not IsNothing(Me.ListOfFieldsInCustomProperty) Then
-                                For Each fldValue2 As Designer.FieldValueControl In Me.ListOfFieldsInCustomProperty
+                                For Each fldValue2 As GalvaVik.Designer.FieldValueControl In Me.ListOfFieldsInCustomProperty
                                     If fldValue2.FieldName.Equals(fieldInfo.UniqueName) AndAlso fldValue2.TableName.Equals(fieldInfo.TableDef.TableName) Then
                                         found = True
                                         Exit For
@@ -2908,7 +2908,7 @@ Namespace Designer
 
                     ' if fieldValue is already found in ListInCustomProperty(need to show image), don't initialise fldvalue from prototype
                     If Not found Then
-                        Dim fieldValue As New Designer.FieldValueControl
+                        Dim fieldValue As New GalvaVik.Designer.FieldValueControl
                         fieldValue.Initialise(fieldInfo, Me, pgDef, FieldValuePrototypeElement, fieldValueList1, fieldValueList2, AppInfoOptionPath, schemaMgr, useProtoFlg, True)
 
                         ' Add the field value here
@@ -2923,7 +2923,7 @@ Namespace Designer
                 '-----------------------------
                 For Each fieldInfo As ColumnDefinition In collst
 
-                    Dim fieldValue As New Designer.FieldValueControl
+                    Dim fieldValue As New GalvaVik.Designer.FieldValueControl
                     fieldValue.Initialise(fieldInfo, Me, pgDef, FieldValuePrototypeElement, fieldValueList1, fieldValueList2, AppInfoOptionPath, schemaMgr, useProtoFlg, True)
                     ' Add the field value here
                     FieldValueList.Add(fieldValue)
@@ -2936,18 +2936,18 @@ Namespace Designer
                 ' Table panels keep labels only with HasColumnHeaders. Otherwise the flag is set
                 ' False and the labels become an empty array, not Nothing.
                 If FieldLabelList.Count() <> 0 AndAlso HasColumnHeaders Then
-                    Me.FieldLabels = CType(FieldLabelList.ToArray(GetType(Designer.FieldLabelControl)), Designer.FieldLabelControl())
+                    Me.FieldLabels = CType(FieldLabelList.ToArray(GetType(GalvaVik.Designer.FieldLabelControl)), GalvaVik.Designer.FieldLabelControl())
                 Else
                     Me.HasColumnHeaders = False
-                    Me.FieldLabels = CType(New ArrayList().ToArray(GetType(Designer.FieldLabelControl)), Designer.FieldLabelControl())
+                    Me.FieldLabels = CType(New ArrayList().ToArray(GetType(GalvaVik.Designer.FieldLabelControl)), GalvaVik.Designer.FieldLabelControl())
                 End If
             Else
                 ' Other panels keep every built label unless the style is "No Labels".
                 If Me.PanelStyle <> "No Labels" Then
-                    Me.FieldLabels = CType(FieldLabelList.ToArray(GetType(Designer.FieldLabelControl)), Designer.FieldLabelControl())
+                    Me.FieldLabels = CType(FieldLabelList.ToArray(GetType(GalvaVik.Designer.FieldLabelControl)), GalvaVik.Designer.FieldLabelControl())
                 Else
                     ' empty fieldlabel list(no labels)
-                    Me.FieldLabels = CType(New ArrayList().ToArray(GetType(Designer.FieldLabelControl)), Designer.FieldLabelControl())
+                    Me.FieldLabels = CType(New ArrayList().ToArray(GetType(GalvaVik.Designer.FieldLabelControl)), GalvaVik.Designer.FieldLabelControl())
                 End If
             End If
 
@@ -3003,7 +3003,7 @@ Namespace Designer
             End If
             ' FieldValues is replaced only when the list has entries.
             If FieldValueList.Count() <> 0 Then
-                Me.FieldValues = CType(FieldValueList.ToArray(GetType(Designer.FieldValueControl)), Designer.FieldValueControl())
+                Me.FieldValues = CType(FieldValueList.ToArray(GetType(GalvaVik.Designer.FieldValueControl)), GalvaVik.Designer.FieldValueControl())
             End If
         End Sub
 

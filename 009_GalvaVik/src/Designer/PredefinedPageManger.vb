@@ -692,7 +692,7 @@ Namespace Designer
             Dim fkName As String
             For Each otoList In pageProps.PanelProps.OneToManyTablePropertiesLists
                 fkName = otoList.OneToManyForeignKey.Name
-                If fkName.ToUpper(Globalization.CultureInfo.InvariantCulture).Equals(oneToManyForeignKeyName.ToUpper(Globalization.CultureInfo.InvariantCulture)) Then
+                If fkName.ToUpper(System.Globalization.CultureInfo.InvariantCulture).Equals(oneToManyForeignKeyName.ToUpper(System.Globalization.CultureInfo.InvariantCulture)) Then
                     ' This list is selected; other lists keep their state.
                     otoList.Selected = True
                     Dim i As Integer
@@ -1485,7 +1485,7 @@ SKIP_TABLE_PROPERTIES:
             ' then cannot be rebuilt.
             expectedCheckSum = ""
             Try
-                Dim cdf As New Designer.Cdf.ComponentDefinition(cdfFilePath)
+                Dim cdf As New GalvaVik.Designer.Cdf.ComponentDefinition(cdfFilePath)
                 If cdf.IsSelfAttributeExisting("CheckSum") Then
                     expectedCheckSum = cdf.GetSelfAttribute("CheckSum", Nothing)
                 End If
@@ -1519,7 +1519,7 @@ SKIP_TABLE_PROPERTIES:
             actualCheckSum = GetCheckSum(CommonUtils.ReadTextFile(cdfFileName))
             expectedCheckSum = ""
             Try
-                Dim cdf As New Designer.Cdf.ComponentDefinition(cdfFilePath)
+                Dim cdf As New GalvaVik.Designer.Cdf.ComponentDefinition(cdfFilePath)
                 cdf.CreateOrUpdateSelfAttribute("CheckSum", actualCheckSum)
 
                 ' The XML is rewritten only when its text would change. Any error here is ignored.

@@ -77,7 +77,7 @@ Namespace Designer
                             ' are matched case-insensitively against spdb and spws.
                             If tg.TagType = Parser.TagType.UnknownTag Then
                                 'SPDB
-                                If Not tg.Name Is Nothing AndAlso tg.Name.Trim <> "" AndAlso tg.Name.ToLower(Globalization.CultureInfo.InvariantCulture) = _tagDB Then
+                                If Not tg.Name Is Nothing AndAlso tg.Name.Trim <> "" AndAlso tg.Name.ToLower(System.Globalization.CultureInfo.InvariantCulture) = _tagDB Then
                                     Dim spconn As New SPConnection
                                     If Not tg.Attributes(_name) Is Nothing Then
                                         spconn.ConnStringName = tg.Attributes(_name).Value
@@ -110,7 +110,7 @@ Namespace Designer
                                         End If
                                     End If
                                     _SPConnectionsList.Add(spconn)
-                                ElseIf Not tg.Name Is Nothing AndAlso tg.Name.Trim <> "" AndAlso tg.Name.ToLower(Globalization.CultureInfo.InvariantCulture) = _tagWS Then
+                                ElseIf Not tg.Name Is Nothing AndAlso tg.Name.Trim <> "" AndAlso tg.Name.ToLower(System.Globalization.CultureInfo.InvariantCulture) = _tagWS Then
                                     'sp web services
                                     Dim bIsDefault As Boolean = False
                                     ' An empty userName, password or domain switches to the

@@ -65,7 +65,7 @@ Namespace Designer
                 Dim Left As TableItem = CType(x, TableItem)
                 Dim Right As TableItem = CType(y, TableItem)
 
-                Dim Result As Integer = String.Compare(Left.Name, Right.Name, True, Globalization.CultureInfo.InvariantCulture)
+                Dim Result As Integer = String.Compare(Left.Name, Right.Name, True, System.Globalization.CultureInfo.InvariantCulture)
 
                 If Result <> 0 Then
                     Return Result

@@ -49,7 +49,7 @@ Partial Friend Class TableNamingPolicy
     ''' Rebuilds all naming state from the table definition files. Connections are reset before any
     ''' table is added, because Add resolves each table's server and database to a connection name.
     ''' </summary>
-    Friend Sub Restart(ByRef errs() As String)
+    Friend Sub Restart(ByRef errs() As String) Implements ITableNamingPolicy.Restart
 
         '***********************
         'TableCodeName
@@ -1034,7 +1034,7 @@ Partial Friend Class TableNamingPolicy
         Return result
     End Function
 
-    Public Function GetFieldDisplayText(ByVal tableUniqueName As String, ByVal field As String) As String
+    Public Function GetFieldDisplayText(ByVal tableUniqueName As String, ByVal field As String) As String Implements ITableNamingPolicy.GetFieldDisplayText
         If field = "" Then
             Return ""
         End If

@@ -1233,7 +1233,7 @@ Namespace Designer
 							componentDef.SetLayoutDefinition(layout, True)
 							' The component file is rewritten only when its content would actually
 							' change.
-							If Not PageBuilder.PageUtils.AreFileAndStringIdentical(cbfPath, componentDef.ToStrXml()) Then
+							If Not DesignerUI.PageBuilder.PageUtils.AreFileAndStringIdentical(cbfPath, componentDef.ToStrXml()) Then
 								componentDef.PrintToFile(cbfPath)
 							End If
 						End If

@@ -28,11 +28,11 @@ Namespace Designer
                 ' CreateDirectory also creates any missing parents of dirPath, and those are left
                 ' in place.
                 Dim scrDir As String = dirPath & "\_DesignerTempTestDir_"
-                IO.Directory.CreateDirectory(scrDir)
-                If IO.Directory.Exists(scrDir) Then
+                System.IO.Directory.CreateDirectory(scrDir)
+                If System.IO.Directory.Exists(scrDir) Then
                     ' Delete is not recursive, so a leftover scratch folder that holds files
                     ' throws here, and the result is False.
-                    IO.Directory.Delete(scrDir)
+                    System.IO.Directory.Delete(scrDir)
                     Return True
                 Else
                     Return False
