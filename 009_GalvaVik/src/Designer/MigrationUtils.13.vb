@@ -247,7 +247,7 @@ Namespace Designer
                         If Not isNewCompositorAdded Then
                             cag.CreateOrUpdateAttribute("Type", "ImageButton")
                             'There might be any layout attribute. And as this is just modification to existing button, the layout attribute will already be there. So need to remove that.
-                            cag.RemoveAttribute("Layout", False)
+                            cag.RemoveAttribute("Layout")
                         End If
                     End If
                 Next

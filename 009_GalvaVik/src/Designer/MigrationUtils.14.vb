@@ -435,12 +435,6 @@ Namespace Designer
             Catch ex As Exception
             End Try
         End Sub
-        ''' <summary>
-        ''' The hrefs go one folder up, which fits pages one level below the application root.
-        ''' </summary>
-        Private Const styleTagsHtml As String = _
-                   "<link rel=""stylesheet"" rev=""stylesheet"" type=""text/css"" href=""../Styles/BaseStyles.css""/>" & ControlChars.NewLine & _
-                   "    <link rel=""stylesheet"" rev=""stylesheet"" type=""text/css"" href=""../Styles/Styles.css""/>"
 
         Private Sub ProcessCbfFiles_5_2_0()
             Dim cbfFiles As New ArrayList(100)

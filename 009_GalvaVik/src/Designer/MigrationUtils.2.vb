@@ -727,7 +727,7 @@ Partial Friend Class MigrationUtils
             Dim pageManager As PredefinedPageManger
             scanner = New PreDefinedPageScanner()
             pageManager = New PredefinedPageManger(_appPath, scanner.GetAllPages())
-            pageManager.ReportStatusProc = New StatusMessage.ReportStatusCallBack(AddressOf ReportStatusCallBack)
+            pageManager.ReportStatusProc = New SchemaManagement.StatusMessage.ReportStatusCallBack(AddressOf ReportStatusCallBack)
             Dim sm As SchemaManager
             sm = New SchemaManager()
 

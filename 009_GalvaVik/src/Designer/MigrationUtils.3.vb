@@ -315,7 +315,7 @@ Namespace Designer
       Else
 CreatePageText:
         panelBinder.CreateCompositor("PageText", "Text")
-        panelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute("PageText", "Text", "Txt:Page", Cdf.Generated.PassThroughValueType.DependsOnLanguage)
+        panelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute("PageText", "Text", "Txt:Page", GalvaVik.Designer.Cdf.Generated.PassThroughValueType.DependsOnLanguage)
       End If
 
       ' Check OFTEXT
@@ -339,7 +339,7 @@ CreatePageText:
       Else
 CreateOfText:
         panelBinder.CreateCompositor("OfText", "Text")
-        panelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute("OfText", "Text", "Txt:Of", Cdf.Generated.PassThroughValueType.DependsOnLanguage)
+        panelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute("OfText", "Text", "Txt:Of", GalvaVik.Designer.Cdf.Generated.PassThroughValueType.DependsOnLanguage)
       End If
 
 
@@ -365,7 +365,7 @@ CreateOfText:
       Else
 CreatePageSizeText:
         panelBinder.CreateCompositor("PageSizeText", "Text")
-        panelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute("PageSizeText", "Text", "Txt:PageSize", Cdf.Generated.PassThroughValueType.DependsOnLanguage)
+        panelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute("PageSizeText", "Text", "Txt:PageSize", GalvaVik.Designer.Cdf.Generated.PassThroughValueType.DependsOnLanguage)
       End If
 
 

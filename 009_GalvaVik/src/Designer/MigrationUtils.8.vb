@@ -646,7 +646,7 @@ Namespace Designer
                                     Dim compAttrGrp As ComponentAttributeGroup = def.GetCompositor(paginationControlName, False)
                                     compAttrGrp.CreateOrUpdateAttribute("Type", "Label")
                                     If (compAttrGrp.IsAttributePresent("PaginationType")) Then
-                                        compAttrGrp.RemoveAttribute("PaginationType", False)
+                                        compAttrGrp.RemoveAttribute("PaginationType")
                                     End If
                                 End If
 

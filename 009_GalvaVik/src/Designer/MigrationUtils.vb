@@ -67,6 +67,9 @@ Namespace Designer
         ''' against.
         ''' </summary>
         Private doMigrate As Version = SharedUtils.GetVersion()
+        ''' <summary>
+        ''' The hrefs go one folder up, which fits pages one level below the application root.
+        ''' </summary>
         Private Const styleTagsHtml As String = "<link rel=""stylesheet"" rev=""stylesheet"" type=""text/css"" href=""../Styles/BaseStyles.css""/>" & vbCrLf & "    <link rel=""stylesheet"" rev=""stylesheet"" type=""text/css"" href=""../Styles/Styles.css""/>"
         Private Const OptionConversionFile As String = "AppinfoConversions52.xml"
         Friend Const Migration6_0_File As String = "Migration60.xml"

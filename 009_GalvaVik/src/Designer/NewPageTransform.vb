@@ -506,13 +506,13 @@ Friend Class NewPageTransform
                 If newCag.IsAttributePresent("InsideControl") Then
                     origCag.CreateOrUpdateAttribute("InsideControl", newCag.GetAttribute("InsideControl", Nothing))
                 ElseIf origCag.IsAttributePresent("InsideControl") Then
-                    origCag.RemoveAttribute("InsideControl", False)
+                    origCag.RemoveAttribute("InsideControl")
                 End If
 
                 If newCag.IsAttributePresent("InsideItemTemplate") Then
                     origCag.CreateOrUpdateAttribute("InsideItemTemplate", newCag.GetAttribute("InsideItemTemplate", Nothing))
                 ElseIf origCag.IsAttributePresent("InsideItemTemplate") Then
-                    origCag.RemoveAttribute("InsideItemTemplate", False)
+                    origCag.RemoveAttribute("InsideItemTemplate")
                 End If
 
             Case "Record"
@@ -576,13 +576,13 @@ Friend Class NewPageTransform
                 If newCag.IsAttributePresent("InsideControl") Then
                     origCag.CreateOrUpdateAttribute("InsideControl", newCag.GetAttribute("InsideControl", Nothing))
                 ElseIf origCag.IsAttributePresent("InsideControl") Then
-                    origCag.RemoveAttribute("InsideControl", False)
+                    origCag.RemoveAttribute("InsideControl")
                 End If
 
                 If newCag.IsAttributePresent("InsideItemTemplate") Then
                     origCag.CreateOrUpdateAttribute("InsideItemTemplate", newCag.GetAttribute("InsideItemTemplate", Nothing))
                 ElseIf origCag.IsAttributePresent("InsideItemTemplate") Then
-                    origCag.RemoveAttribute("InsideItemTemplate", False)
+                    origCag.RemoveAttribute("InsideItemTemplate")
                 End If
 
             Case "SearchFilter"
@@ -606,13 +606,13 @@ Friend Class NewPageTransform
                 If newCag.IsAttributePresent("InsideControl") Then
                     origCag.CreateOrUpdateAttribute("InsideControl", newCag.GetAttribute("InsideControl", Nothing))
                 ElseIf origCag.IsAttributePresent("InsideControl") Then
-                    origCag.RemoveAttribute("InsideControl", False)
+                    origCag.RemoveAttribute("InsideControl")
                 End If
 
                 If newCag.IsAttributePresent("InsideItemTemplate") Then
                     origCag.CreateOrUpdateAttribute("InsideItemTemplate", newCag.GetAttribute("InsideItemTemplate", Nothing))
                 ElseIf origCag.IsAttributePresent("InsideItemTemplate") Then
-                    origCag.RemoveAttribute("InsideItemTemplate", False)
+                    origCag.RemoveAttribute("InsideItemTemplate")
                 End If
 
             Case "Selection"

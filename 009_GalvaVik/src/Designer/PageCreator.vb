@@ -171,7 +171,7 @@ Namespace Designer
                     End If
                     ' Remove the Text (which is presently always null really)
                     If btn.IsAttributePresent("Button-Text") Then
-                        btn.RemoveAttribute("Button-Text", False)
+                        btn.RemoveAttribute("Button-Text")
                     End If
                 End If
             End If
@@ -185,7 +185,7 @@ Namespace Designer
                 btn.UpdateAttribute("Type", "ImageButton")
 
                 If btn.IsAttributePresent("Layout") Then
-                    btn.RemoveAttribute("Layout", False)
+                    btn.RemoveAttribute("Layout")
                 End If
 
                 ' Modify properties
@@ -202,7 +202,7 @@ Namespace Designer
                 End If
                 ' Remove the Text (which is presently always null really)
                 If btn.IsAttributePresent("Button-Text") Then
-                    btn.RemoveAttribute("Button-Text", False)
+                    btn.RemoveAttribute("Button-Text")
                 End If
 
                 ' Cancel, Edit, Save and SaveAndNew get PostBack False and literal Btn: keys for
@@ -1354,12 +1354,12 @@ Namespace Designer
                     If newCag.IsAttributePresent("InsideControl") Then
                         origCag.CreateOrUpdateAttribute("InsideControl", newCag.GetAttribute("InsideControl", Nothing))
                     ElseIf origCag.IsAttributePresent("InsideControl") Then
-                        origCag.RemoveAttribute("InsideControl", False)
+                        origCag.RemoveAttribute("InsideControl")
                     End If
                     If newCag.IsAttributePresent("InsideItemTemplate") Then
                         origCag.CreateOrUpdateAttribute("InsideItemTemplate", newCag.GetAttribute("InsideItemTemplate", Nothing))
                     ElseIf origCag.IsAttributePresent("InsideItemTemplate") Then
-                        origCag.RemoveAttribute("InsideItemTemplate", False)
+                        origCag.RemoveAttribute("InsideItemTemplate")
                     End If
                 Case "Record"
 
@@ -1420,12 +1420,12 @@ Namespace Designer
                     If newCag.IsAttributePresent("InsideControl") Then
                         origCag.CreateOrUpdateAttribute("InsideControl", newCag.GetAttribute("InsideControl", Nothing))
                     ElseIf origCag.IsAttributePresent("InsideControl") Then
-                        origCag.RemoveAttribute("InsideControl", False)
+                        origCag.RemoveAttribute("InsideControl")
                     End If
                     If newCag.IsAttributePresent("InsideItemTemplate") Then
                         origCag.CreateOrUpdateAttribute("InsideItemTemplate", newCag.GetAttribute("InsideItemTemplate", Nothing))
                     ElseIf origCag.IsAttributePresent("InsideItemTemplate") Then
-                        origCag.RemoveAttribute("InsideItemTemplate", False)
+                        origCag.RemoveAttribute("InsideItemTemplate")
                     End If
 
                 Case "SearchFilter"
@@ -1455,12 +1455,12 @@ Namespace Designer
                     If newCag.IsAttributePresent("InsideControl") Then
                         origCag.CreateOrUpdateAttribute("InsideControl", newCag.GetAttribute("InsideControl", Nothing))
                     ElseIf origCag.IsAttributePresent("InsideControl") Then
-                        origCag.RemoveAttribute("InsideControl", False)
+                        origCag.RemoveAttribute("InsideControl")
                     End If
                     If newCag.IsAttributePresent("InsideItemTemplate") Then
                         origCag.CreateOrUpdateAttribute("InsideItemTemplate", newCag.GetAttribute("InsideItemTemplate", Nothing))
                     ElseIf origCag.IsAttributePresent("InsideItemTemplate") Then
-                        origCag.RemoveAttribute("InsideItemTemplate", False)
+                        origCag.RemoveAttribute("InsideItemTemplate")
                     End If
                 Case "Selection"
                     pvalue = newCag.GetProperty("onclick", True)

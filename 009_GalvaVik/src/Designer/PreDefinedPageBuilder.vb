@@ -22,11 +22,11 @@ Namespace Designer
         ''' This overload never overwrites: an existing component definition file is loaded and
         ''' kept.
         ''' </summary>
-        Friend Sub New(ByVal predefinedPageProps As PreDefinedPageProperties, ByVal reportStatusProc As StatusMessage.ReportStatusCallBack)
+        Friend Sub New(ByVal predefinedPageProps As PreDefinedPageProperties, ByVal reportStatusProc As SchemaManagement.StatusMessage.ReportStatusCallBack)
             MyClass.New(predefinedPageProps, False, reportStatusProc)
         End Sub
 
-        Friend Sub New(ByVal predefinedPageProps As PreDefinedPageProperties, ByVal overwriteCDF As Boolean, ByVal reportStatusProc As StatusMessage.ReportStatusCallBack)
+        Friend Sub New(ByVal predefinedPageProps As PreDefinedPageProperties, ByVal overwriteCDF As Boolean, ByVal reportStatusProc As SchemaManagement.StatusMessage.ReportStatusCallBack)
             PreDefinedPageProps = predefinedPageProps
             Me.ReportStatusProc = reportStatusProc
 
@@ -199,7 +199,7 @@ Namespace Designer
 #Region "Private Member Variables"
 
         Private _PreDefinedPageProps As PreDefinedPageProperties
-        Private _ReportStatusProc As StatusMessage.ReportStatusCallBack
+        Private _ReportStatusProc As SchemaManagement.StatusMessage.ReportStatusCallBack
         Private _CdfComponent As ComponentDefinition
         ''' <summary>
         ''' Stays Nothing until WriteTemplate runs.
@@ -218,11 +218,11 @@ Namespace Designer
             End Set
         End Property
 
-        Friend Property ReportStatusProc() As StatusMessage.ReportStatusCallBack
+        Friend Property ReportStatusProc() As SchemaManagement.StatusMessage.ReportStatusCallBack
             Get
                 Return _ReportStatusProc
             End Get
-            Set(ByVal Value As StatusMessage.ReportStatusCallBack)
+            Set(ByVal Value As SchemaManagement.StatusMessage.ReportStatusCallBack)
                 _ReportStatusProc = Value
             End Set
         End Property

@@ -142,13 +142,13 @@ Namespace Designer
 
                     ' Recreated when missing or empty, so the code below always has a list to
                     ' read.
-                    If spConnections Is Nothing OrElse spConnections.ConnectionList Is Nothing OrElse spConnections.ConnectionList.Count = 0 Then
+                    If spConnections Is Nothing OrElse spConnections.ConnectionsList Is Nothing OrElse spConnections.ConnectionsList.Count = 0 Then
                         spConnections = New SPConnectionsList()
                     End If
 
                     iCurrentRowIndex = 0
 
-                    If spConnections.ConnectionList.Count > 0 Then
+                    If spConnections.ConnectionsList.Count > 0 Then
                         Dim curSPConnection As SPConnection
                         Dim curConnection As DatabaseConnection
                         Dim iCurrentSelectedRowIndex As Integer
@@ -158,7 +158,7 @@ Namespace Designer
                         ' Snapshot used by UpdateSPConnections to tell whether the saved
                         ' configuration changed.
                         _originalSPConnection = spConnections.GetSelectedSPConnections()
-                        'we dont need to check if curSPConnection is null because spConnections.ConnectionList.Count > 0
+                        'we dont need to check if curSPConnection is null because spConnections.ConnectionsList.Count > 0
                         curConnection = curSPConnection.GetDatabaseConnection()
 
                         ' The selected connection's server goes to index 1, ahead of all others.
@@ -166,8 +166,8 @@ Namespace Designer
                         cmbServers.Items.Add(itemRichListItem)
                         iCurrentRowIndex = iCurrentRowIndex + 1
 
-                        If spConnections.ConnectionList.Count > 1 Then
-                            For Each SPConn As SPConnection In spConnections.ConnectionList
+                        If spConnections.ConnectionsList.Count > 1 Then
+                            For Each SPConn As SPConnection In spConnections.ConnectionsList
 
                                 Dim tmpCon As DatabaseConnection = SPConn.GetDatabaseConnection()
                                 itemRichListItem = New RichListItem(tmpCon.DatabaseServerDisplayName, tmpCon.DatabaseServer, tmpCon)
@@ -199,7 +199,7 @@ Namespace Designer
                     Me.EndEdit()
                 End Try
             Else
-                If spConnections IsNot Nothing AndAlso spConnections.ConnectionList IsNot Nothing AndAlso spConnections.ConnectionList.Count > 0 Then
+                If spConnections IsNot Nothing AndAlso spConnections.ConnectionsList IsNot Nothing AndAlso spConnections.ConnectionsList.Count > 0 Then
                     _originalSPConnection = spConnections.GetSelectedSPConnections()
                 Else
                     _originalSPConnection = Nothing
@@ -1801,15 +1801,15 @@ Namespace Designer
                     databaseConnection = currentDatabase
                     Select Case databaseConnection.TypeOfServer
                         Case DatabaseConnection.ServerType.MS_SQL_SERVER_CE, DatabaseConnection.ServerType.MS_ACCESS
-                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.OLEDB, , generateEntityFx)
+                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.OLEDB, False, generateEntityFx)
                         Case DatabaseConnection.ServerType.MS_SQL_SERVER
-                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.SQLCLIENT, , generateEntityFx)
+                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.SQLCLIENT, False, generateEntityFx)
                         Case DatabaseConnection.ServerType.MySql
-                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.MYSQLCLIENT, , generateEntityFx)
+                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.MYSQLCLIENT, False, generateEntityFx)
                         Case DatabaseConnection.ServerType.ORACLE
-                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.ORACLECLIENT, , generateEntityFx)
+                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.ORACLECLIENT, False, generateEntityFx)
                         Case DatabaseConnection.ServerType.unknown
-                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.unknown, , generateEntityFx)
+                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.unknown, False, generateEntityFx)
                     End Select
 
                     currentSPConnection = New SPConnection
@@ -1847,15 +1847,15 @@ Namespace Designer
                 databaseConnection = CType(selectedDB.Info, DatabaseConnection)
                 Select Case databaseConnection.TypeOfServer
                     Case DatabaseConnection.ServerType.MS_SQL_SERVER_CE, DatabaseConnection.ServerType.MS_ACCESS
-                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.OLEDB, , generateEntityFx)
+                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.OLEDB, False, generateEntityFx)
                     Case DatabaseConnection.ServerType.MS_SQL_SERVER
-                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.SQLCLIENT, , generateEntityFx)
+                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.SQLCLIENT, False, generateEntityFx)
                     Case DatabaseConnection.ServerType.MySql
-                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.MYSQLCLIENT, , generateEntityFx)
+                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.MYSQLCLIENT, False, generateEntityFx)
                     Case DatabaseConnection.ServerType.ORACLE
-                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.ORACLECLIENT, , generateEntityFx)
+                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.ORACLECLIENT, False, generateEntityFx)
                     Case DatabaseConnection.ServerType.unknown
-                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.unknown, , generateEntityFx)
+                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.unknown, False, generateEntityFx)
                 End Select
 
                 currentSPConnection = New SPConnection
