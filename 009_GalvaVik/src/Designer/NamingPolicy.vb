@@ -3,7 +3,6 @@ Imports System.IO
 Imports GalvaVik.Designer.Cdf
 Imports System.Collections.Generic
 Imports BaseClasses.Configuration
-Imports BaseClasses.Utils
 
 Namespace Designer
 
