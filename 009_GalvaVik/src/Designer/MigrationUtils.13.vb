@@ -670,8 +670,8 @@ Namespace Designer
             ' When a user table is present, both structure keys are set, replacing any values
             ' already there.
             If (ApplicationFunctions.IsUserTablePresent()) Then
-                appWebConfig.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.UserStructureType, "ProprietorySecurity")
-                appWebConfig.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.RoleStructureType, "ProprietoryRoles")
+                appWebConfig.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.AuthenticationType, "ProprietorySecurity")
+                appWebConfig.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.RoleManagement, "ProprietoryRoles")
             End If
 
             ' Test mode only records a Web.Config that cannot be written. Nothing is saved in that

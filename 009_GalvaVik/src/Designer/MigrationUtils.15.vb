@@ -251,7 +251,7 @@ Partial Class MigrationUtils
         Dim settings As New WebConfigSettings(False)
         ' The change is made in memory first. In test mode only writability is checked, and the
         ' message is shown in both modes.
-        settings.SetAppSetting(ApplicationSettings.ConfigurationKey.LogAllExceptions, "false")
+        settings.SetAppSetting("LogAllExceptions", "false")
         If TestMode Then
             If Not PageUtils.IsWriteAllowed(settings.FilePath, False, False, "saved", False) Then
                 ReadOnlyFiles.Add(settings.FilePath)

@@ -292,9 +292,9 @@ Partial Class MigrationUtils
             End If
         Else
             'Migrate Web.Config settings
-            webConfigObj.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.MultiTenantTableAccessClass, "")
-            webConfigObj.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.MultiTenantTableGetMethodName, "")
-            webConfigObj.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.MobileAgentStrings, "android|iphone|ipod|ipad|iemobile|windows ce|windows mobile|windows phone os|blackberry|palm|skyfire|symbian|symbos")
+            webConfigObj.SetAppSetting("MultiTenantTableAccessClass", "")
+            webConfigObj.SetAppSetting("MultiTenantTableGetMethodName", "")
+            webConfigObj.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.MobileUserAgents, "android|iphone|ipod|ipad|iemobile|windows ce|windows mobile|windows phone os|blackberry|palm|skyfire|symbian|symbos")
             ' Saved before MigrateGeoCoding10_0_0, which builds its own WebConfigSettings object,
             ' so these changes are on disk before that object is created.
             webConfigObj.Save(False)

@@ -415,7 +415,7 @@ Partial Friend Class MigrationUtils
 
         ' The compiler and framework are set to VB and framework 2 whatever the application used
         ' before.
-        language = DesignerSettings.GetCompilerString(DesignerSettings.WhichCompilerValue.VB) 'Language change from .Net2003 to .Net2005
+        language = DesignerSettings.GetCompilerString(DesignerSettings.WhichCompilerValue.Framework) 'Language change from .Net2003 to .Net2005
 
         framework = DesignerSettings.GetFrameworkString(DesignerSettings.WhichFrameworkVersion.v2_0) ' Framework change from .Net2003 to .Net2005
 

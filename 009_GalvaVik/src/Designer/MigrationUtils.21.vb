@@ -114,7 +114,7 @@ Partial Class MigrationUtils
         MigrateApplicationStructureToNewFramework(framework)
 
         If Not TestMode Then
-            Dim compiler As String = DesignerSettings.GetCompilerString(DesignerSettings.WhichCompilerValue.CSC)
+            Dim compiler As String = DesignerSettings.GetCompilerString(DesignerSettings.WhichCompilerValue.Framework)
             Dim frameworkValue As String = DesignerSettings.GetFrameworkString(framework)
 
             AppInfoSettings.Current.SetOptionValue("CompilerValue", compiler, Nothing, Cdf.Constants.DeviceSizeEnum.Large)

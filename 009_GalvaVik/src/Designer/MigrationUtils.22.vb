@@ -146,9 +146,9 @@ Partial Friend Class MigrationUtils
 
             ' For any other language compilerValueDC keeps the enum's default value.
             If codeLanguage2 = CodeLanguage.VB Then
-                compilerValueDC = DesignerSettings.WhichCompilerValue.DefaultVB2008
+                compilerValueDC = DesignerSettings.WhichCompilerValue.Framework
             ElseIf codeLanguage2 = CodeLanguage.CSharp Then
-                compilerValueDC = DesignerSettings.WhichCompilerValue.DefaultCSharp2008
+                compilerValueDC = DesignerSettings.WhichCompilerValue.Framework
             End If
 
             newCompiler = DesignerSettings.GetCompilerString(compilerValueDC)

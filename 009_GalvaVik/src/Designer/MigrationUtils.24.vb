@@ -194,19 +194,19 @@ Partial Class MigrationUtils
             ShowMigrationMessage("Web.config is not accessable.")
         End If
 
-        Dim signInTemplate As String = ApplicationFunctions.GetConfiguredPageUrl(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SignInURL)
-        Dim signOutTemplate As String = ApplicationFunctions.GetConfiguredPageUrl(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SignOutFilename)
+        Dim signInTemplate As String = ApplicationFunctions.GetConfiguredPageUrl(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SignInTemplate)
+        Dim signOutTemplate As String = ApplicationFunctions.GetConfiguredPageUrl(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SignOutTemplate)
 
         ' A setting is deleted only when a page URL is configured for it. Otherwise the config is
         ' left as it is.
         If signInTemplate IsNot Nothing Then
             'update web.config, remove the setting SignIn Template
-            webConfig.DeleteAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SignInURL.ToString)
+            webConfig.DeleteAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SignInTemplate.ToString)
         End If
 
         If signOutTemplate IsNot Nothing Then
             'update web.config, remove the setting Signout Template
-            webConfig.DeleteAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SignOutFilename.ToString)
+            webConfig.DeleteAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SignOutTemplate.ToString)
         End If
 
         ' In test mode the config is never saved. It is only checked for write access, and a file

@@ -449,7 +449,7 @@ Namespace Designer
                 ' 1.1 and VS2003 strings are written.
                 If _appVersion < myTempVersion Then
                     FrameworkVersion = DesignerSettings.GetFrameworkString(DesignerSettings.WhichFrameworkVersion.v1_1)
-                    compiler = DesignerSettings.GetCompilerString(DesignerSettings.WhichCompilerValue.VS2003)
+                    compiler = DesignerSettings.GetCompilerString(DesignerSettings.WhichCompilerValue.DEVENV)
                     AppInfoSettings.Current.SetOptionValue("FrameworkVersion", FrameworkVersion)
                     AppInfoSettings.Current.SetOptionValue("CompilerValue", compiler)
                 End If

@@ -763,7 +763,7 @@ Namespace Designer
                 Throw New ArgumentNullException("col")
             End If
 
-            Dim isVirtColumn As Boolean = (col.TableDefinition.TableType = BaseClasses.Data.TableDefinition.TableTypes.VirtualTable)
+            Dim isVirtColumn As Boolean = (col.TableDefinition.TableType = BaseClasses.Data.TableDefinition.TableTypes.Virtual)
             Dim suggestedIdentifier As String
             If (isVirtColumn) Then
                 ' Virtual-table columns are suggested as internal name plus the table part of the

@@ -490,7 +490,7 @@ Namespace Designer
                 UpdateSetting(DesignerSettings.ConfigurationKey.DatabaseType, value.ToString)
             End Set
         End Property
-        Private _DatabaseType As DesignerSettings.WhichDatabaseTypeValue = DesignerSettings.WhichDatabaseTypeValue.SQLServer
+        Private _DatabaseType As DesignerSettings.WhichDatabaseTypeValue = DesignerSettings.WhichDatabaseTypeValue.MSSQLServer
 
         Friend Property DefaultMenuLocation As String
             Get
@@ -523,7 +523,7 @@ Namespace Designer
                 UpdateSetting(DesignerSettings.ConfigurationKey.CompilerValue, value.ToString)
             End Set
         End Property
-        Private _CompilerValue As DesignerSettings.WhichCompilerValue = DesignerSettings.WhichCompilerValue.DotNet
+        Private _CompilerValue As DesignerSettings.WhichCompilerValue = DesignerSettings.WhichCompilerValue.Framework
 
         Friend Property GenerateStoredProcedures As Boolean
             Get

@@ -407,7 +407,7 @@ Namespace Designer
             Dim webConfigFile As New System.IO.FileInfo(webConfigPath)
             Dim webConfig As New WebConfigSettings(webConfigFile, serverAppDir)
 
-            webConfig.SetAppSetting(ApplicationSettings.ConfigurationKey.isRestfulClient, Boolean.FalseString)
+            webConfig.SetAppSetting("isRestfulClient", Boolean.FalseString)
             webConfig.SetAppSetting(ApplicationSettings.ConfigurationKey.restfulHost, String.Empty)
             webConfig.Save(False)
 
@@ -417,7 +417,7 @@ Namespace Designer
             webConfig.RemoveConnectionString()
 
             webConfig = New WebConfigSettings(webConfigFile, clientAppDir)
-            webConfig.SetAppSetting(ApplicationSettings.ConfigurationKey.isRestfulClient, Boolean.TrueString)
+            webConfig.SetAppSetting("isRestfulClient", Boolean.TrueString)
             webConfig.SetAppSetting(ApplicationSettings.ConfigurationKey.restfulHost, ApplicationSettings.Current.RestfulHost)
             webConfig.Save(False)
             webConfig = New WebConfigSettings(True)
@@ -1493,7 +1493,7 @@ Namespace Designer
             Try
 
                 Dim webConfig As WebConfigSettings = New WebConfigSettings(False)
-                Dim appSetting As AppSettingsItem = webConfig.GetAppSetting(ApplicationSettings.ConfigurationKey.EncryptionKey)
+                Dim appSetting As AppSettingsItem = webConfig.GetAppSetting("EncryptionKey")
                 Dim newEncryptionKey As String = ""
                 newEncryptionKey = ProjectUtils.GetNewGUID()
 
@@ -1505,21 +1505,21 @@ Namespace Designer
                     OrElse appSetting.Value = ProjectUtils.PROJECT_ENCRYPTION_KEY _
                     Then
 
-                    appSetting = webConfig.GetAppSetting(ApplicationSettings.ConfigurationKey.oldEncryptionObsolete)
+                    appSetting = webConfig.GetAppSetting("oldEncryptionObsolete")
                     If Not newEncryptionKey Is Nothing OrElse newEncryptionKey.Trim <> "" Then
-                        webConfig.SetAppSetting(ApplicationSettings.ConfigurationKey.EncryptionKey, newEncryptionKey)
+                        webConfig.SetAppSetting("EncryptionKey", newEncryptionKey)
                     ElseIf Not appSetting Is Nothing Then
-                        webConfig.SetAppSetting(ApplicationSettings.ConfigurationKey.EncryptionKey, appSetting.Value)
+                        webConfig.SetAppSetting("EncryptionKey", appSetting.Value)
                     End If
                 End If
 
-                appSetting = webConfig.GetAppSetting(ApplicationSettings.ConfigurationKey.transientEncryptionKey)
+                appSetting = webConfig.GetAppSetting("transientEncryptionKey")
                 If appSetting Is Nothing _
                     OrElse appSetting.Value = "" _
                     OrElse appSetting.Value = ProjectUtils.PROJECT_ENCRYPTION_KEY _
                     Then
                     If Not newEncryptionKey Is Nothing OrElse newEncryptionKey.Trim <> "" Then
-                        webConfig.SetAppSetting(ApplicationSettings.ConfigurationKey.transientEncryptionKey, newEncryptionKey)
+                        webConfig.SetAppSetting("transientEncryptionKey", newEncryptionKey)
                     End If
 
                 End If

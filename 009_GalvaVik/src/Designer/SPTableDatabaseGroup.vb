@@ -1222,7 +1222,7 @@ Namespace Designer
                 Select Case connection.TypeOfServer
                     Case DatabaseConnection.ServerType.MS_ACCESS
                         connectionString = connection.ToOleDBConnectionString()
-                        sqlAdapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.MsAccess
+                        sqlAdapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.Access
                         ConstAsKeyword = " AS "
                     Case DatabaseConnection.ServerType.MS_SQL_SERVER, DatabaseConnection.ServerType.MS_SQL_AZURE, DatabaseConnection.ServerType.MS_SQL_SERVER_CE
                         connectionString = connection.ToOleDBConnectionString()

@@ -150,7 +150,7 @@ Namespace Designer
                 ' It is required for now to generate the Sortable Column List.  We may need
                 '   this later for other code generation too.
 
-                If tableDef.TableType = BaseClasses.Data.TableDefinition.TableTypes.QueryTable Then
+                If tableDef.TableType = BaseClasses.Data.TableDefinition.TableTypes.Virtual Then
 
                     Dim xmlDef As System.Xml.XmlElement = Me.GetXMLQueryDefinition()
 

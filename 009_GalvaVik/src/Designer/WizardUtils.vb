@@ -39,7 +39,7 @@ Namespace Designer
                 End If
             Catch ex As Exception
                 ' Any exception is reported and counted as no access.
-                StatusMessage.Show(StatusMessage.MessageLevel.InternalError, "Failed to create temporary directoy. " & ex.Message, StatusMessage.MessagePriority.Default, False)
+                StatusMessage.Show(StatusMessage.MessageLevel.InternalError, "Failed to create temporary directoy. " & ex.Message, StatusMessage.MessagePriority.Normal, False)
                 Return False
             End Try
         End Function
