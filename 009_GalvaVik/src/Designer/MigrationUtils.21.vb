@@ -14,7 +14,7 @@ Imports GalvaVik.Designer.Cdf
 Imports System.ComponentModel
 Imports CustomDataGridView
 Imports GalvaVik.DesignerUI.PageBuilder.LR
-Imports Interop.AZROLESLib
+Imports AZROLESLib
 Imports ComponentFactory.Krypton.Navigator
 
 

@@ -53,7 +53,7 @@ Partial Class MigrationUtils
             If caInTable.eventBindings IsNot Nothing Then
 
                 Dim updatedControlEvents As New ArrayList(10)
-                For Each consumer In caInTable.eventBindings
+                For Each consumer In caInTable.GetAllEventBindings()
                     If consumer.Producer.StartsWith(buttonName & ".", StringComparison.InvariantCulture) = False Then
                         updatedControlEvents.Add(consumer)
                     Else
@@ -64,7 +64,7 @@ Partial Class MigrationUtils
                         End If
                     End If
                 Next
-                caInTable.eventBindings = updatedControlEvents
+                caInTable.eventBindings = updatedControlEvents.Cast(Of Cdf.ComponentDefinitionTypes.ProducerConsumerPair)().Select(Function(pair) New Cdf.Generated.EventBindingType With {.Producer = pair.Producer, .Consumer = pair.Consumer}).ToArray()
             End If
         Next
 

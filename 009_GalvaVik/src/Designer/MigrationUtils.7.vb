@@ -42,7 +42,7 @@ Namespace Designer
                         For Each binding As ProducerConsumerPair In attGroup.GetAllEventBindings()
                             bindingList.Add(binding)
                         Next
-                        attGroup.eventBindings = New ArrayList
+                        attGroup.eventBindings = Nothing
                     Next
 
                     ' With no bindings the definition is never written back, and the result stays

@@ -401,7 +401,7 @@ Friend Class NewPageTransform
         origCdf = PageUtils.RemoveCBFWithoutHtmlTag(origCdf)
 
 
-        Dim pd As PageDefinition = newCdf.GetPageDefinition
+        Dim pd As String = newCdf.GetPageDefinition
         ' The page definition always comes from the generated output, not from the original file.
         origCdf.SetPageDefinition(pd, True)
 

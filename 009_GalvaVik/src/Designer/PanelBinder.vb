@@ -2670,7 +2670,7 @@ Friend Class PanelBinder
             Next
 
             ' add the producer-consumer pairs to the compositor 
-            compositor.eventBindings = cdfProducerConsumerPairs
+            compositor.eventBindings = cdfProducerConsumerPairs.Cast(Of Cdf.ComponentDefinitionTypes.ProducerConsumerPair)().Select(Function(p) New Cdf.Generated.EventBindingType With {.Producer = p.Producer, .Consumer = p.Consumer}).ToArray()
 
 
             Dim consumerAttribute As String = PanelBinder.ComponentAttributeConsumers
@@ -2837,7 +2837,7 @@ Friend Class PanelBinder
             End If
 
             ' add the producer-consumer pairs to the compositor 
-            compositor.eventBindings = cdfProducerConsumerPairs
+            compositor.eventBindings = cdfProducerConsumerPairs.Cast(Of Cdf.ComponentDefinitionTypes.ProducerConsumerPair)().Select(Function(p) New Cdf.Generated.EventBindingType With {.Producer = p.Producer, .Consumer = p.Consumer}).ToArray()
 
         Next
     End Sub

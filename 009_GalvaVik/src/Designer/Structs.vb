@@ -143,7 +143,7 @@ Namespace Designer
 			Dim appID As String
 			Dim appName As String
 			Dim appVirtualDirectory As String
-			Dim appNode As Xml.XmlElement
+			Dim appNode As System.Xml.XmlElement
 
 			Dim appInfoDoc As New System.Xml.XmlDocument()
 			' Without a resolver, DTDs and external entities referenced by AppInfo.xml are not
