@@ -800,7 +800,7 @@ Partial Friend Class MigrationUtils
                     ' The old reference is removed first, so the project keeps one reference,
                     ' carrying the new hint path.
                     If projFile.BuildReferenceExists(fileName) Then projFile.RemoveBuildReference(fileName)
-                    result = projFile.AddBuildReference(fileName, hintPath:=hintPath)
+                    result = projFile.AddBuildReference(fileName, "", hintPath, True)
                     result = result And projFile.Save(True, False)
                 End If
             End If

@@ -302,7 +302,7 @@ Namespace Designer
             DeleteFile(paginationXmlPath, True)
 
 
-            GalvaVik.DesignerUI.PanelBuilder.CreatePaginationComponent(paginationHtmlPath_Template, paginationHtmlPath_Project, deviceSize)
+            GalvaVik.Designer.PanelBuilder.CreatePaginationComponent(paginationHtmlPath_Template, paginationHtmlPath_Project, deviceSize)
 
         End Sub
 

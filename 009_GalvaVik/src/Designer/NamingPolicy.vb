@@ -269,7 +269,7 @@ Namespace Designer
                 End If
 
                 If tbfDef Is Nothing Then
-                    tbfDef = ApplicationFunctions.GetTableData(tableName)
+                    tbfDef = ApplicationFunctions.GetTableData(tableName, False)
                 End If
             End If
 
@@ -499,7 +499,7 @@ Namespace Designer
 
         Friend Shared Function GetTableAccessTypeName(ByVal tableName As String) As String
             Dim appType As SharedUtils.ApplicationProjectType
-            Dim projtype = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, String.Empty, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim projtype = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, String.Empty, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
             appType = SharedUtils.GetAppTypeNum(projtype)
             If AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v4_5 OrElse _
                 AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v4_0 OrElse _

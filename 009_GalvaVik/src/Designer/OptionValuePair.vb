@@ -81,10 +81,11 @@ Namespace Designer
 		Friend Shared Function GetOptionValuePairFromCSV(ByVal str As String) As OptionValuePair()
 			Dim ovpList As New ArrayList
 			Dim list As ArrayList
+			Dim maxColumns As Integer
 
 			If Not IsNothing(str) AndAlso str.Trim.Length > 0 Then
 				'find all , to decide where value ends and display begins
-				list = (New BaseClasses.Utils.DelimitedDecoder(","C)).Decode(str & vbCrLf, -1)
+				list = (New BaseClasses.Utils.DelimitedDecoder(","C)).Decode(str & vbCrLf, -1, maxColumns)
 				'need to keep adding 2 all the time
 				If Not IsNothing(list) AndAlso list.Count > 0 Then
 					list = list(0)

@@ -316,14 +316,14 @@ Namespace Designer
 			okButton = GetControlName(ComponentNameOkButton)
 			If okButton IsNot Nothing AndAlso Not okButton.Trim() = "" Then
 				' The OK button sends the user to ../Default.aspx.
-				BindButton(RootNode, ParentPageConsumers, "Page", "", okButton, okButton, Boolean.FalseString, "", "", Nothing, "../Default.aspx", "", "", "", False, OKButtonText, True, PanelProps.PanelTemplateObj.FilePath, True, Nothing, False, Nothing, Nothing, Nothing)
+				BindButton(DirectCast(RootNode, System.Xml.XmlElement), ParentPageConsumers, "Page", "", okButton, okButton, Boolean.FalseString, "", "", Nothing, "../Default.aspx", "", "", "", False, OKButtonText, True, PanelProps.PanelTemplateObj.FilePath, True, Nothing, False, Nothing, Nothing, Nothing)
 			End If
 
 
 			' Add the Forget Sign In Button
 			forgetSignInButton = GetControlName(ComponentNameForgetSignInButton)
 			If forgetSignInButton IsNot Nothing AndAlso Not forgetSignInButton.Trim() = "" Then
-				BindButton(RootNode, ParentPageConsumers, "Page", "", forgetSignInButton, forgetSignInButton, Boolean.FalseString, "ForgetSignInInformation", "", Nothing, "", "", "", ForgetButtonToolTip, True, ForgetButtonText, True, PanelProps.PanelTemplateObj.FilePath, True, Nothing, False, Nothing, Nothing, Nothing)
+				BindButton(DirectCast(RootNode, System.Xml.XmlElement), ParentPageConsumers, "Page", "", forgetSignInButton, forgetSignInButton, Boolean.FalseString, "ForgetSignInInformation", "", Nothing, "", "", "", ForgetButtonToolTip, True, ForgetButtonText, True, PanelProps.PanelTemplateObj.FilePath, True, Nothing, False, Nothing, Nothing, Nothing)
 			End If
 
 			If PanelProps.IsFirstPanel Then

@@ -1853,7 +1853,7 @@ Namespace Designer
                 If srchInfo.CorrespondingButton IsNot Nothing Then
                     ' The corresponding button's "NAME" entry names the search button; without
                     ' one, a name is generated.
-                    srchCtrlInformation.SearchButtonName = srchInfo.CorrespondingButton.Item("NAME")
+                    srchCtrlInformation.SearchButtonName = srchInfo.CorrespondingButton.Attribute("NAME")
                 Else
                     srchCtrlInformation.SearchButtonName = pageDef.GetUniqueName("SearchButton", True)
                 End If

@@ -646,8 +646,8 @@ Namespace Designer
                 ' Properties are copied only when panel ID 1 exists and the first panel is not
                 ' Nothing. Otherwise the template keeps its previous values.
                 If pageDef.HasPanelID(1) Then
-                    If Not pageDef.Panels.Item(0) Is Nothing Then
-                        Dim pc As PanelControl = pageDef.Panels.Item(0)
+                    If Not pageDef.Panels(0) Is Nothing Then
+                        Dim pc As PanelControl = pageDef.Panels(0)
 
                         '************************************************************************
                         '*Set Panel Template properties that are necessary to show it correctly

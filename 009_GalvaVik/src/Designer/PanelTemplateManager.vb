@@ -1472,7 +1472,7 @@ Friend Class PanelTemplateManager
         ' The file should be an html or htm file.
         Dim ext As String = System.IO.Path.GetExtension(componentFilePath)
         ' Compared upper-cased and bracketed, so .html and .htm match in any case.
-        If "[.HTML][.HTM]".IndexOf(("[" & ext & "]").InvariantUCase(), StringComparison.InvariantCulture) < 0 Then
+        If "[.HTML][.HTM]".IndexOf(InvariantUCase("[" & ext & "]"), StringComparison.InvariantCulture) < 0 Then
             Return False
         End If
 

@@ -3192,7 +3192,7 @@ Namespace Designer
                 End If
 
                 targetThemeFileDir = SharedUtils.GetApplicationThemesDirectory()
-                Dim targetStylesDir As String = SharedUtils.GetApplicationCurrentStyleDirectory(currentColor)
+                Dim targetStylesDir As String = SharedUtils.GetApplicationCurrentStyleDirectory(currentColor, False)
                 targetThemeFilePath = targetStylesDir & "\BaseStyles.css"
 
                 If System.IO.File.Exists(sourceThemeFilePath) Then

@@ -23,7 +23,7 @@ Namespace Designer
         ''' </summary>
         Friend Sub New(ByVal TableName As String, ByVal connection As DatabaseConnection)
             Me.TableName = TableName
-            Dim tbl As SchemaManagement.XmlTableDefinition = SchemaManagement.SchemaLookup.GetTableSchema(TableName, connection, True)
+            Dim tbl As SchemaManagement.XmlTableDefinition = SchemaLookup.GetTableSchema(TableName, connection, True)
             Dim cols() As SchemaManagement.ColumnDefinition = tbl.GetColumns
             Dim colList As List(Of ReferenceColumn)
             colList = New List(Of ReferenceColumn)()

@@ -108,8 +108,8 @@ Class SPWebServicesGroup
             ' SiteGroupsInfo stores.
             siteUrl = GetSiteNameFromUrl(siteUrl)
 
-            Dim siteInfo As SiteData._sSiteMetadata
-            Dim siteDatasets() As SiteData._sWebWithTime
+            Dim siteInfo As Global.SiteData._sSiteMetadata
+            Dim siteDatasets() As Global.SiteData._sWebWithTime
             Dim groupXMLData As String
             Dim allGroupsInSite As String
             Dim allUsersInSite() As String

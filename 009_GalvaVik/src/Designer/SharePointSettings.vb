@@ -20,7 +20,7 @@ Namespace Designer
 		Friend Const WebAppElement As String = "webApp"
 		Friend Const SPDatabaseElement As String = "spdb"
 		Friend Const SPWebServiceElement As String = "spws"
-		Friend _connections As List(Of SharePointConnection)
+		Friend _connections As List(Of SPConnection)
 		Friend _credentials As SharePointCredentials
 	End Class
 

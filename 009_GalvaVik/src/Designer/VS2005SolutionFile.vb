@@ -102,7 +102,7 @@ Friend Class VS2005SolutionFile
     End Property
 
     Private Sub New()
-        Me._AppPath = SharedUtils.GetApplicationPath()
+        Me._AppPath = SharedUtils.GetApplicationPath("", "")
         SolutionFilePath = SharedUtils.GetApplicationPath("", ApplicationFunctions.GetApplicationName() & ".sln")
         FileContent = CacheUtils.GetFile(SolutionFilePath)
         ' The list must exist before GetProjectsFromSolution runs, because that method adds each
@@ -116,7 +116,7 @@ Friend Class VS2005SolutionFile
     Private Sub New(ByVal appDirPath As String)
         ' Same as the parameterless constructor, but the solution path and every project path are
         ' resolved under appDirPath.
-        Me._AppPath = SharedUtils.GetApplicationPath(, , appDirPath)
+        Me._AppPath = SharedUtils.GetApplicationPath("", "", appDirPath)
         SolutionFilePath = SharedUtils.GetApplicationPath("", ApplicationFunctions.GetApplicationName() & ".sln", appDirPath)
         FileContent = CacheUtils.GetFile(SolutionFilePath)
         ProjectFiles = New List(Of VS2005ProjectFile)
@@ -496,7 +496,7 @@ Friend Class VS2005SolutionFile
             Dim solutionFile As VS2005SolutionFile = VS2005SolutionFile.Instance
             Dim projectFile As VS2005ProjectFile = solutionFile.GetProjectContaining(filePath)
             If Not IsNothing(projectFile) Then
-                projectFile.RemoveFileReference(filePath)
+                projectFile.RemoveFileReference(filePath, False)
                 Return True
             End If
         End If

@@ -216,14 +216,14 @@ Friend Class VirtualPrimaryKeyDlg
                 ' Prefers the currently linked definition. On Nothing or an exception it falls
                 ' back to reading the database; a second failure is swallowed and tableDef stays
                 ' Nothing.
-                tableDef = SchemaMgr.GetCurrentlyLinkedTableDefinition(CType(Me.DBFTGroup.tblDBGroup.cmbTable.SelectedItem, RichListItem).Text)
+                tableDef = SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(CType(Me.DBFTGroup.tblDBGroup.cmbTable.SelectedItem, RichListItem).Text)
                 If (tableDef Is Nothing) Then
-                    tableDef = GetTableDefinition(CType(Me.DBFTGroup.tblDBGroup.cmbTable.SelectedItem, RichListItem).Text, dbcon, False)
+                    tableDef = ApplicationFunctions.GetTableDefinition(CType(Me.DBFTGroup.tblDBGroup.cmbTable.SelectedItem, RichListItem).Text, dbcon, False)
                 End If
             Catch ex As Exception
                 Try
                     'Get the table definition from the database
-                    tableDef = GetTableDefinition(CType(Me.DBFTGroup.tblDBGroup.cmbTable.SelectedItem, RichListItem).Text, dbcon, False)
+                    tableDef = ApplicationFunctions.GetTableDefinition(CType(Me.DBFTGroup.tblDBGroup.cmbTable.SelectedItem, RichListItem).Text, dbcon, False)
                 Catch ex3 As Exception
                 End Try
             End Try
@@ -384,12 +384,12 @@ Friend Class VirtualPrimaryKeyDlg
         Dim tblSchemaManager As TableSchemaManager = Nothing
         'Get the original table definition
         If SharedUtils.GetApplicationDirectory() <> "" Then
-            tblSchemaManager = SchemaMgr.GetTableSchemaManager(dbcon.DatabaseServer, dbcon.DatabaseName, selectedTableName, dbcon)
+            tblSchemaManager = SchemaManagement.Common.SchemaMgr.GetTableSchemaManager(dbcon.DatabaseServer, dbcon.DatabaseName, selectedTableName, dbcon)
             tableDef = tblSchemaManager.CurrentlyLinkedTableDefintion
         End If
         If (tableDef Is Nothing) Then
             'Get the table definition from the database
-            tableDef = GetTableDefinition(selectedTableName, dbcon, False)
+            tableDef = ApplicationFunctions.GetTableDefinition(selectedTableName, dbcon, False)
         End If
 
         If Not tableDef Is Nothing Then
