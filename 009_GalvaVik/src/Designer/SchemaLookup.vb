@@ -288,7 +288,7 @@ Namespace Designer
 					' For Access and SQL CE, DatabaseServer holds the file path.
 					If Not File.Exists(connection.DatabaseServer) Then
 						errorMessage = "Unable to connect to database " & connection.DatabaseServer & _
-						".  The file does not exist.  If the file has been renamed or moved, please update the location of the file in the Database tab of the " & BaseClasses.Utils.MiscUtils.GetApplicationName() & " Explorer."
+						".  The file does not exist.  If the file has been renamed or moved, please update the location of the file in the Database tab of the " & System.Windows.Forms.Application.ProductName & " Explorer."
 						Return False
 					End If
 					' There is a difference between these two modes.  To enforce referential integrity with security, Microsoft
@@ -435,7 +435,7 @@ Namespace Designer
 						  (Not IsNothing(exe.InnerException) AndAlso exe.InnerException.GetType() Is GetType(BadImageFormatException)) Then
 							errorMessage = errorMessage & " Or when running in 32 bit mode with only the 64 bit components installed."
 							errorMessage = errorMessage & " It appears that the correct Oracle components are not loaded on this machine."
-							errorMessage = errorMessage & " " & BaseClasses.Utils.MiscUtils.GetApplicationName() & " supports only 32 bit Oracle Clients, and does not run with 64 bit Oracle Clients."
+							errorMessage = errorMessage & " " & System.Windows.Forms.Application.ProductName & " supports only 32 bit Oracle Clients, and does not run with 64 bit Oracle Clients."
 						End If
 					Else
 						errorMessage = "Unable to connect to " & connection.DatabaseServer & " server.  Error: " & exe.Message
