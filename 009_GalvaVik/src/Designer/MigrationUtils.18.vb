@@ -36,6 +36,14 @@ Partial Friend Class MigrationUtils
 
 #Region "8.0.0 Migration"
 
+    Private Sub Migrate_8_0_0()
+        Dim targetVersion As Version = New Version(8, 0, 0)
+        If Not (_appVersion < targetVersion) Then
+            Return
+        End If
+        MigrateProjFile_8_0_0()
+    End Sub
+
     Private Sub MigrateProjFile_8_0_0()
 
         Dim frameworkVersion As DesignerSettings.WhichFrameworkVersion = AppInfoSettings.Current.GetFrameworkFromString()

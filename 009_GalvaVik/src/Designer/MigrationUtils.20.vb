@@ -18,6 +18,14 @@ Partial Friend Class MigrationUtils
 #End Region
 
 #Region "Migration Options from 10.2.x to 11.0"
+    Private Sub Migrate_11_0_0()
+        Dim targetVersion As Version = New Version(11, 0, 0)
+        If Not (_appVersion < targetVersion) Then
+            Return
+        End If
+        MigrateOptions_11_0_0()
+    End Sub
+
     ''' <summary>
     ''' The Android and iOS defaults are derived from Short_Name and written unconditionally, so any
     ''' existing values in these groups are overwritten.
