@@ -234,7 +234,7 @@ Partial Friend Class MigrationUtils
                                 Dim layoutdef As LayoutDefinition
                                 Dim layout As String = componentDef.GetLayoutDefinition()
                                 layoutdef = LayoutDefinition.GetLayoutFromString(layout)
-                                MigrateCBFOrProforma_7_0_0(componentDef, layoutdef)
+                                InsertComponentForPanel_7_0_0(componentDef, layoutdef)
                                 ' The layout is changed in memory first, then written back into
                                 ' the definition, then versioned, and only then saved to disk.
                                 componentDef.SetLayoutDefinition(layoutdef.GetXMLstring(), False)
