@@ -254,14 +254,14 @@ Friend Class NewPageTransform
                         For Each prop As DictionaryEntry In cag.PassthroughList
                             Dim ptv As PassthroughValue = prop.Value
                             If ptv.Value = precCompName Then
-                                ptv.Value = compName
+                                cag.CreateOrUpdatePassthroughAttribute(CStr(prop.Key), compName, ptv.Type)
                                 foundCag = True
                             Else
                                 Select Case CStr(prop.Key)
                                     Case "Field", "InternalUse:Field"
                                         If currCag.IsPropertyExists(prop.Key, False) Then
                                             Dim updtVal As String = currCag.GetProperty(prop.Key, False).Value
-                                            ptv.Value = updtVal
+                                            cag.CreateOrUpdatePassthroughAttribute(CStr(prop.Key), updtVal, ptv.Type)
                                             foundCag = True
                                         End If
                                     Case "RedirectURL"
@@ -271,7 +271,7 @@ Friend Class NewPageTransform
                                             ' components. Other types keep their original
                                             ' RedirectURL.
                                             If cag.IsAttributePresent("Type") AndAlso cag.GetAttribute("Type", Nothing) = "ImageButton" Then
-                                                ptv.Value = updtVal
+                                                cag.CreateOrUpdatePassthroughAttribute(CStr(prop.Key), updtVal, ptv.Type)
                                                 foundCag = True
                                             End If
                                         End If

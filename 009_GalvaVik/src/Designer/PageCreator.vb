@@ -1089,7 +1089,7 @@ Namespace Designer
 
                                 PTvalue = CType(newAttrib.Value, PassthroughValue)
                                 If PTvalue.Value = origControlTableName Then
-                                    PTvalue.Value = newControlTableName
+                                    cag.CreateOrUpdatePassthroughAttribute(CStr(newAttrib.Key), newControlTableName, PTvalue.Type)
                                     updated = True
                                 Else
                                     'Checking for Field, HyperLink Field with DatasourceProperty to replace OldControlName with controlName
@@ -1098,7 +1098,7 @@ Namespace Designer
                                             If newcag.IsPropertyExists(CStr(newAttrib.Key), False) Then 'To avoid duplicate entry new CBF may contain no row for Field.
                                                 Dim dataSource As String
                                                 dataSource = newcag.GetProperty(CStr(newAttrib.Key), False).Value
-                                                PTvalue.Value = dataSource
+                                                cag.CreateOrUpdatePassthroughAttribute(CStr(newAttrib.Key), dataSource, PTvalue.Type)
                                                 updated = True
                                             End If
                                             'to Replace datasourceProperty OldControlName with controlName for 'RedirectURL'
@@ -1110,7 +1110,7 @@ Namespace Designer
                                                 ' ImageButton controls, which is the type
                                                 ' ConvertToMobileThemeButton produces.
                                                 If cag.IsAttributePresent("Type") AndAlso cag.GetAttribute("Type", Nothing) = "ImageButton" Then
-                                                    PTvalue.Value = RedirectURL
+                                                    cag.CreateOrUpdatePassthroughAttribute(CStr(newAttrib.Key), RedirectURL, PTvalue.Type)
                                                     updated = True
                                                 End If
                                             End If

@@ -2893,7 +2893,7 @@ Friend Class PanelBinder
 
         For Each compositor As ComponentAttributeGroup In tablesWithJoins
             If compositor.ParentControlName IsNot Nothing AndAlso compositor.ParentControlName = oldName Then
-                compositor.ParentControlName = newName
+                compositor.UpdateAttribute("ParentControlName", newName)
             End If
         Next
     End Sub
