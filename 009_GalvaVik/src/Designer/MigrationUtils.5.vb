@@ -53,7 +53,7 @@ Partial Class MigrationUtils
             If caInTable.eventBindings IsNot Nothing Then
 
                 Dim updatedControlEvents As New ArrayList(10)
-                For Each consumer In caInTable.eventBindings
+                For Each consumer In caInTable.GetAllEventBindings()
                     If consumer.Producer.StartsWith(buttonName & ".", StringComparison.InvariantCulture) = False Then
                         updatedControlEvents.Add(consumer)
                     Else
@@ -64,7 +64,7 @@ Partial Class MigrationUtils
                         End If
                     End If
                 Next
-                caInTable.eventBindings = updatedControlEvents
+                caInTable.eventBindings = updatedControlEvents.Cast(Of Cdf.ComponentDefinitionTypes.ProducerConsumerPair)().Select(Function(pair) New Cdf.Generated.EventBindingType With {.Producer = pair.Producer, .Consumer = pair.Consumer}).ToArray()
             End If
         Next
 
@@ -514,7 +514,7 @@ Partial Class MigrationUtils
     ''' either.
     ''' </summary>
     Private Sub CopyNewPaginationLayout()
-        Dim theme As String = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop))
+        Dim theme As String = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
         Dim shareFileOnDisk As String = SharedUtils.GetDesignThemesPath(theme, "\Shared\Pagination.html")
         If File.Exists(shareFileOnDisk) = False Then
             Return
@@ -528,11 +528,11 @@ Partial Class MigrationUtils
             ' parse .xml and add the total items compositors
             Dim componentDefintion As New ComponentDefinition(pagnationXmlOnDisk)
 
-            Global.PanelBinder.CreateCompositor("TotalItems", "PagingControl", componentDefintion)
-            Global.PanelBinder.CreateOrUpdateCompositorAttribute("TotalItems", "PaginationType", "TotalItems", componentDefintion)
+            PanelBinder.CreateCompositor("TotalItems", "PagingControl", componentDefintion)
+            PanelBinder.CreateOrUpdateCompositorAttribute("TotalItems", "PaginationType", "TotalItems", componentDefintion)
 
-            Global.PanelBinder.CreateCompositor("TotalItemsText", "Text", componentDefintion)
-            Global.PanelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute("TotalItemsText", "Text", "Txt:TotalItems", Cdf.Generated.PassThroughValueType.TextString, componentDefintion)
+            PanelBinder.CreateCompositor("TotalItemsText", "Text", componentDefintion)
+            PanelBinder.CreateOrUpdateCompositorTypedPassThroughAttribute("TotalItemsText", "Text", "Txt:TotalItems", Cdf.Generated.PassThroughValueType.Text, componentDefintion)
         End If
     End Sub
 
@@ -750,7 +750,7 @@ Partial Class MigrationUtils
     End Sub
 
     Private Sub FixHighlightedMenuItem()
-        Dim theme As String = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop))
+        Dim theme As String = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
         Dim themesWithMenuImages As String = "[McKinley][Kilimanjaro][Sinai]"
         ' The brackets make the match whole-name only. A theme "Sin" looks for "[SIN]" and is not
         ' found, though "SIN" is a substring of "SINAI". The comparison is case-insensitive.

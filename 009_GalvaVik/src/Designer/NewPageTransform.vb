@@ -60,7 +60,7 @@ Friend Class NewPageTransform
     '''''' main caller ////////////////////////////
     Friend Shared Function BuildPage(ByVal pgDef As PageDefinition, ByVal htmPath As String, ByVal cdfPath As String, ByVal schemaMan As SchemaManagement.SchemaManager, Optional ByVal controlName As String = Nothing, Optional ByVal origCdf As ComponentDefinition = Nothing) As ComponentDefinition
         Dim ps As String
-        Dim codegenerator As Global.MigrationNewPageTransformCodeGen
+        Dim codegenerator As Global.GalvaVik.MigrationNewPageTransformCodeGen
 
         'set version
         Dim appVersion As New Version(AppInfoSettings.Current.GetOptionString("Version", Nothing, "", False))
@@ -91,7 +91,7 @@ Friend Class NewPageTransform
             ' file with hash -12345 gives "-12345-4210".
             Dim checksumbase As String = cnt.GetHashCode & "-" & cnt.Length
 
-            codegenerator = New Global.MigrationNewPageTransformCodeGen(pgDef, schemaMan)
+            codegenerator = New Global.GalvaVik.MigrationNewPageTransformCodeGen(pgDef, schemaMan)
 
             ps = BuildFromXSL(fname, PageType.Cbf, codegenerator, checksumbase)
 
@@ -142,7 +142,7 @@ Friend Class NewPageTransform
         Try
 
 
-            Dim codegenerator As Global.MigrationNewPageTransformCodeGen = New Global.MigrationNewPageTransformCodeGen(pgDef, schemaMan)
+            Dim codegenerator As Global.GalvaVik.MigrationNewPageTransformCodeGen = New Global.GalvaVik.MigrationNewPageTransformCodeGen(pgDef, schemaMan)
 
             ' No checksum is passed, so gCheckSum is an empty string for HTML output.
             htmlStr = BuildFromXSL(fname, PageType.Html, codegenerator)
@@ -254,14 +254,14 @@ Friend Class NewPageTransform
                         For Each prop As DictionaryEntry In cag.PassthroughList
                             Dim ptv As PassthroughValue = prop.Value
                             If ptv.Value = precCompName Then
-                                ptv.Value = compName
+                                cag.CreateOrUpdatePassthroughAttribute(CStr(prop.Key), compName, ptv.Type)
                                 foundCag = True
                             Else
                                 Select Case CStr(prop.Key)
                                     Case "Field", "InternalUse:Field"
                                         If currCag.IsPropertyExists(prop.Key, False) Then
                                             Dim updtVal As String = currCag.GetProperty(prop.Key, False).Value
-                                            ptv.Value = updtVal
+                                            cag.CreateOrUpdatePassthroughAttribute(CStr(prop.Key), updtVal, ptv.Type)
                                             foundCag = True
                                         End If
                                     Case "RedirectURL"
@@ -271,7 +271,7 @@ Friend Class NewPageTransform
                                             ' components. Other types keep their original
                                             ' RedirectURL.
                                             If cag.IsAttributePresent("Type") AndAlso cag.GetAttribute("Type", Nothing) = "ImageButton" Then
-                                                ptv.Value = updtVal
+                                                cag.CreateOrUpdatePassthroughAttribute(CStr(prop.Key), updtVal, ptv.Type)
                                                 foundCag = True
                                             End If
                                         End If
@@ -401,7 +401,7 @@ Friend Class NewPageTransform
         origCdf = PageUtils.RemoveCBFWithoutHtmlTag(origCdf)
 
 
-        Dim pd As PageDefinition = newCdf.GetPageDefinition
+        Dim pd As String = newCdf.GetPageDefinition
         ' The page definition always comes from the generated output, not from the original file.
         origCdf.SetPageDefinition(pd, True)
 
@@ -506,13 +506,13 @@ Friend Class NewPageTransform
                 If newCag.IsAttributePresent("InsideControl") Then
                     origCag.CreateOrUpdateAttribute("InsideControl", newCag.GetAttribute("InsideControl", Nothing))
                 ElseIf origCag.IsAttributePresent("InsideControl") Then
-                    origCag.RemoveAttribute("InsideControl", False)
+                    origCag.RemoveAttribute("InsideControl")
                 End If
 
                 If newCag.IsAttributePresent("InsideItemTemplate") Then
                     origCag.CreateOrUpdateAttribute("InsideItemTemplate", newCag.GetAttribute("InsideItemTemplate", Nothing))
                 ElseIf origCag.IsAttributePresent("InsideItemTemplate") Then
-                    origCag.RemoveAttribute("InsideItemTemplate", False)
+                    origCag.RemoveAttribute("InsideItemTemplate")
                 End If
 
             Case "Record"
@@ -576,13 +576,13 @@ Friend Class NewPageTransform
                 If newCag.IsAttributePresent("InsideControl") Then
                     origCag.CreateOrUpdateAttribute("InsideControl", newCag.GetAttribute("InsideControl", Nothing))
                 ElseIf origCag.IsAttributePresent("InsideControl") Then
-                    origCag.RemoveAttribute("InsideControl", False)
+                    origCag.RemoveAttribute("InsideControl")
                 End If
 
                 If newCag.IsAttributePresent("InsideItemTemplate") Then
                     origCag.CreateOrUpdateAttribute("InsideItemTemplate", newCag.GetAttribute("InsideItemTemplate", Nothing))
                 ElseIf origCag.IsAttributePresent("InsideItemTemplate") Then
-                    origCag.RemoveAttribute("InsideItemTemplate", False)
+                    origCag.RemoveAttribute("InsideItemTemplate")
                 End If
 
             Case "SearchFilter"
@@ -606,13 +606,13 @@ Friend Class NewPageTransform
                 If newCag.IsAttributePresent("InsideControl") Then
                     origCag.CreateOrUpdateAttribute("InsideControl", newCag.GetAttribute("InsideControl", Nothing))
                 ElseIf origCag.IsAttributePresent("InsideControl") Then
-                    origCag.RemoveAttribute("InsideControl", False)
+                    origCag.RemoveAttribute("InsideControl")
                 End If
 
                 If newCag.IsAttributePresent("InsideItemTemplate") Then
                     origCag.CreateOrUpdateAttribute("InsideItemTemplate", newCag.GetAttribute("InsideItemTemplate", Nothing))
                 ElseIf origCag.IsAttributePresent("InsideItemTemplate") Then
-                    origCag.RemoveAttribute("InsideItemTemplate", False)
+                    origCag.RemoveAttribute("InsideItemTemplate")
                 End If
 
             Case "Selection"
@@ -622,7 +622,7 @@ Friend Class NewPageTransform
     End Sub
 
 
-    Private Shared Function BuildFromXSL(ByVal pageDefFilename As String, ByVal outputType As PageType, ByVal namingFns As Global.MigrationNewPageTransformCodeGen, Optional ByVal checkSum As String = "") As String
+    Private Shared Function BuildFromXSL(ByVal pageDefFilename As String, ByVal outputType As PageType, ByVal namingFns As Global.GalvaVik.MigrationNewPageTransformCodeGen, Optional ByVal checkSum As String = "") As String
         ' Execute the transform and output the results to a writer.
         Dim results As New StringWriter
 

@@ -171,7 +171,7 @@ Namespace Designer
                     End If
                     ' Remove the Text (which is presently always null really)
                     If btn.IsAttributePresent("Button-Text") Then
-                        btn.RemoveAttribute("Button-Text", False)
+                        btn.RemoveAttribute("Button-Text")
                     End If
                 End If
             End If
@@ -185,7 +185,7 @@ Namespace Designer
                 btn.UpdateAttribute("Type", "ImageButton")
 
                 If btn.IsAttributePresent("Layout") Then
-                    btn.RemoveAttribute("Layout", False)
+                    btn.RemoveAttribute("Layout")
                 End If
 
                 ' Modify properties
@@ -202,7 +202,7 @@ Namespace Designer
                 End If
                 ' Remove the Text (which is presently always null really)
                 If btn.IsAttributePresent("Button-Text") Then
-                    btn.RemoveAttribute("Button-Text", False)
+                    btn.RemoveAttribute("Button-Text")
                 End If
 
                 ' Cancel, Edit, Save and SaveAndNew get PostBack False and literal Btn: keys for
@@ -599,14 +599,14 @@ Namespace Designer
                         Select Case deviceSize
                             Case Cdf.Constants.DeviceSizeEnum.Small
                                 .DeviceSize = "Small"
-                                If applicationType = SharedUtils.ApplicationProjectType.WebApplicationProject Then
+                                If applicationType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                                     .TopMasterLayout = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPageMobile", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
                                 End If
                             ' Only Large pages get the popup and new-window masters; Small pages
                             ' keep the template's values.
                             Case Else
                                 .DeviceSize = "Large"
-                                If applicationType = SharedUtils.ApplicationProjectType.WebApplicationProject Then
+                                If applicationType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                                     .TopMasterLayout = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPage", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
                                 End If
                                 'modal forms 
@@ -656,7 +656,7 @@ Namespace Designer
                     Dim tagToMatchInTemplate As String = ""
                     Dim tempString As String = ""
                     Select Case applicationType
-                        Case SharedUtils.ApplicationProjectType.WebApplicationProject
+                        Case SharedUtils.ApplicationProjectType.WebApplicationForSharePoint
                             tagPlaceHolderMain = "PlaceHolderMain"
                             getContentPlaceHolderId = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderMain", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
                             ' Each placeholder id falls back to its default name when its option
@@ -682,7 +682,7 @@ Namespace Designer
                             tempString = "{ContentPlaceHolderId_PlaceHolderPageTitle}"
                             tagToMatchInTemplate = "{ContentPlaceHolderID}"
                             tagPlaceHolderScriptManager = "{PlaceHolderScriptManager}"
-                            If DesignerSettings.Current.ApplicationType = SharedUtils.ApplicationProjectType.WebApplicationProject Then
+                            If DesignerSettings.Current.ApplicationType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                                 tagPlaceHolderScriptMobile = "&amp;lt;asp:ScriptManager ID=""scriptManager1"" runat=""server"" EnablePartialRendering=""True"" EnablePageMethods=""True"" EnableScriptGlobalization=""True"" EnableScriptLocalization=""True"" /&amp;gt;"
                             End If
                             tagPlaceHolderScriptMobile = "&amp;lt;asp:ToolkitScriptManager ID=""scriptManager1"" runat=""server"" EnablePartialRendering=""True"" EnablePageMethods=""True"" EnableScriptGlobalization=""True"" EnableScriptLocalization=""True"" /&amp;gt;"
@@ -690,13 +690,13 @@ Namespace Designer
                             ' The script manager token is emptied only when AddScriptManager is
                             ' off and the SharePoint type is Full; otherwise it receives the tag
                             ' set above.
-                            If Not addScriptManager AndAlso AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.Full Then
+                            If Not addScriptManager AndAlso AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SP2010 Then
                                 tagPlaceHolderScriptMobile = ""
                             End If
 
                         ' These deployment types replace only {ContentPlaceHolderID}. The other
                         ' tokens stay empty, and the checks further down skip their Replace calls.
-                        Case SharedUtils.ApplicationProjectType.EmptyDeploy, SharedUtils.ApplicationProjectType.SharePointDeploy
+                        Case SharedUtils.ApplicationProjectType.WebApplicationForDotNet, SharedUtils.ApplicationProjectType.WebSite
                             tagPlaceHolderContent = "PageContent"
                             getContentPlaceHolderId = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderID", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
                             If Not IsNothing(getContentPlaceHolderId) AndAlso getContentPlaceHolderId.Trim <> "" Then
@@ -799,7 +799,7 @@ Namespace Designer
                         If masterPageTempCDF.IsSelfAttributeExisting("DisplayName") Then
                             masterPageTempCDF.UpdateSelfAttribute("DisplayName", filenameBase)
                         End If
-                        If applicationType = SharedUtils.ApplicationProjectType.WebApplicationProject Then
+                        If applicationType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                             Select Case deviceSize
                                 Case Cdf.Constants.DeviceSizeEnum.Small
                                     Dim masterPageMobile As String = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPageMobile", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
@@ -1089,7 +1089,7 @@ Namespace Designer
 
                                 PTvalue = CType(newAttrib.Value, PassthroughValue)
                                 If PTvalue.Value = origControlTableName Then
-                                    PTvalue.Value = newControlTableName
+                                    cag.CreateOrUpdatePassthroughAttribute(CStr(newAttrib.Key), newControlTableName, PTvalue.Type)
                                     updated = True
                                 Else
                                     'Checking for Field, HyperLink Field with DatasourceProperty to replace OldControlName with controlName
@@ -1098,7 +1098,7 @@ Namespace Designer
                                             If newcag.IsPropertyExists(CStr(newAttrib.Key), False) Then 'To avoid duplicate entry new CBF may contain no row for Field.
                                                 Dim dataSource As String
                                                 dataSource = newcag.GetProperty(CStr(newAttrib.Key), False).Value
-                                                PTvalue.Value = dataSource
+                                                cag.CreateOrUpdatePassthroughAttribute(CStr(newAttrib.Key), dataSource, PTvalue.Type)
                                                 updated = True
                                             End If
                                             'to Replace datasourceProperty OldControlName with controlName for 'RedirectURL'
@@ -1110,7 +1110,7 @@ Namespace Designer
                                                 ' ImageButton controls, which is the type
                                                 ' ConvertToMobileThemeButton produces.
                                                 If cag.IsAttributePresent("Type") AndAlso cag.GetAttribute("Type", Nothing) = "ImageButton" Then
-                                                    PTvalue.Value = RedirectURL
+                                                    cag.CreateOrUpdatePassthroughAttribute(CStr(newAttrib.Key), RedirectURL, PTvalue.Type)
                                                     updated = True
                                                 End If
                                             End If
@@ -1354,12 +1354,12 @@ Namespace Designer
                     If newCag.IsAttributePresent("InsideControl") Then
                         origCag.CreateOrUpdateAttribute("InsideControl", newCag.GetAttribute("InsideControl", Nothing))
                     ElseIf origCag.IsAttributePresent("InsideControl") Then
-                        origCag.RemoveAttribute("InsideControl", False)
+                        origCag.RemoveAttribute("InsideControl")
                     End If
                     If newCag.IsAttributePresent("InsideItemTemplate") Then
                         origCag.CreateOrUpdateAttribute("InsideItemTemplate", newCag.GetAttribute("InsideItemTemplate", Nothing))
                     ElseIf origCag.IsAttributePresent("InsideItemTemplate") Then
-                        origCag.RemoveAttribute("InsideItemTemplate", False)
+                        origCag.RemoveAttribute("InsideItemTemplate")
                     End If
                 Case "Record"
 
@@ -1420,12 +1420,12 @@ Namespace Designer
                     If newCag.IsAttributePresent("InsideControl") Then
                         origCag.CreateOrUpdateAttribute("InsideControl", newCag.GetAttribute("InsideControl", Nothing))
                     ElseIf origCag.IsAttributePresent("InsideControl") Then
-                        origCag.RemoveAttribute("InsideControl", False)
+                        origCag.RemoveAttribute("InsideControl")
                     End If
                     If newCag.IsAttributePresent("InsideItemTemplate") Then
                         origCag.CreateOrUpdateAttribute("InsideItemTemplate", newCag.GetAttribute("InsideItemTemplate", Nothing))
                     ElseIf origCag.IsAttributePresent("InsideItemTemplate") Then
-                        origCag.RemoveAttribute("InsideItemTemplate", False)
+                        origCag.RemoveAttribute("InsideItemTemplate")
                     End If
 
                 Case "SearchFilter"
@@ -1455,12 +1455,12 @@ Namespace Designer
                     If newCag.IsAttributePresent("InsideControl") Then
                         origCag.CreateOrUpdateAttribute("InsideControl", newCag.GetAttribute("InsideControl", Nothing))
                     ElseIf origCag.IsAttributePresent("InsideControl") Then
-                        origCag.RemoveAttribute("InsideControl", False)
+                        origCag.RemoveAttribute("InsideControl")
                     End If
                     If newCag.IsAttributePresent("InsideItemTemplate") Then
                         origCag.CreateOrUpdateAttribute("InsideItemTemplate", newCag.GetAttribute("InsideItemTemplate", Nothing))
                     ElseIf origCag.IsAttributePresent("InsideItemTemplate") Then
-                        origCag.RemoveAttribute("InsideItemTemplate", False)
+                        origCag.RemoveAttribute("InsideItemTemplate")
                     End If
                 Case "Selection"
                     pvalue = newCag.GetProperty("onclick", True)
