@@ -631,9 +631,23 @@ Partial Friend Class MainForm
 		LaunchVisualStudio()
 	End Sub
 
+	Private Sub miCustomize_Tutorial_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miCustomize_Tutorial.Click
+		HelpMenuHandler.OnlineCodeCustomizationTutorial()
+	End Sub
+
+	Private Sub miCustomize_AdditionalExamples_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miCustomize_AdditionalExamples.Click
+		HelpMenuHandler.OnlineCodeCustomizationExamples()
+	End Sub
+
 #End Region
 
 #Region "Window Menu"
+
+	Private Sub miTools_MenuWizard_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miTools_MenuWizard.Click
+		' The same command as Configure Menu in the application explorer, for the current page's menu.
+		If DialogIsOpen = True Then Exit Sub
+		objTreeView.miConfigure.PerformClick()
+	End Sub
 
 	Private Sub miTools_ConfigureStartPage_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miTools_ConfigureStartPage.Click
 		ToolsMenuHandler.ConfigureStartPage()

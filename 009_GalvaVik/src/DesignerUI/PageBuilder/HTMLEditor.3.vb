@@ -155,7 +155,7 @@ Namespace DesignerUI.PageBuilder
                     isSingleItem = True
                 End If
 
-                Dim selectedItem As BaseItem = Me.SelectedItem(False)
+                Dim selectedItem As BaseItem = Me.MostRecentlySelectedItem(False)
 
                 ' A Hashtable lookup with a Nothing key throws, so an empty key is used instead.
                 If IsNothing(_lastToolboxTarget) Then
@@ -220,7 +220,7 @@ Namespace DesignerUI.PageBuilder
 
                 ' Insert item
 
-                Dim pageInfo As PageInfo = Me.GetPageInfo()
+                Dim pageInfo As Designer.PageBuilder.PageInfo = Me.GetPageInfo()
 
                 Dim targetItem As HTMLItem = New HTMLItem(Me, targetCell, "LANRODEX" & NewID().ToString(), tag, True, html)
 
@@ -384,7 +384,7 @@ Namespace DesignerUI.PageBuilder
             If ComponentBinding.IsCompositorExisting(recordName) Then
                 Dim componentAttributeGroup As ComponentAttributeGroup = _
                     PagePropertiesPageUtils.GetCompositor(ComponentBinding, recordName)
-                queryDef = componentAttributeGroup.QueryDefinition
+                queryDef = componentAttributeGroup.GetQueryDefinition()
             End If
         End Sub
 

@@ -1351,7 +1351,6 @@ Friend Class TablePropertiesPage
         Try
             Dim selectedTable As String = ""
             Dim tableAdded As Boolean = False
-            Dim myApp As XmlApplicationDefinition
 
             ' An invalid table name only warns. Validation still continues into ValidateDialog,
             ' and that result is what gets returned.
@@ -1695,9 +1694,9 @@ Friend Class TablePropertiesPage
                 ' regular expression lists. We SHOULD have disabled the case conversion setting
                 ' for validation types that are case sensitive, such as regular expression but
                 ' better to be safe and not alter the constraint values (list) without being asked to
-                constraintValue = constraintValue.ToLower(Globalization.CultureInfo.InvariantCulture)
+                constraintValue = constraintValue.ToLower(System.Globalization.CultureInfo.InvariantCulture)
             Case "upper"
-                constraintValue = constraintValue.ToUpper(Globalization.CultureInfo.InvariantCulture)
+                constraintValue = constraintValue.ToUpper(System.Globalization.CultureInfo.InvariantCulture)
             Case "title", "capitalize_sentence"
         End Select
         fieldProperties.PermittedValues = constraintValue
