@@ -104,6 +104,19 @@ Namespace Designer
 #End Region
 
 
+#Region "Cache entry"
+
+        ''' <summary>The linked schema definition of a table, as CacheUtils keeps it for a build.</summary>
+        Friend Class CacheEntry
+            Friend ReadOnly TableDef As SchemaManagement.XmlTableDefinition
+
+            Friend Sub New(ByVal tableDef As SchemaManagement.XmlTableDefinition)
+                Me.TableDef = tableDef
+            End Sub
+        End Class
+
+#End Region
+
 #Region "Constructor"
 
         ''' <summary>

@@ -478,6 +478,44 @@ Namespace Designer
             Return BuildApplication(beforeTime, genDocComments, genDeploymentInstaller, usePreCompilation, messageDelegate, incrementDelegate, enableCancelButtonDelegate, buildCurrentPage)
         End Function
 
+        ''' <summary>
+        ''' Builds the application: loads the generation templates, generates the data access layer
+        ''' of the deployable tables and the pages for files older than regenerateFilesOlderThan,
+        ''' updates the project file, then compiles it (and the deployment installer when asked).
+        ''' A cancel (BuildMenuHandler.StopBuild) ends the build after the step under way; the
+        ''' result is False when it was cancelled or a step reported an error.
+        ''' </summary>
+        Friend Shared Function BuildApplication(ByVal regenerateFilesOlderThan As DateTime, ByVal genDocComments As Boolean, ByVal genDeploymentInstaller As Boolean, ByVal usePreCompilation As Boolean, ByVal messageDelegate As StatusMessageEventHandler, ByVal incrementDelegate As BuildStatusDialog.IncrementCounterDelegate, ByVal enableCancelButtonDelegate As BuildStatusDialog.EnableCancelButtonDelegate, ByVal buildCurrentPage As Boolean) As Boolean
+            If Not IsNothing(enableCancelButtonDelegate) Then enableCancelButtonDelegate(True)
+            ShowMessage(messageDelegate, "Building application " & ApplicationFunctions.GetApplicationName() & "...", StatusMessage.MessageLevel.Information, StatusMessage.MessagePriority.Normal)
+
+            LoadXSL(regenerateFilesOlderThan, messageDelegate, incrementDelegate, buildCurrentPage)
+            If BuildMenuHandler.StopBuild Then Return False
+
+            If Not buildCurrentPage Then
+                DataAccessGenerator.GenerateAll(ApplicationFunctions.GetDeployableTableNames(), regenerateFilesOlderThan, True, messageDelegate, incrementDelegate)
+                If BuildMenuHandler.StopBuild Then Return False
+            End If
+
+            StartCodeGen(regenerateFilesOlderThan, AddressOf StartPagesDeploy, messageDelegate, incrementDelegate, buildCurrentPage)
+            UpdateProjectFile(True)
+            If BuildMenuHandler.StopBuild Then Return False
+
+            ' The compile cannot be stopped half way.
+            If Not IsNothing(enableCancelButtonDelegate) Then enableCancelButtonDelegate(False)
+            Dim errorCount As Integer = 0
+            If usePreCompilation OrElse BuildMenuHandler.ShouldCompileApplication OrElse genDeploymentInstaller Then
+                errorCount = CompileApplication(genDocComments, genDeploymentInstaller, messageDelegate)
+            End If
+            If errorCount = 0 AndAlso genDeploymentInstaller Then
+                errorCount = CompileFrameworkDeploymentProject(messageDelegate)
+            End If
+            If errorCount = 0 Then
+                ShowMessage(messageDelegate, "Build complete.", StatusMessage.MessageLevel.Success, StatusMessage.MessagePriority.Normal)
+            End If
+            Return errorCount = 0
+        End Function
+
 #End Region
 
     End Class
