@@ -160,7 +160,7 @@ Namespace Designer
 
         Friend Shared Function ShouldGenerateQuickSelector(ByVal columnDef As SchemaManagement.ColumnDefinition, ByVal deviceSize As Cdf.Constants.DeviceSizeEnum, ByVal schemaMgr As SchemaManagement.SchemaManager) As Boolean
             ' Quick selectors are only generated for PC pages, and only while the option is on.
-            Dim generateQuickSelectorOptionOn As Boolean = (AppInfoSettings.Current.GetOptionBoolean("GenerateQuickSelector", "NewPageOptions/PageCommonOptions", True) AndAlso deviceSize = Cdf.Constants.DeviceSizeEnum.PC)
+            Dim generateQuickSelectorOptionOn As Boolean = (AppInfoSettings.Current.GetOptionBoolean("GenerateQuickSelector", "NewPageOptions/PageCommonOptions", True) AndAlso deviceSize = Cdf.Constants.DeviceSizeEnum.Large)
             If Not generateQuickSelectorOptionOn Then
                 Return False
             End If
@@ -184,7 +184,7 @@ Namespace Designer
 
             Dim generateOrderSort As Boolean = AppInfoSettings.Current.GetOptionBoolean("GenerateOrderSort", "NewPageOptions/PageCommonOptions", True)
 
-            Dim layoutType As String = AppInfoSettings.Current.GetOptionString("ModernLabelsInRepeaters", panelTypeOptionPath, "", Cdf.Constants.DeviceSizeEnum.PC)
+            Dim layoutType As String = AppInfoSettings.Current.GetOptionString("ModernLabelsInRepeaters", panelTypeOptionPath, "", Cdf.Constants.DeviceSizeEnum.Large)
             ' The classic grid layout disables order sorting even when GenerateOrderSort is on.
             ' The layout is read from the option path of the given panel style.
             If layoutType = "Classic Columnar Grid" Then
@@ -205,7 +205,7 @@ Namespace Designer
 
             ' Unlike the overload taking a style name, this reads the layout from the common page
             ' options.
-            Dim layoutType As String = AppInfoSettings.Current.GetOptionString("ModernLabelsInRepeaters", "NewPageOptions/PageCommonOptions", "", Cdf.Constants.DeviceSizeEnum.PC)
+            Dim layoutType As String = AppInfoSettings.Current.GetOptionString("ModernLabelsInRepeaters", "NewPageOptions/PageCommonOptions", "", Cdf.Constants.DeviceSizeEnum.Large)
             If layoutType = "Classic Columnar Grid" Then
                 generateOrderSort = False
             End If
@@ -308,7 +308,7 @@ Namespace Designer
                 ' FieldsToExclude is a comma-separated list. Entries are trimmed and compared with
                 ' the display name ignoring case. This is consulted only when ExcludeFromPage is
                 ' "Default"; any other unrecognised value returns False.
-                Dim colNames As String() = AppInfoSettings.Current.GetOptionString("FieldsToExclude", "NewPageOptions/PageCommonOptions", "", Cdf.Constants.DeviceSizeEnum.PC).Split(CChar(","))
+                Dim colNames As String() = AppInfoSettings.Current.GetOptionString("FieldsToExclude", "NewPageOptions/PageCommonOptions", "", Cdf.Constants.DeviceSizeEnum.Large).Split(CChar(","))
                 Dim colName As String
                 For Each colName In colNames
                     If StringUtils.InvariantEquals(colName.Trim(), colDef.DisplayName, True) Then
@@ -330,16 +330,16 @@ Namespace Designer
             End Select
         End Function
 
-        Friend Shared Function GetCurrentMenuLayoutFullPath(Optional ByVal deviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.PC, Optional ByVal DefaultMenuLoc As String = Nothing) As String
+        Friend Shared Function GetCurrentMenuLayoutFullPath(Optional ByVal deviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large, Optional ByVal DefaultMenuLoc As String = Nothing) As String
             Dim menuLayoutFilePathRelative As String = DefaultMenuLoc
             If menuLayoutFilePathRelative Is Nothing Then
                 Select Case deviceSize
-                    Case Cdf.Constants.DeviceSizeEnum.PC
+                    Case Cdf.Constants.DeviceSizeEnum.Large
                         ' Only PC and Handheld have a configured location. For any other device
                         ' size the path stays Nothing, and "" is returned.
-                        menuLayoutFilePathRelative = CType(AppInfoSettings.Current.GetOptionValue("DefaultMenuLocation", Nothing, Cdf.Constants.DeviceSizeEnum.PC), String)
-                    Case Cdf.Constants.DeviceSizeEnum.Handheld
-                        menuLayoutFilePathRelative = CType(AppInfoSettings.Current.GetOptionValue("DefaultMobileMenuLocation", Nothing, Cdf.Constants.DeviceSizeEnum.PC), String)
+                        menuLayoutFilePathRelative = CType(AppInfoSettings.Current.GetOptionValue("DefaultMenuLocation", Nothing, Cdf.Constants.DeviceSizeEnum.Large), String)
+                    Case Cdf.Constants.DeviceSizeEnum.Small
+                        menuLayoutFilePathRelative = CType(AppInfoSettings.Current.GetOptionValue("DefaultMobileMenuLocation", Nothing, Cdf.Constants.DeviceSizeEnum.Large), String)
                 End Select
             End If
 
@@ -361,9 +361,9 @@ Namespace Designer
             End If
 
             Select Case deviceSize
-                Case Cdf.Constants.DeviceSizeEnum.PC
+                Case Cdf.Constants.DeviceSizeEnum.Large
                     'use default value
-                Case Cdf.Constants.DeviceSizeEnum.Handheld
+                Case Cdf.Constants.DeviceSizeEnum.Small
                     menuLayoutFileName = "MenuMobile"
             End Select
             Dim uniqueMenuLayoutFileName As String = menuLayoutFileName & ".xml"

@@ -11,6 +11,8 @@ Imports GalvaVik.Designer.ImlParser
 Imports GalvaVik.Designer.Cdf.Constants
 Imports BaseClasses.Utils
 Imports BaseClasses.Data
+Imports XmlTableDefinition = GalvaVik.Designer.SchemaManagement.XmlTableDefinition
+Imports ForeignKey = GalvaVik.Designer.SchemaManagement.ForeignKey
 Imports BaseClasses.Properties
 Imports BaseClasses.Data.SqlProvider
 Imports System.Management

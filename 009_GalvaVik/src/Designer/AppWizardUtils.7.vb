@@ -54,7 +54,7 @@ Friend Partial Class AppWizardUtils
         End If
 
         ' Only used to fill the {ProjectTemplate} placeholder in SharePoint theme CSS.
-        appName = AppInfoSettings.Current.GetOptionString("Name", Nothing, "", Cdf.Constants.DeviceSizeEnum.Desktop)
+        appName = AppInfoSettings.Current.GetOptionString("Name", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
 
         Dim sourcePath As String
         ' This first points at the design theme's menu thumbnails. It is reassigned to the

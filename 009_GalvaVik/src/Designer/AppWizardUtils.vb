@@ -50,7 +50,7 @@ Namespace Designer
             While True
                 candidateName = "MyApp" & index.ToString()
                 ' .. first check the defaultdirectory set - use that
-                dirValue = AppInfoSettings.Current.GetOptionValue("Defaultdirectory", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                dirValue = AppInfoSettings.Current.GetOptionValue("Defaultdirectory", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                 ' The application's Defaultdirectory option takes precedence, and the
                 ' designer-wide setting is used only when that option is blank.
                 If dirValue Is Nothing OrElse dirValue.Trim() = "" Then
@@ -509,7 +509,7 @@ ExitQuery:
             Dim pageName As String = "MyPage"
 
             Select Case deviceSize
-                Case GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Mobile
+                Case GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small
                     pageName = pageName + "Mobile"
             End Select
 
@@ -556,7 +556,7 @@ ExitQuery:
         Friend Shared Function GetSignInPageName(ByVal deviceSize As GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum) As String
             Dim pageName As String = ""
             Select Case deviceSize
-                Case GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Mobile
+                Case GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small
                     pageName = "Mobile"
             End Select
             Return "SignInPage" + pageName
@@ -568,7 +568,7 @@ ExitQuery:
         Friend Shared Function GetSignOutPageName(ByVal deviceSize As GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum) As String
             Dim pageName As String = ""
             Select Case deviceSize
-                Case GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Mobile
+                Case GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small
                     pageName = "Mobile"
             End Select
             Return "SignOutPage" + pageName
@@ -606,7 +606,7 @@ ExitQuery:
             Dim pageName As String = "MyPage"
 
             Select Case deviceSize
-                Case GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Mobile
+                Case GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small
                     pageName = pageName + "Mobile"
             End Select
 

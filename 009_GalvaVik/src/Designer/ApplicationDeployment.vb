@@ -282,9 +282,9 @@ Namespace Designer
                 ' An empty appExtendedName uses the default folder itself; otherwise a subfolder,
                 ' e.g. the name App_Client gives the default folder plus \App_Client.
                 If String.IsNullOrEmpty(appExtendedName) Then
-                    deploymentFolder = CStr(AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop))
+                    deploymentFolder = CStr(AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
                 Else
-                    deploymentFolder = CStr(AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)) + "\" + appExtendedName
+                    deploymentFolder = CStr(AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, Cdf.Constants.DeviceSizeEnum.Large)) + "\" + appExtendedName
                 End If
                 Dim listOfErrors As List(Of String) = DesignerUI.PageBuilder.PageUtils.IsDirectoryWritable(deploymentFolder, True, False, True, "save", True)
                 ' The folder is deleted only when the writability check reports no errors; any
@@ -418,7 +418,7 @@ Namespace Designer
                     errMsg = ""
                     ' Outside framework 4.5 the user sees "The Deployment Installer could not be
                     ' generated. " followed by the exception text; on 4.5 only the exception text.
-                    If framework <> DesignerSettings.WhichFrameworkVersion.Framework_4_5 Then
+                    If framework <> DesignerSettings.WhichFrameworkVersion.v4_5 Then
                         errMsg = "The Deployment Installer could not be generated. "
                     End If
                     errMsg &= ex.Message
@@ -449,8 +449,8 @@ Namespace Designer
                     If Not CreateDeploymentFolder() Then
                         Return False
                     End If
-                    Dim buildApplication As String = CStr(AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop))
-                    Dim lsDefaultLocalServer As String = CStr(AppInfoSettings.Current.GetOptionValue("DefaultLocalServer", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop))
+                    Dim buildApplication As String = CStr(AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
+                    Dim lsDefaultLocalServer As String = CStr(AppInfoSettings.Current.GetOptionValue("DefaultLocalServer", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
                     publish = New NetworkPublish(buildApplication, lsDefaultLocalServer)
                     ' The connection opened here stays open across GetMaxSteps and Deploy; Finish
                     ' closes it on both outcomes.
@@ -508,8 +508,8 @@ Namespace Designer
                     If Not CreateDeploymentFolder() Then
                         Return False
                     End If
-                    Dim lsFTPServerPath As String = CStr(AppInfoSettings.Current.GetOptionValue("FTPServerPath", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop))
-                    Dim lsFTPUser As String = CStr(AppInfoSettings.Current.GetOptionValue("FTPUser", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop))
+                    Dim lsFTPServerPath As String = CStr(AppInfoSettings.Current.GetOptionValue("FTPServerPath", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
+                    Dim lsFTPUser As String = CStr(AppInfoSettings.Current.GetOptionValue("FTPUser", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
                     Dim serverName As String
                     Dim path As String
                     Dim username As String = lsFTPUser
@@ -521,7 +521,7 @@ Namespace Designer
                     Dim ftpServer As Uri = New Uri(lsFTPServerPath)
                     serverName = ftpServer.Host
                     path = (ftpServer.AbsolutePath().Substring(1))
-                    Dim buildApplication As String = CStr(AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop))
+                    Dim buildApplication As String = CStr(AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
                     publish = New FTPPublish(buildApplication, serverName, path, username, password)
                     publish.OpenConnection()
                 Catch ex As System.Exception
@@ -564,7 +564,7 @@ Namespace Designer
 
             Friend Overloads Function Start() As Boolean Implements IDeploy.Start
                 'Set the value of the flag GenerateMSIInstaller to true before calling build.
-                AppInfoSettings.Current.SetOptionValue("GenerateMSIInstaller", True, Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+                AppInfoSettings.Current.SetOptionValue("GenerateMSIInstaller", True, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
                 Try
                     ' Passed on to AddWebDeploymentProject inside CreateDeploymentFolder.
                     GenerateMSI = True
@@ -594,7 +594,7 @@ Namespace Designer
 
             Friend Overloads Function Start() As Boolean Implements IDeploy.Start
                 'Set the value of the flag GenerateMSIInstaller to false before calling build.
-                AppInfoSettings.Current.SetOptionValue("GenerateMSIInstaller", False, Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+                AppInfoSettings.Current.SetOptionValue("GenerateMSIInstaller", False, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
                 Dim success As Boolean = False
                 Try
                     success = CreateDeploymentFolder()
@@ -701,16 +701,16 @@ Namespace Designer
                         errorMessage = _nativeApp.ErrorMessages
                         Return False
                     End If
-                    _nativeApp.AppURL = CType(AppInfoSettings.Current.GetOptionValue("AndroidURL", "", Cdf.Constants.DeviceSizeEnum.Desktop), String)
-                    _nativeApp.AppName = CType(AppInfoSettings.Current.GetOptionValue("AndroidAppName", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.Desktop), String)
-                    _nativeApp.MessageNoInternet = CType(AppInfoSettings.Current.GetOptionValue("MessageNoInternet", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.Desktop), String)
+                    _nativeApp.AppURL = CType(AppInfoSettings.Current.GetOptionValue("AndroidURL", "", Cdf.Constants.DeviceSizeEnum.Large), String)
+                    _nativeApp.AppName = CType(AppInfoSettings.Current.GetOptionValue("AndroidAppName", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.Large), String)
+                    _nativeApp.MessageNoInternet = CType(AppInfoSettings.Current.GetOptionValue("MessageNoInternet", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.Large), String)
                 Catch ex As System.Exception
                     ' Only records the message; the reads below still run and the check before
                     ' GenerateApp stops the run.
                     _nativeApp.ErrorMessages = "Unable to read AppInfo file present inside web application. Please make sure that file exist and is not read-only."
                 End Try
                 Try
-                    _nativeApp.RequiresUserLocation = CType(AppInfoSettings.Current.GetOptionValue("UserLocation", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.Desktop), Boolean)
+                    _nativeApp.RequiresUserLocation = CType(AppInfoSettings.Current.GetOptionValue("UserLocation", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.Large), Boolean)
                 Catch ex As System.Exception
                     ' A missing or unconvertible value falls back to True; the next reads likewise
                     ' fall back to fixed values.
@@ -719,40 +719,40 @@ Namespace Designer
 
 
                 Try
-                    _nativeApp.VersionCode = CType(AppInfoSettings.Current.GetOptionValue("VersionCode", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.Desktop), Integer)
+                    _nativeApp.VersionCode = CType(AppInfoSettings.Current.GetOptionValue("VersionCode", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.Large), Integer)
                 Catch ex As System.Exception
                     _nativeApp.VersionCode = 1
                 End Try
 
                 Try
-                    _nativeApp.TargetSDKVersion = CType(AppInfoSettings.Current.GetOptionValue("TargetSDKVersion", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.Desktop), Integer)
+                    _nativeApp.TargetSDKVersion = CType(AppInfoSettings.Current.GetOptionValue("TargetSDKVersion", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.Large), Integer)
                 Catch ex As System.Exception
                     _nativeApp.TargetSDKVersion = 19
                 End Try
 
                 Try
-                    _nativeApp.KeyValidity = CType(AppInfoSettings.Current.GetOptionValue("KeyValidity", "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", Cdf.Constants.DeviceSizeEnum.Desktop), Integer)
+                    _nativeApp.KeyValidity = CType(AppInfoSettings.Current.GetOptionValue("KeyValidity", "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", Cdf.Constants.DeviceSizeEnum.Large), Integer)
                 Catch ex As System.Exception
                     _nativeApp.KeyValidity = 10000
                 End Try
 
                 Try
-                    _nativeApp.VersionName = CType(AppInfoSettings.Current.GetOptionValue("VersionName", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.Desktop), String)
-                    _nativeApp.AppFolderPath = CType(AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop), String)
-                    _nativeApp.BackgroundColor = CType(AppInfoSettings.Current.GetOptionValue("BackgroundColor", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.Desktop), String)
+                    _nativeApp.VersionName = CType(AppInfoSettings.Current.GetOptionValue("VersionName", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.Large), String)
+                    _nativeApp.AppFolderPath = CType(AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, Cdf.Constants.DeviceSizeEnum.Large), String)
+                    _nativeApp.BackgroundColor = CType(AppInfoSettings.Current.GetOptionValue("BackgroundColor", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.Large), String)
                     ' A new Hashtable per run; Add throws on a repeated key, so each key appears
                     ' once.
                     _nativeApp.appLogoHT = New Hashtable
-                    _nativeApp.appLogoHT.Add("AppLogoMedium", CType(AppInfoSettings.Current.GetOptionValue("AppLogoMedium", "GeneralAppOptions/AndroidAppProperties/AndroidLogo", Cdf.Constants.DeviceSizeEnum.Desktop), String))
-                    _nativeApp.appLogoHT.Add("AppLogoHighDensity", CType(AppInfoSettings.Current.GetOptionValue("AppLogoHighDensity", "GeneralAppOptions/AndroidAppProperties/AndroidLogo", Cdf.Constants.DeviceSizeEnum.Desktop), String))
-                    _nativeApp.appLogoHT.Add("AppLogoExtraHighDensity", CType(AppInfoSettings.Current.GetOptionValue("AppLogoExtraHighDensity", "GeneralAppOptions/AndroidAppProperties/AndroidLogo", Cdf.Constants.DeviceSizeEnum.Desktop), String))
-                    _nativeApp.appLogoHT.Add("AppLogoExtraExtraHighDensity", CType(AppInfoSettings.Current.GetOptionValue("AppLogoExtraExtraHighDensity", "GeneralAppOptions/AndroidAppProperties/AndroidLogo", Cdf.Constants.DeviceSizeEnum.Desktop), String))
+                    _nativeApp.appLogoHT.Add("AppLogoMedium", CType(AppInfoSettings.Current.GetOptionValue("AppLogoMedium", "GeneralAppOptions/AndroidAppProperties/AndroidLogo", Cdf.Constants.DeviceSizeEnum.Large), String))
+                    _nativeApp.appLogoHT.Add("AppLogoHighDensity", CType(AppInfoSettings.Current.GetOptionValue("AppLogoHighDensity", "GeneralAppOptions/AndroidAppProperties/AndroidLogo", Cdf.Constants.DeviceSizeEnum.Large), String))
+                    _nativeApp.appLogoHT.Add("AppLogoExtraHighDensity", CType(AppInfoSettings.Current.GetOptionValue("AppLogoExtraHighDensity", "GeneralAppOptions/AndroidAppProperties/AndroidLogo", Cdf.Constants.DeviceSizeEnum.Large), String))
+                    _nativeApp.appLogoHT.Add("AppLogoExtraExtraHighDensity", CType(AppInfoSettings.Current.GetOptionValue("AppLogoExtraExtraHighDensity", "GeneralAppOptions/AndroidAppProperties/AndroidLogo", Cdf.Constants.DeviceSizeEnum.Large), String))
                     _nativeApp.appIconHT = New Hashtable
-                    _nativeApp.appIconHT.Add("AppIconMedium", CType(AppInfoSettings.Current.GetOptionValue("AppIconMedium", "GeneralAppOptions/AndroidAppProperties/AndroidAppIcon", Cdf.Constants.DeviceSizeEnum.Desktop), String))
-                    _nativeApp.appIconHT.Add("AppIconHighDensity", CType(AppInfoSettings.Current.GetOptionValue("AppIconHighDensity", "GeneralAppOptions/AndroidAppProperties/AndroidAppIcon", Cdf.Constants.DeviceSizeEnum.Desktop), String))
-                    _nativeApp.appIconHT.Add("AppIconExtraHighDensity", CType(AppInfoSettings.Current.GetOptionValue("AppIconExtraHighDensity", "GeneralAppOptions/AndroidAppProperties/AndroidAppIcon", Cdf.Constants.DeviceSizeEnum.Desktop), String))
-                    _nativeApp.appIconHT.Add("AppIconExtraExtraHighDensity", CType(AppInfoSettings.Current.GetOptionValue("AppIconExtraExtraHighDensity", "GeneralAppOptions/AndroidAppProperties/AndroidAppIcon", Cdf.Constants.DeviceSizeEnum.Desktop), String))
-                    _nativeApp.AndroidSDKLoc = CType(AppInfoSettings.Current.GetOptionValue("AndroidSDK", "", Cdf.Constants.DeviceSizeEnum.Desktop), String)
+                    _nativeApp.appIconHT.Add("AppIconMedium", CType(AppInfoSettings.Current.GetOptionValue("AppIconMedium", "GeneralAppOptions/AndroidAppProperties/AndroidAppIcon", Cdf.Constants.DeviceSizeEnum.Large), String))
+                    _nativeApp.appIconHT.Add("AppIconHighDensity", CType(AppInfoSettings.Current.GetOptionValue("AppIconHighDensity", "GeneralAppOptions/AndroidAppProperties/AndroidAppIcon", Cdf.Constants.DeviceSizeEnum.Large), String))
+                    _nativeApp.appIconHT.Add("AppIconExtraHighDensity", CType(AppInfoSettings.Current.GetOptionValue("AppIconExtraHighDensity", "GeneralAppOptions/AndroidAppProperties/AndroidAppIcon", Cdf.Constants.DeviceSizeEnum.Large), String))
+                    _nativeApp.appIconHT.Add("AppIconExtraExtraHighDensity", CType(AppInfoSettings.Current.GetOptionValue("AppIconExtraExtraHighDensity", "GeneralAppOptions/AndroidAppProperties/AndroidAppIcon", Cdf.Constants.DeviceSizeEnum.Large), String))
+                    _nativeApp.AndroidSDKLoc = CType(AppInfoSettings.Current.GetOptionValue("AndroidSDK", "", Cdf.Constants.DeviceSizeEnum.Large), String)
 
                 Catch ex As System.Exception
                     _nativeApp.ErrorMessages = "Unable to read AppInfo file present inside web application. Please make sure that file exist and is not read-only."
@@ -890,44 +890,44 @@ Namespace Designer
                 'These values will be used to create iOS app
                 'If appinfo.xml fails to give settings value then return False.
                 Try
-                    nativeApp.AppURL = CType(AppInfoSettings.Current.GetOptionValue("iOSURL", "", Cdf.Constants.DeviceSizeEnum.Desktop), String)
-                    nativeApp.AppName = CType(AppInfoSettings.Current.GetOptionValue("iOSAppName", "GeneralAppOptions/iOSAppProperties", Cdf.Constants.DeviceSizeEnum.Desktop), String)
-                    nativeApp.MessageNoInternet = CType(AppInfoSettings.Current.GetOptionValue("MessageNoInternet", "GeneralAppOptions/iOSAppProperties", Cdf.Constants.DeviceSizeEnum.Desktop), String)
+                    nativeApp.AppURL = CType(AppInfoSettings.Current.GetOptionValue("iOSURL", "", Cdf.Constants.DeviceSizeEnum.Large), String)
+                    nativeApp.AppName = CType(AppInfoSettings.Current.GetOptionValue("iOSAppName", "GeneralAppOptions/iOSAppProperties", Cdf.Constants.DeviceSizeEnum.Large), String)
+                    nativeApp.MessageNoInternet = CType(AppInfoSettings.Current.GetOptionValue("MessageNoInternet", "GeneralAppOptions/iOSAppProperties", Cdf.Constants.DeviceSizeEnum.Large), String)
                 Catch ex As System.Exception
                     nativeApp.ErrorMessages = "Unable to read AppInfo file present inside web application. Please make sure that file exist and is not read-only."
                 End Try
                 Try
-                    nativeApp.RequiresUserLocation = CType(AppInfoSettings.Current.GetOptionValue("UserLocation", "GeneralAppOptions/iOSAppProperties", Cdf.Constants.DeviceSizeEnum.Desktop), Boolean)
+                    nativeApp.RequiresUserLocation = CType(AppInfoSettings.Current.GetOptionValue("UserLocation", "GeneralAppOptions/iOSAppProperties", Cdf.Constants.DeviceSizeEnum.Large), Boolean)
                 Catch ex As System.Exception
                     nativeApp.RequiresUserLocation = True
                 End Try
 
                 Try
-                    nativeApp.AppFolderPath = CType(AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop), String)
-                    nativeApp.VersionName = CType(AppInfoSettings.Current.GetOptionValue("VersionName", "GeneralAppOptions/iOSAppProperties", Cdf.Constants.DeviceSizeEnum.Desktop), String)
+                    nativeApp.AppFolderPath = CType(AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, Cdf.Constants.DeviceSizeEnum.Large), String)
+                    nativeApp.VersionName = CType(AppInfoSettings.Current.GetOptionValue("VersionName", "GeneralAppOptions/iOSAppProperties", Cdf.Constants.DeviceSizeEnum.Large), String)
                     nativeApp.appLogoHT = New Hashtable
-                    nativeApp.appLogoHT.Add("LaunchImage1024x768", CType(AppInfoSettings.Current.GetOptionValue("LaunchImage1024x768", "GeneralAppOptions/iOSAppProperties/iOSLaunchImage", Cdf.Constants.DeviceSizeEnum.Desktop), String))
-                    nativeApp.appLogoHT.Add("LaunchImage1536x2048", CType(AppInfoSettings.Current.GetOptionValue("LaunchImage1536x2048", "GeneralAppOptions/iOSAppProperties/iOSLaunchImage", Cdf.Constants.DeviceSizeEnum.Desktop), String))
-                    nativeApp.appLogoHT.Add("LaunchImage2048x1536", CType(AppInfoSettings.Current.GetOptionValue("LaunchImage2048x1536", "GeneralAppOptions/iOSAppProperties/iOSLaunchImage", Cdf.Constants.DeviceSizeEnum.Desktop), String))
-                    nativeApp.appLogoHT.Add("LaunchImage320x480", CType(AppInfoSettings.Current.GetOptionValue("LaunchImage320x480", "GeneralAppOptions/iOSAppProperties/iOSLaunchImage", Cdf.Constants.DeviceSizeEnum.Desktop), String))
-                    nativeApp.appLogoHT.Add("LaunchImage640x1136", CType(AppInfoSettings.Current.GetOptionValue("LaunchImage640x1136", "GeneralAppOptions/iOSAppProperties/iOSLaunchImage", Cdf.Constants.DeviceSizeEnum.Desktop), String))
-                    nativeApp.appLogoHT.Add("LaunchImage640x960", CType(AppInfoSettings.Current.GetOptionValue("LaunchImage640x960", "GeneralAppOptions/iOSAppProperties/iOSLaunchImage", Cdf.Constants.DeviceSizeEnum.Desktop), String))
-                    nativeApp.appLogoHT.Add("LaunchImage768x1024", CType(AppInfoSettings.Current.GetOptionValue("LaunchImage768x1024", "GeneralAppOptions/iOSAppProperties/iOSLaunchImage", Cdf.Constants.DeviceSizeEnum.Desktop), String))
+                    nativeApp.appLogoHT.Add("LaunchImage1024x768", CType(AppInfoSettings.Current.GetOptionValue("LaunchImage1024x768", "GeneralAppOptions/iOSAppProperties/iOSLaunchImage", Cdf.Constants.DeviceSizeEnum.Large), String))
+                    nativeApp.appLogoHT.Add("LaunchImage1536x2048", CType(AppInfoSettings.Current.GetOptionValue("LaunchImage1536x2048", "GeneralAppOptions/iOSAppProperties/iOSLaunchImage", Cdf.Constants.DeviceSizeEnum.Large), String))
+                    nativeApp.appLogoHT.Add("LaunchImage2048x1536", CType(AppInfoSettings.Current.GetOptionValue("LaunchImage2048x1536", "GeneralAppOptions/iOSAppProperties/iOSLaunchImage", Cdf.Constants.DeviceSizeEnum.Large), String))
+                    nativeApp.appLogoHT.Add("LaunchImage320x480", CType(AppInfoSettings.Current.GetOptionValue("LaunchImage320x480", "GeneralAppOptions/iOSAppProperties/iOSLaunchImage", Cdf.Constants.DeviceSizeEnum.Large), String))
+                    nativeApp.appLogoHT.Add("LaunchImage640x1136", CType(AppInfoSettings.Current.GetOptionValue("LaunchImage640x1136", "GeneralAppOptions/iOSAppProperties/iOSLaunchImage", Cdf.Constants.DeviceSizeEnum.Large), String))
+                    nativeApp.appLogoHT.Add("LaunchImage640x960", CType(AppInfoSettings.Current.GetOptionValue("LaunchImage640x960", "GeneralAppOptions/iOSAppProperties/iOSLaunchImage", Cdf.Constants.DeviceSizeEnum.Large), String))
+                    nativeApp.appLogoHT.Add("LaunchImage768x1024", CType(AppInfoSettings.Current.GetOptionValue("LaunchImage768x1024", "GeneralAppOptions/iOSAppProperties/iOSLaunchImage", Cdf.Constants.DeviceSizeEnum.Large), String))
                     nativeApp.appIconHT = New Hashtable
-                    nativeApp.appIconHT.Add("AppIcon114x114", CType(AppInfoSettings.Current.GetOptionValue("AppIcon114x114", "GeneralAppOptions/iOSAppProperties/iOSAppIcon", Cdf.Constants.DeviceSizeEnum.Desktop), String))
-                    nativeApp.appIconHT.Add("AppIcon120x120", CType(AppInfoSettings.Current.GetOptionValue("AppIcon120x120", "GeneralAppOptions/iOSAppProperties/iOSAppIcon", Cdf.Constants.DeviceSizeEnum.Desktop), String))
-                    nativeApp.appIconHT.Add("AppIcon144x144", CType(AppInfoSettings.Current.GetOptionValue("AppIcon144x144", "GeneralAppOptions/iOSAppProperties/iOSAppIcon", Cdf.Constants.DeviceSizeEnum.Desktop), String))
-                    nativeApp.appIconHT.Add("AppIcon152x152", CType(AppInfoSettings.Current.GetOptionValue("AppIcon152x152", "GeneralAppOptions/iOSAppProperties/iOSAppIcon", Cdf.Constants.DeviceSizeEnum.Desktop), String))
-                    nativeApp.appIconHT.Add("AppIcon57x57", CType(AppInfoSettings.Current.GetOptionValue("AppIcon57x57", "GeneralAppOptions/iOSAppProperties/iOSAppIcon", Cdf.Constants.DeviceSizeEnum.Desktop), String))
-                    nativeApp.appIconHT.Add("AppIcon72x72", CType(AppInfoSettings.Current.GetOptionValue("AppIcon72x72", "GeneralAppOptions/iOSAppProperties/iOSAppIcon", Cdf.Constants.DeviceSizeEnum.Desktop), String))
-                    nativeApp.appIconHT.Add("AppIcon76x76", CType(AppInfoSettings.Current.GetOptionValue("AppIcon76x76", "GeneralAppOptions/iOSAppProperties/iOSAppIcon", Cdf.Constants.DeviceSizeEnum.Desktop), String))
+                    nativeApp.appIconHT.Add("AppIcon114x114", CType(AppInfoSettings.Current.GetOptionValue("AppIcon114x114", "GeneralAppOptions/iOSAppProperties/iOSAppIcon", Cdf.Constants.DeviceSizeEnum.Large), String))
+                    nativeApp.appIconHT.Add("AppIcon120x120", CType(AppInfoSettings.Current.GetOptionValue("AppIcon120x120", "GeneralAppOptions/iOSAppProperties/iOSAppIcon", Cdf.Constants.DeviceSizeEnum.Large), String))
+                    nativeApp.appIconHT.Add("AppIcon144x144", CType(AppInfoSettings.Current.GetOptionValue("AppIcon144x144", "GeneralAppOptions/iOSAppProperties/iOSAppIcon", Cdf.Constants.DeviceSizeEnum.Large), String))
+                    nativeApp.appIconHT.Add("AppIcon152x152", CType(AppInfoSettings.Current.GetOptionValue("AppIcon152x152", "GeneralAppOptions/iOSAppProperties/iOSAppIcon", Cdf.Constants.DeviceSizeEnum.Large), String))
+                    nativeApp.appIconHT.Add("AppIcon57x57", CType(AppInfoSettings.Current.GetOptionValue("AppIcon57x57", "GeneralAppOptions/iOSAppProperties/iOSAppIcon", Cdf.Constants.DeviceSizeEnum.Large), String))
+                    nativeApp.appIconHT.Add("AppIcon72x72", CType(AppInfoSettings.Current.GetOptionValue("AppIcon72x72", "GeneralAppOptions/iOSAppProperties/iOSAppIcon", Cdf.Constants.DeviceSizeEnum.Large), String))
+                    nativeApp.appIconHT.Add("AppIcon76x76", CType(AppInfoSettings.Current.GetOptionValue("AppIcon76x76", "GeneralAppOptions/iOSAppProperties/iOSAppIcon", Cdf.Constants.DeviceSizeEnum.Large), String))
                     nativeApp.appSpotlightIconHT = New Hashtable
-                    nativeApp.appSpotlightIconHT.Add("SpotlightIcon100x100", CType(AppInfoSettings.Current.GetOptionValue("SpotlightIcon100x100", "GeneralAppOptions/iOSAppProperties/iOSSpotlightIcons", Cdf.Constants.DeviceSizeEnum.Desktop), String))
-                    nativeApp.appSpotlightIconHT.Add("SpotlightIcon29x29", CType(AppInfoSettings.Current.GetOptionValue("SpotlightIcon29x29", "GeneralAppOptions/iOSAppProperties/iOSSpotlightIcons", Cdf.Constants.DeviceSizeEnum.Desktop), String))
-                    nativeApp.appSpotlightIconHT.Add("SpotlightIcon40x40", CType(AppInfoSettings.Current.GetOptionValue("SpotlightIcon40x40", "GeneralAppOptions/iOSAppProperties/iOSSpotlightIcons", Cdf.Constants.DeviceSizeEnum.Desktop), String))
-                    nativeApp.appSpotlightIconHT.Add("SpotlightIcon50x50", CType(AppInfoSettings.Current.GetOptionValue("SpotlightIcon50x50", "GeneralAppOptions/iOSAppProperties/iOSSpotlightIcons", Cdf.Constants.DeviceSizeEnum.Desktop), String))
-                    nativeApp.appSpotlightIconHT.Add("SpotlightIcon58x58", CType(AppInfoSettings.Current.GetOptionValue("SpotlightIcon58x58", "GeneralAppOptions/iOSAppProperties/iOSSpotlightIcons", Cdf.Constants.DeviceSizeEnum.Desktop), String))
-                    nativeApp.appSpotlightIconHT.Add("SpotlightIcon80x80", CType(AppInfoSettings.Current.GetOptionValue("SpotlightIcon80x80", "GeneralAppOptions/iOSAppProperties/iOSSpotlightIcons", Cdf.Constants.DeviceSizeEnum.Desktop), String))
+                    nativeApp.appSpotlightIconHT.Add("SpotlightIcon100x100", CType(AppInfoSettings.Current.GetOptionValue("SpotlightIcon100x100", "GeneralAppOptions/iOSAppProperties/iOSSpotlightIcons", Cdf.Constants.DeviceSizeEnum.Large), String))
+                    nativeApp.appSpotlightIconHT.Add("SpotlightIcon29x29", CType(AppInfoSettings.Current.GetOptionValue("SpotlightIcon29x29", "GeneralAppOptions/iOSAppProperties/iOSSpotlightIcons", Cdf.Constants.DeviceSizeEnum.Large), String))
+                    nativeApp.appSpotlightIconHT.Add("SpotlightIcon40x40", CType(AppInfoSettings.Current.GetOptionValue("SpotlightIcon40x40", "GeneralAppOptions/iOSAppProperties/iOSSpotlightIcons", Cdf.Constants.DeviceSizeEnum.Large), String))
+                    nativeApp.appSpotlightIconHT.Add("SpotlightIcon50x50", CType(AppInfoSettings.Current.GetOptionValue("SpotlightIcon50x50", "GeneralAppOptions/iOSAppProperties/iOSSpotlightIcons", Cdf.Constants.DeviceSizeEnum.Large), String))
+                    nativeApp.appSpotlightIconHT.Add("SpotlightIcon58x58", CType(AppInfoSettings.Current.GetOptionValue("SpotlightIcon58x58", "GeneralAppOptions/iOSAppProperties/iOSSpotlightIcons", Cdf.Constants.DeviceSizeEnum.Large), String))
+                    nativeApp.appSpotlightIconHT.Add("SpotlightIcon80x80", CType(AppInfoSettings.Current.GetOptionValue("SpotlightIcon80x80", "GeneralAppOptions/iOSAppProperties/iOSSpotlightIcons", Cdf.Constants.DeviceSizeEnum.Large), String))
                 Catch ex As System.Exception
                     nativeApp.ErrorMessages = "Unable to read AppInfo file present inside web application. Please make sure that file exist and is not read-only."
                 End Try

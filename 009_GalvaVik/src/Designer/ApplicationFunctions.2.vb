@@ -302,7 +302,7 @@ Partial Friend Class ApplicationFunctions
     ''' </summary>
     Friend Shared Function GetStartPage(ByVal deviceSize As Constants.DeviceSizeEnum) As String
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
+            Case Constants.DeviceSizeEnum.Small
                 Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileAppStartPage)
             Case Else
                 Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.AppStartPage)
@@ -311,7 +311,7 @@ Partial Friend Class ApplicationFunctions
 
     Friend Shared Sub SetStartPage(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pagePath As String)
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
+            Case Constants.DeviceSizeEnum.Small
                 SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileAppStartPage, pagePath)
             Case Else
                 SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.AppStartPage, pagePath)
@@ -320,7 +320,7 @@ Partial Friend Class ApplicationFunctions
 
     Friend Shared Function GetSignInPage(ByVal deviceSize As Constants.DeviceSizeEnum) As String
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
+            Case Constants.DeviceSizeEnum.Small
                 Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileSignInPage)
             Case Else
                 Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SignInPage)
@@ -329,7 +329,7 @@ Partial Friend Class ApplicationFunctions
 
     Friend Shared Sub SetSignInPage(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pagePath As String)
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
+            Case Constants.DeviceSizeEnum.Small
                 SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileSignInPage, pagePath)
             Case Else
                 SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SignInPage, pagePath)
@@ -338,7 +338,7 @@ Partial Friend Class ApplicationFunctions
 
     Friend Shared Function GetForgotUserPage(ByVal deviceSize As Constants.DeviceSizeEnum) As String
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
+            Case Constants.DeviceSizeEnum.Small
                 Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileForgotUserPage)
             Case Else
                 Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ForgotUserPage)
@@ -347,7 +347,7 @@ Partial Friend Class ApplicationFunctions
 
     Friend Shared Sub SetForgotUserPage(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pagePath As String)
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
+            Case Constants.DeviceSizeEnum.Small
                 SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileForgotUserPage, pagePath)
             Case Else
                 SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ForgotUserPage, pagePath)
@@ -357,7 +357,7 @@ Partial Friend Class ApplicationFunctions
 
     Friend Shared Function GetSendUserInfoPage(ByVal deviceSize As Constants.DeviceSizeEnum) As String
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
+            Case Constants.DeviceSizeEnum.Small
                 Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileResetPasswordPage)
             Case Else
                 Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SendUserInfoPage)
@@ -366,7 +366,7 @@ Partial Friend Class ApplicationFunctions
 
     Friend Shared Sub SetSendUserInfoPage(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pagePath As String)
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
+            Case Constants.DeviceSizeEnum.Small
                 SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileResetPasswordPage, pagePath)
             Case Else
                 SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SendUserInfoPage, pagePath)
@@ -375,7 +375,7 @@ Partial Friend Class ApplicationFunctions
 
     Friend Shared Function GetSignedOutPage(ByVal deviceSize As Constants.DeviceSizeEnum) As String
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
+            Case Constants.DeviceSizeEnum.Small
                 Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileSignedOutPage)
             Case Else
                 Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SignedOutPage)
@@ -384,7 +384,7 @@ Partial Friend Class ApplicationFunctions
 
     Friend Shared Sub SetSignedOutPage(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pagePath As String)
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
+            Case Constants.DeviceSizeEnum.Small
                 SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileSignedOutPage, pagePath)
             Case Else
                 SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SignedOutPage, pagePath)
@@ -393,7 +393,7 @@ Partial Friend Class ApplicationFunctions
 
     Friend Shared Function GetErrorPage(ByVal deviceSize As Constants.DeviceSizeEnum) As String
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
+            Case Constants.DeviceSizeEnum.Small
                 Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileErrorPage)
             Case Else
                 Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ErrorPage)
@@ -402,7 +402,7 @@ Partial Friend Class ApplicationFunctions
 
     Friend Shared Sub SetErrorPage(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pagePath As String)
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
+            Case Constants.DeviceSizeEnum.Small
                 SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileErrorPage, pagePath)
             Case Else
                 SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ErrorPage, pagePath)
@@ -411,7 +411,7 @@ Partial Friend Class ApplicationFunctions
 
     Friend Shared Function GetForbiddenPage(ByVal deviceSize As Constants.DeviceSizeEnum) As String
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
+            Case Constants.DeviceSizeEnum.Small
                 Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileForbiddenPage)
             Case Else
                 Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ForbiddenPage)
@@ -420,7 +420,7 @@ Partial Friend Class ApplicationFunctions
 
     Friend Shared Sub SetForbiddenPage(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pagePath As String)
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
+            Case Constants.DeviceSizeEnum.Small
                 SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileForbiddenPage, pagePath)
             Case Else
                 SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ForbiddenPage, pagePath)
@@ -590,9 +590,9 @@ Partial Friend Class ApplicationFunctions
         ' start page, then "default.aspx". A desktop request with no start page because a mobile
         ' start page is configured therefore opens the mobile page.
         If IsNothing(defaultPage) Then
-            defaultPage = GetStartPage(Constants.DeviceSizeEnum.Mobile)
+            defaultPage = GetStartPage(Constants.DeviceSizeEnum.Small)
             If IsNothing(defaultPage) Then
-                defaultPage = GetStartPage(Constants.DeviceSizeEnum.WebMedium)
+                defaultPage = GetStartPage(Constants.DeviceSizeEnum.Medium)
                 If IsNothing(defaultPage) Then
                     'Last chance -- if web def exists.  Note:  We cannot just use the Web Generator to see if it exists
                     'because, it could be pending close and the file missing.  
@@ -659,7 +659,7 @@ Partial Friend Class ApplicationFunctions
 
             ' The project file itself maps to the desktop start page rather than to its own path.
             If pageFilePath.ToUpper(System.Globalization.CultureInfo.InvariantCulture).EndsWith("." & StringUtils.InvariantUCase(CommonUtils.GetProjectFileExtension(GetApplicationCodeLanguage))) Then
-                Dim defaultPageAndName As String = GetStartPage(Constants.DeviceSizeEnum.WebMedium)
+                Dim defaultPageAndName As String = GetStartPage(Constants.DeviceSizeEnum.Medium)
                 retVal = urlPrefix & "/" & defaultPageAndName
                 retVal = retVal.Replace("\", "/")
             Else

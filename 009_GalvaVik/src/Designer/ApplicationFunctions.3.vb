@@ -223,12 +223,12 @@ Namespace Designer
             ' ASP.NET 1.1 builds the path from _generatePath. Versions 2.0 to 4.0 use the raw
             ' GenerateDirectory, placed under App_Code\ for Web Site projects.
             Select Case aspVersion
-                Case DesignerSettings.WhichFrameworkVersion.ASPNET11
+                Case DesignerSettings.WhichFrameworkVersion.v1_1
                     localCpPath = GetApplicationPath(_generatePath, GetCodeBehindControlsFileName())
-                Case DesignerSettings.WhichFrameworkVersion.ASPNET20, _
-                     DesignerSettings.WhichFrameworkVersion.ASPNET30, _
-                     DesignerSettings.WhichFrameworkVersion.ASPNET35, _
-                     DesignerSettings.WhichFrameworkVersion.ASPNET40
+                Case DesignerSettings.WhichFrameworkVersion.v2_0, _
+                     DesignerSettings.WhichFrameworkVersion.v3_5, _
+                     DesignerSettings.WhichFrameworkVersion.v3_5, _
+                     DesignerSettings.WhichFrameworkVersion.v4_0
                     Dim strAppType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "")
                     Dim applicationProjectType As GalvaVik.Designer.SharedUtils.ApplicationProjectType = SharedUtils.GetAppTypeNum(strAppType)
                     Dim subPath As String = ""
@@ -264,10 +264,10 @@ Namespace Designer
         Friend Shared Function IsCultureAvailable(ByVal cultureName As String, ByVal framework As DesignerSettings.WhichFrameworkVersion) As Boolean
             ' For ASP.NET 2.0 through 4.0 every culture is accepted without looking at the name.
             ' Only other framework values reach the list below.
-            If framework.Equals(DesignerSettings.WhichFrameworkVersion.ASPNET40) OrElse _
-                framework.Equals(DesignerSettings.WhichFrameworkVersion.ASPNET35) OrElse _
-              framework.Equals(DesignerSettings.WhichFrameworkVersion.ASPNET30) OrElse _
-              framework.Equals(DesignerSettings.WhichFrameworkVersion.ASPNET20) Then
+            If framework.Equals(DesignerSettings.WhichFrameworkVersion.v4_0) OrElse _
+                framework.Equals(DesignerSettings.WhichFrameworkVersion.v3_5) OrElse _
+              framework.Equals(DesignerSettings.WhichFrameworkVersion.v3_5) OrElse _
+              framework.Equals(DesignerSettings.WhichFrameworkVersion.v2_0) Then
                 'these cultures were added in .net framework 3.5 service packk 1
                 'we will check if it is still available in .net 4.0
                 Return True

@@ -26,9 +26,9 @@ Partial Class ApplicationFunctions
 
         'To properly search and replace we have to modify the master pages
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.STANDARD
+            Case Constants.DeviceSizeEnum.Large
                 'Do nothing because this is the default set above
-            Case Constants.DeviceSizeEnum.MOBILE
+            Case Constants.DeviceSizeEnum.Small
                 ' Mobile keeps both the menu and its layout in the start panel, so both targets
                 ' point to that one file.
                 masterPage = MenuPanelFile
@@ -44,7 +44,7 @@ Partial Class ApplicationFunctions
             End If
             ' Mobile always takes the vertical path, whatever menu style is configured for the
             ' device.
-            If Constants.DeviceSizeEnum.MOBILE = deviceSize Then
+            If Constants.DeviceSizeEnum.Small = deviceSize Then
                 isVerticalMenu = True
             End If
             If isVerticalMenu Then
@@ -72,13 +72,13 @@ Partial Class ApplicationFunctions
                         If cmpDef.IsCompositorExisting("MenuV") Then
                             'set the layout attribute
                             Select Case deviceSize
-                                Case Constants.DeviceSizeEnum.STANDARD
+                                Case Constants.DeviceSizeEnum.Large
                                     ' The layout points to the control rather than its definition,
                                     ' e.g. "Menu Panels\Main.xml" becomes "..\Menu
                                     ' Panels\Main.ascx". Every ".xml" in the path is replaced.
-                                    cmpDef.UpdateCompositorAttribute("MenuV", "Layout", "..\" & AppInfoSettings.Current.GetOptionString("DefaultMenuLocation", Nothing, "", Constants.DeviceSizeEnum.STANDARD).Replace(".xml", ".ascx"))
-                                Case Constants.DeviceSizeEnum.MOBILE
-                                    cmpDef.UpdateCompositorAttribute("MenuV", "Layout", "..\" & AppInfoSettings.Current.GetOptionString("DefaultMobileMenuLocation", Nothing, "", Constants.DeviceSizeEnum.STANDARD).Replace(".xml", ".ascx"))
+                                    cmpDef.UpdateCompositorAttribute("MenuV", "Layout", "..\" & AppInfoSettings.Current.GetOptionString("DefaultMenuLocation", Nothing, "", Constants.DeviceSizeEnum.Large).Replace(".xml", ".ascx"))
+                                Case Constants.DeviceSizeEnum.Small
+                                    cmpDef.UpdateCompositorAttribute("MenuV", "Layout", "..\" & AppInfoSettings.Current.GetOptionString("DefaultMobileMenuLocation", Nothing, "", Constants.DeviceSizeEnum.Large).Replace(".xml", ".ascx"))
                             End Select
                         End If
 
@@ -107,7 +107,7 @@ Partial Class ApplicationFunctions
 
                         cmpDef = New ComponentDefinition(horizMasterPage)
 
-                        cmpDef.UpdateCompositorAttribute("Menu", "Layout", "..\" & AppInfoSettings.Current.GetOptionString("DefaultMenuLocation", Nothing, "", Constants.DeviceSizeEnum.STANDARD).Replace(".xml", ".ascx"))
+                        cmpDef.UpdateCompositorAttribute("Menu", "Layout", "..\" & AppInfoSettings.Current.GetOptionString("DefaultMenuLocation", Nothing, "", Constants.DeviceSizeEnum.Large).Replace(".xml", ".ascx"))
 
                         If Not PageUtils.AreFileAndStringIdentical(horizMasterPage, cmpDef.ToStrXml) Then
                             cmpDef.PrintToFile(horizMasterPage)
@@ -125,11 +125,11 @@ Partial Class ApplicationFunctions
     Friend Shared Function GetIECompatibilityString() As String
         ' VS2010 and earlier limit the page to modes 7–9. Later versions use the newest engine.
         Select Case AppInfoSettings.Current.GetFrameworkFromString()
-            Case DesignerSettings.WhichFrameworkVersion.VS2002, _
-                 DesignerSettings.WhichFrameworkVersion.VS2003, _
-                 DesignerSettings.WhichFrameworkVersion.VS2005, _
-                 DesignerSettings.WhichFrameworkVersion.VS2008, _
-                 DesignerSettings.WhichFrameworkVersion.VS2010
+            Case DesignerSettings.WhichFrameworkVersion.v1_0, _
+                 DesignerSettings.WhichFrameworkVersion.v1_1, _
+                 DesignerSettings.WhichFrameworkVersion.v2_0, _
+                 DesignerSettings.WhichFrameworkVersion.v3_5, _
+                 DesignerSettings.WhichFrameworkVersion.v4_0
                 Return "7,8,9"
             Case Else
                 Return "edge"

@@ -56,13 +56,13 @@ Namespace Designer
             ' The option names an .ascx control, and swapping the extension points at its .xml
             ' definition. The path is built under SharedUtils.GetApplicationDirectory(), not under
             ' appPath.
-            Dim DefaultMenuLocation As String = SharedUtils.GetApplicationDirectory() & "\" & AppInfoSettings.Current.GetOptionString("DefaultMenuLocation", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop).Replace(".ascx", ".xml")
-            Dim DefaultMobileMenuLocation As String = SharedUtils.GetApplicationDirectory() & "\" & AppInfoSettings.Current.GetOptionString("DefaultMobileMenuLocation", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop).Replace(".ascx", ".xml")
+            Dim DefaultMenuLocation As String = SharedUtils.GetApplicationDirectory() & "\" & AppInfoSettings.Current.GetOptionString("DefaultMenuLocation", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large).Replace(".ascx", ".xml")
+            Dim DefaultMobileMenuLocation As String = SharedUtils.GetApplicationDirectory() & "\" & AppInfoSettings.Current.GetOptionString("DefaultMobileMenuLocation", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large).Replace(".ascx", ".xml")
 
             'Add menu where appropriate
             Dim menuRemoved As Boolean = False
             Dim verticalMenuRemoved As Boolean = False
-            ReplaceMenuGoesHere(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop, DefaultMenuLocation, menuRemoved, verticalMenuRemoved, appPath, filename)
+            ReplaceMenuGoesHere(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large, DefaultMenuLocation, menuRemoved, verticalMenuRemoved, appPath, filename)
 
             'If the Desktop menu was removed from this page and the filename = Standard, remove the Compositor from the file.
             If menuRemoved Then
@@ -102,7 +102,7 @@ Namespace Designer
             'Add menu where appropriate
             menuRemoved = False
             verticalMenuRemoved = False
-            ReplaceMenuGoesHere(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Mobile, DefaultMobileMenuLocation, menuRemoved, verticalMenuRemoved, appPath, filename)
+            ReplaceMenuGoesHere(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small, DefaultMobileMenuLocation, menuRemoved, verticalMenuRemoved, appPath, filename)
 
             'If the mobile menu was removed from this page and the filename = Standard, remove the Compositor from the file.
             If menuRemoved Then
@@ -162,7 +162,7 @@ Namespace Designer
             ' Example: "True" turns {FormatDetection} into "yes", while a missing or blank option
             ' gives "no".
             vFormatStringValue = "FormatDetection"
-            tmpString = AppInfoSettings.Current.GetOptionString("FormatDetection", "NewAppOptions/MobilePageControls/Formatting", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+            tmpString = AppInfoSettings.Current.GetOptionString("FormatDetection", "NewAppOptions/MobilePageControls/Formatting", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
             If Not IsNothing(tmpString) AndAlso tmpString.Trim <> "" Then
                 'If there is a value then we are depending on the fact that the values are either 
                 'the strings "True" or "False"
@@ -180,33 +180,33 @@ Namespace Designer
             ' control ID, page title and script manager search strings stay empty, so those
             ' placeholders remain in the files untouched.
             Select Case appType
-                Case SharedUtils.ApplicationProjectType.SharePoint
+                Case SharedUtils.ApplicationProjectType.WebApplicationForSharePoint
                     'Get what control the main image should be displayed. This is important as it provides
                     'some information for the tutorials.
                     vPlaceHolderControlID = "PlaceHolderMain"
                     ' The option is read once to test it and again to use it. A missing, empty or
                     ' whitespace-only value keeps the default set just above. Example: an option
                     ' of "  " leaves vPlaceHolderControlID as "PlaceHolderMain".
-                    tmpString = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderMain", "NewPageOptions/MasterPages", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                    tmpString = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderMain", "NewPageOptions/MasterPages", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                     If Not IsNothing(tmpString) AndAlso tmpString.Trim <> "" Then
-                        vPlaceHolderControlID = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderMain", "NewPageOptions/MasterPages", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                        vPlaceHolderControlID = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderMain", "NewPageOptions/MasterPages", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                     End If
                     vPlaceHolderPageTitle = "PlaceHolderPageTitle"
 
                     'Get what control the main image should be displayed. This is important as it provides
                     'some information for the tutorials.
-                    tmpString = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderPageTitle", "NewPageOptions/MasterPages", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                    tmpString = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderPageTitle", "NewPageOptions/MasterPages", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                     If Not IsNothing(tmpString) AndAlso tmpString.Trim <> "" Then
-                        vPlaceHolderPageTitle = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderPageTitle", "NewPageOptions/MasterPages", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                        vPlaceHolderPageTitle = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderPageTitle", "NewPageOptions/MasterPages", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                     End If
 
                     ' Example: with ContentPlaceHolderID blank, {ContentPlaceHolderID} becomes
                     ' "PageContent".
                     vPlaceHolderCssProperty = "PageContent"
 
-                    tmpString = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderID", "NewPageOptions/MasterPages", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                    tmpString = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderID", "NewPageOptions/MasterPages", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                     If Not IsNothing(tmpString) AndAlso tmpString.Trim <> "" Then
-                        vPlaceHolderCssProperty = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderID", "NewPageOptions/MasterPages", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                        vPlaceHolderCssProperty = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderID", "NewPageOptions/MasterPages", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                     End If
 
                     vPlaceHolderControlIDSearchString = "{ContentPlaceHolderId_PlaceHolderMain}"
@@ -218,7 +218,7 @@ Namespace Designer
                     vScriptSearchString = "&amp;lt;asp:ToolkitScriptManager ID=""scriptManager1"" runat=""server"" EnablePartialRendering=""True"" EnablePageMethods=""True"" EnableScriptGlobalization=""True"" EnableScriptLocalization=""True"" /&amp;gt;"
                     ' This tests the designer's current application type, not appType. Only when
                     ' both are SharePoint is the toolkit script manager swapped for the plain one.
-                    If DesignerSettings.Current.ApplicationType = SharedUtils.ApplicationProjectType.SharePoint Then
+                    If DesignerSettings.Current.ApplicationType = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
                         vScriptSearchString = "&amp;lt;asp:ScriptManager ID=""scriptManager1"" runat=""server"" EnablePartialRendering=""True"" EnablePageMethods=""True"" EnableScriptGlobalization=""True"" EnableScriptLocalization=""True"" /&amp;gt;"
                     End If
 
@@ -228,7 +228,7 @@ Namespace Designer
                     ' Only SharePoint 2007 with AddScriptManager False drops the script manager.
                     ' The placeholder is then replaced with an empty string, which removes it from
                     ' the page. For any other SharePoint type the option has no effect here.
-                    If Not AddScriptManager AndAlso AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SharePoint2007 Then
+                    If Not AddScriptManager AndAlso AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SP2007 Then
                         'Share point is special**
                         'Put an empty string here
                         vScriptSearchString = ""
@@ -239,10 +239,10 @@ Namespace Designer
                     vPlaceHolderCssProperty = "PageContent"
                     'Get what control the main image should be displayed. This is important as it provides
                     'some information for the tutorials.
-                    tmpString = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderID", "NewPageOptions/MasterPages", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                    tmpString = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderID", "NewPageOptions/MasterPages", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
 
                     If Not IsNothing(tmpString) AndAlso tmpString.Trim <> "" Then
-                        vPlaceHolderCssProperty = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderID", "NewPageOptions/MasterPages", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                        vPlaceHolderCssProperty = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderID", "NewPageOptions/MasterPages", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                     End If
                     vPlaceHolderCssPropertySearchString = "{ContentPlaceHolderID}"
             End Select
@@ -268,7 +268,7 @@ Namespace Designer
                         content = content.Replace(vPlaceHolderPageTitleSearchString, vPlaceHolderPageTitle)
                     End If
                     ' {ProjectTemplate} is filled from the "Name" option whatever the appType.
-                    content = content.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop))
+                    content = content.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
                     'Replace the ie compatibility
                     content = content.Replace("{IE_Compatibility}", GetIECompatibilityString())
                     ' The same geolocation markup is repeated in every block below, so a change to
@@ -341,7 +341,7 @@ Namespace Designer
                     If vPlaceHolderPageTitleSearchString <> "" Then
                         content = content.Replace(vPlaceHolderPageTitleSearchString, vPlaceHolderPageTitle)
                     End If
-                    content = content.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop))
+                    content = content.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
 
                     'Replace the ie compatibility
                     content = content.Replace("{IE_Compatibility}", GetIECompatibilityString())
@@ -371,7 +371,7 @@ Namespace Designer
                     If vPlaceHolderPageTitleSearchString <> "" Then
                         content = content.Replace(vPlaceHolderPageTitleSearchString, vPlaceHolderPageTitle)
                     End If
-                    content = content.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop))
+                    content = content.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
 
                     'Replace the ie compatibility
                     content = content.Replace("{IE_Compatibility}", GetIECompatibilityString())
@@ -415,7 +415,7 @@ Namespace Designer
                         ' empty, so the placeholder is removed rather than filled.
                         content = content.Replace(vPlaceHolderScriptSearchString, vScriptSearchString)
                     End If
-                    content = content.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop))
+                    content = content.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
 
                     'Replace the ie compatibility
                     content = content.Replace("{IE_Compatibility}", GetIECompatibilityString())
@@ -447,7 +447,7 @@ Namespace Designer
                     If vPlaceHolderScriptSearchString <> "" Then
                         content = content.Replace(vPlaceHolderScriptSearchString, vScriptSearchString)
                     End If
-                    content = content.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop))
+                    content = content.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
 
                     'Replace the ie compatibility
                     content = content.Replace("{IE_Compatibility}", GetIECompatibilityString())
@@ -482,7 +482,7 @@ Namespace Designer
                     If vPlaceHolderScriptSearchString <> "" Then
                         content = content.Replace(vPlaceHolderScriptSearchString, vScriptSearchString)
                     End If
-                    content = content.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop))
+                    content = content.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
 
                     'Replace the ie compatibility
                     content = content.Replace("{IE_Compatibility}", GetIECompatibilityString())
@@ -515,7 +515,7 @@ Namespace Designer
                     If vPlaceHolderScriptSearchString <> "" Then
                         content = content.Replace(vPlaceHolderScriptSearchString, vScriptSearchString)
                     End If
-                    content = content.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop))
+                    content = content.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
 
                     'Replace the ie compatibility
                     content = content.Replace("{IE_Compatibility}", GetIECompatibilityString())
@@ -547,7 +547,7 @@ Namespace Designer
                     If vPlaceHolderScriptSearchString <> "" Then
                         content = content.Replace(vPlaceHolderScriptSearchString, vScriptSearchString)
                     End If
-                    content = content.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop))
+                    content = content.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
 
                     'Replace the ie compatibility
                     content = content.Replace("{IE_Compatibility}", GetIECompatibilityString())
@@ -579,7 +579,7 @@ Namespace Designer
                     If vPlaceHolderScriptSearchString <> "" Then
                         content = content.Replace(vPlaceHolderScriptSearchString, vScriptSearchString)
                     End If
-                    content = content.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop))
+                    content = content.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
 
                     'Replace the ie compatibility
                     content = content.Replace("{IE_Compatibility}", GetIECompatibilityString())
@@ -611,7 +611,7 @@ Namespace Designer
                     If vPlaceHolderScriptSearchString <> "" Then
                         content = content.Replace(vPlaceHolderScriptSearchString, vScriptSearchString)
                     End If
-                    content = content.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop))
+                    content = content.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
 
                     'Replace the ie compatibility
                     content = content.Replace("{IE_Compatibility}", GetIECompatibilityString())
@@ -643,7 +643,7 @@ Namespace Designer
                     If vPlaceHolderScriptSearchString <> "" Then
                         content = content.Replace(vPlaceHolderScriptSearchString, vScriptSearchString)
                     End If
-                    content = content.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop))
+                    content = content.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
 
                     'Replace the ie compatibility
                     content = content.Replace("{IE_Compatibility}", GetIECompatibilityString())

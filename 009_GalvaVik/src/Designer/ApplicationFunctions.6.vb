@@ -572,7 +572,7 @@ Namespace Designer
         Friend Shared Function IsUserRolesTablePresent(ByVal appShortName As String) As Boolean
             Dim rolesTable As Object
             ' Check the security of the application.
-            rolesTable = AppInfoSettings.Current.GetOptionValue("RolesTable", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+            rolesTable = AppInfoSettings.Current.GetOptionValue("RolesTable", Nothing, Cdf.Constants.DeviceSizeEnum.Large)
             ' A missing or empty RolesTable option means there is no roles table.
             If IsNothing(rolesTable) Then
                 Return False
@@ -746,7 +746,7 @@ Namespace Designer
         ''' </summary>
         Friend Shared Function IsFrameWork11() As Boolean
             Dim whichFramework As DesignerSettings.WhichFrameworkVersion = AppInfoSettings.Current.GetFrameworkFromString()
-            If whichFramework = DesignerSettings.WhichFrameworkVersion.FX11 Then
+            If whichFramework = DesignerSettings.WhichFrameworkVersion.v1_1 Then
                 Return True
             Else
                 Return False
@@ -762,7 +762,7 @@ Namespace Designer
             whichFramework = AppInfoSettings.Current.GetFrameworkFromString()
 
             ' True only for FX20. Every other framework value gives False.
-            If whichFramework = DesignerSettings.WhichFrameworkVersion.FX20 Then
+            If whichFramework = DesignerSettings.WhichFrameworkVersion.v2_0 Then
                 framework20 = True
             End If
             Return framework20
@@ -776,7 +776,7 @@ Namespace Designer
             Dim framework35 As Boolean = False
             whichFramework = AppInfoSettings.Current.GetFrameworkFromString()
 
-            If whichFramework = DesignerSettings.WhichFrameworkVersion.FX35 Then
+            If whichFramework = DesignerSettings.WhichFrameworkVersion.v3_5 Then
                 framework35 = True
             End If
             Return framework35
@@ -790,7 +790,7 @@ Namespace Designer
             Dim framework40 As Boolean = False
             whichFramework = AppInfoSettings.Current.GetFrameworkFromString()
 
-            If whichFramework = DesignerSettings.WhichFrameworkVersion.FX40 Then
+            If whichFramework = DesignerSettings.WhichFrameworkVersion.v4_0 Then
                 framework40 = True
             End If
             Return framework40
@@ -804,7 +804,7 @@ Namespace Designer
             Dim framework45 As Boolean = False
             whichFramework = AppInfoSettings.Current.GetFrameworkFromString()
 
-            If whichFramework = DesignerSettings.WhichFrameworkVersion.FX45 Then
+            If whichFramework = DesignerSettings.WhichFrameworkVersion.v4_5 Then
                 framework45 = True
             End If
             Return framework45

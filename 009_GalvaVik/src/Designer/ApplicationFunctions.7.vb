@@ -16,6 +16,7 @@ Imports GalvaVik.DesignerUI.Dialogs
 Imports GalvaVik.DesignerUI.Main
 
 Imports BaseClasses.Data
+Imports XmlTableDefinition = GalvaVik.Designer.SchemaManagement.XmlTableDefinition
 Imports Khendys.Controls
 Imports ZensaVex.CSharpUtilities
 
@@ -42,7 +43,7 @@ Namespace Designer
             projectDir = SharedUtils.GetApplicationDirectory()
             ' Only web projects not on framework 1.1 keep page classes under App_Code. Every other
             ' project type uses the path as it is.
-            If (nAppType = SharedUtils.ApplicationProjectType.NetWeb AndAlso Not ApplicationFunctions.IsFrameWork11()) Then
+            If (nAppType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet AndAlso Not ApplicationFunctions.IsFrameWork11()) Then
                 appCodeFolder = "\App_Code"
             Else
                 appCodeFolder = ""
@@ -159,7 +160,7 @@ Namespace Designer
             nAppType = SharedUtils.GetAppTypeNum(appType)
 
             projectDir = SharedUtils.GetApplicationDirectory()
-            If (nAppType = SharedUtils.ApplicationProjectType.NetWeb AndAlso Not ApplicationFunctions.IsFrameWork11()) Then
+            If (nAppType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet AndAlso Not ApplicationFunctions.IsFrameWork11()) Then
                 appCodeFolder = "\App_Code"
             Else
                 appCodeFolder = ""

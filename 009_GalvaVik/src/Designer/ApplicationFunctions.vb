@@ -659,7 +659,7 @@ Partial Class ApplicationFunctions
     Friend Shared Function IsReservedApplicationFile(ByVal filePath As String) As Boolean
 
         Dim appType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType
-        If (appType = SharedUtils.ApplicationProjectType.DesignerSharePoint) Then
+        If (appType = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint) Then
             Dim appDirectory As String = SharedUtils.GetApplicationDirectory() + "\"
             Dim ica As String = filePath.Replace(appDirectory, "\")
             If (ica.ToLowerInvariant() = "\" + "DefaultSP.aspx".ToLowerInvariant() OrElse

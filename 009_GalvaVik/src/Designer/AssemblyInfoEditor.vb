@@ -165,7 +165,7 @@ Friend Class AssemblyInfoEditor
         If ApplicationFunctions.IsApplicationOpen() Then
             Dim appType As SharedUtils.ApplicationProjectType
             Dim projectDir As String
-            Dim appTypeStr As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Any)
+            Dim appTypeStr As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
             appType = SharedUtils.GetAppTypeNum(appTypeStr)
 
             projectDir = "My Project"

@@ -14,7 +14,7 @@ Friend Class BinderUtils
         ' On mobile the button layout becomes "..\Shared\ThemeButtonMobile.ascx".
         Dim mobilePostfix As String = ""
         Select Case deviceSize
-            Case DeviceSizeEnum.DS_MOBILE
+            Case DeviceSizeEnum.Small
                 mobilePostfix = "Mobile"
             Case Else
         End Select

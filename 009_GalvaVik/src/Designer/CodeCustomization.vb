@@ -816,12 +816,12 @@ noval:
         Dim appType As String = AppInfoSettings.Current.GetOptionString("ApplicationType")
         Dim appTypeNum As SharedUtils.ApplicationProjectType = SharedUtils.GetAppTypeNum(appType)
         Dim appCodeDir As String = ""
-        If appTypeNum = SharedUtils.ApplicationProjectType.APPLICATION_PROJECT_WAP Then
+        If appTypeNum = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
             appCodeDir = "App_Code\"
         End If
         Dim success As Boolean = False
-        If appTypeNum = SharedUtils.ApplicationProjectType.APPLICATION_PROJECT_VB_2005 _
-        OrElse appTypeNum = SharedUtils.ApplicationProjectType.APPLICATION_PROJECT_CS_2005 Then
+        If appTypeNum = SharedUtils.ApplicationProjectType.WebSite _
+        OrElse appTypeNum = SharedUtils.ApplicationProjectType.WebSite Then
 
             Dim solutionFile As VS2005SolutionFile = VS2005SolutionFile.Instance
             Dim project As VS2005ProjectFile = solutionFile.GetProjectContaining(fileName)

@@ -29,7 +29,7 @@ Partial Friend Class CommonUtils
             Dim MaxLabelWidth As Integer
             Dim MaxLabelWidthStr As String
 
-            MaxLabelWidthStr = GalvaVik.Designer.AppInfoSettings.Current.GetOptionString("MaxNameWidth", "NewPageOptions/PageCommonOptions", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Full)
+            MaxLabelWidthStr = GalvaVik.Designer.AppInfoSettings.Current.GetOptionString("MaxNameWidth", "NewPageOptions/PageCommonOptions", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
             ' A non-numeric setting throws here, and the catch leaves the label as passed in.
             MaxLabelWidth = Integer.Parse(MaxLabelWidthStr)
             ' Widths of 6 or less become 7, so the leading part keeps at least one character.

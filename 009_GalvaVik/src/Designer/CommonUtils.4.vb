@@ -104,7 +104,7 @@ Partial Friend Class CommonUtils
     End Function
 
     Friend Shared Function IsFramework10Installed() As Boolean
-        Dim frameworkDir As String = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.Framework1_0, False)
+        Dim frameworkDir As String = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v1_0, False)
         If (Not frameworkDir Is Nothing) AndAlso (Not frameworkDir.Trim() = "") Then
             Return True
         End If
@@ -114,7 +114,7 @@ Partial Friend Class CommonUtils
     Friend Shared Function IsFramework11Installed() As Boolean
         Dim registryKeyPath As String = "Software\Microsoft\NET Framework Setup\NDP\v1.1.4322"
         Dim keyExists As RegistryKey = Registry.LocalMachine.OpenSubKey(registryKeyPath)
-        Dim frameworkDir As String = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.Framework1_1, False)
+        Dim frameworkDir As String = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v1_1, False)
         ' Concatenating Nothing gives just "\mscorlib.dll" and does not throw. The checks below
         ' decide the result.
         Dim ndpmscorlib As String = frameworkDir & "\mscorlib.dll"
@@ -172,17 +172,17 @@ Partial Friend Class CommonUtils
 
     Friend Shared Function IsFrameworkInstalled(ByVal version As DesignerSettings.WhichFrameworkVersion) As Boolean
         Select Case version
-            Case DesignerSettings.WhichFrameworkVersion.Framework1_0
+            Case DesignerSettings.WhichFrameworkVersion.v1_0
                 Return CommonUtils.IsFramework10Installed()
-            Case DesignerSettings.WhichFrameworkVersion.Framework1_1
+            Case DesignerSettings.WhichFrameworkVersion.v1_1
                 Return CommonUtils.IsFramework11Installed()
-            Case DesignerSettings.WhichFrameworkVersion.Framework2_0
+            Case DesignerSettings.WhichFrameworkVersion.v2_0
                 Return CommonUtils.IsFramework20Installed()
-            Case DesignerSettings.WhichFrameworkVersion.Framework3_5
+            Case DesignerSettings.WhichFrameworkVersion.v3_5
                 Return CommonUtils.IsFramework35Installed()
-            Case DesignerSettings.WhichFrameworkVersion.Framework4_0
+            Case DesignerSettings.WhichFrameworkVersion.v4_0
                 Return CommonUtils.IsFramework40Installed()
-            Case DesignerSettings.WhichFrameworkVersion.Framework4_5
+            Case DesignerSettings.WhichFrameworkVersion.v4_5
                 Return CommonUtils.IsFramework45Installed()
             Case Else
                 ' Only the six listed values are handled. Any other enum value raises here instead

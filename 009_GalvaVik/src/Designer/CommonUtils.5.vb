@@ -14,6 +14,7 @@ Imports GalvaVik.Designer.SchemaManagement.Common
 Imports GalvaVik.Designer.Util
 Imports BaseClasses
 Imports BaseClasses.Data
+Imports XmlTableDefinition = GalvaVik.Designer.SchemaManagement.XmlTableDefinition
 Imports BaseClasses.Utils
 Imports System.Text
 Imports System.Web
@@ -467,13 +468,13 @@ Namespace Designer
             Dim template As String
 
             Select Case appType
-                Case SharedUtils.ApplicationProjectType.WebApp
+                Case SharedUtils.ApplicationProjectType.WebApplicationForDotNet
                     template = "WAP"
                 Case SharedUtils.ApplicationProjectType.WebService
                     template = "WS"
-                Case SharedUtils.ApplicationProjectType.SpApp
+                Case SharedUtils.ApplicationProjectType.WebApplicationForSharePoint
                     Select Case spType
-                        Case SharedUtils.SharePointType.MOSS
+                        Case SharedUtils.SharePointType.SP2007
                             template = "SP2007"
                         Case SharedUtils.SharePointType.SP2010
                             template = "SP2010"
@@ -608,7 +609,7 @@ Namespace Designer
                 Case "VS2012" : deploymentFolder = "App_Data"
 
             End Select
-            If AppInfoSettings.Current.GetAppType = SharedUtils.ApplicationProjectType.SpApp Then
+            If AppInfoSettings.Current.GetAppType = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
                 deploymentFolder = "SP2007\deployment"
                 If AppInfoSettings.Current.GetSPType = SharedUtils.SharePointType.SP2010 Then
                     deploymentFolder = "SP2010\deployment"
@@ -675,7 +676,7 @@ Namespace Designer
             AppName = ApplicationFunctions.GetApplicationName()
             apptype = AppInfoSettings.Current.GetAppType
             debugfolder = "Debug"
-            If (apptype = SharedUtils.ApplicationProjectType.SpApp) Then
+            If (apptype = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint) Then
                 Dim version As String = "12"
 
                 If AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SP2010 Then
@@ -694,7 +695,7 @@ Namespace Designer
 
             apptype = AppInfoSettings.Current.GetAppType
             releasefolder = "Release"
-            If (apptype = SharedUtils.ApplicationProjectType.SpApp) Then
+            If (apptype = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint) Then
                 ' SharePoint builds reuse the debug layout folder instead of a separate release
                 ' folder.
                 releasefolder = GetDeploymentDebugFolder()

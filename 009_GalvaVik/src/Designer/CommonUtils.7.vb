@@ -91,7 +91,7 @@ Namespace Designer
             Dim webConfigPath As String = SharedUtils.GetApplicationPath("", "Web.Config", "")
             Dim webConfig As WebConfigSettings = New WebConfigSettings(False)
 
-            If apptype = SharedUtils.ApplicationProjectType.ASPNET Then
+            If apptype = SharedUtils.ApplicationProjectType.WebSite Then
 
                 If DesignerUI.PageBuilder.PageUtils.IsWriteAllowed(webConfigPath, False, True, "saved", True) Then
                     If isEnabled Then
@@ -103,7 +103,7 @@ Namespace Designer
                     End If
                 End If
 
-            ElseIf apptype = SharedUtils.ApplicationProjectType.MVCasp Then
+            ElseIf apptype = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                 ' nothing  for now
             End If
         End Sub

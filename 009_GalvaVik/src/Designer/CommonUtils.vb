@@ -571,7 +571,7 @@ Namespace Designer
 			Select Case deviceSize
 				Case Cdf.Constants.DeviceSizeEnum.Large
 					If StringUtils.InvariantUCase(AppInfoSettings.Current.GetOptionString("MenuType", "NewAppOptions/WebPageControls", "", Cdf.Constants.DeviceSizeEnum.Large)).Equals(StringUtils.InvariantUCase("Multi-level")) And LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.MultiLevelMenu) Then Return True
-				Case Cdf.Constants.DeviceSizeEnum.phone
+				Case Cdf.Constants.DeviceSizeEnum.Small
 					If (LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.MultiLevelMenu)) Then Return True
 			End Select
 			Return False

@@ -46,8 +46,8 @@ Friend Class ConvertApplications
 
         ' Check the project type and exit if not SharePoint 2007
         Dim ProjectType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType()
-        If ProjectType <> SharedUtils.ApplicationProjectType.SharePointApplicationProject Then Exit Sub
-        If AppInfoSettings.Current.GetSPType() <> SharedUtils.SharePointType.SharePoint2007 Then Exit Sub
+        If ProjectType <> SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then Exit Sub
+        If AppInfoSettings.Current.GetSPType() <> SharedUtils.SharePointType.SP2007 Then Exit Sub
 
         ' Get the code file extension (either "CS" or "VB")
         Dim CodeFileExtension As String = "." & ApplicationFunctions.GetApplicationCodeExtension()
@@ -56,10 +56,10 @@ Friend Class ConvertApplications
         Dim SolutionRoot As String = SharedUtils.GetApplicationDirectory()
 
         ' Mark the app as 2010
-        Dim SPTypeName As String = SharedUtils.GetSPTypeString(SharedUtils.SharePointType.SharePoint2010)
+        Dim SPTypeName As String = SharedUtils.GetSPTypeString(SharedUtils.SharePointType.SP2010)
         ' Set before UpdateFilesFromSP2007ToSP2010, whose CopyMissingProjectFiles call has to
         ' follow the type change.
-        AppInfoSettings.Current.SetOptionValue("SharePointType", SPTypeName, Nothing, Cdf.Constants.DeviceSizeEnum.Whole)
+        AppInfoSettings.Current.SetOptionValue("SharePointType", SPTypeName, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 
         ' Get the path to the Templates\Inherited2010\Master Pages folder
         Dim MasterPagesTemplateFolder As String = SharedUtils.GetDesignThemesPath("Inherited2010", "Master Pages")
@@ -99,7 +99,7 @@ Friend Class ConvertApplications
 
         ' Check the project type and exit if not web
         Dim ProjectType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType()
-        If ProjectType <> SharedUtils.ApplicationProjectType.WebApplicationProject Then Exit Sub
+        If ProjectType <> SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then Exit Sub
 
         ' Get the code file extension (either "CS" or "VB")
         Dim CodeFileExtension As String = "." & ApplicationFunctions.GetApplicationCodeExtension()
@@ -107,8 +107,8 @@ Friend Class ConvertApplications
         ' Get the folder where the project files belong in
         Dim SolutionRoot As String = SharedUtils.GetApplicationDirectory()
 
-        Dim SPTypeName As String = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.SharePointApplicationProject)
-        AppInfoSettings.Current.SetOptionValue("ApplicationType", SPTypeName, Nothing, Cdf.Constants.DeviceSizeEnum.Whole)
+        Dim SPTypeName As String = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.WebApplicationForSharePoint)
+        AppInfoSettings.Current.SetOptionValue("ApplicationType", SPTypeName, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 
         ' Get the path to the Templates\Inherited\Master Pages folder
         Dim MasterPagesTemplateFolder As String = SharedUtils.GetDesignThemesPath("Inherited", "Master Pages")
@@ -145,7 +145,7 @@ Friend Class ConvertApplications
         Dim ApplicationName As String = ApplicationFunctions.GetApplicationName()
         'Check the project type and exit if not a web site
         Dim ProjectType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType()
-        If ProjectType <> SharedUtils.ApplicationProjectType.WebSiteProject Then Exit Sub
+        If ProjectType <> SharedUtils.ApplicationProjectType.WebSite Then Exit Sub
         Dim CodeFileExtension As String = String.Concat(".", ApplicationFunctions.GetApplicationCodeExtension())
         Dim SolutionRoot As String = SharedUtils.GetApplicationDirectory()
         Dim CodeDir As String = Path.Combine(SolutionRoot, "App_Code")
@@ -177,11 +177,11 @@ Friend Class ConvertApplications
         End If
 
         ' Check if we need to generate the wire-up EF class
-        Dim bGenerateEntityFramework As Boolean = CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Whole))
+        Dim bGenerateEntityFramework As Boolean = CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
 
-        Dim AppTypeName As String = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.WebApplicationProject)
+        Dim AppTypeName As String = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.WebApplicationForDotNet)
         ' Set before any file moves; SaveAppSettings is called only at the end of this method.
-        AppInfoSettings.Current.SetOptionValue("ApplicationType", AppTypeName, Nothing, Cdf.Constants.DeviceSizeEnum.Whole)
+        AppInfoSettings.Current.SetOptionValue("ApplicationType", AppTypeName, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 
         ' delete the solution file from the solution directory
         Dim solutionfilepathPrev As String = Path.Combine(SolutionRoot, ApplicationName & ".sln")
@@ -194,10 +194,10 @@ Friend Class ConvertApplications
         DeletSelectedProjectFiles(SolutionRoot)
         ' Runs after the deletions and the type change above, once for the whole-size device and
         ' again for mobile when the tree has mobile pages.
-        ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Whole)
+        ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Large)
 
         If DesignerTreeView.HasMobile() Then
-            ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Mobile)
+            ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Small)
         End If
 
         'set up solutionfile and project file object
@@ -544,10 +544,10 @@ Friend Class ConvertApplications
 
 
         ' Need to do this after changing the AppType
-        ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Whole)
+        ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Large)
 
         If DesignerTreeView.HasMobile() Then
-            ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Mobile)
+            ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Small)
         End If
 
         'set up solutionfile and project file object
@@ -566,7 +566,7 @@ Friend Class ConvertApplications
         Dim excludeFileList As String() = New String() {"DynamicLibrary.vb", "EntityUtils.vb", "IEntityExtended.vb"}
         Dim excludeFileTable As List(Of String) = Nothing
         ' Only exclude the Entity Framework support files if Entity Framework generation is off.
-        Dim bGenerateEntityFramework As Boolean = CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Whole))
+        Dim bGenerateEntityFramework As Boolean = CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
         If (bGenerateEntityFramework = False) Then
             excludeFileTable = New List(Of String)(excludeFileList)
         End If
@@ -611,10 +611,10 @@ Friend Class ConvertApplications
         DeletSelectedProjectFiles(appFolder)
         DeleteSPSpecificFiles(appFolder)
 
-        ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Whole)
+        ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Large)
 
         If DesignerTreeView.HasMobile() Then
-            ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Mobile)
+            ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Small)
         End If
 
         'set up solutionfile and project file object
@@ -631,7 +631,7 @@ Friend Class ConvertApplications
         Dim excludeFileList As String() = New String() {"DynamicLibrary.vb", "EntityUtils.vb", "IEntityExtended.vb"}
         Dim excludeFileTable As List(Of String) = Nothing
         ' Only exclude the Entity Framework support files if Entity Framework generation is off.
-        Dim bGenerateEntityFramework As Boolean = CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Whole))
+        Dim bGenerateEntityFramework As Boolean = CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
         If (bGenerateEntityFramework = False) Then
             excludeFileTable = New List(Of String)(excludeFileList)
         End If
@@ -928,17 +928,17 @@ Friend Class ConvertApplications
                         ' Check if the page requires a master page.
                         ' If this is a top level page then set a default master page if want to use one
 
-                        If DeviceSize = Cdf.Constants.DeviceSizeEnum.Mobile Then
+                        If DeviceSize = Cdf.Constants.DeviceSizeEnum.Small Then
                             ' A mobile page only gets the default top-level master when it has
                             ' none, and its layout is not rewritten. With an existing
                             ' TopMasterLayout or an empty option, nothing changes.
-                            Dim DefaultTopLevelMobileMasterPage As String = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPageMobile", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Whole)
+                            Dim DefaultTopLevelMobileMasterPage As String = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPageMobile", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
                             If (Not cdefLocal.IsSelfAttributeExisting("TopMasterLayout")) AndAlso DefaultTopLevelMobileMasterPage <> "" Then
                                 cdefLocal.CreateOrUpdateSelfAttribute("TopMasterLayout", DefaultTopLevelMobileMasterPage)
                                 Exit Sub
                             End If
                         Else
-                            Dim DefaultTopLevelMasterPage As String = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPage", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Whole)
+                            Dim DefaultTopLevelMasterPage As String = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPage", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
                             If (Not cdefLocal.IsSelfAttributeExisting("TopMasterLayout")) AndAlso DefaultTopLevelMasterPage <> "" Then
                                 ' Unlike in the mobile branch, whole-size pages go on to have
                                 ' their layout cells rewritten.
@@ -1164,11 +1164,11 @@ Friend Class ConvertApplications
 
                                             Dim plId As String = "PlaceHolderMain"
                                             'check if this entry is found in template (it hopefully will be)
-                                            Dim sid As String = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderMain", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Whole)
+                                            Dim sid As String = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderMain", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
                                             ' The configured placeholder ID replaces the
                                             ' PlaceHolderMain default only when it is not blank.
                                             If Not IsNothing(sid) AndAlso sid.Trim() <> "" Then
-                                                plId = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderMain", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Whole)
+                                                plId = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderMain", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
                                             End If
 
                                             Dim ajaxscriptmgr As String = ""
@@ -1190,17 +1190,17 @@ Friend Class ConvertApplications
                                             ' 2010 upgrade later removes the tag from
                                             ' SharePointNested masters when AddScriptManager is
                                             ' off.
-                                            If Not addScriptManager AndAlso AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SharePoint2010 Then
+                                            If Not addScriptManager AndAlso AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SP2010 Then
                                                 ajaxscriptmgr = ""
                                             End If
 
                                             Dim plId_Title As String = "PlaceHolderPageTitle"
-                                            sid = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderPageTitle", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Whole)
+                                            sid = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderPageTitle", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
                                             If Not IsNothing(sid) AndAlso sid.Trim() <> "" Then
-                                                plId_Title = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderPageTitle", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Whole)
+                                                plId_Title = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderPageTitle", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
                                             End If
 
-                                            templatelayoutxml = templatelayoutxml.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", Cdf.Constants.DeviceSizeEnum.Whole)).Replace("{IE_Compatibility}", ApplicationFunctions.GetIECompatibilityString())
+                                            templatelayoutxml = templatelayoutxml.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)).Replace("{IE_Compatibility}", ApplicationFunctions.GetIECompatibilityString())
                                             templatelayoutxml = templatelayoutxml.Replace(targetID, plId).Replace(targetID_Title, plId_Title)
                                             templatelayoutxml = templatelayoutxml.Replace(targetID_ScriptMgr, ajaxscriptmgr)
                                             ' The mobile script placeholder is cleared for these
@@ -1370,7 +1370,7 @@ Friend Class ConvertApplications
                                                 For Each colObject As Cdf.ColumnControl In rowObject.Cell
                                                     ' Mobile menus keep their classes and rows; only the
                                                     ' menu tag itself is processed.
-                                                    If DeviceSize <> Cdf.Constants.DeviceSizeEnum.Mobile Then
+                                                    If DeviceSize <> Cdf.Constants.DeviceSizeEnum.Small Then
                                                         Select Case colObject.GetAttributeValue("class")
                                                             Case "MLMmenuVAlign"
                                                                 'remove cell level align
@@ -1398,7 +1398,7 @@ Friend Class ConvertApplications
                                                         End If
 
                                                         colObject.Value = aspxDocument.ToString()
-                                                        If DeviceSize <> Cdf.Constants.DeviceSizeEnum.Mobile Then
+                                                        If DeviceSize <> Cdf.Constants.DeviceSizeEnum.Small Then
                                                             colObject.AddAttribute("class", "ms-topnavContainer")
                                                         End If
                                                         hasmenus = True
@@ -1406,7 +1406,7 @@ Friend Class ConvertApplications
                                                 Next
                                             Next
 
-                                            If DeviceSize <> Cdf.Constants.DeviceSizeEnum.Mobile Then
+                                            If DeviceSize <> Cdf.Constants.DeviceSizeEnum.Small Then
                                                 If hasmenus Then
                                                     datalayout.AddAttribute("class", "LANRODEXMenu")
                                                 End If
@@ -1565,7 +1565,7 @@ Friend Class ConvertApplications
                         'Do not update mobile pages
                         Dim DeviceSize As Cdf.Constants.DeviceSizeEnum = PageUtils.GetMasterPageDeviceSize(xmlPath, True)
                         ' Mobile pages and mobile menus are not changed by this upgrade.
-                        If DeviceSize = Cdf.Constants.DeviceSizeEnum.Mobile Then
+                        If DeviceSize = Cdf.Constants.DeviceSizeEnum.Small Then
                             Exit Sub
                         End If
 
@@ -1684,7 +1684,7 @@ Friend Class ConvertApplications
                     ElseIf cdefLocal.GetSelfAttribute("Type", Nothing) = "Menu" Then
                         'Do not update mobile menus
                         Dim DeviceSize As Cdf.Constants.DeviceSizeEnum = PageUtils.GetMasterPageDeviceSize(xmlPath, True)
-                        If DeviceSize = Cdf.Constants.DeviceSizeEnum.Mobile Then
+                        If DeviceSize = Cdf.Constants.DeviceSizeEnum.Small Then
                             Exit Sub
                         End If
 
@@ -1902,7 +1902,7 @@ Friend Class ConvertApplications
 
                     If tag.LocalName.ToLowerInvariant() = "menu" Then
                         'Look for a style with the id of the style and then update attribute
-                        If deviceSize <> Cdf.Constants.DeviceSizeEnum.Mobile Then
+                        If deviceSize <> Cdf.Constants.DeviceSizeEnum.Small Then
                             If Not tag.Attributes.Item("DynamicHorizontalOffset") Is Nothing Then
                                 Dim DynamicHorizontalOffset As Parser.Attribute = tag.Attributes.Item("DynamicHorizontalOffset")
                                 tag.Attributes.Remove(DynamicHorizontalOffset)

@@ -1,4 +1,5 @@
 Imports System.Web
+Imports Management = System.Management
 Imports System.Xml
 
 Imports GalvaVik.Designer.CodeGenerator

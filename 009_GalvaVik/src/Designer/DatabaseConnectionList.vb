@@ -171,7 +171,7 @@ Namespace Designer
                 ' This must run before ToConfigurationString and before the provider Select below.
                 ' Both read UsesEntityFramework, and MSSQL and SqlAzure get
                 ' System.Data.EntityClient only when it is set.
-                If (AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Any)) Then
+                If (AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Large)) Then
                     connection.AppType = SharedUtils.GetAppTypeString(AppInfoSettings.Current.GetAppType())
                     connection.UsesEntityFramework = True
                 End If
@@ -180,7 +180,7 @@ Namespace Designer
                 ' Removes the application directory plus a trailing backslash from the connection
                 ' string, so file paths are stored relative. With Directory "C:\App", "Data
                 ' Source=C:\App\db.mdb" becomes "Data Source=db.mdb".
-                Dim newConnectionString As String = connection.ToConfigurationString.Replace(AppInfoSettings.Current.GetOptionValue("Directory", Nothing, Cdf.Constants.DeviceSizeEnum.Any) & "\", "")
+                Dim newConnectionString As String = connection.ToConfigurationString.Replace(AppInfoSettings.Current.GetOptionValue("Directory", Nothing, Cdf.Constants.DeviceSizeEnum.Large) & "\", "")
 
                 Dim connectionStringSettings As New ConnectionStringSettings()
                 connectionStringSettings.ConnectionString = newConnectionString
@@ -240,7 +240,7 @@ Namespace Designer
                 Return False
             End If
 
-            If (AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Any)) Then
+            If (AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Large)) Then
                 connection.AppType = SharedUtils.GetAppTypeString(AppInfoSettings.Current.GetAppType())
                 connection.UsesEntityFramework = True
             End If
@@ -249,7 +249,7 @@ Namespace Designer
             ' was.
             connectionStringSettings.ConnectionString = connection.ToConfigurationString
             ' Same directory stripping as in Add, so an updated entry keeps relative paths too.
-            connectionStringSettings.ConnectionString = connectionStringSettings.ConnectionString.Replace(AppInfoSettings.Current.GetOptionValue("Directory", Nothing, Cdf.Constants.DeviceSizeEnum.Any) & "\", "")
+            connectionStringSettings.ConnectionString = connectionStringSettings.ConnectionString.Replace(AppInfoSettings.Current.GetOptionValue("Directory", Nothing, Cdf.Constants.DeviceSizeEnum.Large) & "\", "")
             WebConfigSettings.UpdateWebConfig()
  
             Return True

@@ -6,6 +6,8 @@ Imports System.Runtime.Remoting.Contexts
 Imports GalvaVik.Designer.SchemaManagement
 Imports GalvaVik.DesignerUI
 Imports BaseClasses.Data
+Imports XmlTableDefinition = GalvaVik.Designer.SchemaManagement.XmlTableDefinition
+Imports ForeignKey = GalvaVik.Designer.SchemaManagement.ForeignKey
 Imports System.Runtime.InteropServices
 
 Namespace Designer

@@ -141,7 +141,7 @@ Namespace Designer
                     End If
                 End If
 
-                If CType(AppInfoSettings.Current.GetOptionValue("RegenerateAll", Nothing, Cdf.Constants.DeviceSizeEnum.All), Boolean) Then
+                If CType(AppInfoSettings.Current.GetOptionValue("RegenerateAll", Nothing, Cdf.Constants.DeviceSizeEnum.Large), Boolean) Then
                     ' Set after the file scan so the RegenerateAll option always overrides the
                     ' file-based cutoff.
                     tableLastModified = DateTime.MaxValue

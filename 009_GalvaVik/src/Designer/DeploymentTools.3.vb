@@ -39,7 +39,7 @@ Namespace Designer
       End If
 
       'Read in the proper selector file based on the theme
-      Dim sSelectorPath As String = SharedUtils.GetCombinedPath("Design Themes", AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", Cdf.Constants.DeviceSizeEnum.Modern), "QuickSelector.xml")
+      Dim sSelectorPath As String = SharedUtils.GetCombinedPath("Design Themes", AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large), "QuickSelector.xml")
 
       'Check if default QuickSelector.xml is existing in the theme's folder
       If Not (File.Exists(sSelectorPath)) Then
@@ -75,7 +75,7 @@ Namespace Designer
         Dim addButtonCompositor As Cdf.ComponentAttributeGroup = tempCDF.GetCompositor("AddButton", False)
 
         'Get the URL of the quickadd's page
-        Dim sRedirectURL As String = GalvaVik.DesignerUI.PageDefinitionPopulator.GetRedirectURL(tableName, "QuickAddModern", Cdf.Constants.DeviceSizeEnum.Modern, False, Nothing, Nothing, False, Nothing)
+        Dim sRedirectURL As String = GalvaVik.DesignerUI.PageDefinitionPopulator.GetRedirectURL(tableName, "QuickAddModern", Cdf.Constants.DeviceSizeEnum.Large, False, Nothing, Nothing, False, Nothing)
 
         'Create or update its attribute
         addButtonCompositor.CreateOrUpdatePassthroughAttribute("Button-RedirectURL", sRedirectURL)
@@ -105,7 +105,7 @@ Namespace Designer
       Dim tableList As Dictionary(Of String, String)
 
       'Check if default QuickSelector.xml is existing in the theme's folder
-      Dim sSelectorPath As String = SharedUtils.GetCombinedPath("Design Themes", AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", Cdf.Constants.DeviceSizeEnum.Modern), "QuickSelector.xml")
+      Dim sSelectorPath As String = SharedUtils.GetCombinedPath("Design Themes", AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large), "QuickSelector.xml")
       If Not (File.Exists(sSelectorPath)) Then
         Throw New Exception(sSelectorPath + " is missing.")
       End If
@@ -323,8 +323,8 @@ Namespace Designer
     End Sub
 
     Friend Shared Sub UpdateProjectFile(Optional ByVal clearFilesAfterUpdate As Boolean = False)
-      If ((AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.VS2005_ASPNET) _
-                  OrElse (AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.VS2005_IIS)) Then
+      If ((AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebSite) _
+                  OrElse (AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebSite)) Then
         ' An empty list returns early. Only a list that has been created can reach this early
         ' return.
         If (Not CodeFilesBuilt Is Nothing) AndAlso (CodeFilesBuilt.Count = 0) Then
@@ -369,8 +369,8 @@ Namespace Designer
     End Sub
 
     Friend Shared Function CompileWebApplication(Optional ByVal messageDelegate As StatusMessageEventHandler = Nothing) As Boolean
-      If ((AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.VS2005_ASPNET) _
-                        OrElse (AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.VS2005_IIS)) Then
+      If ((AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebSite) _
+                        OrElse (AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebSite)) Then
         Try
           ShowMessage(messageDelegate, "Compiling web application project, please wait...", _
                           StatusMessage.MessageLevel.Information, StatusMessage.MessagePriority.Normal)
@@ -407,7 +407,7 @@ Namespace Designer
               If Not File.Exists(binPath) OrElse _
                  Not File.Exists(dataBinPath) OrElse _
                  Not File.Exists(businessBinPath) Then
-                If (AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.VS2005_ASPNET) Then
+                If (AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebSite) Then
                   cause = CompileSolutionUsingFramework(vs2005Solution, False)
                   If (Not cause = "") Then
                     compileError = 1
@@ -418,7 +418,7 @@ Namespace Designer
               End If
             End If
 
-          ElseIf (AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.VS2005_ASPNET) Then
+          ElseIf (AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebSite) Then
             cause = CompileSolutionUsingFramework(vs2005Solution, False)
             If (Not cause = "") Then
               compileError = 1
@@ -439,24 +439,24 @@ Namespace Designer
                 Case "VS2008"
                   cause = "Can not find Visual Studio 2008. Make sure it is installed and Registry key 'Software\Microsoft\VisualStudio\9.0' in LocalMachine has correct 'InstallDir' value"
                 Case Else
-                  If (AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Framework20) Then
+                  If (AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v2_0) Then
                     cause = "Can not find Visual Studio 2005. Make sure it is installed and Registry key 'Software\Microsoft\VisualStudio\8.0' in LocalMachine has correct 'InstallDir' value"
-                  ElseIf (AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Framework30) Then
+                  ElseIf (AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v3_5) Then
                     cause = "Can not find Visual Studio 2008. Make sure it is installed and Registry key 'Software\Microsoft\VisualStudio\9.0' in LocalMachine has correct 'InstallDir' value"
-                  ElseIf (AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Framework40) Then
+                  ElseIf (AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v4_0) Then
                     cause = "Can not find Visual Studio 2010. Make sure it is installed and Registry key 'Software\Microsoft\VisualStudio\10.0' in LocalMachine has correct 'InstallDir' value"
-                  ElseIf (AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Framework45) Then
+                  ElseIf (AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v4_5) Then
                     cause = "Can not find Visual Studio 2012 or 2013. Make sure it is installed and Registry key 'Software\Microsoft\VisualStudio\' in LocalMachine has correct 'InstallDir' value"
                   End If
               End Select
             Else
-              If (AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Framework20) Then
+              If (AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v2_0) Then
                 cause = "Can not find Visual Studio 2005. Make sure it is installed and Registry key 'Software\Microsoft\VisualStudio\8.0' in LocalMachine has correct 'InstallDir' value"
-              ElseIf (AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Framework30) Then
+              ElseIf (AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v3_5) Then
                 cause = "Can not find Visual Studio 2008. Make sure it is installed and Registry key 'Software\Microsoft\VisualStudio\9.0' in LocalMachine has correct 'InstallDir' value"
-              ElseIf (AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Framework40) Then
+              ElseIf (AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v4_0) Then
                 cause = "Can not find Visual Studio 2010. Make sure it is installed and Registry key 'Software\Microsoft\VisualStudio\10.0' in LocalMachine has correct 'InstallDir' value"
-              ElseIf (AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Framework45) Then
+              ElseIf (AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v4_5) Then
                 cause = "Can not find Visual Studio 2012 or 2013. Make sure it is installed and Registry key 'Software\Microsoft\VisualStudio\' in LocalMachine has correct 'InstallDir' value"
               End If
             End If
@@ -581,7 +581,7 @@ Namespace Designer
         ' with VS2010 to VS2013, and 4.5 with VS2012 or VS2013. Any other pairing leaves
         ' compilerAvailable False.
         Select Case fw
-          Case DesignerSettings.WhichFrameworkVersion.Framework20
+          Case DesignerSettings.WhichFrameworkVersion.v2_0
             Select Case vsVersion
               Case "VS2005"
                 compilerAvailable = SharedUtils.IsVS2005Installed()
@@ -590,14 +590,14 @@ Namespace Designer
               Case "VS2010", "VS2012", "VS2013"
                 compilerAvailable = False
             End Select
-          Case DesignerSettings.WhichFrameworkVersion.Framework30
+          Case DesignerSettings.WhichFrameworkVersion.v3_5
             Select Case vsVersion
               Case "VS2008"
                 compilerAvailable = SharedUtils.IsVS2008Installed()
               Case "VS2010"
                 compilerAvailable = SharedUtils.IsVS2010Installed(0)
             End Select
-          Case DesignerSettings.WhichFrameworkVersion.Framework40
+          Case DesignerSettings.WhichFrameworkVersion.v4_0
             If vsVersion = "VS2010" Then
               compilerAvailable = SharedUtils.IsVS2010Installed(0)
             ElseIf vsVersion = "VS2012" Then
@@ -605,7 +605,7 @@ Namespace Designer
             ElseIf vsVersion = "VS2013" Then
               compilerAvailable = SharedUtils.IsVS2013Installed()
             End If
-          Case DesignerSettings.WhichFrameworkVersion.Framework45
+          Case DesignerSettings.WhichFrameworkVersion.v4_5
             If vsVersion = "VS2012" Then
               compilerAvailable = SharedUtils.IsVS2012Installed()
             ElseIf vsVersion = "VS2013" Then
@@ -616,16 +616,16 @@ Namespace Designer
         ' With no configured version, the version is inferred from the framework. For 4.5, VS2013
         ' is preferred over VS2012.
         Select Case fw
-          Case DesignerSettings.WhichFrameworkVersion.Framework20
+          Case DesignerSettings.WhichFrameworkVersion.v2_0
             compilerAvailable = SharedUtils.IsVS2005Installed()
             vsVersion = "VS2005"
-          Case DesignerSettings.WhichFrameworkVersion.Framework30
+          Case DesignerSettings.WhichFrameworkVersion.v3_5
             compilerAvailable = SharedUtils.IsVS2008Installed()
             vsVersion = "VS2008"
-          Case DesignerSettings.WhichFrameworkVersion.Framework40
+          Case DesignerSettings.WhichFrameworkVersion.v4_0
             compilerAvailable = SharedUtils.IsVS2010Installed(0)
             vsVersion = "VS2010"
-          Case DesignerSettings.WhichFrameworkVersion.Framework45
+          Case DesignerSettings.WhichFrameworkVersion.v4_5
             compilerAvailable = (SharedUtils.IsVS2012Installed() OrElse SharedUtils.IsVS2013Installed())
             If SharedUtils.IsVS2013Installed() Then
               vsVersion = "VS2013"

@@ -214,7 +214,7 @@ Partial Class DeploymentTools
         Try
             ' When Current is Nothing the app type is not known, and the check goes on as for
             ' SharePoint.
-            If (Not AppInfoSettings.Current Is Nothing) AndAlso AppInfoSettings.Current.GetAppType() <> SharedUtils.ApplicationProjectType.Sharepoint Then
+            If (Not AppInfoSettings.Current Is Nothing) AndAlso AppInfoSettings.Current.GetAppType() <> SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
                 spSearchCheckRequired = False
                 Exit Sub
             End If
@@ -238,7 +238,7 @@ Partial Class DeploymentTools
     Private Shared Sub RemoveSearchDllIfNeeded()
         Try
             If Not spSearchCheckRequired Then Exit Sub
-            If (Not AppInfoSettings.Current Is Nothing) AndAlso AppInfoSettings.Current.GetAppType() <> SharedUtils.ApplicationProjectType.Sharepoint Then
+            If (Not AppInfoSettings.Current Is Nothing) AndAlso AppInfoSettings.Current.GetAppType() <> SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
                 spSearchCheckRequired = False
                 Exit Sub
             End If
@@ -294,7 +294,7 @@ Partial Class DeploymentTools
             prc.StartInfo.RedirectStandardError = True
             prc.StartInfo.CreateNoWindow = True
 
-            Dim appTypeString As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", DeviceSizeEnum.Desktop)
+            Dim appTypeString As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", DeviceSizeEnum.Large)
             Dim appType As SharedUtils.ApplicationProjectType = SharedUtils.GetAppTypeNum(appTypeString)
 
             Dim rspFilesToCompile As String = SharedUtils.GetApplicationPath("Temp", "FilesToCompile.rsp", appDirPath)
@@ -321,13 +321,13 @@ Partial Class DeploymentTools
                 End Select
             Else
                 Select Case whichFramework
-                    Case DesignerSettings.WhichFrameworkVersion.Framework20
+                    Case DesignerSettings.WhichFrameworkVersion.v2_0
                         vsBuildFolder = SharedUtils.GetVS2005Directory()
-                    Case DesignerSettings.WhichFrameworkVersion.Framework35
+                    Case DesignerSettings.WhichFrameworkVersion.v3_5
                         vsBuildFolder = SharedUtils.GetVS2008Directory()
-                    Case DesignerSettings.WhichFrameworkVersion.Framework40
+                    Case DesignerSettings.WhichFrameworkVersion.v4_0
                         vsBuildFolder = SharedUtils.GetVS2010Directory(0)
-                    Case DesignerSettings.WhichFrameworkVersion.Framework45
+                    Case DesignerSettings.WhichFrameworkVersion.v4_5
                         If SharedUtils.IsVS2012Installed() Then
                             vsBuildFolder = SharedUtils.GetVS2012Directory()
                         Else
@@ -491,7 +491,7 @@ Partial Class DeploymentTools
     Private Shared Function AddEditorReferenceToCompileApplicationRSP() As String
         Dim lang As CodeLanguage = ApplicationFunctions.GetApplicationCodeLanguage
         Dim oldSolFile As String = SharedUtils.GetApplicationPath("", ApplicationFunctions.GetApplicationName & "." & CommonUtils.GetProjectFileExtension(lang))
-        If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.AXVS2005 OrElse AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.AspDotNet20 Then
+        If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebSite OrElse AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebSite Then
             Dim framework As DesignerSettings.WhichFrameworkVersion = AppInfoSettings.Current.GetFrameworkFromString()
             Dim applicationPath As String = SharedUtils.GetApplicationPath()
             Dim aspxDir As String = System.IO.Path.GetDirectoryName(oldSolFile)
@@ -621,11 +621,11 @@ Partial Class DeploymentTools
 
         ' The 2.0 compiler is the default and is also used for Framework35; 4.0 and 4.5 use their
         ' own.
-        aspnet_compilerLoc = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.Framework20, False) & "\aspnet_compiler.exe"
-        If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Framework40 Then
-            aspnet_compilerLoc = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.Framework40, False) & "\aspnet_compiler.exe"
-        ElseIf AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Framework45 Then
-            aspnet_compilerLoc = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.Framework45, False) & "\aspnet_compiler.exe"
+        aspnet_compilerLoc = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v2_0, False) & "\aspnet_compiler.exe"
+        If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v4_0 Then
+            aspnet_compilerLoc = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v4_0, False) & "\aspnet_compiler.exe"
+        ElseIf AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v4_5 Then
+            aspnet_compilerLoc = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v4_5, False) & "\aspnet_compiler.exe"
         End If
 
         prc.EnableRaisingEvents = False

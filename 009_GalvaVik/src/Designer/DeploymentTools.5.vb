@@ -26,13 +26,13 @@ Namespace Designer
             If Not String.IsNullOrEmpty(vsVersion) Then
                 Select Case vsVersion
                     Case "VS2012", "VS2013"
-                        selFramework = DesignerSettings.WhichFrameworkVersion.FrameworkVS2012
+                        selFramework = DesignerSettings.WhichFrameworkVersion.v4_5
                     Case "VS2010"
-                        selFramework = DesignerSettings.WhichFrameworkVersion.FrameworkVS2010
+                        selFramework = DesignerSettings.WhichFrameworkVersion.v4_0
                     Case "VS2008"
-                        selFramework = DesignerSettings.WhichFrameworkVersion.FrameworkVS2008
+                        selFramework = DesignerSettings.WhichFrameworkVersion.v3_5
                     Case "VS2005"
-                        selFramework = DesignerSettings.WhichFrameworkVersion.FrameworkVS2005
+                        selFramework = DesignerSettings.WhichFrameworkVersion.v2_0
                 End Select
             End If
 
@@ -175,7 +175,7 @@ Namespace Designer
             End If
 
             ' Non-SharePoint apps stop here with the msbuild result.
-            If AppInfoSettings.Current.GetAppType() <> SharedUtils.ApplicationProjectType.SharePoint Then
+            If AppInfoSettings.Current.GetAppType() <> SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
                 Return exitCode
             End If
 
@@ -204,7 +204,7 @@ Namespace Designer
             End If
 
             Dim regExp As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex("{[\w|\d|\-]*}")
-            Dim fileName As String = CStr(AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)) & "\" & ApplicationFunctions.GetApplicationName() & ".sln"
+            Dim fileName As String = CStr(AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, Cdf.Constants.DeviceSizeEnum.Large)) & "\" & ApplicationFunctions.GetApplicationName() & ".sln"
             Dim fileContent As String = CommonUtils.ReadTextFile(fileName)
             Dim matches As System.Text.RegularExpressions.MatchCollection = regExp.Matches(fileContent)
 
@@ -286,17 +286,17 @@ Namespace Designer
                 End Select
             Else
                 Select Case selFramework
-                    Case DesignerSettings.WhichFrameworkVersion.FrameworkVS2005
+                    Case DesignerSettings.WhichFrameworkVersion.v2_0
                         CompileCommand.StartInfo.WorkingDirectory = SharedUtils.GetVS2005Directory()
                         CompileCommand.StartInfo.FileName = SharedUtils.GetVS2005Directory() & "devenv.exe"
-                    Case DesignerSettings.WhichFrameworkVersion.FrameworkVS2008
+                    Case DesignerSettings.WhichFrameworkVersion.v3_5
                         CompileCommand.StartInfo.WorkingDirectory = SharedUtils.GetVS2008Directory()
                         CompileCommand.StartInfo.FileName = SharedUtils.GetVS2008Directory() & "devenv.exe"
-                    Case DesignerSettings.WhichFrameworkVersion.FrameworkVS2010
+                    Case DesignerSettings.WhichFrameworkVersion.v4_0
                         CompileCommand.StartInfo.WorkingDirectory = SharedUtils.GetVS2010Directory(0)
                         CompileCommand.StartInfo.FileName = SharedUtils.GetVS2010Directory(0) & "devenv.exe"
                     ' A FrameworkVS2012 setting also covers a VS2013-only machine.
-                    Case DesignerSettings.WhichFrameworkVersion.FrameworkVS2012
+                    Case DesignerSettings.WhichFrameworkVersion.v4_5
                         ' If VS 2012 is not installed, try VS 2013.
                         If SharedUtils.IsVS2012Installed() Then
                             CompileCommand.StartInfo.WorkingDirectory = SharedUtils.GetVS2012Directory()
@@ -310,11 +310,11 @@ Namespace Designer
 
             ' Compile deployment projects using the "Release" configuration.
             Dim deploymentConfiguration As String = "Release"
-            Dim outputLogfile As String = CStr(AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)) & "\logFile.txt"
+            Dim outputLogfile As String = CStr(AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, Cdf.Constants.DeviceSizeEnum.Large)) & "\logFile.txt"
             ' The arguments look like "<folder>\<app>.sln" /build "Release|Mixed Platforms" /out
             ' "<folder>\logFile.txt". The build output that the success check relies on ends up in
             ' that log file.
-            CompileCommand.StartInfo.Arguments = Chr(34) & CStr(AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)) & "\" & ApplicationFunctions.GetApplicationName() & ".sln" & Chr(34) & " /build " & Chr(34) & deploymentConfiguration & "|Mixed Platforms" & Chr(34) & "  /out " & Chr(34) & outputLogfile & Chr(34)
+            CompileCommand.StartInfo.Arguments = Chr(34) & CStr(AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, Cdf.Constants.DeviceSizeEnum.Large)) & "\" & ApplicationFunctions.GetApplicationName() & ".sln" & Chr(34) & " /build " & Chr(34) & deploymentConfiguration & "|Mixed Platforms" & Chr(34) & "  /out " & Chr(34) & outputLogfile & Chr(34)
 
             ' MasterPages issue:
             ' We hide SharePointDefault/Basic/Full.Master files here (temporarilly move them to MasterPages_SharePoint folder under MasterPages),
@@ -355,7 +355,7 @@ Namespace Designer
             ' This test uses the configured framework, because selFramework is never overridden
             ' from the solution version in this method. Any failure while deleting is ignored so
             ' that the build still runs.
-            If selFramework = DesignerSettings.WhichFrameworkVersion.FrameworkVS2010 Then
+            If selFramework = DesignerSettings.WhichFrameworkVersion.v4_0 Then
                 Try
                     ' we need to delete the temp. ASP.Net files for the deployment project to avoid
                     ' build errors (randomly). The location is similar to the following:
@@ -474,7 +474,7 @@ Namespace Designer
             If Not String.IsNullOrEmpty(vsVersion) Then
                 Select Case vsVersion
                     Case "VS2012", "VS2013"
-                        selFramework = DesignerSettings.WhichFrameworkVersion.FrameworkVS2012
+                        selFramework = DesignerSettings.WhichFrameworkVersion.v4_5
                     Case Else
                         errMessage = "Publishing a deployment package is only supported for Visual Studio 2012 or higher"
                         If MiscUtils.IsNull(messageDelegate) Then
@@ -494,7 +494,7 @@ Namespace Designer
                 Case SharedUtils.ApplicationProjectType.MobileClient, SharedUtils.ApplicationProjectType.MobileWMLClient
                     Exit Select
 
-                Case SharedUtils.ApplicationProjectType.SharePoint
+                Case SharedUtils.ApplicationProjectType.WebApplicationForSharePoint
                     errMessage = "Sharepoint project types are not yet supported in Visual Studio 2012."
                     If MiscUtils.IsNull(messageDelegate) Then
                         Throw New System.Exception(errMessage)
@@ -506,7 +506,7 @@ Namespace Designer
                 ' Classic apps never reach MSBuild. A Restful client returns 0 without publishing.
                 ' Every other Classic app has its deployment folder created and then ends with the
                 ' instruction message or an exception.
-                Case SharedUtils.ApplicationProjectType.Classic
+                Case SharedUtils.ApplicationProjectType.WebSite
                     If ApplicationSettings.Current.RestfulEnabled AndAlso appExtendedName.Contains("Client") Then
                         ' For Restful apps we do not yet support Publish in Client web app.
                         Return 0

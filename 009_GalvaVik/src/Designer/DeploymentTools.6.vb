@@ -44,7 +44,7 @@ Partial Friend Class DeploymentTools
         ' The hive folder is "12" by default and "14" for the 2010 type. For example,
         ' deployPath\14\Template\Layouts\MyApp.
         Dim spFolder As String = "12"
-        If AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SharePoint2010 Then
+        If AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SP2010 Then
             spFolder = "14"
         End If
 
@@ -99,7 +99,7 @@ Partial Friend Class DeploymentTools
         End If
 
         Dim filename As String
-        filename = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPage", "NewPageOptions/MasterPages", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Any)
+        filename = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPage", "NewPageOptions/MasterPages", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
         ' The option path is made relative to layoutsPath. For example, "../Master
         ' Pages/Main.master" becomes "Master Pages\Main.master".
         Dim filebase As String = filename.Replace("/", "\")
@@ -120,7 +120,7 @@ Partial Friend Class DeploymentTools
         End If
 
         Dim filenameMobile As String
-        filenameMobile = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPageMobile", "NewPageOptions/MasterPages", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Any)
+        filenameMobile = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPageMobile", "NewPageOptions/MasterPages", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
         Dim filebaseMobile As String = filenameMobile.Replace("/", "\")
         If filebaseMobile.StartsWith("..\") Then
             filebaseMobile = filebaseMobile.Substring(3)
@@ -161,7 +161,7 @@ Partial Friend Class DeploymentTools
         SPopts.RemoveSystemSetting("authentication", "", "")
         SPopts.RemoveSystemSetting("sessionState", "", "")
 
-        If AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SharePoint2010 Then
+        If AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SP2010 Then
             SPopts.RemoveSectionGroupSetting("scriptResourceHandler", "system.web.extensions", "scripting", "")
             SPopts.RemoveSectionGroupSetting("jsonSerialization", "system.web.extensions", "scripting", "webServices")
             SPopts.RemoveSectionGroupSetting("profileService", "system.web.extensions", "scripting", "webServices")
@@ -354,7 +354,7 @@ Partial Friend Class DeploymentTools
 
                     ' Only desktop pages get the links. They go right after the StartOfPageContent
                     ' anchor, and a page without that anchor is written back unchanged.
-                    If (sDeviceSize = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop) Then
+                    If (sDeviceSize = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large) Then
                         Dim sContents As String
                         sContents = CommonUtils.ReadTextFile(dllPath)
 
@@ -487,7 +487,7 @@ Partial Friend Class DeploymentTools
         Dim errMsg1 As String = ""
         Dim errMsg2 As String = ""
 
-        If AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SharePoint2010 Then
+        If AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SP2010 Then
             errMsg2 += vbCrLf + "The WSPBuilder Extensions program for Microsoft SharePoint 2010 is required to create a SharePoint 2010 solution file for deployment."
         Else
             errMsg2 += vbCrLf + "The WSPBuilder Extensions program is required to create a SharePoint solution file for deployment."
@@ -514,7 +514,7 @@ Partial Friend Class DeploymentTools
 
                 ' See if the right version of WSPBuilder Exe is installed on the system.
                 ' This only applies to SharePoint 2010.
-                If AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SharePoint2010 Then
+                If AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SP2010 Then
                     Dim found As Boolean = False
                     ' The search looks first in the machine-wide Installer\Products, then in the
                     ' current user's, then in every hive under HKEY_USERS. Each stage runs only if
@@ -649,7 +649,7 @@ Partial Friend Class DeploymentTools
             Return -1
         End If
 
-        Dim appName As String = AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Any)
+        Dim appName As String = AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
 
         Dim cmdPath As String = CommonUtils.GetDeploymentReleaseFolder
         cmdPath = cmdPath + "\Master Pages\SharePointDefault"
@@ -835,7 +835,7 @@ Partial Friend Class DeploymentTools
             Dim codeImportDirectory As String = Nothing
             Dim workingCodeDirectory As String = CommonUtils.GetProjectTemplatePath(newCodeLang, _
                                 ProjectUtils.GetVisualStudioVersion())
-            Dim updateEntityFramework As Boolean = CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Any))
+            Dim updateEntityFramework As Boolean = CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
 
             ' The cache is flushed both before and after the conversion. Errors from the flush or
             ' the collection are ignored so they cannot stop the conversion.
@@ -861,7 +861,7 @@ Partial Friend Class DeploymentTools
             ' important information to give the application because it needs to know whether all of the files
             ' have been upgraded.
 
-            AppInfoSettings.Current.SetOptionValue("RegenerateFilesOlderThan", DateTime.MinValue.ToBinary(), Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Any)
+            AppInfoSettings.Current.SetOptionValue("RegenerateFilesOlderThan", DateTime.MinValue.ToBinary(), Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
 
             Try
                 CacheUtils.Flush()

@@ -69,7 +69,7 @@ Namespace Designer
                 lanrodexEdition = XSLTGenerator.LANRODEXEditionEnum.Trial
             End If
             Dim dataAccel As XSLTGenerator.DataAccessTypeEnum
-            If CBool(AppInfoSettings.Current.GetOptionValue("GenerateStoredProcedures", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)) Then
+            If CBool(AppInfoSettings.Current.GetOptionValue("GenerateStoredProcedures", Nothing, Cdf.Constants.DeviceSizeEnum.Large)) Then
                 dataAccel = XSLTGenerator.DataAccessTypeEnum.StoredProcedure
             Else
                 dataAccel = XSLTGenerator.DataAccessTypeEnum.Inline

@@ -92,8 +92,8 @@ Namespace Designer
 
             Dim appType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType()
             Dim solutionFile As VS2005SolutionFile = Nothing
-            If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-                appType = SharedUtils.ApplicationProjectType.BareBonesWebApplication Then
+            If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+                appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                 ' solutionFile is created only for web application projects. Every later use sits
                 ' behind the same check, so it is never used while Nothing.
                 solutionFile = VS2005SolutionFile.Instance("")
@@ -115,8 +115,8 @@ Namespace Designer
                             Throw New Exception()
                         End If
                     End If
-                    If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-                        appType = SharedUtils.ApplicationProjectType.BareBonesWebApplication Then
+                    If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+                        appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                         ' The project reference is removed even when the file was not on disk, so
                         ' a reference left behind by an earlier run is also cleared.
                         Dim project As VS2005ProjectFile = solutionFile.GetProjectContaining(codeFilePath)
@@ -143,8 +143,8 @@ Namespace Designer
                             Throw New Exception()
                         End If
                     End If
-                    If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-                        appType = SharedUtils.ApplicationProjectType.BareBonesWebApplication Then
+                    If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+                        appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                         Dim project As VS2005ProjectFile = solutionFile.GetProjectContaining(codeFilePath)
                         If Not IsNothing(project) Then
                             project.RemoveFileReference(codeFilePath, False)
@@ -165,8 +165,8 @@ Namespace Designer
                             Throw New Exception()
                         End If
                     End If
-                    If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-                        appType = SharedUtils.ApplicationProjectType.BareBonesWebApplication Then
+                    If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+                        appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                         Dim project As VS2005ProjectFile = solutionFile.GetProjectContaining(codeFilePath)
                         If Not IsNothing(project) Then
                             project.RemoveFileReference(codeFilePath, False)
@@ -189,8 +189,8 @@ Namespace Designer
                             Throw New Exception()
                         End If
                     End If
-                    If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-                        appType = SharedUtils.ApplicationProjectType.BareBonesWebApplication Then
+                    If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+                        appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                         Dim project As VS2005ProjectFile = solutionFile.GetProjectContaining(codeFilePath)
                         If Not IsNothing(project) Then
                             project.RemoveFileReference(codeFilePath, False)
@@ -215,8 +215,8 @@ Namespace Designer
                             Throw New Exception()
                         End If
                     End If
-                    If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-                        appType = SharedUtils.ApplicationProjectType.BareBonesWebApplication Then
+                    If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+                        appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                         Dim project As VS2005ProjectFile = solutionFile.GetProjectContaining(codeFilePath)
                         If Not IsNothing(project) Then
                             project.RemoveFileReference(codeFilePath, False)
@@ -239,8 +239,8 @@ Namespace Designer
                             Throw New Exception()
                         End If
                     End If
-                    If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-                        appType = SharedUtils.ApplicationProjectType.BareBonesWebApplication Then
+                    If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+                        appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                         Dim project As VS2005ProjectFile = solutionFile.GetProjectContaining(codeFilePath)
                         If Not IsNothing(project) Then
                             project.RemoveFileReference(codeFilePath, False)
@@ -263,8 +263,8 @@ Namespace Designer
                             Throw New Exception()
                         End If
                     End If
-                    If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-                        appType = SharedUtils.ApplicationProjectType.BareBonesWebApplication Then
+                    If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+                        appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                         Dim project As VS2005ProjectFile = solutionFile.GetProjectContaining(codeFilePath)
                         If Not IsNothing(project) Then
                             project.RemoveFileReference(codeFilePath, False)
@@ -289,8 +289,8 @@ Namespace Designer
                             Throw New Exception()
                         End If
                     End If
-                    If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-                        appType = SharedUtils.ApplicationProjectType.BareBonesWebApplication Then
+                    If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+                        appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                         Dim project As VS2005ProjectFile = solutionFile.GetProjectContaining(codeFilePath)
                         If Not IsNothing(project) Then
                             project.RemoveFileReference(codeFilePath, False)
@@ -313,8 +313,8 @@ Namespace Designer
                             Throw New Exception()
                         End If
                     End If
-                    If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-                        appType = SharedUtils.ApplicationProjectType.BareBonesWebApplication Then
+                    If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+                        appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                         Dim project As VS2005ProjectFile = solutionFile.GetProjectContaining(codeFilePath)
                         If Not IsNothing(project) Then
                             project.RemoveFileReference(codeFilePath, False)
@@ -363,8 +363,8 @@ Namespace Designer
                             Throw New Exception()
                         End If
                     End If
-                    If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-                        appType = SharedUtils.ApplicationProjectType.BareBonesWebApplication Then
+                    If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+                        appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                         Dim project As VS2005ProjectFile = solutionFile.GetProjectContaining(codeFilePath)
                         If Not IsNothing(project) Then
                             project.RemoveFileReference(codeFilePath, False)
@@ -379,8 +379,8 @@ Namespace Designer
             ' This runs even after a failed step, so project references removed before the failure
             ' are still saved. The ReadOnlyFiles list is passed in so the save and the warning
             ' share one list.
-            If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-               appType = SharedUtils.ApplicationProjectType.BareBonesWebApplication Then
+            If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+               appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                 If Not solutionFile.SaveAllProjectsChanged(DeploymentTools.ReadOnlyFiles) Then
                     result = False
                 End If

@@ -6,6 +6,7 @@ Imports GalvaVik.Designer.SchemaManagement
 Imports BaseClasses.Utils.StringUtils
 Imports BaseClasses.Configuration
 Imports BaseClasses.Data
+Imports ForeignKey = GalvaVik.Designer.SchemaManagement.ForeignKey
 Imports GalvaVik.Designer.EdmxDom
 
 Namespace Designer

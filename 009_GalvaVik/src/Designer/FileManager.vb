@@ -398,11 +398,11 @@ EndOfCBF:
                     ' ignoring case, outer spaces and slash direction. On a match the tree view's
                     ' default menu is pointed at the renamed definition.
                     Dim newRelativeLayoutPath As String = GetRelativePathFromFullPath(SharedUtils.GetApplicationDirectory, fileCBF)
-                    If newRelativeLayoutPath IsNot Nothing AndAlso newRelativeLayoutPath.ToLowerInvariant.Trim.Replace("/", "\") = AppInfoSettings.Current.GetOptionString("DefaultMenuLocation", Nothing, "", Constants.DeviceSizeEnum.Default).ToLowerInvariant.Trim.Replace("/", "\") Then
-                        MainForm.Instance.objTreeView.UpdateDefaultMenu(newFileCBF, False, Constants.DeviceSizeEnum.Default)
+                    If newRelativeLayoutPath IsNot Nothing AndAlso newRelativeLayoutPath.ToLowerInvariant.Trim.Replace("/", "\") = AppInfoSettings.Current.GetOptionString("DefaultMenuLocation", Nothing, "", Constants.DeviceSizeEnum.Large).ToLowerInvariant.Trim.Replace("/", "\") Then
+                        MainForm.Instance.objTreeView.UpdateDefaultMenu(newFileCBF, False, Constants.DeviceSizeEnum.Large)
                     End If
-                    If newRelativeLayoutPath IsNot Nothing AndAlso newRelativeLayoutPath.ToLowerInvariant.Trim.Replace("/", "\") = AppInfoSettings.Current.GetOptionString("DefaultMobileMenuLocation", Nothing, "", Constants.DeviceSizeEnum.Default).ToLowerInvariant.Trim.Replace("/", "\") Then
-                        MainForm.Instance.objTreeView.UpdateDefaultMenu(newFileCBF, False, Constants.DeviceSizeEnum.Mobile)
+                    If newRelativeLayoutPath IsNot Nothing AndAlso newRelativeLayoutPath.ToLowerInvariant.Trim.Replace("/", "\") = AppInfoSettings.Current.GetOptionString("DefaultMobileMenuLocation", Nothing, "", Constants.DeviceSizeEnum.Large).ToLowerInvariant.Trim.Replace("/", "\") Then
+                        MainForm.Instance.objTreeView.UpdateDefaultMenu(newFileCBF, False, Constants.DeviceSizeEnum.Small)
                     End If
                 ElseIf operation = PageOperationType.Delete Then
                     ' Delete the corresponding foo.sitemap file
@@ -418,8 +418,8 @@ EndOfCBF:
 
                     ' Refreshes the menu images for both sizes, since the deleted page may have
                     ' been a default menu.
-                    MainForm.Instance.objTreeView.SetDefaultMenuImage(Constants.DeviceSizeEnum.Default)
-                    MainForm.Instance.objTreeView.SetDefaultMenuImage(Constants.DeviceSizeEnum.Mobile)
+                    MainForm.Instance.objTreeView.SetDefaultMenuImage(Constants.DeviceSizeEnum.Large)
+                    MainForm.Instance.objTreeView.SetDefaultMenuImage(Constants.DeviceSizeEnum.Small)
 
                 ElseIf operation = PageOperationType.Copy Then
                     ' Copy the corresponding foo.sitemap file
@@ -441,7 +441,7 @@ EndOfCBF:
             Dim appType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType()
             ' Project types other than WebApplication mark the designer preview dirty and request
             ' a full build.
-            If appType <> SharedUtils.ApplicationProjectType.WebApplication Then
+            If appType <> SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                 DesignAndPreviewPage.IsDirty = True
                 DesignAndPreviewPage.BuildAll = True
 
@@ -489,11 +489,11 @@ EndOfCBF:
             Dim codeExtension As String = CommonUtils.GetCodeFileExtension(ApplicationFunctions.GetApplicationCodeLanguage())
             Dim codeGenDir As String = ""
 
-            Dim appType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Constants.DeviceSizeEnum.Default)
+            Dim appType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Constants.DeviceSizeEnum.Large)
             Dim projectTypeNum As SharedUtils.ApplicationProjectType = SharedUtils.GetAppTypeNum(appType)
             ' Only the two class files (.Controls and the I-prefixed file) move under App_Code,
             ' and only for WebApplication projects.
-            If projectTypeNum = SharedUtils.ApplicationProjectType.WebApplication Then
+            If projectTypeNum = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                 codeGenDir = "App_Code\"
             End If
 
@@ -523,7 +523,7 @@ EndOfCBF:
             Dim sMainSolutionFile As VS2005SolutionFile = Nothing
             ' Project file references are edited only for AspNetProject and WebServiceProject. For
             ' other types the files change on disk only.
-            If projectTypeNum = SharedUtils.ApplicationProjectType.AspNetProject OrElse projectTypeNum = SharedUtils.ApplicationProjectType.WebServiceProject Then
+            If projectTypeNum = SharedUtils.ApplicationProjectType.WebSite OrElse projectTypeNum = SharedUtils.ApplicationProjectType.WebServiceProject Then
                 sMainSolutionFile = VS2005SolutionFile.Instance("")
             End If
 
@@ -840,119 +840,119 @@ EndOfCBF:
             End If
 
             Dim configChangeNeeded As Boolean = False
-            If currentPathForUrl = ApplicationFunctions.GetStartPage(Constants.DeviceSizeEnum.Default) Then
+            If currentPathForUrl = ApplicationFunctions.GetStartPage(Constants.DeviceSizeEnum.Large) Then
                 If (operation = PageOperationType.Rename) Then
-                    ApplicationFunctions.SetStartPage(Constants.DeviceSizeEnum.Default, newPathForUrl)
+                    ApplicationFunctions.SetStartPage(Constants.DeviceSizeEnum.Large, newPathForUrl)
                 Else
-                    ApplicationFunctions.SetStartPage(Constants.DeviceSizeEnum.Default, "Shared/Default.aspx")
+                    ApplicationFunctions.SetStartPage(Constants.DeviceSizeEnum.Large, "Shared/Default.aspx")
                 End If
             End If
 
-            Dim strErrorPage As String = ApplicationFunctions.GetErrorPage(Constants.DeviceSizeEnum.Default)
+            Dim strErrorPage As String = ApplicationFunctions.GetErrorPage(Constants.DeviceSizeEnum.Large)
             If Not IsNothing(strErrorPage) AndAlso strErrorPage = currentPathForUrl Then
                 ' The setting is cleared first and set again only on Rename, so a deleted page
                 ' leaves it empty.
-                ApplicationFunctions.SetErrorPage(Constants.DeviceSizeEnum.Default, "") ' This will run the default Galvavik error handling.
+                ApplicationFunctions.SetErrorPage(Constants.DeviceSizeEnum.Large, "") ' This will run the default Galvavik error handling.
                 If (operation = PageOperationType.Rename) Then ' reset the page if it is a rename operation, keep the default handling for a delete.
-                    ApplicationFunctions.SetErrorPage(Constants.DeviceSizeEnum.Default, newPathForUrl)
+                    ApplicationFunctions.SetErrorPage(Constants.DeviceSizeEnum.Large, newPathForUrl)
                 End If
                 configChangeNeeded = True
             End If
 
-            Dim strForbiddenPage As String = ApplicationFunctions.GetForbiddenPage(Constants.DeviceSizeEnum.Default)
+            Dim strForbiddenPage As String = ApplicationFunctions.GetForbiddenPage(Constants.DeviceSizeEnum.Large)
             If Not IsNothing(strForbiddenPage) AndAlso strForbiddenPage = currentPathForUrl Then
-                ApplicationFunctions.SetForbiddenPage(Constants.DeviceSizeEnum.Default, "")  ' This will run the default Galvavik error handling.
+                ApplicationFunctions.SetForbiddenPage(Constants.DeviceSizeEnum.Large, "")  ' This will run the default Galvavik error handling.
                 If (operation = PageOperationType.Rename) Then ' reset the page if it is a rename operation, keep the default handling for a delete.
-                    ApplicationFunctions.SetForbiddenPage(Constants.DeviceSizeEnum.Default, newPathForUrl)
+                    ApplicationFunctions.SetForbiddenPage(Constants.DeviceSizeEnum.Large, newPathForUrl)
                 End If
                 configChangeNeeded = True
             End If
 
-            Dim strSignInPage As String = ApplicationFunctions.GetSignInPage(Constants.DeviceSizeEnum.Default)
+            Dim strSignInPage As String = ApplicationFunctions.GetSignInPage(Constants.DeviceSizeEnum.Large)
             If Not IsNothing(strSignInPage) AndAlso strSignInPage = currentPathForUrl Then
-                ApplicationFunctions.SetSignInPage(Constants.DeviceSizeEnum.Default, "")
+                ApplicationFunctions.SetSignInPage(Constants.DeviceSizeEnum.Large, "")
                 If (operation = PageOperationType.Rename) Then ' reset the page if it is a rename operation, keep the default handling for a delete.
-                    ApplicationFunctions.SetSignInPage(Constants.DeviceSizeEnum.Default, newPathForUrl)
+                    ApplicationFunctions.SetSignInPage(Constants.DeviceSizeEnum.Large, newPathForUrl)
                 End If
                 configChangeNeeded = True
             End If
 
-            Dim strForgotUserPage As String = ApplicationFunctions.GetForgotUserPage(Constants.DeviceSizeEnum.Default)
+            Dim strForgotUserPage As String = ApplicationFunctions.GetForgotUserPage(Constants.DeviceSizeEnum.Large)
             If Not IsNothing(strForgotUserPage) AndAlso strForgotUserPage = currentPathForUrl Then
-                ApplicationFunctions.SetForgotUserPage(Constants.DeviceSizeEnum.Default, "")
+                ApplicationFunctions.SetForgotUserPage(Constants.DeviceSizeEnum.Large, "")
                 If (operation = PageOperationType.Rename) Then ' reset the page if it is a rename operation, keep the default handling for a delete.
-                    ApplicationFunctions.SetForgotUserPage(Constants.DeviceSizeEnum.Default, newPathForUrl)
+                    ApplicationFunctions.SetForgotUserPage(Constants.DeviceSizeEnum.Large, newPathForUrl)
                 End If
                 configChangeNeeded = True
             End If
 
-            Dim strSendUserInfoPage As String = ApplicationFunctions.GetSendUserInfoPage(Constants.DeviceSizeEnum.Default)
+            Dim strSendUserInfoPage As String = ApplicationFunctions.GetSendUserInfoPage(Constants.DeviceSizeEnum.Large)
             If Not IsNothing(strSendUserInfoPage) AndAlso strSendUserInfoPage = currentPathForUrl Then
-                ApplicationFunctions.SetSendUserInfoPage(Constants.DeviceSizeEnum.Default, "")
+                ApplicationFunctions.SetSendUserInfoPage(Constants.DeviceSizeEnum.Large, "")
                 If (operation = PageOperationType.Rename) Then ' reset the page if it is a rename operation, keep the default handling for a delete.
-                    ApplicationFunctions.SetSendUserInfoPage(Constants.DeviceSizeEnum.Default, newPathForUrl)
+                    ApplicationFunctions.SetSendUserInfoPage(Constants.DeviceSizeEnum.Large, newPathForUrl)
                 End If
                 configChangeNeeded = True
             End If
 
-            Dim strSignedOutPage As String = ApplicationFunctions.GetSignedOutPage(Constants.DeviceSizeEnum.Default)
+            Dim strSignedOutPage As String = ApplicationFunctions.GetSignedOutPage(Constants.DeviceSizeEnum.Large)
             If Not IsNothing(strSignedOutPage) AndAlso strSignedOutPage = currentPathForUrl Then
-                ApplicationFunctions.SetSignedOutPage(Constants.DeviceSizeEnum.Default, "")
+                ApplicationFunctions.SetSignedOutPage(Constants.DeviceSizeEnum.Large, "")
                 If (operation = PageOperationType.Rename) Then ' reset the page if it is a rename operation, keep the default handling for a delete.
-                    ApplicationFunctions.SetSignedOutPage(Constants.DeviceSizeEnum.Default, newPathForUrl)
+                    ApplicationFunctions.SetSignedOutPage(Constants.DeviceSizeEnum.Large, newPathForUrl)
                 End If
                 configChangeNeeded = True
             End If
 
-            If currentPathForUrl = ApplicationFunctions.GetStartPage(Constants.DeviceSizeEnum.Mobile) Then
+            If currentPathForUrl = ApplicationFunctions.GetStartPage(Constants.DeviceSizeEnum.Small) Then
                 If (operation = PageOperationType.Rename) Then
-                    ApplicationFunctions.SetStartPage(Constants.DeviceSizeEnum.Mobile, newPathForUrl)
+                    ApplicationFunctions.SetStartPage(Constants.DeviceSizeEnum.Small, newPathForUrl)
                 Else
-                    ApplicationFunctions.SetStartPage(Constants.DeviceSizeEnum.Mobile, "Shared/Default.aspx")
+                    ApplicationFunctions.SetStartPage(Constants.DeviceSizeEnum.Small, "Shared/Default.aspx")
                 End If
             End If
 
-            strErrorPage = ApplicationFunctions.GetErrorPage(Constants.DeviceSizeEnum.Mobile)
+            strErrorPage = ApplicationFunctions.GetErrorPage(Constants.DeviceSizeEnum.Small)
             If Not IsNothing(strErrorPage) AndAlso strErrorPage = currentPathForUrl Then
-                ApplicationFunctions.SetErrorPage(Constants.DeviceSizeEnum.Mobile, "") ' This will run the Mobile default Galvavik error handling.
+                ApplicationFunctions.SetErrorPage(Constants.DeviceSizeEnum.Small, "") ' This will run the Mobile default Galvavik error handling.
                 If (operation = PageOperationType.Rename) Then ' reset the page if it is a rename operation, keep the default handling for a delete.
-                    ApplicationFunctions.SetErrorPage(Constants.DeviceSizeEnum.Mobile, newPathForUrl)
+                    ApplicationFunctions.SetErrorPage(Constants.DeviceSizeEnum.Small, newPathForUrl)
                 End If
                 configChangeNeeded = True
             End If
 
-            strForbiddenPage = ApplicationFunctions.GetForbiddenPage(Constants.DeviceSizeEnum.Mobile)
+            strForbiddenPage = ApplicationFunctions.GetForbiddenPage(Constants.DeviceSizeEnum.Small)
             If Not IsNothing(strForbiddenPage) AndAlso strForbiddenPage = currentPathForUrl Then
-                ApplicationFunctions.SetForbiddenPage(Constants.DeviceSizeEnum.Mobile, "")  ' This will run the Mobile default Galvavik error handling.
+                ApplicationFunctions.SetForbiddenPage(Constants.DeviceSizeEnum.Small, "")  ' This will run the Mobile default Galvavik error handling.
                 If (operation = PageOperationType.Rename) Then ' reset the page if it is a rename operation, keep the default handling for a delete.
-                    ApplicationFunctions.SetForbiddenPage(Constants.DeviceSizeEnum.Mobile, newPathForUrl)
+                    ApplicationFunctions.SetForbiddenPage(Constants.DeviceSizeEnum.Small, newPathForUrl)
                 End If
                 configChangeNeeded = True
             End If
 
-            strSignInPage = ApplicationFunctions.GetSignInPage(Constants.DeviceSizeEnum.Mobile)
+            strSignInPage = ApplicationFunctions.GetSignInPage(Constants.DeviceSizeEnum.Small)
             If Not IsNothing(strSignInPage) AndAlso strSignInPage = currentPathForUrl Then
-                ApplicationFunctions.SetSignInPage(Constants.DeviceSizeEnum.Mobile, "")
+                ApplicationFunctions.SetSignInPage(Constants.DeviceSizeEnum.Small, "")
                 If (operation = PageOperationType.Rename) Then ' reset the page if it is a rename operation, keep the default handling for a delete.
-                    ApplicationFunctions.SetSignInPage(Constants.DeviceSizeEnum.Mobile, newPathForUrl)
+                    ApplicationFunctions.SetSignInPage(Constants.DeviceSizeEnum.Small, newPathForUrl)
                 End If
                 configChangeNeeded = True
             End If
 
-            strForgotUserPage = ApplicationFunctions.GetForgotUserPage(Constants.DeviceSizeEnum.Mobile)
+            strForgotUserPage = ApplicationFunctions.GetForgotUserPage(Constants.DeviceSizeEnum.Small)
             If Not IsNothing(strForgotUserPage) AndAlso strForgotUserPage = currentPathForUrl Then
-                ApplicationFunctions.SetForgotUserPage(Constants.DeviceSizeEnum.Mobile, "")
+                ApplicationFunctions.SetForgotUserPage(Constants.DeviceSizeEnum.Small, "")
                 If (operation = PageOperationType.Rename) Then ' reset the page if it is a rename operation, keep the default handling for a delete.
-                    ApplicationFunctions.SetForgotUserPage(Constants.DeviceSizeEnum.Mobile, newPathForUrl)
+                    ApplicationFunctions.SetForgotUserPage(Constants.DeviceSizeEnum.Small, newPathForUrl)
                 End If
                 configChangeNeeded = True
             End If
 
-            strSignedOutPage = ApplicationFunctions.GetSignedOutPage(Constants.DeviceSizeEnum.Mobile)
+            strSignedOutPage = ApplicationFunctions.GetSignedOutPage(Constants.DeviceSizeEnum.Small)
             If Not IsNothing(strSignedOutPage) AndAlso strSignedOutPage = currentPathForUrl Then
-                ApplicationFunctions.SetSignedOutPage(Constants.DeviceSizeEnum.Mobile, "")
+                ApplicationFunctions.SetSignedOutPage(Constants.DeviceSizeEnum.Small, "")
                 If (operation = PageOperationType.Rename) Then ' reset the page if it is a rename operation, keep the default handling for a delete.
-                    ApplicationFunctions.SetSignedOutPage(Constants.DeviceSizeEnum.Mobile, newPathForUrl)
+                    ApplicationFunctions.SetSignedOutPage(Constants.DeviceSizeEnum.Small, newPathForUrl)
                 End If
                 configChangeNeeded = True
             End If

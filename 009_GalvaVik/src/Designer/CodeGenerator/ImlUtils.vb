@@ -376,7 +376,7 @@ Friend Class ImlUtils
 							value2 = value2.Replace("""", """""")
 							' With EncryptURL on, the value is decrypted and checked for blank
 							' again before use.
-							If CBool(AppInfoSettings.Current.GetOptionValue("EncryptURL", "GeneralAppOptions/Security", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)) Then
+							If CBool(AppInfoSettings.Current.GetOptionValue("EncryptURL", "GeneralAppOptions/Security", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)) Then
 								Dim recIDCode As String = ""
 								Select Case codeLang
 									Case CodeLanguage.CSharp
