@@ -81,11 +81,11 @@ Namespace Designer
             ' The option value, not a path, is stored here and upper-cased. Only "NONE" turns
             ' filters off; any other value leaves them on.
             If template.PanelType.Equals("Edit Multiple Records") Then
-                PagePath = BaseClasses.Utils.StringUtils.InvariantUCase(CStr(AppInfoSettings.Current.GetOptionValue("FieldFilters", "NewPageOptions/Table/EditTable/Parent/Filters", Cdf.Constants.DeviceSizeEnum.Current)))
+                PagePath = BaseClasses.Utils.StringUtils.InvariantUCase(CStr(AppInfoSettings.Current.GetOptionValue("FieldFilters", "NewPageOptions/Table/EditTable/Parent/Filters", Cdf.Constants.DeviceSizeEnum.Large)))
             ElseIf template.PanelType.Equals("View And Edit Multiple Records") Then
-                PagePath = BaseClasses.Utils.StringUtils.InvariantUCase(CStr(AppInfoSettings.Current.GetOptionValue("FieldFilters", "NewPageOptions/WebPageOptions/DataEntryForms/AddRecord/ShowManyToMany_Child/Filters", Cdf.Constants.DeviceSizeEnum.Current)))
+                PagePath = BaseClasses.Utils.StringUtils.InvariantUCase(CStr(AppInfoSettings.Current.GetOptionValue("FieldFilters", "NewPageOptions/WebPageOptions/DataEntryForms/AddRecord/ShowManyToMany_Child/Filters", Cdf.Constants.DeviceSizeEnum.Large)))
             Else
-                PagePath = BaseClasses.Utils.StringUtils.InvariantUCase(CStr(AppInfoSettings.Current.GetOptionValue("FieldFilters", "NewPageOptions/Table/ShowTable/Parent/Filters", Cdf.Constants.DeviceSizeEnum.Current)))
+                PagePath = BaseClasses.Utils.StringUtils.InvariantUCase(CStr(AppInfoSettings.Current.GetOptionValue("FieldFilters", "NewPageOptions/Table/ShowTable/Parent/Filters", Cdf.Constants.DeviceSizeEnum.Large)))
             End If
 
 
@@ -106,14 +106,14 @@ Namespace Designer
             'set defaults from Inspector -> App Info -> Label File, Page Definitions.
             If useDefaultSettings Then
                 If template.PanelType.Equals("Edit Multiple Records") Then
-                    sortingChecked = CBool(AppInfoSettings.Current.GetOptionValue("ColumnSorting", "NewPageOptions/Table/EditTable/Parent", Cdf.Constants.DeviceSizeEnum.Current))
-                    searchChecked = CBool(AppInfoSettings.Current.GetOptionValue("SearchControl", "NewPageOptions/Table/EditTable/Parent/Filters", Cdf.Constants.DeviceSizeEnum.Current))
+                    sortingChecked = CBool(AppInfoSettings.Current.GetOptionValue("ColumnSorting", "NewPageOptions/Table/EditTable/Parent", Cdf.Constants.DeviceSizeEnum.Large))
+                    searchChecked = CBool(AppInfoSettings.Current.GetOptionValue("SearchControl", "NewPageOptions/Table/EditTable/Parent/Filters", Cdf.Constants.DeviceSizeEnum.Large))
                 ElseIf template.PanelType.Equals("View And Edit Multiple Records") Then
-                    sortingChecked = CBool(AppInfoSettings.Current.GetOptionValue("ColumnSorting", "NewPageOptions/Table/EditTable/Parent", Cdf.Constants.DeviceSizeEnum.Current))
-                    searchChecked = CBool(AppInfoSettings.Current.GetOptionValue("SearchControl", "NewPageOptions/WebPageOptions/DataEntryForms/AddRecord/ShowManyToMany_Child/Filters", Cdf.Constants.DeviceSizeEnum.Current))
+                    sortingChecked = CBool(AppInfoSettings.Current.GetOptionValue("ColumnSorting", "NewPageOptions/Table/EditTable/Parent", Cdf.Constants.DeviceSizeEnum.Large))
+                    searchChecked = CBool(AppInfoSettings.Current.GetOptionValue("SearchControl", "NewPageOptions/WebPageOptions/DataEntryForms/AddRecord/ShowManyToMany_Child/Filters", Cdf.Constants.DeviceSizeEnum.Large))
                 Else
-                    sortingChecked = CBool(AppInfoSettings.Current.GetOptionValue("ColumnSorting", "NewPageOptions/Table/ShowTable/Parent", Cdf.Constants.DeviceSizeEnum.Current))
-                    searchChecked = CBool(AppInfoSettings.Current.GetOptionValue("SearchControl", "NewPageOptions/Table/ShowTable/Parent/Filters", Cdf.Constants.DeviceSizeEnum.Current))
+                    sortingChecked = CBool(AppInfoSettings.Current.GetOptionValue("ColumnSorting", "NewPageOptions/Table/ShowTable/Parent", Cdf.Constants.DeviceSizeEnum.Large))
+                    searchChecked = CBool(AppInfoSettings.Current.GetOptionValue("SearchControl", "NewPageOptions/Table/ShowTable/Parent/Filters", Cdf.Constants.DeviceSizeEnum.Large))
                 End If
 
                 filterChecked = filterEnabled
@@ -414,7 +414,7 @@ Namespace Designer
             Dim panelType As String = pnlCtrl.PanelType
 
             ' A missing option reads as "", which is not "NONE", so filters stay enabled.
-            Dim defaultFilterSetting As String = AppInfoSettings.Current.GetOptionString("FieldFilters", PagePath + "/Filters", "", Cdf.Constants.DeviceSizeEnum.Current)
+            Dim defaultFilterSetting As String = AppInfoSettings.Current.GetOptionString("FieldFilters", PagePath + "/Filters", "", Cdf.Constants.DeviceSizeEnum.Large)
 
             If BaseClasses.Utils.StringUtils.InvariantUCase(defaultFilterSetting) = "NONE" Then
                 filterEnabled = False

@@ -472,8 +472,8 @@ afterSettingTheme:
 
     Private Shared Sub CopyAndBindCommonComponents()
         ' Both device sizes get their own button and pagination components.
-        CopyAndBindCommonComponentsForSize(DeviceSizeEnum.LARGER_DEVICE)
-        CopyAndBindCommonComponentsForSize(DeviceSizeEnum.SMALLER_DEVICE)
+        CopyAndBindCommonComponentsForSize(DeviceSizeEnum.Large)
+        CopyAndBindCommonComponentsForSize(DeviceSizeEnum.Small)
     End Sub
 
     Private Shared Sub CopyAndBindCommonComponentsForSize(ByVal deviceSize As DeviceSizeEnum)
@@ -482,13 +482,13 @@ afterSettingTheme:
         ' Only smaller devices get a suffix, so the two sizes use e.g. ThemeButton.html and
         ' ThemeButtonMobile.html.
         Select Case deviceSize
-            Case DeviceSizeEnum.SMALLER_DEVICE
+            Case DeviceSizeEnum.Small
                 deviceConst = "Mobile"
         End Select
         Dim destinationFullPath As String, buttonTemplateFile As String
         ' The theme is always read for LARGER_DEVICE, so both sizes take their templates from the
         ' same theme folder.
-        buttonTemplateFile = SharedUtils.GetDesignThemesPath(CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, DeviceSizeEnum.LARGER_DEVICE)) & "\" & "Shared", "ThemeButton" & deviceConst & ".html")
+        buttonTemplateFile = SharedUtils.GetDesignThemesPath(CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, DeviceSizeEnum.Large)) & "\" & "Shared", "ThemeButton" & deviceConst & ".html")
         Dim componentContainerLocation As String
         Dim componentName As String
         Dim componentFolderName As String
@@ -549,7 +549,7 @@ afterSettingTheme:
         End If
 
         'Add pagination here
-        Dim paginationTemplateFile As String = SharedUtils.GetDesignThemesPath(CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, DeviceSizeEnum.LARGER_DEVICE)) & "\" & "Shared", "Pagination" & deviceConst & ".html")
+        Dim paginationTemplateFile As String = SharedUtils.GetDesignThemesPath(CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, DeviceSizeEnum.Large)) & "\" & "Shared", "Pagination" & deviceConst & ".html")
         Dim paginationFilePath As String = SharedUtils.GetApplicationPath("Shared", "Pagination" & deviceConst & ".html", "")
 
         ' Runs even when the button template is missing.

@@ -26,7 +26,7 @@ Partial Friend Class AppWizardUtils
             Dim theme As String = predefinedMgr.ApplicationTheme
             ' This writes to AppInfoSettings.Current, not to a settings object passed in by the
             ' caller.
-            AppInfoSettings.Current.SetOptionValue("Theme", theme, Nothing, Cdf.Constants.DeviceSizeEnum.NonPhone)
+            AppInfoSettings.Current.SetOptionValue("Theme", theme, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 
         Finally
 
@@ -238,27 +238,27 @@ Partial Friend Class AppWizardUtils
         ' Name, namespace, type, directory, versions and mobile app defaults are written only when
         ' creating. In edit mode the stored values are kept.
         If Not isEditMode Then
-            aiSetting.SetOptionValue("Name", appShortName, Nothing, Cdf.Constants.DeviceSizeEnum.NonPhone)
-            aiSetting.SetOptionValue("Short_Name", appShortName, Nothing, Cdf.Constants.DeviceSizeEnum.NonPhone)
-            aiSetting.SetOptionValue("Namespace", appNameSpace, Nothing, Cdf.Constants.DeviceSizeEnum.NonPhone)
-            aiSetting.SetOptionValue("ApplicationType", appType, Nothing, Cdf.Constants.DeviceSizeEnum.NonPhone)
+            aiSetting.SetOptionValue("Name", appShortName, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
+            aiSetting.SetOptionValue("Short_Name", appShortName, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
+            aiSetting.SetOptionValue("Namespace", appNameSpace, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
+            aiSetting.SetOptionValue("ApplicationType", appType, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
             If Not String.IsNullOrEmpty(spType) Then
                 ' SharePointType is written only when a value is given, so a null or empty spType
                 ' leaves any existing entry alone.
-                aiSetting.SetOptionValue("SharePointType", spType, Nothing, Cdf.Constants.DeviceSizeEnum.NonPhone)
+                aiSetting.SetOptionValue("SharePointType", spType, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
             End If
 
-            aiSetting.SetOptionValue("Directory", appDir, Nothing, Cdf.Constants.DeviceSizeEnum.NonPhone)
+            aiSetting.SetOptionValue("Directory", appDir, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
             ' On creation, OriginalVersion and Version both take the current designer version. In
             ' edit mode neither is touched here.
-            aiSetting.SetOptionValue("OriginalVersion", Trim(SupportedVersion), Nothing, Cdf.Constants.DeviceSizeEnum.NonPhone)
-            aiSetting.SetOptionValue("Version", Trim(SupportedVersion), Nothing, Cdf.Constants.DeviceSizeEnum.NonPhone)
+            aiSetting.SetOptionValue("OriginalVersion", Trim(SupportedVersion), Nothing, Cdf.Constants.DeviceSizeEnum.Large)
+            aiSetting.SetOptionValue("Version", Trim(SupportedVersion), Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 
-            aiSetting.SetOptionValue("AndroidAppName", appShortName, "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.NonPhone)
+            aiSetting.SetOptionValue("AndroidAppName", appShortName, "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.Large)
             ' A new app starts with version code 1 and version name 1.0 for Android.
-            aiSetting.SetOptionValue("VersionCode", "1", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.NonPhone)
-            aiSetting.SetOptionValue("VersionName", "1.0", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.NonPhone)
-            aiSetting.SetOptionValue("AndroidURL", "", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.NonPhone)
+            aiSetting.SetOptionValue("VersionCode", "1", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.Large)
+            aiSetting.SetOptionValue("VersionName", "1.0", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.Large)
+            aiSetting.SetOptionValue("AndroidURL", "", "GeneralAppOptions/AndroidAppProperties", Cdf.Constants.DeviceSizeEnum.Large)
 
             Dim passwordString As New System.Text.StringBuilder()
             passwordString.Append(appShortName)
@@ -279,15 +279,15 @@ Partial Friend Class AppWizardUtils
                 passwordString.Append("MyApp1")
             End Try
 
-            aiSetting.SetOptionValue("Password", passwordString.ToString(), "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", Cdf.Constants.DeviceSizeEnum.NonPhone)
-            aiSetting.SetOptionValue("KeyAlias", appShortName, "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", Cdf.Constants.DeviceSizeEnum.NonPhone)
-            aiSetting.SetOptionValue("iOSAppName", appShortName, "GeneralAppOptions/iOSAppProperties", Cdf.Constants.DeviceSizeEnum.NonPhone)
+            aiSetting.SetOptionValue("Password", passwordString.ToString(), "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", Cdf.Constants.DeviceSizeEnum.Large)
+            aiSetting.SetOptionValue("KeyAlias", appShortName, "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", Cdf.Constants.DeviceSizeEnum.Large)
+            aiSetting.SetOptionValue("iOSAppName", appShortName, "GeneralAppOptions/iOSAppProperties", Cdf.Constants.DeviceSizeEnum.Large)
 
 
         End If
         ' VirtualDirectory and Theme are written in both create and edit mode.
-        aiSetting.SetOptionValue("VirtualDirectory", appVirtualDir, Nothing, Cdf.Constants.DeviceSizeEnum.NonPhone)
-        aiSetting.SetOptionValue("Theme", theme, Nothing, Cdf.Constants.DeviceSizeEnum.NonPhone)
+        aiSetting.SetOptionValue("VirtualDirectory", appVirtualDir, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
+        aiSetting.SetOptionValue("Theme", theme, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 
         'Put the charts settings from theme to AppInfo
         Dim xmlDoc As New System.Xml.XmlDocument
@@ -307,32 +307,32 @@ Partial Friend Class AppWizardUtils
                     Dim bgColor As String = itemNode.InnerText
                     ' Background, grid, colour and palette values go under ChartsConfiguration.
                     ' Font colour and font type go under its Fonts sub-path.
-                    aiSetting.SetOptionValue("BackgroundColor", bgColor, "GeneralAppOptions/ChartsConfiguration", Cdf.Constants.DeviceSizeEnum.NonPhone)
+                    aiSetting.SetOptionValue("BackgroundColor", bgColor, "GeneralAppOptions/ChartsConfiguration", Cdf.Constants.DeviceSizeEnum.Large)
                 Else
                     'Font Color
                     If (childNode.Name.Equals("FontColor")) Then
                         Dim fontColor As String = itemNode.InnerText
-                        aiSetting.SetOptionValue("FontColor", fontColor, "GeneralAppOptions/ChartsConfiguration/Fonts", Cdf.Constants.DeviceSizeEnum.NonPhone)
+                        aiSetting.SetOptionValue("FontColor", fontColor, "GeneralAppOptions/ChartsConfiguration/Fonts", Cdf.Constants.DeviceSizeEnum.Large)
                     Else
                         'Font Type
                         If (childNode.Name.Equals("FontType")) Then
                             Dim fontType As String = itemNode.InnerText
-                            aiSetting.SetOptionValue("FontType", fontType, "GeneralAppOptions/ChartsConfiguration/Fonts", Cdf.Constants.DeviceSizeEnum.NonPhone)
+                            aiSetting.SetOptionValue("FontType", fontType, "GeneralAppOptions/ChartsConfiguration/Fonts", Cdf.Constants.DeviceSizeEnum.Large)
                         Else
                             'Grid Color
                             If (childNode.Name.Equals("GridColor")) Then
                                 Dim gridColor As String = itemNode.InnerText
-                                aiSetting.SetOptionValue("GridColor", gridColor, "GeneralAppOptions/ChartsConfiguration", Cdf.Constants.DeviceSizeEnum.NonPhone)
+                                aiSetting.SetOptionValue("GridColor", gridColor, "GeneralAppOptions/ChartsConfiguration", Cdf.Constants.DeviceSizeEnum.Large)
                             Else
                                 'Color
                                 If (childNode.Name.Equals("Color")) Then
                                     Dim color As String = itemNode.InnerText
-                                    aiSetting.SetOptionValue("Color", color, "GeneralAppOptions/ChartsConfiguration", Cdf.Constants.DeviceSizeEnum.NonPhone)
+                                    aiSetting.SetOptionValue("Color", color, "GeneralAppOptions/ChartsConfiguration", Cdf.Constants.DeviceSizeEnum.Large)
                                 Else
                                     ' Color Palettes
                                     If (childNode.Name.Equals("ColorPalette")) Then
                                         Dim colorPallete As String = itemNode.InnerText
-                                        aiSetting.SetOptionValue("ColorPalette", colorPallete, "GeneralAppOptions/ChartsConfiguration", Cdf.Constants.DeviceSizeEnum.NonPhone)
+                                        aiSetting.SetOptionValue("ColorPalette", colorPallete, "GeneralAppOptions/ChartsConfiguration", Cdf.Constants.DeviceSizeEnum.Large)
                                     End If
                                 End If
                             End If

@@ -37,7 +37,7 @@ Namespace Designer
             Dim startIndex As Integer
             Dim projectDir As String
             Dim nAppType As SharedUtils.ApplicationProjectType
-            Dim appType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim appType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
 
             nAppType = SharedUtils.GetAppTypeNum(appType)
             projectDir = SharedUtils.GetApplicationDirectory()
@@ -155,7 +155,7 @@ Namespace Designer
             Dim appCodeFolder As String
             Dim projectDir As String
             Dim nAppType As SharedUtils.ApplicationProjectType
-            Dim appType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim appType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
 
             nAppType = SharedUtils.GetAppTypeNum(appType)
 
@@ -238,7 +238,7 @@ Namespace Designer
         Friend Shared Function IsStoredProcedureGenerationEnabled() As Boolean
             ' Both the project option and the license feature must be on. If the option value
             ' comes back as Nothing, CType turns it into False.
-            Dim bIsOptionEnabled As Boolean = CType(AppInfoSettings.Current.GetOptionValue("GenerateStoredProcedures", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop), Boolean)
+            Dim bIsOptionEnabled As Boolean = CType(AppInfoSettings.Current.GetOptionValue("GenerateStoredProcedures", Nothing, Cdf.Constants.DeviceSizeEnum.Large), Boolean)
             Dim canHaveSp As Boolean = LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.StoredProcedure)
             Return (bIsOptionEnabled And canHaveSp)
         End Function

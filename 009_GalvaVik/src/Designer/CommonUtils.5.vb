@@ -92,7 +92,7 @@ Namespace Designer
             Dim frameworkVersion As Version
             Dim frameworkDirectory As String
 
-            frameworkDirectory = GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.Framework_V2_0, False)
+            frameworkDirectory = GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v2_0, False)
             If Not frameworkDirectory Is Nothing AndAlso frameworkDirectory.Trim <> "" Then
                 Dim frameworkLibPath As String
 
@@ -157,9 +157,9 @@ Namespace Designer
                         Case "VS2005"
                             WebDeploymentProjectsDir = [String].Concat(WebDeploymentProjectsDir, "v8.0")
                         Case Else
-                            If whichFramework = DesignerSettings.WhichFrameworkVersion.Framework_V2_0 Then
+                            If whichFramework = DesignerSettings.WhichFrameworkVersion.v2_0 Then
                                 WebDeploymentProjectsDir = [String].Concat(WebDeploymentProjectsDir, "v8.0")
-                            ElseIf whichFramework = DesignerSettings.WhichFrameworkVersion.Framework_V3_5 Then
+                            ElseIf whichFramework = DesignerSettings.WhichFrameworkVersion.v3_5 Then
                                 ' Framework 3.5 prefers v9.0 and falls back to v10.0 without
                                 ' checking that it exists; the existence test below decides the
                                 ' result.
@@ -168,24 +168,24 @@ Namespace Designer
                                 Else
                                     WebDeploymentProjectsDir = [String].Concat(WebDeploymentProjectsDir, "v10.0")
                                 End If
-                            ElseIf whichFramework = DesignerSettings.WhichFrameworkVersion.Framework_V4_0 Then
+                            ElseIf whichFramework = DesignerSettings.WhichFrameworkVersion.v4_0 Then
                                 WebDeploymentProjectsDir = [String].Concat(WebDeploymentProjectsDir, "v10.0")
-                            ElseIf whichFramework = DesignerSettings.WhichFrameworkVersion.Framework_V4_5 Then
+                            ElseIf whichFramework = DesignerSettings.WhichFrameworkVersion.v4_5 Then
                                 WebDeploymentProjectsDir = [String].Concat(WebDeploymentProjectsDir, "v11.0")
                             End If
                     End Select
                 Else
-                    If whichFramework = DesignerSettings.WhichFrameworkVersion.Framework_V2_0 Then
+                    If whichFramework = DesignerSettings.WhichFrameworkVersion.v2_0 Then
                         WebDeploymentProjectsDir = [String].Concat(WebDeploymentProjectsDir, "v8.0")
-                    ElseIf whichFramework = DesignerSettings.WhichFrameworkVersion.Framework_V3_5 Then
+                    ElseIf whichFramework = DesignerSettings.WhichFrameworkVersion.v3_5 Then
                         If IO.Directory.Exists(WebDeploymentProjectsDir + "v9.0") Then
                             WebDeploymentProjectsDir = [String].Concat(WebDeploymentProjectsDir, "v9.0")
                         Else
                             WebDeploymentProjectsDir = [String].Concat(WebDeploymentProjectsDir, "v10.0")
                         End If
-                    ElseIf whichFramework = DesignerSettings.WhichFrameworkVersion.Framework_V4_0 Then
+                    ElseIf whichFramework = DesignerSettings.WhichFrameworkVersion.v4_0 Then
                         WebDeploymentProjectsDir = [String].Concat(WebDeploymentProjectsDir, "v10.0")
-                    ElseIf whichFramework = DesignerSettings.WhichFrameworkVersion.Framework_V4_5 Then
+                    ElseIf whichFramework = DesignerSettings.WhichFrameworkVersion.v4_5 Then
                         WebDeploymentProjectsDir = [String].Concat(WebDeploymentProjectsDir, "v11.0")
                     End If
                 End If
@@ -217,10 +217,10 @@ Namespace Designer
             VSVersion = VS2005SolutionFile.GetVSVersion()
 
             Select Case whichFramework
-                Case DesignerSettings.WhichFrameworkVersion.Framework_V2_0, DesignerSettings.WhichFrameworkVersion.Framework_V3_5, DesignerSettings.WhichFrameworkVersion.Framework_V4_0
+                Case DesignerSettings.WhichFrameworkVersion.v2_0, DesignerSettings.WhichFrameworkVersion.v3_5, DesignerSettings.WhichFrameworkVersion.v4_0
                     ' Framework 4.0 always checks for VS2010, whatever the solution says. The
                     ' folder lookup below still uses the solution's own version.
-                    If whichFramework = DesignerSettings.WhichFrameworkVersion.Framework_V4_0 Then
+                    If whichFramework = DesignerSettings.WhichFrameworkVersion.v4_0 Then
                         VSVersion = "VS2010"
                     End If
 
@@ -234,7 +234,7 @@ Namespace Designer
                     End If
                     Return True
 
-                Case DesignerSettings.WhichFrameworkVersion.Framework_V4_5
+                Case DesignerSettings.WhichFrameworkVersion.v4_5
                     Select Case VSVersion
                         Case "VS2013"
                             Return SharedUtils.IsVS2013Installed
@@ -510,13 +510,13 @@ Namespace Designer
 
             ' Frameworks 2.0 to 4.5 keep "<Name>.resx" in App_GlobalResources; any other framework
             ' keeps it in bin.
-            If whichFramework.Equals(DesignerSettings.WhichFrameworkVersion.Framework_V4_5) OrElse whichFramework.Equals(DesignerSettings.WhichFrameworkVersion.Framework_V4_0) OrElse whichFramework.Equals(DesignerSettings.WhichFrameworkVersion.Framework_V3_5) OrElse whichFramework.Equals(DesignerSettings.WhichFrameworkVersion.Framework_V2_0) Then
-                Dim appTypeString As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, [String].Empty, DeviceSizeEnum.Desktop)
+            If whichFramework.Equals(DesignerSettings.WhichFrameworkVersion.v4_5) OrElse whichFramework.Equals(DesignerSettings.WhichFrameworkVersion.v4_0) OrElse whichFramework.Equals(DesignerSettings.WhichFrameworkVersion.v3_5) OrElse whichFramework.Equals(DesignerSettings.WhichFrameworkVersion.v2_0) Then
+                Dim appTypeString As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, [String].Empty, DeviceSizeEnum.Large)
                 Dim appType As SharedUtils.ApplicationProjectType = SharedUtils.GetAppTypeNum(appTypeString)
                 Dim pathString As String = "App_GlobalResources"
-                Return SharedUtils.GetApplicationPath(pathString, AppInfoSettings.Current.GetOptionString("Name", Nothing, [String].Empty, DeviceSizeEnum.Desktop) + ".resx", "")
+                Return SharedUtils.GetApplicationPath(pathString, AppInfoSettings.Current.GetOptionString("Name", Nothing, [String].Empty, DeviceSizeEnum.Large) + ".resx", "")
             Else
-                Return SharedUtils.GetApplicationPath(BIN_DIR, AppInfoSettings.Current.GetOptionString("Name", Nothing, [String].Empty, DeviceSizeEnum.Desktop) + (".resx"), "")
+                Return SharedUtils.GetApplicationPath(BIN_DIR, AppInfoSettings.Current.GetOptionString("Name", Nothing, [String].Empty, DeviceSizeEnum.Large) + (".resx"), "")
             End If
         End Function
 
@@ -632,7 +632,7 @@ Namespace Designer
                 Dim deploymentFolder As String
 
 
-                defaultDeploymentFolder = AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, DeviceSizeEnum.Desktop)
+                defaultDeploymentFolder = AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, DeviceSizeEnum.Large)
                 deploymentFolder = defaultDeploymentFolder + "\" + GetFramework20DeploymentFolderName() + "\" + "Release"
                 msiFilePath = defaultDeploymentFolder + "\" + GetFramework20SetupFolderName() + "\" + ApplicationFunctions.GetApplicationName() + ".msi"
             Else
@@ -650,7 +650,7 @@ Namespace Designer
 
             IsFramework20OrAbove = False
             whichFramework = AppInfoSettings.Current.GetFrameworkFromString()
-            If (whichFramework = DesignerSettings.WhichFrameworkVersion.Framework_V4_5) OrElse (whichFramework = DesignerSettings.WhichFrameworkVersion.Framework_V4_0) OrElse (whichFramework = DesignerSettings.WhichFrameworkVersion.Framework_V3_5) OrElse (whichFramework = DesignerSettings.WhichFrameworkVersion.Framework_V2_0) Then
+            If (whichFramework = DesignerSettings.WhichFrameworkVersion.v4_5) OrElse (whichFramework = DesignerSettings.WhichFrameworkVersion.v4_0) OrElse (whichFramework = DesignerSettings.WhichFrameworkVersion.v3_5) OrElse (whichFramework = DesignerSettings.WhichFrameworkVersion.v2_0) Then
                 IsFramework20OrAbove = True
             End If
         End Function
@@ -661,7 +661,7 @@ Namespace Designer
         ''' separator.
         ''' </summary>
         Friend Shared Function GetDeploymentProjectFolder() As String
-            Return (CType(AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, DeviceSizeEnum.Desktop), String) + "\" + GetFramework20DeploymentFolderName & "\")
+            Return (CType(AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, DeviceSizeEnum.Large), String) + "\" + GetFramework20DeploymentFolderName & "\")
         End Function
 
         ''' <summary>
@@ -780,7 +780,7 @@ Namespace Designer
 
             whichFramework = AppInfoSettings.Current.GetFrameworkFromString
             Select Case whichFramework
-                Case DesignerSettings.WhichFrameworkVersion.Framework_V1_1
+                Case DesignerSettings.WhichFrameworkVersion.v1_1
                     Return ":"
                 Case Else
                     Return "$"

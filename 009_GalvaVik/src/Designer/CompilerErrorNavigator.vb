@@ -12,7 +12,7 @@ Namespace Designer
 		#Region "Class Variables"
 
 		Private Shared _instance As CompilerErrorNavigator
-		Private _compilerErrors As CompilerCollection
+		Private _compilerErrors As CompilerErrorCollection
 
 		#End Region
 
@@ -29,7 +29,7 @@ Namespace Designer
 			End Get
 		End Property
 
-		Friend ReadOnly Property CurrentCompilerErrorsList() as CompilerCollection
+		Friend ReadOnly Property CurrentCompilerErrorsList() as CompilerErrorCollection
 			Get
 				Return  _compilerErrors
 			End Get
@@ -46,7 +46,7 @@ Namespace Designer
 		''' <summary>
 		''' Replaces any earlier list, so only the most recent compile's errors can be navigated.
 		''' </summary>
-		Friend Sub customizeCompileErrors(	byVal errors as CompilerCollection , byVal sesName as String)
+		Friend Sub customizeCompileErrors(	byVal errors as CompilerErrorCollection , byVal sesName as String)
 			_compilerErrors = errors
 		End Sub
 

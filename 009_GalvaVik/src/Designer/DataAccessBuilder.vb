@@ -207,7 +207,7 @@ Namespace Designer
             sb.Replace(TAG_EMBEDDED_TDF_CLASS, NamingPolicy.GetTableAccessDefinitionClassName(Table.Name))
 
             sb.Replace(TAG_APP_NAMESPACE, ApplicationFunctions.GetApplicationNamespace())
-            Dim appType As SharedUtils.ApplicationProjectType = SharedUtils.GetAppTypeNum(AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Desktop))
+            Dim appType As SharedUtils.ApplicationProjectType = SharedUtils.GetAppTypeNum(AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large))
             ' Code-only projects put everything in App_Code, so both the application name and the
             ' assembly name become App_Code. Otherwise the assembly name is the application name
             ' plus .Business, for example Shop gives Shop.Business.
