@@ -611,7 +611,7 @@ Partial Class ApplicationFunctions
         Dim isInterfaceFileFlag As Boolean = False
 
         If isEntireFilePath Then
-            imlFileName = IO.Path.GetFileName(interfaceFile)
+            imlFileName = System.IO.Path.GetFileName(interfaceFile)
         Else
             imlFileName = interfaceFile
         End If

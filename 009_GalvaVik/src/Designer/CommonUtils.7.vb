@@ -56,7 +56,7 @@ Namespace Designer
             Dim webConfigPath As String = SharedUtils.GetApplicationPath("", "Web.Config", "")
             Dim webConfig As WebConfigSettings = New WebConfigSettings(False)
 
-            If Not IO.File.Exists(dllPath) Then ' we are removing the element if the dll has been deleted
+            If Not System.IO.File.Exists(dllPath) Then ' we are removing the element if the dll has been deleted
                 If webConfig.IsSystemWebServerElement("CuteEditor.UploadModule") Then
                     If DesignerUI.PageBuilder.PageUtils.IsWriteAllowed(webConfigPath, False, True, "saved", True) Then
                         webConfig.RemoveSystemWebServerElement("CuteEditor.UploadModule")
@@ -119,7 +119,7 @@ Namespace Designer
             Dim controllersDirPath As String = GetPathForFolders("Controllers", "", "", "")
             If Not projFile Is Nothing Then
                 Dim s As String
-                Dim controllerList() As String = IO.Directory.GetFiles(controllersDirPath)
+                Dim controllerList() As String = System.IO.Directory.GetFiles(controllersDirPath)
                 For Each s In controllerList
                     projFile.RemoveFileReference(s, False)
                 Next
@@ -149,7 +149,7 @@ Namespace Designer
             End Select
 
             If showDialog Then
-                If Not IO.File.Exists(dllPath) Then
+                If Not System.IO.File.Exists(dllPath) Then
                     Dim buttonConfiguration() As String = {"OK", "", _
                                                            "Cancel"}
                     Dim overwriteAllowed As ButtonsForOverwriteMessageBox = New ButtonsForOverwriteMessageBox(buttonConfiguration)

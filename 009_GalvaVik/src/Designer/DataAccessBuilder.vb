@@ -1841,7 +1841,7 @@ Namespace Designer
                 Case "NOT NULL"
                     clauseOperator = "!="
             End Select
-            Select Case clauseOperator.ToLower(Globalization.CultureInfo.InvariantCulture)
+            Select Case clauseOperator.ToLower(System.Globalization.CultureInfo.InvariantCulture)
                 Case "=", ""
                     operation = "EqualsTo"
                 Case "!="

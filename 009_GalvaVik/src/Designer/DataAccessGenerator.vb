@@ -95,7 +95,7 @@ Namespace Designer
             ' Date.MaxValue forces the full-regeneration branch below, so the saved-date check
             ' applies only to a real cutoff date.
             If (regenerateFilesOlderThan <> Date.MaxValue) Then
-                Dim savedDate As DateTime = GalvaVik.AppInfoSettings.Current.GetOptionDate("RegenerateFilesOlderThan", Nothing, Date.MinValue)
+                Dim savedDate As DateTime = GalvaVik.Designer.AppInfoSettings.Current.GetOptionDate("RegenerateFilesOlderThan", Nothing, Date.MinValue)
                 ' A saved option date later than the requested cutoff ends the run with 0, unless
                 ' REST is enabled, in which case the per-table checks still run.
                 If (savedDate > regenerateFilesOlderThan) Then
@@ -188,7 +188,7 @@ Namespace Designer
                 Dim embeddedSavedDate As DateTime
                 Dim paths As IList
 
-                savedDate = GalvaVik.AppInfoSettings.Current.GetOptionDate("RegenerateFilesOlderThan", Nothing, Date.MinValue)
+                savedDate = GalvaVik.Designer.AppInfoSettings.Current.GetOptionDate("RegenerateFilesOlderThan", Nothing, Date.MinValue)
                 ' Regenerate when the cutoff is later than both the file's last write time and the
                 ' saved option date; Date.MinValue is passed as the fallback time.
                 generateTableDefinitionFile = regenerateFilesOlderThan > MiscUtils.Max(FileUtils.GetLastWriteTime(tableDefinitionFilePathName, Date.MinValue), savedDate)
@@ -201,7 +201,7 @@ Namespace Designer
                 End If
                 Dim embeddedDefinitionFilePathName As String = GetDataAccessDir() & tableName & ".xml"
                 Dim generateEmbeddedDefinitionFile As Object = False
-                embeddedSavedDate = GalvaVik.AppInfoSettings.Current.GetOptionDate("RegenerateFilesOlderThan", Nothing, Date.MinValue)
+                embeddedSavedDate = GalvaVik.Designer.AppInfoSettings.Current.GetOptionDate("RegenerateFilesOlderThan", Nothing, Date.MinValue)
                 generateEmbeddedDefinitionFile = (regenerateFilesOlderThan < MiscUtils.Max(FileUtils.GetLastWriteTime(embeddedDefinitionFilePathName, Date.MinValue), savedDate))
 
 

@@ -309,7 +309,7 @@ Namespace Designer
             If type Is Nothing Then
                 Return False
             End If
-            Select Case type.ToUpper(Globalization.CultureInfo.InvariantCulture)
+            Select Case type.ToUpper(System.Globalization.CultureInfo.InvariantCulture)
                 Case TABLETYPES.USER.ToString, TABLETYPES.USERVIEW.ToString
                     Return True
                 Case Else
@@ -352,7 +352,7 @@ Namespace Designer
         Friend Shared Function SetUserType(ByVal type As String, ByVal isUser As Boolean) As TABLETYPES
             Dim tmp As TABLETYPES
             If isUser Then
-                Select Case type.ToUpper(Globalization.CultureInfo.InvariantCulture)
+                Select Case type.ToUpper(System.Globalization.CultureInfo.InvariantCulture)
                     Case TABLETYPES.GENERIC.ToString
                         Return TABLETYPES.USER
                     Case TABLETYPES.VIEW.ToString
@@ -368,7 +368,7 @@ Namespace Designer
                         Return TABLETYPES.USER
                 End Select
             Else
-                Select Case type.ToUpper(Globalization.CultureInfo.InvariantCulture)
+                Select Case type.ToUpper(System.Globalization.CultureInfo.InvariantCulture)
                     Case TABLETYPES.USER.ToString
                         Return TABLETYPES.GENERIC
                     Case TABLETYPES.USERVIEW.ToString
@@ -376,7 +376,7 @@ Namespace Designer
                     Case TABLETYPES.VIRTUAL.ToString
                         Return TABLETYPES.VIRTUAL
                 End Select
-                Select Case type.ToUpper(Globalization.CultureInfo.InvariantCulture)
+                Select Case type.ToUpper(System.Globalization.CultureInfo.InvariantCulture)
                     Case TABLETYPES.GENERIC.ToString
                         Return TABLETYPES.GENERIC
                     Case TABLETYPES.VIEW.ToString

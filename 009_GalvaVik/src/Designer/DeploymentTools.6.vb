@@ -212,7 +212,7 @@ Partial Friend Class DeploymentTools
         System.IO.Directory.CreateDirectory(binPath80)
 
         ' We copy all the dlls
-        files = IO.Directory.GetFiles(binPath)
+        files = System.IO.Directory.GetFiles(binPath)
 
         Dim ext, dllFileName As String
 
@@ -242,7 +242,7 @@ Partial Friend Class DeploymentTools
         Dim themeDirectories() As String
 
         themePath = System.IO.Path.Combine(layoutsPath, "App_Themes")
-        themeDirectories = IO.Directory.GetDirectories(themePath)
+        themeDirectories = System.IO.Directory.GetDirectories(themePath)
         Dim tgtPath As String
         Dim sTemp As String
 
@@ -266,7 +266,7 @@ Partial Friend Class DeploymentTools
         Next
 
         ' The directories are listed again because the renames above changed the folder names.
-        themeDirectories = IO.Directory.GetDirectories(themePath)
+        themeDirectories = System.IO.Directory.GetDirectories(themePath)
         Dim sPath80 As String
         Dim sFolder As String
 
@@ -279,7 +279,7 @@ Partial Friend Class DeploymentTools
             ' files are not refreshed.
             If Not System.IO.Directory.Exists(sPath80) Then
                 System.IO.Directory.CreateDirectory(sPath80)
-                files = IO.Directory.GetFiles(themePage)
+                files = System.IO.Directory.GetFiles(themePage)
                 For Each dllPath In files
                     ext = System.IO.Path.GetFileName(dllPath)
 
@@ -298,12 +298,12 @@ Partial Friend Class DeploymentTools
 
         Dim GlobalPath As String
         GlobalPath = SharedUtils.GetApplicationPath("App_GlobalResources", Nothing, "")
-        If IO.Directory.Exists(GlobalPath) Then
+        If System.IO.Directory.Exists(GlobalPath) Then
             Dim rsxPath As String
             rsxPath = System.IO.Path.Combine(deployPath, "80\wpresources\" & appName & "\App_GlobalResources")
             System.IO.Directory.CreateDirectory(rsxPath)
 
-            files = IO.Directory.GetFiles(GlobalPath)
+            files = System.IO.Directory.GetFiles(GlobalPath)
             For Each dllPath In files
                 ' Only .resx files are copied, and the extension test is case-sensitive. Files
                 ' whose names start with "wss" are left out.
@@ -321,11 +321,11 @@ Partial Friend Class DeploymentTools
         Dim subs() As String
         ' Only the immediate subfolders are scanned. .aspx files directly in layoutsPath, such as
         ' default.aspx, are not changed.
-        subs = IO.Directory.GetDirectories(layoutsPath)
+        subs = System.IO.Directory.GetDirectories(layoutsPath)
 
         For Each sFolder In subs
 
-            files = IO.Directory.GetFiles(sFolder)
+            files = System.IO.Directory.GetFiles(sFolder)
 
             For Each dllPath In files
                 ' We might need less code generated if we use '_layout/<application>' to do our aspx references. This will need

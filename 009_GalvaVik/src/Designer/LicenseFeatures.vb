@@ -154,5 +154,136 @@ Namespace Designer
             Friend Const SubscriberName As String = "Subscriber"
         End Class
 
+        ''' <summary>The edition of the licence read at activation; Nothing until a licence was read.</summary>
+        Friend Shared _productLevel As String
+
+        ''' <summary>The product levels GetProductLevel returns.</summary>
+        Friend Class Levels
+            Friend Const Enterprise As String = EditionNames.EnterpriseName
+            Friend Const Professional As String = EditionNames.ProfessionalName
+            Friend Const Trial As String = EditionNames.TrialName
+            Friend Const Free As String = EditionNames.FreeName
+        End Class
+
+        Friend Shared Function GetProductLevel() As String
+            Return _productLevel
+        End Function
+
+        ''' <summary>
+        ''' Fills featureTable for the product level: Enterprise and Trial have every feature but
+        ''' the other editions' markers, Professional the Professional marker and professionalFeatures.
+        ''' With enable False, or without a licence, no feature is enabled.
+        ''' </summary>
+        Friend Shared Sub SetFeatures(ByVal enable As Boolean)
+            Dim table As New System.Collections.Hashtable
+            For Each f As Features In [Enum].GetValues(GetType(Features))
+                Dim has As Boolean = False
+                Select Case _productLevel
+                    Case Levels.Enterprise
+                        has = f <> Features.Professional AndAlso f <> Features.Trial
+                    Case Levels.Trial
+                        has = f <> Features.Professional AndAlso f <> Features.Enterprise
+                    Case Levels.Professional
+                        has = f = Features.Professional OrElse (professionalFeatures IsNot Nothing AndAlso Array.IndexOf(professionalFeatures, f) >= 0)
+                End Select
+                table(f) = enable AndAlso has
+            Next
+            featureTable = table
+        End Sub
+
+        Friend Shared Function IsFeatureEnabled(ByVal feature As Features) As Boolean
+            If featureTable Is Nothing OrElse featureTable(feature) Is Nothing Then Return False
+            Return CBool(featureTable(feature))
+        End Function
+
+        Friend Shared Function GetFeatureNum(ByVal feature As String) As Features
+            Return CType([Enum].Parse(GetType(Features), feature, True), Features)
+        End Function
+
+        Friend Shared Function GetFeatureString(ByVal feature As Features) As String
+            If featureNames IsNot Nothing AndAlso feature < featureNames.Length Then Return featureNames(feature)
+            Return feature.ToString()
+        End Function
+
+        ''' <summary>The edition a feature needs: Enterprise, or Professional for the Professional ones.</summary>
+        Private Shared Function LevelRequired(ByVal feature As Features) As String
+            If feature = Features.Professional OrElse (professionalFeatures IsNot Nothing AndAlso Array.IndexOf(professionalFeatures, feature) >= 0) Then
+                Return Levels.Professional
+            End If
+            Return Levels.Enterprise
+        End Function
+
+        ''' <summary>The text generated in place of a feature this edition does not have; "" when it has it.</summary>
+        Friend Shared Function FeatureMessageForCodeGen(ByVal feature As Features, ByVal asComment As Boolean) As String
+            If IsFeatureEnabled(feature) Then Return ""
+            Dim msg As String = GetFeatureString(feature) & " requires the " & LevelRequired(feature) & " Edition of GalvaVik Designer."
+            If asComment Then Return "<!-- " & msg & " -->"
+            Return msg
+        End Function
+
+        ''' <summary>Limits apply to every edition but Enterprise and Professional, and without a licence.</summary>
+        Friend Shared Function DoesLimitApply(ByVal limit As LimitType) As Boolean
+            Return _productLevel <> Levels.Enterprise AndAlso _productLevel <> Levels.Professional
+        End Function
+
+        Friend Shared Function GetCurrentLimitValue(ByVal limit As LimitType) As Integer
+            Select Case limit
+                Case LimitType.Tables
+                    Return tableLimit
+                Case LimitType.Pages
+                    Return pageLimit
+                Case Else
+                    Return buildLimit
+            End Select
+        End Function
+
+        ''' <summary>The limit of the Free edition, as the licence's limit table gives it; 0 when it gives none.</summary>
+        Friend Shared Function GetFreeLimitValue(ByVal limit As LimitType) As Integer
+            If limitTable Is Nothing OrElse limitTable(limit) Is Nothing Then Return 0
+            Return CInt(limitTable(limit))
+        End Function
+
+        Friend Shared Function IsWithinLimit(ByVal limit As LimitType, ByVal value As Integer) As Boolean
+            If Not DoesLimitApply(limit) Then Return True
+            Return value <= GetCurrentLimitValue(limit)
+        End Function
+
+        Friend Shared Function LimitMessage(ByVal limit As LimitType, ByVal value As Integer) As String
+            Return "This edition of GalvaVik Designer is limited to " & CStr(GetCurrentLimitValue(limit)) & " " & limit.ToString().ToLowerInvariant() & "; this needs " & CStr(value) & "."
+        End Function
+
+        Friend Shared Function IsSharePointTheme(ByVal theme As String) As Boolean
+            Return theme IsNot Nothing AndAlso theme.IndexOf("SharePoint", StringComparison.InvariantCultureIgnoreCase) >= 0
+        End Function
+
+        ''' <summary>SharePoint page styles need the SharePoint feature, Cameleon styles the CameleonTheme feature.</summary>
+        Friend Shared Function IsThemeEnabled(ByVal theme As String) As Boolean
+            If IsSharePointTheme(theme) Then Return IsFeatureEnabled(Features.SharePoint)
+            If theme IsNot Nothing AndAlso theme.IndexOf("Cameleon", StringComparison.InvariantCultureIgnoreCase) >= 0 Then Return IsFeatureEnabled(Features.CameleonTheme)
+            Return True
+        End Function
+
+        ''' <summary>A page type named as a feature (spaces left out, e.g. "Web Report Page") needs that feature.</summary>
+        Friend Shared Function IsPageTypeEnabled(ByVal pageType As String) As Boolean
+            Dim feature As Features
+            If pageType IsNot Nothing AndAlso [Enum].TryParse(pageType.Replace(" ", ""), True, feature) Then
+                Return IsFeatureEnabled(feature)
+            End If
+            Return True
+        End Function
+
+        ''' <summary>Report panels need the WebReportPage feature.</summary>
+        Friend Shared Function PanelDragDropEnabled(ByVal panelName As String) As Boolean
+            If panelName IsNot Nothing AndAlso panelName.IndexOf("Report", StringComparison.InvariantCultureIgnoreCase) >= 0 Then
+                Return IsFeatureEnabled(Features.WebReportPage)
+            End If
+            Return True
+        End Function
+
+        Friend Shared Function PanelDragDropLevelRequired(ByVal panelName As String) As String
+            Return panelName & " requires the " & LevelRequired(Features.WebReportPage) & " Edition of GalvaVik Designer."
+        End Function
+
     End Class
+
 End Namespace
