@@ -264,9 +264,9 @@ Namespace Designer
                 ' Only SQL Server connections qualify, and only when the database is writable and
                 ' the connection may create stored procedures. All other server types get False.
                 Select Case con.TypeOfServer
-                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServer,
-                         BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServer2005,
-                         BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServer2008
+                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER,
+                         BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER,
+                         BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER
                         If Not SchemaLookup.IsReadOnlyDatabase(con) Then
                             If (SchemaLookup.CanCreateStoredProcedures(con)) Then
                                 bAbleToGenerate = True

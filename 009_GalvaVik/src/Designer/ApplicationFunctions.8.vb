@@ -578,7 +578,7 @@ Friend Class TableDefinitionLoader
 				column.Name = CommonUtils.ConvertFieldNameToDisplayName(column.InternalName, column.Name, column.PhysicalTableAlias, CStr(CInt(tableDef.TableType)))
 			Next
 
-			If tableDef.TableType = BaseClasses.Data.TableDefinition.TableTypes.TABLE_TYPE_VIRTUAL Then
+			If tableDef.TableType = BaseClasses.Data.TableDefinition.TableTypes.Virtual Then
 				Dim xmlElem As System.Xml.XmlElement = Me.GetXMLQueryDefinition()
 				If Not xmlElem Is Nothing Then
 					Dim xmlStr As String = xmlElem.OuterXml

@@ -61,12 +61,12 @@ Namespace Designer
             ' Server types not listed here leave adapter unset, so reading its AdapterMetaData
             ' below throws and the call returns Nothing.
             Select Case tdf.Connection.TypeOfServer
-                Case DatabaseConnection.ServerType.Access
+                Case DatabaseConnection.ServerType.MS_ACCESS
                     strConn = tdf.Connection.ToOleDBConnectionString
                     sqlAdapterType = AdapterMetaData.SQLAdapterType.Access
                     column_alias_prefix = " AS "
                     adapter = New BaseClasses.Data.SqlProvider.DynamicAccessAdapter(tdf.Connection.ConnectionName)
-                Case DatabaseConnection.ServerType.SQLServer, DatabaseConnection.ServerType.WebService, DatabaseConnection.ServerType.ODBChtm
+                Case DatabaseConnection.ServerType.MS_SQL_SERVER, DatabaseConnection.ServerType.WebService, DatabaseConnection.ServerType.ODBChtm
                     strConn = tdf.Connection.ToOleDBConnectionString
                     sqlAdapterType = AdapterMetaData.SQLAdapterType.SQLServer
                     column_alias_prefix = " AS "
@@ -77,7 +77,7 @@ Namespace Designer
                     column_alias_prefix = " AS "
                     adapter = New BaseClasses.Data.SqlProvider.Oracle9DynamicSQLAdapter(tdf.Connection.ConnectionName)
                 Case DatabaseConnection.ServerType.MySql
-                    strConn = tdf.Connection.ToConnectionString(DatabaseConnection.ConnectionType.MySqlNativeDriverConnection, False, False)
+                    strConn = tdf.Connection.ToConnectionString(DatabaseConnection.ConnectionType.MYSQLCLIENT, False, False)
                     sqlAdapterType = AdapterMetaData.SQLAdapterType.MySqlNative
                     column_alias_prefix = " AS "
                     adapter = New BaseClasses.Data.SqlProvider.DynamicMySqlAdapter(tdf.Connection.ConnectionName)

@@ -53,23 +53,23 @@ Namespace Designer
                 ' Server types not listed here leave adapter unset. The first use of
                 ' adapter.AdapterMetaData then throws, and the Catch returns Nothing.
                 Select Case cTableDefinition.Connection.TypeOfServer
-                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.MSAccess2003
+                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS
                         connectionString = cTableDefinition.Connection.ToOleDBConnectionString()
                         adapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.MSAccess
                         TableAliasText = " AS "
                         adapter = New BaseClasses.Data.SqlProvider.DynamicAccessAdapter(cTableDefinition.Connection.ConnectionName)
-                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.SQLSERVER, BaseClasses.Configuration.DatabaseConnection.ServerType.SQLSERVER2005, BaseClasses.Configuration.DatabaseConnection.ServerType.SQLSERVER2008
+                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER, BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER, BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER
                         connectionString = cTableDefinition.Connection.ToOleDBConnectionString()
                         adapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.MSSQL
                         TableAliasText = " AS "
                         adapter = New BaseClasses.Data.SqlProvider.DynamicSQLServerAdapter(cTableDefinition.Connection.ConnectionName)
-                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.ORACLE9
+                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.ORACLE
                         connectionString = cTableDefinition.Connection.ToOleDBConnectionString()
                         adapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.Oracle
                         TableAliasText = " "
                         adapter = New BaseClasses.Data.SqlProvider.Oracle9DynamicSQLAdapter(cTableDefinition.Connection.ConnectionName)
-                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.MYSQL4
-                        connectionString = cTableDefinition.Connection.ToConnectionString(BaseClasses.Configuration.DatabaseConnection.ConnectionType.MYSQLNET, False, False)
+                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.MYSQL
+                        connectionString = cTableDefinition.Connection.ToConnectionString(BaseClasses.Configuration.DatabaseConnection.ConnectionType.MYSQLCLIENT, False, False)
                         adapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.MySQL
                         TableAliasText = " AS "
                         adapter = New BaseClasses.Data.SqlProvider.DynamicMySqlAdapter(cTableDefinition.Connection.ConnectionName)

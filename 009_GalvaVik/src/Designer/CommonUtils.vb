@@ -327,7 +327,7 @@ Namespace Designer
 
 		Friend Shared Function GetSqlServerCEVersion(ByVal connection As BaseClasses.Configuration.DatabaseConnection) As String
 			' Connections of any other server type give vbNullString.
-			If connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServerCE Then
+			If connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER_CE Then
 				Return SchemaManagement.SchemaReaderSqlServerCE.GetSqlServerCEVersion(connection)
 			End If
 			Return vbNullString

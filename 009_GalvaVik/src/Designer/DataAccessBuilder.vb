@@ -142,7 +142,7 @@ Namespace Designer
             Me.Table = tdfloader.GetTableDefinition(tableName)
             ' Only query tables count as Virtual; tables, views and every other type count as
             ' Physical. The keyless variant is chosen when there is no primary key.
-            If Table.TableType = BaseClasses.Data.TableDefinition.TableTypes.Query Then
+            If Table.TableType = BaseClasses.Data.TableDefinition.TableTypes.Virtual Then
                 If Table.IsHasPrimaryKey = False Then
                     TableType = TABLE_TYPE_VIRTUAL_WITHOUT_KEY
                 Else
@@ -1187,7 +1187,7 @@ Namespace Designer
                         ' the columnFKOwner value, so a foreign key table owned by another schema
                         ' resolves through its own connection. All other servers use the
                         ' connection of the table being built.
-                        If BaseClasses.Data.BaseTableNamingManager.GetServerTypeFromConnectionName(connectionName) = BaseClasses.Configuration.DatabaseConnection.ServerType.Oracle9i Then
+                        If BaseClasses.Data.BaseTableNamingManager.GetServerTypeFromConnectionName(connectionName) = BaseClasses.Configuration.DatabaseConnection.ServerType.ORACLE Then
                             Dim servername As String = BaseClasses.Data.BaseTableNamingManager.GetServerNameFromConnectionName(connectionName)
 
                             Dim connname As String = TableNamingManager.GetConnectionName(servername, fktable, -1)
@@ -1644,15 +1644,15 @@ Namespace Designer
                     Select Case Me.Table.TableType
                         Case BaseClasses.Data.TableDefinition.TableTypes.View
                             tableName &= "View"
-                        Case BaseClasses.Data.TableDefinition.TableTypes.MaterializedView
+                        Case BaseClasses.Data.TableDefinition.TableTypes.View
                             tableName &= "View"
-                        Case BaseClasses.Data.TableDefinition.TableTypes.Query
+                        Case BaseClasses.Data.TableDefinition.TableTypes.Virtual
                             tableName &= "Query"
 
-                        Case BaseClasses.Data.TableDefinition.TableTypes.Table
+                        Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                             tableName &= "Table"
 
-                        Case BaseClasses.Data.TableDefinition.TableTypes.EnumTable
+                        Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                             tableName &= "Table"
                         Case Else
                             tableName &= "Table"
@@ -1923,13 +1923,13 @@ Namespace Designer
                             Select Case Me.Table.TableType
                                 Case BaseClasses.Data.TableDefinition.TableTypes.View
                                     constructCode.Append(tableName & "View." & formulaExprStr & ")")
-                                Case BaseClasses.Data.TableDefinition.TableTypes.MaterializedView
+                                Case BaseClasses.Data.TableDefinition.TableTypes.View
                                     constructCode.Append(tableName & "View." & formulaExprStr & ")")
-                                Case BaseClasses.Data.TableDefinition.TableTypes.Query
+                                Case BaseClasses.Data.TableDefinition.TableTypes.Virtual
                                     constructCode.Append(tableName & "Query." & formulaExprStr & ")")
-                                Case BaseClasses.Data.TableDefinition.TableTypes.Table
+                                Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                                     constructCode.Append(tableName & "Table." & formulaExprStr & ")")
-                                Case BaseClasses.Data.TableDefinition.TableTypes.EnumTable
+                                Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                                     constructCode.Append(tableName & "Table." & formulaExprStr & ")")
                                 Case Else
                                     constructCode.Append(tableName & "Table." & formulaExprStr & ")")
@@ -1968,13 +1968,13 @@ Namespace Designer
                                                         Select Case Me.Table.TableType
                                                             Case BaseClasses.Data.TableDefinition.TableTypes.View
                                                                 constructCode.Append(tableName & "View." & formulaExprStr & ")")
-                                                            Case BaseClasses.Data.TableDefinition.TableTypes.MaterializedView
+                                                            Case BaseClasses.Data.TableDefinition.TableTypes.View
                                                                 constructCode.Append(tableName & "View." & formulaExprStr & ")")
-                                                            Case BaseClasses.Data.TableDefinition.TableTypes.Query
+                                                            Case BaseClasses.Data.TableDefinition.TableTypes.Virtual
                                                                 constructCode.Append(tableName & "Query." & formulaExprStr & ")")
-                                                            Case BaseClasses.Data.TableDefinition.TableTypes.Table
+                                                            Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                                                                 constructCode.Append(tableName & "Table." & formulaExprStr & ")")
-                                                            Case BaseClasses.Data.TableDefinition.TableTypes.EnumTable
+                                                            Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                                                                 constructCode.Append(tableName & "Table." & formulaExprStr & ")")
                                                             Case Else
                                                                 constructCode.Append(tableName & "Table." & formulaExprStr & ")")
@@ -2066,13 +2066,13 @@ Namespace Designer
                             Select Case Me.Table.TableType
                                 Case BaseClasses.Data.TableDefinition.TableTypes.View
                                     constructCode.Append(tableName & "View." & formulaExprStr & ")")
-                                Case BaseClasses.Data.TableDefinition.TableTypes.MaterializedView
+                                Case BaseClasses.Data.TableDefinition.TableTypes.View
                                     constructCode.Append(tableName & "View." & formulaExprStr & ")")
-                                Case BaseClasses.Data.TableDefinition.TableTypes.Query
+                                Case BaseClasses.Data.TableDefinition.TableTypes.Virtual
                                     constructCode.Append(tableName & "Query." & formulaExprStr & ")")
-                                Case BaseClasses.Data.TableDefinition.TableTypes.Table
+                                Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                                     constructCode.Append(tableName & "Table." & formulaExprStr & ")")
-                                Case BaseClasses.Data.TableDefinition.TableTypes.EnumTable
+                                Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                                     constructCode.Append(tableName & "Table." & formulaExprStr & ")")
                                 Case Else
                                     constructCode.Append(tableName & "Table." & formulaExprStr & ")")
@@ -2108,13 +2108,13 @@ Namespace Designer
                                                     Select Case Me.Table.TableType
                                                         Case BaseClasses.Data.TableDefinition.TableTypes.View
                                                             constructCode.Append(tableName & "View." & formulaExprStr & ")")
-                                                        Case BaseClasses.Data.TableDefinition.TableTypes.MaterializedView
+                                                        Case BaseClasses.Data.TableDefinition.TableTypes.View
                                                             constructCode.Append(tableName & "View." & formulaExprStr & ")")
-                                                        Case BaseClasses.Data.TableDefinition.TableTypes.Query
+                                                        Case BaseClasses.Data.TableDefinition.TableTypes.Virtual
                                                             constructCode.Append(tableName & "Query." & formulaExprStr & ")")
-                                                        Case BaseClasses.Data.TableDefinition.TableTypes.Table
+                                                        Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                                                             constructCode.Append(tableName & "Table." & formulaExprStr & ")")
-                                                        Case BaseClasses.Data.TableDefinition.TableTypes.EnumTable
+                                                        Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                                                             constructCode.Append(tableName & "Table." & formulaExprStr & ")")
                                                         Case Else
                                                             constructCode.Append(tableName & "Table." & formulaExprStr & ")")
@@ -2204,13 +2204,13 @@ Namespace Designer
                             Select Case Me.Table.TableType
                                 Case BaseClasses.Data.TableDefinition.TableTypes.View
                                     constructCode.Append(tableName & "View." & formulaExprStr & ")")
-                                Case BaseClasses.Data.TableDefinition.TableTypes.MaterializedView
+                                Case BaseClasses.Data.TableDefinition.TableTypes.View
                                     constructCode.Append(tableName & "View." & formulaExprStr & ")")
-                                Case BaseClasses.Data.TableDefinition.TableTypes.Query
+                                Case BaseClasses.Data.TableDefinition.TableTypes.Virtual
                                     constructCode.Append(tableName & "Query." & formulaExprStr & ")")
-                                Case BaseClasses.Data.TableDefinition.TableTypes.Table
+                                Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                                     constructCode.Append(tableName & "Table." & formulaExprStr & ")")
-                                Case BaseClasses.Data.TableDefinition.TableTypes.EnumTable
+                                Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                                     constructCode.Append(tableName & "Table." & formulaExprStr & ")")
                                 Case Else
                                     constructCode.Append(tableName & "Table." & formulaExprStr & ")")
@@ -2246,13 +2246,13 @@ Namespace Designer
                                                     Select Case Me.Table.TableType
                                                         Case BaseClasses.Data.TableDefinition.TableTypes.View
                                                             constructCode.Append(tableName & "View." & formulaExprStr & ")")
-                                                        Case BaseClasses.Data.TableDefinition.TableTypes.MaterializedView
+                                                        Case BaseClasses.Data.TableDefinition.TableTypes.View
                                                             constructCode.Append(tableName & "View." & formulaExprStr & ")")
-                                                        Case BaseClasses.Data.TableDefinition.TableTypes.Query
+                                                        Case BaseClasses.Data.TableDefinition.TableTypes.Virtual
                                                             constructCode.Append(tableName & "Query." & formulaExprStr & ")")
-                                                        Case BaseClasses.Data.TableDefinition.TableTypes.Table
+                                                        Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                                                             constructCode.Append(tableName & "Table." & formulaExprStr & ")")
-                                                        Case BaseClasses.Data.TableDefinition.TableTypes.EnumTable
+                                                        Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                                                             constructCode.Append(tableName & "Table." & formulaExprStr & ")")
                                                         Case Else
                                                             constructCode.Append(tableName & "Table." & formulaExprStr & ")")
@@ -2607,7 +2607,7 @@ Namespace Designer
             Select Case TableDef.Connection.TypeOfServer
                 Case BaseClasses.Configuration.DatabaseConnection.ServerType.OLEDB
                     template = ("DynamicAccessAdapter")
-                Case BaseClasses.Configuration.DatabaseConnection.ServerType.SQLServer, BaseClasses.Configuration.DatabaseConnection.ServerType.SQLServerCE, BaseClasses.Configuration.DatabaseConnection.ServerType.MySQL
+                Case BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER, BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER_CE, BaseClasses.Configuration.DatabaseConnection.ServerType.MySQL
                     If (Me.TableDef.Connection.ShouldGenerateStoreProcedures(AddressOf ApplicationFunctions.ShouldGenerateStoredProcedures)) Then
                         If TableType <> TABLE_TYPE_VIRTUAL AndAlso TableType <> TABLE_TYPE_VIRTUAL_WITHOUT_KEY Then
                             template = "StoredProceduresSQLServerAdapter"
@@ -2617,7 +2617,7 @@ Namespace Designer
                     Else
                         template = ("DynamicSQLServerAdapter")
                     End If
-                Case BaseClasses.Configuration.DatabaseConnection.ServerType.Oracle9i
+                Case BaseClasses.Configuration.DatabaseConnection.ServerType.ORACLE
                     If (Me.TableDef.Connection.ShouldGenerateStoreProcedures(AddressOf ApplicationFunctions.ShouldGenerateStoredProcedures)) Then
                         If TableType <> TABLE_TYPE_VIRTUAL AndAlso TableType <> TABLE_TYPE_VIRTUAL_WITHOUT_KEY Then
                             template = "StoredProceduresOracleAdapter"

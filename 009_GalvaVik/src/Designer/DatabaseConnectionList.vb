@@ -187,17 +187,17 @@ Namespace Designer
                 connectionStringSettings.Name = connection.ConnectionName
 
                 Select Case connection.TypeOfServer
-                    Case DatabaseConnection.ServerType.Access
+                    Case DatabaseConnection.ServerType.MS_ACCESS
                         connectionStringSettings.ProviderName = "System.Data.OleDb"
 
-                    Case DatabaseConnection.ServerType.MSSQL, DatabaseConnection.ServerType.SqlAzure
+                    Case DatabaseConnection.ServerType.MS_SQL_SERVER, DatabaseConnection.ServerType.MS_SQL_AZURE
                         If (connection.UsesEntityFramework) Then
                             connectionStringSettings.ProviderName = "System.Data.EntityClient"
                         Else
                             connectionStringSettings.ProviderName = "System.Data.SqlClient"
                         End If
 
-                    Case DatabaseConnection.ServerType.MSSQLCE
+                    Case DatabaseConnection.ServerType.MS_SQL_SERVER_CE
                         connectionStringSettings.ProviderName = "System.Data.SqlServerCe"
                         'since ssce requires full trust, set the trust level to full in the web.config
                         Dim trustLevel As TrustSection = WebConfigSettings.TrustSction

@@ -60,7 +60,7 @@ Namespace Designer
 			Dim err As Exception = New Exception
 
 			' Only support MS SQL Server through connection, for now
-			If tableDef.Connection.TypeOfServer <> DatabaseConnection.ServerType.SqlServer AndAlso tableDef.Connection.TypeOfServer <> DatabaseConnection.ServerType.SqlServer2005 Then
+			If tableDef.Connection.TypeOfServer <> DatabaseConnection.ServerType.MS_SQL_SERVER AndAlso tableDef.Connection.TypeOfServer <> DatabaseConnection.ServerType.MS_SQL_SERVER Then
 				' Return nothing to indicate EDMX file not generated, because we do not support
 				Return Nothing
 			End If
@@ -1551,7 +1551,7 @@ Namespace Designer
 		Private Function ShouldOutputMaxlength(ByVal dbType As String) As Boolean
 			' Facets are written only for MsSql connections. Any other connection type gets none,
 			' even when Generate accepted the server type.
-			If Me.tableDef.Connection.TypeOfConnection = DatabaseConnection.ConnectionType.MsSql Then
+			If Me.tableDef.Connection.TypeOfConnection = DatabaseConnection.ConnectionType.SQLCLIENT Then
 				Select Case dbType
 					Case "char", "nchar", "varchar", "nvarchar"
 						Return True
@@ -1567,7 +1567,7 @@ Namespace Designer
 
 
 		Private Function ShouldOutputMaxMaxlength(ByVal dbType As String) As Boolean
-			If Me.tableDef.Connection.TypeOfConnection = DatabaseConnection.ConnectionType.MsSql Then
+			If Me.tableDef.Connection.TypeOfConnection = DatabaseConnection.ConnectionType.SQLCLIENT Then
 				Select Case dbType
 					Case "text", "ntext", "image"
 						Return True
@@ -1587,7 +1587,7 @@ Namespace Designer
 			' field's, we are either going to output this or not.  
 			' Only output FALSE if we come across a "non-fixed" type (such as varchar) and
 			' TRUE otherwise.  Returns 1 for true, 0 for false, and -1 for do not output.
-			If Me.tableDef.Connection.TypeOfConnection = DatabaseConnection.ConnectionType.MsSql Then
+			If Me.tableDef.Connection.TypeOfConnection = DatabaseConnection.ConnectionType.SQLCLIENT Then
 				Select Case dbType
 					Case "char", "nchar"
 						Return 1
@@ -1606,7 +1606,7 @@ Namespace Designer
 			' field's, we are either going to output this or not.  
 			' Output TRUE for a unicode type (such as nvarchar) and FALSE for a
 			' non-unicode type.  Returns 1 for true, 0 for false, and -1 for do not output.
-			If Me.tableDef.Connection.TypeOfConnection = DatabaseConnection.ConnectionType.MsSql Then
+			If Me.tableDef.Connection.TypeOfConnection = DatabaseConnection.ConnectionType.SQLCLIENT Then
 				Select Case dbType
 					Case "nchar", "nvarchar", "ntext"
 						Return 1
@@ -1620,7 +1620,7 @@ Namespace Designer
 		End Function
 
 		Private Function ShouldOutputPrecisionScale(ByVal dbType As String) As Boolean
-			If Me.tableDef.Connection.TypeOfConnection = DatabaseConnection.ConnectionType.MsSql Then
+			If Me.tableDef.Connection.TypeOfConnection = DatabaseConnection.ConnectionType.SQLCLIENT Then
 				Select Case dbType
 					Case "decimal", "money"
 						Return True
@@ -1642,7 +1642,7 @@ Namespace Designer
 				formatText = col.Format
 			End If
 
-			If Me.tableDef.Connection.TypeOfConnection = DatabaseConnection.ConnectionType.MsSql Then
+			If Me.tableDef.Connection.TypeOfConnection = DatabaseConnection.ConnectionType.SQLCLIENT Then
 				Try
 					' Numeric and date defaults are parsed with the column's Format and written in
 					' a normalized form. Any other type passes through unchanged.
