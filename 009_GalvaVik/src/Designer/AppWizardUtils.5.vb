@@ -607,7 +607,7 @@ afterSettingTheme:
     ''' exception.
     ''' </summary>
     Friend Shared Function ProcessTables(ByVal selectedTables As List(Of XmlTableDefinition), ByVal schemaMgr As SchemaManager, _
-                                    ByVal predefinedPageMgr As PredefinedPageManger, ByVal reportStatusProc As StatusMessage.ReportStatusCallBack) As Boolean
+                                    ByVal predefinedPageMgr As PredefinedPageManger, ByVal reportStatusProc As SchemaManagement.StatusMessage.ReportStatusCallBack) As Boolean
         Dim success As Boolean
         Try
             Dim connections As New DatabaseConnectionList()
@@ -663,7 +663,7 @@ afterSettingTheme:
             ' Only table definitions are generated here, no pages.
             schemaMgr.GenerateUI = False
             Dim result As Boolean = schemaMgr.PerformChanges(New ArrayList(tablesToMan.Values))
-            reportStatusProc.Invoke(New StatusMessage("Table definition creation is complete.", StatusMessage.MessageType.Information))
+            reportStatusProc.Invoke(New SchemaManagement.StatusMessage("Table definition creation is complete.", SchemaManagement.StatusMessage.MessageType.Information))
             success = result
         Catch ex As Exception
             ' Any failure, including in PerformChanges, yields False, and no completion message is

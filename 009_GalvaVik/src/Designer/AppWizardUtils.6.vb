@@ -9,7 +9,7 @@ Partial Friend Class AppWizardUtils
     Friend Shared Sub ProcessPages(ByVal selectedTables As List(Of XmlTableDefinition), _
                                    ByVal schemaMgr As SchemaManager, _
                                    ByVal predefinedMgr As PredefinedPageManger, _
-                                   ByVal reportStatusProc As StatusMessage.ReportStatusCallBack, _
+                                   ByVal reportStatusProc As SchemaManagement.StatusMessage.ReportStatusCallBack, _
                                    Optional ByVal creatingNewApp As Boolean = False, _
                                    Optional ByVal addMobileToApp As Boolean = False)
 
@@ -43,7 +43,7 @@ Partial Friend Class AppWizardUtils
     ''' </summary>
     ''' <param name="message">Message argument to be displayed</param>
     ''' <remarks></remarks>
-    Private Shared Sub ReportStatus(ByVal message As StatusMessage)
+    Private Shared Sub ReportStatus(ByVal message As SchemaManagement.StatusMessage)
         ' A null message is ignored without output.
         If message Is Nothing Then
             Exit Sub
@@ -51,18 +51,18 @@ Partial Friend Class AppWizardUtils
 
         ' Information and Success are shown at Normal priority, while InternalError and Warning
         ' use High. Any other message type shows nothing.
-        If (message.Type = StatusMessage.MessageType.Information) Then
+        If (message.Type = SchemaManagement.StatusMessage.MessageType.Information) Then
             SchemaManagement.StatusMessage.Show(StatusMessage.MessageLevel.Information, message.Message, StatusMessage.MessagePriority.Normal, True)
 
-        ElseIf (message.Type = StatusMessage.MessageType.Success) Then
+        ElseIf (message.Type = SchemaManagement.StatusMessage.MessageType.Success) Then
             ' Pump out the message for success.
             SchemaManagement.StatusMessage.Show(StatusMessage.MessageLevel.Success, message.Message, StatusMessage.MessagePriority.Normal, True)
 
-        ElseIf (message.Type = StatusMessage.MessageType.InternalError) Then
+        ElseIf (message.Type = SchemaManagement.StatusMessage.MessageType.InternalError) Then
             ' Pump out the error message.
             SchemaManagement.StatusMessage.Show(StatusMessage.MessageLevel.InternalError, message.Message, StatusMessage.MessagePriority.High, True)
 
-        ElseIf (message.Type = StatusMessage.MessageType.Warning) Then
+        ElseIf (message.Type = SchemaManagement.StatusMessage.MessageType.Warning) Then
             SchemaManagement.StatusMessage.Show(StatusMessage.MessageLevel.Warning, message.Message, StatusMessage.MessagePriority.High, True)
 
         End If

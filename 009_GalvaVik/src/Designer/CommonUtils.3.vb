@@ -520,6 +520,24 @@ Namespace Designer
             End Select
         End Function
 
+        ''' <summary>
+        ''' The name a database name is shown under: underscores and dashes become spaces and, with
+        ''' splitWords, words run together in mixed case are split ("order_date" and "OrderDate"
+        ''' give "Order Date", "CustomerID" gives "Customer ID"); each word starts in upper case.
+        ''' </summary>
+        Friend Shared Function ConvertDBNameToUIName(ByVal dbName As String, ByVal splitWords As Boolean) As String
+            If dbName Is Nothing Then Return ""
+            Dim name As String = dbName.Replace("_"c, " "c).Replace("-"c, " "c)
+            If splitWords Then
+                name = System.Text.RegularExpressions.Regex.Replace(name, "(?<=[a-z0-9])(?=[A-Z])|(?<=[A-Z])(?=[A-Z][a-z])", " ")
+            End If
+            Dim words As New List(Of String)
+            For Each word As String In name.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+                words.Add(Char.ToUpperInvariant(word(0)) & word.Substring(1))
+            Next
+            Return String.Join(" ", words.ToArray())
+        End Function
+
         Friend Shared Function ConvertFieldNameToDisplayName(ByVal fieldName As String, ByVal displayName As String, ByVal physicalTableAlias As String, ByVal tableType As String) As String
             ' "%LANRODEX_DEFAULT%" asks for a name built from the field. Any other value is returned
             ' unchanged.
