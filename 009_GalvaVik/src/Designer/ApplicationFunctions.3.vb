@@ -18,7 +18,7 @@ Namespace Designer
         ''' named Shop matches "Shop.fr-FR.resx".
         ''' </summary>
         Friend Shared Function GetResxFileInfos() As System.IO.FileInfo()
-            Dim appPath As String = GetApplicationPath("Bin")
+            Dim appPath As String = GetApplicationPath("Bin", "")
             Dim strPattern As String = GetApplicationName() & ".*.resx"
             Dim dirInfoApp As DirectoryInfo = New DirectoryInfo(appPath)
             Dim arrayFileInfo As FileInfo() = BaseClasses.Utils.FileUtils.FindFiles(dirInfoApp, strPattern, False)
@@ -161,7 +161,7 @@ Namespace Designer
             Dim cdf As GalvaVik.Designer.Cdf.ComponentDefinition = ComponentDefinitionCache.GetComponentDefinition(cdfPath)
             ' These shared fields are overwritten for each page and read by the path helpers
             ' below. They must be set before FirstPanelFileToBuild runs.
-            _generatePath = GetApplicationPath(cdf.GetSelfAttribute("GenerateDirectory", Nothing))
+            _generatePath = GetApplicationPath(cdf.GetSelfAttribute("GenerateDirectory", Nothing), "")
             _getPanelName = cdf.GetSelfAttribute("Name", Nothing)
 
             _generateDirectory = cdf.GetSelfAttribute("GenerateDirectory", Nothing)
@@ -352,7 +352,7 @@ Namespace Designer
         ''' returned.
         ''' </summary>
         Friend Shared Function GetSourceXML(ByVal tablename As String, ByRef definition As XmlTableDefinition, ByRef version As String) As Boolean
-            Dim tabledef As XmlTableDefinition = GetTableData(tablename)
+            Dim tabledef As XmlTableDefinition = GetTableData(tablename, False)
             If IsNothing(tabledef) Then
                 definition = Nothing
                 version = ""
@@ -381,7 +381,7 @@ Namespace Designer
             ' Only a table already linked under a non-empty connection name is read from its
             ' stored definition. Everything else is read from the live schema.
             If connectionName <> "" AndAlso DesignerUI.TableProperties.TabUtils.IsTableAlreadyLinked(tableName, connectionName) Then
-                Return GetTableData(tableName)
+                Return GetTableData(tableName, False)
             Else
                 Return SchemaManager.GetTableSchema(tableName, connectionName, Nothing, skipExtendedSchemaScanning)
             End If
@@ -392,7 +392,7 @@ Namespace Designer
             ' non-linked path checks for Nothing.
             If connection.ConnectionName <> "" AndAlso _
                 DesignerUI.TableProperties.TabUtils.IsTableAlreadyLinked(tableName, connection.ConnectionName) Then
-                Return GetTableData(tableName)
+                Return GetTableData(tableName, False)
             Else
                 Return GetTableDefinitionForNonLinkedTable(tableName, connection, skipExtendedSchemaScanning)
             End If

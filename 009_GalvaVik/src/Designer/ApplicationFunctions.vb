@@ -435,7 +435,7 @@ Partial Class ApplicationFunctions
 
         ' The bin folder is created if absent. Errors here are ignored.
         Try
-            Dim binDir As String = SharedUtils.GetApplicationPath("bin")
+            Dim binDir As String = SharedUtils.GetApplicationPath("bin", "")
             If Not Directory.Exists(binDir) Then
                 Directory.CreateDirectory(binDir)
             End If

@@ -12,11 +12,6 @@ Imports BaseClasses.Utils
 Namespace Designer
 Partial Class CommonUtils
 
-    ''' <summary>
-    ''' Upper bound for the export row limit checked by ValidateExportThreshold. The value itself is
-    ''' allowed.
-    ''' </summary>
-    Friend Const ExportMaxThreshold As Integer = 50000
 
     Friend Shared Function GetChildrenFromParent(ByVal parent As Control, ByVal childType As String) As ArrayList
         Dim childList As New ArrayList()

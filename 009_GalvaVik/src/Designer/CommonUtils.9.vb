@@ -280,7 +280,7 @@ Namespace Designer
                 ' that holds the grouping column rather than on the query itself. The query's
                 ' internal joins are then added to reach its other tables. The alias is SelectAs
                 ' when set, otherwise the field name passed through NamingPolicy.GetColumnName.
-                If cTableDefinition.Type = SchemaManagement.Definition.TABLETYPES.VIRTUAL Then
+                If cTableDefinition.Type = Definition.TABLETYPES.VIRTUAL Then
                     cAlias = selectItemIndex.Field
                     If Not String.IsNullOrEmpty(selectItemIndex.SelectAs) Then
                         cAlias = selectItemIndex.SelectAs
@@ -365,7 +365,7 @@ Namespace Designer
 
                     ' For a custom query aggregate table, the query's internal joins are added to
                     ' the data source created above.
-                    If aTableDefinition.Type = SchemaManagement.Definition.TABLETYPES.VIRTUAL Then
+                    If aTableDefinition.Type = Definition.TABLETYPES.VIRTUAL Then
                         aggSelectItem = New BaseClasses.Data.SelectItem(selectItemAggregate.SQLOperation.ToString(), New BaseClasses.Data.SelectItem(aggSelectItemColumn, aKeylessTable, False, aAlias, selectItemAggregate.TableAlias), aAlias)
                         'We need to let whereclause know of physical tables insode custom query tables
                         'So that newer join info can be applied
@@ -470,7 +470,7 @@ Namespace Designer
                         ' its physical tables. The last join in the list never triggers this,
                         ' since no join follows it.
                         If aBTableDefinition.TableType = BaseClasses.Data.TableDefinition.TableTypes.View AndAlso iter < joinsList1.Count - 1 Then
-                            If joinsList1(iter + 1).FromTable.Type = SchemaManagement.Definition.TABLETYPES.VIRTUAL Then
+                            If joinsList1(iter + 1).FromTable.Type = Definition.TABLETYPES.VIRTUAL Then
                                 'We need to let whereclause know of physical tables insode custom query tables
                                 'So that newer join info can be applied
                                 AddJoinFromCustomQueryToDataSource(joinsList1(iter).ToTable, aBTableDefinition, aBColumn, tables, ds)
@@ -548,7 +548,7 @@ Namespace Designer
                         ds.AddJoin(rColumn, Nothing, joinsList2(iter).FromTableAlias, aRColumn, Nothing, joinsList2(iter).ToTableAlias)
 
                         If aRTableDefinition.TableType = BaseClasses.Data.TableDefinition.TableTypes.View AndAlso iter < joinsList2.Count - 1 Then
-                            If joinsList2(iter + 1).FromTable.Type = SchemaManagement.Definition.TABLETYPES.VIRTUAL Then
+                            If joinsList2(iter + 1).FromTable.Type = Definition.TABLETYPES.VIRTUAL Then
                                 'We need to let whereclause know of physical tables insode custom query tables
                                 'So that newer join info can be applied
                                 AddJoinFromCustomQueryToDataSource(joinsList2(iter).ToTable, aRTableDefinition, aRColumn, tables, ds)

@@ -557,7 +557,7 @@ Namespace Designer
 
       If (updatedInSolutionPath) Then
         'Remove file from Cache
-        Utils.CacheUtils.RemoveFile(destPathName)
+        CacheUtils.RemoveFile(destPathName)
       End If
 
       Return updatedInSolutionPath
@@ -645,15 +645,15 @@ Namespace Designer
           Dim folderNames() As String = Nothing
           Select Case vsVersion
             Case "VS2005"
-              folderNames = Utils.CommonUtils.VS2005InstalledVersion()
+              folderNames = CommonUtils.VS2005InstalledVersion()
             Case "VS2008"
-              folderNames = Utils.CommonUtils.VS2008InstalledVersion()
+              folderNames = CommonUtils.VS2008InstalledVersion()
             Case "VS2010"
-              folderNames = Utils.CommonUtils.VS2010InstalledVersion()
+              folderNames = CommonUtils.VS2010InstalledVersion()
             Case "VS2012"
-              folderNames = Utils.CommonUtils.VS2012InstalledVersion()
+              folderNames = CommonUtils.VS2012InstalledVersion()
             Case "VS2013"
-              folderNames = Utils.CommonUtils.VS2013InstalledVersion()
+              folderNames = CommonUtils.VS2013InstalledVersion()
           End Select
 
           ' A lone "IDE" folder counts as no compiler for this application type.

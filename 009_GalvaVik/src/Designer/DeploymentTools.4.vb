@@ -493,7 +493,7 @@ Partial Class DeploymentTools
         Dim oldSolFile As String = SharedUtils.GetApplicationPath("", ApplicationFunctions.GetApplicationName & "." & CommonUtils.GetProjectFileExtension(lang))
         If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebSite OrElse AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebSite Then
             Dim framework As DesignerSettings.WhichFrameworkVersion = AppInfoSettings.Current.GetFrameworkFromString()
-            Dim applicationPath As String = SharedUtils.GetApplicationPath()
+            Dim applicationPath As String = SharedUtils.GetApplicationPath("", "")
             Dim aspxDir As String = System.IO.Path.GetDirectoryName(oldSolFile)
             Dim outputDir As String = aspxDir & "\bin"
             Dim rspFileName As String = aspxDir & "\CompileApplication.rsp"
