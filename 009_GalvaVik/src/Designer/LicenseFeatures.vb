@@ -23,9 +23,9 @@ Namespace Designer
 
         Friend Shared limitedFeatures() As Features
 
-        Friend Shared licenseInfo As AA
+        Friend Shared licenseInfo As GalvaVik.Tools.LicenseInformation
         Friend Shared expirationDate As Date
-        Friend Shared subscriptionInfo As AA
+        Friend Shared subscriptionInfo As GalvaVik.Tools.LicenseInformation
         Friend Shared subscriptionEndDate As Date
         ''' <summary>
         ''' Double, so a part day can be held, e.g. 1.5 is a day and a half.
