@@ -78,7 +78,7 @@ Namespace Designer
                     adapter = New BaseClasses.Data.SqlProvider.Oracle9DynamicSQLAdapter(tdf.Connection.ConnectionName)
                 Case DatabaseConnection.ServerType.MySql
                     strConn = tdf.Connection.ToConnectionString(DatabaseConnection.ConnectionType.MYSQLCLIENT, False, False)
-                    sqlAdapterType = AdapterMetaData.SQLAdapterType.MySqlNative
+                    sqlAdapterType = AdapterMetaData.SQLAdapterType.MySQL
                     column_alias_prefix = " AS "
                     adapter = New BaseClasses.Data.SqlProvider.DynamicMySqlAdapter(tdf.Connection.ConnectionName)
             End Select
@@ -110,9 +110,9 @@ Namespace Designer
             ' Find the column to order by.
             Dim bFound As Boolean = False
             For Each column As BaseColumn In columns
-                Dim orderDirection As OrderByItem.OrderDir = OrderByItem.OrderDir.Ascending
+                Dim orderDirection As OrderByItem.OrderDir = OrderByItem.OrderDir.Asc
                 If isAscending = False Then
-                    orderDirection = OrderByItem.OrderDir.Descending
+                    orderDirection = OrderByItem.OrderDir.Desc
                 End If
                 If String.Equals(column.UniqueName, colNameToOrderBy, StringComparison.InvariantCultureIgnoreCase) Then
                     orderBy.Add(column, orderDirection)
@@ -125,9 +125,9 @@ Namespace Designer
             If bFound = False Then
 
                 For Each column As BaseColumn In columns
-                    Dim orderDirection As OrderByItem.OrderDir = OrderByItem.OrderDir.Ascending
+                    Dim orderDirection As OrderByItem.OrderDir = OrderByItem.OrderDir.Asc
                     If isAscending = False Then
-                        orderDirection = OrderByItem.OrderDir.Descending
+                        orderDirection = OrderByItem.OrderDir.Desc
                     End If
                     If String.Equals(column.InternalName, colNameToOrderBy, StringComparison.InvariantCultureIgnoreCase) Then
                         orderBy.Add(column, orderDirection)
@@ -160,14 +160,14 @@ Namespace Designer
                         ' column is added with iOR, so a row matching any one of them passes.
                         If searchString.StartsWith("*", StringComparison.InvariantCulture) Then
                             If searchString.EndsWith("*", StringComparison.InvariantCulture) Then
-                                whereClause.iOR(vtc, BaseFilter.ComparisonOperator.EQ_OR_CONTAINS_STR_LIST, modifiedSearchString)
+                                whereClause.iOR(vtc, BaseFilter.ComparisonOperator.Contains, modifiedSearchString)
                             Else
-                                whereClause.iOR(vtc, BaseFilter.ComparisonOperator.EQ_OR_CONTAINS_STR_LIST_END_WITH, modifiedSearchString)
+                                whereClause.iOR(vtc, BaseFilter.ComparisonOperator.Ends_With, modifiedSearchString)
                             End If
                         ElseIf searchString.EndsWith("*", StringComparison.InvariantCulture) Then
-                            whereClause.iOR(vtc, BaseFilter.ComparisonOperator.EQ_OR_CONTAINS_STR_LIST_START_WITH, modifiedSearchString)
+                            whereClause.iOR(vtc, BaseFilter.ComparisonOperator.Starts_With, modifiedSearchString)
                         Else
-                            whereClause.iOR(vtc, BaseFilter.ComparisonOperator.EQ_OR_CONTAINS_STR_LIST_EXACT, modifiedSearchString)
+                            whereClause.iOR(vtc, BaseFilter.ComparisonOperator.EqualsTo, modifiedSearchString)
                         End If
                     Next
                 End If
@@ -212,7 +212,7 @@ Namespace Designer
                 Return Nothing
             End If
 
-            Dim tx As SqlProvider.SqlTransaction = SqlProvider.SqlTransaction.GetExistingTransaction()
+            Dim tx As BaseClasses.Data.SqlProvider.SqlTransaction = BaseClasses.Data.SqlProvider.SqlTransaction.GetExistingTransaction()
             If tx Is Nothing Then
                 tx = BaseClasses.Data.SqlProvider.SqlTransaction.GetOrCreateTransaction()
             End If
@@ -289,11 +289,11 @@ Namespace Designer
                     ' Add this column to the column selection object.
                     ' The column selection object is used by the SQL builder and populates
                     ' the data object datasource.
-                    workingCols.AddColumn(bcColumn, aliasinfo, SqlBuilderColumnOperation.OperationType.Read)
+                    workingCols.AddColumn(bcColumn, aliasinfo, SqlBuilderColumnOperation.OperationType.None)
                     ' Each selection gets its own clone of the alias info so the three selections
                     ' do not share one alias object.
-                    selectCols.AddColumn(bcColumn, CType(aliasinfo.Clone(), IdentifierAliasInfo), SqlBuilderColumnOperation.OperationType.Read)
-                    distinctCols.AddColumn(bcColumn, CType(aliasinfo.Clone(), IdentifierAliasInfo), SqlBuilderColumnOperation.OperationType.Read)
+                    selectCols.AddColumn(bcColumn, CType(aliasinfo.Clone(), IdentifierAliasInfo), SqlBuilderColumnOperation.OperationType.None)
+                    distinctCols.AddColumn(bcColumn, CType(aliasinfo.Clone(), IdentifierAliasInfo), SqlBuilderColumnOperation.OperationType.None)
                     toRet.Add(bcColumn)
                 End If
             Next
