@@ -538,16 +538,16 @@ Partial Class CommonUtils
                 st.SQLOperation = Cdf.Generated.SQLOperationType.Average
                 selectAs = st.Field & "Avg"
             Case BlockEditor.SumsAndCountsPayload.Actions.Max
-                st.SQLOperation = Cdf.Generated.SQLOperationType.Max
+                st.SQLOperation = Cdf.Generated.SQLOperationType.Maximum
                 selectAs = st.Field & "Max"
             Case BlockEditor.SumsAndCountsPayload.Actions.Min
-                st.SQLOperation = Cdf.Generated.SQLOperationType.Min
+                st.SQLOperation = Cdf.Generated.SQLOperationType.Minimum
                 selectAs = st.Field & "Min"
             Case BlockEditor.SumsAndCountsPayload.Actions.Sum
                 st.SQLOperation = Cdf.Generated.SQLOperationType.Sum
                 selectAs = st.Field & "Sum"
             Case BlockEditor.SumsAndCountsPayload.Actions.Count
-                st.SQLOperation = Cdf.Generated.SQLOperationType.Count
+                st.SQLOperation = Cdf.Generated.SQLOperationType.CountOf
                 selectAs = payload.TargetTable.TableCodeName & "Count"
         End Select
 
@@ -573,16 +573,16 @@ Partial Class CommonUtils
                 st.SQLOperation = Cdf.Generated.SQLOperationType.Average
                 selectAs = st.Field & "Avg"
             Case BlockEditor.SumsAndCountsPayload.Actions.Max
-                st.SQLOperation = Cdf.Generated.SQLOperationType.Max
+                st.SQLOperation = Cdf.Generated.SQLOperationType.Maximum
                 selectAs = st.Field & "Max"
             Case BlockEditor.SumsAndCountsPayload.Actions.Min
-                st.SQLOperation = Cdf.Generated.SQLOperationType.Min
+                st.SQLOperation = Cdf.Generated.SQLOperationType.Minimum
                 selectAs = st.Field & "Min"
             Case BlockEditor.SumsAndCountsPayload.Actions.Sum
                 st.SQLOperation = Cdf.Generated.SQLOperationType.Sum
                 selectAs = st.Field & "Sum"
             Case BlockEditor.SumsAndCountsPayload.Actions.Count
-                st.SQLOperation = Cdf.Generated.SQLOperationType.Count
+                st.SQLOperation = Cdf.Generated.SQLOperationType.CountOf
                 selectAs = payload.TargetTable.TableCodeName & "Count"
         End Select
 

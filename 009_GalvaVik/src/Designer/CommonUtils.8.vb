@@ -8,7 +8,7 @@ Imports [WizardResources] = GalvaVik.Designer.PropGrid.WizardProperty.Properties
 
 
 Imports CDFGenerated = GalvaVik.Designer.Cdf.Generated
-Imports TBFGenerated = GalvaVik.Designer.Tbf.Generated
+Imports TBFGenerated = GalvaVik.Designer.V.Generated
 Imports sqltransaction = BaseClasses.Data.SqlProvider.SqlTransaction
 Namespace Designer
 Partial Friend Class CommonUtils
@@ -321,7 +321,7 @@ Partial Friend Class CommonUtils
         ' value is 1000 / 3362. The sum is never zero because the first sample value is 1000.
         If asPercentage Then
             Dim sum As Decimal = 0
-            For Each v In values
+            For Each v As Decimal In values
                 sum += v
             Next
             For i = 0 To values.Length - 1

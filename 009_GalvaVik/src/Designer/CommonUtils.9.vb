@@ -55,12 +55,12 @@ Namespace Designer
                 Select Case cTableDefinition.Connection.TypeOfServer
                     Case BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS
                         connectionString = cTableDefinition.Connection.ToOleDBConnectionString()
-                        adapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.MSAccess
+                        adapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.Access
                         TableAliasText = " AS "
                         adapter = New BaseClasses.Data.SqlProvider.DynamicAccessAdapter(cTableDefinition.Connection.ConnectionName)
                     Case BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER, BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER, BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER
                         connectionString = cTableDefinition.Connection.ToOleDBConnectionString()
-                        adapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.MSSQL
+                        adapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.SQLServer
                         TableAliasText = " AS "
                         adapter = New BaseClasses.Data.SqlProvider.DynamicSQLServerAdapter(cTableDefinition.Connection.ConnectionName)
                     Case BaseClasses.Configuration.DatabaseConnection.ServerType.ORACLE
@@ -320,8 +320,8 @@ Namespace Designer
                 Dim aggSelectItem As BaseClasses.Data.SelectItem = Nothing
                 ' COUNT with no field becomes a count over an ItemType.All item of the aggregate
                 ' table instead of over a single column.
-                If selectItemAggregate.SQLOperation = SQLOperationType.COUNT AndAlso String.IsNullOrEmpty(selectItemAggregate.Field) Then
-                    aggSelectItem = New BaseClasses.Data.SelectItem(SQLOperationType.COUNT.ToString(), New BaseClasses.Data.SelectItem(BaseClasses.Data.SelectItem.ItemType.All, aKeylessTable, selectItemAggregate.SelectAs, selectItemAggregate.TableAlias), selectItemAggregate.SelectAs)
+                If selectItemAggregate.SQLOperation = SQLOperationType.CountOf AndAlso String.IsNullOrEmpty(selectItemAggregate.Field) Then
+                    aggSelectItem = New BaseClasses.Data.SelectItem(SQLOperationType.CountOf.ToString(), New BaseClasses.Data.SelectItem(BaseClasses.Data.SelectItem.ItemType.AllColumns, aKeylessTable, selectItemAggregate.SelectAs, selectItemAggregate.TableAlias), selectItemAggregate.SelectAs)
                 Else
                     Dim aggSelectItemColumn As BaseClasses.Data.BaseColumn = Nothing
                     For Each c As BaseClasses.Data.BaseColumn In aKeylessTable.TableDefinition.ColumnList

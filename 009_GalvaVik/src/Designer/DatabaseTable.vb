@@ -112,7 +112,7 @@ Namespace Designer
             TableName = tableNameValue
             Type = typeValue
             ' Undefined marks that no aggregate operation has been chosen yet.
-            Calculation = Generated.SQLOperationType.Undefined
+            Calculation = Generated.SQLOperationType.None
             ' The field alias and name start as empty strings rather than Nothing, so they can be
             ' read without a null check unless a caller later assigns Nothing.
             FieldAlias = ""
