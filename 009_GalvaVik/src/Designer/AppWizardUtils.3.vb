@@ -72,7 +72,7 @@ Namespace Designer
         Friend Shared Function CurrentCultureDateFormat() As String
             ' This changes the current thread's culture to the designer culture, and the change
             ' remains after the function returns.
-            System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo(CType(SessionState("DesignerCulture"), String))
+            System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo(CType(SessionState.Item("DesignerCulture"), String))
             ' Single quotes are stripped so the pattern cannot end the quoted JavaScript argument
             ' early. Worked example: the en-US pattern "M/d/yyyy" becomes "m/d/yyyy".
             Dim cultureDateFormat As String = System.Threading.Thread.CurrentThread.CurrentCulture.DateTimeFormat.ShortDatePattern.Replace("'", "").ToLower()

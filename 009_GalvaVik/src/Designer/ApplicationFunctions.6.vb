@@ -94,7 +94,7 @@ Namespace Designer
                 sCurFormat = ""
 
                 If compositor.IsPropertyExists("DataFormat") Then
-                    sCurFormat = compositor.GetPropertyString("DataFormat")
+                    sCurFormat = compositor.GetPropertyString("DataFormat", True, "")
                 Else
                     sCurFormat = col.ToDisplayStringFormat
                 End If
@@ -140,7 +140,7 @@ Namespace Designer
                 sCurFormat = ""
 
                 If compositor.IsPropertyExists("DataFormat") Then
-                    sCurFormat = compositor.GetPropertyString("DataFormat")
+                    sCurFormat = compositor.GetPropertyString("DataFormat", True, "")
                 Else
                     sCurFormat = col.ToDisplayStringFormat
                 End If
@@ -175,7 +175,7 @@ Namespace Designer
                 Dim sCurFormat As String
                 sCurFormat = ""
                 If compositor.IsPropertyExists("DataFormat") Then
-                    sCurFormat = compositor.GetPropertyString("DataFormat")
+                    sCurFormat = compositor.GetPropertyString("DataFormat", True, "")
                 Else
                     sCurFormat = col.ToDisplayStringFormat
                 End If

@@ -582,7 +582,7 @@ Friend Class TableDefinitionLoader
 				Dim xmlElem As System.Xml.XmlElement = Me.GetXMLQueryDefinition()
 				If Not xmlElem Is Nothing Then
 					Dim xmlStr As String = xmlElem.OuterXml
-					Dim qDef As Designer.Cdf.ComponentDefinitionTypes.QueryDefinition = Designer.Tbf.TableDefinitionRoutines.GetQueryDefinitionFromXmlStr(xmlStr)
+					Dim qDef As Cdf.ComponentDefinitionTypes.QueryDefinition = Tbf.TableDefinitionRoutines.GetQueryDefinitionFromXmlStr(xmlStr)
 					If Not qDef Is Nothing AndAlso qDef.whereClauses.Count > 0 Then
 						Dim firstWhereClause As IDictionary = qDef.GetWhereClause(1)
 						Dim firstWhereClauseString As String = CType(firstWhereClause("Field"), String)

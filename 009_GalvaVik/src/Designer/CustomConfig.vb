@@ -132,7 +132,7 @@ Class TitleComboBox
             Dim resXResMgr As ResourceManager = CacheUtils.GetResxResourceManagerForCurrentApp()
             ' The culture comes from session state. Without it the throw below lands in the catch,
             ' which only logs.
-            Dim designerUICulture As String = CType(SessionState!DesignerUICulture, String)
+            Dim designerUICulture As String = CType(SessionState.Item("DesignerUICulture"), String)
             If designerUICulture Is Nothing Then
                 Throw New ArgumentNullException("Cannot determine current culture:SessionState.Item:DesignerUICulture", "Designer internal error")
             End If

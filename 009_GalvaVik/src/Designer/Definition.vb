@@ -1020,7 +1020,7 @@ Namespace Designer
         ''' it.
         ''' </summary>
         Friend Sub SetColumnRequired(ByRef rootNode As XmlElement, ByVal value As Boolean)
-            Dim attr As String = Switch(value, "Y", Not value, "N")
+            Dim attr As String = Microsoft.VisualBasic.Interaction.Switch(value, "Y", Not value, "N")
             rootNode.SetAttribute(GetTag(columnTags.[REQUIRED]), attr)
         End Sub
 
