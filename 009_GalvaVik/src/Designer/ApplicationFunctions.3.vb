@@ -158,7 +158,7 @@ Namespace Designer
         End Function
 
         Private Shared Function FirstPageOrComponentToBuild(ByVal cdfPath As String) As String
-            Dim cdf As GalvaVik.Designer.Cdf.ComponentDefinition = ComponentDefinitionCache.GetComponentDefinition(cdfPath)
+            Dim cdf As GalvaVik.Designer.Cdf.ComponentDefinition = CodeGenerator.ComponentDefinitionCache.GetComponentDefinition(cdfPath)
             ' These shared fields are overwritten for each page and read by the path helpers
             ' below. They must be set before FirstPanelFileToBuild runs.
             _generatePath = GetApplicationPath(cdf.GetSelfAttribute("GenerateDirectory", Nothing), "")
@@ -258,7 +258,7 @@ Namespace Designer
         'VB only.
         Private Shared Function GetCodeBehindControlsFileName() As String
             ' For example, a panel named Orders gives "Orders.Controls.<code extension>".
-            Return _getPanelName & ".Controls." & GetCodeFileExtension(_AppCodeLanguage)
+            Return _getPanelName & ".Controls." & CommonUtils.GetCodeFileExtension(_AppCodeLanguage)
         End Function
 
         Friend Shared Function IsCultureAvailable(ByVal cultureName As String, ByVal framework As DesignerSettings.WhichFrameworkVersion) As Boolean
@@ -311,14 +311,14 @@ Namespace Designer
             'Update the Sessionstate with the new cultureinfo for the designer
             'Update the webconfig with the new cultureinfo for the generated web app
 
-            Dim rObjCulture As ResourceObj = New ResourceObj(appCulture)
+            Dim rObjCulture As ResourceObj = New ResourceObj(appCulture, False)
             ' Both culture names are checked before anything is written. An invalid name throws
             ' and leaves the session and web.config untouched.
             If IsNothing(rObjCulture.Culture) Then
                 Throw New Exception(appCulture & " is not a valid Culture")
             End If
 
-            Dim rObjUICulture As ResourceObj = New ResourceObj(appUICulture)
+            Dim rObjUICulture As ResourceObj = New ResourceObj(appUICulture, False)
             If IsNothing(rObjUICulture.Culture) Then
                 Throw New Exception(appUICulture & " is not a valid Culture")
             End If
@@ -365,7 +365,7 @@ Namespace Designer
         End Function
 
         Friend Shared Function GetSourceXMLFromDisk(ByVal tablename As String, ByRef definition As String) As Boolean
-            Dim xmlString As String = CommonUtils.ReadTextFile(GetDataAccessPath("", TableNamingManager.GetTbfFileName(tablename)))
+            Dim xmlString As String = CommonUtils.ReadTextFile(CommonUtils.GetDataAccessPath("", TableNamingManager.GetTbfFileName(tablename)))
 
             ' A file holding only whitespace is treated as missing.
             If xmlString.Trim.Length < 1 Then
@@ -415,8 +415,8 @@ Namespace Designer
         ''' </summary>
         Friend Shared Sub SaveTableDefinition(ByVal definition As XmlTableDefinition)
             Try
-                Dim filepath As String = GetDataAccessPath("", TableNamingManager.GetTbfFileName(definition.TableName))
-                definition.SaveXML()
+                Dim filepath As String = CommonUtils.GetDataAccessPath("", TableNamingManager.GetTbfFileName(definition.TableName))
+                definition.SaveXML(filepath)
             Catch
             End Try
         End Sub
@@ -425,7 +425,7 @@ Namespace Designer
             Dim success As Boolean = True
             Try
                 ' An exception is reported as False, just like a failed save.
-                success = definition.SaveXML()
+                success = definition.SaveXML(definition.FilePath)
             Catch
                 success = False
             End Try
@@ -452,7 +452,7 @@ Namespace Designer
         Friend Shared Sub UpdateMenuForSetLanguagePage(ByVal appPath As String)
             Dim setLPCdfPath As String = appPath & "\Language\SetLanguagePage.xml"
             Dim isMenuPresent As Boolean = False
-            Dim strMenuStyle As String = DesignerUI.PageBuilder.PageUtils.GetMenuStyle()
+            Dim strMenuStyle As String = DesignerUI.PageBuilder.PageUtils.GetMenuStyle(Cdf.Constants.DeviceSizeEnum.Large)
 
             ' The comparison ignores case. Only a vertical menu style selects MenuV, and any other
             ' style swaps back to Menu.

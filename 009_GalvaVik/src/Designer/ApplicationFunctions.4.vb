@@ -59,7 +59,7 @@ Partial Class ApplicationFunctions
                         strNow = strNow.Replace("Vertical Menu goes here", "&amp;lt;GEN:MENU NAME=""MenuV""/&amp;gt;")
                         ' Writing happens only when the placeholder was actually replaced and the
                         ' write is permitted.
-                        If String.CompareOrdinal(strBefore, strNow) <> 0 AndAlso PageBuilder.PageUtils.IsWriteAllowed(masterPage, False, True, "saved", False) Then
+                        If String.CompareOrdinal(strBefore, strNow) <> 0 AndAlso DesignerUI.PageBuilder.PageUtils.IsWriteAllowed(masterPage, False, True, "saved", False) Then
 
                             SharedUtils.WriteTextFile(masterPage, strNow, False, True, "UTF8")
 
@@ -99,7 +99,7 @@ Partial Class ApplicationFunctions
                         Dim cmpDef As ComponentDefinition
                         Dim strBefore As String = strNow
                         strNow = strNow.Replace("Horizontal Menu goes here", "&amp;lt;GEN:MENU NAME=""Menu""/&amp;gt;")
-                        If String.CompareOrdinal(strBefore, strNow) <> 0 AndAlso PageBuilder.PageUtils.IsWriteAllowed(horizMasterPage, False, True, "saved", False) Then
+                        If String.CompareOrdinal(strBefore, strNow) <> 0 AndAlso DesignerUI.PageBuilder.PageUtils.IsWriteAllowed(horizMasterPage, False, True, "saved", False) Then
 
                             SharedUtils.WriteTextFile(horizMasterPage, strNow, False, True, "UTF8")
 

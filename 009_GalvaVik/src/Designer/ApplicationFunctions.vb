@@ -390,7 +390,7 @@ Partial Class ApplicationFunctions
         Dim choices() As String
         Dim themeName As String
 
-        choices = SharedUtils.GetAvailableThemeNames(False, SharedUtils.themeFamilyStyle.Both)
+        choices = SharedUtils.GetAvailableThemeNames(False, SharedUtils.themeFamilyStyle.All)
         themeName = AppInfoSettings.Current.GetOptionString("Theme")
 
         ' SameString reads this shared field because Array.Exists passes only the element. The
@@ -398,12 +398,12 @@ Partial Class ApplicationFunctions
         _findString = themeName
         If Not Array.Exists(choices, AddressOf SameString) AndAlso themeName <> "K2" Then
             StatusMessage.Show(
-                StatusMessage.MessageLevel.Failure,
+                StatusMessage.MessageLevel.InternalError,
                 "The application located in " &
                 appPath &
                 " could not be opened.  It uses a page style called " &
                 """" & themeName & """" &
-                " which does not exist in " & SharedUtils.GetDesignThemesPath &
+                " which does not exist in " & SharedUtils.GetDesignThemesPath("", "") &
                 ".  If this is a custom page style you will need to migrate the page style files to this version of GalvaVik Designer.",
                 StatusMessage.MessagePriority.High)
             ' A missing page style closes the application, so no half-opened state remains, and
@@ -427,7 +427,7 @@ Partial Class ApplicationFunctions
                 DesignerSettings.Current.LastOpenApplication = appPath
             End If
         Catch ex As Exception
-            CommonUtils.LogException(ex, "Error while updating last opened application setting")
+            CommonUtils.LogException(ex, "Error while updating last opened application setting", "OpenApplicationSetup")
         End Try
 
         ' update conn if user has changed the web config connection strings.
