@@ -251,14 +251,14 @@ Partial Friend Class AppWizardUtils
                 CreateAppDirectory(appDir, appShortName)
                 SessionState.Item("AppDirectory") = appDir
 
-                Dim appInfoFilePath As String = CreateOrUpdateAppInfoFile(isEditMode, appShortName, appNameSpace, _
+                CreateOrUpdateAppInfoFile(isEditMode, appShortName, appNameSpace, _
                                                         applicationType, appDir, appVirtualDir, appTheme, spType, aiSettings)
 
                 SessionState.Item("AppShortName") = appShortName
                 SessionState.Item("AppVirtualDirectory") = appVirtualDir
                 SessionState.Item("AppNamespace") = appNameSpace
                 Dim applicationProjType As SharedUtils.ApplicationProjectType = SharedUtils.GetAppTypeNum(applicationType)
-                Dim appSharePointType As SharedUtils.SharePointType = SharedUtils.SharePointType.Default
+                Dim appSharePointType As SharedUtils.SharePointType = SharedUtils.SharePointType.SP2007
                 If Not String.IsNullOrEmpty(spType) Then
                     appSharePointType = SharedUtils.GetSPTypeNum(spType)
                 End If
@@ -310,7 +310,7 @@ afterSettingTheme:
                 ' from session.
                 SessionState.Item("AppVirtualDirectory") = appVirtualDir
 
-                Dim appInfoFilePath As String = CreateOrUpdateAppInfoFile( _
+                CreateOrUpdateAppInfoFile( _
                     isEditMode, appShortName, appNameSpace, _
                     applicationType, appDir, appVirtualDir, appTheme, spType, aiSettings)
 

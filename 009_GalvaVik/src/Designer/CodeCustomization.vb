@@ -831,7 +831,7 @@ noval:
                 If project.BuildReferenceExists(fileName) Then
                     project.RemoveBuildReference(fileName)
                 End If
-                success = project.AddBuildReference(fileName, fileName, filePath)
+                success = project.AddBuildReference(fileName, fileName, filePath, True)
 
                 ' And does not short-circuit, so Save runs even when the add failed. Success
                 ' requires both steps to succeed.

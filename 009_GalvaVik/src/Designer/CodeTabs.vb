@@ -928,7 +928,7 @@ Partial Friend Class CodeTabs
             End Select
         End If
 
-        Me.PopulateDocBrowser(pathToDoc, Me.GotoItem.ItemName())
+        Me.PopulateDocBrowser(pathToDoc, Me.GotoItem.ItemName)
         ' Stored so the Docs view reopens on the next tab Enter.
         Main.MainForm.Instance.LastCustomizationItem = "Docs"
 

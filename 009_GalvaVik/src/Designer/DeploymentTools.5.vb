@@ -511,7 +511,7 @@ Namespace Designer
                         ' For Restful apps we do not yet support Publish in Client web app.
                         Return 0
                     End If
-                    Dim DefFolder As String = AppInfoSettings.Current.GetOptionString(Constants.DefaultDeploymentFolder)
+                    Dim DefFolder As String = AppInfoSettings.Current.GetOptionString(Cdf.Constants.DefaultDeploymentFolder)
                     If Not System.IO.Directory.Exists(DefFolder) Then
                         System.IO.Directory.CreateDirectory(DefFolder)
                     End If
@@ -621,7 +621,7 @@ Namespace Designer
                 VS2005SolutionFile.ResetInstance()
             End If
 
-            Dim deploymentDirPath As String = AppInfoSettings.Current.GetOptionString(Constants.DefaultDeploymentFolder)
+            Dim deploymentDirPath As String = AppInfoSettings.Current.GetOptionString(Cdf.Constants.DefaultDeploymentFolder)
             Dim deploymentProjectName As String = ""
             ' A Restful app is packaged into a subfolder named after appExtendedName. For example,
             ' "D:\Deploy" with "ShopServer" gives "D:\Deploy\ShopServer\ShopServer.zip". Otherwise

@@ -122,7 +122,7 @@ Namespace Designer
                     ' GetDirectories lists only subfolders, so the root is added by hand.
                     dirs.Add(fromFolder)
                     dirs.AddRange(subDirs)
-                    For Each dir In dirs
+                    For Each dir As String In dirs
                         Dim toPath As String = dir.Replace(fromFolder, "..\..\" & toFolder)
                         toPath = GetRelativePath(projectFolder, toPath)
                         If Not Directory.Exists(toPath) Then

@@ -44,7 +44,7 @@ Friend Class FieldSelectionDialog
     Friend Sub SetUpServerDabaseGroup(ByRef dbconns As BaseClasses.Configuration.DatabaseConnection())
         Me.DBFTGroup.tblDBGroup.btnMore.Enabled = False
         Me.DBFTGroup.tblDBGroup.btnMore.Visible = False
-        Me.DBFTGroup.StartPopulatingDBTblFldGrp(Designer.SchemaManagement.Common.SchemaMgr, dbconns, Nothing)
+        Me.DBFTGroup.StartPopulatingDBTblFldGrp(SchemaManagement.Common.SchemaMgr, dbconns, Nothing)
         AddHandler Me.DBFTGroup.tblDBGroup.cmbTable.SelectedIndexChanged, AddressOf Me.CmbTableSelectedIndexChangedHandler
         Dim i As Integer
 
