@@ -87,7 +87,7 @@ Namespace Designer
         Friend Shared Function GetCurrencySymbol(ByVal compositor As ComponentAttributeGroup, ByVal col As BaseColumn) As String
             Dim result As String
             Dim sAns As String
-            If Not IsNothing(col) AndAlso col.ColumnType = BaseColumn.ColumnTypes.CurrencyColumn Then
+            If Not IsNothing(col) AndAlso col.ColumnType = BaseColumn.ColumnTypes.Currency Then
                 Dim testAmt As Double = 1234.56
                 Dim sCurFormat As String
 
@@ -133,7 +133,7 @@ Namespace Designer
         End Function
 
         Friend Shared Function IsCurrencySymbolAtEnd(ByVal compositor As ComponentAttributeGroup, ByVal col As BaseColumn) As Boolean
-            If Not IsNothing(col) AndAlso col.ColumnType = BaseColumn.ColumnTypes.CurrencyColumn Then
+            If Not IsNothing(col) AndAlso col.ColumnType = BaseColumn.ColumnTypes.Currency Then
                 Dim testAmt As Double = 1234.56
                 Dim sCurFormat As String
 
@@ -170,7 +170,7 @@ Namespace Designer
 
         Friend Shared Function GetCurrencyDecimalSeparator(ByVal compositor As ComponentAttributeGroup, ByVal col As BaseColumn) As String
             Dim result As String
-            If Not IsNothing(col) AndAlso col.ColumnType = BaseColumn.ColumnTypes.CurrencyColumn Then
+            If Not IsNothing(col) AndAlso col.ColumnType = BaseColumn.ColumnTypes.Currency Then
                 Dim testAmt As Double = 1234.56
                 Dim sCurFormat As String
                 sCurFormat = ""
@@ -215,7 +215,7 @@ Namespace Designer
         ''' <remarks>Copied from TypeSpecificComboSearchTBCreator class</remarks>
         Friend Shared Function GetDatePattern(ByVal col As BaseColumn, ByVal dateFormat As String) As String
             If Not IsNothing(col) Then
-                If col.ColumnType = BaseColumn.ColumnTypes.DateTimeColumn OrElse col.ColumnType = BaseColumn.ColumnTypes.DateColumn Then
+                If col.ColumnType = BaseColumn.ColumnTypes.Date OrElse col.ColumnType = BaseColumn.ColumnTypes.Date Then
                     Dim currentCulture As CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
                     System.Threading.Thread.CurrentThread.CurrentCulture = New CultureInfo(CStr(HttpContext.Current.Session("DesignerCulture")))
                     Dim sampleDateTime As DateTime = New DateTime(4567, 10, 23)
