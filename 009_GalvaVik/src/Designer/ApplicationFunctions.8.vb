@@ -568,7 +568,7 @@ Friend Class TableDefinitionLoader
 			End If
 		End Function
 
-		Public Overrides Sub InitializeTableDefinition(ByVal tableDef As BaseClasses.Data.TableDefinition, Optional ByVal initializeForeignKeys As Boolean = True)
+		Public Overrides Sub InitializeTableDefinition(ByVal tableDef As BaseClasses.Data.TableDefinition, ByVal initializeForeignKeys As Boolean)
 			MyBase.InitializeTableDefinition(tableDef, initializeForeignKeys)
 			tableDef.TableStoredProcPrefix = GetTableStoredProcPrefix()
 
