@@ -284,6 +284,30 @@ Namespace Designer
             Return panelName & " requires the " & LevelRequired(Features.WebReportPage) & " Edition of GalvaVik Designer."
         End Function
 
+        ''' <summary>
+        ''' True when the application has database connections and each is a database file in the
+        ''' designer's "Sample Databases" (or "SampleDatabases") folder, as the connection dialog
+        ''' lists them.
+        ''' </summary>
+        Friend Shared Function IsFreeUsingSampleDB() As Boolean
+            Dim conns As ArrayList = WizardUtils.GetAppConnectionList.GetArrayList
+            If conns Is Nothing OrElse conns.Count = 0 Then Return False
+            Dim folders() As String = {System.IO.Path.Combine(SharedUtils.GetCodePath(), "Sample Databases"), System.IO.Path.Combine(SharedUtils.GetCodePath(), "SampleDatabases")}
+            For Each conn As BaseClasses.Configuration.DatabaseConnection In conns
+                Dim dbFile As String = conn.DatabaseName
+                If String.IsNullOrEmpty(dbFile) OrElse Not System.IO.File.Exists(dbFile) Then Return False
+                Dim folder As String = System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(dbFile))
+                If Not Array.Exists(folders, Function(f) String.Equals(System.IO.Path.GetFullPath(f).TrimEnd("\"c, "/"c), folder.TrimEnd("\"c, "/"c), StringComparison.InvariantCultureIgnoreCase)) Then Return False
+            Next
+            Return True
+        End Function
+
+        ''' <summary>An application opened or closed makes the next table selection check the sample database again.</summary>
+        Friend Shared Sub ResetSampleDB()
+            SharedUtils.MustVerifyFUSD = True
+        End Sub
+
     End Class
+
 
 End Namespace
