@@ -952,9 +952,9 @@ Friend Class ConvertApplications
                             If layout Is Nothing Then Exit Sub
 
                             ' initialize each layout object
-                            For Each datalayoutObject As Cdf.DataLayout In layout.Layout
+                            For Each datalayoutObject As DataLayout In layout.Layout
 
-                                If datalayoutObject.Type = Cdf.LayoutType.Prolog Then
+                                If datalayoutObject.Type = LayoutType.Prolog Then
                                     ' make the shared folder paths in the prolog relative
                                     If datalayoutObject.Prolog IsNot Nothing Then
                                         ' E.g. ~/Shared/Styles.js becomes ../Shared/Styles.js.
@@ -1223,10 +1223,10 @@ Friend Class ConvertApplications
                                                 ' layout must have a prolog section, or the
                                                 ' exception is caught at the end and nothing is
                                                 ' written.
-                                                Dim templatedatalayout As Cdf.DataLayout = templatelayout.GetLayoutByType(Cdf.LayoutType.Prolog)
+                                                Dim templatedatalayout As DataLayout = templatelayout.GetLayoutByType(LayoutType.Prolog)
                                                 If Not templatedatalayout Is Nothing Then
-                                                    layout.GetLayoutByType(Cdf.LayoutType.Prolog).Prolog.Value = templatedatalayout.Prolog.Value
-                                                    layout.GetLayoutByType(Cdf.LayoutType.Prolog).Epilog.Value = templatedatalayout.Epilog.Value
+                                                    layout.GetLayoutByType(LayoutType.Prolog).Prolog.Value = templatedatalayout.Prolog.Value
+                                                    layout.GetLayoutByType(LayoutType.Prolog).Epilog.Value = templatedatalayout.Epilog.Value
                                                 End If
                                             End If
                                         End If
@@ -1253,21 +1253,21 @@ Friend Class ConvertApplications
                                 If cdefLocal.IsSelfAttributeExisting("MenuType") AndAlso cdefLocal.GetSelfAttribute("MenuType", Nothing) = "MultiLevelMenu" Then
                                     Dim menuOrientation As String = cdefLocal.GetSelfAttribute("MenuOrientation", Nothing)
                                     If menuOrientation = "Horizontal" Then
-                                        For Each datalayout As Cdf.DataLayout In layout.Layout
+                                        For Each datalayout As DataLayout In layout.Layout
                                             Dim hasmenus As Boolean = False
                                             ' Holds a single row index, so only the last spacer
                                             ' row found is removed. Row 0 is never removed.
                                             Dim DeletedRowAbove As Integer = -1
                                             Dim CurrentRow As Integer = -1
 
-                                            For Each rowObject As Cdf.RowControl In datalayout.Row
+                                            For Each rowObject As RowControl In datalayout.Row
                                                 CurrentRow += 1
 
                                                 Dim columnsToRemoveInThisRow As New List(Of Integer)
                                                 Dim CurrentCol As Integer = -1
                                                 Dim MenuColumnToRemove As Integer = -1
 
-                                                For Each colObject As Cdf.ColumnControl In rowObject.Cell
+                                                For Each colObject As ColumnControl In rowObject.Cell
                                                     CurrentCol += 1
 
                                                     ' A right-edge cell is removed only when it directly
@@ -1358,16 +1358,16 @@ Friend Class ConvertApplications
                                         Next
 
                                     ElseIf menuOrientation = "Vertical" Then
-                                        For Each datalayout As Cdf.DataLayout In layout.Layout
+                                        For Each datalayout As DataLayout In layout.Layout
                                             Dim hasmenus As Boolean = False
                                             ' Despite its name, this list holds row indices: any
                                             ' row with an MLMmve edge cell is removed whole.
                                             Dim columnsToRemoveList As New List(Of Integer)
                                             Dim currentRow As Integer = -1
-                                            For Each rowObject As Cdf.RowControl In datalayout.Row
+                                            For Each rowObject As RowControl In datalayout.Row
                                                 currentRow += 1
 
-                                                For Each colObject As Cdf.ColumnControl In rowObject.Cell
+                                                For Each colObject As ColumnControl In rowObject.Cell
                                                     ' Mobile menus keep their classes and rows; only the
                                                     ' menu tag itself is processed.
                                                     If DeviceSize <> Cdf.Constants.DeviceSizeEnum.Small Then
@@ -1425,16 +1425,16 @@ Friend Class ConvertApplications
                                         Next
                                     End If
                                 ElseIf cdefLocal.IsSelfAttributeExisting("MenuType") AndAlso cdefLocal.GetSelfAttribute("MenuType", Nothing) = "Menu" Then
-                                    For Each datalayout As Cdf.DataLayout In layout.Layout
+                                    For Each datalayout As DataLayout In layout.Layout
 
                                         'delete the left and right menu edge columns
                                         Dim menuRowsToRemoveList As New List(Of Integer)
                                         Dim menuRowPositionY As Integer = -1
-                                        For Each rowObject As Cdf.RowControl In datalayout.Row
+                                        For Each rowObject As RowControl In datalayout.Row
                                             menuRowPositionY += 1
                                             Dim menuColPositionX As Integer = -1
                                             Dim menuDefinedPosition As New List(Of Integer)
-                                            For Each colObject As Cdf.ColumnControl In rowObject.Cell
+                                            For Each colObject As ColumnControl In rowObject.Cell
                                                 menuColPositionX += 1
 
                                                 ' Edge cells are recognised by their image or the
@@ -1583,7 +1583,7 @@ Friend Class ConvertApplications
                         If layout Is Nothing Then Exit Sub
 
                         ' initialize each layout object
-                        For Each datalayoutObject As Cdf.DataLayout In layout.Layout
+                        For Each datalayoutObject As DataLayout In layout.Layout
                             For Each RowControl As RowControl In datalayoutObject.Row
                                 For Each ColCntrl As ColumnControl In RowControl.Cell
                                     ' remove specific attributes or change specific attributes
@@ -1658,7 +1658,7 @@ Friend Class ConvertApplications
                                 If Not layout Is Nothing Then
                                     ' The nested master must have a prolog section, or the
                                     ' exception is caught below and nothing is written.
-                                    Dim Prolog As String = layout.GetLayoutByType(Cdf.LayoutType.Prolog).Prolog.Value
+                                    Dim Prolog As String = layout.GetLayoutByType(LayoutType.Prolog).Prolog.Value
                                     Dim aspxParser As New Parser.ASPXParser
                                     aspxParser.Parse(Prolog)
 
@@ -1671,7 +1671,7 @@ Friend Class ConvertApplications
 
                                     ' Written only when a script manager tag was removed.
                                     If MenuChanged Then
-                                        layout.GetLayoutByType(Cdf.LayoutType.Prolog).Prolog.Value = aspxDocument.ToString()
+                                        layout.GetLayoutByType(LayoutType.Prolog).Prolog.Value = aspxDocument.ToString()
                                         LayoutDef = layout.GetXMLstring()
                                         cdefLocal.SetLayoutDefinition(LayoutDef, True)
                                         cdefLocal.PrintToFile(xmlPath)
@@ -1700,9 +1700,9 @@ Friend Class ConvertApplications
                                     Dim menuOrientation As String = cdefLocal.GetSelfAttribute("MenuOrientation", Nothing)
                                     If menuOrientation = "Horizontal" Then
                                         'conversion is needed for "Simple Horizontal Menu"
-                                        For Each datalayout As Cdf.DataLayout In layout.Layout
-                                            For Each rowObject As Cdf.RowControl In datalayout.Row
-                                                For Each colObject As Cdf.ColumnControl In rowObject.Cell
+                                        For Each datalayout As DataLayout In layout.Layout
+                                            For Each rowObject As RowControl In datalayout.Row
+                                                For Each colObject As ColumnControl In rowObject.Cell
                                                     'Look for "asp:Menu" and change the styles
                                                     If colObject.Value.ToLowerInvariant().Contains("asp:menu") Then
                                                         Dim aspxParser As Parser.ASPXParser
@@ -1729,10 +1729,10 @@ Friend Class ConvertApplications
                                         Next
                                     ElseIf menuOrientation = "Vertical" Then
                                         'conversion is needed for "Simple Vertical Menu"
-                                        For Each datalayout As Cdf.DataLayout In layout.Layout
+                                        For Each datalayout As DataLayout In layout.Layout
 
-                                            For Each rowObject As Cdf.RowControl In datalayout.Row
-                                                For Each colObject As Cdf.ColumnControl In rowObject.Cell
+                                            For Each rowObject As RowControl In datalayout.Row
+                                                For Each colObject As ColumnControl In rowObject.Cell
                                                     'Look for "asp:Menu" and change the styles
                                                     If colObject.Value.ToLowerInvariant().Contains("asp:menu") Then
                                                         'remove cell level align
@@ -1757,9 +1757,9 @@ Friend Class ConvertApplications
                                         Next
                                     End If
                                 ElseIf cdefLocal.IsSelfAttributeExisting("MenuType") AndAlso cdefLocal.GetSelfAttribute("MenuType", Nothing) = "Menu" Then
-                                    For Each datalayout As Cdf.DataLayout In layout.Layout
-                                        For Each rowObject As Cdf.RowControl In datalayout.Row
-                                            For Each colObject As Cdf.ColumnControl In rowObject.Cell
+                                    For Each datalayout As DataLayout In layout.Layout
+                                        For Each rowObject As RowControl In datalayout.Row
+                                            For Each colObject As ColumnControl In rowObject.Cell
                                                 'remove the menu container classes
                                                 Select Case colObject.GetAttributeValue("class")
                                                     ' These classes are cleared completely, not
