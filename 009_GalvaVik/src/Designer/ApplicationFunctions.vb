@@ -76,7 +76,7 @@ Partial Class ApplicationFunctions
     Friend Shared Function OpenApplicationByDirectory(ByVal appPath As String, ByVal backupDir As String, ByVal newApp As Boolean) As Boolean
         Dim sCulture As String
         Dim sUICulture As String
-        Dim currentCulture As BaseClasses.Configuration.WebConfigSettings
+        Dim currentCulture As WebConfigSettings
         Dim appName As String
         Dim bManipulatedWebConfig As Boolean = False
 

@@ -1839,7 +1839,7 @@ Friend Class ConvertApplications
                 ' ~/_layouts/Sales/Images/Arrow.gif.
                 If NewBullet.ToLowerInvariant().Contains("MLMBullet1.gif".ToLowerInvariant()) Then
                     'Remove the default bullet
-                    tag.Attributes.Remove(tag.Attributes("imageUrl"))
+                    tag.Attributes.Remove("imageUrl")
                 ElseIf NewBullet.ToLowerInvariant().StartsWith("../Images".ToLowerInvariant()) Then
                     'Change the path
                     NewBullet = NewBullet.Replace("..", "~/_layouts/" & ApplicationFunctions.GetApplicationName())
@@ -1905,22 +1905,22 @@ Friend Class ConvertApplications
                         If deviceSize <> Cdf.Constants.DeviceSizeEnum.Small Then
                             If Not tag.Attributes.Item("DynamicHorizontalOffset") Is Nothing Then
                                 Dim DynamicHorizontalOffset As Parser.Attribute = tag.Attributes.Item("DynamicHorizontalOffset")
-                                tag.Attributes.Remove(DynamicHorizontalOffset)
+                                tag.Attributes.Remove(DynamicHorizontalOffset.Key)
                             End If
 
                             If Not tag.Attributes.Item("staticdisplaylevels") Is Nothing Then
                                 Dim StaticDisplayLevels As Parser.Attribute = tag.Attributes.Item("staticdisplaylevels")
-                                tag.Attributes.Remove(StaticDisplayLevels)
+                                tag.Attributes.Remove(StaticDisplayLevels.Key)
                             End If
 
                             If Not tag.Attributes.Item("StaticSubMenuIndent") Is Nothing Then
                                 Dim StaticSubMenuIndent As Parser.Attribute = tag.Attributes.Item("StaticSubMenuIndent")
-                                tag.Attributes.Remove(StaticSubMenuIndent)
+                                tag.Attributes.Remove(StaticSubMenuIndent.Key)
                             End If
 
                             If Not tag.Attributes.Item("CssClass") Is Nothing Then
                                 Dim cssClass As Parser.Attribute = tag.Attributes.Item("CssClass")
-                                tag.Attributes.Remove(cssClass)
+                                tag.Attributes.Remove(cssClass.Key)
                             End If
 
                             ' Menus without child tags only get the attribute removals above.
