@@ -24,7 +24,7 @@ Namespace DesignerUI.PageBuilder
 
 #Region "PAGEDICTIONARY support"
 
-        Friend Function GetPageInfo() As PageInfo
+        Friend Function GetPageInfo() As Designer.PageBuilder.PageInfo
             ' Reentry guard: code run while the model is being built can call back in here, and it
             ' gets the previous model (Nothing on the first build) instead of starting a second
             ' rebuild.
@@ -51,7 +51,7 @@ Namespace DesignerUI.PageBuilder
 
                 ' The model is built in a fresh object and only assigned to _pageinfo at the end,
                 ' so a failure part way through never leaves a half-built model in the cache.
-                Dim newPageInfo As New PageInfo(FullFilePath)
+                Dim newPageInfo As New Designer.PageBuilder.PageInfo(FullFilePath)
                 Dim currentItemsList As ArrayList = LookupList()
                 'currentItemsList is list of all items on this page
                 Dim currentder As BaseItem
@@ -488,13 +488,13 @@ Namespace DesignerUI.PageBuilder
                                             casesensitive = False
                                             If Not IsNothing(compositor) Then
                                                 If compositor.IsPropertyExists("Fields") Then
-                                                    temptablefield = compositor.GetPropertyString("Fields")
+                                                    temptablefield = compositor.GetPropertyString("Fields", False, "")
                                                 End If
                                                 If compositor.IsPropertyExists("FilterOperator") Then
-                                                    searchoper = compositor.GetPropertyString("FilterOperator")
+                                                    searchoper = compositor.GetPropertyString("FilterOperator", False, "")
                                                 End If
                                                 If compositor.IsPropertyExists("CaseSensitive") Then
-                                                    Dim temp As String = compositor.GetPropertyString("CaseSensitive")
+                                                    Dim temp As String = compositor.GetPropertyString("CaseSensitive", False, "")
                                                     ' Only "true" in any letter case turns case
                                                     ' sensitivity on. Any other value leaves it off.
                                                     If temp.ToUpper(CultureInfo.InvariantCulture) = "TRUE" Then
@@ -570,7 +570,7 @@ Namespace DesignerUI.PageBuilder
                                             'I default to page if compositor is not present
                                             defaultToPage = True
                                         ElseIf compositor.IsPropertyExists("P_Button-Consumers") Then
-                                            Dim ComboValue As String = (compositor.GetPropertyString("P_Button-Consumers").ToUpper(CultureInfo.InvariantCulture))
+                                            Dim ComboValue As String = (compositor.GetPropertyString("P_Button-Consumers", False, "").ToUpper(CultureInfo.InvariantCulture))
                                             defaultToPage = Not (ComboValue = "page")
                                         End If
 
