@@ -69,23 +69,24 @@ Namespace Designer
         Private _running As Boolean
         Private WithEvents _doneTimer As New System.Windows.Forms.Timer()
 
-        ''' <summary>Regenerates the stored procedures when shown.</summary>
+        ''' <summary>Regenerates the stored procedures, whether or not the dialog is then shown.</summary>
         Friend Sub New(ByVal wait As System.Threading.AutoResetEvent)
             Me.New()
             _job = Job.RegenerateStoredProcedures
             _wait = wait
+            StartJob()
         End Sub
 
-        ''' <summary>Compiles the application when shown.</summary>
+        ''' <summary>Compiles the application, whether or not the dialog is then shown.</summary>
         Friend Sub New(ByVal closeBuildDialog As Boolean, ByVal runAfterBuild As Boolean, ByVal wait As System.Threading.AutoResetEvent)
             Me.New()
-            SetCompile(closeBuildDialog, runAfterBuild, wait)
+            StartCompile(closeBuildDialog, runAfterBuild, wait)
         End Sub
 
-        ''' <summary>Builds the application when shown.</summary>
+        ''' <summary>Builds the application, whether or not the dialog is then shown.</summary>
         Friend Sub New(ByVal closeBuildDialog As Boolean, ByVal buildAll As Boolean, ByVal generateDeploymentInstaller As Boolean, ByVal runAfterBuild As Boolean, ByVal startPageUrl As String, ByVal usePreCompilation As Boolean, ByVal wait As System.Threading.AutoResetEvent, ByVal buildCurrentPage As Boolean)
             Me.New()
-            SetBuild(closeBuildDialog, buildAll, generateDeploymentInstaller, runAfterBuild, startPageUrl, usePreCompilation, wait, buildCurrentPage)
+            StartBuild(closeBuildDialog, buildAll, generateDeploymentInstaller, runAfterBuild, startPageUrl, usePreCompilation, wait, buildCurrentPage)
         End Sub
 
         Private Sub New()
@@ -96,6 +97,9 @@ Namespace Designer
             _incrementCountCallback = AddressOf IncrementOnUIThread
             _setEnabledCallback = AddressOf EnableCancelOnUIThread
             _doneTimer.Interval = 250
+            ' The worker reports through BeginInvoke, which needs the window handle before the
+            ' dialog is shown (or when it never is).
+            CreateHandle()
         End Sub
 
         Friend ReadOnly Property BuildAll() As Boolean
@@ -123,20 +127,15 @@ Namespace Designer
             _buildCurrentPage = buildCurrentPage
         End Sub
 
-        ''' <summary>Compiles in this dialog, already open for an earlier step.</summary>
+        ''' <summary>Compiles in this dialog (also one already open for an earlier step).</summary>
         Friend Sub StartCompile(ByVal closeBuildDialog As Boolean, ByVal runAfterBuild As Boolean, ByVal wait As System.Threading.AutoResetEvent)
             SetCompile(closeBuildDialog, runAfterBuild, wait)
             StartJob()
         End Sub
 
-        ''' <summary>Builds in this dialog, already open for an earlier step.</summary>
+        ''' <summary>Builds in this dialog (also one already open for an earlier step).</summary>
         Friend Sub StartBuild(ByVal closeBuildDialog As Boolean, ByVal buildAll As Boolean, ByVal generateDeploymentInstaller As Boolean, ByVal runAfterBuild As Boolean, ByVal startPageUrl As String, ByVal usePreCompilation As Boolean, ByVal wait As System.Threading.AutoResetEvent, ByVal buildCurrentPage As Boolean)
             SetBuild(closeBuildDialog, buildAll, generateDeploymentInstaller, runAfterBuild, startPageUrl, usePreCompilation, wait, buildCurrentPage)
-            StartJob()
-        End Sub
-
-        Protected Overrides Sub OnShown(ByVal e As EventArgs)
-            MyBase.OnShown(e)
             StartJob()
         End Sub
 
