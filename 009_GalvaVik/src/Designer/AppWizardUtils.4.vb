@@ -571,9 +571,9 @@ EndLoop:
         Friend Shared Sub CreateSkinFiles(ByVal themeName As String)
             Dim imagefileSkinString As String
             Dim imageButtonSkinString As String
-            Dim contentImageSkinName As String = SharedUtils.GetApplicationCurrentStyleDirectory(themeName) & "\Images.skin"
-            Dim contentImageButtonSkinName As String = SharedUtils.GetApplicationCurrentStyleDirectory(themeName) & "\ImageButtons.skin"
-            Dim imageDirectoryPath As String = SharedUtils.GetApplicationCurrentStyleDirectory(themeName) & "\Images"
+            Dim contentImageSkinName As String = SharedUtils.GetApplicationCurrentStyleDirectory(themeName, False) & "\Images.skin"
+            Dim contentImageButtonSkinName As String = SharedUtils.GetApplicationCurrentStyleDirectory(themeName, False) & "\ImageButtons.skin"
+            Dim imageDirectoryPath As String = SharedUtils.GetApplicationCurrentStyleDirectory(themeName, False) & "\Images"
             Dim imageDirectoryInfo As New DirectoryInfo(imageDirectoryPath)
             Dim streamWriter As StreamWriter
 

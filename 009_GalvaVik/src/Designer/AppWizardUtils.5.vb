@@ -325,7 +325,7 @@ afterSettingTheme:
                 ' or color. One missing file skips the whole change.
                 Dim appStylesExist As Boolean = True
                 For Each themeOrColor As String In appThemeList
-                    Dim baseStylesFilePath As String = Path.Combine(SharedUtils.GetApplicationCurrentStyleDirectory(themeOrColor), "BaseStyles.css")
+                    Dim baseStylesFilePath As String = Path.Combine(SharedUtils.GetApplicationCurrentStyleDirectory(themeOrColor, False), "BaseStyles.css")
                     If Not File.Exists(baseStylesFilePath) Then
                         appStylesExist = False
                         Exit For

@@ -86,7 +86,7 @@ Friend Partial Class AppWizardUtils
                 End If
                 ' Both directions copy onto the same BaseStyles.css, so whichever direction was
                 ' set last decides the styles.
-                appCssCombinedFileName = Path.Combine(SharedUtils.GetApplicationCurrentStyleDirectory(color), "BaseStyles.css")
+                appCssCombinedFileName = Path.Combine(SharedUtils.GetApplicationCurrentStyleDirectory(color, False), "BaseStyles.css")
 
                 ' In test mode a missing source is not reported; only the target's write
                 ' permission is checked.
@@ -347,7 +347,7 @@ Friend Partial Class AppWizardUtils
                 If isCameleonTheme Then
                     cssFileName = SharedUtils.GetDesignThemesPath(appTheme, "") & "\Variations\" & color & "\BaseStyles.LeftToRight.css"
                 End If
-                appCssCombinedFileName = Path.Combine(SharedUtils.GetApplicationCurrentStyleDirectory(color), "BaseStyles.css")
+                appCssCombinedFileName = Path.Combine(SharedUtils.GetApplicationCurrentStyleDirectory(color, False), "BaseStyles.css")
 
                 ' As in the right-to-left branch, a missing source only throws outside test mode.
                 If Not File.Exists(cssFileName) And Not testMode Then

@@ -558,7 +558,7 @@ Partial Class ApplicationFunctions
         ' style locations.
         Dim systemStyleSheet As String = _
             System.IO.Path.Combine( _
-            SharedUtils.GetApplicationCurrentStyleDirectory(AppInfoSettings.Current.GetOptionString("Theme")), "BaseStyles.css")
+            SharedUtils.GetApplicationCurrentStyleDirectory(AppInfoSettings.Current.GetOptionString("Theme"), False), "BaseStyles.css")
         If Not IsNothing(styleContent) AndAlso styleContent <> "" AndAlso System.IO.File.Exists(systemStyleSheet) Then
 
             Dim block As String = CommonUtils.ReadTextFile(systemStyleSheet)
@@ -585,7 +585,7 @@ Partial Class ApplicationFunctions
 
         Dim systemStyleSheet As String = _
             System.IO.Path.Combine( _
-            SharedUtils.GetApplicationCurrentStyleDirectory(themename), "BaseStyles.css")
+            SharedUtils.GetApplicationCurrentStyleDirectory(themename, False), "BaseStyles.css")
         If Not IsNothing(styleContent) AndAlso styleContent <> "" AndAlso System.IO.File.Exists(systemStyleSheet) Then
 
             Dim block As String = CommonUtils.ReadTextFile(systemStyleSheet)
