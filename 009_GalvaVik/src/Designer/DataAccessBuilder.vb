@@ -134,7 +134,7 @@ Namespace Designer
             Dim queryDefinitionString As String = anotherTableDef.GetQueryDefinition
             ' Len and Trim treat Nothing as empty, so a missing or blank query definition leaves
             ' QueryDefinition as Nothing.
-            If Len(Trim(queryDefinitionString)) > 0 Then
+            If Len(Microsoft.VisualBasic.Strings.Trim(queryDefinitionString)) > 0 Then
                 QueryDefinition = Tbf.TableDefinitionRoutines.GetQueryDefinitionFromXmlStr(queryDefinitionString)
             End If
 
