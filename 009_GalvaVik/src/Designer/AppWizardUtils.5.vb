@@ -299,7 +299,7 @@ afterSettingTheme:
 
                 ' aiSettings must be non-null when creating, because it is dereferenced here
                 ' although the parameter is optional.
-                config.SetAppSetting(ApplicationSettings.ConfigurationKey.EncryptURL, CStr(aiSettings.GetOptionString(DesignerSettings.OptionEncryptURL, DesignerSettings.SectionGeneralAppOptions + "/Security")))
+                config.SetAppSetting(ApplicationSettings.ConfigurationKey.URLParametersEncrypted, CStr(aiSettings.GetOptionString(DesignerSettings.OptionEncryptURL, DesignerSettings.SectionGeneralAppOptions + "/Security")))
                 config.Save(False)
                 ' Copy the reusable components
                 CopyAndBindCommonComponents()

@@ -137,7 +137,7 @@ Namespace Designer
                 End Select
             End If
 
-            Dim distanceUnit As AppSettingsItem = webConfigFile.GetAppSetting(ApplicationSettings.ConfigurationKey.DefaultGeoDistanceUnit)
+            Dim distanceUnit As AppSettingsItem = webConfigFile.GetAppSetting(ApplicationSettings.ConfigurationKey.DefaultDistanceUnit)
             ' Only a missing or empty unit is set, so a unit stored earlier survives a culture
             ' change.
             If distanceUnit Is Nothing OrElse distanceUnit.Value = "" Then
@@ -146,7 +146,7 @@ Namespace Designer
                 If culture.EndsWith("-US") OrElse culture.EndsWith("-UK") Then
                     defaultDistanceUnit = "miles"
                 End If
-                webConfigFile.SetAppSetting(ApplicationSettings.ConfigurationKey.DefaultGeoDistanceUnit, defaultDistanceUnit)
+                webConfigFile.SetAppSetting(ApplicationSettings.ConfigurationKey.DefaultDistanceUnit, defaultDistanceUnit)
                 ' Each setting is saved as soon as it is set, so a later failure does not lose it.
                 webConfigFile.Save(False)
             End If
@@ -154,7 +154,7 @@ Namespace Designer
             ' A parse failure or an unknown culture name leaves the latitude setting untouched.
             ' The separate Try lets longitude still be processed.
             Try
-                Dim latitudeItem As AppSettingsItem = webConfigFile.GetAppSetting(ApplicationSettings.ConfigurationKey.DefaultGeoLatitude)
+                Dim latitudeItem As AppSettingsItem = webConfigFile.GetAppSetting(ApplicationSettings.ConfigurationKey.DefaultLatitude)
                 ' A value already in the configuration overrides the table, so existing
                 ' coordinates are kept and only reformatted to the chosen culture.
                 If latitudeItem IsNot Nothing AndAlso latitudeItem.Value <> "" Then
@@ -171,7 +171,7 @@ Namespace Designer
 
                     Dim latitudeDecimal As Decimal = Decimal.Parse(latitude.Trim(), usaCulture.NumberFormat)
                     latitude = latitudeDecimal.ToString(userCulture)
-                    webConfigFile.SetAppSetting(ApplicationSettings.ConfigurationKey.DefaultGeoLatitude, latitude)
+                    webConfigFile.SetAppSetting(ApplicationSettings.ConfigurationKey.DefaultLatitude, latitude)
                     webConfigFile.Save(False)
                 End If
             Catch
@@ -180,7 +180,7 @@ Namespace Designer
 
             ' Handled like latitude; a failure here leaves only the longitude setting unchanged.
             Try
-                Dim longitudeItem As AppSettingsItem = webConfigFile.GetAppSetting(ApplicationSettings.ConfigurationKey.DefaultGeoLongitude)
+                Dim longitudeItem As AppSettingsItem = webConfigFile.GetAppSetting(ApplicationSettings.ConfigurationKey.DefaultLongitude)
                 If longitudeItem IsNot Nothing AndAlso longitudeItem.Value <> "" Then
                     longitude = longitudeItem.Value
                 End If
@@ -191,7 +191,7 @@ Namespace Designer
 
                     Dim longitudeDecimal As Decimal = Decimal.Parse(longitude.Trim(), usaCulture.NumberFormat)
                     longitude = longitudeDecimal.ToString(userCulture)
-                    webConfigFile.SetAppSetting(ApplicationSettings.ConfigurationKey.DefaultGeoLongitude, longitude)
+                    webConfigFile.SetAppSetting(ApplicationSettings.ConfigurationKey.DefaultLongitude, longitude)
                     webConfigFile.Save(False)
                 End If
             Catch

@@ -272,7 +272,7 @@ Partial Friend Class ApplicationFunctions
 
 
     Friend Shared Function GetMobileStartPagePath() As String
-        Dim configureredPage As String = GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileAppStartPage)
+        Dim configureredPage As String = GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileDefaultPageUrl)
         If IsNothing(configureredPage) OrElse configureredPage = "" Then
             'Default Value
             configureredPage = "../Menu Panels/StartMobile.aspx"
@@ -303,54 +303,54 @@ Partial Friend Class ApplicationFunctions
     Friend Shared Function GetStartPage(ByVal deviceSize As Constants.DeviceSizeEnum) As String
         Select Case deviceSize
             Case Constants.DeviceSizeEnum.Small
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileAppStartPage)
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileDefaultPageUrl)
             Case Else
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.AppStartPage)
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.DefaultPageUrl)
         End Select
     End Function
 
     Friend Shared Sub SetStartPage(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pagePath As String)
         Select Case deviceSize
             Case Constants.DeviceSizeEnum.Small
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileAppStartPage, pagePath)
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileDefaultPageUrl, pagePath)
             Case Else
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.AppStartPage, pagePath)
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.DefaultPageUrl, pagePath)
         End Select
     End Sub
 
     Friend Shared Function GetSignInPage(ByVal deviceSize As Constants.DeviceSizeEnum) As String
         Select Case deviceSize
             Case Constants.DeviceSizeEnum.Small
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileSignInPage)
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileSignInPageUrl)
             Case Else
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SignInPage)
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SignInPageUrl)
         End Select
     End Function
 
     Friend Shared Sub SetSignInPage(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pagePath As String)
         Select Case deviceSize
             Case Constants.DeviceSizeEnum.Small
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileSignInPage, pagePath)
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileSignInPageUrl, pagePath)
             Case Else
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SignInPage, pagePath)
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SignInPageUrl, pagePath)
         End Select
     End Sub
 
     Friend Shared Function GetForgotUserPage(ByVal deviceSize As Constants.DeviceSizeEnum) As String
         Select Case deviceSize
             Case Constants.DeviceSizeEnum.Small
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileForgotUserPage)
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileForgotUserPageUrl)
             Case Else
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ForgotUserPage)
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ForgotUserPageUrl)
         End Select
     End Function
 
     Friend Shared Sub SetForgotUserPage(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pagePath As String)
         Select Case deviceSize
             Case Constants.DeviceSizeEnum.Small
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileForgotUserPage, pagePath)
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileForgotUserPageUrl, pagePath)
             Case Else
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ForgotUserPage, pagePath)
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ForgotUserPageUrl, pagePath)
         End Select
     End Sub
 
@@ -358,72 +358,72 @@ Partial Friend Class ApplicationFunctions
     Friend Shared Function GetSendUserInfoPage(ByVal deviceSize As Constants.DeviceSizeEnum) As String
         Select Case deviceSize
             Case Constants.DeviceSizeEnum.Small
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileResetPasswordPage)
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileSendUserInfoPageUrl)
             Case Else
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SendUserInfoPage)
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SendUserInfoPageUrl)
         End Select
     End Function
 
     Friend Shared Sub SetSendUserInfoPage(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pagePath As String)
         Select Case deviceSize
             Case Constants.DeviceSizeEnum.Small
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileResetPasswordPage, pagePath)
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileSendUserInfoPageUrl, pagePath)
             Case Else
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SendUserInfoPage, pagePath)
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SendUserInfoPageUrl, pagePath)
         End Select
     End Sub
 
     Friend Shared Function GetSignedOutPage(ByVal deviceSize As Constants.DeviceSizeEnum) As String
         Select Case deviceSize
             Case Constants.DeviceSizeEnum.Small
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileSignedOutPage)
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileSignedOutPageUrl)
             Case Else
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SignedOutPage)
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SignedOutPageUrl)
         End Select
     End Function
 
     Friend Shared Sub SetSignedOutPage(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pagePath As String)
         Select Case deviceSize
             Case Constants.DeviceSizeEnum.Small
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileSignedOutPage, pagePath)
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileSignedOutPageUrl, pagePath)
             Case Else
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SignedOutPage, pagePath)
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SignedOutPageUrl, pagePath)
         End Select
     End Sub
 
     Friend Shared Function GetErrorPage(ByVal deviceSize As Constants.DeviceSizeEnum) As String
         Select Case deviceSize
             Case Constants.DeviceSizeEnum.Small
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileErrorPage)
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileErrorPageUrl)
             Case Else
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ErrorPage)
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ErrorPageUrl)
         End Select
     End Function
 
     Friend Shared Sub SetErrorPage(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pagePath As String)
         Select Case deviceSize
             Case Constants.DeviceSizeEnum.Small
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileErrorPage, pagePath)
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileErrorPageUrl, pagePath)
             Case Else
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ErrorPage, pagePath)
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ErrorPageUrl, pagePath)
         End Select
     End Sub
 
     Friend Shared Function GetForbiddenPage(ByVal deviceSize As Constants.DeviceSizeEnum) As String
         Select Case deviceSize
             Case Constants.DeviceSizeEnum.Small
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileForbiddenPage)
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileForbiddenPageUrl)
             Case Else
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ForbiddenPage)
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ForbiddenPageUrl)
         End Select
     End Function
 
     Friend Shared Sub SetForbiddenPage(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pagePath As String)
         Select Case deviceSize
             Case Constants.DeviceSizeEnum.Small
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileForbiddenPage, pagePath)
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileForbiddenPageUrl, pagePath)
             Case Else
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ForbiddenPage, pagePath)
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ForbiddenPageUrl, pagePath)
         End Select
     End Sub
 
@@ -438,14 +438,14 @@ Partial Friend Class ApplicationFunctions
         Dim appSetting As AppSettingsItem = settings.GetAppSetting(key)
         If Not IsNothing(appSetting) AndAlso appSetting.Value.Length > 0 Then
             configuredPage = appSetting.Value.Trim()
-        ElseIf key = ApplicationSettings.ConfigurationKey.AppStartPage Then
-            Dim startPage As AppSettingsItem = settings.GetAppSetting(ApplicationSettings.ConfigurationKey.MobileAppStartPage)
+        ElseIf key = ApplicationSettings.ConfigurationKey.DefaultPageUrl Then
+            Dim startPage As AppSettingsItem = settings.GetAppSetting(ApplicationSettings.ConfigurationKey.MobileDefaultPageUrl)
             If Not IsNothing(startPage) AndAlso startPage.Value.Length > 0 Then
                 configuredPage = Nothing
             Else
                 configuredPage = "Shared/Default.aspx"
             End If
-        ElseIf key = ApplicationSettings.ConfigurationKey.MobileAppStartPage Then
+        ElseIf key = ApplicationSettings.ConfigurationKey.MobileDefaultPageUrl Then
             configuredPage = Nothing
         End If
         ' The emptiness test above runs before Trim, so a value made only of spaces trims to ""
@@ -501,11 +501,11 @@ Partial Friend Class ApplicationFunctions
 
     Friend Shared Sub SetURLEncrypted(ByVal value As String)
         Dim settings As New WebConfigSettings(False)
-        Dim appSetting As AppSettingsItem = settings.GetAppSetting(ApplicationSettings.ConfigurationKey.URLEncryption)
+        Dim appSetting As AppSettingsItem = settings.GetAppSetting(ApplicationSettings.ConfigurationKey.URLParametersEncrypted)
         ' The setting is changed only if the key already exists in web.config. A missing key is
         ' never added.
         If Not IsNothing(appSetting) Then
-            settings.SetAppSetting(ApplicationSettings.ConfigurationKey.URLEncryption, value)
+            settings.SetAppSetting(ApplicationSettings.ConfigurationKey.URLParametersEncrypted, value)
             settings.Save(False)
         End If
 	End Sub
@@ -520,7 +520,7 @@ Partial Friend Class ApplicationFunctions
 
 	Friend Shared Function GetUrlPrefix() As String
 		Dim settings As New WebConfigSettings(False)
-		Dim appSetting As AppSettingsItem = settings.GetAppSetting(ApplicationSettings.ConfigurationKey.UrlPrefix.ToString())
+		Dim appSetting As AppSettingsItem = settings.GetAppSetting("UrlPrefix")
 		If Not IsNothing(appSetting) Then
 			Dim urlPrefix As String = appSetting.Value.Trim()
 			If urlPrefix.StartsWith("http://") Or urlPrefix.StartsWith("https://") Then

@@ -516,7 +516,7 @@ Namespace Designer
             Dim userTable As AppSettingsItem
             ' Check the security of the application.
             Dim webConfig As WebConfigSettings = New WebConfigSettings(False)
-            userTable = webConfig.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.UserTable.ToString)
+            userTable = webConfig.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.UserIdentityTable.ToString)
             If IsNothing(userTable) Then
                 Return False
             End If
@@ -535,7 +535,7 @@ Namespace Designer
 
             webConfig = New WebConfigSettings(False)
             authenticationType = webConfig.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.AuthenticationType)
-            userTable = webConfig.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.UserTable.ToString)
+            userTable = webConfig.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.UserIdentityTable.ToString)
 
             ' With neither setting present, security is off. Only an authentication type of "None"
             ' turns it off otherwise. A user table with no authentication type counts as secured.

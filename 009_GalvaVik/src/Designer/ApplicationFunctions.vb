@@ -278,7 +278,7 @@ Partial Class ApplicationFunctions
         ' or "None" refuses the open.
         If LicenseManager.IsTrial Then
             If Not LicenseFeatures.IsFreeUsingSampleDB Then
-                Dim appSetting As AppSettingsItem = currentCulture.GetAppSetting(ApplicationSettings.ConfigurationKey.AUTHENTICATE)
+                Dim appSetting As AppSettingsItem = currentCulture.GetAppSetting(ApplicationSettings.ConfigurationKey.AuthenticationType)
                 If Not appSetting Is Nothing AndAlso Not appSetting.Value.Trim = "" AndAlso Not appSetting.Value = "None" Then
                     Dim msg As String = "Application security is not available in Trial Edition."
                     Throw New Exception(msg)

@@ -703,14 +703,14 @@ Namespace Designer
                     Dim webconfigFile As String = SharedUtils.GetApplicationPath("", "Web.config", "")
                     Dim editor As New AppSettingsEditor(webconfigFile)
 
-                    Dim userNameItem As AppSettingsItem = editor.Item(ApplicationSettings.ConfigurationKey.UserTableRecordTypeName.ToString)
+                    Dim userNameItem As AppSettingsItem = editor.Item("UserTableRecordTypeName")
 
                     If Not IsNothing(userNameItem) Then
                         editor.Remove(userNameItem)
                     End If
 
                     Dim userValue As String = NamingPolicy.GetTableAccessTypeName(Table.Name)
-                    editor.Add(ApplicationSettings.ConfigurationKey.UserTableRecordTypeName.ToString, userValue)
+                    editor.Add("UserTableRecordTypeName", userValue)
                     editor.Save()
                 End If
 

@@ -102,9 +102,9 @@ Partial Friend Class EmailServerSetup
         webConfigXml.SetEmailSettingsElement("smtp", smtpElement)
 
         If (chbxSSL.Checked = True) Then
-            webConfigXml.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.EMAIL_ENABLE_SSL, "true")
+            webConfigXml.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SmtpSSLEnabled, "true")
         Else
-            webConfigXml.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.EMAIL_ENABLE_SSL, "false")
+            webConfigXml.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SmtpSSLEnabled, "false")
         End If
 
 
@@ -150,7 +150,7 @@ Partial Friend Class EmailServerSetup
         Me.txtPortNumber.Text = GetAttributeValueByName("port", networkElement)
         ' The SSL flag is stored in appSettings, not on the network element. Only "true", in any
         ' case, checks the box.
-        Dim appSetting As AppSettingsItem = webConfigXml.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.EMAIL_ENABLE_SSL)
+        Dim appSetting As AppSettingsItem = webConfigXml.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SmtpSSLEnabled)
         If IsNothing(appSetting) Then
             chbxSSL.Checked = False
         ElseIf (appSetting.Value.Equals("true", StringComparison.InvariantCultureIgnoreCase)) Then
