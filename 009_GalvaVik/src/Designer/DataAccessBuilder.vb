@@ -2605,7 +2605,7 @@ Namespace Designer
         Private Function GetAdapterBaseClassName() As String
             Dim template As String = ""
             Select Case TableDef.Connection.TypeOfServer
-                Case BaseClasses.Configuration.DatabaseConnection.ServerType.OLEDB
+                Case BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS
                     template = ("DynamicAccessAdapter")
                 Case BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER, BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER_CE, BaseClasses.Configuration.DatabaseConnection.ServerType.MySQL
                     If (Me.TableDef.Connection.ShouldGenerateStoreProcedures(AddressOf ApplicationFunctions.ShouldGenerateStoredProcedures)) Then
