@@ -46,7 +46,7 @@ Partial Class MigrationUtils
             FrameworkVersion = "\bin"
             ' Frameworks 2.0 and 3.0 keep the application resx files in App_GlobalResources. Every
             ' other version reads them from bin.
-            If version = DesignerSettings.WhichFrameworkVersion.Framework20 OrElse version = DesignerSettings.WhichFrameworkVersion.Framework30 Then
+            If version = DesignerSettings.WhichFrameworkVersion.v2_0 OrElse version = DesignerSettings.WhichFrameworkVersion.v3_5 Then
                 'In .Net 2.0 resx files located in App_GlobalResources
                 FrameworkVersion = "\App_GlobalResources"
             End If
@@ -194,19 +194,19 @@ Partial Class MigrationUtils
             ShowMigrationMessage("Web.config is not accessable.")
         End If
 
-        Dim signInTemplate As String = ApplicationFunctions.GetConfiguredPageUrl(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SignInURL)
-        Dim signOutTemplate As String = ApplicationFunctions.GetConfiguredPageUrl(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SignOutFilename)
+        Dim signInTemplate As String = ApplicationFunctions.GetConfiguredPageUrl(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SignInTemplate)
+        Dim signOutTemplate As String = ApplicationFunctions.GetConfiguredPageUrl(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SignOutTemplate)
 
         ' A setting is deleted only when a page URL is configured for it. Otherwise the config is
         ' left as it is.
         If signInTemplate IsNot Nothing Then
             'update web.config, remove the setting SignIn Template
-            webConfig.DeleteAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SignInURL.ToString)
+            webConfig.DeleteAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SignInTemplate.ToString)
         End If
 
         If signOutTemplate IsNot Nothing Then
             'update web.config, remove the setting Signout Template
-            webConfig.DeleteAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SignOutFilename.ToString)
+            webConfig.DeleteAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SignOutTemplate.ToString)
         End If
 
         ' In test mode the config is never saved. It is only checked for write access, and a file

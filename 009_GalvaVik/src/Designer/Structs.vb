@@ -143,7 +143,7 @@ Namespace Designer
 			Dim appID As String
 			Dim appName As String
 			Dim appVirtualDirectory As String
-			Dim appNode As Xml.XmlElement
+			Dim appNode As System.Xml.XmlElement
 
 			Dim appInfoDoc As New System.Xml.XmlDocument()
 			' Without a resolver, DTDs and external entities referenced by AppInfo.xml are not
@@ -221,7 +221,7 @@ Namespace Designer
 								Dim roleTableName As String = tableName
 								'update app info setting "Roles Table" with the found roles table
 								If roleTableName <> "" Then
-									AppInfoSettings.Current.SetOptionValue("RolesTable", roleTableName, Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+									AppInfoSettings.Current.SetOptionValue("RolesTable", roleTableName, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 								End If
 								rolesTableExists = True
 							End If
