@@ -316,11 +316,11 @@ Partial Friend Class PageBuilderBaseWizardStep
         Select Case calculation
             Case Cdf.Generated.SQLOperationType.AVERAGE
                 Return "Average of"
-            Case Cdf.Generated.SQLOperationType.COUNT
+            Case Cdf.Generated.SQLOperationType.CountOf
                 Return "Count of Records"
-            Case Cdf.Generated.SQLOperationType.MAX
+            Case Cdf.Generated.SQLOperationType.Maximum
                 Return "Maximum of"
-            Case Cdf.Generated.SQLOperationType.MIN
+            Case Cdf.Generated.SQLOperationType.Minimum
                 Return "Minimum of"
             Case Cdf.Generated.SQLOperationType.NONE
                 Return ""
@@ -338,11 +338,11 @@ Partial Friend Class PageBuilderBaseWizardStep
         If calculationString = "Average of" Then
             Return Cdf.Generated.SQLOperationType.AVERAGE
         ElseIf calculationString = "Count of Records" Then
-            Return Cdf.Generated.SQLOperationType.COUNT
+            Return Cdf.Generated.SQLOperationType.CountOf
         ElseIf calculationString = "Maximum of" Then
-            Return Cdf.Generated.SQLOperationType.MAX
+            Return Cdf.Generated.SQLOperationType.Maximum
         ElseIf calculationString = "Minimum of" Then
-            Return Cdf.Generated.SQLOperationType.MIN
+            Return Cdf.Generated.SQLOperationType.Minimum
         ElseIf calculationString = "Sum of" Then
             Return Cdf.Generated.SQLOperationType.SUM
         Else

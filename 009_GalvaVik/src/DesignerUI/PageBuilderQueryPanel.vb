@@ -95,13 +95,13 @@ Partial Class PageBuilderQueryPanel
     Friend WithEvents Label2 As System.Windows.Forms.Label
     Friend WithEvents Label1 As System.Windows.Forms.Label
     Private enableProximityButton As Boolean = True
-    Private _currentBindingContext As BindingType
+    Private _currentBindingContext As QueryPanel.BindingType
     Private components As System.ComponentModel.IContainer
     Private _whereClauseTables As System.Collections.Hashtable
     Private _tables As System.Collections.ArrayList
 
-    Public Event ButtonAdded As ButtonAddedEventHandler
-    Public Event ButtonListCleared As ButtonListClearedEventHandler
+    Public Event ButtonAdded(ByVal sender As Object, ByVal e As EventArgs)
+    Public Event ButtonListCleared(ByVal sender As Object, ByVal e As EventArgs)
 
     Friend Property FKClausesAdded() As Boolean
         Get
@@ -112,11 +112,11 @@ Partial Class PageBuilderQueryPanel
         End Set
     End Property
 
-    Friend Property CurrentBindingContext() As BindingType
+    Friend Property CurrentBindingContext() As QueryPanel.BindingType
         Get
             Return _currentBindingContext
         End Get
-        Set(ByVal value As BindingType)
+        Set(ByVal value As QueryPanel.BindingType)
             _currentBindingContext = value
         End Set
     End Property

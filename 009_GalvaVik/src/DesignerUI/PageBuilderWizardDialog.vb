@@ -7,6 +7,7 @@ Imports GalvaVik.Designer.Cdf.Generated
 Imports GalvaVik.Designer.Cdf.ComponentDefinitionTypes
 
 Imports GalvaVik.Designer.SchemaManagement
+Imports ComponentDefinition = GalvaVik.Designer.Cdf.ComponentDefinition
 Imports OpenFileDialog = GalvaVik.Designer.OpenFileDialog
 Imports SaveFileDialog = GalvaVik.Designer.SaveFileDialog
 Imports BaseClasses.Utils
@@ -818,7 +819,7 @@ Namespace DesignerUI
 
 #End Region
 
-		Friend Function FindColumnDef(ByVal tableName As String, ByVal columnName As String, ByRef colList As ArrayList, Optional ByVal calculation As SQLOperationType = SQLOperationType.Value) As AliasColumnDefinition
+		Friend Function FindColumnDef(ByVal tableName As String, ByVal columnName As String, ByRef colList As ArrayList, Optional ByVal calculation As SQLOperationType = SQLOperationType.None) As AliasColumnDefinition
 			Dim retVal As AliasColumnDefinition
 			For Each retVal In colList
 				If retVal.TableAliasName <> "" AndAlso BaseClasses.Utils.StringUtils.InvariantLCase(retVal.TableAliasName) = BaseClasses.Utils.StringUtils.InvariantLCase(tableName) Then
@@ -826,7 +827,7 @@ Namespace DesignerUI
 					GoTo nextcol
 				End If
 				If retVal.Calculation = calculation Then
-					If (retVal.Calculation = SQLOperationType.Unnamed _
+					If (retVal.Calculation = SQLOperationType.None _
 					OrElse BaseClasses.Utils.StringUtils.InvariantLCase(columnName) = BaseClasses.Utils.StringUtils.InvariantLCase(retVal.UniqueName)) Then
 						Return retVal
 					End If
@@ -836,7 +837,7 @@ nextcol:
 			Return Nothing
 		End Function
 
-		Friend Function FindColumnDef2(ByVal tableName As String, ByVal tableAlias As String, ByVal columnName As String, ByVal columnAliasName As String, ByRef colList As ArrayList, Optional ByVal calculation As SQLOperationType = SQLOperationType.Value) As AliasColumnDefinition
+		Friend Function FindColumnDef2(ByVal tableName As String, ByVal tableAlias As String, ByVal columnName As String, ByVal columnAliasName As String, ByRef colList As ArrayList, Optional ByVal calculation As SQLOperationType = SQLOperationType.None) As AliasColumnDefinition
 			Dim retVal As AliasColumnDefinition
 			Dim aliasName As String = tableAlias
 			If tableName = tableAlias Then
@@ -846,7 +847,7 @@ nextcol:
 			For Each retVal In colList
 				If BaseClasses.Utils.StringUtils.InvariantLCase(retVal.TableDef.TableName) = BaseClasses.Utils.StringUtils.InvariantLCase(tableName) _
 					AndAlso retVal.Calculation = calculation Then
-					If (retVal.Calculation = SQLOperationType.Unnamed _
+					If (retVal.Calculation = SQLOperationType.None _
 					OrElse BaseClasses.Utils.StringUtils.InvariantLCase(aliasName + "." + columnName) = BaseClasses.Utils.StringUtils.InvariantLCase(retVal.UniqueName)) Then
 						Return retVal
 					End If
@@ -856,7 +857,7 @@ nextcol:
 			For Each retVal In colList
 				If retVal.TableAliasName <> "" AndAlso BaseClasses.Utils.StringUtils.InvariantLCase(retVal.TableAliasName) = BaseClasses.Utils.StringUtils.InvariantLCase(aliasName) _
 					AndAlso retVal.Calculation = calculation Then
-					If (retVal.Calculation = SQLOperationType.Unnamed _
+					If (retVal.Calculation = SQLOperationType.None _
 					OrElse BaseClasses.Utils.StringUtils.InvariantLCase(columnName) = BaseClasses.Utils.StringUtils.InvariantLCase(retVal.DisplayName)) Then
 						Return retVal
 					End If
@@ -866,7 +867,7 @@ nextcol:
 			For Each retVal In colList
 				If retVal.TableAliasName <> "" AndAlso BaseClasses.Utils.StringUtils.InvariantLCase(retVal.TableAliasName) = BaseClasses.Utils.StringUtils.InvariantLCase(tableAlias) _
 					AndAlso retVal.Calculation = calculation Then
-					If (retVal.Calculation = SQLOperationType.Unnamed _
+					If (retVal.Calculation = SQLOperationType.None _
 					OrElse BaseClasses.Utils.StringUtils.InvariantLCase(columnName) = BaseClasses.Utils.StringUtils.InvariantLCase(retVal.TableAliasName & "." & retVal.DisplayName)) Then
 						Return retVal
 					End If
@@ -874,11 +875,11 @@ nextcol:
 			Next
 
 			If (_currentWizardType <> WizardType.CustomQueryWizard) Then
-				If (Not MultipleTablesUsed() OrElse calculation <> SQLOperationType.Value) Then
+				If (Not MultipleTablesUsed() OrElse calculation <> SQLOperationType.None) Then
 					For Each retVal In colList
 						If retVal.TableDef.TableName <> "" AndAlso BaseClasses.Utils.StringUtils.InvariantLCase(retVal.TableDef.TableName) = BaseClasses.Utils.StringUtils.InvariantLCase(tableName) _
 							AndAlso retVal.Calculation = calculation Then
-						   If (retVal.Calculation = SQLOperationType.Unnamed _
+						   If (retVal.Calculation = SQLOperationType.None _
 						   OrElse BaseClasses.Utils.StringUtils.InvariantLCase(tableName & "." & columnName) = BaseClasses.Utils.StringUtils.InvariantLCase(retVal.TableDef.TableName & "." & retVal.DisplayName)) Then
 								Return retVal
 						   End If
@@ -891,7 +892,7 @@ nextcol:
 				For Each retVal In colList
 					If retVal.TableDef.TableName <> "" AndAlso BaseClasses.Utils.StringUtils.InvariantLCase(retVal.TableDef.TableName) = BaseClasses.Utils.StringUtils.InvariantLCase(tableAlias) _
 						AndAlso retVal.Calculation = calculation Then
-						If (retVal.Calculation = SQLOperationType.Unnamed _
+						If (retVal.Calculation = SQLOperationType.None _
 						 OrElse BaseClasses.Utils.StringUtils.InvariantLCase(tableAlias + "." + columnName) = BaseClasses.Utils.StringUtils.InvariantLCase(retVal.TableDef.TableName & "." & retVal.DisplayName)) Then
 							Return retVal
 						End If
@@ -1109,7 +1110,7 @@ nextcol:
 			Return True
 		End Function
 
-		Friend Sub InsertColumnDef(ByVal tableDef As XmlTableDefinition, ByVal columnName As String, Optional ByVal aliasName As String = "", Optional ByVal index As Integer = -1, Optional ByVal calculation As SQLOperationType = SQLOperationType.Value)
+		Friend Sub InsertColumnDef(ByVal tableDef As XmlTableDefinition, ByVal columnName As String, Optional ByVal aliasName As String = "", Optional ByVal index As Integer = -1, Optional ByVal calculation As SQLOperationType = SQLOperationType.None)
 			Dim columnalias As AliasColumnDefinition
 			If Not IsNothing(tableDef) AndAlso Not IsNothing(columnName) AndAlso Not tableDef Is Nothing Then
 				Dim columnDef As ColumnDefinition = tableDef.GetColumnByAnyName(columnName)
@@ -1130,8 +1131,8 @@ nextcol:
 			End If
 		End Sub
 
-		Friend Function InsertColumnDef(ByVal tableName As String, ByVal columnName As String, Optional ByVal aliasName As String = "", Optional ByVal index As Integer = -1, Optional ByVal calculation As SQLOperationType = SQLOperationType.Value, Optional ByVal tableAliasName As String = "") As AliasColumnDefinition
-			If Not calculation = SQLOperationType.Unnamed Then
+		Friend Function InsertColumnDef(ByVal tableName As String, ByVal columnName As String, Optional ByVal aliasName As String = "", Optional ByVal index As Integer = -1, Optional ByVal calculation As SQLOperationType = SQLOperationType.None, Optional ByVal tableAliasName As String = "") As AliasColumnDefinition
+			If Not calculation = SQLOperationType.None Then
 				If IsNothing(tableName) OrElse IsNothing(columnName) Then
 					Return Nothing
 				End If
@@ -1145,7 +1146,7 @@ nextcol:
 			Dim tableDef As XmlTableDefinition = PageBuilderBaseWizardStep.GetLinkedOrUnlinkedTableDef(tableName, CurrentDBConnection)
 			If Not tableDef Is Nothing Then
 
-				If calculation = SQLOperationType.Unnamed Then
+				If calculation = SQLOperationType.None Then
 					columnName = tableDef.GetColumns(0).UniqueName
 				ElseIf (tableDef.Type = Designer.Definition.TABLETYPES.VIRTUAL AndAlso Not tableAliasName = "" AndAlso Not tableAliasName = columnName AndAlso Not columnName.StartsWith(tableAliasName + ".")) Then
 					columnName = tableAliasName + "." + columnName
@@ -1201,7 +1202,7 @@ nextcol:
 			Dim tableFieldAlias As String = ""
 			fieldName = ""
 			fieldAlias = ""
-			operation = SQLOperationType.Value
+			operation = SQLOperationType.None
 			PageBuilderBaseWizardStep.ParseFieldIdentifier(tableField, tableAlias, tableName, tableFieldAlias, fieldName, fieldAlias, operation)
 			If tableName <> "" AndAlso fieldName <> "" Then
 				RemoveColumnDef(tableName, fieldName, operation)

@@ -80,7 +80,7 @@ Class PageButtonsTab
                             For Each rtsCAG As Cdf.ComponentAttributeGroup In RTSCAGs
                                 ' Every compositor is converted in mobile mode, but only the last
                                 ' one is kept and listed.
-                                If designSize = Cdf.Constants.DeviceSizeEnum.MOBILE Then PageCreator.ConvertToMobileThemeButton(rtsCAG)
+                                If designSize = Cdf.Constants.DeviceSizeEnum.Small Then PageCreator.ConvertToMobileThemeButton(rtsCAG)
                                 designTimeCAG = rtsCAG
                             Next
 
@@ -137,7 +137,7 @@ Class PageButtonsTab
         'Now if user wants to show or hide save button in certain condition in Mobile mode, they need to set VisibleFormula property instead of InsideControl property.
         'Generated code sets InsideControl property in Mobile mode, so it was impossible for user to use VisibleFormula property.
         'In Desktop mode generated code does not set InsideControl for Save button. We Drop EditButton object only in View page, so it still sets InsideControl value.
-        If Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DeviceSize() = Cdf.Constants.DeviceSizeEnum.MOBILE Then
+        If Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DeviceSize() = Cdf.Constants.DeviceSizeEnum.Small Then
             ' StartsWith is used so that renamed copies such as EditButton1 still match.
             If cag.Name.StartsWith("EditButton") Then
                 cag.CreateOrUpdateAttribute("InsideControl", Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.CurrentDataLayout.PanelControlName)

@@ -58,7 +58,7 @@ Namespace DesignerUI
 
             ' Phone pages keep only the New and row view buttons. Every other button is hidden and
             ' the method returns here, so it gets no RedirectURL and no popup properties below.
-            If deviceSize = DeviceSizeEnum.Phone AndAlso Not (New List(Of System.Enum) From {ButtonActionName.NewButton, ButtonActionName.RowViewButton}).Contains(btnCtrl.ButtonActionType) Then
+            If deviceSize = DeviceSizeEnum.Small AndAlso Not (New List(Of System.Enum) From {ButtonActionName.NewButton, ButtonActionName.RowViewButton}).Contains(btnCtrl.ButtonActionType) Then
                 btnCtrl.IsShown = False
                 Exit Sub
             End If
@@ -68,8 +68,8 @@ Namespace DesignerUI
                     ' A saved page option, when present, replaces the prototype's setting but is
                     ' still combined with the table permission. It is always read under the
                     ' Browser device size, so phone pages use the same saved settings.
-                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("NewButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser)) Then
-                        btnCtrl.IsShown = (TableDef.CanCreateRecords And AppInfoSettings.Current.GetPageOptionValue("NewButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser))
+                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("NewButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large)) Then
+                        btnCtrl.IsShown = (TableDef.CanCreateRecords And AppInfoSettings.Current.GetPageOptionValue("NewButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large))
                     End If
                     If btnCtrl.IsShown Then
                         ' Only the New button passes the queries, parent fields and itemtemp. All
@@ -78,29 +78,29 @@ Namespace DesignerUI
                     End If
                 Case ButtonActionName.AddButton
                     btnCtrl.IsShown = (TableDef.CanCreateRecords And btnPrototype.IsShown)
-                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("AddButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser)) Then
-                        btnCtrl.IsShown = (TableDef.CanCreateRecords And AppInfoSettings.Current.GetPageOptionValue("AddButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser))
+                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("AddButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large)) Then
+                        btnCtrl.IsShown = (TableDef.CanCreateRecords And AppInfoSettings.Current.GetPageOptionValue("AddButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large))
                     End If
                 Case ButtonActionName.EditButton
                     btnCtrl.IsShown = (TableDef.CanEditRecords And btnPrototype.IsShown)
-                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("EditButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser)) Then
-                        btnCtrl.IsShown = (TableDef.CanEditRecords And AppInfoSettings.Current.GetPageOptionValue("EditButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser))
+                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("EditButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large)) Then
+                        btnCtrl.IsShown = (TableDef.CanEditRecords And AppInfoSettings.Current.GetPageOptionValue("EditButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large))
                     End If
                     If btnCtrl.IsShown Then
                         btnCtrl.RedirectURL = GetRedirectURL(TableDef.TableName, "Edit", deviceSize, False, Nothing, Nothing, False, Nothing)
                     End If
                 Case ButtonActionName.CopyButton
                     btnCtrl.IsShown = (TableDef.CanEditRecords And TableDef.CanCreateRecords And btnPrototype.IsShown And LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.QuickButtons))
-                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("CopyButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser)) Then
-                        btnCtrl.IsShown = (TableDef.CanEditRecords And TableDef.CanCreateRecords And LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.QuickButtons)) And AppInfoSettings.Current.GetPageOptionValue("CopyButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser)
+                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("CopyButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large)) Then
+                        btnCtrl.IsShown = (TableDef.CanEditRecords And TableDef.CanCreateRecords And LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.QuickButtons)) And AppInfoSettings.Current.GetPageOptionValue("CopyButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large)
                     End If
                     If btnCtrl.IsShown Then
                         btnCtrl.RedirectURL = GetRedirectURL(TableDef.TableName, "Copy", deviceSize, False, Nothing, Nothing, False, Nothing)
                     End If
                 Case ButtonActionName.ImportButton
                     btnCtrl.IsShown = (btnPrototype.IsShown And LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.Import))
-                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("ImportButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser)) Then
-                        btnCtrl.IsShown = (LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.Import) And AppInfoSettings.Current.GetPageOptionValue("ImportButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser) And TableDef.CanCreateRecords)
+                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("ImportButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large)) Then
+                        btnCtrl.IsShown = (LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.Import) And AppInfoSettings.Current.GetPageOptionValue("ImportButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large) And TableDef.CanCreateRecords)
                     End If
                     If btnCtrl.IsShown Then
                         btnCtrl.RedirectURL = GetRedirectURL(TableDef.TableName, "Import", deviceSize, False, Nothing, Nothing, False, Nothing)
@@ -109,80 +109,80 @@ Namespace DesignerUI
                     ' Virtual tables never get a Delete button, even when the saved option turns
                     ' it on.
                     btnCtrl.IsShown = (TableDef.CanDeleteRecords And btnPrototype.IsShown And Not (TableDef.Type = TABLETYPES.VIRTUAL))
-                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("DeleteButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser)) Then
-                        btnCtrl.IsShown = ((TableDef.CanDeleteRecords And AppInfoSettings.Current.GetPageOptionValue("DeleteButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser)) And Not (TableDef.Type = TABLETYPES.VIRTUAL))
+                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("DeleteButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large)) Then
+                        btnCtrl.IsShown = ((TableDef.CanDeleteRecords And AppInfoSettings.Current.GetPageOptionValue("DeleteButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large)) And Not (TableDef.Type = TABLETYPES.VIRTUAL))
                     End If
                 Case ButtonActionName.PDFButton
                     btnCtrl.IsShown = (btnPrototype.IsShown And LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.Reporting))
-                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("PDFButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser)) Then
-                        btnCtrl.IsShown = (LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.Reporting) And AppInfoSettings.Current.GetPageOptionValue("PDFButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser))
+                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("PDFButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large)) Then
+                        btnCtrl.IsShown = (LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.Reporting) And AppInfoSettings.Current.GetPageOptionValue("PDFButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large))
                     End If
                 Case ButtonActionName.WordButton
                     btnCtrl.IsShown = (btnPrototype.IsShown And LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.Reporting))
-                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("WordButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser)) Then
-                        btnCtrl.IsShown = (LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.Reporting) And AppInfoSettings.Current.GetPageOptionValue("WordButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser))
+                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("WordButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large)) Then
+                        btnCtrl.IsShown = (LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.Reporting) And AppInfoSettings.Current.GetPageOptionValue("WordButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large))
                     End If
                 Case ButtonActionName.ExportExcelButton
                     btnCtrl.IsShown = (btnPrototype.IsShown And LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.Reporting))
-                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("ExportExcelButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser)) Then
-                        btnCtrl.IsShown = (LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.Reporting) And AppInfoSettings.Current.GetPageOptionValue("ExportExcelButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser))
+                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("ExportExcelButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large)) Then
+                        btnCtrl.IsShown = (LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.Reporting) And AppInfoSettings.Current.GetPageOptionValue("ExportExcelButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large))
                     End If
                 Case ButtonActionName.ExportCSVButton
                     btnCtrl.IsShown = (btnPrototype.IsShown And LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.Export))
                     ' The saved setting for the CSV button is stored under the key "ExportButton".
-                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("ExportButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser)) Then
-                        btnCtrl.IsShown = (LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.Export) And AppInfoSettings.Current.GetPageOptionValue("ExportButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser))
+                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("ExportButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large)) Then
+                        btnCtrl.IsShown = (LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.Export) And AppInfoSettings.Current.GetPageOptionValue("ExportButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large))
                     End If
                 Case ButtonActionName.RefreshButton
                     btnCtrl.IsShown = (btnPrototype.IsShown And LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.RefreshButton))
-                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("RefreshButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser)) Then
-                        btnCtrl.IsShown = (LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.RefreshButton) And AppInfoSettings.Current.GetPageOptionValue("RefreshButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser))
+                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("RefreshButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large)) Then
+                        btnCtrl.IsShown = (LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.RefreshButton) And AppInfoSettings.Current.GetPageOptionValue("RefreshButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large))
                     End If
                 Case ButtonActionName.ResetButton
                     ' Reset is tied to the RefreshButton license feature, the same as Refresh.
                     btnCtrl.IsShown = (btnPrototype.IsShown And LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.RefreshButton))
-                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("ResetButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser)) Then
-                        btnCtrl.IsShown = (LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.RefreshButton) And AppInfoSettings.Current.GetPageOptionValue("ResetButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser))
+                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("ResetButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large)) Then
+                        btnCtrl.IsShown = (LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.RefreshButton) And AppInfoSettings.Current.GetPageOptionValue("ResetButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large))
                     End If
                 Case ButtonActionName.SaveButton
                     ' Save has no permission or license check; only the prototype or the saved
                     ' option decides it.
                     btnCtrl.IsShown = (btnPrototype.IsShown)
-                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("SaveButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser)) Then
-                        btnCtrl.IsShown = (AppInfoSettings.Current.GetPageOptionValue("SaveButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Browser))
+                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("SaveButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large)) Then
+                        btnCtrl.IsShown = (AppInfoSettings.Current.GetPageOptionValue("SaveButton", AppInfoTableButtonOptionGroup, DeviceSizeEnum.Large))
                     End If
                 Case ButtonActionName.RowViewButton
                     btnCtrl.IsShown = (TableDef.CanViewRecords And btnPrototype.IsShown)
                     ' Row buttons read their saved options from the "/TableRowButtons" group, not
                     ' "/TableButtons".
-                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("RowViewButton", AppInfoTableRowButtonOptionGroup, DeviceSizeEnum.Browser)) Then
-                        btnCtrl.IsShown = (TableDef.CanViewRecords And AppInfoSettings.Current.GetPageOptionValue("RowViewButton", AppInfoTableRowButtonOptionGroup, DeviceSizeEnum.Browser))
+                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("RowViewButton", AppInfoTableRowButtonOptionGroup, DeviceSizeEnum.Large)) Then
+                        btnCtrl.IsShown = (TableDef.CanViewRecords And AppInfoSettings.Current.GetPageOptionValue("RowViewButton", AppInfoTableRowButtonOptionGroup, DeviceSizeEnum.Large))
                     End If
                     If btnCtrl.IsShown Then
                         btnCtrl.RedirectURL = GetRedirectURL(TableDef.TableName, "Show", deviceSize, False, Nothing, Nothing, False, Nothing)
                     End If
                 Case ButtonActionName.RowEditButton
                     btnCtrl.IsShown = (TableDef.CanEditRecords And btnPrototype.IsShown)
-                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("RowEditButton", AppInfoTableRowButtonOptionGroup, DeviceSizeEnum.Browser)) Then
-                        btnCtrl.IsShown = (TableDef.CanEditRecords And AppInfoSettings.Current.GetPageOptionValue("RowEditButton", AppInfoTableRowButtonOptionGroup, DeviceSizeEnum.Browser))
+                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("RowEditButton", AppInfoTableRowButtonOptionGroup, DeviceSizeEnum.Large)) Then
+                        btnCtrl.IsShown = (TableDef.CanEditRecords And AppInfoSettings.Current.GetPageOptionValue("RowEditButton", AppInfoTableRowButtonOptionGroup, DeviceSizeEnum.Large))
                     End If
                     If btnCtrl.IsShown Then
                         btnCtrl.RedirectURL = GetRedirectURL(TableDef.TableName, "Edit", deviceSize, False, Nothing, Nothing, False, Nothing)
                     End If
                 Case ButtonActionName.RowCopyButton
                     btnCtrl.IsShown = (TableDef.CanEditRecords And TableDef.CanCreateRecords And btnPrototype.IsShown And LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.QuickButtons))
-                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("RowCopyButton", AppInfoTableRowButtonOptionGroup, DeviceSizeEnum.Browser)) Then
-                        btnCtrl.IsShown = (TableDef.CanEditRecords And TableDef.CanCreateRecords And LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.QuickButtons)) And AppInfoSettings.Current.GetPageOptionValue("RowCopyButton", AppInfoTableRowButtonOptionGroup, DeviceSizeEnum.Browser)
+                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("RowCopyButton", AppInfoTableRowButtonOptionGroup, DeviceSizeEnum.Large)) Then
+                        btnCtrl.IsShown = (TableDef.CanEditRecords And TableDef.CanCreateRecords And LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.QuickButtons)) And AppInfoSettings.Current.GetPageOptionValue("RowCopyButton", AppInfoTableRowButtonOptionGroup, DeviceSizeEnum.Large)
                     End If
                     If btnCtrl.IsShown Then
                         btnCtrl.RedirectURL = GetRedirectURL(TableDef.TableName, "Copy", deviceSize, False, Nothing, Nothing, False, Nothing)
                     End If
                 Case ButtonActionName.RowExpandCollapseRowButton
                     btnCtrl.IsShown = (btnPrototype.IsShown And LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.ExpandCollapseRow))
-                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("RowExpandCollapseRowButton", AppInfoTableRowButtonOptionGroup, DeviceSizeEnum.Browser)) Then
+                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("RowExpandCollapseRowButton", AppInfoTableRowButtonOptionGroup, DeviceSizeEnum.Large)) Then
                         ' Unlike most buttons, this one is hidden when no saved page option
                         ' exists, whatever the prototype says.
-                        btnCtrl.IsShown = (LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.ExpandCollapseRow) And AppInfoSettings.Current.GetPageOptionValue("RowExpandCollapseRowButton", AppInfoTableRowButtonOptionGroup, DeviceSizeEnum.Browser))
+                        btnCtrl.IsShown = (LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.ExpandCollapseRow) And AppInfoSettings.Current.GetPageOptionValue("RowExpandCollapseRowButton", AppInfoTableRowButtonOptionGroup, DeviceSizeEnum.Large))
                     Else
                         btnCtrl.IsShown = False
                     End If
@@ -215,15 +215,15 @@ Namespace DesignerUI
                 Case ButtonActionName.RowUpdatePanelsButton
                     btnCtrl.IsShown = (btnPrototype.IsShown And LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.UpdatePanels))
                     ' As with expand/collapse, a missing saved option means the button is hidden.
-                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("RowUpdatePanelsButton", AppInfoTableRowButtonOptionGroup, DeviceSizeEnum.Browser)) Then
-                        btnCtrl.IsShown = (LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.UpdatePanels) And AppInfoSettings.Current.GetPageOptionValue("RowUpdatePanelsButton", AppInfoTableRowButtonOptionGroup, DeviceSizeEnum.Browser))
+                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("RowUpdatePanelsButton", AppInfoTableRowButtonOptionGroup, DeviceSizeEnum.Large)) Then
+                        btnCtrl.IsShown = (LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.UpdatePanels) And AppInfoSettings.Current.GetPageOptionValue("RowUpdatePanelsButton", AppInfoTableRowButtonOptionGroup, DeviceSizeEnum.Large))
                     Else
                         btnCtrl.IsShown = False
                     End If
                 Case ButtonActionName.RowDeleteButton
                     btnCtrl.IsShown = (TableDef.CanDeleteRecords And btnPrototype.IsShown And Not (TableDef.Type = TABLETYPES.VIRTUAL))
-                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("RowDeleteButton", AppInfoTableRowButtonOptionGroup, DeviceSizeEnum.Browser)) Then
-                        btnCtrl.IsShown = ((TableDef.CanDeleteRecords And AppInfoSettings.Current.GetPageOptionValue("RowDeleteButton", AppInfoTableRowButtonOptionGroup, DeviceSizeEnum.Browser)) And Not (TableDef.Type = TABLETYPES.VIRTUAL))
+                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("RowDeleteButton", AppInfoTableRowButtonOptionGroup, DeviceSizeEnum.Large)) Then
+                        btnCtrl.IsShown = ((TableDef.CanDeleteRecords And AppInfoSettings.Current.GetPageOptionValue("RowDeleteButton", AppInfoTableRowButtonOptionGroup, DeviceSizeEnum.Large)) And Not (TableDef.Type = TABLETYPES.VIRTUAL))
                     End If
             End Select
             ' In VB a RedirectURL of Nothing compares equal to "", so both skip this block.

@@ -9,7 +9,7 @@ Partial Friend Class PageDefinitionPopulator
                                            ByVal AppInfoOptionGroup As String, _
                                            ByVal AppInfoPageOptionGroup As String, _
                                            ByVal schemaMgr As SchemaManager, _
-                                           Optional ByVal deviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Auto, _
+                                           Optional ByVal deviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large, _
                                            Optional ByVal fldDir As FieldDirection = FieldDirection.Down)
         Dim isModern As Boolean = SharedUtils.IsModernFamily()
         ' Integer.MaxValue means outside the modern family there is effectively no limit on
@@ -21,7 +21,7 @@ Partial Friend Class PageDefinitionPopulator
                 ' because Integer.Parse throws and the catch restores it. Negative values are
                 ' clamped to 0, which turns off sort icons and colspans.
                 sortableLabels = 10
-                Dim maxsort As String = AppInfoSettings.Current.GetOptionString("ModernMaxSorts", "NewPageOptions/PageCommonOptions", "", Cdf.Constants.DeviceSizeEnum.Auto)
+                Dim maxsort As String = AppInfoSettings.Current.GetOptionString("ModernMaxSorts", "NewPageOptions/PageCommonOptions", "", Cdf.Constants.DeviceSizeEnum.Large)
                 sortableLabels = Integer.Parse(maxsort)
                 If (sortableLabels < 0) Then
                     sortableLabels = 0
@@ -50,8 +50,8 @@ Partial Friend Class PageDefinitionPopulator
 
         Dim tableColumns() As ColumnDefinition = TableDef.GetColumns
         ' Enum.Parse throws if the option is not a FieldsLayoutType member name.
-        If Not IsNothing(AppInfoSettings.Current().GetPageOptionValue("FieldsLayout", AppInfoOptionGroup, Cdf.Constants.DeviceSizeEnum.Auto)) Then
-            panelCtrl.FieldsLayout = DirectCast([Enum].Parse(GetType(FieldsLayoutType), CStr(AppInfoSettings.Current.GetPageOptionValue("FieldsLayout", AppInfoOptionGroup, Cdf.Constants.DeviceSizeEnum.Auto))), FieldsLayoutType)
+        If Not IsNothing(AppInfoSettings.Current().GetPageOptionValue("FieldsLayout", AppInfoOptionGroup, Cdf.Constants.DeviceSizeEnum.Large)) Then
+            panelCtrl.FieldsLayout = DirectCast([Enum].Parse(GetType(FieldsLayoutType), CStr(AppInfoSettings.Current.GetPageOptionValue("FieldsLayout", AppInfoOptionGroup, Cdf.Constants.DeviceSizeEnum.Large))), FieldsLayoutType)
         End If
         ' An Automatic layout falls back to the prototype. Two columns need at least 6 table
         ' columns and three need at least 9; otherwise one column is used. Example: 7 columns with
@@ -79,7 +79,7 @@ Partial Friend Class PageDefinitionPopulator
         Dim isParentTableVertical1DupFi As Boolean = False
         ' These three flags apply only to desktop prototypes; the gallery flag below applies at
         ' any device size.
-        If panelPrototype.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Desktop Then
+        If panelPrototype.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large Then
             If panelPrototype.PanelType = "Show Multiple Records" Then
                 isParentRecInTableMultiRowDupFi = True
             End If
@@ -98,8 +98,8 @@ Partial Friend Class PageDefinitionPopulator
 
         ''''' checking if you are generating the Table Fields in Vertical or Horizontal layout
         Dim tableFieldsLayout As TableFieldsLayoutType = TableFieldsLayoutType.Automatic
-        If (PanelTemplateManager.IsTablePanel(panelCtrl.PanelType) AndAlso Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("TableFieldsLayout", AppInfoOptionGroup, Cdf.Constants.DeviceSizeEnum.Auto))) Then
-            tableFieldsLayout = DirectCast([Enum].Parse(GetType(TableFieldsLayoutType), CStr(AppInfoSettings.Current.GetPageOptionValue("TableFieldsLayout", AppInfoOptionGroup, Cdf.Constants.DeviceSizeEnum.Auto))), TableFieldsLayoutType)
+        If (PanelTemplateManager.IsTablePanel(panelCtrl.PanelType) AndAlso Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("TableFieldsLayout", AppInfoOptionGroup, Cdf.Constants.DeviceSizeEnum.Large))) Then
+            tableFieldsLayout = DirectCast([Enum].Parse(GetType(TableFieldsLayoutType), CStr(AppInfoSettings.Current.GetPageOptionValue("TableFieldsLayout", AppInfoOptionGroup, Cdf.Constants.DeviceSizeEnum.Large))), TableFieldsLayoutType)
         End If
 
         panelCtrl.TableFieldsLayout = tableFieldsLayout
@@ -132,8 +132,8 @@ Partial Friend Class PageDefinitionPopulator
         End If
 
         Dim panelFieldOrder As FieldOrder = FieldOrder.BestFit
-        If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("PanelFieldOrder", AppInfoOptionGroup, Cdf.Constants.DeviceSizeEnum.Auto)) Then
-            panelFieldOrder = DirectCast([Enum].Parse(GetType(FieldOrder), CStr(AppInfoSettings.Current.GetPageOptionValue("PanelFieldOrder", AppInfoOptionGroup, Cdf.Constants.DeviceSizeEnum.Auto))), FieldOrder)
+        If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("PanelFieldOrder", AppInfoOptionGroup, Cdf.Constants.DeviceSizeEnum.Large)) Then
+            panelFieldOrder = DirectCast([Enum].Parse(GetType(FieldOrder), CStr(AppInfoSettings.Current.GetPageOptionValue("PanelFieldOrder", AppInfoOptionGroup, Cdf.Constants.DeviceSizeEnum.Large))), FieldOrder)
         End If
 
         If isParentTableVertical1DupFi Then
@@ -198,7 +198,7 @@ Partial Friend Class PageDefinitionPopulator
                 tmpFldVal.InitialiseFldVal(columnToInclude, panelCtrl, fldVal, fieldsAreSyncs, fldRightFldVal, AppInfoOptionGroup, _
                                            AppInfoPageOptionGroup, schemaMgr, True, deviceSize, countOfFields, columnsWithoutDataTypes.Count)
 
-                If (panelPrototype.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Desktop) Then
+                If (panelPrototype.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large) Then
                     ' In a desktop Show Multiple Records panel, the first Literal value becomes a
                     ' Label. The next two Literal values become Labels only if the column name
                     ' contains "name", "Name" or "NAME", so at most three Labels are made. Image
@@ -282,9 +282,9 @@ SkipFieldValue:
                     End If
                     ' On desktop table panels, order-sort styles keep the bare column name as the
                     ' label name; other styles add "SortLabel".
-                    If panelCtrl.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Desktop AndAlso PanelTemplateManager.IsTablePanel(panelPrototype.PanelType) Then
+                    If panelCtrl.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large AndAlso PanelTemplateManager.IsTablePanel(panelPrototype.PanelType) Then
                         If ShouldGenerateOrderSort(panelPrototype.StyleName.ToString) Then
-                            If isModern OrElse panelCtrl.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Desktop Then
+                            If isModern OrElse panelCtrl.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large Then
                                 labelType = ""
                             Else
                                 labelType = "SortLabel"
@@ -307,14 +307,14 @@ SkipFieldValue:
                     Else
                         ' When set, ColumnSorting overrides the prototype's HasSortableColumn;
                         ' CBool throws on a value that is not Boolean.
-                        If Not IsNothing(AppInfoSettings.Current().GetPageOptionValue("ColumnSorting", AppInfoOptionGroup, Cdf.Constants.DeviceSizeEnum.Auto)) Then
-                            includeSearchAndSort = CBool(AppInfoSettings.Current().GetPageOptionValue("ColumnSorting", AppInfoOptionGroup, Cdf.Constants.DeviceSizeEnum.Auto))
+                        If Not IsNothing(AppInfoSettings.Current().GetPageOptionValue("ColumnSorting", AppInfoOptionGroup, Cdf.Constants.DeviceSizeEnum.Large)) Then
+                            includeSearchAndSort = CBool(AppInfoSettings.Current().GetPageOptionValue("ColumnSorting", AppInfoOptionGroup, Cdf.Constants.DeviceSizeEnum.Large))
                         End If
 
                         If (includeSearchAndSort AndAlso AppWizardUtils.isSortable(columnToInclude.Type)) Then
                             ' don't have a sorticon if you already have an arrow next to the field label
                             If ShouldGenerateOrderSort(panelPrototype.StyleName.ToString) Then
-                                If isModern OrElse panelCtrl.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Desktop Then
+                                If isModern OrElse panelCtrl.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large Then
                                     includeColspan = True
                                     includeSortIcon = False
                                     GoTo CheckColspan
@@ -347,12 +347,12 @@ CheckColspan:
 
                     End If
                     If (isTablePrototype) Then
-                        If isRecHeading AndAlso (panelPrototype.DeviceSizeEnum <> Cdf.Constants.DeviceSizeEnum.Desktop) Then
+                        If isRecHeading AndAlso (panelPrototype.DeviceSizeEnum <> Cdf.Constants.DeviceSizeEnum.Large) Then
                             tmpFldLabel.InsideItemTemplate = True
                         End If
                     End If
                     Select Case panelPrototype.DeviceSizeEnum
-                        Case Cdf.Constants.DeviceSizeEnum.Desktop
+                        Case Cdf.Constants.DeviceSizeEnum.Large
                             ' This replaces the includeLabel result computed above, including the
                             ' image check. Desktop table panels label a column only when it has a
                             ' sort icon or colspan and the panel has a filter.
@@ -367,7 +367,7 @@ CheckColspan:
                         ' label then carries the sort icon (name suffixed "SortLabel") or the
                         ' colspan (bare column name). This test uses the deviceSize argument, not
                         ' panelPrototype.DeviceSizeEnum.
-                        If (includeSortIcon Or includeColspan) AndAlso isRecHeading AndAlso deviceSize <> Cdf.Constants.DeviceSizeEnum.Desktop Then
+                        If (includeSortIcon Or includeColspan) AndAlso isRecHeading AndAlso deviceSize <> Cdf.Constants.DeviceSizeEnum.Large Then
                             If Not showGallery Then
                                 tmpFldLabel.InitialiseFldLbl(columnToInclude, panelCtrl, fldLbl, False, False, True)
                                 tmpFldLabels.Add(tmpFldLabel)
@@ -508,7 +508,7 @@ ContinueWithNextLabelAndFieldValue:
 
         ' Right-side labels are sorted in mode 1 on desktop, mode 2 for the modern family, and
         ' left unsorted otherwise. They are then appended after the left labels.
-        If deviceSize = Cdf.Constants.DeviceSizeEnum.Desktop Then
+        If deviceSize = Cdf.Constants.DeviceSizeEnum.Large Then
             SortFieldLabelList(fldRightLabels, 1)
         ElseIf SharedUtils.IsModernFamily() Then
             SortFieldLabelList(fldRightLabels, 2)
@@ -517,7 +517,7 @@ ContinueWithNextLabelAndFieldValue:
         AppendList(tmpFldLabels, fldRightLabels)
 
         ' Off desktop, images are reordered before file companion fields are removed.
-        If panelPrototype.DeviceSizeEnum <> Cdf.Constants.DeviceSizeEnum.Desktop Then
+        If panelPrototype.DeviceSizeEnum <> Cdf.Constants.DeviceSizeEnum.Large Then
             ReorderModernImages(tmpFldVals, panelPrototype.PanelType, panelPrototype.StyleName.ToString)
         End If
 

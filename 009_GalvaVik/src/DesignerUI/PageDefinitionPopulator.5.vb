@@ -126,11 +126,11 @@ Namespace DesignerUI
                 ' On Desktop the page option overrides the prototype only when set. Mobile always
                 ' turns expand/collapse off. Other sizes keep the prototype value.
                 Select Case panelPrototype.DeviceSizeEnum
-                    Case (DeviceSizeEnum.Desktop)
-                        If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("ExpandCollapse", AppInfoOptionGroup, DeviceSizeEnum.Desktop)) Then
-                            panelHeader.HasExpandCollapseIcon = CBool(AppInfoSettings.Current.GetPageOptionValue("ExpandCollapse", AppInfoOptionGroup, DeviceSizeEnum.Desktop))
+                    Case (DeviceSizeEnum.Large)
+                        If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("ExpandCollapse", AppInfoOptionGroup, DeviceSizeEnum.Large)) Then
+                            panelHeader.HasExpandCollapseIcon = CBool(AppInfoSettings.Current.GetPageOptionValue("ExpandCollapse", AppInfoOptionGroup, DeviceSizeEnum.Large))
                         End If
-                    Case (DeviceSizeEnum.Mobile)
+                    Case (DeviceSizeEnum.Small)
                         panelHeader.HasExpandCollapseIcon = False
                 End Select
 
@@ -149,7 +149,7 @@ Namespace DesignerUI
                     ' ShowRecordEditButton is read with the Desktop setting for every device size.
                     ' The button shows only when the prototype, the QuickButtons feature and that
                     ' option all allow it.
-                    panelEditButton.IsShown = CBool(panelPrototype.PanelHeader.PanelButton.IsShown And LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.QuickButtons) And AppInfoSettings.Current.GetPageOptionValue("ShowRecordEditButton", AppInfoOptionGroup, DeviceSizeEnum.Desktop))
+                    panelEditButton.IsShown = CBool(panelPrototype.PanelHeader.PanelButton.IsShown And LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.QuickButtons) And AppInfoSettings.Current.GetPageOptionValue("ShowRecordEditButton", AppInfoOptionGroup, DeviceSizeEnum.Large))
                     panelEditButton.ToolTip = panelPrototype.PanelHeader.PanelButton.ToolTip
                     ' When the button is hidden, its flag is cleared so the header never claims a
                     ' button it lacks.
@@ -196,7 +196,7 @@ Namespace DesignerUI
 
         Friend Shared Function GetRedirectURL(ByVal tableName As String, ByVal pageAction As String, ByVal suffix As String, ByVal deviceSize As DeviceSizeEnum, ByVal ParentControlName As ArrayList, ByVal ParentPrimaryKey As ArrayList, Optional ByVal itemtemp As Boolean = False, Optional ByVal TableDeff As XmlTableDefinition = Nothing) As String
             Dim fullPageName As String = Nothing
-            Dim folderName As String = AppInfoSettings.Current.GetOptionString("LayoutFileLocation", fullPageName, "", DeviceSizeEnum.Desktop)
+            Dim folderName As String = AppInfoSettings.Current.GetOptionString("LayoutFileLocation", fullPageName, "", DeviceSizeEnum.Large)
             If folderName = "" Then
                 folderName = TableNamingManager.GetFolderNameFromTableUniqueName(tableName)
             End If
@@ -313,8 +313,8 @@ Namespace DesignerUI
                 redirectUrl = redirectUrl & split & suffix
             End If
             Select Case deviceSize
-                Case DeviceSizeEnum.Desktop
-                Case DeviceSizeEnum.Mobile
+                Case DeviceSizeEnum.Large
+                Case DeviceSizeEnum.Small
                     redirectUrl = redirectUrl & split & "Mobile"
             End Select
             ' Trailing digits are stripped so numbered copies match. File names are stripped the

@@ -188,14 +188,14 @@ Namespace DesignerUI
 
                 ' This stays Web unless the prototype's DeviceSize is "Small". Values other than
                 ' "Small" and "Large" also leave HasSkipNavigationLink untouched.
-                Dim DeviceSize As DeviceSizeEnum = DeviceSizeEnum.Web
+                Dim DeviceSize As DeviceSizeEnum = DeviceSizeEnum.Large
 
                 Select Case PageDefPrototype.Self.DeviceSize
                     Case "Small"
                         ' The skip link is set only when the header option is on and the Section
                         ' 508 feature is licensed. Small pages read the mobile header group and
                         ' large pages read the web group.
-                        PageDef.HasSkipNavigationLink = (AppInfoSettings.Current.GetOptionValue("SkipNavigationLink", "GeneralAppOptions/MobilePageOptions/PageHeader", DeviceSizeEnum.Web) And LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.Section508))
+                        PageDef.HasSkipNavigationLink = (AppInfoSettings.Current.GetOptionValue("SkipNavigationLink", "GeneralAppOptions/MobilePageOptions/PageHeader", DeviceSizeEnum.Large) And LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.Section508))
                         ' The path may use either separator, so both are split on. The parts are
                         ' rejoined with "/" only. For example, "Mobile/ShowTable/PageOptions"
                         ' becomes "MobilePageOptions/ShowTable/PageOptions". Split never returns
@@ -211,9 +211,9 @@ Namespace DesignerUI
                             AppInfoPageOptionGroup &= arr(i) & "/"
                         Next
                         AppInfoPageOptionGroup &= arr(arr.Length - 1)
-                        DeviceSize = DeviceSizeEnum.Mobile
+                        DeviceSize = DeviceSizeEnum.Small
                     Case "Large"
-                        PageDef.HasSkipNavigationLink = (AppInfoSettings.Current.GetOptionValue("SkipNavigationLink", "GeneralAppOptions/WebPageOptions/PageHeader", DeviceSizeEnum.Web) And LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.Section508))
+                        PageDef.HasSkipNavigationLink = (AppInfoSettings.Current.GetOptionValue("SkipNavigationLink", "GeneralAppOptions/WebPageOptions/PageHeader", DeviceSizeEnum.Large) And LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.Section508))
                 End Select
 
                 PageDef.HasMenu = PageDefPrototype.HasMenu
@@ -238,8 +238,8 @@ Namespace DesignerUI
                 Dim ColumnOrientation As FieldDirection = FieldDirection.Down
                 ' If the option is absent, fields run Down. Enum.Parse throws if the stored value
                 ' is not a FieldDirection name.
-                If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("PanelFieldDirection", AppInfoOptionGroup, DeviceSizeEnum.Web)) Then
-                    ColumnOrientation = CType([Enum].Parse(GetType(FieldDirection), CStr(AppInfoSettings.Current.GetPageOptionValue("PanelFieldDirection", AppInfoOptionGroup, DeviceSizeEnum.Web))), FieldDirection)
+                If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("PanelFieldDirection", AppInfoOptionGroup, DeviceSizeEnum.Large)) Then
+                    ColumnOrientation = CType([Enum].Parse(GetType(FieldDirection), CStr(AppInfoSettings.Current.GetPageOptionValue("PanelFieldDirection", AppInfoOptionGroup, DeviceSizeEnum.Large))), FieldDirection)
                 End If
 
                 ' The main panel is always PList(0). The button step, ParentPanel and the sort all
@@ -256,7 +256,7 @@ Namespace DesignerUI
                 ' GetDetailTableNum call below read the group with it. For example,
                 ' "MobilePageOptions/ShowTable/PageOptions" becomes
                 ' "MobilePageOptions/Reports/ShowTable/PageOptions".
-                If DeviceSize = DeviceSizeEnum.Mobile Then
+                If DeviceSize = DeviceSizeEnum.Small Then
                     Dim mobileArray() As String = AppInfoPageOptionGroup.Replace("/"c, "\"c).Split("\"c)
                     For i As Integer = 0 To mobileArray.Length - 1
                         If mobileArray(i).Equals("MobilePageOptions") Then

@@ -322,7 +322,7 @@ Partial Friend Class PagePropertiesSourcePage
                 ' Only files under the configured Directory are handed back to the shared project
                 ' resolver, and this happens after the editor's Filename is cleared. Errors here
                 ' are ignored.
-                If Not IsNothing(oldFileName) AndAlso File.Exists(oldFileName) AndAlso oldFileName.StartsWith(CStr(AppInfoSettings.Current.GetOptionValue("Directory", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop))) Then
+                If Not IsNothing(oldFileName) AndAlso File.Exists(oldFileName) AndAlso oldFileName.StartsWith(CStr(AppInfoSettings.Current.GetOptionValue("Directory", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))) Then
                     If oldFileName.EndsWith("vb") Then
                         MainForm.Instance.DotNetProjectResolver.SourceProjectContent.LoadForFile(New ActiproSoftware.SyntaxEditor.AdvanceVBSyntaxLanguage, oldFileName)
                     ElseIf oldFileName.EndsWith("cs") Then
@@ -373,7 +373,7 @@ Partial Friend Class PagePropertiesSourcePage
                     ' "Orders.Controls.cs" (18 chars) keep "Orders." and give
                     ' Directory\Orders\Orders.aspx.cs. Only the immediate parent folder name is
                     ' carried over.
-                    projectContent = CStr(AppInfoSettings.Current.GetOptionValue("Directory", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)) + "\" + fileInfo.Directory.Name + "\" + fileInfo.Name.Substring(0, fileInfo.Name.Length - 11) + "aspx.cs"
+                    projectContent = CStr(AppInfoSettings.Current.GetOptionValue("Directory", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)) + "\" + fileInfo.Directory.Name + "\" + fileInfo.Name.Substring(0, fileInfo.Name.Length - 11) + "aspx.cs"
 
                     If File.Exists(projectContent) Then
                         MainForm.Instance.DotNetProjectResolver.SourceProjectContent.LoadForFile(New ActiproSoftware.SyntaxEditor.AdvanceCSharpSyntaxLanguage, projectContent)
@@ -382,7 +382,7 @@ Partial Friend Class PagePropertiesSourcePage
             ElseIf sourceFile.EndsWith("Controls.vb") Then
                 ' Same mapping as the C# case, with the 11-character "Controls.vb" replaced by
                 ' "aspx.vb".
-                projectContent = CStr(AppInfoSettings.Current.GetOptionValue("Directory", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)) + "\" + fileInfo.Directory.Name + "\" + fileInfo.Name.Substring(0, fileInfo.Name.Length - 11) + "aspx.vb"
+                projectContent = CStr(AppInfoSettings.Current.GetOptionValue("Directory", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)) + "\" + fileInfo.Directory.Name + "\" + fileInfo.Name.Substring(0, fileInfo.Name.Length - 11) + "aspx.vb"
 
                 If File.Exists(projectContent) Then
                     MainForm.Instance.DotNetProjectResolver.SourceProjectContent.LoadForFile(New ActiproSoftware.SyntaxEditor.AdvanceVBSyntaxLanguage, projectContent)

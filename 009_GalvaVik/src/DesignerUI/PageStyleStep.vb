@@ -136,7 +136,7 @@ Friend Class PageStyleStep
             ' settings.
             If _currentlySelectedTheme = "" Then 'Page style step is not initialized yet
                 Dim appWiz As AppWizard = Wizard
-                Dim theme As String = CStr(appWiz.AISettings.GetOptionValue("Theme", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop))
+                Dim theme As String = CStr(appWiz.AISettings.GetOptionValue("Theme", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
                 If theme Is Nothing OrElse theme.Trim() = "" Then
                     theme = DesignerSettings.Current.Theme
                 End If
@@ -827,7 +827,7 @@ Friend Class PageStyleStep
         ' Only new applications get the SetLanguage page adjusted. A returned path means that file
         ' could not be written, and it is offered in the overwrite dialog.
         If Not IsEditMode Then
-            If predefinedMgr.MenuBuilder(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop).MenuTemplate IsNot Nothing OrElse predefinedMgr.MenuBuilder(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Mobile).MenuTemplate IsNot Nothing Then
+            If predefinedMgr.MenuBuilder(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large).MenuTemplate IsNot Nothing OrElse predefinedMgr.MenuBuilder(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small).MenuTemplate IsNot Nothing Then
                 Dim cdfPath As String = UpdateSetLanguagePageMenu(predefinedMgr)
                 If Not (cdfPath Is Nothing OrElse cdfPath.Trim = "") Then
                     errors.Add(cdfPath)
@@ -1082,24 +1082,24 @@ Friend Class PageStyleStep
                         ' element names are ignored.
                         For Each childNode As XmlNode In rootNode.ChildNodes
                             If rootNode.Name.Equals("BackgroundColor") Then
-                                AppInfoSettings.Current.SetOptionValue("BackgroundColor", childNode.InnerText, "GeneralAppOptions/ChartsConfiguration", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                                AppInfoSettings.Current.SetOptionValue("BackgroundColor", childNode.InnerText, "GeneralAppOptions/ChartsConfiguration", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                             ElseIf rootNode.Name.Equals("FontColor") Then
-                                AppInfoSettings.Current.SetOptionValue("FontColor", childNode.InnerText, "GeneralAppOptions/ChartsConfiguration/Fonts", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                                AppInfoSettings.Current.SetOptionValue("FontColor", childNode.InnerText, "GeneralAppOptions/ChartsConfiguration/Fonts", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                             ElseIf rootNode.Name.Equals("FontType") Then
-                                AppInfoSettings.Current.SetOptionValue("FontType", childNode.InnerText, "GeneralAppOptions/ChartsConfiguration/Fonts", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                                AppInfoSettings.Current.SetOptionValue("FontType", childNode.InnerText, "GeneralAppOptions/ChartsConfiguration/Fonts", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                             ElseIf rootNode.Name.Equals("GridColor") Then
-                                AppInfoSettings.Current.SetOptionValue("GridColor", childNode.InnerText, "GeneralAppOptions/ChartsConfiguration", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                                AppInfoSettings.Current.SetOptionValue("GridColor", childNode.InnerText, "GeneralAppOptions/ChartsConfiguration", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                             ElseIf rootNode.Name.Equals("Color") Then
-                                AppInfoSettings.Current.SetOptionValue("Color", childNode.InnerText, "GeneralAppOptions/ChartsConfiguration", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                                AppInfoSettings.Current.SetOptionValue("Color", childNode.InnerText, "GeneralAppOptions/ChartsConfiguration", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                             ElseIf rootNode.Name.Equals("ColorPalette") Then
-                                AppInfoSettings.Current.SetOptionValue("ColorPalette", childNode.InnerText, "GeneralAppOptions/ChartsConfiguration", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                                AppInfoSettings.Current.SetOptionValue("ColorPalette", childNode.InnerText, "GeneralAppOptions/ChartsConfiguration", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                             End If
                         Next
                     Next
                 End If
                 ' Written after the chart values, so one SaveAppSettings call stores them
                 ' together.
-                AppInfoSettings.Current.SetOptionValue("Theme", newTheme, Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                AppInfoSettings.Current.SetOptionValue("Theme", newTheme, Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
 
                 AppInfoSettings.Current.SaveAppSettings()
 
@@ -1161,23 +1161,23 @@ FINISH_PROCESS_THEME_CHANGE:
                             ' child's text is the one kept.
                             For Each childNode As XmlNode In rootNode.ChildNodes
                                 If rootNode.Name.Equals("BackgroundColor") Then
-                                    AppInfoSettings.Current.SetOptionValue("BackgroundColor", childNode.InnerText, "GeneralAppOptions/ChartsConfiguration", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                                    AppInfoSettings.Current.SetOptionValue("BackgroundColor", childNode.InnerText, "GeneralAppOptions/ChartsConfiguration", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                                 ElseIf rootNode.Name.Equals("FontColor") Then
-                                    AppInfoSettings.Current.SetOptionValue("FontColor", childNode.InnerText, "GeneralAppOptions/ChartsConfiguration/Fonts", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                                    AppInfoSettings.Current.SetOptionValue("FontColor", childNode.InnerText, "GeneralAppOptions/ChartsConfiguration/Fonts", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                                 ElseIf rootNode.Name.Equals("FontType") Then
-                                    AppInfoSettings.Current.SetOptionValue("FontType", childNode.InnerText, "GeneralAppOptions/ChartsConfiguration/Fonts", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                                    AppInfoSettings.Current.SetOptionValue("FontType", childNode.InnerText, "GeneralAppOptions/ChartsConfiguration/Fonts", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                                 ElseIf rootNode.Name.Equals("GridColor") Then
-                                    AppInfoSettings.Current.SetOptionValue("GridColor", childNode.InnerText, "GeneralAppOptions/ChartsConfiguration", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                                    AppInfoSettings.Current.SetOptionValue("GridColor", childNode.InnerText, "GeneralAppOptions/ChartsConfiguration", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                                 ElseIf rootNode.Name.Equals("Color") Then
-                                    AppInfoSettings.Current.SetOptionValue("Color", childNode.InnerText, "GeneralAppOptions/ChartsConfiguration", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                                    AppInfoSettings.Current.SetOptionValue("Color", childNode.InnerText, "GeneralAppOptions/ChartsConfiguration", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                                 ElseIf rootNode.Name.Equals("ColorPalette") Then
-                                    AppInfoSettings.Current.SetOptionValue("ColorPalette", childNode.InnerText, "GeneralAppOptions/ChartsConfiguration", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                                    AppInfoSettings.Current.SetOptionValue("ColorPalette", childNode.InnerText, "GeneralAppOptions/ChartsConfiguration", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                                 End If
                             Next
                         Next
                     End If
 
-                    AppInfoSettings.Current.SetOptionValue("Theme", newTheme, Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                    AppInfoSettings.Current.SetOptionValue("Theme", newTheme, Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
 
 
                     AppInfoSettings.Current.SaveAppSettings()
@@ -1225,7 +1225,7 @@ FINISH_PROCESS_THEME_CHANGE:
     ''' </summary>
     Friend Function UpdateSetLanguagePageMenu(ByVal predefinedMgr As PredefinedPageManger) As String
         'If the old menu is Horizontal then no change is needed for SetLanguage cdf.
-        If Not predefinedMgr.MenuBuilder(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop).MenuTemplate.IsHorizontalMenu Then
+        If Not predefinedMgr.MenuBuilder(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large).MenuTemplate.IsHorizontalMenu Then
             Dim setLanguageCdfPath As String = ApplicationFunctions.GetSetLanguagePageCdfPath()
             If System.IO.File.Exists(setLanguageCdfPath) Then
                 Dim cdfComponent As New ComponentDefinition(setLanguageCdfPath)
@@ -1323,7 +1323,7 @@ FINISH_PROCESS_THEME_CHANGE:
         If Not Me._isCurrentThemeAvl Then
             ' An unavailable theme passes only if it is installed and is already the app's saved
             ' Theme option.
-            If Not SharedUtils.IsThemeLoaded(Me.SelectedTheme) OrElse (IsNothing(appWiz.AISettings.GetOptionValue("Theme", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)) = True OrElse Not appWiz.AISettings.GetOptionString("Theme", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop) = Me.SelectedTheme) Then
+            If Not SharedUtils.IsThemeLoaded(Me.SelectedTheme) OrElse (IsNothing(appWiz.AISettings.GetOptionValue("Theme", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)) = True OrElse Not appWiz.AISettings.GetOptionString("Theme", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large) = Me.SelectedTheme) Then
                 GalvaVik.Tools.LicenseManager.ShowFeatureMessage(Me.SelectedTheme + " page style")
                 e.Cancel = True
                 Me.lbStyles.Focus()
@@ -1333,7 +1333,7 @@ FINISH_PROCESS_THEME_CHANGE:
 
         Dim inherited As Boolean = False
         ' Web projects on .NET 4.0 or 4.5 cannot use the inherited SharePoint themes.
-        If appWiz.AISettings.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.WebProject40 OrElse appWiz.AISettings.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.WebProject45 Then
+        If appWiz.AISettings.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v4_0 OrElse appWiz.AISettings.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v4_5 Then
             inherited = True
         End If
 
@@ -1346,7 +1346,7 @@ FINISH_PROCESS_THEME_CHANGE:
                 Dim errorString As String = ""
                 If appWiz.BuildMode = AppWizard.EditMode.EditAppliction Then
                     Dim strFormattedFxVersion As String = "4.0"
-                    If (appWiz.AISettings.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.WebProject45) Then
+                    If (appWiz.AISettings.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v4_5) Then
                         strFormattedFxVersion = "4.5"
                     End If
                     errorString = "Microsoft SharePoint applications require .NET Framework 3.5, but this " &
@@ -1456,7 +1456,7 @@ FINISH_PROCESS_THEME_CHANGE:
 
         Try
             Dim appWiz As AppWizard = Wizard
-            appWiz.AISettings.SetOptionValue("Theme", Me.SelectedTheme, Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+            appWiz.AISettings.SetOptionValue("Theme", Me.SelectedTheme, Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
             If Not SharedUtils.IsSharePointTheme(Me.SelectedTheme) Then
                 'need to save it back where DesignerSettings is updated with Theme which will be used as the default theme
                 ''in Application Wizard. This is to solve a problem on first opening an application with SharePoint Theme tries to select this theme.
@@ -1509,7 +1509,7 @@ FINISH_PROCESS_THEME_CHANGE:
             'No need to ask user again if he ever said "Don't ask", thus 'add' is not empty in this scenario
             Dim appWiz As AppWizard = Wizard
             ' Asked only when a desktop or mobile menu layout is marked read-only.
-            If appWiz.PredefinedMgr.MenuBuilder(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop).IsReadonly OrElse appWiz.PredefinedMgr.MenuBuilder(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Mobile).IsReadonly Then
+            If appWiz.PredefinedMgr.MenuBuilder(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large).IsReadonly OrElse appWiz.PredefinedMgr.MenuBuilder(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small).IsReadonly Then
 
                 Dim confirmRebuildMenus As New OverwriteLayoutDlg()
                 'Modifying the label to show different buttons
@@ -1528,8 +1528,8 @@ FINISH_PROCESS_THEME_CHANGE:
                 ' OK lets both desktop and mobile menus be overwritten. Any other answer leaves
                 ' them read-only.
                 If confirmRebuildMenus.ShowDialog(Me) = DialogResult.OK Then
-                    appWiz.PredefinedMgr.MenuBuilder(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop).OverwriteReadonly = True
-                    appWiz.PredefinedMgr.MenuBuilder(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Mobile).OverwriteReadonly = True
+                    appWiz.PredefinedMgr.MenuBuilder(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large).OverwriteReadonly = True
+                    appWiz.PredefinedMgr.MenuBuilder(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small).OverwriteReadonly = True
                 End If
                 'this insures that we don't ask the user again
                 SessionState.Item("APP_WIZARD_PAGE_STYLE_ASK_OVERWRITE_MENUS") = "YES"

@@ -598,28 +598,28 @@ Namespace DesignerUI
             ' separators, case-insensitively against the sign-in, signed-out, forgot-user and
             ' send-user-info pages for both Desktop and IPhone. For example,
             ' "C:\App\Security\SignIn.aspx" becomes "SECURITY/SIGNIN.ASPX".
-            Dim bExcludeAspx As String = GalvaVik.Designer.ApplicationFunctions.GetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim bExcludeAspx As String = GalvaVik.Designer.ApplicationFunctions.GetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
             Dim bExcludeAspx_upper As String = BaseClasses.Utils.StringUtils.InvariantUCase(bExcludeAspx)
 
-            Dim sExcludeAspx As String = GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim sExcludeAspx As String = GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
             Dim sExcludeAspx_Upper As String = BaseClasses.Utils.StringUtils.InvariantUCase(sExcludeAspx)
 
-            Dim bForgotUserAspx As String = GalvaVik.Designer.ApplicationFunctions.GetForgotUserPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim bForgotUserAspx As String = GalvaVik.Designer.ApplicationFunctions.GetForgotUserPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
             Dim bForgotUserAspx_Upper As String = BaseClasses.Utils.StringUtils.InvariantUCase(bForgotUserAspx)
 
-            Dim bSendUserInfoAspx As String = GalvaVik.Designer.ApplicationFunctions.GetSendUserInfoPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim bSendUserInfoAspx As String = GalvaVik.Designer.ApplicationFunctions.GetSendUserInfoPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
             Dim bSendUserInfoAspx_Upper As String = BaseClasses.Utils.StringUtils.InvariantUCase(bSendUserInfoAspx)
             ' to fix bug 4279 getting the names for IPhone as well
-            Dim bExcludeMobileAspx As String = GalvaVik.Designer.ApplicationFunctions.GetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.IPhone)
+            Dim bExcludeMobileAspx As String = GalvaVik.Designer.ApplicationFunctions.GetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small)
             Dim bExcludeMobileAspx_upper As String = BaseClasses.Utils.StringUtils.InvariantUCase(bExcludeMobileAspx)
 
-            Dim sExcludeMobileAspx As String = GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.IPhone)
+            Dim sExcludeMobileAspx As String = GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small)
             Dim sExcludeMobileAspx_Upper As String = BaseClasses.Utils.StringUtils.InvariantUCase(sExcludeMobileAspx)
 
-            Dim bForgotUserMobileAspx As String = GalvaVik.Designer.ApplicationFunctions.GetForgotUserPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.IPhone)
+            Dim bForgotUserMobileAspx As String = GalvaVik.Designer.ApplicationFunctions.GetForgotUserPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small)
             Dim bForgotUserMobileAspx_Upper As String = BaseClasses.Utils.StringUtils.InvariantUCase(bForgotUserMobileAspx)
 
-            Dim bSendUserInfoMobileAspx As String = GalvaVik.Designer.ApplicationFunctions.GetSendUserInfoPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.IPhone)
+            Dim bSendUserInfoMobileAspx As String = GalvaVik.Designer.ApplicationFunctions.GetSendUserInfoPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small)
             Dim bSendUserInfoMobileAspx_Upper As String = BaseClasses.Utils.StringUtils.InvariantUCase(bSendUserInfoMobileAspx)
 
             ' The prefix is stripped only when the path starts with the application directory plus

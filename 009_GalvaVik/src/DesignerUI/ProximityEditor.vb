@@ -407,7 +407,7 @@ SetupContextMenu:
             Return False
         End If
         Dim browserLocationOptionValue As String = AppInfoSettings.Current().GetOptionString("BrowserLocation", _
-            "GeneralAppOptions/Geolocation", "", Cdf.Constants.DeviceSizeEnum.Desktop)
+            "GeneralAppOptions/Geolocation", "", Cdf.Constants.DeviceSizeEnum.Large)
         ' The browser location option is checked only when either formula names GetBrowserLocation
         ' or ClearBrowserLocation, in any letter case. Otherwise the input passes here.
         If Not txtOriginFormula.Text.ToUpperInvariant.Contains("GETBROWSERLOCATION") AndAlso _
@@ -425,8 +425,8 @@ SetupContextMenu:
                 MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = DialogResult.OK Then
                 ' Accepting turns the option on, asks for every file to be regenerated, saves the
                 ' settings and resets the build status before the clause is stored.
-                AppInfoSettings.Current.SetOptionValue("BrowserLocation", True, "GeneralAppOptions/Geolocation", Cdf.Constants.DeviceSizeEnum.Desktop)
-                AppInfoSettings.Current.SetOptionValue("RegenerateAll", "True", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+                AppInfoSettings.Current.SetOptionValue("BrowserLocation", True, "GeneralAppOptions/Geolocation", Cdf.Constants.DeviceSizeEnum.Large)
+                AppInfoSettings.Current.SetOptionValue("RegenerateAll", "True", Nothing, Cdf.Constants.DeviceSizeEnum.Large)
                 AppInfoSettings.Current.SaveAppSettings()
                 StateManager.ChangeType = StateManager.BuildStatus.None
             Else

@@ -389,7 +389,7 @@ Partial Friend Class QueryWizard
                 ' Jump out of my nested _selects data structure.
                 sel.Table = tabName
                 sel.TableAlias = tabAlias
-                If col.Calculation = Cdf.Generated.SQLOperationType.COUNT_STAR Then
+                If col.Calculation = Cdf.Generated.SQLOperationType.CountOf Then
                     ' COUNT(*) has no column, so Field is left as Nothing for it.
                     sel.Field = Nothing
                 Else
@@ -451,7 +451,7 @@ Partial Friend Class QueryWizard
                 ' alias takes its place. With no aggregate select at all, the chart is left
                 ' unchanged.
                 For Each _select As Cdf.Generated.SelectType In Me.CurrentControlCBF.Selects
-                    If _select.SQLOperation <> Cdf.Generated.SQLOperationType.NONE_ Then
+                    If _select.SQLOperation <> Cdf.Generated.SQLOperationType.None Then
                         'Check Selects for ValueData
                         If _select.SelectAs = chartValueField Then
                             hasValueField = True
@@ -484,7 +484,7 @@ Partial Friend Class QueryWizard
                     If _select.Field = chartDataField Then
                         hasDataField = True
                         Exit For
-                    ElseIf _select.SQLOperation = Cdf.Generated.SQLOperationType.NONE_ AndAlso firstDataField = "" Then
+                    ElseIf _select.SQLOperation = Cdf.Generated.SQLOperationType.None AndAlso firstDataField = "" Then
                         firstDataField = _select.Field
                     End If
                 Next
@@ -635,7 +635,7 @@ Partial Friend Class QueryWizard
                             If Not IsNothing(virtualTableDefinition) Then
                                 Dim selects(virtualTableDefinition.GetColumns().Count - 1) As Cdf.Generated.SelectType
                                 For Each col As SchemaManagement.ColumnDefinition In virtualTableDefinition.GetColumns()
-                                    d.InsertColumnDef(d.TableDefinition.TableName, col.DisplayName, "", -1, Cdf.Generated.SQLOperationType.NONE_, col.TableAliasName)
+                                    d.InsertColumnDef(d.TableDefinition.TableName, col.DisplayName, "", -1, Cdf.Generated.SQLOperationType.None, col.TableAliasName)
                                 Next
                             End If
                         End If
@@ -714,11 +714,11 @@ Partial Friend Class QueryWizard
                             If Not selectsSpecified AndAlso Not column Is Nothing Then
                                 If d.DBTables.ContainsKey(column.TableAliasName) Then
                                     Dim table As DatabaseTable = CType(d.DBTables(column.TableAliasName), DatabaseTable)
-                                    d.InsertColumnDef(table.TableName, column.DisplayName, column.TableAliasName, -1, Cdf.Generated.SQLOperationType.NONE_, "")
+                                    d.InsertColumnDef(table.TableName, column.DisplayName, column.TableAliasName, -1, Cdf.Generated.SQLOperationType.None, "")
                                 End If
                             End If
                         Else
-                            d.InsertColumnDef(fV.TableAlias, fV.FieldName, "", -1, Cdf.Generated.SQLOperationType.NONE_, "")
+                            d.InsertColumnDef(fV.TableAlias, fV.FieldName, "", -1, Cdf.Generated.SQLOperationType.None, "")
                         End If
                     End If
 
@@ -791,7 +791,7 @@ Partial Friend Class QueryWizard
 
                     If Not IsNothing(tableDef0) AndAlso Not IsNothing(colDef) Then
                         If (d.TableDefinition.Type = Definition.TABLETYPES.VIRTUAL) Then
-                            d.InsertColumnDef(d.QueryName, colDef.DisplayName, "", -1, Cdf.Generated.SQLOperationType.NONE_, colDef.TableAliasName)
+                            d.InsertColumnDef(d.QueryName, colDef.DisplayName, "", -1, Cdf.Generated.SQLOperationType.None, colDef.TableAliasName)
                         Else
                             Dim tabDef0 As SchemaManagement.XmlTableDefinition = PageBuilderBaseWizardStep.GetLinkedOrUnlinkedTableDef(tableDef0.TableName, d.CurrentDBConnection)
                             Dim tabName0 As String = tableDef0.TableName
@@ -807,7 +807,7 @@ Partial Friend Class QueryWizard
 
                             Dim fkDatabaseTable As New DatabaseTable(d.TableDefinition.Connection.DatabaseServer, d.TableDefinition.Connection.DatabaseServerDisplayName, d.TableDefinition.Connection.DatabaseName, tabAlias, tabName0, d.TableDefinition.Type)
                             d.AddAdditionalTableName(tabName0, fkDatabaseTable)
-                            d.InsertColumnDef(tabName0, fieldName, "", -1, Cdf.Generated.SQLOperationType.NONE_, tabAlias)
+                            d.InsertColumnDef(tabName0, fieldName, "", -1, Cdf.Generated.SQLOperationType.None, tabAlias)
                         End If
                     ElseIf IsDataSource() AndAlso Not selectsSpecified AndAlso Not IsNothing(Me.CurrentControlCBF.Selects) Then
                         ' We need to put back all the fields in the "tablesAndFields" object
@@ -912,11 +912,11 @@ Partial Friend Class QueryWizard
             If (column IsNot Nothing) Then
                 If d.DBTables.ContainsKey(column.TableAliasName) Then
                     Dim table As DatabaseTable = CType(d.DBTables(column.TableAliasName), DatabaseTable)
-                    d.InsertColumnDef(table.TableName, column.DisplayName, "", -1, Cdf.Generated.SQLOperationType.NONE_, column.TableAliasName)
+                    d.InsertColumnDef(table.TableName, column.DisplayName, "", -1, Cdf.Generated.SQLOperationType.None, column.TableAliasName)
                 End If
             End If
         Else
-            d.InsertColumnDef(tableName, fieldName, "", -1, Cdf.Generated.SQLOperationType.NONE_, "")
+            d.InsertColumnDef(tableName, fieldName, "", -1, Cdf.Generated.SQLOperationType.None, "")
         End If
 
     End Sub

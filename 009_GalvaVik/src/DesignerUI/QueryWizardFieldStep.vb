@@ -314,7 +314,7 @@ Partial Friend Class QueryWizardFieldStep
                 Dim InternalUseDisplayTableUniqueName As String = ""
                 Dim InternalUseDisplayFieldUniqueName As String = ""
                 Dim InternalUseDisplayFieldDisplayName As String = ""
-                Dim sqlOp As SQLOperationType = SQLOperationType.TableField
+                Dim sqlOp As SQLOperationType = SQLOperationType.None
 
                 'get the user select in the selected list on data tab
 

@@ -129,7 +129,7 @@ Partial Friend Class ReportFormTab
             ' The panel code for a third-party control is generated when dragging starts, from the
             ' template file and the desktop theme option. It travels on the cloned tag so that
             ' Drop can pass it to the configuration wizard.
-            Dim myTemplate As PanelTemplate = PanelTemplateManager.InstantiatePanel(myFileName, CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)))
+            Dim myTemplate As PanelTemplate = PanelTemplateManager.InstantiatePanel(myFileName, CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Large)))
             Dim panelProps As New PanelProperties(BEditor.MasterDict)
             panelProps.PanelTemplateObj = myTemplate
             cb = PageUtils.PanelCodeForthirdPartyControl(myTemplate, CType(BEditor.MasterDict.Clone(), Hashtable), BEditor.CompDef)
@@ -579,7 +579,7 @@ Partial Friend Class ReportFormTab
 		Dim AllowMT2MMultiChildPanel As Boolean = True
 
         ' panels like 1xN/1x1/1x4 are not compatible with MTM
-        If CommonUtils.ValidatePanelForMTM(BEditor.PanelProtoType.StyleName.ToString) = False OrElse BEditor.PanelProtoType.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.NULL OrElse BEditor.PanelProtoType.PanelType = "Add One Record" Then
+        If CommonUtils.ValidatePanelForMTM(BEditor.PanelProtoType.StyleName.ToString) = False OrElse BEditor.PanelProtoType.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large OrElse BEditor.PanelProtoType.PanelType = "Add One Record" Then
             AllowMT2MMultiChildPanel = False
         End If
 

@@ -323,11 +323,11 @@ Friend Class SecurityBinder
 
 		Dim signedInPageWeb As String
 		Dim signedOutPageWeb As String
-		signedInPageMobile = GalvaVik.Designer.ApplicationFunctions.GetSignInPage(Designer.Cdf.Constants.DeviceSizeEnum.Mobilephone)
-		signedOutPageMobile = GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(Designer.Cdf.Constants.DeviceSizeEnum.Mobilephone)
+		signedInPageMobile = GalvaVik.Designer.ApplicationFunctions.GetSignInPage(Designer.Cdf.Constants.DeviceSizeEnum.Small)
+		signedOutPageMobile = GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(Designer.Cdf.Constants.DeviceSizeEnum.Small)
 
-		signedInPageWeb = GalvaVik.Designer.ApplicationFunctions.GetSignInPage(Designer.Cdf.Constants.DeviceSizeEnum.Web)
-		signedOutPageWeb = GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(Designer.Cdf.Constants.DeviceSizeEnum.Web)
+		signedInPageWeb = GalvaVik.Designer.ApplicationFunctions.GetSignInPage(Designer.Cdf.Constants.DeviceSizeEnum.Large)
+		signedOutPageWeb = GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(Designer.Cdf.Constants.DeviceSizeEnum.Large)
 		Try
 			' If either device size has neither page set, the result is False without checking the
 			' other size.
@@ -858,11 +858,11 @@ Friend Class SecurityBinder
 			Dim signedOutPageMobile As String
 			Dim signedInPageWeb As String
 			Dim signedOutPageWeb As String
-			signedInPageMobile = GalvaVik.Designer.ApplicationFunctions.GetSignInPage(Designer.Cdf.Constants.DeviceSizeEnum.Mobilephone)
-			signedOutPageMobile = GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(Designer.Cdf.Constants.DeviceSizeEnum.Mobilephone)
+			signedInPageMobile = GalvaVik.Designer.ApplicationFunctions.GetSignInPage(Designer.Cdf.Constants.DeviceSizeEnum.Small)
+			signedOutPageMobile = GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(Designer.Cdf.Constants.DeviceSizeEnum.Small)
 
-			signedInPageWeb = GalvaVik.Designer.ApplicationFunctions.GetSignInPage(Designer.Cdf.Constants.DeviceSizeEnum.Web)
-			signedOutPageWeb = GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(Designer.Cdf.Constants.DeviceSizeEnum.Web)
+			signedInPageWeb = GalvaVik.Designer.ApplicationFunctions.GetSignInPage(Designer.Cdf.Constants.DeviceSizeEnum.Large)
+			signedOutPageWeb = GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(Designer.Cdf.Constants.DeviceSizeEnum.Large)
 			If (signedInPageMobile Is Nothing) OrElse (signedOutPageMobile Is Nothing) Then
 				Return False
 			End If

@@ -298,14 +298,14 @@ Partial Public Class SelectIndexFieldsStep
             disableAnimation = True
         End If
 
-        chartFont = AppInfoSettings.Current.GetOptionString("FontType", "GeneralAppOptions/ChartsConfiguration/Fonts", "Arial", Designer.Cdf.Constants.DeviceSizeEnum.Browser)
-        fontColor = AppInfoSettings.Current.GetOptionString("FontColor", "GeneralAppOptions/ChartsConfiguration/Fonts", "Black", Designer.Cdf.Constants.DeviceSizeEnum.Browser)
+        chartFont = AppInfoSettings.Current.GetOptionString("FontType", "GeneralAppOptions/ChartsConfiguration/Fonts", "Arial", Designer.Cdf.Constants.DeviceSizeEnum.Large)
+        fontColor = AppInfoSettings.Current.GetOptionString("FontColor", "GeneralAppOptions/ChartsConfiguration/Fonts", "Black", Designer.Cdf.Constants.DeviceSizeEnum.Large)
         labelColor = System.Drawing.Color.FromName(fontColor)
         Dim customProperty As String
         customProperty = AppInfoSettings.Current.GetOptionString("CustomProperties", "NewPageOptions/WebPageOptions/ChartsConfiguration", "", currentDeviceSize)
 
-        backgroundColor = System.Drawing.Color.FromName(AppInfoSettings.Current.GetOptionString("BackgroundColor", "GeneralAppOptions/ChartsConfiguration", "White", Designer.Cdf.Constants.DeviceSizeEnum.Browser))
-        gridColor = System.Drawing.Color.FromName(AppInfoSettings.Current.GetOptionString("GridColor", "GeneralAppOptions/ChartsConfiguration", "DarkGray", Designer.Cdf.Constants.DeviceSizeEnum.Browser))
+        backgroundColor = System.Drawing.Color.FromName(AppInfoSettings.Current.GetOptionString("BackgroundColor", "GeneralAppOptions/ChartsConfiguration", "White", Designer.Cdf.Constants.DeviceSizeEnum.Large))
+        gridColor = System.Drawing.Color.FromName(AppInfoSettings.Current.GetOptionString("GridColor", "GeneralAppOptions/ChartsConfiguration", "DarkGray", Designer.Cdf.Constants.DeviceSizeEnum.Large))
         formatString = _CurrentWizard.Format
         ' A percentage format wins over the action. Otherwise Count shows whole numbers.
         If _CurrentWizard.GeneratePercentage Then
@@ -774,7 +774,7 @@ Partial Public Class SelectIndexFieldsStep
             asType.Field = column.UniqueName
             asType.Position = "0"
             asType.SelectAs = ""
-            asType.SQLOperation = SQLOperationType.LeaveAsIs
+            asType.SQLOperation = SQLOperationType.None
             asType.Table = column.TableDef.TableName
             asType.TableAlias = ""
             _SelectItems.Add(asType)
@@ -795,7 +795,7 @@ Partial Public Class SelectIndexFieldsStep
                     as2.Field = cd.UniqueName
                     as2.Position = i.ToString()
                     as2.SelectAs = ""
-                    as2.SQLOperation = SQLOperationType.LeaveAsIs
+                    as2.SQLOperation = SQLOperationType.None
                     as2.Table = column.TableDef.TableName
                     as2.TableAlias = ""
                     _SelectItems.Add(as2)

@@ -91,7 +91,7 @@ Namespace DesignerUI
 
                 ' In all-devices mode the pop-up and new-window masters cannot be changed. Their
                 ' labels keep the loaded values, so SaveBindings writes nothing for them.
-                If Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DeviceSize() = Cdf.Constants.DeviceSizeEnum.AllDevices Then
+                If Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DeviceSize() = Cdf.Constants.DeviceSizeEnum.Large Then
                     btnBrowseNewWindow.Enabled = False
                     btnBrowsePopup.Enabled = False
                     lblMasterNewWindowPath.Enabled = False

@@ -379,7 +379,7 @@ Friend Class StaticListPopulatePanel
 
         masterPanelProtoType = DesignerUI.Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.PanelProtoType
         ' The option must parse as an integer, because Integer.Parse below throws otherwise.
-        Dim maxFieldsPerColumn As String = AppInfoSettings.Current.GetOptionString("ModernMaxSorts", "NewPageOptions/PageCommonOptions", "", Cdf.Constants.DeviceSizeEnum.None)
+        Dim maxFieldsPerColumn As String = AppInfoSettings.Current.GetOptionString("ModernMaxSorts", "NewPageOptions/PageCommonOptions", "", Cdf.Constants.DeviceSizeEnum.Large)
         ' Starting at 1 lets "fieldCount <= max" admit exactly max columns. With "3", that gives
         ' up to 3 columns, or 6 sort entries plus the placeholder.
         Dim fieldCount As Integer = 1
@@ -410,7 +410,7 @@ Friend Class StaticListPopulatePanel
         panelEditable = PanelTemplateManager.IsPanelEditable(PanelCntrlMaster.PanelType)
         inlineMaxFields = PanelTemplateManager.IsTablePanel(PanelCntrlMaster.PanelType) AndAlso
         PanelCntrlMaster.PanelType <> "Edit Multiple Records"
-        If masterPanelProtoType.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.None Then
+        If masterPanelProtoType.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large Then
             If (masterPanelProtoType.PanelType = "Show Multiple Records") Then
                 isList = True
             End If
@@ -432,7 +432,7 @@ Friend Class StaticListPopulatePanel
             End If
         Next
         Dim IntilaFields As Boolean = False
-        If masterPanelProtoType.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.None Then
+        If masterPanelProtoType.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large Then
             IntilaFields = True
         End If
         If Not IsNothing(Main.MainForm.Instance.CurrentStateManager.CDF) _

@@ -189,7 +189,7 @@ Partial Friend Class SystemInfoDialog
             "C:\Program Files (x86)"}
         ' This entry is added without an existence check. File.Exists below simply returns False
         ' for a missing folder.
-        webServerPaths.Add(GalvaVik.Designer.CommonUtils.GetFrameworkDirectory(GalvaVik.Designer.DesignerSettings.WhichFrameworkVersion.Framework20, False))
+        webServerPaths.Add(GalvaVik.Designer.CommonUtils.GetFrameworkDirectory(GalvaVik.Designer.DesignerSettings.WhichFrameworkVersion.v2_0, False))
 
         For Each rootPath As String In rootPaths
             For Each commonTool As String In commonTools

@@ -83,7 +83,7 @@ Namespace DesignerUI
                     Dim tempPanelTemplatesToBuild() As GalvaVik.Designer.PanelTemplate = panelTemplatesPerPage(panelTemplatesPerPage.Keys.Cast(Of Object)()(i).ToString)
                     If Not IsNothing(tempPanelTemplatesToBuild) Then
                         For Each pTemplate As GalvaVik.Designer.PanelTemplate In tempPanelTemplatesToBuild
-                            If pTemplate.DeviceSize = Designer.Cdf.Constants.DeviceSizeEnum.Mobile Then
+                            If pTemplate.DeviceSize = Designer.Cdf.Constants.DeviceSizeEnum.Small Then
                                 mobileCount += 1
                             End If
                         Next
@@ -94,9 +94,9 @@ Namespace DesignerUI
                 If errors.Count > 0 Then
                     ok = False
                     If creatingNewApp Then
-                        Dim menuBuilder As Designer.PredefinedMenuBuilder = Designer.PredefinedMenuBuilder.CreateMenuBuilder(predefinedMgr.ApplicationTheme, Designer.SharedUtils.GetApplicationDirectory(), Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                        Dim menuBuilder As Designer.PredefinedMenuBuilder = Designer.PredefinedMenuBuilder.CreateMenuBuilder(predefinedMgr.ApplicationTheme, Designer.SharedUtils.GetApplicationDirectory(), Designer.Cdf.Constants.DeviceSizeEnum.Large)
                         Dim horizontal As Boolean
-                        Dim menuStyle As String = CStr(Designer.AppInfoSettings.Current.GetOptionValue("MenuStyle", "NewAppOptions/WebPageControls", Designer.Cdf.Constants.DeviceSizeEnum.Desktop))
+                        Dim menuStyle As String = CStr(Designer.AppInfoSettings.Current.GetOptionValue("MenuStyle", "NewAppOptions/WebPageControls", Designer.Cdf.Constants.DeviceSizeEnum.Large))
 
                         horizontal = False
                         ' Both sides are upper-cased, so the comparison ignores case.
@@ -118,19 +118,19 @@ Namespace DesignerUI
                         ' combined with the menu type check by AndAlso. The outer And and Or do
                         ' not short-circuit, so IsMultiLevelMenuPanel is read even when
                         ' multi-level menus are not licensed.
-                        If multilevelAvailable And (((creatingNewApp Or Not creatingNewApp And Not System.IO.File.Exists(menuBuilder.MenuDestinationFullPathName)) AndAlso BaseClasses.Utils.StringUtils.InvariantUCase(Designer.AppInfoSettings.Current.GetOptionString("MenuType", "NewAppOptions/WebPageControls", "", Designer.Cdf.Constants.DeviceSizeEnum.Desktop)).Equals(BaseClasses.Utils.StringUtils.InvariantUCase("Multi-level"))) Or menuBuilder.MenuTemplate.IsMultiLevelMenuPanel) Then
+                        If multilevelAvailable And (((creatingNewApp Or Not creatingNewApp And Not System.IO.File.Exists(menuBuilder.MenuDestinationFullPathName)) AndAlso BaseClasses.Utils.StringUtils.InvariantUCase(Designer.AppInfoSettings.Current.GetOptionString("MenuType", "NewAppOptions/WebPageControls", "", Designer.Cdf.Constants.DeviceSizeEnum.Large)).Equals(BaseClasses.Utils.StringUtils.InvariantUCase("Multi-level"))) Or menuBuilder.MenuTemplate.IsMultiLevelMenuPanel) Then
 
                             Dim destNewBaseMenuName As String = Designer.AppWizardUtils.GenerateUniqueMenuItemsFileFullPath(menuBuilder.MenuDestinationFullPathName)
                             Dim removedMultiMenuElements As Designer.MenuElements = New Designer.MenuElements(destNewBaseMenuName, False)
                             removedMultiMenuElements.Save()
                         End If
 
-                        Designer.MenuTransform.BuildMenu(menuBuilder, Nothing, Nothing, horizontal, Nothing, Designer.CommonUtils.IsMultiLevelMenuAvailable(Designer.Cdf.Constants.DeviceSizeEnum.Desktop), True)
+                        Designer.MenuTransform.BuildMenu(menuBuilder, Nothing, Nothing, horizontal, Nothing, Designer.CommonUtils.IsMultiLevelMenuAvailable(Designer.Cdf.Constants.DeviceSizeEnum.Large), True)
 
                         If mobilepage Then
-                            menuBuilder = Designer.PredefinedMenuBuilder.CreateMenuBuilder(predefinedMgr.ApplicationTheme, Designer.SharedUtils.GetApplicationDirectory(), Designer.Cdf.Constants.DeviceSizeEnum.Mobile)
+                            menuBuilder = Designer.PredefinedMenuBuilder.CreateMenuBuilder(predefinedMgr.ApplicationTheme, Designer.SharedUtils.GetApplicationDirectory(), Designer.Cdf.Constants.DeviceSizeEnum.Small)
                             horizontal = False
-                            menuStyle = CStr(Designer.AppInfoSettings.Current.GetOptionValue("MenuStyle", "NewAppOptions/WebPageControls", Designer.Cdf.Constants.DeviceSizeEnum.Desktop))
+                            menuStyle = CStr(Designer.AppInfoSettings.Current.GetOptionValue("MenuStyle", "NewAppOptions/WebPageControls", Designer.Cdf.Constants.DeviceSizeEnum.Large))
 
                             If String.Equals(BaseClasses.Utils.StringUtils.InvariantUCase(menuStyle), BaseClasses.Utils.StringUtils.InvariantUCase("DefaultToTheme")) Then
                                 horizontal = menuBuilder.MenuTemplate.IsHorizontalMenu
@@ -142,20 +142,20 @@ Namespace DesignerUI
 
                             multilevelAvailable = Designer.LicenseFeatures.IsFeatureEnabled(Designer.LicenseFeatures.Features.MultiLevelMenu)
 
-                            If multilevelAvailable And (((creatingNewApp Or Not creatingNewApp And Not System.IO.File.Exists(menuBuilder.MenuDestinationFullPathName)) AndAlso BaseClasses.Utils.StringUtils.InvariantUCase(Designer.AppInfoSettings.Current.GetOptionString("MenuType", "NewAppOptions/MobilePageControls", "", Designer.Cdf.Constants.DeviceSizeEnum.Desktop)).Equals(BaseClasses.Utils.StringUtils.InvariantUCase("Multi-level"))) Or menuBuilder.MenuTemplate.IsMultiLevelMenuPanel) Then
+                            If multilevelAvailable And (((creatingNewApp Or Not creatingNewApp And Not System.IO.File.Exists(menuBuilder.MenuDestinationFullPathName)) AndAlso BaseClasses.Utils.StringUtils.InvariantUCase(Designer.AppInfoSettings.Current.GetOptionString("MenuType", "NewAppOptions/MobilePageControls", "", Designer.Cdf.Constants.DeviceSizeEnum.Large)).Equals(BaseClasses.Utils.StringUtils.InvariantUCase("Multi-level"))) Or menuBuilder.MenuTemplate.IsMultiLevelMenuPanel) Then
                                 Dim destNewBaseMenuName As String = Designer.AppWizardUtils.GenerateUniqueMenuItemsFileFullPath(menuBuilder.MenuDestinationFullPathName)
                                 Dim removedMultiMenuElements As Designer.MenuElements = New Designer.MenuElements(destNewBaseMenuName, False)
                                 removedMultiMenuElements.Save()
                             End If
 
-                            Designer.MenuTransform.BuildMenu(menuBuilder, Nothing, Nothing, horizontal, Nothing, Designer.CommonUtils.IsMultiLevelMenuAvailable(Designer.Cdf.Constants.DeviceSizeEnum.Mobile), True)
+                            Designer.MenuTransform.BuildMenu(menuBuilder, Nothing, Nothing, horizontal, Nothing, Designer.CommonUtils.IsMultiLevelMenuAvailable(Designer.Cdf.Constants.DeviceSizeEnum.Small), True)
                         End If
 
                         ' A default master page is chosen only when none is set. menuBuilder is
                         ' the mobile builder when mobile pages exist, so the style is read for
                         ' that device size. A style other than horizontal or vertical saves an
                         ' empty file name.
-                        If Designer.AppInfoSettings.Current.GetOptionValue("DefaultMasterPage", Nothing, Designer.Cdf.Constants.DeviceSizeEnum.Desktop) Is Nothing OrElse (CType(Designer.AppInfoSettings.Current.GetOptionValue("DefaultMasterPage", Nothing, Designer.Cdf.Constants.DeviceSizeEnum.Desktop), String) = "") Then
+                        If Designer.AppInfoSettings.Current.GetOptionValue("DefaultMasterPage", Nothing, Designer.Cdf.Constants.DeviceSizeEnum.Large) Is Nothing OrElse (CType(Designer.AppInfoSettings.Current.GetOptionValue("DefaultMasterPage", Nothing, Designer.Cdf.Constants.DeviceSizeEnum.Large), String) = "") Then
 
                             Dim fileName As String = ""
 
@@ -167,7 +167,7 @@ Namespace DesignerUI
                                 fileName = Designer.CommonUtils.GetMasterPageFilePath("VerticalMenu", menuBuilder.DeviceSize, "Master Pages")
                             End If
 
-                            Designer.AppInfoSettings.Current.SetOptionValue("DefaultMasterPage", fileName, Nothing, Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                            Designer.AppInfoSettings.Current.SetOptionValue("DefaultMasterPage", fileName, Nothing, Designer.Cdf.Constants.DeviceSizeEnum.Large)
                             Designer.AppInfoSettings.Current.SaveAppSettings()
                         End If
 

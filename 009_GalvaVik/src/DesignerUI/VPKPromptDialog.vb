@@ -45,14 +45,14 @@ Namespace DesignerUI
                         ' ColumnDefs and then in RequiredButUnselectedColumns.
                         If Not IsNothing(PageBuilderOrderedFieldSelector1) AndAlso PageBuilderOrderedFieldSelector1.IsSelected(t.TableAlias, colDef.DisplayName) Then
                             'This field is a VPK
-                            appinfoCol = PageBuilderWizardDialog.Instance.FindColumnDef(t.TableAlias, colDef.DisplayName, PageBuilderWizardDialog.Instance.ColumnDefs, GalvaVik.Designer.Cdf.Generated.SQLOperationType.Update)
+                            appinfoCol = PageBuilderWizardDialog.Instance.FindColumnDef(t.TableAlias, colDef.DisplayName, PageBuilderWizardDialog.Instance.ColumnDefs, GalvaVik.Designer.Cdf.Generated.SQLOperationType.None)
                             If Not appinfoCol Is Nothing Then
                                 appinfoCol.PrimaryKey = True
                                 appinfoCol.VirtualPrimayKey(GalvaVik.Designer.XmlDefinition.DataSources.User) = True
                             Else
                                 'this column in a selected column was not found among selected columns. See if 
                                 'it is part of the unselected columns:
-                                appInfoColDef = PageBuilderWizardDialog.Instance.FindColumnDef(t.TableAlias, colDef.DisplayName, PageBuilderWizardDialog.Instance.RequiredButUnselectedColumns, GalvaVik.Designer.Cdf.Generated.SQLOperationType.Update)
+                                appInfoColDef = PageBuilderWizardDialog.Instance.FindColumnDef(t.TableAlias, colDef.DisplayName, PageBuilderWizardDialog.Instance.RequiredButUnselectedColumns, GalvaVik.Designer.Cdf.Generated.SQLOperationType.None)
                                 If Not appInfoColDef Is Nothing Then
                                     appInfoColDef.PrimaryKey = True
                                     appInfoColDef.VirtualPrimayKey(GalvaVik.Designer.XmlDefinition.DataSources.User) = True
@@ -73,7 +73,7 @@ Namespace DesignerUI
                             End If
                         Else
                             'Not a VPK
-                            appinfoCol = PageBuilderWizardDialog.Instance.FindColumnDef(t.TableAlias, colDef.DisplayName, PageBuilderWizardDialog.Instance.ColumnDefs, GalvaVik.Designer.Cdf.Generated.SQLOperationType.Update)
+                            appinfoCol = PageBuilderWizardDialog.Instance.FindColumnDef(t.TableAlias, colDef.DisplayName, PageBuilderWizardDialog.Instance.ColumnDefs, GalvaVik.Designer.Cdf.Generated.SQLOperationType.None)
                             If Not appinfoCol Is Nothing Then
                                 ' A column in ColumnDefs stays there and only loses its key flags.
                                 ' Only RequiredButUnselectedColumns entries are removed.
@@ -82,7 +82,7 @@ Namespace DesignerUI
                             Else
                                 'this column in a un-selected column was not found among selected columns. See if 
                                 'it is part of the required but unselected columns:
-                                appInfoColDef = PageBuilderWizardDialog.Instance.FindColumnDef(t.TableAlias, colDef.DisplayName, PageBuilderWizardDialog.Instance.RequiredButUnselectedColumns, GalvaVik.Designer.Cdf.Generated.SQLOperationType.Update)
+                                appInfoColDef = PageBuilderWizardDialog.Instance.FindColumnDef(t.TableAlias, colDef.DisplayName, PageBuilderWizardDialog.Instance.RequiredButUnselectedColumns, GalvaVik.Designer.Cdf.Generated.SQLOperationType.None)
                                 If Not appInfoColDef Is Nothing Then
                                     'It was found among required but unselected.  Remove because it is no longer a VPK.
                                     PageBuilderWizardDialog.Instance.RequiredButUnselectedColumns.Remove(appInfoColDef)

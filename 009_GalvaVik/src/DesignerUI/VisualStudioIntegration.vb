@@ -149,11 +149,11 @@ Friend Class VisualStudioIntegration
                         frameworkStr = "Microsoft Visual Studio 2005 does not seem to be installed.  Please install Microsoft Visual Studio 2005 before launching the application in Visual Studio."
                     Case Else
                         Select Case framework
-                            Case DesignerSettings.WhichFrameworkVersion.v2
+                            Case DesignerSettings.WhichFrameworkVersion.v2_0
                                 frameworkStr = "Microsoft Visual Studio 2005 does not seem to be installed.  Please install Microsoft Visual Studio 2005 before launching the application in Visual Studio."
-                            Case DesignerSettings.WhichFrameworkVersion.v3
+                            Case DesignerSettings.WhichFrameworkVersion.v3_5
                                 frameworkStr = "Microsoft Visual Studio 2008 does not seem to be installed.  Please install Microsoft Visual Studio 2008 before launching the application in Visual Studio."
-                            Case DesignerSettings.WhichFrameworkVersion.v4
+                            Case DesignerSettings.WhichFrameworkVersion.v4_0
                                 frameworkStr = "Microsoft Visual Studio 2010 does not seem to be installed.  Please install Microsoft Visual Studio 2010 before launching the application in Visual Studio."
                             Case DesignerSettings.WhichFrameworkVersion.v4_5
                                 frameworkStr = "Microsoft Visual Studio 2012 does not seem to be installed.  Please install Microsoft Visual Studio 2012 before launching the application in Visual Studio."
@@ -161,11 +161,11 @@ Friend Class VisualStudioIntegration
                 End Select
             Else
             Select Case framework
-            Case DesignerSettings.WhichFrameworkVersion.v2
+            Case DesignerSettings.WhichFrameworkVersion.v2_0
                     frameworkStr = "Microsoft Visual Studio 2005 does not seem to be installed.  Please install Microsoft Visual Studio 2005 before launching the application in Visual Studio."
-            Case DesignerSettings.WhichFrameworkVersion.v3
+            Case DesignerSettings.WhichFrameworkVersion.v3_5
                     frameworkStr = "Microsoft Visual Studio 2008 does not seem to be installed.  Please install Microsoft Visual Studio 2008 before launching the application in Visual Studio."
-                Case DesignerSettings.WhichFrameworkVersion.v4
+                Case DesignerSettings.WhichFrameworkVersion.v4_0
                     frameworkStr = "Microsoft Visual Studio 2010 does not seem to be installed.  Please install Microsoft Visual Studio 2010 before launching the application in Visual Studio."
                 Case DesignerSettings.WhichFrameworkVersion.v4_5
                     frameworkStr = "Microsoft Visual Studio 2012 does not seem to be installed.  Please install Microsoft Visual Studio 2012 before launching the application in Visual Studio."
@@ -246,11 +246,11 @@ Friend Class VisualStudioIntegration
                         vsTrimmedRegKey = "SOFTWARE\Microsoft\VisualStudio\8.0\Setup\VS"
                     Case Else
                         Select Case framework
-                            Case DesignerSettings.WhichFrameworkVersion.v2
+                            Case DesignerSettings.WhichFrameworkVersion.v2_0
                                 vsTrimmedRegKey = "SOFTWARE\Microsoft\VisualStudio\8.0\Setup\VS"
-                            Case DesignerSettings.WhichFrameworkVersion.v3
+                            Case DesignerSettings.WhichFrameworkVersion.v3_5
                                 vsTrimmedRegKey = "SOFTWARE\Microsoft\VisualStudio\9.0\Setup\VS"
-                            Case DesignerSettings.WhichFrameworkVersion.v4
+                            Case DesignerSettings.WhichFrameworkVersion.v4_0
                                 vsTrimmedRegKey = "SOFTWARE\Microsoft\VisualStudio\10.0\Setup\VS"
                             Case DesignerSettings.WhichFrameworkVersion.v4_5
                                 vsTrimmedRegKey = "SOFTWARE\Microsoft\VisualStudio\11.0\Setup\VS"
@@ -258,11 +258,11 @@ Friend Class VisualStudioIntegration
                 End Select
             Else
             Select Case framework
-            Case DesignerSettings.WhichFrameworkVersion.v2
+            Case DesignerSettings.WhichFrameworkVersion.v2_0
                 vsTrimmedRegKey = "SOFTWARE\Microsoft\VisualStudio\8.0\Setup\VS"
-                Case DesignerSettings.WhichFrameworkVersion.v3
+                Case DesignerSettings.WhichFrameworkVersion.v3_5
                 vsTrimmedRegKey = "SOFTWARE\Microsoft\VisualStudio\9.0\Setup\VS"
-                Case DesignerSettings.WhichFrameworkVersion.v4
+                Case DesignerSettings.WhichFrameworkVersion.v4_0
                     vsTrimmedRegKey = "SOFTWARE\Microsoft\VisualStudio\10.0\Setup\VS"
                 Case DesignerSettings.WhichFrameworkVersion.v4_5
                     vsTrimmedRegKey = "SOFTWARE\Microsoft\VisualStudio\11.0\Setup\VS"

@@ -116,7 +116,7 @@ Friend Class WebBrowserUtils
 
         If Not CommonUtils.IsFrameworkInstalled(fx) Then 
             Dim msg As String
-            If fx = DesignerSettings.WhichFrameworkVersion.v4 AndAlso _
+            If fx = DesignerSettings.WhichFrameworkVersion.v4_0 AndAlso _
                     CommonUtils.IsFramework45Installed() Then
                 msg &= "Before you can test this application, you must run the Application Wizard to change the application to the .NET Framework 4.5"
             Else

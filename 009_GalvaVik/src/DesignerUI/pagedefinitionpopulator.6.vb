@@ -117,7 +117,7 @@ Partial Friend Class PageDefinitionPopulator
 
                     ' The folder option is always read for Desktop, so Mobile links are searched
                     ' in the same folder as Desktop ones.
-                    PageFolder = AppInfoSettings.Current.GetOptionString("LayoutFileLocation", Nothing, "", Cdf.Constants.DeviceSizeEnum.Desktop)
+                    PageFolder = AppInfoSettings.Current.GetOptionString("LayoutFileLocation", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
 
 
                     ' An empty option falls back to the folder derived from the parent table's
@@ -141,7 +141,7 @@ Partial Friend Class PageDefinitionPopulator
 
                     Dim deviceSizeForName As String = ""
                     Select Case (deviceSize)
-                        Case Cdf.Constants.DeviceSizeEnum.Mobile
+                        Case Cdf.Constants.DeviceSizeEnum.Small
                             deviceSizeForName = strSeparator & "Mobile"
                     End Select
 
@@ -196,7 +196,7 @@ Partial Friend Class PageDefinitionPopulator
     ''   '' <param name="manyToManyCount"></param>
     ''   '' <returns></returns>
     ''   '' <remarks></remarks>
-    Friend Shared Function GetDetailPanelType(ByVal manyToManyCount As Integer, Optional ByVal deviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Desktop) As String
+    Friend Shared Function GetDetailPanelType(ByVal manyToManyCount As Integer, Optional ByVal deviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large) As String
         Dim result As String = ""
         If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("DetailPanelType", AppInfoPageOptionGroup, deviceSize)) Then
             result = CStr(AppInfoSettings.Current.GetPageOptionValue("DetailPanelType", AppInfoPageOptionGroup, deviceSize))
@@ -217,7 +217,7 @@ Partial Friend Class PageDefinitionPopulator
     ''   '' <param name="AppInfoPageOptionGroup">AppInfoPageOptionGroup</param>
     ''   '' <returns></returns>
     ''   '' <remarks></remarks>
-    Friend Shared Function GetDetailTableNum(ByVal PageType As String, ByVal AppInfoPageOptionGroup As String, Optional ByVal deviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Desktop) As Integer
+    Friend Shared Function GetDetailTableNum(ByVal PageType As String, ByVal AppInfoPageOptionGroup As String, Optional ByVal deviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large) As Integer
         Dim detailTableNum As Integer
         ' A missing option defaults to two detail tables.
         Dim numberDetailTables As String = "Two"
@@ -259,7 +259,7 @@ Partial Friend Class PageDefinitionPopulator
     ''   '' <param name="AppInfoPageOptionGroup">AppInfoPageOptionGroup</param>
     ''   '' <returns>Returns if new Button Type is  Quick Add or Normal</returns>
     ''   '' <remarks></remarks>
-    Friend Shared Function GetQuickAddButtonOption(ByVal AppInfoPageOptionGroup As String, Optional ByVal deviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Desktop) As Boolean
+    Friend Shared Function GetQuickAddButtonOption(ByVal AppInfoPageOptionGroup As String, Optional ByVal deviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large) As Boolean
         ' A missing option means no quick add. The value passes through CBool, so it must be a
         ' Boolean or a string such as "True" or "False"; anything else throws
         ' InvalidCastException.
@@ -292,8 +292,8 @@ Partial Friend Class PageDefinitionPopulator
             End If
 
             ' The option is always read for Desktop, whatever device the page is for.
-            If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("LinkForeignKey", AppInfoOptionPath, Cdf.Constants.DeviceSizeEnum.Desktop)) Then
-                Return CStr(AppInfoSettings.Current.GetPageOptionValue("LinkForeignKey", AppInfoOptionPath, Cdf.Constants.DeviceSizeEnum.Desktop))
+            If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("LinkForeignKey", AppInfoOptionPath, Cdf.Constants.DeviceSizeEnum.Large)) Then
+                Return CStr(AppInfoSettings.Current.GetPageOptionValue("LinkForeignKey", AppInfoOptionPath, Cdf.Constants.DeviceSizeEnum.Large))
             End If
         Catch x As Exception
             ' Any failure is replaced by a message naming the table and column. The original
@@ -418,7 +418,7 @@ Partial Friend Class PageDefinitionPopulator
         Dim finalMenuItemName As String = TableCodeName & "MenuItem"
         Dim count As Integer = 0
 
-        Dim menuBuilder As New PredefinedMenuBuilder(AppWizardUtils.GetCurrentMenuLayoutFullPath(Cdf.Constants.DeviceSizeEnum.Desktop, Nothing), "", "", Cdf.Constants.DeviceSizeEnum.Desktop)
+        Dim menuBuilder As New PredefinedMenuBuilder(AppWizardUtils.GetCurrentMenuLayoutFullPath(Cdf.Constants.DeviceSizeEnum.Large, Nothing), "", "", Cdf.Constants.DeviceSizeEnum.Large)
 
         If menuBuilder.MenuTemplate IsNot Nothing AndAlso menuBuilder.MenuTemplate.IsMultiLevelMenuPanel Then  'Hide Menu Item is not applicable in Mutli Level Menu 
             Return ""
