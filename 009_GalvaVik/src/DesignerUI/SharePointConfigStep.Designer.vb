@@ -23,8 +23,8 @@ Partial Class SharePointConfigStep
     Friend WithEvents usrInfoTipPassword As InfoTip
     Friend WithEvents usrInfoTipUserID As InfoTip
     Friend WithEvents errProvider As System.Windows.Forms.ErrorProvider
-    Friend WithEvents tblDBGroup As Global.SPTableDatabaseGroup
-    Friend WithEvents wsSPGroup As Global.SPWebServicesGroup
+    Friend WithEvents tblDBGroup As Global.GalvaVik.Designer.SPTableDatabaseGroup
+    Friend WithEvents wsSPGroup As Global.GalvaVik.Designer.SPWebServicesGroup
     Friend WithEvents rbtnWebServices As System.Windows.Forms.RadioButton
     Friend WithEvents rbtnDatabase As System.Windows.Forms.RadioButton
 
@@ -34,8 +34,8 @@ Partial Class SharePointConfigStep
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Dim resources As System.Resources.ResourceManager = New System.Resources.ResourceManager(GetType(UserTableStep))
         Me.errProvider = New System.Windows.Forms.ErrorProvider
-        Me.tblDBGroup = New Global.SPTableDatabaseGroup
-        Me.wsSPGroup = New Global.SPWebServicesGroup
+        Me.tblDBGroup = New Global.GalvaVik.Designer.SPTableDatabaseGroup
+        Me.wsSPGroup = New Global.GalvaVik.Designer.SPWebServicesGroup
         Me.rbtnDatabase = New System.Windows.Forms.RadioButton
         Me.rbtnWebServices = New System.Windows.Forms.RadioButton
         Me.pnlStepDescription.SuspendLayout()

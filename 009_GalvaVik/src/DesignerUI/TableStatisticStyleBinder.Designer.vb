@@ -16,7 +16,7 @@ Namespace DesignerUI
 		'Required by the Windows Form Designer
 		Private components As System.ComponentModel.IContainer
 
-		Friend WithEvents tblDBGrp As Global.tableDatabaseGroup
+		Friend WithEvents tblDBGrp As Global.GalvaVik.tableDatabaseGroup
 		Friend WithEvents lblNoLinkedTables As System.Windows.Forms.Label
 		Friend WithEvents pnlTableStat As System.Windows.Forms.Panel
 		Friend WithEvents pnlRBs As System.Windows.Forms.Panel
@@ -39,7 +39,7 @@ Namespace DesignerUI
 			Me.rbtnCount = New System.Windows.Forms.RadioButton
 			Me.lblStatType = New System.Windows.Forms.Label
 			Me.cmbField = New System.Windows.Forms.ComboBox
-			Me.tblDBGrp = New Global.tableDatabaseGroup
+			Me.tblDBGrp = New Global.GalvaVik.tableDatabaseGroup
 			Me.lblField = New System.Windows.Forms.Label
 			Me.gbxDisplay = New GalvaVik.DesignerUI.ClippedGroupBox
 			Me.pnlTableStat.SuspendLayout()

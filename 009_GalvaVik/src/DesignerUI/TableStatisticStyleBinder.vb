@@ -199,7 +199,7 @@ Namespace DesignerUI
 			End If
 		End Sub
 
-		Private Sub cmbTableViewQuery_SelectedValueChanged(ByVal tableDBGrp As Global.tableDatabaseGroup)
+		Private Sub cmbTableViewQuery_SelectedValueChanged(ByVal tableDBGrp As Global.GalvaVik.tableDatabaseGroup)
 			Dim errString As String = ""
 			Dim localChosenTable As String = ""
 			Dim dbConn As BaseClasses.Configuration.DatabaseConnection
