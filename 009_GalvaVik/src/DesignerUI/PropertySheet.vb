@@ -407,38 +407,38 @@ Namespace DesignerUI
         '-----------------------------------------------------------------------------
         Private Sub ShowSmallControlTypeDialog(ByVal sender As Object, ByVal e As System.EventArgs)
             Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.ShowPagePropertyDialog( _
-                CType(sender, Button).Tag.ToString, StartingTab.ControlType, False, _
-                BindingMode.SuperBasic, 300)
+                CType(sender, Button).Tag.ToString, BindingWizard.StartingTab.ControlType, False, _
+                BindingWizard.BindingMode.SuperBasic, 300)
         End Sub
 
         '-----------------------------------------------------------------------------
         Private Sub ShowSmallDisplayDialog(ByVal sender As Object, ByVal e As System.EventArgs)
             ' Makes the same call as ShowDisplayDialog and opens on the Styles tab.
             Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.ShowPagePropertyDialog( _
-                CType(sender, Button).Tag.ToString, StartingTab.Styles, False, _
-                BindingMode.SuperBasic, 300)
+                CType(sender, Button).Tag.ToString, BindingWizard.StartingTab.Styles, False, _
+                BindingWizard.BindingMode.SuperBasic, 300)
         End Sub
 
         '-----------------------------------------------------------------------------
         Private Sub ShowDisplayDialog(ByVal sender As Object, ByVal e As System.EventArgs)
             Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.ShowPagePropertyDialog( _
-                CType(sender, Button).Tag.ToString, StartingTab.Styles, False, _
-                BindingMode.SuperBasic, 300)
+                CType(sender, Button).Tag.ToString, BindingWizard.StartingTab.Styles, False, _
+                BindingWizard.BindingMode.SuperBasic, 300)
         End Sub
 
         '-----------------------------------------------------------------------------
         Private Sub ShowBindingDialog(ByVal sender As Object, ByVal e As System.EventArgs)
             ' Opens on the Bindings tab, passing 650 instead of the 300 used by the small dialogs.
             Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.ShowPagePropertyDialog( _
-                CType(sender, Button).Tag.ToString, StartingTab.Bindings, False, _
-                BindingMode.SuperBasic, 650)
+                CType(sender, Button).Tag.ToString, BindingWizard.StartingTab.Bindings, False, _
+                BindingWizard.BindingMode.SuperBasic, 650)
         End Sub
 
         '-----------------------------------------------------------------------------
         Private Sub ShowPropertiesDialog(ByVal sender As Object, ByVal e As System.EventArgs)
             Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.ShowPagePropertyDialog( _
-                CType(sender, Button).Tag.ToString, StartingTab.Properties, False, _
-                BindingMode.SuperBasic, 650)
+                CType(sender, Button).Tag.ToString, BindingWizard.StartingTab.Properties, False, _
+                BindingWizard.BindingMode.SuperBasic, 650)
         End Sub
 
     End Class

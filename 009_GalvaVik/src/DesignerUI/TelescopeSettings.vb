@@ -7,6 +7,7 @@ Imports Genghis
 Imports GalvaVik.Designer
 Imports GalvaVik.Designer.Cdf
 Imports GalvaVik.IMLGenerator
+Imports GalvaVik.DesignerUI.TelescopeShared
 
 Namespace DesignerUI
 
@@ -430,7 +431,7 @@ Namespace DesignerUI
 										 "The associated source code file cannot be modified or viewed until the application is built.  Build it now?", _
 										 "Source Code Not Yet Built", _
 										  MessageBoxButtons.YesNo, MessageBoxIcon.Question)
-				If Not dr = Windows.Forms.DialogResult.Yes Then
+				If Not dr = System.Windows.Forms.DialogResult.Yes Then
 					Return False
 				End If
 				' needToBuild is only ever set to True here, so callers must pass it in as False.

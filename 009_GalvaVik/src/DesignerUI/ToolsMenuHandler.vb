@@ -111,7 +111,7 @@ Friend Class ToolsMenuHandler
             Return
         End If
 
-        Dim EmailDialog As New Global.EmailServerSetup()
+        Dim EmailDialog As New Global.GalvaVik.Designer.EmailServerSetup()
         EmailDialog.ShowDialog()
 
     End Sub

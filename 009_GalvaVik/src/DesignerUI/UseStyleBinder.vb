@@ -129,7 +129,7 @@ Namespace DesignerUI
 
             ' A known type is selected by value; otherwise Any is found by its display text.
             If _type <> "" Then
-                BinderUtils.SetSelectedItemValue(cmbType, _type, False)
+                GalvaVik.Designer.BinderUtils.SetSelectedItemValue(cmbType, _type, False)
             Else
                 cmbType.SelectedIndex = cmbType.FindStringExact(CType(_listItemAny.text, String))
             End If
