@@ -104,7 +104,7 @@ Partial Friend Class PageBuilderQueryPanel
         Dim unitStr As String
 
         Dim obj As New GalvaVik.Designer.WebConfigSettings(False)
-        Dim unitSetting As AppSettingsItem = obj.GetAppSetting(ApplicationSettings.ConfigurationKey.geoproximitySearchUnit)
+        Dim unitSetting As AppSettingsItem = obj.GetAppSetting(ApplicationSettings.ConfigurationKey.DefaultDistanceUnit)
         unitStr = "miles" ' Use as the default 
 
         If Not IsNothing(unitSetting) Then

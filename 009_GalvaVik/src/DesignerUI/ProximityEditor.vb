@@ -122,7 +122,7 @@ SetupContextMenu:
         Dim radius As String = "5"
         Dim theWebConfigSettings As New WebConfigSettings(False)
         Dim unitSetting As AppSettingsItem
-        unitSetting = theWebConfigSettings.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.GeoProximityDefaultUnit)
+        unitSetting = theWebConfigSettings.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.DefaultDistanceUnit)
         If Not IsNothing(unitSetting) Then
             Dim settingValue As String = unitSetting.Value.ToLowerInvariant
             ' Order matters. "nm" and "nauticalmile" are tested before the mile prefixes, and "m"

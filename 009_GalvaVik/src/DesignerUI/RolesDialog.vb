@@ -65,13 +65,13 @@ Friend Class RolesDialog
         _programmaticChange = False
 
         Dim settings As New WebConfigSettings(False)
-        Dim appSetting As AppSettingsItem = settings.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.RoleManager)
+        Dim appSetting As AppSettingsItem = settings.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.RoleManagement)
         ' A missing RoleManager key is written back to web.config with the default. If saving
         ' fails, the default still applies for this session.
         If appSetting Is Nothing Then
             roleMan = "ProprietoryRoles"
             Try
-                settings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.RoleManager, "ProprietoryRoles")
+                settings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.RoleManagement, "ProprietoryRoles")
                 settings.Save(False)
             Catch ex As Exception
 
@@ -79,11 +79,11 @@ Friend Class RolesDialog
         Else
             roleMan = appSetting.Value
         End If
-        Dim appSettingType As AppSettingsItem = settings.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.RoleBasedSecurityType)
+        Dim appSettingType As AppSettingsItem = settings.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.AuthenticationType)
         If appSettingType Is Nothing Then
             secType = "ProprietorySecurity"
             Try
-                settings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.RoleBasedSecurityType, "ProprietorySecurity")
+                settings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.AuthenticationType, "ProprietorySecurity")
                 settings.Save(False)
             Catch ex As Exception
 
@@ -308,7 +308,7 @@ Friend Class RolesDialog
         Dim roleManager As String = "None"
         ' This reads the key after InitializeUserControls may have written a default. A key that
         ' is still missing is treated as "None".
-        Dim appSetting As AppSettingsItem = settings.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.RoleManager)
+        Dim appSetting As AppSettingsItem = settings.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.RoleManagement)
         If appSetting Is Nothing Then
             roleManager = "None"
         Else

@@ -97,13 +97,13 @@ Friend Class SecurityBinder
 		' Determine security type/method
 
 		Dim rolemanagementSetting As AppSettingsItem = webConfigSettings. _
-			GetAppSetting(ApplicationSettings.ConfigurationKey.SecurityRoleManagement)
+			GetAppSetting(ApplicationSettings.ConfigurationKey.RoleManagement)
 		' A missing setting is written to the web config with its default. A failed save is
 		' ignored, and the default is still used here.
 		If rolemanagementSetting Is Nothing Then
 			roleMan = "ProprietoryRoles"
 			Try
-				webConfigSettings.SetAppSetting(ApplicationSettings.ConfigurationKey.SecurityRoleManagement, _
+				webConfigSettings.SetAppSetting(ApplicationSettings.ConfigurationKey.RoleManagement, _
 					"ProprietoryRoles")
 				webConfigSettings.Save(False)
 			Catch ex As Exception
@@ -114,12 +114,12 @@ Friend Class SecurityBinder
 		End If
 
 		Dim securitySource As AppSettingsItem = webConfigSettings. _
-			GetAppSetting(ApplicationSettings.ConfigurationKey.SecurityType)
+			GetAppSetting(ApplicationSettings.ConfigurationKey.AuthenticationType)
 
 		If securitySource Is Nothing Then
 			secType = "ProprietorySecurity"
 			Try
-				webConfigSettings.SetAppSetting(ApplicationSettings.ConfigurationKey.SecurityType, _
+				webConfigSettings.SetAppSetting(ApplicationSettings.ConfigurationKey.AuthenticationType, _
 					"ProprietorySecurity")
 				webConfigSettings.Save(False)
 			Catch ex As Exception

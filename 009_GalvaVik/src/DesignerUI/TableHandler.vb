@@ -103,7 +103,7 @@ Namespace DesignerUI
             Dim message As String = ""
             Dim webSetting As WebConfigSettings = New WebConfigSettings(False)
             If Not webSetting Is Nothing Then
-                Dim appSettingsItem As AppSettingsItem = webSetting.GetAppSetting(ApplicationSettings.ConfigurationKey.AuthType)
+                Dim appSettingsItem As AppSettingsItem = webSetting.GetAppSetting(ApplicationSettings.ConfigurationKey.AuthenticationType)
                 If appSettingsItem Is Nothing OrElse appSettingsItem.Value <> "ProprietorySecurity" Then ' proceed if there is no security, or proprietary security
                     Return message
                 End If
