@@ -21,6 +21,7 @@ Imports GalvaVik.Designer.Components
 Imports GalvaVik.Designer.Cdf.Generated
 Imports GalvaVik.Common
 Imports DotNetMagic.Controls
+Imports ComponentDefinition = GalvaVik.Designer.Cdf.ComponentDefinition
 
 Namespace Designer
 	Partial Class MigrationUtils
@@ -286,12 +287,12 @@ Namespace Designer
             Dim suffix As String = ""
             Dim theme As String
 
-            If deviceSize = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Mobile Then
+            If deviceSize = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small Then
                 suffix = "Mobile"
             End If
             ' The theme is always read with the Desktop size, so mobile pagination also comes from
             ' the desktop theme's folder.
-            theme = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop))
+            theme = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
 
             paginationHtmlPath_Template = SharedUtils.GetDesignThemesPath(theme, "\Shared\Pagination" + suffix + ".html")
             paginationXmlPath = _appPath + "\Shared\Pagination" + suffix + ".xml"
@@ -301,7 +302,7 @@ Namespace Designer
             DeleteFile(paginationXmlPath, True)
 
 
-            GalvaVik.DesignerUI.PanelBuilder.CreatePaginationComponent(paginationHtmlPath_Template, paginationHtmlPath_Project, deviceSize)
+            GalvaVik.Designer.PanelBuilder.CreatePaginationComponent(paginationHtmlPath_Template, paginationHtmlPath_Project, deviceSize)
 
         End Sub
 
@@ -310,9 +311,9 @@ Namespace Designer
         ''' </summary>
         Private Sub ReplacePaginationFiles()
 
-            ReplacePaginationFilesForSize(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+            ReplacePaginationFilesForSize(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
 
-            ReplacePaginationFilesForSize(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Mobile)
+            ReplacePaginationFilesForSize(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small)
 
         End Sub
 
@@ -396,7 +397,7 @@ Namespace Designer
             ' The sign-in page URL becomes a relative html file path. For example,
             ' "/Shared/SignIn.aspx" becomes "shared\signin.html". The leading backslash is
             ' stripped so that joining with _appPath gives a single separator.
-            Dim appPageSignIn As String = InvariantLCase(ApplicationFunctions.GetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)).Replace("/", "\").Replace(".aspx", ".html")
+            Dim appPageSignIn As String = InvariantLCase(ApplicationFunctions.GetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)).Replace("/", "\").Replace(".aspx", ".html")
             If appPageSignIn.StartsWith("\", StringComparison.InvariantCulture) Then
                 appPageSignIn = appPageSignIn.Substring(1)
             End If
@@ -585,7 +586,7 @@ Namespace Designer
                                     If (buttonCommand = "DeleteRecord") Then
                                         ' "DeleteConfirm" is stored with the Language value type
                                         ' name rather than as plain text.
-                                        buttonComp.CreateOrUpdatePassthroughAttribute("ConfirmMessage", "DeleteConfirm", [Enum].GetName(GetType(PassThroughValueType), PassThroughValueType.Language))
+                                        buttonComp.CreateOrUpdatePassthroughAttribute("ConfirmMessage", "DeleteConfirm", [Enum].GetName(GetType(PassThroughValueType), PassThroughValueType.DependsOnLanguage))
                                     End If
                                 End If
                             End If
@@ -645,7 +646,7 @@ Namespace Designer
                                     Dim compAttrGrp As ComponentAttributeGroup = def.GetCompositor(paginationControlName, False)
                                     compAttrGrp.CreateOrUpdateAttribute("Type", "Label")
                                     If (compAttrGrp.IsAttributePresent("PaginationType")) Then
-                                        compAttrGrp.RemoveAttribute("PaginationType", False)
+                                        compAttrGrp.RemoveAttribute("PaginationType")
                                     End If
                                 End If
 
