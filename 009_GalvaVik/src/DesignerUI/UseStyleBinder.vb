@@ -76,7 +76,7 @@ Namespace DesignerUI
             ' branches, so the conversion also runs for non-Use nodes and must accept their
             ' TypeParam.
             MyBase.New(node, cbf, _
-              IIf(Not (StringUtils.InvariantLCase(node.TagType) = StringUtils.InvariantLCase(TagType.Use)), _
+              IIf(Not (StringUtils.InvariantLCase(node.TagType) = StringUtils.InvariantLCase("Use")), _
                 node.TagType, _
               ConvertUseTypeToCompositorType(CType(node.TypeParam, String))))
             Me.InitializeComponent()
