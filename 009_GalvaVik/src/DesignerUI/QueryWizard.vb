@@ -1251,6 +1251,10 @@ Partial Friend Class QueryWizard
 
     ' If the user doesn't click next although in the next several steps, the
     ' master list of all step is not initialized
+    Private Sub OnLoadSteps(ByVal sender As Object, ByVal e As EventArgs)
+        InitializeMasterList()
+    End Sub
+
     Private Sub InitializeMasterList()
         ' The master list and its step objects are built only once per wizard instance.
         If Not IsNothing(masterStepList) Then Exit Sub

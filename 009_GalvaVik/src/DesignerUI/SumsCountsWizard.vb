@@ -401,6 +401,10 @@ Partial Public Class SumsCountsWizard
     End Function
 
 
+    Private Sub OnLoadSteps(ByVal sender As Object, ByVal e As EventArgs)
+        LoadSteps_01()
+    End Sub
+
     ''' <summary>
     ''' With loadStep1 False, only the name step is added and no step links are set.
     ''' </summary>
