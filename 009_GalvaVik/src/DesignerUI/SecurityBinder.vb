@@ -97,13 +97,13 @@ Friend Class SecurityBinder
 		' Determine security type/method
 
 		Dim rolemanagementSetting As AppSettingsItem = webConfigSettings. _
-			GetAppSetting(ApplicationSettings.ConfigurationKey.SecurityRoleManagement)
+			GetAppSetting(ApplicationSettings.ConfigurationKey.RoleManagement)
 		' A missing setting is written to the web config with its default. A failed save is
 		' ignored, and the default is still used here.
 		If rolemanagementSetting Is Nothing Then
 			roleMan = "ProprietoryRoles"
 			Try
-				webConfigSettings.SetAppSetting(ApplicationSettings.ConfigurationKey.SecurityRoleManagement, _
+				webConfigSettings.SetAppSetting(ApplicationSettings.ConfigurationKey.RoleManagement, _
 					"ProprietoryRoles")
 				webConfigSettings.Save(False)
 			Catch ex As Exception
@@ -114,12 +114,12 @@ Friend Class SecurityBinder
 		End If
 
 		Dim securitySource As AppSettingsItem = webConfigSettings. _
-			GetAppSetting(ApplicationSettings.ConfigurationKey.SecurityType)
+			GetAppSetting(ApplicationSettings.ConfigurationKey.AuthenticationType)
 
 		If securitySource Is Nothing Then
 			secType = "ProprietorySecurity"
 			Try
-				webConfigSettings.SetAppSetting(ApplicationSettings.ConfigurationKey.SecurityType, _
+				webConfigSettings.SetAppSetting(ApplicationSettings.ConfigurationKey.AuthenticationType, _
 					"ProprietorySecurity")
 				webConfigSettings.Save(False)
 			Catch ex As Exception
@@ -323,11 +323,11 @@ Friend Class SecurityBinder
 
 		Dim signedInPageWeb As String
 		Dim signedOutPageWeb As String
-		signedInPageMobile = GalvaVik.Designer.ApplicationFunctions.GetSignInPage(Designer.Cdf.Constants.DeviceSizeEnum.Mobilephone)
-		signedOutPageMobile = GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(Designer.Cdf.Constants.DeviceSizeEnum.Mobilephone)
+		signedInPageMobile = GalvaVik.Designer.ApplicationFunctions.GetSignInPage(Designer.Cdf.Constants.DeviceSizeEnum.Small)
+		signedOutPageMobile = GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(Designer.Cdf.Constants.DeviceSizeEnum.Small)
 
-		signedInPageWeb = GalvaVik.Designer.ApplicationFunctions.GetSignInPage(Designer.Cdf.Constants.DeviceSizeEnum.Web)
-		signedOutPageWeb = GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(Designer.Cdf.Constants.DeviceSizeEnum.Web)
+		signedInPageWeb = GalvaVik.Designer.ApplicationFunctions.GetSignInPage(Designer.Cdf.Constants.DeviceSizeEnum.Large)
+		signedOutPageWeb = GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(Designer.Cdf.Constants.DeviceSizeEnum.Large)
 		Try
 			' If either device size has neither page set, the result is False without checking the
 			' other size.
@@ -858,11 +858,11 @@ Friend Class SecurityBinder
 			Dim signedOutPageMobile As String
 			Dim signedInPageWeb As String
 			Dim signedOutPageWeb As String
-			signedInPageMobile = GalvaVik.Designer.ApplicationFunctions.GetSignInPage(Designer.Cdf.Constants.DeviceSizeEnum.Mobilephone)
-			signedOutPageMobile = GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(Designer.Cdf.Constants.DeviceSizeEnum.Mobilephone)
+			signedInPageMobile = GalvaVik.Designer.ApplicationFunctions.GetSignInPage(Designer.Cdf.Constants.DeviceSizeEnum.Small)
+			signedOutPageMobile = GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(Designer.Cdf.Constants.DeviceSizeEnum.Small)
 
-			signedInPageWeb = GalvaVik.Designer.ApplicationFunctions.GetSignInPage(Designer.Cdf.Constants.DeviceSizeEnum.Web)
-			signedOutPageWeb = GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(Designer.Cdf.Constants.DeviceSizeEnum.Web)
+			signedInPageWeb = GalvaVik.Designer.ApplicationFunctions.GetSignInPage(Designer.Cdf.Constants.DeviceSizeEnum.Large)
+			signedOutPageWeb = GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(Designer.Cdf.Constants.DeviceSizeEnum.Large)
 			If (signedInPageMobile Is Nothing) OrElse (signedOutPageMobile Is Nothing) Then
 				Return False
 			End If

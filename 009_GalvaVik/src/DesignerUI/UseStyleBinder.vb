@@ -76,7 +76,7 @@ Namespace DesignerUI
             ' branches, so the conversion also runs for non-Use nodes and must accept their
             ' TypeParam.
             MyBase.New(node, cbf, _
-              IIf(Not (StringUtils.InvariantLCase(node.TagType) = StringUtils.InvariantLCase(TagType.Use)), _
+              IIf(Not (StringUtils.InvariantLCase(node.TagType) = StringUtils.InvariantLCase("Use")), _
                 node.TagType, _
               ConvertUseTypeToCompositorType(CType(node.TypeParam, String))))
             Me.InitializeComponent()
@@ -129,7 +129,7 @@ Namespace DesignerUI
 
             ' A known type is selected by value; otherwise Any is found by its display text.
             If _type <> "" Then
-                BinderUtils.SetSelectedItemValue(cmbType, _type, False)
+                GalvaVik.Designer.BinderUtils.SetSelectedItemValue(cmbType, _type, False)
             Else
                 cmbType.SelectedIndex = cmbType.FindStringExact(CType(_listItemAny.text, String))
             End If
