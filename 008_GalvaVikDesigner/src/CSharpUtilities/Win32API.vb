@@ -1,0 +1,48 @@
+Imports System.Windows.Forms
+
+Namespace Global.GalvaVik.CSharpUtilities.MenuManagers
+
+    ''' <summary>
+    ''' The focus look-ups the Edit menu uses: the handle of the focused control and the control of
+    ''' a handle. Read through Windows Forms, so they work where no user32 is to be had.
+    ''' </summary>
+    Public NotInheritable Class Win32API
+
+        Private Sub New()
+        End Sub
+
+        ''' <summary>The handle of the control that has the keyboard focus, or IntPtr.Zero.</summary>
+        Public Shared Function GetFocus() As IntPtr
+            Dim form As Form = Form.ActiveForm
+            If form Is Nothing Then Return IntPtr.Zero
+            Dim ctl As Control = form
+            While True
+                Dim container As ContainerControl = TryCast(ctl, ContainerControl)
+                If container Is Nothing OrElse container.ActiveControl Is Nothing Then Exit While
+                ctl = container.ActiveControl
+            End While
+            Dim inner As Control = FindFocused(ctl)
+            If inner Is Nothing Then Return IntPtr.Zero
+            Return inner.Handle
+        End Function
+
+        Private Shared Function FindFocused(ByVal ctl As Control) As Control
+            If ctl.Focused Then Return ctl
+            For Each child As Control In ctl.Controls
+                If child.ContainsFocus Then Return FindFocused(child)
+            Next
+            Return Nothing
+        End Function
+
+        ''' <summary>The Windows Forms control of handle, or Nothing.</summary>
+        Public Shared Function GetFrameworkControl(ByVal handle As IntPtr) As Control
+            If handle = IntPtr.Zero Then Return Nothing
+            Try
+                Return Control.FromChildHandle(handle)
+            Catch
+                Return Nothing
+            End Try
+        End Function
+    End Class
+
+End Namespace

@@ -1,0 +1,371 @@
+Imports System.Collections
+Imports System.IO
+Imports System.Text
+
+Namespace Global.GalvaVik.Parser
+
+    ''' <summary>
+    ''' Parses ASPX/HTML markup into a tree of tags (GetRoot) that prints back to the same text.
+    ''' Quoted attribute values are read whole, so markup inside them stays text.
+    ''' </summary>
+    Public Class ASPXParser
+        Implements IDisposable
+
+        Private Shared ReadOnly VoidElements() As String = {"br", "hr", "img", "input", "meta", "link", "col", "area", "base", "param", "wbr", "embed", "source"}
+        Private Shared ReadOnly RawTextElements() As String = {"script", "style"}
+
+        Private _root As Document
+        Private _autoGenerateUniqueName As Boolean = True
+
+        Public Sub New()
+            _root = New Document()
+            _root._parser = Me
+        End Sub
+
+        ''' <summary>When set, each GEN tag parsed without a NAME is given one unique in the page.</summary>
+        Public Property AutoGenerateUniqueName() As Boolean
+            Get
+                Return _autoGenerateUniqueName
+            End Get
+            Set(ByVal value As Boolean)
+                _autoGenerateUniqueName = value
+            End Set
+        End Property
+
+        Public ReadOnly Property Document() As Document
+            Get
+                Return _root
+            End Get
+        End Property
+
+        Public Function GetRoot() As Document
+            Return _root
+        End Function
+
+        Public Sub ParseFile(ByVal fileName As String)
+            Parse(File.ReadAllText(fileName))
+        End Sub
+
+        ''' <summary>Replaces the parser's tree by the tree of text.</summary>
+        Public Sub Parse(ByVal text As String)
+            _root = New Document()
+            _root._parser = Me
+            If text Is Nothing Then Return
+
+            Dim stack As New Stack
+            Dim current As Tag = _root
+            Dim i As Integer = 0
+            Dim textStart As Integer = 0
+            Dim n As Integer = text.Length
+
+            While i < n
+                If text(i) <> "<"c OrElse i + 1 >= n Then
+                    i += 1
+                    Continue While
+                End If
+                Dim c As Char = text(i + 1)
+                Dim close As Integer = -1
+                Dim node As Tag = Nothing
+
+                If String.CompareOrdinal(text, i, "<!--", 0, 4) = 0 Then
+                    close = IndexAfter(text, "-->", i + 4)
+                    node = New Tag(TagType.Comment, Nothing)
+                ElseIf c = "%"c Then
+                    close = IndexAfter(text, "%>", i + 2)
+                    node = New Tag(TagType.Code, Nothing)
+                ElseIf c = "!"c OrElse c = "?"c Then
+                    close = IndexAfter(text, ">", i + 2)
+                    node = New Tag(TagType.UnknownTag, Nothing)
+                ElseIf c = "/"c Then
+                    close = IndexAfter(text, ">", i + 2)
+                    If close > 0 Then
+                        FlushText(text, textStart, i, current)
+                        Dim endName As String = text.Substring(i + 2, close - i - 3).Trim()
+                        Dim endTag As New Tag(TagType.EndTag, text.Substring(i, close - i))
+                        endTag.Name = endName
+                        endTag.Value = text.Substring(i, close - i)
+                        current = CloseElement(stack, current, endTag)
+                        i = close
+                        textStart = i
+                        Continue While
+                    End If
+                ElseIf Char.IsLetter(c) Then
+                    Dim element As Tag = ReadStartTag(text, i, close)
+                    If Not element Is Nothing Then
+                        FlushText(text, textStart, i, current)
+                        current.ChildTags.Append(element)
+                        i = close
+                        If Not element.IsSelfClosed AndAlso Array.IndexOf(VoidElements, element.Name.ToLowerInvariant()) < 0 Then
+                            If Array.IndexOf(RawTextElements, element.Name.ToLowerInvariant()) >= 0 Then
+                                Dim endAt As Integer = text.IndexOf("</" & element.Name, i, StringComparison.OrdinalIgnoreCase)
+                                If endAt < 0 Then endAt = n
+                                FlushText(text, i, endAt, element)
+                                i = endAt
+                            End If
+                            stack.Push(current)
+                            current = element
+                        End If
+                        textStart = i
+                        Continue While
+                    End If
+                End If
+
+                If Not node Is Nothing AndAlso close > 0 Then
+                    FlushText(text, textStart, i, current)
+                    node.Value = text.Substring(i, close - i)
+                    current.ChildTags.Append(node)
+                    i = close
+                    textStart = i
+                Else
+                    i += 1
+                End If
+            End While
+            FlushText(text, textStart, n, current)
+
+            If _autoGenerateUniqueName Then GenerateUniqueNames()
+        End Sub
+
+        ''' <summary>Index just past the first match of token at or after start, or -1.</summary>
+        Private Shared Function IndexAfter(ByVal text As String, ByVal token As String, ByVal start As Integer) As Integer
+            If start > text.Length Then Return -1
+            Dim at As Integer = text.IndexOf(token, start, StringComparison.Ordinal)
+            If at < 0 Then Return -1
+            Return at + token.Length
+        End Function
+
+        Private Shared Sub FlushText(ByVal text As String, ByVal fromIndex As Integer, ByVal toIndex As Integer, ByVal parent As Tag)
+            If toIndex > fromIndex Then
+                parent.ChildTags.Append(New Tag(TagType.CData, text.Substring(fromIndex, toIndex - fromIndex)))
+            End If
+        End Sub
+
+        ''' <summary>Closes the open element the end tag names; a stray end tag becomes a node of its own.</summary>
+        Private Shared Function CloseElement(ByVal stack As Stack, ByVal current As Tag, ByVal endTag As Tag) As Tag
+            Dim t As Tag = current
+            Dim depth As Integer = 0
+            While Not t Is Nothing AndAlso Not TypeOf t Is Document
+                If String.Compare(t.Name, endTag.Name, True) = 0 Then
+                    t.CloseTag = endTag
+                    endTag._parent = t
+                    For k As Integer = 0 To depth
+                        current = CType(stack.Pop(), Tag)
+                    Next
+                    Return current
+                End If
+                t = t.Parent
+                depth += 1
+            End While
+            current.ChildTags.Append(endTag)
+            Return current
+        End Function
+
+        ''' <summary>Reads &lt;name attr="v" ...&gt; at start; Nothing when it does not end with '&gt;'.</summary>
+        Private Shared Function ReadStartTag(ByVal text As String, ByVal start As Integer, ByRef close As Integer) As Tag
+            Dim n As Integer = text.Length
+            Dim i As Integer = start + 1
+            While i < n AndAlso (Char.IsLetterOrDigit(text(i)) OrElse ":_.-".IndexOf(text(i)) >= 0)
+                i += 1
+            End While
+            Dim tag As New Tag(TagType.Element, Nothing)
+            tag.Name = text.Substring(start + 1, i - start - 1)
+            While i < n
+                Dim c As Char = text(i)
+                If Char.IsWhiteSpace(c) Then
+                    i += 1
+                ElseIf c = ">"c Then
+                    close = i + 1
+                    tag.Value = text.Substring(start, close - start)
+                    Return tag
+                ElseIf c = "/"c AndAlso i + 1 < n AndAlso text(i + 1) = ">"c Then
+                    tag.IsSelfClosed = True
+                    i += 1
+                ElseIf c = "<"c AndAlso i + 1 < n AndAlso text(i + 1) = "%"c Then
+                    Dim e As Integer = IndexAfter(text, "%>", i + 2)
+                    If e < 0 Then Return Nothing
+                    i = e
+                Else
+                    Dim nameStart As Integer = i
+                    While i < n AndAlso Not Char.IsWhiteSpace(text(i)) AndAlso "=>".IndexOf(text(i)) < 0 _
+                        AndAlso Not (text(i) = "/"c AndAlso i + 1 < n AndAlso text(i + 1) = ">"c)
+                        i += 1
+                    End While
+                    Dim a As New Attribute(tag)
+                    a.Key = text.Substring(nameStart, i - nameStart)
+                    a.Value = Nothing
+                    While i < n AndAlso Char.IsWhiteSpace(text(i))
+                        i += 1
+                    End While
+                    If i < n AndAlso text(i) = "="c Then
+                        i += 1
+                        While i < n AndAlso Char.IsWhiteSpace(text(i))
+                            i += 1
+                        End While
+                        If i < n AndAlso (text(i) = """"c OrElse text(i) = "'"c) Then
+                            Dim q As Char = text(i)
+                            Dim e As Integer = text.IndexOf(q, i + 1)
+                            If e < 0 Then Return Nothing
+                            a.Quote = q
+                            a.Value = text.Substring(i + 1, e - i - 1)
+                            i = e + 1
+                        Else
+                            Dim valueStart As Integer = i
+                            While i < n AndAlso Not Char.IsWhiteSpace(text(i)) AndAlso text(i) <> ">"c
+                                i += 1
+                            End While
+                            a.Quote = ""
+                            a.Value = text.Substring(valueStart, i - valueStart)
+                        End If
+                    End If
+                End If
+            End While
+            Return Nothing
+        End Function
+
+        Private Sub GenerateUniqueNames()
+            Dim used As New Hashtable(StringComparer.OrdinalIgnoreCase)
+            Dim all As ArrayList = AllTagsInAllDomLevel
+            For Each t As Tag In all
+                If t.HasIdentifier Then used(t.Identifier) = True
+            Next
+            For Each t As Tag In all
+                If String.Compare(t.Prefix, "GEN", True) = 0 AndAlso Not t.HasIdentifier Then
+                    Dim k As Integer = 1
+                    While used.Contains(t.LocalName & k)
+                        k += 1
+                    End While
+                    t.Identifier = t.LocalName & k
+                    used(t.Identifier) = True
+                End If
+            Next
+        End Sub
+
+#Region " Queries "
+
+        ''' <summary>The elements at the top level.</summary>
+        Public ReadOnly Property AllTagsInCurrentDomLevel() As ArrayList
+            Get
+                Return _root.AllTagsInCurrentDomLevel
+            End Get
+        End Property
+
+        ''' <summary>The elements at every level, depth first.</summary>
+        Public ReadOnly Property AllTagsInAllDomLevel() As ArrayList
+            Get
+                Return _root.GetAllTagsRecursively()
+            End Get
+        End Property
+
+        ''' <summary>The GEN: and asp: elements at the top level.</summary>
+        Public ReadOnly Property GenAndAspInCurrentDomLevel() As ArrayList
+            Get
+                Return GenOrAsp(AllTagsInCurrentDomLevel)
+            End Get
+        End Property
+
+        ''' <summary>The GEN: and asp: elements at every level.</summary>
+        Public ReadOnly Property GenAndAspInAllDomLevel() As ArrayList
+            Get
+                Return GenOrAsp(AllTagsInAllDomLevel)
+            End Get
+        End Property
+
+        Private Shared Function GenOrAsp(ByVal tags As ArrayList) As ArrayList
+            Dim list As New ArrayList
+            For Each t As Tag In tags
+                If t.IsGenOrAsp Then list.Add(t)
+            Next
+            Return list
+        End Function
+
+        ''' <summary>The GEN: and asp: elements inside tag.</summary>
+        Public Function GetAllGenOrASPXTags(ByVal tag As Tag) As ArrayList
+            Return GenOrAsp(tag.GetAllTagsRecursively())
+        End Function
+
+        Public Function GetAllGenOrASPXTagsFromRoot() As ArrayList
+            Return GenAndAspInAllDomLevel
+        End Function
+
+        ''' <summary>The identifiers of the tag named id and of the GEN: and asp: elements inside it.</summary>
+        Public Function GetAllGenOrAspxTagsFromParent(ByVal id As String) As ArrayList
+            Dim ids As New ArrayList
+            Dim parent As Tag = GetTagById(id)
+            If parent Is Nothing Then Return ids
+            ids.Add(parent.Identifier)
+            For Each t As Tag In GetAllGenOrASPXTags(parent)
+                If t.HasIdentifier Then ids.Add(t.Identifier)
+            Next
+            Return ids
+        End Function
+
+        ''' <summary>The first element at any level whose identifier is id (any case), or Nothing.</summary>
+        Public Function GetTagById(ByVal id As String) As Tag
+            If id Is Nothing OrElse id = "" Then Return Nothing
+            For Each t As Tag In AllTagsInAllDomLevel
+                If t.HasIdentifier AndAlso String.Compare(t.Identifier, id, True) = 0 Then Return t
+            Next
+            Return Nothing
+        End Function
+
+        ''' <summary>The elements at any level named tagName, as full or local name.</summary>
+        Public Function GetTagByName(ByVal tagName As String) As ArrayList
+            Dim list As New ArrayList
+            For Each t As Tag In AllTagsInAllDomLevel
+                If t.IsNamed(tagName) Then list.Add(t)
+            Next
+            Return list
+        End Function
+
+        Public Function GetTagByNameAndID(ByVal tagName As String, ByVal id As String) As Tag
+            For Each t As Tag In GetTagByName(tagName)
+                If String.Compare(t.Identifier, id, True) = 0 Then Return t
+            Next
+            Return Nothing
+        End Function
+
+#End Region
+
+#Region " Changes and printing "
+
+        ''' <summary>Takes tag out of the page; with withChildren False its content stays in its place.</summary>
+        Public Sub Remove(ByVal tag As Tag, ByVal withChildren As Boolean)
+            Dim parent As Tag = tag.Parent
+            If parent Is Nothing Then Return
+            If Not withChildren Then
+                For Each child As Tag In tag.ChildTags.ToArrayList()
+                    parent.ChildTags.InsertBefore(tag, child)
+                Next
+            End If
+            parent.ChildTags.Remove(tag)
+        End Sub
+
+        Public Sub RemoveTagAndMoveChildrenUp(ByVal tag As Tag)
+            Remove(tag, False)
+        End Sub
+
+        Public Function Print(ByVal trim As Boolean) As String
+            If trim Then Return ToString().Trim()
+            Return ToString()
+        End Function
+
+        Public Function PrintWithoutTrim() As String
+            Return Print(False)
+        End Function
+
+        Public Function ConvertToString() As String
+            Return ToString()
+        End Function
+
+        Public Overrides Function ToString() As String
+            Return _root.ToString()
+        End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            _root = New Document()
+        End Sub
+
+#End Region
+
+    End Class
+
+End Namespace
