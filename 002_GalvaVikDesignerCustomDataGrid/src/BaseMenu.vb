@@ -41,6 +41,47 @@ Public MustInherit Class BaseMenu
     End Sub
 
     ''' <summary>
+    ''' Hands each item's click to the grid's handler for it.
+    ''' </summary>
+    Private Sub SetEventHandler()
+        AddHandler copyMI.Click, AddressOf _grid.copyMI_Click
+        AddHandler cutMI.Click, AddressOf _grid.cutMI_Click
+        AddHandler pasteMI.Click, AddressOf _grid.pasteMI_Click
+        AddHandler deleteMI.Click, AddressOf _grid.deleteMI_Click
+        AddHandler renameMI.Click, AddressOf _grid.renameMI_Click
+        AddHandler cellAttributesMI.Click, AddressOf _grid.cellAttributesMI_Click
+        AddHandler rowAttributesMI.Click, AddressOf _grid.rowAttributesMI_Click
+        AddHandler tableAttributesMI.Click, AddressOf _grid.tableAttributesMI_Click
+        AddHandler insertRowAboveMI.Click, AddressOf _grid.insertRowAboveMI_Click
+        AddHandler insertRowBelowMI.Click, AddressOf _grid.insertRowBelowMI_Click
+        AddHandler insertColLeftMI.Click, AddressOf _grid.insertColLeftMI_Click
+        AddHandler insertColRightMI.Click, AddressOf _grid.insertColRightMI_Click
+        AddHandler removeRowMI.Click, AddressOf _grid.removeRowMI_Click
+        AddHandler removeColMI.Click, AddressOf _grid.removeColMI_Click
+        AddHandler mergeMI.Click, AddressOf _grid.mergeMI_Click
+        AddHandler unmergeMI.Click, AddressOf _grid.unmergeMI_Click
+        AddHandler insertTabMI.Click, AddressOf _grid.insertTabContainerMI_Click
+        AddHandler insertAccordMI.Click, AddressOf _grid.insertAccordMI_Click
+        AddHandler insertBlankPanelMI.Click, AddressOf _grid.insertBlankPanelMI_Click
+        AddHandler removeTabMI.Click, AddressOf _grid.removeTabMI_Click
+        AddHandler removeAccordMI.Click, AddressOf _grid.removeAccordMI_Click
+        AddHandler leftAlignMI.Click, AddressOf _grid.alignLeftMI_Click
+        AddHandler centerAlignMI.Click, AddressOf _grid.alignCenterMI_Click
+        AddHandler rightAlignMI.Click, AddressOf _grid.alignRightMI_Click
+        AddHandler justifyAignMI.Click, AddressOf _grid.alignJustiyMI_Click
+        AddHandler topAlignMI.Click, AddressOf _grid.alignTopMI_Click
+        AddHandler middleAlignMI.Click, AddressOf _grid.alignMiddleMI_Click
+        AddHandler bottomAlignMI.Click, AddressOf _grid.alignBottomMI_Click
+        AddHandler pageDirMI.Click, AddressOf _grid.pageDirMI_Click
+        AddHandler propertiesMI.Click, AddressOf _grid.propertiesMI_Click
+        AddHandler toolboxMI.Click, AddressOf _grid.toolboxMI_Click
+        AddHandler formulasMI.Click, AddressOf _grid.formulasMI_Click
+        AddHandler cellEditorMI.Click, AddressOf _grid.cellEditorMI_Click
+        AddHandler dataSourcesMI.Click, AddressOf _grid.dataSourcesMI_Click
+        AddHandler codeMI.Click, AddressOf _grid.codeMI_Click
+    End Sub
+
+    ''' <summary>
     ''' Clear existing MI's, remove invalid items and re-add to this control
     ''' </summary>
     Public Sub Reset()
@@ -449,8 +490,8 @@ Public MustInherit Class BaseMenu
         If rowSection = RowSectionType.Detail AndAlso rowsInSection.Count > 0 Then
             ' AU-10134: Cannot insert row in Openfinish Table detail section
             ' In openfinish table, cell can contains only one component. And Data control occupy 2 cell of the default table.
-            If (_grid.LayoutManager.DataLayout.Type = LayoutDefintiion.LayoutType.OpenFinishMaxHorizTableLayout OrElse _
-                            _grid.LayoutManager.DataLayout.Type = LayoutDefintiion.LayoutType.OpenFinishMinHorizTableLayout) Then
+            If (_grid.LayoutManager.DataLayout.Type = LayoutType.OpenFinishMaxHorizTableLayout OrElse _
+                            _grid.LayoutManager.DataLayout.Type = LayoutType.OpenFinishMinHorizTableLayout) Then
                 insertRowAboveMI.Enabled = False
                 insertRowBelowMI.Enabled = False
                 insertRowMI.Enabled = False

@@ -432,13 +432,13 @@ Public Class CellEditor
     ''' wrapper, no style, or no such property.
     ''' </summary>
     Private Function GetStyleSubAttributeFromHTML(ByVal tagName As String, ByVal subAttrName As String, ByVal html As String) As String
-        Dim css As System.Web.UI.CssStyleCollection = Global.CSharpUtilities.CssStyleTools.Create()
+        Dim css As System.Web.UI.CssStyleCollection = Global.GalvaVik.CSharpUtilities.CssStyleTools.Create()
         Dim theTag As Parser.Tag = GetTag(tagName, html)
 
         If theTag Is Nothing Then Return ""
         Dim styleAts As String = theTag.GetAttribute("style")
         If Not styleAts = "" Then
-            Dim css2 As System.Web.UI.CssStyleCollection = Global.CSharpUtilities.CssStyleTools.Create()
+            Dim css2 As System.Web.UI.CssStyleCollection = Global.GalvaVik.CSharpUtilities.CssStyleTools.Create()
             css2.Value = styleAts
             Dim value As String = css2(subAttrName)
             If value Is Nothing Then
@@ -656,7 +656,7 @@ Public Class CellEditor
             'then it's a string wrapped in matching <b>...</b> begin/end tags.
             If Not parentTag Is Nothing AndAlso parentTag.Name = lastEndTagName Then
                 If parentTag.Name = tagName Then
-                    Dim extCss As System.Web.UI.CssStyleCollection = Global.CSharpUtilities.CssStyleTools.Create()
+                    Dim extCss As System.Web.UI.CssStyleCollection = Global.GalvaVik.CSharpUtilities.CssStyleTools.Create()
                     Dim valHasSemiColonAtTheEnd As Boolean = False
                     Dim oldV As String = parentTag.GetAttribute("style")
                     ' Chr(59) is ';'. The rebuilt value keeps a trailing ';' only if the original
@@ -1129,7 +1129,7 @@ Public Class CellEditor
     End Sub
 
     Private Sub fontColorBtn_ButtonClick(ByVal sender As Object, ByVal e As EventArgs) Handles fontColorBtn.ButtonClick, SetFontColorToolStripMenuItem.Click
-        Dim ColorDlg As New Global.CSharpUtilities.ColorPickerDialog
+        Dim ColorDlg As New Global.GalvaVik.CSharpUtilities.ColorPickerDialog
         ColorDlg.FullOpen = False
         ColorDlg.Title = "Font Color"
         Dim htmlColor As String = ""
@@ -1191,7 +1191,7 @@ Public Class CellEditor
 
 
     Private Sub backColorBtn_ButtonClick(ByVal sender As Object, ByVal e As EventArgs) Handles backColorBtn.ButtonClick, SetBackgroundColorToolStripMenuItem.Click
-        Dim ColorDlg As New Global.CSharpUtilities.ColorPickerDialog
+        Dim ColorDlg As New Global.GalvaVik.CSharpUtilities.ColorPickerDialog
         ColorDlg.FullOpen = False
         ColorDlg.Title = "Background Color"
 
@@ -1247,7 +1247,7 @@ Public Class CellEditor
     End Sub
 
     Private Sub borderColorBtn_ButtonClick(ByVal sender As Object, ByVal e As EventArgs) Handles borderColorBtn.ButtonClick, SetBorderColorToolStripMenuItem.Click
-        Dim ColorDlg As New Global.CSharpUtilities.ColorPickerDialog
+        Dim ColorDlg As New Global.GalvaVik.CSharpUtilities.ColorPickerDialog
         ColorDlg.FullOpen = False
         ColorDlg.Title = "Border Color"
 

@@ -55,6 +55,36 @@ Public Enum CommandType
     ExpandDataSourcesTab
     ExpandCellEditorTab
     ExpandCodeTab
+    InsertAttribute
+    IsSPAttachToEmbeddedQuery
+    IsSPAttachToEmbeddedForInSDT
+    ShowDoubleClickProcessTag
+    CommitChanges
+    CodeControlChanged
+    versionConflictPageRecreateContinue
+    IsGenTagPresentInDesign
+    SelectTagInTree
+    SetPanelMaxSize
+    SetSelfAttributes
+    ' The names the designer's command handler uses for the commands above.
+    AddAccordion = ApplyAccordion
+    AddTabContainer = ApplyTabContainer
+    CommitCodeAndConfigureTabChanges = CommitAllTabChanges
+    CopyOrCut = Copy
+    DisplayOutput = DisplayOutputDialogMessage
+    IsCurrentPageMaster = IsMasterPage
+    IsCurrentPageProforma = IsProforma
+    PageDirectiveEdit = PageDirective
+    GetMenuForPanel = SetupConfigureMI
+    GetEditMenuForPanel = SetupEditMI
+    ShowToolBox = ShowHideToolBox
+    ShowPropertySheet = ShowHideProperties
+    ShowFormulaEditor = ExpandFormulaTab
+    ShowDatabaseEditor = ExpandDataSourcesTab
+    ShowCellEditor = ExpandCellEditorTab
+    ShowCustomizationCodeTabsEditor = ExpandCodeTab
+    RowChanged = ResetAllTabs
+    FindTagInComponentDefinition = CurrentTagChanged
 End Enum
 
 ''' <summary>

@@ -6,7 +6,7 @@ Public Class DataGridCommand
 	Private _args() As Object
 	Private _returnObj As Object
 
-	Public Sub New(ByVal command As CommandType, ByVal args() As Object)
+	Public Sub New(ByVal command As CommandType, ByVal ParamArray args() As Object)
 		_command = command
 		_args = args
 	End Sub

@@ -282,7 +282,7 @@ Partial Public Class DataGridEditor
             UpdateCodeTabs(tag)
         End If
         ' The XML map is updated for every tag change, including a Nothing tag.
-        dataGridView.RaiseSendCommand(New DataGridCommand(CommandType.UpdateXmlMap, tag))
+        dataGridView.RaiseSendCommand(New DataGridCommand(CommandType.CurrentTagChanged, tag))
     End Sub
 
     Private Sub cellEditor_GenTagChangingOnQuickEditor(ByVal e As ChangeOnQEEventArgs) Handles cellEditor.GenTagChangingOnQuickEditor
@@ -410,7 +410,7 @@ Partial Public Class DataGridEditor
 
     Private Sub ResetTabs(ByVal ctrlName As String)
         ' Same rebuild as ResetTabs(), but the host is asked for the tabs of the named control.
-        Dim dgc As New DataGridCommand(CommandType.UpdateCodeTabs, New Object() {ctrlName})
+        Dim dgc As New DataGridCommand(CommandType.ResetAllTabs, New Object() {ctrlName})
         RaiseEvent SendCommand(dgc)
         If tcEditorTabControl.TabPages.Count = 0 Then
             If Not IsNothing(tcEditorTabControl.Controls) Then

@@ -305,7 +305,7 @@ Partial Public Class Grid
     ''' </summary>
     ReadOnly Property CanCut() As Boolean Implements GalvaVik.CSharpUtilities.MenuManagers.ISupportsEdit.CanCut
         Get
-            Dim selectArg As New DataGridCommand(CommandType.CheckCut, New Object() {Me})
+            Dim selectArg As New DataGridCommand(CommandType.CanCopyOrCut, New Object() {Me})
             RaiseEvent SendCommand(selectArg)
             Return Convert.ToBoolean(selectArg.ReturnObj)
         End Get
@@ -313,7 +313,7 @@ Partial Public Class Grid
 
     ReadOnly Property CanCopy() As Boolean Implements GalvaVik.CSharpUtilities.MenuManagers.ISupportsEdit.CanCopy
         Get
-            Dim selectArg As New DataGridCommand(CommandType.CheckCut, New Object() {Me})
+            Dim selectArg As New DataGridCommand(CommandType.CanCopyOrCut, New Object() {Me})
             RaiseEvent SendCommand(selectArg)
             Return Convert.ToBoolean(selectArg.ReturnObj)
         End Get
@@ -321,7 +321,7 @@ Partial Public Class Grid
 
     ReadOnly Property CanPaste() As Boolean Implements GalvaVik.CSharpUtilities.MenuManagers.ISupportsEdit.CanPaste
         Get
-            Dim selectArg As New DataGridCommand(CommandType.CheckPaste, New Object() {Me})
+            Dim selectArg As New DataGridCommand(CommandType.CanPaste, New Object() {Me})
             RaiseEvent SendCommand(selectArg)
             Return Convert.ToBoolean(selectArg.ReturnObj)
         End Get

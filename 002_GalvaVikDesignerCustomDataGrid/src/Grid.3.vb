@@ -1,5 +1,5 @@
 Imports GalvaVik.Designer.CustomHtmlEditor
-Imports Parser = GalvaVik.Designer.CustomHtmlEditor.Parser
+Imports Parser = GalvaVik.Parser
 Imports GalvaVik.CSharpUtilities.CollectionUtilities
 Imports GalvaVik.CSharpUtilities.MenuManagers
 Imports GalvaVik.Designer.CustomDataGrid.LayoutDefintiion

@@ -317,7 +317,7 @@ Partial Public Class Grid
                         ' The id finally stored is whatever the SendCommand handler puts in
                         ' ReturnObj, not necessarily the typed value, so a handler must fill
                         ' ReturnObj whenever the id is new or changed.
-                        Dim cmd As DataGridCommand = New DataGridCommand(CommandType.GetTempKey, AttributeType.GetAttributeValue(atts, "id"))
+                        Dim cmd As DataGridCommand = New DataGridCommand(CommandType.GetUniqueName, AttributeType.GetAttributeValue(atts, "id"))
                         RaiseEvent SendCommand(cmd)
                         atts = AttributeType.AddOrUpdateAttribute(atts, "id", cmd.ReturnObj.ToString)
                     End If
@@ -399,7 +399,7 @@ Partial Public Class Grid
                 End If
 
                 If changed Then
-                    Dim cmd As DataGridCommand = New DataGridCommand(CommandType.GetTempKey, AttributeType.GetAttributeValue(atts, "id"))
+                    Dim cmd As DataGridCommand = New DataGridCommand(CommandType.GetUniqueName, AttributeType.GetAttributeValue(atts, "id"))
                     RaiseEvent SendCommand(cmd)
                     atts = AttributeType.AddOrUpdateAttribute(atts, "id", cmd.ReturnObj.ToString)
                 End If
@@ -454,7 +454,7 @@ Partial Public Class Grid
             End If
 
             If changed Then
-                Dim cmd As DataGridCommand = New DataGridCommand(CommandType.GetTempKey, AttributeType.GetAttributeValue(atts, "id"))
+                Dim cmd As DataGridCommand = New DataGridCommand(CommandType.GetUniqueName, AttributeType.GetAttributeValue(atts, "id"))
                 RaiseEvent SendCommand(cmd)
                 atts = AttributeType.AddOrUpdateAttribute(atts, "id", cmd.ReturnObj.ToString)
             End If
@@ -477,7 +477,7 @@ Partial Public Class Grid
         For Each cell As GridCell In cells
             ' Each selected cell that has a tab container gets its own RemoveTab command.
             If cell.HasTabContainer Then
-                Dim cmd As New DataGridCommand(CommandType.RemoveTab, cell.StringValue)
+                Dim cmd As New DataGridCommand(CommandType.RemoveTabContainer, cell.StringValue)
                 RaiseEvent SendCommand(cmd)
                 ' When the handler returns Nothing, the cell keeps its current value.
                 If Not cmd.ReturnObj Is Nothing Then
@@ -499,7 +499,7 @@ Partial Public Class Grid
         ' to multiple tag groups, we will need to remove ALL the accordions for each of the unique tag group.
         For Each cell As GridCell In cells
             If cell.HasAccordion Then
-                Dim cmd As New DataGridCommand(CommandType.RemoveAccordian, cell.StringValue)
+                Dim cmd As New DataGridCommand(CommandType.RemoveAccordion, cell.StringValue)
                 RaiseEvent SendCommand(cmd)
                 ' When the handler returns Nothing, the cell keeps its current value.
                 If Not cmd.ReturnObj Is Nothing Then
@@ -525,7 +525,7 @@ Partial Public Class Grid
 
         If onlyOneBlankCellSelection Then
             Dim cell As GridCell = DirectCast(cells.Item(0), GridCell)
-            Dim cmd As New DataGridCommand(CommandType.InsertTab, "", GetCellSection(cell))
+            Dim cmd As New DataGridCommand(CommandType.ApplyTabContainer, "", GetCellSection(cell))
             RaiseEvent SendCommand(cmd)
             If Not cmd.ReturnObj Is Nothing Then
                 cell.Value = cmd.ReturnObj.ToString
@@ -535,7 +535,7 @@ Partial Public Class Grid
                 ' In a multi-cell selection, blank cells and cells covered by a span are skipped;
                 ' each remaining owning cell's text is sent to be wrapped.
                 If cell.SpannedBy Is cell AndAlso cell.StringValue.Trim <> "" Then
-                    Dim cmd As New DataGridCommand(CommandType.InsertTab, cell.StringValue, GetCellSection(cell))
+                    Dim cmd As New DataGridCommand(CommandType.ApplyTabContainer, cell.StringValue, GetCellSection(cell))
                     RaiseEvent SendCommand(cmd)
                     If Not cmd.ReturnObj Is Nothing Then
                         cell.Value = cmd.ReturnObj.ToString
@@ -557,7 +557,7 @@ Partial Public Class Grid
 
         If onlyOneBlankCellSelection Then
             Dim cell As GridCell = DirectCast(cells.Item(0), GridCell)
-            Dim cmd As New DataGridCommand(CommandType.InsertAccordian, "", GetCellSection(cell))
+            Dim cmd As New DataGridCommand(CommandType.ApplyAccordion, "", GetCellSection(cell))
             RaiseEvent SendCommand(cmd)
             If Not cmd.ReturnObj Is Nothing Then
                 cell.Value = cmd.ReturnObj.ToString
@@ -566,7 +566,7 @@ Partial Public Class Grid
             For Each cell As GridCell In cells
                 ' In a multi-cell selection, blank cells and cells covered by a span are skipped.
                 If cell.SpannedBy Is cell AndAlso cell.StringValue.Trim <> "" Then
-                    Dim cmd As New DataGridCommand(CommandType.InsertAccordian, cell.StringValue, GetCellSection(cell))
+                    Dim cmd As New DataGridCommand(CommandType.ApplyAccordion, cell.StringValue, GetCellSection(cell))
                     RaiseEvent SendCommand(cmd)
                     If Not cmd.ReturnObj Is Nothing Then
                         cell.Value = cmd.ReturnObj.ToString
@@ -649,7 +649,7 @@ Partial Public Class Grid
 
     Public Function RenameSelectedTag(Optional ByVal newname As String = Nothing) As Boolean
         Dim tag As Parser.Tag = Me.GetTagForContextMenu
-        Dim cmd As New DataGridCommand(CommandType.RenameSelectedTag, tag, newname)
+        Dim cmd As New DataGridCommand(CommandType.Rename, tag, newname)
         RaiseEvent SendCommand(cmd)
 
         'True/False is returned by the layout command, whether rename happened.

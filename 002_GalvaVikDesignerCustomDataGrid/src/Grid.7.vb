@@ -498,7 +498,7 @@ Partial Public Class Grid
                 Dim myatts As New ArrayList
                 myatts.Add(atts)
 
-                RaiseSendCommand(New DataGridCommand(CommandType.UPDATE_CBF, tag, myatts))
+                RaiseSendCommand(New DataGridCommand(CommandType.UpdateCBF, tag, myatts))
             End If
         End If
     End Sub

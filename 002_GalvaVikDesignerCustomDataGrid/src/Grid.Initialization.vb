@@ -46,9 +46,9 @@ Partial Public Class Grid
 
 #Region " - Events - "
 
-    Public Event NewControlDropping(ByVal panelName As String, ByVal tagId As String, ByVal attributes() As GalvaVik.Parser.AttributeType)
-    Public Event ExistingControlDragAndMoved(ByVal tagId As String)
-    Public Event CellChanged(ByVal cellText As String, ByVal spanCols As Integer, ByVal spanRows As Integer, ByVal isSectionHeader As Boolean, ByVal currentRowSectionType As RowSectionType, ByVal currentRowType As RowType)
+    Public Event NewControlDropping As NewControlDroppingEventHandler
+    Public Event ExistingControlDragAndMoved As ExistingControlDragAndMovedEventHandler
+    Public Event CellChanged As CellChangedEventHandler
 
 #End Region
 

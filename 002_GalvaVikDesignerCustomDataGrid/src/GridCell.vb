@@ -856,7 +856,7 @@ Public Class GridCell
         For Each currTag As Parser.Tag In _displayedTags
             ' The grid is asked on every paint, once per tag, whether to underline it. A Nothing
             ' answer converts to False.
-            Dim command As New DataGridCommand(CommandType.HasButtonUnderline, currTag)
+            Dim command As New DataGridCommand(CommandType.ShouldUnderline, currTag)
             Me.Grid.RaiseSendCommand(command)
             If Convert.ToBoolean(command.ReturnObj()) Then
                 Dim tagWidth As Single = SharedUtils.MeasureDisplayStringWidth(graphics, currTag.Identifier, SelectedStyle.Font)

@@ -252,7 +252,7 @@ Public Class HTMLAttributeDialog
                         If curId <> value Then
                             ' The command is answered through the grid's handlers. If the id comes
                             ' back altered, it is taken as already in use.
-                            Dim gCmd As New DataGridCommand(CommandType.FindAvailableId, New Object() {value, False})
+                            Dim gCmd As New DataGridCommand(CommandType.GetUniqueName, New Object() {value, False})
                             _grid.RaiseSendCommand(gCmd)
 
                             If gCmd.ReturnObj.ToString <> value Then
