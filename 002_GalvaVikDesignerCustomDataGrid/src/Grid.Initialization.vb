@@ -337,23 +337,18 @@ Partial Public Class Grid
 
     ''' <summary>
     ''' When _stopResetCurrentCell is set, the requested address is replaced by the current cell's
-    ''' own address, or by -1,-1 when there is none, so the call leaves the current cell where it
-    ''' is.
+    ''' own address, so the call leaves the current cell where it is. With no current cell the
+    ''' request passes: Mono's grid makes the first cell current when rows are added and reads
+    ''' that row back at once, so refusing it there would throw.
     ''' </summary>
     Protected Overrides Function SetCurrentCellAddressCore(ByVal columnIndex As Integer, ByVal rowIndex As Integer, ByVal setAnchorCellAddress As Boolean, ByVal validateCurrentCell As Boolean, ByVal throughMouseClick As Boolean) As Boolean
         ' This calls the Focus overload below, so any cell change caused by gaining focus is
         ' suppressed before the requested address is applied.
         If Not Me.Focused Then Me.Focus()
 
-        If _stopResetCurrentCell Then
-            If (CurrentCell Is Nothing) Then
-                columnIndex = -1
-                rowIndex = -1
-            Else
-                columnIndex = CurrentCell.ColumnIndex
-                rowIndex = CurrentCell.RowIndex
-            End If
-
+        If _stopResetCurrentCell AndAlso CurrentCell IsNot Nothing Then
+            columnIndex = CurrentCell.ColumnIndex
+            rowIndex = CurrentCell.RowIndex
         End If
 
         Return MyBase.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick)

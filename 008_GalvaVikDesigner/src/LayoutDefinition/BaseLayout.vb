@@ -4,7 +4,7 @@ Imports GalvaVik.Parser
 ''' Tells the layout editor how a data layout is laid out: its row sections in order, the
 ''' header text of each, the attributes new rows and cells take, and the prototype to start from
 ''' when the layout is empty. The sections are those of the layout's rows; an empty layout of a
-''' table panel has a header and a body, any other one body.
+''' table panel has a header and a body, any other one section of untyped rows (None).
 ''' </summary>
 Public Class BaseLayout
 
@@ -65,7 +65,7 @@ Public Class BaseLayout
             End If
             If list.Count = 0 Then
                 If _location = LayoutLocationType.TablePanel Then list.Add(RowSectionType.HEADER)
-                list.Add(RowSectionType.BODY)
+                list.Add(RowSectionType.None)
             End If
             Return list.ToArray()
         End Get
