@@ -355,6 +355,30 @@ Partial Public Class Grid
     End Function
 
     ''' <summary>
+    ''' Setting the current cell leaves the cells' own selection flags and selected tags as they
+    ''' were. Mono's grid clears the selection and selects the new current cell whenever
+    ''' CurrentCell is set, so the flags are put back afterwards.
+    ''' </summary>
+    Public Shadows Property CurrentCell() As DataGridViewCell
+        Get
+            Return MyBase.CurrentCell
+        End Get
+        Set(ByVal value As DataGridViewCell)
+            Dim kept As New Hashtable
+            For Each c As GridCell In GetSelectedCells()
+                kept(c) = c.GetTagIndex(c.GetSelectedTag())
+            Next
+            MyBase.CurrentCell = value
+            For Each row As GridRow In Me.Rows
+                For Each c As GridCell In row.Cells
+                    c.Selected = kept.Contains(c)
+                    If kept.Contains(c) Then c.SetSelectedTag(CInt(kept(c)))
+                Next
+            Next
+        End Set
+    End Property
+
+    ''' <summary>
     ''' The flag is raised only around MyBase.Focus, so gaining focus cannot move the current cell;
     ''' when the grid is already focused nothing happens.
     ''' </summary>
