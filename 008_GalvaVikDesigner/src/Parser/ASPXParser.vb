@@ -339,6 +339,89 @@ Namespace Global.GalvaVik.Parser
             parent.ChildTags.Remove(tag)
         End Sub
 
+        ''' <summary>Every node at any level whose kind is type.</summary>
+        Public Function GetAllTagsByTypeFromRoot(ByVal type As TagType) As ArrayList
+            Dim list As New ArrayList
+            CollectByType(_root, type, list)
+            Return list
+        End Function
+
+        Private Shared Sub CollectByType(ByVal parent As Tag, ByVal type As TagType, ByVal list As ArrayList)
+            For Each t As Tag In parent.ChildTags
+                If t.TagType = type Then list.Add(t)
+                CollectByType(t, type, list)
+            Next
+        End Sub
+
+        ''' <summary>Gives every element named oldName (any case) the name newName.</summary>
+        Public Sub Rename(ByVal oldName As String, ByVal newName As String)
+            For Each t As Tag In AllTagsInAllDomLevel
+                If t.HasIdentifier AndAlso String.Compare(t.Identifier, oldName, True) = 0 Then t.Identifier = newName
+            Next
+        End Sub
+
+        ''' <summary>Puts the nodes of text in front of the element named name.</summary>
+        Public Sub InsertAbove(ByVal name As String, ByVal text As String)
+            Dim target As Tag = GetTagById(name)
+            If target Is Nothing OrElse target.Parent Is Nothing Then Return
+            For Each t As Tag In ConvertToTags(text)
+                target.Parent.ChildTags.InsertBefore(target, t)
+            Next
+        End Sub
+
+        ''' <summary>The first node parsed from text, not yet in the page.</summary>
+        Public Function ConvertToTag(ByVal text As String) As Tag
+            Dim tags As ArrayList = ConvertToTags(text)
+            If tags.Count = 0 Then Return Nothing
+            Return CType(tags(0), Tag)
+        End Function
+
+        Private Function ConvertToTags(ByVal text As String) As ArrayList
+            Dim p As New ASPXParser
+            p.AutoGenerateUniqueName = False
+            p.Parse(text)
+            Return p.GetRoot().ChildTags.ToArrayList()
+        End Function
+
+        ''' <summary>A new element name with the given identifier and its end tag, not yet in the page.</summary>
+        Public Sub CreateTag(ByVal name As String, ByVal id As String, ByRef openTag As Tag, ByRef closeTag As Tag)
+            openTag = New Tag(TagType.Element, Nothing)
+            openTag.Name = name
+            openTag.Identifier = id
+            closeTag = New Tag(TagType.EndTag, "</" & name & ">")
+            closeTag.Name = name
+            openTag.CloseTag = closeTag
+        End Sub
+
+        ''' <summary>
+        ''' Puts openTag where the first of tags stands and moves tags into it; closeTag ends it.
+        ''' An end tag in the list that belongs to an element of the list moves with its element.
+        ''' </summary>
+        Public Sub WrapTagsByOpenAndCloseTag(ByVal openTag As Tag, ByVal closeTag As Tag, ByVal tags As ArrayList)
+            Dim first As Boolean = True
+            For Each t As Tag In tags
+                If t.Parent Is Nothing OrElse t.Parent.CloseTag Is t Then Continue For
+                If first Then
+                    t.Parent.ChildTags.InsertBefore(t, openTag)
+                    first = False
+                End If
+                openTag.ChildTags.Append(t)
+            Next
+            openTag.CloseTag = closeTag
+        End Sub
+
+        ''' <summary>Replaces the page by the nodes of text; first and last are its first and last elements.</summary>
+        Public Sub ReplaceContentWithTag(ByVal text As String, ByRef firstTag As Tag, ByRef lastTag As Tag)
+            For Each t As Tag In _root.ChildTags.ToArrayList()
+                _root.ChildTags.Remove(t)
+            Next
+            For Each t As Tag In ConvertToTags(text)
+                _root.ChildTags.Append(t)
+            Next
+            firstTag = _root.ChildTags.FirstTag
+            lastTag = _root.ChildTags.LastTag
+        End Sub
+
         Public Sub RemoveTagAndMoveChildrenUp(ByVal tag As Tag)
             Remove(tag, False)
         End Sub

@@ -207,9 +207,10 @@ Namespace Global.GalvaVik.Parser
             Return sb.ToString()
         End Function
 
+        ''' <summary>The attribute's value, or Nothing when the tag has none of that name.</summary>
         Public Function GetAttribute(ByVal name As String) As String
             Dim a As Attribute = _attributes.Item(name)
-            If a Is Nothing Then Return ""
+            If a Is Nothing Then Return Nothing
             Return a.Value
         End Function
 
