@@ -3,8 +3,9 @@ Imports System.Windows.Forms
 Namespace Global.GalvaVik.CSharpUtilities.MenuManagers
 
     ''' <summary>
-    ''' The focus look-ups the Edit menu uses: the handle of the focused control and the control of
-    ''' a handle. Read through Windows Forms, so they work where no user32 is to be had.
+    ''' The focus look-ups the Edit menu uses (the handle of the focused control, the control of a
+    ''' handle) and a progress bar's state. Done through Windows Forms, so they work where no user32
+    ''' is to be had.
     ''' </summary>
     Public NotInheritable Class Win32API
 
@@ -33,6 +34,24 @@ Namespace Global.GalvaVik.CSharpUtilities.MenuManagers
             Next
             Return Nothing
         End Function
+
+        Public Const PBST_NORMAL As Integer = 1
+        Public Const PBST_ERROR As Integer = 2
+        Public Const PBST_PAUSED As Integer = 3
+
+        ''' <summary>Shows a progress bar's state by its colour: normal, error (red) or paused (yellow).</summary>
+        Public Shared Sub SetState(ByVal handle As IntPtr, ByVal state As Integer)
+            Dim bar As ProgressBar = TryCast(Control.FromHandle(handle), ProgressBar)
+            If bar Is Nothing Then Return
+            Select Case state
+                Case PBST_ERROR
+                    bar.ForeColor = System.Drawing.Color.Red
+                Case PBST_PAUSED
+                    bar.ForeColor = System.Drawing.Color.Goldenrod
+                Case Else
+                    bar.ForeColor = System.Drawing.SystemColors.Highlight
+            End Select
+        End Sub
 
         ''' <summary>The Windows Forms control of handle, or Nothing.</summary>
         Public Shared Function GetFrameworkControl(ByVal handle As IntPtr) As Control
