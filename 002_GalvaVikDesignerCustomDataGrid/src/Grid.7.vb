@@ -233,18 +233,11 @@ Partial Public Class Grid
         End Get
     End Property
     Public Function IsShiftKeyDown() As Boolean
-        ' GetKeyState returns a negative value while a key is down. 0xA0/0xA1 are the Windows
-        ' virtual-key codes for left and right Shift. Without a match the function returns the
-        ' default, False.
-        If Grid.GetKeyState(&HA0L) < 0 OrElse Grid.GetKeyState(&HA1L) < 0 Then
-            Return True
-        End If
+        ' Read through Windows Forms: user32's GetKeyState is not to be had under Mono.
+        Return (Control.ModifierKeys And Keys.Shift) = Keys.Shift
     End Function
     Public Function IsCtrlKeyDown() As Boolean
-        ' 0xA2/0xA3 are the Windows virtual-key codes for left and right Ctrl.
-        If Grid.GetKeyState(&HA2L) < 0 OrElse Grid.GetKeyState(&HA3L) < 0 Then
-            Return True
-        End If
+        Return (Control.ModifierKeys And Keys.Control) = Keys.Control
     End Function
 
     ''' <summary>

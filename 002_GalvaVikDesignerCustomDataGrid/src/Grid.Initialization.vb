@@ -102,6 +102,9 @@ Partial Public Class Grid
         Me.sectionHeaderMenu = New SectionHeaderMenu(Me)
         Me.columnHeaderMenu = New ColumnHeaderMenu(Me)
         Me.rowHeaderMenu = New RowHeaderMenu(Me)
+        For Each menu As BaseMenu In New BaseMenu() {cellMenu, sectionHeaderMenu, columnHeaderMenu, rowHeaderMenu}
+            AddHandler menu.Closed, AddressOf contextMenu_Closed
+        Next
 
         ' The saved layout is used only when it has at least one row and that row has cells.
         ' Otherwise the prototype is loaded and table attributes start empty.
@@ -394,6 +397,64 @@ Partial Public Class Grid
 #End Region
 
 #Region " Mouse Message Handling "
+
+    ''' <summary>
+    ''' After the grid's own handling, a press on a cell selects the whole merged block of its
+    ''' owner and makes the owner current. A left press also picks the tag under the mouse and
+    ''' records where a drag of the block, or of that tag, starts. A right press records the hit
+    ''' and the tag under it for the menu commands and opens the menu of what was hit: a section
+    ''' header, a cell, a row header or a column header.
+    ''' </summary>
+    Protected Overrides Sub OnMouseDown(ByVal e As System.Windows.Forms.MouseEventArgs)
+        MyBase.OnMouseDown(e)
+        If _layoutMgr Is Nothing Then Return
+
+        Dim hit As HitTestInfo = Me.HitTest(e.X, e.Y)
+        Dim cell As GridCell = Me.GetCell(hit)
+        Dim owner As GridCell = Nothing
+        If cell IsNot Nothing Then
+            owner = cell.SpannedBy
+            If e.Button = MouseButtons.Right AndAlso owner.Selected Then
+                ' A right press inside the selection keeps it for the menu.
+            ElseIf Not IsShiftKeyDown() AndAlso Not IsCtrlKeyDown() Then
+                Me.SetSpannedCellSelected(owner.ColumnIndex, owner.RowIndex, owner.CellSpan, owner.RowSpan)
+                Me.CurrentCell = owner
+            End If
+        End If
+
+        If e.Button = MouseButtons.Left Then
+            _leftMouseDownLoc = e.Location
+            _selectStartInfo = hit
+            _draggedGenTagName = Nothing
+            If owner IsNot Nothing Then
+                Dim index As Integer = owner.GetTagIndexUnderMouse(e.Location)
+                owner.SetSelectedTag(index)
+                If index >= 0 Then _draggedGenTagName = owner.FormattedValueArray()(index)
+                _draggingCellOffset = New Point(cell.RowIndex - owner.RowIndex, cell.ColumnIndex - owner.ColumnIndex)
+            End If
+            Me.Refresh()
+            Me.RaiseCurrentTagChangedIfNecessary(False)
+        ElseIf e.Button = MouseButtons.Right Then
+            _rightMouseDownInfo = hit
+            _rightMouseDownPoint = e.Location
+            _rightMouseDownTag = Nothing
+            Dim menu As BaseMenu = Nothing
+            If owner IsNot Nothing Then
+                _rightMouseDownTag = owner.GetTagUnderMouse(e.Location)
+                If _rightMouseDownTag IsNot Nothing Then owner.SetSelectedTag(owner.GetTagIndex(_rightMouseDownTag))
+                menu = If(owner.IsSectionHeader, CType(sectionHeaderMenu, BaseMenu), cellMenu)
+            ElseIf hit.Type = DataGridViewHitTestType.RowHeader Then
+                menu = rowHeaderMenu
+            ElseIf hit.Type = DataGridViewHitTestType.ColumnHeader Then
+                menu = columnHeaderMenu
+            End If
+            Me.Refresh()
+            If menu IsNot Nothing Then
+                menu.Reset()
+                menu.Show(Me, e.Location)
+            End If
+        End If
+    End Sub
 
     ''' <summary>
     ''' A left-button move without Shift starts a drag, but not if the mouse is still exactly at the
