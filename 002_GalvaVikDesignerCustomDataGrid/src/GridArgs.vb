@@ -83,6 +83,10 @@ Public Class DropEventArgs
     Public Enum Orientation
         Vertical
         Horizontal
+        ' The names the designer sets: a page without a device size places the controls one
+        ' under the other, a page for a device size side by side.
+        AbsolutePosition = Vertical
+        RelativePosition = Horizontal
     End Enum
 
     Public Sub New(ByVal treeNode As System.Windows.Forms.TreeNode, ByVal sectionType As RowSectionType)
