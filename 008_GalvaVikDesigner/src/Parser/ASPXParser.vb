@@ -426,6 +426,32 @@ Namespace Global.GalvaVik.Parser
             Remove(tag, False)
         End Sub
 
+        ''' <summary>
+        ''' The page laid out one node a line, each element's content indented two spaces deeper
+        ''' than the element; text is trimmed and blank text dropped.
+        ''' </summary>
+        Public Function PrettyPrint(ByVal trim As Boolean) As String
+            Dim sb As New StringBuilder
+            For Each t As Tag In _root.ChildTags
+                PrettyWrite(t, 0, sb)
+            Next
+            If trim Then Return sb.ToString().Trim()
+            Return sb.ToString()
+        End Function
+
+        Private Shared Sub PrettyWrite(ByVal node As Tag, ByVal depth As Integer, ByVal sb As StringBuilder)
+            Dim indent As New String(" "c, depth * 2)
+            If node.TagType = TagType.Element Then
+                sb.Append(indent).Append(node.Value).Append(vbCrLf)
+                For Each child As Tag In node.ChildTags
+                    PrettyWrite(child, depth + 1, sb)
+                Next
+                If node.CloseTag IsNot Nothing Then sb.Append(indent).Append(node.CloseTag.Value).Append(vbCrLf)
+            ElseIf node.Value.Trim() <> "" Then
+                sb.Append(indent).Append(node.Value.Trim()).Append(vbCrLf)
+            End If
+        End Sub
+
         Public Function Print(ByVal trim As Boolean) As String
             If trim Then Return ToString().Trim()
             Return ToString()

@@ -286,6 +286,10 @@ Namespace Global.GalvaVik.Parser
             writer.Write(ToString())
         End Sub
 
+        Public Shared Sub WriteTraverse(ByVal tag As Tag, ByVal writer As System.IO.TextWriter)
+            writer.Write(tag.ToString())
+        End Sub
+
         ''' <summary>Replaces this tag in its parent by the tags parsed from text.</summary>
         Public Sub Replace(ByVal text As String)
             If _parent Is Nothing Then Return
