@@ -55,7 +55,7 @@ Public Class BaseLayout
         End Get
     End Property
 
-    Public ReadOnly Property RowSections() As RowSectionType()
+    Public Overridable ReadOnly Property RowSections() As RowSectionType()
         Get
             Dim list As New List(Of RowSectionType)
             If Not _dataLayout Is Nothing AndAlso Not _dataLayout.Row Is Nothing Then
@@ -72,13 +72,13 @@ Public Class BaseLayout
     End Property
 
     ''' <summary>A layout with several sections heads each with its name; a single section has no header.</summary>
-    Public Function GetSectionHeaderText(ByVal sectionType As RowSectionType, ByVal layout As DataLayout) As String
+    Public Overridable Function GetSectionHeaderText(ByVal sectionType As RowSectionType, ByVal layout As DataLayout) As String
         If RowSections.Length <= 1 Then Return ""
         Return sectionType.ToString()
     End Function
 
     ''' <summary>The attributes of the section's first row in the layout, copied.</summary>
-    Public Function GetRowAttribute(ByVal sectionType As RowSectionType) As AttributeType()
+    Public Overridable Function GetRowAttribute(ByVal sectionType As RowSectionType) As AttributeType()
         If Not _dataLayout Is Nothing Then
             Dim rows() As RowControl = _dataLayout.GetRowsByType(sectionType)
             If rows.Length > 0 Then Return rows(0).ClonnedAttributes()
@@ -87,7 +87,7 @@ Public Class BaseLayout
     End Function
 
     ''' <summary>The attributes of the cell over column columnIndex in the section's first row, copied.</summary>
-    Public Function GetCellAttribute(ByVal columnIndex As Integer, ByVal sectionType As RowSectionType) As AttributeType()
+    Public Overridable Function GetCellAttribute(ByVal columnIndex As Integer, ByVal sectionType As RowSectionType) As AttributeType()
         If Not _dataLayout Is Nothing Then
             Dim rows() As RowControl = _dataLayout.GetRowsByType(sectionType)
             If rows.Length > 0 AndAlso Not rows(0).Cell Is Nothing Then
@@ -106,12 +106,12 @@ Public Class BaseLayout
         Return New AttributeType() {}
     End Function
 
-    Public Function GetDefaultSelectedColumnIndex() As Integer
+    Public Overridable Function GetDefaultSelectedColumnIndex() As Integer
         Return 0
     End Function
 
     ''' <summary>The layout to start from: this one's name, type and texts with one empty cell per section.</summary>
-    Public Function GetPrototype() As DataLayout
+    Public Overridable Function GetPrototype() As DataLayout
         Dim proto As New DataLayout
         If Not _dataLayout Is Nothing Then
             proto.Name = _dataLayout.Name
