@@ -214,8 +214,12 @@ Namespace Global.GalvaVik.Parser
             Return a.Value
         End Function
 
-        ''' <summary>Sets the attribute, adding it when the tag has none of that name.</summary>
+        ''' <summary>Sets the attribute, adding it when the tag has none of that name; Nothing removes it.</summary>
         Public Sub UpdateAttribute(ByVal name As String, ByVal value As String)
+            If value Is Nothing Then
+                RemoveAttribute(name)
+                Return
+            End If
             Dim a As Attribute = _attributes.Item(name)
             If a Is Nothing Then
                 a = New Attribute(Me)
