@@ -7,6 +7,8 @@ Imports GalvaVik.DesignerUI
 Imports GalvaVik.Layout
 Imports GalvaVik.Designer
 Imports BaseClasses.Data
+Imports XmlTableDefinition = GalvaVik.Designer.SchemaManagement.XmlTableDefinition
+Imports ForeignKey = GalvaVik.Designer.SchemaManagement.ForeignKey
 Imports System.Reflection.Assembly
 Imports System.Management
 Imports BaseClasses
@@ -88,7 +90,7 @@ Namespace Designer.CodeGenerator
                 Dim tblDef As XmlTableDefinition = Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(tableName)
                 Dim colDef As ColumnDefinition = tblDef.GetColumnByAnyName(columnName)
 
-                Return colDef.ForeignKeyTable(Common.SchemaMgr)
+                Return colDef.InUsedFKTable(Common.SchemaMgr)
 
             Catch e As Exception
                 Return ""
@@ -219,7 +221,7 @@ Namespace Designer.CodeGenerator
         Public Function GetForeignKeyColumnIndexField(ByVal showTablePageWithExt As String, ByVal tableName As String, ByVal cbfFolder As String, ByVal ctrlName As String) As String
             ' The component definition file is the page name with ".xml" appended, so
             ' "Show-Table.aspx" maps to "Show-Table.aspx.xml" under cbfFolder.
-            Dim relativecbfPath As String = GalvaVik.SharedUtils.GetCombinedPath(cbfFolder, "", showTablePageWithExt & ".xml")
+            Dim relativecbfPath As String = SharedUtils.GetCombinedPath(cbfFolder, "", showTablePageWithExt & ".xml")
             Dim cdf As ComponentDefinition = GetCBF(relativecbfPath)
 
             Dim tblDef As BaseClasses.Data.TableDefinition = CacheUtils.GetTableDefinitionLoader("primary").GetTableDefinition(tableName)
