@@ -294,6 +294,14 @@ Namespace Global.GalvaVik.Parser
             writer.Write(tag.ToString())
         End Sub
 
+        ''' <summary>Puts other, with its content, in this tag's place; this tag leaves the page.</summary>
+        Public Sub Replace(ByVal other As Tag)
+            If _parent Is Nothing OrElse other Is Nothing Then Return
+            Dim parent As Tag = _parent
+            parent.ChildTags.InsertBefore(Me, other)
+            parent.ChildTags.Remove(Me)
+        End Sub
+
         ''' <summary>Replaces this tag in its parent by the tags parsed from text.</summary>
         Public Sub Replace(ByVal text As String)
             If _parent Is Nothing Then Return
