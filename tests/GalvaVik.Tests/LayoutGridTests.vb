@@ -21,7 +21,9 @@ Public Class LayoutGridTests
         _form.Size = New Drawing.Size(1000, 700)
         _editor.Dock = DockStyle.Fill
         _form.Controls.Add(_editor)
+        ' Laid out once on screen, then hidden: tests that drive a dialog find the one visible form.
         _form.Show()
+        _form.Hide()
         AddHandler _editor.SendCommand, Sub(c) _commands.Add(c)
     End Sub
 
