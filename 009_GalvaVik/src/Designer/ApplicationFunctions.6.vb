@@ -87,14 +87,14 @@ Namespace Designer
         Friend Shared Function GetCurrencySymbol(ByVal compositor As ComponentAttributeGroup, ByVal col As BaseColumn) As String
             Dim result As String
             Dim sAns As String
-            If Not IsNothing(col) AndAlso col.ColumnType = BaseColumn.ColumnTypes.CurrencyColumn Then
+            If Not IsNothing(col) AndAlso col.ColumnType = BaseColumn.ColumnTypes.Currency Then
                 Dim testAmt As Double = 1234.56
                 Dim sCurFormat As String
 
                 sCurFormat = ""
 
                 If compositor.IsPropertyExists("DataFormat") Then
-                    sCurFormat = compositor.GetPropertyString("DataFormat")
+                    sCurFormat = compositor.GetPropertyString("DataFormat", True, "")
                 Else
                     sCurFormat = col.ToDisplayStringFormat
                 End If
@@ -133,14 +133,14 @@ Namespace Designer
         End Function
 
         Friend Shared Function IsCurrencySymbolAtEnd(ByVal compositor As ComponentAttributeGroup, ByVal col As BaseColumn) As Boolean
-            If Not IsNothing(col) AndAlso col.ColumnType = BaseColumn.ColumnTypes.CurrencyColumn Then
+            If Not IsNothing(col) AndAlso col.ColumnType = BaseColumn.ColumnTypes.Currency Then
                 Dim testAmt As Double = 1234.56
                 Dim sCurFormat As String
 
                 sCurFormat = ""
 
                 If compositor.IsPropertyExists("DataFormat") Then
-                    sCurFormat = compositor.GetPropertyString("DataFormat")
+                    sCurFormat = compositor.GetPropertyString("DataFormat", True, "")
                 Else
                     sCurFormat = col.ToDisplayStringFormat
                 End If
@@ -170,12 +170,12 @@ Namespace Designer
 
         Friend Shared Function GetCurrencyDecimalSeparator(ByVal compositor As ComponentAttributeGroup, ByVal col As BaseColumn) As String
             Dim result As String
-            If Not IsNothing(col) AndAlso col.ColumnType = BaseColumn.ColumnTypes.CurrencyColumn Then
+            If Not IsNothing(col) AndAlso col.ColumnType = BaseColumn.ColumnTypes.Currency Then
                 Dim testAmt As Double = 1234.56
                 Dim sCurFormat As String
                 sCurFormat = ""
                 If compositor.IsPropertyExists("DataFormat") Then
-                    sCurFormat = compositor.GetPropertyString("DataFormat")
+                    sCurFormat = compositor.GetPropertyString("DataFormat", True, "")
                 Else
                     sCurFormat = col.ToDisplayStringFormat
                 End If
@@ -215,7 +215,7 @@ Namespace Designer
         ''' <remarks>Copied from TypeSpecificComboSearchTBCreator class</remarks>
         Friend Shared Function GetDatePattern(ByVal col As BaseColumn, ByVal dateFormat As String) As String
             If Not IsNothing(col) Then
-                If col.ColumnType = BaseColumn.ColumnTypes.DateTimeColumn OrElse col.ColumnType = BaseColumn.ColumnTypes.DateColumn Then
+                If col.ColumnType = BaseColumn.ColumnTypes.Date OrElse col.ColumnType = BaseColumn.ColumnTypes.Date Then
                     Dim currentCulture As CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
                     System.Threading.Thread.CurrentThread.CurrentCulture = New CultureInfo(CStr(HttpContext.Current.Session("DesignerCulture")))
                     Dim sampleDateTime As DateTime = New DateTime(4567, 10, 23)
@@ -516,7 +516,7 @@ Namespace Designer
             Dim userTable As AppSettingsItem
             ' Check the security of the application.
             Dim webConfig As WebConfigSettings = New WebConfigSettings(False)
-            userTable = webConfig.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.UserTable.ToString)
+            userTable = webConfig.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.UserIdentityTable.ToString)
             If IsNothing(userTable) Then
                 Return False
             End If
@@ -535,7 +535,7 @@ Namespace Designer
 
             webConfig = New WebConfigSettings(False)
             authenticationType = webConfig.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.AuthenticationType)
-            userTable = webConfig.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.UserTable.ToString)
+            userTable = webConfig.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.UserIdentityTable.ToString)
 
             ' With neither setting present, security is off. Only an authentication type of "None"
             ' turns it off otherwise. A user table with no authentication type counts as secured.
@@ -572,7 +572,7 @@ Namespace Designer
         Friend Shared Function IsUserRolesTablePresent(ByVal appShortName As String) As Boolean
             Dim rolesTable As Object
             ' Check the security of the application.
-            rolesTable = AppInfoSettings.Current.GetOptionValue("RolesTable", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)
+            rolesTable = AppInfoSettings.Current.GetOptionValue("RolesTable", Nothing, Cdf.Constants.DeviceSizeEnum.Large)
             ' A missing or empty RolesTable option means there is no roles table.
             If IsNothing(rolesTable) Then
                 Return False
@@ -746,7 +746,7 @@ Namespace Designer
         ''' </summary>
         Friend Shared Function IsFrameWork11() As Boolean
             Dim whichFramework As DesignerSettings.WhichFrameworkVersion = AppInfoSettings.Current.GetFrameworkFromString()
-            If whichFramework = DesignerSettings.WhichFrameworkVersion.FX11 Then
+            If whichFramework = DesignerSettings.WhichFrameworkVersion.v1_1 Then
                 Return True
             Else
                 Return False
@@ -762,7 +762,7 @@ Namespace Designer
             whichFramework = AppInfoSettings.Current.GetFrameworkFromString()
 
             ' True only for FX20. Every other framework value gives False.
-            If whichFramework = DesignerSettings.WhichFrameworkVersion.FX20 Then
+            If whichFramework = DesignerSettings.WhichFrameworkVersion.v2_0 Then
                 framework20 = True
             End If
             Return framework20
@@ -776,7 +776,7 @@ Namespace Designer
             Dim framework35 As Boolean = False
             whichFramework = AppInfoSettings.Current.GetFrameworkFromString()
 
-            If whichFramework = DesignerSettings.WhichFrameworkVersion.FX35 Then
+            If whichFramework = DesignerSettings.WhichFrameworkVersion.v3_5 Then
                 framework35 = True
             End If
             Return framework35
@@ -790,7 +790,7 @@ Namespace Designer
             Dim framework40 As Boolean = False
             whichFramework = AppInfoSettings.Current.GetFrameworkFromString()
 
-            If whichFramework = DesignerSettings.WhichFrameworkVersion.FX40 Then
+            If whichFramework = DesignerSettings.WhichFrameworkVersion.v4_0 Then
                 framework40 = True
             End If
             Return framework40
@@ -804,7 +804,7 @@ Namespace Designer
             Dim framework45 As Boolean = False
             whichFramework = AppInfoSettings.Current.GetFrameworkFromString()
 
-            If whichFramework = DesignerSettings.WhichFrameworkVersion.FX45 Then
+            If whichFramework = DesignerSettings.WhichFrameworkVersion.v4_5 Then
                 framework45 = True
             End If
             Return framework45

@@ -141,7 +141,7 @@ Namespace Designer
                     End If
                 End If
 
-                If CType(AppInfoSettings.Current.GetOptionValue("RegenerateAll", Nothing, Cdf.Constants.DeviceSizeEnum.All), Boolean) Then
+                If CType(AppInfoSettings.Current.GetOptionValue("RegenerateAll", Nothing, Cdf.Constants.DeviceSizeEnum.Large), Boolean) Then
                     ' Set after the file scan so the RegenerateAll option always overrides the
                     ' file-based cutoff.
                     tableLastModified = DateTime.MaxValue
@@ -274,7 +274,7 @@ Namespace Designer
                     GC.Collect()
                     ' Invoke runs RefreshTree on the main form's UI thread and waits for it to
                     ' finish.
-                    MainForm.Instance.Invoke(CType(AddressOf MainForm.Instance.RefreshTree, System.Windows.Forms.MethodInvoker))
+                    MainForm.Instance.Invoke(MainForm.Instance.RefreshTree)
                 Catch ex As Exception
                 End Try
                 ApplicationFunctions.TestForBuildReset()

@@ -69,7 +69,7 @@ Namespace Designer
                 lanrodexEdition = XSLTGenerator.LANRODEXEditionEnum.Trial
             End If
             Dim dataAccel As XSLTGenerator.DataAccessTypeEnum
-            If CBool(AppInfoSettings.Current.GetOptionValue("GenerateStoredProcedures", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)) Then
+            If CBool(AppInfoSettings.Current.GetOptionValue("GenerateStoredProcedures", Nothing, Cdf.Constants.DeviceSizeEnum.Large)) Then
                 dataAccel = XSLTGenerator.DataAccessTypeEnum.StoredProcedure
             Else
                 dataAccel = XSLTGenerator.DataAccessTypeEnum.Inline
@@ -125,7 +125,7 @@ Namespace Designer
                     ' BeginInvoke posts the message to the UI thread without waiting, so the build
                     ' thread never blocks on the form. It throws if the form's handle is gone, and
                     ' then this warning is dropped.
-                    mainWindow.BeginInvoke(New MainForm.AddStatusMessageDelegate(AddressOf mainWindow.AddStatusMessage), New Object() {New StatusMessageEventArgs() {statArgs}})
+                    mainWindow.BeginInvoke(mainWindow.AddStatusMessage, New Object() {New StatusMessageEventArgs() {statArgs}})
                 Catch ex As Exception
                     'Can ignore because we can lose one message in an obvious case
                 End Try

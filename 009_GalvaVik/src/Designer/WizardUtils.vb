@@ -28,18 +28,18 @@ Namespace Designer
                 ' CreateDirectory also creates any missing parents of dirPath, and those are left
                 ' in place.
                 Dim scrDir As String = dirPath & "\_DesignerTempTestDir_"
-                IO.Directory.CreateDirectory(scrDir)
-                If IO.Directory.Exists(scrDir) Then
+                System.IO.Directory.CreateDirectory(scrDir)
+                If System.IO.Directory.Exists(scrDir) Then
                     ' Delete is not recursive, so a leftover scratch folder that holds files
                     ' throws here, and the result is False.
-                    IO.Directory.Delete(scrDir)
+                    System.IO.Directory.Delete(scrDir)
                     Return True
                 Else
                     Return False
                 End If
             Catch ex As Exception
                 ' Any exception is reported and counted as no access.
-                StatusMessage.Show(StatusMessage.MessageLevel.InternalError, "Failed to create temporary directoy. " & ex.Message, StatusMessage.MessagePriority.Default, False)
+                StatusMessage.Show(StatusMessage.MessageLevel.InternalError, "Failed to create temporary directoy. " & ex.Message, StatusMessage.MessagePriority.Normal, False)
                 Return False
             End Try
         End Function

@@ -10,10 +10,6 @@ Namespace DesignerUI
 Partial Friend Class codeTelescopeUserControl
     Inherits System.Windows.Forms.UserControl
 
-    Friend ReadOnly Telescope As Telescope
-    Friend ComponentDefinition As GalvaVik.Designer.Cdf.ComponentDefinition
-    Friend EditedFilePath As String
-
     ''' <summary>
     ''' Returns True for every selection type not listed here. OverridesTableControl and
     ''' OverridesRecordControl are not listed, so they count as needing substitution.
@@ -186,7 +182,7 @@ Partial Friend Class codeTelescopeUserControl
     End Function
 
     Private Function IsItemTemplateParent(ByVal elementName As String) As Boolean
-        If elementName.ToUpper(Globalization.CultureInfo.InvariantCulture).Equals("GEN:ITEMTEMPLATE") Then
+        If elementName.ToUpper(System.Globalization.CultureInfo.InvariantCulture).Equals("GEN:ITEMTEMPLATE") Then
             Return True
         End If
         Return False
@@ -194,7 +190,7 @@ Partial Friend Class codeTelescopeUserControl
 
     Private Function IsParentFound(ByVal elementName As String) As Boolean
         If Not IsNothing(elementName) Then
-            If elementName.ToUpper(Globalization.CultureInfo.InvariantCulture).Equals("GEN:TABLE") OrElse elementName.ToUpper(Globalization.CultureInfo.InvariantCulture).Equals("GEN:RECORD") Then
+            If elementName.ToUpper(System.Globalization.CultureInfo.InvariantCulture).Equals("GEN:TABLE") OrElse elementName.ToUpper(System.Globalization.CultureInfo.InvariantCulture).Equals("GEN:RECORD") Then
                 Return True
             End If
             Return False
