@@ -7,6 +7,7 @@ Imports GalvaVik.Designer
 ' L7: common support (008): an application's settings (AppInfo.xml) read, changed in the property
 ' grid and saved; the web.config appSettings editor. Needs DISPLAY and MONO_IOMAP=all (.ci/run):
 ' the library writes Windows paths.
+<Collection("WinForms")>
 Public Class DesignerLibrarySettingsTests
 
     Private Const AppInfo As String =

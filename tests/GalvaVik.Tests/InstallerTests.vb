@@ -7,6 +7,7 @@ Imports System.Windows.Forms
 ''' /Dir /Vdir /Framework (or /SP), for an application folder with a Web.config. The test plays the user in
 ''' the installer's dialogs (needs DISPLAY, and the MariaDB of GALVAVIK_TEST_MYSQL).
 ''' </summary>
+<Collection("WinForms")>
 Public Class InstallerTests
     Implements IDisposable
 

@@ -3,6 +3,7 @@ Imports System.Windows.Forms
 Imports ActiproSoftware.SyntaxEditor
 
 ' L3: the syntax-editor add-on (005) on the editor stand-in. Needs DISPLAY and MONO_IOMAP=all (.ci/run).
+<Collection("WinForms")>
 Public Class ParsersSyntaxEditorTests
 
     Private Shared Function LanguageFolder() As String
