@@ -1,7 +1,7 @@
 #Region " Imports "
 
 Imports Telescope
-Imports TelescopeShared
+Imports GalvaVik.DesignerUI.TelescopeShared
 Imports BaseClasses.Utils
 Imports System.Globalization
 Imports System.IO

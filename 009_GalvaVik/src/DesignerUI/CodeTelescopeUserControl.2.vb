@@ -1,5 +1,5 @@
 Imports System.IO
-Imports TelescopeShared
+Imports GalvaVik.DesignerUI.TelescopeShared
 Imports GalvaVik.DesignerUI.Main
 Imports System.Data.SqlClient
 Imports System.Drawing.Drawing2D

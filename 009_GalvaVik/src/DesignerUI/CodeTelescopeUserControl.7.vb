@@ -1,5 +1,5 @@
 Imports CodeTelescope
-Imports TelescopeShared
+Imports GalvaVik.DesignerUI.TelescopeShared
 Imports GalvaVik.Designer
 Imports System.Xml
 Imports System.IO

@@ -7,7 +7,7 @@ Imports BaseClasses
 Imports BaseClasses.Data
 Imports BaseClasses.Utils
 Imports GalvaVik.Designer.SchemaManagement
-Imports TelescopeShared
+Imports GalvaVik.DesignerUI.TelescopeShared
 
 Namespace DesignerUI
     Friend Class DatabaseLayerLense

@@ -1,7 +1,7 @@
 Option Strict On
 
 Namespace DesignerUI
-Friend Class EntityChangedEventArgs
+Friend Class EntityChangeEventArgs
     Inherits EventArgs
 
 #Region "Member Variables"
@@ -13,6 +13,41 @@ Friend Class EntityChangedEventArgs
     Friend changeAction As EntityAction
     Friend entityName As String
     Friend handled As Boolean
+    Friend deferRefresh As Boolean
+
+    Friend Sub New(ByVal type As EntityType, ByVal action As EntityAction, ByVal name As String, ByVal defer As Boolean)
+        Me.changedType = type
+        Me.changeAction = action
+        Me.entityName = name
+        Me.deferRefresh = defer
+    End Sub
+
+    Friend ReadOnly Property Type() As EntityType
+        Get
+            Return changedType
+        End Get
+    End Property
+
+    Friend ReadOnly Property Action() As EntityAction
+        Get
+            Return changeAction
+        End Get
+    End Property
+
+    Friend ReadOnly Property Name() As String
+        Get
+            Return entityName
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' True when the listener may put the refresh off until its view is shown.
+    ''' </summary>
+    Friend ReadOnly Property Defer() As Boolean
+        Get
+            Return deferRefresh
+        End Get
+    End Property
 
 #End Region
 
@@ -46,6 +81,7 @@ Friend Class EntityChangedEventArgs
         All
         Culture
         SelectorControl
+        CalculatedFields
     End Enum
 
 #End Region

@@ -22,8 +22,8 @@ Friend Class EntityNotifier
     ''' <summary>
     ''' The event is passed ByRef so the handler can signal it when its work is done.
     ''' </summary>
-    Public Delegate Sub EntityChangedSyncHandler(ByVal sender As Object, ByVal e As EntityChangedEventArgs, ByRef done As System.Threading.AutoResetEvent)
-    Friend Delegate Sub EntityChangedHandler(ByVal sender As Object, ByVal e As EntityChangedEventArgs)
+    Public Delegate Sub EntityChangedSyncHandler(ByVal sender As Object, ByVal e As EntityChangeEventArgs, ByRef done As System.Threading.AutoResetEvent)
+    Friend Delegate Sub EntityChangedHandler(ByVal sender As Object, ByVal e As EntityChangeEventArgs)
 
 #End Region
 

@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.Reflection
 Imports BaseClasses.Utils.StringUtils
 Imports GalvaVik.Designer
-Imports TelescopeShared
+Imports GalvaVik.DesignerUI.TelescopeShared
 
 
 Namespace DesignerUI

@@ -1,7 +1,7 @@
 Imports System.Xml
 Imports System.IO
 Imports System.Globalization
-Imports TelescopeShared
+Imports GalvaVik.DesignerUI.TelescopeShared
 Imports BaseClasses.Utils.StringUtils
 
 Imports GalvaVik.Designer

@@ -10,7 +10,6 @@ Namespace DesignerUI
 Partial Friend Class codeTelescopeUserControl
     Inherits System.Windows.Forms.UserControl
 
-    Friend ReadOnly Telescope As Telescope
     Friend ComponentDefinition As GalvaVik.Designer.Cdf.ComponentDefinition
     Friend EditedFilePath As String
 

@@ -6,7 +6,7 @@ Imports System.Xml
 Imports System.IO
 Imports GalvaVik.DesignerUI.Main
 Imports GalvaVik.Designer.Cdf
-Imports TelescopeShared
+Imports GalvaVik.DesignerUI.TelescopeShared
 
 #End Region
 

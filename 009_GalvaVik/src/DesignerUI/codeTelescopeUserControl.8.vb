@@ -1,5 +1,5 @@
 Imports BaseClasses.Utils.StringUtils
-Imports TelescopeShared
+Imports GalvaVik.DesignerUI.TelescopeShared
 Imports GalvaVik.Designer
 Imports ComponentFactory.Krypton.Navigator
 
