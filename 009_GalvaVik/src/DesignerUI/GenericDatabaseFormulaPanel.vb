@@ -1,0 +1,116 @@
+Option Strict Off
+Option Explicit On
+
+Imports System.Windows.Forms
+Imports ActiproSoftware.SyntaxEditor
+Imports GalvaVik.Designer.SchemaManagement
+
+Namespace DesignerUI
+    ''' <summary>
+    ''' Base of the Formula tab's column panels: one formula of the column _colDefinition, shown as
+    ''' DefaultFormulaValue and saved into the column property named FormulaName with a leading
+    ''' "= " (the readers trim it off). Each edit clicks DummyButton, as in GenericFormulaPanel.
+    ''' </summary>
+    <System.Reflection.Obfuscation(Exclude:=True, ApplyToMembers:=True)> _
+    Friend MustInherit Class GenericDatabaseFormulaPanel
+        Inherits System.Windows.Forms.UserControl
+        Implements IDatabaseFormulaPanel
+
+        Protected _colDefinition As ColumnDefinition
+        Friend WithEvents tbFormula As SyntaxEditor
+        Friend Label1 As Label
+        Friend WithEvents lblHelpLink As LinkLabel
+        Friend DummyButton As New GenericFormulaPanel.ChangeButton
+        Friend hasChanges As Boolean
+        Private _shownFormula As String = ""
+        Private _showing As Boolean
+
+        Public Sub New()
+            MyBase.New()
+            Me.Label1 = New Label
+            Me.tbFormula = New SyntaxEditor
+            Me.lblHelpLink = New LinkLabel
+            Me.SuspendLayout()
+            Me.tbFormula.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
+            Me.tbFormula.Document = New Document()
+            Me.tbFormula.IndicatorMarginVisible = False
+            Me.tbFormula.Location = New System.Drawing.Point(0, 17)
+            Me.tbFormula.Name = "tbFormula"
+            Me.tbFormula.ScrollBarType = ScrollBarType.None
+            Me.tbFormula.Size = New System.Drawing.Size(462, 243)
+            Me.Label1.AutoSize = True
+            Me.Label1.Location = New System.Drawing.Point(0, 0)
+            Me.Label1.Name = "Label1"
+            Me.Label1.Text = "Formula:"
+            Me.lblHelpLink.AutoSize = True
+            Me.lblHelpLink.Dock = DockStyle.Right
+            Me.lblHelpLink.LinkArea = New LinkArea(32, 4)
+            Me.lblHelpLink.Name = "lblHelpLink"
+            Me.lblHelpLink.Text = "Right-click for function list.  Help"
+            Me.Controls.Add(Me.tbFormula)
+            Me.Controls.Add(Me.Label1)
+            Me.Controls.Add(Me.lblHelpLink)
+            Me.Name = "GenericDatabaseFormulaPanel"
+            Me.Size = New System.Drawing.Size(462, 260)
+            Me.ResumeLayout(False)
+            Me.PerformLayout()
+        End Sub
+
+        Public MustOverride ReadOnly Property ApplyAttributeName() As String Implements IDatabaseFormulaPanel.ApplyAttributeName
+        Public MustOverride ReadOnly Property FormulaName() As String
+        Public MustOverride ReadOnly Property DefaultFormulaValue() As String
+
+        Public Overridable ReadOnly Property DefaultValueOfApply() As Boolean Implements IDatabaseFormulaPanel.DefaultValueOfApply
+            Get
+                Return True
+            End Get
+        End Property
+
+        Public Sub Initialize() Implements IDatabaseFormulaPanel.Initialize
+            _colDefinition = Nothing
+            _shownFormula = ""
+            hasChanges = False
+        End Sub
+
+        Public Sub LoadTBF(ByVal schema As ColumnDefinition) Implements IDatabaseFormulaPanel.LoadTBF
+            _colDefinition = schema
+        End Sub
+
+        Public Sub RefreshDatabaseFormula() Implements IDatabaseFormulaPanel.RefreshDatabaseFormula
+            _shownFormula = If(DefaultFormulaValue, "")
+            _showing = True
+            Try
+                tbFormula.Document.Text = _shownFormula
+            Finally
+                _showing = False
+            End Try
+            hasChanges = False
+        End Sub
+
+        ''' <summary>
+        ''' Writes the edited formula into the column; an emptied formula clears the property.
+        ''' Returns True when something was written.
+        ''' </summary>
+        Public Function Save() As Boolean Implements IDatabaseFormulaPanel.Save
+            If _colDefinition Is Nothing Then Return False
+            Dim formula As String = tbFormula.Document.Text.Trim()
+            If formula = _shownFormula.Trim() Then Return False
+            Dim prop As System.Reflection.PropertyInfo = _colDefinition.GetType().GetProperty(FormulaName)
+            If prop Is Nothing OrElse Not prop.CanWrite Then Return False
+            prop.SetValue(_colDefinition, If(formula = "", "", "= " & formula), Nothing)
+            _shownFormula = formula
+            hasChanges = False
+            Return True
+        End Function
+
+        Private Sub tbFormula_DocumentTextChanged(ByVal sender As Object, ByVal e As DocumentModificationEventArgs) Handles tbFormula.DocumentTextChanged
+            If _showing Then Return
+            hasChanges = (tbFormula.Document.Text.Trim() <> _shownFormula.Trim())
+            DummyButton.RaiseClick()
+        End Sub
+
+        Private Sub lblHelpLink_LinkClicked(ByVal sender As Object, ByVal e As LinkLabelLinkClickedEventArgs) Handles lblHelpLink.LinkClicked
+            HelpMenuHandler.ShowHelp(Me, "OnlineHelp_Part_4_Formula")
+        End Sub
+    End Class
+End Namespace
