@@ -218,7 +218,7 @@ Namespace DesignerUI
         ''' </summary>
         Friend Function PopulateClassHierarchyForFile(ByVal parentNode As TelescopeTreeNode, ByVal filePath As String, ByVal hasPrimaryKey As Boolean, Optional ByVal nodeTextToSelect As String = Nothing, Optional ByVal nodeTypeToSelect As NodeTypes = NodeTypes.Invalid) As Boolean
 
-            Dim parser As CodeParser.CodeParser = CodeManager.GetParsedFile(filePath, True)
+            Dim parser As CodeParser = CodeManager.GetParsedFile(filePath, True)
             Dim cArray As ArrayList = parser.Classes("")
             Dim classNode As TelescopeTreeNode = Nothing
             Dim childNode As TelescopeTreeNode

@@ -15,7 +15,7 @@ Imports GalvaVik.Designer.SupportedDataType
 Imports GalvaVik.Designer.SharedUtils
 Imports Crownwood.DotNetMagic.Controls
 Imports GalvaVik.DesignerUI.Main
-Imports Interop.SHDocVw
+Imports SHDocVw
 
 Imports GalvaVik.Designer.Parser
 

@@ -1,4 +1,4 @@
-Imports BlockEditor
+Imports GalvaVik.DesignerUI.BlockEditor
 Imports TSWizards
 Imports GalvaVik.Designer.SchemaManagement
 Imports GalvaVik.Designer.SchemaManagement.Common

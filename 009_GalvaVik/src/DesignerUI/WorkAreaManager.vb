@@ -305,12 +305,12 @@ Namespace DesignerUI
 						Call WorkAreaManager.SetDisplayTablePropertiesArea(True, forceRefresh)
 					ElseIf (Not IsNothing(treeNode.Parent) AndAlso Not IsNothing(treeNode.Parent.Parent) AndAlso treeNode.Parent.Parent.Text = "Databases") Then
 						If treeNode.Text = "Custom Queries" Then
-							ShowHtmlContent(MainMenuHandler.HelpMenuHandler.GetTopicUrl("NewQueryDialog", True))
+							ShowHtmlContent(HelpMenuHandler.GetTopicUrl("NewQueryDialog", True))
 						Else
-							ShowHtmlContent(MainMenuHandler.HelpMenuHandler.GetTopicUrl("DatabaseLayer", True))
+							ShowHtmlContent(HelpMenuHandler.GetTopicUrl("DatabaseLayer", True))
 						End If
 					Else
-						ShowHtmlContent(MainMenuHandler.HelpMenuHandler.GetTopicUrl("DatabaseLayer", True))
+						ShowHtmlContent(HelpMenuHandler.GetTopicUrl("DatabaseLayer", True))
 					End If
 
 				Case DesignerTreeNode.TreeNodeType.DatabaseField
@@ -328,23 +328,23 @@ Namespace DesignerUI
 					If treeNode Is mainFrm.objTreeView.RootNode Then
 						LoadStartPage()
 					ElseIf treeNode Is mainFrm.objTreeView.GeneratedApplicationNode Then
-						ShowHtmlContent(MainMenuHandler.HelpMenuHandler.GetTopicUrl("Architecture", True))
+						ShowHtmlContent(HelpMenuHandler.GetTopicUrl("Architecture", True))
 					ElseIf treeNode Is mainFrm.objTreeView.PresentationLayerNode Then
-						ShowHtmlContent(MainMenuHandler.HelpMenuHandler.GetTopicUrl("PresentationLayer", True))
+						ShowHtmlContent(HelpMenuHandler.GetTopicUrl("PresentationLayer", True))
 					ElseIf treeNode Is mainFrm.objTreeView.BusinessLayerNode Then
-						ShowHtmlContent(MainMenuHandler.HelpMenuHandler.GetTopicUrl("BusinessLayer", True))
+						ShowHtmlContent(HelpMenuHandler.GetTopicUrl("BusinessLayer", True))
 					ElseIf treeNode Is mainFrm.objTreeView.ControllersNode Then
-						ShowHtmlContent(MainMenuHandler.HelpMenuHandler.GetTopicUrl("Controllers", True))
+						ShowHtmlContent(HelpMenuHandler.GetTopicUrl("Controllers", True))
 					ElseIf treeNode Is mainFrm.objTreeView.DataAccessLayerNode Then
-						ShowHtmlContent(MainMenuHandler.HelpMenuHandler.GetTopicUrl("DataAccessLayer", True))
+						ShowHtmlContent(HelpMenuHandler.GetTopicUrl("DataAccessLayer", True))
 					ElseIf treeNode Is mainFrm.objTreeView.DatabaseLayerNode Then
-						ShowHtmlContent(MainMenuHandler.HelpMenuHandler.GetTopicUrl("DatabaseLayer", True))
+						ShowHtmlContent(HelpMenuHandler.GetTopicUrl("DatabaseLayer", True))
 					ElseIf treeNode Is mainFrm.objTreeView.BaseClassFilesNode Then
-						ShowHtmlContent(MainMenuHandler.HelpMenuHandler.GetTopicUrl("GalvaVikBase", True))
+						ShowHtmlContent(HelpMenuHandler.GetTopicUrl("GalvaVikBase", True))
 					ElseIf treeNode Is mainFrm.objTreeView.DatabaseNode Then
-						ShowHtmlContent(MainMenuHandler.HelpMenuHandler.GetTopicUrl("DataValidation", True))
+						ShowHtmlContent(HelpMenuHandler.GetTopicUrl("DataValidation", True))
 					ElseIf treeNode Is mainFrm.objTreeView.DocumentationNode Then
-						ShowHtmlContent(MainMenuHandler.HelpMenuHandler.GetTopicUrl("ApplicationDocumentation", True))
+						ShowHtmlContent(HelpMenuHandler.GetTopicUrl("ApplicationDocumentation", True))
 					End If
 
 				Case DesignerTreeNode.TreeNodeType.Folder
