@@ -1,6 +1,7 @@
 Imports GalvaVik.Designer
 Imports GalvaVik.Designer.Cdf
 Imports GalvaVik.Designer.Cdf.Generated
+Imports ComponentDefinition = GalvaVik.Designer.Cdf.ComponentDefinition
 Imports GalvaVik.DesignerUI
 Imports System
 Imports System.Collections

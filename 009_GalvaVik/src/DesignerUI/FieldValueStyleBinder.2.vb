@@ -8,17 +8,6 @@ Imports GalvaVik.Designer
 Namespace DesignerUI
 Partial Friend Class FieldValueStyleBinder
     Inherits TagBinderBase
-    Private mypage As Designer.SchemaManagement.SchemaManager = Designer.SchemaManagement.Common.SchemaMgr
-
-    Friend Property ControlStyle() As controlStyles
-        Get
-            Return _controlStyle
-        End Get
-        Set(value As controlStyles)
-            _controlStyle = value
-        End Set
-    End Property
-
     Friend Sub New(ByVal node As BinderTreeNode, ByVal cbf As Designer.Cdf.ComponentDefinition)
         MyBase.New(node, cbf, "FieldValue")
 

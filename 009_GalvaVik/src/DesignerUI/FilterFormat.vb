@@ -32,15 +32,15 @@ Namespace DesignerUI
         Friend LabelValue As String
 
 
-        Friend Property Format() As WebDesigner.FilterFormatType
+        Friend Property Format() As PageBuilder.FilterInfo.FilterFormatType
             Get
                 Return FormatValue
             End Get
-            Set(ByVal Value As WebDesigner.FilterFormatType)
+            Set(ByVal Value As PageBuilder.FilterInfo.FilterFormatType)
                 FormatValue = Value
             End Set
         End Property
-        Friend FormatValue As WebDesigner.FilterFormatType
+        Friend FormatValue As PageBuilder.FilterInfo.FilterFormatType
 
 
     End Class

@@ -3,6 +3,7 @@ Imports System.Collections.Generic
 Imports BaseClasses.Utils
 Imports GalvaVik.Designer.Cdf
 Imports GalvaVik.Designer.Cdf.Generated
+Imports ComponentDefinition = GalvaVik.Designer.Cdf.ComponentDefinition
 Imports ContextManager
 Imports BaseClasses
 Imports GalvaVik.DesignerUI.Main

@@ -1,4 +1,3 @@
-Imports System.Windows.Forms.PaintEventHandler
 Imports System.Drawing.Drawing2D
 
 Namespace DesignerUI
