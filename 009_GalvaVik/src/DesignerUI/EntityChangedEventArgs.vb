@@ -13,13 +13,17 @@ Friend Class EntityChangeEventArgs
     Friend changeAction As EntityAction
     Friend entityName As String
     Friend handled As Boolean
-    Friend deferRefresh As Boolean
 
-    Friend Sub New(ByVal type As EntityType, ByVal action As EntityAction, ByVal name As String, ByVal defer As Boolean)
-        Me.changedType = type
-        Me.changeAction = action
-        Me.entityName = name
-        Me.deferRefresh = defer
+    Private _defer As Boolean
+
+    ''' <summary>
+    ''' defer asks the receivers to leave their refresh until they are shown.
+    ''' </summary>
+    Friend Sub New(ByVal type As EntityType, ByVal action As EntityAction, Optional ByVal name As String = "", Optional ByVal defer As Boolean = False)
+        changedType = type
+        changeAction = action
+        entityName = name
+        _defer = defer
     End Sub
 
     Friend ReadOnly Property Type() As EntityType
@@ -40,12 +44,9 @@ Friend Class EntityChangeEventArgs
         End Get
     End Property
 
-    ''' <summary>
-    ''' True when the listener may put the refresh off until its view is shown.
-    ''' </summary>
     Friend ReadOnly Property Defer() As Boolean
         Get
-            Return deferRefresh
+            Return _defer
         End Get
     End Property
 

@@ -20,7 +20,7 @@ Imports GalvaVik.Designer.SchemaManagement
 Imports BaseClasses.Utils
 Imports BaseClasses.Utils.StringUtils
 Imports GalvaVik.Designer.Cdf
-Imports GalvaVik.DesignerUI.BindingWizard
+Imports ComponentDefinition = GalvaVik.Designer.Cdf.ComponentDefinition
 
 Namespace DesignerUI.PageBuilder
     ''' <summary>
@@ -2846,7 +2846,7 @@ Namespace DesignerUI.PageBuilder
 
             Dim directoryName As String = Path.GetDirectoryName(folderPath)
             For Each dirName As String In IgnoreReadOnlyFolders
-                If String.Compare(dirName, directoryName, True, Globalization.CultureInfo.InvariantCulture) = 0 Then
+                If String.Compare(dirName, directoryName, True, System.Globalization.CultureInfo.InvariantCulture) = 0 Then
                     IsDirectoryWritable(folderPath, True, True, False, "save", False)
                     Return True
                 End If
@@ -2870,7 +2870,7 @@ Namespace DesignerUI.PageBuilder
 
             Dim fileExtension As String = Path.GetExtension(filePath)
             For Each fileExt As String In IgnoreReadOnlyFilesExtensions
-                If String.Compare(fileExtension, fileExt, True, Globalization.CultureInfo.InvariantCulture) = 0 Then
+                If String.Compare(fileExtension, fileExt, True, System.Globalization.CultureInfo.InvariantCulture) = 0 Then
                     ' Source control files are always made writable.
                     BaseClasses.Utils.FileUtils.SetFileReadOnly(filePath, False)
                     Return True
