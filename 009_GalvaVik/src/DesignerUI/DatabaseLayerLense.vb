@@ -7,6 +7,7 @@ Imports BaseClasses
 Imports BaseClasses.Data
 Imports BaseClasses.Utils
 Imports GalvaVik.Designer.SchemaManagement
+Imports XmlTableDefinition = GalvaVik.Designer.SchemaManagement.XmlTableDefinition
 Imports GalvaVik.DesignerUI.TelescopeShared
 
 Namespace DesignerUI

@@ -178,9 +178,9 @@ Public Class DeploymentSettingsStep
         End If
         ' The deployment-folder type saves only the Restful host and never an app URL.
         If deploymentType = DeploymentTypes.CreateAndroidApplication Then
-            AppInfoSettings.Current.SetOptionValue("AndroidURL", AppURL, "", DeviceSizeEnum.SizeAll)
+            AppInfoSettings.Current.SetOptionValue("AndroidURL", AppURL, "", DeviceSizeEnum.Large)
         ElseIf deploymentType = DeploymentTypes.CreateiOSApplication Then
-            AppInfoSettings.Current.SetOptionValue("iOSURL", AppURL, "", DeviceSizeEnum.SizeAll)
+            AppInfoSettings.Current.SetOptionValue("iOSURL", AppURL, "", DeviceSizeEnum.Large)
         End If
     End Sub
 
@@ -309,7 +309,7 @@ Public Class DeploymentSettingsStep
         If Not appURLTempStorage = tempStorageValue Then
             tbxApplicationURL.Text = appURLTempStorage
         Else
-            tbxApplicationURL.Text = CStr(AppInfoSettings.Current.GetOptionValue("iOSURL", "", DeviceSizeEnum.SizeAll))
+            tbxApplicationURL.Text = CStr(AppInfoSettings.Current.GetOptionValue("iOSURL", "", DeviceSizeEnum.Large))
         End If
 
     End Sub
@@ -323,7 +323,7 @@ Public Class DeploymentSettingsStep
         If Not appURLTempStorage = tempStorageValue Then
             tbxApplicationURL.Text = appURLTempStorage
         Else
-            tbxApplicationURL.Text = CStr(AppInfoSettings.Current.GetOptionValue("AndroidURL", "", DeviceSizeEnum.SizeAll))
+            tbxApplicationURL.Text = CStr(AppInfoSettings.Current.GetOptionValue("AndroidURL", "", DeviceSizeEnum.Large))
         End If
 
     End Sub

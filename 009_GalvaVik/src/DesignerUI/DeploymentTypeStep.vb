@@ -193,7 +193,7 @@ Public Class DeploymentTypeStep
                 ' becomes "C:\sdk". This saves the app settings as a side effect of a validity
                 ' check.
                 Dim androidSDKPath As String = standardOut.Replace("\tools\android.bat", "")
-                AppInfoSettings.Current.SetOptionValue("AndroidSDK", androidSDKPath, "", Cdf.Constants.DeviceSizeEnum.All)
+                AppInfoSettings.Current.SetOptionValue("AndroidSDK", androidSDKPath, "", Cdf.Constants.DeviceSizeEnum.Large)
                 AppInfoSettings.Current.SaveAppSettings()
             End If
         Else
@@ -431,24 +431,24 @@ Public Class DeploymentTypeStep
                                 lblInfo.Text &= " To generate an MSI installer, Microsoft Visual Studio 2005 must be installed."
                             End If
                         Case Else
-                            If frameworkVersion = DesignerSettings.WhichFrameworkVersion.oldDotNet2 Then
+                            If frameworkVersion = DesignerSettings.WhichFrameworkVersion.v2_0 Then
                                 lblInfo.Text = "Generate a Windows Installer (.msi) file for your application. Only the necessary .aspx, .ascx, binary, image, and other content files will be included." + ControlChars.NewLine + ControlChars.NewLine + "Before generating, please verify and/or update your application's assembly information. To generate an MSI installer, Microsoft Visual Studio must be installed."
-                            ElseIf frameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet3 Then
+                            ElseIf frameworkVersion = DesignerSettings.WhichFrameworkVersion.v3_5 Then
                                 lblInfo.Text = "Generate a Windows Installer (.msi) file for your application. Only the necessary .aspx, .ascx, binary, image, and other content files will be included." + ControlChars.NewLine + ControlChars.NewLine + "Before generating, please verify and/or update your application's assembly information.  To generate an MSI installer, Microsoft Visual Studio 2008 or above must be installed."
-                            ElseIf frameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet4 Then
+                            ElseIf frameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0 Then
                                 lblInfo.Text = "Generate a Windows Installer (.msi) file for your application. Only the necessary .aspx, .ascx, binary, image, and other content files will be included." + ControlChars.NewLine + ControlChars.NewLine + "Before generating, please verify and/or update your application's assembly information.  To generate an MSI installer, Microsoft Visual Studio 2010 must be installed."
-                            ElseIf frameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet45 Then
+                            ElseIf frameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_5 Then
                                 lblInfo.Text = "Generate a Windows Installer (.msi) file for your application. Only the necessary .aspx, .ascx, binary, image, and other content files will be included." + ControlChars.NewLine + ControlChars.NewLine + "Before generating, please verify and/or update your application's assembly information.  To generate an MSI installer, Microsoft Visual Studio 2012 must be installed."
                             End If
                     End Select
                 Else
-                    If frameworkVersion = DesignerSettings.WhichFrameworkVersion.oldDotNet2 Then
+                    If frameworkVersion = DesignerSettings.WhichFrameworkVersion.v2_0 Then
                         lblInfo.Text = "Generate a Windows Installer (.msi) file for your application. Only the necessary .aspx, .ascx, binary, image, and other content files will be included." + ControlChars.NewLine + ControlChars.NewLine + "Before generating, please verify and/or update your application's assembly information. To generate an MSI installer, Microsoft Visual Studio must be installed."
-                    ElseIf frameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet3 Then
+                    ElseIf frameworkVersion = DesignerSettings.WhichFrameworkVersion.v3_5 Then
                         lblInfo.Text = "Generate a Windows Installer (.msi) file for your application. Only the necessary .aspx, .ascx, binary, image, and other content files will be included." + ControlChars.NewLine + ControlChars.NewLine + "Before generating, please verify and/or update your application's assembly information.  To generate an MSI installer, Microsoft Visual Studio 2008 or above must be installed."
-                    ElseIf frameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet4 Then
+                    ElseIf frameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0 Then
                         lblInfo.Text = "Generate a Windows Installer (.msi) file for your application. Only the necessary .aspx, .ascx, binary, image, and other content files will be included." + ControlChars.NewLine + ControlChars.NewLine + "Before generating, please verify and/or update your application's assembly information.  To generate an MSI installer, Microsoft Visual Studio 2010 must be installed."
-                    ElseIf frameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet45 Then
+                    ElseIf frameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_5 Then
                         lblInfo.Text = "Generate a Windows Installer (.msi) file for your application. Only the necessary .aspx, .ascx, binary, image, and other content files will be included." + ControlChars.NewLine + ControlChars.NewLine + "Before generating, please verify and/or update your application's assembly information.  To generate an MSI installer, Microsoft Visual Studio 2012 must be installed."
                     End If
                 End If
@@ -530,12 +530,12 @@ Public Class DeploymentTypeStep
     ''' back there. For MVCHTML5 apps, SharePoint is the fallback instead.
     ''' </summary>
     Friend Sub SaveSettings()
-        AppInfoSettings.Current.SetOptionValue("GenerateMSIInstaller", rbtnMSI.Checked, Nothing, Cdf.Constants.DeviceSizeEnum.All)
-        AppInfoSettings.Current.SetOptionValue("PublishToLocalServer", rbtnPublishToLocal.Checked, Nothing, Cdf.Constants.DeviceSizeEnum.All)
-        AppInfoSettings.Current.SetOptionValue("SharePointInstaller", rbtnSharePoint.Checked, Nothing, Cdf.Constants.DeviceSizeEnum.All)
-        AppInfoSettings.Current.SetOptionValue("PublishToCloud", rbtnCloud.Checked, Nothing, Cdf.Constants.DeviceSizeEnum.All)
-        AppInfoSettings.Current.SetOptionValue("GenerateAndroidApplication", rbtnAndroid.Checked, Nothing, Cdf.Constants.DeviceSizeEnum.All)
-        AppInfoSettings.Current.SetOptionValue("GenerateiOSApplication", rbtniOS.Checked, Nothing, Cdf.Constants.DeviceSizeEnum.All)
+        AppInfoSettings.Current.SetOptionValue("GenerateMSIInstaller", rbtnMSI.Checked, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
+        AppInfoSettings.Current.SetOptionValue("PublishToLocalServer", rbtnPublishToLocal.Checked, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
+        AppInfoSettings.Current.SetOptionValue("SharePointInstaller", rbtnSharePoint.Checked, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
+        AppInfoSettings.Current.SetOptionValue("PublishToCloud", rbtnCloud.Checked, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
+        AppInfoSettings.Current.SetOptionValue("GenerateAndroidApplication", rbtnAndroid.Checked, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
+        AppInfoSettings.Current.SetOptionValue("GenerateiOSApplication", rbtniOS.Checked, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
     End Sub
 
     Private Sub DeploymentTypeStep_InitializeStep(ByVal sender As System.Object, ByVal e As EventArgs) Handles MyBase.InitializeStep

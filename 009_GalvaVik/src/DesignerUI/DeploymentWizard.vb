@@ -92,14 +92,14 @@ Namespace DesignerUI
       ' AppURL is taken from the saved per-platform option and is empty for non-mobile types or
       ' when the option is unset. RestfulHost and ServerURL are cleared on every initialisation.
       If DeploymentWizardDialog.Instance.CurrentWizard.DeploymentType = DeploymentTypes.CreateiOSApplication Then
-        If Not String.IsNullOrEmpty(CStr(AppInfoSettings.Current.GetOptionValue("iOSURL", "", DeviceSizeEnum.Desktop))) Then
-          DeploymentSettingsStep.Instance.AppURL = CStr(AppInfoSettings.Current.GetOptionValue("iOSURL", "", DeviceSizeEnum.Desktop))
+        If Not String.IsNullOrEmpty(CStr(AppInfoSettings.Current.GetOptionValue("iOSURL", "", DeviceSizeEnum.Large))) Then
+          DeploymentSettingsStep.Instance.AppURL = CStr(AppInfoSettings.Current.GetOptionValue("iOSURL", "", DeviceSizeEnum.Large))
         Else
           DeploymentSettingsStep.Instance.AppURL = String.Empty
         End If
       ElseIf DeploymentWizardDialog.Instance.CurrentWizard.DeploymentType = DeploymentTypes.CreateAndroidApplication Then
-        If Not String.IsNullOrEmpty(CStr(AppInfoSettings.Current.GetOptionValue("AndroidURL", "", DeviceSizeEnum.Desktop))) Then
-          DeploymentSettingsStep.Instance.AppURL = CStr(AppInfoSettings.Current.GetOptionValue("AndroidURL", "", DeviceSizeEnum.Desktop))
+        If Not String.IsNullOrEmpty(CStr(AppInfoSettings.Current.GetOptionValue("AndroidURL", "", DeviceSizeEnum.Large))) Then
+          DeploymentSettingsStep.Instance.AppURL = CStr(AppInfoSettings.Current.GetOptionValue("AndroidURL", "", DeviceSizeEnum.Large))
         Else
           DeploymentSettingsStep.Instance.AppURL = String.Empty
         End If
@@ -507,7 +507,7 @@ Namespace DesignerUI
         ' VS2012 or VS2013 with Framework 4.0 is refused before the add-in check, whether or not
         ' the add-in is installed.
         If vsVersion = "VS2012" OrElse vsVersion = "VS2013" Then
-          If frameworkVersion = DesignerSettings.WhichFrameworkVersion.Framework4_dot_0 Then
+          If frameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0 Then
             Dim message As String = "To generate Deployment Folder or MSI Installer, please switch to Visual Studio 2010 Solution File in Application Wizard." + vbCrLf + vbCrLf + "To generate Deployment Project, please switch to .NET Framework version 4.5."
             Dim reference As String = ""
             Dim dialog As New HttpLinkMessage(MessageBoxButtons.OK, "Handling Web Deployment", message, reference, reference, Nothing, Nothing)
@@ -542,29 +542,29 @@ Namespace DesignerUI
             Case "VS2005"
               'default case
             Case Else
-              If frameworkVersion = DesignerSettings.WhichFrameworkVersion.Framework2_dot_0 Then
+              If frameworkVersion = DesignerSettings.WhichFrameworkVersion.v2_0 Then
                 message = message.Replace("2005", "2008")
                 reference = "http://www.microsoft.com/downloads/details.aspx?FamilyId=0AA30AE8-C73B-4BDD-BB1B-FE697256C459&displaylang=en"
               End If
-              If frameworkVersion = DesignerSettings.WhichFrameworkVersion.Framework4_dot_0 Then
+              If frameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0 Then
                 message = message.Replace("2005", "2010")
                 reference = "http://www.microsoft.com/en-us/download/details.aspx?id=17718"
               End If
-              If (frameworkVersion = DesignerSettings.WhichFrameworkVersion.Framework4_dot_5) Then
+              If (frameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_5) Then
                 message = "To generate a deployment folder for the ASP.NET framework 4.5, you must have Visual Studio 2012 or Visual Studio 2013. Visual Studio " + vsString + " does not seem to be installed. You can switch between these two by selecting Visual Studio 2012 or Visual Studio 2013 Solution File in Application Wizard." + vbCrLf + vbCrLf + "Deployment is handled by publishing in Visual Studio as explained at:"
                 reference = "http://msdn.microsoft.com/en-us/library/dd394698.aspx"
               End If
           End Select
         Else
-          If frameworkVersion = DesignerSettings.WhichFrameworkVersion.Framework2_dot_0 Then
+          If frameworkVersion = DesignerSettings.WhichFrameworkVersion.v2_0 Then
             message = message.Replace("2005", "2008")
             reference = "http://www.microsoft.com/downloads/details.aspx?FamilyId=0AA30AE8-C73B-4BDD-BB1B-FE697256C459&displaylang=en"
           End If
-          If frameworkVersion = DesignerSettings.WhichFrameworkVersion.Framework4_dot_0 Then
+          If frameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0 Then
             message = message.Replace("2005", "2010")
             reference = "http://www.microsoft.com/downloads/details.aspx?FamilyID=89f2c4f5-5d3a-49b6-bcad-f776c6edfa63&displaylang=en"
           End If
-          If (frameworkVersion = DesignerSettings.WhichFrameworkVersion.Framework4_dot_5) Then
+          If (frameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_5) Then
             message = "To generate a deployment folder for the ASP.NET framework 4.5, you must have Visual Studio 2012 or Visual Studio 2013. Visual Studio " + vsString + " does not seem to be installed. You can switch between these two by selecting Visual Studio 2012 or Visual Studio 2013 Solution File in Application Wizard." + vbCrLf + "Deployment is handled by publishing in Visual Studio as explained at:"
             reference = "http://msdn.microsoft.com/en-us/library/dd394698.aspx"
           End If
@@ -1136,7 +1136,7 @@ Namespace DesignerUI
       Dim bRetVal As Boolean = False
       ' Framework 4.5 or a VS2012 solution passes without adding any entry to the list. VS2013
       ' with Framework 4.0 is still checked below.
-      If (frameworkVersion = DesignerSettings.WhichFrameworkVersion.Framework4_dot_5 OrElse vsVersion = "VS2012") Then
+      If (frameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_5 OrElse vsVersion = "VS2012") Then
         Return True
       End If
 
@@ -1150,16 +1150,16 @@ Namespace DesignerUI
             Case "VS2005"
               'default case
             Case Else
-              If frameworkVersion = DesignerSettings.WhichFrameworkVersion.Framework2_dot_0 Then
+              If frameworkVersion = DesignerSettings.WhichFrameworkVersion.v2_0 Then
                 list.Add("Visual Studio 2008 Web Deployment Projects", False)
-              ElseIf frameworkVersion = DesignerSettings.WhichFrameworkVersion.Framework4_dot_0 Then
+              ElseIf frameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0 Then
                 list.Add("Visual Studio 2010 Web Deployment Projects", False)
               End If
           End Select
         Else
-          If frameworkVersion = DesignerSettings.WhichFrameworkVersion.Framework2_dot_0 Then
+          If frameworkVersion = DesignerSettings.WhichFrameworkVersion.v2_0 Then
             list.Add("Visual Studio 2008 Web Deployment Projects", False)
-          ElseIf frameworkVersion = DesignerSettings.WhichFrameworkVersion.Framework4_dot_0 Then
+          ElseIf frameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0 Then
             list.Add("Visual Studio 2010 Web Deployment Projects", False)
           End If
         End If
@@ -1177,19 +1177,19 @@ Namespace DesignerUI
             Case "VS2005"
               'default case
             Case Else
-              If frameworkVersion = DesignerSettings.WhichFrameworkVersion.Framework2_dot_0 Then
+              If frameworkVersion = DesignerSettings.WhichFrameworkVersion.v2_0 Then
                 list.Add("Visual Studio 2008 Web Deployment Projects", True)
                 bRetVal = True
-              ElseIf frameworkVersion = DesignerSettings.WhichFrameworkVersion.Framework4_dot_0 Then
+              ElseIf frameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0 Then
                 list.Add("Visual Studio 2010 Web Deployment Projects", True)
                 bRetVal = True
               End If
           End Select
         Else
-          If frameworkVersion = DesignerSettings.WhichFrameworkVersion.Framework2_dot_0 Then
+          If frameworkVersion = DesignerSettings.WhichFrameworkVersion.v2_0 Then
             list.Add("Visual Studio 2008 Web Deployment Projects", True)
             bRetVal = True
-          ElseIf frameworkVersion = DesignerSettings.WhichFrameworkVersion.Framework4_dot_0 Then
+          ElseIf frameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0 Then
             list.Add("Visual Studio 2010 Web Deployment Projects", True)
             bRetVal = True
           End If
@@ -1249,7 +1249,7 @@ Namespace DesignerUI
             ' For example, "C:\sdk\tools\android.bat" becomes "C:\sdk". Replace is case-sensitive,
             ' unlike the lowercase Contains check above.
             Dim loc As String = output.Replace("\tools\android.bat", "")
-            AppInfoSettings.Current.SetOptionValue("AndroidSDK", loc, "", DeviceSizeEnum.Desktop)
+            AppInfoSettings.Current.SetOptionValue("AndroidSDK", loc, "", DeviceSizeEnum.Large)
             AppInfoSettings.Current.SaveAppSettings()
           End If
         End If

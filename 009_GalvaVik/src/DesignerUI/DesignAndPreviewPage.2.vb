@@ -45,7 +45,7 @@ Namespace DesignerUI
         ''' </summary>
         Friend CurrVersion As New System.Version(AppInfoSettings.Current.GetOptionString( _
               "Version", Nothing, "", _
-              GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.PC))
+              GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
 
         Private _URL As String = ""
 
@@ -83,7 +83,7 @@ Namespace DesignerUI
         Private _navigateTo As Boolean = False
         Private _docCompleteProcessingRequired As Boolean = False
 
-        Private lastDeviceSize As GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.PC
+        Private lastDeviceSize As GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large
         Private lastPageHadError As Boolean = False
 
 

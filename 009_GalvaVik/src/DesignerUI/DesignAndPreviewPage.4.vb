@@ -244,13 +244,13 @@ Namespace DesignerUI
 
 			Dim whichFramework As DesignerSettings.WhichFrameworkVersion = AppInfoSettings.Current.GetFrameworkFromString()
 
-			If whichFramework = DesignerSettings.WhichFrameworkVersion.Framework45 AndAlso Not CommonUtils.IsFramework45Installed() Then
+			If whichFramework = DesignerSettings.WhichFrameworkVersion.v4_5 AndAlso Not CommonUtils.IsFramework45Installed() Then
 				StatusMessage.Show(StatusMessage.MessageLevel.Information, ".NET Framework Not Installed. You need to install .NET Framework 4.5 before you can run the application.", StatusMessage.MessagePriority.Normal, False)
 				Return False
 			End If
 
 			' A 4.0 application is accepted when either 4.0 or 4.5 is installed.
-			If whichFramework = DesignerSettings.WhichFrameworkVersion.Framework40 AndAlso (Not CommonUtils.IsFramework40Installed() AndAlso Not CommonUtils.IsFramework45Installed()) Then
+			If whichFramework = DesignerSettings.WhichFrameworkVersion.v4_0 AndAlso (Not CommonUtils.IsFramework40Installed() AndAlso Not CommonUtils.IsFramework45Installed()) Then
 				Dim message As String = ""
 				If CommonUtils.IsFramework45Installed() Then
 					message &= "Before you can run this application, you must run the Application Wizard to change the application to the .NET Framework 4.5"
@@ -261,7 +261,7 @@ Namespace DesignerUI
 				Return False
 			End If
 
-			If whichFramework = DesignerSettings.WhichFrameworkVersion.Framework35 AndAlso Not CommonUtils.IsFramework35Installed() Then
+			If whichFramework = DesignerSettings.WhichFrameworkVersion.v3_5 AndAlso Not CommonUtils.IsFramework35Installed() Then
 				StatusMessage.Show(StatusMessage.MessageLevel.Information, ".NET Framework Not Installed. You need to install .NET Framework 3.5 before you can run the application.", StatusMessage.MessagePriority.Normal, False)
 				Return False
 			End If
@@ -399,7 +399,7 @@ Namespace DesignerUI
 
 		Friend Function GetDeviceSize() As DeviceSizeEnum
 			' Error case, show the full-sized browser
-			Dim deviceSize As DeviceSizeEnum = DeviceSizeEnum.FullSized
+			Dim deviceSize As DeviceSizeEnum = DeviceSizeEnum.Large
 			' After a failed request the page is always shown full size. The master page is not
 			' consulted.
 			If lastPageHadError Then
@@ -433,7 +433,7 @@ Namespace DesignerUI
 				PreviewPanel.Location = New Point(0, 0)
 				PreviewPanel.Dock = DockStyle.Fill
 				MobilePreviewImage.Visible = False
-				lastDeviceSize = DeviceSizeEnum.FullSized
+				lastDeviceSize = DeviceSizeEnum.Large
 				Return
 			End If
 
@@ -444,7 +444,7 @@ Namespace DesignerUI
 			End Try
 
 			Select Case deviceSize
-				Case DeviceSizeEnum.Mobile
+				Case DeviceSizeEnum.Small
 					PreviewPanel.BackColor = Color.Black
 					DockingPanel.BackColor = Color.Black
 					MobilePreviewImage.Visible = PreviewPanel.Contains(VBrowser)
@@ -568,7 +568,7 @@ Namespace DesignerUI
 				Dim webViewZoomFactor As Double = VBrowser.AxWebBrowser2.WebView.ZoomFactor
 				If Not IsNothing(VBrowser) AndAlso Not IsNothing(VBrowser.AxWebBrowser2) Then
 					webViewZoomFactor = VBrowser.AxWebBrowser2.WebView.ZoomFactor
-					If GetDeviceSize() = DeviceSizeEnum.FullSized Then
+					If GetDeviceSize() = DeviceSizeEnum.Large Then
 						If makeMinimalChanges AndAlso webViewZoomFactor = 1.0 Then
 							Return
 						End If
@@ -651,8 +651,8 @@ Namespace DesignerUI
 			Dim signInURL As String = ""
 			Dim signInURL2 As String = ""
 			Try
-				signInURL = ApplicationFunctions.GetSignInPage(DeviceSizeEnum.FullSized)
-				signInURL2 = ApplicationFunctions.GetSignInPage(DeviceSizeEnum.Mobile)
+				signInURL = ApplicationFunctions.GetSignInPage(DeviceSizeEnum.Large)
+				signInURL2 = ApplicationFunctions.GetSignInPage(DeviceSizeEnum.Small)
 			Catch ex As Exception
 			End Try
 

@@ -67,7 +67,7 @@ Namespace DesignerUI
             UpdateSize(False)
             PreviewPanel.Visible = True
             lastDeviceSize = GetDeviceSize()
-            Me.MobilePreviewImage.Visible = (GetDeviceSize() = DeviceSizeEnum.Browser) AndAlso PreviewPanel.Contains(Me.VBrowser)
+            Me.MobilePreviewImage.Visible = (GetDeviceSize() = DeviceSizeEnum.Large) AndAlso PreviewPanel.Contains(Me.VBrowser)
 
             ' In trial mode, nopage.html and "blank" return before anything below runs. That
             ' includes the progress bar kill and the browser reveal. Every other completed page is
@@ -133,14 +133,14 @@ Namespace DesignerUI
 
                     ' Catch error, reset the zoom level.
                     If lastDeviceSize = 0 Then
-                        ForceSize(DeviceSizeEnum.Mobile610x450, False)
+                        ForceSize(DeviceSizeEnum.Small, False)
                         VBrowser.AxWebBrowser2.WebView.Zoom = 1.0
                         lastPageHadError = True
                     End If
                 End If
                 RestoreZoomLevel(False)
 
-                If lastDeviceSize = DeviceSizeEnum.Mobile610x450 AndAlso areWeAtDestinationURL() Then
+                If lastDeviceSize = DeviceSizeEnum.Small AndAlso areWeAtDestinationURL() Then
                     Try
 
 
@@ -234,7 +234,7 @@ Namespace DesignerUI
             ' With a 10 ms interval, _documentCompleteTimer and _firstTimerTickDone both True, the
             ' next tick takes the document-complete path. It shows the browser, and then the tick
             ' stops the timer after one run.
-            If (Not _firstMobileDocumentComplete AndAlso GetDeviceSize() = DeviceSizeEnum.Browser AndAlso _LayoutFileUrl.Contains("TableMobile")) Then
+            If (Not _firstMobileDocumentComplete AndAlso GetDeviceSize() = DeviceSizeEnum.Large AndAlso _LayoutFileUrl.Contains("TableMobile")) Then
                 If Not IsNothing(_restorePreviewImageTimer) Then
                     _restorePreviewImageTimer.Stop()
                     _restorePreviewImageTimer.Dispose()
@@ -260,7 +260,7 @@ Namespace DesignerUI
                 MobilePreviewImage.SendToBack()
             End If
             ' The first mobile completion flag is reset only after a Browser-size page.
-            If lastDeviceSize = DeviceSizeEnum.Browser Then
+            If lastDeviceSize = DeviceSizeEnum.Large Then
                 _firstMobileDocumentComplete = False
             End If
 
@@ -424,7 +424,7 @@ Namespace DesignerUI
 
             ' Device sizes other than Browser stop the timer at once and clear the
             ' document-complete flag.
-            If GetDeviceSize() <> DeviceSizeEnum.Browser Then
+            If GetDeviceSize() <> DeviceSizeEnum.Large Then
                 If Not _restorePreviewImageTimer Is Nothing Then
                     _restorePreviewImageTimer.Stop()
                 End If
@@ -654,7 +654,7 @@ Namespace DesignerUI
 
             ' The 200 ms restore timer runs for every navigation except a Navigate call at Browser
             ' size.
-            If (Not navigateTo OrElse GetDeviceSize() <> DeviceSizeEnum.Browser) Then
+            If (Not navigateTo OrElse GetDeviceSize() <> DeviceSizeEnum.Large) Then
 
                 _restorePreviewImageTimer.Interval = 200
                 LogApplicationEvent("2.13. Before Navigate: " & e.NewUrl, EventLogEntryType.Information, False)

@@ -13,10 +13,6 @@ Namespace DesignerUI
 Partial Friend Class DesignAndPreviewPage
     Inherits System.Windows.Forms.UserControl
 
-    ''' <summary>
-    ''' Shared, so the flag applies to every instance of this page.
-    ''' </summary>
-    Friend Shared Property IsDirty As Boolean
     Friend Sub AddWebBrowserControl()
         If PreviewTitleBar.Text <> LivePreview Then
             PreviewTitleBar.Text = LivePreview
@@ -49,7 +45,7 @@ Partial Friend Class DesignAndPreviewPage
         Try
             ' None gives a fixed-size preview placed relative to pnlTopLiveControl on a black
             ' background. Any other device size lets the browser fill the panel.
-            If GetDeviceSize() = Constants.DeviceSizeEnum.None Then
+            If GetDeviceSize() = Constants.DeviceSizeEnum.Large Then
                 PreviewPanel.BackColor = Color.Black
                 DockingPanel.BackColor = Color.Black
                 ' The frame image is shown only while the browser is hosted in the panel.
@@ -99,7 +95,7 @@ Partial Friend Class DesignAndPreviewPage
                     Me.PreviewPanel.Location = New Point(0, 0)
                     Me.PreviewPanel.Dock = DockStyle.Fill
                     Me.MobilePreviewImage.Visible = False
-                    lastDeviceSize = Constants.DeviceSizeEnum.All 'reset it back to all
+                    lastDeviceSize = Constants.DeviceSizeEnum.Large 'reset it back to all
                 Catch ex As Exception
                 End Try
             Finally

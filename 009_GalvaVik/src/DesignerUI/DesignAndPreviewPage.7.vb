@@ -260,7 +260,7 @@ Partial Class DesignAndPreviewPage
 
     End Sub
 
-    Friend Function GetDataLayoutForGenTag(ByVal tag As Tag) As DataLayout
+    Friend Function GetDataLayoutForGenTag(ByVal tag As Parser.Tag) As DataLayout
         ' The tag must carry a non-empty "name" attribute, yet the tree is searched by its
         ' Identifier.
         If tag Is Nothing OrElse tag.GetAttribute("name") = "" Then Return Nothing
@@ -678,7 +678,7 @@ Partial Class DesignAndPreviewPage
             Me.RefreshButtonsStatus()
         End If
 
-        TbxTheme = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, DeviceSizeEnum.LargeDevice))
+        TbxTheme = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, DeviceSizeEnum.Large))
 
         Dim needBrowser As Boolean = False
         If Not ShowLivePreview Then

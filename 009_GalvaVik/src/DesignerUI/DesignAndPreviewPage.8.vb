@@ -273,7 +273,7 @@ Partial Class DesignAndPreviewPage
             Static _checkAlert As Boolean = False
 
             If Not _checkAlert Then
-                Dim geoLocationCheckStr As String = Designer.AppInfoSettings.Current.GetOptionString("BrowserLocation", "GeneralAppOptions/Geolocation", "", Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                Dim geoLocationCheckStr As String = Designer.AppInfoSettings.Current.GetOptionString("BrowserLocation", "GeneralAppOptions/Geolocation", "", Designer.Cdf.Constants.DeviceSizeEnum.Large)
                 If (geoLocationCheckStr.ToLowerInvariant() = "true") Then
                     _checkAlert = True
                     MessageBox.Show("Geolocation related functionalities are not available on Live Preview.  To test on a browser, please click the 'Run application' button and set Internet Explorer to 'Always Allow' location access for your application.", "Live Preview Browser Location", MessageBoxButtons.OK, MessageBoxIcon.Information)

@@ -346,7 +346,7 @@ Namespace DesignerUI
 
 			' Desktop previews get no compatibility meta tag. Every other device size gets the
 			' IE=7,8,9 tag.
-			If GetDeviceSize() = Constants.DeviceSizeEnum.Desktop Then
+			If GetDeviceSize() = Constants.DeviceSizeEnum.Large Then
 				tempString = tempString.Replace("{IECompatibleMetaTag}", "")
 			Else
 				tempString = tempString.Replace("{IECompatibleMetaTag}", "<meta http-equiv=""X-UA-Compatible"" content=""IE=7,8,9""/>")
@@ -475,7 +475,7 @@ Namespace DesignerUI
 				End If
 				Dim deviceSize As Constants.DeviceSizeEnum = GetDeviceSize()
 				' Sizes and places come from the mobile preview helpers relative to the top panel.
-				If Not IsNothing(Me.PreviewPanel.Parent) AndAlso deviceSize = Constants.DeviceSizeEnum.Desktop Then
+				If Not IsNothing(Me.PreviewPanel.Parent) AndAlso deviceSize = Constants.DeviceSizeEnum.Large Then
 					Dim prl As Panel = CType(sender, Panel)
 					Dim offsetXHorizontal As Integer = (prl.Size.Width - Me.PreviewPanel.Size.Width) / 2
 					Me.MobilePreviewImage.Size = GetMobilePreviewImageSize()

@@ -568,7 +568,7 @@ Friend Class DesignerMainTabControl
         If (BaseClasses.Utils.StringUtils.InvariantUCase(codePath).IndexOf(BaseClasses.Utils.StringUtils.InvariantUCase(strBusinessLayerPath)) >= 0) _
             Then
 
-            Dim strAppType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Full)
+            Dim strAppType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
             Dim AppTypeNum As SharedUtils.ApplicationProjectType = SharedUtils.GetAppTypeNum(strAppType)
             Dim strPrefix As String = "" ' stores language specific data
             If (ApplicationFunctions.IsFrameWork20 OrElse ApplicationFunctions.IsFrameWork35) Then
@@ -620,7 +620,7 @@ Friend Class DesignerMainTabControl
         Dim strDataAccessLayerPath As String = ApplicationFunctions.GetDataAccessPath
         If (BaseClasses.Utils.StringUtils.InvariantUCase(codePath).IndexOf(BaseClasses.Utils.StringUtils.InvariantUCase(strDataAccessLayerPath)) >= 0) Then
 
-            Dim strAppType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Full)
+            Dim strAppType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
             Dim AppTypeNum As SharedUtils.ApplicationProjectType = SharedUtils.GetAppTypeNum(strAppType)
             Dim strPrefix As String = "" ' stores language specific data
             If (ApplicationFunctions.IsFrameWork20 OrElse ApplicationFunctions.IsFrameWork35) Then

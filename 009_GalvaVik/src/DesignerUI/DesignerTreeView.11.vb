@@ -178,7 +178,7 @@ Namespace DesignerUI
 			_mainFormInstance = Main.MainForm.Instance
 
 			' User controls are always created from the Blank template at desktop size.
-			Dim fileName As String = PageCreator.CreateNewPage("UserControl", "Blank", "MyPage", Nothing, DeviceSizeEnum.Desktop, Nothing)
+			Dim fileName As String = PageCreator.CreateNewPage("UserControl", "Blank", "MyPage", Nothing, DeviceSizeEnum.Large, Nothing)
 			Dim NewNode As DesignerTreeNode = FindPresentationLayerNode(fileName, True)
 			If Not IsNothing(NewNode) Then
 				SelectedNode = NewNode
@@ -227,12 +227,12 @@ Namespace DesignerUI
 
 		End Sub
 		Private Sub miNewMobileMasterPage_Click(ByVal sender As Object, ByVal e As EventArgs) Handles miNewMobileMasterPage.Click
-			NewMasterPage(sender, DeviceSizeEnum.Mobile)
+			NewMasterPage(sender, DeviceSizeEnum.Small)
 
 		End Sub
 
 		Private Sub miNewMasterPage_Click(ByVal sender As Object, ByVal e As EventArgs) Handles miNewMasterPage.Click
-			NewMasterPage(sender, DeviceSizeEnum.Desktop)
+			NewMasterPage(sender, DeviceSizeEnum.Large)
 		End Sub
 
 		Private Sub miNewDB_Click(ByVal sender As Object, ByVal e As EventArgs) Handles miNewDB.Click
@@ -278,7 +278,7 @@ Namespace DesignerUI
 				newStartPage = newStartPage.Replace("\"c, "/"c)
 
 				Dim tempString As String = ""
-				tempString = ApplicationFunctions.GetSignInPage(DeviceSizeEnum.Desktop)
+				tempString = ApplicationFunctions.GetSignInPage(DeviceSizeEnum.Large)
 				' The sign-in, error and forbidden pages are checked in that order. The first
 				' match shows a warning and returns before anything is saved.
 				If tempString = newStartPage Then
@@ -286,13 +286,13 @@ Namespace DesignerUI
 					Return
 				End If
 
-				tempString = ApplicationFunctions.GetErrorPage(DeviceSizeEnum.Desktop)
+				tempString = ApplicationFunctions.GetErrorPage(DeviceSizeEnum.Large)
 				If tempString = newStartPage Then
 					MessageBox.Show(newStartPage & " is your application's error page.  A page cannot simultaneously be the error page and start page.", "Unable To Set Start Page", MessageBoxButtons.OK, MessageBoxIcon.Warning)
 					Return
 				End If
 
-				tempString = ApplicationFunctions.GetForbiddenPage(DeviceSizeEnum.Desktop)
+				tempString = ApplicationFunctions.GetForbiddenPage(DeviceSizeEnum.Large)
 				If tempString = newStartPage Then
 					MessageBox.Show(newStartPage & " is your application's forbidden page.  A page cannot simultaneously be the forbidden page and start page.", "Unable To Set Start Page", MessageBoxButtons.OK, MessageBoxIcon.Warning)
 					Return
@@ -301,12 +301,12 @@ Namespace DesignerUI
 
 				' The tree's start page marker is refreshed only after the new value has been
 				' saved.
-				ApplicationFunctions.SetStartPage(DeviceSizeEnum.Desktop, newStartPage)
+				ApplicationFunctions.SetStartPage(DeviceSizeEnum.Large, newStartPage)
 				UpdateStartPageNode()
 
 				Dim mainFormInstance As Main.MainForm = Main.MainForm.Instance
 				If mainFormInstance IsNot Nothing Then
-					mainFormInstance.StatusBarMessage("Start page has been set to: " + ApplicationFunctions.GetUrl(DeviceSizeEnum.Desktop))
+					mainFormInstance.StatusBarMessage("Start page has been set to: " + ApplicationFunctions.GetUrl(DeviceSizeEnum.Large))
 				End If
 			End If
 		End Sub
@@ -320,31 +320,31 @@ Namespace DesignerUI
 				newStartPage = newStartPage.Replace("\"c, "/"c)
 
 				Dim tempString As String = ""
-				tempString = ApplicationFunctions.GetSignInPage(DeviceSizeEnum.Mobile)
+				tempString = ApplicationFunctions.GetSignInPage(DeviceSizeEnum.Small)
 				If tempString = newStartPage Then
 					MessageBox.Show(newStartPage & " is your application's Mobile sign in page.  A page cannot simultaneously be the sign in page and start page.  Note that if you're start page requires the user to log in, the user will be first taken to the sign in page before going to the start page.", "Unable To Set Start Page", MessageBoxButtons.OK, MessageBoxIcon.Warning)
 					Return
 				End If
 
-				tempString = ApplicationFunctions.GetErrorPage(DeviceSizeEnum.Mobile)
+				tempString = ApplicationFunctions.GetErrorPage(DeviceSizeEnum.Small)
 				If tempString = newStartPage Then
 					MessageBox.Show(newStartPage & " is your application's error page.  A page cannot simultaneously be the error page and start page.", "Unable To Set Start Page", MessageBoxButtons.OK, MessageBoxIcon.Warning)
 					Return
 				End If
 
-				tempString = ApplicationFunctions.GetForbiddenPage(DeviceSizeEnum.Mobile)
+				tempString = ApplicationFunctions.GetForbiddenPage(DeviceSizeEnum.Small)
 				If tempString = newStartPage Then
 					MessageBox.Show(newStartPage & " is your application's forbidden page.  A page cannot simultaneously be the forbidden page and start page.", "Unable To Set Start Page", MessageBoxButtons.OK, MessageBoxIcon.Warning)
 					Return
 				End If
 
 
-				ApplicationFunctions.SetStartPage(DeviceSizeEnum.Mobile, newStartPage)
+				ApplicationFunctions.SetStartPage(DeviceSizeEnum.Small, newStartPage)
 				UpdateStartPageNode()
 
 				Dim mainFormInstance As Main.MainForm = Main.MainForm.Instance
 				If mainFormInstance IsNot Nothing Then
-					mainFormInstance.StatusBarMessage("Start page has been set to: " + ApplicationFunctions.GetUrl(DeviceSizeEnum.Mobile))
+					mainFormInstance.StatusBarMessage("Start page has been set to: " + ApplicationFunctions.GetUrl(DeviceSizeEnum.Small))
 				End If
 			End If
 		End Sub
@@ -385,12 +385,12 @@ Namespace DesignerUI
 				defaultMasterPage = defaultMasterPage.Replace("\", "/")
 
 
-				AppInfoSettings.Current.SetOptionValue("DefaultMasterPage", defaultMasterPage, Nothing, DeviceSizeEnum.Desktop)
+				AppInfoSettings.Current.SetOptionValue("DefaultMasterPage", defaultMasterPage, Nothing, DeviceSizeEnum.Large)
 				UpdateDefaultMasterPageNode()
 
 				Dim mainFormInstance As Main.MainForm = Main.MainForm.Instance
 				If mainFormInstance IsNot Nothing Then
-					mainFormInstance.StatusBarMessage("Default master page has been set to: " + ApplicationFunctions.GetUrl(DeviceSizeEnum.Desktop))
+					mainFormInstance.StatusBarMessage("Default master page has been set to: " + ApplicationFunctions.GetUrl(DeviceSizeEnum.Large))
 				End If
 			End If
 		End Sub
@@ -406,12 +406,12 @@ Namespace DesignerUI
 				End If
 				defaultMasterPage = defaultMasterPage.Replace("\", "/")
 
-				AppInfoSettings.Current.SetOptionValue("DefaultMobileMasterPage", defaultMasterPage, Nothing, DeviceSizeEnum.Desktop)
+				AppInfoSettings.Current.SetOptionValue("DefaultMobileMasterPage", defaultMasterPage, Nothing, DeviceSizeEnum.Large)
 				UpdateDefaultMasterPageNode()
 
 				Dim mainFormInstance As Main.MainForm = Main.MainForm.Instance
 				If mainFormInstance IsNot Nothing Then
-					mainFormInstance.StatusBarMessage("Default master page has been set to: " + ApplicationFunctions.GetUrl(DeviceSizeEnum.Mobile))
+					mainFormInstance.StatusBarMessage("Default master page has been set to: " + ApplicationFunctions.GetUrl(DeviceSizeEnum.Small))
 				End If
 			End If
 		End Sub
@@ -431,12 +431,12 @@ Namespace DesignerUI
 				defaultMasterPage = "../" + BaseClasses.Utils.FileUtils.GetRelativePathFromFullPath(SharedUtils.GetApplicationDirectory(), master)
 				defaultMasterPage = defaultMasterPage.Replace("\", "/")
 
-				AppInfoSettings.Current.SetOptionValue("DefaultTopLevelMasterPage", defaultMasterPage, "NewPageOptions/MasterPages", DeviceSizeEnum.Desktop)
+				AppInfoSettings.Current.SetOptionValue("DefaultTopLevelMasterPage", defaultMasterPage, "NewPageOptions/MasterPages", DeviceSizeEnum.Large)
 				UpdateDefaultMasterPageNode()
 
 				Dim mainFormInstance As Main.MainForm = Main.MainForm.Instance
 				If mainFormInstance IsNot Nothing Then
-					mainFormInstance.StatusBarMessage("Default top level master page has been set to: " + ApplicationFunctions.GetUrl(DeviceSizeEnum.Desktop))
+					mainFormInstance.StatusBarMessage("Default top level master page has been set to: " + ApplicationFunctions.GetUrl(DeviceSizeEnum.Large))
 				End If
 			End If
 		End Sub
@@ -447,26 +447,26 @@ Namespace DesignerUI
 				defaultMasterPage = "../" + BaseClasses.Utils.FileUtils.GetRelativePathFromFullPath(SharedUtils.GetApplicationDirectory(), master)
 				defaultMasterPage = defaultMasterPage.Replace("\", "/")
 
-				AppInfoSettings.Current.SetOptionValue("DefaultTopLevelMasterPageMobile", defaultMasterPage, "NewPageOptions/MasterPages", DeviceSizeEnum.Desktop)
+				AppInfoSettings.Current.SetOptionValue("DefaultTopLevelMasterPageMobile", defaultMasterPage, "NewPageOptions/MasterPages", DeviceSizeEnum.Large)
 				UpdateDefaultMasterPageNode()
 
 				Dim mainFormInstance As Main.MainForm = Main.MainForm.Instance
 				If mainFormInstance IsNot Nothing Then
-					mainFormInstance.StatusBarMessage("Default top level master page has been set to: " + ApplicationFunctions.GetUrl(DeviceSizeEnum.Mobile))
+					mainFormInstance.StatusBarMessage("Default top level master page has been set to: " + ApplicationFunctions.GetUrl(DeviceSizeEnum.Small))
 				End If
 			End If
 		End Sub
 		Private Sub miSetAsDefaultMenu_Click(ByVal sender As Object, ByVal e As EventArgs) Handles miSetAsDefaultMenu.Click
 			If Not IsNothing(CurrentSelectedNode) Then
 				Dim master As String = CStr(CurrentSelectedNode.Tag)
-				UpdateDefaultMenu(master, False, DeviceSizeEnum.Desktop)
+				UpdateDefaultMenu(master, False, DeviceSizeEnum.Large)
 			End If
 		End Sub
 
 		Private Sub miSetAsMobileDefaultMenu_Click(ByVal sender As Object, ByVal e As EventArgs) Handles miSetAsMobileDefaultMenu.Click
 			If Not IsNothing(CurrentSelectedNode) Then
 				Dim master As String = CStr(CurrentSelectedNode.Tag)
-				UpdateDefaultMenu(master, False, DeviceSizeEnum.Mobile)
+				UpdateDefaultMenu(master, False, DeviceSizeEnum.Small)
 			End If
 		End Sub
 

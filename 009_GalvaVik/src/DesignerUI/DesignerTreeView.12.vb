@@ -240,8 +240,8 @@ Namespace DesignerUI
 
             ' These two shared selectors never count as pages, whatever is on disk. The test
             ' ignores case.
-            If (pageName.ToUpper(Globalization.CultureInfo.InvariantCulture).EndsWith("DATESELECTOR.HTML") OrElse _
-                pageName.ToUpper(Globalization.CultureInfo.InvariantCulture).EndsWith("LARGELISTSELECTOR.HTML")) Then
+            If (pageName.ToUpper(System.Globalization.CultureInfo.InvariantCulture).EndsWith("DATESELECTOR.HTML") OrElse _
+                pageName.ToUpper(System.Globalization.CultureInfo.InvariantCulture).EndsWith("LARGELISTSELECTOR.HTML")) Then
                 storedAsAspx = False
                 storedAsAscx = False
             End If
@@ -437,13 +437,13 @@ Namespace DesignerUI
                         MainForm.Instance.CurrentStateManager.RenameFramesID(newActualPagePath)
 
                         Dim defaultMenuLocationPath As String
-                        defaultMenuLocationPath = SharedUtils.GetApplicationDirectory() & "\" & CStr(AppInfoSettings.Current.GetOptionValue("DefaultMenuLocation", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop))
+                        defaultMenuLocationPath = SharedUtils.GetApplicationDirectory() & "\" & CStr(AppInfoSettings.Current.GetOptionValue("DefaultMenuLocation", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
 
                         ' The menu location is stored relative to the application directory. It is
                         ' moved to the new file only when it pointed at the renamed page, compared
                         ' without case. The Menu change event lets listeners reload it.
                         If BaseClasses.Utils.StringUtils.InvariantUCase(defaultMenuLocationPath).Equals(BaseClasses.Utils.StringUtils.InvariantUCase(oldHtmlPath)) Then
-                            AppInfoSettings.Current.SetOptionValue("DefaultMenuLocation", BaseClasses.Utils.FileUtils.GetRelativePathFromFullPath(SharedUtils.GetApplicationDirectory(), newHtmlPath), Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                            AppInfoSettings.Current.SetOptionValue("DefaultMenuLocation", BaseClasses.Utils.FileUtils.GetRelativePathFromFullPath(SharedUtils.GetApplicationDirectory(), newHtmlPath), Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                             Dim evtArgs As New EntityChangeEventArgs(EntityChangeEventArgs.EntityType.Menu, EntityChangeEventArgs.EntityAction.Changed, "", False)
                             MainForm.Instance.MainEntityChangeHandler.RaiseEntityChangeEvent(MainForm.Instance, evtArgs)
                         End If
@@ -459,16 +459,16 @@ Namespace DesignerUI
                         ' separator is added, so the value must start with "/" once "~" is
                         ' removed.
                         DefaultMasterPageTargetFilePath = SharedUtils.GetApplicationDirectory() & _
-                          CStr(AppInfoSettings.Current.GetOptionValue("DefaultMasterPage", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)).Replace("~", "").Replace("/", "\")
+                          CStr(AppInfoSettings.Current.GetOptionValue("DefaultMasterPage", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)).Replace("~", "").Replace("/", "\")
                         If BaseClasses.Utils.StringUtils.InvariantUCase(DefaultMasterPageTargetFilePath).Equals(BaseClasses.Utils.StringUtils.InvariantUCase(oldMasterFilePath)) Then
                             Dim defaultMasterPageFileName As String
-                            defaultMasterPageFileName = AppInfoSettings.Current.GetOptionString("DefaultMasterPage", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                            defaultMasterPageFileName = AppInfoSettings.Current.GetOptionString("DefaultMasterPage", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                             ' Only the file name is swapped in the stored value, so the folder and
                             ' the "~/" form stay. For example, "~/Shared/Main.master" becomes
                             ' "~/Shared/Site.master".
                             targetPageName = defaultMasterPageFileName.Replace(New FileInfo(oldMasterFilePath).Name, _
                                                                                New FileInfo(newMasterFilePath).Name)
-                            AppInfoSettings.Current.SetOptionValue("DefaultMasterPage", targetPageName, Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                            AppInfoSettings.Current.SetOptionValue("DefaultMasterPage", targetPageName, Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
 
                         End If
 

@@ -164,7 +164,7 @@ Partial Friend Class DesignerTreeView
     End Sub
 
     Private Sub InitializeTabs()
-        Me.Dock = Windows.Forms.DockStyle.Fill
+        Me.Dock = System.Windows.Forms.DockStyle.Fill
         Me.Location = New System.Drawing.Point(0, 0)
         Me.Margin = New System.Windows.Forms.Padding(0)
 
@@ -203,14 +203,14 @@ Partial Friend Class DesignerTreeView
         Button.NextButtonAction = CType(2, ComponentFactory.Krypton.Navigator.DirectionButtonAction)
         Button.PreviousButtonAction = CType(2, ComponentFactory.Krypton.Navigator.DirectionButtonAction)
 
-        Me.codeTree.Dock = Windows.Forms.DockStyle.Fill
-        Me.codeTree.BorderStyle = Windows.Forms.BorderStyle.None
+        Me.codeTree.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.codeTree.BorderStyle = System.Windows.Forms.BorderStyle.None
         ' HideSelection is False so the selected node stays highlighted after the tree loses
         ' focus.
         Me.codeTree.HideSelection = False
 
-        Me.dbTree.Dock = Windows.Forms.DockStyle.Fill
-        Me.dbTree.BorderStyle = Windows.Forms.BorderStyle.None
+        Me.dbTree.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.dbTree.BorderStyle = System.Windows.Forms.BorderStyle.None
         Me.dbTree.HideSelection = False
 
         Me.codeTab.Text = "Pages"
@@ -262,7 +262,7 @@ Partial Friend Class DesignerTreeView
     Private Sub LoadImages(ByVal tree As PrunableTreeView)
         ' Each tree gets its own ImageList instance. Both trees are filled by this one method, so
         ' an index means the same icon in either tree.
-        tree.ImageList = New Windows.Forms.ImageList
+        tree.ImageList = New System.Windows.Forms.ImageList
         tree.ImageList.Images.Add(MainForm.LoadImageResource("myapp.gif")) '0 project
         tree.ImageList.Images.Add(MainForm.LoadImageResource("html.gif")) '1 build document
         tree.ImageList.Images.Add(MainForm.LoadImageResource("database.gif")) '2 database

@@ -79,7 +79,7 @@ Namespace DesignerUI
                             ' The default mobile master page uses image 41 only when its template
                             ' reports a Mobile device size. Otherwise it shares image 40 with the
                             ' desktop default.
-                            If dsSize = Cdf.Constants.DeviceSizeEnum.Mobile Then
+                            If dsSize = Cdf.Constants.DeviceSizeEnum.Small Then
                                 item.Image = codeTree.ImageList.Images(41)
                             Else
                                 item.Image = codeTree.ImageList.Images(40)
@@ -89,7 +89,7 @@ Namespace DesignerUI
 
                         ' Templates whose device size is Mobile are left out when the project has
                         ' no mobile pages. Every other master template is added.
-                        Dim allowToAdd As Boolean = If(Not hasMobilePages AndAlso dsSize = Cdf.Constants.DeviceSizeEnum.Mobile, False, True)
+                        Dim allowToAdd As Boolean = If(Not hasMobilePages AndAlso dsSize = Cdf.Constants.DeviceSizeEnum.Small, False, True)
 
                         'For uncategorized pages use following condition
                         If allowToAdd Then

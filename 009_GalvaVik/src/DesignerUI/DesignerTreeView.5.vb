@@ -243,8 +243,8 @@ Namespace DesignerUI
 			UpdateStartPageNode()
 			UpdateDefaultMasterPageNode()
 			' Mobile and desktop each have their own default menu page, so both are set.
-			Me.SetDefaultMenuImage(Designer.Cdf.Constants.DeviceSizeEnum.Mobile)
-			Me.SetDefaultMenuImage(Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+			Me.SetDefaultMenuImage(Designer.Cdf.Constants.DeviceSizeEnum.Small)
+			Me.SetDefaultMenuImage(Designer.Cdf.Constants.DeviceSizeEnum.Large)
 		End Sub
 
 		''' <summary>

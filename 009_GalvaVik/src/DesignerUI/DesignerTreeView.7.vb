@@ -509,10 +509,10 @@ Partial Friend Class DesignerTreeView
         Dim menuLocation As String
         ' The mobile key is read only for Mobile; every other size uses the standard key. The
         ' option itself is always read for Standard.
-        If deviceSize = Cdf.Constants.DeviceSizeEnum.Mobile Then
-            menuLocation = AppInfoSettings.Current.GetOptionString("DefaultMobileMenuLocation", Nothing, "", Cdf.Constants.DeviceSizeEnum.Standard)
+        If deviceSize = Cdf.Constants.DeviceSizeEnum.Small Then
+            menuLocation = AppInfoSettings.Current.GetOptionString("DefaultMobileMenuLocation", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
         Else
-            menuLocation = AppInfoSettings.Current.GetOptionString("DefaultMenuLocation", Nothing, "", Cdf.Constants.DeviceSizeEnum.Standard)
+            menuLocation = AppInfoSettings.Current.GetOptionString("DefaultMenuLocation", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
         End If
 
         If menuLocation Is Nothing OrElse menuLocation.Trim() = "" Then
@@ -568,10 +568,10 @@ Partial Friend Class DesignerTreeView
     ''' <returns>Returns DesignerTreeNode or null if not set or there's no default masterpage.</returns>
     Friend Function FindMasterPageNode(ByVal deviceSize As Designer.Cdf.Constants.DeviceSizeEnum) As DesignerTreeNode
         Dim masterPageLocation As String
-        If deviceSize = Cdf.Constants.DeviceSizeEnum.Mobile Then
-            masterPageLocation = AppInfoSettings.Current.GetOptionString("DefaultMobileMasterPage", Nothing, "", Cdf.Constants.DeviceSizeEnum.Standard)
+        If deviceSize = Cdf.Constants.DeviceSizeEnum.Small Then
+            masterPageLocation = AppInfoSettings.Current.GetOptionString("DefaultMobileMasterPage", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
         Else
-            masterPageLocation = AppInfoSettings.Current.GetOptionString("DefaultMasterPage", Nothing, "", Cdf.Constants.DeviceSizeEnum.Standard)
+            masterPageLocation = AppInfoSettings.Current.GetOptionString("DefaultMasterPage", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
         End If
 
         If masterPageLocation Is Nothing OrElse masterPageLocation.Trim() = "" Then
@@ -626,12 +626,12 @@ Partial Friend Class DesignerTreeView
 
         Dim masterPageLocation As String
         Select Case (deviceSize)
-            Case Cdf.Constants.DeviceSizeEnum.Mobile
+            Case Cdf.Constants.DeviceSizeEnum.Small
                 ' Read from the "NewPageOptions/MasterPages" section, unlike the default master
                 ' page keys, which use none.
-                masterPageLocation = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPageMobile", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Standard)
+                masterPageLocation = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPageMobile", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
             Case Else
-                masterPageLocation = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPage", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Standard)
+                masterPageLocation = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPage", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
         End Select
 
         If masterPageLocation Is Nothing OrElse masterPageLocation.Trim() = "" Then
@@ -675,8 +675,8 @@ Partial Friend Class DesignerTreeView
     ''' to the ones the current settings name.
     ''' </summary>
     Friend Sub UpdateStartPageNode()
-        Dim oldStartPageNode As DesignerTreeNode = FindStartPageNode(Designer.Cdf.Constants.DeviceSizeEnum.Standard)
-        Dim oldMobileStartPageNode As DesignerTreeNode = FindStartPageNode(Designer.Cdf.Constants.DeviceSizeEnum.Mobile)
+        Dim oldStartPageNode As DesignerTreeNode = FindStartPageNode(Designer.Cdf.Constants.DeviceSizeEnum.Large)
+        Dim oldMobileStartPageNode As DesignerTreeNode = FindStartPageNode(Designer.Cdf.Constants.DeviceSizeEnum.Small)
         Dim oldStartPageMasterPage As String = ""
         Dim oldMobileStartPageMasterPage As String = ""
         If Not IsNothing(oldStartPageNode) Then
@@ -692,7 +692,7 @@ Partial Friend Class DesignerTreeView
         ' The star icon follows the device size derived from the node's Tag, not the size the node
         ' was looked up for. A mobile start page whose Tag yields Standard gets the plain star.
         If (Not IsNothing(oldStartPageNode)) Then
-            If (oldDeviceSize = Designer.Cdf.Constants.DeviceSizeEnum.Mobile) Then
+            If (oldDeviceSize = Designer.Cdf.Constants.DeviceSizeEnum.Small) Then
                 oldStartPageNode.ImageIndex = DesignerTreeNode.TreeNodeImageIndex.StarredMobilePage
                 oldStartPageNode.SelectedImageIndex = DesignerTreeNode.TreeNodeImageIndex.StarredMobilePage
             Else
@@ -701,7 +701,7 @@ Partial Friend Class DesignerTreeView
             End If
         End If
         If (Not IsNothing(oldMobileStartPageNode)) Then
-            If (mobileOldDeviceSize = Designer.Cdf.Constants.DeviceSizeEnum.Mobile) Then
+            If (mobileOldDeviceSize = Designer.Cdf.Constants.DeviceSizeEnum.Small) Then
                 oldMobileStartPageNode.ImageIndex = DesignerTreeNode.TreeNodeImageIndex.StarredMobilePage
                 oldMobileStartPageNode.SelectedImageIndex = DesignerTreeNode.TreeNodeImageIndex.StarredMobilePage
             Else
@@ -716,10 +716,10 @@ Partial Friend Class DesignerTreeView
         If (Not IsNothing(StartPageNode) AndAlso StartPageNode IsNot oldStartPageNode AndAlso StartPageNode IsNot oldMobileStartPageNode AndAlso TypeOf (StartPageNode.Tag) Is String) Then
             Dim deviceSize As Designer.Cdf.Constants.DeviceSizeEnum = PageBuilder.PageUtils.GetMasterPageDeviceSize(CType(StartPageNode.Tag, String), False)
             Select Case (deviceSize)
-                Case Designer.Cdf.Constants.DeviceSizeEnum.Mobile
+                Case Designer.Cdf.Constants.DeviceSizeEnum.Small
                     StartPageNode.ImageIndex = DesignerTreeNode.TreeNodeImageIndex.MobilePage
                     StartPageNode.SelectedImageIndex = DesignerTreeNode.TreeNodeImageIndex.MobilePage
-                Case Designer.Cdf.Constants.DeviceSizeEnum.Standard
+                Case Designer.Cdf.Constants.DeviceSizeEnum.Large
                     StartPageNode.ImageIndex = DesignerTreeNode.TreeNodeImageIndex.Page
                     StartPageNode.SelectedImageIndex = DesignerTreeNode.TreeNodeImageIndex.Page
             End Select
@@ -727,10 +727,10 @@ Partial Friend Class DesignerTreeView
         If (Not IsNothing(MobileStartPageNode) AndAlso MobileStartPageNode IsNot oldStartPageNode AndAlso MobileStartPageNode IsNot oldMobileStartPageNode AndAlso TypeOf (MobileStartPageNode.Tag) Is String) Then
             Dim deviceSize As Designer.Cdf.Constants.DeviceSizeEnum = PageBuilder.PageUtils.GetMasterPageDeviceSize(CType(MobileStartPageNode.Tag, String), False)
             Select Case (deviceSize)
-                Case Designer.Cdf.Constants.DeviceSizeEnum.Mobile
+                Case Designer.Cdf.Constants.DeviceSizeEnum.Small
                     MobileStartPageNode.ImageIndex = DesignerTreeNode.TreeNodeImageIndex.MobilePage
                     MobileStartPageNode.SelectedImageIndex = DesignerTreeNode.TreeNodeImageIndex.MobilePage
-                Case Designer.Cdf.Constants.DeviceSizeEnum.Standard
+                Case Designer.Cdf.Constants.DeviceSizeEnum.Large
                     MobileStartPageNode.ImageIndex = DesignerTreeNode.TreeNodeImageIndex.Page
                     MobileStartPageNode.SelectedImageIndex = DesignerTreeNode.TreeNodeImageIndex.Page
             End Select

@@ -40,8 +40,8 @@ Namespace DesignerUI
 
             ' Desktop and mobile defaults get their own icons, 40 and 41, so they stand out from
             ' plain master pages.
-            Dim defaultNode As DesignerTreeNode = FindMasterPageNode(Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
-            Dim mobileNode As DesignerTreeNode = FindMasterPageNode(Designer.Cdf.Constants.DeviceSizeEnum.Mobile)
+            Dim defaultNode As DesignerTreeNode = FindMasterPageNode(Designer.Cdf.Constants.DeviceSizeEnum.Large)
+            Dim mobileNode As DesignerTreeNode = FindMasterPageNode(Designer.Cdf.Constants.DeviceSizeEnum.Small)
 
             If Not IsNothing(defaultNode) Then
                 defaultNode.ImageIndex = 40
@@ -64,10 +64,10 @@ Namespace DesignerUI
                 AndAlso TypeOf DefaultMasterPageNode.Tag Is String Then
 
                     Select Case PageBuilder.PageUtils.GetMasterPageDeviceSize(CType(DefaultMasterPageNode.Tag, String), False)
-                        Case Designer.Cdf.Constants.DeviceSizeEnum.Mobile
+                        Case Designer.Cdf.Constants.DeviceSizeEnum.Small
                             DefaultMasterPageNode.ImageIndex = 34
                             DefaultMasterPageNode.SelectedImageIndex = 34
-                        Case Designer.Cdf.Constants.DeviceSizeEnum.Desktop
+                        Case Designer.Cdf.Constants.DeviceSizeEnum.Large
                             DefaultMasterPageNode.ImageIndex = 11
                             DefaultMasterPageNode.SelectedImageIndex = 11
                     End Select
@@ -82,10 +82,10 @@ Namespace DesignerUI
                 AndAlso TypeOf DefaultMobileMasterPageNode.Tag Is String Then
 
                     Select Case PageBuilder.PageUtils.GetMasterPageDeviceSize(CType(DefaultMobileMasterPageNode.Tag, String), False)
-                        Case Designer.Cdf.Constants.DeviceSizeEnum.Mobile
+                        Case Designer.Cdf.Constants.DeviceSizeEnum.Small
                             DefaultMobileMasterPageNode.ImageIndex = 34
                             DefaultMobileMasterPageNode.SelectedImageIndex = 34
-                        Case Designer.Cdf.Constants.DeviceSizeEnum.Desktop
+                        Case Designer.Cdf.Constants.DeviceSizeEnum.Large
                             DefaultMobileMasterPageNode.ImageIndex = 11
                             DefaultMobileMasterPageNode.SelectedImageIndex = 11
                     End Select
@@ -99,8 +99,8 @@ Namespace DesignerUI
             DefaultMasterPageNode = defaultNode
             DefaultMobileMasterPageNode = mobileNode
 
-            Dim defaultTopNode As DesignerTreeNode = FindTopMasterPageNode(Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
-            Dim mobileTopNode As DesignerTreeNode = FindTopMasterPageNode(Designer.Cdf.Constants.DeviceSizeEnum.Mobile)
+            Dim defaultTopNode As DesignerTreeNode = FindTopMasterPageNode(Designer.Cdf.Constants.DeviceSizeEnum.Large)
+            Dim mobileTopNode As DesignerTreeNode = FindTopMasterPageNode(Designer.Cdf.Constants.DeviceSizeEnum.Small)
 
             ' Top master pages follow the same scheme as above, with 14 for the desktop default
             ' and 39 for the mobile default.
@@ -121,10 +121,10 @@ Namespace DesignerUI
                 AndAlso TypeOf DefaultTopMasterPageNode.Tag Is String Then
 
                     Select Case PageBuilder.PageUtils.GetMasterPageDeviceSize(CType(DefaultTopMasterPageNode.Tag, String), False)
-                        Case Designer.Cdf.Constants.DeviceSizeEnum.Mobile
+                        Case Designer.Cdf.Constants.DeviceSizeEnum.Small
                             DefaultTopMasterPageNode.ImageIndex = 34
                             DefaultTopMasterPageNode.SelectedImageIndex = 34
-                        Case Designer.Cdf.Constants.DeviceSizeEnum.Desktop
+                        Case Designer.Cdf.Constants.DeviceSizeEnum.Large
                             DefaultTopMasterPageNode.ImageIndex = 11
                             DefaultTopMasterPageNode.SelectedImageIndex = 11
                     End Select
@@ -139,10 +139,10 @@ Namespace DesignerUI
                 AndAlso TypeOf DefaultTopMasterPageMobileNode.Tag Is String Then
 
                     Select Case PageBuilder.PageUtils.GetMasterPageDeviceSize(CType(DefaultTopMasterPageMobileNode.Tag, String), False)
-                        Case Designer.Cdf.Constants.DeviceSizeEnum.Mobile
+                        Case Designer.Cdf.Constants.DeviceSizeEnum.Small
                             DefaultTopMasterPageMobileNode.ImageIndex = 34
                             DefaultTopMasterPageMobileNode.SelectedImageIndex = 34
-                        Case Designer.Cdf.Constants.DeviceSizeEnum.Desktop
+                        Case Designer.Cdf.Constants.DeviceSizeEnum.Large
                             DefaultTopMasterPageMobileNode.ImageIndex = 11
                             DefaultTopMasterPageMobileNode.SelectedImageIndex = 11
                     End Select
@@ -177,12 +177,12 @@ Namespace DesignerUI
                 newDefaultMenuFile = Utils.FileUtils.GetRelativePathFromFullPath(Designer.SharedUtils.GetApplicationDirectory(), newDefaultMenuFile)
             End If
 
-            If deviceSize = Designer.Cdf.Constants.DeviceSizeEnum.Mobile Then
+            If deviceSize = Designer.Cdf.Constants.DeviceSizeEnum.Small Then
                 ' Both branches pass Desktop as the last argument. Mobile versus desktop is
                 ' carried only by the option name.
-                Designer.AppInfoSettings.Current.SetOptionValue("DefaultMobileMenuLocation", newDefaultMenuFile, Nothing, Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                Designer.AppInfoSettings.Current.SetOptionValue("DefaultMobileMenuLocation", newDefaultMenuFile, Nothing, Designer.Cdf.Constants.DeviceSizeEnum.Large)
             Else
-                Designer.AppInfoSettings.Current.SetOptionValue("DefaultMenuLocation", newDefaultMenuFile, Nothing, Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                Designer.AppInfoSettings.Current.SetOptionValue("DefaultMenuLocation", newDefaultMenuFile, Nothing, Designer.Cdf.Constants.DeviceSizeEnum.Large)
             End If
 
             Dim eventArgs As New EntityChangeEventArgs(EntityChangeEventArgs.EntityType.Menu,
@@ -197,8 +197,8 @@ Namespace DesignerUI
         End Sub
 
         Friend Sub SetDefaultMenuImage(ByVal deviceSize As Designer.Cdf.Constants.DeviceSizeEnum)
-            Dim defaultNode As DesignerTreeNode = FindDefaultMenuNode(Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
-            Dim mobileNode As DesignerTreeNode = FindDefaultMenuNode(Designer.Cdf.Constants.DeviceSizeEnum.Mobile)
+            Dim defaultNode As DesignerTreeNode = FindDefaultMenuNode(Designer.Cdf.Constants.DeviceSizeEnum.Large)
+            Dim mobileNode As DesignerTreeNode = FindDefaultMenuNode(Designer.Cdf.Constants.DeviceSizeEnum.Small)
 
             ' When neither default menu is found, the stored nodes and their icons are left as
             ' they were.
@@ -267,9 +267,9 @@ Namespace DesignerUI
             ShowPageTab()
             Dim defaultStartPageNode As DesignerTreeNode = Nothing
 
-            Dim mobileStartPageNode As DesignerTreeNode = FindStartPageNode(Designer.Cdf.Constants.DeviceSizeEnum.Mobile)
+            Dim mobileStartPageNode As DesignerTreeNode = FindStartPageNode(Designer.Cdf.Constants.DeviceSizeEnum.Small)
 
-            Dim stationaryStartPageNode As DesignerTreeNode = FindStartPageNode(Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim stationaryStartPageNode As DesignerTreeNode = FindStartPageNode(Designer.Cdf.Constants.DeviceSizeEnum.Large)
 
             ' The desktop start page is preferred over the mobile one. Both parents are expanded
             ' even though only one node is selected.
@@ -298,7 +298,7 @@ Namespace DesignerUI
         ' Select the default master page node
         Friend Function SelectDefaultMasterPageNode() As DesignerTreeNode
 
-            Dim defaultNode As DesignerTreeNode = FindMasterPageNode(Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim defaultNode As DesignerTreeNode = FindMasterPageNode(Designer.Cdf.Constants.DeviceSizeEnum.Large)
             ' The stored default is replaced only when a desktop master page is found. Otherwise
             ' the previous reference is kept and Nothing is returned.
             If defaultNode IsNot Nothing Then

@@ -4,6 +4,7 @@ Imports Genghis
 Imports System.Windows.Forms
 Imports GalvaVik.DesignerUI.TableProperties
 Imports GalvaVik.Designer.SchemaManagement
+Imports XmlTableDefinition = GalvaVik.Designer.SchemaManagement.XmlTableDefinition
 Imports BaseClasses.Data
 
 

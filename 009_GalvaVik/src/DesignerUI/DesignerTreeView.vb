@@ -463,7 +463,7 @@ Namespace DesignerUI
 			' off, never on.
 			Dim result As Boolean = LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.Mobile)
 
-			Dim startPage As String = ApplicationFunctions.GetStartPage(Designer.Cdf.Constants.DeviceSizeEnum.Mobile)
+			Dim startPage As String = ApplicationFunctions.GetStartPage(Designer.Cdf.Constants.DeviceSizeEnum.Small)
 			' Nothing and an empty string both mean no mobile start page has been set.
 			If IsNothing(startPage) OrElse startPage = "" Then
 				result = False

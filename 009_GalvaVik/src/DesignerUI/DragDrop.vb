@@ -98,7 +98,7 @@ Namespace DesignerUI
             If PanelGroupingType = ReportFormTab.PanelGroupingType.ManyToMany AndAlso
                 PanelTemplateManager.IsTablePanel(Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.PanelProtoType.PanelType) AndAlso
                 Not PanelTemplateManager.IsManyToManyPanel(Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.PanelProtoType.PanelType) AndAlso
-                Not Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.PanelProtoType.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Phone Then
+                Not Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.PanelProtoType.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Small Then
 
                 Select Case sectionName
                     Case RowSectionType.Header

@@ -376,7 +376,7 @@ Friend Class EditMenuHandler
             If Not IsNothing(sGenFile) Then
                 Dim sCodeExtension As String = CommonUtils.GetCodeFileExtension(ApplicationFunctions.GetApplicationCodeLanguage)
                 Dim sGenFilePath As String = Path.GetDirectoryName(sGenFile)
-                Dim appType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Designer.Cdf.Constants.DeviceSizeEnum.All)
+                Dim appType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Designer.Cdf.Constants.DeviceSizeEnum.Large)
                 Dim sAppType As SharedUtils.ApplicationProjectType = SharedUtils.GetAppTypeNum(appType)
                 Dim codeFilepath As String = ""
                 If sAppType = SharedUtils.ApplicationProjectType.AspDotNetProject Then

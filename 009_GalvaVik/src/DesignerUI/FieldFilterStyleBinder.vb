@@ -142,7 +142,7 @@ Friend Class FieldFilterStyleBinder
         ' stays checked.
         Dim deviceSize As GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum = GalvaVik.DesignerUI.Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DeviceSize()
 
-        If deviceSize = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.LargeScreen Then
+        If deviceSize = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large Then
             rbtnSelector.Enabled = False
         End If
 

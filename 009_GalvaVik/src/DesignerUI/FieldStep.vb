@@ -811,7 +811,7 @@ Namespace DesignerUI
 			If TypeOf Me.CurrentWizard Is ConfigureWizard Then
 				cwizard = CType(Me.CurrentWizard, ConfigureWizard)
 				Dim n As Boolean = Me.NoSpecialTreatmentForImages()
-				If cwizard.CurrentPanelControl.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.QVGASmall_240x240 AndAlso PanelTemplateManager.IsTablePanel(Me.CurrentWizard.CurrentPanelType) Then
+				If cwizard.CurrentPanelControl.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Small AndAlso PanelTemplateManager.IsTablePanel(Me.CurrentWizard.CurrentPanelType) Then
 					n = False
 				End If
 				If Not n Then
@@ -867,7 +867,7 @@ Namespace DesignerUI
 			If TypeOf Me.CurrentWizard Is ConfigureWizard Then
 				cwizard = CType(Me.CurrentWizard, ConfigureWizard)
 				If StringUtils.InvariantUCase(cwizard.CurrentPanelControl.PanelType).Equals(StringUtils.InvariantUCase("Show Gallery")) Then Return False
-				If cwizard.CurrentPanelControl.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.QVGASmall_240x240 Then Return False
+				If cwizard.CurrentPanelControl.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Small Then Return False
 				'Allow wide/narrow fields on table panel in modern apps only
 				If Not SharedUtils.IsModernFamily AndAlso PanelTemplateManager.IsTablePanel(Me.CurrentWizard.CurrentPanelType) Then Return False
 			Else
@@ -915,7 +915,7 @@ Namespace DesignerUI
 				If StringUtils.InvariantUCase(cwizard.CurrentPanelControl.PanelType).Equals(StringUtils.InvariantUCase("Show Gallery")) Then
 					ret = 1
 				ElseIf PanelTemplateManager.IsTablePanel(cwizard.CurrentPanelControl.PanelType) Then
-					If Not Me.DoFieldLabelsGoInRepeater(cwizard.CurrentPanelControl.StyleName.ToString()) OrElse cwizard.CurrentPanelControl.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.QVGASmall_240x240 Then
+					If Not Me.DoFieldLabelsGoInRepeater(cwizard.CurrentPanelControl.StyleName.ToString()) OrElse cwizard.CurrentPanelControl.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Small Then
 						'for modern panels, if there are less than two columns, don't use more
 						ret = 1
                     ElseIf ret = 2 AndAlso Image_Arr.Count > 0 Then

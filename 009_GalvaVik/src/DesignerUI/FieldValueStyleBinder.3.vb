@@ -115,7 +115,7 @@ Namespace DesignerUI
                                     ' An unrecognised default editor type falls back by device:
                                     ' the multi-line box on desktop, the HTML Editor on any other
                                     ' size.
-                                    If size = (Cdf.Constants.DeviceSizeEnum.desktop) Then
+                                    If size = (Cdf.Constants.DeviceSizeEnum.Large) Then
                                         etype = "ASP Multi-line"
                                     Else
                                         'Default for mobile.

@@ -47,7 +47,7 @@ Namespace DesignerUI
             End If
 
             '''''' Get general setting of popup threshold 
-            Dim popupThreshold As String = AppInfoSettings.Current.GetOptionString("DisplayPopupThreshold", "GeneralAppOptions/TextControls", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim popupThreshold As String = AppInfoSettings.Current.GetOptionString("DisplayPopupThreshold", "GeneralAppOptions/TextControls", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
 
             If ControlStyle = controlStyles.DSLiteral _
             Or ControlStyle = controlStyles.DSLabel Then

@@ -445,7 +445,7 @@ Namespace DesignerUI
         Me.cmbDisplayFormat.DropDownStyle = ComboBoxStyle.DropDownList
       End If
 
-      Dim cultureInfo As Globalization.CultureInfo
+      Dim cultureInfo As System.Globalization.CultureInfo
 
       cultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
       ' The thread culture captured before TurnOnCurrentCulture is put back in Finally, even if
@@ -464,7 +464,7 @@ Namespace DesignerUI
     Private Sub cmbDisplayFormat_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbDisplayFormat.TextChanged
       If _ignoreNotifications Then Return
 
-      Dim cultureInfo As Globalization.CultureInfo
+      Dim cultureInfo As System.Globalization.CultureInfo
 
       cultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
       Try

@@ -45,8 +45,8 @@ Partial Friend Class FieldValueStyleBinder
         Me.lblRTEWidthPixels = New System.Windows.Forms.Label
         Me.lblRTEHeight = New System.Windows.Forms.Label
         Me.lblRTEWidth = New System.Windows.Forms.Label
-        Me.txtRTEHeight = New Global.IntegerTextBox
-        Me.txtRTEWidth = New Global.IntegerTextBox
+        Me.txtRTEHeight = New Global.GalvaVik.IntegerTextBox
+        Me.txtRTEWidth = New Global.GalvaVik.IntegerTextBox
         Me.lblEditorType = New System.Windows.Forms.Label
         Me.cmbEditorType = New System.Windows.Forms.ComboBox
         Me.pnlTextBoxStyleOptions = New System.Windows.Forms.Panel
@@ -57,8 +57,8 @@ Partial Friend Class FieldValueStyleBinder
         Me.rbtnUseDateSelectorNo = New System.Windows.Forms.RadioButton
         Me.rbtnUseDateSelectorDefault = New System.Windows.Forms.RadioButton
         Me.lblTextMode = New System.Windows.Forms.Label
-        Me.txtTextBoxRows = New Global.IntegerTextBox
-        Me.txtTextBoxColumns = New Global.IntegerTextBox
+        Me.txtTextBoxRows = New Global.GalvaVik.IntegerTextBox
+        Me.txtTextBoxColumns = New Global.GalvaVik.IntegerTextBox
         Me.lblTextBoxRows = New System.Windows.Forms.Label
         Me.rbtnTMPassword = New System.Windows.Forms.RadioButton
         Me.rbtnTMMultiLine = New System.Windows.Forms.RadioButton
@@ -73,7 +73,7 @@ Partial Friend Class FieldValueStyleBinder
         Me.txtCheckedValue = New System.Windows.Forms.TextBox
         Me.pnlListStyleOptions = New System.Windows.Forms.Panel
         Me.pbxListStyleHelp = New System.Windows.Forms.PictureBox
-        Me.txtMaxItemsToDisplay = New Global.IntegerTextBox
+        Me.txtMaxItemsToDisplay = New Global.GalvaVik.IntegerTextBox
         Me.txtSpecifiedItems = New System.Windows.Forms.TextBox
         Me.rbtnSpecifyItems = New System.Windows.Forms.RadioButton
         Me.lblMaxItemsToDisplay = New System.Windows.Forms.Label

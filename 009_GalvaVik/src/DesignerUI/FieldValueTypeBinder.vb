@@ -163,7 +163,7 @@ Namespace DesignerUI
             Dim deviceSize As Cdf.Constants.DeviceSizeEnum = Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DeviceSize()
             ' Disabling does not clear the check, so a field already saved as QuickSelector still
             ' shows that choice on mobile.
-            If deviceSize = Cdf.Constants.DeviceSizeEnum.Mobile Then
+            If deviceSize = Cdf.Constants.DeviceSizeEnum.Small Then
                 rbtnDSSelector.Enabled = False
             End If
             Return True
@@ -275,7 +275,7 @@ Namespace DesignerUI
 
             ' For mobile, set the css class of the control if the current class
             ' has not been changed to something that seems specific.
-            If (deviceSize = Cdf.Constants.DeviceSizeEnum.Mobile) Then
+            If (deviceSize = Cdf.Constants.DeviceSizeEnum.Small) Then
                 ' An empty class or one of the mobile defaults below falls through and is replaced
                 ' with the default for the selected control. Any other value is treated as chosen
                 ' by the user and left untouched.
@@ -321,7 +321,7 @@ CssClassHasBeenSet:
             oldDisplayStyle = GetAttribute("FieldDisplayStyle")
 
             Dim displayPopupThreshold As String = AppInfoSettings.Current.GetOptionString("DisplayPopupThreshold", "GeneralAppOptions/TextControls", _
-                                                    "", Cdf.Constants.DeviceSizeEnum.Normal)
+                                                    "", Cdf.Constants.DeviceSizeEnum.Large)
 
             ' Each default is written only when the property is absent, so values already set by
             ' the user are kept. Example: with no PopupWindowHeight or PopupWindowWidth set, the

@@ -294,7 +294,7 @@ Namespace DesignerUI
                             Throw New Exception("")
                         End If
 
-                        If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.version2 Then
+                        If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v2_0 Then
 							Throw New Exception("GalvaVik Designer version " & SharedUtils.GetVersionMajorMinorBuild() & " supports .NET Framework 3.5 and later.  Before migrating this application, please convert it to 3.5 or later from GalvaVik Designer version " & AppInfoSettings.Current.GetVersionAsVersion().ToString & ". ")
 						End If
 
@@ -757,7 +757,7 @@ Namespace DesignerUI
                         End If
 
                         ' Update last selected Style/Theme
-                        If Not MainForm.Exiting AndAlso SharedUtils.IsCameleonTheme(AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)) AndAlso Not String.IsNullOrEmpty(SharedUtils.GetApplicationPath("", "Web.Config", "")) Then
+                        If Not MainForm.Exiting AndAlso SharedUtils.IsCameleonTheme(AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)) AndAlso Not String.IsNullOrEmpty(SharedUtils.GetApplicationPath("", "Web.Config", "")) Then
                             Dim webConfig = New WebConfigSettings(False)
                             Dim selectedColor As String = webConfig.GetSystemSetting("pages", "theme")
                             If Not String.IsNullOrEmpty(selectedColor) Then

@@ -99,7 +99,7 @@ Friend Class FilterButtonsTab
 
                 Dim deviceSize As Cdf.Constants.DeviceSizeEnum
 
-                deviceSize = Cdf.Constants.DeviceSizeEnum.Base
+                deviceSize = Cdf.Constants.DeviceSizeEnum.Large
 
                 ' Small layouts list reset buttons with mobile images and device marks. Base
                 ' layouts list them only for the modern family, so otherwise only "Go Search"

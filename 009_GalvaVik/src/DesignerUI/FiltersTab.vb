@@ -684,7 +684,7 @@ Partial Friend Class FiltersTab
         result.Html = treeObject.GetGenTagPrototype()
 
         ' DotNetNuke GUID change
-        If (GetDeviceSize = Designer.Cdf.Constants.DeviceSizeEnum.XSmall) Then
+        If (GetDeviceSize = Designer.Cdf.Constants.DeviceSizeEnum.Small) Then
             Dim arrHtml() As String
             arrHtml = result.Html
             Dim html As String

@@ -283,21 +283,21 @@ Friend Class FinishProcessor
             ' Only one of these three checks can match, since _newFramework holds a single value.
             ' Declining ends the wizard through _finalWork with the same arguments used for
             ' validation errors.
-            If _newFramework = WhichFrameworkVersion.DotNet4_5 AndAlso Not CommonUtils.IsFramework45Installed() Then
+            If _newFramework = WhichFrameworkVersion.v4_5 AndAlso Not CommonUtils.IsFramework45Installed() Then
                 If Not WizardUtils.ShowConfirm(Nothing, ".NET Framework 4.5 Not Installed", "You will not be able to compile and run the application because the .NET Framework 4.5 is not installed.  Would you like to continue?") Then
                     _appWiz.Cursor = Cursors.Default
                     _finalWork(_predefinedMgr, 1, False, False, False, False, Nothing, Nothing)
                     Return False
                 End If
             End If
-            If _newFramework = WhichFrameworkVersion.DotNet4_0 AndAlso Not CommonUtils.IsFramework40Installed() Then
+            If _newFramework = WhichFrameworkVersion.v4_0 AndAlso Not CommonUtils.IsFramework40Installed() Then
                 If Not WizardUtils.ShowConfirm(Nothing, ".NET Framework 4.0 Not Installed", "You will not be able to compile and run the application because the .NET Framework 4.0 is not installed.  Would you like to continue?") Then
                     _appWiz.Cursor = Cursors.Default
                     _finalWork(_predefinedMgr, 1, False, False, False, False, Nothing, Nothing)
                     Return False
                 End If
             End If
-            If _newFramework = WhichFrameworkVersion.DotNet3_5 AndAlso Not CommonUtils.IsFramework35Installed() Then
+            If _newFramework = WhichFrameworkVersion.v3_5 AndAlso Not CommonUtils.IsFramework35Installed() Then
                 If Not WizardUtils.ShowConfirm(Nothing, ".NET Framework 3.5 Not Installed", "You will not be able to compile and run the application because the .NET Framework 3.5 is not installed.  Would you like to continue?") Then
                     _appWiz.Cursor = Cursors.Default
                     _finalWork(_predefinedMgr, 1, False, False, False, False, Nothing, Nothing)

@@ -4,7 +4,7 @@ Imports BaseClasses.Utils
 Imports GalvaVik.Designer.Cdf
 Imports GalvaVik.Designer.Cdf.Generated
 Imports ComponentDefinition = GalvaVik.Designer.Cdf.ComponentDefinition
-Imports ContextManager
+Imports GalvaVik.DesignerUI.ContextManager
 Imports BaseClasses
 Imports GalvaVik.DesignerUI.Main
 Imports ButtonTabNameConstants = GalvaVik.Designer.Resources.StringTable.ButtonTabNameConstants

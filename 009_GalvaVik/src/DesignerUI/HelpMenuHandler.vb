@@ -703,7 +703,7 @@ Namespace DesignerUI
       Dim row As Integer
       Try
         Dim frameWorkVersion As DesignerSettings.WhichFrameworkVersion
-        frameWorkVersion = DesignerSettings.WhichFrameworkVersion.DotNet20
+        frameWorkVersion = DesignerSettings.WhichFrameworkVersion.v2_0
         Dim defaultWebsite As Boolean = WebServerUtils.IsDefaultWebsite20
         '
         ' Uninstall old settings

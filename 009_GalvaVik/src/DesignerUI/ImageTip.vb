@@ -134,7 +134,7 @@ Friend Class ImageTip
         If Not pbxPictureBox1.Image Is Nothing Then
             ' Location is this control's position within its parent. The popup is centred on that
             ' point. ShowDialog blocks until the popup closes itself.
-            Dim pictureTip As New Global.PictureTipForm(pbxPictureBox1.Image, Location)
+            Dim pictureTip As New Global.GalvaVik.PictureTipForm(pbxPictureBox1.Image, Location)
             pictureTip.ShowDialog()
         End If
     End Sub

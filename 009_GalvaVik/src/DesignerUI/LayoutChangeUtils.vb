@@ -781,13 +781,13 @@ Namespace DesignerUI
 
 			' Non-element tags fall through and yield Nothing.
 			If tag.TagType = Parser.TagType.Element Then
-				If tag.Prefix IsNot Nothing AndAlso tag.Prefix.Trim() <> "" AndAlso tag.Prefix.ToLower(Globalization.CultureInfo.InvariantCulture) = "gen" Then
+				If tag.Prefix IsNot Nothing AndAlso tag.Prefix.Trim() <> "" AndAlso tag.Prefix.ToLower(System.Globalization.CultureInfo.InvariantCulture) = "gen" Then
 					'if identifier is ii.oldname then replace to ii.newname
 					If tag.Identifier = oldName Then
 						tag.Identifier = newName
 						renamed = True
 					End If
-				ElseIf tag.Prefix IsNot Nothing AndAlso tag.Prefix.Trim() <> "" AndAlso tag.Prefix.ToLower(Globalization.CultureInfo.InvariantCulture) = "asp" Then
+				ElseIf tag.Prefix IsNot Nothing AndAlso tag.Prefix.Trim() <> "" AndAlso tag.Prefix.ToLower(System.Globalization.CultureInfo.InvariantCulture) = "asp" Then
 					' On asp tags, both id and name are renamed when either equals oldName.
 					If tag.Attributes("id") IsNot Nothing AndAlso tag.Attributes("id").Value = oldName Then
 						tag.Attributes("id").Value = newName
@@ -836,14 +836,14 @@ Namespace DesignerUI
 			If tag.TagType = Parser.TagType.Element Then
 				Dim names As New List(Of NameAndTagPair)()
 				Dim newChildNode As TreeNode
-				If tag.Prefix IsNot Nothing AndAlso tag.Prefix.Trim() <> "" AndAlso tag.Prefix.ToLower(Globalization.CultureInfo.InvariantCulture) = "gen" Then
+				If tag.Prefix IsNot Nothing AndAlso tag.Prefix.Trim() <> "" AndAlso tag.Prefix.ToLower(System.Globalization.CultureInfo.InvariantCulture) = "gen" Then
 					Dim newNameAndTag As New NameAndTagPair(tag.Identifier, tag)
 					names.Add(newNameAndTag)
 					newChildNode = New TreeNode()
 					newChildNode.Tag = newNameAndTag
 					newChildNode.Text = newNameAndTag.Name
 					nodeNames.Add(newChildNode)
-				ElseIf tag.Prefix IsNot Nothing AndAlso tag.Prefix.Trim() <> "" AndAlso tag.Prefix.ToLower(Globalization.CultureInfo.InvariantCulture) = "asp" Then
+				ElseIf tag.Prefix IsNot Nothing AndAlso tag.Prefix.Trim() <> "" AndAlso tag.Prefix.ToLower(System.Globalization.CultureInfo.InvariantCulture) = "asp" Then
 					'look in the id in asp tags
 					If tag.Attributes("id") IsNot Nothing Then
 						Dim newAspIDNameAndTag As New NameAndTagPair(tag.Attributes("id").Value, tag)
@@ -1070,7 +1070,7 @@ Namespace DesignerUI
 				Next
 			End If
 
-			Dim colDefault As String = AppInfoSettings.Current.GetOptionString("DefaultMasterPage", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+			Dim colDefault As String = AppInfoSettings.Current.GetOptionString("DefaultMasterPage", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
 			' A special master page is used only if its file exists under the application
 			' directory; otherwise the configured default stays.
 			If EmailPageCheck AndAlso File.Exists(Path.Combine(SharedUtils.GetApplicationDirectory, "Master Pages\Email.master")) Then

@@ -276,7 +276,7 @@ Namespace DesignerUI
 		Private Sub PerformBackup()
 			Wizard.Cursor = Cursors.WaitCursor
 			Try
-				Dim appNameString As String = AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+				Dim appNameString As String = AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
 				If Not IsNothing(_backupDirectory) Then
                     ' Any warning from the writability check aborts the copy.
                     Dim warnings As List(Of String) = PageBuilder.PageUtils.IsDirectoryWritable(_backupDirectory, True, False, True, "save", False)

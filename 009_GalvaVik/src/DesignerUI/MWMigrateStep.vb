@@ -93,7 +93,7 @@ Friend Class MWMigrateStep
             End If
 
             ' Set it to regenerate all files
-            AppInfoSettings.Current.SetOptionValue("RegenerateAll", "True", Nothing, Cdf.Constants.DeviceSizeEnum.All)
+            AppInfoSettings.Current.SetOptionValue("RegenerateAll", "True", Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 
             ' Only set when a design page is open.
             If MainForm.Instance IsNot Nothing AndAlso MainForm.Instance.CurrentDesignAndPreviewPage IsNot Nothing Then

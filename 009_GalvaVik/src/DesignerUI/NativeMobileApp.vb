@@ -187,7 +187,7 @@ Namespace DesignerUI
         Public Property Password As String
             Get
                 If String.IsNullOrEmpty(_password) Then
-                    _password = AppInfoSettings.Current.GetOptionString("Password", "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", "", Cdf.Constants.DeviceSizeEnum.Desktop)
+                    _password = AppInfoSettings.Current.GetOptionString("Password", "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", "", Cdf.Constants.DeviceSizeEnum.Large)
                 End If
                 Return _password
             End Get
@@ -209,7 +209,7 @@ Namespace DesignerUI
         Public Property KeyAlias As String
             Get
                 If String.IsNullOrEmpty(_keyAlias) Then
-                    _keyAlias = AppInfoSettings.Current.GetOptionString("KeyAlias", "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", "", Cdf.Constants.DeviceSizeEnum.Desktop)
+                    _keyAlias = AppInfoSettings.Current.GetOptionString("KeyAlias", "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", "", Cdf.Constants.DeviceSizeEnum.Large)
                 End If
                 Return _keyAlias
             End Get
@@ -225,7 +225,7 @@ Namespace DesignerUI
         Friend Property CommonName As String
             Get
                 If String.IsNullOrEmpty(_commonName) Then
-                    _commonName = AppInfoSettings.Current.GetOptionString("CommonName", "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", "", Cdf.Constants.DeviceSizeEnum.Desktop)
+                    _commonName = AppInfoSettings.Current.GetOptionString("CommonName", "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", "", Cdf.Constants.DeviceSizeEnum.Large)
                 End If
                 Return _commonName
             End Get
@@ -237,7 +237,7 @@ Namespace DesignerUI
         Friend Property OrganizationUnit As String
             Get
                 If String.IsNullOrEmpty(_organizationUnit) Then
-                    _organizationUnit = AppInfoSettings.Current.GetOptionString("OrganizationUnit", "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", "", Cdf.Constants.DeviceSizeEnum.Desktop)
+                    _organizationUnit = AppInfoSettings.Current.GetOptionString("OrganizationUnit", "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", "", Cdf.Constants.DeviceSizeEnum.Large)
                 End If
                 Return _organizationUnit
             End Get
@@ -249,7 +249,7 @@ Namespace DesignerUI
         Friend Property OrganizationName As String
             Get
                 If String.IsNullOrEmpty(_organizationName) Then
-                    _organizationName = AppInfoSettings.Current.GetOptionString("OrganizationName", "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", "", Cdf.Constants.DeviceSizeEnum.Desktop)
+                    _organizationName = AppInfoSettings.Current.GetOptionString("OrganizationName", "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", "", Cdf.Constants.DeviceSizeEnum.Large)
                 End If
                 Return _organizationName
             End Get
@@ -261,7 +261,7 @@ Namespace DesignerUI
         Friend Property LocalityName As String
             Get
                 If String.IsNullOrEmpty(_localityName) Then
-                    _localityName = AppInfoSettings.Current.GetOptionString("LocalityName", "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", "", Cdf.Constants.DeviceSizeEnum.Desktop)
+                    _localityName = AppInfoSettings.Current.GetOptionString("LocalityName", "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", "", Cdf.Constants.DeviceSizeEnum.Large)
                 End If
                 Return _localityName
             End Get
@@ -273,7 +273,7 @@ Namespace DesignerUI
         Friend Property StateName As String
             Get
                 If String.IsNullOrEmpty(_stateName) Then
-                    _stateName = AppInfoSettings.Current.GetOptionString("StateName", "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", "", Cdf.Constants.DeviceSizeEnum.Desktop)
+                    _stateName = AppInfoSettings.Current.GetOptionString("StateName", "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", "", Cdf.Constants.DeviceSizeEnum.Large)
                 End If
                 Return _stateName
             End Get
@@ -285,7 +285,7 @@ Namespace DesignerUI
         Friend Property CountryCode As String
             Get
                 If String.IsNullOrEmpty(_countryCode) Then
-                    _countryCode = AppInfoSettings.Current.GetOptionString("CountryCode", "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", "", Cdf.Constants.DeviceSizeEnum.Desktop)
+                    _countryCode = AppInfoSettings.Current.GetOptionString("CountryCode", "GeneralAppOptions/AndroidAppProperties/AndroidKeyGenerationOptions", "", Cdf.Constants.DeviceSizeEnum.Large)
                 End If
                 Return _countryCode
             End Get

@@ -588,7 +588,7 @@ Partial Class OrderByStep
                 ' A count(*) column shows just the table, and any calculation is put in front of
                 ' the text. With an alias, the alias becomes both the display text and the value.
                 If columnDef.AliasName = "" Then
-                    If columnDef.Calculation = Cdf.Generated.SQLOperationType.count_star Then
+                    If columnDef.Calculation = Cdf.Generated.SQLOperationType.CountOf Then
                         displayvalue = TableNamingManager.GetSchemaAndTableDisplayText(tableName, True)
                     Else
                         displayvalue = TableNamingManager.GetSchemaAndTableDisplayText(tableName, True) + "." + valuestring
