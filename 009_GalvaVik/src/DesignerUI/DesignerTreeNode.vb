@@ -38,6 +38,21 @@ Namespace DesignerUI
             Sitemap
         End Enum
 
+        ''' <summary>
+        ''' Positions in the image list DesignerTreeView.LoadImages fills for both trees.
+        ''' </summary>
+        Friend Enum TreeNodeImageIndex
+            ClosedFolder = 5
+            StoredProcedureFolder = 9
+            Page = 11
+            StarredPage = 13
+            VBClase = 17
+            CSClass = 18
+            StoredProcedure = 19
+            MobilePage = 34
+            StarredMobilePage = 35
+        End Enum
+
         <System.Reflection.Obfuscation(Exclude:=True, ApplyToMembers:=True)> _
         Friend Enum TreeNodeStatusType
             Active
@@ -94,7 +109,7 @@ Namespace DesignerUI
             _nodeStatus = statusOfNode
         End Sub
 
-        Friend Function AddNode(ByVal nodeText As String, ByVal nodeImageIndex As Integer, ByVal nodeSelectedImageIndex As Integer, ByVal typeOfNode As TreeNodeType, ByVal statusOfNode As TreeNodeStatusType, Optional ByVal sorted As Boolean = True) As DesignerTreeNode
+        Friend Overloads Function AddNode(ByVal nodeText As String, ByVal nodeImageIndex As Integer, ByVal nodeSelectedImageIndex As Integer, ByVal typeOfNode As TreeNodeType, ByVal statusOfNode As TreeNodeStatusType, Optional ByVal sorted As Boolean = True) As DesignerTreeNode
             ' A node found here must be a DesignerTreeNode, or the cast throws.
             Dim tempNode As DesignerTreeNode = CType(Me.FindNode(nodeText, False), DesignerTreeNode)
 

@@ -13,6 +13,9 @@ Namespace DesignerUI
 Partial Class DisposableComponent
     Implements System.ComponentModel.IComponent
 
+    Private componentName As String
+    Private siteValue As ISite
+
     Friend Sub New(ByVal Name As String)
         Me.componentName = Name
         ' The site stays Nothing until a container assigns it through Site.

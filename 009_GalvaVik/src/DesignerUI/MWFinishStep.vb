@@ -17,8 +17,8 @@ Friend Class MWFinishStep
     End Sub
 
     Public Overrides Sub OnShowStep(ByVal e As TSWizards.ShowStepEventArgs)
-        _appPath = Designer.SessionState("AppDirectory")
-        _appName = Designer.SessionState("AppShortName")
+        _appPath = Designer.SessionState.ItemAsString("AppDirectory")
+        _appName = Designer.SessionState.ItemAsString("AppShortName")
 
         ' Notes are optional. If the file is absent, the editor keeps whatever text it already
         ' held.

@@ -72,5 +72,22 @@ Namespace DesignerUI
 
         End Sub
 
+        ''' <summary>
+        ''' Records the form's size, position and window state as it closes, so the next
+        ''' InitializeForm restores them. A minimized form records nothing; a maximized one only its
+        ''' state, keeping the normal size and position from before.
+        ''' </summary>
+        Public Sub SetValues(ByVal f As System.Windows.Forms.Form)
+            If f.WindowState = System.Windows.Forms.FormWindowState.Minimized Then Return
+            _windowState = f.WindowState
+            _isStateModified = True
+            If f.WindowState = System.Windows.Forms.FormWindowState.Normal Then
+                _size = f.ClientSize
+                _location = f.Location
+                _isSizeModified = True
+                _isLocationModified = True
+            End If
+        End Sub
+
     End Class
 End Namespace
