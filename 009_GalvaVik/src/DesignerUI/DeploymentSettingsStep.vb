@@ -72,7 +72,7 @@ Public Class DeploymentSettingsStep
         Get
             _errorMsg = ""
             ' When Restful is disabled the server address is not checked and this returns True.
-            If Configuration.ApplicationSettings.Current.RestfulEnabled Then
+            If BaseClasses.Configuration.ApplicationSettings.Current.RestfulEnabled Then
                 If String.IsNullOrEmpty(tbxServerURL.Text) Then
                     _errorMsg = "Please enter valid server address"
                 End If
@@ -169,12 +169,12 @@ Public Class DeploymentSettingsStep
     End Property
 
     Friend Sub SaveSettings()
-        If Configuration.ApplicationSettings.Current.RestfulEnabled Then
+        If BaseClasses.Configuration.ApplicationSettings.Current.RestfulEnabled Then
             Dim url As String = ServerURL
             If Not String.IsNullOrEmpty(url) AndAlso Not url.EndsWith("/") Then
                 url = url & "/"
             End If
-            Configuration.ApplicationSettings.Current.RestfulHost = url
+            BaseClasses.Configuration.ApplicationSettings.Current.RestfulHost = url
         End If
         ' The deployment-folder type saves only the Restful host and never an app URL.
         If deploymentType = DeploymentTypes.CreateAndroidApplication Then
@@ -220,7 +220,7 @@ Public Class DeploymentSettingsStep
         ' before the setting is cleared. The setting is written back only by SaveSettings after a
         ' successful validation.
         InitializeSettingStep()
-        Configuration.ApplicationSettings.Current.RestfulHost = ""
+        BaseClasses.Configuration.ApplicationSettings.Current.RestfulHost = ""
     End Sub
 
     Private Sub InitializeSettingStep()

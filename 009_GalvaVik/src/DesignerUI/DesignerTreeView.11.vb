@@ -376,7 +376,7 @@ Namespace DesignerUI
 				' Web project types store a "../" path and other types store "~/". For example, a
 				' relative path of "Master Pages\Site.master" is stored as "~/Master
 				' Pages/Site.master".
-				If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.TheWeb Then
+				If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebSite Then
 					defaultMasterPage = "../" + BaseClasses.Utils.FileUtils.GetRelativePathFromFullPath(SharedUtils.GetApplicationDirectory(), master)
 				Else
 					defaultMasterPage = "~/" + BaseClasses.Utils.FileUtils.GetRelativePathFromFullPath(SharedUtils.GetApplicationDirectory(), master)
@@ -399,7 +399,7 @@ Namespace DesignerUI
 			If Not IsNothing(CurrentSelectedNode) Then
 				Dim master As String = CStr(CurrentSelectedNode.Tag)
 				Dim defaultMasterPage As String = ""
-				If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.TheWeb Then
+				If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebSite Then
 					defaultMasterPage = "../" + BaseClasses.Utils.FileUtils.GetRelativePathFromFullPath(SharedUtils.GetApplicationDirectory(), master)
 				Else
 					defaultMasterPage = "~/" + BaseClasses.Utils.FileUtils.GetRelativePathFromFullPath(SharedUtils.GetApplicationDirectory(), master)

@@ -342,7 +342,7 @@ Namespace DesignerUI
 
 				Dim dirname As String = parentNode.Tag
 
-				If IO.Directory.Exists(dirname) Then
+				If System.IO.Directory.Exists(dirname) Then
 
 					'populate the subfolders first
 					Dim subfolders() As String = System.IO.Directory.GetDirectories(dirname)
@@ -517,7 +517,7 @@ Namespace DesignerUI
 
 				Dim dirname As String = parentNode.Tag
 
-				If IO.Directory.Exists(dirname) Then
+				If System.IO.Directory.Exists(dirname) Then
 
 					'populate the subfolders first
 					Dim subfolders() As String = System.IO.Directory.GetDirectories(dirname)
