@@ -263,6 +263,47 @@ Namespace DesignerUI
     Partial Friend Class ApplicationExplorer
         Inherits ComponentFactory.Krypton.Navigator.KryptonNavigator
 
+        ''' <summary>
+        ''' These members have no explicit values, so they are numbered from 0 in declaration order.
+        ''' Inserting, removing or reordering one shifts the value of every member after it.
+        ''' </summary>
+        Friend Enum TreeImage
+            myapp_gif
+            html_gif
+            database_gif
+            application_gif
+            documentation_gif
+            folder_gif
+            folder_aspx_gif
+            folder_vb_gif
+            folder_cs_gif
+            folder_sql_gif
+            mydoc_gif
+            aspx_gif
+            aspx_vb_gif
+            aspx_start_gif
+            sp_top_mp_gif
+            ascx_gif
+            ascx_vb_gif
+            vb_gif
+            cs_gif
+            sql_gif
+            image_gif
+            config_gif
+            css_gif
+            blank_gif
+            table_normal_gif
+            table_unlinked_gif
+            view_normal_gif
+            view_unlinked_gif
+            queries_gif
+            report_gif
+            word_gif
+            sitemap_gif
+            master_gif
+            databaseField_gif
+        End Enum
+
         Partial Private Class TreeItem
             Implements IComparable
             Friend Key As String
