@@ -11,6 +11,8 @@ Imports GalvaVik.Designer.ImlParser
 Imports GalvaVik.Designer.Cdf.Constants
 Imports BaseClasses.Utils
 Imports BaseClasses.Data
+Imports XmlTableDefinition = GalvaVik.Designer.SchemaManagement.XmlTableDefinition
+Imports ForeignKey = GalvaVik.Designer.SchemaManagement.ForeignKey
 Imports BaseClasses.Properties
 Imports BaseClasses.Data.SqlProvider
 Imports System.Management
@@ -249,14 +251,14 @@ Partial Friend Class AppWizardUtils
                 CreateAppDirectory(appDir, appShortName)
                 SessionState.Item("AppDirectory") = appDir
 
-                Dim appInfoFilePath As String = CreateOrUpdateAppInfoFile(isEditMode, appShortName, appNameSpace, _
+                CreateOrUpdateAppInfoFile(isEditMode, appShortName, appNameSpace, _
                                                         applicationType, appDir, appVirtualDir, appTheme, spType, aiSettings)
 
                 SessionState.Item("AppShortName") = appShortName
                 SessionState.Item("AppVirtualDirectory") = appVirtualDir
                 SessionState.Item("AppNamespace") = appNameSpace
                 Dim applicationProjType As SharedUtils.ApplicationProjectType = SharedUtils.GetAppTypeNum(applicationType)
-                Dim appSharePointType As SharedUtils.SharePointType = SharedUtils.SharePointType.Default
+                Dim appSharePointType As SharedUtils.SharePointType = SharedUtils.SharePointType.SP2007
                 If Not String.IsNullOrEmpty(spType) Then
                     appSharePointType = SharedUtils.GetSPTypeNum(spType)
                 End If
@@ -297,7 +299,7 @@ afterSettingTheme:
 
                 ' aiSettings must be non-null when creating, because it is dereferenced here
                 ' although the parameter is optional.
-                config.SetAppSetting(ApplicationSettings.ConfigurationKey.EncryptURL, CStr(aiSettings.GetOptionString(DesignerSettings.OptionEncryptURL, DesignerSettings.SectionGeneralAppOptions + "/Security")))
+                config.SetAppSetting(ApplicationSettings.ConfigurationKey.URLParametersEncrypted, CStr(aiSettings.GetOptionString(DesignerSettings.OptionEncryptURL, DesignerSettings.SectionGeneralAppOptions + "/Security")))
                 config.Save(False)
                 ' Copy the reusable components
                 CopyAndBindCommonComponents()
@@ -308,7 +310,7 @@ afterSettingTheme:
                 ' from session.
                 SessionState.Item("AppVirtualDirectory") = appVirtualDir
 
-                Dim appInfoFilePath As String = CreateOrUpdateAppInfoFile( _
+                CreateOrUpdateAppInfoFile( _
                     isEditMode, appShortName, appNameSpace, _
                     applicationType, appDir, appVirtualDir, appTheme, spType, aiSettings)
 
@@ -323,7 +325,7 @@ afterSettingTheme:
                 ' or color. One missing file skips the whole change.
                 Dim appStylesExist As Boolean = True
                 For Each themeOrColor As String In appThemeList
-                    Dim baseStylesFilePath As String = Path.Combine(SharedUtils.GetApplicationCurrentStyleDirectory(themeOrColor), "BaseStyles.css")
+                    Dim baseStylesFilePath As String = Path.Combine(SharedUtils.GetApplicationCurrentStyleDirectory(themeOrColor, False), "BaseStyles.css")
                     If Not File.Exists(baseStylesFilePath) Then
                         appStylesExist = False
                         Exit For
@@ -470,8 +472,8 @@ afterSettingTheme:
 
     Private Shared Sub CopyAndBindCommonComponents()
         ' Both device sizes get their own button and pagination components.
-        CopyAndBindCommonComponentsForSize(DeviceSizeEnum.LARGER_DEVICE)
-        CopyAndBindCommonComponentsForSize(DeviceSizeEnum.SMALLER_DEVICE)
+        CopyAndBindCommonComponentsForSize(DeviceSizeEnum.Large)
+        CopyAndBindCommonComponentsForSize(DeviceSizeEnum.Small)
     End Sub
 
     Private Shared Sub CopyAndBindCommonComponentsForSize(ByVal deviceSize As DeviceSizeEnum)
@@ -480,13 +482,13 @@ afterSettingTheme:
         ' Only smaller devices get a suffix, so the two sizes use e.g. ThemeButton.html and
         ' ThemeButtonMobile.html.
         Select Case deviceSize
-            Case DeviceSizeEnum.SMALLER_DEVICE
+            Case DeviceSizeEnum.Small
                 deviceConst = "Mobile"
         End Select
         Dim destinationFullPath As String, buttonTemplateFile As String
         ' The theme is always read for LARGER_DEVICE, so both sizes take their templates from the
         ' same theme folder.
-        buttonTemplateFile = SharedUtils.GetDesignThemesPath(CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, DeviceSizeEnum.LARGER_DEVICE)) & "\" & "Shared", "ThemeButton" & deviceConst & ".html")
+        buttonTemplateFile = SharedUtils.GetDesignThemesPath(CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, DeviceSizeEnum.Large)) & "\" & "Shared", "ThemeButton" & deviceConst & ".html")
         Dim componentContainerLocation As String
         Dim componentName As String
         Dim componentFolderName As String
@@ -547,7 +549,7 @@ afterSettingTheme:
         End If
 
         'Add pagination here
-        Dim paginationTemplateFile As String = SharedUtils.GetDesignThemesPath(CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, DeviceSizeEnum.LARGER_DEVICE)) & "\" & "Shared", "Pagination" & deviceConst & ".html")
+        Dim paginationTemplateFile As String = SharedUtils.GetDesignThemesPath(CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, DeviceSizeEnum.Large)) & "\" & "Shared", "Pagination" & deviceConst & ".html")
         Dim paginationFilePath As String = SharedUtils.GetApplicationPath("Shared", "Pagination" & deviceConst & ".html", "")
 
         ' Runs even when the button template is missing.
@@ -605,7 +607,7 @@ afterSettingTheme:
     ''' exception.
     ''' </summary>
     Friend Shared Function ProcessTables(ByVal selectedTables As List(Of XmlTableDefinition), ByVal schemaMgr As SchemaManager, _
-                                    ByVal predefinedPageMgr As PredefinedPageManger, ByVal reportStatusProc As StatusMessage.ReportStatusCallBack) As Boolean
+                                    ByVal predefinedPageMgr As PredefinedPageManger, ByVal reportStatusProc As SchemaManagement.StatusMessage.ReportStatusCallBack) As Boolean
         Dim success As Boolean
         Try
             Dim connections As New DatabaseConnectionList()
@@ -661,7 +663,7 @@ afterSettingTheme:
             ' Only table definitions are generated here, no pages.
             schemaMgr.GenerateUI = False
             Dim result As Boolean = schemaMgr.PerformChanges(New ArrayList(tablesToMan.Values))
-            reportStatusProc.Invoke(New StatusMessage("Table definition creation is complete.", StatusMessage.MessageType.Information))
+            reportStatusProc.Invoke(New SchemaManagement.StatusMessage("Table definition creation is complete.", SchemaManagement.StatusMessage.MessageType.Information))
             success = result
         Catch ex As Exception
             ' Any failure, including in PerformChanges, yields False, and no completion message is

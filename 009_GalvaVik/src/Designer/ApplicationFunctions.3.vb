@@ -18,7 +18,7 @@ Namespace Designer
         ''' named Shop matches "Shop.fr-FR.resx".
         ''' </summary>
         Friend Shared Function GetResxFileInfos() As System.IO.FileInfo()
-            Dim appPath As String = GetApplicationPath("Bin")
+            Dim appPath As String = GetApplicationPath("Bin", "")
             Dim strPattern As String = GetApplicationName() & ".*.resx"
             Dim dirInfoApp As DirectoryInfo = New DirectoryInfo(appPath)
             Dim arrayFileInfo As FileInfo() = BaseClasses.Utils.FileUtils.FindFiles(dirInfoApp, strPattern, False)
@@ -158,10 +158,10 @@ Namespace Designer
         End Function
 
         Private Shared Function FirstPageOrComponentToBuild(ByVal cdfPath As String) As String
-            Dim cdf As GalvaVik.Designer.Cdf.ComponentDefinition = ComponentDefinitionCache.GetComponentDefinition(cdfPath)
+            Dim cdf As GalvaVik.Designer.Cdf.ComponentDefinition = CodeGenerator.ComponentDefinitionCache.GetComponentDefinition(cdfPath)
             ' These shared fields are overwritten for each page and read by the path helpers
             ' below. They must be set before FirstPanelFileToBuild runs.
-            _generatePath = GetApplicationPath(cdf.GetSelfAttribute("GenerateDirectory", Nothing))
+            _generatePath = GetApplicationPath(cdf.GetSelfAttribute("GenerateDirectory", Nothing), "")
             _getPanelName = cdf.GetSelfAttribute("Name", Nothing)
 
             _generateDirectory = cdf.GetSelfAttribute("GenerateDirectory", Nothing)
@@ -223,12 +223,12 @@ Namespace Designer
             ' ASP.NET 1.1 builds the path from _generatePath. Versions 2.0 to 4.0 use the raw
             ' GenerateDirectory, placed under App_Code\ for Web Site projects.
             Select Case aspVersion
-                Case DesignerSettings.WhichFrameworkVersion.ASPNET11
+                Case DesignerSettings.WhichFrameworkVersion.v1_1
                     localCpPath = GetApplicationPath(_generatePath, GetCodeBehindControlsFileName())
-                Case DesignerSettings.WhichFrameworkVersion.ASPNET20, _
-                     DesignerSettings.WhichFrameworkVersion.ASPNET30, _
-                     DesignerSettings.WhichFrameworkVersion.ASPNET35, _
-                     DesignerSettings.WhichFrameworkVersion.ASPNET40
+                Case DesignerSettings.WhichFrameworkVersion.v2_0, _
+                     DesignerSettings.WhichFrameworkVersion.v3_5, _
+                     DesignerSettings.WhichFrameworkVersion.v3_5, _
+                     DesignerSettings.WhichFrameworkVersion.v4_0
                     Dim strAppType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "")
                     Dim applicationProjectType As GalvaVik.Designer.SharedUtils.ApplicationProjectType = SharedUtils.GetAppTypeNum(strAppType)
                     Dim subPath As String = ""
@@ -258,16 +258,16 @@ Namespace Designer
         'VB only.
         Private Shared Function GetCodeBehindControlsFileName() As String
             ' For example, a panel named Orders gives "Orders.Controls.<code extension>".
-            Return _getPanelName & ".Controls." & GetCodeFileExtension(_AppCodeLanguage)
+            Return _getPanelName & ".Controls." & CommonUtils.GetCodeFileExtension(_AppCodeLanguage)
         End Function
 
         Friend Shared Function IsCultureAvailable(ByVal cultureName As String, ByVal framework As DesignerSettings.WhichFrameworkVersion) As Boolean
             ' For ASP.NET 2.0 through 4.0 every culture is accepted without looking at the name.
             ' Only other framework values reach the list below.
-            If framework.Equals(DesignerSettings.WhichFrameworkVersion.ASPNET40) OrElse _
-                framework.Equals(DesignerSettings.WhichFrameworkVersion.ASPNET35) OrElse _
-              framework.Equals(DesignerSettings.WhichFrameworkVersion.ASPNET30) OrElse _
-              framework.Equals(DesignerSettings.WhichFrameworkVersion.ASPNET20) Then
+            If framework.Equals(DesignerSettings.WhichFrameworkVersion.v4_0) OrElse _
+                framework.Equals(DesignerSettings.WhichFrameworkVersion.v3_5) OrElse _
+              framework.Equals(DesignerSettings.WhichFrameworkVersion.v3_5) OrElse _
+              framework.Equals(DesignerSettings.WhichFrameworkVersion.v2_0) Then
                 'these cultures were added in .net framework 3.5 service packk 1
                 'we will check if it is still available in .net 4.0
                 Return True
@@ -311,14 +311,14 @@ Namespace Designer
             'Update the Sessionstate with the new cultureinfo for the designer
             'Update the webconfig with the new cultureinfo for the generated web app
 
-            Dim rObjCulture As ResourceObj = New ResourceObj(appCulture)
+            Dim rObjCulture As ResourceObj = New ResourceObj(appCulture, False)
             ' Both culture names are checked before anything is written. An invalid name throws
             ' and leaves the session and web.config untouched.
             If IsNothing(rObjCulture.Culture) Then
                 Throw New Exception(appCulture & " is not a valid Culture")
             End If
 
-            Dim rObjUICulture As ResourceObj = New ResourceObj(appUICulture)
+            Dim rObjUICulture As ResourceObj = New ResourceObj(appUICulture, False)
             If IsNothing(rObjUICulture.Culture) Then
                 Throw New Exception(appUICulture & " is not a valid Culture")
             End If
@@ -352,7 +352,7 @@ Namespace Designer
         ''' returned.
         ''' </summary>
         Friend Shared Function GetSourceXML(ByVal tablename As String, ByRef definition As XmlTableDefinition, ByRef version As String) As Boolean
-            Dim tabledef As XmlTableDefinition = GetTableData(tablename)
+            Dim tabledef As XmlTableDefinition = GetTableData(tablename, False)
             If IsNothing(tabledef) Then
                 definition = Nothing
                 version = ""
@@ -365,7 +365,7 @@ Namespace Designer
         End Function
 
         Friend Shared Function GetSourceXMLFromDisk(ByVal tablename As String, ByRef definition As String) As Boolean
-            Dim xmlString As String = CommonUtils.ReadTextFile(GetDataAccessPath("", TableNamingManager.GetTbfFileName(tablename)))
+            Dim xmlString As String = CommonUtils.ReadTextFile(CommonUtils.GetDataAccessPath("", TableNamingManager.GetTbfFileName(tablename)))
 
             ' A file holding only whitespace is treated as missing.
             If xmlString.Trim.Length < 1 Then
@@ -381,7 +381,7 @@ Namespace Designer
             ' Only a table already linked under a non-empty connection name is read from its
             ' stored definition. Everything else is read from the live schema.
             If connectionName <> "" AndAlso DesignerUI.TableProperties.TabUtils.IsTableAlreadyLinked(tableName, connectionName) Then
-                Return GetTableData(tableName)
+                Return GetTableData(tableName, False)
             Else
                 Return SchemaManager.GetTableSchema(tableName, connectionName, Nothing, skipExtendedSchemaScanning)
             End If
@@ -392,7 +392,7 @@ Namespace Designer
             ' non-linked path checks for Nothing.
             If connection.ConnectionName <> "" AndAlso _
                 DesignerUI.TableProperties.TabUtils.IsTableAlreadyLinked(tableName, connection.ConnectionName) Then
-                Return GetTableData(tableName)
+                Return GetTableData(tableName, False)
             Else
                 Return GetTableDefinitionForNonLinkedTable(tableName, connection, skipExtendedSchemaScanning)
             End If
@@ -415,8 +415,8 @@ Namespace Designer
         ''' </summary>
         Friend Shared Sub SaveTableDefinition(ByVal definition As XmlTableDefinition)
             Try
-                Dim filepath As String = GetDataAccessPath("", TableNamingManager.GetTbfFileName(definition.TableName))
-                definition.SaveXML()
+                Dim filepath As String = CommonUtils.GetDataAccessPath("", TableNamingManager.GetTbfFileName(definition.TableName))
+                definition.SaveXML(filepath)
             Catch
             End Try
         End Sub
@@ -425,7 +425,7 @@ Namespace Designer
             Dim success As Boolean = True
             Try
                 ' An exception is reported as False, just like a failed save.
-                success = definition.SaveXML()
+                success = definition.SaveXML(definition.FilePath)
             Catch
                 success = False
             End Try
@@ -452,7 +452,7 @@ Namespace Designer
         Friend Shared Sub UpdateMenuForSetLanguagePage(ByVal appPath As String)
             Dim setLPCdfPath As String = appPath & "\Language\SetLanguagePage.xml"
             Dim isMenuPresent As Boolean = False
-            Dim strMenuStyle As String = DesignerUI.PageBuilder.PageUtils.GetMenuStyle()
+            Dim strMenuStyle As String = DesignerUI.PageBuilder.PageUtils.GetMenuStyle(Cdf.Constants.DeviceSizeEnum.Large)
 
             ' The comparison ignores case. Only a vertical menu style selects MenuV, and any other
             ' style swaps back to Menu.

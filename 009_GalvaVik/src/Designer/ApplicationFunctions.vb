@@ -76,7 +76,7 @@ Partial Class ApplicationFunctions
     Friend Shared Function OpenApplicationByDirectory(ByVal appPath As String, ByVal backupDir As String, ByVal newApp As Boolean) As Boolean
         Dim sCulture As String
         Dim sUICulture As String
-        Dim currentCulture As BaseClasses.Configuration.WebConfigSettings
+        Dim currentCulture As WebConfigSettings
         Dim appName As String
         Dim bManipulatedWebConfig As Boolean = False
 
@@ -278,7 +278,7 @@ Partial Class ApplicationFunctions
         ' or "None" refuses the open.
         If LicenseManager.IsTrial Then
             If Not LicenseFeatures.IsFreeUsingSampleDB Then
-                Dim appSetting As AppSettingsItem = currentCulture.GetAppSetting(ApplicationSettings.ConfigurationKey.AUTHENTICATE)
+                Dim appSetting As AppSettingsItem = currentCulture.GetAppSetting(ApplicationSettings.ConfigurationKey.AuthenticationType)
                 If Not appSetting Is Nothing AndAlso Not appSetting.Value.Trim = "" AndAlso Not appSetting.Value = "None" Then
                     Dim msg As String = "Application security is not available in Trial Edition."
                     Throw New Exception(msg)
@@ -390,7 +390,7 @@ Partial Class ApplicationFunctions
         Dim choices() As String
         Dim themeName As String
 
-        choices = SharedUtils.GetAvailableThemeNames(False, SharedUtils.themeFamilyStyle.Both)
+        choices = SharedUtils.GetAvailableThemeNames(False, SharedUtils.themeFamilyStyle.All)
         themeName = AppInfoSettings.Current.GetOptionString("Theme")
 
         ' SameString reads this shared field because Array.Exists passes only the element. The
@@ -398,12 +398,12 @@ Partial Class ApplicationFunctions
         _findString = themeName
         If Not Array.Exists(choices, AddressOf SameString) AndAlso themeName <> "K2" Then
             StatusMessage.Show(
-                StatusMessage.MessageLevel.Failure,
+                StatusMessage.MessageLevel.InternalError,
                 "The application located in " &
                 appPath &
                 " could not be opened.  It uses a page style called " &
                 """" & themeName & """" &
-                " which does not exist in " & SharedUtils.GetDesignThemesPath &
+                " which does not exist in " & SharedUtils.GetDesignThemesPath("", "") &
                 ".  If this is a custom page style you will need to migrate the page style files to this version of GalvaVik Designer.",
                 StatusMessage.MessagePriority.High)
             ' A missing page style closes the application, so no half-opened state remains, and
@@ -427,7 +427,7 @@ Partial Class ApplicationFunctions
                 DesignerSettings.Current.LastOpenApplication = appPath
             End If
         Catch ex As Exception
-            CommonUtils.LogException(ex, "Error while updating last opened application setting")
+            CommonUtils.LogException(ex, "Error while updating last opened application setting", "OpenApplicationSetup")
         End Try
 
         ' update conn if user has changed the web config connection strings.
@@ -435,7 +435,7 @@ Partial Class ApplicationFunctions
 
         ' The bin folder is created if absent. Errors here are ignored.
         Try
-            Dim binDir As String = SharedUtils.GetApplicationPath("bin")
+            Dim binDir As String = SharedUtils.GetApplicationPath("bin", "")
             If Not Directory.Exists(binDir) Then
                 Directory.CreateDirectory(binDir)
             End If
@@ -558,7 +558,7 @@ Partial Class ApplicationFunctions
         ' style locations.
         Dim systemStyleSheet As String = _
             System.IO.Path.Combine( _
-            SharedUtils.GetApplicationCurrentStyleDirectory(AppInfoSettings.Current.GetOptionString("Theme")), "BaseStyles.css")
+            SharedUtils.GetApplicationCurrentStyleDirectory(AppInfoSettings.Current.GetOptionString("Theme"), False), "BaseStyles.css")
         If Not IsNothing(styleContent) AndAlso styleContent <> "" AndAlso System.IO.File.Exists(systemStyleSheet) Then
 
             Dim block As String = CommonUtils.ReadTextFile(systemStyleSheet)
@@ -585,7 +585,7 @@ Partial Class ApplicationFunctions
 
         Dim systemStyleSheet As String = _
             System.IO.Path.Combine( _
-            SharedUtils.GetApplicationCurrentStyleDirectory(themename), "BaseStyles.css")
+            SharedUtils.GetApplicationCurrentStyleDirectory(themename, False), "BaseStyles.css")
         If Not IsNothing(styleContent) AndAlso styleContent <> "" AndAlso System.IO.File.Exists(systemStyleSheet) Then
 
             Dim block As String = CommonUtils.ReadTextFile(systemStyleSheet)
@@ -611,7 +611,7 @@ Partial Class ApplicationFunctions
         Dim isInterfaceFileFlag As Boolean = False
 
         If isEntireFilePath Then
-            imlFileName = IO.Path.GetFileName(interfaceFile)
+            imlFileName = System.IO.Path.GetFileName(interfaceFile)
         Else
             imlFileName = interfaceFile
         End If
@@ -659,7 +659,7 @@ Partial Class ApplicationFunctions
     Friend Shared Function IsReservedApplicationFile(ByVal filePath As String) As Boolean
 
         Dim appType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType
-        If (appType = SharedUtils.ApplicationProjectType.DesignerSharePoint) Then
+        If (appType = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint) Then
             Dim appDirectory As String = SharedUtils.GetApplicationDirectory() + "\"
             Dim ica As String = filePath.Replace(appDirectory, "\")
             If (ica.ToLowerInvariant() = "\" + "DefaultSP.aspx".ToLowerInvariant() OrElse

@@ -46,8 +46,8 @@ Friend Class ConvertApplications
 
         ' Check the project type and exit if not SharePoint 2007
         Dim ProjectType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType()
-        If ProjectType <> SharedUtils.ApplicationProjectType.SharePointApplicationProject Then Exit Sub
-        If AppInfoSettings.Current.GetSPType() <> SharedUtils.SharePointType.SharePoint2007 Then Exit Sub
+        If ProjectType <> SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then Exit Sub
+        If AppInfoSettings.Current.GetSPType() <> SharedUtils.SharePointType.SP2007 Then Exit Sub
 
         ' Get the code file extension (either "CS" or "VB")
         Dim CodeFileExtension As String = "." & ApplicationFunctions.GetApplicationCodeExtension()
@@ -56,10 +56,10 @@ Friend Class ConvertApplications
         Dim SolutionRoot As String = SharedUtils.GetApplicationDirectory()
 
         ' Mark the app as 2010
-        Dim SPTypeName As String = SharedUtils.GetSPTypeString(SharedUtils.SharePointType.SharePoint2010)
+        Dim SPTypeName As String = SharedUtils.GetSPTypeString(SharedUtils.SharePointType.SP2010)
         ' Set before UpdateFilesFromSP2007ToSP2010, whose CopyMissingProjectFiles call has to
         ' follow the type change.
-        AppInfoSettings.Current.SetOptionValue("SharePointType", SPTypeName, Nothing, Cdf.Constants.DeviceSizeEnum.Whole)
+        AppInfoSettings.Current.SetOptionValue("SharePointType", SPTypeName, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 
         ' Get the path to the Templates\Inherited2010\Master Pages folder
         Dim MasterPagesTemplateFolder As String = SharedUtils.GetDesignThemesPath("Inherited2010", "Master Pages")
@@ -99,7 +99,7 @@ Friend Class ConvertApplications
 
         ' Check the project type and exit if not web
         Dim ProjectType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType()
-        If ProjectType <> SharedUtils.ApplicationProjectType.WebApplicationProject Then Exit Sub
+        If ProjectType <> SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then Exit Sub
 
         ' Get the code file extension (either "CS" or "VB")
         Dim CodeFileExtension As String = "." & ApplicationFunctions.GetApplicationCodeExtension()
@@ -107,8 +107,8 @@ Friend Class ConvertApplications
         ' Get the folder where the project files belong in
         Dim SolutionRoot As String = SharedUtils.GetApplicationDirectory()
 
-        Dim SPTypeName As String = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.SharePointApplicationProject)
-        AppInfoSettings.Current.SetOptionValue("ApplicationType", SPTypeName, Nothing, Cdf.Constants.DeviceSizeEnum.Whole)
+        Dim SPTypeName As String = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.WebApplicationForSharePoint)
+        AppInfoSettings.Current.SetOptionValue("ApplicationType", SPTypeName, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 
         ' Get the path to the Templates\Inherited\Master Pages folder
         Dim MasterPagesTemplateFolder As String = SharedUtils.GetDesignThemesPath("Inherited", "Master Pages")
@@ -145,7 +145,7 @@ Friend Class ConvertApplications
         Dim ApplicationName As String = ApplicationFunctions.GetApplicationName()
         'Check the project type and exit if not a web site
         Dim ProjectType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType()
-        If ProjectType <> SharedUtils.ApplicationProjectType.WebSiteProject Then Exit Sub
+        If ProjectType <> SharedUtils.ApplicationProjectType.WebSite Then Exit Sub
         Dim CodeFileExtension As String = String.Concat(".", ApplicationFunctions.GetApplicationCodeExtension())
         Dim SolutionRoot As String = SharedUtils.GetApplicationDirectory()
         Dim CodeDir As String = Path.Combine(SolutionRoot, "App_Code")
@@ -177,11 +177,11 @@ Friend Class ConvertApplications
         End If
 
         ' Check if we need to generate the wire-up EF class
-        Dim bGenerateEntityFramework As Boolean = CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Whole))
+        Dim bGenerateEntityFramework As Boolean = CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
 
-        Dim AppTypeName As String = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.WebApplicationProject)
+        Dim AppTypeName As String = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.WebApplicationForDotNet)
         ' Set before any file moves; SaveAppSettings is called only at the end of this method.
-        AppInfoSettings.Current.SetOptionValue("ApplicationType", AppTypeName, Nothing, Cdf.Constants.DeviceSizeEnum.Whole)
+        AppInfoSettings.Current.SetOptionValue("ApplicationType", AppTypeName, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 
         ' delete the solution file from the solution directory
         Dim solutionfilepathPrev As String = Path.Combine(SolutionRoot, ApplicationName & ".sln")
@@ -194,10 +194,10 @@ Friend Class ConvertApplications
         DeletSelectedProjectFiles(SolutionRoot)
         ' Runs after the deletions and the type change above, once for the whole-size device and
         ' again for mobile when the tree has mobile pages.
-        ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Whole)
+        ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Large)
 
         If DesignerTreeView.HasMobile() Then
-            ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Mobile)
+            ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Small)
         End If
 
         'set up solutionfile and project file object
@@ -544,10 +544,10 @@ Friend Class ConvertApplications
 
 
         ' Need to do this after changing the AppType
-        ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Whole)
+        ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Large)
 
         If DesignerTreeView.HasMobile() Then
-            ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Mobile)
+            ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Small)
         End If
 
         'set up solutionfile and project file object
@@ -566,7 +566,7 @@ Friend Class ConvertApplications
         Dim excludeFileList As String() = New String() {"DynamicLibrary.vb", "EntityUtils.vb", "IEntityExtended.vb"}
         Dim excludeFileTable As List(Of String) = Nothing
         ' Only exclude the Entity Framework support files if Entity Framework generation is off.
-        Dim bGenerateEntityFramework As Boolean = CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Whole))
+        Dim bGenerateEntityFramework As Boolean = CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
         If (bGenerateEntityFramework = False) Then
             excludeFileTable = New List(Of String)(excludeFileList)
         End If
@@ -611,10 +611,10 @@ Friend Class ConvertApplications
         DeletSelectedProjectFiles(appFolder)
         DeleteSPSpecificFiles(appFolder)
 
-        ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Whole)
+        ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Large)
 
         If DesignerTreeView.HasMobile() Then
-            ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Mobile)
+            ProjectUtils.CopyMissingProjectFiles(Cdf.Constants.DeviceSizeEnum.Small)
         End If
 
         'set up solutionfile and project file object
@@ -631,7 +631,7 @@ Friend Class ConvertApplications
         Dim excludeFileList As String() = New String() {"DynamicLibrary.vb", "EntityUtils.vb", "IEntityExtended.vb"}
         Dim excludeFileTable As List(Of String) = Nothing
         ' Only exclude the Entity Framework support files if Entity Framework generation is off.
-        Dim bGenerateEntityFramework As Boolean = CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Whole))
+        Dim bGenerateEntityFramework As Boolean = CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
         If (bGenerateEntityFramework = False) Then
             excludeFileTable = New List(Of String)(excludeFileList)
         End If
@@ -928,17 +928,17 @@ Friend Class ConvertApplications
                         ' Check if the page requires a master page.
                         ' If this is a top level page then set a default master page if want to use one
 
-                        If DeviceSize = Cdf.Constants.DeviceSizeEnum.Mobile Then
+                        If DeviceSize = Cdf.Constants.DeviceSizeEnum.Small Then
                             ' A mobile page only gets the default top-level master when it has
                             ' none, and its layout is not rewritten. With an existing
                             ' TopMasterLayout or an empty option, nothing changes.
-                            Dim DefaultTopLevelMobileMasterPage As String = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPageMobile", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Whole)
+                            Dim DefaultTopLevelMobileMasterPage As String = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPageMobile", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
                             If (Not cdefLocal.IsSelfAttributeExisting("TopMasterLayout")) AndAlso DefaultTopLevelMobileMasterPage <> "" Then
                                 cdefLocal.CreateOrUpdateSelfAttribute("TopMasterLayout", DefaultTopLevelMobileMasterPage)
                                 Exit Sub
                             End If
                         Else
-                            Dim DefaultTopLevelMasterPage As String = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPage", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Whole)
+                            Dim DefaultTopLevelMasterPage As String = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPage", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
                             If (Not cdefLocal.IsSelfAttributeExisting("TopMasterLayout")) AndAlso DefaultTopLevelMasterPage <> "" Then
                                 ' Unlike in the mobile branch, whole-size pages go on to have
                                 ' their layout cells rewritten.
@@ -952,9 +952,9 @@ Friend Class ConvertApplications
                             If layout Is Nothing Then Exit Sub
 
                             ' initialize each layout object
-                            For Each datalayoutObject As Cdf.DataLayout In layout.Layout
+                            For Each datalayoutObject As DataLayout In layout.Layout
 
-                                If datalayoutObject.Type = Cdf.LayoutType.Prolog Then
+                                If datalayoutObject.Type = LayoutType.Prolog Then
                                     ' make the shared folder paths in the prolog relative
                                     If datalayoutObject.Prolog IsNot Nothing Then
                                         ' E.g. ~/Shared/Styles.js becomes ../Shared/Styles.js.
@@ -1164,11 +1164,11 @@ Friend Class ConvertApplications
 
                                             Dim plId As String = "PlaceHolderMain"
                                             'check if this entry is found in template (it hopefully will be)
-                                            Dim sid As String = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderMain", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Whole)
+                                            Dim sid As String = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderMain", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
                                             ' The configured placeholder ID replaces the
                                             ' PlaceHolderMain default only when it is not blank.
                                             If Not IsNothing(sid) AndAlso sid.Trim() <> "" Then
-                                                plId = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderMain", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Whole)
+                                                plId = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderMain", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
                                             End If
 
                                             Dim ajaxscriptmgr As String = ""
@@ -1190,17 +1190,17 @@ Friend Class ConvertApplications
                                             ' 2010 upgrade later removes the tag from
                                             ' SharePointNested masters when AddScriptManager is
                                             ' off.
-                                            If Not addScriptManager AndAlso AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SharePoint2010 Then
+                                            If Not addScriptManager AndAlso AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SP2010 Then
                                                 ajaxscriptmgr = ""
                                             End If
 
                                             Dim plId_Title As String = "PlaceHolderPageTitle"
-                                            sid = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderPageTitle", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Whole)
+                                            sid = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderPageTitle", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
                                             If Not IsNothing(sid) AndAlso sid.Trim() <> "" Then
-                                                plId_Title = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderPageTitle", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Whole)
+                                                plId_Title = AppInfoSettings.Current.GetOptionString("ContentPlaceHolderId_PlaceHolderPageTitle", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
                                             End If
 
-                                            templatelayoutxml = templatelayoutxml.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", Cdf.Constants.DeviceSizeEnum.Whole)).Replace("{IE_Compatibility}", ApplicationFunctions.GetIECompatibilityString())
+                                            templatelayoutxml = templatelayoutxml.Replace("{ProjectTemplate}", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)).Replace("{IE_Compatibility}", ApplicationFunctions.GetIECompatibilityString())
                                             templatelayoutxml = templatelayoutxml.Replace(targetID, plId).Replace(targetID_Title, plId_Title)
                                             templatelayoutxml = templatelayoutxml.Replace(targetID_ScriptMgr, ajaxscriptmgr)
                                             ' The mobile script placeholder is cleared for these
@@ -1223,10 +1223,10 @@ Friend Class ConvertApplications
                                                 ' layout must have a prolog section, or the
                                                 ' exception is caught at the end and nothing is
                                                 ' written.
-                                                Dim templatedatalayout As Cdf.DataLayout = templatelayout.GetLayoutByType(Cdf.LayoutType.Prolog)
+                                                Dim templatedatalayout As DataLayout = templatelayout.GetLayoutByType(LayoutType.Prolog)
                                                 If Not templatedatalayout Is Nothing Then
-                                                    layout.GetLayoutByType(Cdf.LayoutType.Prolog).Prolog.Value = templatedatalayout.Prolog.Value
-                                                    layout.GetLayoutByType(Cdf.LayoutType.Prolog).Epilog.Value = templatedatalayout.Epilog.Value
+                                                    layout.GetLayoutByType(LayoutType.Prolog).Prolog.Value = templatedatalayout.Prolog.Value
+                                                    layout.GetLayoutByType(LayoutType.Prolog).Epilog.Value = templatedatalayout.Epilog.Value
                                                 End If
                                             End If
                                         End If
@@ -1253,21 +1253,21 @@ Friend Class ConvertApplications
                                 If cdefLocal.IsSelfAttributeExisting("MenuType") AndAlso cdefLocal.GetSelfAttribute("MenuType", Nothing) = "MultiLevelMenu" Then
                                     Dim menuOrientation As String = cdefLocal.GetSelfAttribute("MenuOrientation", Nothing)
                                     If menuOrientation = "Horizontal" Then
-                                        For Each datalayout As Cdf.DataLayout In layout.Layout
+                                        For Each datalayout As DataLayout In layout.Layout
                                             Dim hasmenus As Boolean = False
                                             ' Holds a single row index, so only the last spacer
                                             ' row found is removed. Row 0 is never removed.
                                             Dim DeletedRowAbove As Integer = -1
                                             Dim CurrentRow As Integer = -1
 
-                                            For Each rowObject As Cdf.RowControl In datalayout.Row
+                                            For Each rowObject As RowControl In datalayout.Row
                                                 CurrentRow += 1
 
                                                 Dim columnsToRemoveInThisRow As New List(Of Integer)
                                                 Dim CurrentCol As Integer = -1
                                                 Dim MenuColumnToRemove As Integer = -1
 
-                                                For Each colObject As Cdf.ColumnControl In rowObject.Cell
+                                                For Each colObject As ColumnControl In rowObject.Cell
                                                     CurrentCol += 1
 
                                                     ' A right-edge cell is removed only when it directly
@@ -1358,19 +1358,19 @@ Friend Class ConvertApplications
                                         Next
 
                                     ElseIf menuOrientation = "Vertical" Then
-                                        For Each datalayout As Cdf.DataLayout In layout.Layout
+                                        For Each datalayout As DataLayout In layout.Layout
                                             Dim hasmenus As Boolean = False
                                             ' Despite its name, this list holds row indices: any
                                             ' row with an MLMmve edge cell is removed whole.
                                             Dim columnsToRemoveList As New List(Of Integer)
                                             Dim currentRow As Integer = -1
-                                            For Each rowObject As Cdf.RowControl In datalayout.Row
+                                            For Each rowObject As RowControl In datalayout.Row
                                                 currentRow += 1
 
-                                                For Each colObject As Cdf.ColumnControl In rowObject.Cell
+                                                For Each colObject As ColumnControl In rowObject.Cell
                                                     ' Mobile menus keep their classes and rows; only the
                                                     ' menu tag itself is processed.
-                                                    If DeviceSize <> Cdf.Constants.DeviceSizeEnum.Mobile Then
+                                                    If DeviceSize <> Cdf.Constants.DeviceSizeEnum.Small Then
                                                         Select Case colObject.GetAttributeValue("class")
                                                             Case "MLMmenuVAlign"
                                                                 'remove cell level align
@@ -1398,7 +1398,7 @@ Friend Class ConvertApplications
                                                         End If
 
                                                         colObject.Value = aspxDocument.ToString()
-                                                        If DeviceSize <> Cdf.Constants.DeviceSizeEnum.Mobile Then
+                                                        If DeviceSize <> Cdf.Constants.DeviceSizeEnum.Small Then
                                                             colObject.AddAttribute("class", "ms-topnavContainer")
                                                         End If
                                                         hasmenus = True
@@ -1406,7 +1406,7 @@ Friend Class ConvertApplications
                                                 Next
                                             Next
 
-                                            If DeviceSize <> Cdf.Constants.DeviceSizeEnum.Mobile Then
+                                            If DeviceSize <> Cdf.Constants.DeviceSizeEnum.Small Then
                                                 If hasmenus Then
                                                     datalayout.AddAttribute("class", "LANRODEXMenu")
                                                 End If
@@ -1425,16 +1425,16 @@ Friend Class ConvertApplications
                                         Next
                                     End If
                                 ElseIf cdefLocal.IsSelfAttributeExisting("MenuType") AndAlso cdefLocal.GetSelfAttribute("MenuType", Nothing) = "Menu" Then
-                                    For Each datalayout As Cdf.DataLayout In layout.Layout
+                                    For Each datalayout As DataLayout In layout.Layout
 
                                         'delete the left and right menu edge columns
                                         Dim menuRowsToRemoveList As New List(Of Integer)
                                         Dim menuRowPositionY As Integer = -1
-                                        For Each rowObject As Cdf.RowControl In datalayout.Row
+                                        For Each rowObject As RowControl In datalayout.Row
                                             menuRowPositionY += 1
                                             Dim menuColPositionX As Integer = -1
                                             Dim menuDefinedPosition As New List(Of Integer)
-                                            For Each colObject As Cdf.ColumnControl In rowObject.Cell
+                                            For Each colObject As ColumnControl In rowObject.Cell
                                                 menuColPositionX += 1
 
                                                 ' Edge cells are recognised by their image or the
@@ -1565,7 +1565,7 @@ Friend Class ConvertApplications
                         'Do not update mobile pages
                         Dim DeviceSize As Cdf.Constants.DeviceSizeEnum = PageUtils.GetMasterPageDeviceSize(xmlPath, True)
                         ' Mobile pages and mobile menus are not changed by this upgrade.
-                        If DeviceSize = Cdf.Constants.DeviceSizeEnum.Mobile Then
+                        If DeviceSize = Cdf.Constants.DeviceSizeEnum.Small Then
                             Exit Sub
                         End If
 
@@ -1583,7 +1583,7 @@ Friend Class ConvertApplications
                         If layout Is Nothing Then Exit Sub
 
                         ' initialize each layout object
-                        For Each datalayoutObject As Cdf.DataLayout In layout.Layout
+                        For Each datalayoutObject As DataLayout In layout.Layout
                             For Each RowControl As RowControl In datalayoutObject.Row
                                 For Each ColCntrl As ColumnControl In RowControl.Cell
                                     ' remove specific attributes or change specific attributes
@@ -1658,7 +1658,7 @@ Friend Class ConvertApplications
                                 If Not layout Is Nothing Then
                                     ' The nested master must have a prolog section, or the
                                     ' exception is caught below and nothing is written.
-                                    Dim Prolog As String = layout.GetLayoutByType(Cdf.LayoutType.Prolog).Prolog.Value
+                                    Dim Prolog As String = layout.GetLayoutByType(LayoutType.Prolog).Prolog.Value
                                     Dim aspxParser As New Parser.ASPXParser
                                     aspxParser.Parse(Prolog)
 
@@ -1671,7 +1671,7 @@ Friend Class ConvertApplications
 
                                     ' Written only when a script manager tag was removed.
                                     If MenuChanged Then
-                                        layout.GetLayoutByType(Cdf.LayoutType.Prolog).Prolog.Value = aspxDocument.ToString()
+                                        layout.GetLayoutByType(LayoutType.Prolog).Prolog.Value = aspxDocument.ToString()
                                         LayoutDef = layout.GetXMLstring()
                                         cdefLocal.SetLayoutDefinition(LayoutDef, True)
                                         cdefLocal.PrintToFile(xmlPath)
@@ -1684,7 +1684,7 @@ Friend Class ConvertApplications
                     ElseIf cdefLocal.GetSelfAttribute("Type", Nothing) = "Menu" Then
                         'Do not update mobile menus
                         Dim DeviceSize As Cdf.Constants.DeviceSizeEnum = PageUtils.GetMasterPageDeviceSize(xmlPath, True)
-                        If DeviceSize = Cdf.Constants.DeviceSizeEnum.Mobile Then
+                        If DeviceSize = Cdf.Constants.DeviceSizeEnum.Small Then
                             Exit Sub
                         End If
 
@@ -1700,9 +1700,9 @@ Friend Class ConvertApplications
                                     Dim menuOrientation As String = cdefLocal.GetSelfAttribute("MenuOrientation", Nothing)
                                     If menuOrientation = "Horizontal" Then
                                         'conversion is needed for "Simple Horizontal Menu"
-                                        For Each datalayout As Cdf.DataLayout In layout.Layout
-                                            For Each rowObject As Cdf.RowControl In datalayout.Row
-                                                For Each colObject As Cdf.ColumnControl In rowObject.Cell
+                                        For Each datalayout As DataLayout In layout.Layout
+                                            For Each rowObject As RowControl In datalayout.Row
+                                                For Each colObject As ColumnControl In rowObject.Cell
                                                     'Look for "asp:Menu" and change the styles
                                                     If colObject.Value.ToLowerInvariant().Contains("asp:menu") Then
                                                         Dim aspxParser As Parser.ASPXParser
@@ -1729,10 +1729,10 @@ Friend Class ConvertApplications
                                         Next
                                     ElseIf menuOrientation = "Vertical" Then
                                         'conversion is needed for "Simple Vertical Menu"
-                                        For Each datalayout As Cdf.DataLayout In layout.Layout
+                                        For Each datalayout As DataLayout In layout.Layout
 
-                                            For Each rowObject As Cdf.RowControl In datalayout.Row
-                                                For Each colObject As Cdf.ColumnControl In rowObject.Cell
+                                            For Each rowObject As RowControl In datalayout.Row
+                                                For Each colObject As ColumnControl In rowObject.Cell
                                                     'Look for "asp:Menu" and change the styles
                                                     If colObject.Value.ToLowerInvariant().Contains("asp:menu") Then
                                                         'remove cell level align
@@ -1757,9 +1757,9 @@ Friend Class ConvertApplications
                                         Next
                                     End If
                                 ElseIf cdefLocal.IsSelfAttributeExisting("MenuType") AndAlso cdefLocal.GetSelfAttribute("MenuType", Nothing) = "Menu" Then
-                                    For Each datalayout As Cdf.DataLayout In layout.Layout
-                                        For Each rowObject As Cdf.RowControl In datalayout.Row
-                                            For Each colObject As Cdf.ColumnControl In rowObject.Cell
+                                    For Each datalayout As DataLayout In layout.Layout
+                                        For Each rowObject As RowControl In datalayout.Row
+                                            For Each colObject As ColumnControl In rowObject.Cell
                                                 'remove the menu container classes
                                                 Select Case colObject.GetAttributeValue("class")
                                                     ' These classes are cleared completely, not
@@ -1839,7 +1839,7 @@ Friend Class ConvertApplications
                 ' ~/_layouts/Sales/Images/Arrow.gif.
                 If NewBullet.ToLowerInvariant().Contains("MLMBullet1.gif".ToLowerInvariant()) Then
                     'Remove the default bullet
-                    tag.Attributes.Remove(tag.Attributes("imageUrl"))
+                    tag.Attributes.Remove("imageUrl")
                 ElseIf NewBullet.ToLowerInvariant().StartsWith("../Images".ToLowerInvariant()) Then
                     'Change the path
                     NewBullet = NewBullet.Replace("..", "~/_layouts/" & ApplicationFunctions.GetApplicationName())
@@ -1902,25 +1902,25 @@ Friend Class ConvertApplications
 
                     If tag.LocalName.ToLowerInvariant() = "menu" Then
                         'Look for a style with the id of the style and then update attribute
-                        If deviceSize <> Cdf.Constants.DeviceSizeEnum.Mobile Then
+                        If deviceSize <> Cdf.Constants.DeviceSizeEnum.Small Then
                             If Not tag.Attributes.Item("DynamicHorizontalOffset") Is Nothing Then
                                 Dim DynamicHorizontalOffset As Parser.Attribute = tag.Attributes.Item("DynamicHorizontalOffset")
-                                tag.Attributes.Remove(DynamicHorizontalOffset)
+                                tag.Attributes.Remove(DynamicHorizontalOffset.Key)
                             End If
 
                             If Not tag.Attributes.Item("staticdisplaylevels") Is Nothing Then
                                 Dim StaticDisplayLevels As Parser.Attribute = tag.Attributes.Item("staticdisplaylevels")
-                                tag.Attributes.Remove(StaticDisplayLevels)
+                                tag.Attributes.Remove(StaticDisplayLevels.Key)
                             End If
 
                             If Not tag.Attributes.Item("StaticSubMenuIndent") Is Nothing Then
                                 Dim StaticSubMenuIndent As Parser.Attribute = tag.Attributes.Item("StaticSubMenuIndent")
-                                tag.Attributes.Remove(StaticSubMenuIndent)
+                                tag.Attributes.Remove(StaticSubMenuIndent.Key)
                             End If
 
                             If Not tag.Attributes.Item("CssClass") Is Nothing Then
                                 Dim cssClass As Parser.Attribute = tag.Attributes.Item("CssClass")
-                                tag.Attributes.Remove(cssClass)
+                                tag.Attributes.Remove(cssClass.Key)
                             End If
 
                             ' Menus without child tags only get the attribute removals above.

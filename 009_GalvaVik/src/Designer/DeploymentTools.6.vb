@@ -44,7 +44,7 @@ Partial Friend Class DeploymentTools
         ' The hive folder is "12" by default and "14" for the 2010 type. For example,
         ' deployPath\14\Template\Layouts\MyApp.
         Dim spFolder As String = "12"
-        If AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SharePoint2010 Then
+        If AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SP2010 Then
             spFolder = "14"
         End If
 
@@ -99,7 +99,7 @@ Partial Friend Class DeploymentTools
         End If
 
         Dim filename As String
-        filename = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPage", "NewPageOptions/MasterPages", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Any)
+        filename = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPage", "NewPageOptions/MasterPages", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
         ' The option path is made relative to layoutsPath. For example, "../Master
         ' Pages/Main.master" becomes "Master Pages\Main.master".
         Dim filebase As String = filename.Replace("/", "\")
@@ -120,7 +120,7 @@ Partial Friend Class DeploymentTools
         End If
 
         Dim filenameMobile As String
-        filenameMobile = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPageMobile", "NewPageOptions/MasterPages", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Any)
+        filenameMobile = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPageMobile", "NewPageOptions/MasterPages", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
         Dim filebaseMobile As String = filenameMobile.Replace("/", "\")
         If filebaseMobile.StartsWith("..\") Then
             filebaseMobile = filebaseMobile.Substring(3)
@@ -161,7 +161,7 @@ Partial Friend Class DeploymentTools
         SPopts.RemoveSystemSetting("authentication", "", "")
         SPopts.RemoveSystemSetting("sessionState", "", "")
 
-        If AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SharePoint2010 Then
+        If AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SP2010 Then
             SPopts.RemoveSectionGroupSetting("scriptResourceHandler", "system.web.extensions", "scripting", "")
             SPopts.RemoveSectionGroupSetting("jsonSerialization", "system.web.extensions", "scripting", "webServices")
             SPopts.RemoveSectionGroupSetting("profileService", "system.web.extensions", "scripting", "webServices")
@@ -212,7 +212,7 @@ Partial Friend Class DeploymentTools
         System.IO.Directory.CreateDirectory(binPath80)
 
         ' We copy all the dlls
-        files = IO.Directory.GetFiles(binPath)
+        files = System.IO.Directory.GetFiles(binPath)
 
         Dim ext, dllFileName As String
 
@@ -242,7 +242,7 @@ Partial Friend Class DeploymentTools
         Dim themeDirectories() As String
 
         themePath = System.IO.Path.Combine(layoutsPath, "App_Themes")
-        themeDirectories = IO.Directory.GetDirectories(themePath)
+        themeDirectories = System.IO.Directory.GetDirectories(themePath)
         Dim tgtPath As String
         Dim sTemp As String
 
@@ -266,7 +266,7 @@ Partial Friend Class DeploymentTools
         Next
 
         ' The directories are listed again because the renames above changed the folder names.
-        themeDirectories = IO.Directory.GetDirectories(themePath)
+        themeDirectories = System.IO.Directory.GetDirectories(themePath)
         Dim sPath80 As String
         Dim sFolder As String
 
@@ -279,7 +279,7 @@ Partial Friend Class DeploymentTools
             ' files are not refreshed.
             If Not System.IO.Directory.Exists(sPath80) Then
                 System.IO.Directory.CreateDirectory(sPath80)
-                files = IO.Directory.GetFiles(themePage)
+                files = System.IO.Directory.GetFiles(themePage)
                 For Each dllPath In files
                     ext = System.IO.Path.GetFileName(dllPath)
 
@@ -298,12 +298,12 @@ Partial Friend Class DeploymentTools
 
         Dim GlobalPath As String
         GlobalPath = SharedUtils.GetApplicationPath("App_GlobalResources", Nothing, "")
-        If IO.Directory.Exists(GlobalPath) Then
+        If System.IO.Directory.Exists(GlobalPath) Then
             Dim rsxPath As String
             rsxPath = System.IO.Path.Combine(deployPath, "80\wpresources\" & appName & "\App_GlobalResources")
             System.IO.Directory.CreateDirectory(rsxPath)
 
-            files = IO.Directory.GetFiles(GlobalPath)
+            files = System.IO.Directory.GetFiles(GlobalPath)
             For Each dllPath In files
                 ' Only .resx files are copied, and the extension test is case-sensitive. Files
                 ' whose names start with "wss" are left out.
@@ -321,11 +321,11 @@ Partial Friend Class DeploymentTools
         Dim subs() As String
         ' Only the immediate subfolders are scanned. .aspx files directly in layoutsPath, such as
         ' default.aspx, are not changed.
-        subs = IO.Directory.GetDirectories(layoutsPath)
+        subs = System.IO.Directory.GetDirectories(layoutsPath)
 
         For Each sFolder In subs
 
-            files = IO.Directory.GetFiles(sFolder)
+            files = System.IO.Directory.GetFiles(sFolder)
 
             For Each dllPath In files
                 ' We might need less code generated if we use '_layout/<application>' to do our aspx references. This will need
@@ -354,7 +354,7 @@ Partial Friend Class DeploymentTools
 
                     ' Only desktop pages get the links. They go right after the StartOfPageContent
                     ' anchor, and a page without that anchor is written back unchanged.
-                    If (sDeviceSize = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop) Then
+                    If (sDeviceSize = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large) Then
                         Dim sContents As String
                         sContents = CommonUtils.ReadTextFile(dllPath)
 
@@ -487,7 +487,7 @@ Partial Friend Class DeploymentTools
         Dim errMsg1 As String = ""
         Dim errMsg2 As String = ""
 
-        If AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SharePoint2010 Then
+        If AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SP2010 Then
             errMsg2 += vbCrLf + "The WSPBuilder Extensions program for Microsoft SharePoint 2010 is required to create a SharePoint 2010 solution file for deployment."
         Else
             errMsg2 += vbCrLf + "The WSPBuilder Extensions program is required to create a SharePoint solution file for deployment."
@@ -514,7 +514,7 @@ Partial Friend Class DeploymentTools
 
                 ' See if the right version of WSPBuilder Exe is installed on the system.
                 ' This only applies to SharePoint 2010.
-                If AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SharePoint2010 Then
+                If AppInfoSettings.Current.GetSPType() = SharedUtils.SharePointType.SP2010 Then
                     Dim found As Boolean = False
                     ' The search looks first in the machine-wide Installer\Products, then in the
                     ' current user's, then in every hive under HKEY_USERS. Each stage runs only if
@@ -649,7 +649,7 @@ Partial Friend Class DeploymentTools
             Return -1
         End If
 
-        Dim appName As String = AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Any)
+        Dim appName As String = AppInfoSettings.Current.GetOptionString("Name", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
 
         Dim cmdPath As String = CommonUtils.GetDeploymentReleaseFolder
         cmdPath = cmdPath + "\Master Pages\SharePointDefault"
@@ -835,7 +835,7 @@ Partial Friend Class DeploymentTools
             Dim codeImportDirectory As String = Nothing
             Dim workingCodeDirectory As String = CommonUtils.GetProjectTemplatePath(newCodeLang, _
                                 ProjectUtils.GetVisualStudioVersion())
-            Dim updateEntityFramework As Boolean = CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Any))
+            Dim updateEntityFramework As Boolean = CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
 
             ' The cache is flushed both before and after the conversion. Errors from the flush or
             ' the collection are ignored so they cannot stop the conversion.
@@ -861,7 +861,7 @@ Partial Friend Class DeploymentTools
             ' important information to give the application because it needs to know whether all of the files
             ' have been upgraded.
 
-            AppInfoSettings.Current.SetOptionValue("RegenerateFilesOlderThan", DateTime.MinValue.ToBinary(), Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Any)
+            AppInfoSettings.Current.SetOptionValue("RegenerateFilesOlderThan", DateTime.MinValue.ToBinary(), Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
 
             Try
                 CacheUtils.Flush()

@@ -67,6 +67,9 @@ Namespace Designer
         ''' against.
         ''' </summary>
         Private doMigrate As Version = SharedUtils.GetVersion()
+        ''' <summary>
+        ''' The hrefs go one folder up, which fits pages one level below the application root.
+        ''' </summary>
         Private Const styleTagsHtml As String = "<link rel=""stylesheet"" rev=""stylesheet"" type=""text/css"" href=""../Styles/BaseStyles.css""/>" & vbCrLf & "    <link rel=""stylesheet"" rev=""stylesheet"" type=""text/css"" href=""../Styles/Styles.css""/>"
         Private Const OptionConversionFile As String = "AppinfoConversions52.xml"
         Friend Const Migration6_0_File As String = "Migration60.xml"
@@ -445,8 +448,8 @@ Namespace Designer
                 ' Before 3.2.0 the settings held no framework or compiler values, so the Framework
                 ' 1.1 and VS2003 strings are written.
                 If _appVersion < myTempVersion Then
-                    FrameworkVersion = DesignerSettings.GetFrameworkString(DesignerSettings.WhichFrameworkVersion.Framework_1_1)
-                    compiler = DesignerSettings.GetCompilerString(DesignerSettings.WhichCompilerValue.VS2003)
+                    FrameworkVersion = DesignerSettings.GetFrameworkString(DesignerSettings.WhichFrameworkVersion.v1_1)
+                    compiler = DesignerSettings.GetCompilerString(DesignerSettings.WhichCompilerValue.DEVENV)
                     AppInfoSettings.Current.SetOptionValue("FrameworkVersion", FrameworkVersion)
                     AppInfoSettings.Current.SetOptionValue("CompilerValue", compiler)
                 End If

@@ -142,13 +142,13 @@ Namespace Designer
 
                     ' Recreated when missing or empty, so the code below always has a list to
                     ' read.
-                    If spConnections Is Nothing OrElse spConnections.ConnectionList Is Nothing OrElse spConnections.ConnectionList.Count = 0 Then
+                    If spConnections Is Nothing OrElse spConnections.ConnectionsList Is Nothing OrElse spConnections.ConnectionsList.Count = 0 Then
                         spConnections = New SPConnectionsList()
                     End If
 
                     iCurrentRowIndex = 0
 
-                    If spConnections.ConnectionList.Count > 0 Then
+                    If spConnections.ConnectionsList.Count > 0 Then
                         Dim curSPConnection As SPConnection
                         Dim curConnection As DatabaseConnection
                         Dim iCurrentSelectedRowIndex As Integer
@@ -158,7 +158,7 @@ Namespace Designer
                         ' Snapshot used by UpdateSPConnections to tell whether the saved
                         ' configuration changed.
                         _originalSPConnection = spConnections.GetSelectedSPConnections()
-                        'we dont need to check if curSPConnection is null because spConnections.ConnectionList.Count > 0
+                        'we dont need to check if curSPConnection is null because spConnections.ConnectionsList.Count > 0
                         curConnection = curSPConnection.GetDatabaseConnection()
 
                         ' The selected connection's server goes to index 1, ahead of all others.
@@ -166,8 +166,8 @@ Namespace Designer
                         cmbServers.Items.Add(itemRichListItem)
                         iCurrentRowIndex = iCurrentRowIndex + 1
 
-                        If spConnections.ConnectionList.Count > 1 Then
-                            For Each SPConn As SPConnection In spConnections.ConnectionList
+                        If spConnections.ConnectionsList.Count > 1 Then
+                            For Each SPConn As SPConnection In spConnections.ConnectionsList
 
                                 Dim tmpCon As DatabaseConnection = SPConn.GetDatabaseConnection()
                                 itemRichListItem = New RichListItem(tmpCon.DatabaseServerDisplayName, tmpCon.DatabaseServer, tmpCon)
@@ -199,7 +199,7 @@ Namespace Designer
                     Me.EndEdit()
                 End Try
             Else
-                If spConnections IsNot Nothing AndAlso spConnections.ConnectionList IsNot Nothing AndAlso spConnections.ConnectionList.Count > 0 Then
+                If spConnections IsNot Nothing AndAlso spConnections.ConnectionsList IsNot Nothing AndAlso spConnections.ConnectionsList.Count > 0 Then
                     _originalSPConnection = spConnections.GetSelectedSPConnections()
                 Else
                     _originalSPConnection = Nothing
@@ -1220,22 +1220,22 @@ Namespace Designer
                 Dim sqlAdapterType As BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType
                 Dim ConstAsKeyword As String
                 Select Case connection.TypeOfServer
-                    Case DatabaseConnection.ServerType.MsAccess
+                    Case DatabaseConnection.ServerType.MS_ACCESS
                         connectionString = connection.ToOleDBConnectionString()
-                        sqlAdapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.MsAccess
+                        sqlAdapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.Access
                         ConstAsKeyword = " AS "
-                    Case DatabaseConnection.ServerType.SQLServer, DatabaseConnection.ServerType.SQLAzure, DatabaseConnection.ServerType.AF2011
+                    Case DatabaseConnection.ServerType.MS_SQL_SERVER, DatabaseConnection.ServerType.MS_SQL_AZURE, DatabaseConnection.ServerType.MS_SQL_SERVER_CE
                         connectionString = connection.ToOleDBConnectionString()
                         sqlAdapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.SqlServer
                         ConstAsKeyword = " AS "
-                    Case DatabaseConnection.ServerType.OracleServer
+                    Case DatabaseConnection.ServerType.ORACLE
                         connectionString = connection.ToOleDBConnectionString()
                         sqlAdapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.Oracle
                         ' Oracle does not accept AS before a table alias, so only a space
                         ' separates them.
                         ConstAsKeyword = " "
                     Case DatabaseConnection.ServerType.MySql
-                        connectionString = connection.ToConnectionString(DatabaseConnection.ConnectionType.MySql, False, False)
+                        connectionString = connection.ToConnectionString(DatabaseConnection.ConnectionType.MYSQLCLIENT, False, False)
                         sqlAdapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.MySql
                         ConstAsKeyword = " AS "
                 End Select
@@ -1800,16 +1800,16 @@ Namespace Designer
                     Dim databaseConnection As DatabaseConnection
                     databaseConnection = currentDatabase
                     Select Case databaseConnection.TypeOfServer
-                        Case DatabaseConnection.ServerType.AF2011, DatabaseConnection.ServerType.MsAccess
-                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.MsAccess, , generateEntityFx)
-                        Case DatabaseConnection.ServerType.SQLServer
-                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.SqlServer, , generateEntityFx)
+                        Case DatabaseConnection.ServerType.MS_SQL_SERVER_CE, DatabaseConnection.ServerType.MS_ACCESS
+                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.OLEDB, False, generateEntityFx)
+                        Case DatabaseConnection.ServerType.MS_SQL_SERVER
+                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.SQLCLIENT, False, generateEntityFx)
                         Case DatabaseConnection.ServerType.MySql
-                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.MySql, , generateEntityFx)
-                        Case DatabaseConnection.ServerType.OracleServer
-                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.Oracle, , generateEntityFx)
+                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.MYSQLCLIENT, False, generateEntityFx)
+                        Case DatabaseConnection.ServerType.ORACLE
+                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.ORACLECLIENT, False, generateEntityFx)
                         Case DatabaseConnection.ServerType.unknown
-                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.unknown, , generateEntityFx)
+                            connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.unknown, False, generateEntityFx)
                     End Select
 
                     currentSPConnection = New SPConnection
@@ -1846,16 +1846,16 @@ Namespace Designer
                 Dim databaseConnection As DatabaseConnection
                 databaseConnection = CType(selectedDB.Info, DatabaseConnection)
                 Select Case databaseConnection.TypeOfServer
-                    Case DatabaseConnection.ServerType.AF2011, DatabaseConnection.ServerType.MsAccess
-                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.MsAccess, , generateEntityFx)
-                    Case DatabaseConnection.ServerType.SQLServer
-                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.SqlServer, , generateEntityFx)
+                    Case DatabaseConnection.ServerType.MS_SQL_SERVER_CE, DatabaseConnection.ServerType.MS_ACCESS
+                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.OLEDB, False, generateEntityFx)
+                    Case DatabaseConnection.ServerType.MS_SQL_SERVER
+                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.SQLCLIENT, False, generateEntityFx)
                     Case DatabaseConnection.ServerType.MySql
-                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.MySql, , generateEntityFx)
-                    Case DatabaseConnection.ServerType.OracleServer
-                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.Oracle, , generateEntityFx)
+                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.MYSQLCLIENT, False, generateEntityFx)
+                    Case DatabaseConnection.ServerType.ORACLE
+                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.ORACLECLIENT, False, generateEntityFx)
                     Case DatabaseConnection.ServerType.unknown
-                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.unknown, , generateEntityFx)
+                        connectionStr = databaseConnection.ToConnectionString(DatabaseConnection.ConnectionType.unknown, False, generateEntityFx)
                 End Select
 
                 currentSPConnection = New SPConnection
@@ -1911,23 +1911,23 @@ Namespace Designer
             Dim providerName As String = ""
 
             Select Case connection.TypeOfServer
-                Case DatabaseConnection.ServerType.MsAccess
+                Case DatabaseConnection.ServerType.MS_ACCESS
                     providerName = "System.Data.OleDb"
 
-                Case DatabaseConnection.ServerType.SQLServer, DatabaseConnection.ServerType.SQLAzure
+                Case DatabaseConnection.ServerType.MS_SQL_SERVER, DatabaseConnection.ServerType.MS_SQL_AZURE
                     If connection.UsesEntityFramework Then
                         providerName = "System.Data.EntityClient"
                     Else
                         providerName = "System.Data.SqlClient"
                     End If
 
-                Case DatabaseConnection.ServerType.AF2011
+                Case DatabaseConnection.ServerType.MS_SQL_SERVER_CE
                     providerName = "System.Data.SqlServerCe"
 
                 Case DatabaseConnection.ServerType.MySql
                     providerName = "MySql.Data.MySqlClient"
 
-                Case DatabaseConnection.ServerType.OracleServer
+                Case DatabaseConnection.ServerType.ORACLE
                     providerName = "System.Data.OracleClient"
 
                 Case Else

@@ -27,7 +27,7 @@ Friend Class VS2005SolutionFile
                 If IsNothing(AppInfoSettings.Current) Then Return Nothing
                 If String.IsNullOrEmpty(AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)) Then Return Nothing
                 Dim appType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType
-                If appType = SharedUtils.ApplicationProjectType.WebApp OrElse appType = SharedUtils.ApplicationProjectType.Website Then
+                If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse appType = SharedUtils.ApplicationProjectType.Website Then
                     Try
                         If String.IsNullOrEmpty(appDirPath) Then
                             _instance = New VS2005SolutionFile
@@ -102,7 +102,7 @@ Friend Class VS2005SolutionFile
     End Property
 
     Private Sub New()
-        Me._AppPath = SharedUtils.GetApplicationPath()
+        Me._AppPath = SharedUtils.GetApplicationPath("", "")
         SolutionFilePath = SharedUtils.GetApplicationPath("", ApplicationFunctions.GetApplicationName() & ".sln")
         FileContent = CacheUtils.GetFile(SolutionFilePath)
         ' The list must exist before GetProjectsFromSolution runs, because that method adds each
@@ -116,7 +116,7 @@ Friend Class VS2005SolutionFile
     Private Sub New(ByVal appDirPath As String)
         ' Same as the parameterless constructor, but the solution path and every project path are
         ' resolved under appDirPath.
-        Me._AppPath = SharedUtils.GetApplicationPath(, , appDirPath)
+        Me._AppPath = SharedUtils.GetApplicationPath("", "", appDirPath)
         SolutionFilePath = SharedUtils.GetApplicationPath("", ApplicationFunctions.GetApplicationName() & ".sln", appDirPath)
         FileContent = CacheUtils.GetFile(SolutionFilePath)
         ProjectFiles = New List(Of VS2005ProjectFile)
@@ -492,11 +492,11 @@ Friend Class VS2005SolutionFile
         Dim appType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType
         ' Only web application types have a solution file here. filePath must be relative; True
         ' means a containing project was found and the reference removed from it.
-        If appType = SharedUtils.ApplicationProjectType.WebApp OrElse appType = SharedUtils.ApplicationProjectType.Website Then
+        If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse appType = SharedUtils.ApplicationProjectType.Website Then
             Dim solutionFile As VS2005SolutionFile = VS2005SolutionFile.Instance
             Dim projectFile As VS2005ProjectFile = solutionFile.GetProjectContaining(filePath)
             If Not IsNothing(projectFile) Then
-                projectFile.RemoveFileReference(filePath)
+                projectFile.RemoveFileReference(filePath, False)
                 Return True
             End If
         End If
