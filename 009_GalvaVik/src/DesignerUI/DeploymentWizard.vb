@@ -800,6 +800,10 @@ Namespace DesignerUI
       RemoveStep("Step3")
     End Sub
 
+    Private Sub OnLoadSteps(ByVal sender As Object, ByVal e As EventArgs)
+      LoadSteps_01234()
+    End Sub
+
     Private Sub LoadSteps_01234()
       Dim introBgImage As System.Drawing.Image = MainForm.LoadImageResource("BatchMeisterWizardIntroduction.png")
       Dim select0BgImage As System.Drawing.Image = MainForm.LoadImageResource("Select.png")

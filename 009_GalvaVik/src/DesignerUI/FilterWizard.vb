@@ -328,6 +328,10 @@ Partial Public Class FilterWizard
 #End Region
 
 #Region "Load Steps"
+    Private Sub OnLoadSteps(ByVal sender As Object, ByVal e As EventArgs)
+        LoadSteps_01()
+    End Sub
+
     ''' <summary>
     ''' Adds the only step. Finish starts disabled until SelectionCompleted enables it.
     ''' </summary>
