@@ -272,7 +272,7 @@ Partial Friend Class ApplicationFunctions
 
 
     Friend Shared Function GetMobileStartPagePath() As String
-        Dim configureredPage As String = GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileAppStartPage)
+        Dim configureredPage As String = GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileDefaultPageUrl)
         If IsNothing(configureredPage) OrElse configureredPage = "" Then
             'Default Value
             configureredPage = "../Menu Panels/StartMobile.aspx"
@@ -302,128 +302,128 @@ Partial Friend Class ApplicationFunctions
     ''' </summary>
     Friend Shared Function GetStartPage(ByVal deviceSize As Constants.DeviceSizeEnum) As String
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileAppStartPage)
+            Case Constants.DeviceSizeEnum.Small
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileDefaultPageUrl)
             Case Else
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.AppStartPage)
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.DefaultPageUrl)
         End Select
     End Function
 
     Friend Shared Sub SetStartPage(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pagePath As String)
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileAppStartPage, pagePath)
+            Case Constants.DeviceSizeEnum.Small
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileDefaultPageUrl, pagePath)
             Case Else
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.AppStartPage, pagePath)
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.DefaultPageUrl, pagePath)
         End Select
     End Sub
 
     Friend Shared Function GetSignInPage(ByVal deviceSize As Constants.DeviceSizeEnum) As String
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileSignInPage)
+            Case Constants.DeviceSizeEnum.Small
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileSignInPageUrl)
             Case Else
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SignInPage)
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SignInPageUrl)
         End Select
     End Function
 
     Friend Shared Sub SetSignInPage(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pagePath As String)
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileSignInPage, pagePath)
+            Case Constants.DeviceSizeEnum.Small
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileSignInPageUrl, pagePath)
             Case Else
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SignInPage, pagePath)
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SignInPageUrl, pagePath)
         End Select
     End Sub
 
     Friend Shared Function GetForgotUserPage(ByVal deviceSize As Constants.DeviceSizeEnum) As String
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileForgotUserPage)
+            Case Constants.DeviceSizeEnum.Small
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileForgotUserPageUrl)
             Case Else
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ForgotUserPage)
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ForgotUserPageUrl)
         End Select
     End Function
 
     Friend Shared Sub SetForgotUserPage(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pagePath As String)
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileForgotUserPage, pagePath)
+            Case Constants.DeviceSizeEnum.Small
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileForgotUserPageUrl, pagePath)
             Case Else
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ForgotUserPage, pagePath)
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ForgotUserPageUrl, pagePath)
         End Select
     End Sub
 
 
     Friend Shared Function GetSendUserInfoPage(ByVal deviceSize As Constants.DeviceSizeEnum) As String
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileResetPasswordPage)
+            Case Constants.DeviceSizeEnum.Small
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileSendUserInfoPageUrl)
             Case Else
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SendUserInfoPage)
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SendUserInfoPageUrl)
         End Select
     End Function
 
     Friend Shared Sub SetSendUserInfoPage(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pagePath As String)
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileResetPasswordPage, pagePath)
+            Case Constants.DeviceSizeEnum.Small
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileSendUserInfoPageUrl, pagePath)
             Case Else
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SendUserInfoPage, pagePath)
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SendUserInfoPageUrl, pagePath)
         End Select
     End Sub
 
     Friend Shared Function GetSignedOutPage(ByVal deviceSize As Constants.DeviceSizeEnum) As String
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileSignedOutPage)
+            Case Constants.DeviceSizeEnum.Small
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileSignedOutPageUrl)
             Case Else
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SignedOutPage)
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SignedOutPageUrl)
         End Select
     End Function
 
     Friend Shared Sub SetSignedOutPage(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pagePath As String)
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileSignedOutPage, pagePath)
+            Case Constants.DeviceSizeEnum.Small
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileSignedOutPageUrl, pagePath)
             Case Else
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SignedOutPage, pagePath)
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.SignedOutPageUrl, pagePath)
         End Select
     End Sub
 
     Friend Shared Function GetErrorPage(ByVal deviceSize As Constants.DeviceSizeEnum) As String
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileErrorPage)
+            Case Constants.DeviceSizeEnum.Small
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileErrorPageUrl)
             Case Else
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ErrorPage)
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ErrorPageUrl)
         End Select
     End Function
 
     Friend Shared Sub SetErrorPage(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pagePath As String)
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileErrorPage, pagePath)
+            Case Constants.DeviceSizeEnum.Small
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileErrorPageUrl, pagePath)
             Case Else
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ErrorPage, pagePath)
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ErrorPageUrl, pagePath)
         End Select
     End Sub
 
     Friend Shared Function GetForbiddenPage(ByVal deviceSize As Constants.DeviceSizeEnum) As String
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileForbiddenPage)
+            Case Constants.DeviceSizeEnum.Small
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileForbiddenPageUrl)
             Case Else
-                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ForbiddenPage)
+                Return GetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ForbiddenPageUrl)
         End Select
     End Function
 
     Friend Shared Sub SetForbiddenPage(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pagePath As String)
         Select Case deviceSize
-            Case Constants.DeviceSizeEnum.Mobile
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileForbiddenPage, pagePath)
+            Case Constants.DeviceSizeEnum.Small
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.MobileForbiddenPageUrl, pagePath)
             Case Else
-                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ForbiddenPage, pagePath)
+                SetConfiguredPageUrl(ApplicationSettings.ConfigurationKey.ForbiddenPageUrl, pagePath)
         End Select
     End Sub
 
@@ -438,14 +438,14 @@ Partial Friend Class ApplicationFunctions
         Dim appSetting As AppSettingsItem = settings.GetAppSetting(key)
         If Not IsNothing(appSetting) AndAlso appSetting.Value.Length > 0 Then
             configuredPage = appSetting.Value.Trim()
-        ElseIf key = ApplicationSettings.ConfigurationKey.AppStartPage Then
-            Dim startPage As AppSettingsItem = settings.GetAppSetting(ApplicationSettings.ConfigurationKey.MobileAppStartPage)
+        ElseIf key = ApplicationSettings.ConfigurationKey.DefaultPageUrl Then
+            Dim startPage As AppSettingsItem = settings.GetAppSetting(ApplicationSettings.ConfigurationKey.MobileDefaultPageUrl)
             If Not IsNothing(startPage) AndAlso startPage.Value.Length > 0 Then
                 configuredPage = Nothing
             Else
                 configuredPage = "Shared/Default.aspx"
             End If
-        ElseIf key = ApplicationSettings.ConfigurationKey.MobileAppStartPage Then
+        ElseIf key = ApplicationSettings.ConfigurationKey.MobileDefaultPageUrl Then
             configuredPage = Nothing
         End If
         ' The emptiness test above runs before Trim, so a value made only of spaces trims to ""
@@ -501,11 +501,11 @@ Partial Friend Class ApplicationFunctions
 
     Friend Shared Sub SetURLEncrypted(ByVal value As String)
         Dim settings As New WebConfigSettings(False)
-        Dim appSetting As AppSettingsItem = settings.GetAppSetting(ApplicationSettings.ConfigurationKey.URLEncryption)
+        Dim appSetting As AppSettingsItem = settings.GetAppSetting(ApplicationSettings.ConfigurationKey.URLParametersEncrypted)
         ' The setting is changed only if the key already exists in web.config. A missing key is
         ' never added.
         If Not IsNothing(appSetting) Then
-            settings.SetAppSetting(ApplicationSettings.ConfigurationKey.URLEncryption, value)
+            settings.SetAppSetting(ApplicationSettings.ConfigurationKey.URLParametersEncrypted, value)
             settings.Save(False)
         End If
 	End Sub
@@ -520,7 +520,7 @@ Partial Friend Class ApplicationFunctions
 
 	Friend Shared Function GetUrlPrefix() As String
 		Dim settings As New WebConfigSettings(False)
-		Dim appSetting As AppSettingsItem = settings.GetAppSetting(ApplicationSettings.ConfigurationKey.UrlPrefix.ToString())
+		Dim appSetting As AppSettingsItem = settings.GetAppSetting("UrlPrefix")
 		If Not IsNothing(appSetting) Then
 			Dim urlPrefix As String = appSetting.Value.Trim()
 			If urlPrefix.StartsWith("http://") Or urlPrefix.StartsWith("https://") Then
@@ -590,9 +590,9 @@ Partial Friend Class ApplicationFunctions
         ' start page, then "default.aspx". A desktop request with no start page because a mobile
         ' start page is configured therefore opens the mobile page.
         If IsNothing(defaultPage) Then
-            defaultPage = GetStartPage(Constants.DeviceSizeEnum.Mobile)
+            defaultPage = GetStartPage(Constants.DeviceSizeEnum.Small)
             If IsNothing(defaultPage) Then
-                defaultPage = GetStartPage(Constants.DeviceSizeEnum.WebMedium)
+                defaultPage = GetStartPage(Constants.DeviceSizeEnum.Medium)
                 If IsNothing(defaultPage) Then
                     'Last chance -- if web def exists.  Note:  We cannot just use the Web Generator to see if it exists
                     'because, it could be pending close and the file missing.  
@@ -659,7 +659,7 @@ Partial Friend Class ApplicationFunctions
 
             ' The project file itself maps to the desktop start page rather than to its own path.
             If pageFilePath.ToUpper(System.Globalization.CultureInfo.InvariantCulture).EndsWith("." & StringUtils.InvariantUCase(CommonUtils.GetProjectFileExtension(GetApplicationCodeLanguage))) Then
-                Dim defaultPageAndName As String = GetStartPage(Constants.DeviceSizeEnum.WebMedium)
+                Dim defaultPageAndName As String = GetStartPage(Constants.DeviceSizeEnum.Medium)
                 retVal = urlPrefix & "/" & defaultPageAndName
                 retVal = retVal.Replace("\", "/")
             Else

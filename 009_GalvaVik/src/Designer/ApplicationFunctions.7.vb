@@ -16,6 +16,7 @@ Imports GalvaVik.DesignerUI.Dialogs
 Imports GalvaVik.DesignerUI.Main
 
 Imports BaseClasses.Data
+Imports XmlTableDefinition = GalvaVik.Designer.SchemaManagement.XmlTableDefinition
 Imports Khendys.Controls
 Imports ZensaVex.CSharpUtilities
 
@@ -36,13 +37,13 @@ Namespace Designer
             Dim startIndex As Integer
             Dim projectDir As String
             Dim nAppType As SharedUtils.ApplicationProjectType
-            Dim appType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim appType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
 
             nAppType = SharedUtils.GetAppTypeNum(appType)
             projectDir = SharedUtils.GetApplicationDirectory()
             ' Only web projects not on framework 1.1 keep page classes under App_Code. Every other
             ' project type uses the path as it is.
-            If (nAppType = SharedUtils.ApplicationProjectType.NetWeb AndAlso Not ApplicationFunctions.IsFrameWork11()) Then
+            If (nAppType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet AndAlso Not ApplicationFunctions.IsFrameWork11()) Then
                 appCodeFolder = "\App_Code"
             Else
                 appCodeFolder = ""
@@ -154,12 +155,12 @@ Namespace Designer
             Dim appCodeFolder As String
             Dim projectDir As String
             Dim nAppType As SharedUtils.ApplicationProjectType
-            Dim appType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim appType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
 
             nAppType = SharedUtils.GetAppTypeNum(appType)
 
             projectDir = SharedUtils.GetApplicationDirectory()
-            If (nAppType = SharedUtils.ApplicationProjectType.NetWeb AndAlso Not ApplicationFunctions.IsFrameWork11()) Then
+            If (nAppType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet AndAlso Not ApplicationFunctions.IsFrameWork11()) Then
                 appCodeFolder = "\App_Code"
             Else
                 appCodeFolder = ""
@@ -237,7 +238,7 @@ Namespace Designer
         Friend Shared Function IsStoredProcedureGenerationEnabled() As Boolean
             ' Both the project option and the license feature must be on. If the option value
             ' comes back as Nothing, CType turns it into False.
-            Dim bIsOptionEnabled As Boolean = CType(AppInfoSettings.Current.GetOptionValue("GenerateStoredProcedures", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop), Boolean)
+            Dim bIsOptionEnabled As Boolean = CType(AppInfoSettings.Current.GetOptionValue("GenerateStoredProcedures", Nothing, Cdf.Constants.DeviceSizeEnum.Large), Boolean)
             Dim canHaveSp As Boolean = LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.StoredProcedure)
             Return (bIsOptionEnabled And canHaveSp)
         End Function
@@ -263,9 +264,9 @@ Namespace Designer
                 ' Only SQL Server connections qualify, and only when the database is writable and
                 ' the connection may create stored procedures. All other server types get False.
                 Select Case con.TypeOfServer
-                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServer,
-                         BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServer2005,
-                         BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServer2008
+                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER,
+                         BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER,
+                         BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER
                         If Not SchemaLookup.IsReadOnlyDatabase(con) Then
                             If (SchemaLookup.CanCreateStoredProcedures(con)) Then
                                 bAbleToGenerate = True

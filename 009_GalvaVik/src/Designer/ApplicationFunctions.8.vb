@@ -568,7 +568,7 @@ Friend Class TableDefinitionLoader
 			End If
 		End Function
 
-		Public Overrides Sub InitializeTableDefinition(ByVal tableDef As BaseClasses.Data.TableDefinition, Optional ByVal initializeForeignKeys As Boolean = True)
+		Public Overrides Sub InitializeTableDefinition(ByVal tableDef As BaseClasses.Data.TableDefinition, ByVal initializeForeignKeys As Boolean)
 			MyBase.InitializeTableDefinition(tableDef, initializeForeignKeys)
 			tableDef.TableStoredProcPrefix = GetTableStoredProcPrefix()
 
@@ -578,11 +578,11 @@ Friend Class TableDefinitionLoader
 				column.Name = CommonUtils.ConvertFieldNameToDisplayName(column.InternalName, column.Name, column.PhysicalTableAlias, CStr(CInt(tableDef.TableType)))
 			Next
 
-			If tableDef.TableType = BaseClasses.Data.TableDefinition.TableTypes.TABLE_TYPE_VIRTUAL Then
+			If tableDef.TableType = BaseClasses.Data.TableDefinition.TableTypes.Virtual Then
 				Dim xmlElem As System.Xml.XmlElement = Me.GetXMLQueryDefinition()
 				If Not xmlElem Is Nothing Then
 					Dim xmlStr As String = xmlElem.OuterXml
-					Dim qDef As Designer.Cdf.ComponentDefinitionTypes.QueryDefinition = Designer.Tbf.TableDefinitionRoutines.GetQueryDefinitionFromXmlStr(xmlStr)
+					Dim qDef As Cdf.ComponentDefinitionTypes.QueryDefinition = Tbf.TableDefinitionRoutines.GetQueryDefinitionFromXmlStr(xmlStr)
 					If Not qDef Is Nothing AndAlso qDef.whereClauses.Count > 0 Then
 						Dim firstWhereClause As IDictionary = qDef.GetWhereClause(1)
 						Dim firstWhereClauseString As String = CType(firstWhereClause("Field"), String)

@@ -53,23 +53,23 @@ Namespace Designer
                 ' Server types not listed here leave adapter unset. The first use of
                 ' adapter.AdapterMetaData then throws, and the Catch returns Nothing.
                 Select Case cTableDefinition.Connection.TypeOfServer
-                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.MSAccess2003
+                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS
                         connectionString = cTableDefinition.Connection.ToOleDBConnectionString()
-                        adapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.MSAccess
+                        adapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.Access
                         TableAliasText = " AS "
                         adapter = New BaseClasses.Data.SqlProvider.DynamicAccessAdapter(cTableDefinition.Connection.ConnectionName)
-                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.SQLSERVER, BaseClasses.Configuration.DatabaseConnection.ServerType.SQLSERVER2005, BaseClasses.Configuration.DatabaseConnection.ServerType.SQLSERVER2008
+                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER, BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER, BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER
                         connectionString = cTableDefinition.Connection.ToOleDBConnectionString()
-                        adapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.MSSQL
+                        adapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.SQLServer
                         TableAliasText = " AS "
                         adapter = New BaseClasses.Data.SqlProvider.DynamicSQLServerAdapter(cTableDefinition.Connection.ConnectionName)
-                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.ORACLE9
+                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.ORACLE
                         connectionString = cTableDefinition.Connection.ToOleDBConnectionString()
                         adapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.Oracle
                         TableAliasText = " "
                         adapter = New BaseClasses.Data.SqlProvider.Oracle9DynamicSQLAdapter(cTableDefinition.Connection.ConnectionName)
-                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.MYSQL4
-                        connectionString = cTableDefinition.Connection.ToConnectionString(BaseClasses.Configuration.DatabaseConnection.ConnectionType.MYSQLNET, False, False)
+                    Case BaseClasses.Configuration.DatabaseConnection.ServerType.MYSQL
+                        connectionString = cTableDefinition.Connection.ToConnectionString(BaseClasses.Configuration.DatabaseConnection.ConnectionType.MYSQLCLIENT, False, False)
                         adapterType = BaseClasses.Data.SqlProvider.AdapterMetaData.SQLAdapterType.MySQL
                         TableAliasText = " AS "
                         adapter = New BaseClasses.Data.SqlProvider.DynamicMySqlAdapter(cTableDefinition.Connection.ConnectionName)
@@ -280,7 +280,7 @@ Namespace Designer
                 ' that holds the grouping column rather than on the query itself. The query's
                 ' internal joins are then added to reach its other tables. The alias is SelectAs
                 ' when set, otherwise the field name passed through NamingPolicy.GetColumnName.
-                If cTableDefinition.Type = SchemaManagement.Definition.TABLETYPES.VIRTUAL Then
+                If cTableDefinition.Type = Definition.TABLETYPES.VIRTUAL Then
                     cAlias = selectItemIndex.Field
                     If Not String.IsNullOrEmpty(selectItemIndex.SelectAs) Then
                         cAlias = selectItemIndex.SelectAs
@@ -320,8 +320,8 @@ Namespace Designer
                 Dim aggSelectItem As BaseClasses.Data.SelectItem = Nothing
                 ' COUNT with no field becomes a count over an ItemType.All item of the aggregate
                 ' table instead of over a single column.
-                If selectItemAggregate.SQLOperation = SQLOperationType.COUNT AndAlso String.IsNullOrEmpty(selectItemAggregate.Field) Then
-                    aggSelectItem = New BaseClasses.Data.SelectItem(SQLOperationType.COUNT.ToString(), New BaseClasses.Data.SelectItem(BaseClasses.Data.SelectItem.ItemType.All, aKeylessTable, selectItemAggregate.SelectAs, selectItemAggregate.TableAlias), selectItemAggregate.SelectAs)
+                If selectItemAggregate.SQLOperation = SQLOperationType.CountOf AndAlso String.IsNullOrEmpty(selectItemAggregate.Field) Then
+                    aggSelectItem = New BaseClasses.Data.SelectItem(SQLOperationType.CountOf.ToString(), New BaseClasses.Data.SelectItem(BaseClasses.Data.SelectItem.ItemType.AllColumns, aKeylessTable, selectItemAggregate.SelectAs, selectItemAggregate.TableAlias), selectItemAggregate.SelectAs)
                 Else
                     Dim aggSelectItemColumn As BaseClasses.Data.BaseColumn = Nothing
                     For Each c As BaseClasses.Data.BaseColumn In aKeylessTable.TableDefinition.ColumnList
@@ -365,7 +365,7 @@ Namespace Designer
 
                     ' For a custom query aggregate table, the query's internal joins are added to
                     ' the data source created above.
-                    If aTableDefinition.Type = SchemaManagement.Definition.TABLETYPES.VIRTUAL Then
+                    If aTableDefinition.Type = Definition.TABLETYPES.VIRTUAL Then
                         aggSelectItem = New BaseClasses.Data.SelectItem(selectItemAggregate.SQLOperation.ToString(), New BaseClasses.Data.SelectItem(aggSelectItemColumn, aKeylessTable, False, aAlias, selectItemAggregate.TableAlias), aAlias)
                         'We need to let whereclause know of physical tables insode custom query tables
                         'So that newer join info can be applied
@@ -470,7 +470,7 @@ Namespace Designer
                         ' its physical tables. The last join in the list never triggers this,
                         ' since no join follows it.
                         If aBTableDefinition.TableType = BaseClasses.Data.TableDefinition.TableTypes.View AndAlso iter < joinsList1.Count - 1 Then
-                            If joinsList1(iter + 1).FromTable.Type = SchemaManagement.Definition.TABLETYPES.VIRTUAL Then
+                            If joinsList1(iter + 1).FromTable.Type = Definition.TABLETYPES.VIRTUAL Then
                                 'We need to let whereclause know of physical tables insode custom query tables
                                 'So that newer join info can be applied
                                 AddJoinFromCustomQueryToDataSource(joinsList1(iter).ToTable, aBTableDefinition, aBColumn, tables, ds)
@@ -548,7 +548,7 @@ Namespace Designer
                         ds.AddJoin(rColumn, Nothing, joinsList2(iter).FromTableAlias, aRColumn, Nothing, joinsList2(iter).ToTableAlias)
 
                         If aRTableDefinition.TableType = BaseClasses.Data.TableDefinition.TableTypes.View AndAlso iter < joinsList2.Count - 1 Then
-                            If joinsList2(iter + 1).FromTable.Type = SchemaManagement.Definition.TABLETYPES.VIRTUAL Then
+                            If joinsList2(iter + 1).FromTable.Type = Definition.TABLETYPES.VIRTUAL Then
                                 'We need to let whereclause know of physical tables insode custom query tables
                                 'So that newer join info can be applied
                                 AddJoinFromCustomQueryToDataSource(joinsList2(iter).ToTable, aRTableDefinition, aRColumn, tables, ds)

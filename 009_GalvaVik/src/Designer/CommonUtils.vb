@@ -327,7 +327,7 @@ Namespace Designer
 
 		Friend Shared Function GetSqlServerCEVersion(ByVal connection As BaseClasses.Configuration.DatabaseConnection) As String
 			' Connections of any other server type give vbNullString.
-			If connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServerCE Then
+			If connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER_CE Then
 				Return SchemaManagement.SchemaReaderSqlServerCE.GetSqlServerCEVersion(connection)
 			End If
 			Return vbNullString
@@ -571,7 +571,7 @@ Namespace Designer
 			Select Case deviceSize
 				Case Cdf.Constants.DeviceSizeEnum.Large
 					If StringUtils.InvariantUCase(AppInfoSettings.Current.GetOptionString("MenuType", "NewAppOptions/WebPageControls", "", Cdf.Constants.DeviceSizeEnum.Large)).Equals(StringUtils.InvariantUCase("Multi-level")) And LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.MultiLevelMenu) Then Return True
-				Case Cdf.Constants.DeviceSizeEnum.phone
+				Case Cdf.Constants.DeviceSizeEnum.Small
 					If (LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.MultiLevelMenu)) Then Return True
 			End Select
 			Return False

@@ -1,4 +1,5 @@
 Imports System.Web
+Imports Management = System.Management
 Imports System.Xml
 
 Imports GalvaVik.Designer.CodeGenerator
@@ -104,6 +105,19 @@ Namespace Designer
 #End Region
 
 
+#Region "Cache entry"
+
+        ''' <summary>The linked schema definition of a table, as CacheUtils keeps it for a build.</summary>
+        Friend Class CacheEntry
+            Friend ReadOnly TableDef As SchemaManagement.XmlTableDefinition
+
+            Friend Sub New(ByVal tableDef As SchemaManagement.XmlTableDefinition)
+                Me.TableDef = tableDef
+            End Sub
+        End Class
+
+#End Region
+
 #Region "Constructor"
 
         ''' <summary>
@@ -120,7 +134,7 @@ Namespace Designer
             Dim queryDefinitionString As String = anotherTableDef.GetQueryDefinition
             ' Len and Trim treat Nothing as empty, so a missing or blank query definition leaves
             ' QueryDefinition as Nothing.
-            If Len(Trim(queryDefinitionString)) > 0 Then
+            If Len(Microsoft.VisualBasic.Strings.Trim(queryDefinitionString)) > 0 Then
                 QueryDefinition = Tbf.TableDefinitionRoutines.GetQueryDefinitionFromXmlStr(queryDefinitionString)
             End If
 
@@ -128,7 +142,7 @@ Namespace Designer
             Me.Table = tdfloader.GetTableDefinition(tableName)
             ' Only query tables count as Virtual; tables, views and every other type count as
             ' Physical. The keyless variant is chosen when there is no primary key.
-            If Table.TableType = BaseClasses.Data.TableDefinition.TableTypes.Query Then
+            If Table.TableType = BaseClasses.Data.TableDefinition.TableTypes.Virtual Then
                 If Table.IsHasPrimaryKey = False Then
                     TableType = TABLE_TYPE_VIRTUAL_WITHOUT_KEY
                 Else
@@ -193,7 +207,7 @@ Namespace Designer
             sb.Replace(TAG_EMBEDDED_TDF_CLASS, NamingPolicy.GetTableAccessDefinitionClassName(Table.Name))
 
             sb.Replace(TAG_APP_NAMESPACE, ApplicationFunctions.GetApplicationNamespace())
-            Dim appType As SharedUtils.ApplicationProjectType = SharedUtils.GetAppTypeNum(AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Desktop))
+            Dim appType As SharedUtils.ApplicationProjectType = SharedUtils.GetAppTypeNum(AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large))
             ' Code-only projects put everything in App_Code, so both the application name and the
             ' assembly name become App_Code. Otherwise the assembly name is the application name
             ' plus .Business, for example Shop gives Shop.Business.
@@ -689,14 +703,14 @@ Namespace Designer
                     Dim webconfigFile As String = SharedUtils.GetApplicationPath("", "Web.config", "")
                     Dim editor As New AppSettingsEditor(webconfigFile)
 
-                    Dim userNameItem As AppSettingsItem = editor.Item(ApplicationSettings.ConfigurationKey.UserTableRecordTypeName.ToString)
+                    Dim userNameItem As AppSettingsItem = editor.Item("UserTableRecordTypeName")
 
                     If Not IsNothing(userNameItem) Then
                         editor.Remove(userNameItem)
                     End If
 
                     Dim userValue As String = NamingPolicy.GetTableAccessTypeName(Table.Name)
-                    editor.Add(ApplicationSettings.ConfigurationKey.UserTableRecordTypeName.ToString, userValue)
+                    editor.Add("UserTableRecordTypeName", userValue)
                     editor.Save()
                 End If
 
@@ -1173,7 +1187,7 @@ Namespace Designer
                         ' the columnFKOwner value, so a foreign key table owned by another schema
                         ' resolves through its own connection. All other servers use the
                         ' connection of the table being built.
-                        If BaseClasses.Data.BaseTableNamingManager.GetServerTypeFromConnectionName(connectionName) = BaseClasses.Configuration.DatabaseConnection.ServerType.Oracle9i Then
+                        If BaseClasses.Data.BaseTableNamingManager.GetServerTypeFromConnectionName(connectionName) = BaseClasses.Configuration.DatabaseConnection.ServerType.ORACLE Then
                             Dim servername As String = BaseClasses.Data.BaseTableNamingManager.GetServerNameFromConnectionName(connectionName)
 
                             Dim connname As String = TableNamingManager.GetConnectionName(servername, fktable, -1)
@@ -1630,15 +1644,15 @@ Namespace Designer
                     Select Case Me.Table.TableType
                         Case BaseClasses.Data.TableDefinition.TableTypes.View
                             tableName &= "View"
-                        Case BaseClasses.Data.TableDefinition.TableTypes.MaterializedView
+                        Case BaseClasses.Data.TableDefinition.TableTypes.View
                             tableName &= "View"
-                        Case BaseClasses.Data.TableDefinition.TableTypes.Query
+                        Case BaseClasses.Data.TableDefinition.TableTypes.Virtual
                             tableName &= "Query"
 
-                        Case BaseClasses.Data.TableDefinition.TableTypes.Table
+                        Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                             tableName &= "Table"
 
-                        Case BaseClasses.Data.TableDefinition.TableTypes.EnumTable
+                        Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                             tableName &= "Table"
                         Case Else
                             tableName &= "Table"
@@ -1827,7 +1841,7 @@ Namespace Designer
                 Case "NOT NULL"
                     clauseOperator = "!="
             End Select
-            Select Case clauseOperator.ToLower(Globalization.CultureInfo.InvariantCulture)
+            Select Case clauseOperator.ToLower(System.Globalization.CultureInfo.InvariantCulture)
                 Case "=", ""
                     operation = "EqualsTo"
                 Case "!="
@@ -1909,13 +1923,13 @@ Namespace Designer
                             Select Case Me.Table.TableType
                                 Case BaseClasses.Data.TableDefinition.TableTypes.View
                                     constructCode.Append(tableName & "View." & formulaExprStr & ")")
-                                Case BaseClasses.Data.TableDefinition.TableTypes.MaterializedView
+                                Case BaseClasses.Data.TableDefinition.TableTypes.View
                                     constructCode.Append(tableName & "View." & formulaExprStr & ")")
-                                Case BaseClasses.Data.TableDefinition.TableTypes.Query
+                                Case BaseClasses.Data.TableDefinition.TableTypes.Virtual
                                     constructCode.Append(tableName & "Query." & formulaExprStr & ")")
-                                Case BaseClasses.Data.TableDefinition.TableTypes.Table
+                                Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                                     constructCode.Append(tableName & "Table." & formulaExprStr & ")")
-                                Case BaseClasses.Data.TableDefinition.TableTypes.EnumTable
+                                Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                                     constructCode.Append(tableName & "Table." & formulaExprStr & ")")
                                 Case Else
                                     constructCode.Append(tableName & "Table." & formulaExprStr & ")")
@@ -1954,13 +1968,13 @@ Namespace Designer
                                                         Select Case Me.Table.TableType
                                                             Case BaseClasses.Data.TableDefinition.TableTypes.View
                                                                 constructCode.Append(tableName & "View." & formulaExprStr & ")")
-                                                            Case BaseClasses.Data.TableDefinition.TableTypes.MaterializedView
+                                                            Case BaseClasses.Data.TableDefinition.TableTypes.View
                                                                 constructCode.Append(tableName & "View." & formulaExprStr & ")")
-                                                            Case BaseClasses.Data.TableDefinition.TableTypes.Query
+                                                            Case BaseClasses.Data.TableDefinition.TableTypes.Virtual
                                                                 constructCode.Append(tableName & "Query." & formulaExprStr & ")")
-                                                            Case BaseClasses.Data.TableDefinition.TableTypes.Table
+                                                            Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                                                                 constructCode.Append(tableName & "Table." & formulaExprStr & ")")
-                                                            Case BaseClasses.Data.TableDefinition.TableTypes.EnumTable
+                                                            Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                                                                 constructCode.Append(tableName & "Table." & formulaExprStr & ")")
                                                             Case Else
                                                                 constructCode.Append(tableName & "Table." & formulaExprStr & ")")
@@ -2052,13 +2066,13 @@ Namespace Designer
                             Select Case Me.Table.TableType
                                 Case BaseClasses.Data.TableDefinition.TableTypes.View
                                     constructCode.Append(tableName & "View." & formulaExprStr & ")")
-                                Case BaseClasses.Data.TableDefinition.TableTypes.MaterializedView
+                                Case BaseClasses.Data.TableDefinition.TableTypes.View
                                     constructCode.Append(tableName & "View." & formulaExprStr & ")")
-                                Case BaseClasses.Data.TableDefinition.TableTypes.Query
+                                Case BaseClasses.Data.TableDefinition.TableTypes.Virtual
                                     constructCode.Append(tableName & "Query." & formulaExprStr & ")")
-                                Case BaseClasses.Data.TableDefinition.TableTypes.Table
+                                Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                                     constructCode.Append(tableName & "Table." & formulaExprStr & ")")
-                                Case BaseClasses.Data.TableDefinition.TableTypes.EnumTable
+                                Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                                     constructCode.Append(tableName & "Table." & formulaExprStr & ")")
                                 Case Else
                                     constructCode.Append(tableName & "Table." & formulaExprStr & ")")
@@ -2094,13 +2108,13 @@ Namespace Designer
                                                     Select Case Me.Table.TableType
                                                         Case BaseClasses.Data.TableDefinition.TableTypes.View
                                                             constructCode.Append(tableName & "View." & formulaExprStr & ")")
-                                                        Case BaseClasses.Data.TableDefinition.TableTypes.MaterializedView
+                                                        Case BaseClasses.Data.TableDefinition.TableTypes.View
                                                             constructCode.Append(tableName & "View." & formulaExprStr & ")")
-                                                        Case BaseClasses.Data.TableDefinition.TableTypes.Query
+                                                        Case BaseClasses.Data.TableDefinition.TableTypes.Virtual
                                                             constructCode.Append(tableName & "Query." & formulaExprStr & ")")
-                                                        Case BaseClasses.Data.TableDefinition.TableTypes.Table
+                                                        Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                                                             constructCode.Append(tableName & "Table." & formulaExprStr & ")")
-                                                        Case BaseClasses.Data.TableDefinition.TableTypes.EnumTable
+                                                        Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                                                             constructCode.Append(tableName & "Table." & formulaExprStr & ")")
                                                         Case Else
                                                             constructCode.Append(tableName & "Table." & formulaExprStr & ")")
@@ -2190,13 +2204,13 @@ Namespace Designer
                             Select Case Me.Table.TableType
                                 Case BaseClasses.Data.TableDefinition.TableTypes.View
                                     constructCode.Append(tableName & "View." & formulaExprStr & ")")
-                                Case BaseClasses.Data.TableDefinition.TableTypes.MaterializedView
+                                Case BaseClasses.Data.TableDefinition.TableTypes.View
                                     constructCode.Append(tableName & "View." & formulaExprStr & ")")
-                                Case BaseClasses.Data.TableDefinition.TableTypes.Query
+                                Case BaseClasses.Data.TableDefinition.TableTypes.Virtual
                                     constructCode.Append(tableName & "Query." & formulaExprStr & ")")
-                                Case BaseClasses.Data.TableDefinition.TableTypes.Table
+                                Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                                     constructCode.Append(tableName & "Table." & formulaExprStr & ")")
-                                Case BaseClasses.Data.TableDefinition.TableTypes.EnumTable
+                                Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                                     constructCode.Append(tableName & "Table." & formulaExprStr & ")")
                                 Case Else
                                     constructCode.Append(tableName & "Table." & formulaExprStr & ")")
@@ -2232,13 +2246,13 @@ Namespace Designer
                                                     Select Case Me.Table.TableType
                                                         Case BaseClasses.Data.TableDefinition.TableTypes.View
                                                             constructCode.Append(tableName & "View." & formulaExprStr & ")")
-                                                        Case BaseClasses.Data.TableDefinition.TableTypes.MaterializedView
+                                                        Case BaseClasses.Data.TableDefinition.TableTypes.View
                                                             constructCode.Append(tableName & "View." & formulaExprStr & ")")
-                                                        Case BaseClasses.Data.TableDefinition.TableTypes.Query
+                                                        Case BaseClasses.Data.TableDefinition.TableTypes.Virtual
                                                             constructCode.Append(tableName & "Query." & formulaExprStr & ")")
-                                                        Case BaseClasses.Data.TableDefinition.TableTypes.Table
+                                                        Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                                                             constructCode.Append(tableName & "Table." & formulaExprStr & ")")
-                                                        Case BaseClasses.Data.TableDefinition.TableTypes.EnumTable
+                                                        Case BaseClasses.Data.TableDefinition.TableTypes.Generic
                                                             constructCode.Append(tableName & "Table." & formulaExprStr & ")")
                                                         Case Else
                                                             constructCode.Append(tableName & "Table." & formulaExprStr & ")")
@@ -2591,9 +2605,9 @@ Namespace Designer
         Private Function GetAdapterBaseClassName() As String
             Dim template As String = ""
             Select Case TableDef.Connection.TypeOfServer
-                Case BaseClasses.Configuration.DatabaseConnection.ServerType.OLEDB
+                Case BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS
                     template = ("DynamicAccessAdapter")
-                Case BaseClasses.Configuration.DatabaseConnection.ServerType.SQLServer, BaseClasses.Configuration.DatabaseConnection.ServerType.SQLServerCE, BaseClasses.Configuration.DatabaseConnection.ServerType.MySQL
+                Case BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER, BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER_CE, BaseClasses.Configuration.DatabaseConnection.ServerType.MySQL
                     If (Me.TableDef.Connection.ShouldGenerateStoreProcedures(AddressOf ApplicationFunctions.ShouldGenerateStoredProcedures)) Then
                         If TableType <> TABLE_TYPE_VIRTUAL AndAlso TableType <> TABLE_TYPE_VIRTUAL_WITHOUT_KEY Then
                             template = "StoredProceduresSQLServerAdapter"
@@ -2603,7 +2617,7 @@ Namespace Designer
                     Else
                         template = ("DynamicSQLServerAdapter")
                     End If
-                Case BaseClasses.Configuration.DatabaseConnection.ServerType.Oracle9i
+                Case BaseClasses.Configuration.DatabaseConnection.ServerType.ORACLE
                     If (Me.TableDef.Connection.ShouldGenerateStoreProcedures(AddressOf ApplicationFunctions.ShouldGenerateStoredProcedures)) Then
                         If TableType <> TABLE_TYPE_VIRTUAL AndAlso TableType <> TABLE_TYPE_VIRTUAL_WITHOUT_KEY Then
                             template = "StoredProceduresOracleAdapter"

@@ -92,8 +92,8 @@ Namespace Designer
 
             Dim appType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType()
             Dim solutionFile As VS2005SolutionFile = Nothing
-            If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-                appType = SharedUtils.ApplicationProjectType.BareBonesWebApplication Then
+            If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+                appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                 ' solutionFile is created only for web application projects. Every later use sits
                 ' behind the same check, so it is never used while Nothing.
                 solutionFile = VS2005SolutionFile.Instance("")
@@ -115,8 +115,8 @@ Namespace Designer
                             Throw New Exception()
                         End If
                     End If
-                    If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-                        appType = SharedUtils.ApplicationProjectType.BareBonesWebApplication Then
+                    If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+                        appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                         ' The project reference is removed even when the file was not on disk, so
                         ' a reference left behind by an earlier run is also cleared.
                         Dim project As VS2005ProjectFile = solutionFile.GetProjectContaining(codeFilePath)
@@ -143,8 +143,8 @@ Namespace Designer
                             Throw New Exception()
                         End If
                     End If
-                    If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-                        appType = SharedUtils.ApplicationProjectType.BareBonesWebApplication Then
+                    If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+                        appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                         Dim project As VS2005ProjectFile = solutionFile.GetProjectContaining(codeFilePath)
                         If Not IsNothing(project) Then
                             project.RemoveFileReference(codeFilePath, False)
@@ -165,8 +165,8 @@ Namespace Designer
                             Throw New Exception()
                         End If
                     End If
-                    If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-                        appType = SharedUtils.ApplicationProjectType.BareBonesWebApplication Then
+                    If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+                        appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                         Dim project As VS2005ProjectFile = solutionFile.GetProjectContaining(codeFilePath)
                         If Not IsNothing(project) Then
                             project.RemoveFileReference(codeFilePath, False)
@@ -189,8 +189,8 @@ Namespace Designer
                             Throw New Exception()
                         End If
                     End If
-                    If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-                        appType = SharedUtils.ApplicationProjectType.BareBonesWebApplication Then
+                    If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+                        appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                         Dim project As VS2005ProjectFile = solutionFile.GetProjectContaining(codeFilePath)
                         If Not IsNothing(project) Then
                             project.RemoveFileReference(codeFilePath, False)
@@ -215,8 +215,8 @@ Namespace Designer
                             Throw New Exception()
                         End If
                     End If
-                    If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-                        appType = SharedUtils.ApplicationProjectType.BareBonesWebApplication Then
+                    If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+                        appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                         Dim project As VS2005ProjectFile = solutionFile.GetProjectContaining(codeFilePath)
                         If Not IsNothing(project) Then
                             project.RemoveFileReference(codeFilePath, False)
@@ -239,8 +239,8 @@ Namespace Designer
                             Throw New Exception()
                         End If
                     End If
-                    If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-                        appType = SharedUtils.ApplicationProjectType.BareBonesWebApplication Then
+                    If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+                        appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                         Dim project As VS2005ProjectFile = solutionFile.GetProjectContaining(codeFilePath)
                         If Not IsNothing(project) Then
                             project.RemoveFileReference(codeFilePath, False)
@@ -263,8 +263,8 @@ Namespace Designer
                             Throw New Exception()
                         End If
                     End If
-                    If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-                        appType = SharedUtils.ApplicationProjectType.BareBonesWebApplication Then
+                    If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+                        appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                         Dim project As VS2005ProjectFile = solutionFile.GetProjectContaining(codeFilePath)
                         If Not IsNothing(project) Then
                             project.RemoveFileReference(codeFilePath, False)
@@ -289,8 +289,8 @@ Namespace Designer
                             Throw New Exception()
                         End If
                     End If
-                    If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-                        appType = SharedUtils.ApplicationProjectType.BareBonesWebApplication Then
+                    If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+                        appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                         Dim project As VS2005ProjectFile = solutionFile.GetProjectContaining(codeFilePath)
                         If Not IsNothing(project) Then
                             project.RemoveFileReference(codeFilePath, False)
@@ -313,8 +313,8 @@ Namespace Designer
                             Throw New Exception()
                         End If
                     End If
-                    If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-                        appType = SharedUtils.ApplicationProjectType.BareBonesWebApplication Then
+                    If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+                        appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                         Dim project As VS2005ProjectFile = solutionFile.GetProjectContaining(codeFilePath)
                         If Not IsNothing(project) Then
                             project.RemoveFileReference(codeFilePath, False)
@@ -363,8 +363,8 @@ Namespace Designer
                             Throw New Exception()
                         End If
                     End If
-                    If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-                        appType = SharedUtils.ApplicationProjectType.BareBonesWebApplication Then
+                    If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+                        appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                         Dim project As VS2005ProjectFile = solutionFile.GetProjectContaining(codeFilePath)
                         If Not IsNothing(project) Then
                             project.RemoveFileReference(codeFilePath, False)
@@ -379,8 +379,8 @@ Namespace Designer
             ' This runs even after a failed step, so project references removed before the failure
             ' are still saved. The ReadOnlyFiles list is passed in so the save and the warning
             ' share one list.
-            If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse _
-               appType = SharedUtils.ApplicationProjectType.BareBonesWebApplication Then
+            If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse _
+               appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                 If Not solutionFile.SaveAllProjectsChanged(DeploymentTools.ReadOnlyFiles) Then
                     result = False
                 End If
@@ -476,6 +476,44 @@ Namespace Designer
             End If
             ' All remaining work is done by the overload that takes the cutoff time.
             Return BuildApplication(beforeTime, genDocComments, genDeploymentInstaller, usePreCompilation, messageDelegate, incrementDelegate, enableCancelButtonDelegate, buildCurrentPage)
+        End Function
+
+        ''' <summary>
+        ''' Builds the application: loads the generation templates, generates the data access layer
+        ''' of the deployable tables and the pages for files older than regenerateFilesOlderThan,
+        ''' updates the project file, then compiles it (and the deployment installer when asked).
+        ''' A cancel (BuildMenuHandler.StopBuild) ends the build after the step under way; the
+        ''' result is False when it was cancelled or a step reported an error.
+        ''' </summary>
+        Friend Shared Function BuildApplication(ByVal regenerateFilesOlderThan As DateTime, ByVal genDocComments As Boolean, ByVal genDeploymentInstaller As Boolean, ByVal usePreCompilation As Boolean, ByVal messageDelegate As StatusMessageEventHandler, ByVal incrementDelegate As BuildStatusDialog.IncrementCounterDelegate, ByVal enableCancelButtonDelegate As BuildStatusDialog.EnableCancelButtonDelegate, ByVal buildCurrentPage As Boolean) As Boolean
+            If Not IsNothing(enableCancelButtonDelegate) Then enableCancelButtonDelegate(True)
+            ShowMessage(messageDelegate, "Building application " & ApplicationFunctions.GetApplicationName() & "...", StatusMessage.MessageLevel.Information, StatusMessage.MessagePriority.Normal)
+
+            LoadXSL(regenerateFilesOlderThan, messageDelegate, incrementDelegate, buildCurrentPage)
+            If BuildMenuHandler.StopBuild Then Return False
+
+            If Not buildCurrentPage Then
+                DataAccessGenerator.GenerateAll(ApplicationFunctions.GetDeployableTableNames(), regenerateFilesOlderThan, True, messageDelegate, incrementDelegate)
+                If BuildMenuHandler.StopBuild Then Return False
+            End If
+
+            StartCodeGen(regenerateFilesOlderThan, AddressOf StartPagesDeploy, messageDelegate, incrementDelegate, buildCurrentPage)
+            UpdateProjectFile(True)
+            If BuildMenuHandler.StopBuild Then Return False
+
+            ' The compile cannot be stopped half way.
+            If Not IsNothing(enableCancelButtonDelegate) Then enableCancelButtonDelegate(False)
+            Dim errorCount As Integer = 0
+            If usePreCompilation OrElse BuildMenuHandler.ShouldCompileApplication OrElse genDeploymentInstaller Then
+                errorCount = CompileApplication(genDocComments, genDeploymentInstaller, messageDelegate)
+            End If
+            If errorCount = 0 AndAlso genDeploymentInstaller Then
+                errorCount = CompileFrameworkDeploymentProject(messageDelegate)
+            End If
+            If errorCount = 0 Then
+                ShowMessage(messageDelegate, "Build complete.", StatusMessage.MessageLevel.Success, StatusMessage.MessagePriority.Normal)
+            End If
+            Return errorCount = 0
         End Function
 
 #End Region

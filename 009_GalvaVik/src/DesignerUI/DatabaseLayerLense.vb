@@ -7,7 +7,8 @@ Imports BaseClasses
 Imports BaseClasses.Data
 Imports BaseClasses.Utils
 Imports GalvaVik.Designer.SchemaManagement
-Imports TelescopeShared
+Imports XmlTableDefinition = GalvaVik.Designer.SchemaManagement.XmlTableDefinition
+Imports GalvaVik.DesignerUI.TelescopeShared
 
 Namespace DesignerUI
     Friend Class DatabaseLayerLense
@@ -218,7 +219,7 @@ Namespace DesignerUI
         ''' </summary>
         Friend Function PopulateClassHierarchyForFile(ByVal parentNode As TelescopeTreeNode, ByVal filePath As String, ByVal hasPrimaryKey As Boolean, Optional ByVal nodeTextToSelect As String = Nothing, Optional ByVal nodeTypeToSelect As NodeTypes = NodeTypes.Invalid) As Boolean
 
-            Dim parser As CodeParser.CodeParser = CodeManager.GetParsedFile(filePath, True)
+            Dim parser As CodeParser = CodeManager.GetParsedFile(filePath, True)
             Dim cArray As ArrayList = parser.Classes("")
             Dim classNode As TelescopeTreeNode = Nothing
             Dim childNode As TelescopeTreeNode
