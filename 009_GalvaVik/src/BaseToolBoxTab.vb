@@ -33,7 +33,7 @@ Friend MustInherit Class BaseToolBoxTab
 
     Public MustOverride Function GetHTMLToInsert(ByVal e As GalvaVik.Designer.CustomDataGrid.DropEventArgs) As String
 
-    Public MustOverride Function Drop(ByVal e As GalvaVik.Designer.CustomDataGrid.DropEventArgs) As UpdateForDrop
+    Public MustOverride Function Drop(ByVal e As GalvaVik.Designer.CustomDataGrid.DropEventArgs) As DesignerUI.UpdateForDrop
 
     Private Sub trFields_GotFocus(ByVal sender As Object, ByVal e As EventArgs) Handles trFields.GotFocus
         ' Commits pending changes of the current page's block editor whenever the tree gains
