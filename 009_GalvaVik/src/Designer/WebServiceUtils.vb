@@ -39,7 +39,7 @@ Friend Class WebServiceUtils
     ''' <summary>
     ''' A missing or empty ActivateURL setting keeps the server's existing Url.
     ''' </summary>
-    Friend Shared Sub SetServerUrl(ByVal server As GalvaVik.Tools.ActivationServer)
+    Friend Shared Sub SetServerUrl(ByVal server As GalvaVik.Tools.ac)
         Dim url As String
         url = DesignerSettings.Current.ActivateURL
         If (Not IsNothing(url) AndAlso url.Length > 0) Then
