@@ -318,7 +318,7 @@ Namespace Designer
             ' applicationName". The same test gates the ApplicationName cast in createTableGen and
             ' the choice of stored-procedure adapter in GetAdapterBaseClassName, so a change to
             ' one of them must be matched in the others.
-            If (Me.TableDef.Connection.ShouldGenerateStoreProcedures(AddressOf ApplicationFunctions.ShouldGenerateStoredProcedures)) Then
+            If (Me.TableDef.Connection.ShouldGenerateStoreProcedures(ApplicationFunctions.ShouldGenerateStoredProcedures)) Then
                 If TableType <> TABLE_TYPE_VIRTUAL AndAlso TableType <> TABLE_TYPE_VIRTUAL_WITHOUT_KEY Then
                     Select Case CodeLang
                         Case Management.CodeLanguage.VB
@@ -471,7 +471,7 @@ Namespace Designer
             ' This emits, for example, Directcast(Me.DataAdapter, <SqlAccess
             ' class>).ApplicationName = Me.ApplicationName in VB. It stays empty when stored
             ' procedures are not used, which removes the tag.
-            If (Me.TableDef.Connection.ShouldGenerateStoreProcedures(AddressOf ApplicationFunctions.ShouldGenerateStoredProcedures)) Then
+            If (Me.TableDef.Connection.ShouldGenerateStoreProcedures(ApplicationFunctions.ShouldGenerateStoredProcedures)) Then
                 If TableType <> TABLE_TYPE_VIRTUAL AndAlso TableType <> TABLE_TYPE_VIRTUAL_WITHOUT_KEY Then
                     Dim sqlAccessClassName As String = NamingPolicy.GetTableSqlAccessClassName(Table.Name, Nothing, False)
                     Select Case CodeLang
@@ -2608,7 +2608,7 @@ Namespace Designer
                 Case BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS
                     template = ("DynamicAccessAdapter")
                 Case BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER, BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER_CE, BaseClasses.Configuration.DatabaseConnection.ServerType.MySQL
-                    If (Me.TableDef.Connection.ShouldGenerateStoreProcedures(AddressOf ApplicationFunctions.ShouldGenerateStoredProcedures)) Then
+                    If (Me.TableDef.Connection.ShouldGenerateStoreProcedures(ApplicationFunctions.ShouldGenerateStoredProcedures)) Then
                         If TableType <> TABLE_TYPE_VIRTUAL AndAlso TableType <> TABLE_TYPE_VIRTUAL_WITHOUT_KEY Then
                             template = "StoredProceduresSQLServerAdapter"
                         Else
@@ -2618,7 +2618,7 @@ Namespace Designer
                         template = ("DynamicSQLServerAdapter")
                     End If
                 Case BaseClasses.Configuration.DatabaseConnection.ServerType.ORACLE
-                    If (Me.TableDef.Connection.ShouldGenerateStoreProcedures(AddressOf ApplicationFunctions.ShouldGenerateStoredProcedures)) Then
+                    If (Me.TableDef.Connection.ShouldGenerateStoreProcedures(ApplicationFunctions.ShouldGenerateStoredProcedures)) Then
                         If TableType <> TABLE_TYPE_VIRTUAL AndAlso TableType <> TABLE_TYPE_VIRTUAL_WITHOUT_KEY Then
                             template = "StoredProceduresOracleAdapter"
                         Else

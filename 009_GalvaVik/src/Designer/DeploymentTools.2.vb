@@ -95,7 +95,7 @@ Namespace Designer
                     For Each connection As BaseClasses.Configuration.DatabaseConnection In connections
                         ' Only connections that pass this per-connection test are checked for
                         ' reachability and permissions.
-                        If connection.ShouldGenerateStoreProcedures(AddressOf ApplicationFunctions.ShouldGenerateStoredProcedures) Then
+                        If connection.ShouldGenerateStoreProcedures(ApplicationFunctions.ShouldGenerateStoredProcedures) Then
                             Dim failureMessage As String = ""
                             If Not SchemaLookup.VerifyConnection(connection, failureMessage, True, False) Then
                                 ShowMessage(messageDelegate, failureMessage, StatusMessage.MessageLevel.InternalError, StatusMessage.MessagePriority.Normal)

@@ -269,7 +269,7 @@ Namespace Designer
         Dim db As BaseClasses.Configuration.DatabaseConnection = CType(i.Current, _
                                                                           BaseClasses.Configuration.DatabaseConnection)
 
-        If db.ShouldGenerateStoreProcedures(AddressOf ApplicationFunctions.ShouldGenerateStoredProcedures) Then
+        If db.ShouldGenerateStoreProcedures(ApplicationFunctions.ShouldGenerateStoredProcedures) Then
           Dim errmsg As String = ""
 
           If Not SchemaLookup.VerifyConnection(db, errmsg, True, False) Then

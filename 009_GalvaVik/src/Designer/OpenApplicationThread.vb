@@ -22,7 +22,7 @@ Namespace Designer
             ' disable table def cache since we need to use 
             ' non-cached version to avoid additional load 
             ' on administrator machine
-            BaseClasses.Utils.CacheUtils.EnabledTableDefCaching = False
+            CacheUtils.EnabledTableDefCaching = False
 
             ' wait for the thread to complete
             _Done = New Threading.AutoResetEvent(False)

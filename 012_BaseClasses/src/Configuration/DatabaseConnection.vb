@@ -1316,6 +1316,16 @@ Namespace Configuration
             Return Parse(connectionName, connectionString, "", "")
         End Function
 
+        ''' <summary>
+        ''' Asks the designer's rule (option, licence, server type) whether stored procedures are
+        ''' generated for this connection; the rule and its answer are kept on the connection.
+        ''' </summary>
+        Public Function ShouldGenerateStoreProcedures(ByVal shouldGenerateMethod As ShouldGenerateStoreProceduresDelegate) As Boolean
+            _ShouldGenerateStoredProceduresMethod = shouldGenerateMethod
+            _ShouldGenerateStoredProcedures = shouldGenerateMethod IsNot Nothing AndAlso shouldGenerateMethod(Me)
+            Return _ShouldGenerateStoredProcedures
+        End Function
+
         Public Delegate Function ShouldGenerateStoreProceduresDelegate(dbconn As DatabaseConnection) As Boolean
     End Class
 
