@@ -370,9 +370,9 @@ Namespace Designer
                     ProjectUtils.UpdateClientAndServerDirForDeployment(clientFolder, serverFolder)
                     Dim num1 As Integer = 0
                     Dim num2 As Integer = 0
-                    ' Client and server are compiled only for Framework projects;
+                    ' Client and server are compiled only for web application projects;
                     ' CompileApplication returns 0 on success and both must be 0.
-                    If (applicationType = SharedUtils.ApplicationProjectType.Framework) Then
+                    If (applicationType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet) Then
                         If (DeploymentTools.CanBuildWithVS(framework)) Then
                             num1 = (DeploymentTools.CompileApplication(False, False, Nothing, False, clientFolder))
                             num2 = (DeploymentTools.CompileApplication(False, False, Nothing, False, serverFolder))
@@ -396,9 +396,9 @@ Namespace Designer
                     errMsg = "Unable to build application. Deployment failed"
                     Return success
                 End If
-                ' The client and server working folders are removed only for Framework projects
+                ' The client and server working folders are removed only for web application projects
                 ' and only after both deployment folders were created.
-                If applicationType = SharedUtils.ApplicationProjectType.Framework Then
+                If applicationType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                     FileUtils.DeleteDirectory(clientFolder, True, True)
                     FileUtils.DeleteDirectory(serverFolder, True, True)
                 End If

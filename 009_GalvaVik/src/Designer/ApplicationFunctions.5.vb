@@ -234,7 +234,7 @@ Namespace Designer
                         vScriptSearchString = ""
                     End If
 
-                Case SharedUtils.ApplicationProjectType.Page, SharedUtils.ApplicationProjectType.PageLevelHostedInSite
+                Case SharedUtils.ApplicationProjectType.WebApplicationForDotNet, SharedUtils.ApplicationProjectType.WebSite
                     'Get the cssClass option from the AppInfo.xml file.
                     vPlaceHolderCssProperty = "PageContent"
                     'Get what control the main image should be displayed. This is important as it provides

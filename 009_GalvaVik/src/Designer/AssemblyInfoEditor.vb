@@ -169,8 +169,8 @@ Friend Class AssemblyInfoEditor
             appType = SharedUtils.GetAppTypeNum(appTypeStr)
 
             projectDir = "My Project"
-            ' Class library projects keep the file under App_Code; all others use "My Project".
-            If (appType = SharedUtils.ApplicationProjectType.ClassLibrary) Then
+            ' Web sites keep the file under App_Code; all others use "My Project".
+            If (appType = SharedUtils.ApplicationProjectType.WebSite) Then
                 projectDir = "App_Code"
             End If
 

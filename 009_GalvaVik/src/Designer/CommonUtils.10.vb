@@ -66,7 +66,7 @@ Namespace Designer
                     sqlAdapterType = AdapterMetaData.SQLAdapterType.Access
                     column_alias_prefix = " AS "
                     adapter = New BaseClasses.Data.SqlProvider.DynamicAccessAdapter(tdf.Connection.ConnectionName)
-                Case DatabaseConnection.ServerType.MS_SQL_SERVER, DatabaseConnection.ServerType.WebService, DatabaseConnection.ServerType.ODBChtm
+                Case DatabaseConnection.ServerType.MS_SQL_SERVER, DatabaseConnection.ServerType.MS_SQL_AZURE, DatabaseConnection.ServerType.MS_SQL_SERVER_CE
                     strConn = tdf.Connection.ToOleDBConnectionString
                     sqlAdapterType = AdapterMetaData.SQLAdapterType.SQLServer
                     column_alias_prefix = " AS "
@@ -249,9 +249,9 @@ Namespace Designer
                 ' GetValuesFromTable.
                 For Each column As BaseColumn In tableDef.ColumnList
                     If column.UniqueName = colName Then
-                        ' Lookup tables select the inner column, which is given this adapter's
+                        ' Virtual tables select the inner column, which is given this adapter's
                         ' metadata so SQL is built for the same server.
-                        If tableDef.TableType = TableDefinition.TableTypes.LookupTable Then
+                        If tableDef.TableType = TableDefinition.TableTypes.Virtual Then
                             bcColumn = column.InnerColumn
                             bcColumn.TableDefinition.AdapterMetaData = adapter.AdapterMetaData
                         Else
@@ -264,7 +264,7 @@ Namespace Designer
                 If bcColumn Is Nothing Then
                     For Each column As BaseColumn In tableDef.ColumnList
                         If column.InternalName = colName Then
-                            If tableDef.TableType = TableDefinition.TableTypes.LookupTable Then
+                            If tableDef.TableType = TableDefinition.TableTypes.Virtual Then
                                 bcColumn = column.InnerColumn
                                 bcColumn.TableDefinition.AdapterMetaData = adapter.AdapterMetaData
                             Else

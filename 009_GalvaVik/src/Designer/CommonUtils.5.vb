@@ -470,7 +470,7 @@ Namespace Designer
             Select Case appType
                 Case SharedUtils.ApplicationProjectType.WebApplicationForDotNet
                     template = "WAP"
-                Case SharedUtils.ApplicationProjectType.WebService
+                Case SharedUtils.ApplicationProjectType.WebSite
                     template = "WS"
                 Case SharedUtils.ApplicationProjectType.WebApplicationForSharePoint
                     Select Case spType

@@ -491,11 +491,11 @@ Partial Class CommonUtils
 
             If Not (td Is Nothing) Then
                 For Each bc As BaseClasses.Data.BaseColumn In td.ColumnList
-                    ' A column is used when the table is a join and its UniqueName equals the
+                    ' A column is used when the table is virtual (a join of other tables) and its UniqueName equals the
                     ' column's UniqueName, or, for any table type, when its InternalName equals
                     ' that UniqueName. The first column that qualifies decides the result, because
                     ' every path below returns.
-                    If td.TableType = BaseClasses.Data.TableDefinition.TableTypes.Join AndAlso _
+                    If td.TableType = BaseClasses.Data.TableDefinition.TableTypes.Virtual AndAlso _
                        bc.UniqueName = cd.UniqueName Then
                     ElseIf bc.InternalName <> cd.UniqueName Then
                         'Move on 

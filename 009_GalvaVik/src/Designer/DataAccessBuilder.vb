@@ -208,16 +208,16 @@ Namespace Designer
 
             sb.Replace(TAG_APP_NAMESPACE, ApplicationFunctions.GetApplicationNamespace())
             Dim appType As SharedUtils.ApplicationProjectType = SharedUtils.GetAppTypeNum(AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large))
-            ' Code-only projects put everything in App_Code, so both the application name and the
+            ' Web sites put everything in App_Code, so both the application name and the
             ' assembly name become App_Code. Otherwise the assembly name is the application name
             ' plus .Business, for example Shop gives Shop.Business.
-            If (appType = SharedUtils.ApplicationProjectType.CodeOnly) Then
+            If (appType = SharedUtils.ApplicationProjectType.WebSite) Then
                 sb.Replace(TAG_APP_NAME, "App_Code")
             Else
                 sb.Replace(TAG_APP_NAME, ApplicationFunctions.GetApplicationName())
             End If
 
-            If (appType = SharedUtils.ApplicationProjectType.CodeOnly) Then
+            If (appType = SharedUtils.ApplicationProjectType.WebSite) Then
                 sb.Replace(TAG_ASSEMBLY_NAME, "App_Code")
             Else
                 sb.Replace(TAG_ASSEMBLY_NAME, ApplicationFunctions.GetApplicationName() & ".Business")
@@ -2600,14 +2600,15 @@ Namespace Designer
         ''' <summary>
         ''' Picks the base class for the generated SqlAccess class by server type. An unsupported
         ''' server throws InvalidOperationException and stops the build. Stored-procedure adapters
-        ''' are used only for physical tables on SQL Server, SQL Server CE, MySQL and Oracle 9i.
+        ''' are used only for physical tables on SQL Server, SQL Server CE, SQL Azure and Oracle 9i;
+        ''' MySQL takes the MySQL adapter.
         ''' </summary>
         Private Function GetAdapterBaseClassName() As String
             Dim template As String = ""
             Select Case TableDef.Connection.TypeOfServer
                 Case BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS
                     template = ("DynamicAccessAdapter")
-                Case BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER, BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER_CE, BaseClasses.Configuration.DatabaseConnection.ServerType.MySQL
+                Case BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER, BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER_CE, BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_AZURE
                     If (Me.TableDef.Connection.ShouldGenerateStoreProcedures(ApplicationFunctions.ShouldGenerateStoredProcedures)) Then
                         If TableType <> TABLE_TYPE_VIRTUAL AndAlso TableType <> TABLE_TYPE_VIRTUAL_WITHOUT_KEY Then
                             template = "StoredProceduresSQLServerAdapter"
@@ -2627,7 +2628,7 @@ Namespace Designer
                     Else
                         template = ("Oracle9DynamicSQLAdapter")
                     End If
-                Case BaseClasses.Configuration.DatabaseConnection.ServerType.MySqlODBC
+                Case BaseClasses.Configuration.DatabaseConnection.ServerType.MYSQL
                     template = "DynamicMySqlAdapter"
                 Case Else
                     Throw New InvalidOperationException("Database is not supported.")

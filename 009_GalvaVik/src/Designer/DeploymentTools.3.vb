@@ -637,10 +637,9 @@ Namespace Designer
 
       If (compilerAvailable) Then
 
-        ' The installed-folder check applies only when the application type is defined. Otherwise
-        ' an installed Visual Studio is enough.
-        If (Not AppInfoSettings.Current Is Nothing AndAlso _
-            Not AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.Undefined) Then
+        ' The installed-folder check applies only when an application is open (GetAppType gives every
+        ' open application a type). Otherwise an installed Visual Studio is enough.
+        If (Not AppInfoSettings.Current Is Nothing) Then
 
           Dim folderNames() As String = Nothing
           Select Case vsVersion

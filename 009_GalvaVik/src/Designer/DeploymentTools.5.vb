@@ -487,12 +487,8 @@ Namespace Designer
             End If
 
             Select Case ApplicationFunctions.GetApplicationType()
-                ' Framework and both mobile types leave the Select and go on to packaging. The
-                ' empty Framework case and Exit Select have the same effect.
-                Case SharedUtils.ApplicationProjectType.Framework
-
-                Case SharedUtils.ApplicationProjectType.MobileClient, SharedUtils.ApplicationProjectType.MobileWMLClient
-                    Exit Select
+                ' Web application projects leave the Select and go on to packaging.
+                Case SharedUtils.ApplicationProjectType.WebApplicationForDotNet
 
                 Case SharedUtils.ApplicationProjectType.WebApplicationForSharePoint
                     errMessage = "Sharepoint project types are not yet supported in Visual Studio 2012."

@@ -333,10 +333,10 @@ EndOfCBF:
                             Dim newProviderName As String = ""
                             Dim currentProviderName As String = ""
 
-                            ' Example: for application Shop and sitemap Menu.sitemap, a web
-                            ' service project uses ShopMenuElementsProvider and other project
+                            ' Example: for application Shop and sitemap Menu.sitemap, a SharePoint
+                            ' project uses ShopMenuElementsProvider and other project
                             ' types use MenuElementsProvider.
-                            If (AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebServiceProject) Then ' Web service projects show the app name as a prefix 
+                            If (AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint) Then ' SharePoint projects show the app name as a prefix (as MenuTransformCodeGen names the provider) 
                                 newProviderName = ApplicationFunctions.GetApplicationName() + Path.GetFileNameWithoutExtension(FileUtils.GetFileName(newFileLayoutSiteMap)) + "ElementsProvider"
                                 currentProviderName = ApplicationFunctions.GetApplicationName() + Path.GetFileNameWithoutExtension(FileUtils.GetFileName(previewFileLayoutSiteMap)) + "ElementsProvider"
                             Else ' Web apps do not show the app name as a prefix 
@@ -521,9 +521,9 @@ EndOfCBF:
             End If
 
             Dim sMainSolutionFile As VS2005SolutionFile = Nothing
-            ' Project file references are edited only for AspNetProject and WebServiceProject. For
+            ' Project file references are edited only for web sites and SharePoint projects. For
             ' other types the files change on disk only.
-            If projectTypeNum = SharedUtils.ApplicationProjectType.WebSite OrElse projectTypeNum = SharedUtils.ApplicationProjectType.WebServiceProject Then
+            If projectTypeNum = SharedUtils.ApplicationProjectType.WebSite OrElse projectTypeNum = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
                 sMainSolutionFile = VS2005SolutionFile.Instance("")
             End If
 
