@@ -41,7 +41,7 @@ Partial Class CodeTabs
         Me.btnReset = New System.Windows.Forms.ToolStripButton
         Me.ToolStripSeparator2 = New System.Windows.Forms.ToolStripSeparator
         Me.lblDescription = New System.Windows.Forms.ToolStripLabel
-        Me.brwDocWindow = New System.Windows.Forms.WebBrowser
+        Me.brwDocWindow = New AxSHDocVw.AxWebBrowser
         Me.methodTree = New Crownwood.DotNetMagic.Controls.TreeControl
         Me.splitter.SuspendLayout()
         Me.methodTree.SuspendLayout()
@@ -303,7 +303,7 @@ Partial Class CodeTabs
     Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents splitter As System.Windows.Forms.Splitter
-    Friend WithEvents brwDocWindow As System.Windows.Forms.WebBrowser
+    Friend WithEvents brwDocWindow As AxSHDocVw.AxWebBrowser
     Friend WithEvents lblUnbuiltApp As System.Windows.Forms.Label
     Friend WithEvents lnklblBuildNow As System.Windows.Forms.LinkLabel
     Friend WithEvents methodTree As Crownwood.DotNetMagic.Controls.TreeControl

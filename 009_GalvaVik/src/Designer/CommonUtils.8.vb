@@ -343,7 +343,7 @@ Partial Friend Class CommonUtils
         If dataSource Is Nothing Then Return Nothing
         If arraySize > 1024 * 1024 * 1024 Then arraySize = 1024 * 1024 * 1024
         If dataSource.PageSize <> arraySize Then
-            dataSource.DataSource = Nothing
+            dataSource.aa = Nothing
             dataSource.PageSize = arraySize
         End If
         Dim resultList As New List(Of Decimal)
@@ -393,7 +393,7 @@ Partial Friend Class CommonUtils
         ' The cap is 2^30 = 1073741824 rows.
         If arraySize > 1024 * 1024 * 1024 Then arraySize = 1024 * 1024 * 1024
         If dataSource.PageSize <> arraySize Then
-            dataSource.DataSource = Nothing
+            dataSource.aa = Nothing
             dataSource.PageSize = arraySize
         End If
         Dim othersName As String = ""
