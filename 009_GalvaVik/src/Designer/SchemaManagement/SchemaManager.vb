@@ -28,10 +28,13 @@ Namespace Designer.SchemaManagement
 
 #Region " Properties "
 
-        Friend ReadOnly Property ApplicationName() As String
+        Friend Property ApplicationName() As String
             Get
                 Return _ApplicationName
             End Get
+            Set(ByVal value As String)
+                _ApplicationName = value
+            End Set
         End Property
 
         Friend Property ReportStatusProc() As StatusMessage.ReportStatusCallBack
