@@ -44,6 +44,12 @@ Namespace Designer
         Friend Sub AddCtrlToCBF(ByVal insideItemTemplate As Boolean, ByVal sectionType As RowSectionType)
             If _curTreeObject Is Nothing OrElse _curTreeObject.GetGenTagPrototype Is Nothing Then Return
             Dim cdf As ComponentDefinition = MainForm.Instance.CurrentStateManager.CDF
+            Dim page As DesignAndPreviewPage = MainForm.Instance.CurrentDesignAndPreviewPage
+
+            ' The blank panel takes its unique name first, so its components and HTML carry it.
+            If sectionType = RowSectionType.BlankPanelHeader AndAlso TypeOf _curTreeObject Is PanelsTreeObject Then
+                AddBlankPanelLayout(CType(_curTreeObject, PanelsTreeObject), page.blockEditor.CurrentDataLayout, _panelName)
+            End If
 
             Dim tags As New List(Of Parser.Tag)
             For Each prototype As String In _curTreeObject.GetGenTagPrototype
@@ -64,7 +70,6 @@ Namespace Designer
 
             ' As in the field and filter tabs, the components sit in the control hosting the node
             ' selected in the page object tree; without a selection, in the current panel.
-            Dim page As DesignAndPreviewPage = MainForm.Instance.CurrentDesignAndPreviewPage
             Dim insideControl As String = _panelName
             If page.pageObjectTree.SelectedNode IsNot Nothing Then
                 insideControl = page.GetInsideControlFromParent(page.pageObjectTree.SelectedNode.Text)
@@ -93,10 +98,6 @@ Namespace Designer
                 End If
                 cdf.AddCompositor(tag.Identifier, attrGroup)
             Next
-
-            If sectionType = RowSectionType.BlankPanelHeader AndAlso TypeOf _curTreeObject Is PanelsTreeObject Then
-                AddBlankPanelLayout(CType(_curTreeObject, PanelsTreeObject), page.blockEditor.CurrentDataLayout, _panelName)
-            End If
         End Sub
 
         ''' <summary>
