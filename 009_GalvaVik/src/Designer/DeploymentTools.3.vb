@@ -269,7 +269,7 @@ Namespace Designer
         Dim db As BaseClasses.Configuration.DatabaseConnection = CType(i.Current, _
                                                                           BaseClasses.Configuration.DatabaseConnection)
 
-        If db.ShouldGenerateStoreProcedures(AddressOf ApplicationFunctions.ShouldGenerateStoredProcedures) Then
+        If db.ShouldGenerateStoreProcedures(ApplicationFunctions.ShouldGenerateStoredProcedures) Then
           Dim errmsg As String = ""
 
           If Not SchemaLookup.VerifyConnection(db, errmsg, True, False) Then
@@ -637,10 +637,9 @@ Namespace Designer
 
       If (compilerAvailable) Then
 
-        ' The installed-folder check applies only when the application type is defined. Otherwise
-        ' an installed Visual Studio is enough.
-        If (Not AppInfoSettings.Current Is Nothing AndAlso _
-            Not AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.Undefined) Then
+        ' The installed-folder check applies only when an application is open (GetAppType gives every
+        ' open application a type). Otherwise an installed Visual Studio is enough.
+        If (Not AppInfoSettings.Current Is Nothing) Then
 
           Dim folderNames() As String = Nothing
           Select Case vsVersion
