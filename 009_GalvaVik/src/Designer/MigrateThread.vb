@@ -59,7 +59,7 @@ Namespace Designer
                 DesignerUI.Main.MainForm.Instance.CanOverwriteReadOnlyFiles = savedSetting
                 RaiseDoneEvent(New BaseProcessingThreadEventArgs(False, ex))
             Finally
-                BaseClasses.Utils.CacheUtils.Flush()
+                CacheUtils.Flush()
                 DesignerUI.CodeManager.FlushAll()
                 GC.Collect()
             End Try

@@ -41,7 +41,7 @@ Namespace Designer.CodeGenerator
                 If Me.cannotGenerateStoredProcedureList.Contains(tableDefinition.ConnectionName) Then
                     Return False
                 End If
-                If tableDefinition.Connection.ShouldGenerateStoreProcedures(New BaseClasses.Configuration.DatabaseConnection.ShouldGenerateStoreProceduresDelegate(AddressOf ApplicationFunctions.ShouldGenerateStoredProcedures)) Then
+                If tableDefinition.Connection.ShouldGenerateStoreProcedures(ApplicationFunctions.ShouldGenerateStoredProcedures) Then
                     ' Only the key matters; the empty string value is never read.
                     Me.canGenerateStoredProcedureList.Add(tableDefinition.ConnectionName, "")
                     Return True

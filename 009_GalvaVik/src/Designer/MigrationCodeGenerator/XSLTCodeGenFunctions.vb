@@ -1193,7 +1193,7 @@ Namespace Designer.MigrationCodeGenerator
                 ElseIf cannotGenerateStoredProcedureList.Contains(tableDefinition.ConnectionName) Then
                     Return False
                 Else
-                    If tableDefinition.Connection.ShouldGenerateStoreProcedures(AddressOf ApplicationFunctions.ShouldGenerateStoredProcedures) Then
+                    If tableDefinition.Connection.ShouldGenerateStoreProcedures(ApplicationFunctions.ShouldGenerateStoredProcedures) Then
                         canGenerateStoredProcedureList.Add(tableDefinition.ConnectionName, "")
                         Return True
                     Else
