@@ -1,0 +1,58 @@
+Imports BaseClasses.Configuration
+Imports BaseClasses.Data
+Imports BaseClasses.Data.SqlProvider
+Imports MySql.Data.MySqlClient
+
+''' <summary>
+''' BaseClasses jobs against the MariaDB that .ci/run starts (connection string in
+''' GALVAVIK_TEST_MYSQL): the tables of BaseClassesTables, made and filled here.
+''' </summary>
+<Collection("BaseClasses")>
+Public Class BaseClassesDatabaseTests
+    Implements IDisposable
+
+    Private Shared ReadOnly ConnectionString As String =
+        If(Environment.GetEnvironmentVariable("GALVAVIK_TEST_MYSQL"), "Server=127.0.0.1;Port=3306;Database=galvavik_test;Uid=galvavik;Pwd=galvavik;")
+
+    Private ReadOnly _Transaction As SqlTransaction
+
+    Public Sub New()
+        Using cn As New MySqlConnection(ConnectionString)
+            cn.Open()
+            For Each sql As String In {
+                "DROP TABLE IF EXISTS Orders", "DROP TABLE IF EXISTS Customers",
+                "CREATE TABLE Customers (CustomerID int NOT NULL PRIMARY KEY, Name varchar(50))",
+                "CREATE TABLE Orders (OrderID int NOT NULL AUTO_INCREMENT PRIMARY KEY, CustomerID int, Amount decimal(10,2), OrderDate datetime, Note varchar(200), FOREIGN KEY (CustomerID) REFERENCES Customers(CustomerID))",
+                "INSERT INTO Customers VALUES (1, 'Ann'), (2, 'Bob'), (3, 'Cid')",
+                "INSERT INTO Orders (CustomerID, Amount, OrderDate, Note) VALUES (1, 5, '2026-01-01', 'rush'), (2, 20, '2026-01-02', 'rush order'), (3, 30, '2026-01-03', 'slow'), (1, 40, '2026-01-04', 'RUSH again'), (2, 50, '2026-01-05', NULL)"}
+                Using cmd As New MySqlCommand(sql, cn)
+                    cmd.ExecuteNonQuery()
+                End Using
+            Next
+        End Using
+        UseProgramSettings()
+        _Transaction = SqlTransaction.GetOrCreateTransaction()
+        Dim conn As DatabaseConnection = DatabaseConnection.Parse("TestDb", ConnectionString, "MySql.Data.MySqlClient")
+        If Not _Transaction.NameStringTable.ContainsKey("TestDb") Then _Transaction.NameStringTable.Add("TestDb", conn)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _Transaction.RollBack()
+        _Transaction.Release(True)
+    End Sub
+
+    <Fact>
+    Public Sub PageOfRecords()
+        Dim where As New WhereClause()
+        where.iAND(Col(Orders, "Note"), BaseFilter.ComparisonOperator.Contains, "rush")
+        Dim order As New OrderBy(False, False)
+        order.Add(Col(Orders, "Amount"), OrderByItem.OrderDir.Desc)
+        Dim total As Integer
+        Dim page As System.Collections.ArrayList = Business.OrdersTable.Instance.GetRecordList(where.GetFilter(), order, 0, 2, total)
+        Assert.Equal(3, total)
+        Assert.Equal(2, page.Count)
+        Dim first As Business.OrdersRecord = CType(page(0), Business.OrdersRecord)
+        Assert.Equal(40D, CDec(first.GetValue(Col(Orders, "Amount")).Value))
+    End Sub
+
+End Class
