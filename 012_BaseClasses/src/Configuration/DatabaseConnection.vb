@@ -669,6 +669,10 @@ Namespace Configuration
 
         Public Property UserName As String
             Get
+                ' User Id wins over Uid when reading, as Password does over Pwd.
+                If Not Elements.ContainsKey(_elementUserId.ToLower(CultureInfo.InvariantCulture)) AndAlso Elements.ContainsKey(_elementUid.ToLower(CultureInfo.InvariantCulture)) Then
+                    Return GetProperty(_elementUid)
+                End If
                 Return GetProperty(_elementUserId)
             End Get
             Set(ByVal value As String)
@@ -1142,12 +1146,12 @@ Namespace Configuration
             tmpElements.Remove(_elementTrustedConnection.ToLower(CultureInfo.InvariantCulture))
             tmpElements.Remove(_elementIntegratedSecurity.ToLower(CultureInfo.InvariantCulture))
 
-            ' Only "User Id" is read. A "Uid" key is not removed and passes through among the
-            ' trailing keys.
+            ' A Uid key is written as User Id.
             If Not IsNothing(UserName) Then
                 retVal &= "User Id=" & UserName & ";"
             End If
             tmpElements.Remove(_elementUserId.ToLower(CultureInfo.InvariantCulture))
+            tmpElements.Remove(_elementUid.ToLower(CultureInfo.InvariantCulture))
 
             ' The password keeps the key name the source used: Pwd if it had one, else Password.
             If Not IsNothing(Password) Then

@@ -55,4 +55,51 @@ Public Class BaseClassesDatabaseTests
         Assert.Equal(40D, CDec(first.GetValue(Col(Orders, "Amount")).Value))
     End Sub
 
+    Private Shared Function Scalar(ByVal sql As String) As Object
+        Using cn As New MySqlConnection(ConnectionString)
+            cn.Open()
+            Using cmd As New MySqlCommand(sql, cn)
+                Return cmd.ExecuteScalar()
+            End Using
+        End Using
+    End Function
+
+    Private Shared Function Key(ByVal orderId As Integer) As KeyValue
+        Dim id As New KeyValue()
+        id.AddElement(Col(Orders, "OrderID"), New ColumnValue(orderId))
+        Return id
+    End Function
+
+    ''' <summary>
+    ''' One record by key; a new record inserted, one updated, one deleted by key and the rest by
+    ''' a filter, all committed with the request transaction.
+    ''' </summary>
+    <Fact>
+    Public Sub ReadInsertUpdateDelete()
+        Dim table As Business.OrdersTable = Business.OrdersTable.Instance
+        Dim second As Business.OrdersRecord = CType(table.GetRecordData(Key(2), False), Business.OrdersRecord)
+        Assert.Equal("rush order", second.GetValue(Col(Orders, "Note")).Value)
+
+        Dim added As Business.OrdersRecord = CType(table.CreateRecord(Nothing), Business.OrdersRecord)
+        added.SetString("3", Col(Orders, "CustomerID"))
+        added.SetString("60", Col(Orders, "Amount"))
+        added.SetString("new", Col(Orders, "Note"))
+        added.Save()
+
+        Dim changed As Business.OrdersRecord = CType(table.GetRecordData(Key(3), True), Business.OrdersRecord)
+        changed.SetString("fast", Col(Orders, "Note"))
+        changed.Save()
+
+        table.DeleteRecordData(Key(1))
+        Dim where As New WhereClause()
+        where.iAND(Col(Orders, "Amount"), BaseFilter.ComparisonOperator.Greater_Than_Or_Equal, "40")
+        where.iAND(Col(Orders, "Note"), BaseFilter.ComparisonOperator.Not_Equals, "new")
+        table.DeleteRecordList(where.GetFilter())
+        _Transaction.Commit()
+
+        Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM Orders WHERE Note = 'new' AND Amount = 60 AND CustomerID = 3")))
+        Assert.Equal("fast", CStr(Scalar("SELECT Note FROM Orders WHERE OrderID = 3")))
+        Assert.Equal("2,3,5,6", CStr(Scalar("SELECT GROUP_CONCAT(OrderID ORDER BY OrderID) FROM Orders")))
+    End Sub
+
 End Class

@@ -95,6 +95,7 @@ Public Class BaseClassesJobTests
         Assert.Equal("127.0.0.1", mysql.DatabaseServer)
         Assert.Equal("shop", mysql.DatabaseName)
         Assert.Equal("3306", mysql.Port)
+        Assert.Equal("u", mysql.UserName)
         Assert.Equal("p", mysql.Password)
 
         Dim sqlServer As DatabaseConnection = DatabaseConnection.Parse("b", "Data Source=srv\SQLEXPRESS;Initial Catalog=Shop;Integrated Security=True", "System.Data.SqlClient")
