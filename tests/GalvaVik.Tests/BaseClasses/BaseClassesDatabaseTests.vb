@@ -102,4 +102,43 @@ Public Class BaseClassesDatabaseTests
         Assert.Equal("2,3,5,6", CStr(Scalar("SELECT GROUP_CONCAT(OrderID ORDER BY OrderID) FROM Orders")))
     End Sub
 
+    ''' <summary>
+    ''' A page read with the foreign key shown by the customer's name (a join), ordered by that
+    ''' name, and the count of the rows it pages through.
+    ''' </summary>
+    <Fact>
+    Public Sub JoinedPageAndCount()
+        Dim table As Business.OrdersTable = Business.OrdersTable.Instance
+        Dim selection As New SqlBuilderColumnSelection(True, False)
+        selection.AddColumn(Col(Orders, "OrderID"))
+        selection.AddColumn(Col(Orders, "CustomerID"))
+        Dim order As New OrderBy(True, False)
+        order.Add(Col(Orders, "CustomerID"), OrderByItem.OrderDir.Desc)
+        Dim where As New WhereClause()
+        where.iAND(Col(Orders, "Amount"), BaseFilter.ComparisonOperator.Greater_Than, "10")
+        Dim total As Integer
+        Dim page As System.Collections.ArrayList = table.GetRecordList(selection, CType(selection.Clone(), SqlBuilderColumnSelection), CType(selection.Clone(), SqlBuilderColumnSelection), Nothing, where.GetFilter(), Nothing, order, 0, 3, total)
+        Assert.Equal(4, total)
+        Assert.Equal(4L, table.GetRecordListCount(Nothing, where.GetFilter(), Nothing, Nothing))
+        ' Cid (3), then Bob (2) twice: ordered by the shown name, descending.
+        Assert.Equal({3, 2, 2}, page.Cast(Of Business.OrdersRecord)().Select(Function(r) CInt(r.GetValue(Col(Orders, "CustomerID")).Value)).ToArray())
+    End Sub
+
+    ''' <summary>
+    ''' A rolled back transaction leaves the table as it was; a key that is not there is an error.
+    ''' </summary>
+    <Fact>
+    Public Sub RollbackAndMissingRecord()
+        Dim table As Business.OrdersTable = Business.OrdersTable.Instance
+        Dim changed As Business.OrdersRecord = CType(table.GetRecordData(Key(3), True), Business.OrdersRecord)
+        changed.SetString("changed", Col(Orders, "Note"))
+        changed.Save()
+        table.DeleteRecordData(Key(4))
+        _Transaction.RollBack()
+
+        Assert.Equal("slow", CStr(Scalar("SELECT Note FROM Orders WHERE OrderID = 3")))
+        Assert.Equal(5L, CLng(Scalar("SELECT COUNT(*) FROM Orders")))
+        Assert.ThrowsAny(Of Exception)(Function() table.GetRecordData(Key(99), False))
+    End Sub
+
 End Class
