@@ -141,4 +141,23 @@ Public Class BaseClassesDatabaseTests
         Assert.ThrowsAny(Of Exception)(Function() table.GetRecordData(Key(99), False))
     End Sub
 
+    ''' <summary>
+    ''' The sum of a column over a filter, and the distinct values of a column for a lookup.
+    ''' </summary>
+    <Fact>
+    Public Sub StatisticsAndDistinctValues()
+        Dim table As Business.OrdersTable = Business.OrdersTable.Instance
+        Dim sum As New SqlBuilderColumnSelection(False, False)
+        sum.AddColumn(Col(Orders, "Amount"), SqlBuilderColumnOperation.OperationType.Sum)
+        Dim where As New WhereClause()
+        where.iAND(Col(Orders, "CustomerID"), BaseFilter.ComparisonOperator.EqualsTo, "2")
+        Assert.Equal(70D, CDec(table.GetColumnStatistics(sum, where.GetFilter(), Nothing, 0, 100)))
+
+        Dim customers As New SqlBuilderColumnSelection(False, True)
+        customers.AddColumn(Col(Orders, "CustomerID"))
+        Dim order As New OrderBy(False, False)
+        order.Add(Col(Orders, "CustomerID"), OrderByItem.OrderDir.Asc)
+        Assert.Equal({"1", "2", "3"}, table.GetColumnValues(customers, Nothing, order, 0, 100))
+    End Sub
+
 End Class
