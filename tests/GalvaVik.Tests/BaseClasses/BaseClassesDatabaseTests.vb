@@ -160,4 +160,25 @@ Public Class BaseClassesDatabaseTests
         Assert.Equal({"1", "2", "3"}, table.GetColumnValues(customers, Nothing, order, 0, 100))
     End Sub
 
+    ''' <summary>
+    ''' Export to delimited text: the column titles, then one line per record of the filter, with
+    ''' the foreign key's shown name next to it.
+    ''' </summary>
+    <Fact>
+    Public Sub ExportToDelimitedText()
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            Dim where As New WhereClause()
+            where.iAND(Col(Orders, "CustomerID"), BaseFilter.ComparisonOperator.EqualsTo, "1")
+            Dim text As String = Business.OrdersTable.Instance.ExportRecordData(where.GetFilter())
+            Dim lines As String() = text.Split(New String() {vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
+            Assert.Equal(3, lines.Length)
+            Assert.Equal("""Order"",""Customer"",""Name"",""Amount"",""Order Date"",""Note""", lines(0))
+            Assert.Equal({"1,1,Ann,5.00,2026-01-01 00:00:00,rush", "4,1,Ann,40.00,2026-01-04 00:00:00,RUSH again"}, lines.Skip(1).OrderBy(Function(l) l).ToArray())
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
 End Class

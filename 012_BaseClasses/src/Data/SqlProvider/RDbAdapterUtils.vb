@@ -2151,6 +2151,12 @@ Namespace Data.SqlProvider
 			Dim sqlExpPart As String
 			Dim selectSQL As System.Text.StringBuilder = New System.Text.StringBuilder(100)
 			Dim idx As Integer = 1
+			' An operator ending in "()" names a function (MySQL CONCAT): the parts become its
+			' arguments, e.g. CONCAT(a, ',', b). Any other operator is used infix.
+			Dim concatFunction As Boolean = concatOp.EndsWith("()", StringComparison.InvariantCulture)
+			If concatFunction Then
+				concatOp = ","
+			End If
 			For Each sqlColumnOpertion In resolvedSelection.Items
 				If (sqlColumnOpertion.Column.IsValuesExportable(generationSql.Adapter.AdapterMetaData)) Then
 					If selectSQL.Length > 0 Then
@@ -2175,6 +2181,9 @@ Namespace Data.SqlProvider
 				End If
 			Next
 
+			If concatFunction Then
+				Return "CONCAT(" & selectSQL.ToString() & ")"
+			End If
 			Return selectSQL.ToString()
 		End Function
 
@@ -2190,7 +2199,7 @@ Namespace Data.SqlProvider
 
 			Dim typeCode As TypeCode
 
-			Dim selectSQLPart As String = ""
+			Dim selectSQLPart As String = "{0}"
 			Dim selColIdentifier As String = colIdentifier
 
 			Select Case adapterType
