@@ -181,4 +181,65 @@ Public Class BaseClassesDatabaseTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Sign-in against the users table (B15, B16) in a request with a session: a wrong password
+    ''' fails and signs out, the right one signs in with the user's roles, a role check passes for
+    ''' a role the user has and fails for another, sign-out leaves nobody signed in; each step is
+    ''' reported to the handler.
+    ''' </summary>
+    <Fact>
+    Public Sub SignInRolesAndSignOut()
+        Using cn As New MySqlConnection(ConnectionString)
+            cn.Open()
+            For Each sql As String In {
+                "DROP TABLE IF EXISTS UserRoles", "DROP TABLE IF EXISTS Users",
+                "CREATE TABLE Users (UserID int NOT NULL PRIMARY KEY, UserName varchar(50), Password varchar(50), Email varchar(50))",
+                "CREATE TABLE UserRoles (UserID int NOT NULL, Role varchar(50) NOT NULL, PRIMARY KEY (UserID, Role))",
+                "INSERT INTO Users VALUES (1, 'ann', 'secret', 'ann@example.com'), (2, 'bob', 'pw', 'bob@example.com')",
+                "INSERT INTO UserRoles VALUES (1, 'Admin'), (2, 'Sales')"}
+                Using cmd As New MySqlCommand(sql, cn)
+                    cmd.ExecuteNonQuery()
+                End Using
+            Next
+        End Using
+        AppDomain.CurrentDomain.SetData(".appPath", AppDomain.CurrentDomain.BaseDirectory)
+        AppDomain.CurrentDomain.SetData(".appVPath", "/")
+        AppDomain.CurrentDomain.SetData(".hostingVirtualPath", "/")
+        AppDomain.CurrentDomain.SetData(".hostingInstallDir", AppDomain.CurrentDomain.BaseDirectory)
+        Dim context As New Web.HttpContext(New Web.HttpRequest("", "http://localhost/default.aspx", ""), New Web.HttpResponse(New IO.StringWriter()))
+        Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(context, New Web.SessionState.HttpSessionStateContainer("s1", New Web.SessionState.SessionStateItemCollection(), New Web.HttpStaticObjectsCollection(), 20, True, Web.HttpCookieMode.UseCookies, Web.SessionState.SessionStateMode.InProc, False))
+        Web.HttpContext.Current = context
+        UseProgramSettings()
+        Dim settings As ApplicationSettings = ApplicationSettings.Current
+        Dim identityTable As Reflection.FieldInfo = GetType(ApplicationSettings).GetField("_UserIdentityTable", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Dim saved As Object() = {settings.AuthenticationType, settings.RoleManagement, settings.CurrentRoleManagement, identityTable.GetValue(settings)}
+        Try
+            settings.AuthenticationType = "ProprietorySecurity"
+            settings.RoleManagement = "ProprietoryRoles"
+            settings.CurrentRoleManagement = New BaseClasses.Utils.ProprietoryRoles()
+            identityTable.SetValue(settings, GetType(Business.UsersTable).AssemblyQualifiedName)
+            Dim steps As New List(Of String)
+            Dim security As New BaseClasses.Utils.RoleBasedSecurity()
+            security.InitializeDelegate(Sub(e) steps.Add(e.EventType.ToString()))
+            Dim message As String = Nothing
+
+            Assert.False(security.SetLoginInfo("ann", "wrong", message))
+            Assert.Equal("", security.GetUserStatus())
+            Assert.True(security.SetLoginInfo("ann", "secret", message))
+            Assert.Equal("ann", security.GetUserStatus())
+            Assert.Equal(BaseClasses.Utils.SecurityControls.ValidationResults.Validated_inRole, security.ValidateCurrentUser("Admin"))
+            Assert.Equal(BaseClasses.Utils.SecurityControls.ValidationResults.Validated_not_inRole, security.ValidateCurrentUser("Sales"))
+            Assert.True(security.Logout(Nothing))
+            Assert.Equal("", security.GetUserStatus())
+            Assert.Equal(BaseClasses.Utils.SecurityControls.ValidationResults.NotValidated, security.ValidateCurrentUser("Admin"))
+            Assert.Equal({"LoggingIn", "LoggingOut", "LoggedOut", "LoggingIn", "LoggedIn", "LoggingOut", "LoggedOut"}, steps.ToArray())
+        Finally
+            settings.AuthenticationType = CStr(saved(0))
+            settings.RoleManagement = CStr(saved(1))
+            settings.CurrentRoleManagement = CType(saved(2), BaseClasses.IRolesManagement)
+            identityTable.SetValue(settings, saved(3))
+            Web.HttpContext.Current = Nothing
+        End Try
+    End Sub
+
 End Class
