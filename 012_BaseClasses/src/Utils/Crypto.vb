@@ -50,8 +50,11 @@ Public Class Crypto
         Return Me.Decrypt(source, Encoding.UTF8.GetBytes(If(key, "")), urlDecode)
     End Function
 
+    ''' <summary>
+    ''' Reads back the URL-encoded text Encrypt(source, includeSession, True) made.
+    ''' </summary>
     Public Function Decrypt(ByVal source As String, ByVal includeSession As Boolean) As String
-        Return Me.Decrypt(source, ApplicationKey(includeSession), False)
+        Return Me.Decrypt(source, ApplicationKey(includeSession), True)
     End Function
 
     Private Function Encrypt(ByVal source As String, ByVal key As Byte(), ByVal urlEncode As Boolean) As String

@@ -1,0 +1,64 @@
+Imports System.Net
+Imports System.Threading.Tasks
+Imports BaseClasses.Configuration
+Imports BaseClasses.Utils
+
+''' <summary>
+''' REST mode (B20): a request to the Web API is signed with the keys and its body encrypted,
+''' as a small listener on 127.0.0.1 checks.
+''' </summary>
+<Collection("BaseClasses")>
+Public Class BaseClassesRestTests
+
+    <Fact>
+    Public Sub SignedEncryptedRequest()
+        Dim port As Integer
+        Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        port = CType(probe.LocalEndpoint, IPEndPoint).Port
+        probe.Stop()
+        Dim host As String = "http://127.0.0.1:" & port & "/"
+        Dim privateKey As String = Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("private-key"))
+        Dim settings As ApplicationSettings = ApplicationSettings.Current
+        Dim saved As Object() = {settings.RestfulHost, settings.RestfulPublicKey, settings.RestfulPrivateKey, settings.RestfulEnforcePublicPrivateKey, settings.RestfulEnforceEncryption}
+        Dim listener As New HttpListener()
+        listener.Prefixes.Add(host)
+        listener.Start()
+        Try
+            settings.RestfulHost = host
+            settings.RestfulPublicKey = "public-key"
+            settings.RestfulPrivateKey = privateKey
+            settings.RestfulEnforcePublicPrivateKey = True
+            settings.RestfulEnforceEncryption = True
+            Dim seen As Task(Of String()) = Task.Run(Function()
+                                                         Dim context As HttpListenerContext = listener.GetContext()
+                                                         Dim body As String = New IO.StreamReader(context.Request.InputStream).ReadToEnd()
+                                                         Dim reply As Byte() = Text.Encoding.UTF8.GetBytes("""42""")
+                                                         context.Response.OutputStream.Write(reply, 0, reply.Length)
+                                                         context.Response.Close()
+                                                         Return {context.Request.Url.ToString(), context.Request.Headers("X-SK"), context.Request.Headers("X-TStamp"), context.Request.Headers("X-Sign"), body}
+                                                     End Function)
+
+            Dim answer As String = NetUtils.PostRequest("count me", "PostGetCount", "Orders")
+
+            Assert.Equal("""42""", answer)
+            Dim request As String() = seen.Result
+            Assert.Equal(host & "Controllers/Orders/PostGetCount", request(0))
+            Assert.Equal("public-key", request(1))
+            Using hmac As New System.Security.Cryptography.HMACSHA1(Convert.FromBase64String(privateKey))
+                Dim expected As Byte() = hmac.ComputeHash(Text.Encoding.UTF8.GetBytes("public-key" & request(2) & request(0) & "POST"))
+                Assert.Equal(Convert.ToBase64String(expected), request(3))
+            End Using
+            Assert.DoesNotContain("count me", request(4))
+            Assert.Equal("""count me""", New Crypto().Decrypt(request(4), False))
+        Finally
+            listener.Stop()
+            settings.RestfulHost = CStr(saved(0))
+            settings.RestfulPublicKey = CStr(saved(1))
+            settings.RestfulPrivateKey = CStr(saved(2))
+            settings.RestfulEnforcePublicPrivateKey = CBool(saved(3))
+            settings.RestfulEnforceEncryption = CBool(saved(4))
+        End Try
+    End Sub
+
+End Class
