@@ -202,14 +202,7 @@ Public Class BaseClassesDatabaseTests
                 End Using
             Next
         End Using
-        AppDomain.CurrentDomain.SetData(".appPath", AppDomain.CurrentDomain.BaseDirectory)
-        AppDomain.CurrentDomain.SetData(".appVPath", "/")
-        AppDomain.CurrentDomain.SetData(".hostingVirtualPath", "/")
-        AppDomain.CurrentDomain.SetData(".hostingInstallDir", AppDomain.CurrentDomain.BaseDirectory)
-        Dim context As New Web.HttpContext(New Web.HttpRequest("", "http://localhost/default.aspx", ""), New Web.HttpResponse(New IO.StringWriter()))
-        Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(context, New Web.SessionState.HttpSessionStateContainer("s1", New Web.SessionState.SessionStateItemCollection(), New Web.HttpStaticObjectsCollection(), 20, True, Web.HttpCookieMode.UseCookies, Web.SessionState.SessionStateMode.InProc, False))
-        Web.HttpContext.Current = context
-        UseProgramSettings()
+        StartRequest("http://localhost/default.aspx")
         Dim settings As ApplicationSettings = ApplicationSettings.Current
         Dim identityTable As Reflection.FieldInfo = GetType(ApplicationSettings).GetField("_UserIdentityTable", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         Dim saved As Object() = {settings.AuthenticationType, settings.RoleManagement, settings.CurrentRoleManagement, identityTable.GetValue(settings)}

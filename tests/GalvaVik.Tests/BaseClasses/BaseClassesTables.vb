@@ -134,6 +134,23 @@ Public Module BaseClassesTables
         Return xml.Replace(">int<", ">" & types(0) & "<").Replace(">decimal<", ">" & types(1) & "<").Replace(">datetime<", ">" & types(2) & "<").Replace(">nvarchar<", ">" & types(3) & "<")
     End Function
 
+    ''' <summary>
+    ''' Makes HttpContext.Current a request for url with a new session, as a web application has
+    ''' it; the application's folder is the test folder.
+    ''' </summary>
+    Public Function StartRequest(ByVal url As String) As System.Web.HttpContext
+        AppDomain.CurrentDomain.SetData(".appPath", AppDomain.CurrentDomain.BaseDirectory)
+        AppDomain.CurrentDomain.SetData(".appVPath", "/")
+        AppDomain.CurrentDomain.SetData(".hostingVirtualPath", "/")
+        AppDomain.CurrentDomain.SetData(".hostingInstallDir", AppDomain.CurrentDomain.BaseDirectory)
+        Dim uri As New Uri(url)
+        Dim context As New System.Web.HttpContext(New System.Web.HttpRequest("", url, uri.Query.TrimStart("?"c)), New System.Web.HttpResponse(New IO.StringWriter()))
+        System.Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(context, New System.Web.SessionState.HttpSessionStateContainer("s1", New System.Web.SessionState.SessionStateItemCollection(), New System.Web.HttpStaticObjectsCollection(), 20, True, System.Web.HttpCookieMode.UseCookies, System.Web.SessionState.SessionStateMode.InProc, False))
+        System.Web.HttpContext.Current = context
+        UseProgramSettings()
+        Return context
+    End Function
+
     Public Function Col(ByVal td As TableDefinition, ByVal name As String) As BaseColumn
         Return td.ColumnList.GetByInternalName(name)
     End Function
