@@ -27,6 +27,23 @@ Partial Friend Class MainForm
 
         _instance = Me
         _currentStateManager = New StateManager
+        _MainEntityChangeHandler = New EntityChangeEventHandler
+        _MainBuildProgressEventHandler = New BuildProgressEventHandler
+        _richTextMutex = New Mutex
+        _lockDesignerUI = AddressOf HandleLockDesignerUI
+        _unLockDesignerUI = AddressOf HandleUnLockDesignerUI
+        _refreshTree = AddressOf HandleRefreshTree
+        _runApplication = AddressOf HandleRunApplication
+        _subscriptionRenewalSub = AddressOf HandleSubscriptionRenewal
+        _runCurrentPage = AddressOf HandleRunCurrentPage
+        _buildApplication = AddressOf HandleBuildApplication
+        _addStatusMessage = AddressOf HandleAddStatusMessage
+        _statusMessageShow = AddressOf HandleStatusMessageShow
+        _ProcessingDone = AddressOf HandleProcessingDone
+        _CloseStatusDialog = AddressOf RaiseCloseStatusDialogEventHandle
+        _RaiseBuildCompleteEvent = AddressOf RaiseBuildCompleteEventHandle
+        _RaiseBuildStartEvent = AddressOf RaiseBuildStartEventHandle
+        _EndOpenApplication = AddressOf FileMenuHandler.EndOpenApplication
 
         'This call is required by the Windows Form Designer.
         InitializeComponent()
@@ -47,7 +64,7 @@ Partial Friend Class MainForm
         End If
         strDesignerName = SharedUtils.GetCodePath()
 
-        Dim strVersion As String = SharedUtils.GetVersion()
+        Dim strVersion As String = SharedUtils.GetVersion().ToString()
 
         'Load images (must be before InitializeMainToolBar and others),
         'initialize the toolbar, menus, tab control and output area
@@ -140,25 +157,25 @@ Partial Friend Class MainForm
     Private Sub StartInternetConnectionCheckingThread()
         _isInternetAvailable = False
         Dim theThread As New System.Threading.ThreadStart(AddressOf CheckForInternetAvailability)
-        Dim t As New TimeoutThread()
+        Dim t As New BaseClasses.Utils.ThreadWithTimeout()
         t.Run(theThread, 20, ThreadPriority.Lowest)
     End Sub
 
     Private Sub LoadPageXSLCompilerThread()
         Dim threadPageXSLCompile As New System.Threading.ThreadStart(AddressOf Me.PageXSLCompileTransfrom)
-        Dim t As New TimeoutThread()
+        Dim t As New BaseClasses.Utils.ThreadWithTimeout()
         t.Run(threadPageXSLCompile, 200, ThreadPriority.Normal)
     End Sub
 
     Private Sub LoadMenuXSLCompilerThread()
         Dim threadMenuXSLCompile As New System.Threading.ThreadStart(AddressOf Me.MenuXSLCompileTransform)
-        Dim t As New TimeoutThread()
+        Dim t As New BaseClasses.Utils.ThreadWithTimeout()
         t.Run(threadMenuXSLCompile, 200, ThreadPriority.Normal)
     End Sub
 
     Private Sub LoadASPXSLCompilerThread()
         Dim threadASPXSLCompile As New System.Threading.ThreadStart(AddressOf Me.ASPXSLCompileTransfrom)
-        Dim t As New TimeoutThread()
+        Dim t As New BaseClasses.Utils.ThreadWithTimeout()
         t.Run(threadASPXSLCompile, 200, ThreadPriority.Normal)
     End Sub
 

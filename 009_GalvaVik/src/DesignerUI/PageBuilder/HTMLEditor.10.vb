@@ -719,7 +719,7 @@ ignoreThis:
 
 
                         If isSelectable = True Then
-                            Dim findRecord As BaseClasses.Data.RecordInfo = MyBase.Editor.FindRecordFromItemID(ID)
+                            Dim findRecord As RecordInfo = MyBase.Editor.FindRecordFromItemID(ID)
                             ' The panel test comes first, so a panel outside a hidden special
                             ' group stays selectable even in a placeholder record.
                             If IsAPanel AndAlso Not IsGroupAHiddenSpecialOne Then
@@ -1053,7 +1053,7 @@ ignoreThis:
                 End If
 
                 For Each child As BaseItem In Me._itemList
-                    If child.IsText AndAlso child.IsEmpty = False Then
+                    If child.IsText AndAlso child.IsWhiteSpace = False Then
                         Return True
                     End If
                 Next
