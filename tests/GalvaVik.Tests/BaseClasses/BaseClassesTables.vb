@@ -90,16 +90,17 @@ Public Module BaseClassesTables
         Return td
     End Function
 
-    Private ReadOnly ConfigFlags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static
-    Private ReadOnly ProgramConfigSystem As Object = GetType(System.Configuration.ConfigurationManager).GetProperty("ConfigurationSystem", ConfigFlags).GetValue(Nothing)
-
     ''' <summary>
-    ''' Under Mono, System.Web's first use in a process that is no web application puts its own
-    ''' configuration in place of the program's (App.config), and the settings BaseClasses reads
-    ''' (ApplicationNamespace, ApplicationName) vanish; this puts the program's back.
+    ''' Under Mono, System.Web's first use in a process that is no web application (by these
+    ''' tests or others in the same run) puts its own configuration in place of the program's
+    ''' (App.config), and the settings BaseClasses reads (ApplicationNamespace, ApplicationName)
+    ''' vanish; this puts a configuration of the program's back.
     ''' </summary>
     Public Sub UseProgramSettings()
-        GetType(System.Configuration.ConfigurationManager).GetMethod("ChangeConfigurationSystem", ConfigFlags).Invoke(Nothing, New Object() {ProgramConfigSystem})
+        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static
+        Dim manager As Type = GetType(System.Configuration.ConfigurationManager)
+        Dim clientSystem As Object = Activator.CreateInstance(manager.Assembly.GetType("System.Configuration.ClientConfigurationSystem"), True)
+        manager.GetMethod("ChangeConfigurationSystem", flags).Invoke(Nothing, New Object() {clientSystem})
     End Sub
 
     Public ReadOnly Property Orders As TableDefinition
@@ -175,3 +176,11 @@ Public Module BaseClassesTables
     End Function
 
 End Module
+
+''' <summary>
+''' The BaseClasses tests share the library's settings and the process configuration, so they
+''' run one at a time and apart from the other tests.
+''' </summary>
+<CollectionDefinition("BaseClasses", DisableParallelization:=True)>
+Public Class BaseClassesCollection
+End Class
