@@ -11,6 +11,7 @@ Imports System.Collections.Generic
 Imports System.Drawing
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.Designer.ApplicationFunctions
+Imports XmlTableDefinition = GalvaVik.Designer.SchemaManagement.XmlTableDefinition
 
 
 
