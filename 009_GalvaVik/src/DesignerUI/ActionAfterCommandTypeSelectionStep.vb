@@ -155,7 +155,7 @@ Namespace DesignerUI
             Me._previousCtrlToUpdate = Me.cmbCtrlToUpdate.SelectedItem
             ' This runs after the edit-mode enabling, so on mobile it turns pop-up and new window
             ' off again.
-            If Main.MainForm.Instance.CurrentDesignAndPreviewPage.GetDeviceSize() = Designer.Cdf.Constants.DeviceSizeEnum.cMobile Then
+            If Main.MainForm.Instance.CurrentDesignAndPreviewPage.GetDeviceSize() = Designer.Cdf.Constants.DeviceSizeEnum.Small Then
                 Me.rbtnPopup.Enabled = False
                 Me.rbtnNewWindow.Enabled = False
             End If

@@ -63,7 +63,7 @@ Namespace DesignerUI
             selectedItem = Nothing
 
             ' The theme is read for the Desktop device size.
-            Dim currentTheme As String = CType(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop), String)
+            Dim currentTheme As String = CType(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Large), String)
 
             Dim pTemplates() As PanelTemplate = PanelTemplateManager.GetTemplatesByTheme(currentTheme)
 

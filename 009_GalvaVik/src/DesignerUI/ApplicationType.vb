@@ -169,8 +169,8 @@ Friend Class ApplicationType
                     If AppWizEditMode Then
                         If SharedUtils.IsModernFamily(AppWiz.Step1.SelectedTheme) OrElse _
                                     SharedUtils.IsModernGrid(AppWiz.Step1.SelectedTheme) OrElse _
-                                    DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.Bootstrap1 OrElse _
-                                    DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.Bootstrap3 Then
+                                    DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0 OrElse _
+                                    DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_5 Then
                             'cannot change apptype with layout changes
                             MSsharept.ForeColor = Color.Gray
                             MSsharept10.ForeColor = Color.Gray
@@ -431,7 +431,7 @@ Friend Class ApplicationType
                     End If
                     ChangesMade = True
                     ' Checking REST always switches the framework to Bootstrap3.
-                    DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.Bootstrap3
+                    DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_5
                 ElseIf e.Node.Text = WebApplication Then
                     'can not uncheck
 

@@ -22,7 +22,7 @@ Friend Class AspNetRegDialog
 
         Select Case DesignerSettings.Current.FrameworkVersion
 
-            Case DesignerSettings.WhichFrameworkVersion.LIVE_INSTALLED_VERSION
+            Case DesignerSettings.WhichFrameworkVersion.v4_0
                 ' 4.0 is tested before 4.5, so a machine reporting both shows 4.0.
                 If CommonUtils.IsFramework40Installed() Then
                     aspnetVersion = "4.0"

@@ -95,7 +95,7 @@ Partial Friend Class BlockEditor
                 End If
                 attrGroup.CreateOrUpdatePassthroughAttribute("Text", "Txt:SortBy", "ResourceReference")
 
-                If protoPanel.DeviceSizeEnum = DeviceSizeEnum.Desktop Then
+                If protoPanel.DeviceSizeEnum = DeviceSizeEnum.Large Then
                 End If
                 ' Text and order sort groups go to the page-wide definition under the tag
                 ' identifier, not to the panel definition. They take their InsideControl from the
@@ -133,7 +133,7 @@ Partial Friend Class BlockEditor
                 ' list sorts to 1, 3 and the new one gets 4; with none it gets 1.
                 Dim priorityNo As Integer = highest + 1
 
-                Dim maxSortsStr As String = AppInfoSettings.Current.GetOptionString("ModernMaxSorts", "NewPageOptions/PageCommonOptions", "", DeviceSizeEnum.Mobile)
+                Dim maxSortsStr As String = AppInfoSettings.Current.GetOptionString("ModernMaxSorts", "NewPageOptions/PageCommonOptions", "", DeviceSizeEnum.Small)
 
                 Dim counter As Integer = 1
                 Dim tmpColumns() = tableDef.GetColumns
@@ -168,7 +168,7 @@ Partial Friend Class BlockEditor
                     withPanelLabel = True
                 End If
 
-                If protoPanel.DeviceSizeEnum = DeviceSizeEnum.Desktop Then
+                If protoPanel.DeviceSizeEnum = DeviceSizeEnum.Large Then
                     If protoPanel.PanelType = "Show Multiple Records" Then
                         isPanelGallery = True
                     End If
@@ -201,7 +201,7 @@ Partial Friend Class BlockEditor
 
                 Dim isPageStandard As Boolean = False
 
-                If protoPanel.DeviceSizeEnum = DeviceSizeEnum.Desktop Then
+                If protoPanel.DeviceSizeEnum = DeviceSizeEnum.Large Then
                     isPageStandard = True
                 End If
 
@@ -311,7 +311,7 @@ Partial Friend Class BlockEditor
                     attrGroup.CreateOrUpdatePassthroughAttribute("PriorityNo", priorityNo.ToString)
                 End If
 
-                If protoPanel.DeviceSizeEnum = DeviceSizeEnum.Desktop Then
+                If protoPanel.DeviceSizeEnum = DeviceSizeEnum.Large Then
                     attrGroup.CreateOrUpdatePassthroughAttribute("CssClass", "mobileFilterInput")
                 Else
                     attrGroup.CreateOrUpdatePassthroughAttribute("CssClass", "Filter_Input")

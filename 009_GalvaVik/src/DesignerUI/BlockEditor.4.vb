@@ -252,7 +252,7 @@ Partial Friend Class BlockEditor
             e.HTMLReturn = html
             ' With no device size the control is placed absolutely. Any device size uses relative
             ' positioning.
-            If DeviceSize() = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.NoDevice Then
+            If DeviceSize() = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large Then
                 e.ControlPositioning = DropEventArgs.Orientation.AbsolutePosition
             Else
                 e.ControlPositioning = DropEventArgs.Orientation.RelativePosition

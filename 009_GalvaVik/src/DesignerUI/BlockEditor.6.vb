@@ -116,7 +116,7 @@ Partial Friend Class BlockEditor
                 Dim accordionHeaderStr1 As String = "accordionHeader"
                 Dim accordionHeaderStr2 As String = "accordionHeaderTitle"
 
-                If (DeviceSize() = Designer.Cdf.Constants.DeviceSizeEnum.Handheld) Then
+                If (DeviceSize() = Designer.Cdf.Constants.DeviceSizeEnum.Small) Then
                     accordionHeaderStr1 = "mobileAccordionHeader"
                     accordionHeaderStr2 = "mobileAccordionHeaderTitle"
                 End If

@@ -310,10 +310,10 @@ Namespace DesignerUI
 
                 MainForm.Instance.DotNetProjectResolver.StopIntellisenseLoading()
                 currentProjectCurrentFramework = AppInfoSettings.Current.GetFrameworkFromString()
-                If currentProjectCurrentFramework = Designer.DesignerSettings.WhichFrameworkVersion.DotNet_4_5 AndAlso Not Designer.CommonUtils.IsFramework45Installed() Then
+                If currentProjectCurrentFramework = Designer.DesignerSettings.WhichFrameworkVersion.v4_5 AndAlso Not Designer.CommonUtils.IsFramework45Installed() Then
                     Designer.WizardUtils.ShowError(Main.MainForm.Instance, ".NET Framework Not Installed", "You need to install .NET Framework 4.5 before you can build the application.")
                     Return False
-                ElseIf currentProjectCurrentFramework = Designer.DesignerSettings.WhichFrameworkVersion.DotNet_4 AndAlso Not Designer.CommonUtils.IsFramework40Installed() Then
+                ElseIf currentProjectCurrentFramework = Designer.DesignerSettings.WhichFrameworkVersion.v4_0 AndAlso Not Designer.CommonUtils.IsFramework40Installed() Then
                     Dim msg As String = ""
                     If Designer.CommonUtils.IsFramework45Installed() Then
                         msg &= "Before you can run this application, you must run the Application Wizard to change the application to the .NET Framework 4.5"
@@ -322,13 +322,13 @@ Namespace DesignerUI
                     End If
                     Designer.WizardUtils.ShowError(Main.MainForm.Instance, ".NET Framework Not Installed", msg)
                     Return False
-                ElseIf currentProjectCurrentFramework = Designer.DesignerSettings.WhichFrameworkVersion.DotNet_3_5 AndAlso Not Designer.CommonUtils.IsFramework35Installed Then
+                ElseIf currentProjectCurrentFramework = Designer.DesignerSettings.WhichFrameworkVersion.v3_5 AndAlso Not Designer.CommonUtils.IsFramework35Installed Then
                     Designer.WizardUtils.ShowError(Main.MainForm.Instance, ".NET Framework Not Installed", "You need to install .NET Framework 3.5 before you can build the application.")
                     Return False
-                ElseIf currentProjectCurrentFramework = Designer.DesignerSettings.WhichFrameworkVersion.DotNet_2 AndAlso Not Designer.CommonUtils.IsFramework20Installed Then
+                ElseIf currentProjectCurrentFramework = Designer.DesignerSettings.WhichFrameworkVersion.v2_0 AndAlso Not Designer.CommonUtils.IsFramework20Installed Then
                     Designer.WizardUtils.ShowError(Main.MainForm.Instance, ".NET Framework Not Installed", "You need to install .NET Framework 2.0 before you can build the application.")
                     Return False
-                ElseIf currentProjectCurrentFramework = Designer.DesignerSettings.WhichFrameworkVersion.DotNet_2 AndAlso Not Designer.CommonUtils.IsFramework20MinimumBuildVersion Then
+                ElseIf currentProjectCurrentFramework = Designer.DesignerSettings.WhichFrameworkVersion.v2_0 AndAlso Not Designer.CommonUtils.IsFramework20MinimumBuildVersion Then
                     ' Upgrade instructions and link to www.microsoft.com
                     Dim badFramework20Dialog As New BadFramework20Dialog
                     badFramework20Dialog.ShowDialog(Main.MainForm.Instance)
@@ -393,10 +393,10 @@ Namespace DesignerUI
 
                 MainForm.Instance.DotNetProjectResolver.StopIntellisenseLoading()
                 fwver = AppInfoSettings.Current.GetFrameworkFromString()
-                If fwver = Designer.DesignerSettings.WhichFrameworkVersion.DotNet_4_5 AndAlso Not Designer.CommonUtils.IsFramework45Installed() Then
+                If fwver = Designer.DesignerSettings.WhichFrameworkVersion.v4_5 AndAlso Not Designer.CommonUtils.IsFramework45Installed() Then
                     Designer.WizardUtils.ShowError(Main.MainForm.Instance, ".NET Framework Not Installed", "You need to install .NET Framework 4.5 before you can build the application.")
                     Return False
-                ElseIf fwver = Designer.DesignerSettings.WhichFrameworkVersion.DotNet_4 AndAlso Not Designer.CommonUtils.IsFramework40Installed() Then
+                ElseIf fwver = Designer.DesignerSettings.WhichFrameworkVersion.v4_0 AndAlso Not Designer.CommonUtils.IsFramework40Installed() Then
                     Dim msg As String = ""
                     If Designer.CommonUtils.IsFramework45Installed() Then
                         msg &= "Before you can build this application, you must run the Application Wizard to change the application to the .NET Framework 4.5"
@@ -405,13 +405,13 @@ Namespace DesignerUI
                     End If
                     Designer.WizardUtils.ShowError(Main.MainForm.Instance, ".NET Framework Not Installed", msg)
                     Return False
-                ElseIf fwver = Designer.DesignerSettings.WhichFrameworkVersion.DotNet_3_5 AndAlso Not Designer.CommonUtils.IsFramework35Installed() Then
+                ElseIf fwver = Designer.DesignerSettings.WhichFrameworkVersion.v3_5 AndAlso Not Designer.CommonUtils.IsFramework35Installed() Then
                     Designer.WizardUtils.ShowError(Main.MainForm.Instance, ".NET Framework Not Installed", "You need to install .NET Framework 3.5 before you can build the application.")
                     Return False
-                ElseIf fwver = Designer.DesignerSettings.WhichFrameworkVersion.DotNet_2 AndAlso Not Designer.CommonUtils.IsFramework20Installed() Then
+                ElseIf fwver = Designer.DesignerSettings.WhichFrameworkVersion.v2_0 AndAlso Not Designer.CommonUtils.IsFramework20Installed() Then
                     Designer.WizardUtils.ShowError(Main.MainForm.Instance, ".NET Framework Not Installed", "You need to install .NET Framework 2.0 before you can build the application.")
                     Return False
-                ElseIf fwver = Designer.DesignerSettings.WhichFrameworkVersion.DotNet_2 AndAlso Not Designer.CommonUtils.IsFramework20MinimumBuildVersion Then
+                ElseIf fwver = Designer.DesignerSettings.WhichFrameworkVersion.v2_0 AndAlso Not Designer.CommonUtils.IsFramework20MinimumBuildVersion Then
                     'Upgrade instructions and link to www.microsoft.com
                     Dim badFramework20Dialog As New BadFramework20Dialog
                     badFramework20Dialog.ShowDialog(Main.MainForm.Instance)
@@ -431,7 +431,7 @@ Namespace DesignerUI
 
                 ' Or does not short-circuit, so the option lookup and GetAppType always run. Any
                 ' of the three conditions makes the estimate treat the build as a full rebuild.
-                tmpInt = EstimateFilesToBuild(buildAll Or CBool(AppInfoSettings.Current.GetOptionValue("RegenerateAll", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)) Or AppInfoSettings.Current.GetAppType() <> SharedUtils.ApplicationProjectType.WebApplication)
+                tmpInt = EstimateFilesToBuild(buildAll Or CBool(AppInfoSettings.Current.GetOptionValue("RegenerateAll", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)) Or AppInfoSettings.Current.GetAppType() <> SharedUtils.ApplicationProjectType.WebApplication)
 
                 ' A zero estimate with no installer skips the build entirely. The application is
                 ' run directly if requested, the wait handle is signaled, any passed-in dialog is
@@ -597,7 +597,7 @@ Namespace DesignerUI
                     ' framework to be none of 2.0, 3.5, 4 or 4.5. For those four versions the
                     ' compile goes ahead either way. Exit Sub still runs the Finally block and
                     ' releases the lock.
-                    If Not SharedUtils.IsVSforFwInstalled(currentProjectCurrentFramework, vsString) AndAlso currentProjectCurrentFramework <> Designer.DesignerSettings.WhichFrameworkVersion.DotNet_2 AndAlso currentProjectCurrentFramework <> Designer.DesignerSettings.WhichFrameworkVersion.DotNet_3_5 AndAlso currentProjectCurrentFramework <> Designer.DesignerSettings.WhichFrameworkVersion.DotNet_4 AndAlso currentProjectCurrentFramework <> Designer.DesignerSettings.WhichFrameworkVersion.DotNet_4_5 Then
+                    If Not SharedUtils.IsVSforFwInstalled(currentProjectCurrentFramework, vsString) AndAlso currentProjectCurrentFramework <> Designer.DesignerSettings.WhichFrameworkVersion.v2_0 AndAlso currentProjectCurrentFramework <> Designer.DesignerSettings.WhichFrameworkVersion.v3_5 AndAlso currentProjectCurrentFramework <> Designer.DesignerSettings.WhichFrameworkVersion.v4_0 AndAlso currentProjectCurrentFramework <> Designer.DesignerSettings.WhichFrameworkVersion.v4_5 Then
                         If Not _messageDelegate Is Nothing Then
                             _messageDelegate.Invoke(Nothing, New GalvaVik.Designer.StatusMessageEventArgs("Unable to compile application.  No Compiler is Present.", GalvaVik.Designer.StatusMessage.MessageLevel.InternalError, GalvaVik.Designer.StatusMessage.MessagePriority.Normal))
                         End If
@@ -652,7 +652,7 @@ Namespace DesignerUI
                     SharedUtils.IsVSforFwInstalled(currentProjectCurrentFramework, vsString)
                     ' Same four-version exemption as in StartCompile, and this check only applies
                     ' when a deployment installer was requested.
-                    If Not SharedUtils.IsVSforFwInstalled(currentProjectCurrentFramework, vsString) AndAlso _generateDeploymentInstaller AndAlso currentProjectCurrentFramework <> Designer.DesignerSettings.WhichFrameworkVersion.DotNet_2 AndAlso currentProjectCurrentFramework <> Designer.DesignerSettings.WhichFrameworkVersion.DotNet_3_5 AndAlso currentProjectCurrentFramework <> Designer.DesignerSettings.WhichFrameworkVersion.DotNet_4 AndAlso currentProjectCurrentFramework <> Designer.DesignerSettings.WhichFrameworkVersion.DotNet_4_5 Then
+                    If Not SharedUtils.IsVSforFwInstalled(currentProjectCurrentFramework, vsString) AndAlso _generateDeploymentInstaller AndAlso currentProjectCurrentFramework <> Designer.DesignerSettings.WhichFrameworkVersion.v2_0 AndAlso currentProjectCurrentFramework <> Designer.DesignerSettings.WhichFrameworkVersion.v3_5 AndAlso currentProjectCurrentFramework <> Designer.DesignerSettings.WhichFrameworkVersion.v4_0 AndAlso currentProjectCurrentFramework <> Designer.DesignerSettings.WhichFrameworkVersion.v4_5 Then
                         If Not _messageDelegate Is Nothing Then
                             _messageDelegate.Invoke(Nothing, New GalvaVik.Designer.StatusMessageEventArgs("Unable to compile application.  Requested to generate deployment installer but compiler is not Visual Studio.", GalvaVik.Designer.StatusMessage.MessageLevel.InternalError, GalvaVik.Designer.StatusMessage.MessagePriority.Normal))
                         End If
@@ -726,7 +726,7 @@ Namespace DesignerUI
             ' Unlike the other commands, the framework check comes before the save.
             If Not Designer.CommonUtils.IsFrameworkInstalled(applicationTargetFramework) Then
                 Dim MsgText As String = ""
-                If Designer.CommonUtils.IsFramework45Installed() AndAlso applicationTargetFramework = Designer.DesignerSettings.WhichFrameworkVersion.DotNet_4 Then
+                If Designer.CommonUtils.IsFramework45Installed() AndAlso applicationTargetFramework = Designer.DesignerSettings.WhichFrameworkVersion.v4_0 Then
                     MsgText = "Before you can build this application, you must run the Application Wizard to change the application to the .NET Framework v4.5"
                 Else
                     ' The version is taken from the enum name, for example DotNet_3_5 gives
@@ -754,10 +754,10 @@ Namespace DesignerUI
         Friend Shared Sub RunApplication(ByVal buildCompleted As Boolean, ByVal pageUrl As String)
             ' Not allowing application to run if the framework version is not the same as the DNF version
             Dim fwver As GalvaVik.Designer.DesignerSettings.WhichFrameworkVersion = AppInfoSettings.Current.GetFrameworkFromString()
-            If fwver = Designer.DesignerSettings.WhichFrameworkVersion.DotNet_4_5 AndAlso Not Designer.CommonUtils.IsFramework45Installed() Then
+            If fwver = Designer.DesignerSettings.WhichFrameworkVersion.v4_5 AndAlso Not Designer.CommonUtils.IsFramework45Installed() Then
                 Designer.WizardUtils.ShowError(Main.MainForm.Instance, ".NET Framework Not Installed", "You need to install .NET Framework 4.5 before you can run the application.")
                 Return
-            ElseIf fwver = Designer.DesignerSettings.WhichFrameworkVersion.DotNet_4 AndAlso Not Designer.CommonUtils.IsFramework40Installed() Then
+            ElseIf fwver = Designer.DesignerSettings.WhichFrameworkVersion.v4_0 AndAlso Not Designer.CommonUtils.IsFramework40Installed() Then
                 Dim msg As String = ""
                 If Designer.CommonUtils.IsFramework45Installed() Then
                     msg &= "Before you can run this application, you must run the Application Wizard to change the application to the .NET Framework 4.5"
@@ -766,7 +766,7 @@ Namespace DesignerUI
                 End If
                 Designer.WizardUtils.ShowError(Main.MainForm.Instance, ".NET Framework Not Installed", msg)
                 Return
-            ElseIf fwver = Designer.DesignerSettings.WhichFrameworkVersion.DotNet_3_5 AndAlso Not Designer.CommonUtils.IsFramework35Installed() Then
+            ElseIf fwver = Designer.DesignerSettings.WhichFrameworkVersion.v3_5 AndAlso Not Designer.CommonUtils.IsFramework35Installed() Then
                 Designer.WizardUtils.ShowError(Main.MainForm.Instance, ".NET Framework Not Installed", "You need to install .NET Framework 3.5 before you can run the application.")
                 Return
             End If
@@ -820,10 +820,10 @@ Namespace DesignerUI
             TracingUtils.LogTracingMessage("Run Application", False, 1)
             ' Not allowing application to run if the framework version is not the same as the DNF version
             Dim fwver As GalvaVik.Designer.DesignerSettings.WhichFrameworkVersion = AppInfoSettings.Current.GetFrameworkFromString()
-            If fwver = Designer.DesignerSettings.WhichFrameworkVersion.DotNet_4_5 AndAlso Not Designer.CommonUtils.IsFramework45Installed() Then
+            If fwver = Designer.DesignerSettings.WhichFrameworkVersion.v4_5 AndAlso Not Designer.CommonUtils.IsFramework45Installed() Then
                 Designer.WizardUtils.ShowError(Main.MainForm.Instance, ".NET Framework Not Installed", "You need to install .NET Framework 4.5 before you can run the application.")
                 Return
-            ElseIf fwver = Designer.DesignerSettings.WhichFrameworkVersion.DotNet_4 AndAlso Not Designer.CommonUtils.IsFramework40Installed() Then
+            ElseIf fwver = Designer.DesignerSettings.WhichFrameworkVersion.v4_0 AndAlso Not Designer.CommonUtils.IsFramework40Installed() Then
                 Dim msg As String = ""
                 If Designer.CommonUtils.IsFramework45Installed() Then
                     msg &= "Before you can run this application, you must run the Application Wizard to change the application to the .NET Framework 4.5"
@@ -832,7 +832,7 @@ Namespace DesignerUI
                 End If
                 Designer.WizardUtils.ShowError(Main.MainForm.Instance, ".NET Framework Not Installed", msg)
                 Return
-            ElseIf fwver = Designer.DesignerSettings.WhichFrameworkVersion.DotNet_3_5 AndAlso Not Designer.CommonUtils.IsFramework35Installed() Then
+            ElseIf fwver = Designer.DesignerSettings.WhichFrameworkVersion.v3_5 AndAlso Not Designer.CommonUtils.IsFramework35Installed() Then
                 Designer.WizardUtils.ShowError(Main.MainForm.Instance, ".NET Framework Not Installed", "You need to install .NET Framework 3.5 before you can run the application.")
                 Return
             End If
@@ -884,10 +884,10 @@ Namespace DesignerUI
         Friend Shared Sub RunPage(ByVal pageUrl As String)
             ' Not allowing application to run if the framework version is not the same as the DNF version
             Dim fwver As GalvaVik.Designer.DesignerSettings.WhichFrameworkVersion = AppInfoSettings.Current.GetFrameworkFromString()
-            If fwver = Designer.DesignerSettings.WhichFrameworkVersion.DotNet_4_5 AndAlso Not Designer.CommonUtils.IsFramework45Installed() Then
+            If fwver = Designer.DesignerSettings.WhichFrameworkVersion.v4_5 AndAlso Not Designer.CommonUtils.IsFramework45Installed() Then
                 Designer.WizardUtils.ShowError(Main.MainForm.Instance, ".NET Framework Not Installed", "You need to install .NET Framework 4.5 before you can run the application.")
                 Return
-            ElseIf fwver = Designer.DesignerSettings.WhichFrameworkVersion.DotNet_4 AndAlso Not Designer.CommonUtils.IsFramework40Installed() Then
+            ElseIf fwver = Designer.DesignerSettings.WhichFrameworkVersion.v4_0 AndAlso Not Designer.CommonUtils.IsFramework40Installed() Then
                 Dim msg As String = ""
                 If Designer.CommonUtils.IsFramework45Installed() Then
                     msg &= "Before you can run this application, you must run the Application Wizard to change the application to the .NET Framework 4.5"
@@ -896,7 +896,7 @@ Namespace DesignerUI
                 End If
                 Designer.WizardUtils.ShowError(Main.MainForm.Instance, ".NET Framework Not Installed", msg)
                 Return
-            ElseIf fwver = Designer.DesignerSettings.WhichFrameworkVersion.DotNet_3_5 AndAlso Not Designer.CommonUtils.IsFramework35Installed() Then
+            ElseIf fwver = Designer.DesignerSettings.WhichFrameworkVersion.v3_5 AndAlso Not Designer.CommonUtils.IsFramework35Installed() Then
                 Designer.WizardUtils.ShowError(Main.MainForm.Instance, ".NET Framework Not Installed", "You need to install .NET Framework 3.5 before you can run the application.")
                 Return
             End If
@@ -927,10 +927,10 @@ Namespace DesignerUI
 
             '  Not allowing application to run if the framework version is not the same as the DNF version
             Dim fwver As GalvaVik.Designer.DesignerSettings.WhichFrameworkVersion = AppInfoSettings.Current.GetFrameworkFromString()
-            If fwver = Designer.DesignerSettings.WhichFrameworkVersion.DotNet_4_5 AndAlso Not Designer.CommonUtils.IsFramework45Installed() Then
+            If fwver = Designer.DesignerSettings.WhichFrameworkVersion.v4_5 AndAlso Not Designer.CommonUtils.IsFramework45Installed() Then
                 Designer.WizardUtils.ShowError(Main.MainForm.Instance, ".NET Framework Not Installed", "You need to install .NET Framework 4.5 before you can run the application.")
                 Return
-            ElseIf fwver = Designer.DesignerSettings.WhichFrameworkVersion.DotNet_4 AndAlso Not Designer.CommonUtils.IsFramework40Installed() Then
+            ElseIf fwver = Designer.DesignerSettings.WhichFrameworkVersion.v4_0 AndAlso Not Designer.CommonUtils.IsFramework40Installed() Then
                 Dim msg As String = ""
                 If Designer.CommonUtils.IsFramework45Installed() Then
                     msg &= "Before you can run this application, you must run the Application Wizard to change the application to the .NET Framework 4.5"
@@ -939,7 +939,7 @@ Namespace DesignerUI
                 End If
                 Designer.WizardUtils.ShowError(Main.MainForm.Instance, ".NET Framework Not Installed", msg)
                 Return
-            ElseIf fwver = Designer.DesignerSettings.WhichFrameworkVersion.DotNet_3_5 AndAlso Not Designer.CommonUtils.IsFramework35Installed() Then
+            ElseIf fwver = Designer.DesignerSettings.WhichFrameworkVersion.v3_5 AndAlso Not Designer.CommonUtils.IsFramework35Installed() Then
                 Designer.WizardUtils.ShowError(Main.MainForm.Instance, ".NET Framework Not Installed", "You need to install .NET Framework 3.5 before you can run the application.")
                 Return
             End If
@@ -1113,7 +1113,7 @@ Namespace DesignerUI
             Dim dlgStatus As StatusDialog
             ' Client scripts are always checked against the 2.0 version, whatever framework the
             ' project targets.
-            Dim requiredAspnetClientFilesVersion As Designer.DesignerSettings.WhichFrameworkVersion = Designer.DesignerSettings.WhichFrameworkVersion.DotNet_2
+            Dim requiredAspnetClientFilesVersion As Designer.DesignerSettings.WhichFrameworkVersion = Designer.DesignerSettings.WhichFrameworkVersion.v2_0
 
             ' first check to make sure ASPX.NET is registered correctly...
             Dim errorstring As String

@@ -151,7 +151,7 @@ Partial Friend Class ButtonsTab
                     ' Only on MobileSmall. The button is matched by the ending of its name, and
                     ' the first match wins. The image, mouse-out and mouse-over values are set to
                     ' the same file, so the button does not change on hover.
-                    If pageChoice.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.MobileSmall Then
+                    If pageChoice.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Small Then
                         '' We are saving the specifis options for Mobile New Edit Delete Refresh and Resert buttons since they are choosen by default
                         If bto.Name.EndsWith("NewButton") Then
                             bto.ButtonProtoType.ImageURL = "../Images/MobileButtonNew.png"
@@ -212,7 +212,7 @@ Partial Friend Class ButtonsTab
                 trFields.Nodes.Add(rowbtnNode)
                 ' This is marked against the Regular size, not the current device size used for
                 ' the action buttons.
-                MarkForDeviceCompatibility("rowbuttons", rowbtnNode, Cdf.Constants.DeviceSizeEnum.Regular)
+                MarkForDeviceCompatibility("rowbuttons", rowbtnNode, Cdf.Constants.DeviceSizeEnum.Large)
             End If
 
         Catch ex As Exception

@@ -734,7 +734,7 @@ Namespace DesignerUI
             Dim curDevice As GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum = Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DeviceSize()
             ' Palette and colour are always read for the Desktop device size. The options below
             ' are read for the device size of the current design page.
-            Dim paletteString As String = AppInfoSettings.Current.GetOptionString("ColorPalette", "GeneralAppOptions/ChartsConfiguration", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim paletteString As String = AppInfoSettings.Current.GetOptionString("ColorPalette", "GeneralAppOptions/ChartsConfiguration", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
 
             'Get the Default Palette.
             Dim paletteNames As String() = [Enum].GetNames(GetType(ChartColorPalette))
@@ -760,7 +760,7 @@ Namespace DesignerUI
             DefaultPalette = _Palette
 
             'Get the Default Color.
-            Dim colorString As String = AppInfoSettings.Current.GetOptionString("Color", "GeneralAppOptions/ChartsConfiguration", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim colorString As String = AppInfoSettings.Current.GetOptionString("Color", "GeneralAppOptions/ChartsConfiguration", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
 
             Dim colorNames As String() = [Enum].GetNames(GetType(System.Drawing.KnownColor))
             ' This relies on the same underlying-type rule as the palette lookup. KnownColor's

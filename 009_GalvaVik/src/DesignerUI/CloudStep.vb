@@ -135,8 +135,8 @@ Public Class CloudStep
     ''' Only the server path and user name are stored. The password is never saved.
     ''' </summary>
     Friend Sub SaveSettings()
-        AppInfoSettings.Current.SetOptionValue("FTPServerPath", FTPServerPath, Nothing, Cdf.Constants.DeviceSizeEnum.All)
-        AppInfoSettings.Current.SetOptionValue("FTPUser", FTPUser, Nothing, Cdf.Constants.DeviceSizeEnum.All)
+        AppInfoSettings.Current.SetOptionValue("FTPServerPath", FTPServerPath, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
+        AppInfoSettings.Current.SetOptionValue("FTPUser", FTPUser, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
     End Sub
 
 
@@ -162,8 +162,8 @@ Public Class CloudStep
     End Sub
 
     Private Sub InitializeDefaultValues()
-        txtServerPath.Text = AppInfoSettings.Current.GetOptionValue("FTPServerPath", Nothing, Cdf.Constants.DeviceSizeEnum.All)
-        txtUserName.Text = AppInfoSettings.Current.GetOptionValue("FTPUser", Nothing, Cdf.Constants.DeviceSizeEnum.All)
+        txtServerPath.Text = AppInfoSettings.Current.GetOptionValue("FTPServerPath", Nothing, Cdf.Constants.DeviceSizeEnum.Large)
+        txtUserName.Text = AppInfoSettings.Current.GetOptionValue("FTPUser", Nothing, Cdf.Constants.DeviceSizeEnum.Large)
     End Sub
 
     Private Sub CloudStep_ValidateStep(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.ValidateStep

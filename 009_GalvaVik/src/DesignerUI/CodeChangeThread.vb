@@ -83,9 +83,9 @@ Namespace DesignerUI
                     If _appWiz Is Nothing Then
                         ' With no wizard, the current application settings are updated. Otherwise
                         ' only the wizard's AISettings receive the new language.
-                        AppInfoSettings.Current.SetOptionValue("CodeLanguage", _newLangCode, Nothing, Designer.Cdf.Constants.DeviceSizeEnum.All)
+                        AppInfoSettings.Current.SetOptionValue("CodeLanguage", _newLangCode, Nothing, Designer.Cdf.Constants.DeviceSizeEnum.Large)
                     Else
-                        _appWiz.AISettings.SetOptionValue("CodeLanguage", _newLangCode, Nothing, Designer.Cdf.Constants.DeviceSizeEnum.All)
+                        _appWiz.AISettings.SetOptionValue("CodeLanguage", _newLangCode, Nothing, Designer.Cdf.Constants.DeviceSizeEnum.Large)
                     End If
 
                     ' update Web.sitemap - it will not change the Web.sitemap if there is no SetLanguage page in that app

@@ -191,7 +191,7 @@ Friend Class ConfigureWizardFilterStep
 
             ' Set the initial state of the filterable column field
             Dim columnDefn As AliasColumnDefinition = _
-                PageBuilderWizardDialog.Instance.FindColumnDef(fieldRowControl.TableName, fieldRowControl.FieldName, PageBuilderWizardDialog.Instance.ColumnDefs, Designer.Cdf.Generated.SQLOperationType.Select)
+                PageBuilderWizardDialog.Instance.FindColumnDef(fieldRowControl.TableName, fieldRowControl.FieldName, PageBuilderWizardDialog.Instance.ColumnDefs, Designer.Cdf.Generated.SQLOperationType.None)
             ' A column filter is offered only when the field is among the selected columns and the
             ' panel has column headers.
             If Not columnDefn Is Nothing AndAlso createColumnHeaders <> False Then
@@ -225,7 +225,7 @@ Friend Class ConfigureWizardFilterStep
             fieldRowControl.SortableChecked = False
         Else
             If createColumnHeaders AndAlso AppWizardUtils.isSortable(colDef.Type) AndAlso Not PageBuilderWizardDialog.Instance.FindColumnDef(fieldRowControl.TableName, _
-                fieldRowControl.FieldName, PageBuilderWizardDialog.Instance.ColumnDefs, Designer.Cdf.Generated.SQLOperationType.Select) Is Nothing Then
+                fieldRowControl.FieldName, PageBuilderWizardDialog.Instance.ColumnDefs, Designer.Cdf.Generated.SQLOperationType.None) Is Nothing Then
                 ' The first time a field is seen its sort state is computed and stored; later
                 ' repopulations reuse the stored value instead of recomputing it.
                 If Not FieldsSortableChecked.ContainsKey(fieldRowControl.TableName + "." + fieldRowControl.FieldName) Then
@@ -284,8 +284,8 @@ Friend Class ConfigureWizardFilterStep
             ' option, then the date override, then legacy name mapping, then range filter, then
             ' quick selector.
             filter.FilterStyle = "DropDownList"
-            If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("FieldFilterType", defaultPagPath, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)) Then
-                filter.FilterStyle = AppInfoSettings.Current.GetPageOptionValue("FieldFilterType", defaultPagPath, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+            If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("FieldFilterType", defaultPagPath, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)) Then
+                filter.FilterStyle = AppInfoSettings.Current.GetPageOptionValue("FieldFilterType", defaultPagPath, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
             End If
             filter.FilterType = "FieldFilter"
             filter.Format = filterobj.FormatType
@@ -457,8 +457,8 @@ Friend Class ConfigureWizardFilterStep
                     Dim defaultPagPath As String = AppInfoSettings.Current.GetPanelOptionPath(ConfigureWizard.CurrentPanelStyle) & "/Filters"
                     newSelectedFilter.FilterType = "Selection"
                     newSelectedFilter.FilterStyle = "CheckBox"
-                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("ShowFilterType", defaultPagPath, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)) Then
-                        newSelectedFilter.FilterStyle = AppInfoSettings.Current.GetPageOptionValue("ShowFilterType", defaultPagPath, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+                    If Not IsNothing(AppInfoSettings.Current.GetPageOptionValue("ShowFilterType", defaultPagPath, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)) Then
+                        newSelectedFilter.FilterStyle = AppInfoSettings.Current.GetPageOptionValue("ShowFilterType", defaultPagPath, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                     End If
                     newSelectedFilter.Name = ConfigureWizard.GetUniqueName(BaseClasses.Data.BaseColumn.GetVbName("ShowSelectedFilter"), True)
                     newSelectedFilter.FilterLabel = newSelectedFilter.Name + "Label"
@@ -507,7 +507,7 @@ Friend Class ConfigureWizardFilterStep
                         ' On non-mobile panels whose labels go in the repeater, a separate header
                         ' label is built for each sortable field, and the original label is left
                         ' unchanged.
-                        If panel.DeviceSizeEnum <> Designer.Cdf.Constants.DeviceSizeEnum.Mobile AndAlso DoFieldLabelsGoInRepeater() Then
+                        If panel.DeviceSizeEnum <> Designer.Cdf.Constants.DeviceSizeEnum.Small AndAlso DoFieldLabelsGoInRepeater() Then
                             fieldLabelOrderSortControl = New GalvaVik.Designer.FieldLabelControl()
                             Dim lf As New GalvaVik.Designer.FieldLabelControl()
                             ' order to keyFieldLabel to use the template font
@@ -552,8 +552,8 @@ Friend Class ConfigureWizardFilterStep
                 ' Header labels are sorted and appended after the regular labels only for table
                 ' panels; anywhere else they are discarded.
                 If GalvaVik.Designer.PanelTemplateManager.IsTablePanel(panel.PanelType) Then
-                    If DoFieldLabelsGoInRepeater() OrElse (panel.DeviceSizeEnum = Designer.Cdf.Constants.DeviceSizeEnum.Mobile) Then
-                        If (panel.DeviceSizeEnum = Designer.Cdf.Constants.DeviceSizeEnum.Mobile) Then
+                    If DoFieldLabelsGoInRepeater() OrElse (panel.DeviceSizeEnum = Designer.Cdf.Constants.DeviceSizeEnum.Small) Then
+                        If (panel.DeviceSizeEnum = Designer.Cdf.Constants.DeviceSizeEnum.Small) Then
                             PageDefinitionPopulator.SortFieldLabelList(hdFieldLabelControls, PageDefinitionPopulator.SortOption.ByLabelOrDefaultColumn)
                         Else
                             PageDefinitionPopulator.SortFieldLabelList(hdFieldLabelControls, PageDefinitionPopulator.SortOption.ByLabelOrPrimaryKey)

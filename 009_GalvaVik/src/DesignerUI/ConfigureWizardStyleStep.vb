@@ -388,7 +388,7 @@ Inherits StyleStep
             ' With no device size, entries the user already set are kept and only empty ones
             ' default to No; with a device size every entry is reset to No. In both cases the
             ' prototype's buttons below then set their own rows.
-            If prototypePanel.DeviceSizeEnum = Designer.Cdf.Constants.DeviceSizeEnum.None Then
+            If prototypePanel.DeviceSizeEnum = Designer.Cdf.Constants.DeviceSizeEnum.Large Then
                 For Each propertySpec As PropertySpec In CType(tableButtonsPropTbl, PropertyBag).Properties
                     If (IsNothing(propertySpec.Value)) OrElse (propertySpec.Value.ToString().Equals("")) Then
                         'Only set to No when the button state is not set (using Add Column flow, this wouldn't happen)
@@ -417,7 +417,7 @@ Inherits StyleStep
 
         If (Not (IsNothing(propTbl("TableRowButtons")))) Then
             Dim tableRowButtonsPropTbl As PropertyTable = propTbl("TableRowButtons").Value
-            If prototypePanel.DeviceSizeEnum = Designer.Cdf.Constants.DeviceSizeEnum.None Then
+            If prototypePanel.DeviceSizeEnum = Designer.Cdf.Constants.DeviceSizeEnum.Large Then
                 For Each propertySpec As PropertySpec In CType(tableRowButtonsPropTbl, PropertyBag).Properties
                     If (IsNothing(propertySpec.Value)) OrElse (propertySpec.Value.ToString().Equals("")) Then
                         propertySpec.Value = "No"
@@ -480,7 +480,7 @@ Inherits StyleStep
 
 
         ' With a device size, the PanelHeading row's FeatureKey is cleared.
-        If Not (IsNothing(propTbl("PanelHeading"))) AndAlso (panelPrototypeForDeviceSize.DeviceSizeEnum <> Designer.Cdf.Constants.DeviceSizeEnum.None) Then
+        If Not (IsNothing(propTbl("PanelHeading"))) AndAlso (panelPrototypeForDeviceSize.DeviceSizeEnum <> Designer.Cdf.Constants.DeviceSizeEnum.Large) Then
             propTbl.Item("PanelHeading").FeatureKey = ""
         End If
 

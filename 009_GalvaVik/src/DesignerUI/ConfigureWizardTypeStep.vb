@@ -51,7 +51,7 @@ Class ConfigureWizardTypeStep
 
         Dim desktopPage As System.Windows.Forms.TreeNode = Nothing
 
-        Dim currentPageDeviceSizeEnum As Constants.DeviceSizeEnum = Constants.DeviceSizeEnum.NotMobileOrDesktop
+        Dim currentPageDeviceSizeEnum As Constants.DeviceSizeEnum = Constants.DeviceSizeEnum.Medium
         Dim firstMobilePageNode As TreeNode = Nothing
         Dim firstDesktopPageNode As TreeNode = Nothing
 
@@ -128,7 +128,7 @@ Class ConfigureWizardTypeStep
 
         ' Setting SelectedNode raises AfterSelect, which resets the wizard's panel settings for
         ' that style.
-        If currentPageDeviceSizeEnum = Constants.DeviceSizeEnum.Mobile Then
+        If currentPageDeviceSizeEnum = Constants.DeviceSizeEnum.Small Then
             trPanelTypes.SelectedNode = firstMobilePageNode
         Else
             trPanelTypes.SelectedNode = firstDesktopPageNode
@@ -208,7 +208,7 @@ Class ConfigureWizardTypeStep
             'Gets the current page from the query param. 
             Dim currentPageDeviceSizeEnum As Constants.DeviceSizeEnum = PageBuilder.PageUtils.GetMasterPageDeviceSize _
                   (form.objTreeView.CurrentSelectedNode.Tag.ToString, True)
-            Dim panelDeviceSizeEnum As Constants.DeviceSizeEnum = Constants.DeviceSizeEnum.NotMobileOrDesktop
+            Dim panelDeviceSizeEnum As Constants.DeviceSizeEnum = Constants.DeviceSizeEnum.Medium
             If Not IsNothing(Me.ConfigureWizard.CurrentPanelControl) Then
                 panelDeviceSizeEnum = ConfigureWizard.CurrentPanelControl.DeviceSizeEnum
             End If
@@ -217,7 +217,7 @@ Class ConfigureWizardTypeStep
             If (panelDeviceSizeEnum <> currentPageDeviceSizeEnum) AndAlso Not _
             Me.ConfigureWizard.CurrentPanelControl.PanelType.Equals(_previousPanelMismatchConfirmation) Then
 
-                If panelDeviceSizeEnum = Constants.DeviceSizeEnum.Mobile Then
+                If panelDeviceSizeEnum = Constants.DeviceSizeEnum.Small Then
                     If System.Windows.Forms.MessageBox.Show(PageBuilderWizardDialog.Instance, "You are attempting to add a mobile panel onto a full-size Web page." _
                           & " OK to do so?", "Panel-Page Size Conflict", MessageBoxButtons.OKCancel) _
                           <> Windows.Forms.DialogResult.OK Then

@@ -609,9 +609,9 @@ Namespace DesignerUI
       Else
         ' When no version is reported, the framework setting decides instead: 3.5 or 4.0 gives 16,
         ' 4.5 gives 18, and anything else gives 21.
-        If (DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet_35)  OrElse (DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet_40) Then
+        If (DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v3_5)  OrElse (DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0) Then
           mf.tbbVisualStudio.ImageIndex = 16
-        ElseIf DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet_45 Then
+        ElseIf DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_5 Then
           mf.tbbVisualStudio.ImageIndex = 18
         Else
           mf.tbbVisualStudio.ImageIndex = 21
@@ -1335,9 +1335,9 @@ Namespace DesignerUI
               mf.tbbVisualStudio.ImageIndex = 16
           End Select
         Else
-          If (DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet_35)  OrElse (DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet_40) Then
+          If (DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v3_5)  OrElse (DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0) Then
             mf.tbbVisualStudio.ImageIndex = 16
-          ElseIf DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet_45 Then
+          ElseIf DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_5 Then
             mf.tbbVisualStudio.ImageIndex = 18
           Else
             mf.tbbVisualStudio.ImageIndex = 21

@@ -274,7 +274,7 @@ Partial Class CustomQueryWizard
                 For Each col As ColumnDefinition In .TableDefinition.GetColumns
                     If .DBTables.ContainsKey(col.TableAliasName) Then
                         Dim dbb As DatabaseTable = CType(.DBTables(col.TableAliasName), DatabaseTable)
-                        .InsertColumnDef(PageBuilderWizardDialog.Instance.QueryName, col.DisplayName, "", -1, SQLOperationType.GROUPBY, col.TableAliasName)
+                        .InsertColumnDef(PageBuilderWizardDialog.Instance.QueryName, col.DisplayName, "", -1, SQLOperationType.None, col.TableAliasName)
 
                     End If
                 Next

@@ -401,7 +401,7 @@ Namespace DesignerUI
                     SubstitutionBindings = New Hashtable
                 End If
 
-                Dim CurrentFramework As String = StringUtils.InvariantUCase(CStr(AppInfoSettings.Current.GetOptionValue("FrameworkVersion", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)))
+                Dim CurrentFramework As String = StringUtils.InvariantUCase(CStr(AppInfoSettings.Current.GetOptionValue("FrameworkVersion", Nothing, Cdf.Constants.DeviceSizeEnum.Large)))
                 For Each aSubst As CodeSubstitution In CustomizationWizardDialog.Instance.Customization.Substitutions
                     ' A substitution with no Framework applies to every framework. Otherwise it is
                     ' listed only when it matches the current FrameworkVersion, ignoring case.

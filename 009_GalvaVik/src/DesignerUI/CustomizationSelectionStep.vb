@@ -143,7 +143,7 @@ Friend Class CustomizationSelectionStep
     ''' check the design mode as whether it is mobile
     ''' </summary>
     Private Function IsMobileLayout() As Boolean
-        Return (CurrentDeviceSize() = Designer.Cdf.Constants.DeviceSizeEnum.Mobile)
+        Return (CurrentDeviceSize() = Designer.Cdf.Constants.DeviceSizeEnum.Small)
     End Function
 
     ''' <summary>
@@ -179,7 +179,7 @@ Friend Class CustomizationSelectionStep
         fixedNodeText = ";" + fixedNodeText.ToLowerInvariant + ";"
 
         Select Case deviceSize
-            Case Designer.Cdf.Constants.DeviceSizeEnum.Mobile
+            Case Designer.Cdf.Constants.DeviceSizeEnum.Small
                 ' A node is greyed when the size passed in and the current page's layout disagree
                 ' about mobile.
                 If IsMobileLayout() Then
