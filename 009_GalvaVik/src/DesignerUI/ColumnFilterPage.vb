@@ -19,6 +19,10 @@ Partial Class ColumnFilterPage
     Partial Private Class AboveColumnFilterDragObject
         Implements IDragNDropObject
 
+        Private _columnName, _controlType, _filterFieldName, _fieldFilterName, _fieldName As String
+        Private _buttonName, _labelName, _secondFilterName As String
+        Private _table As GalvaVik.Designer.DesignerTable
+
         'Get name of control 
         Friend ReadOnly Property ColumnName() As String Implements IDragNDropObject.Name
             Get
@@ -206,6 +210,10 @@ Partial Class ButtonDragHost
     Partial Private Class ButtonDragObject
         Implements IDragNDropObject
 
+        Private _tableName, _tableCodeName, _buttonName, _objectKind As String
+        Private _descriptor As ButtonDescriptors.ButtonDescriptor
+        Private _canDrop As Boolean
+
         ''' <summary>
         ''' When a prototype is given, the button name comes from it regardless of objType: the
         ''' table code name plus the action type name. For example, "Customers" and "Delete" give
@@ -351,6 +359,9 @@ Partial Friend Class FieldValueDragHost
 
     Partial Private Class FieldValueDragObject
         Implements IDragNDropObject
+
+        Private _fieldValueName, _fieldName, _valueAlias As String
+        Private _table As GalvaVik.Designer.DesignerTable
         'Get or set the name
         Friend Property FieldValueName() As String Implements IDragNDropObject.Name
             Get
@@ -443,6 +454,10 @@ Partial Class FilterButtonDragHost
 
     Partial Private Class FilterButtonDragObject
         Implements IDragNDropObject
+
+        Private _tableName, _tableCodeName, _buttonName, _objectKind As String
+        Private _descriptor As ButtonDescriptors.FilterButtonDescriptor
+        Private _canDrop As Boolean
 
         ''' <summary>
         ''' With a prototype, the name is the table code name plus the action type name, as for
@@ -572,6 +587,10 @@ Partial Class FilterDragHost
 #Region "Filter details"
     Partial Private Class FilterDragObject
         Implements IDragNDropObject
+
+        Private _controlName, _columnFieldName, _controlType, _fieldName, _filterMode As String
+        Private _filterName, _labelName, _buttonName, _textLabelName, _secondFilterName As String
+        Private _table As GalvaVik.Designer.DesignerTable
 
         Friend ReadOnly Property ControlName() As String Implements IDragNDropObject.Name
             Get
