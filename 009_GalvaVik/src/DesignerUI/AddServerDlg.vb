@@ -27,13 +27,13 @@ Namespace DesignerUI
         ''' </summary>
         Private Sub SetDBType()
 
-            If _servType = DesignerSettings.WhichDatabaseTypeValue.MicrosoftAccess Then
+            If _servType = DesignerSettings.WhichDatabaseTypeValue.MSAccess Then
                 rbtnMicrosoftAccess.Checked = True
-            ElseIf _servType = DesignerSettings.WhichDatabaseTypeValue.SQLServer Then
+            ElseIf _servType = DesignerSettings.WhichDatabaseTypeValue.MSSQLServer Then
                 rbtnSqlServer.Checked = True
-            ElseIf _servType = DesignerSettings.WhichDatabaseTypeValue.AzureSQL Then
+            ElseIf _servType = DesignerSettings.WhichDatabaseTypeValue.MSSQLAzure Then
                 rbtnSqlAzure.Checked = True
-            ElseIf _servType = DesignerSettings.WhichDatabaseTypeValue.SQLServerCE Then
+            ElseIf _servType = DesignerSettings.WhichDatabaseTypeValue.MSSQLServerCE Then
                 rbtnSqlServerCE.Checked = True
             ElseIf _servType = DesignerSettings.WhichDatabaseTypeValue.Oracle Then
                 rbtnOracle.Checked = True
@@ -55,17 +55,17 @@ Namespace DesignerUI
             ' The radio buttons share one group box, so at most one branch runs. If none is
             ' checked, nothing is added and the saved type stays unchanged.
             If rbtnSqlServer.Checked Then
-                Me._dbCtl.AddNewServer(DatabaseConnection.ServerType.SqlServer)
-                DesignerSettings.Current.DatabaseType = DesignerSettings.WhichDatabaseTypeValue.SQLServer
+                Me._dbCtl.AddNewServer(DatabaseConnection.ServerType.MS_SQL_SERVER)
+                DesignerSettings.Current.DatabaseType = DesignerSettings.WhichDatabaseTypeValue.MSSQLServer
             ElseIf rbtnSqlAzure.Checked Then
-                Me._dbCtl.AddNewServer(DatabaseConnection.ServerType.SqlAzure)
-                DesignerSettings.Current.DatabaseType = DesignerSettings.WhichDatabaseTypeValue.AzureSQL
+                Me._dbCtl.AddNewServer(DatabaseConnection.ServerType.MS_SQL_AZURE)
+                DesignerSettings.Current.DatabaseType = DesignerSettings.WhichDatabaseTypeValue.MSSQLAzure
             ElseIf rbtnSqlServerCE.Checked Then
-                Me._dbCtl.AddNewServer(DatabaseConnection.ServerType.SqlCE)
-                DesignerSettings.Current.DatabaseType = DesignerSettings.WhichDatabaseTypeValue.SQLServerCE
+                Me._dbCtl.AddNewServer(DatabaseConnection.ServerType.MS_SQL_SERVER_CE)
+                DesignerSettings.Current.DatabaseType = DesignerSettings.WhichDatabaseTypeValue.MSSQLServerCE
             ElseIf rbtnMicrosoftAccess.Checked Then
-                Me._dbCtl.AddNewServer(DatabaseConnection.ServerType.MSAccess)
-                DesignerSettings.Current.DatabaseType = DesignerSettings.WhichDatabaseTypeValue.MicrosoftAccess
+                Me._dbCtl.AddNewServer(DatabaseConnection.ServerType.MS_ACCESS)
+                DesignerSettings.Current.DatabaseType = DesignerSettings.WhichDatabaseTypeValue.MSAccess
             ElseIf rbtnOracle.Checked Then
                 Me._dbCtl.AddNewServer(DatabaseConnection.ServerType.Oracle)
                 DesignerSettings.Current.DatabaseType = DesignerSettings.WhichDatabaseTypeValue.Oracle

@@ -164,7 +164,7 @@ Friend Class ApplicationType
             End If
 
             Select Case AppInfoSettings.Current.GetAppType()
-                Case SharedUtils.ApplicationProjectType.Web, SharedUtils.ApplicationProjectType.SharedDb
+                Case SharedUtils.ApplicationProjectType.WebSite, SharedUtils.ApplicationProjectType.WebSite
                     'shared db app is really is an app type of web
                     If AppWizEditMode Then
                         If SharedUtils.IsModernFamily(AppWiz.Step1.SelectedTheme) OrElse _
@@ -176,7 +176,7 @@ Friend Class ApplicationType
                             MSsharept10.ForeColor = Color.Gray
                             MSsharept07.ForeColor = Color.Gray
                         End If
-                        If AppInfoSettings.Current.GetAppType() <> SharedUtils.ApplicationProjectType.SharePointOnline OrElse
+                        If AppInfoSettings.Current.GetAppType() <> SharedUtils.ApplicationProjectType.WebApplicationForSharePoint OrElse
                             AppWiz.AISettings.GetSPType <> SharedUtils.SharePointType.SP2013 Then
                             MSsharept07.ForeColor = Color.Gray
                         End If
@@ -185,7 +185,7 @@ Friend Class ApplicationType
                 ' For SharePoint Online, SP2013 is shown by checking the node labelled
                 ' MSSharepnt2007. SP2010 grays every SharePoint node, so the version cannot be
                 ' changed.
-                Case SharedUtils.ApplicationProjectType.SharePointOnline
+                Case SharedUtils.ApplicationProjectType.WebApplicationForSharePoint
                     Select Case AppWiz.AISettings.GetSPType()
                         Case SharedUtils.SharePointType.SP2013
                             MSsharept07.Checked = True
@@ -371,7 +371,7 @@ Friend Class ApplicationType
                 ElseIf e.Node.Text = MSSharepnt2007 Then  'sp07
                     ' For SharePoint Online with SP2013, a version can be unchecked only while the
                     ' other version is checked. Otherwise it is refused.
-                    If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.SharePointOnline AndAlso _
+                    If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint AndAlso _
                             AppWiz.AISettings.GetSPType() = SharedUtils.SharePointType.SP2013 AndAlso _
                             Not MSsharept10.Checked Then
                         e.Cancel = True
@@ -385,7 +385,7 @@ Friend Class ApplicationType
                 ElseIf e.Node.Text = MSSharepnt2010 Then
 
 
-                    If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.SharePointOnline AndAlso _
+                    If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint AndAlso _
                             AppWiz.AISettings.GetSPType() = SharedUtils.SharePointType.SP2013 AndAlso _
                             Not MSsharept07.Checked Then
                         e.Cancel = True

@@ -60,7 +60,7 @@ Namespace DesignerUI
                     Dim numFilesBefore As Integer = FileUtils.FindFiles(New DirectoryInfo(SharedUtils.GetApplicationDirectory()), "*.html", True).Length
 
                     ' close project
-                    If AppInfoSettings.Current.GetAppType <> SharedUtils.ApplicationProjectType.Web Then
+                    If AppInfoSettings.Current.GetAppType <> SharedUtils.ApplicationProjectType.WebSite Then
                         ' Only non-Web project types have their solution closed before the files
                         ' are rewritten.
                         VS2005SolutionFile.CloseSolution(False)

@@ -119,7 +119,7 @@ Partial Friend Class ConnectionInfoSqlAzure
         Dim conn As New BaseClasses.Configuration.DatabaseConnection()
         ' A new connection object is built for the check, so a failed validation leaves
         ' CurrentConnection untouched.
-        conn.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SqlAzure
+        conn.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_AZURE
         conn.DatabaseServer = serverName
         conn.IntegratedSecurity = False
         ' Unlike the server name, the user name and password are used exactly as typed, with no

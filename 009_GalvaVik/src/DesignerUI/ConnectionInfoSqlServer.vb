@@ -156,7 +156,7 @@ Namespace DesignerUI
             End If
 
             Dim connInfo As New DatabaseConnection()
-            connInfo.TypeOfServer = DatabaseConnection.ServerType.SqlServer
+            connInfo.TypeOfServer = DatabaseConnection.ServerType.MS_SQL_SERVER
             connInfo.DatabaseServer = currentServer
             connInfo.IntegratedSecurity = btnUseWinAuthentication.Checked
             connInfo.UserName = tbxUserName.Text

@@ -148,7 +148,7 @@ Partial Friend Class ConnectionInfoSqlServerCE
 
       Dim dbConnection As DatabaseConnection
       dbConnection = New DatabaseConnection(SharedUtils.GetApplicationDirectory())
-      dbConnection.TypeOfServer = DatabaseConnection.ServerType.SqlCE
+      dbConnection.TypeOfServer = DatabaseConnection.ServerType.MS_SQL_SERVER_CE
       dbConnection.DatabaseServer = dbFile
       dbConnection.IntegratedSecurity = False
       ' An empty box leaves DatabasePassword as the new connection has it, rather than setting it
@@ -167,7 +167,7 @@ Partial Friend Class ConnectionInfoSqlServerCE
       ' against SqlCE entries whose path differs from the file being validated.
       If DatabaseCtl.lstConnectedServers.Items.Count > 1 Then
          For Each dbServer In DatabaseCtl.lstConnectedServers.Items
-            If dbServer.TypeOfServer = DatabaseConnection.ServerType.SqlCE Then
+            If dbServer.TypeOfServer = DatabaseConnection.ServerType.MS_SQL_SERVER_CE Then
                Dim dbFileName As String = dbFile.Substring(dbFile.LastIndexOf("\", StringComparison.InvariantCulture) + 1)
                Try
                   ' A 3.5 file is let through only when an existing connection is 4.0 and

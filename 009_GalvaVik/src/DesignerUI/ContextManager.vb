@@ -669,7 +669,7 @@ Namespace DesignerUI
       ' For DWS applications the item is touched only when running under IIS with an accepted IIS
       ' version. Otherwise it keeps whatever state it had before. For every other project type
       ' precompilation is shown checked and cannot be changed.
-      If Designer.AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.DWS Then
+      If Designer.AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebSite Then
         If DesignerSettings.Current.RunUsingIIS AndAlso WebServerUtils.IISVersionOK() Then
           Main.MainForm.Instance.miBuild_UsePreCompilation.Enabled = True
           Main.MainForm.Instance.miBuild_UsePreCompilation.Checked = DesignerSettings.Current.UsePreCompilation
@@ -756,15 +756,15 @@ Namespace DesignerUI
       ' AppInfoSettings.Current must not be Nothing here. Project types not listed get all three
       ' conversions disabled.
       Select Case Designer.AppInfoSettings.Current.GetAppType()
-        Case SharedUtils.ApplicationProjectType.DWS
+        Case SharedUtils.ApplicationProjectType.WebSite
           Main.MainForm.Instance.miTools_ConvertToWS.Enabled = False
           Main.MainForm.Instance.miTools_ConvertToWAP.Enabled = True
           Main.MainForm.Instance.miTools_ConvertToWAPSP.Enabled = False
-        Case SharedUtils.ApplicationProjectType.SILVERLIGHT
+        Case SharedUtils.ApplicationProjectType.WebApplicationForDotNet
           Main.MainForm.Instance.miTools_ConvertToWS.Enabled = True
           Main.MainForm.Instance.miTools_ConvertToWAP.Enabled = False
           Main.MainForm.Instance.miTools_ConvertToWAPSP.Enabled = True
-        Case SharedUtils.ApplicationProjectType.WebApplicationProject
+        Case SharedUtils.ApplicationProjectType.WebApplicationForSharePoint
           Main.MainForm.Instance.miTools_ConvertToWS.Enabled = False
           Main.MainForm.Instance.miTools_ConvertToWAP.Enabled = True
           Main.MainForm.Instance.miTools_ConvertToWAPSP.Enabled = False
