@@ -86,7 +86,7 @@ Friend Class ConfigureWizardFilterStep
         ' Filters are turned off for mobile, Show Gallery and single-record panel types; sorts are
         ' turned off only for Show Gallery outside the modern family.
         Select Case ConfigureWizard.CurrentPanelControl.DeviceSizeEnum
-            Case GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Mobile
+            Case GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small
                 disableAllFilters = True
         End Select
 
