@@ -471,7 +471,7 @@ Partial Friend Class BlockEditor
         CType(nod.Tag, LayoutChangeUtils.PageTreeObject).Tag.Identifier = newname
         nod.Text = newname
         If Main.MainForm.Instance.CurrentStateManager.CDF.IsCompositorExisting(oldId) Then
-            Global.PanelBinder.RenameCompositor(oldId, newname, CompDef)
+            Global.GalvaVik.Designer.PanelBinder.RenameCompositor(oldId, newname, CompDef)
         End If
         If Me.masterDictionary.Contains(BaseClasses.Utils.StringUtils.InvariantUCase(oldId)) = True Then
             Me.masterDictionary.Remove(BaseClasses.Utils.StringUtils.InvariantUCase(oldId))

@@ -46,9 +46,9 @@ Partial Friend Class BlockEditor
     Friend WithEvents FTab As FieldTab
     Friend WithEvents FBTab As FilterButtonsTab
     Friend WithEvents PTab As ReportFormTab
-    Friend WithEvents GTab As Global.OthersTab
-    Friend WithEvents HeaderFooterMenuTab As Global.HeaderFooterMenuTab
-    Friend WithEvents Ntab As Global.NoObjectTab
+    Friend WithEvents GTab As Global.GalvaVik.OthersTab
+    Friend WithEvents HeaderFooterMenuTab As Global.GalvaVik.HeaderFooterMenuTab
+    Friend WithEvents Ntab As Global.GalvaVik.NoObjectTab
     Friend WithEvents FilterTab As FiltersTab
     Friend WithEvents BTab As ButtonsTab
     Friend WithEvents RTab As RowButtonsTab

@@ -3,7 +3,7 @@ Imports GalvaVik.Designer.Cdf
 
 Namespace DesignerUI
     Friend Class ButtonDragDrop
-        Inherits Global.DesignerBase
+        Inherits DesignerBase
 
         ''' <summary>
         ''' This is the drop item for a page button. It reports the object type "PageButtons" and

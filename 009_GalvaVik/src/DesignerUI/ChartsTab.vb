@@ -4,7 +4,7 @@ Option Explicit On
 Namespace DesignerUI
 Partial Friend Class ChartsTab
 
-    Inherits Global.BaseToolBoxTab
+    Inherits Global.GalvaVik.BaseToolBoxTab
 
 #Region "Drag and Drop"
     ''' <summary>
