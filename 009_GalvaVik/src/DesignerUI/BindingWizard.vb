@@ -43,7 +43,7 @@ Namespace DesignerUI
         Private _TEMPLATE_FOOTER As String = "FooterTemplate"
         Private _TEMPLATE_SEPARATOR As String = "SeparatorTemplate"
 
-        Private _startingNode As Data.Action.BinderTreeNode
+        Private _startingNode As BinderTreeNode
         Private _startingNodeName As String
 
         Friend imageComponentBindings As System.Drawing.Image
