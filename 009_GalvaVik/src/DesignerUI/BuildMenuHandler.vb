@@ -431,7 +431,7 @@ Namespace DesignerUI
 
                 ' Or does not short-circuit, so the option lookup and GetAppType always run. Any
                 ' of the three conditions makes the estimate treat the build as a full rebuild.
-                tmpInt = EstimateFilesToBuild(buildAll Or CBool(AppInfoSettings.Current.GetOptionValue("RegenerateAll", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)) Or AppInfoSettings.Current.GetAppType() <> SharedUtils.ApplicationProjectType.WebApplication)
+                tmpInt = EstimateFilesToBuild(buildAll Or CBool(AppInfoSettings.Current.GetOptionValue("RegenerateAll", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)) Or AppInfoSettings.Current.GetAppType() <> SharedUtils.ApplicationProjectType.WebApplicationForDotNet)
 
                 ' A zero estimate with no installer skips the build entirely. The application is
                 ' run directly if requested, the wait handle is signaled, any passed-in dialog is
@@ -799,7 +799,7 @@ Namespace DesignerUI
                 ' Non-web-application projects that need compiling are compiled and run instead of
                 ' browsed.
                 If DesignAndPreviewPage.CompileRequired Then
-                    If AppInfoSettings.Current.GetAppType() <> SharedUtils.ApplicationProjectType.WebApplication Then
+                    If AppInfoSettings.Current.GetAppType() <> SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                         'call runapp again passing url and build successful boolean
                         CompileApplication(False, True)
                         Return

@@ -1385,6 +1385,34 @@ Namespace DesignerUI
             End If
         End Sub
 
+        ''' <summary>
+        ''' Adds the steps CreateSteps made, in the order chart type, data fields, joins (the second
+        ''' joins step only inside a panel), chart options. Only the first crumb starts enabled; the
+        ''' selection handlers open the others.
+        ''' </summary>
+        Private Sub OnLoadSteps(ByVal sender As Object, ByVal e As EventArgs)
+            Dim joinsImage As Image = Main.MainForm.LoadImageResource("SumsCountsJoins.png")
+            Dim joinsDisabledImage As Image = Main.MainForm.LoadImageResource("SumsCountsJoinsDisabled.png")
+            Dim steps As New List(Of BaseStep)()
+            Me.AddStep(_step0.Name, _step0, Main.MainForm.LoadImageResource("ColumnChart.png"), Main.MainForm.LoadImageResource("ColumnChart.png"), "Chart Type", True)
+            steps.Add(_step0)
+            Me.AddStep(_step05.Name, _step05, Main.MainForm.LoadImageResource("fields.gif"), Main.MainForm.LoadImageResource("fieldsDisabled.gif"), "Data", False)
+            steps.Add(_step05)
+            Me.AddStep(_step1.Name, _step1, joinsImage, joinsDisabledImage, "Joins", False)
+            steps.Add(_step1)
+            If _step2 IsNot Nothing Then
+                Me.AddStep(_step2.Name, _step2, joinsImage, joinsDisabledImage, "Joins", False)
+                steps.Add(_step2)
+            End If
+            Me.AddStep(_Step06.Name, _Step06, Main.MainForm.LoadImageResource("ThemeSelection.gif"), Main.MainForm.LoadImageResource("ThemeSelectionDisabled.gif"), "Options", False)
+            steps.Add(_Step06)
+            For i As Integer = 0 To steps.Count - 1
+                If i > 0 Then steps(i).PreviousStep = steps(i - 1).Name
+                If i < steps.Count - 1 Then steps(i).NextStep = steps(i + 1).Name
+            Next
+            Me.FirstStepName = _step0.Name
+        End Sub
+
         Private Function IsSecondJoinStepEnabled() As Boolean
             ' This is False whenever there is no panel host or no second step, so callers can
             ' disable _step2 without extra checks.

@@ -70,8 +70,8 @@ Namespace DesignerUI
                 appType = AppInfoSettings.Current.GetAppType()
                 Dim sfile As VS2005SolutionFile = Nothing
 
-                If appType = SharedUtils.ApplicationProjectType.Web2005 OrElse _
-                   appType = SharedUtils.ApplicationProjectType.Windows2005 Then
+                If appType = SharedUtils.ApplicationProjectType.WebSite OrElse _
+                   appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                     ' For any other project type sfile stays Nothing. The project removal and add
                     ' loops then skip every file, but they still flag the explorer for refresh.
                     sfile = VS2005SolutionFile.Instance("")
