@@ -116,7 +116,7 @@ Partial Friend Class BlockEditor
                 Dim accordionHeaderStr1 As String = "accordionHeader"
                 Dim accordionHeaderStr2 As String = "accordionHeaderTitle"
 
-                If (DeviceSize() = Designer.Cdf.Constants.DeviceSizeEnum.Handheld) Then
+                If (DeviceSize() = Designer.Cdf.Constants.DeviceSizeEnum.Small) Then
                     accordionHeaderStr1 = "mobileAccordionHeader"
                     accordionHeaderStr2 = "mobileAccordionHeaderTitle"
                 End If
@@ -471,7 +471,7 @@ Partial Friend Class BlockEditor
         CType(nod.Tag, LayoutChangeUtils.PageTreeObject).Tag.Identifier = newname
         nod.Text = newname
         If Main.MainForm.Instance.CurrentStateManager.CDF.IsCompositorExisting(oldId) Then
-            Global.PanelBinder.RenameCompositor(oldId, newname, CompDef)
+            Global.GalvaVik.Designer.PanelBinder.RenameCompositor(oldId, newname, CompDef)
         End If
         If Me.masterDictionary.Contains(BaseClasses.Utils.StringUtils.InvariantUCase(oldId)) = True Then
             Me.masterDictionary.Remove(BaseClasses.Utils.StringUtils.InvariantUCase(oldId))
