@@ -243,8 +243,8 @@ Namespace DesignerUI
 			UpdateStartPageNode()
 			UpdateDefaultMasterPageNode()
 			' Mobile and desktop each have their own default menu page, so both are set.
-			Me.SetDefaultMenuImage(Designer.Cdf.Constants.DeviceSizeEnum.Mobile)
-			Me.SetDefaultMenuImage(Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+			Me.SetDefaultMenuImage(Designer.Cdf.Constants.DeviceSizeEnum.Small)
+			Me.SetDefaultMenuImage(Designer.Cdf.Constants.DeviceSizeEnum.Large)
 		End Sub
 
 		''' <summary>
@@ -342,7 +342,7 @@ Namespace DesignerUI
 
 				Dim dirname As String = parentNode.Tag
 
-				If IO.Directory.Exists(dirname) Then
+				If System.IO.Directory.Exists(dirname) Then
 
 					'populate the subfolders first
 					Dim subfolders() As String = System.IO.Directory.GetDirectories(dirname)
@@ -517,7 +517,7 @@ Namespace DesignerUI
 
 				Dim dirname As String = parentNode.Tag
 
-				If IO.Directory.Exists(dirname) Then
+				If System.IO.Directory.Exists(dirname) Then
 
 					'populate the subfolders first
 					Dim subfolders() As String = System.IO.Directory.GetDirectories(dirname)

@@ -3,7 +3,8 @@ Imports System.Collections.Generic
 Imports BaseClasses.Utils
 Imports GalvaVik.Designer.Cdf
 Imports GalvaVik.Designer.Cdf.Generated
-Imports ContextManager
+Imports ComponentDefinition = GalvaVik.Designer.Cdf.ComponentDefinition
+Imports GalvaVik.DesignerUI.ContextManager
 Imports BaseClasses
 Imports GalvaVik.DesignerUI.Main
 Imports ButtonTabNameConstants = GalvaVik.Designer.Resources.StringTable.ButtonTabNameConstants
