@@ -44,7 +44,7 @@ Friend Class TabInterface
     ''' also hold the page's design and preview.
     ''' </summary>
     Friend Shared Function IsDesignAndPreviewTabSelected(ByVal tabOnly As Boolean) As Boolean
-        If Not IsSelected(Tabs.tabPageDesignAndPreview) Then Return False
+        If Tabs Is Nothing OrElse Not IsSelected(Tabs.tabPageDesignAndPreview) Then Return False
         If tabOnly Then Return True
         Dim page As DesignAndPreviewPage = MainForm.Instance.CurrentDesignAndPreviewPage
         Dim area As Control.ControlCollection = Tabs.usrWorkArea.pnlApplicationWorkArea.Controls
@@ -75,6 +75,7 @@ Friend Class TabInterface
     End Function
 
     Friend Shared Sub SelectPrimaryTab(ByVal tab As PrimaryTabs)
+        If Tabs Is Nothing Then Return
         Dim page As TabPage = Tabs.tabpageStartPage
         Select Case tab
             Case PrimaryTabs.DesignAndPreview
