@@ -130,12 +130,12 @@ Namespace DesignerUI
             End Set
         End Property
 
-        Private _userTableDefinition As GalvaVik.Designer.Definition
-        Friend Property UserTableDefinition() As GalvaVik.Designer.Definition
+        Private _userTableDefinition As GalvaVik.Designer.SchemaManagement.XmlTableDefinition
+        Friend Property UserTableDefinition() As GalvaVik.Designer.SchemaManagement.XmlTableDefinition
             Get
                 Return Me._userTableDefinition
             End Get
-            Set(value As GalvaVik.Designer.Definition)
+            Set(value As GalvaVik.Designer.SchemaManagement.XmlTableDefinition)
                 Me._userTableDefinition = value
             End Set
         End Property

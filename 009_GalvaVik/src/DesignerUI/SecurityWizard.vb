@@ -214,7 +214,7 @@ Friend Class SecurityWizard
             ApplyTables()
             Dim userDef As XmlTableDefinition = LinkedTable(UserTableUniqueName)
             Dim roleDef As XmlTableDefinition = LinkedTable(SelectedTable(_rolesStep.tblDBGroup.cmbTable))
-            If userDef IsNot Nothing Then _pagesStep.UserTableDefinition = userDef.Definition
+            _pagesStep.UserTableDefinition = userDef
             _pagesStep.UserRolesTableDefinition = roleDef
             _pagesStep.RolesTableDefinition = RoleListTable(roleDef)
             _pagesStep.RoleTableDBConnection = _rolesStep.RoleTableDBConnection
