@@ -15,6 +15,9 @@ Namespace DesignerUI
         Implements IFormulaPanel
 
         Protected _Comp As ComponentAttributeGroup
+        ''' <summary>Clicked on each tick, so a PropertyDialog hosting the panel can enable Cancel.</summary>
+        Friend DummyButton As New GenericFormulaPanel.ChangeButton
+        Friend hasChanges As Boolean
 
         Public Sub New()
             MyBase.New()
@@ -176,6 +179,8 @@ Namespace DesignerUI
         ' GHI 4414 - fixed the problem with left over unchecked controls in the
         ' combined string.
         Private Sub CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+            hasChanges = (GetCurrentResetControlInString() <> _prevResetControlsInStr)
+            DummyButton.RaiseClick()
             ' Aspx changes edit both the parsed markup tag and the property sheet's tag so the two
             ' stay in step. Other components edit the AutoPostBack property directly.
             Dim blockEditor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor

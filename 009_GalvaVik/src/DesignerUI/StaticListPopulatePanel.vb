@@ -21,6 +21,9 @@ Friend Class StaticListPopulatePanel
     Private IsInitializing As Boolean = False
     Private populating As Boolean = False
     Private _prevStaticList As List(Of DictionaryEntry)
+    ''' <summary>Clicked on each edit of the list, so a PropertyDialog hosting the panel can enable Cancel.</summary>
+    Friend DummyButton As New GenericFormulaPanel.ChangeButton
+    Friend hasChanges As Boolean
     ''' <summary>
     ''' Shared, so column widths carry over to later panels. The key is the column Name, so both
     ''' value columns, each named "Value", share one entry.
@@ -344,6 +347,21 @@ Friend Class StaticListPopulatePanel
 
         Return somethingHasChanged
     End Function
+
+    ''' <summary>True when the list shown differs from the one loaded or last saved (rows compared by position).</summary>
+    Friend Function ChangesMade() As Boolean
+        Dim current As List(Of DictionaryEntry) = GetCurrentStaticList()
+        If _prevStaticList Is Nothing OrElse _prevStaticList.Count <> current.Count Then Return True
+        For i As Integer = 0 To current.Count - 1
+            If current(i).Key.ToString <> _prevStaticList(i).Key.ToString OrElse current(i).Value.ToString <> _prevStaticList(i).Value.ToString Then Return True
+        Next
+        Return False
+    End Function
+
+    Private Sub NoteChange()
+        hasChanges = ChangesMade()
+        DummyButton.RaiseClick()
+    End Sub
 
     ReadOnly Property ApplyAttributeName() As String Implements IFormulaPanel.ApplyAttributeName
         Get
@@ -748,6 +766,7 @@ Friend Class StaticListPopulatePanel
                 _Comp.CreateOrUpdatePassthroughAttribute("ChangesMade", "True")
             End If
             EnabledDisableButtons()
+            NoteChange()
         End If
     End Sub
 
@@ -765,6 +784,7 @@ Friend Class StaticListPopulatePanel
         If Not populating Then
             btnRestore.Enabled = True
             EnabledDisableButtons()
+            NoteChange()
         End If
         ' Runs even while populating, so loaded rows also get a fixed height.
         dataViewStaticList.Rows(e.RowIndex).Resizable = DataGridViewTriState.[False]
@@ -774,6 +794,7 @@ Friend Class StaticListPopulatePanel
         If Not populating Then
             btnRestore.Enabled = True
             EnabledDisableButtons()
+            NoteChange()
         End If
     End Sub
 
