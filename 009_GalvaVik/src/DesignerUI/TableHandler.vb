@@ -826,7 +826,7 @@ Namespace DesignerUI
                             Dim tableNames As ArrayList = scMgr.GetTableSchemaManagersTableNames(MigrationAction.ReLink)
                             If tableNames.Count > 0 Then
                                 Dim message As String = "Changes should be accepted for the following dependent tables before rebuilding the application: "
-                                For Each name In tableNames
+                                For Each name As String In tableNames
                                     message = message & name & " "
                                 Next
                                 Designer.StatusMessage.Show(Designer.StatusMessage.MessageLevel.Warning, message, Designer.StatusMessage.MessagePriority.Normal, False)
