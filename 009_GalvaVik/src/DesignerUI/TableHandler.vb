@@ -266,13 +266,11 @@ Namespace DesignerUI
                     dbconnection = dbconnections.Item(connectionName)
 
                     Select Case dbconnection.TypeOfServer
-                        Case DatabaseConnection.ServerType.SqlServer, DatabaseConnection.ServerType.MySql
+                        Case DatabaseConnection.ServerType.MS_SQL_SERVER, DatabaseConnection.ServerType.MySql
                             servername = dbconnection.DatabaseName + " on " + dbconnection.DatabaseServer
-                        Case DatabaseConnection.ServerType.DB2400, DatabaseConnection.ServerType.MSAccess
+                        Case DatabaseConnection.ServerType.MS_ACCESS
                             servername = dbconnection.DatabaseServer
                         Case DatabaseConnection.ServerType.Oracle
-                            servername = dbconnection.DatabaseName + " on " + dbconnection.DatabaseServer
-                        Case DatabaseConnection.ServerType.DB2LUW
                             servername = dbconnection.DatabaseName + " on " + dbconnection.DatabaseServer
                     End Select
 
