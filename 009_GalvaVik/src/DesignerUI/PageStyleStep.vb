@@ -850,7 +850,7 @@ Friend Class PageStyleStep
         Dim badColumn As Boolean = True
 
         For Each column As String In columns
-            Dim styleFilePath As String = System.IO.Path.Combine(SharedUtils.GetApplicationCurrentStyleDirectory(column), "BaseStyles.css")
+            Dim styleFilePath As String = System.IO.Path.Combine(SharedUtils.GetApplicationCurrentStyleDirectory(column, False), "BaseStyles.css")
 
             If Not File.Exists(styleFilePath) Then
                 badColumn = False
@@ -951,7 +951,7 @@ Friend Class PageStyleStep
                     Throw New Exception(strErrorMessage)
                 End If
             Else
-                stlXSubDirs.Add(SharedUtils.GetApplicationCurrentStyleDirectory(oldTheme))
+                stlXSubDirs.Add(SharedUtils.GetApplicationCurrentStyleDirectory(oldTheme, False))
             End If
 
             'Here we need to make the call to the webconfig code

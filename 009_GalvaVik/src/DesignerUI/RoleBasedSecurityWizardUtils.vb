@@ -461,7 +461,7 @@ Namespace DesignerUI
             fBrowser.ShowNewFolderButton = True
             ' An empty or missing default path falls back to the application directory.
             If defaultPath <> "" Then
-                If IO.Directory.Exists(defaultPath) Then
+                If System.IO.Directory.Exists(defaultPath) Then
                     fBrowser.SelectedPath = defaultPath
                 Else
                     fBrowser.SelectedPath = GetApplicationDirectory()
@@ -558,7 +558,7 @@ Namespace DesignerUI
             ElseIf lcTargetDir = StringUtils.InvariantUCase(GetApplicationPath("bin", Nothing, "")) Then
                 errorText = "The bin folder is reserved for binary files. Please select a different folder under the application folder " & appDir & "."
                 hasError = True
-            ElseIf lcTargetDir = StringUtils.InvariantUCase(GetDataAccessPath(Nothing, Nothing)) Then
+            ElseIf lcTargetDir = StringUtils.InvariantUCase(CommonUtils.GetDataAccessPath(Nothing, Nothing)) Then
                 errorText = "The DataAccess folder is reserved for data access class files. Please select a different folder under the application folder " & appDir & "."
                 hasError = True
             ElseIf lcTargetDir = StringUtils.InvariantUCase(GetApplicationPath("doc", Nothing, "")) Then
@@ -567,7 +567,7 @@ Namespace DesignerUI
             ElseIf lcTargetDir = StringUtils.InvariantUCase(GetApplicationPath("Images", Nothing, "")) Then
                 errorText = "The Images folder is reserved for image files. Please select a different folder under the application folder " & appDir & "."
                 hasError = True
-            ElseIf lcTargetDir = StringUtils.InvariantUCase(System.IO.Path.Combine(GetApplicationCurrentStyleDirectory(AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", DeviceSizeEnum.Large)), "BaseStyles.css")) Then
+            ElseIf lcTargetDir = StringUtils.InvariantUCase(System.IO.Path.Combine(GetApplicationCurrentStyleDirectory(AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", DeviceSizeEnum.Large), False), "BaseStyles.css")) Then
                 errorText = "The Styles folder is reserved for style sheet files. Please select a different folder under the application folder " & appDir & "."
                 hasError = True
             ElseIf lcTargetDir = StringUtils.InvariantUCase(GetApplicationPath("StoredProcedures", Nothing, "")) Then
