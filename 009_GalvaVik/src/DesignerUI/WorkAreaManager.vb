@@ -627,7 +627,7 @@ Namespace DesignerUI
 			mainFrm.objWebBrowserControl.pnlHeader.Enabled = False
 			mainFrm.objWebBrowserControl.pnlHeader.Visible = False
 			mainFrm.objWebBrowserControl.SetContextMenu(WebBrowserControl.ContextMenuType.None)
-			Call MainForm.DoNavigate(mainFrm.objWebBrowserControl, url)
+			mainFrm.objWebBrowserControl.Navigate(url)
 		End Sub
 
 		Friend Shared Sub InitializeHtmlContent()
