@@ -209,19 +209,19 @@ Partial Friend Class BlockEditor
                 Dim filterRightsSuffix As String = ""
 
                 If Not IsNothing(MainForm.Instance.CurrentStateManager.CDF) AndAlso Not IsNothing(MainForm.Instance.CurrentStateManager.CDF.GetCompositor(panelName, False)) AndAlso Not IsNothing(MainForm.Instance.CurrentStateManager.CDF.GetCompositor(panelName, False).querys) AndAlso MainForm.Instance.CurrentStateManager.CDF.GetCompositor(panelName, False).querys.Count > 0 Then
-                    Dim queryObj As Hashtable
+                    Dim queryObj As Cdf.Generated.QueryType
                     For Each queryObj In MainForm.Instance.CurrentStateManager.CDF.GetCompositor(panelName, False).querys
 
-                        If queryObj.Contains("RightQueryContent") AndAlso queryObj.Contains("LeftQueryContent") Then
-                            Dim rightQueryObj As Hashtable
-                            Dim leftQueryObj As Hashtable
+                        If queryObj.RightQueryContent IsNot Nothing AndAlso queryObj.LeftQueryContent IsNot Nothing Then
+                            Dim rightQueryObj As Cdf.Generated.QueryContentType
+                            Dim leftQueryObj As Cdf.Generated.QueryContentType
 
-                            rightQueryObj = CType(queryObj("RightQueryContent"), Hashtable)
-                            leftQueryObj = CType(queryObj("LeftQueryContent"), Hashtable)
+                            rightQueryObj = queryObj.RightQueryContent
+                            leftQueryObj = queryObj.LeftQueryContent
                             ' Each match overwrites the suffix, so only the last query with both a
                             ' left and a right part decides it. The column whose display name
                             ' equals it is kept out of the sort list.
-                            filterRightsSuffix = leftQueryObj("Suffix").ToString
+                            filterRightsSuffix = leftQueryObj.Suffix
                         End If
 
                     Next

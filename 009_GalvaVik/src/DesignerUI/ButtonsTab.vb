@@ -100,19 +100,19 @@ Partial Friend Class ButtonsTab
                 If (cag.Name = BEditor.CurrentPanelName) Then
                     InsideItemTemplate = cag.InsideItemTemplate
                     If (Not IsNothing(cag.querys)) Then
-                        For Each hmDef As Hashtable In cag.querys
-                            Dim hmLeftContent As Hashtable
-                            Dim hmRightContent As Hashtable
-                            If (hmDef.Contains("RightQueryContent") AndAlso hmDef.Contains("LeftQueryContent")) Then
-                                hmRightContent = CType(hmDef("RightQueryContent"), Hashtable)
-                                hmLeftContent = CType(hmDef("LeftQueryContent"), Hashtable)
-                                If (hmRightContent.Contains("Prefix") AndAlso hmLeftContent.Contains("Suffix")) Then
+                        For Each hmDef As Cdf.Generated.QueryType In cag.querys
+                            Dim hmLeftContent As Cdf.Generated.QueryContentType
+                            Dim hmRightContent As Cdf.Generated.QueryContentType
+                            If (hmDef.RightQueryContent IsNot Nothing AndAlso hmDef.LeftQueryContent IsNot Nothing) Then
+                                hmRightContent = hmDef.RightQueryContent
+                                hmLeftContent = hmDef.LeftQueryContent
+                                If (hmRightContent.Prefix IsNot Nothing AndAlso hmLeftContent.Suffix IsNot Nothing) Then
                                     ' Prefix comes from the right content and goes to the left
                                     ' list. Suffix comes from the left content and goes to the
                                     ' right list. Both are added only when all four keys exist, so
                                     ' the two lists stay index-aligned, one entry per query.
-                                    arrLeftSearchOps.Add(hmRightContent("Prefix").ToString)
-                                    arrRightSearchOps.Add(hmLeftContent("Suffix").ToString)
+                                    arrLeftSearchOps.Add(hmRightContent.Prefix)
+                                    arrRightSearchOps.Add(hmLeftContent.Suffix)
                                 End If
                             End If
                         Next

@@ -164,7 +164,7 @@ Partial Class ConnectionInfoAccess
 		End If
 
 		Dim con As New BaseClasses.Configuration.DatabaseConnection(SharedUtils.GetApplicationDirectory)
-		con.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.Access
+		con.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS
 		con.DatabaseServer = dbName
 		con.IntegratedSecurity = False
 

@@ -140,7 +140,7 @@ Namespace DesignerUI
       End If
 
       Dim wcs As WebConfigSettings = New WebConfigSettings(False)
-      Dim ais2 As AppSettingsItem = wcs.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SiteSecurity)
+      Dim ais2 As AppSettingsItem = wcs.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.AuthenticationType)
       ' A missing, blank or "None" site security setting leaves the menu unchecked and disabled,
       ' the same as the reset above.
       If ais2 Is Nothing OrElse ais2.Value Is Nothing OrElse ais2.Value.Trim = "" OrElse ais2.Value = "None" Then
@@ -149,12 +149,12 @@ Namespace DesignerUI
       ElseIf Not wcs Is Nothing Then
         'check to see if this configuration value exists
         Dim securityEnabled As Boolean = False
-        Dim ais As AppSettingsItem = wcs.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SiteSecurityEnabled)
+        Dim ais As AppSettingsItem = wcs.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SecurityDisabled)
         ' If the key is missing, empty or not a valid Boolean, it is written as "False". After
         ' this the key always exists with a parseable value.
         If ais Is Nothing OrElse ais.Value = "" OrElse Not System.Boolean.TryParse(ais.Value, securityEnabled) Then
           'if not , lets set one and enable it
-          wcs.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SiteSecurityEnabled, Boolean.FalseString)
+          wcs.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SecurityDisabled, Boolean.FalseString)
         End If
         ' ais still holds the value read before SetAppSetting, so this test sees the state from
         ' before a default was written.
