@@ -493,7 +493,7 @@ Partial Friend Class BlockEditor
     ''' </summary>
     Private Sub UniquifyUnboundTag(ByVal ParamArray tagToUniquify() As Parser.Tag)
 
-        Dim tagChildren As Parser.TagCollection
+        Dim tagChildren As ArrayList
         Dim y As Integer
         Dim nameparts() As String
         Dim str1 As String

@@ -384,7 +384,7 @@ Partial Friend Class BlockEditor
                     For Each innerTag As Parser.Tag In currentTag.GetAllTagsRecursively
                         cd.RemoveCompositor(tagIdentifier, True)
                     Next
-                    RemoveTag(CType(currentTag.GetAllTagsRecursively.ToArrayList.ToArray(GetType(Parser.Tag)), Parser.Tag()))
+                    RemoveTag(CType(currentTag.GetAllTagsRecursively.ToArray(GetType(Parser.Tag)), Parser.Tag()))
                     aspxp.Remove(currentTag, True)
                     RemoveTag(New Parser.Tag() {currentTag})
                     cd.RemoveCompositor(tagIdentifier, True)

@@ -265,13 +265,13 @@ Namespace DesignerUI
                         ' If the class is in none of them, obj stays Nothing and the property is
                         ' handled at tag level.
                         If obj Is Nothing Then
-                            obj = CommonUtils.CreateObject(System.Reflection.Assembly.GetAssembly(GetType(System.Web.UI.WebControls.TextBox)), asspName, Nothing)
+                            obj = CommonUtils.CreateObject(System.Reflection.Assembly.GetAssembly(GetType(System.Web.UI.WebControls.TextBox)), asspName)
                         End If
                         If obj Is Nothing Then
-                            obj = CommonUtils.CreateObject(System.Reflection.Assembly.GetAssembly(GetType(AjaxControlToolkit.TabContainer)), asspName, Nothing)
+                            obj = CommonUtils.CreateObject(System.Reflection.Assembly.GetAssembly(GetType(AjaxControlToolkit.TabContainer)), asspName)
                         End If
                         If obj Is Nothing Then
-                            obj = CommonUtils.CreateObject(System.Reflection.Assembly.GetAssembly(GetType(System.Web.UI.DataVisualization.Charting.Chart)), asspName, Nothing)
+                            obj = CommonUtils.CreateObject(System.Reflection.Assembly.GetAssembly(GetType(System.Web.UI.DataVisualization.Charting.Chart)), asspName)
                         End If
                         If CType(e.ChangedItem.PropertyDescriptor.Attributes(GetType(System.ComponentModel.CategoryAttribute)), CategoryAttribute).Category = "[Application generation]" Then
                             PropertyGridUtils.UpdatePassthroughAttributes(attributes, ptName, newValue)

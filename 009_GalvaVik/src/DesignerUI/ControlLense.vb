@@ -497,7 +497,7 @@ Namespace DesignerUI
             If (Not IsNothing(filters)) Then
                 ' Only a file named config.xml in lowercase drives subfolders in this loop. The
                 ' file loop below recognises config.xml in any case when setting up ordering.
-                For Each filter In filters
+                For Each filter As String In filters
                     'The config.xml should be added in
                     If (filter.EndsWith("config.xml")) Then
                         'For each filter, add the entry in the header array
