@@ -31,8 +31,8 @@ Namespace Designer.Cdf
 
         ''' <summary>The same for a phone (isMobile) or a web page.</summary>
         Friend Shared Function getDefaultRTEValue(ByVal optionName As String, ByVal isMobile As Boolean) As String
-            If isMobile Then Return getDefaultRTEValue(optionName, Constants.DeviceSizeEnum.Phone)
-            Return getDefaultRTEValue(optionName, Constants.DeviceSizeEnum.Web)
+            If isMobile Then Return getDefaultRTEValue(optionName, Constants.DeviceSizeEnum.Small)
+            Return getDefaultRTEValue(optionName, Constants.DeviceSizeEnum.Large)
         End Function
 
         Private Shared Function GetRTEBuiltInDefault(ByVal optionName As String) As String

@@ -217,7 +217,7 @@ Namespace Designer.CodeGenerator
         End Sub
 
         ' base function for getting the containing panel device setting
-        Public Function GetDeviceSize() As Constants.DeviceSizeEnum
+        Public Function GetDeviceSize() As Cdf.Constants.DeviceSizeEnum
             ' A MasterLayout self attribute decides first: the value minus the "../Master Pages/"
             ' prefix is the master page name, so "../Master Pages/Main.master" gives
             ' "Main.master". Otherwise only the exact, case-sensitive value "Large" maps to Large.
@@ -235,13 +235,13 @@ Namespace Designer.CodeGenerator
                 Dim devicePageSize As String = InstanceDefinition.GetDeviceSize()
                 If Not IsNothing(devicePageSize) Then
                     If "Large".Equals(devicePageSize) Then
-                        Return Constants.DeviceSizeEnum.Large
+                        Return Cdf.Constants.DeviceSizeEnum.Large
                     Else
-                        Return Constants.DeviceSizeEnum.Small
+                        Return Cdf.Constants.DeviceSizeEnum.Small
                     End If
                 Else
                     ' mark to return big as default value for old apps or to handle vb components inside panetels
-                    Return Constants.DeviceSizeEnum.Large
+                    Return Cdf.Constants.DeviceSizeEnum.Large
                 End If
             End If
         End Function
@@ -421,11 +421,11 @@ Namespace Designer.CodeGenerator
                 Exit Sub
             End If
 
-            If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Framework10 Then
+            If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v1_0 Then
                 Exit Sub
             End If
 
-            If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Framework20 Then
+            If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v2_0 Then
                 Exit Sub
             End If
 
@@ -490,11 +490,11 @@ Namespace Designer.CodeGenerator
                 Exit Sub
             End If
 
-            If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Framework10 Then
+            If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v1_0 Then
                 Exit Sub
             End If
 
-            If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Framework20 Then
+            If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v2_0 Then
                 Exit Sub
             End If
         End Sub
@@ -650,10 +650,10 @@ Namespace Designer.CodeGenerator
                                 ' inside-repeater size. Small devices read the mobile page option;
                                 ' all others read the web page option.
                                 If cdfAttributes.GetAttribute("InsideControl", Nothing).Contains("Record") Then
-                                    If (GetDeviceSize() = Constants.DeviceSizeEnum.Small) Then
-                                        maxImageWidth = AppInfoSettings.Current.GetOptionInteger("OutsideRepeater", "GeneralAppOptions/MobilePageOptions/PageControls/MaximumImageSize", 0, Constants.DeviceSizeEnum.Large).ToString()
+                                    If (GetDeviceSize() = Cdf.Constants.DeviceSizeEnum.Small) Then
+                                        maxImageWidth = AppInfoSettings.Current.GetOptionInteger("OutsideRepeater", "GeneralAppOptions/MobilePageOptions/PageControls/MaximumImageSize", 0, Cdf.Constants.DeviceSizeEnum.Large).ToString()
                                     Else
-                                        maxImageWidth = AppInfoSettings.Current.GetOptionInteger("OutsideRepeater", "GeneralAppOptions/WebPageOptions/PageControls/MaximumImageSize", 0, Constants.DeviceSizeEnum.Large).ToString()
+                                        maxImageWidth = AppInfoSettings.Current.GetOptionInteger("OutsideRepeater", "GeneralAppOptions/WebPageOptions/PageControls/MaximumImageSize", 0, Cdf.Constants.DeviceSizeEnum.Large).ToString()
                                     End If
 
                                     'Check parent the internal repeater
@@ -663,12 +663,12 @@ Namespace Designer.CodeGenerator
                                         If Not IsNothing(compContainer) AndAlso compContainer.IsAttributePresent("InsideControl") Then
                                             Dim parentInsideControl As String = compContainer.GetAttribute("InsideControl", Nothing)
                                             If (parentInsideControl.Contains("Table")) Then
-                                                If (GetDeviceSize() = Constants.DeviceSizeEnum.Small) Then
-                                                    maxImageWidth = AppInfoSettings.Current.GetOptionInteger("InsideRepeater", "GeneralAppOptions/MobilePageOptions/PageControls/MaximumImageSize", 0, Constants.DeviceSizeEnum.Large).ToString()
+                                                If (GetDeviceSize() = Cdf.Constants.DeviceSizeEnum.Small) Then
+                                                    maxImageWidth = AppInfoSettings.Current.GetOptionInteger("InsideRepeater", "GeneralAppOptions/MobilePageOptions/PageControls/MaximumImageSize", 0, Cdf.Constants.DeviceSizeEnum.Large).ToString()
                                                 ElseIf IsGallery() Then
-                                                    maxImageWidth = AppInfoSettings.Current.GetOptionInteger("InsideGalleryRepeater", "GeneralAppOptions/WebPageOptions/PageControls/MaximumImageSize", 0, Constants.DeviceSizeEnum.Large).ToString()
+                                                    maxImageWidth = AppInfoSettings.Current.GetOptionInteger("InsideGalleryRepeater", "GeneralAppOptions/WebPageOptions/PageControls/MaximumImageSize", 0, Cdf.Constants.DeviceSizeEnum.Large).ToString()
                                                 Else
-                                                    maxImageWidth = AppInfoSettings.Current.GetOptionInteger("InsideRepeater", "GeneralAppOptions/WebPageOptions/PageControls/MaximumImageSize", 0, Constants.DeviceSizeEnum.Large).ToString()
+                                                    maxImageWidth = AppInfoSettings.Current.GetOptionInteger("InsideRepeater", "GeneralAppOptions/WebPageOptions/PageControls/MaximumImageSize", 0, Cdf.Constants.DeviceSizeEnum.Large).ToString()
                                                 End If
                                             End If
                                         End If
@@ -678,12 +678,12 @@ Namespace Designer.CodeGenerator
                                         ' As in the record branch, the gallery size is used only
                                         ' on large devices; a gallery on a small device gets the
                                         ' mobile inside-repeater size.
-                                        If (GetDeviceSize() = Constants.DeviceSizeEnum.Small) Then
-                                            maxImageWidth = AppInfoSettings.Current.GetOptionInteger("InsideRepeater", "GeneralAppOptions/MobilePageOptions/PageControls/MaximumImageSize", 0, Constants.DeviceSizeEnum.Large).ToString()
+                                        If (GetDeviceSize() = Cdf.Constants.DeviceSizeEnum.Small) Then
+                                            maxImageWidth = AppInfoSettings.Current.GetOptionInteger("InsideRepeater", "GeneralAppOptions/MobilePageOptions/PageControls/MaximumImageSize", 0, Cdf.Constants.DeviceSizeEnum.Large).ToString()
                                         ElseIf IsGallery() Then
-                                            maxImageWidth = AppInfoSettings.Current.GetOptionInteger("InsideGalleryRepeater", "GeneralAppOptions/WebPageOptions/PageControls/MaximumImageSize", 0, Constants.DeviceSizeEnum.Large).ToString()
+                                            maxImageWidth = AppInfoSettings.Current.GetOptionInteger("InsideGalleryRepeater", "GeneralAppOptions/WebPageOptions/PageControls/MaximumImageSize", 0, Cdf.Constants.DeviceSizeEnum.Large).ToString()
                                         Else
-                                            maxImageWidth = AppInfoSettings.Current.GetOptionInteger("InsideRepeater", "GeneralAppOptions/WebPageOptions/PageControls/MaximumImageSize", 0, Constants.DeviceSizeEnum.Large).ToString()
+                                            maxImageWidth = AppInfoSettings.Current.GetOptionInteger("InsideRepeater", "GeneralAppOptions/WebPageOptions/PageControls/MaximumImageSize", 0, Cdf.Constants.DeviceSizeEnum.Large).ToString()
                                         End If
                                     End If
                                 End If

@@ -133,7 +133,7 @@ Class ImlFieldValueFilter
     Friend Overridable Function IsRendersWithDateSelectorLink() As Boolean
         Dim dateSelector As String = CStr(AppInfoSettings.Current.GetOptionValue("CalendarControl",
                                    "GeneralAppOptions/WebPageOptions/PageControls",
-                                   Cdf.Constants.DeviceSizeEnum.Web))
+                                   Cdf.Constants.DeviceSizeEnum.Large))
         Dim masterlayout As String = InstanceDefinition.GetMasterLayout()    'form layout override
         Dim masterPageName As String = ""
         If InstanceDefinition.IsSelfAttributeExisting("MasterLayout") Then
@@ -141,10 +141,10 @@ Class ImlFieldValueFilter
             masterPageName.Replace("/", "\")
             Dim relativeMasterLayoutName As String = masterPageName.Replace("../Master Pages/", "")
             Dim usedSize As GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum = PageUtils.GetMasterPageDeviceSize(relativeMasterLayoutName, False)
-            If usedSize = Cdf.Constants.DeviceSizeEnum.Mobile Then
+            If usedSize = Cdf.Constants.DeviceSizeEnum.Small Then
                 dateSelector = CStr(AppInfoSettings.Current.GetOptionValue("CalendarControl",
                                "GeneralAppOptions/MobilePageOptions/PageControls",
-                               Cdf.Constants.DeviceSizeEnum.Web))
+                               Cdf.Constants.DeviceSizeEnum.Large))
 
             End If
         End If
@@ -254,7 +254,7 @@ Class ImlListBox
     Friend Overridable Function IsRendersWithDateSelectorLink() As Boolean
         Dim dateSelector As String = CStr(AppInfoSettings.Current.GetOptionValue("CalendarControl",
                                    "GeneralAppOptions/WebPageOptions/PageControls",
-                                   Cdf.Constants.DeviceSizeEnum.Web))
+                                   Cdf.Constants.DeviceSizeEnum.Large))
         Dim masterlayout As String = InstanceDefinition.GetMasterLayout()    'form layout override
         Dim masterPageName As String = ""
         If InstanceDefinition.IsSelfAttributeExisting("MasterLayout") Then
@@ -262,10 +262,10 @@ Class ImlListBox
             masterPageName.Replace("/", "\")
             Dim relativeMasterLayoutName As String = masterPageName.Replace("../Master Pages/", "")
             Dim usedSize As GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum = PageUtils.GetMasterPageDeviceSize(relativeMasterLayoutName, False)
-            If usedSize = Cdf.Constants.DeviceSizeEnum.Mobile Then
+            If usedSize = Cdf.Constants.DeviceSizeEnum.Small Then
                 dateSelector = CStr(AppInfoSettings.Current.GetOptionValue("CalendarControl",
                                "GeneralAppOptions/MobilePageOptions/PageControls",
-                               Cdf.Constants.DeviceSizeEnum.Web))
+                               Cdf.Constants.DeviceSizeEnum.Large))
 
             End If
         End If
@@ -399,10 +399,10 @@ Class ImlDateFieldValueFilter
     Private Sub RenderAjaxDateSelectorLink()
         ' The AJAX Control Toolkit calendar needs ASP.NET 2.0 or later, so nothing is emitted for
         ' the 1.0 and 1.1 framework settings.
-        If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.DotNet10 Then
+        If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v1_0 Then
             Return
         End If
-        If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.DotNet11 Then
+        If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v1_1 Then
             Return
         End If
         Dim dateSelectorControlName As String = GetAjaxDateSelectorLinkId()
@@ -411,22 +411,22 @@ Class ImlDateFieldValueFilter
         Dim imageButtonName As String = GetAjaxDateSelectorImageButtonId()
         dateSelector = CStr(AppInfoSettings.Current.GetOptionValue("CalendarControl",
                                    "GeneralAppOptions/WebPageOptions/PageControls",
-                                   Cdf.Constants.DeviceSizeEnum.Web))
+                                   Cdf.Constants.DeviceSizeEnum.Large))
         Dim masterlayout As String = InstanceDefinition.GetMasterLayout()    'form layout override
         Dim masterPageName As String = ""
         ' Without a MasterLayout, the size stays Web, which selects the desktop image, CSS class
         ' and popup behaviour below.
-        Dim usedSize As GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Web
+        Dim usedSize As GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large
 
         If InstanceDefinition.IsSelfAttributeExisting("MasterLayout") Then
             masterPageName = InstanceDefinition.GetSelfAttribute("MasterLayout", Nothing)
             masterPageName.Replace("/", "\")
             Dim relativeMasterLayoutName As String = masterPageName.Replace("../Master Pages/", "")
             usedSize = PageUtils.GetMasterPageDeviceSize(relativeMasterLayoutName, False)
-            If usedSize = Cdf.Constants.DeviceSizeEnum.Mobile Then
+            If usedSize = Cdf.Constants.DeviceSizeEnum.Small Then
                 dateSelector = CStr(AppInfoSettings.Current.GetOptionValue("CalendarControl",
                                "GeneralAppOptions/MobilePageOptions/PageControls",
-                               Cdf.Constants.DeviceSizeEnum.Web))
+                               Cdf.Constants.DeviceSizeEnum.Large))
 
             End If
         End If
@@ -443,7 +443,7 @@ Class ImlDateFieldValueFilter
                     ' This ID must equal the PopupButtonID written on the extender below. Both
                     ' come from GetAjaxDateSelectorImageButtonId.
                     uiWriter.WriteAttribute("ID", imageButtonName)
-                    If usedSize = Cdf.Constants.DeviceSizeEnum.Mobile Then
+                    If usedSize = Cdf.Constants.DeviceSizeEnum.Small Then
                         uiWriter.WriteAttribute("ImageUrl", "../Images/MobileCalendar.png")
                     Else
                         uiWriter.WriteAttribute("ImageUrl", "../Images/DateSelector.gif")
@@ -465,7 +465,7 @@ Class ImlDateFieldValueFilter
         ' and controlId "OrderDate" give "POrderDate", "POrderDateCalenderExtender" and
         ' "POrderDatePopupButton".
         uiWriter.WriteAttribute("TargetControlID", GetControlNamePrefix() + controlId)
-        If usedSize = Cdf.Constants.DeviceSizeEnum.Mobile Then
+        If usedSize = Cdf.Constants.DeviceSizeEnum.Small Then
             uiWriter.WriteAttribute("CssClass", "MyCalendarMobile")
             ' Names a client-side script function that the generated page has to provide.
             uiWriter.WriteAttribute("OnClientShown", "mobileCalendarShown")
@@ -485,7 +485,7 @@ Class ImlDateFieldValueFilter
     Friend Overridable Function IsRendersWithDateSelectorLink() As Boolean
         Dim dateSelector As String = CStr(AppInfoSettings.Current.GetOptionValue("CalendarControl",
                                    "GeneralAppOptions/WebPageOptions/PageControls",
-                                   Cdf.Constants.DeviceSizeEnum.Web))
+                                   Cdf.Constants.DeviceSizeEnum.Large))
         Dim masterlayout As String = InstanceDefinition.GetMasterLayout()    'form layout override
         Dim masterPageName As String = ""
         If InstanceDefinition.IsSelfAttributeExisting("MasterLayout") Then
@@ -493,10 +493,10 @@ Class ImlDateFieldValueFilter
             masterPageName.Replace("/", "\")
             Dim relativeMasterLayoutName As String = masterPageName.Replace("../Master Pages/", "")
             Dim usedSize As GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum = PageUtils.GetMasterPageDeviceSize(relativeMasterLayoutName, False)
-            If usedSize = Cdf.Constants.DeviceSizeEnum.Mobile Then
+            If usedSize = Cdf.Constants.DeviceSizeEnum.Small Then
                 dateSelector = CStr(AppInfoSettings.Current.GetOptionValue("CalendarControl",
                                "GeneralAppOptions/MobilePageOptions/PageControls",
-                               Cdf.Constants.DeviceSizeEnum.Web))
+                               Cdf.Constants.DeviceSizeEnum.Large))
 
             End If
         End If
@@ -564,7 +564,7 @@ Class ImlDateFieldValueFilter
                 ' For ordinary tables the internal name is tried before any other name. A
                 ' one-column table has the same internal and output name, so a single lookup is
                 ' enough.
-                If (table.TableType <> TableDefinition.TableTypes.OneColumnTable) Then
+                If (table.TableType <> TableDefinition.TableTypes.Virtual) Then
                     column = table.ColumnList.GetByInternalName(columnName)
                     If IsNothing(column) Then
                         column = table.ColumnList.GetByAnyName(columnName)

@@ -602,7 +602,7 @@ SkipLogic:
 
         Friend Overridable Function GetMasterDirectiveTemplate(ByVal deviceSize As Cdf.Constants.DeviceSizeEnum) As String
             Dim appType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType()
-            If appType = SharedUtils.ApplicationProjectType.SharePointNested Then
+            If appType = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
                 'Get the name of page
                 Dim pageCodeInFrontFullFilePath As String = GetCodeInFrontFilePath()
 
@@ -624,7 +624,7 @@ SkipLogic:
                         ' SubType "SharePointNested" (case-sensitive). Mobile devices get the
                         ' mobile master.
                         If pageDefinition.IsSelfAttributeExisting("SubType") AndAlso pageDefinition.GetSelfAttribute("SubType", Nothing) = "SharePointNested" Then
-                            If (deviceSize = Cdf.Constants.DeviceSizeEnum.Mobile) Then
+                            If (deviceSize = Cdf.Constants.DeviceSizeEnum.Small) Then
                                 Return "<%@ Master Language=""${CodeLanguage}"" MasterPageFile=""../Master Pages/SharePointMobile.master"" %>"
                             Else
                                 Return "<%@ Master Language=""${CodeLanguage}"" MasterPageFile=""../Master Pages/SharePointMaster.master"" %>"
@@ -641,7 +641,7 @@ SkipLogic:
             Dim appType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType()
 
             ' The Assembly attribute is written only for Web20 and SharePointNested projects.
-            If appType = SharedUtils.ApplicationProjectType.Web20 OrElse appType = SharedUtils.ApplicationProjectType.SharePointNested Then
+            If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse appType = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
                 Return "<%@ Register Tagprefix=""${TagPrefix}"" Namespace=""${NameSpace}"" Assembly=""${Assembly}"" %>" & vbNewLine
             Else
                 Return "<%@ Register Tagprefix=""${TagPrefix}"" Namespace=""${NameSpace}"" %>" & vbNewLine
@@ -1304,7 +1304,7 @@ SkipLogic:
 
             ' ASP.NET reads Codebehind for precompiled web application projects and CodeFile for
             ' files compiled at runtime.
-            If appProjectType = SharedUtils.ApplicationProjectType.Web20 OrElse appProjectType = SharedUtils.ApplicationProjectType.SharePointNested Then
+            If appProjectType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse appProjectType = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
                 codeBehindName = "Codebehind"
             End If
             templateBuilder.Replace("${CodeBehindName}", codeBehindName)

@@ -112,7 +112,7 @@ Namespace Designer.CodeGenerator
 				Dim isClosureDivRenderd As Boolean = False
 				' Defaults to large screen unless the page names a MasterLayout. A device size of
 				' 0 is treated as a mobile layout throughout this class.
-				masterPageDeviceSize = Cdf.Constants.DeviceSizeEnum.LargeScreen
+				masterPageDeviceSize = Cdf.Constants.DeviceSizeEnum.Large
 				masterPagePath = ""
 				If InstanceDefinition.IsSelfAttributeExisting("MasterLayout") Then
 					masterPagePath = InstanceDefinition.GetSelfAttribute("MasterLayout")
@@ -535,7 +535,7 @@ Namespace Designer.CodeGenerator
 		''' threshold of "255" qualifies. Val reads only the leading number, so a missing length
 		''' counts as 0.
 		''' </summary>
-		Private Sub RenderEditor(Optional ByVal deviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.LargeScreen)
+		Private Sub RenderEditor(Optional ByVal deviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large)
 			Dim webConfig As New WebConfigSettings(False)
 
 			'RTEs are not deleted for those unsupported data types. If a column type has been
@@ -1003,7 +1003,7 @@ Namespace Designer.CodeGenerator
 		''' only when it is not field_input. Record containers get custom:HTMLEditor and table
 		''' containers get custom:CustomEditor.
 		''' </summary>
-		Private Sub RenderHTMLEditor(Optional ByVal deviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.LargeScreen)
+		Private Sub RenderHTMLEditor(Optional ByVal deviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large)
 			Dim EditorType As String
 			Dim editorId As String = ""
 			Dim errorString As String = ""
@@ -1164,7 +1164,7 @@ Namespace Designer.CodeGenerator
 		''' Renders a CE:Editor whose size comes from RichTextEditorWidth/Height. "Default" resolves
 		''' to the record or table default. Both project types register the same directive.
 		''' </summary>
-		Private Sub RenderCuteEditor(Optional ByVal deviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.LargeScreen)
+		Private Sub RenderCuteEditor(Optional ByVal deviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large)
 			Dim EditorType As String
 			Dim editorId As String = ""
 			Dim errorString As String = ""
@@ -1289,7 +1289,7 @@ Namespace Designer.CodeGenerator
 		''' Renders a CKEditorControl with the same passthrough attributes as the HTML editor. Its
 		''' size comes from RichTextEditorWidth/Height, with "Default" resolved by container type.
 		''' </summary>
-		Private Sub RenderCKEditor(Optional ByVal deviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.LargeScreen)
+		Private Sub RenderCKEditor(Optional ByVal deviceSize As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large)
 			Dim EditorType As String
 			Dim editorId As String = ""
 			Dim errorString As String = ""
@@ -1613,7 +1613,7 @@ Namespace Designer.CodeGenerator
 
 			Me.ProcessPrimaryTagPassthroughAttributes(Me.GetFinalExlusions("Text", "Field", "filenamefield"), Nothing)
 			Dim tagname As String = "asp:"
-			If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.FxV1 Then
+			If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v1_0 Then
 				tagname = "BaseClasses:"
 			End If
 			uiWriter.RenderBeginAndEndTags(tagname & "FileUpload", False)
@@ -1799,10 +1799,10 @@ Namespace Designer.CodeGenerator
 		''' any other value writes only the extender.
 		''' </summary>
 		Private Sub RenderAjaxDateSelectorLink(ByVal deviceSize As Cdf.Constants.DeviceSizeEnum)
-			If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Invalid Then
+			If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v2_0 Then
 				Return
 			End If
-			If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.FxV1 Then
+			If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v1_0 Then
 				'not rendered for FX1.x applications
 				Return
 			End If
@@ -1840,7 +1840,7 @@ Namespace Designer.CodeGenerator
 								Me.uiWriter.WriteAttribute("runat", "server")
 								Me.uiWriter.WriteAttribute("ID", popupButtonId)
 								' Small screens get the mobile calendar image.
-								If deviceSize = Cdf.Constants.DeviceSizeEnum.SmallScreen Then
+								If deviceSize = Cdf.Constants.DeviceSizeEnum.Small Then
 									Me.uiWriter.WriteAttribute("ImageUrl", "../Images/MobileCalendar.png")
 								Else
 									Me.uiWriter.WriteAttribute("ImageUrl", "../Images/DateSelector.gif")
@@ -1868,7 +1868,7 @@ Namespace Designer.CodeGenerator
 									Me.uiWriter.WriteBeginTag("asp:ImageButton")
 									Me.uiWriter.WriteAttribute("runat", "server")
 									Me.uiWriter.WriteAttribute("ID", popupButtonId)
-									If deviceSize = Cdf.Constants.DeviceSizeEnum.SmallScreen Then
+									If deviceSize = Cdf.Constants.DeviceSizeEnum.Small Then
 										Me.uiWriter.WriteAttribute("ImageUrl", "../Images/MobileCalendar.png")
 									Else
 										Me.uiWriter.WriteAttribute("ImageUrl", "../Images/DateSelector.gif")
@@ -1888,7 +1888,7 @@ Namespace Designer.CodeGenerator
 					Me.uiWriter.WriteAttribute("runat", "server")
 					Me.uiWriter.WriteAttribute("ID", dateSelectorLinkId)
 					Me.uiWriter.WriteAttribute("TargetControlID", GetControlNamePrefix() & Me.controlId)
-					If deviceSize = Cdf.Constants.DeviceSizeEnum.SmallScreen Then
+					If deviceSize = Cdf.Constants.DeviceSizeEnum.Small Then
 						Me.uiWriter.WriteAttribute("CssClass", "MyCalendarMobile")
 						Me.uiWriter.WriteAttribute("OnClientShown", "mobileCalendarShown")
 						Me.uiWriter.WriteAttribute("PopupPosition", "BottomLeft")
@@ -2163,7 +2163,7 @@ Namespace Designer.CodeGenerator
 						columnName = cdfAttributes.GetAttribute("Field", Nothing)
 					End If
 					Dim column As BaseClasses.Data.BaseColumn = Nothing
-					If table.TableType <> BaseClasses.Data.TableDefinition.TableTypes.ExternalWebTable Then
+					If table.TableType <> BaseClasses.Data.TableDefinition.TableTypes.Virtual Then
 						column = table.ColumnList.GetByInternalName(columnName)
 						If IsNothing(column) Then
 							column = table.ColumnList.GetByAnyName(columnName)
@@ -2220,7 +2220,7 @@ Namespace Designer.CodeGenerator
 			Dim column As BaseClasses.Data.BaseColumn = Me.GetColumnObject()
 
 			If Not IsNothing(column) Then
-				Return column.ColumnType = BaseClasses.Data.BaseColumn.ColumnTypes.CreditCardDate
+				Return column.ColumnType = BaseClasses.Data.BaseColumn.ColumnTypes.Credit_Card_Date
 			End If
 
 			Return False

@@ -36,7 +36,7 @@ Namespace Designer.CodeGenerator
         ''' </summary>
         Protected Overrides Function RenderDirectivesForSP() As Boolean
             Dim appType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType()
-            If appType = SharedUtils.ApplicationProjectType.BD2008MixOne Then
+            If appType = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
                 Dim designFile As String = GetCodeInFrontFilePath()
                 ' The design file is the code-front path with its last extension replaced by
                 ' ".xml". For example, "C:\App\Site.master" becomes "C:\App\Site.xml". A path that
@@ -125,9 +125,9 @@ Namespace Designer.CodeGenerator
         ''' Unlike a page, there are no master-file or title placeholders to fill.
         ''' </summary>
         Protected Overrides Sub RenderControlDirective()
-            Dim viewConstant As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Web
+            Dim viewConstant As Cdf.Constants.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large
             If PanelDefinition.IsSelfAttributeExisting("DeviceSize") AndAlso StringUtils.InvariantUCase(PanelDefinition.GetSelfAttribute("DeviceSize")).Equals("SMALL") Then
-                viewConstant = Cdf.Constants.DeviceSizeEnum.Mobile
+                viewConstant = Cdf.Constants.DeviceSizeEnum.Small
             End If
 
             Dim directive As New System.Text.StringBuilder(GetMasterDirectiveTemplate(viewConstant))

@@ -41,7 +41,7 @@ Namespace Designer.CodeGenerator
             ' ASP.NET compiles a CodeFile page on the server at run time. Codebehind is only read
             ' by projects that are compiled ahead of time. Only these two project types use
             ' Codebehind; every other type uses CodeFile.
-            If (appTypeNum = SharedUtils.ApplicationProjectType.BD2008MixReflection OrElse appTypeNum = SharedUtils.ApplicationProjectType.BD2008MixOne) Then
+            If (appTypeNum = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse appTypeNum = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint) Then
                 ccbSUffix = "Codebehind"
             End If
             directive.Replace("${CodeBehindName}", ccbSUffix)
@@ -97,7 +97,7 @@ Namespace Designer.CodeGenerator
             End If
 
             ' If app type is framework 2 we add the asp script manager to all code-front pages.
-            If AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.Framework20 Then
+            If AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v2_0 Then
                 Dim scriptManagerDirective As New System.Text.StringBuilder(GetScriptManagerTemplate())
                 uiPageWriter.AddDirective(scriptManagerDirective.ToString)
             End If

@@ -65,7 +65,7 @@ Namespace Designer.CodeGenerator
       Dim isSmoothPanlePresent As Boolean = Me.cdfAttributes.IsPropertyExists("SmoothPanelUpdate", True)
       ' The web page option is the default. The mobile page option replaces it only when the
       ' instance sets its own MasterLayout and that master page is classed as mobile.
-      isSmoothPanelUpdate = CBool(AppInfoSettings.Current.GetOptionValue("SmoothPanelUpdate", "GeneralAppOptions/WebPageOptions/PageControls", DeviceSizeEnum.Web))
+      isSmoothPanelUpdate = CBool(AppInfoSettings.Current.GetOptionValue("SmoothPanelUpdate", "GeneralAppOptions/WebPageOptions/PageControls", DeviceSizeEnum.Large))
       Dim masterLayout As String
       Dim masterLayoutAttributeValue As String = ""
       masterLayout = Me.InstanceDefinition.GetMasterLayout()
@@ -76,10 +76,10 @@ Namespace Designer.CodeGenerator
         ' Only the "../Master Pages/" prefix is removed before the device size lookup, e.g.
         ' "../Master Pages/Mobile.master" becomes "Mobile.master".
         Dim mobilemasterPageName As String = masterLayoutAttributeValue.Replace("../Master Pages/", "")
-        Dim deviceSize As Constants.DeviceSizeEnum
+        Dim deviceSize As Cdf.Constants.DeviceSizeEnum
         deviceSize = PageUtils.GetMasterPageDeviceSize(mobilemasterPageName, False)
-        If (deviceSize = Constants.DeviceSizeEnum.Mobile) Then
-          isSmoothPanelUpdate = CBool(AppInfoSettings.Current.GetOptionValue("SmoothPanelUpdate", "GeneralAppOptions/MobilePageOptions/PageControls", DeviceSizeEnum.Web))
+        If (deviceSize = Cdf.Constants.DeviceSizeEnum.Small) Then
+          isSmoothPanelUpdate = CBool(AppInfoSettings.Current.GetOptionValue("SmoothPanelUpdate", "GeneralAppOptions/MobilePageOptions/PageControls", DeviceSizeEnum.Large))
         End If
       End If
 
@@ -125,7 +125,7 @@ Namespace Designer.CodeGenerator
 
       Me.uiWriter.Indent -= 1
 
-      isSmoothPanelUpdate = CBool(AppInfoSettings.Current.GetOptionValue("SmoothPanelUpdate", "GeneralAppOptions/WebPageOptions/PageControls", DeviceSizeEnum.Web))
+      isSmoothPanelUpdate = CBool(AppInfoSettings.Current.GetOptionValue("SmoothPanelUpdate", "GeneralAppOptions/WebPageOptions/PageControls", DeviceSizeEnum.Large))
       Dim masterLayout As String
       Dim masterLayoutAttributeValue As String = ""
       masterLayout = Me.InstanceDefinition.GetMasterLayout()
@@ -134,10 +134,10 @@ Namespace Designer.CodeGenerator
         masterLayoutAttributeValue = Me.InstanceDefinition.GetSelfAttribute("MasterLayout", Nothing)
         masterLayoutAttributeValue.Replace("/", "\")
         Dim mobilemasterPageName As String = masterLayoutAttributeValue.Replace("../Master Pages/", "")
-        Dim deviceSize As Constants.DeviceSizeEnum
+        Dim deviceSize As Cdf.Constants.DeviceSizeEnum
         deviceSize = PageUtils.GetMasterPageDeviceSize(mobilemasterPageName, False)
-        If (deviceSize = Constants.DeviceSizeEnum.Mobile) Then
-          isSmoothPanelUpdate = CBool(AppInfoSettings.Current.GetOptionValue("SmoothPanelUpdate", "GeneralAppOptions/MobilePageOptions/PageControls", DeviceSizeEnum.Web))
+        If (deviceSize = Cdf.Constants.DeviceSizeEnum.Small) Then
+          isSmoothPanelUpdate = CBool(AppInfoSettings.Current.GetOptionValue("SmoothPanelUpdate", "GeneralAppOptions/MobilePageOptions/PageControls", DeviceSizeEnum.Large))
         End If
       End If
 
@@ -426,7 +426,7 @@ Namespace Designer.CodeGenerator
 
         Return
       End If
-      If (Me.GetDeviceSize() = Constants.DeviceSizeEnum.Mobile) Then
+      If (Me.GetDeviceSize() = Cdf.Constants.DeviceSizeEnum.Small) Then
         Return
       End If
       If Not Me.IsInsidePage Then Return
@@ -438,7 +438,7 @@ Namespace Designer.CodeGenerator
         Return
       End If
 
-      Dim checkOptionTypeahead As Boolean = CBool(AppInfoSettings.Current.GetOptionValue("AutoTypeahead", "GeneralAppOptions/SearchControls", DeviceSizeEnum.Web))
+      Dim checkOptionTypeahead As Boolean = CBool(AppInfoSettings.Current.GetOptionValue("AutoTypeahead", "GeneralAppOptions/SearchControls", DeviceSizeEnum.Large))
       Dim checkItemTemplateAttribute As Integer
       If Me.cdfAttributes.IsPropertyExists("InsideItemTemplate", True) AndAlso StringUtils.InvariantUCase(Me.cdfAttributes.GetPropertyString("InsideItemTemplate", True, Nothing)).Equals(StringUtils.InvariantUCase("true")) Then
         checkItemTemplateAttribute = False
@@ -491,13 +491,13 @@ Namespace Designer.CodeGenerator
               If intMinimumPrefixLength >= 1 Then
                 Me.uiWriter.WriteAttribute("MinimumPrefixLength", (checkPropvalue))
               Else
-                Me.uiWriter.WriteAttribute("MinimumPrefixLength", CStr(AppInfoSettings.Current.GetOptionValue("MinimumCharacter", "GeneralAppOptions/SearchControls", DeviceSizeEnum.Web)))
+                Me.uiWriter.WriteAttribute("MinimumPrefixLength", CStr(AppInfoSettings.Current.GetOptionValue("MinimumCharacter", "GeneralAppOptions/SearchControls", DeviceSizeEnum.Large)))
               End If
             Catch
-              Me.uiWriter.WriteAttribute("MinimumPrefixLength", CStr(AppInfoSettings.Current.GetOptionValue("MinimumCharacter", "GeneralAppOptions/SearchControls", DeviceSizeEnum.Web)))
+              Me.uiWriter.WriteAttribute("MinimumPrefixLength", CStr(AppInfoSettings.Current.GetOptionValue("MinimumCharacter", "GeneralAppOptions/SearchControls", DeviceSizeEnum.Large)))
             End Try
           Else
-            Me.uiWriter.WriteAttribute("MinimumPrefixLength", CStr(AppInfoSettings.Current.GetOptionValue("MinimumCharacter", "GeneralAppOptions/SearchControls", DeviceSizeEnum.Web)))
+            Me.uiWriter.WriteAttribute("MinimumPrefixLength", CStr(AppInfoSettings.Current.GetOptionValue("MinimumCharacter", "GeneralAppOptions/SearchControls", DeviceSizeEnum.Large)))
           End If
 
           If (Me.cdfAttributes.IsPropertyExists("AutoTypeAheadDelay", True) And Not StringUtils.InvariantUCase(Me.cdfAttributes.GetPropertyString("AutoTypeAheadDelay", True, Nothing)).Equals(StringUtils.InvariantUCase("Default"))) Then
@@ -509,13 +509,13 @@ Namespace Designer.CodeGenerator
               If intCompletionInterval >= 1 Then
                 Me.uiWriter.WriteAttribute("CompletionInterval", (checkPropvalue))
               Else
-                Me.uiWriter.WriteAttribute("CompletionInterval", CStr(AppInfoSettings.Current.GetOptionValue("TypeaheadDelay", "GeneralAppOptions/SearchControls", DeviceSizeEnum.Web)))
+                Me.uiWriter.WriteAttribute("CompletionInterval", CStr(AppInfoSettings.Current.GetOptionValue("TypeaheadDelay", "GeneralAppOptions/SearchControls", DeviceSizeEnum.Large)))
               End If
             Catch
-              Me.uiWriter.WriteAttribute("CompletionInterval", CStr(AppInfoSettings.Current.GetOptionValue("TypeaheadDelay", "GeneralAppOptions/SearchControls", DeviceSizeEnum.Web)))
+              Me.uiWriter.WriteAttribute("CompletionInterval", CStr(AppInfoSettings.Current.GetOptionValue("TypeaheadDelay", "GeneralAppOptions/SearchControls", DeviceSizeEnum.Large)))
             End Try
           Else
-            Me.uiWriter.WriteAttribute("CompletionInterval", CStr(AppInfoSettings.Current.GetOptionValue("TypeaheadDelay", "GeneralAppOptions/SearchControls", DeviceSizeEnum.Web)))
+            Me.uiWriter.WriteAttribute("CompletionInterval", CStr(AppInfoSettings.Current.GetOptionValue("TypeaheadDelay", "GeneralAppOptions/SearchControls", DeviceSizeEnum.Large)))
           End If
 
           If (Me.cdfAttributes.IsPropertyExists("AutoTypeAheadListSize", True) And Not StringUtils.InvariantUCase(Me.cdfAttributes.GetPropertyString("AutoTypeAheadListSize", True, Nothing)).Equals(StringUtils.InvariantUCase("Default"))) Then
@@ -527,13 +527,13 @@ Namespace Designer.CodeGenerator
               If intCompletionSetCount >= 1 Then
                 Me.uiWriter.WriteAttribute("CompletionSetCount", (checkPropvalue))
               Else
-                Me.uiWriter.WriteAttribute("CompletionSetCount", CStr(AppInfoSettings.Current.GetOptionValue("SuggestionListSize", "GeneralAppOptions/SearchControls", DeviceSizeEnum.Web)))
+                Me.uiWriter.WriteAttribute("CompletionSetCount", CStr(AppInfoSettings.Current.GetOptionValue("SuggestionListSize", "GeneralAppOptions/SearchControls", DeviceSizeEnum.Large)))
               End If
             Catch
-              Me.uiWriter.WriteAttribute("CompletionSetCount", CStr(AppInfoSettings.Current.GetOptionValue("SuggestionListSize", "GeneralAppOptions/SearchControls", DeviceSizeEnum.Web)))
+              Me.uiWriter.WriteAttribute("CompletionSetCount", CStr(AppInfoSettings.Current.GetOptionValue("SuggestionListSize", "GeneralAppOptions/SearchControls", DeviceSizeEnum.Large)))
             End Try
           Else
-            Me.uiWriter.WriteAttribute("CompletionSetCount", CStr(AppInfoSettings.Current.GetOptionValue("SuggestionListSize", "GeneralAppOptions/SearchControls", DeviceSizeEnum.Web)))
+            Me.uiWriter.WriteAttribute("CompletionSetCount", CStr(AppInfoSettings.Current.GetOptionValue("SuggestionListSize", "GeneralAppOptions/SearchControls", DeviceSizeEnum.Large)))
           End If
 
           Me.uiWriter.WriteAttribute("CompletionListCssClass", "autotypeahead_completionListElement")
@@ -717,9 +717,9 @@ Namespace Designer.CodeGenerator
     Friend Overrides Sub RenderSuccessor(Optional ByVal generateRecordControl As Boolean = True)
       uiWriter.WriteEndTag("asp:" & Me.BaseClassType)
       If (Me.ComponentName.ToLower = "copyrightmobile") Then
-        uiWriter.WriteLine(GalvaVik.Tools.LicenseManager.GetEpilogue(DeviceSizeEnum.Mobile))
+        uiWriter.WriteLine(GalvaVik.Tools.LicenseManager.GetEpilogue(DeviceSizeEnum.Small))
       ElseIf (Me.ComponentName.ToLower = "copyright") Then
-        uiWriter.WriteLine(GalvaVik.Tools.LicenseManager.GetEpilogue(DeviceSizeEnum.Web))
+        uiWriter.WriteLine(GalvaVik.Tools.LicenseManager.GetEpilogue(DeviceSizeEnum.Large))
       End If
 
     End Sub

@@ -50,7 +50,7 @@ Namespace Designer.CodeGenerator
                 ' Pages/Small.master" becomes "Small.master".
                 Dim justMasterName As String = masterPageName.Replace("../Master Pages/", "")
                 Dim viewConstant As Cdf.Constants.DeviceSizeEnum = DesignerUI.PageBuilder.PageUtils.GetMasterPageDeviceSize(justMasterName, False)
-                If viewConstant = Cdf.Constants.DeviceSizeEnum.Mobile Then
+                If viewConstant = Cdf.Constants.DeviceSizeEnum.Small Then
                     ' reset the pagePanelUpdate for mobile
                     pagePanelUpdate = CType(AppInfoSettings.Current.GetOptionValue("SmoothPanelUpdate", "GeneralAppOptions/MobilePageOptions/PageControls"), Boolean)
                 End If
@@ -112,7 +112,7 @@ Namespace Designer.CodeGenerator
                 masterPageName.Replace("/", "\")
                 Dim justMasterName As String = masterPageName.Replace("../Master Pages/", "")
                 Dim viewConstant As Cdf.Constants.DeviceSizeEnum = DesignerUI.PageBuilder.PageUtils.GetMasterPageDeviceSize(justMasterName, False)
-                If viewConstant = Cdf.Constants.DeviceSizeEnum.Mobile Then
+                If viewConstant = Cdf.Constants.DeviceSizeEnum.Small Then
                     ' reset the pagePanelUpdate for mobile
                     pagePanelUpdate = CType(AppInfoSettings.Current.GetOptionValue("SmoothPanelUpdate", "GeneralAppOptions/MobilePageOptions/PageControls"), Boolean)
                 End If
@@ -134,8 +134,8 @@ Namespace Designer.CodeGenerator
         ''' </summary>
         Protected Overrides Sub RenderEndAjaxUpdatePanel()
             If Not LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.Ajax) Then Return
-            If AppInfoSettings.Current.GetFrameworkFromString() <> DesignerSettings.WhichFrameworkVersion.Framework10 Then
-                If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Framework11 Then Exit Sub
+            If AppInfoSettings.Current.GetFrameworkFromString() <> DesignerSettings.WhichFrameworkVersion.v1_0 Then
+                If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v1_1 Then Exit Sub
                 uiWriter.WriteLine()
                 uiWriter.WriteEndTag("ContentTemplate")
                 uiWriter.WriteLine()

@@ -76,12 +76,12 @@ Friend Class ImlUpdatePanelComponent
             masterfile = masterLayout.Replace("../Master Pages/", "")
             mobile = GalvaVik.DesignerUI.PageBuilder.PageUtils.GetMasterPageDeviceSize(masterfile, False)
 
-            If (mobile = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Mobile) Then
-                If AppInfoSettings.Current.GetOptionValue("SmoothPanelUpdate", "GeneralAppOptions/MobilePageOptions/PageControls", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Web) IsNot Nothing Then
+            If (mobile = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small) Then
+                If AppInfoSettings.Current.GetOptionValue("SmoothPanelUpdate", "GeneralAppOptions/MobilePageOptions/PageControls", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large) IsNot Nothing Then
                     isAppOptionEnabled = AppInfoSettings.Current.GetOptionBoolean("SmoothPanelUpdate", "GeneralAppOptions/MobilePageOptions/PageControls", True)
                 End If
-            ElseIf (mobile = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Web) Then
-                If AppInfoSettings.Current.GetOptionValue("SmoothPanelUpdate", "GeneralAppOptions/WebPageOptions/PageControls", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Web) IsNot Nothing Then
+            ElseIf (mobile = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large) Then
+                If AppInfoSettings.Current.GetOptionValue("SmoothPanelUpdate", "GeneralAppOptions/WebPageOptions/PageControls", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large) IsNot Nothing Then
                     isAppOptionEnabled = AppInfoSettings.Current.GetOptionBoolean("SmoothPanelUpdate", "GeneralAppOptions/WebPageOptions/PageControls", True)
                 End If
             End If

@@ -45,7 +45,7 @@ Namespace Designer.CodeGenerator
                 ' Check to see if the project setting forces SQL Server 7 compatibility mode.
                 Dim spCompatibility As Object = _
                         AppInfoSettings.Current.GetOptionValue("SQLServerSPCompatibility", Nothing, _
-                            GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Web)
+                            GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                 Dim compatibilityLevel As Double
 
                 If IsNothing(spCompatibility) OrElse CStr(spCompatibility) = "" Then

@@ -62,7 +62,7 @@ Namespace Designer.CodeGenerator
 
                 Select Case t.Connection.TypeOfServer
                     ' SQL Anywhere shares the SQL Server generator.
-                    Case DestinationConnection.ServerType.SQLServer, DestinationConnection.ServerType.SQLAnywhere
+                    Case DestinationConnection.ServerType.MS_SQL_SERVER, DestinationConnection.ServerType.MS_SQL_AZURE
                         GenStoredProcedureCodeSqlServer(t, False, regenerateAll)
                     Case DestinationConnection.ServerType.Oracle
                         GenStoredProcedureCodeOracle(t, False, regenerateAll)
@@ -883,11 +883,11 @@ Namespace Designer.CodeGenerator
             ' Any server type not listed leaves sp as Nothing, so the first generateDrop call
             ' throws and the function returns False.
             Select Case tableDef.Connection.TypeOfServer
-                Case DestinationConnection.ServerType.SQLServer, DestinationConnection.ServerType.SQLAnywhere
+                Case DestinationConnection.ServerType.MS_SQL_SERVER, DestinationConnection.ServerType.MS_SQL_AZURE
                     sp = New SQLStoredProcedureGenerator(tableDef)
                 Case DestinationConnection.ServerType.Oracle
                     sp = New OracleStoredProcedureGenerator(tableDef)
-                Case DestinationConnection.ServerType.MSAccess, DestinationConnection.ServerType.MySQL
+                Case DestinationConnection.ServerType.MS_ACCESS, DestinationConnection.ServerType.MySQL
                     ' Not supported yet, so return True
                     Return True
             End Select

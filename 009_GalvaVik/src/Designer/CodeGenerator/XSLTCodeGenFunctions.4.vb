@@ -30,7 +30,7 @@ Namespace Designer.CodeGenerator
                     Return False
                 End If
                 ' By default we enable the checksum functionality only for SQLServer.
-                If tableDefinition.Connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SQLServer OrElse tableDefinition.Connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SQLServer_2005 OrElse tableDefinition.Connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SQLServer_Azure Then
+                If tableDefinition.Connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER OrElse tableDefinition.Connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER OrElse tableDefinition.Connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_AZURE Then
                     Return True
                 End If
                 ' The two lookups come before the delegate call, so each connection name is added
@@ -73,7 +73,7 @@ Namespace Designer.CodeGenerator
 
             ' Only an Informix connection using exactly the pattern "[^a-zA-Z0-9]" is changed,
             ' giving "[!a-zA-Z0-9]". Every other server or pattern is returned unchanged.
-            If tableDefinition.Connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.Informix And _
+            If tableDefinition.Connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS And _
                 AutoTypeAheadWordSeparators = "[^a-zA-Z0-9]" AndAlso AutoTypeAheadWordSeparators.Contains("^") Then
                 Return AutoTypeAheadWordSeparators.Replace("^", "!")
             End If
@@ -90,11 +90,11 @@ Namespace Designer.CodeGenerator
         ''' </summary>
         Public Function ShouldGenerateSearchForCode(masterLayout As String, styleName As String) As Boolean
             ' Without a device-specific layout the result is False whatever the option says.
-            If Not IsModernFamily() OrElse GetDeviceSize(masterLayout) = Cdf.Constants.DeviceSizeEnum.None Then
+            If Not IsModernFamily() OrElse GetDeviceSize(masterLayout) = Cdf.Constants.DeviceSizeEnum.Large Then
                 Return False
             End If
             ' The option is always read at Desktop size, whatever the layout's device size.
-            Return CBool(AppInfoSettings.Current.GetOptionValue("GenerateSearchForCode", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop))
+            Return CBool(AppInfoSettings.Current.GetOptionValue("GenerateSearchForCode", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
         End Function
 
         ''' <summary>
@@ -175,7 +175,7 @@ Namespace Designer.CodeGenerator
                                 ' with code name OrderDate, justification J and width 100:
                                 ' report.AddColumn(OrdersTable.OrderDate.Name, J, "${OrderDate}",
                                 ' J, 100).
-                                If CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)) Then
+                                If CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Large)) Then
                                     Dim colDisplayName As String = GetColumnDisplayName(sGridTable, field)
                                     sb.Append("                 report.AddColumn(""" + colDisplayName + """, " + colJustification + ", ""$" + "{" + baseCol.Name + "}" + """, " + colJustification + ", " + colWidth.ToString + ")")
                                 Else

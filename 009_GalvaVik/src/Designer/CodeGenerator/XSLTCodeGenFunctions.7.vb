@@ -505,24 +505,24 @@ Namespace Designer.CodeGenerator
             Dim appSetting As AppSettingsItem
             Dim securityType As String = ""
             Dim rolesType As String = ""
-            appSetting = configSettings.GetAppSetting(ApplicationSettings.ConfigurationKey.SecurityType)
+            appSetting = configSettings.GetAppSetting(ApplicationSettings.ConfigurationKey.AuthenticationType)
             ' A missing key falls back to the default and is written back. A failed save is
             ' ignored, and the default is still used for this call.
             If appSetting Is Nothing Then
                 securityType = "ProprietorySecurity"
                 Try
-                    configSettings.SetAppSetting(ApplicationSettings.ConfigurationKey.SecurityType, "ProprietorySecurity")
+                    configSettings.SetAppSetting(ApplicationSettings.ConfigurationKey.AuthenticationType, "ProprietorySecurity")
                     configSettings.Save(False)
                 Catch ex As Exception
                 End Try
             Else
                 securityType = appSetting.Value
             End If
-            appSetting = configSettings.GetAppSetting(ApplicationSettings.ConfigurationKey.RoleType)
+            appSetting = configSettings.GetAppSetting(ApplicationSettings.ConfigurationKey.RoleManagement)
             If appSetting Is Nothing Then
                 rolesType = "ProprietoryRoles"
                 Try
-                    configSettings.SetAppSetting(ApplicationSettings.ConfigurationKey.RoleType, "ProprietoryRoles")
+                    configSettings.SetAppSetting(ApplicationSettings.ConfigurationKey.RoleManagement, "ProprietoryRoles")
                     configSettings.Save(False)
                 Catch ex As Exception
                 End Try
@@ -681,7 +681,7 @@ Namespace Designer.CodeGenerator
         ''' </summary>
         Public Function IsMobile(ByVal masterLayout As String) As Boolean
             Dim deviceSite As DeviceSizeEnum = PageUtils.GetMasterPageDeviceSize(masterLayout, False)
-            Return deviceSite = DeviceSizeEnum.Mobile
+            Return deviceSite = DeviceSizeEnum.Small
 
         End Function
 

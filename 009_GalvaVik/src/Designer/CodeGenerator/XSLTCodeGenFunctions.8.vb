@@ -25,7 +25,7 @@ Partial Public Class XSLTCodeGenFunctions
     Public Function IsSignInPagePresent() As Boolean
         ' Tests for the page's .xml definition in the application directory, not for the .aspx.
         ' For example, "Security/SignIn.aspx" gives "<app dir>\Security\SignIn.xml".
-        Dim LoadSignInPagePath As String = SharedUtils.GetApplicationDirectory() + "\" + Path.GetDirectoryName(ApplicationFunctions.GetSignInPage(Constants.DeviceSizeEnum.Full)) + "\" + Path.GetFileNameWithoutExtension(ApplicationFunctions.GetSignInPage(Constants.DeviceSizeEnum.Full)) + ".xml"
+        Dim LoadSignInPagePath As String = SharedUtils.GetApplicationDirectory() + "\" + Path.GetDirectoryName(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.Large)) + "\" + Path.GetFileNameWithoutExtension(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.Large)) + ".xml"
         Dim signInPagePresent As Boolean = False
         If (LoadSignInPagePath IsNot Nothing) AndAlso (LoadSignInPagePath.Trim()) <> "" Then
             signInPagePresent = File.Exists(LoadSignInPagePath)
@@ -35,7 +35,7 @@ Partial Public Class XSLTCodeGenFunctions
 
     Public Function IsSharePoint() As Boolean
         Dim optionType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType()
-        If optionType = SharedUtils.ApplicationProjectType.SharePointOnPremise Then
+        If optionType = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
             Return True
         Else
             Return False
@@ -46,7 +46,7 @@ Partial Public Class XSLTCodeGenFunctions
         Dim optionType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType()
         ' SharePoint on-premise projects use the plain ScriptManager, and all other project types
         ' use the toolkit one.
-        If optionType = SharedUtils.ApplicationProjectType.SharePointOnPremise Then
+        If optionType = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
             Return "ScriptManager"
         Else
             Return "AjaxControlToolkit.ToolkitScriptManager"
@@ -54,7 +54,7 @@ Partial Public Class XSLTCodeGenFunctions
     End Function
 
     Public Function IsCameleonTheme() As Boolean
-        Dim theme As String = AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", Constants.DeviceSizeEnum.Full)
+        Dim theme As String = AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
         Return SharedUtils.IsCameleonTheme(theme)
     End Function
 
@@ -73,16 +73,16 @@ Partial Public Class XSLTCodeGenFunctions
         ' Only "Small", compared without case, selects the mobile master page option. Any other
         ' size uses the full-size option.
         If deviceSize.Equals("Small", StringComparison.InvariantCultureIgnoreCase) Then
-            Return AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPageMobile", "NewPageOptions/MasterPages", "", Constants.DeviceSizeEnum.Full)
+            Return AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPageMobile", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
         Else
-            Return AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPage", "NewPageOptions/MasterPages", "", Constants.DeviceSizeEnum.Full)
+            Return AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPage", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
         End If
 
     End Function
 
     Public Function IsSmtpServerSSLEnabled() As Boolean
         Dim webConfigSettings As New WebConfigSettings(False)
-        Dim smtpUseSSLAppSetting As AppSettingsItem = webConfigSettings.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SmtpUseSSLKey)
+        Dim smtpUseSSLAppSetting As AppSettingsItem = webConfigSettings.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SmtpSSLEnabled)
         If IsNothing(smtpUseSSLAppSetting) Then
             Return False
         End If
@@ -94,7 +94,7 @@ Partial Public Class XSLTCodeGenFunctions
         End If
     End Function
 
-    Public Function IsThisOnePageSignIn(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pageName As String, ByVal pageFolder As String) As Boolean
+    Public Function IsThisOnePageSignIn(ByVal deviceSize As Cdf.Constants.DeviceSizeEnum, ByVal pageName As String, ByVal pageFolder As String) As Boolean
         ' A blank page name or folder is rejected before the configured page is looked up, so
         ' empty input is always False.
         If pageName Is Nothing OrElse pageName.Trim() = "" OrElse pageFolder Is Nothing OrElse pageFolder.Trim() = "" Then
@@ -134,8 +134,8 @@ Partial Public Class XSLTCodeGenFunctions
 
         ' True if the page is the sign-in page for either the Full or the Mini device size. Mini
         ' is checked only when Full does not match.
-        If Not IsThisOnePageSignIn(Constants.DeviceSizeEnum.Full, pageName, pageFolder) AndAlso _
-            Not IsThisOnePageSignIn(Constants.DeviceSizeEnum.Mini, pageName, pageFolder) Then
+        If Not IsThisOnePageSignIn(Cdf.Constants.DeviceSizeEnum.Large, pageName, pageFolder) AndAlso _
+            Not IsThisOnePageSignIn(Cdf.Constants.DeviceSizeEnum.Small, pageName, pageFolder) Then
             Return False
         Else
             Return True
@@ -143,7 +143,7 @@ Partial Public Class XSLTCodeGenFunctions
 
     End Function
 
-    Public Function IsThisOnePageForgotUser(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pageName As String, ByVal pageFolder As String) As Boolean
+    Public Function IsThisOnePageForgotUser(ByVal deviceSize As Cdf.Constants.DeviceSizeEnum, ByVal pageName As String, ByVal pageFolder As String) As Boolean
         If pageName Is Nothing OrElse pageName.Trim() = "" OrElse pageFolder Is Nothing OrElse pageFolder.Trim() = "" Then
             Return False
         End If
@@ -171,8 +171,8 @@ Partial Public Class XSLTCodeGenFunctions
 
     Public Function IsThisPageForgotUser(ByVal pageName As String, ByVal pageFolder As String) As Boolean
 
-        If Not IsThisOnePageForgotUser(Constants.DeviceSizeEnum.Full, pageName, pageFolder) AndAlso _
-            Not IsThisOnePageForgotUser(Constants.DeviceSizeEnum.Mini, pageName, pageFolder) Then
+        If Not IsThisOnePageForgotUser(Cdf.Constants.DeviceSizeEnum.Large, pageName, pageFolder) AndAlso _
+            Not IsThisOnePageForgotUser(Cdf.Constants.DeviceSizeEnum.Small, pageName, pageFolder) Then
             Return False
         Else
             Return True
@@ -180,7 +180,7 @@ Partial Public Class XSLTCodeGenFunctions
 
     End Function
 
-    Public Function IsThisOnePageSendUserInfo(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pageName As String, ByVal pageFolder As String) As Boolean
+    Public Function IsThisOnePageSendUserInfo(ByVal deviceSize As Cdf.Constants.DeviceSizeEnum, ByVal pageName As String, ByVal pageFolder As String) As Boolean
         If pageName Is Nothing OrElse pageName.Trim() = "" OrElse pageFolder Is Nothing OrElse pageFolder.Trim() = "" Then
             Return False
         End If
@@ -207,8 +207,8 @@ Partial Public Class XSLTCodeGenFunctions
     End Function
 
     Public Function IsThisPageSendUserInfo(ByVal pageName As String, ByVal pageFolder As String) As Boolean
-        If Not IsThisOnePageSendUserInfo(Constants.DeviceSizeEnum.Full, pageName, pageFolder) AndAlso _
-            Not IsThisOnePageSendUserInfo(Constants.DeviceSizeEnum.Mini, pageName, pageFolder) Then
+        If Not IsThisOnePageSendUserInfo(Cdf.Constants.DeviceSizeEnum.Large, pageName, pageFolder) AndAlso _
+            Not IsThisOnePageSendUserInfo(Cdf.Constants.DeviceSizeEnum.Small, pageName, pageFolder) Then
             Return False
         Else
             Return True
@@ -216,7 +216,7 @@ Partial Public Class XSLTCodeGenFunctions
 
     End Function
 
-    Public Function IsThisOnePageSignOut(ByVal deviceSize As Constants.DeviceSizeEnum, ByVal pageName As String, ByVal pageFolder As String) As Boolean
+    Public Function IsThisOnePageSignOut(ByVal deviceSize As Cdf.Constants.DeviceSizeEnum, ByVal pageName As String, ByVal pageFolder As String) As Boolean
         If pageName Is Nothing OrElse pageName.Trim() = "" OrElse pageFolder Is Nothing OrElse pageFolder.Trim() = "" Then
             Return False
         End If
@@ -243,8 +243,8 @@ Partial Public Class XSLTCodeGenFunctions
     End Function
 
     Public Function IsThisPageSignOut(ByVal pageName As String, ByVal pageFolder As String) As Boolean
-        If Not IsThisOnePageSignOut(Constants.DeviceSizeEnum.Full, pageName, pageFolder) AndAlso _
-            Not IsThisOnePageSignOut(Constants.DeviceSizeEnum.Mini, pageName, pageFolder) Then
+        If Not IsThisOnePageSignOut(Cdf.Constants.DeviceSizeEnum.Large, pageName, pageFolder) AndAlso _
+            Not IsThisOnePageSignOut(Cdf.Constants.DeviceSizeEnum.Small, pageName, pageFolder) Then
             Return False
         Else
             Return True
@@ -252,7 +252,7 @@ Partial Public Class XSLTCodeGenFunctions
     End Function
 
     Public Function BrowserLocationRetrievalEnabled() As Boolean
-        Dim optionValue As String = AppInfoSettings.Current.GetOptionString("BrowserLocation", "GeneralAppOptions/Geolocation", "", Constants.DeviceSizeEnum.Full)
+        Dim optionValue As String = AppInfoSettings.Current.GetOptionString("BrowserLocation", "GeneralAppOptions/Geolocation", "", Cdf.Constants.DeviceSizeEnum.Large)
         ' Only "true" in any case enables it, so " true" or "1" do not.
         Return optionValue.ToLowerInvariant() = "true"
     End Function

@@ -265,7 +265,7 @@ Namespace Designer.CodeGenerator
 
         Public Function GetGeneralAppOption(optionName As String, optiionGroup As String) As String
             Return AppInfoSettings.Current.GetOptionString(optionName, _
-                "GeneralAppOptions/" & optiionGroup, "", Cdf.Constants.DeviceSizeEnum.Web)
+                "GeneralAppOptions/" & optiionGroup, "", Cdf.Constants.DeviceSizeEnum.Large)
 
         End Function
 
@@ -275,35 +275,35 @@ Namespace Designer.CodeGenerator
                 ' The fallback here is "", unlike the named colours used by the other chart
                 ' options.
                 Return AppInfoSettings.Current.GetOptionString("Color", _
-                    "GeneralAppOptions/ChartsConfiguration", "", Cdf.Constants.DeviceSizeEnum.Web)
+                    "GeneralAppOptions/ChartsConfiguration", "", Cdf.Constants.DeviceSizeEnum.Large)
             End If
             Return selectedColor
         End Function
         Public Function GetBackgroundColorForChart(selectedColor As String, UseDefaultColorScheme As Boolean) As String
             If UseDefaultColorScheme Then
                 Return AppInfoSettings.Current.GetOptionString("BackgroundColor", _
-                    "GeneralAppOptions/ChartsConfiguration", "White", Cdf.Constants.DeviceSizeEnum.Web)
+                    "GeneralAppOptions/ChartsConfiguration", "White", Cdf.Constants.DeviceSizeEnum.Large)
             End If
             Return selectedColor
         End Function
         Public Function GetGridColorForChart(selectedColor As String, UseDefaultColorScheme As Boolean) As String
             If UseDefaultColorScheme Then
                 Return AppInfoSettings.Current.GetOptionString("GridColor", _
-                    "GeneralAppOptions/ChartsConfiguration", "DarkGray", Cdf.Constants.DeviceSizeEnum.Web)
+                    "GeneralAppOptions/ChartsConfiguration", "DarkGray", Cdf.Constants.DeviceSizeEnum.Large)
             End If
             Return selectedColor
         End Function
         Public Function GetFontTypeForChart(selectedFontType As String, UseDefaultColorScheme As Boolean) As String
             If UseDefaultColorScheme Then
                 Return AppInfoSettings.Current.GetOptionString("FontType", _
-                    "GeneralAppOptions/ChartsConfiguration/Fonts", "Arial", Cdf.Constants.DeviceSizeEnum.Web)
+                    "GeneralAppOptions/ChartsConfiguration/Fonts", "Arial", Cdf.Constants.DeviceSizeEnum.Large)
             End If
             Return selectedFontType
         End Function
         Public Function GetFontColorForChart(selectedColor As String, UseDefaultColorScheme As Boolean) As String
             If UseDefaultColorScheme Then
                 Return AppInfoSettings.Current.GetOptionString("FontColor", _
-                    "GeneralAppOptions/ChartsConfiguration/Fonts", "Black", Cdf.Constants.DeviceSizeEnum.Web)
+                    "GeneralAppOptions/ChartsConfiguration/Fonts", "Black", Cdf.Constants.DeviceSizeEnum.Large)
             End If
             Return selectedColor
         End Function
@@ -318,20 +318,20 @@ Namespace Designer.CodeGenerator
                 ' Otherwise they use the single chart colour.
                 If String.Equals(chartType, "Pie", StringComparison.InvariantCultureIgnoreCase) Then
                     selColor = CommonUtils.GetLabelColorFromPalette(AppInfoSettings.Current.GetOptionString("ColorPalette", _
-                        "GeneralAppOptions/ChartsConfiguration", "", Cdf.Constants.DeviceSizeEnum.Web)).Name
+                        "GeneralAppOptions/ChartsConfiguration", "", Cdf.Constants.DeviceSizeEnum.Large)).Name
                 Else
                     ' This is an exact, case-sensitive match on this display text.
                     If showInside = "Label inside bar" Then
                         If usePalette Then
                             selColor = CommonUtils.GetLabelColorFromPalette(AppInfoSettings.Current.GetOptionString("ColorPalette", _
-                                "GeneralAppOptions/ChartsConfiguration", "", Cdf.Constants.DeviceSizeEnum.Web)).Name
+                                "GeneralAppOptions/ChartsConfiguration", "", Cdf.Constants.DeviceSizeEnum.Large)).Name
                         Else
                             selColor = CommonUtils.GetLabelColorFromColor(AppInfoSettings.Current.GetOptionString("Color", _
-                                "GeneralAppOptions/ChartsConfiguration", "", Cdf.Constants.DeviceSizeEnum.Web)).Name
+                                "GeneralAppOptions/ChartsConfiguration", "", Cdf.Constants.DeviceSizeEnum.Large)).Name
                         End If
                     Else
                         selColor = CommonUtils.GetLabelColorFromColor(AppInfoSettings.Current.GetOptionString("Color", _
-                            "GeneralAppOptions/ChartsConfiguration", "", Cdf.Constants.DeviceSizeEnum.Web)).Name
+                            "GeneralAppOptions/ChartsConfiguration", "", Cdf.Constants.DeviceSizeEnum.Large)).Name
                     End If
                 End If
             End If
@@ -340,7 +340,7 @@ Namespace Designer.CodeGenerator
         Public Function GetPaletteForChart(selectedPalette As String, UseDefaultColorScheme As Boolean) As String
             If UseDefaultColorScheme Then
                 Return AppInfoSettings.Current.GetOptionString("ColorPalette", _
-                    "GeneralAppOptions/ChartsConfiguration", "", Cdf.Constants.DeviceSizeEnum.Web)
+                    "GeneralAppOptions/ChartsConfiguration", "", Cdf.Constants.DeviceSizeEnum.Large)
             End If
             Return selectedPalette
         End Function
@@ -351,25 +351,25 @@ Namespace Designer.CodeGenerator
         ''' </summary>
         Public Function GetImagePercentSize() As Integer
             Return AppInfoSettings.Current.GetOptionInteger("ThumbnailSize", _
-                "GeneralAppOptions/WebPageOptions/PopupImageControls", 20, Cdf.Constants.DeviceSizeEnum.Web)
+                "GeneralAppOptions/WebPageOptions/PopupImageControls", 20, Cdf.Constants.DeviceSizeEnum.Large)
         End Function
 
         Public Function GetImagePercentSize(masterLayout As String) As Integer
             ' Phone layouts read the mobile option with a default of 100. All other layouts read
             ' the web popup option with a default of 20.
-            If GetDeviceSize(masterLayout) = Cdf.Constants.DeviceSizeEnum.Phone Then
+            If GetDeviceSize(masterLayout) = Cdf.Constants.DeviceSizeEnum.Small Then
                 Return AppInfoSettings.Current.GetOptionInteger("ThumbnailSize", _
-                    "GeneralAppOptions/MobilePageOptions/PageControls", 100, Cdf.Constants.DeviceSizeEnum.Phone)
+                    "GeneralAppOptions/MobilePageOptions/PageControls", 100, Cdf.Constants.DeviceSizeEnum.Small)
             Else
                 Return AppInfoSettings.Current.GetOptionInteger("ThumbnailSize", _
-                    "GeneralAppOptions/WebPageOptions/PopupImageControls", 20, Cdf.Constants.DeviceSizeEnum.Web)
+                    "GeneralAppOptions/WebPageOptions/PopupImageControls", 20, Cdf.Constants.DeviceSizeEnum.Large)
             End If
         End Function
         Public Function GenerateHandlersInLoad() As Boolean
             ' With no option group and a default of "Load", an unset option means handlers are
             ' generated in Load.
             If AppInfoSettings.Current.GetOptionString("EventHandlersLocation", Nothing, _
-                "Load", Cdf.Constants.DeviceSizeEnum.Web) = "Load" Then
+                "Load", Cdf.Constants.DeviceSizeEnum.Large) = "Load" Then
                 Return True
             End If
             Return False
@@ -377,19 +377,19 @@ Namespace Designer.CodeGenerator
 
         Public Function GetPopupThreshold() As Integer
             Return AppInfoSettings.Current.GetOptionInteger("DisplayPopupThreshold", _
-                "GeneralAppOptions/WebPageOptions/PopupTextControls", 100, Cdf.Constants.DeviceSizeEnum.Web)
+                "GeneralAppOptions/WebPageOptions/PopupTextControls", 100, Cdf.Constants.DeviceSizeEnum.Large)
         End Function
 
         Private Function GetFieldMaxLengthForWebPage() As String
             Return AppInfoSettings.Current.GetOptionString("LimitTextOnPage", _
-                "GeneralAppOptions/TextControls", "300", Cdf.Constants.DeviceSizeEnum.Web)
+                "GeneralAppOptions/TextControls", "300", Cdf.Constants.DeviceSizeEnum.Large)
         End Function
         Public Function GetRTEDefault(ByVal param As String, gGenAppOptionPath As String) As String
-            Dim deviceSize = Cdf.Constants.DeviceSizeEnum.Web
+            Dim deviceSize = Cdf.Constants.DeviceSizeEnum.Large
             ' Any path containing "MobilePageOptions" selects the Phone defaults. Everything else
             ' uses Web.
             If gGenAppOptionPath.Contains("MobilePageOptions") Then
-                deviceSize = Cdf.Constants.DeviceSizeEnum.Phone
+                deviceSize = Cdf.Constants.DeviceSizeEnum.Small
             End If
             Return Cdf.ComponentDefinitionRoutines.getDefaultRTEValue(param, deviceSize)
         End Function
@@ -410,34 +410,34 @@ Namespace Designer.CodeGenerator
         Public Function GetMaxGenItems(gGenAppOptionPath As String) As Integer
             ' The path gets "/PageControls" appended. Example:
             ' "GeneralAppOptions/MobilePageOptions" reads ".../MobilePageOptions/PageControls".
-            Return AppInfoSettings.Current.GetOptionInteger("MaximumListBoxSize", gGenAppOptionPath & "/" & "PageControls", 0, Cdf.Constants.DeviceSizeEnum.Web)
+            Return AppInfoSettings.Current.GetOptionInteger("MaximumListBoxSize", gGenAppOptionPath & "/" & "PageControls", 0, Cdf.Constants.DeviceSizeEnum.Large)
         End Function
 
         Public Function GetMaxGenItems() As Integer
             Return AppInfoSettings.Current.GetOptionInteger("MaximumListBoxSize", _
-                "GeneralAppOptions/WebPageOptions/PageControls", 0, Cdf.Constants.DeviceSizeEnum.Web)
+                "GeneralAppOptions/WebPageOptions/PageControls", 0, Cdf.Constants.DeviceSizeEnum.Large)
         End Function
 
         Public Function GetMinListItems() As Integer
             Return AppInfoSettings.Current.GetOptionInteger("LargeListSelectorThreshold",
-                "GeneralAppOptions/WebPageOptions/LargeListSelectorControls", 0, Cdf.Constants.DeviceSizeEnum.Web)
+                "GeneralAppOptions/WebPageOptions/LargeListSelectorControls", 0, Cdf.Constants.DeviceSizeEnum.Large)
         End Function
 
         Public Function GetExportThresholdValue() As Integer
             Return AppInfoSettings.Current.GetOptionInteger("ThresholdValue", _
-                "GeneralAppOptions/WebPageOptions/ExportThreshold", 0, Cdf.Constants.DeviceSizeEnum.Web)
+                "GeneralAppOptions/WebPageOptions/ExportThreshold", 0, Cdf.Constants.DeviceSizeEnum.Large)
         End Function
         Public Function GetAutoTypeAheadSearch() As String
             Return AppInfoSettings.Current.GetOptionString("SearchFor", _
-                "GeneralAppOptions/SearchControls", "", Cdf.Constants.DeviceSizeEnum.Web)
+                "GeneralAppOptions/SearchControls", "", Cdf.Constants.DeviceSizeEnum.Large)
         End Function
         Public Function GetAutoTypeAheadDisplayFoundText() As String
             Return AppInfoSettings.Current.GetOptionString("DisplayMatchedText", _
-                "GeneralAppOptions/SearchControls", "", Cdf.Constants.DeviceSizeEnum.Web)
+                "GeneralAppOptions/SearchControls", "", Cdf.Constants.DeviceSizeEnum.Large)
         End Function
         Public Function GetAutoTypeAheadWordSeparators() As String
             Return AppInfoSettings.Current.GetOptionString("WordSeparationCharacters", _
-                "GeneralAppOptions/SearchControls", "", Cdf.Constants.DeviceSizeEnum.Web)
+                "GeneralAppOptions/SearchControls", "", Cdf.Constants.DeviceSizeEnum.Large)
         End Function
 
         Private Shared Function GetColumnNameByType(ByVal tableName As String, type As String) As String

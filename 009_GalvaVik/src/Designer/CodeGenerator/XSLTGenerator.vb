@@ -52,11 +52,11 @@ Friend Class XSLTGenerator
             Case System.Management.CodeLanguage.CSharp, System.Management.CodeLanguage.VB
                 ' Framework versions 1.0 through 4.0 are accepted here. initalizedInformation
                 ' accepts only 1.0, 1.1 and 2.0.
-                If dotNetFramework <> DesignerSettings.WhichFrameworkVersion.Framework1_0 AndAlso _
-                    dotNetFramework <> DesignerSettings.WhichFrameworkVersion.Framework1_1 AndAlso _
-                    dotNetFramework <> DesignerSettings.WhichFrameworkVersion.Framework2_0 AndAlso _
-                    dotNetFramework <> DesignerSettings.WhichFrameworkVersion.Framework3_5 AndAlso _
-                    dotNetFramework <> DesignerSettings.WhichFrameworkVersion.Framework4_0 Then
+                If dotNetFramework <> DesignerSettings.WhichFrameworkVersion.v1_0 AndAlso _
+                    dotNetFramework <> DesignerSettings.WhichFrameworkVersion.v1_1 AndAlso _
+                    dotNetFramework <> DesignerSettings.WhichFrameworkVersion.v2_0 AndAlso _
+                    dotNetFramework <> DesignerSettings.WhichFrameworkVersion.v3_5 AndAlso _
+                    dotNetFramework <> DesignerSettings.WhichFrameworkVersion.v4_0 Then
                     Throw New Exception("The framework version " & dotNetFramework.ToString & _
                                         " is not supported.")
                 End If
@@ -190,9 +190,9 @@ Friend Class XSLTGenerator
             Case System.Management.CodeLanguage.CSharp, System.Management.CodeLanguage.VB
                 ' This accepts only 1.0, 1.1 and 2.0; 3.5 and 4.0 are rejected here although the
                 ' constructor allows them.
-                If dotNetFramework <> DesignerSettings.WhichFrameworkVersion.Framework1_0 AndAlso _
-                        dotNetFramework <> DesignerSettings.WhichFrameworkVersion.Framework1_1 AndAlso _
-                        dotNetFramework <> DesignerSettings.WhichFrameworkVersion.Framework2_0 Then
+                If dotNetFramework <> DesignerSettings.WhichFrameworkVersion.v1_0 AndAlso _
+                        dotNetFramework <> DesignerSettings.WhichFrameworkVersion.v1_1 AndAlso _
+                        dotNetFramework <> DesignerSettings.WhichFrameworkVersion.v2_0 Then
                     Throw New Exception("The framework version " & dotNetFramework.ToString & _
                                         " is not supported.")
                 End If
@@ -388,7 +388,7 @@ Friend Class XSLTGenerator
                         _XslArguments.AddParam("gGenAppOptionPath", "", "GeneralAppOptions/WebPageOptions")
                     Case Cdf.Constants.DeviceSizeEnum.Small
                         _XslArguments.AddParam("gGenAppOptionPath", "", "GeneralAppOptions/MobilePageOptions")
-                    Case Cdf.Constants.DeviceSizeEnum.XSmall
+                    Case Cdf.Constants.DeviceSizeEnum.Small
                         _XslArguments.AddParam("gGenAppOptionPath", "", "GeneralAppOptions/WebPageOptions")
                     Case Else
                         _XslArguments.AddParam("gGenAppOptionPath", "", "GeneralAppOptions/WebPageOptions")
@@ -455,8 +455,8 @@ Friend Class XSLTGenerator
             Dim isWebApp As Boolean = False
             ' Both web and mobile application project types count as web application projects for
             ' the template.
-            If appType = SharedUtils.ApplicationProjectType.WebApplication OrElse
-                appType = SharedUtils.ApplicationProjectType.MobileApplication Then
+            If appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet OrElse
+                appType = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
                 isWebApp = True
             End If
             _XslArguments.AddParam("gIsWebAppProject", "", isWebApp)

@@ -294,15 +294,15 @@ Friend Class G10NRoutines
     ''' </summary>
     Friend Shared Function GetThisAppResx(ByVal currentAppCultureStr As String) As String
         Dim appType As SharedUtils.ApplicationProjectType
-        Dim applicationType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+        Dim applicationType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
         appType = SharedUtils.GetAppTypeNum(applicationType)
         Dim currentFrameworkVersion As DesignerSettings.WhichFrameworkVersion = AppInfoSettings.Current.GetFrameworkFromString()
         Dim resxName As String = ApplicationFunctions.GetApplicationName()
         Dim appFolder As String
-        If currentFrameworkVersion = DesignerSettings.WhichFrameworkVersion.Framework40 OrElse _
-           currentFrameworkVersion = DesignerSettings.WhichFrameworkVersion.Framework45 OrElse _
-           currentFrameworkVersion = DesignerSettings.WhichFrameworkVersion.Framework35 OrElse _
-           currentFrameworkVersion = DesignerSettings.WhichFrameworkVersion.Framework20 Then
+        If currentFrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0 OrElse _
+           currentFrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_5 OrElse _
+           currentFrameworkVersion = DesignerSettings.WhichFrameworkVersion.v3_5 OrElse _
+           currentFrameworkVersion = DesignerSettings.WhichFrameworkVersion.v2_0 Then
             appFolder = "\App_GlobalResources\"
         Else
             appFolder = "\Bin\"
@@ -359,7 +359,7 @@ Friend Class G10NRoutines
         Dim defaultResxFName As String = Nothing
         Dim applicationName As String
         Dim applicationSettings As DesignerSettings.WhichFrameworkVersion = AppInfoSettings.Current.GetFrameworkFromString()
-        Dim applicationType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+        Dim applicationType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
         Dim appTypeNum As SharedUtils.ApplicationProjectType = SharedUtils.GetAppTypeNum(applicationType)
 
         ' filetype picks the source folder under the code path and the target folder in the app.
@@ -368,10 +368,10 @@ Friend Class G10NRoutines
             Case "BaseClasses"
                 resourceFolder = "\BaseClasses\Bin"
                 resourceFilename = "BaseClasses"
-                If applicationSettings = DesignerSettings.WhichFrameworkVersion.Framework40 OrElse _
-                   applicationSettings = DesignerSettings.WhichFrameworkVersion.Framework45 OrElse _
-                   applicationSettings = DesignerSettings.WhichFrameworkVersion.Framework35 OrElse _
-                   applicationSettings = DesignerSettings.WhichFrameworkVersion.Framework20 Then
+                If applicationSettings = DesignerSettings.WhichFrameworkVersion.v4_0 OrElse _
+                   applicationSettings = DesignerSettings.WhichFrameworkVersion.v4_5 OrElse _
+                   applicationSettings = DesignerSettings.WhichFrameworkVersion.v3_5 OrElse _
+                   applicationSettings = DesignerSettings.WhichFrameworkVersion.v2_0 Then
                     ' Resx files go to App_GlobalResources for these framework versions and to Bin
                     ' otherwise. GetThisAppResx applies the same test.
                     resourceFolderPath = "App_GlobalResources"
@@ -383,10 +383,10 @@ Friend Class G10NRoutines
                 resourceFolder = "\ProjectTemplates\Resources"
                 resourceFilename = "ProjectTemplate"
                 applicationName = ApplicationFunctions.GetApplicationName()
-                If applicationSettings = DesignerSettings.WhichFrameworkVersion.Framework40 OrElse _
-                   applicationSettings = DesignerSettings.WhichFrameworkVersion.Framework45 OrElse _
-                   applicationSettings = DesignerSettings.WhichFrameworkVersion.Framework35 OrElse _
-                   applicationSettings = DesignerSettings.WhichFrameworkVersion.Framework20 Then
+                If applicationSettings = DesignerSettings.WhichFrameworkVersion.v4_0 OrElse _
+                   applicationSettings = DesignerSettings.WhichFrameworkVersion.v4_5 OrElse _
+                   applicationSettings = DesignerSettings.WhichFrameworkVersion.v3_5 OrElse _
+                   applicationSettings = DesignerSettings.WhichFrameworkVersion.v2_0 Then
                     resourceFolderPath = "App_GlobalResources"
                 Else
                     resourceFolderPath = "Bin"
@@ -413,11 +413,11 @@ Friend Class G10NRoutines
         ' framework other than 4.5, 4.0 or 3.5 uses the vs2005 source folder.
         If filetype = "AjaxControlToolkit" Then
             'if framework is currently 4.0 resource file should be picked from 4.0 folder
-            If AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.Framework45 Then
+            If AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v4_5 Then
                 resourceFolder = resourceFolder & "vs2012\Bin\"
-            ElseIf AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.Framework40 Then
+            ElseIf AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v4_0 Then
                 resourceFolder = resourceFolder & "vs2010\Bin\"
-            ElseIf AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.Framework35 Then
+            ElseIf AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v3_5 Then
                 resourceFolder = resourceFolder & "vs2008\Bin\"
             Else
                 resourceFolder = resourceFolder & "vs2005\Bin\"
@@ -619,11 +619,11 @@ Friend Class G10NRoutines
 
         If filetype = "AjaxControlToolkit" Then
             'if framework is currently 4.0 resource file should be picked from 4.0 folder
-            If AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.Framework45 Then
+            If AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v4_5 Then
                 resourceFolder = resourceFolder & "vs2012\Bin\"
-            ElseIf AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.Framework40 Then
+            ElseIf AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v4_0 Then
                 resourceFolder = resourceFolder & "vs2010\Bin\"
-            ElseIf AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.Framework35 Then
+            ElseIf AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v3_5 Then
                 resourceFolder = resourceFolder & "vs2008\Bin\"
             Else
                 resourceFolder = resourceFolder & "vs2005\Bin\"

@@ -191,7 +191,7 @@ Namespace Designer.Globalization
 
 
         Friend Shared Function GetResourceFolder() As String
-            Dim frameworkVersion As String = CStr(AppInfoSettings.Current.GetOptionValue("FrameworkVersion", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop))
+            Dim frameworkVersion As String = CStr(AppInfoSettings.Current.GetOptionValue("FrameworkVersion", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
             Dim resourceFolder As String = "\App_GlobalResources"
             Dim resPath As String = SharedUtils.GetApplicationDirectory() & resourceFolder
             If Not System.IO.Directory.Exists(resPath) Then

@@ -76,9 +76,9 @@ Namespace Designer.MigrationCodeGenerator
 
             ' DotNet2 writes nothing and DotNet1 returns early. Only other framework settings emit
             ' the progress and panel markup.
-            If AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.DotNet2 Then
+            If AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v2_0 Then
 
-            ElseIf AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.DotNet1 Then
+            ElseIf AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v1_0 Then
                 Return
             Else
 
@@ -138,9 +138,9 @@ Namespace Designer.MigrationCodeGenerator
                 Return
             End If
 
-            If AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.DotNet2 Then
+            If AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v2_0 Then
                 Return
-            ElseIf AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.DotNet1 Then
+            ElseIf AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v1_0 Then
                 Return
             End If
         End Sub
@@ -150,8 +150,8 @@ Namespace Designer.MigrationCodeGenerator
                 Return
             End If
 
-            If AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.DotNet2 Then
-            ElseIf AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.DotNet1 Then
+            If AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v2_0 Then
+            ElseIf AppInfoSettings.Current.GetFrameworkFromString = DesignerSettings.WhichFrameworkVersion.v1_0 Then
                 Return
             Else
                 Dim autoTypeAheadInSuggestionTemplate As Boolean

@@ -90,8 +90,8 @@ Class ImlDateFieldValueFilter
    Private Sub RenderAjaxDateSelectorLink()
 
       ' For these framework settings, no calendar markup is written, so the TextBox stands alone.
-      If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.DotNetFramework3 Then Exit Sub
-      If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Ruby Then Exit Sub
+      If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v2_0 Then Exit Sub
+      If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v2_0 Then Exit Sub
 
       Dim calendarControlValue As String
       Dim CalendarExtendarId As String, CalendarImageButtonId As String

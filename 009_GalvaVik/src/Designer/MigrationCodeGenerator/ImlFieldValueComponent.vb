@@ -1661,7 +1661,7 @@ datatypeSet:
         Dim openString As String = "asp:"
         ' On framework 1.1 the FileUpload control comes from BaseClasses, because asp:FileUpload
         ' does not exist before ASP.NET 2.0.
-        If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Net11 Then
+        If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v1_1 Then
             openString = "BaseClasses:"
         End If
 
@@ -1968,9 +1968,9 @@ datatypeSet:
     Private Sub RenderAjaxDateSelectorLink()
         ' Net10 and Net11 both render no calendar. Net10 reaches the end without writing anything,
         ' and Net11 returns straight away.
-        If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Net10 Then
+        If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v1_0 Then
             'Do nothing
-        ElseIf AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Net11 Then
+        ElseIf AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v1_1 Then
             Return
         Else
 
@@ -2335,7 +2335,7 @@ datatypeSet:
                 End If
                 Dim columnDefn As BaseClasses.Data.BaseColumn = Nothing
                 ' for some files tableDefn.TabelName will be nothing, and we will need to match the inernlName of the column
-                If tableDefn.TableType <> BaseClasses.Data.TableDefinition.TableTypes.File Then
+                If tableDefn.TableType <> BaseClasses.Data.TableDefinition.TableTypes.Virtual Then
 
                     columnDefn = tableDefn.ColumnList.GetByInternalName(columnName)
 
@@ -2392,7 +2392,7 @@ datatypeSet:
     Private Function IsFieldCreditCardDateType() As Boolean
         Dim column As BaseClasses.Data.BaseColumn = GetColumnObject()
 
-        Return Not IsNothing(column) AndAlso column.ColumnType = BaseClasses.Data.BaseColumn.ColumnTypes.CreditCardDate
+        Return Not IsNothing(column) AndAlso column.ColumnType = BaseClasses.Data.BaseColumn.ColumnTypes.Credit_Card_Date
     End Function
 
     Private Function IsFieldNumberType() As Boolean

@@ -51,9 +51,9 @@ Namespace Designer.MigrationCodeGenerator
 
 			uiWriter.RenderBeginAndEndTags("asp:" + Me.BaseClassType, True)
 			If Me.ComponentName.ToLower() = "copyrightmobile" Then
-				uiWriter.WriteLine(GalvaVik.Tools.LicenseManager.GetEpilogue(Cdf.Constants.DeviceSizeEnum.MOBILE))
+				uiWriter.WriteLine(GalvaVik.Tools.LicenseManager.GetEpilogue(Cdf.Constants.DeviceSizeEnum.Small))
 			ElseIf Me.ComponentName.ToLower() = "copyright" Then
-				uiWriter.WriteLine(GalvaVik.Tools.LicenseManager.GetEpilogue(Cdf.Constants.DeviceSizeEnum.DEFAULT))
+				uiWriter.WriteLine(GalvaVik.Tools.LicenseManager.GetEpilogue(Cdf.Constants.DeviceSizeEnum.Large))
 			End If
 		End Sub
 

@@ -72,8 +72,8 @@ Namespace Designer.MigrationCodeGenerator
 
             ' On Framework 2.0 and 4.0 no ScriptManager is added; only other framework versions
             ' continue past here.
-            If AppInfoSettings.Current.GetFrameworkFromString() <> DesignerSettings.WhichFrameworkVersion.Framework20 Then
-                If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Framework40 Then
+            If AppInfoSettings.Current.GetFrameworkFromString() <> DesignerSettings.WhichFrameworkVersion.v2_0 Then
+                If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v4_0 Then
                     Exit Sub
                 End If
 

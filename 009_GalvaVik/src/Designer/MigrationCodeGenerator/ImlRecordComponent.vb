@@ -71,9 +71,9 @@ Namespace Designer.MigrationCodeGenerator
 		''' </summary>
 		Protected Overrides Sub RenderEndAjaxUpdatePanel()
 			If Not LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.Ajax) Then Return
-            If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Version35 Then
+            If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v3_5 Then
                 ' Do nothing
-            ElseIf AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Version40 Then
+            ElseIf AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v4_0 Then
                 Return
             Else
                 Me.uiWriter.WriteLine()

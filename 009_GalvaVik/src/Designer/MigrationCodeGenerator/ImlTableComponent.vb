@@ -99,12 +99,12 @@ Namespace Designer.MigrationCodeGenerator
 				Exit Sub
 			End If
 
-			If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Framework10 Then
+			If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v1_0 Then
 				Exit Sub ' no updatepanels on asp.net 1.0
 			Else
 				' Framework 1.1 writes nothing here either. Only later frameworks close the
 				' ContentTemplate and the UpdatePanel.
-				If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.Framework11 Then
+				If AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v1_1 Then
 
 				Else
 					Me.uiWriter.WriteLine()

@@ -2465,11 +2465,11 @@ Namespace Designer.MigrationCodeGenerator
             ' A missing SecurityMode or RoleMode setting is written back to the web config
             ' settings with its default, so calling this can change the config file. Save failures
             ' are ignored, and the default is still used.
-            Confi_Key = WConfig.GetAppSetting(ApplicationSettings.ConfigurationKey.SecurityMode)
+            Confi_Key = WConfig.GetAppSetting(ApplicationSettings.ConfigurationKey.AuthenticationType)
             If Confi_Key Is Nothing Then
                 secMode = "ProprietorySecurity"
                 Try
-                    WConfig.SetAppSetting(ApplicationSettings.ConfigurationKey.SecurityMode, "ProprietorySecurity")
+                    WConfig.SetAppSetting(ApplicationSettings.ConfigurationKey.AuthenticationType, "ProprietorySecurity")
                     WConfig.Save(False)
                 Catch ex As Exception
                 End Try
@@ -2477,11 +2477,11 @@ Namespace Designer.MigrationCodeGenerator
                 secMode = Confi_Key.Value
             End If
 
-            Confi_Key = WConfig.GetAppSetting(ApplicationSettings.ConfigurationKey.RoleMode)
+            Confi_Key = WConfig.GetAppSetting(ApplicationSettings.ConfigurationKey.RoleManagement)
             If Confi_Key Is Nothing Then
                 roleMode = "ProprietoryRoles"
                 Try
-                    WConfig.SetAppSetting(ApplicationSettings.ConfigurationKey.RoleMode, "ProprietoryRoles")
+                    WConfig.SetAppSetting(ApplicationSettings.ConfigurationKey.RoleManagement, "ProprietoryRoles")
                     WConfig.Save(False)
                 Catch ex As Exception
                 End Try
@@ -2687,11 +2687,11 @@ Namespace Designer.MigrationCodeGenerator
             ' size. Example: the sign-in page "Security/SignIn.aspx" is looked for as
             ' Security\SignIn.xml under the application directory.
             Dim isSignIn As Boolean = False
-            Dim signInMobile As String = SharedUtils.GetApplicationDirectory() & "\" & System.IO.Path.GetDirectoryName(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.smallSize)) & "\" & System.IO.Path.GetFileNameWithoutExtension(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.smallSize)) & ".xml"
+            Dim signInMobile As String = SharedUtils.GetApplicationDirectory() & "\" & System.IO.Path.GetDirectoryName(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.Small)) & "\" & System.IO.Path.GetFileNameWithoutExtension(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.Small)) & ".xml"
             If signInMobile IsNot Nothing AndAlso signInMobile.Trim <> "" Then
                 isSignIn = System.IO.File.Exists(signInMobile)
             End If
-            Dim signInDesktop As String = SharedUtils.GetApplicationDirectory() & "\" & System.IO.Path.GetDirectoryName(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.standardSize)) & "\" & System.IO.Path.GetFileNameWithoutExtension(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.standardSize)) & ".xml"
+            Dim signInDesktop As String = SharedUtils.GetApplicationDirectory() & "\" & System.IO.Path.GetDirectoryName(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.Large)) & "\" & System.IO.Path.GetFileNameWithoutExtension(ApplicationFunctions.GetSignInPage(Cdf.Constants.DeviceSizeEnum.Large)) & ".xml"
             If signInDesktop IsNot Nothing AndAlso signInDesktop.Trim <> "" Then
                 isSignIn = (isSignIn OrElse System.IO.File.Exists(signInDesktop))
             End If
@@ -2705,7 +2705,7 @@ Namespace Designer.MigrationCodeGenerator
         Public Function IsSmtpServerSSLEnabled() As Boolean
             ' Only the text "true", in any case, enables SSL. A missing setting means disabled.
             Dim wSetting As New WebConfigSettings()
-            Dim ssl As AppSettingsItem = wSetting.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SMTPUseSSL)
+            Dim ssl As AppSettingsItem = wSetting.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SmtpSSLEnabled)
             If (IsNothing(ssl)) Then
                 Return False
             End If
@@ -2749,7 +2749,7 @@ Namespace Designer.MigrationCodeGenerator
 
         Public Function IsThisPageSignIn(ByVal pageName As String, ByVal pageFolder As String) As Boolean
             ' True when the page is the sign-in page for either device size.
-            If IsThisOnePageSignIn(Cdf.Constants.DeviceSizeEnum.smallSize, pageName, pageFolder) OrElse IsThisOnePageSignIn(Cdf.Constants.DeviceSizeEnum.standardSize, pageName, pageFolder) Then
+            If IsThisOnePageSignIn(Cdf.Constants.DeviceSizeEnum.Small, pageName, pageFolder) OrElse IsThisOnePageSignIn(Cdf.Constants.DeviceSizeEnum.Large, pageName, pageFolder) Then
                 Return True
             Else
                 Return False
@@ -2785,7 +2785,7 @@ Namespace Designer.MigrationCodeGenerator
         End Function
 
         Public Function IsThisPageForgotUser(ByVal pageName As String, ByVal pageFolder As String) As Boolean
-            If IsThisOnePageForgotUser(Cdf.Constants.DeviceSizeEnum.smallSize, pageName, pageFolder) OrElse IsThisOnePageForgotUser(Cdf.Constants.DeviceSizeEnum.standardSize, pageName, pageFolder) Then
+            If IsThisOnePageForgotUser(Cdf.Constants.DeviceSizeEnum.Small, pageName, pageFolder) OrElse IsThisOnePageForgotUser(Cdf.Constants.DeviceSizeEnum.Large, pageName, pageFolder) Then
                 Return True
             Else
                 Return False
@@ -2821,7 +2821,7 @@ Namespace Designer.MigrationCodeGenerator
         End Function
 
         Public Function IsThisPageSendUserInfo(ByVal pageName As String, ByVal pageFolder As String) As Boolean
-            If IsThisOnePageSendUserInfo(Cdf.Constants.DeviceSizeEnum.smallSize, pageName, pageFolder) OrElse IsThisOnePageSendUserInfo(Cdf.Constants.DeviceSizeEnum.standardSize, pageName, pageFolder) Then
+            If IsThisOnePageSendUserInfo(Cdf.Constants.DeviceSizeEnum.Small, pageName, pageFolder) OrElse IsThisOnePageSendUserInfo(Cdf.Constants.DeviceSizeEnum.Large, pageName, pageFolder) Then
                 Return True
             Else
                 Return False
@@ -2857,7 +2857,7 @@ Namespace Designer.MigrationCodeGenerator
         End Function
 
         Public Function IsThisPageSignOut(ByVal pageName As String, ByVal pageFolder As String) As Boolean
-            If IsThisOnePageSignOut(Cdf.Constants.DeviceSizeEnum.smallSize, pageName, pageFolder) OrElse IsThisOnePageSignOut(Cdf.Constants.DeviceSizeEnum.standardSize, pageName, pageFolder) Then
+            If IsThisOnePageSignOut(Cdf.Constants.DeviceSizeEnum.Small, pageName, pageFolder) OrElse IsThisOnePageSignOut(Cdf.Constants.DeviceSizeEnum.Large, pageName, pageFolder) Then
                 Return True
             Else
                 Return False

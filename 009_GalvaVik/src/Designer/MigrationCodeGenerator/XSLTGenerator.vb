@@ -214,8 +214,8 @@ Friend Class XSLTGenerator
         End Select
 
         Select Case dotNetFramework
-            Case DesignerSettings.WhichFrameworkVersion.Version10, DesignerSettings.WhichFrameworkVersion.Version11, _
-                 DesignerSettings.WhichFrameworkVersion.Version20, DesignerSettings.WhichFrameworkVersion.Mono, DesignerSettings.WhichFrameworkVersion.Version35
+            Case DesignerSettings.WhichFrameworkVersion.v1_0, DesignerSettings.WhichFrameworkVersion.v1_1, _
+                 DesignerSettings.WhichFrameworkVersion.v2_0, DesignerSettings.WhichFrameworkVersion.v3_5, DesignerSettings.WhichFrameworkVersion.v3_5
                 'ok
 
             Case Else
@@ -342,8 +342,8 @@ Friend Class XSLTGenerator
         End Select
 
         Select Case dotNetFramework
-            Case DesignerSettings.WhichFrameworkVersion.Version10, DesignerSettings.WhichFrameworkVersion.Version11, _
-                 DesignerSettings.WhichFrameworkVersion.Version20, DesignerSettings.WhichFrameworkVersion.Mono, DesignerSettings.WhichFrameworkVersion.Version35
+            Case DesignerSettings.WhichFrameworkVersion.v1_0, DesignerSettings.WhichFrameworkVersion.v1_1, _
+                 DesignerSettings.WhichFrameworkVersion.v2_0, DesignerSettings.WhichFrameworkVersion.v3_5, DesignerSettings.WhichFrameworkVersion.v3_5
                 'ok
 
             Case Else
