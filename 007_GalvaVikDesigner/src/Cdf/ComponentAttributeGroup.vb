@@ -228,7 +228,7 @@ Namespace Cdf
             Return New SortedList(PassthroughList)
         End Function
 
-        Public Function GetPropertyString(ByVal name As String, ByVal ignoreCase As Boolean, ByVal defaultValue As String) As String
+        Public Function GetPropertyString(ByVal name As String, ByVal ignoreCase As Boolean, Optional ByVal defaultValue As String = Nothing) As String
             Dim value As PassthroughValue = GetProperty(name, ignoreCase)
             If value Is Nothing Then Return defaultValue
             Return value.GetRawValue()

@@ -219,7 +219,7 @@ Namespace Designer.CodeGenerator
                     If Not tmpGenTag Is Nothing AndAlso Not tmpLayoutTag Is Nothing Then
                         'add the layout to the gen tag, then remove the gen tag
                         ASPXParser.Remove(tmpLayoutTag, True)
-                        ASPXParser.InsertAboveTag(tmpGenTag, tmpLayoutTag.GetFullChildTagsValue)
+                        ASPXParser.InsertAbove(tmpGenTag.Identifier, tmpLayoutTag.GetFullChildTagsValue)
                         ASPXParser.Remove(tmpGenTag, True)
                     ElseIf Not tmpGenTag Is Nothing AndAlso tmpLayoutTag Is Nothing Then
                         ASPXParser.Remove(tmpGenTag, True)

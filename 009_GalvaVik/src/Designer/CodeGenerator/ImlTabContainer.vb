@@ -1,5 +1,5 @@
 Imports GalvaVik.Designer.Cdf
-Imports Parser
+Imports GalvaVik.Parser
 Namespace Designer.CodeGenerator
 ''' <summary>
 ''' Renders a BaseClasses:TabContainer. Its children are written as raw markup through
@@ -49,7 +49,7 @@ Friend Class ImlTabContainer
         'Report an error if the open tag has other child components besides a TabPanel, Text,or spaces
         If Me.CurrentTag.ChildTags IsNot Nothing Then
             For Each childTag As Tag In Me.CurrentTag.ChildTags
-                If (childTag.TagType = TagType.TEXT) Then
+                If (childTag.TagType = TagType.CData) Then
                     If childTag.Value.Trim() <> "" Then
                         'display the error message here that only spaces are allowed, as well as only accordion panel tags.  Generate a problem in the error page
                         InsertInvalidTabMessage()

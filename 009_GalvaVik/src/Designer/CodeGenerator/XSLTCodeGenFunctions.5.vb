@@ -218,7 +218,7 @@ Partial Public Class XSLTCodeGenFunctions
                                 Dim _format As String = GetFormatForExcelExport(column)
 
                                 'Additional data
-                                If (AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)) Then
+                                If (AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Global.GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)) Then
                                     ' For a foreign key, the Excel data type and width come from
                                     ' the referenced base column. The format from
                                     ' GetFormatForExcelExport still comes from this column.
@@ -547,7 +547,7 @@ Partial Public Class XSLTCodeGenFunctions
                                 'The ReportDataLineEnd value is taken from the FieldMaxLength value.
                                 reportDataLineEnd = GetReportDataLineEnd(_fieldmaxlength)
                                 'Additional data
-                                If (AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Desktop)) Then
+                                If (AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Global.GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)) Then
                                     'Need to add the alias to the columns which have duplicate names
                                     propName = GetEFColumnNameExpandedToDisplay(_table, field, True)
                                     Dim fieldData As String

@@ -200,8 +200,8 @@ Namespace Designer.SchemaManagement
                             ' loses only Fields and FieldSelectionType. Any other control hit by
                             ' the same Delete "Fields" change is removed entirely.
                             If compositortype = "Table" AndAlso cdfChange.CompositorSelectionCriteria = "Fields" Then
-                                compositor.RemoveProperty("Fields")
-                                compositor.RemoveProperty("FieldSelectionType")
+                                compositor.RemoveProperty("Fields", False)
+                                compositor.RemoveProperty("FieldSelectionType", False)
                             ElseIf layouts IsNot Nothing AndAlso compositortype = "Table" Then
                                 RemoveCompositorAndLayoutDefinition(cdfChange.CompositorName, CompDef, layouts)
                                 ' RemoveCompositorAndLayoutDefinition() calls RemoveCompositor() so that is why we are not calling 
@@ -1236,7 +1236,7 @@ Namespace Designer.SchemaManagement
             ' twice.
             componentAttributeGroupList = compDef.GetCompositors("")
             If compDef.IsCompositorExisting(compName) Then
-                compDef.RemoveCompositor(compName)
+                compDef.RemoveCompositor(compName, False)
                 For Each comp As ComponentAttributeGroup In componentAttributeGroupList
                     If comp.Type = "Table" OrElse comp.Type = "Record" Then
                         ' Table and Record controls whose queries point at the removed control
@@ -1258,7 +1258,7 @@ Namespace Designer.SchemaManagement
                     If comp.Type = "Table" OrElse comp.Type = "Record" Then
                         RemoveCompositorAndLayoutDefinition(comp.Name, compDef, layouts, False)
                     ElseIf compDef.IsCompositorExisting(comp.Name) Then
-                        compDef.RemoveCompositor(comp.Name)
+                        compDef.RemoveCompositor(comp.Name, False)
                     End If
                 End If
             Next

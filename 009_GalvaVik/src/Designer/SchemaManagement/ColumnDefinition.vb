@@ -104,7 +104,7 @@ Namespace Designer.SchemaManagement
 			Me.InternalName = InternalName
 			Me.TableDefinition = tableDefinition
 			' Calculation is kept in memory only and is never written to the definition file.
-			Me.Calculation = SQLOperationType.UnSpecified
+			Me.Calculation = SQLOperationType.None
 		End Sub
 
 		''' <summary>
@@ -204,7 +204,7 @@ Namespace Designer.SchemaManagement
 			Me._applyDefaultValue = ApplyDefaultValue
 			Me._applyDFKA = ApplyDFKA
 
-            Me._calculation = SQLOperationType.UnSpecified
+            Me._calculation = SQLOperationType.None
 		End Sub
 
 #End Region ' Table field constructors
