@@ -1190,11 +1190,11 @@ Namespace Designer.SchemaManagement
         ''' that array back into the layout definition for the removal to persist. layouts must not
         ''' be Nothing, because it is enumerated directly.
         ''' </summary>
-        Friend Shared Sub RemoveCompositorAndLayoutDefinition(ByVal compName As String, ByVal compDef As CDF.ComponentDefinition, ByRef layouts() As CDF.Generated.DataLayout, Optional ByVal updateLayoutDef As Boolean = True)
+        Friend Shared Sub RemoveCompositorAndLayoutDefinition(ByVal compName As String, ByVal compDef As CDF.ComponentDefinition, ByRef layouts() As DataLayout, Optional ByVal updateLayoutDef As Boolean = True)
             Dim componentAttributeGroupList As ComponentAttributeGroup()
-            Dim componentList As New List(Of Generated.DataLayout)
+            Dim componentList As New List(Of DataLayout)
             Dim parser As New Parser.ASPXParser
-            Dim layout As Generated.DataLayout
+            Dim layout As DataLayout
 
             For Each layout In layouts
                 ' Layouts whose panel is the removed control are dropped by not being copied into
@@ -1204,8 +1204,8 @@ Namespace Designer.SchemaManagement
                     ' layouts only on the outer call. Recursive calls pass False because the
                     ' enclosing control's cells have already been handled.
                     If updateLayoutDef AndAlso Not IsNothing(layout.Row) Then
-                        Dim layoutRowObj As Generated.RowControl
-                        Dim cellObj As Generated.ColumnControl
+                        Dim layoutRowObj As RowControl
+                        Dim cellObj As ColumnControl
                         For Each layoutRowObj In layout.Row
                             For Each cellObj In layoutRowObj.Cell
                                 If cellObj.Value <> "" Then
@@ -1829,7 +1829,7 @@ Namespace Designer.SchemaManagement
                 arrList.Add(New NameValuePair("Table", tableMgr.TableName))
                 Dim componentAttributeGroupList As IList = CompDef.SelectCompositors(arrList)
                 For Each compositor In componentAttributeGroupList
-                    If compositor.HasQueryDefinition() AndAlso QueryDefinitionContainsTable(compositor.QueryDefinition, tableMgr) Then
+                    If compositor.HasQueryDefinition() AndAlso QueryDefinitionContainsTable(compositor.GetQueryDefinition(), tableMgr) Then
                         Dim columnName As String = colChange.ColumnName
                         If colChange.ColumnMigrationAction = ColumnSchemaChanges.MigrationAction.Rename Then
                             columnName = colChange.DisplayName.CurrentValue
@@ -1837,7 +1837,7 @@ Namespace Designer.SchemaManagement
                         ' Migrate clears the whole query definition for an AdvancedQuery change. A
                         ' renamed column therefore removes the advanced filter instead of patching
                         ' it.
-                        If QueryDefinitionContainsColumn(compositor.QueryDefinition, tableMgr, columnName) AndAlso ShouldDeleteQueryDefinition(colChange) Then
+                        If QueryDefinitionContainsColumn(compositor.GetQueryDefinition(), tableMgr, columnName) AndAlso ShouldDeleteQueryDefinition(colChange) Then
                             Dim cdfChange As CDFChange
                             cdfChange = New CDFChange(CDFChange.ChangeAction.Delete, compositor.GetAttribute("Name"), "QueryDefinition", "", CDFChange.ChangeType.AdvancedQuery)
                             CDFChangesCache.Add(cdfChange)
