@@ -515,6 +515,21 @@ Namespace Cdf
             Return GetCompositor(name).GetQueryDefinition()
         End Function
 
+        ''' <summary>
+        ''' Sets the query of the named component; Nothing removes it.
+        ''' </summary>
+        Public Sub setQueryDefinitionInCompositor(ByVal name As String, ByVal value As Generated.QueryDefinitionType)
+            If Not IsCompositorExisting(name) Then Return
+            GetCompositor(name).QueryDefinition = value
+        End Sub
+
+        ''' <summary>
+        ''' The definition as it stands, as an XPath document for the code generator's templates.
+        ''' </summary>
+        Public Function ToXPathDocument() As System.Xml.XPath.XPathDocument
+            Return New System.Xml.XPath.XPathDocument(New StringReader(ToStrXml()))
+        End Function
+
 #End Region
 
         ''' <summary>

@@ -1760,7 +1760,7 @@ Namespace Designer.SchemaManagement
                         fieldstring = compositor.GetAttribute("Fields")
                         fieldPresent = True
                     ElseIf compositor.IsPropertyExists("Fields") Then
-                        fieldstring = compositor.GetPropertyString("Fields")
+                        fieldstring = compositor.GetPropertyString("Fields", False)
                         fieldPresent = True
                     End If
                     If fieldPresent AndAlso Not fieldstring Is Nothing AndAlso fieldstring.Trim() <> "" Then
