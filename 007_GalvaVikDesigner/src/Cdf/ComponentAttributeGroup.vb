@@ -388,6 +388,50 @@ Namespace Cdf
             End Set
         End Property
 
+        ''' <summary>
+        ''' Renames the field oldName to newName (case ignored) in the selects.
+        ''' </summary>
+        Public Sub UpdateSelectField(ByVal oldName As String, ByVal newName As String)
+            Dim list As Generated.SelectType() = Selects
+            If list Is Nothing Then Return
+            For Each item As Generated.SelectType In list
+                If String.Equals(item.Field, oldName, StringComparison.OrdinalIgnoreCase) Then item.Field = newName
+            Next
+            Selects = list
+        End Sub
+
+        ''' <summary>
+        ''' Renames the field oldName to newName (case ignored) on the "left" or "right" side of the joins.
+        ''' </summary>
+        Public Sub UpdateJoinField(ByVal oldName As String, ByVal newName As String, ByVal side As String)
+            Dim lists As Generated.JoinsListType() = Joins
+            If lists Is Nothing Then Return
+            RenameJoinField(lists, oldName, newName, side)
+            Joins = lists
+        End Sub
+
+        ''' <summary>
+        ''' As UpdateJoinField, in the joins of the controls this one filters.
+        ''' </summary>
+        Public Sub UpdateControlToFilterJoinsField(ByVal oldName As String, ByVal newName As String, ByVal side As String)
+            Dim filters As Generated.ControlToFilterType() = ControlsToFilter
+            If filters Is Nothing Then Return
+            For Each filter As Generated.ControlToFilterType In filters
+                If filter.JoinList IsNot Nothing Then RenameJoinField(filter.JoinList, oldName, newName, side)
+            Next
+            ControlsToFilter = filters
+        End Sub
+
+        Private Shared Sub RenameJoinField(ByVal lists As Generated.JoinsListType(), ByVal oldName As String, ByVal newName As String, ByVal side As String)
+            For Each joinList As Generated.JoinsListType In lists
+                If joinList.Join Is Nothing Then Continue For
+                For Each join As Generated.JoinType In joinList.Join
+                    Dim content As Generated.JoinContentType = If(String.Equals(side, "left", StringComparison.OrdinalIgnoreCase), join.LeftJoinContent, join.RightJoinContent)
+                    If content IsNot Nothing AndAlso String.Equals(content.Field, oldName, StringComparison.OrdinalIgnoreCase) Then content.Field = newName
+                Next
+            Next
+        End Sub
+
         Public Property Cluster() As Generated.ClusterType
             Get
                 Return CType(ReadPart("Cluster"), Generated.ClusterType)
