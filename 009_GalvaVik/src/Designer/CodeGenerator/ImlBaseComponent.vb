@@ -248,7 +248,7 @@ Namespace Designer.CodeGenerator
 
         ' determine if gallery tag
         Public Function IsGallery() As Boolean
-            Return InstanceDefinition.IsGallery()
+            Return CacheUtils.GetPanelType(InstanceDefinition.GetAttributValueFromAttributeGroup("PanelStyle")) = "Show Gallery"
         End Function
 
         Public Function IsModernFamily() As Boolean
@@ -657,7 +657,7 @@ Namespace Designer.CodeGenerator
                                     End If
 
                                     'Check parent the internal repeater
-                                    container = cdfAttributes.getParent()
+                                    container = InstanceDefinition
                                     If Not IsNothing(container) Then
                                         compContainer = container.GetCompositor(cdfAttributes.GetAttribute("InsideControl", Nothing), False)
                                         If Not IsNothing(compContainer) AndAlso compContainer.IsAttributePresent("InsideControl") Then
