@@ -200,8 +200,8 @@ Namespace Designer.SchemaManagement
                             ' loses only Fields and FieldSelectionType. Any other control hit by
                             ' the same Delete "Fields" change is removed entirely.
                             If compositortype = "Table" AndAlso cdfChange.CompositorSelectionCriteria = "Fields" Then
-                                compositor.RemoveProperty("Fields")
-                                compositor.RemoveProperty("FieldSelectionType")
+                                compositor.RemoveProperty("Fields", False)
+                                compositor.RemoveProperty("FieldSelectionType", False)
                             ElseIf layouts IsNot Nothing AndAlso compositortype = "Table" Then
                                 RemoveCompositorAndLayoutDefinition(cdfChange.CompositorName, CompDef, layouts)
                                 ' RemoveCompositorAndLayoutDefinition() calls RemoveCompositor() so that is why we are not calling 
@@ -1190,11 +1190,11 @@ Namespace Designer.SchemaManagement
         ''' that array back into the layout definition for the removal to persist. layouts must not
         ''' be Nothing, because it is enumerated directly.
         ''' </summary>
-        Friend Shared Sub RemoveCompositorAndLayoutDefinition(ByVal compName As String, ByVal compDef As CDF.ComponentDefinition, ByRef layouts() As CDF.Generated.DataLayout, Optional ByVal updateLayoutDef As Boolean = True)
+        Friend Shared Sub RemoveCompositorAndLayoutDefinition(ByVal compName As String, ByVal compDef As CDF.ComponentDefinition, ByRef layouts() As DataLayout, Optional ByVal updateLayoutDef As Boolean = True)
             Dim componentAttributeGroupList As ComponentAttributeGroup()
-            Dim componentList As New List(Of Generated.DataLayout)
+            Dim componentList As New List(Of DataLayout)
             Dim parser As New Parser.ASPXParser
-            Dim layout As Generated.DataLayout
+            Dim layout As DataLayout
 
             For Each layout In layouts
                 ' Layouts whose panel is the removed control are dropped by not being copied into
@@ -1204,8 +1204,8 @@ Namespace Designer.SchemaManagement
                     ' layouts only on the outer call. Recursive calls pass False because the
                     ' enclosing control's cells have already been handled.
                     If updateLayoutDef AndAlso Not IsNothing(layout.Row) Then
-                        Dim layoutRowObj As Generated.RowControl
-                        Dim cellObj As Generated.ColumnControl
+                        Dim layoutRowObj As RowControl
+                        Dim cellObj As ColumnControl
                         For Each layoutRowObj In layout.Row
                             For Each cellObj In layoutRowObj.Cell
                                 If cellObj.Value <> "" Then
@@ -1236,7 +1236,7 @@ Namespace Designer.SchemaManagement
             ' twice.
             componentAttributeGroupList = compDef.GetCompositors("")
             If compDef.IsCompositorExisting(compName) Then
-                compDef.RemoveCompositor(compName)
+                compDef.RemoveCompositor(compName, False)
                 For Each comp As ComponentAttributeGroup In componentAttributeGroupList
                     If comp.Type = "Table" OrElse comp.Type = "Record" Then
                         ' Table and Record controls whose queries point at the removed control
@@ -1258,7 +1258,7 @@ Namespace Designer.SchemaManagement
                     If comp.Type = "Table" OrElse comp.Type = "Record" Then
                         RemoveCompositorAndLayoutDefinition(comp.Name, compDef, layouts, False)
                     ElseIf compDef.IsCompositorExisting(comp.Name) Then
-                        compDef.RemoveCompositor(comp.Name)
+                        compDef.RemoveCompositor(comp.Name, False)
                     End If
                 End If
             Next
@@ -1760,7 +1760,7 @@ Namespace Designer.SchemaManagement
                         fieldstring = compositor.GetAttribute("Fields")
                         fieldPresent = True
                     ElseIf compositor.IsPropertyExists("Fields") Then
-                        fieldstring = compositor.GetPropertyString("Fields")
+                        fieldstring = compositor.GetPropertyString("Fields", False)
                         fieldPresent = True
                     End If
                     If fieldPresent AndAlso Not fieldstring Is Nothing AndAlso fieldstring.Trim() <> "" Then
@@ -1829,7 +1829,7 @@ Namespace Designer.SchemaManagement
                 arrList.Add(New NameValuePair("Table", tableMgr.TableName))
                 Dim componentAttributeGroupList As IList = CompDef.SelectCompositors(arrList)
                 For Each compositor In componentAttributeGroupList
-                    If compositor.HasQueryDefinition() AndAlso QueryDefinitionContainsTable(compositor.QueryDefinition, tableMgr) Then
+                    If compositor.HasQueryDefinition() AndAlso QueryDefinitionContainsTable(compositor.GetQueryDefinition(), tableMgr) Then
                         Dim columnName As String = colChange.ColumnName
                         If colChange.ColumnMigrationAction = ColumnSchemaChanges.MigrationAction.Rename Then
                             columnName = colChange.DisplayName.CurrentValue
@@ -1837,7 +1837,7 @@ Namespace Designer.SchemaManagement
                         ' Migrate clears the whole query definition for an AdvancedQuery change. A
                         ' renamed column therefore removes the advanced filter instead of patching
                         ' it.
-                        If QueryDefinitionContainsColumn(compositor.QueryDefinition, tableMgr, columnName) AndAlso ShouldDeleteQueryDefinition(colChange) Then
+                        If QueryDefinitionContainsColumn(compositor.GetQueryDefinition(), tableMgr, columnName) AndAlso ShouldDeleteQueryDefinition(colChange) Then
                             Dim cdfChange As CDFChange
                             cdfChange = New CDFChange(CDFChange.ChangeAction.Delete, compositor.GetAttribute("Name"), "QueryDefinition", "", CDFChange.ChangeType.AdvancedQuery)
                             CDFChangesCache.Add(cdfChange)
