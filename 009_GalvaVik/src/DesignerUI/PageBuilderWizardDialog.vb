@@ -1345,7 +1345,7 @@ nextcol:
 		End Sub
 
 		Private Sub LogLinkErrors(ByVal message As Designer.SchemaManagement.StatusMessage)
-			If message.Type = StatusMessage.MessageType.InternalError Then
+			If message.Type = Designer.SchemaManagement.StatusMessage.MessageType.InternalError Then
 				LinkErrors.Add(message.Message)
 			End If
 		End Sub

@@ -5,6 +5,10 @@ Partial Friend Class PageButtonsTreeObject
     Inherits DragNDropObject
 
     Private _ButtonPrototypeobjectType As String = "PageButton"
+    Private _cag As Cdf.ComponentAttributeGroup
+    Private _name As String
+    Private _canDrop As Boolean
+    Private _objType As String
 
     ''' <summary>
     ''' cag must not be Nothing; the tag prototype and Clone read it.
@@ -112,6 +116,7 @@ Partial Friend Class LayoutComponent
     Implements System.ComponentModel.IComponent
 
     Private m_curISBNSite As System.ComponentModel.ISite
+    Private title As String
     Friend Event Disposed As System.EventHandler Implements System.ComponentModel.IComponent.Disposed
 
     Friend Sub New(ByVal Name As String)

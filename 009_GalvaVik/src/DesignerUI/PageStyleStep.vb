@@ -144,7 +144,7 @@ Friend Class PageStyleStep
                 Dim found As Boolean = False
                 Dim themeName As String
                 'check if theme is available
-                For Each themeName In SharedUtils.GetAvailableThemeNames(False, SharedUtils.themeFamilyStyle.All, False, Nothing)
+                For Each themeName In SharedUtils.GetAvailableThemeNames(False, SharedUtils.themeFamilyStyle.All)
                     If theme = themeName Then
                         found = True
                         Exit For
@@ -458,11 +458,11 @@ Friend Class PageStyleStep
                     Dim appWiz As AppWizard = Wizard
                     appType = appWiz.AISettings.GetAppType()
                     Select Case appType
-                        Case SharedUtils.ApplicationProjectType.SharePointNative
+                        Case SharedUtils.ApplicationProjectType.WebApplicationForSharePoint
                             Select Case appWiz.AISettings.GetSPType()
-                                Case SharedUtils.SharePointType.Microsoft_Office_SharePoint_Server_2007
+                                Case SharedUtils.SharePointType.SP2007
                                     Me._currentlySelectedTheme = "Inherited"
-                                Case SharedUtils.SharePointType.Microsoft_SharePoint_Foundation_2010
+                                Case SharedUtils.SharePointType.SP2010
                                     Me._currentlySelectedTheme = "Inherited2010"
                             End Select
                         Case Else
@@ -541,7 +541,7 @@ Friend Class PageStyleStep
                         Me.lbModernStyles.SuspendLayout()
                         Me.lbModernStyles.Items.Clear()
 
-                        arThemes_modern = SharedUtils.GetAvailableThemes(theme, False, SharedUtils.themeFamilyStyle.ModernNonGrid)
+                        arThemes_modern = SharedUtils.GetAvailableThemes(theme, False, SharedUtils.themeFamilyStyle.Modern)
                         Dim themeModern As ThemeProperties
                         For Each themeModern In arThemes_modern
                             If Not SharedUtils.IsModernGrid(themeModern.ThemeName) Then
@@ -572,7 +572,7 @@ Friend Class PageStyleStep
                         Me.lbClassicStyles.SuspendLayout()
                         Me.lbClassicStyles.Items.Clear()
 
-                        Dim arThemes() As ThemeProperties = SharedUtils.GetAvailableThemes(theme, False, SharedUtils.themeFamilyStyle.ClassicNonGrid)
+                        Dim arThemes() As ThemeProperties = SharedUtils.GetAvailableThemes(theme, False, SharedUtils.themeFamilyStyle.Classic)
                         Dim themeClassic As ThemeProperties
                         For Each themeClassic In arThemes
                             ' Inherited themes are listed under display names. The selection
@@ -850,7 +850,7 @@ Friend Class PageStyleStep
         Dim badColumn As Boolean = True
 
         For Each column As String In columns
-            Dim styleFilePath As String = System.IO.Path.Combine(SharedUtils.GetApplicationCurrentStyleDirectory(column), "BaseStyles.css")
+            Dim styleFilePath As String = System.IO.Path.Combine(SharedUtils.GetApplicationCurrentStyleDirectory(column, False), "BaseStyles.css")
 
             If Not File.Exists(styleFilePath) Then
                 badColumn = False
@@ -951,7 +951,7 @@ Friend Class PageStyleStep
                     Throw New Exception(strErrorMessage)
                 End If
             Else
-                stlXSubDirs.Add(SharedUtils.GetApplicationCurrentStyleDirectory(oldTheme))
+                stlXSubDirs.Add(SharedUtils.GetApplicationCurrentStyleDirectory(oldTheme, False))
             End If
 
             'Here we need to make the call to the webconfig code
@@ -1260,7 +1260,7 @@ FINISH_PROCESS_THEME_CHANGE:
         appWiz = Wizard
 
         microsoftOfficeFlag = SharedUtils.IsSharePointTheme(appWiz.SelectedTheme)
-        ajaxType = appWiz.Step6.ApplicationTypeName = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.SharePointNative)
+        ajaxType = appWiz.Step6.ApplicationTypeName = SharedUtils.GetAppTypeString(SharedUtils.ApplicationProjectType.WebApplicationForSharePoint)
 
         bRestrict = False
         If ajaxType = False AndAlso microsoftOfficeFlag Then
@@ -1271,12 +1271,12 @@ FINISH_PROCESS_THEME_CHANGE:
                     bRestrict = True
                 Else
                     If SharedUtils.IsSharePoint2010Theme(appWiz.SelectedTheme) Then
-                        If appWiz.Step6.SharePointTypeName <> SharedUtils.GetSPTypeString(SharedUtils.SharePointType.Microsoft_SharePoint_Foundation_2010) Then
+                        If appWiz.Step6.SharePointTypeName <> SharedUtils.GetSPTypeString(SharedUtils.SharePointType.SP2010) Then
                             bRestrict = True
                         End If
                     Else
 
-                        If appWiz.Step6.SharePointTypeName = SharedUtils.GetSPTypeString(SharedUtils.SharePointType.Microsoft_SharePoint_Foundation_2010) Then
+                        If appWiz.Step6.SharePointTypeName = SharedUtils.GetSPTypeString(SharedUtils.SharePointType.SP2010) Then
                             bRestrict = True
                         End If
                     End If
@@ -1288,7 +1288,7 @@ FINISH_PROCESS_THEME_CHANGE:
 
             If ajaxType Then
                 Dim themeName As String = ""
-                If appWiz.Step6.SharePointTypeName = SharedUtils.GetSPTypeString(SharedUtils.SharePointType.Microsoft_SharePoint_Foundation_2010) Then
+                If appWiz.Step6.SharePointTypeName = SharedUtils.GetSPTypeString(SharedUtils.SharePointType.SP2010) Then
                     themeName = "Inherited2010"
                 Else
                     themeName = "Inherited"

@@ -48,8 +48,8 @@ Namespace DesignerUI
         ''' </summary>
         Private Sub ReportStatusCallBack(ByVal message As GalvaVik.Designer.SchemaManagement.StatusMessage)
             If Not message Is Nothing AndAlso _
-                (message.Type = StatusMessage.MessageType.InternalError _
-                OrElse message.Type = StatusMessage.MessageType.Warning) Then
+                (message.Type = GalvaVik.Designer.SchemaManagement.StatusMessage.MessageType.InternalError _
+                OrElse message.Type = GalvaVik.Designer.SchemaManagement.StatusMessage.MessageType.Warning) Then
                 errors.Add(message.Message)
             End If
 

@@ -849,8 +849,8 @@ Partial Friend Class ReportFormTab
                         End If
                     End If
                 Next
-                Designer.StatusMessage.Show(StatusMessage.MessageLevel.Information, _
-                    errorMessage, StatusMessage.MessagePriority.Normal, True)
+                Designer.StatusMessage.Show(Designer.StatusMessage.MessageLevel.Information, _
+                    errorMessage, Designer.StatusMessage.MessagePriority.Normal, True)
             End If
         End Try
     End Sub

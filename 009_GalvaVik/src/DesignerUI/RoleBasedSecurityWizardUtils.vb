@@ -567,7 +567,7 @@ Namespace DesignerUI
             ElseIf lcTargetDir = StringUtils.InvariantUCase(GetApplicationPath("Images", Nothing, "")) Then
                 errorText = "The Images folder is reserved for image files. Please select a different folder under the application folder " & appDir & "."
                 hasError = True
-            ElseIf lcTargetDir = StringUtils.InvariantUCase(System.IO.Path.Combine(GetApplicationCurrentStyleDirectory(AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", DeviceSizeEnum.Large)), "BaseStyles.css")) Then
+            ElseIf lcTargetDir = StringUtils.InvariantUCase(System.IO.Path.Combine(GetApplicationCurrentStyleDirectory(AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", DeviceSizeEnum.Large), False), "BaseStyles.css")) Then
                 errorText = "The Styles folder is reserved for style sheet files. Please select a different folder under the application folder " & appDir & "."
                 hasError = True
             ElseIf lcTargetDir = StringUtils.InvariantUCase(GetApplicationPath("StoredProcedures", Nothing, "")) Then

@@ -118,7 +118,7 @@ Partial Friend Class SPSecuritySettings
         _ignoreEvents = True
         'This call is required by the Windows Form Designer.
         InitializeComponent()
-        If IsFeatureEnabled(Features.SharePoint) = False AndAlso Not SecurityWizard.isInWizard Then
+        If LicenseFeatures.IsFeatureEnabled(Features.SharePoint) = False AndAlso Not SecurityWizard.isInWizard Then
             Me.mstvRoles.Enabled = False 'this is a short cut to prevent the user from 
             'populating the tree with roles and their "unchecking"
         End If
@@ -185,7 +185,7 @@ Partial Friend Class SPSecuritySettings
                 InitializeSitesGroups(ForceInitialize)
                 PopulateRolesTree(pageSize, searchString, ForceInitialize)
             End If
-            If IsFeatureEnabled(Features.SharePoint) = False AndAlso Not SecurityWizard.isInWizard Then
+            If LicenseFeatures.IsFeatureEnabled(Features.SharePoint) = False AndAlso Not SecurityWizard.isInWizard Then
                 Me.mstvRoles.Enabled = False 'this is a short cut to prevent the user from 
             End If
         End If
@@ -303,7 +303,7 @@ Partial Friend Class SPSecuritySettings
         anode.FirstNode.Expand()
         Me.mstvRoles.ResumeLayout()
         Me.mstvRoles.Refresh()
-        If IsFeatureEnabled(Features.SharePoint) = False AndAlso Not SecurityWizard.isInWizard Then
+        If LicenseFeatures.IsFeatureEnabled(Features.SharePoint) = False AndAlso Not SecurityWizard.isInWizard Then
             Me.mstvRoles.Enabled = False 'this is a short cut to prevent the user from 
         End If
     End Sub
@@ -418,7 +418,7 @@ Partial Friend Class SPSecuritySettings
                 cnode.EnsureVisible()
                 cnode.Checked = True
                 bnode.Checked = True
-                If IsFeatureEnabled(Features.SharePoint) = False AndAlso Not SecurityWizard.isInWizard Then
+                If LicenseFeatures.IsFeatureEnabled(Features.SharePoint) = False AndAlso Not SecurityWizard.isInWizard Then
                     Me.mstvRoles.Enabled = False 'this is a short cut to prevent the user from 
                 Else
                     Me.mstvRoles.Enabled = True
@@ -527,7 +527,7 @@ Partial Friend Class SPSecuritySettings
                 End If
             Next
             Me.mstvRoles.ExpandAll()
-            If IsFeatureEnabled(Features.SharePoint) = False AndAlso Not SecurityWizard.isInWizard Then
+            If LicenseFeatures.IsFeatureEnabled(Features.SharePoint) = False AndAlso Not SecurityWizard.isInWizard Then
                 Me.mstvRoles.Enabled = False 'this is a short cut to prevent the user from 
             Else
                 Me.mstvRoles.Enabled = True
@@ -602,7 +602,7 @@ Partial Friend Class SPSecuritySettings
                 cnode.EnsureVisible()
                 cnode.Checked = True
                 bnode.Checked = True
-                If IsFeatureEnabled(Features.SharePoint) = False AndAlso Not SecurityWizard.isInWizard Then
+                If LicenseFeatures.IsFeatureEnabled(Features.SharePoint) = False AndAlso Not SecurityWizard.isInWizard Then
                     Me.mstvRoles.Enabled = False 'this is a short cut to prevent the user from 
                 Else
                     Me.mstvRoles.Enabled = True
@@ -696,7 +696,7 @@ Partial Friend Class SPSecuritySettings
                     End If
                 End If
             Next
-            If IsFeatureEnabled(Features.SharePoint) = False AndAlso Not SecurityWizard.isInWizard Then
+            If LicenseFeatures.IsFeatureEnabled(Features.SharePoint) = False AndAlso Not SecurityWizard.isInWizard Then
                 Me.mstvRoles.Enabled = False 'this is a short cut to prevent the user from 
             Else
                 Me.mstvRoles.Enabled = True

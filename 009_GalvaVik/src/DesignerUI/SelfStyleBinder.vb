@@ -27,7 +27,7 @@ Namespace DesignerUI
 
             ' Add any initialization after the InitializeComponent() call.
 
-            If AppInfoSettings.Current.GetAppType() <> SharedUtils.ApplicationProjectType.WebApplication Then
+            If AppInfoSettings.Current.GetAppType() <> SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                 Me.lblMasterTopPath.Enabled = False
                 Me.lblMasterTop.Enabled = False
                 Me.btnBrowseTop.Enabled = False
@@ -78,7 +78,7 @@ Namespace DesignerUI
 
                 ' The top-level master applies only to web application projects. Otherwise its
                 ' label stays empty.
-                If AppInfoSettings.Current.GetAppType() <> SharedUtils.ApplicationProjectType.WebApplication Then
+                If AppInfoSettings.Current.GetAppType() <> SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                     Me.lblMasterTopPath.Enabled = False
                     Me.lblMasterTop.Enabled = False
                     Me.btnBrowseTop.Enabled = False

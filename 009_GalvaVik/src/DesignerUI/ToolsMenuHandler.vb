@@ -140,11 +140,11 @@ Friend Class ToolsMenuHandler
         ' Conversion only runs from WS to WAP and from WS or WAP to WAPSP; every other combination
         ' only shows a message.
         Select Case AppInfoSettings.Current.GetAppType
-            Case SharedUtils.ApplicationProjectType.WS
+            Case SharedUtils.ApplicationProjectType.WebSite
                 MessageBox.Show("Not available.")
-            Case SharedUtils.ApplicationProjectType.WAP
+            Case SharedUtils.ApplicationProjectType.WebApplicationForDotNet
                 MessageBox.Show("Not yet implemented.")
-            Case SharedUtils.ApplicationProjectType.WAPSP
+            Case SharedUtils.ApplicationProjectType.WebApplicationForSharePoint
                 MessageBox.Show("Not available.")
             Case Else
                 MessageBox.Show("Not available.")
@@ -153,7 +153,7 @@ Friend Class ToolsMenuHandler
 
     Friend Shared Sub ConvertToWAP()
         Select Case AppInfoSettings.Current.GetAppType
-            Case SharedUtils.ApplicationProjectType.WS
+            Case SharedUtils.ApplicationProjectType.WebSite
                 Try
                     ConvertApplications.ConvertWStoWAP()
                 Catch ex As Exception
@@ -166,9 +166,9 @@ Friend Class ToolsMenuHandler
                     End If
 
                 End Try
-            Case SharedUtils.ApplicationProjectType.WAP
+            Case SharedUtils.ApplicationProjectType.WebApplicationForDotNet
                 MessageBox.Show("Not available.")
-            Case SharedUtils.ApplicationProjectType.WAPSP
+            Case SharedUtils.ApplicationProjectType.WebApplicationForSharePoint
                 MessageBox.Show("Not yet implemented.")
             Case Else
                 MessageBox.Show("Not available.")
@@ -177,7 +177,7 @@ Friend Class ToolsMenuHandler
 
     Friend Shared Sub ConvertToWAPSP()
         Select Case AppInfoSettings.Current.GetAppType
-            Case SharedUtils.ApplicationProjectType.WS
+            Case SharedUtils.ApplicationProjectType.WebSite
                 Try
                     ConvertApplications.ConvertWSToWAPSP()
                 Catch ex As Exception
@@ -188,10 +188,10 @@ Friend Class ToolsMenuHandler
                     End If
 
                 End Try
-            Case SharedUtils.ApplicationProjectType.WAP
+            Case SharedUtils.ApplicationProjectType.WebApplicationForDotNet
                 ' Not wrapped in Try, so exceptions from this conversion reach the caller.
                 ConvertApplications.ConvertWAPToWAPSP()
-            Case SharedUtils.ApplicationProjectType.WAPSP
+            Case SharedUtils.ApplicationProjectType.WebApplicationForSharePoint
                 MessageBox.Show("Not available.")
             Case Else
                 MessageBox.Show("Not available.")

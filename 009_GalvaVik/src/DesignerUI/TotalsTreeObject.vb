@@ -194,6 +194,12 @@ Namespace DesignerUI
 
 #Region "Private Variables"
         Private _databaseTable As Designer.DatabaseTable
+        Private _tableName As String
+        Private _fieldName As String
+        Private _totalType As String
+        Private _uniqueName As String
+        Private _name As String
+        Private _canDrop As Boolean
 #End Region
     End Class
 End Namespace
