@@ -1,5 +1,6 @@
 Namespace DesignerUI
 Partial Class PageBuilderLayoutWizard
+    Inherits System.Windows.Forms.DataGridView
 
   Private Sub InitializeComponent()
     Me.SuspendLayout()

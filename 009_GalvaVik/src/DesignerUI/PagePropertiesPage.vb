@@ -533,7 +533,7 @@ Namespace DesignerUI
                 msg &= "This file has been modified outside of GalvaVik Designer."
                 msg &= vbCr + vbLf
                 msg &= "Do you want to reload it?"
-                If (MessageBox.Show(Instance, msg, "GalvaVik Designer", MessageBoxButtons.YesNo) = DialogResult.Yes) Then
+                If (MessageBox.Show(Instance, msg, "GalvaVik Designer", MessageBoxButtons.YesNo) = System.Windows.Forms.DialogResult.Yes) Then
                     Return True
                 End If
                 Return False

@@ -115,7 +115,7 @@ Namespace DesignerUI
 
                                 Dim redirectURL As String = ""
 
-                                If ca.PassthroughList IsNot Nothing AndAlso ca.PassthroughList.ContainsKey("RedirectURL") Then
+                                If ca.PassthroughList IsNot Nothing AndAlso ca.PassthroughList.Contains("RedirectURL") Then
                                     redirectURL = ca.GetPropertyString("RedirectUrl", True, "")
                                 End If
 

@@ -21,7 +21,7 @@ Namespace DesignerUI
         ''' The Configure button currently added to Controls. It is removed at the start of the next
         ''' refresh.
         ''' </summary>
-        Private _ConfigureBtnToAdd As Button
+        Private _ConfigureBtnToAdd As System.Windows.Forms.Button
 
 
         Public Sub New()
@@ -289,7 +289,7 @@ Namespace DesignerUI
                             ' Could not instantiate an Object: just show the attributes.
 
                             ' Show Configure Button for these Tags
-                            Dim btn As Button = ConfigureButtonToAdd(tag)
+                            Dim btn As System.Windows.Forms.Button = ConfigureButtonToAdd(tag)
                             If btn Is Nothing Then
                                 Me.propertyGridEx1.Visible = True
                                 obj = New MiscControl()
@@ -342,18 +342,18 @@ Namespace DesignerUI
             End Try
         End Sub
 
-        Private Function ConfigureButtonToAdd(ByVal tag As Parser.Tag) As Button
+        Private Function ConfigureButtonToAdd(ByVal tag As Parser.Tag) As System.Windows.Forms.Button
             If _compDef Is Nothing Then Return Nothing
 
             Const ButtonText As String = "Configure..."
 
             Dim selectedNodeText As String = Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.CurrentPanelName
 
-            Dim configureBtn As New Button()
+            Dim configureBtn As New System.Windows.Forms.Button()
 
             ' Using btn property is specific. We do not want to pick up the default button properties for the 
             ' configure button.
-            configureBtn = New Button()
+            configureBtn = New System.Windows.Forms.Button()
             configureBtn.Location = New System.Drawing.Point(27, 46)
             configureBtn.Size = New System.Drawing.Size(75, 23)
             configureBtn.Text = ButtonText
@@ -407,7 +407,7 @@ Namespace DesignerUI
         '-----------------------------------------------------------------------------
         Private Sub ShowSmallControlTypeDialog(ByVal sender As Object, ByVal e As System.EventArgs)
             Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.ShowPagePropertyDialog( _
-                CType(sender, Button).Tag.ToString, BindingWizard.StartingTab.ControlType, False, _
+                CType(sender, System.Windows.Forms.Button).Tag.ToString, BindingWizard.StartingTab.ControlType, False, _
                 BindingWizard.BindingMode.SuperBasic, 300)
         End Sub
 
@@ -415,14 +415,14 @@ Namespace DesignerUI
         Private Sub ShowSmallDisplayDialog(ByVal sender As Object, ByVal e As System.EventArgs)
             ' Makes the same call as ShowDisplayDialog and opens on the Styles tab.
             Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.ShowPagePropertyDialog( _
-                CType(sender, Button).Tag.ToString, BindingWizard.StartingTab.Styles, False, _
+                CType(sender, System.Windows.Forms.Button).Tag.ToString, BindingWizard.StartingTab.Styles, False, _
                 BindingWizard.BindingMode.SuperBasic, 300)
         End Sub
 
         '-----------------------------------------------------------------------------
         Private Sub ShowDisplayDialog(ByVal sender As Object, ByVal e As System.EventArgs)
             Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.ShowPagePropertyDialog( _
-                CType(sender, Button).Tag.ToString, BindingWizard.StartingTab.Styles, False, _
+                CType(sender, System.Windows.Forms.Button).Tag.ToString, BindingWizard.StartingTab.Styles, False, _
                 BindingWizard.BindingMode.SuperBasic, 300)
         End Sub
 
@@ -430,14 +430,14 @@ Namespace DesignerUI
         Private Sub ShowBindingDialog(ByVal sender As Object, ByVal e As System.EventArgs)
             ' Opens on the Bindings tab, passing 650 instead of the 300 used by the small dialogs.
             Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.ShowPagePropertyDialog( _
-                CType(sender, Button).Tag.ToString, BindingWizard.StartingTab.Bindings, False, _
+                CType(sender, System.Windows.Forms.Button).Tag.ToString, BindingWizard.StartingTab.Bindings, False, _
                 BindingWizard.BindingMode.SuperBasic, 650)
         End Sub
 
         '-----------------------------------------------------------------------------
         Private Sub ShowPropertiesDialog(ByVal sender As Object, ByVal e As System.EventArgs)
             Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.ShowPagePropertyDialog( _
-                CType(sender, Button).Tag.ToString, BindingWizard.StartingTab.Properties, False, _
+                CType(sender, System.Windows.Forms.Button).Tag.ToString, BindingWizard.StartingTab.Properties, False, _
                 BindingWizard.BindingMode.SuperBasic, 650)
         End Sub
 

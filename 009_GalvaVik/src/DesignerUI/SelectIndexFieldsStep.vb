@@ -212,7 +212,7 @@ Partial Public Class SelectIndexFieldsStep
         Dim boolShowAtEnd As Boolean
 
         Dim currentDeviceSize As Designer.Cdf.Constants.DeviceSizeEnum = GalvaVik.DesignerUI.Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DeviceSize()
-        Dim wizardCursor As Cursor = Cursor
+        Dim wizardCursor As System.Windows.Forms.Cursor = Cursor
 
         Me.Cursor = Cursors.WaitCursor
         SetBarThickness(Height, Width)
@@ -643,7 +643,7 @@ Partial Public Class SelectIndexFieldsStep
         '' populate tables list
 
         If _CurrentWizard.Payload IsNot Nothing AndAlso _CurrentWizard.Payload.TargetTable IsNot Nothing Then
-            Dim currentCursor As Cursor = Cursor
+            Dim currentCursor As System.Windows.Forms.Cursor = Cursor
             _CurrentWizard.Cursor = Cursors.WaitCursor
             Dim tablesWithJoins As Hashtable = JoinsSelectionStep.GetTablesWithJoins(_CurrentWizard.Payload.TargetTable.TableName, "", 6, True) ''only for one to many
             _CurrentWizard.Cursor = currentCursor

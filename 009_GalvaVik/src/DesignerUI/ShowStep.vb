@@ -95,7 +95,7 @@ Namespace DesignerUI
                     qw = CType(CurrentWizard, QueryWizard)
                     PageBuilderWizardDialog.Instance.TopRecords = Nothing
 
-                    If qw.CurrentControlCBF.PassthroughList.IndexOfKey("Top") >= 0 Then
+                    If qw.CurrentControlCBF.PassthroughList.Contains("Top") Then
                         filtering = CType(qw.CurrentControlCBF.PassthroughList.Item("Top"), PassthroughValue)
                     End If
 

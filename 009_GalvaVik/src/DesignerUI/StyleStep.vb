@@ -317,9 +317,9 @@ Partial Friend Class StyleStep
 #Region "Button Related Events from the Options Pane"
 
     Private Function ValueChanged(ByVal e As PropertyValueChangedEventArgs) As Object
-        ' True only for a change from BoolEnum.Second to BoolEnum.First. Every other transition
+        ' True only for a change from BoolEnum.No to BoolEnum.Yes. Every other transition
         ' gives False.
-        If e.OldValue = BoolEnum.Second AndAlso e.ChangedItem.Value = BoolEnum.First Then
+        If e.OldValue = BoolEnum.No AndAlso e.ChangedItem.Value = BoolEnum.Yes Then
             Return True
         End If
         Return False

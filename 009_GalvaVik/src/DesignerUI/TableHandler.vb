@@ -266,13 +266,11 @@ Namespace DesignerUI
                     dbconnection = dbconnections.Item(connectionName)
 
                     Select Case dbconnection.TypeOfServer
-                        Case DatabaseConnection.ServerType.SqlServer, DatabaseConnection.ServerType.MySql
+                        Case DatabaseConnection.ServerType.MS_SQL_SERVER, DatabaseConnection.ServerType.MySql
                             servername = dbconnection.DatabaseName + " on " + dbconnection.DatabaseServer
-                        Case DatabaseConnection.ServerType.DB2400, DatabaseConnection.ServerType.MSAccess
+                        Case DatabaseConnection.ServerType.MS_ACCESS
                             servername = dbconnection.DatabaseServer
                         Case DatabaseConnection.ServerType.Oracle
-                            servername = dbconnection.DatabaseName + " on " + dbconnection.DatabaseServer
-                        Case DatabaseConnection.ServerType.DB2LUW
                             servername = dbconnection.DatabaseName + " on " + dbconnection.DatabaseServer
                     End Select
 
@@ -826,7 +824,7 @@ Namespace DesignerUI
                             Dim tableNames As ArrayList = scMgr.GetTableSchemaManagersTableNames(MigrationAction.ReLink)
                             If tableNames.Count > 0 Then
                                 Dim message As String = "Changes should be accepted for the following dependent tables before rebuilding the application: "
-                                For Each name In tableNames
+                                For Each name As String In tableNames
                                     message = message & name & " "
                                 Next
                                 Designer.StatusMessage.Show(Designer.StatusMessage.MessageLevel.Warning, message, Designer.StatusMessage.MessagePriority.Normal, False)

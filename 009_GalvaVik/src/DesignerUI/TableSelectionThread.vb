@@ -194,7 +194,7 @@ Namespace DesignerUI
                         For Each tableDef As Designer.SchemaManagement.XmlTableDefinition In updatedTableDefs
                             ' Definitions on the "<New Connection>" placeholder are not saved.
                             If (tableDef.ConnectionName <> "<New Connection>") Then
-                                tableDef.SaveXML()
+                                tableDef.SaveXML(tableDef.FilePath)
                             End If
 
                         Next
@@ -232,7 +232,7 @@ Namespace DesignerUI
                             ' Only tables from the original scan map then take part in the in-use
                             ' marking and in ProcessPages below.
                             For Each tdef As Designer.SchemaManagement.XmlTableDefinition In _scannedTableDefList
-                                tdef.SaveXML()
+                                tdef.SaveXML(tdef.FilePath)
                                 scannedTableDefs.Remove(tdef)
                             Next
 

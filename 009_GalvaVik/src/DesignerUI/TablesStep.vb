@@ -1087,13 +1087,13 @@ Namespace DesignerUI
 
                     If Not tDef Is Nothing AndAlso Not originalTableDef Is Nothing Then
                         tDef.CanCreateRecords(GalvaVik.Designer.XmlDefinition.DataSources.Database) = _
-                            originalTableDef.CanCreateRecords(GalvaVik.Designer.XmlDefinition.DataSources.Database)
+                            originalTableDef.CanCreateRecords
                         tDef.CanDeleteRecords(GalvaVik.Designer.XmlDefinition.DataSources.Database) = _
-                            originalTableDef.CanDeleteRecords(GalvaVik.Designer.XmlDefinition.DataSources.Database)
+                            originalTableDef.CanDeleteRecords
                         tDef.CanEditRecords(GalvaVik.Designer.XmlDefinition.DataSources.Database) = _
-                            originalTableDef.CanEditRecords(GalvaVik.Designer.XmlDefinition.DataSources.Database)
+                            originalTableDef.CanEditRecords
                         tDef.CanViewRecords(GalvaVik.Designer.XmlDefinition.DataSources.Database) = _
-                            originalTableDef.CanViewRecords(GalvaVik.Designer.XmlDefinition.DataSources.Database)
+                            originalTableDef.CanViewRecords
                     End If
 
                     CurrentWizardDialog.TableDefinition = tDef
