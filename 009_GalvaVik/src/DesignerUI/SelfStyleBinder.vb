@@ -1,6 +1,7 @@
 Imports GalvaVik.Designer
 Imports GalvaVik.Designer.Cdf.Generated
 Imports GalvaVik.Designer.Cdf
+Imports ComponentDefinition = GalvaVik.Designer.Cdf.ComponentDefinition
 Imports BaseClasses.Utils
 Imports ListItem = System.Web.UI.WebControls.ListItem
 

@@ -1,4 +1,5 @@
 Imports GalvaVik.Designer
+Imports GalvaVik.Designer.ApplicationFunctions
 Imports Microsoft.Win32
 Imports System.Runtime.InteropServices
 Imports System.Diagnostics

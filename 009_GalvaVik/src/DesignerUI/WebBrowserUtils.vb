@@ -1,4 +1,5 @@
 Imports System.IO
+Imports GalvaVik.Designer.ApplicationFunctions
 Imports GalvaVik.Designer
 Imports Microsoft.Win32
 Imports System.Diagnostics

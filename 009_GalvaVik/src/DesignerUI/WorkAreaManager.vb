@@ -395,7 +395,7 @@ Namespace DesignerUI
 					ShowHtmlContent(Designer.SharedUtils.GetDesignerPath("DesignerUI", "Html") & "\ApplicationDocumentation.html")
 					Dim appDoc As String = Designer.SharedUtils.GetApplicationDirectory() & "\doc\index.html"
 					If System.IO.File.Exists(appDoc) Then
-						Call BaseClasses.Utils.WebBrowserUtils.Browse(appDoc)
+						Call WebBrowserUtils.Browse(appDoc)
 					Else
 						MessageBox.Show("Documentation for your application has not yet been generated.  Select Build, Generate Documentation to create documentation for your application.", _
 							"Documentation Not Yet Generated", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -627,7 +627,7 @@ Namespace DesignerUI
 			mainFrm.objWebBrowserControl.pnlHeader.Enabled = False
 			mainFrm.objWebBrowserControl.pnlHeader.Visible = False
 			mainFrm.objWebBrowserControl.SetContextMenu(WebBrowserControl.ContextMenuType.None)
-			Call MainForm.DoNavigate(mainFrm.objWebBrowserControl, url)
+			Call mainFrm.objWebBrowserControl.Navigate(url)
 		End Sub
 
 		Friend Shared Sub InitializeHtmlContent()
