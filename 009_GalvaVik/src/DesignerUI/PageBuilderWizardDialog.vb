@@ -1302,7 +1302,7 @@ nextcol:
 
 			Dim _allTables As Designer.SchemaManagement.XmlTableDefinition
 			For Each _allTables In allTables
-				XmlTableDefinition.SetInUse(_allTables, Nothing)
+				XmlTableDefinition.SetInUse(_allTables, Nothing, "", False)
 			Next _allTables
 		End Sub
 

@@ -130,7 +130,7 @@ Partial Friend Class PropertiesBinder
             If Len(propertyName) > 0 AndAlso Len(propertyValue) > 0 Then
                 ' Both name and value must be non-empty, so a property with an empty value cannot
                 ' be stored from this table.
-                Dim comattr As Object = Bindings.CreateOrUpdateCompositorPassthroughAttribute(nID, propertyName, propertyValue, propertyType)
+                Bindings.CreateOrUpdateCompositorPassthroughAttribute(nID, propertyName, propertyValue, propertyType)
             End If
         Next
 

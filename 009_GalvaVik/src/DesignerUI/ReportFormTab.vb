@@ -1111,7 +1111,7 @@ EndOfCheckForRTRDragNDrop:
                         End If
 
                         Dim selectedNode As TreeNode = MainForm.Instance.CurrentDesignAndPreviewPage.pageObjectTree.SelectedNode
-                        DesignAndPreviewPage.InsertNewNodeToTree(selectedNode, BEditor.CurrentDataLayout, CType(currentPageLayoutDef.Layout, Designer.DataLayout), MainForm.Instance.CurrentDesignAndPreviewPage.Name)
+                        DesignAndPreviewPage.InsertNewNodeToTree(selectedNode, BEditor.CurrentDataLayout, currentPageLayoutDef.Layout, MainForm.Instance.CurrentDesignAndPreviewPage.Name)
                         Dim compositors() As ComponentAttributeGroup = currentCBFComponents.GetCompositors("")
                         For Each compositor As ComponentAttributeGroup In compositors
                             ' A compositor that already exists under the same name is kept as it

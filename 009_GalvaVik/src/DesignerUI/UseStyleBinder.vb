@@ -313,7 +313,7 @@ Namespace DesignerUI
             Dim newCompositorCdf As New ComponentAttributeGroup(Nothing)
             'Get current compositor cdf
             If Not ComponentDef.IsCompositorExisting(compName) Then Return
-            Dim currentCompositorCdf As ComponentDefinition = ComponentDef.GetCompositor(compName, False)
+            Dim currentCompositorCdf As ComponentAttributeGroup = ComponentDef.GetCompositor(compName, False)
             Dim currentCompAttributes As IDictionary = currentCompositorCdf.GetAttributes()
 
             'Create a new cdf with current attributes with a new type
