@@ -383,7 +383,7 @@ Partial Friend Class PageBuilderQueryPanel
                 If ((checkQuery = False) OrElse fk.Name = curr_fk_name) Then
                     ' InternalName is parsed as an index into the child table's columns. A
                     ' non-numeric value throws FormatException.
-                    childColumn = fk.ChildTable.GetColumns.Item(Integer.Parse(fkcol.InternalName))
+                    childColumn = fk.ChildTable.GetColumns()(Integer.Parse(fkcol.InternalName))
                     Return True
                 End If
             Next
@@ -443,7 +443,7 @@ Partial Friend Class PageBuilderQueryPanel
                     ' childColumn is set only when a column matches by name. Otherwise fieldname
                     ' is returned and childColumn is left unchanged.
                     If fkcol.Name = fieldname Then
-                        childColumn = fk.ChildTable.GetColumns.Item(Integer.Parse(fkcol.InternalName))
+                        childColumn = fk.ChildTable.GetColumns()(Integer.Parse(fkcol.InternalName))
                         Return fkcol.DisplayAs
                     End If
                 Next
