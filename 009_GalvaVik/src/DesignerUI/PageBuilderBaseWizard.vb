@@ -632,7 +632,7 @@ Namespace DesignerUI
 
                 'panel style determines if the panel is grid or not, if panel is grid type we cannot use it as it is reserved for 
                 'showing one table not as a related table
-                Dim panelStyle As PanelControl = GetPanelProtoTypeForStyle(panel.GetAttribute("PanelStyle", Nothing))
+                Dim panelStyle As PanelControl = PageUtils.GetPanelProtoTypeForStyle(panel.GetAttribute("PanelStyle", Nothing))
 
                 ' This assumes every panel's PanelStyle resolves to a prototype.
                 Dim pt As String = panelStyle.PanelType
