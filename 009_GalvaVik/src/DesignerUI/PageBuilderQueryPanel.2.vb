@@ -314,7 +314,7 @@ Partial Friend Class PageBuilderQueryPanel
     Private Function FKClauseExists(ByVal childColumnTableAlias As String, ByVal childColumnName As String, ByVal parentColumnTableAlias As String, ByVal parentColumnName As String) As Boolean
         FKClauseExists = False
 
-        Dim whereClauseTable As IDictionary = PageBuilderWizardDialog.Instance.QueryDef.whereClauses()
+        Dim whereClauseTable As IDictionary = PageBuilderWizardDialog.Instance.QueryDef.whereClauses
         Dim fkData As Hashtable
         For Each de As DictionaryEntry In whereClauseTable
             If de.Value IsNot Nothing Then
