@@ -953,7 +953,7 @@ Namespace DesignerUI
 
 					Dim newNode As TreeNode = Nothing
 					Select Case layerName
-						Case Layers.PresentationLayer
+						Case Presentation_Layer
 							newNode = New TelescopeTreeNode( _
 							   layerName & FolderPostfix, _
 							   NodeTypes.PresentationLayer, _
@@ -961,7 +961,7 @@ Namespace DesignerUI
 							   Nothing)
 							newNode.ImageIndex = Screen_Image_Index
 							newNode.SelectedImageIndex = Screen_Image_Index
-						Case Layers.BusinessLayer
+						Case Business_Layer
 							newNode = New TelescopeTreeNode( _
 							   layerName & FolderPostfix, _
 							   NodeTypes.BusinessLayer, _
@@ -969,7 +969,7 @@ Namespace DesignerUI
 							   Nothing)
 							newNode.ImageIndex = Code_Image_Index
 							newNode.SelectedImageIndex = Code_Image_Index
-						Case Layers.DataAccessLayer
+						Case DataAccess_Layer
 							newNode = New TelescopeTreeNode( _
 							   layerName & FolderPostfix, _
 							   NodeTypes.DataAccessLayer, _
@@ -977,7 +977,7 @@ Namespace DesignerUI
 							   Nothing)
 							newNode.ImageIndex = DataAccess_Image_Index
 							newNode.SelectedImageIndex = DataAccess_Image_Index
-						Case Layers.StoredProcedures
+						Case StoredProcedure_Layer
 							newNode = New TelescopeTreeNode( _
 							   layerName & FolderPostfix, _
 							   NodeTypes.StoredProceduresLayer, _
