@@ -97,7 +97,7 @@ Namespace DesignerUI
                     ' The display text is also the connection node's text: Oracle and PostgreSQL
                     ' show the server only, while the other listed types show "database on
                     ' server". Unlisted server types keep an empty text.
-                    If connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SqlServer Or connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.Access Then
+                    If connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER Or connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS Then
                         dbConnection = connection.DatabaseName & " on " & connection.DatabaseServer
                     ElseIf connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.Oracle Or connection.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.PostgreSQL Then
                         dbConnection = connection.DatabaseServer

@@ -239,13 +239,13 @@ Partial Friend Class DatabaseServerSelection
             ' The saved database type is applied only to an empty list. Checking a button fires
             ' its handler, which removes nothing while no entry exists.
             If lstConnectedServers.Items.Count = 0 Then
-                If DesignerSettings.Current.DatabaseType = DesignerSettings.WhichDatabaseTypeValue.MicrosoftAccess Then
+                If DesignerSettings.Current.DatabaseType = DesignerSettings.WhichDatabaseTypeValue.MSAccess Then
                     rbtnMicrosoftAccess.Checked = True
-                ElseIf DesignerSettings.Current.DatabaseType = DesignerSettings.WhichDatabaseTypeValue.SQLServer Then
+                ElseIf DesignerSettings.Current.DatabaseType = DesignerSettings.WhichDatabaseTypeValue.MSSQLServer Then
                     rbtnSqlServer.Checked = True
-                ElseIf DesignerSettings.Current.DatabaseType = DesignerSettings.WhichDatabaseTypeValue.SQLAzure Then
+                ElseIf DesignerSettings.Current.DatabaseType = DesignerSettings.WhichDatabaseTypeValue.MSSQLAzure Then
                     rbtnSqlAzure.Checked = True
-                ElseIf DesignerSettings.Current.DatabaseType = DesignerSettings.WhichDatabaseTypeValue.SQLServerCE Then
+                ElseIf DesignerSettings.Current.DatabaseType = DesignerSettings.WhichDatabaseTypeValue.MSSQLServerCE Then
                     rbtnSqlServerCE.Checked = True
                 ElseIf DesignerSettings.Current.DatabaseType = DesignerSettings.WhichDatabaseTypeValue.Oracle Then
                     rbtnOracle.Checked = True
@@ -287,7 +287,7 @@ Partial Friend Class DatabaseServerSelection
             Me.Size = pnlConnectionInformation.Size
 
             ' Add a new connection potentially using the defaults using SQL Server
-            AddNewServer(BaseClasses.Configuration.DatabaseConnection.ServerType.SQLServer)
+            AddNewServer(BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER)
         Finally
             ResumeChangeNotification()
         End Try
@@ -394,15 +394,15 @@ Partial Friend Class DatabaseServerSelection
                 ' Server CE get no credential values here in either case.
                 If IsNothing(dbConnDefault) Then
                     Select Case serverType
-                        Case Configuration.DatabaseConnection.ServerType.SQLServer
+                        Case Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER
                             dbConn.IntegratedSecurity = True
                             dbConn.UserName = ""
                             dbConn.Password = ""
-                        Case Configuration.DatabaseConnection.ServerType.SQLAzure
+                        Case Configuration.DatabaseConnection.ServerType.MS_SQL_AZURE
                             dbConn.IntegratedSecurity = False
                             dbConn.UserName = ""
                             dbConn.Password = ""
-                        Case Configuration.DatabaseConnection.ServerType.MicrosoftAccess
+                        Case Configuration.DatabaseConnection.ServerType.MS_ACCESS
                         Case Configuration.DatabaseConnection.ServerType.Oracle
                             dbConn.UserName = ""
                             dbConn.Password = ""
@@ -412,15 +412,15 @@ Partial Friend Class DatabaseServerSelection
                     End Select
                 Else
                     Select Case serverType
-                        Case Configuration.DatabaseConnection.ServerType.SQLServer
+                        Case Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER
                             dbConn.IntegratedSecurity = dbConnDefault.IntegratedSecurity
                             dbConn.UserName = dbConnDefault.UserName
                             dbConn.Password = dbConnDefault.Password
-                        Case Configuration.DatabaseConnection.ServerType.SQLAzure
+                        Case Configuration.DatabaseConnection.ServerType.MS_SQL_AZURE
                             dbConn.IntegratedSecurity = False
                             dbConn.UserName = dbConnDefault.UserName
                             dbConn.Password = dbConnDefault.Password
-                        Case Configuration.DatabaseConnection.ServerType.MicrosoftAccess
+                        Case Configuration.DatabaseConnection.ServerType.MS_ACCESS
                         Case Configuration.DatabaseConnection.ServerType.Oracle
                             dbConn.UserName = dbConnDefault.UserName
                             dbConn.Password = dbConnDefault.Password
@@ -441,25 +441,25 @@ Partial Friend Class DatabaseServerSelection
 
                 ' set the visibility of the type based on the type of server being used, and give focus
                 Select Case serverType
-                    Case Configuration.DatabaseConnection.ServerType.SQLServer
+                    Case Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER
                         If Not IsNothing(_connectionInfoSqlServer) Then
                             _connectionInfoSqlServer.Visible = True
                             _connectionInfoSqlServer.BringToFront()
                             _connectionInfoSqlServer.cbxServerList.Focus()
                         End If
-                    Case Configuration.DatabaseConnection.ServerType.SQLAzure
+                    Case Configuration.DatabaseConnection.ServerType.MS_SQL_AZURE
                         If Not IsNothing(_connectionInfoSqlAzure) Then
                             _connectionInfoSqlAzure.Visible = True
                             _connectionInfoSqlAzure.BringToFront()
                             _connectionInfoSqlAzure.tbxServer.Focus()
                         End If
-                    Case Configuration.DatabaseConnection.ServerType.SQLServerCE
+                    Case Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER_CE
                         If Not IsNothing(_connectionInfoSqlServerCE) Then
                             _connectionInfoSqlServerCE.Visible = True
                             _connectionInfoSqlServerCE.BringToFront()
                             _connectionInfoSqlServerCE.cbxDbFileList.Focus()
                         End If
-                    Case Configuration.DatabaseConnection.ServerType.MicrosoftAccess
+                    Case Configuration.DatabaseConnection.ServerType.MS_ACCESS
                         If Not IsNothing(_connectionInfoAccess) Then
                             _connectionInfoAccess.Visible = True
                             _connectionInfoAccess.BringToFront()
@@ -526,7 +526,7 @@ Partial Friend Class DatabaseServerSelection
         If IsNothing(CurrentConnection) Then
             Return Nothing
         End If
-        If CurrentConnection.TypeOfServer <> Configuration.DatabaseConnection.ServerType.SQLServerCE Then
+        If CurrentConnection.TypeOfServer <> Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER_CE Then
             Return Nothing
         End If
 
@@ -659,7 +659,7 @@ Partial Friend Class DatabaseServerSelection
                         End If
                         Return False
                     Else
-                        If conn.TypeOfServer = Configuration.DatabaseConnection.ServerType.SQLServerCE Then
+                        If conn.TypeOfServer = Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER_CE Then
                             If Not VerifyTrust() Then
                                 Return False
                             End If
@@ -675,7 +675,7 @@ Partial Friend Class DatabaseServerSelection
                 Designer.SessionState.Item("APP_WIZARD_SERVER") = dbServer
                 Designer.SessionState.Item("APP_WIZARD_DATABASE") = ""
             End If
-            ConnectionInfoControl.SelectCurrentServer()
+            ConnectionInfoControl.SelectCurrentServer(False)
             lstConnectedServers.Focus()
             lstConnectedServers.Select()
             ' The radio buttons are stored as the preferred type for the next empty list (see
@@ -683,7 +683,7 @@ Partial Friend Class DatabaseServerSelection
             If Not IsChangeNotificationSuspended() Then
                 If rbtnMicrosoftAccess.Checked Then
                     DesignerSettings.Current.DatabaseType =
-                        DesignerSettings.WhichDatabaseTypeValue.MicrosoftAccess
+                        DesignerSettings.WhichDatabaseTypeValue.MSAccess
                 ElseIf rbtnMySql.Checked Then
                     DesignerSettings.Current.DatabaseType = DesignerSettings.WhichDatabaseTypeValue.MySQL
                 ElseIf rbtnOracle.Checked Then
@@ -691,13 +691,13 @@ Partial Friend Class DatabaseServerSelection
                         DesignerSettings.WhichDatabaseTypeValue.Oracle
                 ElseIf rbtnSqlAzure.Checked Then
                     DesignerSettings.Current.DatabaseType =
-                        DesignerSettings.WhichDatabaseTypeValue.SQLAzure
+                        DesignerSettings.WhichDatabaseTypeValue.MSSQLAzure
                 ElseIf rbtnSqlServerCE.Checked Then
                     DesignerSettings.Current.DatabaseType =
-                        DesignerSettings.WhichDatabaseTypeValue.SQLServerCE
+                        DesignerSettings.WhichDatabaseTypeValue.MSSQLServerCE
                 Else
                     DesignerSettings.Current.DatabaseType =
-                        DesignerSettings.WhichDatabaseTypeValue.SQLServer
+                        DesignerSettings.WhichDatabaseTypeValue.MSSQLServer
                 End If
             End If
             Return True
@@ -809,7 +809,7 @@ Partial Friend Class DatabaseServerSelection
                         End If
                     End If
 
-                    If conn.TypeOfServer = Configuration.DatabaseConnection.ServerType.SQLServerCE Then
+                    If conn.TypeOfServer = Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER_CE Then
                         sqlServerCE = True
                     End If
                 End If
@@ -833,13 +833,13 @@ Partial Friend Class DatabaseServerSelection
                 Designer.SessionState.Item("APP_WIZARD_SERVER") = dbServer
                 Designer.SessionState.Item("APP_WIZARD_DATABASE") = ""
             End If
-            ConnectionInfoControl.SelectCurrentServer()
+            ConnectionInfoControl.SelectCurrentServer(False)
             lstConnectedServers.Focus()
             lstConnectedServers.Select()
             If Not IsChangeNotificationSuspended() Then
                 If rbtnMicrosoftAccess.Checked Then
                     DesignerSettings.Current.DatabaseType =
-                        DesignerSettings.WhichDatabaseTypeValue.MicrosoftAccess
+                        DesignerSettings.WhichDatabaseTypeValue.MSAccess
                 ElseIf rbtnMySql.Checked Then
                     DesignerSettings.Current.DatabaseType = DesignerSettings.WhichDatabaseTypeValue.MySQL
                 ElseIf rbtnOracle.Checked Then
@@ -847,13 +847,13 @@ Partial Friend Class DatabaseServerSelection
                         DesignerSettings.WhichDatabaseTypeValue.Oracle
                 ElseIf rbtnSqlAzure.Checked Then
                     DesignerSettings.Current.DatabaseType =
-                        DesignerSettings.WhichDatabaseTypeValue.SQLAzure
+                        DesignerSettings.WhichDatabaseTypeValue.MSSQLAzure
                 ElseIf rbtnSqlServerCE.Checked Then
                     DesignerSettings.Current.DatabaseType =
-                        DesignerSettings.WhichDatabaseTypeValue.SQLServerCE
+                        DesignerSettings.WhichDatabaseTypeValue.MSSQLServerCE
                 Else
                     DesignerSettings.Current.DatabaseType =
-                        DesignerSettings.WhichDatabaseTypeValue.SQLServer
+                        DesignerSettings.WhichDatabaseTypeValue.MSSQLServer
                 End If
             End If
             Return True
@@ -901,7 +901,7 @@ Partial Friend Class DatabaseServerSelection
                     End If
                 Else
                     If Not IsNothing(ConnectionInfoControl) Then
-                        ConnectionInfoControl.SelectCurrentServer()
+                        ConnectionInfoControl.SelectCurrentServer(False)
                     End If
                     lstConnectedServers.Focus()
                     lstConnectedServers.Select()
@@ -927,7 +927,7 @@ Partial Friend Class DatabaseServerSelection
                     End If
                 Else
                     If Not IsNothing(ConnectionInfoControl) Then
-                        ConnectionInfoControl.SelectCurrentServer()
+                        ConnectionInfoControl.SelectCurrentServer(False)
                     End If
                     lstConnectedServers.Focus()
                     lstConnectedServers.Select()
@@ -1030,7 +1030,7 @@ Partial Friend Class DatabaseServerSelection
         If lstConnectedServers.Items.Count = 1 Then
             ConnectionInfoControl.SelectCurrentServer(True)
         Else
-            ConnectionInfoControl.SelectCurrentServer()
+            ConnectionInfoControl.SelectCurrentServer(False)
             lstConnectedServers.Focus()
             lstConnectedServers.Select()
         End If
@@ -1075,13 +1075,13 @@ Partial Friend Class DatabaseServerSelection
             ' AddNewServer reuses an existing placeholder, so repeated calls do not pile up "<New
             ' Server>" entries.
             If rbtnSqlServer.Checked Then
-                AddNewServer(Configuration.DatabaseConnection.ServerType.SQLServer)
+                AddNewServer(Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER)
             ElseIf rbtnSqlAzure.Checked Then
-                AddNewServer(Configuration.DatabaseConnection.ServerType.SQLAzure)
+                AddNewServer(Configuration.DatabaseConnection.ServerType.MS_SQL_AZURE)
             ElseIf rbtnSqlServerCE.Checked Then
-                AddNewServer(Configuration.DatabaseConnection.ServerType.SQLServerCE)
+                AddNewServer(Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER_CE)
             ElseIf rbtnMicrosoftAccess.Checked Then
-                AddNewServer(Configuration.DatabaseConnection.ServerType.MicrosoftAccess)
+                AddNewServer(Configuration.DatabaseConnection.ServerType.MS_ACCESS)
             ElseIf rbtnOracle.Checked Then
                 AddNewServer(Configuration.DatabaseConnection.ServerType.Oracle)
             ElseIf rbtnMySql.Checked Then
@@ -1163,7 +1163,7 @@ Partial Friend Class DatabaseServerSelection
                     ' suspended.
                     SuspendChangeNotification()
                     Select Case currentConn.TypeOfServer
-                        Case Configuration.DatabaseConnection.ServerType.SQLServer
+                        Case Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER
                             ' The panel is swapped only when the type differs. Panels live in
                             ' fields and are reused, so removing one from Controls loses none of
                             ' its state.
@@ -1172,19 +1172,19 @@ Partial Friend Class DatabaseServerSelection
                                 pnlConnectionInformation.Controls.Clear()
                                 pnlConnectionInformation.Controls.Add(ConnectionInfoControl)
                             End If
-                        Case Configuration.DatabaseConnection.ServerType.SQLAzure
+                        Case Configuration.DatabaseConnection.ServerType.MS_SQL_AZURE
                             If IsNothing(ConnectionInfoControl) OrElse ConnectionInfoControl IsNot _connectionInfoSqlAzure Then
                                 ConnectionInfoControl = _connectionInfoSqlAzure
                                 pnlConnectionInformation.Controls.Clear()
                                 pnlConnectionInformation.Controls.Add(ConnectionInfoControl)
                             End If
-                        Case Configuration.DatabaseConnection.ServerType.SQLServerCE
+                        Case Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER_CE
                             If IsNothing(ConnectionInfoControl) OrElse ConnectionInfoControl IsNot _connectionInfoSqlServerCE Then
                                 ConnectionInfoControl = _connectionInfoSqlServerCE
                                 pnlConnectionInformation.Controls.Clear()
                                 pnlConnectionInformation.Controls.Add(ConnectionInfoControl)
                             End If
-                        Case Configuration.DatabaseConnection.ServerType.MicrosoftAccess
+                        Case Configuration.DatabaseConnection.ServerType.MS_ACCESS
                             If IsNothing(ConnectionInfoControl) OrElse ConnectionInfoControl IsNot _connectionInfoAccess Then
                                 ' The flag reaches the Access panel only when the display switches
                                 ' to it. A change while that panel is already shown waits for the
@@ -1240,12 +1240,12 @@ Partial Friend Class DatabaseServerSelection
                 For Each conn In existingList.GetArrayList
                     If tConn.TypeOfServer = conn.TypeOfServer Then
                         ' Server-based types match on the server name.
-                        If (conn.TypeOfServer = Configuration.DatabaseConnection.ServerType.SQLServer) Or _
-                        (conn.TypeOfServer = Configuration.DatabaseConnection.ServerType.SQLAzure) Then
+                        If (conn.TypeOfServer = Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER) Or _
+                        (conn.TypeOfServer = Configuration.DatabaseConnection.ServerType.MS_SQL_AZURE) Then
                             checkName = tConn.DatabaseServer
                             targetName = conn.DatabaseServer
-                        ElseIf (conn.TypeOfServer = Configuration.DatabaseConnection.ServerType.MicrosoftAccess) Or _
-                        (conn.TypeOfServer = Configuration.DatabaseConnection.ServerType.SQLServerCE) Then
+                        ElseIf (conn.TypeOfServer = Configuration.DatabaseConnection.ServerType.MS_ACCESS) Or _
+                        (conn.TypeOfServer = Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER_CE) Then
                             ' Access and SQL Server CE match on the connection name. Their
                             ' DatabaseServer is among the copied values, so a changed file
                             ' location reaches the stored connection.
@@ -1259,20 +1259,20 @@ Partial Friend Class DatabaseServerSelection
                             targetName = conn.DatabaseServer
                         End If
                         If StringUtils.InvariantUCase(checkName).Equals(StringUtils.InvariantUCase(targetName)) Then
-                            If conn.TypeOfServer = Configuration.DatabaseConnection.ServerType.SQLServer Then
+                            If conn.TypeOfServer = Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER Then
                                 conn.IntegratedSecurity = tConn.IntegratedSecurity
                                 conn.UserName = tConn.UserName
                                 conn.Password = tConn.Password
-                            ElseIf conn.TypeOfServer = Configuration.DatabaseConnection.ServerType.SQLAzure Then
+                            ElseIf conn.TypeOfServer = Configuration.DatabaseConnection.ServerType.MS_SQL_AZURE Then
                                 ' SQL Azure is always stored with SQL authentication, whatever the
                                 ' list entry says.
                                 conn.IntegratedSecurity = False
                                 conn.UserName = tConn.UserName
                                 conn.Password = tConn.Password
-                            ElseIf conn.TypeOfServer = Configuration.DatabaseConnection.ServerType.SQLServerCE Then
+                            ElseIf conn.TypeOfServer = Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER_CE Then
                                 conn.DatabaseServer = tConn.DatabaseServer
                                 conn.DatabasePassword = tConn.DatabasePassword
-                            ElseIf conn.TypeOfServer = Configuration.DatabaseConnection.ServerType.MicrosoftAccess Then
+                            ElseIf conn.TypeOfServer = Configuration.DatabaseConnection.ServerType.MS_ACCESS Then
                                 conn.DatabaseServer = tConn.DatabaseServer
                                 conn.DatabasePassword = tConn.DatabasePassword
                                 conn.SystemDatabase = tConn.SystemDatabase
@@ -1414,7 +1414,7 @@ Partial Friend Class DatabaseServerSelection
                 ' A stored server is shown unchanged, so leaving it without edits does not save it
                 ' again.
                 ConnectionInformationChanged = False
-                ConnectionInfoControl.SelectCurrentServer()
+                ConnectionInfoControl.SelectCurrentServer(False)
                 lstConnectedServers.Focus()
                 lstConnectedServers.Select()
             End If
@@ -1452,11 +1452,11 @@ Partial Friend Class DatabaseServerSelection
         End If
         Dim dbType As DesignerSettings.WhichDatabaseTypeValue
         If rbtnSqlServer.Checked Then
-            dbType = DesignerSettings.WhichDatabaseTypeValue.SQLServer
+            dbType = DesignerSettings.WhichDatabaseTypeValue.MSSQLServer
         ElseIf rbtnSqlAzure.Checked Then
-            dbType = DesignerSettings.WhichDatabaseTypeValue.SQLAzure
+            dbType = DesignerSettings.WhichDatabaseTypeValue.MSSQLAzure
         ElseIf rbtnMicrosoftAccess.Checked Then
-            dbType = DesignerSettings.WhichDatabaseTypeValue.MicrosoftAccess
+            dbType = DesignerSettings.WhichDatabaseTypeValue.MSAccess
         ElseIf rbtnOracle.Checked Then
             dbType = DesignerSettings.WhichDatabaseTypeValue.Oracle
         ElseIf rbtnMySql.Checked Then

@@ -289,7 +289,7 @@ Friend Class DatabaseServerStep
 
     dconn = conns(0)
     Select Case dconn.TypeOfServer
-      Case DatabaseConnection.ServerType.Access
+      Case DatabaseConnection.ServerType.MS_ACCESS
         If dconn.Provider <> "Microsoft.Jet.OLEDB.4.0" Then
           'Can't have two types of Access providers, remove later
           Return False
@@ -297,7 +297,7 @@ Friend Class DatabaseServerStep
 
       ' An empty Case does not fall through in VB; SQL CE leaves the Select and goes on to the
       ' name check whatever its provider.
-      Case DatabaseConnection.ServerType.SqlCe
+      Case DatabaseConnection.ServerType.MS_SQL_SERVER_CE
       Case Else
         'Rest of the database types are not sample databases!
         Return False

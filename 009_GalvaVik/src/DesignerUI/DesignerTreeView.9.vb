@@ -41,16 +41,16 @@ Namespace DesignerUI
             While de.MoveNext()
                 Dim db As BaseClasses.Configuration.DatabaseConnection = DirectCast(de.Current, BaseClasses.Configuration.DatabaseConnection)
                 If DirectCast(de.Current, BaseClasses.Configuration.DatabaseConnection).ConnectionName = connectionName Then
-                    If ((db.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MsAccess) Or (db.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.Sqlite)) Then
+                    If ((db.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS) Or (db.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.Sqlite)) Then
                         ' The display name must match the node text built for the tree, for
                         ' example DatabaseName "Sales" and DatabaseServer "HOST1" give "Sales on
                         ' HOST1".
                         connectionDisplayName = db.DatabaseName & " on " & db.DatabaseServer
                         Exit While
-                    ElseIf ((db.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MsAccess2007) Or (db.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.Sqlite2)) Then
+                    ElseIf ((db.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS) Or (db.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.Sqlite2)) Then
                         connectionDisplayName = db.DatabaseServer
                         Exit While
-                    ElseIf (db.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MsSql) Then
+                    ElseIf (db.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER) Then
                         connectionDisplayName = db.DatabaseName & " on " & db.DatabaseServer
                         Exit While
                     ElseIf (db.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.Oracle) Then

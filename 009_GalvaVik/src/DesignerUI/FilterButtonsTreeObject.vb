@@ -23,6 +23,15 @@ Namespace DesignerUI
         End Sub
 #End Region
 
+#Region "Private Variables"
+        Private _tableName As String
+        Private _tableCodeName As String
+        Private _buttonProtoType As ButtonControl
+        Private _canDrop As Boolean
+        Private _name As String
+        Private _objType As String
+#End Region
+
 #Region "Properties"
         Friend Property Name() As String
             Get
