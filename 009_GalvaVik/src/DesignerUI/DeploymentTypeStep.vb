@@ -339,7 +339,7 @@ Public Class DeploymentTypeStep
         _initializeRadioButtonsFlg = True
 
         Dim appType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType()
-        If appType = SharedUtils.ApplicationProjectType.MVCHTML5 Then
+        If appType = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
             ' only sharepoint supported
             If AppInfoSettings.Current.GetOptionBoolean("GenerateAndroidApplication", Nothing, False) Then
                 rbtnAndroid.Checked = True
@@ -386,10 +386,10 @@ Public Class DeploymentTypeStep
             If ApplicationFunctions.IsFrameWork45() Then
                 rbtnMSI.Enabled = False
                 Select Case ApplicationFunctions.GetApplicationType()
-                    Case SharedUtils.ApplicationProjectType.Web
+                    Case SharedUtils.ApplicationProjectType.WebSite
                         rbtnPublishToLocal.Enabled = False
                         rbtnCloud.Enabled = False
-                    Case SharedUtils.ApplicationProjectType.Periscope
+                    Case SharedUtils.ApplicationProjectType.WebApplicationForDotNet
                         rbtnPublishToLocal.Enabled = True
                         rbtnCloud.Enabled = True
                 End Select

@@ -278,7 +278,7 @@ Namespace DesignerUI
 			Dim returnUrl As String = originalUrl
 			If PageType = TypeMASTER Then
 				Dim designerMASTERFilePath As String = GetDesignerPath("DesignerUI/Html", designerMASTERFileName)
-				If Designer.AppInfoSettings.Current.GetAppType() = ApplicationProjectType.SinglePageApplication Then
+				If Designer.AppInfoSettings.Current.GetAppType() = ApplicationProjectType.WebApplicationForSharePoint Then
 					designerMASTERFilePath = GetDesignerPath("DesignerUI/Html", designerMASTERSPFileName)
 				End If
 

@@ -572,7 +572,7 @@ Friend Class DesignerMainTabControl
             Dim AppTypeNum As SharedUtils.ApplicationProjectType = SharedUtils.GetAppTypeNum(strAppType)
             Dim strPrefix As String = "" ' stores language specific data
             If (ApplicationFunctions.IsFrameWork20 OrElse ApplicationFunctions.IsFrameWork35) Then
-                If (AppTypeNum = SharedUtils.ApplicationProjectType.SingleLayer) Then
+                If (AppTypeNum = SharedUtils.ApplicationProjectType.WebSite) Then
                     Return True
                 End If
             End If
@@ -624,7 +624,7 @@ Friend Class DesignerMainTabControl
             Dim AppTypeNum As SharedUtils.ApplicationProjectType = SharedUtils.GetAppTypeNum(strAppType)
             Dim strPrefix As String = "" ' stores language specific data
             If (ApplicationFunctions.IsFrameWork20 OrElse ApplicationFunctions.IsFrameWork35) Then
-                If (AppTypeNum = SharedUtils.ApplicationProjectType.SingleLayer) Then
+                If (AppTypeNum = SharedUtils.ApplicationProjectType.WebSite) Then
                     Return True
                 End If
             End If

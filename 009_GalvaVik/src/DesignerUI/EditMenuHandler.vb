@@ -379,7 +379,7 @@ Friend Class EditMenuHandler
                 Dim appType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Designer.Cdf.Constants.DeviceSizeEnum.Large)
                 Dim sAppType As SharedUtils.ApplicationProjectType = SharedUtils.GetAppTypeNum(appType)
                 Dim codeFilepath As String = ""
-                If sAppType = SharedUtils.ApplicationProjectType.AspDotNetProject Then
+                If sAppType = SharedUtils.ApplicationProjectType.WebSite Then
                     codeFilepath = "App_Code\"
                 End If
 

@@ -152,7 +152,7 @@ Friend Class FinishProcessor
                 convert = True
                 _tablesToProcessList.Clear()
                 _generateStoredProcedures = AppInfoSettings.Current.GetOptionBoolean("GenerateStoredProcedures", Nothing, True)
-            ElseIf oldType = ApplicationProjectType.SharePoint Then
+            ElseIf oldType = ApplicationProjectType.WebApplicationForSharePoint Then
                 If Not String.IsNullOrEmpty(_spType) Then
                     newSPType = GetSPTypeNum(_spType)
                 End If
@@ -188,9 +188,9 @@ Friend Class FinishProcessor
                     If convert Then
                         Select Case (oldType)
                             Case ApplicationProjectType.WebSite
-                                If newType = ApplicationProjectType.WebApplication Then
+                                If newType = ApplicationProjectType.WebApplicationForDotNet Then
                                     ConvertApplications.ConvertWStoWAP()
-                                ElseIf newType = ApplicationProjectType.SharePoint Then
+                                ElseIf newType = ApplicationProjectType.WebApplicationForSharePoint Then
                                     ' A WebSite goes to SharePoint 2007 first. For 2010 it then
                                     ' gets the 2007-to-2010 step, so the two calls must stay in
                                     ' this order.
@@ -199,8 +199,8 @@ Friend Class FinishProcessor
                                         ConvertApplications.ConvertWAPSP2007ToWAPSP2010()
                                     End If
                                 End If
-                            Case ApplicationProjectType.WebApplication
-                                If newType = ApplicationProjectType.SharePoint Then
+                            Case ApplicationProjectType.WebApplicationForDotNet
+                                If newType = ApplicationProjectType.WebApplicationForSharePoint Then
                                     If Not String.IsNullOrEmpty(_spType) Then
                                         Select Case (GetSPTypeNum(_spType))
                                             Case SharePointType.SharePoint2007
@@ -215,7 +215,7 @@ Friend Class FinishProcessor
                                         ConvertApplications.ConvertWAPToWAPSP()
                                     End If
                                 End If
-                            Case ApplicationProjectType.SharePoint
+                            Case ApplicationProjectType.WebApplicationForSharePoint
                                 If oldSpType = SharePointType.SharePoint2007 AndAlso newSPType = SharePointType.SharePoint2010 Then
                                     ConvertApplications.ConvertWAPSP2007ToWAPSP2010()
                                 End If

@@ -554,7 +554,7 @@ Namespace DesignerUI
       Try
         '#496
         If appType <> "" Then
-          If Designer.SharedUtils.GetAppTypeNum(appType) = Designer.SharedUtils.ApplicationProjectType.SharePoint2007 Then
+          If Designer.SharedUtils.GetAppTypeNum(appType) = Designer.SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
             spType = Designer.SharedUtils.GetSPTypeString(Designer.DesignerSettings.Current.SharePointType)
             If Not (AppInfoSettings.Current Is Nothing) Then
               spType = Designer.SharedUtils.GetAppTypeString(AppInfoSettings.Current.GetSPType)
