@@ -102,7 +102,7 @@ Namespace DesignerUI
             End If
 
             'Get whether or not Event Logging is turned on.
-            appSetting = _webConfigSettings.GetAppSetting(ApplicationSettings.ConfigurationKey.EventLogsEnabled)
+            appSetting = _webConfigSettings.GetAppSetting(ApplicationSettings.ConfigurationKey.LogEvents)
             If IsNothing(appSetting) OrElse CBool(appSetting.Value) = False Then
                 chkLog.Checked = False
             Else

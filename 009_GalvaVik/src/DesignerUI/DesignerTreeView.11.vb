@@ -8,6 +8,7 @@ Imports GalvaVik.Designer
 Imports GalvaVik.Designer.Cdf
 Imports GalvaVik.Designer.Cdf.Constants
 Imports GalvaVik.Designer.Cdf.Generated
+Imports ComponentDefinition = GalvaVik.Designer.Cdf.ComponentDefinition
 Imports GalvaVik.DesignerUI.PageBuilder
 
 Namespace DesignerUI

@@ -11,6 +11,8 @@ Imports GalvaVik.Designer.CustomDataGrid
 Imports GalvaVik.Designer.DataLayout
 Imports GalvaVik.Designer.Cdf
 Imports GalvaVik.Designer.Cdf.Generated
+Imports JoinsListType = GalvaVik.Designer.Cdf.Generated.JoinsListType
+Imports JoinType = GalvaVik.Designer.Cdf.Generated.JoinType
 Imports GalvaVik.Designer
 Imports GalvaVik.AppForm
 Imports GalvaVik.AppFlash

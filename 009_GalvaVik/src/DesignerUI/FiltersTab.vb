@@ -2,6 +2,9 @@ Imports GalvaVik.Designer.SchemaManagement
 Imports GalvaVik.Designer.Definition
 Imports GalvaVik.Designer.Cdf
 Imports GalvaVik.Designer.Cdf.Generated
+Imports JoinsListType = GalvaVik.Designer.Cdf.Generated.JoinsListType
+Imports JoinType = GalvaVik.Designer.Cdf.Generated.JoinType
+Imports ComponentDefinition = GalvaVik.Designer.Cdf.ComponentDefinition
 Imports GalvaVik.Designer.SchemaManagement.Common
 Imports GalvaVik.Designer
 Imports GalvaVik.Designer.CustomDataGrid

@@ -1,4 +1,5 @@
 Imports GalvaVik.Designer
+Imports StatusMessage = GalvaVik.Designer.StatusMessage
 Imports GalvaVik.Designer.ProjectManagement
 Imports GalvaVik.Designer.SchemaManagement
 Imports GalvaVik.Designer.Cdf

@@ -6,6 +6,7 @@ Imports GalvaVik.Designer.UserPrefs
 Imports GalvaVik.Designer.StatusMessage
 Imports GalvaVik.Designer.SharedUtils
 Imports GalvaVik.Designer
+Imports SharePointType = GalvaVik.Designer.SharedUtils.SharePointType
 
 Namespace DesignerUI
 ''' <summary>
@@ -142,7 +143,7 @@ Friend Class FinishProcessor
         Dim oldSpType As SharePointType = AppInfoSettings.Current.GetSPType()
         ' This stays SharePoint2007 when no SharePoint type was passed. An unchanged SharePoint
         ' app with an empty type therefore only converts if it was not already 2007.
-        Dim newSPType As SharePointType = SharePointType.SharePoint2007
+        Dim newSPType As SharePointType = SharePointType.SP2007
 
         ' When the project type changes, the table list is emptied, so no tables are added after a
         ' conversion. The stored-procedures option is also reread from the saved settings instead
@@ -195,7 +196,7 @@ Friend Class FinishProcessor
                                     ' gets the 2007-to-2010 step, so the two calls must stay in
                                     ' this order.
                                     ConvertApplications.ConvertWSToWAPSP()
-                                    If Not String.IsNullOrEmpty(_spType) AndAlso GetSPTypeNum(_spType) = SharePointType.SharePoint2010 Then
+                                    If Not String.IsNullOrEmpty(_spType) AndAlso GetSPTypeNum(_spType) = SharePointType.SP2010 Then
                                         ConvertApplications.ConvertWAPSP2007ToWAPSP2010()
                                     End If
                                 End If
@@ -203,9 +204,9 @@ Friend Class FinishProcessor
                                 If newType = ApplicationProjectType.WebApplicationForSharePoint Then
                                     If Not String.IsNullOrEmpty(_spType) Then
                                         Select Case (GetSPTypeNum(_spType))
-                                            Case SharePointType.SharePoint2007
+                                            Case SharePointType.SP2007
                                                 ConvertApplications.ConvertWAPToWAPSP()
-                                            Case SharePointType.SharePoint2010
+                                            Case SharePointType.SP2010
                                                 ConvertApplications.ConvertWAPToWAPSP2010()
                                             ' Any other SharePoint type leaves a WebApplication
                                             ' unconverted.
@@ -216,7 +217,7 @@ Friend Class FinishProcessor
                                     End If
                                 End If
                             Case ApplicationProjectType.WebApplicationForSharePoint
-                                If oldSpType = SharePointType.SharePoint2007 AndAlso newSPType = SharePointType.SharePoint2010 Then
+                                If oldSpType = SharePointType.SP2007 AndAlso newSPType = SharePointType.SP2010 Then
                                     ConvertApplications.ConvertWAPSP2007ToWAPSP2010()
                                 End If
                         End Select
