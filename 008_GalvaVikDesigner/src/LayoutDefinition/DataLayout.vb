@@ -246,6 +246,15 @@ Public Class RowControl
         AttributeType.AddOrUpdateAttribute(_rowAttributes, name, value)
     End Sub
 
+    Public Shared Function Clone(ByVal rows() As RowControl) As RowControl()
+        If rows Is Nothing Then Return New RowControl() {}
+        Dim copy(rows.Length - 1) As RowControl
+        For i As Integer = 0 To rows.Length - 1
+            If Not rows(i) Is Nothing Then copy(i) = rows(i).Clone()
+        Next
+        Return copy
+    End Function
+
     Public Function Clone() As RowControl
         Dim copy As New RowControl
         copy.Type = _type

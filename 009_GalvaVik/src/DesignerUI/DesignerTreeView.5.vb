@@ -287,7 +287,7 @@ Namespace DesignerUI
 						' "Orders.Controls.vb".
 						Dim justFileName As String = fileLoc.Substring(fileLoc.LastIndexOf("\") + 1)
 						' No node is added when the code file is not on disk.
-						If IO.File.Exists(fileLoc) Then
+						If System.IO.File.Exists(fileLoc) Then
 							Dim newNode As DesignerTreeNode
 							If AppInfoSettings.Current.GetCodeLanguageFromString = System.Management.CodeLanguage.VB Then
 								newNode = AddNodeToCodeTree(DirectCast(currentPageNode, DesignerTreeNode), justFileName, 17, 17, DesignerTreeNode.TreeNodeType.VisualBasicCodeBehind, DesignerTreeNode.TreeNodeStatusType.Active, False)

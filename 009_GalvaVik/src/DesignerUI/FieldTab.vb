@@ -5,6 +5,7 @@ Imports GalvaVik.Designer.ID
 Imports GalvaVik.Licensing
 Imports GalvaVik.Designer.NamingPolicy
 Imports GalvaVik.Designer.SchemaManagement
+Imports GalvaVik.Designer.SchemaManagement.Common
 Imports GalvaVik.Designer.Definition
 Imports GalvaVik.DesignerUI.Main
 Imports GalvaVik.Designer.CustomDataGrid

@@ -91,7 +91,7 @@ Namespace DesignerUI
 
 			Dim m As MainForm = MainForm.Instance
 			If (Not IsNothing(m) AndAlso Not IsNothing(m.objPagePropertiesTabControl)) Then
-				m.objPagePropertiesTabControl.Save()
+				m.objPagePropertiesTabControl.Save(False)
 			End If
 
 			Dim tempPath As String = GetApplicationDirectory()
@@ -326,7 +326,7 @@ Namespace DesignerUI
                     AppInfoSettings.Current.SetOptionValue("DefaultMenuStyle", mobileMenuStyle)
 
                 Else
-                    Dim regenerate As Boolean = AppInfoSettings.Current.GetOptionBoolean("RegenerateAll")
+                    Dim regenerate As Boolean = AppInfoSettings.Current.GetOptionBoolean("RegenerateAll", Nothing, False)
                     If regenerate Then
                         DesignAndPreviewPage.IsDirty = True
                     End If

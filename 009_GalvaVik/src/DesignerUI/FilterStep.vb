@@ -156,7 +156,7 @@ Namespace DesignerUI
 
                         ' On small devices, non-search panels show their filters in a popup, so
                         ' the header is relabelled to match.
-                        If currentDialog.CurrentPanelControl.DeviceSizeEnum = PanelControl.DeviceSizesEnum.Small AndAlso Not isSearchPanel Then
+                        If currentDialog.CurrentPanelControl.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Small AndAlso Not isSearchPanel Then
                             lblAboveTable.Text = "Inside Popup"
                         Else
                             lblAboveTable.Text = "Above Table"

@@ -459,7 +459,7 @@ Friend Class FinishProcessor
     ''' is returned.
     ''' </summary>
     Private Function ProcessThemeChange() As Boolean
-        Dim stylesheetFilePath As String = Path.Combine(GetApplicationCurrentStyleDirectory(_theme), "BaseStyles.css")
+        Dim stylesheetFilePath As String = Path.Combine(GetApplicationCurrentStyleDirectory(_theme, False), "BaseStyles.css")
         Try
             ' The theme is reapplied when its BaseStyles.css is missing or the stored theme
             ' differs. It runs on the main form's thread through Invoke.

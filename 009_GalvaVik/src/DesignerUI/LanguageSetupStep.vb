@@ -276,7 +276,7 @@ Partial Friend Class LanguageSetupStep
                 ' For an existing application, the text direction comes from the current theme
                 ' when its BaseStyles.css exists. Otherwise an existing choice is kept, with
                 ' left-to-right as the fallback.
-                Dim filePath As String = Path.Combine(SharedUtils.GetApplicationCurrentStyleDirectory(AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)), "BaseStyles.css")
+                Dim filePath As String = Path.Combine(SharedUtils.GetApplicationCurrentStyleDirectory(AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large), False), "BaseStyles.css")
 
                 If File.Exists(filePath) Then
                     rbRightToLeft.Checked = SharedUtils.IsAppThemeRightToLeft(SharedUtils.GetApplicationDirectory(), Nothing)

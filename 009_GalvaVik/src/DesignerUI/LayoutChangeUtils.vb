@@ -373,8 +373,8 @@ Namespace DesignerUI
 		Friend Shared Function BuildTreeWithPrologEpilog(ByVal rootNode As TreeNode, ByVal rootLayout As DataLayout) As TreeNode
 			'go through the PE nodes and make the tree
 
-			Dim prolog As DataType = rootLayout.Prolog
-			Dim epilog As DataType = rootLayout.Epilog
+			Dim prolog As LayoutText = rootLayout.Prolog
+			Dim epilog As LayoutText = rootLayout.Epilog
 
 			Dim prologValue As String = ""
 			If prolog IsNot Nothing Then

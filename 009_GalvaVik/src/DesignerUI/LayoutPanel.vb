@@ -149,7 +149,7 @@ Namespace DesignerUI
       Dim strApplicationPath As String
       Dim strControlLayoutFileName As String
       Dim bIsValidFile As Boolean = True
-      Dim fiLayoutFile As IO.FileInfo
+      Dim fiLayoutFile As System.IO.FileInfo
       Dim strErrors As String = Nothing
 
       fiLayoutFile = New System.IO.FileInfo(layoutFileName)
