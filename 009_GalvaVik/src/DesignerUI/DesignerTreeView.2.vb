@@ -255,6 +255,27 @@ Partial Friend Class DesignerTreeView
     End Function
 
     ''' <summary>
+    ''' Under a parent the node goes through DesignerTreeNode.AddNode. Without one it is a top node
+    ''' of the tree; a top node with the same text is reused.
+    ''' </summary>
+    Private Function AddNode(ByVal tree As PrunableTreeView, ByRef parentNode As DesignerTreeNode, _
+                             ByVal text As String, ByVal imageIndex As Integer, _
+                             ByVal selectedImageIndex As Integer, _
+                             ByVal typeOfNode As DesignerTreeNode.TreeNodeType, _
+                             ByVal nodeStatus As DesignerTreeNode.TreeNodeStatusType, _
+                             ByVal sorted As Boolean) As DesignerTreeNode
+        If Not IsNothing(parentNode) Then
+            Return parentNode.AddNode(text, imageIndex, selectedImageIndex, typeOfNode, nodeStatus, sorted)
+        End If
+        For Each topNode As TreeNode In tree.Nodes
+            If topNode.Text = text Then Return CType(topNode, DesignerTreeNode)
+        Next
+        Dim newNode As New DesignerTreeNode(text, imageIndex, selectedImageIndex, typeOfNode, nodeStatus)
+        tree.Nodes.Add(newNode)
+        Return newNode
+    End Function
+
+    ''' <summary>
     ''' Nodes refer to these images by index, so the order of the Add calls is the contract. For
     ''' example, a node created with imageIndex 11 shows aspx.gif. Inserting or removing an entry
     ''' shifts every later index.

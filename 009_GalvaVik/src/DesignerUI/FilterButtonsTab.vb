@@ -121,7 +121,7 @@ Friend Class FilterButtonsTab
 
                                     Dim btnActionName As String = PageDefinitionPopulator.GetButtonActionNameString(btn.ButtonActionType)
                                     Dim tn As New TreeNode(btnActionName)
-                                    Dim tnTag As New ButtonsTreeObject(xtd.TableName, xtd.TableCodeName, btn, True)
+                                    Dim tnTag As New ButtonsTreeObject(xtd.TableName, xtd.TableCodeName, btn, True, "Button")
                                     ' Mobile images depend on the panel's own device size, not the
                                     ' layout size checked above.
                                     If panel.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Small Then
@@ -172,7 +172,7 @@ Friend Class FilterButtonsTab
 
                                         Dim btnActionName As String = PageDefinitionPopulator.GetButtonActionNameString(btn.ButtonActionType)
                                         Dim tn As New TreeNode(btnActionName)
-                                        Dim tnTag As New ButtonsTreeObject(xtd.TableName, xtd.TableCodeName, btn, True)
+                                        Dim tnTag As New ButtonsTreeObject(xtd.TableName, xtd.TableCodeName, btn, True, "Button")
                                         tn.Tag = tnTag
                                         trFields.Nodes.Add(tn)
                                     End If
