@@ -112,6 +112,26 @@ Partial Friend Class JoinsSelectionDialog
             _brush = New SolidBrush(_RightColor)
         End Sub
 
+        ''' <summary>
+        ''' -1 draws nothing. The left line runs from the panel's left edge at StartLeft to the
+        ''' diagram at EndLeft; the right line runs from the diagram at StartRight to the panel's
+        ''' right edge and ends in an arrow head while ArrowAtTheEnd is set.
+        ''' </summary>
+        Friend Sub Draw(ByVal g As Graphics)
+            If _StartLeft >= 0 AndAlso _EndLeft >= 0 Then
+                Dim middle As Integer = _DiagramLeftIdent \ 2
+                g.DrawLines(_LeftPen, New Point() {New Point(0, _StartLeft), New Point(middle, _StartLeft), New Point(middle, _EndLeft), New Point(_DiagramLeftIdent, _EndLeft)})
+            End If
+            If _StartRight >= 0 Then
+                g.DrawLine(_RightPen, _DiagramRightIdent, _StartRight, _PanelWidth, _StartRight)
+                If _ArrowAtTheEnd Then
+                    Dim head As Point() = {New Point(_PanelWidth - 8, _StartRight - 5), New Point(_PanelWidth - 1, _StartRight), New Point(_PanelWidth - 8, _StartRight + 5)}
+                    g.FillPolygon(_brush, head)
+                    g.DrawPolygon(_ArrowPen, head)
+                End If
+            End If
+        End Sub
+
         Public Sub New(ByVal diagramLeftIdent As Integer, _
             ByVal diagramRightIdent As Integer, _
             ByVal panelWidth As Integer, _

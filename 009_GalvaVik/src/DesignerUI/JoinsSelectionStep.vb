@@ -1799,6 +1799,26 @@ Partial Class JoinsSelectionStep
             _LeftBrush = New SolidBrush(_LeftColor)
             _RightBrush = New SolidBrush(_RightColor)
         End Sub
+
+        ''' <summary>
+        ''' -1 draws nothing. The left line runs from the panel's left edge at StartLeft to the
+        ''' diagram at EndLeft; the right line runs from the diagram at StartRight to the panel's
+        ''' right edge and ends in an arrow head while ArrowAtTheEnd is set.
+        ''' </summary>
+        Friend Sub Draw(ByVal g As Graphics)
+            If _StartLeft >= 0 AndAlso _EndLeft >= 0 Then
+                Dim middle As Integer = _DiagramLeftIdent \ 2
+                g.DrawLines(_LeftPen, New Point() {New Point(0, _StartLeft), New Point(middle, _StartLeft), New Point(middle, _EndLeft), New Point(_DiagramLeftIdent, _EndLeft)})
+            End If
+            If _StartRight >= 0 Then
+                g.DrawLine(_RightPen, _DiagramRightIdent, _StartRight, _PanelWidth, _StartRight)
+                If _ArrowAtTheEnd Then
+                    Dim head As Point() = {New Point(_PanelWidth - 8, _StartRight - 5), New Point(_PanelWidth - 1, _StartRight), New Point(_PanelWidth - 8, _StartRight + 5)}
+                    g.FillPolygon(_RightBrush, head)
+                    g.DrawPolygon(_ArrowPen, head)
+                End If
+            End If
+        End Sub
     End Class
     ''' <summary>
     ''' Orders join lists by length first, shorter lists first, then compares them join by join. A
