@@ -775,7 +775,7 @@ Namespace DesignerUI
             Dim updatedConnection As New DatabaseConnectionList(SharedUtils.GetApplicationDirectory())
             Dim updatedConnectionList As ArrayList = updatedConnection.GetArrayList()
 
-            For Each selectedConnection As DatabaseConnection In appwiz.Step2.GetConnectionList(True)
+            For Each selectedConnection As DatabaseConnection In appwiz.Step2.DefaultConnections(True)
                 If selectedConnection.ConnectionString = "" Then
                     updatedConnectionList.Add(selectedConnection)
                 End If

@@ -58,8 +58,8 @@ Partial Friend Class DeploymentWizardDialog
             Catch ex As Exception
                 Dim statusMessage As New StatusMessageEventArgs( _
                            ex.Message, _
-                           StatusMessage.MessageLevel.InternalError, _
-                           StatusMessage.MessagePriority.High)
+                           GalvaVik.Designer.StatusMessage.MessageLevel.InternalError, _
+                           GalvaVik.Designer.StatusMessage.MessagePriority.High)
                 DesignerUI.Main.MainForm.Instance.HandleAddStatusMessage(statusMessage)
                 ' Closing here still raises FormClosing, so the wizard is closed without saving
                 ' and the code editor is refreshed.

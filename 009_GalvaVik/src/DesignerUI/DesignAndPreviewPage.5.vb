@@ -346,7 +346,7 @@ Namespace DesignerUI
                     Dim newTreeNode As DesignerTreeNode = _
                         MainForm.Instance.objTreeView.FindNodeByRelativeUrl(HttpUtility.UrlDecode(absURL))
                     If newTreeNode IsNot Nothing _
-                            AndAlso newTreeNode.CBFFile <> MainForm.Instance.objTreeView.CurrentSelectedNode.CBFFile _
+                            AndAlso newTreeNode.CBFFile <> CType(MainForm.Instance.objTreeView.CurrentSelectedNode, DesignerTreeNode).CBFFile _
                             AndAlso newTreeNode.LayoutFile <> SharedUtils.GetApplicationPath("Shared", "PreviewPage.html", "") Then
 
                         ' This is recorded before the tree selection changes, so the URL already

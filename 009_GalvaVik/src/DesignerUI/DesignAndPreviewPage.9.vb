@@ -66,7 +66,7 @@ Namespace DesignerUI
 					If Me.pageObjectTree.SelectedNode.Nodes.Count > 0 Then
 						Dim bFound As Boolean = False
 						For Each oTreeNode In Me.pageObjectTree.SelectedNode.Nodes
-							Dim pgo As PageObject = Me.GetLayoutNode(oTreeNode, Nothing)
+							Dim pgo As TreeNode = Me.GetLayoutNode(oTreeNode, Nothing)
 							If Not pgo Is Nothing Then
 								bFound = True
 								Exit For

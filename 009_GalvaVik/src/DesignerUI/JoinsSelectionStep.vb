@@ -1637,7 +1637,7 @@ Partial Class JoinsSelectionStep
                     j.ToField = CType(fk.Columns(z), ForeignKeyColumn).ParentName
                     j.ToTable = Nothing
 
-                    Dim jList2 As List(Of BlockEditor.Join) = ChartsTab.CloneJoinsList(jList)
+                    Dim jList2 As List(Of BlockEditor.Join) = FieldTab.CloneJoinsList(jList)
                     jList2.Add(j)
                     GetTablesWithJoins(tablesHT, jList2, fk.ParentTable, "", nestedLevel, allowAutoJoin, tList)
                 Next z
@@ -1661,7 +1661,7 @@ Partial Class JoinsSelectionStep
                         j.FromField = CType(flop.Columns(z), ForeignKeyColumn).ParentName
                         j.ToField = CType(flop.Columns(z), ForeignKeyColumn).Name
                         j.ToTable = flop.ChildTable
-                        Dim jList2 As List(Of BlockEditor.Join) = ChartsTab.CloneJoinsList(jList)
+                        Dim jList2 As List(Of BlockEditor.Join) = FieldTab.CloneJoinsList(jList)
                         jList2.Add(j)
                         GetTablesWithJoins(tablesHT, jList2, flop.ChildTableName, "", nestedLevel, allowAutoJoin, tList)
                     Next z
