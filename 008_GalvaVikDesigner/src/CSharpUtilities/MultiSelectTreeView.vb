@@ -7,7 +7,7 @@ Namespace Global.GalvaVik.CSharpUtilities.CustomControls
     ''' A tree whose nodes can be selected together when MultiSelection is on: Ctrl+click adds or
     ''' takes away a node, Shift+click selects the visible nodes from the last clicked one. The
     ''' selected nodes are listed in SelectedNodes and shown highlighted; adding to or removing from
-    ''' that list selects or unselects a node.
+    ''' that list selects or unselects a node, and setting it replaces the selection.
     ''' </summary>
     Public Class MultiSelectTreeView
         Inherits TreeView
@@ -25,10 +25,19 @@ Namespace Global.GalvaVik.CSharpUtilities.CustomControls
             End Set
         End Property
 
-        Public ReadOnly Property SelectedNodes() As ArrayList
+        Public Property SelectedNodes() As ArrayList
             Get
                 Return _selectedNodes
             End Get
+            Set(ByVal value As ArrayList)
+                If value Is _selectedNodes Then Return
+                _selectedNodes.Clear()
+                If value IsNot Nothing Then
+                    For Each node As TreeNode In value
+                        _selectedNodes.Add(node)
+                    Next
+                End If
+            End Set
         End Property
 
         Protected Overrides Sub OnAfterSelect(ByVal e As TreeViewEventArgs)
