@@ -357,7 +357,7 @@ Friend Class EmailAddressEditor
                     rbtnEmailAddressDataValue.Enabled = False
                     lblEmailAddressFieldValue.Enabled = False
                 End If
-                txtEmailAddressConstant.Text = emailAddress.EmailAddress
+                txtEmailAddressConstant.Text = emailAddress.Email
                 ' This is set before the display-name check below, so a constant address always
                 ' reopens with a constant display name.
                 emailAddress.IsDisplayNameConstant = True
@@ -485,7 +485,7 @@ Friend Class EmailAddressEditor
 
                 ' Binding expression stored as the address. For example, control ID "C" and field
                 ' "Email" give "{C:NoUrlEncode:FV:Email}".
-                emailAddress.EmailAddress = "{" + recordControlID + ":NoUrlEncode:FV:" + strFieldValue + "}"
+                emailAddress.Email = "{" + recordControlID + ":NoUrlEncode:FV:" + strFieldValue + "}"
 
                 emailAddress.IsEmailAddressConstant = False
 
@@ -512,7 +512,7 @@ Friend Class EmailAddressEditor
                 addressValid = False
                 Return
             Else
-                emailAddress.EmailAddress = txtEmailAddressConstant.Text.Trim()
+                emailAddress.Email = txtEmailAddressConstant.Text.Trim()
                 emailAddress.IsEmailAddressConstant = True
 
             End If

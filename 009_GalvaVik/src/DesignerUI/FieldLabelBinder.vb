@@ -299,7 +299,7 @@ Namespace DesignerUI
                 End If
                 For Each data In indices
                     entry = CType(data, String)
-                    Global.PanelBinder.BindEvents(CurrentCompositorName, "FieldLabel", entry, "Table", False, ComponentDef)
+                    Global.GalvaVik.Designer.PanelBinder.BindEvents(CurrentCompositorName, "FieldLabel", entry, "Table", False, ComponentDef)
                 Next
             Else
                 If CurrentCompositor.IsPropertyExists("Consumers", False) Then
