@@ -18,6 +18,7 @@ Imports GalvaVik.DesignerUI.Main
 Imports SHDocVw
 
 Imports GalvaVik.Designer.Parser
+Imports Tag = GalvaVik.Parser.Tag
 
 Namespace DesignerUI
 

@@ -779,7 +779,7 @@ Namespace DesignerUI
 							' Clear tabs
 							If (Not IsNothing(m.CurrentDesignAndPreviewPage)) Then
 								m.CurrentDesignAndPreviewPage.PreviousAppPath = SharedUtils.GetApplicationDirectory()
-								Dim success As Boolean = DesignAndPreviewPage.DeleteTempFolderContents("")
+								DesignAndPreviewPage.DeleteTempFolderContents("")
 
 								If (Not m.CurrentDesignAndPreviewPage.blockEditor Is Nothing) Then
 									m.CurrentDesignAndPreviewPage.blockEditor.ResetTabs()
