@@ -1098,7 +1098,7 @@ SkipDefaultContext:
 
             currentWhereClause = New Hashtable()
 
-            If PageBuilderWizardDialog.Instance().MultipleTablesUsed Then
+            If PageBuilderWizardDialog.Instance.MultipleTablesUsed Then
                 ' Add in the table name for the LHS field
                 currentWhereClause.Add("TableAlias", PageBuilderWizardDialog.Instance.QueryName)
 
@@ -1173,7 +1173,7 @@ SkipDefaultContext:
 
             ' _currentQueryDef is left as Nothing here. The new definition exists only on the
             ' wizard, so GetQueryDefn returns Nothing after a first clause is created.
-            PageBuilderWizardDialog.Instance().QueryDef = newQueryDef
+            PageBuilderWizardDialog.Instance.QueryDef = newQueryDef
 
         End If
 
@@ -1191,7 +1191,7 @@ SkipDefaultContext:
 
             currentWhereClause = New Hashtable()
 
-            If PageBuilderWizardDialog.Instance().MultipleTablesUsed Then
+            If PageBuilderWizardDialog.Instance.MultipleTablesUsed Then
                 ' Add in the table alias name for the LHS field
                 currentWhereClause.Add("TableAlias", PageBuilderWizardDialog.Instance.QueryName)
 
@@ -1423,7 +1423,7 @@ SkipDefaultContext:
         Dim currentWhereClause As IDictionary
         currentWhereClause = New Hashtable()
 
-        If PageBuilderWizardDialog.Instance().MultipleTablesUsed Then
+        If PageBuilderWizardDialog.Instance.MultipleTablesUsed Then
             ' Add in the table alias name for the LHS field
             currentWhereClause.Add("TableAlias", PageBuilderWizardDialog.Instance.QueryName)
 
@@ -1491,7 +1491,7 @@ SkipDefaultContext:
 
         _currentQueryDef.UpdateWhereClause(whereClauseID, currentWhereClause)
 
-        PageBuilderWizardDialog.Instance().QueryDef = _currentQueryDef
+        PageBuilderWizardDialog.Instance.QueryDef = _currentQueryDef
     End Sub
 
 
@@ -1582,7 +1582,7 @@ SkipDefaultContext:
                 If Not qDef Is Nothing Then
                     ' The right-hand operator has a table.  We need to add the
                     ' table to the query definition.
-                    If PageBuilderWizardDialog.Instance().MultipleTablesUsed Then
+                    If PageBuilderWizardDialog.Instance.MultipleTablesUsed Then
                         qDef.AddTableAlias( _
                             CType(Me.dbTblFieldGrpRHS.tblDBGroup.cmbTable.SelectedItem, _
                                                      RichListItem).Text, _
@@ -1727,8 +1727,8 @@ SkipDefaultContext:
         Else
 
             If CurrentDialogType = DialogType.PanelWizard Then
-                If PageBuilderWizardDialog.Instance().MultipleTablesUsed Then
-                    Return "[" & PageBuilderWizardDialog.Instance().QueryName() & "].[" & _
+                If PageBuilderWizardDialog.Instance.MultipleTablesUsed Then
+                    Return "[" & PageBuilderWizardDialog.Instance.QueryName() & "].[" & _
                                CType(Me.dbTblFieldGrpRHS.tblDBGroup.cmbTable.SelectedItem, _
                                                            RichListItem).Text & "].[" & _
                                CType(Me.dbTblFieldGrpRHS.cmbField.SelectedItem, _
@@ -1785,7 +1785,7 @@ SkipDefaultContext:
             End If
             fullFieldReference = fieldName
         Else
-            If PageBuilderWizardDialog.Instance().MultipleTablesUsed Then
+            If PageBuilderWizardDialog.Instance.MultipleTablesUsed Then
                 fullFieldReference = "[" & CType(Me.dbTblFieldGrpLHS.tblDBGroup.cmbTable.SelectedItem, _
                     RichListItem).Text & "].[" & _
                     CType(Me.dbTblFieldGrpLHS.cmbField.SelectedItem, _
