@@ -276,6 +276,34 @@ Partial Friend Class DesignerTreeView
     End Function
 
     ''' <summary>
+    ''' Empties both trees and forgets every node shortcut, so the next refresh builds them again
+    ''' for the application being opened.
+    ''' </summary>
+    Friend Sub Clear()
+        codeTree.Nodes.Clear()
+        dbTree.Nodes.Clear()
+        _rootNode = Nothing
+        _databaseNode = Nothing
+        _generatedApplicationNode = Nothing
+        _documentationNode = Nothing
+        _presentationLayerNode = Nothing
+        _businessLayerNode = Nothing
+        _dataAccessLayerNode = Nothing
+        _controllersNode = Nothing
+        _startPageNode = Nothing
+        _mobileStartPageNode = Nothing
+        _defaultMasterPageNode = Nothing
+        _defaultMobileMasterPageNode = Nothing
+        _defaultTopMasterPageNode = Nothing
+        _defaultTopMasterPageMobileNode = Nothing
+        _defaultMobileMenuNode = Nothing
+        _defaultMenuNode = Nothing
+        _databaseLayerNode = Nothing
+        _baseClassFilesNode = Nothing
+        _previousSelectedNode = Nothing
+    End Sub
+
+    ''' <summary>
     ''' Nodes refer to these images by index, so the order of the Add calls is the contract. For
     ''' example, a node created with imageIndex 11 shows aspx.gif. Inserting or removing an entry
     ''' shifts every later index.

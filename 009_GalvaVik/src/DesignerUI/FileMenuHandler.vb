@@ -553,7 +553,7 @@ Namespace DesignerUI
 
                 ' Update restful api setting
                 Dim webConfig = New WebConfigSettings(False)
-                Dim appSetting As AppSettingsItem = webConfig.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.RestViewEnabled)
+                Dim appSetting As AppSettingsItem = webConfig.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.RestfulEnabled)
                 If (Not IsNothing(appSetting)) Then
                     Dim oldValue As Boolean
 
