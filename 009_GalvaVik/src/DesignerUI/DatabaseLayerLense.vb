@@ -2,7 +2,7 @@ Imports System.IO
 Imports GalvaVik.Designer
 Imports GalvaVik.Designer.Definition
 Imports CustomDataGridView
-Imports CodeParser
+Imports GalvaVik.DesignerUI.CodeParser
 Imports BaseClasses
 Imports BaseClasses.Data
 Imports BaseClasses.Utils

@@ -546,7 +546,7 @@ Partial Friend Class DesignerTreeView
         Dim connection As String = TableNamingManager.GetTableUniqueName(resType, "", TableNamingManager.GetSchemaAndTableName(objMainTabControl.objTreeView.CurrentSelectedNode))
 
         'Checking if Database Schema has been changed and scanned but not synchronized.  Then Enable
-        Dim tableDef As GalvaVik.Base.TableDefinition = SchemaMgr.GetCurrentlyLinkedTableDefinition(connection)
+        Dim tableDef As GalvaVik.Designer.SchemaManagement.XmlTableDefinition = SchemaMgr.GetCurrentlyLinkedTableDefinition(connection)
         ' A table with no currently linked definition always allows accepting changes.
         If tableDef Is Nothing Then
             DBScanNotSynchron = True
