@@ -5,12 +5,15 @@ Imports GalvaVik.Designer.ID
 Imports GalvaVik.Licensing
 Imports GalvaVik.Designer.NamingPolicy
 Imports GalvaVik.Designer.SchemaManagement
+Imports GalvaVik.Designer.SchemaManagement.Common
 Imports GalvaVik.Designer.Definition
 Imports GalvaVik.DesignerUI.Main
 Imports GalvaVik.Designer.CustomDataGrid
 Imports GalvaVik.Designer.DataLayout
 Imports GalvaVik.Designer.Cdf
 Imports GalvaVik.Designer.Cdf.Generated
+Imports JoinsListType = GalvaVik.Designer.Cdf.Generated.JoinsListType
+Imports JoinType = GalvaVik.Designer.Cdf.Generated.JoinType
 Imports GalvaVik.Designer
 Imports GalvaVik.AppForm
 Imports GalvaVik.AppFlash

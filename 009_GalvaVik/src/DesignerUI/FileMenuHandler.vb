@@ -91,7 +91,7 @@ Namespace DesignerUI
 
 			Dim m As MainForm = MainForm.Instance
 			If (Not IsNothing(m) AndAlso Not IsNothing(m.objPagePropertiesTabControl)) Then
-				m.objPagePropertiesTabControl.Save()
+				m.objPagePropertiesTabControl.Save(False)
 			End If
 
 			Dim tempPath As String = GetApplicationDirectory()
@@ -326,7 +326,7 @@ Namespace DesignerUI
                     AppInfoSettings.Current.SetOptionValue("DefaultMenuStyle", mobileMenuStyle)
 
                 Else
-                    Dim regenerate As Boolean = AppInfoSettings.Current.GetOptionBoolean("RegenerateAll")
+                    Dim regenerate As Boolean = AppInfoSettings.Current.GetOptionBoolean("RegenerateAll", Nothing, False)
                     If regenerate Then
                         DesignAndPreviewPage.IsDirty = True
                     End If
@@ -553,7 +553,7 @@ Namespace DesignerUI
 
                 ' Update restful api setting
                 Dim webConfig = New WebConfigSettings(False)
-                Dim appSetting As AppSettingsItem = webConfig.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.RestViewEnabled)
+                Dim appSetting As AppSettingsItem = webConfig.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.RestfulEnabled)
                 If (Not IsNothing(appSetting)) Then
                     Dim oldValue As Boolean
 
@@ -779,7 +779,7 @@ Namespace DesignerUI
 							' Clear tabs
 							If (Not IsNothing(m.CurrentDesignAndPreviewPage)) Then
 								m.CurrentDesignAndPreviewPage.PreviousAppPath = SharedUtils.GetApplicationDirectory()
-								Dim success As Boolean = DesignAndPreviewPage.DeleteTempFolderContents("")
+								DesignAndPreviewPage.DeleteTempFolderContents("")
 
 								If (Not m.CurrentDesignAndPreviewPage.blockEditor Is Nothing) Then
 									m.CurrentDesignAndPreviewPage.blockEditor.ResetTabs()

@@ -6,6 +6,7 @@ Imports GalvaVik.Designer.UserPrefs
 Imports GalvaVik.Designer.StatusMessage
 Imports GalvaVik.Designer.SharedUtils
 Imports GalvaVik.Designer
+Imports SharePointType = GalvaVik.Designer.SharedUtils.SharePointType
 
 Namespace DesignerUI
 ''' <summary>
@@ -142,7 +143,7 @@ Friend Class FinishProcessor
         Dim oldSpType As SharePointType = AppInfoSettings.Current.GetSPType()
         ' This stays SharePoint2007 when no SharePoint type was passed. An unchanged SharePoint
         ' app with an empty type therefore only converts if it was not already 2007.
-        Dim newSPType As SharePointType = SharePointType.SharePoint2007
+        Dim newSPType As SharePointType = SharePointType.SP2007
 
         ' When the project type changes, the table list is emptied, so no tables are added after a
         ' conversion. The stored-procedures option is also reread from the saved settings instead
@@ -152,7 +153,7 @@ Friend Class FinishProcessor
                 convert = True
                 _tablesToProcessList.Clear()
                 _generateStoredProcedures = AppInfoSettings.Current.GetOptionBoolean("GenerateStoredProcedures", Nothing, True)
-            ElseIf oldType = ApplicationProjectType.SharePoint Then
+            ElseIf oldType = ApplicationProjectType.WebApplicationForSharePoint Then
                 If Not String.IsNullOrEmpty(_spType) Then
                     newSPType = GetSPTypeNum(_spType)
                 End If
@@ -188,24 +189,24 @@ Friend Class FinishProcessor
                     If convert Then
                         Select Case (oldType)
                             Case ApplicationProjectType.WebSite
-                                If newType = ApplicationProjectType.WebApplication Then
+                                If newType = ApplicationProjectType.WebApplicationForDotNet Then
                                     ConvertApplications.ConvertWStoWAP()
-                                ElseIf newType = ApplicationProjectType.SharePoint Then
+                                ElseIf newType = ApplicationProjectType.WebApplicationForSharePoint Then
                                     ' A WebSite goes to SharePoint 2007 first. For 2010 it then
                                     ' gets the 2007-to-2010 step, so the two calls must stay in
                                     ' this order.
                                     ConvertApplications.ConvertWSToWAPSP()
-                                    If Not String.IsNullOrEmpty(_spType) AndAlso GetSPTypeNum(_spType) = SharePointType.SharePoint2010 Then
+                                    If Not String.IsNullOrEmpty(_spType) AndAlso GetSPTypeNum(_spType) = SharePointType.SP2010 Then
                                         ConvertApplications.ConvertWAPSP2007ToWAPSP2010()
                                     End If
                                 End If
-                            Case ApplicationProjectType.WebApplication
-                                If newType = ApplicationProjectType.SharePoint Then
+                            Case ApplicationProjectType.WebApplicationForDotNet
+                                If newType = ApplicationProjectType.WebApplicationForSharePoint Then
                                     If Not String.IsNullOrEmpty(_spType) Then
                                         Select Case (GetSPTypeNum(_spType))
-                                            Case SharePointType.SharePoint2007
+                                            Case SharePointType.SP2007
                                                 ConvertApplications.ConvertWAPToWAPSP()
-                                            Case SharePointType.SharePoint2010
+                                            Case SharePointType.SP2010
                                                 ConvertApplications.ConvertWAPToWAPSP2010()
                                             ' Any other SharePoint type leaves a WebApplication
                                             ' unconverted.
@@ -215,8 +216,8 @@ Friend Class FinishProcessor
                                         ConvertApplications.ConvertWAPToWAPSP()
                                     End If
                                 End If
-                            Case ApplicationProjectType.SharePoint
-                                If oldSpType = SharePointType.SharePoint2007 AndAlso newSPType = SharePointType.SharePoint2010 Then
+                            Case ApplicationProjectType.WebApplicationForSharePoint
+                                If oldSpType = SharePointType.SP2007 AndAlso newSPType = SharePointType.SP2010 Then
                                     ConvertApplications.ConvertWAPSP2007ToWAPSP2010()
                                 End If
                         End Select
@@ -458,7 +459,7 @@ Friend Class FinishProcessor
     ''' is returned.
     ''' </summary>
     Private Function ProcessThemeChange() As Boolean
-        Dim stylesheetFilePath As String = Path.Combine(GetApplicationCurrentStyleDirectory(_theme), "BaseStyles.css")
+        Dim stylesheetFilePath As String = Path.Combine(GetApplicationCurrentStyleDirectory(_theme, False), "BaseStyles.css")
         Try
             ' The theme is reapplied when its BaseStyles.css is missing or the stored theme
             ' differs. It runs on the main form's thread through Invoke.
