@@ -4,7 +4,7 @@ Imports System.Runtime.InteropServices
 Imports BaseClasses
 Imports BaseClasses.Utils
 Imports System.Security.Cryptography
-Imports Parser
+Imports GalvaVik.Parser
 Imports System.Web.UI.WebControls
 
 Imports GalvaVik.Designer

@@ -7,7 +7,7 @@ Imports GalvaVik.Designer.SchemaManagement
 
 Imports GalvaVik.Designer
 
-Imports Parser
+Imports GalvaVik.Parser
 Imports XmlTableDefinition = GalvaVik.Designer.SchemaManagement.XmlTableDefinition
 Imports ForeignKey = GalvaVik.Designer.SchemaManagement.ForeignKey
 

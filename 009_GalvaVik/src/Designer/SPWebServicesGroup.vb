@@ -2,7 +2,7 @@ Imports System.Windows.Forms
 Imports System.Xml
 Imports System.Net
 Imports System.Globalization
-Imports Parser
+Imports GalvaVik.Parser
 
 Namespace Designer
 ''' <summary>

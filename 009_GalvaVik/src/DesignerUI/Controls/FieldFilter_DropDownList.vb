@@ -27,8 +27,8 @@ Namespace DesignerUI.Controls
         Public Overrides Function GetStandardValues(ByVal context As System.ComponentModel.ITypeDescriptorContext) As System.ComponentModel.TypeConverter.StandardValuesCollection
             ' Tablet and mobile pages leave out "AutomaticPopUp"; every other device size offers
             ' all four styles.
-            If MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DeviceSize = Constants.DeviceSizeEnum.Tablet _
-             OrElse MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DeviceSize = Constants.DeviceSizeEnum.Mobile Then
+            If MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DeviceSize = Constants.DeviceSizeEnum.Medium _
+             OrElse MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DeviceSize = Constants.DeviceSizeEnum.Small Then
                 Return New TypeConverter.StandardValuesCollection(New String() {"Default", "CalendarWithButton", "None"})
             Else
                 Return New TypeConverter.StandardValuesCollection(New String() {"Default", "AutomaticPopUp", "CalendarWithButton", "None"})

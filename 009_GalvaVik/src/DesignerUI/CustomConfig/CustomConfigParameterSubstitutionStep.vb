@@ -1477,7 +1477,7 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
       codeFileExtension = ".vb"
     End If
 
-    typeString = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Designer.Cdf.Constants.DeviceSizeEnum.All)
+    typeString = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Designer.Cdf.Constants.DeviceSizeEnum.Large)
     appType = Designer.SharedUtils.GetAppTypeNum(typeString)
 
     Select Case cc.CustomizationType
@@ -1808,7 +1808,7 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
     AndAlso Not currentBindingControl.ComponentDef Is Nothing _
     AndAlso currentBindingControl.ComponentDef.IsCompositorExisting(currentBindingControl.CurrentCompositorName) Then
       If Not cmbResourceList.SelectedItem Is Nothing Then
-        currentBindingControl.SetTypedPassthrough(attrName, New Designer.Cdf.PassthroughValue(BinderUtils.GetSelectedItemValue(cmbResourceList), Designer.Cdf.Generated.PassThroughValueType.RESOURCEVALUE))
+        currentBindingControl.SetTypedPassthrough(attrName, New Designer.Cdf.PassthroughValue(BinderUtils.GetSelectedItemValue(cmbResourceList), Designer.Cdf.Generated.PassThroughValueType.Resource))
       Else
         ' Not saved yet, just save whatever was entered, if it exists
         currentBindingControl.SetTypedPassthrough(attrName, New Designer.Cdf.PassthroughValue(cmbResourceList.Text, Designer.Cdf.Generated.PassThroughValueType.LITERAL))

@@ -322,7 +322,7 @@ Friend Class CustomConfigWizard
             Dim myFlname As String = CustomConfigWizardDialog.Instance.CustomConfig.FilePath
 
             Dim theme As String
-            theme = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.A))
+            theme = CStr(AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
 
             Dim theTemplate As PanelTemplate = PanelTemplateManager.InstantiatePanel(myFlname, theme)
 

@@ -1970,7 +1970,7 @@ Partial Friend Class FieldPropertiesDialog
             End If
 
             ' Sets RegenerateAll to "True" for phone size after every successful write.
-            Designer.AppInfoSettings.Current.SetOptionValue("RegenerateAll", "True", Nothing, Designer.Cdf.Constants.DeviceSizeEnum.phone)
+            Designer.AppInfoSettings.Current.SetOptionValue("RegenerateAll", "True", Nothing, Designer.Cdf.Constants.DeviceSizeEnum.Small)
 
             If Main.MainForm.Instance IsNot Nothing AndAlso Main.MainForm.Instance.CurrentDesignAndPreviewPage IsNot Nothing Then
                 DesignAndPreviewPage.IsDirty = True

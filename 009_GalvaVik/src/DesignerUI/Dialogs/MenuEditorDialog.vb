@@ -16,7 +16,7 @@ Namespace DesignerUI.Dialogs
             _appWizard = MainForm.Instance.LoadAppWizard()
             Dim xmlDoc As New Xml.XmlDocument
             _menuBuilder = New PredefinedMenuBuilder(_MenuPath, menuCompnentName, layoutFilePath, _
-                                                     GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.ccNone)
+                                                     GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
 
             ' The definition file sits next to the menu file with an .xml extension. Example: a
             ' path ending in .ascx is changed to end in .xml.
@@ -93,8 +93,8 @@ Namespace DesignerUI.Dialogs
             ''' so it matches nothing.
             ''' </summary>
             Friend Sub New()
-                signInURL = BaseClasses.Utils.StringUtils.InvariantUCase(GalvaVik.Designer.ApplicationFunctions.GetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.ccNone))
-                signOutURL = BaseClasses.Utils.StringUtils.InvariantUCase(GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.ccNone))
+                signInURL = BaseClasses.Utils.StringUtils.InvariantUCase(GalvaVik.Designer.ApplicationFunctions.GetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
+                signOutURL = BaseClasses.Utils.StringUtils.InvariantUCase(GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
 
                 If signInURL Is Nothing Then
                     signInURL = ""
@@ -103,8 +103,8 @@ Namespace DesignerUI.Dialogs
                     signOutURL = ""
                 End If
 
-                mobileSignInURL = BaseClasses.Utils.StringUtils.InvariantUCase(GalvaVik.Designer.ApplicationFunctions.GetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Mobile))
-                mobileSignOutURL = BaseClasses.Utils.StringUtils.InvariantUCase(GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Mobile))
+                mobileSignInURL = BaseClasses.Utils.StringUtils.InvariantUCase(GalvaVik.Designer.ApplicationFunctions.GetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small))
+                mobileSignOutURL = BaseClasses.Utils.StringUtils.InvariantUCase(GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small))
 
                 If mobileSignInURL Is Nothing Then
                     mobileSignInURL = ""
@@ -572,8 +572,8 @@ Namespace DesignerUI.Dialogs
                 menuName = menuName.Replace("../", "")
                 menuName = menuName.Replace("..\", "")
 
-                Dim startPage As String = BaseClasses.Utils.StringUtils.InvariantUCase(GalvaVik.Designer.ApplicationFunctions.GetStartPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.ccNone))
-                Dim mobileStartPage As String = BaseClasses.Utils.StringUtils.InvariantUCase(GalvaVik.Designer.ApplicationFunctions.GetStartPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Mobile))
+                Dim startPage As String = BaseClasses.Utils.StringUtils.InvariantUCase(GalvaVik.Designer.ApplicationFunctions.GetStartPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
+                Dim mobileStartPage As String = BaseClasses.Utils.StringUtils.InvariantUCase(GalvaVik.Designer.ApplicationFunctions.GetStartPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small))
 
                 Dim promptMsg As String = "Delete the selected menu items?"
                 If startPage.IndexOf(menuName) >= 0 OrElse mobileStartPage.IndexOf(menuName) >= 0 Then
@@ -717,16 +717,16 @@ Namespace DesignerUI.Dialogs
         Friend Sub Add(ByVal menuItem As ConfigureMenuItem)
             If menuArrayList.Count > 0 Then
                 Dim itHasSignInOrSignOutPage As Boolean
-                Dim signInURL As String = BaseClasses.Utils.StringUtils.InvariantUCase(GalvaVik.Designer.ApplicationFunctions.GetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.ccNone))
-                Dim signOutURL As String = BaseClasses.Utils.StringUtils.InvariantUCase(GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.ccNone))
+                Dim signInURL As String = BaseClasses.Utils.StringUtils.InvariantUCase(GalvaVik.Designer.ApplicationFunctions.GetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
+                Dim signOutURL As String = BaseClasses.Utils.StringUtils.InvariantUCase(GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
                 If signInURL Is Nothing Then
                     signInURL = ""
                 End If
                 If signOutURL Is Nothing Then
                     signOutURL = ""
                 End If
-                Dim mobileSignInURL As String = BaseClasses.Utils.StringUtils.InvariantUCase(GalvaVik.Designer.ApplicationFunctions.GetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Mobile))
-                Dim mobileSignOutURL As String = BaseClasses.Utils.StringUtils.InvariantUCase(GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Mobile))
+                Dim mobileSignInURL As String = BaseClasses.Utils.StringUtils.InvariantUCase(GalvaVik.Designer.ApplicationFunctions.GetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small))
+                Dim mobileSignOutURL As String = BaseClasses.Utils.StringUtils.InvariantUCase(GalvaVik.Designer.ApplicationFunctions.GetSignedOutPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small))
                 If mobileSignInURL Is Nothing Then
                     mobileSignInURL = ""
                 End If
@@ -1112,7 +1112,7 @@ Namespace DesignerUI.Dialogs
                 If xmlnode.Count = 0 Then
                     xmlnode = rootNode.SelectNodes(layoutnodeVertical, nsmgr)
                     IsHorizontal = False
-                    Dim menuStyle As String = AppInfoSettings.Current.GetOptionString("MenuStyle", "NewAppOptions/WebPageControls", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.ccNone)
+                    Dim menuStyle As String = AppInfoSettings.Current.GetOptionString("MenuStyle", "NewAppOptions/WebPageControls", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                     If xmlnode.Count = 0 Then
                         If String.Equals(BaseClasses.Utils.StringUtils.InvariantUCase(menuStyle), BaseClasses.Utils.StringUtils.InvariantUCase("DefaultToTheme")) Then
                             IsHorizontal = _menuBuilder.MenuTemplate.IsHorizontalMenu
@@ -1130,7 +1130,7 @@ Namespace DesignerUI.Dialogs
                     layoutnodeVertical = "/cbf:ComponentDefinition/cbf:ComposedOf/cbf:ContainedComponent[cbf:Layout='..\Shared\Menu_ItemVertical.html']"
                     xmlnode = rootNode.SelectNodes(layoutnodeVertical, nsmgr)
                     IsHorizontal = False
-                    Dim menuStyle As String = AppInfoSettings.Current.GetOptionString("MenuStyle", "NewAppOptions/WebPageControls", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.ccNone)
+                    Dim menuStyle As String = AppInfoSettings.Current.GetOptionString("MenuStyle", "NewAppOptions/WebPageControls", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                     If xmlnode.Count = 0 Then
                         If String.Equals(BaseClasses.Utils.StringUtils.InvariantUCase(menuStyle), BaseClasses.Utils.StringUtils.InvariantUCase("DefaultToTheme")) Then
                             IsHorizontal = _menuBuilder.MenuTemplate.IsHorizontalMenu

@@ -163,7 +163,7 @@ Namespace DesignerUI.Dialogs
         Private Function CreateSitemapPropertyGrid() As SitemapPropertyGrid
             Dim currentSize As Cdf.Constants.DeviceSizeEnum = menuBuilder.DeviceSize
 
-            If currentSize = Cdf.Constants.DeviceSizeEnum.Mobile Then
+            If currentSize = Cdf.Constants.DeviceSizeEnum.Small Then
                 Return New SitemapPropertyGridMobile()
             End If
             Return New SitemapPropertyGrid()
@@ -435,7 +435,7 @@ Namespace DesignerUI.Dialogs
         ''' wins. With none, IsHorizontal keeps its previous value, which is False at first.
         ''' </summary>
         Private Function SetMenu(ByVal layoutDefString As String)
-            Me.menuBuilder = Me.CreateMenuBuilderForMenu(AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", Cdf.Constants.DeviceSizeEnum.All), SharedUtils.GetApplicationDirectory())
+            Me.menuBuilder = Me.CreateMenuBuilderForMenu(AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large), SharedUtils.GetApplicationDirectory())
 
 
             Dim orientation As String
@@ -763,7 +763,7 @@ Namespace DesignerUI.Dialogs
             sitemapGrid.Url = ""
             ' Default bullet images apply only to non-mobile sites outside the modern family.
             ' level is the selected node's level.
-            If menuBuilder.DeviceSize = Cdf.Constants.DeviceSizeEnum.Mobile Then
+            If menuBuilder.DeviceSize = Cdf.Constants.DeviceSizeEnum.Small Then
                 sitemapGrid.Imageurl = ""
             Else
                 If Not SharedUtils.IsModernFamily() Then
@@ -1418,7 +1418,7 @@ Namespace DesignerUI.Dialogs
             End If
             ' On mobile, an item may only be dropped directly under the root. The drop target must
             ' exist and have no parent, so mobile menus stay one level deep.
-            If menuBuilder.DeviceSize = Cdf.Constants.DeviceSizeEnum.Mobile Then
+            If menuBuilder.DeviceSize = Cdf.Constants.DeviceSizeEnum.Small Then
                 If IsNothing(e.ParentNode) OrElse Not IsNothing(e.ParentNode.Parent) Then
                     e.Effect = System.Windows.Forms.DragDropEffects.None
                     e.AllowDrop = False

@@ -536,7 +536,7 @@ ShowSecurityOff:
     End If
 
     If Not AppInfoSettings.Current Is Nothing AndAlso
-       Not String.IsNullOrEmpty(AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)) Then
+       Not String.IsNullOrEmpty(AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)) Then
 
       Dim appType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType()
       If appType = SharedUtils.ApplicationProjectType.VS2005Web OrElse

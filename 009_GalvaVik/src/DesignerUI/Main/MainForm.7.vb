@@ -551,9 +551,9 @@ Namespace DesignerUI.Main
 
                 'If this is first time (in this project), then check if user has an installed version matching the framework version.
                 Dim buildVersion As DesignerSettings.WhichFrameworkVersion = AppInfoSettings.Current.GetFrameworkFromString()
-                If (buildVersion = DesignerSettings.WhichFrameworkVersion.Framework40 AndAlso Not String.IsNullOrEmpty(BuildVS) AndAlso BuildVS = "VS2010" AndAlso SharedUtils.IsVS2010Installed(0)) Then
+                If (buildVersion = DesignerSettings.WhichFrameworkVersion.v4_0 AndAlso Not String.IsNullOrEmpty(BuildVS) AndAlso BuildVS = "VS2010" AndAlso SharedUtils.IsVS2010Installed(0)) Then
                     CopyUserFile = True
-                ElseIf (buildVersion = DesignerSettings.WhichFrameworkVersion.Framework45 AndAlso Not String.IsNullOrEmpty(BuildVS) AndAlso BuildVS = "VS2012" AndAlso SharedUtils.IsVS2012Installed()) Then
+                ElseIf (buildVersion = DesignerSettings.WhichFrameworkVersion.v4_5 AndAlso Not String.IsNullOrEmpty(BuildVS) AndAlso BuildVS = "VS2012" AndAlso SharedUtils.IsVS2012Installed()) Then
                     CopyUserFile = True
                 End If
 

@@ -32,7 +32,7 @@ Partial Friend Class MainForm
         ' failure message.
         If args.BuildWasSuccessful = True OrElse BuildMenuHandler.StopBuild = False Then
             'to fix the bug  07585-Designer will not regenerate all files in next build
-            AppInfoSettings.Current.SetOptionValue("RegenerateAll", "False", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+            AppInfoSettings.Current.SetOptionValue("RegenerateAll", "False", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
             AppInfoSettings.Current.SaveAppSettings()
             objMainStatusBar.Text = buildSuccessMsg
         Else

@@ -49,18 +49,18 @@ Partial Friend Class MainForm
         InitializeComponent()
 
         Dim strDesignerName As String
-        If GalvaVik.Designer.AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.AspnetFramework5 Then
+        If GalvaVik.Designer.AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v4_5 Then
             Me.DotNetProjectResolver = New ActiproSoftware.SyntaxEditor.AdvanceDotNetProjectResolver(Me, Me.objMainStatusBar, _
-                CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.AspnetFramework5, False), True)
-        ElseIf GalvaVik.Designer.AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.AspnetFramework4 Then
+                CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v4_5, False), True)
+        ElseIf GalvaVik.Designer.AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v4_0 Then
             Me.DotNetProjectResolver = New ActiproSoftware.SyntaxEditor.AdvanceDotNetProjectResolver(Me, Me.objMainStatusBar, _
-                CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.AspnetFramework4, False), True)
-        ElseIf GalvaVik.Designer.AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.AspnetFramework3 Then
+                CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v4_0, False), True)
+        ElseIf GalvaVik.Designer.AppInfoSettings.Current.GetFrameworkFromString() = DesignerSettings.WhichFrameworkVersion.v3_5 Then
             Me.DotNetProjectResolver = New ActiproSoftware.SyntaxEditor.AdvanceDotNetProjectResolver(Me, Me.objMainStatusBar, _
-                 CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.AspnetFramework3, False), True)
+                 CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v3_5, False), True)
         Else
             Me.DotNetProjectResolver = New ActiproSoftware.SyntaxEditor.AdvanceDotNetProjectResolver(Me, Me.objMainStatusBar, _
-                CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.AspnetFramework2, False), True)
+                CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v2_0, False), True)
         End If
         strDesignerName = SharedUtils.GetCodePath()
 
@@ -378,7 +378,7 @@ Partial Friend Class MainForm
             If args.BuildWasSuccessful Then
                 If BuildMenuHandler._buildCurrentPage = False Then
                     'should only restart the time when doing a full build it was white before
-                    AppInfoSettings.Current.SetOptionValue("RegenerateFilesOlderThan", Date.Now.ToBinary, Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Any)
+                    AppInfoSettings.Current.SetOptionValue("RegenerateFilesOlderThan", Date.Now.ToBinary, Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                 End If
                 'reset paths
                 DeploymentTools.MyFilesBuilt.Clear()

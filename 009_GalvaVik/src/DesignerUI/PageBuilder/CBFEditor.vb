@@ -124,7 +124,7 @@ Namespace DesignerUI.PageBuilder
 			' uses "..\Shared\ThemeButton.html".
 			Dim mobileStr As String = ""
 			Select Case deviceSize
-				Case GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Mobile
+				Case GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small
 					mobileStr = "Mobile"
 			End Select
 
@@ -316,7 +316,7 @@ Namespace DesignerUI.PageBuilder
 		Friend Sub AddButton(ByVal button As ButtonInfo, ByVal deviceSize As Designer.Cdf.Constants.DeviceSizeEnum)
 			Dim mobileStr As String = ""
 			Select Case deviceSize
-				Case GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Mobile
+				Case GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small
 					mobileStr = "Mobile"
 			End Select
 

@@ -21,6 +21,10 @@ Imports BaseClasses.Utils
 Imports BaseClasses.Utils.StringUtils
 Imports GalvaVik.Designer.Cdf
 Imports ComponentDefinition = GalvaVik.Designer.Cdf.ComponentDefinition
+Imports QueryDefinitionType = GalvaVik.Designer.QueryDefinitionType
+Imports WhereClauseType = GalvaVik.Designer.WhereClauseType
+Imports AliasType = GalvaVik.Designer.AliasType
+Imports AttributeType = GalvaVik.Parser.AttributeType
 
 Namespace DesignerUI.PageBuilder
     ''' <summary>
@@ -1565,7 +1569,7 @@ Namespace DesignerUI.PageBuilder
             Dim newFamilyVersion As New Version("6.0.0")
             ' The version string must parse as a System.Version; an empty or malformed setting
             ' makes the constructor throw, and this method has no handler.
-            Dim solutionVesrion As New Version(AppInfoSettings.Current().GetOptionString("Version", Nothing, "", Cdf.Constants.DeviceSizeEnum.Blank))
+            Dim solutionVesrion As New Version(AppInfoSettings.Current().GetOptionString("Version", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large))
 
             Dim editor As HTMLEditor = DesignerUI.Main.MainForm.Instance.CurrentStateManager.currentHTMLEditor
 
@@ -1573,7 +1577,7 @@ Namespace DesignerUI.PageBuilder
             If pageDef Is Nothing AndAlso editor IsNot Nothing Then
                 Dim asxpParser As Parser.ASPXParser = New Parser.ASPXParser
                 asxpParser.ParseFile(editor.FullFilePath)
-                Dim newPageDef As PageDefinition = New PageDefinition(editor.GetPageInfo(), compDef, asxpParser.GetMasterDictionary(), Cdf.Constants.DeviceSizeEnum.Blank)
+                Dim newPageDef As PageDefinition = New PageDefinition(editor.GetPageInfo(), compDef, asxpParser.GetMasterDictionary(), Cdf.Constants.DeviceSizeEnum.Large)
 
                 pageDef = newPageDef
 
@@ -1699,7 +1703,7 @@ Namespace DesignerUI.PageBuilder
                         panel.TitleRegion = pageDef.GetUniqueName(existingTableDef.TableCodeName & "TitleRegion", True)
                     End If
                     If panel.PanelHeaderGroup = "" Then
-                        If panel.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Mobile Then
+                        If panel.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Small Then
                             panel.PanelHeaderGroup = pageDef.GetUniqueName(existingTableDef.TableCodeName & "Header", True)
                         Else
                             panel.PanelHeaderGroup = pageDef.GetUniqueName(existingTableDef.TableCodeName & "Header", True)
@@ -2251,15 +2255,15 @@ Namespace DesignerUI.PageBuilder
             ' A device size other than Blank or Mobile keeps the HORIZONTAL default and ignores
             ' the options.
             Select Case deviceSize
-                Case Cdf.Constants.DeviceSizeEnum.Blank
+                Case Cdf.Constants.DeviceSizeEnum.Large
                     menuStyle = InvariantUCase("Horizontal")
-                    If Not IsNothing(AppInfoSettings.Current.GetOptionValue("MenuStyle", "NewAppOptions/WebPageControls", Cdf.Constants.DeviceSizeEnum.Blank)) Then
-                        menuStyle = AppInfoSettings.Current.GetOptionString("MenuStyle", "NewAppOptions/WebPageControls", "", Cdf.Constants.DeviceSizeEnum.Blank)
+                    If Not IsNothing(AppInfoSettings.Current.GetOptionValue("MenuStyle", "NewAppOptions/WebPageControls", Cdf.Constants.DeviceSizeEnum.Large)) Then
+                        menuStyle = AppInfoSettings.Current.GetOptionString("MenuStyle", "NewAppOptions/WebPageControls", "", Cdf.Constants.DeviceSizeEnum.Large)
                     End If
-                Case Cdf.Constants.DeviceSizeEnum.Mobile
+                Case Cdf.Constants.DeviceSizeEnum.Small
                     menuStyle = InvariantUCase("Vertical")
-                    If Not IsNothing(AppInfoSettings.Current.GetOptionValue("MenuStyle", "NewAppOptions/MobilePageControls", Cdf.Constants.DeviceSizeEnum.Blank)) Then
-                        menuStyle = AppInfoSettings.Current.GetOptionString("MenuStyle", "NewAppOptions/MobilePageControls", "", Cdf.Constants.DeviceSizeEnum.Blank)
+                    If Not IsNothing(AppInfoSettings.Current.GetOptionValue("MenuStyle", "NewAppOptions/MobilePageControls", Cdf.Constants.DeviceSizeEnum.Large)) Then
+                        menuStyle = AppInfoSettings.Current.GetOptionString("MenuStyle", "NewAppOptions/MobilePageControls", "", Cdf.Constants.DeviceSizeEnum.Large)
                     End If
             End Select
 
@@ -2269,7 +2273,7 @@ Namespace DesignerUI.PageBuilder
                 If Not menu Is Nothing Then
                     menuStyle = InvariantUCase("Horizontal")
                     Select Case deviceSize
-                        Case Cdf.Constants.DeviceSizeEnum.Mobile
+                        Case Cdf.Constants.DeviceSizeEnum.Small
                             menuStyle = InvariantUCase("Vertical")
                     End Select
 
@@ -2660,7 +2664,7 @@ Namespace DesignerUI.PageBuilder
 
         Friend Shared Function GetMasterPageDeviceSize(ByVal fileName As String, ByVal isFullPath As Boolean) As Cdf.Constants.DeviceSizeEnum
             If String.IsNullOrEmpty(fileName) Then
-                Return Cdf.Constants.DeviceSizeEnum.Blank
+                Return Cdf.Constants.DeviceSizeEnum.Large
             End If
 
             If Not isFullPath Then
@@ -2691,11 +2695,11 @@ Namespace DesignerUI.PageBuilder
             ' This name check comes before the existence check, so a file named this way counts as
             ' Mobile even when it is not on disk.
             If fileName.EndsWith("ForbiddenMobile.xml") OrElse fileName.EndsWith("ForbiddenMobile.aspx") OrElse fileName.EndsWith("SharePointMobile.master") Then
-                Return Cdf.Constants.DeviceSizeEnum.Mobile
+                Return Cdf.Constants.DeviceSizeEnum.Small
             End If
 
             If Not System.IO.File.Exists(fileName) Then
-                Return Cdf.Constants.DeviceSizeEnum.Blank
+                Return Cdf.Constants.DeviceSizeEnum.Large
             End If
 
             Return CommonUtils.GetDeviceSizeFromFilePath(fileName)

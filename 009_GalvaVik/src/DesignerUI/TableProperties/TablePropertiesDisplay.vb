@@ -828,7 +828,7 @@ Partial Friend Class TablePropertiesDisplay
 			TabUtils.RaiseEntityChangeEvent(EntityChangeEventArgs.EntityType.Table, EntityChangeEventArgs.EntityAction.Changed, Designer.AppWizardUtils.JoinConnectionTable(_schema.ConnectionName, _schema.TableName), False)
 			PagePropertiesPage.NeedToRefresh = True
 			' A query-string path change asks for every page to be regenerated.
-			Designer.AppInfoSettings.Current.SetOptionValue("RegenerateAll", "True", Nothing, Cdf.Constants.DeviceSizeEnum.DESKTOP)
+			Designer.AppInfoSettings.Current.SetOptionValue("RegenerateAll", "True", Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 			' The dirty flag is set only when a design page exists.
 			If Main.MainForm.Instance IsNot Nothing AndAlso Main.MainForm.Instance.CurrentDesignAndPreviewPage IsNot Nothing Then
 				DesignAndPreviewPage.IsDirty = True
