@@ -237,7 +237,7 @@ Partial Friend Class MainForm
     Dim value As Boolean = False
     If Not settings Is Nothing Then
 
-      Dim setting As AppSettingsItem = settings.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.AuthenticationProvider)
+      Dim setting As AppSettingsItem = settings.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.AuthenticationType)
 
       If Not setting Is Nothing AndAlso Not setting.Value Is Nothing AndAlso Not (setting.Value.Trim = "") AndAlso Not setting.Value = "None" Then
 
@@ -246,7 +246,7 @@ Partial Friend Class MainForm
         Dim src As Image = LoadImageResource("Standard16.gif")
 
         ' Set tbbSecurityEnabled, miView_SecurityEnabled Text and Image
-        setting = settings.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.AuthenticationDisabled)
+        setting = settings.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SecurityDisabled)
         If Not setting Is Nothing Then
           If setting.Value = "" Then GoTo ShowSecurityOn
           If Not Boolean.TryParse(setting.Value, value) Then GoTo ShowSecurityOn

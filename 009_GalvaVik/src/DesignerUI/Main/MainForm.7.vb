@@ -585,8 +585,8 @@ Namespace DesignerUI.Main
             Dim enableSecurity As Boolean = False
             If webConfig IsNot Nothing Then
                 Dim img As Image = LoadImageResource("Standard16.gif")
-                Dim enableSecuritySetting As AppSettingsItem = webConfig.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.EnableSecurity)
-                ' A missing, empty or unparsable EnableSecurity value counts as off and takes the
+                Dim enableSecuritySetting As AppSettingsItem = webConfig.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SecurityDisabled)
+                ' A missing, empty or unparsable SecurityDisabled value counts as False and takes the
                 ' Else branch, which writes True.
                 If enableSecuritySetting IsNot Nothing AndAlso enableSecuritySetting.Value <> "" AndAlso Boolean.TryParse(enableSecuritySetting.Value, enableSecurity) AndAlso enableSecurity Then
                     tbbSecurityEnabled.Text = "Security: On"
@@ -595,13 +595,13 @@ Namespace DesignerUI.Main
                     ' Images are 16x16 cells cut from the Standard16.gif strip. 53 and 63 select
                     ' the cells for the two states.
                     tbbSecurityEnabled.Image = Me.GetSubImage(img, 53, New Size(16, 16))
-                    webConfig.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.EnableSecurity, Boolean.FalseString)
+                    webConfig.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SecurityDisabled, Boolean.FalseString)
                 Else
                     tbbSecurityEnabled.Text = "Security: Off"
                     Me.miView_SecurityEnabled.Checked = False
                     tbbSecurityEnabled.ToolTipText = "Switch On Security"
                     tbbSecurityEnabled.Image = Me.GetSubImage(img, 63, New Size(16, 16))
-                    webConfig.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.EnableSecurity, Boolean.TrueString)
+                    webConfig.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SecurityDisabled, Boolean.TrueString)
                 End If
                 ' The setting is persisted right away on each click; there is no separate save
                 ' step.

@@ -230,9 +230,9 @@ Partial Friend Class MainForm
 
 
                 If configDialog.chkTrace.Checked Then
-                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.TraceViewStateUse, "true")
-                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.TraceEntityAccess, "true")
-                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.TraceCookieRead, "true")
+                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.TraceDatabaseCommands, "true")
+                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.TraceTransactionCache, "true")
+                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.TraceDataAccessMethods, "true")
 
                     configDialog.DebugSettings.SetSystemSetting("trace", "enabled", "true")
                     ' Turning tracing on raises the request limit to 999; turning it off sets it
@@ -241,9 +241,9 @@ Partial Friend Class MainForm
                     configDialog.DebugSettings.SetSystemSetting("trace", "pageOutput", "true")
                     configDialog.DebugSettings.SetSystemSetting("trace", "localOnly", localUsers)
                 Else
-                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.TraceViewStateUse, "false")
-                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.TraceEntityAccess, "false")
-                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.TraceCookieRead, localUsers)
+                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.TraceDatabaseCommands, "false")
+                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.TraceTransactionCache, "false")
+                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.TraceDataAccessMethods, localUsers)
 
                     configDialog.DebugSettings.SetSystemSetting("trace", "enabled", "false")
                     configDialog.DebugSettings.SetSystemSetting("trace", "requestLimit", "10")
@@ -252,17 +252,17 @@ Partial Friend Class MainForm
                 End If
 
                 If configDialog.chkLog.Checked Then
-                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.LogTraceHigh, "true")
-                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.TraceLogEntries, "true")
-                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.LogTraceDetail, "all")
-                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.LogTraceLow, "all")
+                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.LogEvents, "true")
+                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.LogDatabaseCommands, "true")
+                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.LogCommitExceptions, "all")
+                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.LogDatabaseExceptions, "all")
                 Else
-                    ' LogTraceHigh stays "true" in both branches; only the other three log keys
+                    ' LogEvents stays "true" in both branches; only the other three log keys
                     ' follow the checkbox.
-                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.LogTraceHigh, "true")
-                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.TraceLogEntries, "false")
-                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.LogTraceDetail, "default")
-                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.LogTraceLow, "default")
+                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.LogEvents, "true")
+                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.LogDatabaseCommands, "false")
+                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.LogCommitExceptions, "default")
+                    configDialog.DebugSettings.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.LogDatabaseExceptions, "default")
                 End If
                 configDialog.DebugSettings.Save(False)
             End If

@@ -269,7 +269,7 @@ Partial Friend Class MainForm
 				miView_SecurityEnabled.Checked = Not miView_SecurityEnabled.Checked
 				' Update the app settings
 				Dim publicToggle As Boolean = Not miView_SecurityEnabled.Checked
-				webconfigsettings.SetAppSetting(ApplicationSettings.ConfigurationKey.DesignerOnly_IS_SECURE, publicToggle.ToString())
+				webconfigsettings.SetAppSetting(ApplicationSettings.ConfigurationKey.SecurityDisabled, publicToggle.ToString())
 				webconfigsettings.Save(False)
 			End If
 		End If
