@@ -1488,7 +1488,7 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
         ' On framework 2.0 or 3.5, Web Site projects keep these classes under "Bussiness Layer";
         ' every other case uses "Data Access Layer".
         If (Designer.ApplicationFunctions.IsFrameWork20() OrElse Designer.ApplicationFunctions.IsFrameWork35()) Then
-          If appType = Designer.SharedUtils.ApplicationProjectType.Net_2_0_Web_Site_Project Then
+          If appType = Designer.SharedUtils.ApplicationProjectType.WebSite Then
             CustomConfigWizardDialog.Instance.SafeClassPath = CustomConfigWizard.FindPagePropertiesSourcePageText("Bussiness Layer", safeClassFilename)
           Else
             CustomConfigWizardDialog.Instance.SafeClassPath = CustomConfigWizard.FindPagePropertiesSourcePageText("Data Access Layer", safeClassFilename)
@@ -1517,7 +1517,7 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
         If Not selectedTableName Is Nothing Then
           safeClassFilename = Designer.NamingPolicy.GetRecordClassFileName(selectedTableName, Designer.AppInfoSettings.Current.GetCodeLanguageFromString())
           If (Designer.ApplicationFunctions.IsFrameWork20() OrElse Designer.ApplicationFunctions.IsFrameWork35()) Then
-            If appType = Designer.SharedUtils.ApplicationProjectType.Net_2_0_Web_Site_Project Then
+            If appType = Designer.SharedUtils.ApplicationProjectType.WebSite Then
               CustomConfigWizardDialog.Instance.SafeClassPath = CustomConfigWizard.FindPagePropertiesSourcePageText("Bussiness Layer", safeClassFilename)
             Else
               CustomConfigWizardDialog.Instance.SafeClassPath = CustomConfigWizard.FindPagePropertiesSourcePageText("Data Access Layer", safeClassFilename)

@@ -539,8 +539,8 @@ ShowSecurityOff:
        Not String.IsNullOrEmpty(AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)) Then
 
       Dim appType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType()
-      If appType = SharedUtils.ApplicationProjectType.VS2005Web OrElse
-         appType = SharedUtils.ApplicationProjectType.VS2005WindowsForms Then
+      If appType = SharedUtils.ApplicationProjectType.WebSite OrElse
+         appType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
 
         If Not String.IsNullOrEmpty(SharedUtils.GetApplicationPath("", "", "")) Then
           Dim sln As VS2005SolutionFile = VS2005SolutionFile.Instance("")

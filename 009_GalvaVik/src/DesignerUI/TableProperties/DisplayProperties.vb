@@ -219,7 +219,7 @@ Public Class DisplayProperties
                     Dim conInfo As String = ""
                     Dim conInfoMsg As String = ""
                     For Each conInfo In conInfoArray
-                        If (updatedConnectionInfo.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MicrosoftSqlServer) Or (updatedConnectionInfo.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MySql) Or (updatedConnectionInfo.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.SASOLEDB) Then
+                        If (updatedConnectionInfo.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER) Or (updatedConnectionInfo.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MySql) Or (updatedConnectionInfo.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_AZURE) Then
                             If conInfo.Contains("Data Source") Then
                                 updatedConnectionInfo.DatabaseServer = conInfo.Substring(conInfo.IndexOf("=") + 1)
                             ElseIf conInfo.Contains("Database") Then
@@ -236,7 +236,7 @@ Public Class DisplayProperties
                             ElseIf conInfo.Contains("User Id") Then
                                 updatedConnectionInfo.UserName = conInfo.Substring(conInfo.IndexOf("=") + 1)
                             End If
-                        ElseIf (updatedConnectionInfo.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MicrosoftAccess) Or (updatedConnectionInfo.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MicrosoftAccess2007) Then
+                        ElseIf (updatedConnectionInfo.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS) Or (updatedConnectionInfo.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS) Then
                             If conInfo.Contains("Data Source") Then
                                 ' For Access, DatabaseName is the text after the last backslash:
                                 ' "Data Source=C:\db\Shop.mdb" gives server "C:\db\Shop.mdb", name
