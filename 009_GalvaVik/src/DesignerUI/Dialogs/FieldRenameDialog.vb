@@ -86,7 +86,7 @@ Partial Friend Class FieldRenameDialog
                                 Dim oldChanges As ColumnSchemaChanges
                                 ' The change record is looked up through the old definition by
                                 ' unique name.
-                                oldChanges = _tableInfo.GetColumnSchemaChanges(oldTableDef.GetColumn(oldColumn.UniqueName))
+                                oldChanges = _tableInfo.GetColumnSchemaChanges(oldTableDef.GetColumnByAnyName(oldColumn.UniqueName))
                                 If Not IsNothing(oldChanges.DisplayName) AndAlso _
                                    oldChanges.DisplayName.CurrentValue <> oldChanges.DisplayName.NewValue AndAlso _
                                    oldChanges.DisplayName.CurrentValue = currentColumn.UniqueName AndAlso _
@@ -114,7 +114,7 @@ Partial Friend Class FieldRenameDialog
         Dim newChanges1 As ColumnSchemaChanges
         ' DisplayName.CurrentValue is the column this field is currently mapped from. It stays
         ' empty when there is no record, so "is a new field" remains selected.
-        newChanges1 = _tableInfo.GetColumnSchemaChanges(oldTableDef.GetColumn(_uniqueFieldName))
+        newChanges1 = _tableInfo.GetColumnSchemaChanges(oldTableDef.GetColumnByAnyName(_uniqueFieldName))
 
         Dim selectedOption As String = ""
         If Not IsNothing(newChanges1.DisplayName) Then

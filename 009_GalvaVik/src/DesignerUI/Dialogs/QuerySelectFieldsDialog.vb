@@ -731,7 +731,7 @@ Friend Class QuerySelectFieldsDialog
         'will just be added to the selectedNodes array.
         If ctrlBeingPressed = False And shiftBeingPressed = False Then
             selectedNodes.Clear()
-            tree.SelectedNodes = New ArrayList
+            tree.SelectedNodes.Clear()
             tree.SelectedNode = Nothing
 
             ' Layout is resumed and the tree updated so the cleared selection repaints before the
@@ -764,7 +764,8 @@ Friend Class QuerySelectFieldsDialog
             Next
         Next
 
-        tree.SelectedNodes = selectedNodes
+        tree.SelectedNodes.Clear()
+        For Each selectedNode As TreeNode In selectedNodes : tree.SelectedNodes.Add(selectedNode) : Next
 
         tree.ResumeLayout(True)
 
