@@ -131,6 +131,7 @@ Namespace Designer
             WindowsSecurity
 
             CameleonTheme
+            Mobile
 
         End Enum
 

@@ -715,7 +715,7 @@ Namespace Designer
                                                 tmpValue = tmpRow("Name").ToString()
                                             End If
 
-                                            Dim dbList As List(Of Parser.Tag) = tag.GetAllTagsByNameAndAttribute("fld", "type", "Microsoft.SharePoint.Administration.SPContentDatabase,*")
+                                            Dim dbList As ArrayList = tag.GetAllTagsByNameAndAttribute("fld", "type", "Microsoft.SharePoint.Administration.SPContentDatabase,*")
                                             If dbList IsNot Nothing AndAlso dbList.Count > 0 Then
                                                 For Each dbTag As Parser.Tag In dbList
                                                     Dim tmpDB As String = dbTag.GetFullChildTagsValue()
