@@ -687,7 +687,7 @@ Class MenuElements
 
         ' Find the contentplaceholdercontrol's content tag.
         For Each tagElement As Parser.Tag In innerDoc.ChildTags
-            If tagElement.TagType = Parser.TagType.ASPX_CONTROL AndAlso Not tagElement.Prefix Is Nothing AndAlso Not tagElement.Prefix.Trim() = "" AndAlso _
+            If tagElement.TagType = Global.GalvaVik.Parser.TagType.ASPX_CONTROL AndAlso Not tagElement.Prefix Is Nothing AndAlso Not tagElement.Prefix.Trim() = "" AndAlso _
                 tagElement.Prefix.ToLower(System.Globalization.CultureInfo.InvariantCulture) = "asp" AndAlso _
                 Not tagElement.LocalName Is Nothing AndAlso tagElement.LocalName.ToLowerInvariant() = "content" Then
                 ' Copy the menu builder controls to all content regions
