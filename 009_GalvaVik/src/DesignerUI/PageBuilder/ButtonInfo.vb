@@ -32,7 +32,7 @@ Namespace DesignerUI.PageBuilder
             End If
             ' A button can be created only when the template makes buttons of this action type
             ' visible.
-            Return Me.ParentRecord.Template.CheckButtonVisibility(Me.ButtonActionType)
+            Return Me.ParentRecord.Template.IsButtonSupported(Me.ButtonActionType)
         End Function
 
         Friend Sub New(ByVal name As String, ByRef item As HTMLEditor.BaseItem, ByVal index As Long)
