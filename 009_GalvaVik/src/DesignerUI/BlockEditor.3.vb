@@ -95,7 +95,7 @@ Partial Friend Class BlockEditor
                 End If
                 attrGroup.CreateOrUpdatePassthroughAttribute("Text", "Txt:SortBy", "ResourceReference")
 
-                If protoPanel.DeviceSizeEnum = DeviceSizeEnum.Desktop Then
+                If protoPanel.DeviceSizeEnum = DeviceSizeEnum.Large Then
                 End If
                 ' Text and order sort groups go to the page-wide definition under the tag
                 ' identifier, not to the panel definition. They take their InsideControl from the
@@ -133,7 +133,7 @@ Partial Friend Class BlockEditor
                 ' list sorts to 1, 3 and the new one gets 4; with none it gets 1.
                 Dim priorityNo As Integer = highest + 1
 
-                Dim maxSortsStr As String = AppInfoSettings.Current.GetOptionString("ModernMaxSorts", "NewPageOptions/PageCommonOptions", "", DeviceSizeEnum.Mobile)
+                Dim maxSortsStr As String = AppInfoSettings.Current.GetOptionString("ModernMaxSorts", "NewPageOptions/PageCommonOptions", "", DeviceSizeEnum.Small)
 
                 Dim counter As Integer = 1
                 Dim tmpColumns() = tableDef.GetColumns
@@ -168,7 +168,7 @@ Partial Friend Class BlockEditor
                     withPanelLabel = True
                 End If
 
-                If protoPanel.DeviceSizeEnum = DeviceSizeEnum.Desktop Then
+                If protoPanel.DeviceSizeEnum = DeviceSizeEnum.Large Then
                     If protoPanel.PanelType = "Show Multiple Records" Then
                         isPanelGallery = True
                     End If
@@ -201,7 +201,7 @@ Partial Friend Class BlockEditor
 
                 Dim isPageStandard As Boolean = False
 
-                If protoPanel.DeviceSizeEnum = DeviceSizeEnum.Desktop Then
+                If protoPanel.DeviceSizeEnum = DeviceSizeEnum.Large Then
                     isPageStandard = True
                 End If
 
@@ -209,19 +209,19 @@ Partial Friend Class BlockEditor
                 Dim filterRightsSuffix As String = ""
 
                 If Not IsNothing(MainForm.Instance.CurrentStateManager.CDF) AndAlso Not IsNothing(MainForm.Instance.CurrentStateManager.CDF.GetCompositor(panelName, False)) AndAlso Not IsNothing(MainForm.Instance.CurrentStateManager.CDF.GetCompositor(panelName, False).querys) AndAlso MainForm.Instance.CurrentStateManager.CDF.GetCompositor(panelName, False).querys.Count > 0 Then
-                    Dim queryObj As Hashtable
+                    Dim queryObj As Cdf.Generated.QueryType
                     For Each queryObj In MainForm.Instance.CurrentStateManager.CDF.GetCompositor(panelName, False).querys
 
-                        If queryObj.Contains("RightQueryContent") AndAlso queryObj.Contains("LeftQueryContent") Then
-                            Dim rightQueryObj As Hashtable
-                            Dim leftQueryObj As Hashtable
+                        If queryObj.RightQueryContent IsNot Nothing AndAlso queryObj.LeftQueryContent IsNot Nothing Then
+                            Dim rightQueryObj As Cdf.Generated.QueryContentType
+                            Dim leftQueryObj As Cdf.Generated.QueryContentType
 
-                            rightQueryObj = CType(queryObj("RightQueryContent"), Hashtable)
-                            leftQueryObj = CType(queryObj("LeftQueryContent"), Hashtable)
+                            rightQueryObj = queryObj.RightQueryContent
+                            leftQueryObj = queryObj.LeftQueryContent
                             ' Each match overwrites the suffix, so only the last query with both a
                             ' left and a right part decides it. The column whose display name
                             ' equals it is kept out of the sort list.
-                            filterRightsSuffix = leftQueryObj("Suffix").ToString
+                            filterRightsSuffix = leftQueryObj.Suffix
                         End If
 
                     Next
@@ -311,7 +311,7 @@ Partial Friend Class BlockEditor
                     attrGroup.CreateOrUpdatePassthroughAttribute("PriorityNo", priorityNo.ToString)
                 End If
 
-                If protoPanel.DeviceSizeEnum = DeviceSizeEnum.Desktop Then
+                If protoPanel.DeviceSizeEnum = DeviceSizeEnum.Large Then
                     attrGroup.CreateOrUpdatePassthroughAttribute("CssClass", "mobileFilterInput")
                 Else
                     attrGroup.CreateOrUpdatePassthroughAttribute("CssClass", "Filter_Input")
@@ -493,7 +493,7 @@ Partial Friend Class BlockEditor
     ''' </summary>
     Private Sub UniquifyUnboundTag(ByVal ParamArray tagToUniquify() As Parser.Tag)
 
-        Dim tagChildren As Parser.TagCollection
+        Dim tagChildren As ArrayList
         Dim y As Integer
         Dim nameparts() As String
         Dim str1 As String

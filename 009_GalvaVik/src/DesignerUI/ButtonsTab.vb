@@ -100,19 +100,19 @@ Partial Friend Class ButtonsTab
                 If (cag.Name = BEditor.CurrentPanelName) Then
                     InsideItemTemplate = cag.InsideItemTemplate
                     If (Not IsNothing(cag.querys)) Then
-                        For Each hmDef As Hashtable In cag.querys
-                            Dim hmLeftContent As Hashtable
-                            Dim hmRightContent As Hashtable
-                            If (hmDef.Contains("RightQueryContent") AndAlso hmDef.Contains("LeftQueryContent")) Then
-                                hmRightContent = CType(hmDef("RightQueryContent"), Hashtable)
-                                hmLeftContent = CType(hmDef("LeftQueryContent"), Hashtable)
-                                If (hmRightContent.Contains("Prefix") AndAlso hmLeftContent.Contains("Suffix")) Then
+                        For Each hmDef As Cdf.Generated.QueryType In cag.querys
+                            Dim hmLeftContent As Cdf.Generated.QueryContentType
+                            Dim hmRightContent As Cdf.Generated.QueryContentType
+                            If (hmDef.RightQueryContent IsNot Nothing AndAlso hmDef.LeftQueryContent IsNot Nothing) Then
+                                hmRightContent = hmDef.RightQueryContent
+                                hmLeftContent = hmDef.LeftQueryContent
+                                If (hmRightContent.Prefix IsNot Nothing AndAlso hmLeftContent.Suffix IsNot Nothing) Then
                                     ' Prefix comes from the right content and goes to the left
                                     ' list. Suffix comes from the left content and goes to the
                                     ' right list. Both are added only when all four keys exist, so
                                     ' the two lists stay index-aligned, one entry per query.
-                                    arrLeftSearchOps.Add(hmRightContent("Prefix").ToString)
-                                    arrRightSearchOps.Add(hmLeftContent("Suffix").ToString)
+                                    arrLeftSearchOps.Add(hmRightContent.Prefix)
+                                    arrRightSearchOps.Add(hmLeftContent.Suffix)
                                 End If
                             End If
                         Next
@@ -151,7 +151,7 @@ Partial Friend Class ButtonsTab
                     ' Only on MobileSmall. The button is matched by the ending of its name, and
                     ' the first match wins. The image, mouse-out and mouse-over values are set to
                     ' the same file, so the button does not change on hover.
-                    If pageChoice.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.MobileSmall Then
+                    If pageChoice.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Small Then
                         '' We are saving the specifis options for Mobile New Edit Delete Refresh and Resert buttons since they are choosen by default
                         If bto.Name.EndsWith("NewButton") Then
                             bto.ButtonProtoType.ImageURL = "../Images/MobileButtonNew.png"
@@ -212,7 +212,7 @@ Partial Friend Class ButtonsTab
                 trFields.Nodes.Add(rowbtnNode)
                 ' This is marked against the Regular size, not the current device size used for
                 ' the action buttons.
-                MarkForDeviceCompatibility("rowbuttons", rowbtnNode, Cdf.Constants.DeviceSizeEnum.Regular)
+                MarkForDeviceCompatibility("rowbuttons", rowbtnNode, Cdf.Constants.DeviceSizeEnum.Large)
             End If
 
         Catch ex As Exception

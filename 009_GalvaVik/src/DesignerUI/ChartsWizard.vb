@@ -734,7 +734,7 @@ Namespace DesignerUI
             Dim curDevice As GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum = Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DeviceSize()
             ' Palette and colour are always read for the Desktop device size. The options below
             ' are read for the device size of the current design page.
-            Dim paletteString As String = AppInfoSettings.Current.GetOptionString("ColorPalette", "GeneralAppOptions/ChartsConfiguration", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim paletteString As String = AppInfoSettings.Current.GetOptionString("ColorPalette", "GeneralAppOptions/ChartsConfiguration", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
 
             'Get the Default Palette.
             Dim paletteNames As String() = [Enum].GetNames(GetType(ChartColorPalette))
@@ -760,7 +760,7 @@ Namespace DesignerUI
             DefaultPalette = _Palette
 
             'Get the Default Color.
-            Dim colorString As String = AppInfoSettings.Current.GetOptionString("Color", "GeneralAppOptions/ChartsConfiguration", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+            Dim colorString As String = AppInfoSettings.Current.GetOptionString("Color", "GeneralAppOptions/ChartsConfiguration", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
 
             Dim colorNames As String() = [Enum].GetNames(GetType(System.Drawing.KnownColor))
             ' This relies on the same underlying-type rule as the palette lookup. KnownColor's
@@ -1383,6 +1383,34 @@ Namespace DesignerUI
                 _step2 = New JoinsSelectionStep(Nothing, "", Nothing, "", Me.RaiseSelectionCompletedEvent, Me.RaiseSelectionStartedEvent, True, Nothing, 6, False)
                 _step2.Name = JOINS_STEP_2
             End If
+        End Sub
+
+        ''' <summary>
+        ''' Adds the steps CreateSteps made, in the order chart type, data fields, joins (the second
+        ''' joins step only inside a panel), chart options. Only the first crumb starts enabled; the
+        ''' selection handlers open the others.
+        ''' </summary>
+        Private Sub OnLoadSteps(ByVal sender As Object, ByVal e As EventArgs)
+            Dim joinsImage As Image = Main.MainForm.LoadImageResource("SumsCountsJoins.png")
+            Dim joinsDisabledImage As Image = Main.MainForm.LoadImageResource("SumsCountsJoinsDisabled.png")
+            Dim steps As New List(Of BaseStep)()
+            Me.AddStep(_step0.Name, _step0, Main.MainForm.LoadImageResource("ColumnChart.png"), Main.MainForm.LoadImageResource("ColumnChart.png"), "Chart Type", True)
+            steps.Add(_step0)
+            Me.AddStep(_step05.Name, _step05, Main.MainForm.LoadImageResource("fields.gif"), Main.MainForm.LoadImageResource("fieldsDisabled.gif"), "Data", False)
+            steps.Add(_step05)
+            Me.AddStep(_step1.Name, _step1, joinsImage, joinsDisabledImage, "Joins", False)
+            steps.Add(_step1)
+            If _step2 IsNot Nothing Then
+                Me.AddStep(_step2.Name, _step2, joinsImage, joinsDisabledImage, "Joins", False)
+                steps.Add(_step2)
+            End If
+            Me.AddStep(_Step06.Name, _Step06, Main.MainForm.LoadImageResource("ThemeSelection.gif"), Main.MainForm.LoadImageResource("ThemeSelectionDisabled.gif"), "Options", False)
+            steps.Add(_Step06)
+            For i As Integer = 0 To steps.Count - 1
+                If i > 0 Then steps(i).PreviousStep = steps(i - 1).Name
+                If i < steps.Count - 1 Then steps(i).NextStep = steps(i + 1).Name
+            Next
+            Me.FirstStepName = _step0.Name
         End Sub
 
         Private Function IsSecondJoinStepEnabled() As Boolean

@@ -140,7 +140,7 @@ Namespace DesignerUI
       End If
 
       Dim wcs As WebConfigSettings = New WebConfigSettings(False)
-      Dim ais2 As AppSettingsItem = wcs.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SiteSecurity)
+      Dim ais2 As AppSettingsItem = wcs.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.AuthenticationType)
       ' A missing, blank or "None" site security setting leaves the menu unchecked and disabled,
       ' the same as the reset above.
       If ais2 Is Nothing OrElse ais2.Value Is Nothing OrElse ais2.Value.Trim = "" OrElse ais2.Value = "None" Then
@@ -149,12 +149,12 @@ Namespace DesignerUI
       ElseIf Not wcs Is Nothing Then
         'check to see if this configuration value exists
         Dim securityEnabled As Boolean = False
-        Dim ais As AppSettingsItem = wcs.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SiteSecurityEnabled)
+        Dim ais As AppSettingsItem = wcs.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SecurityDisabled)
         ' If the key is missing, empty or not a valid Boolean, it is written as "False". After
         ' this the key always exists with a parseable value.
         If ais Is Nothing OrElse ais.Value = "" OrElse Not System.Boolean.TryParse(ais.Value, securityEnabled) Then
           'if not , lets set one and enable it
-          wcs.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SiteSecurityEnabled, Boolean.FalseString)
+          wcs.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SecurityDisabled, Boolean.FalseString)
         End If
         ' ais still holds the value read before SetAppSetting, so this test sees the state from
         ' before a default was written.
@@ -609,9 +609,9 @@ Namespace DesignerUI
       Else
         ' When no version is reported, the framework setting decides instead: 3.5 or 4.0 gives 16,
         ' 4.5 gives 18, and anything else gives 21.
-        If (DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet_35)  OrElse (DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet_40) Then
+        If (DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v3_5)  OrElse (DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0) Then
           mf.tbbVisualStudio.ImageIndex = 16
-        ElseIf DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet_45 Then
+        ElseIf DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_5 Then
           mf.tbbVisualStudio.ImageIndex = 18
         Else
           mf.tbbVisualStudio.ImageIndex = 21
@@ -669,7 +669,7 @@ Namespace DesignerUI
       ' For DWS applications the item is touched only when running under IIS with an accepted IIS
       ' version. Otherwise it keeps whatever state it had before. For every other project type
       ' precompilation is shown checked and cannot be changed.
-      If Designer.AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.DWS Then
+      If Designer.AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebSite Then
         If DesignerSettings.Current.RunUsingIIS AndAlso WebServerUtils.IISVersionOK() Then
           Main.MainForm.Instance.miBuild_UsePreCompilation.Enabled = True
           Main.MainForm.Instance.miBuild_UsePreCompilation.Checked = DesignerSettings.Current.UsePreCompilation
@@ -756,15 +756,15 @@ Namespace DesignerUI
       ' AppInfoSettings.Current must not be Nothing here. Project types not listed get all three
       ' conversions disabled.
       Select Case Designer.AppInfoSettings.Current.GetAppType()
-        Case SharedUtils.ApplicationProjectType.DWS
+        Case SharedUtils.ApplicationProjectType.WebSite
           Main.MainForm.Instance.miTools_ConvertToWS.Enabled = False
           Main.MainForm.Instance.miTools_ConvertToWAP.Enabled = True
           Main.MainForm.Instance.miTools_ConvertToWAPSP.Enabled = False
-        Case SharedUtils.ApplicationProjectType.SILVERLIGHT
+        Case SharedUtils.ApplicationProjectType.WebApplicationForDotNet
           Main.MainForm.Instance.miTools_ConvertToWS.Enabled = True
           Main.MainForm.Instance.miTools_ConvertToWAP.Enabled = False
           Main.MainForm.Instance.miTools_ConvertToWAPSP.Enabled = True
-        Case SharedUtils.ApplicationProjectType.WebApplicationProject
+        Case SharedUtils.ApplicationProjectType.WebApplicationForSharePoint
           Main.MainForm.Instance.miTools_ConvertToWS.Enabled = False
           Main.MainForm.Instance.miTools_ConvertToWAP.Enabled = True
           Main.MainForm.Instance.miTools_ConvertToWAPSP.Enabled = False
@@ -1335,9 +1335,9 @@ Namespace DesignerUI
               mf.tbbVisualStudio.ImageIndex = 16
           End Select
         Else
-          If (DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet_35)  OrElse (DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet_40) Then
+          If (DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v3_5)  OrElse (DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0) Then
             mf.tbbVisualStudio.ImageIndex = 16
-          ElseIf DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.DotNet_45 Then
+          ElseIf DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_5 Then
             mf.tbbVisualStudio.ImageIndex = 18
           Else
             mf.tbbVisualStudio.ImageIndex = 21
