@@ -1477,7 +1477,7 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
       codeFileExtension = ".vb"
     End If
 
-    typeString = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Designer.Cdf.Constants.DeviceSizeEnum.All)
+    typeString = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Designer.Cdf.Constants.DeviceSizeEnum.Large)
     appType = Designer.SharedUtils.GetAppTypeNum(typeString)
 
     Select Case cc.CustomizationType
@@ -1488,7 +1488,7 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
         ' On framework 2.0 or 3.5, Web Site projects keep these classes under "Bussiness Layer";
         ' every other case uses "Data Access Layer".
         If (Designer.ApplicationFunctions.IsFrameWork20() OrElse Designer.ApplicationFunctions.IsFrameWork35()) Then
-          If appType = Designer.SharedUtils.ApplicationProjectType.Net_2_0_Web_Site_Project Then
+          If appType = Designer.SharedUtils.ApplicationProjectType.WebSite Then
             CustomConfigWizardDialog.Instance.SafeClassPath = CustomConfigWizard.FindPagePropertiesSourcePageText("Bussiness Layer", safeClassFilename)
           Else
             CustomConfigWizardDialog.Instance.SafeClassPath = CustomConfigWizard.FindPagePropertiesSourcePageText("Data Access Layer", safeClassFilename)
@@ -1517,7 +1517,7 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
         If Not selectedTableName Is Nothing Then
           safeClassFilename = Designer.NamingPolicy.GetRecordClassFileName(selectedTableName, Designer.AppInfoSettings.Current.GetCodeLanguageFromString())
           If (Designer.ApplicationFunctions.IsFrameWork20() OrElse Designer.ApplicationFunctions.IsFrameWork35()) Then
-            If appType = Designer.SharedUtils.ApplicationProjectType.Net_2_0_Web_Site_Project Then
+            If appType = Designer.SharedUtils.ApplicationProjectType.WebSite Then
               CustomConfigWizardDialog.Instance.SafeClassPath = CustomConfigWizard.FindPagePropertiesSourcePageText("Bussiness Layer", safeClassFilename)
             Else
               CustomConfigWizardDialog.Instance.SafeClassPath = CustomConfigWizard.FindPagePropertiesSourcePageText("Data Access Layer", safeClassFilename)
@@ -1808,7 +1808,7 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
     AndAlso Not currentBindingControl.ComponentDef Is Nothing _
     AndAlso currentBindingControl.ComponentDef.IsCompositorExisting(currentBindingControl.CurrentCompositorName) Then
       If Not cmbResourceList.SelectedItem Is Nothing Then
-        currentBindingControl.SetTypedPassthrough(attrName, New Designer.Cdf.PassthroughValue(BinderUtils.GetSelectedItemValue(cmbResourceList), Designer.Cdf.Generated.PassThroughValueType.RESOURCEVALUE))
+        currentBindingControl.SetTypedPassthrough(attrName, New Designer.Cdf.PassthroughValue(BinderUtils.GetSelectedItemValue(cmbResourceList), Designer.Cdf.Generated.PassThroughValueType.Resource))
       Else
         ' Not saved yet, just save whatever was entered, if it exists
         currentBindingControl.SetTypedPassthrough(attrName, New Designer.Cdf.PassthroughValue(cmbResourceList.Text, Designer.Cdf.Generated.PassThroughValueType.LITERAL))

@@ -551,9 +551,9 @@ Namespace DesignerUI.Main
 
                 'If this is first time (in this project), then check if user has an installed version matching the framework version.
                 Dim buildVersion As DesignerSettings.WhichFrameworkVersion = AppInfoSettings.Current.GetFrameworkFromString()
-                If (buildVersion = DesignerSettings.WhichFrameworkVersion.Framework40 AndAlso Not String.IsNullOrEmpty(BuildVS) AndAlso BuildVS = "VS2010" AndAlso SharedUtils.IsVS2010Installed(0)) Then
+                If (buildVersion = DesignerSettings.WhichFrameworkVersion.v4_0 AndAlso Not String.IsNullOrEmpty(BuildVS) AndAlso BuildVS = "VS2010" AndAlso SharedUtils.IsVS2010Installed(0)) Then
                     CopyUserFile = True
-                ElseIf (buildVersion = DesignerSettings.WhichFrameworkVersion.Framework45 AndAlso Not String.IsNullOrEmpty(BuildVS) AndAlso BuildVS = "VS2012" AndAlso SharedUtils.IsVS2012Installed()) Then
+                ElseIf (buildVersion = DesignerSettings.WhichFrameworkVersion.v4_5 AndAlso Not String.IsNullOrEmpty(BuildVS) AndAlso BuildVS = "VS2012" AndAlso SharedUtils.IsVS2012Installed()) Then
                     CopyUserFile = True
                 End If
 
@@ -585,8 +585,8 @@ Namespace DesignerUI.Main
             Dim enableSecurity As Boolean = False
             If webConfig IsNot Nothing Then
                 Dim img As Image = LoadImageResource("Standard16.gif")
-                Dim enableSecuritySetting As AppSettingsItem = webConfig.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.EnableSecurity)
-                ' A missing, empty or unparsable EnableSecurity value counts as off and takes the
+                Dim enableSecuritySetting As AppSettingsItem = webConfig.GetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SecurityDisabled)
+                ' A missing, empty or unparsable SecurityDisabled value counts as False and takes the
                 ' Else branch, which writes True.
                 If enableSecuritySetting IsNot Nothing AndAlso enableSecuritySetting.Value <> "" AndAlso Boolean.TryParse(enableSecuritySetting.Value, enableSecurity) AndAlso enableSecurity Then
                     tbbSecurityEnabled.Text = "Security: On"
@@ -595,13 +595,13 @@ Namespace DesignerUI.Main
                     ' Images are 16x16 cells cut from the Standard16.gif strip. 53 and 63 select
                     ' the cells for the two states.
                     tbbSecurityEnabled.Image = Me.GetSubImage(img, 53, New Size(16, 16))
-                    webConfig.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.EnableSecurity, Boolean.FalseString)
+                    webConfig.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SecurityDisabled, Boolean.FalseString)
                 Else
                     tbbSecurityEnabled.Text = "Security: Off"
                     Me.miView_SecurityEnabled.Checked = False
                     tbbSecurityEnabled.ToolTipText = "Switch On Security"
                     tbbSecurityEnabled.Image = Me.GetSubImage(img, 63, New Size(16, 16))
-                    webConfig.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.EnableSecurity, Boolean.TrueString)
+                    webConfig.SetAppSetting(BaseClasses.Configuration.ApplicationSettings.ConfigurationKey.SecurityDisabled, Boolean.TrueString)
                 End If
                 ' The setting is persisted right away on each click; there is no separate save
                 ' step.

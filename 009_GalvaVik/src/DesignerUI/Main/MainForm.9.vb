@@ -32,7 +32,7 @@ Partial Friend Class MainForm
         ' failure message.
         If args.BuildWasSuccessful = True OrElse BuildMenuHandler.StopBuild = False Then
             'to fix the bug  07585-Designer will not regenerate all files in next build
-            AppInfoSettings.Current.SetOptionValue("RegenerateAll", "False", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Desktop)
+            AppInfoSettings.Current.SetOptionValue("RegenerateAll", "False", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
             AppInfoSettings.Current.SaveAppSettings()
             objMainStatusBar.Text = buildSuccessMsg
         Else
@@ -269,7 +269,7 @@ Partial Friend Class MainForm
 				miView_SecurityEnabled.Checked = Not miView_SecurityEnabled.Checked
 				' Update the app settings
 				Dim publicToggle As Boolean = Not miView_SecurityEnabled.Checked
-				webconfigsettings.SetAppSetting(ApplicationSettings.ConfigurationKey.DesignerOnly_IS_SECURE, publicToggle.ToString())
+				webconfigsettings.SetAppSetting(ApplicationSettings.ConfigurationKey.SecurityDisabled, publicToggle.ToString())
 				webconfigsettings.Save(False)
 			End If
 		End If
