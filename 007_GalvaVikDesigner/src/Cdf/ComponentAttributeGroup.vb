@@ -57,9 +57,10 @@ Namespace Cdf
 
 #Region " Attributes "
 
-        Private Function Child(ByVal name As String) As XmlElement
+        Private Function Child(ByVal name As String, Optional ByVal ignoreCase As Boolean = False) As XmlElement
+            Dim comparison As StringComparison = If(ignoreCase, StringComparison.OrdinalIgnoreCase, StringComparison.Ordinal)
             For Each node As XmlNode In _element.ChildNodes
-                If node.NodeType = XmlNodeType.Element AndAlso node.LocalName = name Then Return CType(node, XmlElement)
+                If node.NodeType = XmlNodeType.Element AndAlso String.Equals(node.LocalName, name, comparison) Then Return CType(node, XmlElement)
             Next
             Return Nothing
         End Function
@@ -95,8 +96,11 @@ Namespace Cdf
             Return True
         End Function
 
-        Public Sub RemoveAttribute(ByVal name As String)
-            Dim attr As XmlElement = Child(name)
+        ''' <summary>
+        ''' Removes the attribute, found without case where ignoreCase is set.
+        ''' </summary>
+        Public Sub RemoveAttribute(ByVal name As String, Optional ByVal ignoreCase As Boolean = False)
+            Dim attr As XmlElement = Child(name, ignoreCase)
             If attr IsNot Nothing Then _element.RemoveChild(attr)
         End Sub
 
@@ -228,7 +232,7 @@ Namespace Cdf
             Return New SortedList(PassthroughList)
         End Function
 
-        Public Function GetPropertyString(ByVal name As String, ByVal ignoreCase As Boolean, ByVal defaultValue As String) As String
+        Public Function GetPropertyString(ByVal name As String, Optional ByVal ignoreCase As Boolean = False, Optional ByVal defaultValue As String = "") As String
             Dim value As PassthroughValue = GetProperty(name, ignoreCase)
             If value Is Nothing Then Return defaultValue
             Return value.GetRawValue()
@@ -285,7 +289,7 @@ Namespace Cdf
             CreateOrUpdatePassthroughAttribute(If(existing Is Nothing, name, EntryPart(existing, "Name")), value, type.ToString())
         End Sub
 
-        Public Sub RemoveProperty(ByVal name As String, ByVal ignoreCase As Boolean)
+        Public Sub RemoveProperty(ByVal name As String, Optional ByVal ignoreCase As Boolean = False)
             Dim entry As XmlElement = FindEntry(name, ignoreCase)
             If entry IsNot Nothing Then entry.ParentNode.RemoveChild(entry)
         End Sub
@@ -561,16 +565,58 @@ Namespace Cdf
         End Function
 
         ''' <summary>
-        ''' The group's query as the generated type, Nothing when it has none.
+        ''' The group's query (as GetQueryDefinition reads it), Nothing when it has none; setting
+        ''' Nothing removes it.
         ''' </summary>
-        Public Property QueryDefinition() As Generated.QueryDefinitionType
+        Public Property QueryDefinition() As ComponentDefinitionTypes.QueryDefinition
             Get
-                Return CType(ReadPart("QueryDefinition"), Generated.QueryDefinitionType)
+                Return GetQueryDefinition()
             End Get
-            Set(ByVal value As Generated.QueryDefinitionType)
-                WritePart("QueryDefinition", value)
+            Set(ByVal value As ComponentDefinitionTypes.QueryDefinition)
+                WritePart("QueryDefinition", ToXmlQuery(value))
             End Set
         End Property
+
+        ''' <summary>
+        ''' The query as the generated type: the table aliases, the where clauses from their
+        ''' attribute tables and the operators between them.
+        ''' </summary>
+        Private Shared Function ToXmlQuery(ByVal query As ComponentDefinitionTypes.QueryDefinition) As Generated.QueryDefinitionType
+            If query Is Nothing Then Return Nothing
+            Dim result As New Generated.QueryDefinitionType With {.Description = query.Description}
+            Dim aliases As IDictionary = query.GetAllTableAliases()
+            If aliases IsNot Nothing AndAlso aliases.Count > 0 Then
+                result.TableAliases = aliases.Cast(Of DictionaryEntry)().Select(Function(e) New Generated.AliasType With {.AliasName = CStr(e.Key), .TableName = CStr(e.Value)}).ToArray()
+            End If
+            Dim clauses As New List(Of Generated.WhereClauseType)
+            For Each entry As DictionaryEntry In query.whereClauses
+                Dim attributes As IDictionary = CType(entry.Value, IDictionary)
+                Dim clause As New Generated.WhereClauseType With {.Position = CStr(If(attributes("Position"), entry.Key)), .Field = CStr(attributes("Field")), .TableAlias = CStr(attributes("TableAlias")), .ForeignKey = CStr(attributes("ForeignKey"))}
+                If attributes.Contains("Operator") Then clause.Operator = FromXmlText(clause.Operator.GetType(), CStr(attributes("Operator")))
+                If attributes.Contains("Operand.Type") OrElse attributes.Contains("Operand.Value") Then
+                    clause.Operand = New Generated.OperandType With {.Value = CStr(attributes("Operand.Value"))}
+                    If attributes.Contains("Operand.Type") Then clause.Operand.Type = FromXmlText(GetType(Generated.OperandValueType), CStr(attributes("Operand.Type")))
+                End If
+                If attributes.Contains("CompareDFKA") Then clause.CompareDFKA = FromXmlText(clause.CompareDFKA.GetType(), CStr(attributes("CompareDFKA")))
+                If attributes.Contains("IgnoreBlankString") Then clause.IgnoreBlankString = FromXmlText(clause.IgnoreBlankString.GetType(), CStr(attributes("IgnoreBlankString")))
+                clauses.Add(clause)
+            Next
+            If clauses.Count > 0 Then result.WhereClause = clauses.ToArray()
+            If query.Operators.Count > 0 Then
+                result.Operators = query.Operators.Cast(Of DictionaryEntry)().Select(Function(e) New Generated.OperatorsType With {.Position = CStr(e.Key), .Operatr = CStr(e.Value)}).ToArray()
+            End If
+            Return result
+        End Function
+
+        ''' <summary>
+        ''' The enum member written as the text (its XmlEnum name or its own name).
+        ''' </summary>
+        Private Shared Function FromXmlText(ByVal enumType As System.Type, ByVal text As String) As Object
+            For Each value As [Enum] In [Enum].GetValues(enumType)
+                If XmlText(value) = text OrElse value.ToString() = text Then Return value
+            Next
+            Throw New ArgumentException(text & " is no " & enumType.Name)
+        End Function
 
         ''' <summary>
         ''' The group's query as a QueryDefinition: its table aliases, where clauses (keyed by
@@ -578,7 +624,7 @@ Namespace Cdf
         ''' and the operators between them. Nothing when the group has no query.
         ''' </summary>
         Public Function GetQueryDefinition() As ComponentDefinitionTypes.QueryDefinition
-            Dim source As Generated.QueryDefinitionType = QueryDefinition
+            Dim source As Generated.QueryDefinitionType = CType(ReadPart("QueryDefinition"), Generated.QueryDefinitionType)
             If source Is Nothing Then Return Nothing
             Dim query As New ComponentDefinitionTypes.QueryDefinition
             query.Description = source.Description

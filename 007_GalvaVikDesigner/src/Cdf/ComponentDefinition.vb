@@ -335,7 +335,7 @@ Namespace Cdf
         ''' Removes the named component; with includeChildren, also those whose ParentControlName
         ''' names it. False when there is no such component.
         ''' </summary>
-        Public Function RemoveCompositor(ByVal name As String, ByVal includeChildren As Boolean) As Boolean
+        Public Function RemoveCompositor(ByVal name As String, Optional ByVal includeChildren As Boolean = False) As Boolean
             If Not IsCompositorExisting(name) Then Return False
             _groups.Remove(name)
             If includeChildren Then
