@@ -510,6 +510,28 @@ Namespace Cdf
             Return Querys(0).ForeignKeyName
         End Function
 
+        ''' <summary>
+        ''' The field value enumerations (the SpecifiedItems list) as DictionaryEntry of item value
+        ''' and text, in file order; Nothing when the group has no list.
+        ''' </summary>
+        Public Function GetFVEnumerations() As ArrayList
+            Dim items As Generated.NameValueType() = CType(ReadPart("SpecifiedItems"), Generated.NameValueType())
+            If items Is Nothing Then Return Nothing
+            Return New ArrayList(items.Select(Function(i) New DictionaryEntry(i.Name, i.Value)).ToArray())
+        End Function
+
+        ''' <summary>
+        ''' Replaces the field value enumerations with the DictionaryEntry items (value, text);
+        ''' Nothing removes the list, an empty list is kept empty.
+        ''' </summary>
+        Public Sub CreateOrUpdateFVEnumerations(ByVal enumerations As ArrayList)
+            If enumerations Is Nothing Then
+                WritePart("SpecifiedItems", Nothing)
+                Return
+            End If
+            WritePart("SpecifiedItems", enumerations.Cast(Of DictionaryEntry)().Select(Function(e) New Generated.NameValueType With {.Name = CStr(e.Key), .Value = CStr(e.Value)}).ToArray())
+        End Sub
+
         Public Property SubstitutionVariables() As Generated.SubstitutionsTypeVariable()
             Get
                 Return CType(ReadPart("Substitutions"), Generated.SubstitutionsTypeVariable())

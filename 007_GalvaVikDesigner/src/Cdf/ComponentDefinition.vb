@@ -515,6 +515,47 @@ Namespace Cdf
             Return GetCompositor(name).GetQueryDefinition()
         End Function
 
+        ''' <summary>
+        ''' Sets (Nothing: removes) the query of the named component; a missing component throws
+        ''' ArgumentException.
+        ''' </summary>
+        Public Sub setQueryDefinitionInCompositor(ByVal compositorName As String, ByVal queryDef As ComponentDefinitionTypes.QueryDefinition)
+            ExistingCompositor(compositorName).QueryDefinition = queryDef
+        End Sub
+
+        Public Function GetFVEnumerations(ByVal compositorName As String) As ArrayList
+            If Not IsCompositorExisting(compositorName) Then Return Nothing
+            Return GetCompositor(compositorName).GetFVEnumerations()
+        End Function
+
+        Public Sub CreateOrUpdateFVEnumerations(ByVal compositorName As String, ByVal enumerations As ArrayList)
+            ExistingCompositor(compositorName).CreateOrUpdateFVEnumerations(enumerations)
+        End Sub
+
+        ''' <summary>
+        ''' The show-selected filter (a Selection component) inside the named panel, Nothing when
+        ''' the panel has none.
+        ''' </summary>
+        Public Function GetShowSelectedFilter(ByVal panelName As String) As ComponentAttributeGroup
+            Return CompositorsOfTypes(Constants.ComponentType.Selection).FirstOrDefault(Function(g) String.Equals(g.InsideControl, panelName, StringComparison.OrdinalIgnoreCase))
+        End Function
+
+        ''' <summary>
+        ''' The contained components, by name, of the definition the XML holds.
+        ''' </summary>
+        Public Function GetSubComponentAttributeGroups(ByVal xml As String) As IDictionary
+            Return GetCompDefFromXMLStr(xml).GetAttributeGroups()
+        End Function
+
+        ''' <summary>
+        ''' The definition as it would be written, for XSLT transforms.
+        ''' </summary>
+        Public Function ToXPathDocument() As XPath.XPathDocument
+            Using reader As New StringReader(ToStrXml())
+                Return New XPath.XPathDocument(reader)
+            End Using
+        End Function
+
 #End Region
 
         ''' <summary>
