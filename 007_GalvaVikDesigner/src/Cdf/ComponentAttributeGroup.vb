@@ -15,6 +15,7 @@ Namespace Cdf
         Private Const PassthroughElement As String = "PassthroughAttributes"
 
         Private _element As XmlElement
+        Private _parent As ComponentDefinition
 
         Friend Sub New(ByVal element As XmlElement)
             _element = element
@@ -32,6 +33,17 @@ Namespace Cdf
             Me.New(CType(Nothing, ComponentDefinition))
             CreateOrUpdateAttribute("Name", name)
             CreateOrUpdateAttribute("Type", type)
+        End Sub
+
+        ''' <summary>
+        ''' The definition the group was read from or added to; Nothing for a group of its own.
+        ''' </summary>
+        Public Function getParent() As ComponentDefinition
+            Return _parent
+        End Function
+
+        Friend Sub SetParent(ByVal parent As ComponentDefinition)
+            _parent = parent
         End Sub
 
         Friend ReadOnly Property Element() As XmlElement
@@ -428,6 +440,71 @@ Namespace Cdf
                 .LeftQueryContent = New Generated.QueryContentType With {.Type = QueryContentTypeType.TableField, .Prefix = tableName, .Suffix = columnName},
                 .RightQueryContent = New Generated.QueryContentType With {.Type = QueryContentTypeType.Control, .Prefix = parentControlName, .Suffix = parentColumnName}})
             Querys = list.ToArray()
+        End Sub
+
+        ''' <summary>
+        ''' Points the queries' control sides that name the renamed control (the driver) at its
+        ''' new name.
+        ''' </summary>
+        Public Sub RenameDriverInQuery(ByVal oldName As String, ByVal newName As String)
+            Dim q As Generated.QueryType() = Querys
+            If q Is Nothing Then Return
+            Dim changed As Boolean = False
+            For Each query As Generated.QueryType In q
+                For Each side As Generated.QueryContentType In New Generated.QueryContentType() {query.LeftQueryContent, query.RightQueryContent}
+                    If side IsNot Nothing AndAlso side.Type = QueryContentTypeType.Control AndAlso String.Equals(side.Prefix, oldName, StringComparison.OrdinalIgnoreCase) Then
+                        side.Prefix = newName
+                        changed = True
+                    End If
+                Next
+            Next
+            If changed Then Querys = q
+        End Sub
+
+        ''' <summary>
+        ''' Renames a field (case ignored) in the selects.
+        ''' </summary>
+        Public Sub UpdateSelectField(ByVal oldField As String, ByVal newField As String)
+            Dim list As Generated.SelectType() = Selects
+            If list Is Nothing Then Return
+            For Each item As Generated.SelectType In list
+                If String.Equals(item.Field, oldField, StringComparison.OrdinalIgnoreCase) Then item.Field = newField
+            Next
+            Selects = list
+        End Sub
+
+        ''' <summary>
+        ''' Renames a field (case ignored) on the "left" or "right" side of the joins.
+        ''' </summary>
+        Public Sub UpdateJoinField(ByVal oldField As String, ByVal newField As String, ByVal side As String)
+            Dim list As Generated.JoinsListType() = Joins
+            If list Is Nothing Then Return
+            RenameJoinField(list, oldField, newField, side)
+            Joins = list
+        End Sub
+
+        ''' <summary>
+        ''' Renames a field (case ignored) on the "left" or "right" side of the joins of the
+        ''' controls to filter.
+        ''' </summary>
+        Public Sub UpdateControlToFilterJoinsField(ByVal oldField As String, ByVal newField As String, ByVal side As String)
+            Dim list As Generated.ControlToFilterType() = ControlsToFilter
+            If list Is Nothing Then Return
+            For Each control As Generated.ControlToFilterType In list
+                If control.JoinList IsNot Nothing Then RenameJoinField(control.JoinList, oldField, newField, side)
+            Next
+            ControlsToFilter = list
+        End Sub
+
+        Private Shared Sub RenameJoinField(ByVal lists As Generated.JoinsListType(), ByVal oldField As String, ByVal newField As String, ByVal side As String)
+            Dim leftSide As Boolean = String.Equals(side, "left", StringComparison.OrdinalIgnoreCase)
+            For Each joinList As Generated.JoinsListType In lists
+                If joinList.Join Is Nothing Then Continue For
+                For Each join As Generated.JoinType In joinList.Join
+                    Dim content As Generated.JoinContentType = If(leftSide, join.LeftJoinContent, join.RightJoinContent)
+                    If content IsNot Nothing AndAlso String.Equals(content.Field, oldField, StringComparison.OrdinalIgnoreCase) Then content.Field = newField
+                Next
+            Next
         End Sub
 
         Public Sub RemoveQuerys()

@@ -34,6 +34,13 @@ Namespace Cdf
         ''' </summary>
         Public Sub New(ByVal selfAttributes As ComponentAttributeGroup)
             Me.New()
+            RenewSelf(selfAttributes)
+        End Sub
+
+        ''' <summary>
+        ''' Replaces the Self element by the given attributes; what the old one held is dropped.
+        ''' </summary>
+        Public Sub RenewSelf(ByVal selfAttributes As ComponentAttributeGroup)
             selfAttributes.MoveTo(_doc, "Self")
             _doc.DocumentElement.ReplaceChild(selfAttributes.Element, _self.Element)
             _self = selfAttributes
@@ -85,6 +92,7 @@ Namespace Cdf
             If composedOf IsNot Nothing Then
                 For Each element As XmlElement In composedOf.ChildNodes.OfType(Of XmlElement)()
                     Dim group As New ComponentAttributeGroup(element)
+                    group.SetParent(Me)
                     If group.Name IsNot Nothing AndAlso Not _groups.Contains(group.Name) Then _groups.Add(group.Name, group)
                 Next
             End If
@@ -269,6 +277,7 @@ Namespace Cdf
         ''' Adds the component under the name, replacing one of that name.
         ''' </summary>
         Public Sub AddCompositor(ByVal name As String, ByVal group As ComponentAttributeGroup)
+            group.SetParent(Me)
             If _groups.Contains(name) Then _groups.Remove(name)
             _groups.Add(name, group)
         End Sub
@@ -277,6 +286,7 @@ Namespace Cdf
         ''' Puts the component under the name, in the place of one of that name if there is one.
         ''' </summary>
         Public Sub AddOrUpdateCompositor(ByVal name As String, ByVal group As ComponentAttributeGroup)
+            group.SetParent(Me)
             If Not _groups.Contains(name) Then
                 _groups.Add(name, group)
                 Return
