@@ -452,8 +452,24 @@ Namespace Cdf
             Return GetFilters(panelName).Where(Function(g) String.Equals(g.Type, Constants.ComponentType.SearchFilter, StringComparison.OrdinalIgnoreCase)).ToArray()
         End Function
 
+        ''' <summary>
+        ''' Whether a panel of the definition is shown in a gallery style (with or without text
+        ''' laid over the images).
+        ''' </summary>
+        Public Function IsGallery() As Boolean
+            Return GetCompositors("").Any(Function(g) g.GetAttribute("PanelStyle") = StyleNameEnum.ShowGallery.ToString() OrElse g.GetAttribute("PanelStyle") = StyleNameEnum.ShowGallerywithOverlaidText.ToString())
+        End Function
+
         Public Function GetFieldValues() As ComponentAttributeGroup()
             Return CompositorsOfTypes(Constants.ComponentType.FieldValue)
+        End Function
+
+        ''' <summary>
+        ''' The field values inside the named control shown in one of the styles (FieldValueStyle,
+        ''' case ignored).
+        ''' </summary>
+        Public Function GetFieldValues(ByVal insideControl As String, ByVal styles As String()) As ComponentAttributeGroup()
+            Return GetFieldValues().Where(Function(g) String.Equals(g.InsideControl, insideControl, StringComparison.OrdinalIgnoreCase) AndAlso styles.Contains(g.GetAttribute("FieldValueStyle"), StringComparer.OrdinalIgnoreCase)).ToArray()
         End Function
 
         Public Sub setEventBindingsInCompositor(ByVal compositorName As String, ByVal bindings As ArrayList)
