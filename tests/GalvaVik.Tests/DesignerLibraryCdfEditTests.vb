@@ -75,6 +75,22 @@ Public Class DesignerLibraryCdfEditTests
     End Sub
 
     <Fact>
+    Public Sub ListFieldsOfAPanelAndGalleryPanelsAreFoundByStyle()
+        Dim definition As ComponentDefinition = ComponentDefinition.GetCompDefFromXMLStr(Page)
+        For Each field As String() In {({"StatusList", "DropDownList", "OrdersTableControl"}), ({"CityText", "TextBox", "OrdersTableControl"}), ({"CountryList", "ListBox", "CustomersRecord"})}
+            Dim group As New ComponentAttributeGroup(field(0), "FieldValue")
+            group.CreateOrUpdateAttribute("FieldValueStyle", field(1))
+            group.CreateOrUpdateAttribute("InsideControl", field(2))
+            definition.AddCompositor(group.Name, group)
+        Next
+
+        Assert.Equal({"StatusList"}, definition.GetFieldValues("orderstablecontrol", {"dropdownlist", "ListBox"}).Select(Function(g) g.Name).ToArray())
+        Assert.False(definition.IsGallery())
+        definition.CreateOrUpdateCompositorAttribute("OrdersTableControl", "PanelStyle", StyleNameEnum.ShowGallerywithOverlaidText.ToString())
+        Assert.True(definition.IsGallery())
+    End Sub
+
+    <Fact>
     Public Sub APre52ApplicationGivesItsOptionsAndVersion()
         Dim app As String = Path.Combine(Path.GetTempPath(), "galvavik-pre52-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(app)
