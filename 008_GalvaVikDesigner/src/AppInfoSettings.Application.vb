@@ -51,11 +51,11 @@ Partial Public Class AppInfoSettings
     ''' The AppInfo.xml of an application folder: the copy in Source comes before the one in the
     ''' folder itself.
     ''' </summary>
-    Private Shared Function AppInfoFilePath(ByVal appPath As String) As String
-        If File.Exists(appPath & "\Source\AppInfo.xml") Then
-            Return appPath & "\Source\AppInfo.xml"
+    Public Shared Function GetFilePath(ByVal appPath As String) As String
+        If File.Exists(Path.Combine(appPath, "Source", "AppInfo.xml")) Then
+            Return Path.Combine(appPath, "Source", "AppInfo.xml")
         End If
-        Return appPath & "\AppInfo.xml"
+        Return Path.Combine(appPath, "AppInfo.xml")
     End Function
 
     ''' <summary>
@@ -63,7 +63,7 @@ Partial Public Class AppInfoSettings
     ''' current.
     ''' </summary>
     Public Shared Function GetApplicationSettings(ByVal appPath As String, ByVal canOverwriteReadOnlyFiles As Boolean) As AppInfoSettings
-        Dim settings As AppInfoSettings = CreateApplicationSettings(AppInfoFilePath(appPath), _current Is Nothing)
+        Dim settings As AppInfoSettings = CreateApplicationSettings(GetFilePath(appPath), _current Is Nothing)
         settings.CanOverwriteReadOnlyFiles = canOverwriteReadOnlyFiles
         Return settings
     End Function
@@ -133,7 +133,7 @@ Partial Public Class AppInfoSettings
     Public Function SaveAppSettings() As Boolean
         FoldPropertyTable(False)
         If String.IsNullOrEmpty(_path) Then
-            _path = AppInfoFilePath(SharedUtils.GetApplicationDirectory())
+            _path = GetFilePath(SharedUtils.GetApplicationDirectory())
         End If
         Return AppwizardOptions.SaveToXML(_path, _options)
     End Function
@@ -143,7 +143,7 @@ Partial Public Class AppInfoSettings
     ''' belong to.
     ''' </summary>
     Public Function SaveAppSettings(ByVal appPath As String) As Boolean
-        _path = AppInfoFilePath(appPath)
+        _path = GetFilePath(appPath)
         Return SaveAppSettings()
     End Function
 

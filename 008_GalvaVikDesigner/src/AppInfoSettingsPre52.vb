@@ -20,8 +20,7 @@ Public Class AppInfoSettingsPre52
     ''' canOverwriteReadOnlyFiles says.
     ''' </summary>
     Public Shared Function GetApplicationSettings(ByVal appPath As String, ByVal canOverwriteReadOnlyFiles As Boolean) As AppInfoSettingsPre52
-        Dim fileName As String = Path.Combine(appPath, "Source", "AppInfo.xml")
-        If Not File.Exists(fileName) Then fileName = Path.Combine(appPath, "AppInfo.xml")
+        Dim fileName As String = AppInfoSettings.GetFilePath(appPath)
         If Not File.Exists(fileName) Then Return New AppInfoSettingsPre52(Nothing)
         Dim doc As New XmlDocument()
         doc.XmlResolver = Nothing
