@@ -15,6 +15,7 @@ Namespace Cdf
         Private Const PassthroughElement As String = "PassthroughAttributes"
 
         Private _element As XmlElement
+        Private _parent As ComponentDefinition
 
         Friend Sub New(ByVal element As XmlElement)
             _element = element
@@ -32,6 +33,17 @@ Namespace Cdf
             Me.New(CType(Nothing, ComponentDefinition))
             CreateOrUpdateAttribute("Name", name)
             CreateOrUpdateAttribute("Type", type)
+        End Sub
+
+        ''' <summary>
+        ''' The definition the group was read from or added to; Nothing for a group of its own.
+        ''' </summary>
+        Public Function getParent() As ComponentDefinition
+            Return _parent
+        End Function
+
+        Friend Sub SetParent(ByVal parent As ComponentDefinition)
+            _parent = parent
         End Sub
 
         Friend ReadOnly Property Element() As XmlElement
@@ -57,9 +69,10 @@ Namespace Cdf
 
 #Region " Attributes "
 
-        Private Function Child(ByVal name As String) As XmlElement
+        Private Function Child(ByVal name As String, Optional ByVal ignoreCase As Boolean = False) As XmlElement
+            Dim comparison As StringComparison = If(ignoreCase, StringComparison.OrdinalIgnoreCase, StringComparison.Ordinal)
             For Each node As XmlNode In _element.ChildNodes
-                If node.NodeType = XmlNodeType.Element AndAlso node.LocalName = name Then Return CType(node, XmlElement)
+                If node.NodeType = XmlNodeType.Element AndAlso String.Equals(node.LocalName, name, comparison) Then Return CType(node, XmlElement)
             Next
             Return Nothing
         End Function
@@ -95,8 +108,11 @@ Namespace Cdf
             Return True
         End Function
 
-        Public Sub RemoveAttribute(ByVal name As String)
-            Dim attr As XmlElement = Child(name)
+        ''' <summary>
+        ''' Removes the attribute, found without case where ignoreCase is set.
+        ''' </summary>
+        Public Sub RemoveAttribute(ByVal name As String, Optional ByVal ignoreCase As Boolean = False)
+            Dim attr As XmlElement = Child(name, ignoreCase)
             If attr IsNot Nothing Then _element.RemoveChild(attr)
         End Sub
 
@@ -228,7 +244,7 @@ Namespace Cdf
             Return New SortedList(PassthroughList)
         End Function
 
-        Public Function GetPropertyString(ByVal name As String, ByVal ignoreCase As Boolean, Optional ByVal defaultValue As String = Nothing) As String
+        Public Function GetPropertyString(ByVal name As String, Optional ByVal ignoreCase As Boolean = False, Optional ByVal defaultValue As String = "") As String
             Dim value As PassthroughValue = GetProperty(name, ignoreCase)
             If value Is Nothing Then Return defaultValue
             Return value.GetRawValue()
@@ -285,7 +301,7 @@ Namespace Cdf
             CreateOrUpdatePassthroughAttribute(If(existing Is Nothing, name, EntryPart(existing, "Name")), value, type.ToString())
         End Sub
 
-        Public Sub RemoveProperty(ByVal name As String, ByVal ignoreCase As Boolean)
+        Public Sub RemoveProperty(ByVal name As String, Optional ByVal ignoreCase As Boolean = False)
             Dim entry As XmlElement = FindEntry(name, ignoreCase)
             If entry IsNot Nothing Then entry.ParentNode.RemoveChild(entry)
         End Sub
@@ -388,50 +404,6 @@ Namespace Cdf
             End Set
         End Property
 
-        ''' <summary>
-        ''' Renames the field oldName to newName (case ignored) in the selects.
-        ''' </summary>
-        Public Sub UpdateSelectField(ByVal oldName As String, ByVal newName As String)
-            Dim list As Generated.SelectType() = Selects
-            If list Is Nothing Then Return
-            For Each item As Generated.SelectType In list
-                If String.Equals(item.Field, oldName, StringComparison.OrdinalIgnoreCase) Then item.Field = newName
-            Next
-            Selects = list
-        End Sub
-
-        ''' <summary>
-        ''' Renames the field oldName to newName (case ignored) on the "left" or "right" side of the joins.
-        ''' </summary>
-        Public Sub UpdateJoinField(ByVal oldName As String, ByVal newName As String, ByVal side As String)
-            Dim lists As Generated.JoinsListType() = Joins
-            If lists Is Nothing Then Return
-            RenameJoinField(lists, oldName, newName, side)
-            Joins = lists
-        End Sub
-
-        ''' <summary>
-        ''' As UpdateJoinField, in the joins of the controls this one filters.
-        ''' </summary>
-        Public Sub UpdateControlToFilterJoinsField(ByVal oldName As String, ByVal newName As String, ByVal side As String)
-            Dim filters As Generated.ControlToFilterType() = ControlsToFilter
-            If filters Is Nothing Then Return
-            For Each filter As Generated.ControlToFilterType In filters
-                If filter.JoinList IsNot Nothing Then RenameJoinField(filter.JoinList, oldName, newName, side)
-            Next
-            ControlsToFilter = filters
-        End Sub
-
-        Private Shared Sub RenameJoinField(ByVal lists As Generated.JoinsListType(), ByVal oldName As String, ByVal newName As String, ByVal side As String)
-            For Each joinList As Generated.JoinsListType In lists
-                If joinList.Join Is Nothing Then Continue For
-                For Each join As Generated.JoinType In joinList.Join
-                    Dim content As Generated.JoinContentType = If(String.Equals(side, "left", StringComparison.OrdinalIgnoreCase), join.LeftJoinContent, join.RightJoinContent)
-                    If content IsNot Nothing AndAlso String.Equals(content.Field, oldName, StringComparison.OrdinalIgnoreCase) Then content.Field = newName
-                Next
-            Next
-        End Sub
-
         Public Property Cluster() As Generated.ClusterType
             Get
                 Return CType(ReadPart("Cluster"), Generated.ClusterType)
@@ -468,6 +440,71 @@ Namespace Cdf
                 .LeftQueryContent = New Generated.QueryContentType With {.Type = QueryContentTypeType.TableField, .Prefix = tableName, .Suffix = columnName},
                 .RightQueryContent = New Generated.QueryContentType With {.Type = QueryContentTypeType.Control, .Prefix = parentControlName, .Suffix = parentColumnName}})
             Querys = list.ToArray()
+        End Sub
+
+        ''' <summary>
+        ''' Points the queries' control sides that name the renamed control (the driver) at its
+        ''' new name.
+        ''' </summary>
+        Public Sub RenameDriverInQuery(ByVal oldName As String, ByVal newName As String)
+            Dim q As Generated.QueryType() = Querys
+            If q Is Nothing Then Return
+            Dim changed As Boolean = False
+            For Each query As Generated.QueryType In q
+                For Each side As Generated.QueryContentType In New Generated.QueryContentType() {query.LeftQueryContent, query.RightQueryContent}
+                    If side IsNot Nothing AndAlso side.Type = QueryContentTypeType.Control AndAlso String.Equals(side.Prefix, oldName, StringComparison.OrdinalIgnoreCase) Then
+                        side.Prefix = newName
+                        changed = True
+                    End If
+                Next
+            Next
+            If changed Then Querys = q
+        End Sub
+
+        ''' <summary>
+        ''' Renames a field (case ignored) in the selects.
+        ''' </summary>
+        Public Sub UpdateSelectField(ByVal oldField As String, ByVal newField As String)
+            Dim list As Generated.SelectType() = Selects
+            If list Is Nothing Then Return
+            For Each item As Generated.SelectType In list
+                If String.Equals(item.Field, oldField, StringComparison.OrdinalIgnoreCase) Then item.Field = newField
+            Next
+            Selects = list
+        End Sub
+
+        ''' <summary>
+        ''' Renames a field (case ignored) on the "left" or "right" side of the joins.
+        ''' </summary>
+        Public Sub UpdateJoinField(ByVal oldField As String, ByVal newField As String, ByVal side As String)
+            Dim list As Generated.JoinsListType() = Joins
+            If list Is Nothing Then Return
+            RenameJoinField(list, oldField, newField, side)
+            Joins = list
+        End Sub
+
+        ''' <summary>
+        ''' Renames a field (case ignored) on the "left" or "right" side of the joins of the
+        ''' controls to filter.
+        ''' </summary>
+        Public Sub UpdateControlToFilterJoinsField(ByVal oldField As String, ByVal newField As String, ByVal side As String)
+            Dim list As Generated.ControlToFilterType() = ControlsToFilter
+            If list Is Nothing Then Return
+            For Each control As Generated.ControlToFilterType In list
+                If control.JoinList IsNot Nothing Then RenameJoinField(control.JoinList, oldField, newField, side)
+            Next
+            ControlsToFilter = list
+        End Sub
+
+        Private Shared Sub RenameJoinField(ByVal lists As Generated.JoinsListType(), ByVal oldField As String, ByVal newField As String, ByVal side As String)
+            Dim leftSide As Boolean = String.Equals(side, "left", StringComparison.OrdinalIgnoreCase)
+            For Each joinList As Generated.JoinsListType In lists
+                If joinList.Join Is Nothing Then Continue For
+                For Each join As Generated.JoinType In joinList.Join
+                    Dim content As Generated.JoinContentType = If(leftSide, join.LeftJoinContent, join.RightJoinContent)
+                    If content IsNot Nothing AndAlso String.Equals(content.Field, oldField, StringComparison.OrdinalIgnoreCase) Then content.Field = newField
+                Next
+            Next
         End Sub
 
         Public Sub RemoveQuerys()
@@ -550,6 +587,28 @@ Namespace Cdf
             Return Querys(0).ForeignKeyName
         End Function
 
+        ''' <summary>
+        ''' The field value enumerations (the SpecifiedItems list) as DictionaryEntry of item value
+        ''' and text, in file order; Nothing when the group has no list.
+        ''' </summary>
+        Public Function GetFVEnumerations() As ArrayList
+            Dim items As Generated.NameValueType() = CType(ReadPart("SpecifiedItems"), Generated.NameValueType())
+            If items Is Nothing Then Return Nothing
+            Return New ArrayList(items.Select(Function(i) New DictionaryEntry(i.Name, i.Value)).ToArray())
+        End Function
+
+        ''' <summary>
+        ''' Replaces the field value enumerations with the DictionaryEntry items (value, text);
+        ''' Nothing removes the list, an empty list is kept empty.
+        ''' </summary>
+        Public Sub CreateOrUpdateFVEnumerations(ByVal enumerations As ArrayList)
+            If enumerations Is Nothing Then
+                WritePart("SpecifiedItems", Nothing)
+                Return
+            End If
+            WritePart("SpecifiedItems", enumerations.Cast(Of DictionaryEntry)().Select(Function(e) New Generated.NameValueType With {.Name = CStr(e.Key), .Value = CStr(e.Value)}).ToArray())
+        End Sub
+
         Public Property SubstitutionVariables() As Generated.SubstitutionsTypeVariable()
             Get
                 Return CType(ReadPart("Substitutions"), Generated.SubstitutionsTypeVariable())
@@ -605,16 +664,58 @@ Namespace Cdf
         End Function
 
         ''' <summary>
-        ''' The group's query as the generated type, Nothing when it has none.
+        ''' The group's query (as GetQueryDefinition reads it), Nothing when it has none; setting
+        ''' Nothing removes it.
         ''' </summary>
-        Public Property QueryDefinition() As Generated.QueryDefinitionType
+        Public Property QueryDefinition() As ComponentDefinitionTypes.QueryDefinition
             Get
-                Return CType(ReadPart("QueryDefinition"), Generated.QueryDefinitionType)
+                Return GetQueryDefinition()
             End Get
-            Set(ByVal value As Generated.QueryDefinitionType)
-                WritePart("QueryDefinition", value)
+            Set(ByVal value As ComponentDefinitionTypes.QueryDefinition)
+                WritePart("QueryDefinition", ToXmlQuery(value))
             End Set
         End Property
+
+        ''' <summary>
+        ''' The query as the generated type: the table aliases, the where clauses from their
+        ''' attribute tables and the operators between them.
+        ''' </summary>
+        Private Shared Function ToXmlQuery(ByVal query As ComponentDefinitionTypes.QueryDefinition) As Generated.QueryDefinitionType
+            If query Is Nothing Then Return Nothing
+            Dim result As New Generated.QueryDefinitionType With {.Description = query.Description}
+            Dim aliases As IDictionary = query.GetAllTableAliases()
+            If aliases IsNot Nothing AndAlso aliases.Count > 0 Then
+                result.TableAliases = aliases.Cast(Of DictionaryEntry)().Select(Function(e) New Generated.AliasType With {.AliasName = CStr(e.Key), .TableName = CStr(e.Value)}).ToArray()
+            End If
+            Dim clauses As New List(Of Generated.WhereClauseType)
+            For Each entry As DictionaryEntry In query.whereClauses
+                Dim attributes As IDictionary = CType(entry.Value, IDictionary)
+                Dim clause As New Generated.WhereClauseType With {.Position = CStr(If(attributes("Position"), entry.Key)), .Field = CStr(attributes("Field")), .TableAlias = CStr(attributes("TableAlias")), .ForeignKey = CStr(attributes("ForeignKey"))}
+                If attributes.Contains("Operator") Then clause.Operator = FromXmlText(clause.Operator.GetType(), CStr(attributes("Operator")))
+                If attributes.Contains("Operand.Type") OrElse attributes.Contains("Operand.Value") Then
+                    clause.Operand = New Generated.OperandType With {.Value = CStr(attributes("Operand.Value"))}
+                    If attributes.Contains("Operand.Type") Then clause.Operand.Type = FromXmlText(GetType(Generated.OperandValueType), CStr(attributes("Operand.Type")))
+                End If
+                If attributes.Contains("CompareDFKA") Then clause.CompareDFKA = FromXmlText(clause.CompareDFKA.GetType(), CStr(attributes("CompareDFKA")))
+                If attributes.Contains("IgnoreBlankString") Then clause.IgnoreBlankString = FromXmlText(clause.IgnoreBlankString.GetType(), CStr(attributes("IgnoreBlankString")))
+                clauses.Add(clause)
+            Next
+            If clauses.Count > 0 Then result.WhereClause = clauses.ToArray()
+            If query.Operators.Count > 0 Then
+                result.Operators = query.Operators.Cast(Of DictionaryEntry)().Select(Function(e) New Generated.OperatorsType With {.Position = CStr(e.Key), .Operatr = CStr(e.Value)}).ToArray()
+            End If
+            Return result
+        End Function
+
+        ''' <summary>
+        ''' The enum member written as the text (its XmlEnum name or its own name).
+        ''' </summary>
+        Private Shared Function FromXmlText(ByVal enumType As System.Type, ByVal text As String) As Object
+            For Each value As [Enum] In [Enum].GetValues(enumType)
+                If XmlText(value) = text OrElse value.ToString() = text Then Return value
+            Next
+            Throw New ArgumentException(text & " is no " & enumType.Name)
+        End Function
 
         ''' <summary>
         ''' The group's query as a QueryDefinition: its table aliases, where clauses (keyed by
@@ -622,7 +723,7 @@ Namespace Cdf
         ''' and the operators between them. Nothing when the group has no query.
         ''' </summary>
         Public Function GetQueryDefinition() As ComponentDefinitionTypes.QueryDefinition
-            Dim source As Generated.QueryDefinitionType = QueryDefinition
+            Dim source As Generated.QueryDefinitionType = CType(ReadPart("QueryDefinition"), Generated.QueryDefinitionType)
             If source Is Nothing Then Return Nothing
             Dim query As New ComponentDefinitionTypes.QueryDefinition
             query.Description = source.Description

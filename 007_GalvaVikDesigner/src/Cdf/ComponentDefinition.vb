@@ -34,6 +34,13 @@ Namespace Cdf
         ''' </summary>
         Public Sub New(ByVal selfAttributes As ComponentAttributeGroup)
             Me.New()
+            RenewSelf(selfAttributes)
+        End Sub
+
+        ''' <summary>
+        ''' Replaces the Self element by the given attributes; what the old one held is dropped.
+        ''' </summary>
+        Public Sub RenewSelf(ByVal selfAttributes As ComponentAttributeGroup)
             selfAttributes.MoveTo(_doc, "Self")
             _doc.DocumentElement.ReplaceChild(selfAttributes.Element, _self.Element)
             _self = selfAttributes
@@ -85,6 +92,7 @@ Namespace Cdf
             If composedOf IsNot Nothing Then
                 For Each element As XmlElement In composedOf.ChildNodes.OfType(Of XmlElement)()
                     Dim group As New ComponentAttributeGroup(element)
+                    group.SetParent(Me)
                     If group.Name IsNot Nothing AndAlso Not _groups.Contains(group.Name) Then _groups.Add(group.Name, group)
                 Next
             End If
@@ -269,6 +277,7 @@ Namespace Cdf
         ''' Adds the component under the name, replacing one of that name.
         ''' </summary>
         Public Sub AddCompositor(ByVal name As String, ByVal group As ComponentAttributeGroup)
+            group.SetParent(Me)
             If _groups.Contains(name) Then _groups.Remove(name)
             _groups.Add(name, group)
         End Sub
@@ -277,6 +286,7 @@ Namespace Cdf
         ''' Puts the component under the name, in the place of one of that name if there is one.
         ''' </summary>
         Public Sub AddOrUpdateCompositor(ByVal name As String, ByVal group As ComponentAttributeGroup)
+            group.SetParent(Me)
             If Not _groups.Contains(name) Then
                 _groups.Add(name, group)
                 Return
@@ -335,7 +345,7 @@ Namespace Cdf
         ''' Removes the named component; with includeChildren, also those whose ParentControlName
         ''' names it. False when there is no such component.
         ''' </summary>
-        Public Function RemoveCompositor(ByVal name As String, ByVal includeChildren As Boolean) As Boolean
+        Public Function RemoveCompositor(ByVal name As String, Optional ByVal includeChildren As Boolean = False) As Boolean
             If Not IsCompositorExisting(name) Then Return False
             _groups.Remove(name)
             If includeChildren Then
@@ -442,8 +452,24 @@ Namespace Cdf
             Return GetFilters(panelName).Where(Function(g) String.Equals(g.Type, Constants.ComponentType.SearchFilter, StringComparison.OrdinalIgnoreCase)).ToArray()
         End Function
 
+        ''' <summary>
+        ''' Whether a panel of the definition is shown in a gallery style (with or without text
+        ''' laid over the images).
+        ''' </summary>
+        Public Function IsGallery() As Boolean
+            Return GetCompositors("").Any(Function(g) g.GetAttribute("PanelStyle") = StyleNameEnum.ShowGallery.ToString() OrElse g.GetAttribute("PanelStyle") = StyleNameEnum.ShowGallerywithOverlaidText.ToString())
+        End Function
+
         Public Function GetFieldValues() As ComponentAttributeGroup()
             Return CompositorsOfTypes(Constants.ComponentType.FieldValue)
+        End Function
+
+        ''' <summary>
+        ''' The field values inside the named control shown in one of the styles (FieldValueStyle,
+        ''' case ignored).
+        ''' </summary>
+        Public Function GetFieldValues(ByVal insideControl As String, ByVal styles As String()) As ComponentAttributeGroup()
+            Return GetFieldValues().Where(Function(g) String.Equals(g.InsideControl, insideControl, StringComparison.OrdinalIgnoreCase) AndAlso styles.Contains(g.GetAttribute("FieldValueStyle"), StringComparer.OrdinalIgnoreCase)).ToArray()
         End Function
 
         Public Sub setEventBindingsInCompositor(ByVal compositorName As String, ByVal bindings As ArrayList)
@@ -516,18 +542,44 @@ Namespace Cdf
         End Function
 
         ''' <summary>
-        ''' Sets the query of the named component; Nothing removes it.
+        ''' Sets (Nothing: removes) the query of the named component; a missing component throws
+        ''' ArgumentException.
         ''' </summary>
-        Public Sub setQueryDefinitionInCompositor(ByVal name As String, ByVal value As Generated.QueryDefinitionType)
-            If Not IsCompositorExisting(name) Then Return
-            GetCompositor(name).QueryDefinition = value
+        Public Sub setQueryDefinitionInCompositor(ByVal compositorName As String, ByVal queryDef As ComponentDefinitionTypes.QueryDefinition)
+            ExistingCompositor(compositorName).QueryDefinition = queryDef
+        End Sub
+
+        Public Function GetFVEnumerations(ByVal compositorName As String) As ArrayList
+            If Not IsCompositorExisting(compositorName) Then Return Nothing
+            Return GetCompositor(compositorName).GetFVEnumerations()
+        End Function
+
+        Public Sub CreateOrUpdateFVEnumerations(ByVal compositorName As String, ByVal enumerations As ArrayList)
+            ExistingCompositor(compositorName).CreateOrUpdateFVEnumerations(enumerations)
         End Sub
 
         ''' <summary>
-        ''' The definition as it stands, as an XPath document for the code generator's templates.
+        ''' The show-selected filter (a Selection component) inside the named panel, Nothing when
+        ''' the panel has none.
         ''' </summary>
-        Public Function ToXPathDocument() As System.Xml.XPath.XPathDocument
-            Return New System.Xml.XPath.XPathDocument(New StringReader(ToStrXml()))
+        Public Function GetShowSelectedFilter(ByVal panelName As String) As ComponentAttributeGroup
+            Return CompositorsOfTypes(Constants.ComponentType.Selection).FirstOrDefault(Function(g) String.Equals(g.InsideControl, panelName, StringComparison.OrdinalIgnoreCase))
+        End Function
+
+        ''' <summary>
+        ''' The contained components, by name, of the definition the XML holds.
+        ''' </summary>
+        Public Function GetSubComponentAttributeGroups(ByVal xml As String) As IDictionary
+            Return GetCompDefFromXMLStr(xml).GetAttributeGroups()
+        End Function
+
+        ''' <summary>
+        ''' The definition as it would be written, for XSLT transforms.
+        ''' </summary>
+        Public Function ToXPathDocument() As XPath.XPathDocument
+            Using reader As New StringReader(ToStrXml())
+                Return New XPath.XPathDocument(reader)
+            End Using
         End Function
 
 #End Region
