@@ -105,8 +105,8 @@ Namespace DesignerUI
                 ' done must be tested first: once parentNode is Nothing, AndAlso stops before its
                 ' TagType is read.
                 While done = False AndAlso _
-                  Not (StringUtils.InvariantUCase(parentNode.TagType).Equals(StringUtils.InvariantUCase(TagType.Record))) AndAlso _
-                  Not (StringUtils.InvariantUCase(parentNode.TagType).Equals(StringUtils.InvariantUCase(TagType.Table)))
+                  Not (StringUtils.InvariantUCase(parentNode.TagType).Equals(StringUtils.InvariantUCase(ComponentType.Record))) AndAlso _
+                  Not (StringUtils.InvariantUCase(parentNode.TagType).Equals(StringUtils.InvariantUCase(ComponentType.Table)))
                     parentNode = CType(parentNode.Parent, BinderTreeNode)
                     If IsNothing(parentNode) Then
                         done = True
