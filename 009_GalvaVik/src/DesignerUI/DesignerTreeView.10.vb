@@ -25,6 +25,37 @@ Namespace DesignerUI
 
 #Region " Refresh "
 
+        ''' <summary>
+        ''' Rebuilds the pages and database trees after the application's files changed, then
+        ''' selects the pages node named nodeTextToSelect when one is given.
+        ''' </summary>
+        Friend Sub RefreshRoot(Optional ByVal nodeTextToSelect As String = "", Optional ByVal selectChangedNode As Boolean = False)
+            Me.RefreshGeneratedApplicationNode()
+            Me.RefreshDatabaseNode(selectChangedNode)
+            If nodeTextToSelect <> "" AndAlso Not IsNothing(PresentationLayerNode) Then
+                Dim node As DesignerTreeNode = FindPresentationLayerNode(nodeTextToSelect, True)
+                If Not IsNothing(node) Then Me.SelectedNode = node
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' Refreshes one top-level code folder node (pages, business layer, data access layer,
+        ''' stored procedures or controllers) from the files on disk.
+        ''' </summary>
+        Friend Sub RefreshNode(ByVal node As DesignerTreeNode)
+            If node Is PresentationLayerNode Then
+                RefreshPresentationLayerNode(node)
+            ElseIf node Is BusinessLayerNode Then
+                RefreshBusinessLayerNode(node, False)
+            ElseIf node Is DataAccessLayerNode Then
+                RefreshDataAccessLayerNode(node)
+            ElseIf node Is DatabaseLayerNode Then
+                RefreshDatabaseLayerNode(node, False)
+            ElseIf node Is ControllersNode Then
+                RefreshControllersNode(node, False)
+            End If
+        End Sub
+
 
         Friend Sub RefreshDatabaseNode(Optional ByVal selectChangedNode As Boolean = False, Optional ByVal populateDBNode As Boolean = True)
             ' With populateDBNode False, only InitializeDatabaseNode runs. No connection is
