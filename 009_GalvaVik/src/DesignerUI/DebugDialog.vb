@@ -87,7 +87,7 @@ Namespace DesignerUI
             End If
 
             'Get whether or not Tracing is turned on.
-            Dim appSetting As AppSettingsItem = _webConfigSettings.GetAppSetting(ApplicationSettings.ConfigurationKey.Trace)
+            Dim appSetting As AppSettingsItem = _webConfigSettings.GetAppSetting(ApplicationSettings.ConfigurationKey.TraceDatabaseCommands)
             ' A missing setting counts as off. CBool throws if the value is text that is neither a
             ' boolean nor a number.
             If IsNothing(appSetting) OrElse CBool(appSetting.Value) = False Then

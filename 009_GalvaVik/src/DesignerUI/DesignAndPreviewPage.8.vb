@@ -495,10 +495,10 @@ Partial Class DesignAndPreviewPage
         Dim settingObject As AppSettingsItem
         Dim isSecurityEnabled As Boolean = False
         Dim hasChanged As Boolean = False
-        settingObject = WebConfig.GetAppSetting(ApplicationSettings.ConfigurationKey.EnableApplicationSecurity)
+        settingObject = WebConfig.GetAppSetting(ApplicationSettings.ConfigurationKey.SecurityDisabled)
         ' A missing, empty or unparsable setting is written as False and counts as a change.
         If settingObject Is Nothing OrElse settingObject.Value = "" OrElse Not Boolean.TryParse(settingObject.Value, isSecurityEnabled) Then
-            WebConfig.SetAppSetting(ApplicationSettings.ConfigurationKey.EnableApplicationSecurity, Boolean.FalseString)
+            WebConfig.SetAppSetting(ApplicationSettings.ConfigurationKey.SecurityDisabled, Boolean.FalseString)
             hasChanged = True
         End If
 
@@ -506,7 +506,7 @@ Partial Class DesignAndPreviewPage
             Return False
         End If
 
-        settingObject = WebConfig.GetAppSetting(ApplicationSettings.ConfigurationKey.SelectedSecurityType)
+        settingObject = WebConfig.GetAppSetting(ApplicationSettings.ConfigurationKey.AuthenticationType)
         ' With no security type selected, there is nothing to ask. The file is saved only if the
         ' default was written above.
         If settingObject Is Nothing OrElse settingObject.Value.Trim = "" OrElse settingObject.Value = "None" Then
@@ -530,7 +530,7 @@ Partial Class DesignAndPreviewPage
 
             ' After a Yes, the setting is written and the file is saved below, and the security
             ' button is updated.
-            WebConfig.SetAppSetting(ApplicationSettings.ConfigurationKey.EnableApplicationSecurity, Boolean.TrueString)
+            WebConfig.SetAppSetting(ApplicationSettings.ConfigurationKey.SecurityDisabled, Boolean.TrueString)
             hasChanged = True
         End If
 

@@ -94,7 +94,7 @@ Partial Class InitialValueBinder
 
         ' A missing setting disables the user ID choice. A value not listed below leaves the
         ' button's enabled state unchanged.
-        Dim appSetting As GalvaVik.Designer.AppSettingsItem = webconfigSettings.GetAppSetting(ApplicationSettings.ConfigurationKey.ApplicationSecurity)
+        Dim appSetting As GalvaVik.Designer.AppSettingsItem = webconfigSettings.GetAppSetting(ApplicationSettings.ConfigurationKey.AuthenticationType)
         If (Not appSetting Is Nothing) Then
             Dim configValue As String = appSetting.Value
             If configValue = "ActiveDirectory" Then
