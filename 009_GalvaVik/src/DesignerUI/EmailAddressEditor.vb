@@ -506,7 +506,7 @@ Friend Class EmailAddressEditor
                 MessageBox.Show(Me, "Only 1 Email address at a time may be entered in this form. Entry may not contain ',' or ';'", "Invalid entry")
                 addressValid = False
                 Return
-            ElseIf Not ActionAfterCommandWizardBaseStep.IsEmailAddressValid(txtEmailAddressConstant.Text.Trim()) Then
+            ElseIf Not BaseClasses.Data.EmailColumn.ValidateEmail(txtEmailAddressConstant.Text.Trim(), True) Then
                 txtEmailAddressConstant.Focus()
                 MessageBox.Show(Me, "Email address is not valid. Please enter a valid email address.", "Invalid email address")
                 addressValid = False

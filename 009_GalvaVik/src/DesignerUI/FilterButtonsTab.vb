@@ -15,6 +15,9 @@ Namespace DesignerUI
 ''' </summary>
 Friend Class FilterButtonsTab
 
+    ' Mobile button images sit in the application's Images folder, one level up from the page (as in ButtonsTab).
+    Private Const NavigatorLocator As String = "../"
+
 #Region "Constructors"
 
 
