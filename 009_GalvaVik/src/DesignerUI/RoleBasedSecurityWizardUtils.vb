@@ -654,7 +654,7 @@ Namespace DesignerUI
                     Dim menuCompositor As ComponentAttributeGroup
                     If Not IsNothing(layoutComponentDefinition) Then
                         If layoutComponentDefinition.IsCompositorExisting("Menu") Then
-                            menuCompositor = layoutComponentDefinition.GetCompositor(HtmlGenerator.HtmlGenUtilsBase.Compositor.Menu.ToString(), False)
+                            menuCompositor = layoutComponentDefinition.GetCompositor("Menu", False)
                         ElseIf layoutComponentDefinition.IsCompositorExisting("MenuV") Then
                             menuCompositor = layoutComponentDefinition.GetCompositor("MenuV", False)
                         End If

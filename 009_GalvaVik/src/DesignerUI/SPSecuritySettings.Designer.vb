@@ -19,7 +19,7 @@ Partial Class SPSecuritySettings
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(ActiveDirectorySecuritySettings))
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(SPSecuritySettings))
         Me.mstvRoles = New GalvaVik.CSharpUtilities.CustomControls.TreeViewMultiSelectVer2
         Me.SuspendLayout()
         '

@@ -338,7 +338,7 @@ Partial Friend Class SearchFilterBinder
 
             For Each selectedObject In selectedItems
                 consumerId = CStr(selectedObject)
-                PanelBinder.BindEvents(CurrentCompositorName, "FieldLabel", consumerId, "Table", False, ComponentDef)
+                Designer.PanelBinder.BindEvents(CurrentCompositorName, "FieldLabel", consumerId, "Table", False, ComponentDef)
 
             Next
         Else

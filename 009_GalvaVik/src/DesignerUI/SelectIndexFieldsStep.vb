@@ -292,7 +292,7 @@ Partial Public Class SelectIndexFieldsStep
         Dim title As String
         title = GetTitleLabel(False)
 
-        Dim disableAnimation As Boolean = _CurrentWizard(True)
+        Dim disableAnimation As Boolean = False
 
         If _CurrentWizard.ChartType = "Pie" Then
             disableAnimation = True

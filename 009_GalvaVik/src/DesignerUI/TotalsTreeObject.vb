@@ -8,13 +8,6 @@ Namespace DesignerUI
     Friend Class TotalsTreeObject
         Inherits DragNDropObject
 
-        Private _tableName As String
-        Private _fieldName As String
-        Private _totalType As String
-        Private _uniqueName As String
-        Private _name As String
-        Private _canDrop As Boolean
-
 #Region "Constructor"
         Public Sub New(ByVal uniqueName As String, ByVal fieldName As String, ByVal totalType As String, ByVal canDrop As Boolean)
             _tableName = ""
