@@ -164,10 +164,10 @@ Namespace DesignerUI
 					Dim databasesInApp As ArrayList
 					For Each dir In subDirs
 						dirName = dir.Substring(dir.LastIndexOf("\") + 1)
-						' Reserved folders and those the main tree view rejects are skipped before
+						' Reserved folders and those that hold no pages are skipped before
 						' the name checks below.
 						If Not GalvaVik.Designer.ApplicationFunctions.IsReservedApplicationFolder(dirName, False) AndAlso _
-						   Main.MainForm.Instance.objTreeView.IsValidDirectory(dir) Then
+						   GalvaVik.Designer.CommonUtils.IsValidPageDirectory(dirName) Then
 
 							' These directories need to be ignored.
 							If ((dirName = "Styles") OrElse (dirName = "Menu Panels") OrElse _

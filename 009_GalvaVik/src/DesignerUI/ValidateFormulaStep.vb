@@ -1,5 +1,6 @@
 Imports TSWizards
 Imports GalvaVik.Designer
+Imports GalvaVik.DesignerUI.IXVIVAN
 
 Namespace DesignerUI
 ''' <summary>
