@@ -1,6 +1,5 @@
 Imports TSWizards
 Imports GalvaVik.Designer
-Imports GalvaVik.DesignerUI.IXVIVAN
 
 Namespace DesignerUI
 ''' <summary>
