@@ -25,6 +25,12 @@ Namespace DesignerUI
 		Friend Const DOUBLE_CLICKABLE_NODE_POSTFIX As String = _
 							 "..."
 
+		' Image list indexes of the layer root nodes, the same the layer lenses give them.
+		Friend Const Screen_Image_Index As Integer = 26
+		Friend Const Code_Image_Index As Integer = 29
+		Friend Const DataAccess_Image_Index As Integer = 27
+		Friend Const StoredProcedure_Image_Index As Integer = 28
+
 #End Region
 
 #Region "Cached Variables"
@@ -955,7 +961,7 @@ Namespace DesignerUI
 					Select Case layerName
 						Case Presentation_Layer
 							newNode = New TelescopeTreeNode( _
-							   layerName & FolderPostfix, _
+							   layerName & DOUBLE_CLICKABLE_NODE_POSTFIX, _
 							   NodeTypes.PresentationLayer, _
 							   layerLevel.ToString, _
 							   Nothing)
@@ -963,7 +969,7 @@ Namespace DesignerUI
 							newNode.SelectedImageIndex = Screen_Image_Index
 						Case Business_Layer
 							newNode = New TelescopeTreeNode( _
-							   layerName & FolderPostfix, _
+							   layerName & DOUBLE_CLICKABLE_NODE_POSTFIX, _
 							   NodeTypes.BusinessLayer, _
 							   layerLevel.ToString, _
 							   Nothing)
@@ -971,7 +977,7 @@ Namespace DesignerUI
 							newNode.SelectedImageIndex = Code_Image_Index
 						Case DataAccess_Layer
 							newNode = New TelescopeTreeNode( _
-							   layerName & FolderPostfix, _
+							   layerName & DOUBLE_CLICKABLE_NODE_POSTFIX, _
 							   NodeTypes.DataAccessLayer, _
 							   layerLevel.ToString, _
 							   Nothing)
@@ -979,7 +985,7 @@ Namespace DesignerUI
 							newNode.SelectedImageIndex = DataAccess_Image_Index
 						Case StoredProcedure_Layer
 							newNode = New TelescopeTreeNode( _
-							   layerName & FolderPostfix, _
+							   layerName & DOUBLE_CLICKABLE_NODE_POSTFIX, _
 							   NodeTypes.StoredProceduresLayer, _
 							   layerLevel.ToString, _
 							   Nothing)
