@@ -34,6 +34,15 @@ Partial Friend Class PageBuilderQueryPanel
     End Sub
 
     ''' <summary>
+    ''' Grows the select records panel to hold the criteria rows placed so far (both counters
+    ''' already point past the last row) and moves the where clauses panel below it.
+    ''' </summary>
+    Private Sub ExpandSelectRecordsPanel()
+        pnlSelectRecords.Height = STARTING_CRITERIA_ROW_Y_POS + (_noneQueryRowsIndex + _queryRowIndex - 2) * CRITERIA_ROW_OFFSET
+        pnlWhereClauses.Location = New Point(pnlWhereClauses.Location.X, pnlSelectRecords.Location.Y + pnlSelectRecords.Height + 7)
+    End Sub
+
+    ''' <summary>
     ''' The query header and the criteria are shown when the panel first loads.
     ''' </summary>
     Private Sub PageBuilderQueryPanel_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load

@@ -283,7 +283,7 @@ SkipFieldValue:
                     ' On desktop table panels, order-sort styles keep the bare column name as the
                     ' label name; other styles add "SortLabel".
                     If panelCtrl.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large AndAlso PanelTemplateManager.IsTablePanel(panelPrototype.PanelType) Then
-                        If ShouldGenerateOrderSort(panelPrototype.StyleName.ToString) Then
+                        If AppWizardUtils.ShouldGenerateOrderSort(panelPrototype.StyleName.ToString) Then
                             If isModern OrElse panelCtrl.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large Then
                                 labelType = ""
                             Else
@@ -313,7 +313,7 @@ SkipFieldValue:
 
                         If (includeSearchAndSort AndAlso AppWizardUtils.isSortable(columnToInclude.Type)) Then
                             ' don't have a sorticon if you already have an arrow next to the field label
-                            If ShouldGenerateOrderSort(panelPrototype.StyleName.ToString) Then
+                            If AppWizardUtils.ShouldGenerateOrderSort(panelPrototype.StyleName.ToString) Then
                                 If isModern OrElse panelCtrl.DeviceSizeEnum = Cdf.Constants.DeviceSizeEnum.Large Then
                                     includeColspan = True
                                     includeSortIcon = False
