@@ -107,7 +107,7 @@ Partial Friend Class PageDefinitionPopulator
         ' This runs after the ModernMaxSorts value is read and overrides it. With no sorts the
         ' budget is 0. For the modern family with inline filters (not in a popup) it is fixed at
         ' 3.
-        If Not SortsGetCreated(panelCtrl) Then
+        If Not AppWizardUtils.ShouldGenerateOrderSort(panelCtrl.StyleName.ToString) Then
             sortableLabels = 0
         ElseIf Not FiltersGoInPopup(panelCtrl, deviceSize) AndAlso SharedUtils.IsModernFamily() Then
             sortableLabels = 3
@@ -545,5 +545,22 @@ ContinueWithNextLabelAndFieldValue:
         End If
     End Sub
 
+
+    ''' <summary>
+    ''' The page generator's rule: filters go in a popup only in the modern family, off mobile,
+    ''' and not for the search and select styles below.
+    ''' </summary>
+    Private Shared Function FiltersGoInPopup(ByVal panelCtrl As PanelControl, ByVal deviceSize As Cdf.Constants.DeviceSizeEnum) As Boolean
+        If Not SharedUtils.IsModernFamily() OrElse deviceSize = Cdf.Constants.DeviceSizeEnum.Small Then
+            Return False
+        End If
+        Select Case panelCtrl.StyleName
+            Case StyleNameEnum.SearchShowRec_DTB_Parent, StyleNameEnum.SearchEditRec_EDTB_Parent, _
+                 StyleNameEnum.SelectShowRec_DTB_Parent, StyleNameEnum.SelectEditRec_EDTB_Parent, StyleNameEnum.SearchShowTable
+                Return False
+            Case Else
+                Return True
+        End Select
+    End Function
 End Class
 End Namespace
