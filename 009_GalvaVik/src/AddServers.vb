@@ -114,7 +114,7 @@ Partial Friend Class AddServers
         ' ServerList is filled only for a selection that passes validation.
         If Me.userDatabaseServerSelection1.ValidateSelection(Me._FromSPSecurity) Then
             'If CurrentServer is different from the one around while connected, get the new list
-            Me._serverEnumerator = Me.userDatabaseServerSelection1.GetDatabaseServers(True).GetEnumerator
+            Me._serverEnumerator = Me.userDatabaseServerSelection1.DefaultConnections(True).GetEnumerator
         Else
             Me.DialogResult = Windows.Forms.DialogResult.None
         End If

@@ -321,4 +321,34 @@ Namespace System.Data.SqlServerCe
         End Sub
     End Class
 
+    ''' <summary>
+    ''' Upgrade rewrites the database file in the engine's current format (SQLite VACUUM); a file
+    ''' the engine cannot read throws.
+    ''' </summary>
+    Public Class SqlCeEngine
+        Implements IDisposable
+
+        Private ReadOnly _connection As SqliteConnection
+
+        Public Sub New(ByVal connectionString As String)
+            _connection = New SqliteConnection(connectionString)
+        End Sub
+
+        Public Sub Upgrade()
+            _connection.Open()
+            Try
+                Using cmd As SqliteCommand = _connection.CreateCommand()
+                    cmd.CommandText = "VACUUM"
+                    cmd.ExecuteNonQuery()
+                End Using
+            Finally
+                _connection.Close()
+            End Try
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            _connection.Dispose()
+        End Sub
+    End Class
+
 End Namespace
