@@ -922,32 +922,32 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
   End Sub
 
   ''' <summary>
-  ''' These items have text only, so each item's value equals its text, for example "BooleanColumn",
+  ''' These items have text only, so each item's value equals its text, for example "Boolean",
   ''' and that text is stored as the binding.
   ''' </summary>
   Private Sub ShowAvailableColumnTypes()
     SetVisibilityForSubstitutionValues(CustomValuePanelTypes.SubstitutionValuesListBox)
     Me.lbxSubstitutionValues.Items.Clear()
 
-    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.BooleanColumn.ToString))
-    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.AutoNumberColumn.ToString))
-    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.DateTimeColumn.ToString))
-    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.ImageColumn.ToString))
-    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.CurrencyColumn.ToString))
-    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.LongColumn.ToString))
-    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.ByteColumn.ToString))
-    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.SingleColumn.ToString))
-    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.SmallIntColumn.ToString))
-    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.BinaryColumn.ToString))
-    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.AnyTypeColumn.ToString))
-    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.ShortTextColumn.ToString))
-    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.CharColumn.ToString))
-    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.TextColumn.ToString))
-    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.DoubleColumn.ToString))
-    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.IntegerColumn.ToString))
-    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.FileColumn.ToString))
-    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.ForeignKeyColumn.ToString))
-    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.DecimalColumn.ToString))
+    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.Binary.ToString))
+    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.[Boolean].ToString))
+    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.Credit_Card_Date.ToString))
+    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.Credit_Card_Number.ToString))
+    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.Currency.ToString))
+    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.[Date].ToString))
+    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.Email.ToString))
+    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.File.ToString))
+    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.Image.ToString))
+    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.Number.ToString))
+    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.Password.ToString))
+    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.Percentage.ToString))
+    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.[String].ToString))
+    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.Unique_Identifier.ToString))
+    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.USA_Phone_Number.ToString))
+    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.USA_State.ToString))
+    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.USA_Zip_Code.ToString))
+    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.Very_Large_String.ToString))
+    Me.lbxSubstitutionValues.Items.Add(New System.Web.UI.WebControls.ListItem(BaseClasses.Data.BaseColumn.ColumnTypes.Web_Url.ToString))
   End Sub
 
   Private Sub ShowAvailableDropDownListControls()
