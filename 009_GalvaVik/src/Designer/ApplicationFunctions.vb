@@ -510,6 +510,18 @@ Partial Class ApplicationFunctions
         Return appName
     End Function
 
+    ''' <summary>
+    ''' The application folder that holds the application's own resx files (<application name>.<culture>.resx):
+    ''' App_GlobalResources from framework 2.0 on, Bin before, as G10NRoutines.GetThisAppResx places them.
+    ''' </summary>
+    Friend Shared Function GetApplicationNameFolder() As String
+        Select Case AppInfoSettings.Current.GetFrameworkFromString()
+            Case DesignerSettings.WhichFrameworkVersion.v1_0, DesignerSettings.WhichFrameworkVersion.v1_1
+                Return "Bin"
+        End Select
+        Return "App_GlobalResources"
+    End Function
+
     Friend Shared Function GetApplicationCodeLanguage() As System.Management.CodeLanguage
         Return AppInfoSettings.Current.GetCodeLanguageFromString()
     End Function
