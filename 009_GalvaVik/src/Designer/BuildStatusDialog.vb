@@ -23,10 +23,6 @@ Namespace Designer
         Friend _showMessageCallback As ShowBuildMessageCallback
         Friend _incrementCountCallback As IncrementCountCallback
         Friend _setEnabledCallback As SetEnabledCallback
-        ''' <summary>
-        ''' Shared, so every form instance uses the same reporter.
-        ''' </summary>
-        Friend Shared _progressReporter As GalvaVik.DesignerUI.ProgressReporter
 
         ''' <summary>
         ''' Values 0 to 3 select a counter; None (4) selects no counter.
