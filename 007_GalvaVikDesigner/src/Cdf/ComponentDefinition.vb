@@ -515,14 +515,7 @@ Namespace Cdf
         ''' The Self event bindings as producer/consumer pairs.
         ''' </summary>
         Public Function GetEventBindingsForSelf() As ArrayList
-            Dim result As New ArrayList
-            Dim bindings As Generated.EventBindingType() = _self.EventBindings
-            If bindings IsNot Nothing Then
-                For Each binding As Generated.EventBindingType In bindings
-                    result.Add(New ComponentDefinitionTypes.ProducerConsumerPair(binding.Producer, binding.Consumer))
-                Next
-            End If
-            Return result
+            Return _self.GetAllEventBindings()
         End Function
 
         Public Sub setEventBindingsInSelf(ByVal bindings As ArrayList)
