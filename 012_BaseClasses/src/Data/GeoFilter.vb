@@ -42,10 +42,10 @@ Public Class GeoFilter
         ' This is a rectangle, not a circle, so rows near its corners can be up to about 1.41
         ' times radius away.
         boundingFilter = New CompoundFilter(CompoundFilter.CompoundingOperators.And_Operator)
-        longFilterMax = New ColumnValueFilter(longitudeColumn, maxLon.ToString, BaseFilter.ComparisonOperator.Less_Than_Or_Equal)
-        longFilterMin = New ColumnValueFilter(longitudeColumn, minLon.ToString, BaseFilter.ComparisonOperator.Greater_Than_Or_Equal)
-        latFilterMax = New ColumnValueFilter(latitudeColumm, maxLat.ToString, BaseFilter.ComparisonOperator.Less_Than_Or_Equal)
-        latFilterMin = New ColumnValueFilter(latitudeColumm, minLat.ToString, BaseFilter.ComparisonOperator.Greater_Than_Or_Equal)
+        longFilterMax = New ColumnValueFilter(longitudeColumn, maxLon.ToString, BaseFilter.ComparisonOperator.Less_Than_Or_Equal, False)
+        longFilterMin = New ColumnValueFilter(longitudeColumn, minLon.ToString, BaseFilter.ComparisonOperator.Greater_Than_Or_Equal, False)
+        latFilterMax = New ColumnValueFilter(latitudeColumm, maxLat.ToString, BaseFilter.ComparisonOperator.Less_Than_Or_Equal, False)
+        latFilterMin = New ColumnValueFilter(latitudeColumm, minLat.ToString, BaseFilter.ComparisonOperator.Greater_Than_Or_Equal, False)
 
         boundingFilter.AddFilter(longFilterMax)
         boundingFilter.AddFilter(longFilterMin)

@@ -21,9 +21,9 @@ Public Class BaseClassesDatabaseTests
             cn.Open()
             For Each sql As String In {
                 "DROP TABLE IF EXISTS Orders", "DROP TABLE IF EXISTS Customers",
-                "CREATE TABLE Customers (CustomerID int NOT NULL PRIMARY KEY, Name varchar(50))",
+                "CREATE TABLE Customers (CustomerID int NOT NULL PRIMARY KEY, Name varchar(50), Latitude decimal(9,6), Longitude decimal(9,6))",
                 "CREATE TABLE Orders (OrderID int NOT NULL AUTO_INCREMENT PRIMARY KEY, CustomerID int, Amount decimal(10,2), OrderDate datetime, Note varchar(200), FOREIGN KEY (CustomerID) REFERENCES Customers(CustomerID))",
-                "INSERT INTO Customers VALUES (1, 'Ann'), (2, 'Bob'), (3, 'Cid')",
+                "INSERT INTO Customers VALUES (1, 'Ann', 60, 10), (2, 'Bob', 60.05, 10.05), (3, 'Cid', 61, 11)",
                 "INSERT INTO Orders (CustomerID, Amount, OrderDate, Note) VALUES (1, 5, '2026-01-01', 'rush'), (2, 20, '2026-01-02', 'rush order'), (3, 30, '2026-01-03', 'slow'), (1, 40, '2026-01-04', 'RUSH again'), (2, 50, '2026-01-05', NULL)"}
                 Using cmd As New MySqlCommand(sql, cn)
                     cmd.ExecuteNonQuery()
@@ -179,6 +179,63 @@ Public Class BaseClassesDatabaseTests
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = culture
         End Try
+    End Sub
+
+    Private Shared Function OrderIds(ByVal filter As BaseFilter) As Integer()
+        Dim order As New OrderBy(False, False)
+        order.Add(Col(Orders, "OrderID"), OrderByItem.OrderDir.Asc)
+        Return Business.OrdersTable.Instance.GetRecordList(filter, order, 0, 10).Cast(Of Business.OrdersRecord)().Select(Function(r) CInt(r.GetValue(Col(Orders, "OrderID")).Value)).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' Free-text search over the note and the customer shown for the foreign key, in any case
+    ''' (B4); with a comparison in a where clause that is saved as XML and read back (B3).
+    ''' </summary>
+    <Fact>
+    Public Sub SearchAndFilterFromXml()
+        Dim search As New SearchFilter(False, False, False, {Col(Orders, "Note"), Col(Orders, "CustomerID")}, {"AGAIN", "bob"})
+        Assert.Equal({2, 4, 5}, OrderIds(search))
+        Dim where As New WhereClause()
+        where.iAND(search)
+        where.iAND(Col(Orders, "Amount"), BaseFilter.ComparisonOperator.Greater_Than_Or_Equal, "30")
+        Assert.Equal({4, 5}, OrderIds(BaseFilter.DeSerializeFromXml(where.GetFilter().SerializeToXml("F").OuterXml)))
+    End Sub
+
+    ''' <summary>
+    ''' The customers within 10 km of a point, the farthest first (B8).
+    ''' </summary>
+    <Fact>
+    Public Sub GeoFilterAndOrder()
+        Dim customers As TableDefinition = Business.CustomersTable.Instance.TableDefinition
+        Dim near As New GeoFilter(Col(customers, "Latitude"), Col(customers, "Longitude"), 60, 10, 10)
+        Dim farthestFirst As New GeoOrderBy(Col(customers, "Latitude"), Col(customers, "Longitude"), 60, 10, OrderByItem.OrderDir.Desc)
+        Dim found As System.Collections.ArrayList = Business.CustomersTable.Instance.GetRecordList(near, farthestFirst, 0, 10)
+        Assert.Equal({"Bob", "Ann"}, found.Cast(Of Business.CustomersRecord)().Select(Function(r) CStr(r.GetValue(Col(customers, "Name")).Value)).ToArray())
+    End Sub
+
+    ''' <summary>
+    ''' A server that does not answer fails the read; a second customer with a key already
+    ''' taken is refused.
+    ''' </summary>
+    <Fact>
+    Public Sub DuplicateKeyAndUnreachableServer()
+        Dim saved As Object = _Transaction.NameStringTable("TestDb")
+        _Transaction.NameStringTable("TestDb") = DatabaseConnection.Parse("TestDb", ConnectionString.Replace("Port=3306", "Port=1"), "MySql.Data.MySqlClient")
+        Try
+            Assert.ThrowsAny(Of Exception)(Function() Business.OrdersTable.Instance.GetRecordList(Nothing, Nothing, 0, 10))
+        Finally
+            _Transaction.NameStringTable("TestDb") = saved
+        End Try
+
+        Dim customers As TableDefinition = Business.CustomersTable.Instance.TableDefinition
+        Dim twin As Business.CustomersRecord = CType(Business.CustomersTable.Instance.CreateRecord(Nothing), Business.CustomersRecord)
+        twin.SetString("1", Col(customers, "CustomerID"))
+        twin.SetString("Twin", Col(customers, "Name"))
+        Dim duplicate As Exception = Record.Exception(Sub()
+                                                          twin.Save()
+                                                          _Transaction.Commit()
+                                                      End Sub)
+        Assert.Contains("Duplicate", duplicate.Message)
     End Sub
 
     ''' <summary>

@@ -6,7 +6,7 @@ Imports BaseClasses.Utils
 
 ''' <summary>
 ''' BaseClasses jobs that need no database or web request: a filter's and a selection's XML form
-''' (B3, B5), free-text search (B4), typed parse and format (B13), connection strings (B10, B14),
+''' (B3, B5), free-text search (B4), table metadata (B12), typed parse and format (B13), connection strings (B10, B14),
 ''' the Crypto round trip (B20).
 ''' </summary>
 <Collection("BaseClasses")>
@@ -61,6 +61,25 @@ Public Class BaseClassesJobTests
                      ft.ToFullTextExpression("rush -cancelled ""next day"" or urgent*"))
         Assert.Equal("rush", ft.GetFirstNonExcludedTerm("-cancelled rush"))
         Assert.Equal(String.Empty, ft.ToFullTextExpression(""))
+    End Sub
+
+    ''' <summary>
+    ''' Table metadata as the definition gives it (B12): the key, the foreign key with the table
+    ''' and column it shows, the column rules, the rights, the table's SQL name and its class.
+    ''' </summary>
+    <Fact>
+    Public Sub TableMetadata()
+        UseProgramSettings()
+        Assert.True(Orders.IsPrimaryKeyElement(Col(Orders, "OrderID")))
+        Assert.False(Orders.IsPrimaryKeyElement(Col(Orders, "CustomerID")))
+        Dim fk As ForeignKey = Orders.GetForeignKey(Col(Orders, "CustomerID"))
+        Assert.Same(Business.CustomersTable.Instance.TableDefinition, fk.PrimaryKeyTableDefinition)
+        Assert.Equal({"Name"}, fk.GetPrimaryKeyDisplayColumns().Select(Function(c) c.InternalName).ToArray())
+        Assert.True(Col(Orders, "OrderID").IsIdentity)
+        Assert.False(Col(Orders, "Note").IsRequired)
+        Assert.True(Orders.IsAllowsRecordDeletion)
+        Assert.Equal("`Orders`", Orders.ToSQLIdentifier(GenArgs("MySQL")))
+        Assert.IsType(Of Business.OrdersTable)(Orders.CreateBaseTable())
     End Sub
 
     <Fact>

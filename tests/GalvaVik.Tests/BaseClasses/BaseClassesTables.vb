@@ -4,7 +4,7 @@ Imports BaseClasses.Data.SqlProvider
 Namespace Business
 
     ''' <summary>
-    ''' Customers (CustomerID key, Name), declared as generated code declares a table: the table
+    ''' Customers (CustomerID key, Name, Latitude, Longitude), declared as generated code declares a table: the table
     ''' definition string read by XmlTableDefinition, a shared Instance, the record class by name.
     ''' </summary>
     Public Class CustomersTable
@@ -19,6 +19,8 @@ Namespace Business
             "<ColumnDefinition>" &
             "<Column ColumnNum=""0""><columnName>CustomerID</columnName><columnUIName>Customer</columnUIName><columnType>Number</columnType><columnDBType>int</columnDBType><columnPK>Y</columnPK><columnRequired>Y</columnRequired></Column>" &
             "<Column ColumnNum=""1""><columnName>Name</columnName><columnUIName>Name</columnUIName><columnType>String</columnType><columnDBType>nvarchar</columnDBType><columnLengthSet>50</columnLengthSet></Column>" &
+            "<Column ColumnNum=""2""><columnName>Latitude</columnName><columnUIName>Latitude</columnUIName><columnType>Number</columnType><columnDBType>decimal</columnDBType></Column>" &
+            "<Column ColumnNum=""3""><columnName>Longitude</columnName><columnUIName>Longitude</columnUIName><columnType>Number</columnType><columnDBType>decimal</columnDBType></Column>" &
             "</ColumnDefinition></XMLDefinition>"
 
         Protected Sub New()
