@@ -1,11 +1,17 @@
 Imports System.Data
+Imports System.Web.UI
 Imports BaseClasses.Configuration
 Imports BaseClasses.Data
+Imports BaseClasses.Utils
+Imports BaseClasses.Web
+Imports BaseClasses.Web.UI
+Imports BaseClasses.Web.UI.ViewState
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
 ''' BaseClasses with its settings and connection in web.config, as a generated application has
-''' them: each job runs in an application domain of its own whose configuration is that file.
+''' them, and its pages serving requests: each job runs in an application domain of its own whose
+''' configuration is that file.
 ''' </summary>
 Partial Public Class BaseClassesDatabaseTests
 
@@ -31,6 +37,60 @@ Partial Public Class BaseClassesDatabaseTests
             Dim rows As IEnumerable(Of String) = proc.Records.Cast(Of RecordValue)().Select(Function(r) r.ColumnValues(0).Value.ToString() & ":" & CDec(r.ColumnValues(1).Value).ToString("0"))
             Return rows.Concat({CDec(CType(proc.OutputParameters(0), IDataParameter).Value).ToString("0")}).ToArray()
         End Function
+
+        ''' <summary>
+        ''' Two requests of one session through the page plumbing (B18): the first page keeps its
+        ''' view state in the session and in the cache and links to the second with a parameter
+        ''' encrypted for the session; the second reads it back, and the history holds both pages
+        ''' once however often a page logs itself.
+        ''' </summary>
+        Public Function PagePlumbing() As String()
+            Dim history As New SessionNavigationHistory()
+            Dim crypto As New Crypto()
+            Dim results As New List(Of String)
+            Dim link As String = Nothing
+            Serve("http://localhost/Orders.aspx", Sub(page)
+                                                      history.LogRequest(page)
+                                                      Dim state As New Pair("Order", 5)
+                                                      Dim inSession As Pair = CType(ViewStateUtils.LoadViewStateFromSession(page, ViewStateUtils.SaveViewStateToSession(state, page)), Pair)
+                                                      Dim inCache As Pair = CType(ViewStateUtils.LoadViewStateFromCache(page, ViewStateUtils.SaveViewStateToCache(state, page)), Pair)
+                                                      results.AddRange({CStr(inSession.First) & CStr(inSession.Second), CStr(inCache.First) & CStr(inCache.Second)})
+                                                      link = NetUtils.AddUrlParam("http://localhost/Edit.aspx", "Order", crypto.Encrypt("5", True, True))
+                                                  End Sub)
+            Serve(link, Sub(page)
+                            history.LogRequest(page)
+                            history.LogRequest(page)
+                            results.Add(crypto.Decrypt(NetUtils.GetUrlParam(page, "Order", False), True))
+                        End Sub)
+            results.AddRange({history.GetPreviousRequest()._Url.AbsolutePath, CStr(history.GetRequestHistory().Length)})
+            Return results.ToArray()
+        End Function
+
+        Private Shared Sub Serve(ByVal url As String, ByVal onLoad As Action(Of BasePage))
+            Dim page As New AppPage()
+            page.Loaded = onLoad
+            page.ProcessRequest(StartRequest(url))
+            If page.Failure IsNot Nothing Then Throw page.Failure
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' A page of the application, built on the library's BasePage; on load it runs what the test
+    ''' hands it.
+    ''' </summary>
+    Public Class AppPage
+        Inherits BasePage
+        Public Loaded As Action(Of BasePage)
+        Public Failure As Exception
+
+        Protected Overrides Sub OnLoad(ByVal e As EventArgs)
+            MyBase.OnLoad(e)
+            Try
+                Loaded(Me)
+            Catch ex As Exception
+                Failure = ex
+            End Try
+        End Sub
     End Class
 
     ''' <summary>
@@ -71,6 +131,11 @@ Partial Public Class BaseClassesDatabaseTests
             Next
         End Using
         Assert.Equal({"1:5", "4:40", "45"}, InWebApp(Function(app) app.CustomerOrders(1)))
+    End Sub
+
+    <Fact>
+    Public Sub PageViewStateLinkAndHistory()
+        Assert.Equal({"Order5", "Order5", "5", "/Orders.aspx", "2"}, InWebApp(Function(app) app.PagePlumbing()))
     End Sub
 
 End Class
