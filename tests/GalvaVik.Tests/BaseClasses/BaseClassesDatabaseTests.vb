@@ -222,7 +222,7 @@ Public Class BaseClassesDatabaseTests
         Dim saved As Object = _Transaction.NameStringTable("TestDb")
         _Transaction.NameStringTable("TestDb") = DatabaseConnection.Parse("TestDb", ConnectionString.Replace("Port=3306", "Port=1"), "MySql.Data.MySqlClient")
         Try
-            Assert.ThrowsAny(Of Exception)(Function() Business.OrdersTable.Instance.GetRecordList(Nothing, Nothing, 0, 10))
+            Assert.StartsWith("Unable to connect to database.", Assert.ThrowsAny(Of Exception)(Function() Business.OrdersTable.Instance.GetRecordList(Nothing, Nothing, 0, 10)).Message)
         Finally
             _Transaction.NameStringTable("TestDb") = saved
         End Try
