@@ -54,7 +54,7 @@ Public Class BaseStep
         Get
             Return _wizard
         End Get
-        Friend Set(ByVal value As BaseWizard)
+        Set(ByVal value As BaseWizard)
             _wizard = value
         End Set
     End Property

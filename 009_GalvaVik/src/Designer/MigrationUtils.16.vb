@@ -666,5 +666,38 @@ Partial Friend Class MigrationUtils
 
 #End Region
 
+#Region "7.0.1 - 7.1.1"
+    ' Each of these steps moves the definitions that the step before it left at its version on to
+    ' its own, so a definition stamped 7.0.0 ends at 7.1.1.
+    Private Sub Migrate_7_0_1()
+        If Not (_appVersion < New Version(7, 0, 1)) Then
+            Return
+        End If
+        DeleteSPFilesFor701()
+        MigrateCBFVersion(New Version(7, 0, 0), New Version(7, 0, 1))
+    End Sub
+
+    Private Sub Migrate_7_0_2()
+        If Not (_appVersion < New Version(7, 0, 2)) Then
+            Return
+        End If
+        MigrateCBFVersion(New Version(7, 0, 1), New Version(7, 0, 2))
+    End Sub
+
+    Private Sub Migrate_7_1_0()
+        If Not (_appVersion < New Version(7, 1, 0)) Then
+            Return
+        End If
+        MigrateCBFVersion(New Version(7, 0, 2), New Version(7, 1, 0))
+    End Sub
+
+    Private Sub Migrate_7_1_1()
+        If Not (_appVersion < New Version(7, 1, 1)) Then
+            Return
+        End If
+        MigrateCBFVersion(New Version(7, 1, 0), New Version(7, 1, 1))
+    End Sub
+#End Region
+
 End Class
 End Namespace

@@ -44,6 +44,17 @@ Partial Friend Class MigrationUtils
         MigrateProjFile_8_0_0()
     End Sub
 
+    ''' <summary>
+    ''' The 8.0.0 step changes the project files only (MigrateProjFile_8_0_0), not the content of a
+    ''' definition, so a definition older than 8.0.0 is only stamped 8.0.0. Saving is left to the
+    ''' caller.
+    ''' </summary>
+    Friend Shared Sub MigrateCBFOrProforma_8_0_0(ByVal cbf As ComponentDefinition)
+        If cbf.GetVersion() < New Version(8, 0, 0) Then
+            cbf.SetVersion(New Version(8, 0, 0))
+        End If
+    End Sub
+
     Private Sub MigrateProjFile_8_0_0()
 
         Dim frameworkVersion As DesignerSettings.WhichFrameworkVersion = AppInfoSettings.Current.GetFrameworkFromString()

@@ -427,6 +427,58 @@ Partial Class MigrationUtils
     End Sub
 
     ''' <summary>
+    ''' Before 10.0.0 a compositor's Table attribute held the plain table name. Each one becomes the
+    ''' unique name that the naming policy, restarted just before this step, holds for that table.
+    ''' Names it does not know are left as they are.
+    ''' </summary>
+    Private Sub MigrateTableNameToTableUniqueName_10_0_0()
+        If _appVersion >= New Version(10, 0, 0) Then
+            Return
+        End If
+
+        Dim namingHT As New Dictionary(Of String, String)
+        Dim allCbfFiles As New System.Collections.ArrayList()
+        GetCbfFileNames(allCbfFiles)
+        For Each cbfLoc As String In allCbfFiles
+            If Not File.Exists(cbfLoc) Then
+                Continue For
+            End If
+            Try
+                Dim cbf As New ComponentDefinition(cbfLoc)
+                Dim isChanged As Boolean = False
+                For Each compositor As ComponentAttributeGroup In cbf.GetCompositors("")
+                    Dim oldName As String = compositor.GetAttribute("Table", "")
+                    If oldName = "" Then
+                        Continue For
+                    End If
+                    If Not namingHT.ContainsKey(oldName) Then
+                        Dim uniqueName As String = TableNamingManager.GetTableUniqueNameForMigration_10_0_0(oldName)
+                        If uniqueName <> "" Then
+                            namingHT.Add(oldName, uniqueName)
+                        End If
+                    End If
+                    Dim newName As String = GetNewTableName(namingHT, oldName)
+                    If newName <> oldName Then
+                        compositor.UpdateAttribute("Table", newName)
+                        isChanged = True
+                    End If
+                Next
+                If isChanged Then
+                    If TestMode Then
+                        If Not PageUtils.IsWriteAllowed(cbfLoc, False, False, "saved", False) Then
+                            ReadOnlyFiles.Add(cbfLoc)
+                        End If
+                    Else
+                        cbf.PrintToFile(cbfLoc)
+                    End If
+                End If
+            Catch ex As Exception
+                'do nothing
+            End Try
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Returns the mapped name when oldname is a key, otherwise oldname unchanged.
     ''' </summary>
     Private Function GetNewTableName(ByVal namingHT As Dictionary(Of String, String), ByVal oldname As String) As String
@@ -471,6 +523,52 @@ Partial Class MigrationUtils
         Next
     End Sub
 
+#End Region
+
+#Region "Migrate 10.0.1 - 10.2.1"
+    ' Each of these steps moves the definitions that the step before it left at its version on to
+    ' its own, so a definition stamped 10.0.0 ends at 10.2.1, the version MigrateCBF_11_0_1 looks for.
+    Private Sub Migrate_10_0_1()
+        If _appVersion >= New Version(10, 0, 1) Then
+            Return
+        End If
+        MigrateCBFVersion(New Version(10, 0, 0), New Version(10, 0, 1))
+    End Sub
+
+    Private Sub Migrate_10_0_2()
+        If _appVersion >= New Version(10, 0, 2) Then
+            Return
+        End If
+        MigrateCBFVersion(New Version(10, 0, 1), New Version(10, 0, 2))
+    End Sub
+
+    Private Sub Migrate_10_0_3()
+        If _appVersion >= New Version(10, 0, 3) Then
+            Return
+        End If
+        MigrateCBFVersion(New Version(10, 0, 2), New Version(10, 0, 3))
+    End Sub
+
+    Private Sub Migrate_10_1_0()
+        If _appVersion >= New Version(10, 1, 0) Then
+            Return
+        End If
+        MigrateCBFVersion(New Version(10, 0, 3), New Version(10, 1, 0))
+    End Sub
+
+    Private Sub Migrate_10_2_0()
+        If _appVersion >= New Version(10, 2, 0) Then
+            Return
+        End If
+        MigrateCBFVersion(New Version(10, 1, 0), New Version(10, 2, 0))
+    End Sub
+
+    Private Sub Migrate_10_2_1()
+        If _appVersion >= New Version(10, 2, 1) Then
+            Return
+        End If
+        MigrateCBFVersion(New Version(10, 2, 0), New Version(10, 2, 1))
+    End Sub
 #End Region
 
 End Class

@@ -209,6 +209,19 @@ Partial Friend Class MigrationUtils
         AppInfoSettings.Reset()
         AppInfoSettings.CreateApplicationSettings(appInfoFilename, True)
     End Sub
+    ''' <summary>
+    ''' The 11.0.0 step for one definition file. 11.0.0 moved page options in AppInfo.xml only
+    ''' (MigrateAppWizardOptionsForBefore_11_0_0), so the definition is only stamped 11.0.0. Test
+    ''' mode writes nothing.
+    ''' </summary>
+    Private Sub MigrateCBFOne_11_0_0(ByVal cbfFile As String)
+        If TestMode Then
+            Return
+        End If
+        Dim componentDef As New Cdf.ComponentDefinition(cbfFile)
+        componentDef.SetVersion(New Version(11, 0, 0))
+        componentDef.PrintToFile(cbfFile)
+    End Sub
 #End Region
 
 #Region "11.0.1"

@@ -400,6 +400,72 @@ Namespace Designer
             End If
         End Sub
 
+        ''' <summary>
+        ''' Carries the code customizations kept in the backup (.back) files into the files that
+        ''' replace them (GetNewFileName). In each class of a backup, the methods outside its
+        ''' "Generated Code" region are customizations, and so is any other content outside that
+        ''' region; each is brought up to date by MigrateContent. A scan (doMigrate False) lists every
+        ''' customization in MigrationCustomCode.txt. A migration adds each method to its class in the
+        ''' new file (a renamed record control class under its new name) and lists only what it could
+        ''' not place there: no new file or class, a method of that name already in the class, and
+        ''' content other than methods.
+        ''' </summary>
+        Friend Sub MigrateCodeCustomizations(ByVal fileList As ArrayList, ByVal doMigrate As Boolean)
+            Dim report As New System.Text.StringBuilder()
+            For Each backupFile As String In fileList
+                If Not File.Exists(backupFile) Then
+                    Continue For
+                End If
+                Dim newFile As String = GetNewFileName(backupFile)
+                Dim oldParser As CodeParser = CodeManager.GetParsedString(CommonUtils.ReadTextFile(backupFile))
+                Dim newParser As CodeParser = Nothing
+                If Not IsNothing(newFile) AndAlso File.Exists(newFile) Then
+                    newParser = CodeManager.GetParsedString(CommonUtils.ReadTextFile(newFile))
+                End If
+                Dim isChanged As Boolean = False
+                Dim notPlaced As New System.Text.StringBuilder()
+                For Each cInfo As ClassInfo In oldParser.Classes
+                    Dim targetClass As String = cInfo.Name
+                    If newParser IsNot Nothing Then
+                        targetClass = GetUpdatedTableControlRecontrolClassName(cInfo.Name, newParser)
+                        If Not IsClassTableOrRecordControlClass(targetClass, newParser) AndAlso cInfo.Type = NodeTypes.TableControl Then
+                            targetClass = GetFirstAvailableTableControlClass(newParser.Classes)
+                        End If
+                    End If
+                    Dim canPlace As Boolean = doMigrate AndAlso newParser IsNot Nothing AndAlso IsClassTableOrRecordControlClass(targetClass, newParser)
+                    Dim classCode As New System.Text.StringBuilder()
+                    Dim generatedCodeRegion As RegionInfo = oldParser.FindRegion("Generated Code", cInfo.Name, 1, False)
+                    Dim mInfo As MethodInfo
+                    For Each mInfo In cInfo.Methods
+                        If generatedCodeRegion IsNot Nothing AndAlso mInfo.StartPosition > generatedCodeRegion.StartPosition AndAlso mInfo.EndPosition < generatedCodeRegion.EndPosition Then
+                            Continue For
+                        End If
+                        Dim code As String = MigrateContent(oldParser.Contents.Substring(mInfo.StartPosition, mInfo.EndPosition - mInfo.StartPosition))
+                        If canPlace AndAlso Not newParser.IsMethodDefined(targetClass, mInfo.Name) AndAlso _
+                           newParser.InsertCodeAtClassEnd(targetClass, vbCrLf & code & vbCrLf, False, False, False) Then
+                            isChanged = True
+                        Else
+                            classCode.Append(code).Append(vbCrLf)
+                        End If
+                    Next
+                    Dim otherCode As String = GetNonMethodContentFromClass(oldParser, cInfo)
+                    If otherCode.Trim() <> "" Then
+                        classCode.Append(MigrateContent(otherCode)).Append(vbCrLf)
+                    End If
+                    If classCode.Length > 0 Then
+                        notPlaced.Append("Class ").Append(cInfo.Name).Append(" -> ").Append(targetClass).Append(":").Append(vbCrLf).Append(classCode.ToString())
+                    End If
+                Next
+                If isChanged Then
+                    WriteFile(newFile, newParser.Contents, False)
+                End If
+                If notPlaced.Length > 0 Then
+                    report.Append(backupFile).Append(" -> ").Append(newFile).Append(vbCrLf).Append(notPlaced.ToString()).Append(vbCrLf)
+                End If
+            Next
+            WriteFile(_appPath & MigrateCustomCodeFile, report.ToString(), False)
+        End Sub
+
         Private Function IsDataAccessFile(ByVal filePath As String) As Object
             Return REDataAccess.IsMatch(filePath)
         End Function

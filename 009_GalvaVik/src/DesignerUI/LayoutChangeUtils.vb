@@ -47,7 +47,7 @@ Namespace DesignerUI
 					' The migration steps run in ascending version order, and each step changes
 					' the cbf left by the one before it. The legacy step above must run first,
 					' because it also adds rows to the layout that the 7.0.0 step receives.
-					GalvaVik.Designer.MigrationUtils.MigrateCBFOrProforma_7_0_0(cbf, layout)
+					GalvaVik.Designer.MigrationUtils.InsertComponentForPanel_7_0_0(cbf, layout)
 					GalvaVik.Designer.MigrationUtils.MigrateCBFOrProforma_8_0_0(cbf)
 					GalvaVik.Designer.MigrationUtils.MigrateCBFOrProforma_9_0_0(cbf, layout)
 					GalvaVik.Designer.MigrationUtils.MigrateCBFOrProforma_9_1_0(cbf)
