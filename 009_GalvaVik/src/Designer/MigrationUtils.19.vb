@@ -427,7 +427,8 @@ Partial Class MigrationUtils
     End Sub
 
     ''' <summary>
-    ''' Before 10.0.0 a compositor's Table attribute held the plain table name. Each one becomes the
+    ''' Before 10.0.0 a compositor's Table attribute and InternalUse:Table pass-through held the plain
+    ''' table name. Each one becomes the
     ''' unique name that the naming policy, restarted just before this step, holds for that table.
     ''' Names it does not know are left as they are.
     ''' </summary>
@@ -448,18 +449,15 @@ Partial Class MigrationUtils
                 Dim isChanged As Boolean = False
                 For Each compositor As ComponentAttributeGroup In cbf.GetCompositors("")
                     Dim oldName As String = compositor.GetAttribute("Table", "")
-                    If oldName = "" Then
-                        Continue For
-                    End If
-                    If Not namingHT.ContainsKey(oldName) Then
-                        Dim uniqueName As String = TableNamingManager.GetTableUniqueNameForMigration_10_0_0(oldName)
-                        If uniqueName <> "" Then
-                            namingHT.Add(oldName, uniqueName)
-                        End If
-                    End If
-                    Dim newName As String = GetNewTableName(namingHT, oldName)
+                    Dim newName As String = GetTableUniqueName_10_0_0(namingHT, oldName)
                     If newName <> oldName Then
-                        compositor.UpdateAttribute("Table", newName)
+                        compositor.CreateOrUpdateAttribute("Table", newName)
+                        isChanged = True
+                    End If
+                    oldName = compositor.GetPropertyString("InternalUse:Table", True, "")
+                    newName = GetTableUniqueName_10_0_0(namingHT, oldName)
+                    If newName <> oldName Then
+                        compositor.CreateOrUpdatePassthroughAttribute("InternalUse:Table", newName)
                         isChanged = True
                     End If
                 Next
@@ -477,6 +475,20 @@ Partial Class MigrationUtils
             End Try
         Next
     End Sub
+
+    ''' <summary>
+    ''' Looks a table name up in the naming policy the first time it is seen, then maps it with
+    ''' GetNewTableName.
+    ''' </summary>
+    Private Function GetTableUniqueName_10_0_0(ByVal namingHT As Dictionary(Of String, String), ByVal oldname As String) As String
+        If oldname <> "" AndAlso Not namingHT.ContainsKey(oldname) Then
+            Dim uniqueName As String = TableNamingManager.GetTableUniqueNameForMigration_10_0_0(oldname)
+            If uniqueName <> "" Then
+                namingHT.Add(oldname, uniqueName)
+            End If
+        End If
+        Return GetNewTableName(namingHT, oldname)
+    End Function
 
     ''' <summary>
     ''' Returns the mapped name when oldname is a key, otherwise oldname unchanged.
