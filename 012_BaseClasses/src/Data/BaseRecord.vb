@@ -163,7 +163,8 @@ Namespace Data
         ''' <summary>
         ''' Creates a record of the table; with rec, a copy of rec's values, change flags, key and
         ''' state, so the copy can be changed without touching rec. Without rec the record is new:
-        ''' valid, with an empty value for each selected column.
+        ''' valid and writable (a data source fills its result records so), with an empty value for
+        ''' each selected column.
         ''' </summary>
         Protected Sub New(ByVal ta As BaseTable, ByVal rec As BaseRecord)
             Me.TableAccess = ta
@@ -172,6 +173,7 @@ Namespace Data
                 If ta IsNot Nothing AndAlso ta.SelectedColumns IsNot Nothing Then count = ta.SelectedColumns.Count
                 Me.RecordValue = New RecordValue(count)
                 _IsValid = True
+                _IsWritable = True
                 Return
             End If
             Me.RecordValue = New RecordValue(CType(rec.RecordValue.ColumnValues.Clone(), ColumnValue()), rec.RecordValue.CheckSumValue)

@@ -50,10 +50,12 @@ Public Class WhereClause
     End Sub
 
     ''' <summary>
-    ''' The combined filter, or Nothing when no condition was added.
+    ''' The combined filter, always a CompoundFilter (DataSource clones it as one); without
+    ''' conditions it holds none.
     ''' </summary>
     Public Function GetFilter() As BaseFilter
-        If Me._Filter IsNot Nothing Then Me._Filter.IgnoreGlobalWhereClause = Me.IgnoreGlobalWhereClause
+        If Not TypeOf Me._Filter Is CompoundFilter Then Me._Filter = New CompoundFilter(CompoundFilter.CompoundingOperators.And_Operator, Me._Filter, Nothing)
+        Me._Filter.IgnoreGlobalWhereClause = Me.IgnoreGlobalWhereClause
         Return Me._Filter
     End Function
 

@@ -161,6 +161,23 @@ Public Class BaseClassesDatabaseTests
     End Sub
 
     ''' <summary>
+    ''' The aggregate data source a chart reads (B6): the amounts summed per customer, as the
+    ''' customer column and the total column.
+    ''' </summary>
+    <Fact>
+    Public Sub AggregateDataSource()
+        Dim table As Business.OrdersTable = Business.OrdersTable.Instance
+        Dim source As New DataSource("AmountByCustomer", table)
+        source.AddSelectItem(New SelectItem(Col(Orders, "CustomerID"), table, False, "Customer"))
+        source.AddSelectItem(New SelectItem(SelectItem.Operation.SUM, New SelectItem(Col(Orders, "Amount"), table, False), "Total"))
+        source.AddAggregateOrderBy("Customer", OrderByItem.OrderDir.Asc)
+        source.LoadData(True)
+        Assert.Equal("", source.ErrorMessage)
+        Assert.Equal({"1", "2", "3"}, source.GetStringColumn("Customer"))
+        Assert.Equal({45D, 70D, 30D}, source.GetDecimalColumn("Total"))
+    End Sub
+
+    ''' <summary>
     ''' Export to delimited text: the column titles, then one line per record of the filter, with
     ''' the foreign key's shown name next to it.
     ''' </summary>
