@@ -142,6 +142,26 @@ Public Class BaseClassesDatabaseTests
     End Sub
 
     ''' <summary>
+    ''' A dependent save (B11): a new order of a new customer takes the customer's key and is
+    ''' saved when the customer is.
+    ''' </summary>
+    <Fact>
+    Public Sub DependentSave()
+        Dim customers As TableDefinition = Business.CustomersTable.Instance.TableDefinition
+        Dim customer As Business.CustomersRecord = CType(Business.CustomersTable.Instance.CreateRecord(Nothing), Business.CustomersRecord)
+        customer.SetString("4", Col(customers, "CustomerID"))
+        customer.SetString("Dee", Col(customers, "Name"))
+        Dim order As Business.OrdersRecord = CType(Business.OrdersTable.Instance.CreateRecord(Nothing), Business.OrdersRecord)
+        order.SetString("70", Col(Orders, "Amount"))
+        Dim dependencies As RecordDependencyManager = _Transaction.GetRecordDependencyManager()
+        dependencies.CreateUpdateForeignKeyValueDependency(order, Orders.GetForeignKey(Col(Orders, "CustomerID")), customer, False)
+        dependencies.CreateSaveOtherRecordFirstDependency(order, customer, False)
+        customer.Save()
+        _Transaction.Commit()
+        Assert.Equal("Dee", CStr(Scalar("SELECT c.Name FROM Orders o JOIN Customers c ON c.CustomerID = o.CustomerID WHERE o.Amount = 70")))
+    End Sub
+
+    ''' <summary>
     ''' The sum of a column over a filter, and the distinct values of a column for a lookup.
     ''' </summary>
     <Fact>
