@@ -1,6 +1,7 @@
 ' Stand-in for Genghis.Windows.Forms.CoolMenuItem: a MenuItem that can carry an image. An item
 ' with an image draws itself (image at the left, checked frame, text with its access key and the
-' shortcut at the right); an item without one is drawn by Windows Forms as usual.
+' shortcut at the right); an item without one is drawn by Windows Forms as usual. Made from a
+' MenuItem, it takes that item's text, shortcut and click handlers.
 
 Namespace Windows.Forms
 
@@ -16,6 +17,11 @@ Namespace Windows.Forms
 
         Public Sub New(ByVal text As String)
             MyBase.New(text)
+        End Sub
+
+        Public Sub New(ByVal item As MenuItem)
+            MyBase.New()
+            CloneMenu(item)
         End Sub
 
         Public Property Image() As Image

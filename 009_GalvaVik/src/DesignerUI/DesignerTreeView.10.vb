@@ -222,7 +222,7 @@ Namespace DesignerUI
                         flConnection = info.ConnectionName
                         If (flConnection.ToLower = prevConnName.ToLower) Then
                             isLinked = True
-                            Dim currmntInfo As XmlTableDefinition = sm.GetCurrentlyLinkedTableDefinition(flName, prevConnName, connList)
+                            Dim currmntInfo As XmlTableDefinition = sm.GetCurrentlyLinkedTableDefinition(flName, prevConnName, Nothing)
                             If (IsNothing(currmntInfo) = False) Then
                                 prevTableType = StandardizeTableType(currmntInfo.GetTableType().ToString())
                                 tableHash(flName) = New TableInfo(prevConnName, flName, "", prevTableType, isLinked, currmntInfo.InUse, False)

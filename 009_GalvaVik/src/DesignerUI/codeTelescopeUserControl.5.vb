@@ -32,7 +32,7 @@ Partial Friend Class codeTelescopeUserControl
             Return
         End If
 
-        Dim cdf As ComponentDefinition = PageProperties.PagePropertiesPageUtils.GetComponentDefinition(Me.Telescope.Settings.Filepath)
+        Dim cdf As ComponentDefinition = PagePropertiesPageUtils.GetComponentDefinition(Me.Telescope.Settings.Filepath)
 
 
         'get the owner file that we want.
@@ -300,7 +300,7 @@ Partial Friend Class codeTelescopeUserControl
             Return
         End If
 
-        Dim cdf As ComponentDefinition = PageProperties.PagePropertiesPageUtils.GetComponentDefinition(Me.Telescope.Settings.Filepath)
+        Dim cdf As ComponentDefinition = PagePropertiesPageUtils.GetComponentDefinition(Me.Telescope.Settings.Filepath)
 
 
         'get the owner file that we want.
@@ -659,7 +659,7 @@ Partial Friend Class codeTelescopeUserControl
         ' Without a CBF file, the main menu's wizard item is clicked instead, but only when that
         ' item is both enabled and visible.
         If filename <> "" AndAlso File.Exists(filename) Then
-            Dim cdf As ComponentDefinition = PageProperties.PagePropertiesPageUtils.GetComponentDefinition(filename)
+            Dim cdf As ComponentDefinition = PagePropertiesPageUtils.GetComponentDefinition(filename)
 
             ' If no component definition can be loaded, nothing happens and no message is shown.
             If Not IsNothing(cdf) Then
@@ -704,7 +704,7 @@ Partial Friend Class codeTelescopeUserControl
                     End If
                 End If
 
-                SpreadsheetView.CustomizationWizardDialog.InvokeCodeCustomizationWizard(cdf, controlName, pageName)
+                CustomizationWizardDialog.InvokeCodeCustomizationWizard(cdf, controlName, pageName)
             End If
         Else
             If mainWin.miCustomize_CodeCustomizationWizard.Enabled AndAlso _
