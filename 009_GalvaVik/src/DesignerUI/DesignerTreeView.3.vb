@@ -280,6 +280,102 @@ Namespace DesignerUI
             menu.ResumeLayout()
         End Sub
 
+        ''' <summary>
+        ''' Shows the context menu items that apply to the selected node and hides the others; a
+        ''' separator shows only between two visible groups. Delete stays visible but disabled on a
+        ''' folder the developer may not delete. The page templates are offered under New wherever
+        ''' New is shown.
+        ''' </summary>
+        Friend Sub UpdateContextMenu()
+            For Each item As MenuItem In Me.ctxMenu.MenuItems
+                item.Visible = False
+                item.Enabled = True
+            Next
+
+            Dim node As DesignerTreeNode = TryCast(CurrentSelectedNode, DesignerTreeNode)
+            If Not IsNothing(node) Then
+                Select Case node.NodeType
+                    Case DesignerTreeNode.TreeNodeType.Aspx
+                        ShowItems(miNewPage, miBuildCurrentPage, miRunPage, miCopy, miDelete, miRename)
+                        miSetAsStartPage.Visible = Not isLocatedUnderSharedDirectory(node)
+                        miSetAsMobileStartPage.Visible = miSetAsStartPage.Visible AndAlso HasMobile()
+                    Case DesignerTreeNode.TreeNodeType.Ascx
+                        ShowItems(miNewPage, miBuildCurrentPage, miCopy, miDelete, miRename)
+                        If isLocatedUnderMenuPanelsDirectory(node) Then
+                            ShowItems(miConfigure, miSetAsDefaultMenu)
+                            miSetAsMobileDefaultMenu.Visible = HasMobile()
+                        End If
+                    Case DesignerTreeNode.TreeNodeType.Master
+                        ShowItems(miNewPage, miShowContentPages, miSetAsDefaultMaster, miCopy, miDelete, miRename)
+                        miSetAsMobileDefaultMaster.Visible = HasMobile()
+                        ' Only Blank applications name top level master pages (FindTopMasterPageNode).
+                        miSetAsDefaultTopMaster.Visible = AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.Blank
+                        miSetAsDefaultTopMasterMobile.Visible = miSetAsDefaultTopMaster.Visible AndAlso HasMobile()
+                    Case DesignerTreeNode.TreeNodeType.Html, DesignerTreeNode.TreeNodeType.DatabaseQuery
+                        ShowItems(miDelete)
+                    Case DesignerTreeNode.TreeNodeType.Folder
+                        ShowItems(miNewPage, miDelete)
+                        miDelete.Enabled = CanDeleteFolder(node)
+                    Case DesignerTreeNode.TreeNodeType.VisualBasicCodeBehind, DesignerTreeNode.TreeNodeType.CSharpCodeBehind
+                        ShowItems(miCodeTelescopeForCodeBehind, miBaseClassDocumentationForCodeBehind, miCodeCustomizationsForCodeBehind, _
+                                  miLaunchVisualStudioForCodeBehind, miBuildCurrentPageForCodeBehind, miRunPageForCodeBehind, miDelete)
+                    Case DesignerTreeNode.TreeNodeType.VisualBasicClass, DesignerTreeNode.TreeNodeType.CSharpClass
+                        ShowItems(miCodeTelescopeForCodeBehind, miBaseClassDocumentationForCodeBehind, miCodeCustomizationsForCodeBehind, _
+                                  miLaunchVisualStudioForCodeBehind, miDelete)
+                        miCodeCustomizationsForCodeBehind.Enabled = CanCCMenuBeEnabled()
+                    Case DesignerTreeNode.TreeNodeType.DatabaseConnection
+                        ShowItems(miNewDB, miDatabase)
+                    Case DesignerTreeNode.TreeNodeType.DatabaseTable, DesignerTreeNode.TreeNodeType.DatabaseView
+                        ShowItems(miDatabase, miScanForChanges, miAcceptChanges, miIncludeInApplication)
+                    Case DesignerTreeNode.TreeNodeType.Generic
+                        If node Is PresentationLayerNode Then ShowItems(miNewPage)
+                        If node Is DatabaseNode Then ShowItems(miNewDB, miDatabase)
+                End Select
+            End If
+            _showNewASPXPages = miNewPage.Visible
+
+            Dim lastVisible As MenuItem = Nothing
+            For Each item As MenuItem In Me.ctxMenu.MenuItems
+                If item.Text = "-" Then item.Visible = Not IsNothing(lastVisible) AndAlso lastVisible.Text <> "-"
+                If item.Visible Then lastVisible = item
+            Next
+            If Not IsNothing(lastVisible) AndAlso lastVisible.Text = "-" Then lastVisible.Visible = False
+        End Sub
+
+        Private Shared Sub ShowItems(ByVal ParamArray items() As MenuItem)
+            For Each item As MenuItem In items
+                item.Visible = True
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' The page folders every application is made with, in lower case: the pages tree shows
+        ''' them, but CanDeleteFolder refuses them at the top of the tree.
+        ''' </summary>
+        Private _reservedFolderNames As List(Of String)
+
+        Private Sub InitializeReservedFolderNames()
+            _reservedFolderNames = New List(Of String)
+            For Each name As String In New String() {"Shared", "Master Pages", "Menu Panels", "Header and Footer", "Images", "Styles"}
+                _reservedFolderNames.Add(StringUtils.InvariantLCase(name))
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' True for a folder node of the pages tree whose folder exists and that is not one of the
+        ''' reserved page folders directly under the pages node; a "Shared" folder deeper down is
+        ''' the developer's own.
+        ''' </summary>
+        Friend Function CanDeleteFolder(ByVal node As DesignerTreeNode) As Boolean
+            If IsNothing(node) OrElse node.NodeType <> DesignerTreeNode.TreeNodeType.Folder OrElse Not TypeOf node.Tag Is String Then
+                Return False
+            End If
+            If node.Parent Is PresentationLayerNode AndAlso _reservedFolderNames.Contains(StringUtils.InvariantLCase(node.Text)) Then
+                Return False
+            End If
+            Return Directory.Exists(CStr(node.Tag))
+        End Function
+
 #End Region ' Contextual Menu Methods
 
     End Class

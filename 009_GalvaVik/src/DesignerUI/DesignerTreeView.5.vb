@@ -248,6 +248,72 @@ Namespace DesignerUI
 		End Sub
 
 		''' <summary>
+		''' Mirrors the page folders below parentNode's folder: a Folder node for each folder that is
+		''' no reserved application folder (bin, BaseClasses, the layers...), and in it a page node
+		''' for each layout (component definition .xml). A folder without pages stays dirty, so the
+		''' prune after the refresh removes it.
+		''' </summary>
+		Private Sub RefreshLayoutPages(ByVal parentNode As DesignerTreeNode)
+			If IsNothing(parentNode) OrElse Not TypeOf parentNode.Tag Is String OrElse Not Directory.Exists(CStr(parentNode.Tag)) Then
+				Return
+			End If
+			For Each folder As String In Directory.GetDirectories(CStr(parentNode.Tag))
+				If ApplicationFunctions.IsReservedApplicationFolder(Path.GetFileName(folder)) Then Continue For
+				Dim folderNode As DesignerTreeNode = AddNodeToCodeTree(parentNode, Path.GetFileName(folder), 5, 5, DesignerTreeNode.TreeNodeType.Folder, DesignerTreeNode.TreeNodeStatusType.Active, False)
+				folderNode.Tag = folder
+				RefreshLayoutPages(folderNode)
+				For Each layoutFile As String In Directory.GetFiles(folder, "*.xml")
+					If Designer.Cdf.ComponentDefinition.IsFileOK(New FileInfo(layoutFile)) Then
+						AddPageNode(folderNode, FileManager.GetGenFilePath(layoutFile), layoutFile)
+					End If
+				Next
+				folderNode.IsDirty = True
+				For Each child As PrunableTreeNode In folderNode.Nodes
+					If Not child.IsDirty Then folderNode.IsDirty = False
+				Next
+			Next
+		End Sub
+
+		''' <summary>
+		''' Adds the pages at the top of parentNode's folder by their generated files (.aspx, .ascx);
+		''' a page whose layout (.xml) stands beside it carries that layout as its CBFFile.
+		''' </summary>
+		Private Sub RefreshGeneratedPages(ByVal parentNode As DesignerTreeNode)
+			If IsNothing(parentNode) OrElse Not TypeOf parentNode.Tag Is String OrElse Not Directory.Exists(CStr(parentNode.Tag)) Then
+				Return
+			End If
+			For Each pageFile As String In Directory.GetFiles(CStr(parentNode.Tag))
+				Dim extension As String = Path.GetExtension(pageFile).ToLowerInvariant()
+				If extension = ".aspx" OrElse extension = ".ascx" Then
+					Dim layoutFile As String = Path.ChangeExtension(pageFile, ".xml")
+					AddPageNode(parentNode, pageFile, If(File.Exists(layoutFile), layoutFile, Nothing))
+				End If
+			Next
+		End Sub
+
+		''' <summary>
+		''' Adds (or keeps) the node of one page, named after its generated file: Home.aspx is a
+		''' page, Menu.ascx a user control, Site.master a master page. Its Tag is the generated
+		''' file's path; mobile layouts get the mobile icons.
+		''' </summary>
+		Private Sub AddPageNode(ByVal folderNode As DesignerTreeNode, ByVal pageFile As String, ByVal layoutFile As String)
+			If IsNothing(pageFile) Then Return
+			Dim mobile As Boolean = Not IsNothing(layoutFile) AndAlso PageBuilder.PageUtils.GetMasterPageDeviceSize(layoutFile, True) = Designer.Cdf.Constants.DeviceSizeEnum.Small
+			Dim nodeType As DesignerTreeNode.TreeNodeType = DesignerTreeNode.TreeNodeType.Aspx
+			Dim image As Integer = If(mobile, 34, 11)
+			Select Case Path.GetExtension(pageFile).ToLowerInvariant()
+				Case ".ascx"
+					nodeType = DesignerTreeNode.TreeNodeType.Ascx
+					image = If(mobile, 36, 15)
+				Case ".master"
+					nodeType = DesignerTreeNode.TreeNodeType.Master
+			End Select
+			Dim pageNode As DesignerTreeNode = AddNodeToCodeTree(folderNode, Path.GetFileName(pageFile), image, image, nodeType, DesignerTreeNode.TreeNodeStatusType.Active, False)
+			pageNode.Tag = pageFile
+			pageNode.CBFFile = layoutFile
+		End Sub
+
+		''' <summary>
 		''' Walks the page tree recursively and adds a code-behind node under each leaf .aspx or
 		''' .ascx page whose code file exists.
 		''' </summary>
