@@ -308,8 +308,8 @@ Namespace DesignerUI
                     Case DesignerTreeNode.TreeNodeType.Master
                         ShowItems(miNewPage, miShowContentPages, miSetAsDefaultMaster, miCopy, miDelete, miRename)
                         miSetAsMobileDefaultMaster.Visible = HasMobile()
-                        ' Only Blank applications name top level master pages (FindTopMasterPageNode).
-                        miSetAsDefaultTopMaster.Visible = AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.Blank
+                        ' New pages take the default top level master only in web application projects (PageCreator).
+                        miSetAsDefaultTopMaster.Visible = AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebApplicationForDotNet
                         miSetAsDefaultTopMasterMobile.Visible = miSetAsDefaultTopMaster.Visible AndAlso HasMobile()
                     Case DesignerTreeNode.TreeNodeType.Html, DesignerTreeNode.TreeNodeType.DatabaseQuery
                         ShowItems(miDelete)
