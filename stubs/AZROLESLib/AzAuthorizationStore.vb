@@ -1,5 +1,6 @@
 ' Stand-in for AZROLESLib (Authorization Manager): an authorization store kept in a local XML policy file
-' (msxml://<path>, root AzAdminManager with one AzApplication element per application).
+' (msxml://<path>, root AzAdminManager with one AzApplication element per application, whose AzRole
+' elements are its roles).
 Imports System.Collections
 Imports System.Xml
 
@@ -7,7 +8,40 @@ Namespace AZROLESLib
 
     Public Interface IAzApplication
         ReadOnly Property Name As String
+        ReadOnly Property Roles As IAzRoles
     End Interface
+
+    Public Interface IAzRole
+        ReadOnly Property Name As String
+    End Interface
+
+    Public Interface IAzRoles
+        Inherits IEnumerable
+        ReadOnly Property Count As Integer
+    End Interface
+
+    Public Class AzRoleClass
+        Implements IAzRole
+        Public Sub New(ByVal name As String)
+            _name = name
+        End Sub
+        Private ReadOnly _name As String
+        Public ReadOnly Property Name As String Implements IAzRole.Name
+            Get
+                Return _name
+            End Get
+        End Property
+    End Class
+
+    Public Class AzRolesClass
+        Inherits List(Of IAzRole)
+        Implements IAzRoles
+        Private ReadOnly Property CountOfRoles As Integer Implements IAzRoles.Count
+            Get
+                Return Count
+            End Get
+        End Property
+    End Class
 
     Public Interface IAzApplications
         Inherits IEnumerable
@@ -28,6 +62,12 @@ Namespace AZROLESLib
         Public ReadOnly Property Name As String Implements IAzApplication.Name
             Get
                 Return _name
+            End Get
+        End Property
+        Private ReadOnly _roles As New AzRolesClass()
+        Public ReadOnly Property Roles As IAzRoles Implements IAzApplication.Roles
+            Get
+                Return _roles
             End Get
         End Property
     End Class
@@ -57,7 +97,11 @@ Namespace AZROLESLib
             doc.Load(bstrPolicyURL.Substring(XmlStorePrefix.Length))
             _applications.Clear()
             For Each app As XmlElement In doc.SelectNodes("/AzAdminManager/AzApplication")
-                _applications.Add(New AzApplicationClass(app.GetAttribute("Name")))
+                Dim application As New AzApplicationClass(app.GetAttribute("Name"))
+                For Each role As XmlElement In app.SelectNodes("AzRole")
+                    CType(application.Roles, AzRolesClass).Add(New AzRoleClass(role.GetAttribute("Name")))
+                Next
+                _applications.Add(application)
             Next
         End Sub
 
