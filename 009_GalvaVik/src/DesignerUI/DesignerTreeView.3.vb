@@ -232,7 +232,7 @@ Namespace DesignerUI
                             If (Not (DefaultMasterPageNode Is Nothing) AndAlso (Not (DefaultMasterPageNode.CBFFile Is Nothing) AndAlso DefaultMasterPageNode.CBFFile.ToLowerInvariant().Trim().Replace("/", "\") = pagePath.FullName.ToLowerInvariant().Trim().Replace("/", "\"))) Then
                                 ' The icon follows the template's device size, not whether it is
                                 ' the web or the mobile default.
-                                If deviceSize = Constants.DeviceSizeEnum.Large Then
+                                If deviceSize = Constants.DeviceSizeEnum.Small Then
                                     menuItem.Image = DirectCast(codeTree.ImageList.Images(41), Image)
                                 Else
                                     menuItem.Image = DirectCast(codeTree.ImageList.Images(40), Image)
@@ -240,7 +240,7 @@ Namespace DesignerUI
                                 menuItem.ShortcutKeys = (Keys.Control Or Keys.N)
                             Else
                                 If (Not (DefaultMobileMasterPageNode Is Nothing) AndAlso (Not (DefaultMobileMasterPageNode.CBFFile Is Nothing) AndAlso DefaultMobileMasterPageNode.CBFFile.ToLowerInvariant().Trim().Replace("/", "\") = pagePath.FullName.ToLowerInvariant().Trim().Replace("/", "\"))) Then
-                                    If deviceSize = Constants.DeviceSizeEnum.Large Then
+                                    If deviceSize = Constants.DeviceSizeEnum.Small Then
                                         menuItem.Image = DirectCast(codeTree.ImageList.Images(41), Image)
                                     Else
                                         menuItem.Image = DirectCast(codeTree.ImageList.Images(40), Image)
@@ -249,7 +249,7 @@ Namespace DesignerUI
                                 End If
                             End If
                             Dim isVisible As Boolean
-                            If Not hasMobileDevices AndAlso (deviceSize = Constants.DeviceSizeEnum.Large) Then
+                            If Not hasMobileDevices AndAlso (deviceSize = Constants.DeviceSizeEnum.Small) Then
                                 isVisible = False
                             Else
                                 isVisible = True
