@@ -50,6 +50,8 @@ Namespace DesignerUI
             AcceptButton = btnOK
             CancelButton = btnCancel
 
+            ' A key joins tables, so no query is offered beside them.
+            DBFTGroup.NeedToAddQuery = False
             DBFTGroup.StartPopulatingDBTblFldGrp(schemaManager, connections, serverNames)
             AddHandler DBFTGroup.tblDBGroup.cmbTable.SelectedIndexChanged, AddressOf SourceTableChanged
             AddHandler DBFTGroup.cmbField.SelectedIndexChanged, AddressOf KeyChanged
