@@ -1319,9 +1319,10 @@ Friend Class OthersTab
       'from which it is inherited. If its, then the Is_Inherited_Table parameter is set to TRUE
       Dim is_Inherited_Table As Boolean = DesignAndPreviewPage.GetInheritedInsideItemTemplate(BEditor.CurrentDataLayout, e.SectionName)
 
-      ' GEN drops go through AddOtherControlToCBF. ASPX and custom entries go through
-      ' BlockEditorUpdate into the current layout's item template for the drop section.
-      AddOtherControlToCBF(genObject, is_Inherited_Table, deviceSize, Nothing)
+      ' GEN drops register their components in the item template of an inherited layout table.
+      ' ASPX and custom entries go into the current layout's item template for the drop section.
+      Dim genEditorUpdate As New GalvaVik.Designer.BlockEditorUpdate(genObject, BEditor.MasterDict, BEditor.PanelProtoType, BEditor.CurrentPanelName)
+      genEditorUpdate.AddCtrlToCBF(is_Inherited_Table, GalvaVik.Designer.RowSectionType.InsideItemsTemplate)
       Dim utpHtml As New UpdateForDrop
       utpHtml.Html = genObject.GetGenTagPrototype
       Return utpHtml

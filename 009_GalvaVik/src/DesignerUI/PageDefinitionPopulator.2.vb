@@ -21,14 +21,16 @@ Namespace DesignerUI
         ''' prototype's IsShown together with the table permission and license checks.
         ''' </summary>
         Friend Shared Sub PopulateButtonProperties(ByVal btnCtrl As ButtonControl, ByVal btnPrototype As ButtonControl, ByVal panelControl As PanelControl, ByVal TableDef As XmlTableDefinition, _
-                                                   ByVal AppInfoOptionGroup As String, ByVal deviceSize As GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum, ByVal schemaMgr As SchemaManager, Optional ByVal itemtemp As Boolean = False, Optional ByVal ParentName As String = "")
+                                                   ByVal AppInfoOptionGroup As String, ByVal deviceSize As GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum, ByVal schemaMgr As SchemaManager, Optional ByVal itemtemp As Boolean = False, Optional ByVal ParentName As String = "", _
+                                                   Optional ByVal Querys As ArrayList = Nothing, Optional ByVal parentfield As ArrayList = Nothing)
 
             ' For example, "Pages/Orders" gives "Pages/Orders/TableButtons" and
             ' "Pages/Orders/TableRowButtons".
             Dim AppInfoTableButtonOptionGroup As String = AppInfoOptionGroup + "/TableButtons"
             Dim AppInfoTableRowButtonOptionGroup As String = AppInfoOptionGroup + "/TableRowButtons"
-            Dim Querys As ArrayList = New ArrayList()
-            Dim parentfield As ArrayList = New ArrayList()
+            ' Callers that know no panel hand over the queries' parent controls and key columns.
+            If Querys Is Nothing Then Querys = New ArrayList()
+            If parentfield Is Nothing Then parentfield = New ArrayList()
 
 
             ' This reads btnCtrl.IsShown as it was before this call decides it. The column scan
@@ -190,10 +192,10 @@ Namespace DesignerUI
                     ' every other style except TableTable_DSepRow_Parent, the table needs at least
                     ' one column with an explicit in-use foreign key. In the modern family it also
                     ' needs at least one column without one. A table with no columns therefore
-                    ' hides the button.
-                    If panelControl.StyleName = StyleNameEnum.RecInTable_RISepC_Parent AndAlso Not SharedUtils.IsModernFamily Then
+                    ' hides the button. Without a panel only the key checks apply.
+                    If panelControl IsNot Nothing AndAlso panelControl.StyleName = StyleNameEnum.RecInTable_RISepC_Parent AndAlso Not SharedUtils.IsModernFamily Then
                         btnCtrl.IsShown = False
-                    ElseIf btnCtrl.IsShown AndAlso panelControl.StyleName <> StyleNameEnum.TableTable_DSepRow_Parent Then
+                    ElseIf btnCtrl.IsShown AndAlso (panelControl Is Nothing OrElse panelControl.StyleName <> StyleNameEnum.TableTable_DSepRow_Parent) Then
                         Dim hasFK As Boolean = False
                         Dim hasNoFK As Boolean = False
                         For Each col In TableDef.GetColumns
@@ -237,14 +239,23 @@ Namespace DesignerUI
                 End If
                 btnCtrl.RedirectURL += Param1 + "TabVisible=False&SaveAndNewVisible=False"
 
-                ' The popup updates the panel named here, so panelControl must not be Nothing when
-                ' a New button has a URL.
+                ' The popup updates the panel named here; without a panel it names none.
                 btnCtrl.CreateOrUpdateCustomProperty("RedirectStyle", "Popup")
-                btnCtrl.CreateOrUpdateCustomProperty("ControlToUpdate", panelControl.Name)
+                If panelControl IsNot Nothing Then btnCtrl.CreateOrUpdateCustomProperty("ControlToUpdate", panelControl.Name)
 
             End If
         End Sub
 
+        ''' <summary>
+        ''' The form the button tabs and the configure wizard use: the button is its own prototype and
+        ''' no panel or saved panel option applies. The caller hands over the parent controls and key
+        ''' columns of the panel's queries, which the New button's redirect carries.
+        ''' </summary>
+        Friend Shared Sub PopulateButtonProperties(ByVal btnCtrl As ButtonControl, ByVal TableDef As XmlTableDefinition, ByVal deviceSize As GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum, _
+                                                   Optional ByVal ParentControlName As ArrayList = Nothing, Optional ByVal ParentPrimaryKey As ArrayList = Nothing, _
+                                                   Optional ByVal itemtemp As Boolean = False, Optional ByVal ParentName As String = "")
+            PopulateButtonProperties(btnCtrl, btnCtrl, Nothing, TableDef, "", deviceSize, SchemaManagement.Common.SchemaMgr, itemtemp, ParentName, ParentControlName, ParentPrimaryKey)
+        End Sub
 
         ''' <summary>
         ''' Adds the UniqueNames of indexed text columns to searchField, filtered by fieldName.
