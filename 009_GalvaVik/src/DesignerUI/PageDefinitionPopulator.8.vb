@@ -143,6 +143,8 @@ Partial Friend Class PageDefinitionPopulator
         ForeignKey = foreignKeyColumn
 
         Dim panelCtrl As PanelControl = GetPanelCntrl(panelTableDef.GetColumns, New PanelControl(), panelPrototype, AppInfoOptionGroup, panelTableDef)
+        ' An empty query list, so the detail and lookup panels can add their links to it.
+        panelCtrl.Querys = CType(New ArrayList().ToArray(GetType(QueryType)), QueryType())
         ' Record panels are named like the parent controls the redirect URLs look for.
         If PanelTemplateManager.IsTablePanel(panelCtrl.PanelType) Then
             panelCtrl.Name = GetUniqueName(GetTableName(panelTableDef.TableName))
