@@ -364,7 +364,7 @@ Partial Friend Class PageBuilderQueryPanel
 
             Dim foreignColumns As String = ""
             For Each fkcol In fk.Columns
-                Dim mytables As ArrayList = cbf.querys
+                Dim mytables As ArrayList = cbf.GetQuerys()
                 Dim curr_fk_name As String = ""
                 If (checkQuery AndAlso mytables IsNot Nothing) Then
                     For Each selmycolumn As Hashtable In mytables

@@ -1393,7 +1393,7 @@ Partial Friend Class QueryWizard
     Private Function GetLayoutTableName() As String
         'Retrieve from query .. JOINS .. TableToJoin
         If Not CurrentControlCBF.querys Is Nothing Then
-            For Each col As Hashtable In CurrentControlCBF.querys
+            For Each col As Hashtable In CurrentControlCBF.GetQuerys()
                 If Not col.ContainsKey("LeftQueryContent") Then
                     Continue For
                 End If

@@ -790,7 +790,7 @@ Friend Class SecurityBinder
 			End If
 
 			If Not IsNothing(requiredRoles) Then
-				Bindings.CreateOrUpdateCompositorPassthroughAttribute(SelectedComponentName, "RequiredRoles", requiredRoles, False)
+				Bindings.CreateOrUpdateCompositorPassthroughAttribute(SelectedComponentName, "RequiredRoles", requiredRoles)
 			End If
 		End If
 	End Sub

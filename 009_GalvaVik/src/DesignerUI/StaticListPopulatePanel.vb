@@ -457,7 +457,7 @@ Friend Class StaticListPopulatePanel
             AndAlso Not IsNothing(Main.MainForm.Instance.CurrentStateManager.CDF.GetCompositor(CrudName, False)) _
             AndAlso Not IsNothing(Main.MainForm.Instance.CurrentStateManager.CDF.GetCompositor(CrudName, False).querys) Then
             If Main.MainForm.Instance.CurrentStateManager.CDF.GetCompositor(CrudName, False).querys.Count > 0 Then
-                For Each RelationTab As Hashtable In Main.MainForm.Instance.CurrentStateManager.CDF.GetCompositor(CrudName, False).querys
+                For Each RelationTab As Hashtable In Main.MainForm.Instance.CurrentStateManager.CDF.GetCompositor(CrudName, False).GetQuerys()
                     If RelationTab.Contains("RightQueryContent") AndAlso RelationTab.Contains("LeftQueryContent") Then
                         Dim RightQueryContent As Hashtable = RelationTab("RightQueryContent")
                         Dim LeftQueryContent As Hashtable = RelationTab("LeftQueryContent")
