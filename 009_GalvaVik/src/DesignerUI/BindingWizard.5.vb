@@ -497,5 +497,84 @@ Partial Friend Class BindingWizard
         If showPropertiesTab Then tabctrlBinderMain.TabPages.Add(Me.tabpageProperties)
     End Sub
 
+    ''' <summary>
+    ''' Shows the tabs that apply to the node's tag and fills the selected tab with the node's
+    ''' binder for that tab, saving the binder shown there before. Security and Properties follow
+    ''' the tree selection themselves. False for a tag whose name is not valid; the tab then says
+    ''' it has no properties.
+    ''' </summary>
+    Friend Function ShowBinderTag(ByVal node As BinderTreeNode) As Boolean
+        If node Is Nothing Then Return False
+        Dim isSelf As Boolean = node.Text = _selfNode.Text
+        Dim tagType As String = InvariantLCase(node.TagType)
+        Dim isUse As Boolean = Not isSelf AndAlso Designer.CodeGenerator.ImlComponentFactory.IsUseTagOrAlias(node.TagType)
+
+        Dim page As Crownwood.DotNetMagic.Controls.TabPage = tabctrlBinderMain.SelectedTab
+        If page IsNot Nothing AndAlso page.Controls.Count > 0 AndAlso TypeOf page.Controls(0) Is TagBinderBase Then
+            CType(page.Controls(0), TagBinderBase).SaveBindings(GetDeviceSize())
+        End If
+        For Each dataPage As Crownwood.DotNetMagic.Controls.TabPage In New Crownwood.DotNetMagic.Controls.TabPage() {tabpageControlType, tabpageStyles, tabpageInitialize, tabpageBindings}
+            If dataPage.Controls.Count > 0 Then dataPage.Controls.RemoveAt(0)
+        Next
+
+        ShowTabs(isSelf OrElse isUse OrElse tagType = "fieldvalue", True, Not isSelf AndAlso tagType = "fieldvalue", Not isSelf, False, True, True, False)
+        If page Is Nothing OrElse Not tabctrlBinderMain.TabPages.Contains(page) Then page = tabctrlBinderMain.TabPages(0)
+        tabctrlBinderMain.SelectedTab = page
+        If page Is tabpageSecurity OrElse page Is tabpageProperties Then Return node.IsValid OrElse isSelf
+
+        If Not isSelf AndAlso Not node.IsValid Then
+            page.Controls.Add(New NotBindable(node))
+            Return False
+        End If
+        page.Controls.Add(CreateTabBinder(page, node, isSelf, isUse))
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' The binder of a tab for a tag type; tabs with nothing to set for the tag say so.
+    ''' </summary>
+    Private Function CreateTabBinder(ByVal page As Crownwood.DotNetMagic.Controls.TabPage, ByVal node As BinderTreeNode, ByVal isSelf As Boolean, ByVal isUse As Boolean) As Control
+        Dim cbf As Designer.Cdf.ComponentDefinition = ComponentBinding
+        Dim tagType As String = InvariantLCase(node.TagType)
+        If page Is tabpageControlType Then
+            If isSelf Then Return New SelfBinder(node, cbf)
+            If isUse Then Return New UseBinder(node, cbf)
+            If tagType = "fieldvalue" Then Return New FieldValueTypeBinder(node, cbf)
+        ElseIf page Is tabpageStyles Then
+            If isSelf Then Return New SelfStyleBinder(node, cbf)
+            If isUse Then Return New UseStyleBinder(node, cbf)
+            Select Case tagType
+                Case "fieldvalue" : Return New FieldValueStyleBinder(node, cbf)
+                Case "fieldlabel" : Return New FieldLabelStyleBinder(node, cbf)
+                Case "fieldfilter" : Return New FieldFilterStyleBinder(node, cbf)
+                Case "searchfilter" : Return New SearchFilterStyleBinder(node, cbf)
+                Case "table", "record" : Return New TableStyleBinder(node, cbf)
+                Case "tablestatistic" : Return New TableStatisticStyleBinder(node, cbf)
+                Case "button", "imagebutton", "linkbutton", "pushbutton" : Return New ButtonStylebinder(node, cbf)
+                Case "hyperlink" : Return New HyperLinkBinder(node, cbf)
+                Case "image" : Return New ImageBinder(node, cbf)
+                Case "label" : Return New LabelBinder(node, cbf)
+                Case "textbox" : Return New TextBoxBinder(node, cbf)
+                Case "text", "literal", "html" : Return New TextLiteralHtmlBinder(node, cbf, node.TagType)
+            End Select
+        ElseIf page Is tabpageInitialize Then
+            If tagType = "fieldvalue" Then Return New InitialValueBinder(node, cbf)
+        ElseIf page Is tabpageBindings Then
+            Select Case tagType
+                Case "fieldvalue" : Return New FieldValueBinder(node, cbf)
+                Case "fieldlabel" : Return New FieldLabelBinder(node, cbf)
+                Case "fieldfilter" : Return New FieldFilterBinder(node, cbf)
+                Case "categoryfilter" : Return New CategoryFilterBinder(node, cbf)
+                Case "fieldstatistic" : Return New FieldStatisticBinder(node, cbf)
+                Case "searchfilter" : Return New SearchFilterBinder(node, cbf)
+                Case "button", "imagebutton", "linkbutton", "pushbutton" : Return New ButtonBinder(node, cbf)
+                Case "pagination", "pagingcontrol" : Return New PagingControlBinder(node, cbf)
+                Case "table", "record" : Return New RecordTabBinder(node, cbf, node.TagType)
+                Case "selection" : Return New SelectionBinder(node, cbf)
+            End Select
+        End If
+        Return New NotBindable(node)
+    End Function
+
 End Class
 End Namespace

@@ -2580,6 +2580,22 @@ Friend Class ButtonPropertiesPanel
         pnlPagination.Visible = False
     End Sub
 
+    ''' <summary>
+    ''' The redirect-URL binder opens this panel on the Redirect action, as a click on it does.
+    ''' </summary>
+    Friend Sub RedirectURLClick()
+        rbtnRedirect.Checked = True
+        rbtnRedirect_Click(rbtnRedirect, EventArgs.Empty)
+    End Sub
+
+    ''' <summary>
+    ''' The send-email binder opens this panel on its e-mails, which are actions after the command:
+    ''' only that list and its buttons show.
+    ''' </summary>
+    Friend Sub SendEmailActionClick()
+        gbxButtonAction.Visible = False
+    End Sub
+
     Private Sub rbtnRefreshData_Click(ByVal sender As Object, ByVal e As EventArgs) Handles rbtnRefreshData.Click
         cbxCausesValidation.Visible = False
         cbxCausesValidation.Enabled = False

@@ -180,5 +180,190 @@ Partial Friend Class PageBuilderQueryPanel
         HelpMenuHandler.ShowHelp(Me, "VirtualPrimaryKeys")
     End Sub
 
+    ''' <summary>
+    ''' Rebuilds the add rows below the criteria: one per foreign key linking the query's tables to
+    ''' another record or table panel of the page (first, so a row's number is its index in
+    ''' _KeyNames), the URL parameter row, and the Add WHERE and Geo-Proximity buttons. The query
+    ''' name and date grouping panels move down below them.
+    ''' </summary>
+    Private Sub PopulateAddWhereClauseTable()
+        Me.SuspendLayout()
+        Me.pnlWhereClauses.Controls.Clear()
+        RaiseEvent ButtonListCleared(Me, Nothing)
+        _buttonCount = 0
+        _buttonStartPoint = New Point(STARTING_X_POS, STARTING_Y_POS)
+        _buttonLabelTexts.Clear()
+        _KeyNames.Clear()
+        Me.pnlWhereClauses.Height = STARTING_Y_POS
+
+        Dim height As Integer
+        Dim thisPanel As String = PageBuilderWizardDialog.Instance.CurrentPanelName
+        Dim pageCBF As Cdf.ComponentDefinition = PageBuilderWizardDialog.Instance.CBF
+        _otherPanelsInPage = New ArrayList
+        If pageCBF IsNot Nothing Then
+            For Each rc As Cdf.ComponentAttributeGroup In pageCBF.GetCompositors("")
+                If (rc.Type = "Record" OrElse rc.Type = "Table") AndAlso rc.Name <> thisPanel AndAlso rc.TableName <> "" Then
+                    _otherPanelsInPage.Add(rc)
+                End If
+            Next
+        End If
+        For Each tableAlias As String In PageBuilderWizardDialog.Instance.DBTables.Keys
+            Dim tableName As String = CType(PageBuilderWizardDialog.Instance.DBTables(tableAlias), GalvaVik.Designer.DatabaseTable).TableName
+            For Each rc As Cdf.ComponentAttributeGroup In _otherPanelsInPage
+                ' Keys from this table to the panel's table show the panel's record; keys from the
+                ' panel's table to this one show the records that belong to it.
+                For Each fk As GalvaVik.Designer.SchemaManagement.ForeignKey In GetFKs(tableName)
+                    If fk.ParentTable = rc.TableName Then AddParentFKButton(tableAlias, fk, rc.Name, height)
+                Next
+                For Each fk As GalvaVik.Designer.SchemaManagement.ForeignKey In GetFKs(rc.TableName)
+                    If fk.ParentTable = tableName Then AddChildFKButton(tableAlias, fk, rc.Name, height)
+                Next
+            Next
+        Next
+
+        AddButtonRow("Primary_Key = URL parameter", AddButtonTypes.AddURLParam)
+        AddButtonRow("", AddButtonTypes.AddOtherCriteria)
+
+        Dim btnProximity As New Button
+        btnProximity.Name = "btnAddProximity"
+        btnProximity.Text = ADD_PROXIMITY_TEXT
+        btnProximity.FlatStyle = FlatStyle.System
+        btnProximity.Size = New Size(BUTTON_WHERE_WIDTH, BUTTON_HEIGHT)
+        btnProximity.Location = New Point(_buttonStartPoint.X, _buttonStartPoint.Y + _buttonCount * VERTICAL_OFFSET)
+        btnProximity.Enabled = enableProximityButton
+        AddHandler btnProximity.Click, AddressOf btnAddProximity_Click
+        Me.pnlWhereClauses.Controls.Add(btnProximity)
+        Me.pnlWhereClauses.Height += VERTICAL_OFFSET
+
+        Me.pnlQueryInfo.Top = Me.pnlWhereClauses.Bottom + 7
+        Me.pnlCluster.Top = Me.pnlQueryInfo.Bottom + 6
+        Me.Height = Me.pnlCluster.Bottom
+        If Me.Parent IsNot Nothing Then Me.Parent.Height = Me.Height + 10
+        Me.ResumeLayout()
+    End Sub
+
+    ''' <summary>
+    ''' Adds the join clause child = parent of a foreign key to the wizard's query, in the form
+    ''' FKClauseExists looks for: Field "[child].[column]", operand "[query].[parent].[column]".
+    ''' </summary>
+    Private Sub AddFKClauseToQueryDef(ByVal childTableAlias As String, ByVal childTableName As String, ByVal childColumnName As String, ByVal parentTableAlias As String, ByVal parentColumnName As String)
+        Dim queryDef As Cdf.ComponentDefinitionTypes.QueryDefinition = PageBuilderWizardDialog.Instance.QueryDef
+        Dim queryName As String = PageBuilderWizardDialog.Instance.QueryName
+        Dim clause As New Hashtable
+        clause.Add("TableAlias", queryName)
+        clause.Add("Field", "[" & childTableAlias & "].[" & childColumnName & "]")
+        clause.Add("Operator", "=")
+        clause.Add("Operand.Type", FIELD_SELECTOR_OPERAND)
+        clause.Add("Operand.Value", "[" & queryName & "].[" & parentTableAlias & "].[" & parentColumnName & "]")
+        clause.Add("CompareDFKA", "Default")
+        clause.Add("IgnoreBlankString", "No")
+        clause.Add(FilterClauseEditor.connectionKey, PageBuilderWizardDialog.Instance.CurrentDBConnection)
+        queryDef.AddTableAlias(childTableAlias, childTableName)
+        queryDef.AddWhereClause(queryDef.whereClauses.Count + 1, clause)
+        FKClausesAdded = True
+    End Sub
+
+    ''' <summary>
+    ''' The SQL a control's query stands for, as the query wizard and the data source panel preview
+    ''' it: the given columns (else the control's selects, else *), its table and joins, its where
+    ''' clauses and the queries on other controls, and its sort.
+    ''' </summary>
+    Friend Shared Function GetSQLString(ByVal controlCBF As Cdf.ComponentAttributeGroup, ByVal pageCBF As Cdf.ComponentDefinition, ByVal columns As ArrayList) As String
+        Dim fields As New List(Of String)
+        If columns IsNot Nothing Then
+            For Each col As GalvaVik.Designer.SchemaManagement.ColumnDefinition In columns
+                Dim tableName As String = col.TableAliasName
+                If tableName = "" Then tableName = col.TableDef.TableName
+                Dim field As String = "[" & tableName & "].[" & col.DisplayName & "]"
+                If TypeOf col Is AliasColumnDefinition AndAlso CType(col, AliasColumnDefinition).AliasName <> "" Then
+                    field &= " AS [" & CType(col, AliasColumnDefinition).AliasName & "]"
+                End If
+                fields.Add(field)
+            Next
+        ElseIf controlCBF.Selects IsNot Nothing Then
+            For Each sel As Cdf.Generated.SelectType In controlCBF.Selects
+                Dim field As String = "[" & If(sel.TableAlias <> "", sel.TableAlias, sel.Table) & "].[" & sel.Field & "]"
+                If sel.SelectAs <> "" Then field &= " AS [" & sel.SelectAs & "]"
+                fields.Add(field)
+            Next
+        End If
+        If fields.Count = 0 Then fields.Add("*")
+
+        Dim sql As New System.Text.StringBuilder("SELECT " & String.Join(", ", fields.ToArray()))
+        sql.Append(vbCrLf & "FROM [" & controlCBF.TableName & "]")
+        If controlCBF.Joins IsNot Nothing Then
+            For Each joinList As Cdf.Generated.JoinsListType In controlCBF.Joins
+                If joinList.Join Is Nothing Then Continue For
+                For Each join As Cdf.Generated.JoinType In joinList.Join
+                    sql.Append(vbCrLf & "INNER JOIN [" & join.TableToJoin & "] ON " & JoinSideSql(join.LeftJoinContent) & " = " & JoinSideSql(join.RightJoinContent))
+                Next
+            Next
+        End If
+
+        Dim where As New System.Text.StringBuilder
+        Dim queryDef As Cdf.ComponentDefinitionTypes.QueryDefinition = controlCBF.GetQueryDefinition()
+        Dim nextOperator As String = ""
+        If queryDef IsNot Nothing Then
+            For Each de As DictionaryEntry In queryDef.whereClauses
+                where.Append(nextOperator & WhereClauseSql(CType(de.Value, IDictionary)))
+                nextOperator = vbCrLf & "  " & If(queryDef.Operators(de.Key) Is Nothing, "AND", queryDef.Operators(de.Key).ToString()) & " "
+            Next
+        End If
+        For Each query As Hashtable In controlCBF.GetQuerys()
+            Dim leftSide As Hashtable = CType(query("LeftQueryContent"), Hashtable)
+            Dim rightSide As Hashtable = CType(query("RightQueryContent"), Hashtable)
+            If leftSide Is Nothing OrElse rightSide Is Nothing Then Continue For
+            ' The right side names a control of the page; its table is the one compared with.
+            Dim rightTable As String = CStr(rightSide("Prefix"))
+            If pageCBF IsNot Nothing AndAlso pageCBF.IsCompositorExisting(rightTable) Then rightTable = pageCBF.GetCompositor(rightTable, False).TableName
+            where.Append(nextOperator & "[" & CStr(leftSide("Prefix")) & "].[" & CStr(leftSide("Suffix")) & "] = [" & rightTable & "].[" & CStr(rightSide("Suffix")) & "]")
+            nextOperator = vbCrLf & "  AND "
+        Next
+        If where.Length > 0 Then sql.Append(vbCrLf & "WHERE " & where.ToString())
+
+        If controlCBF.OrderBys IsNot Nothing AndAlso controlCBF.OrderBys.Length > 0 Then
+            Dim sorts As New List(Of String)
+            For Each orderBy As Cdf.Generated.OrderByType In controlCBF.OrderBys.OrderBy(Function(o) Val(o.Position))
+                sorts.Add("[" & orderBy.ColumnName & "] " & orderBy.Direction)
+            Next
+            sql.Append(vbCrLf & "ORDER BY " & String.Join(", ", sorts.ToArray()))
+        End If
+        Return sql.ToString()
+    End Function
+
+    Private Shared Function JoinSideSql(ByVal side As Cdf.Generated.JoinContentType) As String
+        If side Is Nothing Then Return ""
+        Return "[" & If(side.TableAlias <> "", side.TableAlias, side.Table) & "].[" & side.Field & "]"
+    End Function
+
+    ''' <summary>
+    ''' One where clause as SQL: constants quoted, URL values named as the URL parameter that
+    ''' supplies them at run time, null tests without an operand.
+    ''' </summary>
+    Private Shared Function WhereClauseSql(ByVal clause As IDictionary) As String
+        Dim op As String = CStr(clause("Operator"))
+        Dim text As String = CStr(clause("Field")) & " " & op
+        If op = "IS NULL" OrElse op = "IS NOT NULL" OrElse clause("Operand.Type") Is Nothing Then Return text
+        Dim value As String = CStr(clause("Operand.Value"))
+        Select Case CStr(clause("Operand.Type"))
+            Case FIELD_SELECTOR_OPERAND, FORMULA_OPERAND, BUILTIN_FUNCTION_OPERAND, CUSTOM_FUNCTION_OPERAND
+                Return text & " " & value
+            Case QUERYSTRING_OPERAND
+                Return text & " URL(""" & value & """)"
+            Case Else
+                Return text & " '" & value.Replace("'", "''") & "'"
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' Readies a syntax editor to show a query preview: read-only, without margins.
+    ''' </summary>
+    Friend Shared Sub InitSQLPreview(ByVal editor As ActiproSoftware.SyntaxEditor.SyntaxEditor)
+        editor.Document.ReadOnly = True
+        editor.IndicatorMarginVisible = False
+        editor.LineNumberMarginVisible = False
+        editor.IndentationGuidesVisible = False
+    End Sub
+
 End Class
 End Namespace

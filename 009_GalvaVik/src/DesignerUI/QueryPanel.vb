@@ -1247,6 +1247,59 @@ Partial Class QueryPanel
         Return Nothing
     End Function
 
+    ''' <summary>
+    ''' Fills the panel once its binder hosts it: the table lists with the tag's table chosen, the
+    ''' record or table control around the tag, the data source read from the tag, and the rows.
+    ''' </summary>
+    Private Sub QueryPanel_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Me.Site IsNot Nothing AndAlso Me.Site.DesignMode Then Return
+        InitializePrivateMembers()
+        PopulateTableDatabaseGroup()
+        If _currentBindingControl.ParentCompositor IsNot Nothing Then
+            _parentRecordTable = _currentBindingControl.ParentCompositor.TableName
+            _parentRecordTBF = GetTableDefinition(_parentRecordTable)
+        End If
+
+        ' Choosing the tag's table runs the table change handler, which draws the rows for it.
+        Dim tableName As String = _currentBindingControl.GetAttribute("Table")
+        Dim dbName As String = ""
+        If tableName <> "" Then dbName = GetDBConnectionNameFromGivenTable(tableName)
+        If dbName <> "" Then
+            Dim connection As BaseClasses.Configuration.DatabaseConnection = WizardUtils.GetDBConnectionObject(dbName)
+            _currentTableName = ""
+            Me.tblDBGrp.SelectServer(connection.DatabaseServerDisplayName)
+            Me.tblDBGrp.SelectDatabase(connection.DatabaseName)
+            Me.tblDBGrp.SelectTable(tableName)
+        End If
+
+        SetInitialDatasourceFieldValues()
+        PopulateCriteriaTable()
+        PopulateAddWhereClauseTable()
+    End Sub
+
+    ''' <summary>
+    ''' Rebuilds the add rows of the where clauses panel: one per foreign key to another record or
+    ''' table control of the page (first, so a row's number is its index in _KeyNames), the URL
+    ''' parameter row and the Add WHERE button.
+    ''' </summary>
+    Private Sub PopulateAddWhereClauseTable()
+        Me.pnlWhereClauses.Controls.Clear()
+        OnButtonListCleared(Nothing)
+        _buttonCount = 0
+        _buttonStartPoint = New Point(STARTING_X_POS, STARTING_Y_POS)
+        _buttonLabelTexts = New ArrayList
+        _KeyNames = New ArrayList
+        Me.pnlWhereClauses.Height = STARTING_Y_POS
+
+        AddFKButtons(GetSelectedItemValue(Me.tblDBGrp.cmbTable))
+        AddButtonRow("Primary_Key = URL parameter", AddButtonTypes.AddURLParam, Nothing)
+        AddButtonRow("", AddButtonTypes.AddOtherCriteria, Nothing)
+
+        If Me.rbtnAddRecord.Checked Then
+            DisableWhereClausesPanel()
+        End If
+    End Sub
+
 #Region " Add button triggering events and methods "
     Private Sub AddFKButtons(ByVal childTable As String)
         'First find all record controls in the page
