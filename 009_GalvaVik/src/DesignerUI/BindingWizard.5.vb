@@ -548,7 +548,7 @@ Partial Friend Class BindingWizard
                 Case "fieldlabel" : Return New FieldLabelStyleBinder(node, cbf)
                 Case "fieldfilter" : Return New FieldFilterStyleBinder(node, cbf)
                 Case "searchfilter" : Return New SearchFilterStyleBinder(node, cbf)
-                Case "table", "record" : Return New TableStyleBinder(node, cbf)
+                Case "table" : Return New TableStyleBinder(node, cbf)
                 Case "tablestatistic" : Return New TableStatisticStyleBinder(node, cbf)
                 Case "button", "imagebutton", "linkbutton", "pushbutton" : Return New ButtonStylebinder(node, cbf)
                 Case "hyperlink" : Return New HyperLinkBinder(node, cbf)

@@ -210,6 +210,7 @@ Partial Friend Class PageBuilderQueryPanel
         For Each tableAlias As String In PageBuilderWizardDialog.Instance.DBTables.Keys
             Dim tableName As String = CType(PageBuilderWizardDialog.Instance.DBTables(tableAlias), GalvaVik.Designer.DatabaseTable).TableName
             For Each rc As Cdf.ComponentAttributeGroup In _otherPanelsInPage
+                If PageBuilderBaseWizardStep.GetLinkedOrUnlinkedTableDef(rc.TableName, PageBuilderWizardDialog.Instance.CurrentDBConnection) Is Nothing Then Continue For
                 ' Keys from this table to the panel's table show the panel's record; keys from the
                 ' panel's table to this one show the records that belong to it.
                 For Each fk As GalvaVik.Designer.SchemaManagement.ForeignKey In GetFKs(tableName)
@@ -258,6 +259,8 @@ Partial Friend Class PageBuilderQueryPanel
         clause.Add("CompareDFKA", "Default")
         clause.Add("IgnoreBlankString", "No")
         clause.Add(FilterClauseEditor.connectionKey, PageBuilderWizardDialog.Instance.CurrentDBConnection)
+        ' A clause is kept only under an alias the query knows.
+        queryDef.AddTableAlias(queryName, queryName)
         queryDef.AddTableAlias(childTableAlias, childTableName)
         queryDef.AddWhereClause(queryDef.whereClauses.Count + 1, clause)
         FKClausesAdded = True
@@ -272,6 +275,7 @@ Partial Friend Class PageBuilderQueryPanel
         Dim fields As New List(Of String)
         If columns IsNot Nothing Then
             For Each col As GalvaVik.Designer.SchemaManagement.ColumnDefinition In columns
+                If col Is Nothing Then Continue For
                 Dim tableName As String = col.TableAliasName
                 If tableName = "" Then tableName = col.TableDef.TableName
                 Dim field As String = "[" & tableName & "].[" & col.DisplayName & "]"
