@@ -499,9 +499,9 @@ Partial Friend Class BindingWizard
 
     ''' <summary>
     ''' Shows the tabs that apply to the node's tag and fills the selected tab with the node's
-    ''' binder for that tab, saving the binder shown there before. Security and Properties follow
-    ''' the tree selection themselves. False for a tag whose name is not valid; the tab then says
-    ''' it has no properties.
+    ''' binder for that tab (the binder shown before saved itself when the focus left it).
+    ''' Security and Properties follow the tree selection themselves. False for a tag whose name is
+    ''' not valid; the tab then says it has no properties.
     ''' </summary>
     Friend Function ShowBinderTag(ByVal node As BinderTreeNode) As Boolean
         If node Is Nothing Then Return False
@@ -510,9 +510,6 @@ Partial Friend Class BindingWizard
         Dim isUse As Boolean = Not isSelf AndAlso Designer.CodeGenerator.ImlComponentFactory.IsUseTagOrAlias(node.TagType)
 
         Dim page As Crownwood.DotNetMagic.Controls.TabPage = tabctrlBinderMain.SelectedTab
-        If page IsNot Nothing AndAlso page.Controls.Count > 0 AndAlso TypeOf page.Controls(0) Is TagBinderBase Then
-            CType(page.Controls(0), TagBinderBase).SaveBindings(GetDeviceSize())
-        End If
         For Each dataPage As Crownwood.DotNetMagic.Controls.TabPage In New Crownwood.DotNetMagic.Controls.TabPage() {tabpageControlType, tabpageStyles, tabpageInitialize, tabpageBindings}
             If dataPage.Controls.Count > 0 Then dataPage.Controls.RemoveAt(0)
         Next
