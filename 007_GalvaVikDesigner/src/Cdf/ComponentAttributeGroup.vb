@@ -179,6 +179,43 @@ Namespace Cdf
 
 #End Region
 
+#Region " Kinds "
+
+        Private Const ChartControlClass As String = "System.Web.UI.DataVisualization.Charting.Chart"
+
+        ''' <summary>
+        ''' Whether the component is a chart: a control whose ControlClass is the chart class.
+        ''' </summary>
+        Public Function IsChartControl() As Boolean
+            Return GetAttribute("ControlClass") = ChartControlClass
+        End Function
+
+        ''' <summary>
+        ''' Whether the component has no tag of its own on the page: a data source or a parameter
+        ''' binding.
+        ''' </summary>
+        Public Function IsNonUICompositor() As Boolean
+            Return String.Equals(Type, Constants.ComponentType.DataSource, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(Type, Constants.ComponentType.ParameterBinding, StringComparison.OrdinalIgnoreCase)
+        End Function
+
+        ''' <summary>
+        ''' Whether the component takes properties (passthrough attributes): the ones its tag on
+        ''' the page carries to the control, so every component with a tag.
+        ''' </summary>
+        Public Function IsPassthroughAttributesAllowed() As Boolean
+            Return Not IsNonUICompositor()
+        End Function
+
+        ''' <summary>
+        ''' Whether roles can be required for the component. The roles are its RequiredRoles
+        ''' property, so a component can be secured where it takes properties.
+        ''' </summary>
+        Public Function IsSecurable() As Boolean
+            Return IsPassthroughAttributesAllowed()
+        End Function
+
+#End Region
+
 #Region " Passthrough attributes (properties) "
 
         Private Function PassthroughEntries() As List(Of XmlElement)

@@ -453,6 +453,14 @@ Namespace Cdf
         End Function
 
         ''' <summary>
+        ''' The buttons inside the named panel that run its search: command name (CommandName, or
+        ''' Button-CommandName) Search.
+        ''' </summary>
+        Public Function GetSearchButtons(ByVal panelName As String) As ComponentAttributeGroup()
+            Return GetInsideControls(panelName).Where(Function(g) String.Equals(If(g.GetPropertyString("CommandName", False, Nothing), g.GetPropertyString("Button-CommandName", False, Nothing)), "Search", StringComparison.OrdinalIgnoreCase)).ToArray()
+        End Function
+
+        ''' <summary>
         ''' Whether a panel of the definition is shown in a gallery style (with or without text
         ''' laid over the images).
         ''' </summary>
@@ -573,6 +581,31 @@ Namespace Cdf
             Using reader As New StringReader(ToStrXml())
                 Return New XPath.XPathDocument(reader)
             End Using
+        End Function
+
+        ''' <summary>
+        ''' The definition for the code templates (as ToXPathDocument), its components ordered so
+        ''' that each comes after the components its formulas (properties whose name holds
+        ''' "Formula") name, and otherwise in file order; components that name each other keep
+        ''' their file order. The definition itself is not changed.
+        ''' </summary>
+        Public Function SortCompByFormula() As XPath.XPathDocument
+            Dim sorted As ComponentDefinition = Clone()
+            Dim pending As New List(Of ComponentAttributeGroup)(sorted.GetCompositors(""))
+            Dim uses As New Dictionary(Of ComponentAttributeGroup, List(Of ComponentAttributeGroup))
+            For Each group As ComponentAttributeGroup In pending
+                ' Text in quotes is no name: "Orders" in a formula is a string.
+                Dim formulas As String() = group.PassthroughList.Keys.Cast(Of String)().Where(Function(k) k.IndexOf("Formula", StringComparison.OrdinalIgnoreCase) >= 0).Select(Function(k) Text.RegularExpressions.Regex.Replace(group.GetPropertyString(k), """[^""]*""", """""")).ToArray()
+                uses(group) = pending.Where(Function(other) other IsNot group AndAlso formulas.Any(Function(f) Text.RegularExpressions.Regex.IsMatch(f, "(?<![\w.])" & Text.RegularExpressions.Regex.Escape(other.Name) & "(?!\w)", Text.RegularExpressions.RegexOptions.IgnoreCase))).ToList()
+            Next
+            sorted._groups.Clear()
+            While pending.Count > 0
+                Dim ready As ComponentAttributeGroup = pending.FirstOrDefault(Function(g) Not uses(g).Any(Function(used) pending.Contains(used)))
+                If ready Is Nothing Then ready = pending(0)
+                pending.Remove(ready)
+                sorted._groups.Add(ready.Name, ready)
+            End While
+            Return sorted.ToXPathDocument()
         End Function
 
 #End Region

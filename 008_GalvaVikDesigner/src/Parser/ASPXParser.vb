@@ -16,6 +16,7 @@ Namespace Global.GalvaVik.Parser
 
         Private _root As Document
         Private _autoGenerateUniqueName As Boolean = True
+        Private _ignoreGenTagInTagAttribute As Boolean
 
         Public Sub New()
             _root = New Document()
@@ -29,6 +30,20 @@ Namespace Global.GalvaVik.Parser
             End Get
             Set(ByVal value As Boolean)
                 _autoGenerateUniqueName = value
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' When set, a tag written inside another tag's attributes (a GEN tag giving an attribute
+        ''' its value, whose own quotes may be those of the value) is read as part of the attribute,
+        ''' not as a tag; otherwise a quoted value ends at the next quote of its kind.
+        ''' </summary>
+        Public Property IgnoreGenTagInTagAttribute() As Boolean
+            Get
+                Return _ignoreGenTagInTagAttribute
+            End Get
+            Set(ByVal value As Boolean)
+                _ignoreGenTagInTagAttribute = value
             End Set
         End Property
 
@@ -90,7 +105,7 @@ Namespace Global.GalvaVik.Parser
                         Continue While
                     End If
                 ElseIf Char.IsLetter(c) Then
-                    Dim element As Tag = ReadStartTag(text, i, close)
+                    Dim element As Tag = ReadStartTag(text, i, close, _ignoreGenTagInTagAttribute)
                     If Not element Is Nothing Then
                         FlushText(text, textStart, i, current)
                         current.ChildTags.Append(element)
@@ -160,7 +175,7 @@ Namespace Global.GalvaVik.Parser
         End Function
 
         ''' <summary>Reads &lt;name attr="v" ...&gt; at start; Nothing when it does not end with '&gt;'.</summary>
-        Private Shared Function ReadStartTag(ByVal text As String, ByVal start As Integer, ByRef close As Integer) As Tag
+        Private Shared Function ReadStartTag(ByVal text As String, ByVal start As Integer, ByRef close As Integer, ByVal nestedTags As Boolean) As Tag
             Dim n As Integer = text.Length
             Dim i As Integer = start + 1
             While i < n AndAlso (Char.IsLetterOrDigit(text(i)) OrElse ":_.-".IndexOf(text(i)) >= 0)
@@ -183,6 +198,9 @@ Namespace Global.GalvaVik.Parser
                     Dim e As Integer = IndexAfter(text, "%>", i + 2)
                     If e < 0 Then Return Nothing
                     i = e
+                ElseIf c = "<"c AndAlso nestedTags Then
+                    i = IndexOutsideTags(text, ">"c, i) + 1
+                    If i = 0 Then Return Nothing
                 Else
                     Dim nameStart As Integer = i
                     While i < n AndAlso Not Char.IsWhiteSpace(text(i)) AndAlso "=>".IndexOf(text(i)) < 0 _
@@ -202,7 +220,7 @@ Namespace Global.GalvaVik.Parser
                         End While
                         If i < n AndAlso (text(i) = """"c OrElse text(i) = "'"c) Then
                             Dim q As Char = text(i)
-                            Dim e As Integer = text.IndexOf(q, i + 1)
+                            Dim e As Integer = If(nestedTags, IndexOutsideTags(text, q, i + 1), text.IndexOf(q, i + 1))
                             If e < 0 Then Return Nothing
                             a.Quote = q
                             a.Value = text.Substring(i + 1, e - i - 1)
@@ -210,6 +228,10 @@ Namespace Global.GalvaVik.Parser
                         Else
                             Dim valueStart As Integer = i
                             While i < n AndAlso Not Char.IsWhiteSpace(text(i)) AndAlso text(i) <> ">"c
+                                If text(i) = "<"c AndAlso nestedTags Then
+                                    i = IndexOutsideTags(text, ">"c, i)
+                                    If i < 0 Then Return Nothing
+                                End If
                                 i += 1
                             End While
                             a.Quote = ""
@@ -219,6 +241,26 @@ Namespace Global.GalvaVik.Parser
                 End If
             End While
             Return Nothing
+        End Function
+
+        ''' <summary>
+        ''' Index of the first ch at or after start that stands outside the tags written there
+        ''' (each &lt; opens one, each &gt; closes one; a &gt; that closes the first counts as
+        ''' outside it), or -1.
+        ''' </summary>
+        Private Shared Function IndexOutsideTags(ByVal text As String, ByVal ch As Char, ByVal start As Integer) As Integer
+            Dim depth As Integer = 0
+            For k As Integer = start To text.Length - 1
+                If text(k) = "<"c Then
+                    depth += 1
+                ElseIf text(k) = ">"c AndAlso depth > 0 Then
+                    depth -= 1
+                    If depth = 0 AndAlso ch = ">"c Then Return k
+                ElseIf text(k) = ch AndAlso depth = 0 Then
+                    Return k
+                End If
+            Next
+            Return -1
         End Function
 
         Private Sub GenerateUniqueNames()
@@ -321,6 +363,18 @@ Namespace Global.GalvaVik.Parser
                 If String.Compare(t.Identifier, id, True) = 0 Then Return t
             Next
             Return Nothing
+        End Function
+
+        ''' <summary>
+        ''' The names used in the page: the identifier (GEN tags' NAME, others' ID) of every element
+        ''' at any level, upper case, each with the value "".
+        ''' </summary>
+        Public Function GetMasterDictionary() As Hashtable
+            Dim names As New Hashtable
+            For Each t As Tag In AllTagsInAllDomLevel
+                If t.HasIdentifier Then names(t.Identifier.ToUpperInvariant()) = ""
+            Next
+            Return names
         End Function
 
 #End Region
@@ -472,6 +526,100 @@ Namespace Global.GalvaVik.Parser
         Public Sub Dispose() Implements IDisposable.Dispose
             _root = New Document()
         End Sub
+
+#End Region
+
+#Region " Regions "
+
+        ' A region is the run of nodes between the comments <!-- Begin Name --> and
+        ' <!-- End Name --> that share a parent; names compare without case.
+
+        ''' <summary>
+        ''' The nodes of the region named regionName inside the element named panelName (anywhere
+        ''' in the page for Nothing); empty when there is no such region.
+        ''' </summary>
+        Public Function GetContent(ByVal panelName As String, ByVal regionName As String) As ArrayList
+            Dim endMark As Tag = Nothing
+            Dim content As ArrayList = FindRegion(panelName, regionName, endMark)
+            If content Is Nothing Then Return New ArrayList
+            Return content
+        End Function
+
+        ''' <summary>
+        ''' Puts the nodes of content (taken out of the page that held them) in the place of the
+        ''' nodes of the region; nothing changes when there is no such region.
+        ''' </summary>
+        Public Sub ReplaceInRegion(ByVal panelName As String, ByVal regionName As String, ByVal content As ArrayList)
+            Dim endMark As Tag = Nothing
+            Dim current As ArrayList = FindRegion(panelName, regionName, endMark)
+            If current Is Nothing Then Return
+            For Each t As Tag In current
+                endMark.Parent.ChildTags.Remove(t)
+            Next
+            For Each t As Tag In content
+                endMark.Parent.ChildTags.InsertBefore(endMark, t)
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' Makes the content of each named group (GEN:GROUP with an end tag) a region of the
+        ''' group's name, where the group holds no such region yet.
+        ''' </summary>
+        Public Sub Regionize()
+            For Each group As Tag In GetTagByName("GEN:GROUP")
+                If Not group.HasIdentifier OrElse group.CloseTag Is Nothing Then Continue For
+                Dim endMark As Tag = Nothing
+                If Not FindRegion(group, group.Identifier, endMark) Is Nothing Then Continue For
+                group.ChildTags.InsertAt(0, New Tag(TagType.Comment, "<!-- Begin " & group.Identifier & " -->"))
+                group.ChildTags.Append(New Tag(TagType.Comment, "<!-- End " & group.Identifier & " -->"))
+            Next
+        End Sub
+
+        ''' <summary>Puts the nodes of content into parent, at its start or at its end.</summary>
+        Public Sub Insert(ByVal parent As Tag, ByVal content As ArrayList, ByVal atStart As Boolean)
+            Dim index As Integer = If(atStart, 0, parent.ChildTags.Count)
+            For Each t As Tag In content
+                parent.ChildTags.InsertAt(index, t)
+                index = parent.ChildTags.IndexOf(t) + 1
+            Next
+        End Sub
+
+        Private Function FindRegion(ByVal panelName As String, ByVal regionName As String, ByRef endMark As Tag) As ArrayList
+            Dim scope As Tag = _root
+            If Not panelName Is Nothing Then scope = GetTagById(panelName)
+            If scope Is Nothing Then Return Nothing
+            Return FindRegion(scope, regionName, endMark)
+        End Function
+
+        ''' <summary>
+        ''' The nodes between the first Begin mark of the region inside scope and the End mark
+        ''' after it (endMark); Nothing when there are no such marks.
+        ''' </summary>
+        Private Shared Function FindRegion(ByVal scope As Tag, ByVal regionName As String, ByRef endMark As Tag) As ArrayList
+            Dim marks As New ArrayList
+            CollectByType(scope, TagType.Comment, marks)
+            For Each beginMark As Tag In marks
+                If String.Compare(RegionMark(beginMark, "Begin"), regionName, True) <> 0 Then Continue For
+                Dim content As New ArrayList
+                Dim siblings As TagCollection = beginMark.Parent.ChildTags
+                For i As Integer = siblings.IndexOf(beginMark) + 1 To siblings.Count - 1
+                    If String.Compare(RegionMark(siblings.Item(i), "End"), regionName, True) = 0 Then
+                        endMark = siblings.Item(i)
+                        Return content
+                    End If
+                    content.Add(siblings.Item(i))
+                Next
+            Next
+            Return Nothing
+        End Function
+
+        ''' <summary>The region name of a &lt;!-- kind Name --&gt; comment, or Nothing for any other node.</summary>
+        Private Shared Function RegionMark(ByVal node As Tag, ByVal kind As String) As String
+            If node Is Nothing OrElse node.TagType <> TagType.Comment Then Return Nothing
+            Dim words() As String = node.Value.Substring(4, node.Value.Length - 7).Trim().Split(New Char() {" "c}, 2)
+            If words.Length < 2 OrElse String.Compare(words(0), kind, True) <> 0 Then Return Nothing
+            Return words(1).Trim()
+        End Function
 
 #End Region
 
