@@ -146,7 +146,7 @@ Friend Class FastImlParser
 	End Function
 
 	Private Function SlowParseFile(ByVal filePath As String) As LanrodexRootElement
-		Dim parser As New ImlParser.Parser()
+		Dim parser As New FastImlParser()
 		Return parser.ParseFile(filePath)
 	End Function
 

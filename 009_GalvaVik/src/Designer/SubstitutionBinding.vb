@@ -92,6 +92,43 @@ Namespace Designer
                 Next
                 Return hash
             End Function
+
+            ''' <summary>
+            ''' The variables to store for the bindings (as GetSubstitutionBindings reads them back):
+            ''' database values with their server, database and table, file values with the full
+            ''' path of the file chosen for the variable in selectedFiles. Unbound variables are
+            ''' left out; Nothing gives Nothing.
+            ''' </summary>
+            <System.Runtime.CompilerServices.Extension()> _
+            Friend Function CreateSubstitutionVariables(ByVal cag As ComponentAttributeGroup, ByVal bindings As Hashtable, ByVal selectedFiles As Hashtable) As Generated.SubstitutionsTypeVariable()
+                If bindings Is Nothing Then
+                    Return Nothing
+                End If
+                Dim variables As New List(Of Generated.SubstitutionsTypeVariable)
+                For Each binding As DictionaryEntry In bindings
+                    If binding.Value Is Nothing Then
+                        Continue For
+                    End If
+                    Dim hashkey As TypeNameHashkey = CType(binding.Key, TypeNameHashkey)
+                    Dim sv As New Generated.SubstitutionsTypeVariable()
+                    sv.Name = hashkey.Name
+                    sv.Type = hashkey.Type
+                    Dim info As GalvaVik.Designer.SubstitutionVariableInformation = TryCast(binding.Value, GalvaVik.Designer.SubstitutionVariableInformation)
+                    If Not IsNothing(info) Then
+                        sv.Value = info.SubstitutionValue
+                        sv.Server = info.ServerName
+                        sv.Database = info.DatabaseName
+                        sv.Table = info.TableName
+                    Else
+                        sv.Value = binding.Value.ToString()
+                        If Not IsNothing(selectedFiles) AndAlso TypeOf selectedFiles(hashkey.Name) Is FileInfo Then
+                            sv.Filevalue = CType(selectedFiles(hashkey.Name), FileInfo).FullName
+                        End If
+                    End If
+                    variables.Add(sv)
+                Next
+                Return variables.ToArray()
+            End Function
         End Module
     End Namespace
 End Namespace

@@ -390,22 +390,22 @@ Partial Friend Class WebBrowserControl
             LoadGotoMenuImages()
 
             Dim sBindingTargetName As String = _editor.ComponentBinding.GetSelfAttribute("Name", Nothing)
-            Dim sRecordPanelName As String = _editor.ComponentBinding.RecordPanel.Name
+            Dim sRecordPanelName As String = _editor.MostRecentlySelectedItem(False).RecordPanel.Name
             Dim sTableControlName As String = ""
             Dim sRowName As String = ""
             ' For GEN:TABLE the row name is the table name plus "Row", so "OrdersTable" gives
             ' "OrdersTableRow". Placeholder panels leave the names Nothing, which skips the table
             ' and row scans below.
-            Select Case _editor.ComponentBinding.TagName
+            Select Case _editor.MostRecentlySelectedItem(False).RecordPanel.Item.TagName
                 Case "GEN:RECORD"
-                    sRowName = _editor.ComponentBinding.RecordPanel.Name
-                    If _editor.ComponentBinding.RecordPanel.IsPlaceHolder Then
+                    sRowName = _editor.MostRecentlySelectedItem(False).RecordPanel.Name
+                    If _editor.MostRecentlySelectedItem(False).RecordPanel.IsPlaceHolder Then
                         sRowName = Nothing
                     End If
                 Case "GEN:TABLE"
-                    sTableControlName = _editor.ComponentBinding.RecordPanel.Name
+                    sTableControlName = _editor.MostRecentlySelectedItem(False).RecordPanel.Name
                     sRowName = sTableControlName & "Row"
-                    If _editor.ComponentBinding.RecordPanel.IsPlaceHolder Then
+                    If _editor.MostRecentlySelectedItem(False).RecordPanel.IsPlaceHolder Then
                         sTableControlName = Nothing
                         sRowName = Nothing
                     End If
