@@ -62,6 +62,8 @@ Public Class PageMergeParserCdfTests
         Assert.Null(p.GetTagById("T"))
         Assert.NotNull(p.GetTagById("F"))
         Assert.Equal(cell, p.ToString())
+        p.InsertAbove("F", cell)
+        Assert.Equal("<GEN:TEXT NAME=""T""/>", CType(p.GetTagByName("td")(1), Tag).GetAttribute("title"))
 
         p.IgnoreGenTagInTagAttribute = False
         p.Parse(cell)

@@ -433,6 +433,7 @@ Namespace Global.GalvaVik.Parser
         Private Function ConvertToTags(ByVal text As String) As ArrayList
             Dim p As New ASPXParser
             p.AutoGenerateUniqueName = False
+            p.IgnoreGenTagInTagAttribute = _ignoreGenTagInTagAttribute
             p.Parse(text)
             Return p.GetRoot().ChildTags.ToArrayList()
         End Function
