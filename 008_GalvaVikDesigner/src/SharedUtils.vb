@@ -141,6 +141,12 @@ Public Module SharedUtils
         WebSite
         WebApplicationForDotNet
         WebApplicationForSharePoint
+        AutoencodingAppType
+        Client
+        Blank
+        mlm
+        DBWiz
+        GenericXML
     End Enum
 
     Public Function GetAppTypeString(appNum As ApplicationProjectType) As String
@@ -1062,6 +1068,7 @@ Public Module SharedUtils
         All
         Modern
         Classic
+        FluidiOs
     End Enum
 
     ' For Vs 2005, we need to check the registry entry of
@@ -1514,8 +1521,16 @@ Public Module SharedUtils
     ''' </summary>
     ''' <param name="themeFamily" default="All">gives every theme, 'Modern' gives Modern themes or 'Classic' gives Classic themes</param>
     ''' <returns>array of theme names</returns>
-    ''' <remarks></remarks>
-    Public Function GetAvailableThemeNames(Optional ByVal exludeSharePoint As Boolean = False, Optional ByVal themeFamily As themeFamilyStyle = themeFamilyStyle.All) As String()
+    ''' <remarks>With missingImagesOnly, the names of themeSet (every available theme when Nothing) that have no page style preview yet.</remarks>
+    Public Function GetAvailableThemeNames(Optional ByVal exludeSharePoint As Boolean = False, Optional ByVal themeFamily As themeFamilyStyle = themeFamilyStyle.All, _
+                                           Optional ByVal missingImagesOnly As Boolean = False, Optional ByVal themeSet As ArrayList = Nothing) As String()
+        If missingImagesOnly Then
+            Dim missing As New ArrayList
+            For Each name As String In If(themeSet, New ArrayList(GetAvailableThemeNames(exludeSharePoint, themeFamily)))
+                If GetThemeThumbnailPath(name) = GetNoImageThumbnailPath() Then missing.Add(name)
+            Next
+            Return CType(missing.ToArray(GetType(String)), String())
+        End If
         Dim directories() As String
         Dim curDir As String
         Dim themesDir As String = GetDesignThemesPath("", "")
@@ -1604,6 +1619,16 @@ Public Module SharedUtils
             thumbnailPath = GetNoImageThumbnailPath()
         End If
         Return thumbnailPath
+    End Function
+
+    ''' <summary>Where a downloaded page style preview of a theme is kept: the PNG GetThemeThumbnailPath looks for first.</summary>
+    Public Function GetThemeThumbnailLocalPath(ByVal themeName As String) As String
+        Return GetDesignThemesPath(themeName, DESIGN_THEMES_THUMNAILS & "\PageStyle.png")
+    End Function
+
+    ''' <summary>Where that preview is downloaded from: the same layout under the designer's web site.</summary>
+    Public Function GetThemeThumbnailRemotePath(ByVal themeName As String) As String
+        Return New Uri(DesignerSettings.Current.TraceURL).GetLeftPart(UriPartial.Authority) & "/" & Uri.EscapeDataString(DESIGN_THEMES) & "/" & Uri.EscapeDataString(themeName) & "/" & DESIGN_THEMES_THUMNAILS & "/PageStyle.png"
     End Function
 
     Public Const NoImageFile As String = "NoImageAvailable.gif"
@@ -1877,6 +1902,7 @@ Public Module SharedUtils
     Public Enum SharePointType
         SP2007
         SP2010
+        SP2013
     End Enum
     Public Function GetSPTypeString(ByVal spNum As SharePointType) As String
         Select Case spNum

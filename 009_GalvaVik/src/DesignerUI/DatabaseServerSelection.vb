@@ -711,9 +711,10 @@ Partial Friend Class DatabaseServerSelection
 
     ''' <summary>
     ''' Asks at most once per control: after a Yes, or when no question was needed, the result is
-    ''' cached. A No is not cached, so the question returns on the next validation.
+    ''' cached. A No is not cached, so the question returns on the next validation. The application
+    ''' wizard's type step asks it for a RESTful application.
     ''' </summary>
-    Private Function VerifyTrust() As Boolean
+    Friend Function VerifyTrust(Optional ByVal forRestful As Boolean = False) As Boolean
         If _fullTrustAccepted Then  ' already confirmed previously
             Return True
         End If
@@ -731,7 +732,7 @@ Partial Friend Class DatabaseServerSelection
             End If
         End If
         If validateNeeded Then
-            Dim msg As String = "Using SQL CE database requires Full trust setting in the Web.config." & ControlChars.NewLine & _
+            Dim msg As String = If(forRestful, "Using the RESTful API", "Using SQL CE database") & " requires Full trust setting in the Web.config." & ControlChars.NewLine & _
                 "Are you sure you want to proceed?"
             Dim mbr As DialogResult = MessageBox.Show(msg, "Full trust warning", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
             If mbr = Windows.Forms.DialogResult.No Then

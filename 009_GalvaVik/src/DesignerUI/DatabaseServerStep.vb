@@ -85,7 +85,7 @@ Friend Class DatabaseServerStep
             Me.pnlSampleDB.Visible = True
             Me.rbtnYour.Visible = True
 
-            If DesignerSettings.Current.DatabaseType = DesignerSettings.WhichDatabaseTypeValue.DatabaseTypeSample Then
+            If DesignerSettings.Current.DatabaseType = DesignerSettings.WhichDatabaseTypeValue.MSAccess Then
               Me.rbtnSample.Checked = True
               Me.pnlSampleDB.Enabled = True
               Me.rbtnYour.Checked = False

@@ -355,7 +355,7 @@ Partial Friend Class JoinsSelectionDialog
                 Dim buttonPK As New Button
                 Dim imagePath As String
                 buttonPK.Text = pk
-                imagePath = GalvaVik.Designer.SharedUtils.GetDesignerImages(GalvaVik.Designer.XmlGlobal.ThemeName, "Key.png")
+                imagePath = GalvaVik.Designer.SharedUtils.GetDesignerImages(GalvaVik.Designer.DesignerSettings.Current.Theme, "Key.png")
                 buttonPK.Image = Image.FromFile(imagePath)
                 buttonPK.ImageAlign = ContentAlignment.TopLeft
                 buttonPK.TextImageRelation = TextImageRelation.ImageBeforeText

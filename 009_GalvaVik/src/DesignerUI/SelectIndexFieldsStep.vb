@@ -32,6 +32,16 @@ Partial Public Class SelectIndexFieldsStep
     Private _RaiseSelectionStarted As SumsCountsWizard.RaiseSelectionStartedDelegate
 
 
+    ''' <summary>The chart's join path starts from the target table; the wizard hands on its selection events.</summary>
+    Friend Sub New(ByVal targetTable As Designer.SchemaManagement.XmlTableDefinition, _
+                   ByVal raiseSelectionCompleted As SumsCountsWizard.RaiseSelectionCompletedDelegate, _
+                   ByVal raiseSelectionStarted As SumsCountsWizard.RaiseSelectionStartedDelegate)
+        _FromTable = targetTable
+        _RaiseSelectionCompleted = raiseSelectionCompleted
+        _RaiseSelectionStarted = raiseSelectionStarted
+        InitializeComponent()
+    End Sub
+
     Private _LastTable1 As String
     Private _LastTable2 As String
     Private _CurrentChart As System.Windows.Forms.DataVisualization.Charting.Chart

@@ -349,6 +349,12 @@ Namespace Configuration
             MS_SQL_AZURE = 6
 
             MS_SQL_SERVER_CE = 7
+            PostgreSQL = 8
+            DB2 = 9
+            Sqlite = 10
+            Sqlite2 = 11
+            Generic_Provider_Connection = 12
+            ODBC_Provider_Connection = 13
         End Enum
 
         Private _TypeOfServer As ServerType

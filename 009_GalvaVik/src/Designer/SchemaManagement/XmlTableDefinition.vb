@@ -542,9 +542,9 @@ Namespace Designer.SchemaManagement
 
         ''' <summary>
         ''' Adds to a virtual (query) table a copy of a column of one of its source tables, marked
-        ''' with the alias and name of that table.
+        ''' with the alias and name of that table, and returns the copy.
         ''' </summary>
-        Friend Sub AddColumnAsVirtual(ByVal tableAlias As String, ByVal tableName As String, ByVal sourceColumn As ColumnDefinition)
+        Friend Function AddColumnAsVirtual(ByVal tableAlias As String, ByVal tableName As String, ByVal sourceColumn As ColumnDefinition) As ColumnDefinition
             Dim col As New ColumnDefinition(NextInternalName(), sourceColumn.DisplayName, sourceColumn.DefaultUiName, sourceColumn.Type, _
                 sourceColumn.DatabaseType, sourceColumn.LengthSet, sourceColumn.DefaultValue, sourceColumn.DBDefaultValue, _
                 sourceColumn.Constraint, sourceColumn.Index, sourceColumn.Unique, sourceColumn.ColumnFunction, sourceColumn.Format, _
@@ -558,7 +558,8 @@ Namespace Designer.SchemaManagement
                 sourceColumn.ValidateInsertingRecordFormula, sourceColumn.ValidateUpdatingRecordFormula, sourceColumn.ExcludeFromPage, _
                 sourceColumn.ApplyLabelText, sourceColumn.ApplyDefaultValue, sourceColumn.ApplyDFKA)
             AddColumn(col)
-        End Sub
+            Return col
+        End Function
 
         ''' <summary>Removes a column, and the foreign keys it is part of, by internal name.</summary>
         Friend Sub DeleteColumn(ByVal internalName As String)
