@@ -85,7 +85,8 @@ Namespace Designer
             StartBuild(closeBuildDialog, buildAll, generateDeploymentInstaller, runAfterBuild, startPageUrl, usePreCompilation, wait, buildCurrentPage)
         End Sub
 
-        Private Sub New()
+        ''' <summary>With no job: the Application Wizard's status window, which its build then reuses.</summary>
+        Friend Sub New()
             InitializeComponent()
             _errors = New ArrayList
             _warnings = New ArrayList

@@ -333,7 +333,7 @@ Friend Class AppWizard
             Step3.GetTableProcessList(), Nothing, Step3.GetPagesPerTableToBuild(), _
             Step1.ProcessThemeChange, _
             AddressOf FinalWork, AddressOf ShowErrorMsg, AddressOf UpdateAppInfoForEditMode, _
-            Nothing, True, AISettings.GetVSForSolutionFileSetting(), Step6.SharePointTypeName)
+            New BuildStatusDialog(), True, AISettings.GetVSForSolutionFileSetting(), Step6.SharePointTypeName)
         RaiseEvent FinishProcessingStarted()
         processor.Start()
     End Sub

@@ -26,6 +26,20 @@ Namespace DesignerUI
             Me.appwiz = appwiz
         End Sub
         ''' <summary>
+        ''' The tables to process are the ones to scan, remembered by hash key as the original scan
+        ''' set; CreatePages then runs on a thread of its own.
+        ''' </summary>
+        Friend Sub Start()
+            For Each tableToMan As Designer.SchemaManagement.TableToManage In tablesToProcessList
+                tablesToScanList.Add(tableToMan)
+                originalTablesToScanMap(DatabaseTuningStep.GetTableDefinitionHashkey(tableToMan)) = tableToMan
+            Next
+            Dim worker As New System.Threading.Thread(AddressOf CreatePages)
+            worker.Name = "TableSelectionThread"
+            worker.Start()
+        End Sub
+
+        ''' <summary>
         ''' Every path ends in EndCreatePages through Finally, so the main window always receives a
         ''' result. Any exception thrown inside the Try becomes an entry in errors.
         ''' </summary>
