@@ -610,7 +610,11 @@ Friend Class ApplicationType
 
     End Sub
 
+    ''' <summary>Keeps the Mobile choice in the wizard's application settings, where InitRadioButtons reads it back.</summary>
     Friend Sub SaveSettings()
+        Dim AppWiz As AppWizard = DirectCast(Wizard, AppWizard)
+        If Not IsBuilt OrElse AppWiz.AISettings Is Nothing Then Return
+        AppWiz.AISettings.SetOptionValue("GenerateMobApplication", MobApp.Checked.ToString())
     End Sub
 End Class
 End Namespace
