@@ -335,7 +335,10 @@ Friend Class AppWizard
             AddressOf FinalWork, AddressOf ShowErrorMsg, AddressOf UpdateAppInfoForEditMode, _
             New BuildStatusDialog(), True, AISettings.GetVSForSolutionFileSetting(), Step6.SharePointTypeName)
         RaiseEvent FinishProcessingStarted()
-        processor.Start()
+        ' The processing waits on work it hands to the main form's thread, so it runs on a thread of its own.
+        Dim worker As New Threading.Thread(AddressOf processor.Start)
+        worker.SetApartmentState(Threading.ApartmentState.STA)
+        worker.Start()
     End Sub
 
 #End Region

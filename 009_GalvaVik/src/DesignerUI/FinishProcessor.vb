@@ -251,8 +251,6 @@ Friend Class FinishProcessor
                     'Do nothing for now.
                 End Try
             End If
-            ' For a new app this runs while the AppInfoThread may still be working, because
-            ' ProcessAppCreation does not wait for it.
             ProcessAddTables()
         End If
 
@@ -272,8 +270,8 @@ Friend Class FinishProcessor
 
 #Region "Private Methods"
     ''' <summary>
-    ''' Returns True as soon as the creation thread starts, not when it finishes. Returns False when
-    ''' the user cancels or validation fails, and _finalWork has then already been called.
+    ''' Returns True once the creation thread has finished. Returns False when the user cancels or
+    ''' validation fails, and _finalWork has then already been called.
     ''' </summary>
     Private Function ProcessAppCreation() As Boolean
         Dim errorMessages As New ArrayList(10)
@@ -364,6 +362,8 @@ Friend Class FinishProcessor
             ' the Step6 text boxes directly.
             Dim appInfoThread As New AppInfoThread(_appWiz, _appWiz.Step6, False, _appName, _appNameSpace, _directoryName, _applicationType, _spType, _virtualDirectoryName, _newCodeLang, _theme, _formatting, _messages, _isRightToLeftLanguage, _newFramework, _compiler, _generateStoredProcedures, _generateEntityFramework, _multiLingual, _selectedLanguages, _buildDlg, _vsForSolutionFile)
             appInfoThread.Start()
+            ' The creation runs on the main form's thread; the theme and the tables wait for it.
+            appInfoThread.WorkThread.Join()
 
 
         Catch ex As Exception
