@@ -48,13 +48,23 @@ Namespace DesignerUI
 #Region "Property checks"
 
         ''' <summary>
-        ''' Checks the Android properties of the table the options dialog edits. Only properties
-        ''' that are present are checked; the first failure sets errMsg and returns False.
+        ''' Checks the Android properties (the AndroidAppProperties group) of the table the options
+        ''' dialog edits. Only properties that are present are checked; the first failure sets errMsg
+        ''' and returns False.
         ''' </summary>
         Public Overloads Shared Function CheckProperties(ByVal ptable As Designer.PropertyTable, ByRef errMsg As String) As Boolean
             For Each prop As Designer.PropertySpec In ptable.Properties
+                If prop.Name = "AndroidAppProperties" AndAlso TypeOf prop.Value Is Designer.PropertyTable Then
+                    Return CheckGroup(DirectCast(prop.Value, Designer.PropertyTable), errMsg)
+                End If
+            Next
+            Return True
+        End Function
+
+        Private Shared Function CheckGroup(ByVal ptable As Designer.PropertyTable, ByRef errMsg As String) As Boolean
+            For Each prop As Designer.PropertySpec In ptable.Properties
                 If TypeOf prop.Value Is Designer.PropertyTable Then
-                    If Not CheckProperties(DirectCast(prop.Value, Designer.PropertyTable), errMsg) Then Return False
+                    If Not CheckGroup(DirectCast(prop.Value, Designer.PropertyTable), errMsg) Then Return False
                 ElseIf IsRequired(prop.Name) AndAlso Not CheckValue(prop.Name, If(prop.Value Is Nothing, "", prop.Value.ToString()), errMsg) Then
                     Return False
                 End If
@@ -167,7 +177,13 @@ Namespace DesignerUI
         ''' <summary>Creates the signing key store with keytool, unless the project already has one.</summary>
         Public Overrides Sub GenerateKeys()
             If File.Exists(KeyStorePath) Then Return
-            Dim dname As String = String.Format("CN={0}, OU={1}, O={2}, L={3}, ST={4}, C={5}", CommonName, OrganizationUnit, OrganizationName, LocalityName, StateName, CountryCode)
+            ' The certificate names the settings give; the app name when they give none.
+            Dim names As New List(Of String)
+            For Each part As String In New String() {"CN=" & CommonName, "OU=" & OrganizationUnit, "O=" & OrganizationName, "L=" & LocalityName, "ST=" & StateName, "C=" & CountryCode}
+                If Not part.EndsWith("=") Then names.Add(part)
+            Next
+            If names.Count = 0 Then names.Add("CN=" & AppName)
+            Dim dname As String = String.Join(", ", names.ToArray())
             RunTool("keytool", String.Format("-genkeypair -keystore ""{0}"" -alias ""{1}"" -keyalg RSA -keysize 2048 -validity {2} -storepass ""{3}"" -keypass ""{3}"" -dname ""{4}""", _
                 KeyStorePath, KeyAlias, KeyValidity, Password, dname))
         End Sub
