@@ -64,6 +64,7 @@ Friend Class ApplicationType
 
     Public Overrides Sub OnShowStep(ByVal e As TSWizards.ShowStepEventArgs)
         MyBase.OnShowStep(e)
+        InitRadioButtons()
         ApplicationTypeList.Select()
         ApplicationTypeList.Focus()
         Me.ActiveControl = ApplicationTypeList
@@ -145,7 +146,7 @@ Friend Class ApplicationType
         If Not isInitialized OrElse AppWizEditMode Then
             Call BuildTree()
             Dim TreeNodeNameStart As String = ""
-            If System.IO.File.Exists(SharedUtils.GetApplicationDirectory() + "\" + "Menu Panels\" + "StartMobile.aspx") OrElse AppInfoSettings.Current.GetOptionBoolean("GenerateMobApplication", Nothing, False) Then   'Changed so that the Build Wizard does not need to be run first
+            If System.IO.File.Exists(SharedUtils.GetApplicationDirectory() + "\" + "Menu Panels\" + "StartMobile.aspx") OrElse AppWiz.AISettings.GetOptionBoolean("GenerateMobApplication", Nothing, False) Then   'Changed so that the Build Wizard does not need to be run first
                 TreeNodeNameStart = Mobile
                 Webapp.Checked = True
                 MobApp.Checked = True
@@ -163,7 +164,7 @@ Friend Class ApplicationType
                 End If
             End If
 
-            Select Case AppInfoSettings.Current.GetAppType()
+            Select Case AppWiz.AISettings.GetAppType()
                 Case SharedUtils.ApplicationProjectType.WebSite, SharedUtils.ApplicationProjectType.WebSite
                     'shared db app is really is an app type of web
                     If AppWizEditMode Then
@@ -371,7 +372,7 @@ Friend Class ApplicationType
                 ElseIf e.Node.Text = MSSharepnt2007 Then  'sp07
                     ' For SharePoint Online with SP2013, a version can be unchecked only while the
                     ' other version is checked. Otherwise it is refused.
-                    If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint AndAlso _
+                    If AppWiz.AISettings.GetAppType() = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint AndAlso _
                             AppWiz.AISettings.GetSPType() = SharedUtils.SharePointType.SP2013 AndAlso _
                             Not MSsharept10.Checked Then
                         e.Cancel = True
@@ -385,7 +386,7 @@ Friend Class ApplicationType
                 ElseIf e.Node.Text = MSSharepnt2010 Then
 
 
-                    If AppInfoSettings.Current.GetAppType() = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint AndAlso _
+                    If AppWiz.AISettings.GetAppType() = SharedUtils.ApplicationProjectType.WebApplicationForSharePoint AndAlso _
                             AppWiz.AISettings.GetSPType() = SharedUtils.SharePointType.SP2013 AndAlso _
                             Not MSsharept07.Checked Then
                         e.Cancel = True

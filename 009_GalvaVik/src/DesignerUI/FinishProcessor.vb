@@ -137,6 +137,8 @@ Friend Class FinishProcessor
     ''' </summary>
     Friend Sub Start()
         Dim frmMain As Main.MainForm = Main.MainForm.Instance
+        ' A new application's settings, which the wizard kept aside until now, become the current ones.
+        If _creatingNewApp Then AppInfoSettings.ReplaceWith(_appWiz.AISettings)
         Dim convert As Boolean = False
         Dim oldType As ApplicationProjectType = AppInfoSettings.Current.GetAppType()
         Dim newType As ApplicationProjectType = GetAppTypeNum(_applicationType)
