@@ -19,6 +19,7 @@ Public Class BaseLayout
     Private _parentDataLayout As DataLayout
     Private ReadOnly _location As LayoutLocationType
     Private ReadOnly _deviceSize As Cdf.Constants.DeviceSizeEnum
+    Private _isMaster As Boolean
 
     Public Sub New(ByVal dataLayout As DataLayout, ByVal deviceSize As Cdf.Constants.DeviceSizeEnum)
         Me.New(dataLayout, LayoutLocationType.None, deviceSize)
@@ -52,6 +53,48 @@ Public Class BaseLayout
     Public ReadOnly Property LayoutLocation() As LayoutLocationType
         Get
             Return _location
+        End Get
+    End Property
+
+    ''' <summary>True for a layout of a master page.</summary>
+    Public Property IsMaster() As Boolean
+        Get
+            Return _isMaster
+        End Get
+        Set(ByVal value As Boolean)
+            _isMaster = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The names of the toolbox tabs whose objects can be dropped into this layout, in the order
+    ''' the block editor shows them. A master page takes headers, footers, menus and other
+    ''' controls; a page outside any panel takes panels (reports and forms) and other controls; a
+    ''' panel takes its fields and other controls, a record or table panel also charts, and a
+    ''' record panel its page buttons while a table panel takes filters, column filters, buttons,
+    ''' row buttons and filter buttons. A workflow's data panel takes only fields, page buttons and
+    ''' other controls.
+    ''' </summary>
+    Public Overridable ReadOnly Property TabsList() As ArrayList
+        Get
+            Dim tabs As New ArrayList
+            If _isMaster Then
+                tabs.Add("Header, Footer && Menu")
+                tabs.Add("ASPX && Other Controls")
+                Return tabs
+            End If
+            Select Case _location
+                Case LayoutLocationType.None
+                    tabs.Add("Reports && Forms")
+                Case LayoutLocationType.SingleRecordPanel
+                    tabs.AddRange(New String() {"Fields, Labels, Sums && Counts", "PageButtons", "Reports && Forms", "Charts"})
+                Case LayoutLocationType.TablePanel
+                    tabs.AddRange(New String() {"Fields, Labels, Sums && Counts", "Filters", "AboveColumnFilters", "Buttons", "RowButtons", "FilterButtons", "Reports && Forms", "Charts"})
+                Case LayoutLocationType.WorkflowData
+                    tabs.AddRange(New String() {"Fields, Labels, Sums && Counts", "PageButtons"})
+            End Select
+            tabs.Add("ASPX && Other Controls")
+            Return tabs
         End Get
     End Property
 

@@ -197,7 +197,9 @@ Public Class DataLayout
 
     ''' <summary>The manager that tells the layout editor this layout's sections and defaults.</summary>
     Public Function LayoutManager(ByVal isMaster As Boolean, ByVal location As BaseLayout.LayoutLocationType, ByVal deviceSize As Cdf.Constants.DeviceSizeEnum) As BaseLayout
-        Return New BaseLayout(Me, location, deviceSize)
+        Dim manager As New BaseLayout(Me, location, deviceSize)
+        manager.IsMaster = isMaster
+        Return manager
     End Function
 End Class
 

@@ -294,7 +294,7 @@ Partial Class CodeTabs
     Friend WithEvents toolStrip As System.Windows.Forms.ToolStrip
     Friend WithEvents btnReset As System.Windows.Forms.ToolStripButton
     Friend WithEvents Panel1 As System.Windows.Forms.Panel
-    Private WithEvents codeEditor As ActiproSoftware.SyntaxEditor.SyntaxEditor
+    Friend WithEvents codeEditor As ActiproSoftware.SyntaxEditor.SyntaxEditor
     Friend WithEvents btnCode As System.Windows.Forms.ToolStripButton
     Friend WithEvents btnLaunchDocs As System.Windows.Forms.ToolStripButton
     Friend WithEvents btnExpandCollapse As System.Windows.Forms.ToolStripButton

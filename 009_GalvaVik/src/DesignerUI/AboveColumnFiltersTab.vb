@@ -22,7 +22,7 @@ Namespace DesignerUI
             Me.trFields.Name = "trFields"
             Me.Controls.Add(Me.trFields)
             Me.Text = "Column Filters"
-            Me.Name = "AboveColumnFiltersTab"
+            Me.Name = "AboveColumnFilters"
         End Sub
 
         Protected Overrides Sub InitializeTreeView()

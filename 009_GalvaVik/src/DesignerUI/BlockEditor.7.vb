@@ -757,6 +757,42 @@ Namespace DesignerUI
 
         End Class
 
+        ''' <summary>
+        ''' What a toolbox panel style (a toolboxstyle name of the wizard options, such as
+        ''' ShowTableRelated or EditRecordUnRelated) asks of its table and which control it drops.
+        ''' </summary>
+        Friend Class ToolBoxPanelStyles
+            ''' <summary>
+            ''' A style that shows or edits one record, or edits or adds rows, finds its records by the
+            ''' primary key, so a table without one only allows the styles that show a table of
+            ''' records. With no table definition no style is allowed.
+            ''' </summary>
+            Friend Shared Function IsStyleAllowedForTableDefinition(ByVal tableDef As SchemaManagement.XmlTableDefinition, ByVal styleName As String) As Boolean
+                If tableDef Is Nothing OrElse String.IsNullOrEmpty(styleName) Then Return False
+                If tableDef.HasPrimayKey() Then Return True
+                Return GetControlType(styleName) = LayoutDesignerControl.PageTemplateNames.ControlTypeNames.TableControl AndAlso _
+                    Not styleName.StartsWith("Edit", StringComparison.InvariantCultureIgnoreCase) AndAlso _
+                    Not styleName.StartsWith("Add", StringComparison.InvariantCultureIgnoreCase)
+            End Function
+
+            ''' <summary>
+            ''' The kind of control a style drops, which ends the dropped panel's name: TableControl
+            ''' for a style with "Table" or "ManyToMany" in its name (the related records of a
+            ''' many-to-many panel are listed in a table), RecordControl for one with "Record", else "".
+            ''' </summary>
+            Friend Shared Function GetControlType(ByVal styleName As String) As String
+                If styleName Is Nothing Then Return ""
+                If styleName.IndexOf("Table", StringComparison.InvariantCultureIgnoreCase) >= 0 OrElse _
+                    styleName.IndexOf("ManyToMany", StringComparison.InvariantCultureIgnoreCase) >= 0 Then
+                    Return LayoutDesignerControl.PageTemplateNames.ControlTypeNames.TableControl
+                End If
+                If styleName.IndexOf("Record", StringComparison.InvariantCultureIgnoreCase) >= 0 Then
+                    Return LayoutDesignerControl.PageTemplateNames.ControlTypeNames.RecordControl
+                End If
+                Return ""
+            End Function
+        End Class
+
 #Region "Property Grid helper classes"
         '// Helper classes to represent Join during property editing
         Partial Friend Class Join
@@ -815,6 +851,28 @@ Namespace DesignerUI
                     _ToTableAlias = value
                 End Set
             End Property
+            ''' <summary>
+            ''' The CDF form of this join at place position of its chain: the from side on the left
+            ''' and the to side, the table joined in, on the right, each with its alias. A join that
+            ''' misses either table has no CDF form and gives Nothing.
+            ''' </summary>
+            Friend Function GetJoinCdf(ByVal position As Integer) As Cdf.Generated.JoinType
+                If _FromTable Is Nothing OrElse _ToTable Is Nothing Then Return Nothing
+                Dim leftContent As New Cdf.Generated.JoinContentType
+                leftContent.Table = _FromTable.TableName
+                leftContent.TableAlias = _FromTableAlias
+                leftContent.Field = _FromField
+                Dim rightContent As New Cdf.Generated.JoinContentType
+                rightContent.Table = _ToTable.TableName
+                rightContent.TableAlias = _ToTableAlias
+                rightContent.Field = _ToField
+                Dim joinCdf As New Cdf.Generated.JoinType
+                joinCdf.Position = position.ToString()
+                joinCdf.TableToJoin = _ToTable.TableName
+                joinCdf.LeftJoinContent = leftContent
+                joinCdf.RightJoinContent = rightContent
+                Return joinCdf
+            End Function
             Friend Function GetJoinImage() As GalvaVik.DesignerUI.Controls.Image
             End Function
             Friend Function GetFromTableTextBox() As System.Windows.Forms.TextBox

@@ -60,6 +60,8 @@ Namespace DesignerUI.PageBuilder
         Private _skipAppendingHTML As Boolean
         Private _doNotInsertMarkers As Boolean
         Private _editorShouldNotTakeFocus As Boolean
+        ' Set by the page builder panel whenever the text of its HTML snippet editor changes.
+        Friend UnsavedSnippetChanges As Boolean
 
         Private _renderInProgress As Boolean
         Private _renderDone As Boolean
@@ -218,7 +220,7 @@ Namespace DesignerUI.PageBuilder
         ''' <summary>
         ''' Gives the focus back to the layout in the browser, unless the editor is told not to take it.
         ''' </summary>
-        Private Sub RestoreFocus()
+        Friend Sub RestoreFocus()
             If _editorShouldNotTakeFocus OrElse IsNothing(_browser) Then Return
             _browser.Focus()
         End Sub
