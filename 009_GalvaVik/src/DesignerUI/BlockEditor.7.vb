@@ -770,7 +770,7 @@ Namespace DesignerUI
             Friend Shared Function IsStyleAllowedForTableDefinition(ByVal tableDef As SchemaManagement.XmlTableDefinition, ByVal styleName As String) As Boolean
                 If tableDef Is Nothing OrElse String.IsNullOrEmpty(styleName) Then Return False
                 If tableDef.HasPrimayKey() Then Return True
-                Return GetControlType(styleName) = LayoutDesignerControl.PageTemplateNames.ControlTypeNames.TableControl AndAlso _
+                Return GetControlType(styleName) = "TableControl" AndAlso _
                     Not styleName.StartsWith("Edit", StringComparison.InvariantCultureIgnoreCase) AndAlso _
                     Not styleName.StartsWith("Add", StringComparison.InvariantCultureIgnoreCase)
             End Function
@@ -784,10 +784,10 @@ Namespace DesignerUI
                 If styleName Is Nothing Then Return ""
                 If styleName.IndexOf("Table", StringComparison.InvariantCultureIgnoreCase) >= 0 OrElse _
                     styleName.IndexOf("ManyToMany", StringComparison.InvariantCultureIgnoreCase) >= 0 Then
-                    Return LayoutDesignerControl.PageTemplateNames.ControlTypeNames.TableControl
+                    Return "TableControl"
                 End If
                 If styleName.IndexOf("Record", StringComparison.InvariantCultureIgnoreCase) >= 0 Then
-                    Return LayoutDesignerControl.PageTemplateNames.ControlTypeNames.RecordControl
+                    Return "RecordControl"
                 End If
                 Return ""
             End Function

@@ -1304,29 +1304,7 @@ Partial Public Class FormulaTabInPagesTab
         Dim ctrls As ComponentAttributeGroup() = compDef.GetInsideControls(pnlname, insideItemTemplate)
         Dim arll As New List(Of System.Windows.Forms.ToolStripMenuItem)
         For Each ctrl As ComponentAttributeGroup In ctrls
-            Dim ctrlpath As String
-            Dim ctrlValue As String = ctrl.Type
-            Select Case ctrlValue
-                Case "FieldValue", "FieldFilter"
-                    ctrlValue = ctrl.GetAttribute("FieldDisplayStyle", "")
-                Case "Aspx"
-                    ctrlValue = ctrl.GetAttribute("ControlClass", "").Replace("System.Web.UI.WebControls.", "")
-            End Select
-            If insideItemTemplate Then
-                ctrlpath = ctrl.InsideControl & "Row." & ctrl.Name & "."
-            Else
-                ctrlpath = ctrl.InsideControl & "." & ctrl.Name & "."
-            End If
-            Select Case ctrlValue
-                Case "Literal", "Label", "TextBox"
-                    ctrlpath = ctrlpath & "Text"
-                Case "CheckBox"
-                    ctrlpath = ctrlpath & "Checked"
-                Case "DropDownList", "ListBox", "RadioButtonList"
-                    ctrlpath = ctrlpath & "SelectedValue"
-                Case "QuickSelector"
-                    ctrlpath = ctrlpath & "SelectedValue"
-            End Select
+            Dim ctrlpath As String = GetControlValuePath(ctrl, insideItemTemplate)
             If Not ctrlpath.EndsWith(".") Then
                 Dim menu As New System.Windows.Forms.ToolStripMenuItem(ctrl.Name, Nothing, AddressOf MI_Click)
                 menu.Tag = ctrlpath
@@ -1334,6 +1312,53 @@ Partial Public Class FormulaTabInPagesTab
             End If
         Next
         Return arll
+    End Function
+
+    ''' <summary>
+    ''' The controls of comp's panel (those beside it in the item template when insideItemTemplate)
+    ''' that have a value a formula can read, keyed by name. With getFormula each holds the value
+    ''' path of GetPanelUIControlMenuItem, such as "Table1Row.Name.Text"; without, "".
+    ''' </summary>
+    Friend Shared Function GetDependsOnText(ByVal compDef As ComponentDefinition, ByVal comp As ComponentAttributeGroup, ByVal insideItemTemplate As Boolean, ByVal getFormula As Boolean) As Dictionary(Of String, String)
+        Dim ret As New Dictionary(Of String, String)
+        For Each ctrl As ComponentAttributeGroup In compDef.GetInsideControls(comp.InsideControl, insideItemTemplate)
+            Dim ctrlpath As String = GetControlValuePath(ctrl, insideItemTemplate)
+            If Not ctrlpath.EndsWith(".") AndAlso Not ret.ContainsKey(ctrl.Name) Then
+                ret.Add(ctrl.Name, If(getFormula, ctrlpath, ""))
+            End If
+        Next
+        Return ret
+    End Function
+
+    ''' <summary>
+    ''' The path a formula reads a control's value by; a control type with no such value gives the
+    ''' path ending in ".".
+    ''' </summary>
+    Private Shared Function GetControlValuePath(ByVal ctrl As ComponentAttributeGroup, ByVal insideItemTemplate As Boolean) As String
+        Dim ctrlpath As String
+        Dim ctrlValue As String = ctrl.Type
+        Select Case ctrlValue
+            Case "FieldValue", "FieldFilter"
+                ctrlValue = ctrl.GetAttribute("FieldDisplayStyle", "")
+            Case "Aspx"
+                ctrlValue = ctrl.GetAttribute("ControlClass", "").Replace("System.Web.UI.WebControls.", "")
+        End Select
+        If insideItemTemplate Then
+            ctrlpath = ctrl.InsideControl & "Row." & ctrl.Name & "."
+        Else
+            ctrlpath = ctrl.InsideControl & "." & ctrl.Name & "."
+        End If
+        Select Case ctrlValue
+            Case "Literal", "Label", "TextBox"
+                ctrlpath = ctrlpath & "Text"
+            Case "CheckBox"
+                ctrlpath = ctrlpath & "Checked"
+            Case "DropDownList", "ListBox", "RadioButtonList"
+                ctrlpath = ctrlpath & "SelectedValue"
+            Case "QuickSelector"
+                ctrlpath = ctrlpath & "SelectedValue"
+        End Select
+        Return ctrlpath
     End Function
 
     ''' <summary>

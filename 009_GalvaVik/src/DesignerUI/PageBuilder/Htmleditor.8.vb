@@ -25,6 +25,24 @@ Namespace DesignerUI.PageBuilder
                 Return ParentItem.FindNearestTable()
             End Function
 
+            ''' <summary>
+            ''' True when the item stands inside a box of its cell: a DIV opened before it among its
+            ''' siblings and not yet closed. Only tables, rows and cells nest, so a DIV's start and
+            ''' end tags are siblings of what they hold.
+            ''' </summary>
+            Friend Function IsInsideLayoutBox() As Boolean
+                Dim parent As NestedHTMLItem = TryCast(ParentItem, NestedHTMLItem)
+                If IsNothing(parent) Then Return False
+                Dim openBoxes As Integer = 0
+                For Each sibling As BaseItem In parent.ItemList
+                    If sibling Is Me Then Return openBoxes > 0
+                    If sibling.TagName = "DIV" Then
+                        openBoxes += If(sibling.IsStartTag, 1, -1)
+                    End If
+                Next
+                Return False
+            End Function
+
             Friend Overridable Function FindNearestRow() As NestedHTMLItem
                 If IsNothing(ParentItem) Then
                     Return Nothing
