@@ -68,12 +68,12 @@ Public Class BaseLayout
 
     ''' <summary>
     ''' The names of the toolbox tabs whose objects can be dropped into this layout, in the order
-    ''' the block editor shows them. A master page takes headers, footers, menus and other
-    ''' controls; a page outside any panel takes panels (reports and forms) and other controls; a
-    ''' panel takes its fields and other controls, a record or table panel also charts, and a
-    ''' record panel its page buttons while a table panel takes filters, column filters, buttons,
-    ''' row buttons and filter buttons. A workflow's data panel takes only fields, page buttons and
-    ''' other controls.
+    ''' the block editor shows them, no two with the same text. A master page takes headers,
+    ''' footers, menus and other controls. A panel's search and filter section takes filters and
+    ''' filter buttons, its button section buttons, its page buttons section page buttons. A page
+    ''' outside any panel takes panels (reports and forms); a record or table panel takes its
+    ''' fields, panels and charts, a table panel also column filters and row buttons; a workflow's
+    ''' data panel fields and page buttons. Every layout but a master's ends with other controls.
     ''' </summary>
     Public Overridable ReadOnly Property TabsList() As ArrayList
         Get
@@ -83,15 +83,26 @@ Public Class BaseLayout
                 tabs.Add("ASPX && Other Controls")
                 Return tabs
             End If
-            Select Case _location
-                Case LayoutLocationType.None
-                    tabs.Add("Reports && Forms")
-                Case LayoutLocationType.SingleRecordPanel
-                    tabs.AddRange(New String() {"Fields, Labels, Sums && Counts", "PageButtons", "Reports && Forms", "Charts"})
-                Case LayoutLocationType.TablePanel
-                    tabs.AddRange(New String() {"Fields, Labels, Sums && Counts", "Filters", "AboveColumnFilters", "Buttons", "RowButtons", "FilterButtons", "Reports && Forms", "Charts"})
-                Case LayoutLocationType.WorkflowData
-                    tabs.AddRange(New String() {"Fields, Labels, Sums && Counts", "PageButtons"})
+            Dim type As LayoutType = LayoutType.Unspecified
+            If Not _dataLayout Is Nothing Then type = _dataLayout.Type
+            Select Case type
+                Case LayoutType.SearchAndFilterSection
+                    tabs.AddRange(New String() {"Filters", "FilterButtons"})
+                Case LayoutType.ButtonSection
+                    tabs.Add("Buttons")
+                Case LayoutType.PageButtonsLayout
+                    tabs.Add("PageButtons")
+                Case Else
+                    Select Case _location
+                        Case LayoutLocationType.None
+                            tabs.Add("Reports && Forms")
+                        Case LayoutLocationType.SingleRecordPanel
+                            tabs.AddRange(New String() {"Fields, Labels, Sums && Counts", "Reports && Forms", "Charts"})
+                        Case LayoutLocationType.TablePanel
+                            tabs.AddRange(New String() {"Fields, Labels, Sums && Counts", "AboveColumnFilters", "RowButtons", "Reports && Forms", "Charts"})
+                        Case LayoutLocationType.WorkflowData
+                            tabs.AddRange(New String() {"Fields, Labels, Sums && Counts", "PageButtons"})
+                    End Select
             End Select
             tabs.Add("ASPX && Other Controls")
             Return tabs
