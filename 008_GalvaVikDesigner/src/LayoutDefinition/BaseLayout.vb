@@ -19,6 +19,7 @@ Public Class BaseLayout
     Private _parentDataLayout As DataLayout
     Private ReadOnly _location As LayoutLocationType
     Private ReadOnly _deviceSize As Cdf.Constants.DeviceSizeEnum
+    Private _isMaster As Boolean
 
     Public Sub New(ByVal dataLayout As DataLayout, ByVal deviceSize As Cdf.Constants.DeviceSizeEnum)
         Me.New(dataLayout, LayoutLocationType.None, deviceSize)
@@ -52,6 +53,59 @@ Public Class BaseLayout
     Public ReadOnly Property LayoutLocation() As LayoutLocationType
         Get
             Return _location
+        End Get
+    End Property
+
+    ''' <summary>True for a layout of a master page.</summary>
+    Public Property IsMaster() As Boolean
+        Get
+            Return _isMaster
+        End Get
+        Set(ByVal value As Boolean)
+            _isMaster = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The names of the toolbox tabs whose objects can be dropped into this layout, in the order
+    ''' the block editor shows them, no two with the same text. A master page takes headers,
+    ''' footers, menus and other controls. A panel's search and filter section takes filters and
+    ''' filter buttons, its button section buttons, its page buttons section page buttons. A page
+    ''' outside any panel takes panels (reports and forms); a record or table panel takes its
+    ''' fields, panels and charts, a table panel also column filters and row buttons; a workflow's
+    ''' data panel fields and page buttons. Every layout but a master's ends with other controls.
+    ''' </summary>
+    Public Overridable ReadOnly Property TabsList() As ArrayList
+        Get
+            Dim tabs As New ArrayList
+            If _isMaster Then
+                tabs.Add("Header, Footer && Menu")
+                tabs.Add("ASPX && Other Controls")
+                Return tabs
+            End If
+            Dim type As LayoutType = LayoutType.Unspecified
+            If Not _dataLayout Is Nothing Then type = _dataLayout.Type
+            Select Case type
+                Case LayoutType.SearchAndFilterSection
+                    tabs.AddRange(New String() {"Filters", "FilterButtons"})
+                Case LayoutType.ButtonSection
+                    tabs.Add("Buttons")
+                Case LayoutType.PageButtonsLayout
+                    tabs.Add("PageButtons")
+                Case Else
+                    Select Case _location
+                        Case LayoutLocationType.None
+                            tabs.Add("Reports && Forms")
+                        Case LayoutLocationType.SingleRecordPanel
+                            tabs.AddRange(New String() {"Fields, Labels, Sums && Counts", "Reports && Forms", "Charts"})
+                        Case LayoutLocationType.TablePanel
+                            tabs.AddRange(New String() {"Fields, Labels, Sums && Counts", "AboveColumnFilters", "RowButtons", "Reports && Forms", "Charts"})
+                        Case LayoutLocationType.WorkflowData
+                            tabs.AddRange(New String() {"Fields, Labels, Sums && Counts", "PageButtons"})
+                    End Select
+            End Select
+            tabs.Add("ASPX && Other Controls")
+            Return tabs
         End Get
     End Property
 

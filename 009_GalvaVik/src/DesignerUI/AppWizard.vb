@@ -333,9 +333,12 @@ Friend Class AppWizard
             Step3.GetTableProcessList(), Nothing, Step3.GetPagesPerTableToBuild(), _
             Step1.ProcessThemeChange, _
             AddressOf FinalWork, AddressOf ShowErrorMsg, AddressOf UpdateAppInfoForEditMode, _
-            Nothing, True, AISettings.GetVSForSolutionFileSetting(), Step6.SharePointTypeName)
+            New BuildStatusDialog(), True, AISettings.GetVSForSolutionFileSetting(), Step6.SharePointTypeName)
         RaiseEvent FinishProcessingStarted()
-        processor.Start()
+        ' The processing waits on work it hands to the main form's thread, so it runs on a thread of its own.
+        Dim worker As New Threading.Thread(AddressOf processor.Start)
+        worker.SetApartmentState(Threading.ApartmentState.STA)
+        worker.Start()
     End Sub
 
 #End Region

@@ -137,6 +137,8 @@ Friend Class FinishProcessor
     ''' </summary>
     Friend Sub Start()
         Dim frmMain As Main.MainForm = Main.MainForm.Instance
+        ' A new application's settings, which the wizard kept aside until now, become the current ones.
+        If _creatingNewApp Then AppInfoSettings.ReplaceWith(_appWiz.AISettings)
         Dim convert As Boolean = False
         Dim oldType As ApplicationProjectType = AppInfoSettings.Current.GetAppType()
         Dim newType As ApplicationProjectType = GetAppTypeNum(_applicationType)
@@ -251,8 +253,6 @@ Friend Class FinishProcessor
                     'Do nothing for now.
                 End Try
             End If
-            ' For a new app this runs while the AppInfoThread may still be working, because
-            ' ProcessAppCreation does not wait for it.
             ProcessAddTables()
         End If
 
@@ -272,8 +272,8 @@ Friend Class FinishProcessor
 
 #Region "Private Methods"
     ''' <summary>
-    ''' Returns True as soon as the creation thread starts, not when it finishes. Returns False when
-    ''' the user cancels or validation fails, and _finalWork has then already been called.
+    ''' Returns True once the creation thread has finished. Returns False when the user cancels or
+    ''' validation fails, and _finalWork has then already been called.
     ''' </summary>
     Private Function ProcessAppCreation() As Boolean
         Dim errorMessages As New ArrayList(10)
@@ -364,6 +364,8 @@ Friend Class FinishProcessor
             ' the Step6 text boxes directly.
             Dim appInfoThread As New AppInfoThread(_appWiz, _appWiz.Step6, False, _appName, _appNameSpace, _directoryName, _applicationType, _spType, _virtualDirectoryName, _newCodeLang, _theme, _formatting, _messages, _isRightToLeftLanguage, _newFramework, _compiler, _generateStoredProcedures, _generateEntityFramework, _multiLingual, _selectedLanguages, _buildDlg, _vsForSolutionFile)
             appInfoThread.Start()
+            ' The creation runs on the main form's thread; the theme and the tables wait for it.
+            appInfoThread.WorkThread.Join()
 
 
         Catch ex As Exception
