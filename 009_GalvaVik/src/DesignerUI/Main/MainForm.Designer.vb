@@ -18,6 +18,10 @@ Partial Friend Class MainForm
     Friend Sub New(ByVal args() As String)
         MyBase.New()
 
+        _instance = Me
+        _currentStateManager = New StateManager
+        _MainEntityChangeHandler = New EntityChangeEventHandler
+
         Try
             objPagePropertiesTabControl = New PagePropertiesPage(Me)
             objPagePropertiesSourcePage = Nothing
@@ -25,9 +29,6 @@ Partial Friend Class MainForm
             Throw New System.Exception("Unable to instantiate PagePropertiesPage.", objException1)
         End Try
 
-        _instance = Me
-        _currentStateManager = New StateManager
-        _MainEntityChangeHandler = New EntityChangeEventHandler
         _MainBuildProgressEventHandler = New BuildProgressEventHandler
         _richTextMutex = New Mutex
         _lockDesignerUI = AddressOf HandleLockDesignerUI

@@ -1,0 +1,38 @@
+' The designer's install folder as its build lays it out (009_GalvaVik/src/bin/<Configuration>: Main\bin and the folders
+' beside it), copied once per run to a temporary folder with this test assembly beside GalvaVik.exe. Each test domain's base
+' is that Main\bin, where SharedUtils.GetCodePath finds the install root as it does for the program.
+Friend Module DesignerInstall
+
+    Private _root As String
+
+    Private Sub CopyTree(source As String, target As String)
+        Directory.CreateDirectory(target)
+        For Each f As String In Directory.GetFiles(source)
+            File.Copy(f, Path.Combine(target, Path.GetFileName(f)))
+        Next
+        For Each d As String In Directory.GetDirectories(source)
+            CopyTree(d, Path.Combine(target, Path.GetFileName(d)))
+        Next
+    End Sub
+
+    Friend Function Root() As String
+        If _root Is Nothing Then
+            Dim here As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar)
+            Dim config As String = Path.GetFileName(Path.GetDirectoryName(here))
+            Dim source As String = Path.GetFullPath(Path.Combine(here, "..", "..", "..", "..", "..", "009_GalvaVik", "src", "bin", config))
+            Dim target As String = Path.Combine(Path.GetTempPath(), "galvavik-designer-" & Guid.NewGuid().ToString("N"))
+            CopyTree(source, target)
+            File.Copy(GetType(DesignerInstall).Assembly.Location, Path.Combine(target, "Main", "bin", "GalvaVik.Tests.dll"))
+            _root = target
+        End If
+        Return _root
+    End Function
+
+    ' An instance of T made in a new AppDomain based on the install's Main\bin; unload the domain when done.
+    Friend Function Create(Of T As MarshalByRefObject)(ByRef domain As AppDomain) As T
+        Dim bin As String = Path.Combine(Root(), "Main", "bin")
+        domain = AppDomain.CreateDomain(GetType(T).Name, Nothing, New AppDomainSetup With {.ApplicationBase = bin})
+        Return CType(domain.CreateInstanceFromAndUnwrap(Path.Combine(bin, "GalvaVik.Tests.dll"), GetType(T).FullName), T)
+    End Function
+
+End Module
