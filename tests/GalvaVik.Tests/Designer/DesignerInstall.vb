@@ -24,9 +24,20 @@ Friend Module DesignerInstall
             CopyTree(source, target)
             File.Copy(GetType(DesignerInstall).Assembly.Location, Path.Combine(target, "Main", "bin", "GalvaVik.Tests.dll"))
             _root = target
+            FrameworkInstallRoot(Path.Combine(target, "Microsoft.NET", "Framework"))
         End If
         Return _root
     End Function
+
+    ' Windows records the .NET Framework's install root in the registry, with a folder per version under it.
+    Private Sub FrameworkInstallRoot(folder As String)
+        For Each version As String In {"v2.0.50727", "v3.5", "v4.0.30319"}
+            Directory.CreateDirectory(Path.Combine(folder, version))
+        Next
+        Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\Microsoft\.NetFramework")
+            key.SetValue("InstallRoot", folder & Path.DirectorySeparatorChar)
+        End Using
+    End Sub
 
     ' An instance of T made in a new AppDomain based on the install's Main\bin; unload the domain when done.
     Friend Function Create(Of T As MarshalByRefObject)(ByRef domain As AppDomain) As T

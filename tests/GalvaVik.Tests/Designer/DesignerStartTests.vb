@@ -22,10 +22,6 @@ Public Class DesignerStartTests
 
         ' Creates MainForm(args) as the program does and shows it; returns what the window holds.
         Public Function Open(screenshot As String) As String()
-            ' Windows records the .NET Framework's install root in the registry; here it is Mono's.
-            Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\Microsoft\.NetFramework")
-                If key.GetValue("InstallRoot") Is Nothing Then key.SetValue("InstallRoot", Path.GetDirectoryName(GetType(Object).Assembly.Location.TrimEnd("\"c, "/"c)) & "\")
-            End Using
             ' The constructor reads the framework from the current application settings: before an application is open
             ' they are the defaults.
             GalvaVik.Designer.AppInfoSettings.ReplaceWith(GalvaVik.Designer.AppInfoSettings.CreateApplicationSettings(New GalvaVik.Designer.AppwizardOptions()))
