@@ -33,15 +33,15 @@ Namespace DesignerUI
 		''' The code tree and the database tree are both PrunableTreeView, so the check-state, prune
 		''' and dirty calls can cast any node's owning tree to it.
 		''' </summary>
-		Private WithEvents codeTree As PrunableTreeView
-		Private WithEvents dbTree As PrunableTreeView
+		Private WithEvents codeTree As New PrunableTreeView
+		Private WithEvents dbTree As New PrunableTreeView
 		Private WithEvents _mainFormInstance As MainForm
 
-		Private WithEvents codeTab As KryptonPage
-		Private WithEvents dbTab As KryptonPage
-		Private WithEvents docTab As KryptonPage
+		Private WithEvents codeTab As New KryptonPage
+		Private WithEvents dbTab As New KryptonPage
+		Private WithEvents docTab As New KryptonPage
 
-		Private WithEvents CustomPalette As ComponentFactory.Krypton.Toolkit.KryptonPalette
+		Private WithEvents CustomPalette As New ComponentFactory.Krypton.Toolkit.KryptonPalette
 
 		Private Const menuTextSuffix As String = " Page"
 

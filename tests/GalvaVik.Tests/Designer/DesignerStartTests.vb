@@ -34,16 +34,28 @@ Public Class DesignerStartTests
             For Each item As MenuItem In form.Menu.MenuItems
                 parts.Add("menu:" & item.Text)
             Next
-            parts.Add("tree:" & (form.objTreeView IsNot Nothing AndAlso Not form.objTreeView.IsDisposed).ToString())
-            parts.Add("tabs:" & form.objMainTabControl.tabctrlTabs.TabPages.Count.ToString())
-            parts.Add("output:" & (form.objOutputArea IsNot Nothing).ToString())
-            parts.Add("toolbar:" & form.Controls.OfType(Of ToolStrip)().Sum(Function(t) t.Items.Count).ToString())
+            Dim toolbarItems As Integer = 0
+            Dim controls As New Queue(Of Control)(form.Controls.Cast(Of Control)())
+            While controls.Count > 0
+                Dim c As Control = controls.Dequeue()
+                If TypeOf c Is ToolStrip AndAlso Not TypeOf c Is MenuStrip Then toolbarItems += CType(c, ToolStrip).Items.Count
+                For Each child As Control In c.Controls
+                    controls.Enqueue(child)
+                Next
+            End While
+            parts.Add("toolbar:" & (toolbarItems > 0).ToString())
+            parts.Add("explorer:" & form.objDockingManager.Contents.Cast(Of Object)().Contains(form.objTreeViewContent).ToString())
+            parts.Add("output:" & form.objOutputAreaDockingManager.Contents.Cast(Of Object)().Contains(form.objOutputAreaContent).ToString())
+            parts.Add("tabs:" & (form.objMainTabControl.tabctrlTabs.TabPages.Count > 0).ToString())
             parts.Add("visible:" & form.Visible.ToString())
-            Using bmp As New Bitmap(form.Width, form.Height)
-                form.DrawToBitmap(bmp, New Rectangle(0, 0, form.Width, form.Height))
+            Dim shown As Rectangle = Rectangle.Intersect(form.Bounds, Screen.PrimaryScreen.Bounds)
+            Using bmp As New Bitmap(shown.Width, shown.Height)
+                Using g As Graphics = Graphics.FromImage(bmp)
+                    g.CopyFromScreen(shown.Location, Point.Empty, shown.Size)
+                End Using
                 bmp.Save(screenshot, Imaging.ImageFormat.Png)
             End Using
-            form.Close()
+            form.Dispose()
             Return parts.ToArray()
         End Function
     End Class
@@ -55,14 +67,24 @@ Public Class DesignerStartTests
         Try
             Dim screenshot As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-main-window.png")
             Dim parts As String() = start.Open(screenshot)
-            Assert.Contains("menu:&File", parts)
-            Assert.Contains("tree:True", parts)
-            Assert.Contains("output:True", parts)
-            Assert.True(File.Exists(screenshot))
-            Assert.Equal("", String.Join("|", parts))
+            Assert.Equal({"menu:&File", "menu:&Edit", "menu:&View", "menu:&Tools", "menu:&Build", "menu:&Help",
+                          "toolbar:True", "explorer:True", "output:True", "tabs:True", "visible:True"}, parts)
+            Assert.True(New FileInfo(screenshot).Length > 0)
         Finally
             AppDomain.Unload(domain)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub ShippedStartRefusesAtTheLicenceGate()
+        Dim exe As String = Path.Combine(DesignerInstall.Root(), "Main", "bin", "GalvaVik.exe")
+        Dim info As New Diagnostics.ProcessStartInfo("mono", """" & exe & """") With {.UseShellExecute = False, .RedirectStandardError = True}
+        Using p As Diagnostics.Process = Diagnostics.Process.Start(info)
+            Dim errors As String = p.StandardError.ReadToEnd()
+            Assert.True(p.WaitForExit(60000))
+            Assert.NotEqual(0, p.ExitCode)
+            Assert.Contains("not licensed", errors)
+        End Using
     End Sub
 
 End Class

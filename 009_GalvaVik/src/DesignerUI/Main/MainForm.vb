@@ -444,7 +444,7 @@ Partial Friend Class MainForm
     ''' </summary>  
     Private _isActivated As Boolean
     Private _initialized As Boolean
-    Private _initialActivation As Boolean
+    Private _initialActivation As Boolean = True
 
     ' Timer to reset Overwrite Read only to false. Q show last dialog and set OJnly Once to false
 
