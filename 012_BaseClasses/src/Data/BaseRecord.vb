@@ -452,7 +452,7 @@ Namespace Data
         Public Function GetCacheHashKey() As RecordCacheHashKey Implements ICacheableRecord.GetCacheHashKey
             Dim recordId As KeyValue = Nothing
             If _IsExistsInDatabase Then
-                recordId = Me.PrimaryKeyValue
+                recordId = If(TypeOf Me Is IPrimaryKeyRecord, DirectCast(Me, IPrimaryKeyRecord).GetID(), Me.PrimaryKeyValue)
             End If
             Dim hashKey As RecordCacheHashKey = CreateHashKey(Of KeyValue)(Me.TableAccess, recordId, _IsWritable)
             hashKey.VirtualId = _TemporaryId

@@ -276,13 +276,9 @@ Public Class BaseClassesDatabaseTests
     End Sub
 
     ''' <summary>
-    ''' Sign-in against the users table (B15, B16) in a request with a session: a wrong password
-    ''' fails and signs out, the right one signs in with the user's roles, a role check passes for
-    ''' a role the user has and fails for another, sign-out leaves nobody signed in; each step is
-    ''' reported to the handler.
+    ''' Makes the users table (ann with the Admin role, bob with Sales) and its roles table.
     ''' </summary>
-    <Fact>
-    Public Sub SignInRolesAndSignOut()
+    Private Shared Sub CreateUsers()
         Using cn As New MySqlConnection(ConnectionString)
             cn.Open()
             For Each sql As String In {
@@ -296,6 +292,17 @@ Public Class BaseClassesDatabaseTests
                 End Using
             Next
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' Sign-in against the users table (B15, B16) in a request with a session: a wrong password
+    ''' fails and signs out, the right one signs in with the user's roles, a role check passes for
+    ''' a role the user has and fails for another, sign-out leaves nobody signed in; each step is
+    ''' reported to the handler.
+    ''' </summary>
+    <Fact>
+    Public Sub SignInRolesAndSignOut()
+        CreateUsers()
         StartRequest("http://localhost/default.aspx")
         Dim settings As ApplicationSettings = ApplicationSettings.Current
         Dim identityTable As Reflection.FieldInfo = GetType(ApplicationSettings).GetField("_UserIdentityTable", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
