@@ -1,5 +1,5 @@
 ' The designer's install folder as its build lays it out (009_GalvaVik/src/bin/<Configuration>: Main\bin and the folders
-' beside it), copied once per run to a temporary folder with this test assembly beside GalvaVik.exe. Each test domain's base
+' beside it), copied once per run to the temporary folder galvavik-designer (replacing the previous run's) with this test assembly beside GalvaVik.exe. Each test domain's base
 ' is that Main\bin, where SharedUtils.GetCodePath finds the install root as it does for the program.
 Friend Module DesignerInstall
 
@@ -16,18 +16,23 @@ Friend Module DesignerInstall
     End Sub
 
     Friend Function Root() As String
-        If _root Is Nothing Then
-            Dim here As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar)
-            Dim config As String = Path.GetFileName(Path.GetDirectoryName(here))
-            Dim source As String = Path.GetFullPath(Path.Combine(here, "..", "..", "..", "..", "..", "009_GalvaVik", "src", "bin", config))
-            Dim target As String = Path.Combine(Path.GetTempPath(), "galvavik-designer-" & Guid.NewGuid().ToString("N"))
-            CopyTree(source, target)
-            File.Copy(GetType(DesignerInstall).Assembly.Location, Path.Combine(target, "Main", "bin", "GalvaVik.Tests.dll"))
-            _root = target
-            FrameworkInstallRoot(Path.Combine(target, "Microsoft.NET", "Framework"))
-        End If
+        SyncLock GetType(DesignerInstall)
+            If _root Is Nothing Then RootCopy()
+        End SyncLock
         Return _root
     End Function
+
+    Private Sub RootCopy()
+        Dim here As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar)
+        Dim config As String = Path.GetFileName(Path.GetDirectoryName(here))
+        Dim source As String = Path.GetFullPath(Path.Combine(here, "..", "..", "..", "..", "..", "009_GalvaVik", "src", "bin", config))
+        Dim target As String = Path.Combine(Path.GetTempPath(), "galvavik-designer")
+        If Directory.Exists(target) Then Directory.Delete(target, True)
+        CopyTree(source, target)
+        File.Copy(GetType(DesignerInstall).Assembly.Location, Path.Combine(target, "Main", "bin", "GalvaVik.Tests.dll"))
+        _root = target
+        FrameworkInstallRoot(Path.Combine(target, "Microsoft.NET", "Framework"))
+    End Sub
 
     ' Windows records the .NET Framework's install root in the registry, with a folder per version under it.
     Private Sub FrameworkInstallRoot(folder As String)
