@@ -2,6 +2,7 @@ Option Strict Off
 Imports System.Collections
 Imports BaseClasses.Data
 Imports BaseClasses.Data.SqlProvider
+Imports BaseClasses.Data.SqlProvider.SqlProvider
 Imports BaseClasses.Resources
 Imports BaseClasses.Utils
 
@@ -147,7 +148,7 @@ Public Class StoredProceduresSQLServerAdapter
             cn = SqlTransaction.GetExistingTransaction().GetADOConnectionByName(ConnectionName)
             trans = SqlTransaction.GetExistingTransaction().GetADOTransaction(cn, False)
 
-            cmd = SqlProvider.GetCommand(spName, cn)
+            cmd = GetCommand(spName, cn)
 
             cmd.Transaction = trans
 
@@ -163,29 +164,29 @@ Public Class StoredProceduresSQLServerAdapter
             GetParameters(Nothing, join, filter, GetFinalOrderBy(table, requestedSelection, sortOrder), Nothing, startIndex, count, selectStr, whereStr, sortStr, joinStr, pageNumber, batchsize)
 
             Dim joinParam As IDataParameter
-            joinParam = SqlProvider.GetParameter("@p_join_str", SqlDbType.NVarChar, cn)
+            joinParam = GetParameter("@p_join_str", SqlDbType.NVarChar, cn)
             ' Len treats Nothing as length 0, so both null and empty strings reach the procedure
             ' as DBNull.
             joinParam.Value = IIf(Len(joinStr) = 0, DBNull.Value, joinStr)
             cmd.Parameters.Add(joinParam)
 
             Dim whereParam As IDataParameter
-            whereParam = SqlProvider.GetParameter("@p_where_str", SqlDbType.NVarChar, cn)
+            whereParam = GetParameter("@p_where_str", SqlDbType.NVarChar, cn)
             whereParam.Value = IIf(Len(whereStr) = 0, DBNull.Value, whereStr)
             cmd.Parameters.Add(whereParam)
 
             Dim sortParam As IDataParameter
-            sortParam = SqlProvider.GetParameter("@p_sort_str", SqlDbType.NVarChar, cn)
+            sortParam = GetParameter("@p_sort_str", SqlDbType.NVarChar, cn)
             sortParam.Value = IIf(Len(sortStr) = 0, DBNull.Value, sortStr)
             cmd.Parameters.Add(sortParam)
 
             Dim pageNumberParam As IDataParameter
-            pageNumberParam = SqlProvider.GetParameter("@p_page_number", SqlDbType.Int, cn)
+            pageNumberParam = GetParameter("@p_page_number", SqlDbType.Int, cn)
             pageNumberParam.Value = pageNumber
             cmd.Parameters.Add(pageNumberParam)
 
             Dim batchsizeParam As IDataParameter
-            batchsizeParam = SqlProvider.GetParameter("@p_batch_size", SqlDbType.Int, cn)
+            batchsizeParam = GetParameter("@p_batch_size", SqlDbType.Int, cn)
             batchsizeParam.Value = batchsize
             cmd.Parameters.Add(batchsizeParam)
 
@@ -363,48 +364,48 @@ Public Class StoredProceduresSQLServerAdapter
             cn = SqlTransaction.GetExistingTransaction().GetADOConnectionByName(ConnectionName)
             trans = SqlTransaction.GetExistingTransaction().GetADOTransaction(cn, False)
 
-            cmd = SqlProvider.GetCommand(spName, cn)
+            cmd = GetCommand(spName, cn)
             cmd.Transaction = trans
             cmd.CommandType = CommandType.StoredProcedure
 
             Dim selectStringParam As IDataParameter
-            selectStringParam = SqlProvider.GetParameter("@p_select_str", SqlDbType.NVarChar, cn)
+            selectStringParam = GetParameter("@p_select_str", SqlDbType.NVarChar, cn)
             selectStringParam.Value = IIf(Len(requestedColumns) = 0, DBNull.Value, requestedColumns)
             cmd.Parameters.Add(selectStringParam)
 
             Dim isDistinctParam As IDataParameter
-            isDistinctParam = SqlProvider.GetParameter("@p_is_distinct", SqlDbType.Int, cn)
+            isDistinctParam = GetParameter("@p_is_distinct", SqlDbType.Int, cn)
             ' The procedure expects the distinct flag as an integer, 1 or 0.
             isDistinctParam.Value = IIf(selectDistinct, CType(1, Integer), CType(0, Integer))
             cmd.Parameters.Add(isDistinctParam)
 
             Dim selectStringBParam As IDataParameter
-            selectStringBParam = SqlProvider.GetParameter("@p_select_str_b", SqlDbType.NVarChar, cn)
+            selectStringBParam = GetParameter("@p_select_str_b", SqlDbType.NVarChar, cn)
             selectStringBParam.Value = IIf(Len(selectStr) = 0, DBNull.Value, selectStr)
             cmd.Parameters.Add(selectStringBParam)
 
             Dim fromStringParam As IDataParameter
-            fromStringParam = SqlProvider.GetParameter("@p_join_str", SqlDbType.NVarChar, cn)
+            fromStringParam = GetParameter("@p_join_str", SqlDbType.NVarChar, cn)
             fromStringParam.Value = IIf(Len(joinStr) = 0, DBNull.Value, joinStr)
             cmd.Parameters.Add(fromStringParam)
 
             Dim whereStringParam As IDataParameter
-            whereStringParam = SqlProvider.GetParameter("@p_where_str", SqlDbType.NVarChar, cn)
+            whereStringParam = GetParameter("@p_where_str", SqlDbType.NVarChar, cn)
             whereStringParam.Value = IIf(Len(whereStr) = 0, DBNull.Value, whereStr)
             cmd.Parameters.Add(whereStringParam)
 
             Dim sortStringParam As IDataParameter
-            sortStringParam = SqlProvider.GetParameter("@p_sort_str", SqlDbType.NVarChar, cn)
+            sortStringParam = GetParameter("@p_sort_str", SqlDbType.NVarChar, cn)
             sortStringParam.Value = IIf(Len(sortStr) = 0, DBNull.Value, sortStr)
             cmd.Parameters.Add(sortStringParam)
 
             Dim requestedRowNumberParam As IDataParameter
-            requestedRowNumberParam = SqlProvider.GetParameter("@p_page_number", SqlDbType.Int, cn)
+            requestedRowNumberParam = GetParameter("@p_page_number", SqlDbType.Int, cn)
             requestedRowNumberParam.Value = pageNumber
             cmd.Parameters.Add(requestedRowNumberParam)
 
             Dim maxRowCountParam As IDataParameter
-            maxRowCountParam = SqlProvider.GetParameter("@p_batch_size", SqlDbType.Int, cn)
+            maxRowCountParam = GetParameter("@p_batch_size", SqlDbType.Int, cn)
             maxRowCountParam.Value = batchsize
             cmd.Parameters.Add(maxRowCountParam)
 
@@ -477,37 +478,37 @@ Public Class StoredProceduresSQLServerAdapter
             cn = SqlTransaction.GetExistingTransaction().GetADOConnectionByName(ConnectionName)
             trans = SqlTransaction.GetExistingTransaction().GetADOTransaction(cn, False)
 
-            cmd = SqlProvider.GetCommand(spName, cn)
+            cmd = GetCommand(spName, cn)
             cmd.Transaction = trans
             cmd.CommandType = CommandType.StoredProcedure
 
             Dim selectStrParam As IDataParameter
-            selectStrParam = SqlProvider.GetParameter("@p_select_str", SqlDbType.NVarChar, cn)
+            selectStrParam = GetParameter("@p_select_str", SqlDbType.NVarChar, cn)
             selectStrParam.Value = IIf(Len(selectStr) = 0, DBNull.Value, selectStr)
             cmd.Parameters.Add(selectStrParam)
 
             Dim joinStrParam As IDataParameter
-            joinStrParam = SqlProvider.GetParameter("@p_join_str", SqlDbType.NVarChar, cn)
+            joinStrParam = GetParameter("@p_join_str", SqlDbType.NVarChar, cn)
             joinStrParam.Value = IIf(Len(joinStr) = 0, DBNull.Value, joinStr)
             cmd.Parameters.Add(joinStrParam)
 
             Dim whereStrParam As IDataParameter
-            whereStrParam = SqlProvider.GetParameter("@p_where_str", SqlDbType.NVarChar, cn)
+            whereStrParam = GetParameter("@p_where_str", SqlDbType.NVarChar, cn)
             whereStrParam.Value = IIf(Len(whereStr) = 0, DBNull.Value, whereStr)
             cmd.Parameters.Add(whereStrParam)
 
             Dim sortStrParam As IDataParameter
-            sortStrParam = SqlProvider.GetParameter("@p_sort_str", SqlDbType.NVarChar, cn)
+            sortStrParam = GetParameter("@p_sort_str", SqlDbType.NVarChar, cn)
             sortStrParam.Value = IIf(Len(sortStr) = 0, DBNull.Value, sortStr)
             cmd.Parameters.Add(sortStrParam)
 
             Dim requestedRowNumberParam As IDataParameter
-            requestedRowNumberParam = SqlProvider.GetParameter("@p_page_number", SqlDbType.Int, cn)
+            requestedRowNumberParam = GetParameter("@p_page_number", SqlDbType.Int, cn)
             requestedRowNumberParam.Value = pageNumber
             cmd.Parameters.Add(requestedRowNumberParam)
 
             Dim maxRowCountParam As IDataParameter
-            maxRowCountParam = SqlProvider.GetParameter("@p_batch_size", SqlDbType.Int, cn)
+            maxRowCountParam = GetParameter("@p_batch_size", SqlDbType.Int, cn)
             maxRowCountParam.Value = batchsize
             cmd.Parameters.Add(maxRowCountParam)
 
@@ -609,39 +610,39 @@ Public Class StoredProceduresSQLServerAdapter
             cn = SqlTransaction.GetExistingTransaction().GetADOConnectionByName(ConnectionName)
             trans = SqlTransaction.GetExistingTransaction().GetADOTransaction(cn, False)
 
-            cmd = SqlProvider.GetCommand(spName, cn)
+            cmd = GetCommand(spName, cn)
             cmd.Transaction = trans
             cmd.CommandType = CommandType.StoredProcedure
 
             Dim delimitedListSeparatorParam As IDataParameter
-            delimitedListSeparatorParam = SqlProvider.GetParameter("@p_separator_str", SqlDbType.NVarChar, cn)
+            delimitedListSeparatorParam = GetParameter("@p_separator_str", SqlDbType.NVarChar, cn)
             ' Fields are separated with the current culture's list separator. That is "," under
             ' en-US and ";" under many European cultures.
             delimitedListSeparatorParam.Value = Threading.Thread.CurrentThread.CurrentCulture.TextInfo.ListSeparator
             cmd.Parameters.Add(delimitedListSeparatorParam)
 
             Dim titleParam As IDataParameter
-            titleParam = SqlProvider.GetParameter("@p_title_str", SqlDbType.NVarChar, cn)
+            titleParam = GetParameter("@p_title_str", SqlDbType.NVarChar, cn)
             titleParam.Value = IIf(Len(titleStr) = 0, DBNull.Value, titleStr)
             cmd.Parameters.Add(titleParam)
 
             Dim selectStringParam As IDataParameter
-            selectStringParam = SqlProvider.GetParameter("@p_select_str", SqlDbType.NVarChar, cn)
+            selectStringParam = GetParameter("@p_select_str", SqlDbType.NVarChar, cn)
             selectStringParam.Value = IIf(Len(selectStr) = 0, DBNull.Value, selectStr)
             cmd.Parameters.Add(selectStringParam)
 
             Dim fromStringParam As IDataParameter
-            fromStringParam = SqlProvider.GetParameter("@p_join_str", SqlDbType.NVarChar, cn)
+            fromStringParam = GetParameter("@p_join_str", SqlDbType.NVarChar, cn)
             fromStringParam.Value = IIf(Len(joinStr) = 0, DBNull.Value, joinStr)
             cmd.Parameters.Add(fromStringParam)
 
             Dim whereStringParam As IDataParameter
-            whereStringParam = SqlProvider.GetParameter("@p_where_str", SqlDbType.NVarChar, cn)
+            whereStringParam = GetParameter("@p_where_str", SqlDbType.NVarChar, cn)
             whereStringParam.Value = IIf(Len(whereStr) = 0, DBNull.Value, whereStr)
             cmd.Parameters.Add(whereStringParam)
 
             Dim numExportedParam As IDataParameter
-            numExportedParam = SqlProvider.GetParameter("@p_num_exported", SqlDbType.Int, cn)
+            numExportedParam = GetParameter("@p_num_exported", SqlDbType.Int, cn)
             numExportedParam.Direction = ParameterDirection.Output
             cmd.Parameters.Add(numExportedParam)
 
@@ -693,7 +694,7 @@ Public Class StoredProceduresSQLServerAdapter
             ' Compensate for Issue 31689
             For Each column In table.ColumnList          'Possibly expensive. We should take the first computed column that Is Not an identity only If holds true for all computed columns - that Is, a computed column In the PK Is enough.
                 If column.IsValuesComputed And Not column.IsIdentity Then
-                    Dim cmd0 As IDbCommand = SqlProvider.GetCommand(Nothing, cn)
+                    Dim cmd0 As IDbCommand = GetCommand(Nothing, cn)
                     cmd0.Transaction = trans
                     cmd0.CommandText = "SET ARITHABORT ON"
                     cmd0.ExecuteNonQuery()
@@ -701,7 +702,7 @@ Public Class StoredProceduresSQLServerAdapter
                 End If
             Next column
 
-            Dim cmd As IDbCommand = SqlProvider.GetCommand(spName, cn)
+            Dim cmd As IDbCommand = GetCommand(spName, cn)
             cmd.Transaction = trans
 
             cmd.CommandType = CommandType.StoredProcedure
@@ -748,9 +749,9 @@ Public Class StoredProceduresSQLServerAdapter
                     value = column.ToDatabaseValue(recVal.ColumnValues(columnIndex))
                     Dim changed As Boolean = columnsChanged(columnIndex)
                     paramName = "@p_" & RDbAdapterUtils.GetSqlParameterName(column.InternalName(), columnIndex, Me.AdapterMetaData.AdapterType)
-                    paramType = SqlProvider.GetParameterType(column.DbDataType, cn)
+                    paramType = GetParameterType(column.DbDataType, cn)
 
-                    param = SqlProvider.GetParameter(paramName, paramType, cn)
+                    param = GetParameter(paramName, paramType, cn)
 
                     ' Determine whether the value has actually changed
                     If Not changed AndAlso IsNothing(value) Then
@@ -762,7 +763,7 @@ Public Class StoredProceduresSQLServerAdapter
                         End If
                     End If
 
-                    SqlProvider.SetParameterValue(param, paramType, value, cn)
+                    SetParameterValue(param, paramType, value, cn)
                     cmd.Parameters.Add(param)
 
                 End If
@@ -774,8 +775,8 @@ Public Class StoredProceduresSQLServerAdapter
                     If (column.ColumnType = BaseColumn.ColumnTypes.Unique_Identifier AndAlso Not uniqueIdentifierVar AndAlso Not column.IsValuesComputed AndAlso column.IsIdentity AndAlso column.IsPrimaryKeyElement) Then
                     Else
                         paramName = "@p_" & RDbAdapterUtils.GetSqlParameterName(column.InternalName(), columnIndex, Me.AdapterMetaData.AdapterType) & "_out"
-                        paramType = SqlProvider.GetParameterType(column.DbDataType, cn)
-                        param = SqlProvider.GetParameter(paramName, paramType, cn)
+                        paramType = GetParameterType(column.DbDataType, cn)
+                        param = GetParameter(paramName, paramType, cn)
                         param.Direction = ParameterDirection.Output
                         outputParams.Add(param)
                         cmd.Parameters.Add(param)
@@ -867,7 +868,7 @@ Public Class StoredProceduresSQLServerAdapter
             'Compensate for Issue 31689
             For Each column In table.ColumnList           'Possibly expensive. We should take the first computed column that Is Not an identity only If holds true for all computed columns - that Is, a computed column In the PK Is enough.
                 If column.IsValuesComputed And Not column.IsIdentity Then
-                    Dim cmd0 As IDbCommand = SqlProvider.GetCommand(Nothing, cn)
+                    Dim cmd0 As IDbCommand = GetCommand(Nothing, cn)
                     cmd0.Transaction = trans
                     cmd0.CommandText = "SET ARITHABORT ON"
                     cmd0.ExecuteNonQuery()
@@ -875,7 +876,7 @@ Public Class StoredProceduresSQLServerAdapter
                 End If
             Next column
 
-            Dim cmd As IDbCommand = SqlProvider.GetCommand(spName, cn)
+            Dim cmd As IDbCommand = GetCommand(spName, cn)
             cmd.Transaction = trans
             cmd.CommandType = CommandType.StoredProcedure
 
@@ -917,9 +918,9 @@ Public Class StoredProceduresSQLServerAdapter
                     ' Parameter names use the column's position in ColumnList, the same scheme
                     ' Insert uses, so names line up with the generated procedure.
                     paramName = "@p_" & RDbAdapterUtils.GetSqlParameterName(column.InternalName(), table.ColumnList.IndexOf(column), Me.AdapterMetaData.AdapterType)
-                    paramType = SqlProvider.GetParameterType(column.DbDataType, cn)
-                    param = SqlProvider.GetParameter(paramName, paramType, cn)
-                    SqlProvider.SetParameterValue(param, paramType, value, cn)
+                    paramType = GetParameterType(column.DbDataType, cn)
+                    param = GetParameter(paramName, paramType, cn)
+                    SetParameterValue(param, paramType, value, cn)
                     cmd.Parameters.Add(param)
 
                 End If
@@ -936,14 +937,14 @@ Public Class StoredProceduresSQLServerAdapter
                 Dim forceUpdateParam As IDataParameter
 
                 prevConValue = recValue.CheckSumValue
-                prevConValueParam = SqlProvider.GetParameter("@p_prevConValue", SqlDbType.NVarChar, cn)
-                forceUpdateParam = SqlProvider.GetParameter("@p_force_update", SqlDbType.Char, cn)
+                prevConValueParam = GetParameter("@p_prevConValue", SqlDbType.NVarChar, cn)
+                forceUpdateParam = GetParameter("@p_force_update", SqlDbType.Char, cn)
 
                 If Not IsNothing(prevConValue) Then
-                    prevConValueParam.Value = SqlProvider.GetParameterValue(SqlDbType.VarChar, prevConValue.Value, cn)
+                    prevConValueParam.Value = GetParameterValue(SqlDbType.VarChar, prevConValue.Value, cn)
                     forceUpdateParam.Value = "N"
                 Else
-                    prevConValueParam.Value = SqlProvider.GetParameterValue(SqlDbType.VarChar, DBNull.Value, cn)
+                    prevConValueParam.Value = GetParameterValue(SqlDbType.VarChar, DBNull.Value, cn)
                     forceUpdateParam.Value = "Y"
                 End If
                 cmd.Parameters.Add(prevConValueParam)
@@ -986,7 +987,7 @@ Public Class StoredProceduresSQLServerAdapter
             ' Get a connection
             cn = SqlTransaction.GetExistingTransaction().GetADOConnectionByName(ConnectionName)
             Dim trans As IDbTransaction = SqlTransaction.GetExistingTransaction().GetADOTransaction(cn, True)
-            Dim cmd As IDbCommand = SqlProvider.GetCommand(spName, cn)
+            Dim cmd As IDbCommand = GetCommand(spName, cn)
             cmd.Transaction = trans
 
             cmd.CommandType = CommandType.StoredProcedure
@@ -1032,7 +1033,7 @@ Public Class StoredProceduresSQLServerAdapter
             Dim trans As IDbTransaction = SqlTransaction.GetExistingTransaction().GetADOTransaction(cn, False)
             Dim cmd As IDbCommand
 
-            cmd = SqlProvider.GetCommand(spName, cn)
+            cmd = GetCommand(spName, cn)
             cmd.Transaction = trans
 
             cmd.CommandType = CommandType.StoredProcedure
@@ -1132,17 +1133,17 @@ Public Class StoredProceduresSQLServerAdapter
             cn = SqlTransaction.GetExistingTransaction().GetADOConnectionByName(ConnectionName)
             trans = SqlTransaction.GetExistingTransaction().GetADOTransaction(cn, True)
 
-            cmd = SqlProvider.GetCommand(spName, cn)
+            cmd = GetCommand(spName, cn)
             cmd.Transaction = trans
 
             cmd.CommandType = CommandType.StoredProcedure
 
-            whereStrParam = SqlProvider.GetParameter("@p_where_str", SqlDbType.NVarChar, cn)
+            whereStrParam = GetParameter("@p_where_str", SqlDbType.NVarChar, cn)
             ' A null filter, or one that renders no expression, sends DBNull as the where string.
             whereStrParam.Value = IIf(IsNothing(whereStr) Or (whereStr.Length = 0), DBNull.Value, whereStr)
             cmd.Parameters.Add(whereStrParam)
 
-            numDeletedParam = SqlProvider.GetParameter("@p_num_deleted", SqlDbType.Int, cn)
+            numDeletedParam = GetParameter("@p_num_deleted", SqlDbType.Int, cn)
             numDeletedParam.Direction = ParameterDirection.Output
             cmd.Parameters.Add(numDeletedParam)
             cmd.ExecuteNonQuery()
