@@ -1328,12 +1328,10 @@ Namespace Configuration
 
         ''' <summary>
         ''' Asks the designer's rule (option, licence, server type) whether stored procedures are
-        ''' generated for this connection; the rule and its answer are kept on the connection.
+        ''' generated for this connection.
         ''' </summary>
         Public Function ShouldGenerateStoreProcedures(ByVal shouldGenerateMethod As ShouldGenerateStoreProceduresDelegate) As Boolean
-            _ShouldGenerateStoredProceduresMethod = shouldGenerateMethod
-            _ShouldGenerateStoredProcedures = shouldGenerateMethod IsNot Nothing AndAlso shouldGenerateMethod(Me)
-            Return _ShouldGenerateStoredProcedures
+            Return shouldGenerateMethod IsNot Nothing AndAlso shouldGenerateMethod(Me)
         End Function
 
         Public Delegate Function ShouldGenerateStoreProceduresDelegate(dbconn As DatabaseConnection) As Boolean
