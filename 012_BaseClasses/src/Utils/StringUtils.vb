@@ -618,6 +618,13 @@ Namespace Utils
 
     End Function
 
+    ''' <summary>
+    ''' String.Format with the invariant culture.
+    ''' </summary>
+    Public Function InvariantFormat(ByVal format As String, ByVal ParamArray args() As Object) As String
+        Return String.Format(CultureInfo.InvariantCulture, format, args)
+    End Function
+
 #End Region
 
 
@@ -645,13 +652,6 @@ Namespace Utils
     ''' when the current thread's locale should not affect the string being converted,
     ''' such as when dealing with entities that are language-independent (e.g.
     ''' converting XML elements to lower-case).</remarks>
-    ''' <summary>
-    ''' String.Format with the invariant culture.
-    ''' </summary>
-    Public Function InvariantFormat(ByVal format As String, ByVal ParamArray args() As Object) As String
-        Return String.Format(CultureInfo.InvariantCulture, format, args)
-    End Function
-
     Public Function InvariantLCase(ByVal s As String) As String
 
         If IsNothing(s) Then
