@@ -641,9 +641,10 @@ Friend Class WebConfigSettings
                     Dim cs As ConnectionStringSettings
                     For Each cs In ConnectionStrings.ConnectionStrings
                         ' The entry is found by its name, as .NET's IndexOf does (Mono's compares every value).
+                        Dim existing As ConnectionStringSettings = newConnectionStringsSection.ConnectionStrings(cs.Name)
                         Dim index As Integer = -1
-                        If newConnectionStringsSection.ConnectionStrings(cs.Name) IsNot Nothing Then
-                            index = newConnectionStringsSection.ConnectionStrings.IndexOf(newConnectionStringsSection.ConnectionStrings(cs.Name))
+                        If existing IsNot Nothing Then
+                            index = newConnectionStringsSection.ConnectionStrings.IndexOf(existing)
                         End If
                         ' Only matching entries whose name starts with "Database" (case-sensitive)
                         ' are updated in place. For example, "DatabaseMain" keeps its position and
