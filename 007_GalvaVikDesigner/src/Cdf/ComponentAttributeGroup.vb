@@ -365,8 +365,21 @@ Namespace Cdf
             Return elements.Cast(Of XmlElementAttribute)().Select(Function(e) If(String.IsNullOrEmpty(e.ElementName), pi.Name, e.ElementName)).ToArray()
         End Function
 
+        ''' <summary>
+        ''' The serializers by root element name, each made once: the framework does not cache a
+        ''' serializer built with a root override, and every part read or written needs one.
+        ''' </summary>
+        Private Shared ReadOnly Serializers As New Dictionary(Of String, XmlSerializer)
+
         Private Function Serializer() As XmlSerializer
-            Return New XmlSerializer(Schema(), New XmlRootAttribute(_element.LocalName) With {.Namespace = CdfNamespace})
+            SyncLock Serializers
+                Dim result As XmlSerializer = Nothing
+                If Not Serializers.TryGetValue(_element.LocalName, result) Then
+                    result = New XmlSerializer(Schema(), New XmlRootAttribute(_element.LocalName) With {.Namespace = CdfNamespace})
+                    Serializers.Add(_element.LocalName, result)
+                End If
+                Return result
+            End SyncLock
         End Function
 
         ''' <summary>
