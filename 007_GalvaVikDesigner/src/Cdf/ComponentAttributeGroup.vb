@@ -484,7 +484,8 @@ Namespace Cdf
         ''' </summary>
         Public Sub AddQuery(ByVal foreignKeyName As String, ByVal tableName As String, ByVal columnName As String, ByVal parentControlName As String, ByVal parentColumnName As String)
             Dim list As New List(Of Generated.QueryType)
-            If Querys IsNot Nothing Then list.AddRange(Querys)
+            Dim q As Generated.QueryType() = Querys
+            If q IsNot Nothing Then list.AddRange(q)
             list.Add(New Generated.QueryType With {
                 .ForeignKeyName = foreignKeyName,
                 .LeftQueryContent = New Generated.QueryContentType With {.Type = QueryContentTypeType.TableField, .Prefix = tableName, .Suffix = columnName},
@@ -567,8 +568,9 @@ Namespace Cdf
         ''' </summary>
         Public Function GetQuerys() As ArrayList
             Dim result As New ArrayList
-            If Querys Is Nothing Then Return result
-            For Each query As Generated.QueryType In Querys
+            Dim q As Generated.QueryType() = Querys
+            If q Is Nothing Then Return result
+            For Each query As Generated.QueryType In q
                 Dim entry As New Hashtable
                 entry("ForeignKeyName") = query.ForeignKeyName
                 If query.LeftQueryContent IsNot Nothing Then entry("LeftQueryContent") = ContentTable(query.LeftQueryContent)
@@ -590,8 +592,9 @@ Namespace Cdf
         ''' The control the component's queries point at, Nothing without queries.
         ''' </summary>
         Public Function GetQueryControlName() As String
-            If Not HasQuerys() Then Return Nothing
-            Dim right As Generated.QueryContentType = Querys.Select(Function(q) q.RightQueryContent).FirstOrDefault(Function(c) c IsNot Nothing AndAlso c.Type = QueryContentTypeType.Control)
+            Dim queries As Generated.QueryType() = Querys
+            If queries Is Nothing OrElse queries.Length = 0 Then Return Nothing
+            Dim right As Generated.QueryContentType = queries.Select(Function(q) q.RightQueryContent).FirstOrDefault(Function(c) c IsNot Nothing AndAlso c.Type = QueryContentTypeType.Control)
             Return If(right Is Nothing, Nothing, right.Prefix)
         End Function
 
@@ -600,8 +603,9 @@ Namespace Cdf
         ''' </summary>
         Public Function GetAllEventBindings() As ArrayList
             Dim result As New ArrayList
-            If EventBindings IsNot Nothing Then
-                For Each binding As Generated.EventBindingType In EventBindings
+            Dim bindings As Generated.EventBindingType() = EventBindings
+            If bindings IsNot Nothing Then
+                For Each binding As Generated.EventBindingType In bindings
                     result.Add(New ComponentDefinitionTypes.ProducerConsumerPair(binding.Producer, binding.Consumer))
                 Next
             End If
@@ -633,8 +637,9 @@ Namespace Cdf
         ''' The foreign key of the first query, "" without queries.
         ''' </summary>
         Public Function GetQueryFK() As String
-            If Not HasQuerys() Then Return ""
-            Return Querys(0).ForeignKeyName
+            Dim q As Generated.QueryType() = Querys
+            If q Is Nothing OrElse q.Length = 0 Then Return ""
+            Return q(0).ForeignKeyName
         End Function
 
         ''' <summary>
@@ -673,13 +678,15 @@ Namespace Cdf
         ''' </summary>
         Public ReadOnly Property IsEventProducer() As Boolean
             Get
-                Return EventBindings IsNot Nothing AndAlso EventBindings.Any(Function(b) String.Equals(b.Producer, Name, StringComparison.OrdinalIgnoreCase))
+                Dim bindings As Generated.EventBindingType() = EventBindings
+                Return bindings IsNot Nothing AndAlso bindings.Any(Function(b) String.Equals(b.Producer, Name, StringComparison.OrdinalIgnoreCase))
             End Get
         End Property
 
         Public ReadOnly Property IsEventConsumer() As Boolean
             Get
-                Return EventBindings IsNot Nothing AndAlso EventBindings.Any(Function(b) String.Equals(b.Consumer, Name, StringComparison.OrdinalIgnoreCase))
+                Dim bindings As Generated.EventBindingType() = EventBindings
+                Return bindings IsNot Nothing AndAlso bindings.Any(Function(b) String.Equals(b.Consumer, Name, StringComparison.OrdinalIgnoreCase))
             End Get
         End Property
 

@@ -424,7 +424,7 @@ Namespace Cdf
         End Function
 
         Public Function GetAllTablesWithJoins() As ComponentAttributeGroup()
-            Return GetCompositors("").Where(Function(g) g.Joins IsNot Nothing AndAlso g.Joins.Length > 0).ToArray()
+            Return GetCompositors("").Where(Function(g) If(g.Joins, New Generated.JoinsListType() {}).Length > 0).ToArray()
         End Function
 
         ''' <summary>
