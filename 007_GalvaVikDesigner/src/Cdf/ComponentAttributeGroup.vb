@@ -612,6 +612,18 @@ Namespace Cdf
             Return result
         End Function
 
+        ''' <summary>
+        ''' Replaces the component's event bindings by the producer/consumer pairs; Nothing or no
+        ''' pairs removes them.
+        ''' </summary>
+        Friend Sub SetAllEventBindings(ByVal bindings As ArrayList)
+            If bindings Is Nothing OrElse bindings.Count = 0 Then
+                EventBindings = Nothing
+            Else
+                EventBindings = bindings.Cast(Of ComponentDefinitionTypes.ProducerConsumerPair)().Select(Function(p) New Generated.EventBindingType With {.Producer = p.Producer, .Consumer = p.Consumer}).ToArray()
+            End If
+        End Sub
+
         Public Sub UpdateQueryLeftSuffix(ByVal suffix As String)
             UpdateQuerySuffix(suffix, True)
         End Sub

@@ -481,12 +481,7 @@ Namespace Cdf
         End Function
 
         Public Sub setEventBindingsInCompositor(ByVal compositorName As String, ByVal bindings As ArrayList)
-            Dim group As ComponentAttributeGroup = ExistingCompositor(compositorName)
-            If bindings Is Nothing OrElse bindings.Count = 0 Then
-                group.EventBindings = Nothing
-            Else
-                group.EventBindings = bindings.Cast(Of ComponentDefinitionTypes.ProducerConsumerPair)().Select(Function(p) New Generated.EventBindingType With {.Producer = p.Producer, .Consumer = p.Consumer}).ToArray()
-            End If
+            ExistingCompositor(compositorName).SetAllEventBindings(bindings)
         End Sub
 
         ''' <summary>
@@ -527,11 +522,7 @@ Namespace Cdf
         End Function
 
         Public Sub setEventBindingsInSelf(ByVal bindings As ArrayList)
-            If bindings Is Nothing OrElse bindings.Count = 0 Then
-                _self.EventBindings = Nothing
-                Return
-            End If
-            _self.EventBindings = bindings.Cast(Of ComponentDefinitionTypes.ProducerConsumerPair)().Select(Function(p) New Generated.EventBindingType With {.Producer = p.Producer, .Consumer = p.Consumer}).ToArray()
+            _self.SetAllEventBindings(bindings)
         End Sub
 
         ''' <summary>
