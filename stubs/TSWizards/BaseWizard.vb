@@ -36,8 +36,6 @@ Public Class BaseWizard
 
     ''' <summary>Raised on load, before the first step is shown: handlers add the steps.</summary>
     Public Event LoadSteps As EventHandler
-    Public Event HelpClicked As EventHandler
-    Public Event VideoClicked As EventHandler
 
     Public Sub New()
         panelStep = New Panel()
@@ -311,12 +309,11 @@ Public Class BaseWizard
         If Not form.Modal Then form.Close()
     End Sub
 
+    ''' <summary>Help and Video do nothing of their own: the wizards that offer them override these.</summary>
     Protected Overridable Sub OnHelpClicked(ByVal e As EventArgs)
-        RaiseEvent HelpClicked(Me, e)
     End Sub
 
     Protected Overridable Sub OnVideoClicked(ByVal e As EventArgs)
-        RaiseEvent VideoClicked(Me, e)
     End Sub
 
     Private Sub next_Click(ByVal sender As Object, ByVal e As EventArgs) Handles [next].Click
