@@ -1,5 +1,5 @@
 ' Stand-in for EO.WebBrowser.WebView and BeforeNavigateEventArgs, and for EO.WinForm.WebControl that shows
-' a WebView on a form. No page is rendered: the view keeps the URL and the HTML it is given or loads, reports
+' a WebView on a form. No page is rendered: the view keeps the URL and the HTML it loads, reports
 ' them back (Url, GetHtml), and raises BeforeNavigate, UrlChanged and LoadCompleted around each load.
 Imports System.IO
 Imports System.Net
@@ -51,12 +51,6 @@ Namespace EO.WebBrowser
             Me.Url = url
             RaiseEvent UrlChanged(Me, EventArgs.Empty)
             _html = Download(url)
-            RaiseEvent LoadCompleted(Me, EventArgs.Empty)
-        End Sub
-
-        ''' <summary>Shows the given HTML as the page.</summary>
-        Public Sub LoadHtml(ByVal html As String)
-            _html = html
             RaiseEvent LoadCompleted(Me, EventArgs.Empty)
         End Sub
 
