@@ -119,16 +119,12 @@ Namespace ActiproSoftware.SyntaxEditor.Addons.DotNet.Dom
         End Function
     End Class
 
-    ''' <summary>The background parser of open documents; the stand-in parses on demand, so it only records its state.</summary>
+    ''' <summary>The background parser of open documents; the stand-in parses on demand, so there is nothing to start or stop.</summary>
     Public Class SemanticParserService
-        Private Shared _running As Boolean
-
         Public Shared Sub Start()
-            _running = True
         End Sub
 
         Public Shared Sub [Stop]()
-            _running = False
         End Sub
     End Class
 
