@@ -473,8 +473,14 @@ Namespace Designer.SchemaManagement
             For Each el As XmlElement In _Definition.GetElementByPriority(_Definition.ColumnDefinition)
                 Dim n As String = el.GetAttribute(XmlDefinition._DATA_INTERNAL_NAME)
                 If n Is Nothing OrElse n = "" Then Continue For
-                Dim d As Definition = _Definition
-                Dim col As New ColumnDefinition(n, _
+                _Columns.Add(ReadColumn(n))
+            Next
+        End Sub
+
+        ''' <summary>Builds the column object of one Column element, by internal name.</summary>
+        Private Function ReadColumn(ByVal n As String) As ColumnDefinition
+            Dim d As Definition = _Definition
+            Return New ColumnDefinition(n, _
                     d.GetValue(n, Definition.columnTags.DISPLAY_NAME), d.GetValue(n, Definition.columnTags.DEFAULT_UI_NAME), _
                     d.GetValue(n, Definition.columnTags.TYPE), d.GetValue(n, Definition.columnTags.DB_TYPE), _
                     d.GetValue(n, Definition.columnTags.LENGTH_SET), d.GetValue(n, Definition.columnTags.DEFAULT_), _
@@ -499,9 +505,7 @@ Namespace Designer.SchemaManagement
                     d.GetValue(n, Definition.columnTags.UPDATING_FORMULA), d.GetValue(n, Definition.columnTags.EXCLUDE_FROM_PAGE), _
                     IsYes(d.GetValue(n, Definition.columnTags.APPLY_LABELTEXT)), IsYes(d.GetValue(n, Definition.columnTags.APPLY_DEFAULTVALUE)), _
                     IsYes(d.GetValue(n, Definition.columnTags.APPLY_DFKA)))
-                _Columns.Add(col)
-            Next
-        End Sub
+        End Function
 
         ''' <summary>
         ''' Adds a column built outside the table (as a schema scan does): its values are written
@@ -520,17 +524,6 @@ Namespace Designer.SchemaManagement
             attached.DataSource = columnDef.DataSource
             _Columns.Add(attached)
         End Sub
-
-        Private Function ReadColumn(ByVal internalName As String) As ColumnDefinition
-            Dim saved As New ArrayList(_Columns)
-            LoadColumns()
-            Dim found As ColumnDefinition = Nothing
-            For Each c As ColumnDefinition In _Columns
-                If c.InternalName = internalName Then found = c
-            Next
-            _Columns = saved
-            Return found
-        End Function
 
         Private Function NextInternalName() As String
             Dim max As Integer = -1
