@@ -12,7 +12,6 @@ Namespace Designer.SchemaManagement
 
         Private _ApplicationName As String
         Private _Linked As Dictionary(Of String, XmlTableDefinition)
-        Private _Managers As New TableSchemaManagerCache
         Private _ConnectionMap As New Hashtable
         Private _ReportStatusProc As StatusMessage.ReportStatusCallBack
         Private _GenerateUI As Boolean = True
@@ -203,7 +202,6 @@ Namespace Designer.SchemaManagement
             If mgr Is Nothing Then
                 mgr = New TableSchemaManager(tableName, connection, GetCurrentlyLinkedTableDefinition(tableName))
                 _ManagerKeys.Add(GetKey(databaseServer, databaseName, tableName), mgr)
-                _Managers.Add(mgr)
             End If
             Return mgr
         End Function
@@ -235,7 +233,7 @@ Namespace Designer.SchemaManagement
         End Function
 
         Friend Function GetTableSchemaManagerEnumerator() As IEnumerator
-            Return _Managers.Values().GetEnumerator()
+            Return _ManagerKeys.Values.GetEnumerator()
         End Function
 
         Friend Function GetTableSchemaManagersTableNames() As ArrayList
@@ -257,7 +255,6 @@ Namespace Designer.SchemaManagement
 
         Friend Sub ClearScannedTables()
             _ManagerKeys.Clear()
-            _Managers.Clear()
         End Sub
 
         Friend Sub AddTableToManage(ByVal table As TableToManage)
@@ -322,12 +319,7 @@ Namespace Designer.SchemaManagement
         ''' <summary>Forgets the earlier scans of these tables and scans them again.</summary>
         Friend Sub RefreshScannedTables(ByVal tablesToManage As ICollection)
             For Each table As TableToManage In tablesToManage
-                Dim key As String = GetKey(table.Connection.DatabaseServer, table.Connection.DatabaseName, table.TableName)
-                Dim mgr As TableSchemaManager = Nothing
-                If _ManagerKeys.TryGetValue(key, mgr) Then
-                    _Managers.Remove(mgr.GetHashCode())
-                    _ManagerKeys.Remove(key)
-                End If
+                _ManagerKeys.Remove(GetKey(table.Connection.DatabaseServer, table.Connection.DatabaseName, table.TableName))
             Next
             ScanTables(tablesToManage)
         End Sub
