@@ -185,7 +185,7 @@ Namespace Designer
                     Case Levels.Trial
                         has = f <> Features.Professional AndAlso f <> Features.Enterprise
                     Case Levels.Professional
-                        has = f = Features.Professional OrElse (professionalFeatures IsNot Nothing AndAlso Array.IndexOf(professionalFeatures, f) >= 0)
+                        has = IsProfessionalFeature(f)
                 End Select
                 table(f) = enable AndAlso has
             Next
@@ -206,9 +206,14 @@ Namespace Designer
             Return feature.ToString()
         End Function
 
+        ''' <summary>The Professional marker and the features listed in professionalFeatures.</summary>
+        Private Shared Function IsProfessionalFeature(ByVal feature As Features) As Boolean
+            Return feature = Features.Professional OrElse (professionalFeatures IsNot Nothing AndAlso Array.IndexOf(professionalFeatures, feature) >= 0)
+        End Function
+
         ''' <summary>The edition a feature needs: Enterprise, or Professional for the Professional ones.</summary>
         Private Shared Function LevelRequired(ByVal feature As Features) As String
-            If feature = Features.Professional OrElse (professionalFeatures IsNot Nothing AndAlso Array.IndexOf(professionalFeatures, feature) >= 0) Then
+            If IsProfessionalFeature(feature) Then
                 Return Levels.Professional
             End If
             Return Levels.Enterprise
