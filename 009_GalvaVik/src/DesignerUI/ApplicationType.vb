@@ -165,7 +165,7 @@ Friend Class ApplicationType
             End If
 
             Select Case AppWiz.AISettings.GetAppType()
-                Case SharedUtils.ApplicationProjectType.WebSite, SharedUtils.ApplicationProjectType.WebSite
+                Case SharedUtils.ApplicationProjectType.WebSite
                     'shared db app is really is an app type of web
                     If AppWizEditMode Then
                         If SharedUtils.IsModernFamily(AppWiz.Step1.SelectedTheme) OrElse _

@@ -75,8 +75,7 @@ Partial Friend Class BlockEditor
 
     ''' <summary>A layout made for a device other than the desktop.</summary>
     Friend Function IsMobileLayout() As Boolean
-        Dim size As Cdf.Constants.DeviceSizeEnum = DeviceSize()
-        Return size <> Cdf.Constants.DeviceSizeEnum.Large AndAlso size <> Cdf.Constants.DeviceSizeEnum.Large
+        Return DeviceSize() <> Cdf.Constants.DeviceSizeEnum.Large
     End Function
 
     ''' <summary>

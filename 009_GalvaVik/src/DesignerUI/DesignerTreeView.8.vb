@@ -484,11 +484,9 @@ Namespace DesignerUI
             ' The returned text is the lookup key for connection nodes. Access, Jet4, SqlServer
             ' and Mysql give "Name on Server", for example "Sales on DEV01". Oracle gives only the
             ' server display name. Any other server type gives Nothing.
-            If connection.TypeOfServer = Configuration.DatabaseConnection.ServerType.MS_ACCESS Or _
-                    connection.TypeOfServer = Configuration.DatabaseConnection.ServerType.MS_ACCESS Then
+            If connection.TypeOfServer = Configuration.DatabaseConnection.ServerType.MS_ACCESS Then
                 Return connection.DatabaseName + " on " + connection.DatabaseServerDisplayName
-            ElseIf connection.TypeOfServer = Configuration.DatabaseConnection.ServerType.Oracle Or _
-                    connection.TypeOfServer = Configuration.DatabaseConnection.ServerType.ORACLE Then
+            ElseIf connection.TypeOfServer = Configuration.DatabaseConnection.ServerType.Oracle Then
                 Return connection.DatabaseServerDisplayName
             ElseIf connection.TypeOfServer = Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER Then
                 Return connection.DatabaseName + " on " + connection.DatabaseServerDisplayName

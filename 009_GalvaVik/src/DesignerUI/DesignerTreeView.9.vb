@@ -47,7 +47,7 @@ Namespace DesignerUI
                         ' HOST1".
                         connectionDisplayName = db.DatabaseName & " on " & db.DatabaseServer
                         Exit While
-                    ElseIf ((db.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS) Or (db.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.Sqlite2)) Then
+                    ElseIf (db.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.Sqlite2) Then
                         connectionDisplayName = db.DatabaseServer
                         Exit While
                     ElseIf (db.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_SQL_SERVER) Then

@@ -376,8 +376,7 @@ Namespace DesignerUI
                             ' Extra-small and small device sizes get a plain BUTTON beside the
                             ' box. Larger sizes wrap the box and an IMAGEBUTTON in a
                             ' panelSearchBox table.
-                            If Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DeviceSize() = Designer.Cdf.Constants.DeviceSizeEnum.Small _
-                                OrElse Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DeviceSize() = Designer.Cdf.Constants.DeviceSizeEnum.Small Then
+                            If Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DeviceSize() = Designer.Cdf.Constants.DeviceSizeEnum.Small Then
                                 Return New String() {"<GEN:SEARCHFILTER NAME=""" & Me.FilterName & """ /> " & "<GEN:BUTTON NAME=""" & Me.ButtonName & """/>"}
                             Else
                                 Return New String() {"<table class=""panelSearchBox""><tr>" & "<td><GEN:SEARCHFILTER NAME=""" & Me.FilterName & """ /> " & "<GEN:IMAGEBUTTON NAME=""" & Me.ButtonName & """/></td></tr></table>"}
