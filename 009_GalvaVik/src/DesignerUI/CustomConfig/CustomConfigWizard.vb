@@ -291,8 +291,7 @@ Friend Class CustomConfigWizard
 
                 ' The project file, response file and build reference are updated only for the two
                 ' ASP.NET 2.0 project types; other types only get the copy into bin.
-                If projectType = SharedUtils.ApplicationProjectType.WebSite OrElse _
-                       projectType = SharedUtils.ApplicationProjectType.WebSite Then
+                If projectType = SharedUtils.ApplicationProjectType.WebSite Then
                     retVal = retVal And ccInstance.AddToProjectFileAndSave(curFile.Name, ccInstance.GetBinDirectory() & curFile.Name, False)
                     retVal = retVal And ccInstance.AddToRspFile(curFile.Name)
 

@@ -236,7 +236,7 @@ Public Class DisplayProperties
                             ElseIf conInfo.Contains("User Id") Then
                                 updatedConnectionInfo.UserName = conInfo.Substring(conInfo.IndexOf("=") + 1)
                             End If
-                        ElseIf (updatedConnectionInfo.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS) Or (updatedConnectionInfo.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS) Then
+                        ElseIf (updatedConnectionInfo.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.MS_ACCESS) Then
                             If conInfo.Contains("Data Source") Then
                                 ' For Access, DatabaseName is the text after the last backslash:
                                 ' "Data Source=C:\db\Shop.mdb" gives server "C:\db\Shop.mdb", name
