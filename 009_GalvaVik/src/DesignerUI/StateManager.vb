@@ -148,9 +148,7 @@ Friend Class StateManager
             ToFlush = False
         End If
         If pageFile Is Nothing Then pageFile = ""
-        Dim id As String = pageFile
-        Dim name As String = Path.GetFileName(id)
-        If name.Contains(".") Then id = id.Substring(0, id.Length - name.Length + name.IndexOf("."))
+        Dim id As String = PageIDOf(pageFile)
         _currentPageID = id
         IsProforma = False
         Position = Nothing
@@ -309,8 +307,7 @@ Friend Class StateManager
 
     ''' <summary>Drops the undo buffer of the page of the given file (deleted or rewritten).</summary>
     Friend Sub ClearBuffer(ByVal pageFile As String)
-        Dim name As String = Path.GetFileName(pageFile)
-        If name.Contains(".") Then pageFile = pageFile.Substring(0, pageFile.Length - name.Length + name.IndexOf("."))
+        pageFile = PageIDOf(pageFile)
         _buffers.Remove(pageFile)
         If String.Equals(pageFile, _currentPageID, StringComparison.OrdinalIgnoreCase) Then _buffers(pageFile) = New UndoBuffer
     End Sub
@@ -326,12 +323,18 @@ Friend Class StateManager
         If _currentPageID Is Nothing Then Return
         Dim buffer As UndoBuffer = CurrentBuffer()
         _buffers.Remove(_currentPageID)
-        Dim name As String = Path.GetFileName(newPageFile)
-        If name.Contains(".") Then newPageFile = newPageFile.Substring(0, newPageFile.Length - name.Length + name.IndexOf("."))
+        newPageFile = PageIDOf(newPageFile)
         _currentPageID = newPageFile
         _buffers(newPageFile) = buffer
         _fileTimes.Clear()
     End Sub
+
+    ''' <summary>The page of a file: its path up to the first dot of its name ("C:\App\Pages\Orders.aspx.vb" gives "C:\App\Pages\Orders").</summary>
+    Private Shared Function PageIDOf(ByVal pageFile As String) As String
+        Dim name As String = Path.GetFileName(pageFile)
+        If name.Contains(".") Then Return pageFile.Substring(0, pageFile.Length - name.Length + name.IndexOf("."))
+        Return pageFile
+    End Function
 
     Private Function CurrentBuffer() As UndoBuffer
         Dim buffer As UndoBuffer = Nothing
