@@ -367,79 +367,79 @@ Namespace DesignerUI
             Dim imagePath As String = ""
 
             imagePath = CodeTelescopeApplicationFolder & "\DesignerUI\CodeTelescope\Images\CodeTelescopeTreeIconBlank.gif"
-            _imgList.Images.Add(System.Drawing.Image.FromFile(imagePath.Replace("\"c, Path.DirectorySeparatorChar)))
+            _imgList.Images.Add(LoadTreeIcon(imagePath))
             _imgIndices.Add(imagePath, IconIndices.blankIcon)
 
             imagePath = CodeTelescopeApplicationFolder & "\DesignerUI\CodeTelescope\Images\CodeTelescopeTreeIconClasses.gif"
-            _imgList.Images.Add(System.Drawing.Image.FromFile(imagePath.Replace("\"c, Path.DirectorySeparatorChar)))
+            _imgList.Images.Add(LoadTreeIcon(imagePath))
             _imgIndices.Add(imagePath, IconIndices.classesIcon)
 
             imagePath = CodeTelescopeApplicationFolder & "\DesignerUI\CodeTelescope\Images\CodeTelescopeTreeIconCommonlyCalledFunctions.gif"
-            _imgList.Images.Add(System.Drawing.Image.FromFile(imagePath.Replace("\"c, Path.DirectorySeparatorChar)))
+            _imgList.Images.Add(LoadTreeIcon(imagePath))
             _imgIndices.Add(imagePath, IconIndices.ccfIcon)
 
             imagePath = CodeTelescopeApplicationFolder & "\DesignerUI\CodeTelescope\Images\CodeTelescopeTreeIconEvents.gif"
-            _imgList.Images.Add(System.Drawing.Image.FromFile(imagePath.Replace("\"c, Path.DirectorySeparatorChar)))
+            _imgList.Images.Add(LoadTreeIcon(imagePath))
             _imgIndices.Add(imagePath, IconIndices.eventsIcon)
 
             imagePath = CodeTelescopeApplicationFolder & "\DesignerUI\CodeTelescope\Images\CodeTelescopeTreeIconEventsDefined.gif"
-            _imgList.Images.Add(System.Drawing.Image.FromFile(imagePath.Replace("\"c, Path.DirectorySeparatorChar)))
+            _imgList.Images.Add(LoadTreeIcon(imagePath))
             _imgIndices.Add(imagePath, IconIndices.eventsDefinedIcon)
 
             imagePath = CodeTelescopeApplicationFolder & "\DesignerUI\CodeTelescope\Images\CodeTelescopeTreeIconOverrides.gif"
-            _imgList.Images.Add(System.Drawing.Image.FromFile(imagePath.Replace("\"c, Path.DirectorySeparatorChar)))
+            _imgList.Images.Add(LoadTreeIcon(imagePath))
             _imgIndices.Add(imagePath, IconIndices.overridesIcon)
 
             imagePath = CodeTelescopeApplicationFolder & "\DesignerUI\CodeTelescope\Images\CodeTelescopeTreeIconOverridesDefined.gif"
-            _imgList.Images.Add(System.Drawing.Image.FromFile(imagePath.Replace("\"c, Path.DirectorySeparatorChar)))
+            _imgList.Images.Add(LoadTreeIcon(imagePath))
             _imgIndices.Add(imagePath, IconIndices.overridesDefinedIcon)
 
             imagePath = CodeTelescopeApplicationFolder & "\DesignerUI\CodeTelescope\Images\CodeTelescopeTreeIconCommonlyCustomizedFunctions.gif"
-            _imgList.Images.Add(System.Drawing.Image.FromFile(imagePath.Replace("\"c, Path.DirectorySeparatorChar)))
+            _imgList.Images.Add(LoadTreeIcon(imagePath))
             _imgIndices.Add(imagePath, IconIndices.commonlyCustomizedFunctionsIcon)
 
             imagePath = CodeTelescopeApplicationFolder & "\DesignerUI\CodeTelescope\Images\CodeTelescopeTreeIconProperties.gif"
-            _imgList.Images.Add(System.Drawing.Image.FromFile(imagePath.Replace("\"c, Path.DirectorySeparatorChar)))
+            _imgList.Images.Add(LoadTreeIcon(imagePath))
             _imgIndices.Add(imagePath, IconIndices.propertiesIcon)
 
             imagePath = CodeTelescopeApplicationFolder & "\DesignerUI\CodeTelescope\Images\CodeTelescopeTreeIconButton.gif"
-            _imgList.Images.Add(System.Drawing.Image.FromFile(imagePath.Replace("\"c, Path.DirectorySeparatorChar)))
+            _imgList.Images.Add(LoadTreeIcon(imagePath))
             _imgIndices.Add(imagePath, IconIndices.buttonIcon)
 
             imagePath = CodeTelescopeApplicationFolder & "\DesignerUI\CodeTelescope\Images\CodeTelescopeTreeIconControls.gif"
-            _imgList.Images.Add(System.Drawing.Image.FromFile(imagePath.Replace("\"c, Path.DirectorySeparatorChar)))
+            _imgList.Images.Add(LoadTreeIcon(imagePath))
             _imgIndices.Add(imagePath, IconIndices.controlIcon)
 
             imagePath = CodeTelescopeApplicationFolder & "\DesignerUI\CodeTelescope\Images\CodeTelescopeTreeIconFields.gif"
-            _imgList.Images.Add(System.Drawing.Image.FromFile(imagePath.Replace("\"c, Path.DirectorySeparatorChar)))
+            _imgList.Images.Add(LoadTreeIcon(imagePath))
             _imgIndices.Add(imagePath, IconIndices.fieldIcon)
 
             imagePath = CodeTelescopeApplicationFolder & "\DesignerUI\CodeTelescope\Images\CodeTelescopeTreeIconFilters.gif"
-            _imgList.Images.Add(System.Drawing.Image.FromFile(imagePath.Replace("\"c, Path.DirectorySeparatorChar)))
+            _imgList.Images.Add(LoadTreeIcon(imagePath))
             _imgIndices.Add(imagePath, IconIndices.filterIcon)
 
             imagePath = CodeTelescopeApplicationFolder & "\DesignerUI\CodeTelescope\Images\CodeTelescopeTreeIconImages.gif"
-            _imgList.Images.Add(System.Drawing.Image.FromFile(imagePath.Replace("\"c, Path.DirectorySeparatorChar)))
+            _imgList.Images.Add(LoadTreeIcon(imagePath))
             _imgIndices.Add(imagePath, IconIndices.propertiesIcon)
 
             imagePath = CodeTelescopeApplicationFolder & "\DesignerUI\CodeTelescope\Images\CodeTelescopeTreeIconLabelsAndLiterals.gif"
-            _imgList.Images.Add(System.Drawing.Image.FromFile(imagePath.Replace("\"c, Path.DirectorySeparatorChar)))
+            _imgList.Images.Add(LoadTreeIcon(imagePath))
             _imgIndices.Add(imagePath, IconIndices.labelsAndLiteralsIcon)
 
             imagePath = CodeTelescopeApplicationFolder & "\DesignerUI\CodeTelescope\Images\CodeTelescopeTreeIconOthers.gif"
-            _imgList.Images.Add(System.Drawing.Image.FromFile(imagePath.Replace("\"c, Path.DirectorySeparatorChar)))
+            _imgList.Images.Add(LoadTreeIcon(imagePath))
             _imgIndices.Add(imagePath, IconIndices.otherIcon)
 
             imagePath = CodeTelescopeApplicationFolder & "\DesignerUI\CodeTelescope\Images\CodeTelescopeTreeIconRecords.gif"
-            _imgList.Images.Add(System.Drawing.Image.FromFile(imagePath.Replace("\"c, Path.DirectorySeparatorChar)))
+            _imgList.Images.Add(LoadTreeIcon(imagePath))
             _imgIndices.Add(imagePath, IconIndices.recordIcon)
 
             imagePath = CodeTelescopeApplicationFolder & "\DesignerUI\CodeTelescope\Images\CodeTelescopeTreeIconTables.gif"
-            _imgList.Images.Add(System.Drawing.Image.FromFile(imagePath.Replace("\"c, Path.DirectorySeparatorChar)))
+            _imgList.Images.Add(LoadTreeIcon(imagePath))
             _imgIndices.Add(imagePath, IconIndices.tableIcon)
 
             imagePath = CodeTelescopeApplicationFolder & "\DesignerUI\CodeTelescope\Images\CodeTelescopeTreeIconHyperlink.gif"
-            _imgList.Images.Add(System.Drawing.Image.FromFile(imagePath.Replace("\"c, Path.DirectorySeparatorChar)))
+            _imgList.Images.Add(LoadTreeIcon(imagePath))
             _imgIndices.Add(imagePath, IconIndices.fieldValueHyperlink)
 
             With Main.MainForm.Instance
@@ -489,9 +489,17 @@ Namespace DesignerUI
 
             ' Added last so that it lands at position 29.
             imagePath = CodeTelescopeApplicationFolder & "\DesignerUI\CodeTelescope\Images\CodeTelescopeTreeIconBusinessLayer.gif"
-            _imgList.Images.Add(System.Drawing.Image.FromFile(imagePath.Replace("\"c, Path.DirectorySeparatorChar)))
+            _imgList.Images.Add(LoadTreeIcon(imagePath))
             _imgIndices.Add(imagePath, IconIndices.businessLayerIcon)
         End Sub
+
+        ''' <summary>
+        ''' The icon files are named with backslashes (they are also the keys of _imgIndices); the
+        ''' file is opened with the platform's separator.
+        ''' </summary>
+        Private Shared Function LoadTreeIcon(ByVal imagePath As String) As System.Drawing.Image
+            Return System.Drawing.Image.FromFile(imagePath.Replace("\"c, Path.DirectorySeparatorChar))
+        End Function
 
 #End Region ' Private
 
