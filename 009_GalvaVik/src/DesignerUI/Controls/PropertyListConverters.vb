@@ -21,7 +21,7 @@ Public MustInherit Class FixedListConverter
       Return New StandardValuesCollection(GetValues())
    End Function
 
-   Protected MustOverride Function GetValues() As String()
+   Protected MustOverride Function GetValues() As ICollection
 End Class
 
 ''' <summary>
@@ -29,7 +29,7 @@ End Class
 ''' </summary>
 Public Class AdvanceBooleanConverter
    Inherits FixedListConverter
-   Protected Overrides Function GetValues() As String()
+   Protected Overrides Function GetValues() As ICollection
       Return New String() {"Default", "True", "False"}
    End Function
 End Class
@@ -39,14 +39,14 @@ End Class
 ''' </summary>
 Public Class RequiredValidatorDisplayConverter
    Inherits FixedListConverter
-   Protected Overrides Function GetValues() As String()
+   Protected Overrides Function GetValues() As ICollection
       Return [Enum].GetNames(GetType(System.Web.UI.WebControls.ValidatorDisplay))
    End Function
 End Class
 
 Public Class InitialRowDisplayStyleConverter
    Inherits FixedListConverter
-   Protected Overrides Function GetValues() As String()
+   Protected Overrides Function GetValues() As ICollection
       Return [Enum].GetNames(GetType(Designer.InitialRowDisplayStyleType))
    End Function
 End Class
@@ -56,7 +56,7 @@ End Class
 ''' </summary>
 Public Class SelectorModeConverter
    Inherits FixedListConverter
-   Protected Overrides Function GetValues() As String()
+   Protected Overrides Function GetValues() As ICollection
       Return [Enum].GetNames(GetType(System.Web.UI.WebControls.ListSelectionMode))
    End Function
 End Class
@@ -66,7 +66,7 @@ End Class
 ''' </summary>
 Public Class ShowInsideBarConverter
    Inherits FixedListConverter
-   Protected Overrides Function GetValues() As String()
+   Protected Overrides Function GetValues() As ICollection
       Return New String() {"Label inside bar", "Value at bar end", "Nothing"}
    End Function
 End Class
@@ -76,7 +76,7 @@ End Class
 ''' </summary>
 Public Class TableStatisticQueryFunctionConverter
    Inherits FixedListConverter
-   Protected Overrides Function GetValues() As String()
+   Protected Overrides Function GetValues() As ICollection
       Return New String() {"Count", "Sum"}
    End Function
 End Class
@@ -86,7 +86,7 @@ End Class
 ''' </summary>
 Public Class SearchOperatorConverter
    Inherits FixedListConverter
-   Protected Overrides Function GetValues() As String()
+   Protected Overrides Function GetValues() As ICollection
       Return New String() {"Contains", "Equals", "Starts_With", "Ends_With"}
    End Function
 End Class
@@ -96,14 +96,14 @@ End Class
 ''' </summary>
 Public Class TabConverter
    Inherits FixedListConverter
-   Protected Overrides Function GetValues() As String()
+   Protected Overrides Function GetValues() As ICollection
       Return New String() {"Tabbed", "Stacked"}
    End Function
 End Class
 
 Public Class AutoTypeAheadSearchConverter
    Inherits FixedListConverter
-   Protected Overrides Function GetValues() As String()
+   Protected Overrides Function GetValues() As ICollection
       Dim values As New List(Of String)({"Default"})
       values.AddRange(PropertyGridValues.AutoTypeAheadSearchValueList)
       Return values.ToArray()
@@ -112,7 +112,7 @@ End Class
 
 Public Class AutoTypeAheadDisplayFoundTextConverter
    Inherits FixedListConverter
-   Protected Overrides Function GetValues() As String()
+   Protected Overrides Function GetValues() As ICollection
       Dim values As New List(Of String)({"Default"})
       values.AddRange(PropertyGridValues.AutoTypeAheadDisplayFoundTextValueList)
       Return values.ToArray()
@@ -131,7 +131,7 @@ Public Class DataSouceListConverter
       _dataSources = dataSources
    End Sub
 
-   Protected Overrides Function GetValues() As String()
+   Protected Overrides Function GetValues() As ICollection
       Return _dataSources
    End Function
 End Class
@@ -148,7 +148,7 @@ Public Class ConsumerListConverter
       _consumers = consumers
    End Sub
 
-   Protected Overrides Function GetValues() As String()
+   Protected Overrides Function GetValues() As ICollection
       Return _consumers
    End Function
 End Class

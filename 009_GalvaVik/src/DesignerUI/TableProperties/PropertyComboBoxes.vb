@@ -8,21 +8,7 @@ Namespace DesignerUI.TableProperties
     ''' the field being shown.
     ''' </summary>
     Public MustInherit Class PropertyListConverter
-        Inherits StringConverter
-
-        Public Overrides Function GetStandardValuesSupported(ByVal context As ITypeDescriptorContext) As Boolean
-            Return True
-        End Function
-
-        Public Overrides Function GetStandardValuesExclusive(ByVal context As ITypeDescriptorContext) As Boolean
-            Return True
-        End Function
-
-        Public Overrides Function GetStandardValues(ByVal context As ITypeDescriptorContext) As StandardValuesCollection
-            Return New StandardValuesCollection(GetValues())
-        End Function
-
-        Protected MustOverride Function GetValues() As ICollection
+        Inherits GalvaVik.DesignerUI.Controls.FixedListConverter
 
         ' An unfilled list shows an empty drop-down.
         Protected Shared Function ListValues(ByVal list As ArrayList) As ICollection
