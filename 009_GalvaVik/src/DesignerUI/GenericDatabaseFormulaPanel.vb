@@ -30,30 +30,7 @@ Namespace DesignerUI
             Me.Label1 = New Label
             Me.tbFormula = New SyntaxEditor
             Me.lblHelpLink = New LinkLabel
-            Me.SuspendLayout()
-            Me.tbFormula.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
-            Me.tbFormula.Document = New Document()
-            Me.tbFormula.IndicatorMarginVisible = False
-            Me.tbFormula.Location = New System.Drawing.Point(0, 17)
-            Me.tbFormula.Name = "tbFormula"
-            Me.tbFormula.ScrollBarType = ScrollBarType.None
-            Me.tbFormula.Size = New System.Drawing.Size(462, 243)
-            Me.Label1.AutoSize = True
-            Me.Label1.Location = New System.Drawing.Point(0, 0)
-            Me.Label1.Name = "Label1"
-            Me.Label1.Text = "Formula:"
-            Me.lblHelpLink.AutoSize = True
-            Me.lblHelpLink.Dock = DockStyle.Right
-            Me.lblHelpLink.LinkArea = New LinkArea(32, 4)
-            Me.lblHelpLink.Name = "lblHelpLink"
-            Me.lblHelpLink.Text = "Right-click for function list.  Help"
-            Me.Controls.Add(Me.tbFormula)
-            Me.Controls.Add(Me.Label1)
-            Me.Controls.Add(Me.lblHelpLink)
-            Me.Name = "GenericDatabaseFormulaPanel"
-            Me.Size = New System.Drawing.Size(462, 260)
-            Me.ResumeLayout(False)
-            Me.PerformLayout()
+            GenericFormulaPanel.LayOutFormulaEditor(Me, Me.Label1, Me.tbFormula, Me.lblHelpLink, "GenericDatabaseFormulaPanel")
         End Sub
 
         Public MustOverride ReadOnly Property ApplyAttributeName() As String Implements IDatabaseFormulaPanel.ApplyAttributeName

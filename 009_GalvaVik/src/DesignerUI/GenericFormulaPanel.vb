@@ -61,31 +61,39 @@ Namespace DesignerUI
             Me.Label1 = New Label
             Me.tbFormula = New SyntaxEditor
             Me.lblHelpLink = New LinkLabel
-            Me.SuspendLayout()
-            Me.tbFormula.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
-            Me.tbFormula.Document = New Document()
-            Me.tbFormula.IndicatorMarginVisible = False
-            Me.tbFormula.Location = New System.Drawing.Point(0, 17)
-            Me.tbFormula.Name = "tbFormula"
-            Me.tbFormula.ScrollBarType = ScrollBarType.None
-            Me.tbFormula.Size = New System.Drawing.Size(462, 243)
             Me.tbFormula.TabIndex = 0
-            Me.Label1.AutoSize = True
-            Me.Label1.Location = New System.Drawing.Point(0, 0)
-            Me.Label1.Name = "Label1"
-            Me.Label1.Text = "Formula:"
-            Me.lblHelpLink.AutoSize = True
-            Me.lblHelpLink.Dock = DockStyle.Right
-            Me.lblHelpLink.LinkArea = New LinkArea(32, 4)
-            Me.lblHelpLink.Name = "lblHelpLink"
-            Me.lblHelpLink.Text = "Right-click for function list.  Help"
-            Me.Controls.Add(Me.tbFormula)
-            Me.Controls.Add(Me.Label1)
-            Me.Controls.Add(Me.lblHelpLink)
-            Me.Name = "GenericFormulaPanel"
-            Me.Size = New System.Drawing.Size(462, 260)
-            Me.ResumeLayout(False)
-            Me.PerformLayout()
+            LayOutFormulaEditor(Me, Me.Label1, Me.tbFormula, Me.lblHelpLink, "GenericFormulaPanel")
+        End Sub
+
+        ''' <summary>
+        ''' Lays out a formula panel on host: the "Formula:" label above a full-size editor, and
+        ''' the help link on its right. GenericDatabaseFormulaPanel has the same layout.
+        ''' </summary>
+        Friend Shared Sub LayOutFormulaEditor(ByVal host As UserControl, ByVal label As Label, ByVal editor As SyntaxEditor, ByVal helpLink As LinkLabel, ByVal hostName As String)
+            host.SuspendLayout()
+            editor.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
+            editor.Document = New Document()
+            editor.IndicatorMarginVisible = False
+            editor.Location = New System.Drawing.Point(0, 17)
+            editor.Name = "tbFormula"
+            editor.ScrollBarType = ScrollBarType.None
+            editor.Size = New System.Drawing.Size(462, 243)
+            label.AutoSize = True
+            label.Location = New System.Drawing.Point(0, 0)
+            label.Name = "Label1"
+            label.Text = "Formula:"
+            helpLink.AutoSize = True
+            helpLink.Dock = DockStyle.Right
+            helpLink.LinkArea = New LinkArea(32, 4)
+            helpLink.Name = "lblHelpLink"
+            helpLink.Text = "Right-click for function list.  Help"
+            host.Controls.Add(editor)
+            host.Controls.Add(label)
+            host.Controls.Add(helpLink)
+            host.Name = hostName
+            host.Size = New System.Drawing.Size(462, 260)
+            host.ResumeLayout(False)
+            host.PerformLayout()
         End Sub
 
         Public Sub Initialize() Implements IFormulaPanel.Initialize
