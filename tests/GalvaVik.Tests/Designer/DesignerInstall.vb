@@ -25,7 +25,7 @@ Friend Module DesignerInstall
     Private Sub RootCopy()
         Dim here As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar)
         Dim config As String = Path.GetFileName(Path.GetDirectoryName(here))
-        Dim source As String = Path.GetFullPath(Path.Combine(here, "..", "..", "..", "..", "..", "009_GalvaVik", "src", "bin", config))
+        Dim source As String = Path.Combine(RepoRoot(), "009_GalvaVik", "src", "bin", config)
         Dim target As String = Path.Combine(Path.GetTempPath(), "galvavik-designer")
         If Directory.Exists(target) Then Directory.Delete(target, True)
         CopyTree(source, target)

@@ -5,11 +5,7 @@ Imports GalvaVik.Designer.GoldParser
 Public Class ParsersGoldTests
 
     Private Shared Function GrammarFolder() As String
-        Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        While Not File.Exists(Path.Combine(dir.FullName, "GalvaVik.sln"))
-            dir = dir.Parent
-        End While
-        Return Path.Combine(dir.FullName, "009_GalvaVik", "LanguageGrammar")
+        Return Path.Combine(RepoRoot(), "009_GalvaVik", "LanguageGrammar")
     End Function
 
     Private Shared Sub UseGrammar(language As GoldAPI2.Language, folder As String)

@@ -5,14 +5,6 @@ Imports GalvaVik.Designer.ImlParser
 ' L2: the IML parser (003), fed through TokenManager as 009's scanner feeds it.
 Public Class ParsersImlTests
 
-    Private Shared Function RepoRoot() As String
-        Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        While Not File.Exists(Path.Combine(dir.FullName, "GalvaVik.sln"))
-            dir = dir.Parent
-        End While
-        Return dir.FullName
-    End Function
-
     Private Shared Function ShippedXml(name As String) As String
         Return Path.Combine(RepoRoot(), "009_GalvaVik", "Designer", "XML", name)
     End Function

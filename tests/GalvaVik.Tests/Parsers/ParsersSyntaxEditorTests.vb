@@ -7,11 +7,7 @@ Imports ActiproSoftware.SyntaxEditor
 Public Class ParsersSyntaxEditorTests
 
     Private Shared Function LanguageFolder() As String
-        Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        While Not File.Exists(Path.Combine(dir.FullName, "GalvaVik.sln"))
-            dir = dir.Parent
-        End While
-        Return Path.Combine(dir.FullName, "009_GalvaVik", "LanguageSyntax")
+        Return Path.Combine(RepoRoot(), "009_GalvaVik", "LanguageSyntax")
     End Function
 
     <Fact>
