@@ -17,19 +17,11 @@ Public Class BaseClassesDatabaseTests
     Private ReadOnly _Transaction As SqlTransaction
 
     Public Sub New()
-        Using cn As New MySqlConnection(ConnectionString)
-            cn.Open()
-            For Each sql As String In {
-                "DROP TABLE IF EXISTS Orders", "DROP TABLE IF EXISTS Customers",
+        Execute("DROP TABLE IF EXISTS Orders", "DROP TABLE IF EXISTS Customers",
                 "CREATE TABLE Customers (CustomerID int NOT NULL PRIMARY KEY, Name varchar(50), Latitude decimal(9,6), Longitude decimal(9,6))",
                 "CREATE TABLE Orders (OrderID int NOT NULL AUTO_INCREMENT PRIMARY KEY, CustomerID int, Amount decimal(10,2), OrderDate datetime, Note varchar(200), FOREIGN KEY (CustomerID) REFERENCES Customers(CustomerID))",
                 "INSERT INTO Customers VALUES (1, 'Ann', 60, 10), (2, 'Bob', 60.05, 10.05), (3, 'Cid', 61, 11)",
-                "INSERT INTO Orders (CustomerID, Amount, OrderDate, Note) VALUES (1, 5, '2026-01-01', 'rush'), (2, 20, '2026-01-02', 'rush order'), (3, 30, '2026-01-03', 'slow'), (1, 40, '2026-01-04', 'RUSH again'), (2, 50, '2026-01-05', NULL)"}
-                Using cmd As New MySqlCommand(sql, cn)
-                    cmd.ExecuteNonQuery()
-                End Using
-            Next
-        End Using
+                "INSERT INTO Orders (CustomerID, Amount, OrderDate, Note) VALUES (1, 5, '2026-01-01', 'rush'), (2, 20, '2026-01-02', 'rush order'), (3, 30, '2026-01-03', 'slow'), (1, 40, '2026-01-04', 'RUSH again'), (2, 50, '2026-01-05', NULL)")
         UseProgramSettings()
         _Transaction = SqlTransaction.GetOrCreateTransaction()
         Dim conn As DatabaseConnection = DatabaseConnection.Parse("TestDb", ConnectionString, "MySql.Data.MySqlClient")
@@ -53,6 +45,20 @@ Public Class BaseClassesDatabaseTests
         Assert.Equal(2, page.Count)
         Dim first As Business.OrdersRecord = CType(page(0), Business.OrdersRecord)
         Assert.Equal(40D, CDec(first.GetValue(Col(Orders, "Amount")).Value))
+    End Sub
+
+    ''' <summary>
+    ''' Runs the statements in order on one connection of their own.
+    ''' </summary>
+    Private Shared Sub Execute(ByVal ParamArray statements() As String)
+        Using cn As New MySqlConnection(ConnectionString)
+            cn.Open()
+            For Each sql As String In statements
+                Using cmd As New MySqlCommand(sql, cn)
+                    cmd.ExecuteNonQuery()
+                End Using
+            Next
+        End Using
     End Sub
 
     Private Shared Function Scalar(ByVal sql As String) As Object
@@ -279,19 +285,11 @@ Public Class BaseClassesDatabaseTests
     ''' Makes the users table (ann with the Admin role, bob with Sales) and its roles table.
     ''' </summary>
     Private Shared Sub CreateUsers()
-        Using cn As New MySqlConnection(ConnectionString)
-            cn.Open()
-            For Each sql As String In {
-                "DROP TABLE IF EXISTS UserRoles", "DROP TABLE IF EXISTS Users",
+        Execute("DROP TABLE IF EXISTS UserRoles", "DROP TABLE IF EXISTS Users",
                 "CREATE TABLE Users (UserID int NOT NULL PRIMARY KEY, UserName varchar(50), Password varchar(50), Email varchar(50))",
                 "CREATE TABLE UserRoles (UserID int NOT NULL, Role varchar(50) NOT NULL, PRIMARY KEY (UserID, Role))",
                 "INSERT INTO Users VALUES (1, 'ann', 'secret', 'ann@example.com'), (2, 'bob', 'pw', 'bob@example.com')",
-                "INSERT INTO UserRoles VALUES (1, 'Admin'), (2, 'Sales')"}
-                Using cmd As New MySqlCommand(sql, cn)
-                    cmd.ExecuteNonQuery()
-                End Using
-            Next
-        End Using
+                "INSERT INTO UserRoles VALUES (1, 'Admin'), (2, 'Sales')")
     End Sub
 
     ''' <summary>

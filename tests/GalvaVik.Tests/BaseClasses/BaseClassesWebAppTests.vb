@@ -121,15 +121,8 @@ Partial Public Class BaseClassesDatabaseTests
 
     <Fact>
     Public Sub StoredProcedureRowsAndOutput()
-        Using cn As New MySqlConnection(ConnectionString)
-            cn.Open()
-            For Each sql As String In {"DROP PROCEDURE IF EXISTS CustomerOrders",
-                "CREATE PROCEDURE CustomerOrders(IN pCustomer INT, OUT total DECIMAL(10,2)) BEGIN SELECT OrderID, Amount FROM Orders WHERE CustomerID = pCustomer ORDER BY OrderID; SELECT SUM(Amount) INTO total FROM Orders WHERE CustomerID = pCustomer; END"}
-                Using cmd As New MySqlCommand(sql, cn)
-                    cmd.ExecuteNonQuery()
-                End Using
-            Next
-        End Using
+        Execute("DROP PROCEDURE IF EXISTS CustomerOrders",
+            "CREATE PROCEDURE CustomerOrders(IN pCustomer INT, OUT total DECIMAL(10,2)) BEGIN SELECT OrderID, Amount FROM Orders WHERE CustomerID = pCustomer ORDER BY OrderID; SELECT SUM(Amount) INTO total FROM Orders WHERE CustomerID = pCustomer; END")
         Assert.Equal({"1:5", "4:40", "45"}, InWebApp(Function(app) app.CustomerOrders(1)))
     End Sub
 
