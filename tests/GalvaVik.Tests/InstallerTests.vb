@@ -15,8 +15,7 @@ Public Class InstallerTests
     Private ReadOnly _db As New DbConnectionStringBuilder()
 
     Public Sub New()
-        _db.ConnectionString = If(Environment.GetEnvironmentVariable("GALVAVIK_TEST_MYSQL"),
-            "Server=127.0.0.1;Port=3306;Database=galvavik_test;Uid=galvavik;Pwd=galvavik;")
+        _db.ConnectionString = BaseClassesDatabaseTests.ConnectionString
         Directory.CreateDirectory(_app)
     End Sub
 

@@ -11,7 +11,7 @@ Imports MySql.Data.MySqlClient
 Public Class BaseClassesDatabaseTests
     Implements IDisposable
 
-    Private Shared ReadOnly ConnectionString As String =
+    Friend Shared ReadOnly ConnectionString As String =
         If(Environment.GetEnvironmentVariable("GALVAVIK_TEST_MYSQL"), "Server=127.0.0.1;Port=3306;Database=galvavik_test;Uid=galvavik;Pwd=galvavik;")
 
     Private ReadOnly _Transaction As SqlTransaction
