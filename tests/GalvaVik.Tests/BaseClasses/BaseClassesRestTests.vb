@@ -11,20 +11,27 @@ Imports BaseClasses.Utils
 <Collection("BaseClasses")>
 Public Class BaseClassesRestTests
 
-    <Fact>
-    Public Sub SignedEncryptedRequest()
-        Dim port As Integer
+    ''' <summary>
+    ''' An HTTP listener started on a free port of 127.0.0.1; host is its address.
+    ''' </summary>
+    Private Shared Function StartListener(ByRef host As String) As HttpListener
         Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
         probe.Start()
-        port = CType(probe.LocalEndpoint, IPEndPoint).Port
+        host = "http://127.0.0.1:" & CType(probe.LocalEndpoint, IPEndPoint).Port & "/"
         probe.Stop()
-        Dim host As String = "http://127.0.0.1:" & port & "/"
-        Dim privateKey As String = Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("private-key"))
-        Dim settings As ApplicationSettings = ApplicationSettings.Current
-        Dim saved As Object() = {settings.RestfulHost, settings.RestfulPublicKey, settings.RestfulPrivateKey, settings.RestfulEnforcePublicPrivateKey, settings.RestfulEnforceEncryption}
         Dim listener As New HttpListener()
         listener.Prefixes.Add(host)
         listener.Start()
+        Return listener
+    End Function
+
+    <Fact>
+    Public Sub SignedEncryptedRequest()
+        Dim host As String = Nothing
+        Dim privateKey As String = Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("private-key"))
+        Dim settings As ApplicationSettings = ApplicationSettings.Current
+        Dim saved As Object() = {settings.RestfulHost, settings.RestfulPublicKey, settings.RestfulPrivateKey, settings.RestfulEnforcePublicPrivateKey, settings.RestfulEnforceEncryption}
+        Dim listener As HttpListener = StartListener(host)
         Try
             settings.RestfulHost = host
             settings.RestfulPublicKey = "public-key"
@@ -69,15 +76,10 @@ Public Class BaseClassesRestTests
     <Fact>
     Public Sub RecordsFromJson()
         UseProgramSettings()
-        Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        probe.Start()
-        Dim host As String = "http://127.0.0.1:" & CType(probe.LocalEndpoint, IPEndPoint).Port & "/"
-        probe.Stop()
+        Dim host As String = Nothing
         Dim settings As ApplicationSettings = ApplicationSettings.Current
         Dim saved As Object() = {settings.RestfulHost, settings.RestfulEnabled}
-        Dim listener As New HttpListener()
-        listener.Prefixes.Add(host)
-        listener.Start()
+        Dim listener As HttpListener = StartListener(host)
         Try
             settings.RestfulHost = host
             settings.RestfulEnabled = True
