@@ -1,5 +1,6 @@
 ' The designer's install folder as its build lays it out (009_GalvaVik/src/bin/<Configuration>: Main\bin and the folders
-' beside it), copied once per run to the temporary folder galvavik-designer (replacing the previous run's) with this test assembly beside GalvaVik.exe. Each test domain's base
+' beside it), copied once per run into designer-install in the test output folder (replacing the previous run's, so runs
+' from other checkouts don't share it) with this test assembly beside GalvaVik.exe. Each test domain's base
 ' is that Main\bin, where SharedUtils.GetCodePath finds the install root as it does for the program.
 Friend Module DesignerInstall
 
@@ -26,7 +27,7 @@ Friend Module DesignerInstall
         Dim here As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar)
         Dim config As String = Path.GetFileName(Path.GetDirectoryName(here))
         Dim source As String = Path.Combine(RepoRoot(), "009_GalvaVik", "src", "bin", config)
-        Dim target As String = Path.Combine(Path.GetTempPath(), "galvavik-designer")
+        Dim target As String = Path.Combine(here, "designer-install")
         If Directory.Exists(target) Then Directory.Delete(target, True)
         CopyTree(source, target)
         File.Copy(GetType(DesignerInstall).Assembly.Location, Path.Combine(target, "Main", "bin", "GalvaVik.Tests.dll"))
