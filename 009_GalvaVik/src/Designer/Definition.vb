@@ -1036,7 +1036,7 @@ Namespace Designer
         ''' <summary>
         ''' Nothing goes to the String overload unconverted; any other value is converted with CStr.
         ''' </summary>
-        Friend Function CreateOrUpdateMisc(ByRef rootNode As XmlElement, ByVal tag As miscTags, ByVal value As Object) As XmlElement
+        Friend Overloads Function CreateOrUpdateMisc(ByRef rootNode As XmlElement, ByVal tag As miscTags, ByVal value As Object) As XmlElement
             If IsNothing(value) Then : Return (CreateOrUpdateMisc(rootNode, GetTag(tag), Nothing))
             Else : Return CreateOrUpdateMisc(rootNode, GetTag(tag), CStr(value))
             End If
