@@ -429,11 +429,11 @@ Namespace Designer
             Return miscTagsArr(CInt(miscTag))
         End Function
 
-        Protected Shared Function CreateDataId(ByVal parentTag As parentTags, ByVal tag As columnTags, ByVal internalName As String) As String
+        Protected Shared Overloads Function CreateDataId(ByVal parentTag As parentTags, ByVal tag As columnTags, ByVal internalName As String) As String
             Return XmlDefinition.CreateDataId(_FORM_COLUMN_PREFIX, GetTag(parentTag), GetTag(tag), internalName)
         End Function
 
-        Protected Shared Function CreateMiscId(ByVal tag As String, ByVal internalName As String) As String
+        Protected Shared Overloads Function CreateMiscId(ByVal tag As String, ByVal internalName As String) As String
             Return XmlDefinition.CreateMiscId(_FORM_MISC_PREFIX, tag, internalName)
         End Function
 
@@ -976,7 +976,7 @@ Namespace Designer
         ''' ExtractName splits each key into a tag and a column number. Keys without such a suffix
         ''' get -1, and CreateOrUpdateColumn skips them.
         ''' </summary>
-        Friend Sub UpdateXml(ByVal Form As Collections.Specialized.NameValueCollection, ByVal applicationId As String)
+        Friend Overloads Sub UpdateXml(ByVal Form As Collections.Specialized.NameValueCollection, ByVal applicationId As String)
             Dim key As String
             Dim name As String
             Dim value As String
@@ -1042,11 +1042,11 @@ Namespace Designer
             End If
         End Function
 
-        Friend Sub UpdateMiscAttribute(ByRef rootNode As XmlElement, ByVal tag As miscTags, ByVal attribute As String, ByVal value As Object)
+        Friend Overloads Sub UpdateMiscAttribute(ByRef rootNode As XmlElement, ByVal tag As miscTags, ByVal attribute As String, ByVal value As Object)
             Me.UpdateMiscAttribute(rootNode, GetTag(tag), attribute, CStr(value))
         End Sub
 
-        Friend Function CreateOrUpdateData(ByVal rootNode As XmlElement, ByVal parentTag As parentTags, ByVal tag As columnTags, ByVal internalName As String, ByVal value As Object) As XmlElement
+        Friend Overloads Function CreateOrUpdateData(ByVal rootNode As XmlElement, ByVal parentTag As parentTags, ByVal tag As columnTags, ByVal internalName As String, ByVal value As Object) As XmlElement
             If (IsNothing(value)) Then
                 Return CreateOrUpdateData(rootNode, GetTag(parentTag), GetTag(tag), internalName, Nothing)
             Else
