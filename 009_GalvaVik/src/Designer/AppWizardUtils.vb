@@ -130,17 +130,17 @@ Namespace Designer
 
             If directoryName Is Nothing OrElse directoryName.Trim() = "" Then
                 validationMessage = "The application folder is required."
-            ElseIf directoryName.EndsWith(":") Or directoryName.EndsWith(":\") Then
+            ElseIf directoryName.EndsWith(":") Or directoryName.EndsWith(":\") Or directoryName = Path.DirectorySeparatorChar Then
                 validationMessage = "Creating an application in a root folder is not allowed."
             ElseIf directoryName <> directoryName.Trim() OrElse directoryName.IndexOf("\ ", StringComparison.InvariantCulture) >= 0 OrElse directoryName.IndexOf(" \", StringComparison.InvariantCulture) >= 0 OrElse _
                     directoryName.IndexOf(" /", StringComparison.InvariantCulture) >= 0 OrElse directoryName.IndexOf(" /", StringComparison.InvariantCulture) >= 0 Then
                 validationMessage = "The application folder cannot have preceding or trailing spaces."
-            ElseIf Not rgxSubAppWithDriveLetter.IsMatch(directoryName) Then
+            ElseIf Not rgxSubAppWithDriveLetter.IsMatch(directoryName) AndAlso Not (Path.DirectorySeparatorChar = "/"c AndAlso Path.IsPathRooted(directoryName)) Then
                 validationMessage = "This folder path has an invalid format.  Please enter a folder path of the form C:\MyDir\MySubdir"
             ElseIf directoryName.IndexOf("\\", StringComparison.InvariantCulture) >= 0 Then
                 validationMessage = "This folder path has an invalid format; double slashes are not allowed.  Please enter a folder path of the form C:\MyDir\MySubdir"
-            ElseIf (Not System.IO.Directory.Exists(directoryName.Substring(0, 3))) Then
-                validationMessage = "GalvaVik Designer cannot find " + directoryName.Substring(0, 3) + "."
+            ElseIf (Not System.IO.Directory.Exists(Path.GetPathRoot(directoryName))) Then
+                validationMessage = "GalvaVik Designer cannot find " + Path.GetPathRoot(directoryName) + "."
             Else
                 Dim di As System.IO.DirectoryInfo
                 ' Check the parent directories of this path to ensure we aren't creating an app within an app.
