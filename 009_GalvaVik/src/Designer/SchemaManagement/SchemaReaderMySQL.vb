@@ -14,9 +14,12 @@ Namespace Designer.SchemaManagement
             MyBase.New(connection)
         End Sub
 
+        ''' <summary>MySql.Data reads information_schema's utf8mb3 text (MariaDB) only as utf8mb4, so the results come as that.</summary>
         Protected Overrides Function CreateConnection() As DbConnection
-            Return New MySql.Data.MySqlClient.MySqlConnection( _
+            Dim result As New MySql.Data.MySqlClient.MySqlConnection( _
                 Connection.ToConnectionString(BaseClasses.Configuration.DatabaseConnection.ConnectionType.MYSQLCLIENT, False, False))
+            AddHandler result.StateChange, Sub(sender, e) If e.CurrentState = ConnectionState.Open Then Call New MySql.Data.MySqlClient.MySqlCommand("SET character_set_results=utf8mb4", result).ExecuteNonQuery()
+            Return result
         End Function
 
         Private Const SchemaFilter As String = "TABLE_SCHEMA = COALESCE(@p0, DATABASE())"
