@@ -365,14 +365,12 @@ Partial Class ApplicationFunctions
             Return False
         End If
 
-        ' Trimming makes LastIndexOf find the parent folder. For example, "C:\Apps\Orders\"
-        ' becomes "C:\Apps\Orders", and the default directory becomes "C:\Apps". The path must
-        ' still hold a backslash after trimming.
+        ' For example, "C:\Apps\Orders\" becomes "C:\Apps\Orders", and the default directory "C:\Apps".
         appPath = appPath.Trim("\".ToCharArray())
 
         ApplicationFunctions.ClearApplicationSessionState()
         SessionState.Item("AppDirectory") = appPath
-        DesignerSettings.Current.Defaultdirectory = appPath.Substring(0, appPath.LastIndexOf("\"))
+        DesignerSettings.Current.Defaultdirectory = Path.GetDirectoryName(appPath)
 
         appShortName = AppInfoSettings.Current.GetOptionString("Name")
         vDir = AppInfoSettings.Current.GetOptionString("VirtualDirectory")

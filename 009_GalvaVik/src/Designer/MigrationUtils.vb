@@ -198,11 +198,9 @@ Namespace Designer
                 Dim message As String = "There is no application at " & appPath
                 Throw New Exception(message)
             End If
-            ' Leading and trailing backslashes are stripped. The path must still contain a
-            ' backslash, for example C:\Apps\MyApp gives C:\Apps; otherwise Substring is given a
-            ' negative length and throws.
+            ' Leading and trailing backslashes are stripped; C:\Apps\MyApp gives the parent C:\Apps.
             appPath = appPath.Trim("\".ToCharArray())
-            parentFolder = appPath.Substring(0, appPath.LastIndexOf("\", System.StringComparison.InvariantCulture))
+            parentFolder = Path.GetDirectoryName(appPath)
             _appPath = appPath
             ApplicationFunctions.ClearApplicationSessionState()
             SessionState.Item("AppDirectory") = appPath
