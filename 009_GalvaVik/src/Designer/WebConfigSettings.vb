@@ -113,7 +113,7 @@ Namespace Designer
 
 			' Load the web.config for the running application in IS Menu.
 			Dim pathToSearch As String
-			pathToSearch = SharedUtils.GetApplicationPath("", "Web.Config", "")
+			pathToSearch = SharedUtils.GetApplicationPath("", "Web.config", "")
 
 			' Cross-thread checks are turned off while the retry dialog may be shown from this
 			' thread. The saved value is restored once the file exists.
@@ -1059,9 +1059,9 @@ Namespace Designer
 			Dim config As System.Configuration.Configuration = Nothing
 			Dim pathToSearch As String = Nothing
 			If String.IsNullOrEmpty(appDirPath) Then
-				pathToSearch = SharedUtils.GetApplicationPath("", "Web.Config", "")
+				pathToSearch = SharedUtils.GetApplicationPath("", "Web.config", "")
 			Else
-				pathToSearch = SharedUtils.GetApplicationPath("", "Web.Config", appDirPath)
+				pathToSearch = SharedUtils.GetApplicationPath("", "Web.config", appDirPath)
 			End If
 
 			Dim check As Boolean = Control.CheckForIllegalCrossThreadCalls
