@@ -1083,8 +1083,7 @@ Namespace Designer
 
 			While True
 				Try
-					Dim fileMapping As WebConfigurationFileMap = CreateFileMap(appDirPath)
-					ConfigContent = WebConfigurationManager.OpenMappedWebConfiguration(fileMapping, VIRTUAL_DIRECTORY_NAME)
+					ConfigContent = OpenWebConfig(pathToSearch)
 					SiteMapContent = CType(ConfigContent.GetSection("system.web/siteMap"), SiteMapSection)
 					ConnectionStrings = ConfigContent.ConnectionStrings
 					' Every reload starts with an empty removal list, so connection strings queued
@@ -1507,6 +1506,11 @@ Namespace Designer
 
 		End Sub
 
+		''' <summary>The web.config at the path, opened as a mapped configuration file (its sections, with machine.config's declarations).</summary>
+		Private Shared Function OpenWebConfig(ByVal webConfigPath As String) As System.Configuration.Configuration
+			Return ConfigurationManager.OpenMappedExeConfiguration(New ExeConfigurationFileMap With {.ExeConfigFilename = webConfigPath}, ConfigurationUserLevel.None)
+		End Function
+
 		''' <summary>
 		''' Maps VIRTUAL_DIRECTORY_NAME to the application folder. The same name must be passed to
 		''' OpenMappedWebConfiguration.
@@ -1610,8 +1614,7 @@ Namespace Designer
 			Try
 				Dim config As System.Configuration.Configuration = Nothing
 
-				Dim fileMapping As WebConfigurationFileMap = CreateFileMap("")
-				config = WebConfigurationManager.OpenMappedWebConfiguration(fileMapping, VIRTUAL_DIRECTORY_NAME)
+				config = OpenWebConfig(SharedUtils.GetApplicationPath("", "Web.config", ""))
 				If config Is Nothing Then
 					Return
 				End If
