@@ -69,9 +69,10 @@ Friend Class AppWizardDlg
         ' BUG# 4962: If user edits app on existing model and chooses 'Rebuild all pages' option,
         ' then WebControls.xml CDF file must be parsed first to discover all the pages. Then auth tables and main tables 
         ' will be selected in step 2 automatically.
-        If (Me.AppWiz.Mode <> AppWizard.EditMode.NewApplication) AndAlso (Me.AppWiz.AISettings.GetAppType = Designer.SharedUtils.ApplicationProjectType.AutoencodingAppType) AndAlso _
+        If (Me.AppWiz.Mode <> AppWizard.EditMode.NewApplication) AndAlso (AppInfoSettings.Current.GetAppType = Designer.SharedUtils.ApplicationProjectType.AutoencodingAppType) AndAlso _
             (Me.InitialVisibleStep = "Step1") Then
-            ' Autoencoding applications in edit mode never start on Step1; they start on Step2.
+            ' Autoencoding applications in edit mode never start on Step1; they start on Step2. The wizard's
+            ' AISettings are the current ones in edit mode, set only once the dialog is shown.
             Me.InitialVisibleStep = "Step2"
         End If
     End Sub
