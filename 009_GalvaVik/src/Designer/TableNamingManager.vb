@@ -34,35 +34,35 @@ Friend Class TableNamingManager
 
 #Region "Methods for Getting one representation from another"
 
-    Friend Shared Function GetTbfFileName(ByVal tableUniqueName As String) As String
+    Friend Overloads Shared Function GetTbfFileName(ByVal tableUniqueName As String) As String
         Return myTableNamingPolicy.GetTbfFileName(tableUniqueName)
     End Function
 
-    Friend Shared Function GetTbfFileName(ByVal server As String, ByVal database As String, ByVal schema As String, ByVal table As String) As String
+    Friend Overloads Shared Function GetTbfFileName(ByVal server As String, ByVal database As String, ByVal schema As String, ByVal table As String) As String
         Return myTableNamingPolicy.GetTbfFileName(server, database, schema, table)
     End Function
 
-    Friend Shared Function GetTbfFilePath(ByVal server As String, ByVal database As String, ByVal schema As String, ByVal table As String) As String
+    Friend Overloads Shared Function GetTbfFilePath(ByVal server As String, ByVal database As String, ByVal schema As String, ByVal table As String) As String
         Return myTableNamingPolicy.GetTbfFilePath(server, database, schema, table)
     End Function
 
-    Friend Shared Function GetTableUniqueNameFromTableCodeName(ByVal tableCodeName As String) As String
+    Friend Overloads Shared Function GetTableUniqueNameFromTableCodeName(ByVal tableCodeName As String) As String
         Return myTableNamingPolicy.GetTableUniqueNameFromTableCodeName(tableCodeName)
     End Function
 
-    Friend Shared Function GetTableUniqueNameFromFileName(ByVal filename As String) As String
+    Friend Overloads Shared Function GetTableUniqueNameFromFileName(ByVal filename As String) As String
         Return myTableNamingPolicy.GetTableUniqueNameFromFileName(filename)
     End Function
 
-    Friend Shared Function GetTableUniqueName(ByVal connectionName As String, ByVal schema As String, ByVal table As String) As String
+    Friend Overloads Shared Function GetTableUniqueName(ByVal connectionName As String, ByVal schema As String, ByVal table As String) As String
         Return myTableNamingPolicy.GetTableUniqueName(connectionName, schema, table)
     End Function
 
-    Friend Shared Function GetTableUniqueName(ByVal server As String, ByVal database As String, ByVal schema As String, ByVal table As String) As String
+    Friend Overloads Shared Function GetTableUniqueName(ByVal server As String, ByVal database As String, ByVal schema As String, ByVal table As String) As String
         Return myTableNamingPolicy.GetTableUniqueName(server, database, schema, table)
     End Function
 
-    Friend Shared Function GetTableCodeNameFromTableUniqueName(ByVal tableUniqueName As String) As String
+    Friend Overloads Shared Function GetTableCodeNameFromTableUniqueName(ByVal tableUniqueName As String) As String
         Return myTableNamingPolicy.GetTableCodeNameFromTableUniqueName(tableUniqueName)
     End Function
 
@@ -70,51 +70,51 @@ Friend Class TableNamingManager
         Return myTableNamingPolicy.GetQSPathFromTableUniqueName(tableUniqueName)
     End Function
 
-    Friend Shared Function GetFolderNameFromTableUniqueName(ByVal tableUniqueName As String) As String
+    Friend Overloads Shared Function GetFolderNameFromTableUniqueName(ByVal tableUniqueName As String) As String
         Return myTableNamingPolicy.GetFolderNameFromTableUniqueName(tableUniqueName)
     End Function
 
-    Friend Shared Function GetMenuNameFromTableUniqueName(ByVal tableUniqueName As String) As String
+    Friend Overloads Shared Function GetMenuNameFromTableUniqueName(ByVal tableUniqueName As String) As String
         Return myTableNamingPolicy.GetMenuNameFromTableUniqueName(tableUniqueName)
     End Function
 
-    Friend Shared Function GetTbfFileNameFromTableUniqueName(ByVal tableUniqueName As String) As String
+    Friend Overloads Shared Function GetTbfFileNameFromTableUniqueName(ByVal tableUniqueName As String) As String
         Return myTableNamingPolicy.GetTbfFileNameFromTableUniqueName(tableUniqueName)
     End Function
 
-    Friend Shared Function GetConnectionNameFromTableUniqueName(ByVal tableUniqueName As String) As String
+    Friend Overloads Shared Function GetConnectionNameFromTableUniqueName(ByVal tableUniqueName As String) As String
         Return myTableNamingPolicy.GetConnectionNameFromTableUniqueName(tableUniqueName)
     End Function
 
-    Friend Shared Function GetServerNameFromTableUniqueName(ByVal tableUniqueName As String) As String
+    Friend Overloads Shared Function GetServerNameFromTableUniqueName(ByVal tableUniqueName As String) As String
         Return myTableNamingPolicy.GetServerNameFromTableUniqueName(tableUniqueName)
     End Function
 
-    Friend Shared Function GetServerTypeFromTableUniqueName(ByVal tableUniqueName As String) As BaseClasses.Configuration.DatabaseConnection.ServerType
+    Friend Overloads Shared Function GetServerTypeFromTableUniqueName(ByVal tableUniqueName As String) As BaseClasses.Configuration.DatabaseConnection.ServerType
         Return myTableNamingPolicy.GetServerTypeFromTableUniqueName(tableUniqueName)
     End Function
 
-    Public Shared Function GetDatabaseAndServerDisplayText(ByVal server As String, ByVal database As String) As String
+    Public Overloads Shared Function GetDatabaseAndServerDisplayText(ByVal server As String, ByVal database As String) As String
         Return myTableNamingPolicy.GetDatabaseAndServerDisplayText(server, database)
     End Function
 
-    Friend Shared Function GetDatabaseNameFromTableUniqueName(ByVal tableUniqueName As String) As String
+    Friend Overloads Shared Function GetDatabaseNameFromTableUniqueName(ByVal tableUniqueName As String) As String
         Return myTableNamingPolicy.GetDatabaseNameFromTableUniqueName(tableUniqueName)
     End Function
 
-    Friend Shared Function GetSchemaNameFromTableUniqueName(ByVal tableUniqueName As String) As String
+    Friend Overloads Shared Function GetSchemaNameFromTableUniqueName(ByVal tableUniqueName As String) As String
         Return myTableNamingPolicy.GetSchemaNameFromTableUniqueName(tableUniqueName)
     End Function
 
-    Friend Shared Function IsTableUniqueName(ByVal name As String) As Boolean
+    Friend Overloads Shared Function IsTableUniqueName(ByVal name As String) As Boolean
         Return myTableNamingPolicy.IsTableUniqueName(name)
     End Function
 
-    Friend Shared Function GetTableNameFromTableUniqueName(ByVal tableUniqueName As String) As String
+    Friend Overloads Shared Function GetTableNameFromTableUniqueName(ByVal tableUniqueName As String) As String
         Return myTableNamingPolicy.GetTableNameFromTableUniqueName(tableUniqueName)
     End Function
 
-    Friend Shared Function GetSchemaAndTableDisplayText(ByVal tableUniqueName As String, Optional ByVal omitSchemaNameIfPossible As Boolean = False) As String
+    Friend Overloads Shared Function GetSchemaAndTableDisplayText(ByVal tableUniqueName As String, Optional ByVal omitSchemaNameIfPossible As Boolean = False) As String
         Return myTableNamingPolicy.GetSchemaAndTableDisplayText(tableUniqueName, omitSchemaNameIfPossible)
     End Function
 
@@ -127,11 +127,11 @@ Friend Class TableNamingManager
         Return myTableNamingPolicy.GetSchemaAndTablesDisplayText(connectionName, tables, omitSchemaNameIfPossible)
     End Function
 
-    Friend Shared Function GetDatabaseAndTableDisplayText(ByVal tableUniqueName As String, ByVal tableToMans As GalvaVik.Designer.SchemaManagement.TableToManage()) As String
+    Friend Overloads Shared Function GetDatabaseAndTableDisplayText(ByVal tableUniqueName As String, ByVal tableToMans As GalvaVik.Designer.SchemaManagement.TableToManage()) As String
         Return CType(myTableNamingPolicy, TableNamingPolicy).GetDatabaseAndTableDisplayText(tableUniqueName, tableToMans)
     End Function
 
-    Friend Shared Function GetDatabaseAndTableDisplayText(ByVal tableUniqueName As String) As String
+    Friend Overloads Shared Function GetDatabaseAndTableDisplayText(ByVal tableUniqueName As String) As String
         Return myTableNamingPolicy.GetDatabaseAndTableDisplayText(tableUniqueName)
     End Function
 
@@ -139,7 +139,7 @@ Friend Class TableNamingManager
         Return myTableNamingPolicy.TbfCreated(tableUniqueName)
     End Function
 
-    Friend Shared Function GetFieldDisplayText(ByVal tableUniqueName As String, ByVal field As String) As String
+    Friend Overloads Shared Function GetFieldDisplayText(ByVal tableUniqueName As String, ByVal field As String) As String
         Return myTableNamingPolicy.GetFieldDisplayText(tableUniqueName, field)
     End Function
 
@@ -147,7 +147,7 @@ Friend Class TableNamingManager
         Return myTableNamingPolicy.GetFieldsDisplayText(tableUniqueName, field)
     End Function
 
-    Friend Shared Function GetConnectionName(ByVal serverName As String, ByVal databaseName As String, ByVal type As BaseClasses.Configuration.DatabaseConnection.ServerType) As String
+    Friend Overloads Shared Function GetConnectionName(ByVal serverName As String, ByVal databaseName As String, ByVal type As BaseClasses.Configuration.DatabaseConnection.ServerType) As String
         Return CType(myTableNamingPolicy, TableNamingPolicy).GetConnectionName(serverName, databaseName, type)
     End Function
 
