@@ -758,7 +758,7 @@ Namespace Designer
 			End Get
 		End Property
 
-		Friend Sub Add(ByVal tablePropertiesObj As TableProperties)
+		Friend Overloads Sub Add(ByVal tablePropertiesObj As TableProperties)
 			MyBase.Add(tablePropertiesObj)
 		End Sub
 	End Class

@@ -60,7 +60,7 @@ Namespace DesignerUI
         ''' For example, LHS "Price", Operand "Gt" and RHS "10" give the key "Price Gt 10". A
         ''' Nothing part concatenates as an empty string.
         ''' </summary>
-        Friend Function GetHashCode(ByVal obj As GalvaVik.Designer.WebConfigDataAccessLayerWhereClauseSection.WhereClause) As String
+        Friend Overloads Function GetHashCode(ByVal obj As GalvaVik.Designer.WebConfigDataAccessLayerWhereClauseSection.WhereClause) As String
             Dim returnValue As String
             returnValue = obj.LHS + " " & obj.Operand & " " & obj.RHS
             Return returnValue
@@ -134,7 +134,7 @@ Namespace DesignerUI
         ''' <summary>
         ''' For example, Event "Insert", ColumnName "Stamp" and Value "1" give "Insert Stamp = 1".
         ''' </summary>
-        Friend Function GetHashCode(ByVal obj As GalvaVik.Designer.WebConfigDataAccessLayerWhereClauseSection.Formula) As String
+        Friend Overloads Function GetHashCode(ByVal obj As GalvaVik.Designer.WebConfigDataAccessLayerWhereClauseSection.Formula) As String
             Dim returnValue As String
             returnValue = obj.Event & " " & obj.ColumnName & " = " & obj.Value
             Return returnValue

@@ -5,11 +5,11 @@ Namespace Designer.SchemaManagement
     Class CDFChangeUniversalCache
         Inherits SchemaManagerCache
 
-        Friend Sub Add(ByVal change As CDFChangeUniversal)
+        Friend Overloads Sub Add(ByVal change As CDFChangeUniversal)
             MyBase.Add(change)
         End Sub
 
-        Friend Sub Remove(ByVal key As Integer)
+        Friend Overloads Sub Remove(ByVal key As Integer)
             MyBase.Remove(key)
         End Sub
 

@@ -15,7 +15,7 @@ Namespace Designer.SchemaManagement
         ''' compared. This overloads rather than overrides Object.Equals. A Nothing argument or a
         ''' Nothing name throws NullReferenceException.
         ''' </summary>
-        Friend Function Equals(ByVal fkCol As ForeignKeyColumn) As Boolean
+        Friend Overloads Function Equals(ByVal fkCol As ForeignKeyColumn) As Boolean
             ' Invariant-culture upper-casing keeps matches the same on every machine culture, so
             ' "orders" and "ORDERS" always match, even under Turkish casing rules.
             Dim pName1 As String = Me.ParentName.ToUpper(System.Globalization.CultureInfo.InvariantCulture)

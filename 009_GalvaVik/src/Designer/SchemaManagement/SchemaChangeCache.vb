@@ -45,15 +45,15 @@ Namespace Designer.SchemaManagement
     ''' </summary>
     Class ColumnSchemaChangesCache
         Inherits SchemaManagerCache
-        Friend Sub Add(ByVal manager As ColumnSchemaChanges)
+        Friend Overloads Sub Add(ByVal manager As ColumnSchemaChanges)
             MyBase.Add(manager)
         End Sub
 
-        Friend Sub Remove(ByVal key As Integer)
+        Friend Overloads Sub Remove(ByVal key As Integer)
             MyBase.Remove(key)
         End Sub
 
-        Public Default ReadOnly Property GetObject(ByVal key As Integer) As ColumnSchemaChanges
+        Public Overloads Default ReadOnly Property GetObject(ByVal key As Integer) As ColumnSchemaChanges
             Get
                 ' The cast assumes every entry was stored through this Add; an entry of another
                 ' type throws InvalidCastException.
@@ -66,15 +66,15 @@ Namespace Designer.SchemaManagement
 
     Class ForeignKeyChangeCache
         Inherits SchemaManagerCache
-        Friend Sub Add(ByVal fkChange As ForeignKeyChange)
+        Friend Overloads Sub Add(ByVal fkChange As ForeignKeyChange)
             MyBase.Add(fkChange)
         End Sub
 
-        Friend Sub Remove(ByVal key As Integer)
+        Friend Overloads Sub Remove(ByVal key As Integer)
             MyBase.Remove(key)
         End Sub
 
-        Public Default ReadOnly Property GetObject(ByVal key As Integer) As ForeignKeyChange
+        Public Overloads Default ReadOnly Property GetObject(ByVal key As Integer) As ForeignKeyChange
             Get
                 ' The cast assumes every entry is a ForeignKeyChange; any other type throws
                 ' InvalidCastException.

@@ -5,7 +5,7 @@ Namespace Designer.SchemaManagement
     Friend Class CurrentTableDefinitionCache
         Inherits SchemaManagerCache
 
-        Friend Sub Add(ByVal currentTableDefinition As XmlTableDefinition)
+        Friend Overloads Sub Add(ByVal currentTableDefinition As XmlTableDefinition)
             MyBase.Add(currentTableDefinition)
         End Sub
 
@@ -13,7 +13,7 @@ Namespace Designer.SchemaManagement
         ''' The GetHashCode parameter is the integer key, not a call. Pass the value the
         ''' definition's GetHashCode returned when it was added.
         ''' </summary>
-        Friend Sub Remove(ByVal GetHashCode As Integer)
+        Friend Overloads Sub Remove(ByVal GetHashCode As Integer)
             MyBase.Remove(GetHashCode)
         End Sub
 
@@ -28,11 +28,11 @@ Namespace Designer.SchemaManagement
     Friend Class TableSchemaManagerCache
         Inherits SchemaManagerCache
 
-        Friend Sub Add(ByVal manager As TableSchemaManager)
+        Friend Overloads Sub Add(ByVal manager As TableSchemaManager)
             MyBase.Add(manager)
         End Sub
 
-        Friend Sub Remove(ByVal key As Integer)
+        Friend Overloads Sub Remove(ByVal key As Integer)
             MyBase.Remove(key)
         End Sub
 
@@ -48,11 +48,11 @@ Namespace Designer.SchemaManagement
     Friend Class CDFFileMigrationManagerCache
         Inherits SchemaManagerCache
 
-        Friend Sub Add(ByVal manager As CDFFileMigrationManager)
+        Friend Overloads Sub Add(ByVal manager As CDFFileMigrationManager)
             MyBase.Add(manager)
         End Sub
 
-        Friend Sub Remove(ByVal key As Integer)
+        Friend Overloads Sub Remove(ByVal key As Integer)
             MyBase.Remove(key)
         End Sub
 

@@ -7,11 +7,11 @@ Namespace Designer.SchemaManagement
     Friend Class TableToManageCache
         Inherits SchemaManagerCache
 
-        Friend Sub Add(ByVal table As TableToManage)
+        Friend Overloads Sub Add(ByVal table As TableToManage)
             MyBase.Add(table)
         End Sub
 
-        Friend Sub Remove(ByVal key As Integer)
+        Friend Overloads Sub Remove(ByVal key As Integer)
             MyBase.Remove(key)
         End Sub
 

@@ -72,7 +72,7 @@ Namespace DesignerUI.IXVIVAN
 		''' <summary>
 		''' Gets a hash code for the object
 		''' </summary>
-		Friend Function GetHashCode(ByVal obj As WebConfigDataAccessLayerWhereClauseSection.Formula) As String
+		Friend Overloads Function GetHashCode(ByVal obj As WebConfigDataAccessLayerWhereClauseSection.Formula) As String
 			Return obj.Event & " " & obj.ColumnName & " = " & obj.Value
 		End Function
 

@@ -76,7 +76,7 @@ Namespace DesignerUI.IXVIVAN
             Return
         End Sub 'Remove
 
-        Friend Function GetHashCode(ByVal obj As GalvaVik.Designer.WebConfigDataAccessLayerWhereClauseSection.WhereClause) As String
+        Friend Overloads Function GetHashCode(ByVal obj As GalvaVik.Designer.WebConfigDataAccessLayerWhereClauseSection.WhereClause) As String
             Return obj.LHS & " " & obj.Operand & " " & obj.RHS
 
         End Function
