@@ -472,7 +472,7 @@ Namespace Designer
                 Return True
             End Function
 
-            Public Function GetMaxSteps() As Integer Implements ApplicationDeployment.IDeploy.GetMaxSteps
+            Public Overloads Function GetMaxSteps() As Integer Implements ApplicationDeployment.IDeploy.GetMaxSteps
                 ' Called only after Start returned True, so publish is set. One step per file; an
                 ' empty list gives 0 and the run skips the progress dialog.
                 Return publish.FilesList.Length
@@ -499,7 +499,7 @@ Namespace Designer
 
             End Sub
 
-            Public Function GetMaxSteps() As Integer Implements ApplicationDeployment.IDeploy.GetMaxSteps
+            Public Overloads Function GetMaxSteps() As Integer Implements ApplicationDeployment.IDeploy.GetMaxSteps
                 Return publish.FilesList.Length
             End Function
 
@@ -609,7 +609,7 @@ Namespace Designer
                 Return True
             End Function
 
-            Public Function GetMaxSteps() As Integer Implements ApplicationDeployment.IDeploy.GetMaxSteps
+            Public Overloads Function GetMaxSteps() As Integer Implements ApplicationDeployment.IDeploy.GetMaxSteps
                 Return 0
             End Function
 
@@ -633,7 +633,7 @@ Namespace Designer
             ''' </summary>
             Private _BuildWasSuccessful As Boolean
             Private _BuiltCurrentPageOnly As Boolean
-            Friend Sub BuildCompleted(ByVal sender As Object, ByVal args As DesignerUI.Main.BuildCompleteEventArgs)
+            Friend Overloads Sub BuildCompleted(ByVal sender As Object, ByVal args As DesignerUI.Main.BuildCompleteEventArgs)
                 _BuildWasSuccessful = args.BuildWasSuccessful
                 _BuiltCurrentPageOnly = args.BuildCurrentPageOnly
             End Sub
@@ -662,7 +662,7 @@ Namespace Designer
                 Return True
             End Function
 
-            Public Function GetMaxSteps() As Integer Implements ApplicationDeployment.IDeploy.GetMaxSteps
+            Public Overloads Function GetMaxSteps() As Integer Implements ApplicationDeployment.IDeploy.GetMaxSteps
                 ' Fixed bar range; the progress reported below is 20, 40, 60 and 100.
                 Return 5
             End Function
@@ -832,7 +832,7 @@ Namespace Designer
                 AddHandler GalvaVik.DesignerUI.Main.MainForm.Instance.BuildComplete, AddressOf BuildCompleted
             End Sub
 
-            Friend Sub BuildCompleted(ByVal sender As Object, ByVal args As DesignerUI.Main.BuildCompleteEventArgs)
+            Friend Overloads Sub BuildCompleted(ByVal sender As Object, ByVal args As DesignerUI.Main.BuildCompleteEventArgs)
                 _BuildWasSuccessful = args.BuildWasSuccessful
                 _BuiltCurrentPageOnly = args.BuildCurrentPageOnly
             End Sub
@@ -869,7 +869,7 @@ Namespace Designer
                 Return True
             End Function
 
-            Public Function GetMaxSteps() As Integer Implements ApplicationDeployment.IDeploy.GetMaxSteps
+            Public Overloads Function GetMaxSteps() As Integer Implements ApplicationDeployment.IDeploy.GetMaxSteps
                 Return 0
             End Function
 

@@ -210,7 +210,7 @@ Partial Friend Class QueryWizard
         End Get
     End Property
 
-    Friend Function HasStep(ByVal stepName As String) As Boolean
+    Friend Overloads Function HasStep(ByVal stepName As String) As Boolean
         If stepNamesList.Contains(stepName) Then Return True
         Return False
     End Function

@@ -108,7 +108,7 @@ Namespace Designer.CodeGenerator
             Return repeaterName
         End Function
 
-        Friend Overridable ReadOnly Property AppCodeLanguage() As CodeLanguage
+        Friend Overloads Overridable ReadOnly Property AppCodeLanguage() As CodeLanguage
             Get
                 Return ApplicationFunctions.GetApplicationCodeLanguage()
             End Get
