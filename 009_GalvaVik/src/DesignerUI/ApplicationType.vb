@@ -18,7 +18,7 @@ Friend Class ApplicationType
     Const ImageSharept = "ApplicationWizard.ApplicationTypeMicrosoftSharePoint.jpg"
     Const ImageSharept10 = "ApplicationWizard.ApplicationTypeMicrosoftSharePoint.jpg"
     Const ImageSharept07 = "ApplicationWizard.ApplicationTypeMicrosoftSharePoint.jpg"
-    Dim isInitialized As Boolean
+    Shadows isInitialized As Boolean
     Public IsBuilt As Boolean = False
     Dim AppWizEditMode As Boolean
     Dim AppWizEditModeCheck As Boolean

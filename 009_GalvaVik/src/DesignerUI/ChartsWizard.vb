@@ -577,7 +577,7 @@ Namespace DesignerUI
             End Set
         End Property
 
-        Friend Property Top() As Integer
+        Friend Shadows Property Top() As Integer
             Get
                 ' A clustered chart reports 0 here, meaning no row limit. Its row count comes from
                 ' Cluster.PeriodsShown instead. The stored value is kept for when the cluster is

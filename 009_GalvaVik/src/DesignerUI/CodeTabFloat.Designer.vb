@@ -5,7 +5,7 @@ Partial Class CodeTabFloat
 
     Friend WithEvents pnlContent As System.Windows.Forms.Panel
     Friend WithEvents OKButton As System.Windows.Forms.Button
-    Friend WithEvents CancelButton As System.Windows.Forms.Button
+    Friend Shadows WithEvents CancelButton As System.Windows.Forms.Button
 
     Private Sub InitializeComponent()
 		Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(CodeTabFloat))

@@ -45,7 +45,7 @@ Partial Friend Class DataSourcePanel
   ''' <summary>
   ''' Rebuilds the whole panel from the component given to LoadComp rather than only repainting it.
   ''' </summary>
-  Public Sub Refresh()
+  Public Shadows Sub Refresh()
     InitializeUI()
   End Sub
 

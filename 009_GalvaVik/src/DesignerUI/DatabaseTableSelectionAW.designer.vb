@@ -32,7 +32,7 @@ Partial Class DatabaseTableSelectionAW
     Friend WithEvents imgPage As System.Windows.Forms.PictureBox
     Friend WithEvents imgPageBlank As System.Windows.Forms.Panel
     Friend WithEvents btnOptions As System.Windows.Forms.Button
-    Friend WithEvents contextMenu As System.Windows.Forms.ContextMenuStrip
+    Friend Shadows WithEvents contextMenu As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents optionLabel As System.Windows.Forms.ToolStripMenuItem
 
     'NOTE: The following procedure is required by the Windows Form Designer

@@ -1471,7 +1471,7 @@ Partial Public Class FormulaTabInPagesTab
             Return GetMenuFromMenuItem(CType(mi.OwnerItem, System.Windows.Forms.ToolStripMenuItem))
         End If
     End Function
-    Protected Sub OnControlAdded(ByVal sender As Object, ByVal e As ControlEventArgs) Handles Me.ControlAdded
+    Protected Overloads Sub OnControlAdded(ByVal sender As Object, ByVal e As ControlEventArgs) Handles Me.ControlAdded
         If e IsNot Nothing AndAlso e.Control IsNot Nothing Then
             Me.OnControlAdded(e.Control)
         End If
@@ -1480,7 +1480,7 @@ Partial Public Class FormulaTabInPagesTab
     ''' Hooks each added control and its descendants, so focus and text changes anywhere in a
     ''' formula panel update the undo and redo buttons.
     ''' </summary>
-    Protected Sub OnControlAdded(ByVal ctrl As Windows.Forms.Control)
+    Protected Overloads Sub OnControlAdded(ByVal ctrl As Windows.Forms.Control)
         AddHandler ctrl.ControlAdded, AddressOf OnControlAdded
         AddHandler ctrl.GotFocus, AddressOf OnGotFocus
         AddHandler ctrl.LostFocus, AddressOf OnLostFocus
@@ -1496,7 +1496,7 @@ Partial Public Class FormulaTabInPagesTab
             Me.OnControlAdded(subsubctrl)
         Next
     End Sub
-    Protected Sub OnControlRemoved(ByVal sender As Object, ByVal e As ControlEventArgs) Handles Me.ControlRemoved
+    Protected Overloads Sub OnControlRemoved(ByVal sender As Object, ByVal e As ControlEventArgs) Handles Me.ControlRemoved
         If e IsNot Nothing AndAlso e.Control IsNot Nothing Then
             Me.OnControlRemoved(e.Control)
         End If
@@ -1504,7 +1504,7 @@ Partial Public Class FormulaTabInPagesTab
     ''' <summary>
     ''' Detaches the same handlers. Removing a handler that was never added does nothing.
     ''' </summary>
-    Protected Sub OnControlRemoved(ByVal ctrl As Windows.Forms.Control)
+    Protected Overloads Sub OnControlRemoved(ByVal ctrl As Windows.Forms.Control)
         RemoveHandler ctrl.ControlAdded, AddressOf OnControlAdded
         RemoveHandler ctrl.GotFocus, AddressOf OnGotFocus
         RemoveHandler ctrl.LostFocus, AddressOf OnLostFocus
@@ -1523,7 +1523,7 @@ Partial Public Class FormulaTabInPagesTab
     ''' A focused SyntaxEditor drives the buttons from its own undo stack. Any other control
     ''' disables both.
     ''' </summary>
-    Protected Sub OnGotFocus(ByVal sender As Object, ByVal e As EventArgs)
+    Protected Overloads Sub OnGotFocus(ByVal sender As Object, ByVal e As EventArgs)
         If sender.GetType Is GetType(SyntaxEditor) Then
             Dim synedit As SyntaxEditor = CType(sender, SyntaxEditor)
             MainForm.Instance.EnableOrDisableRedoButton(synedit.Document.UndoRedo.CanRedo)
@@ -1537,7 +1537,7 @@ Partial Public Class FormulaTabInPagesTab
     ''' Gives the buttons back to the page-level undo state, but only when the design tab is
     ''' selected and live preview is off.
     ''' </summary>
-    Protected Sub OnLostFocus(ByVal sender As Object, ByVal e As EventArgs)
+    Protected Overloads Sub OnLostFocus(ByVal sender As Object, ByVal e As EventArgs)
         If TabInterface.IsDesignAndPreviewTabSelected(False) Then
             If Not MainForm.Instance.CurrentDesignAndPreviewPage.ShowLivePreview Then
                 MainForm.Instance.EnableOrDisableRedoButton(MainForm.Instance.CurrentStateManager.CanRedo())
@@ -1545,7 +1545,7 @@ Partial Public Class FormulaTabInPagesTab
             End If
         End If
     End Sub
-    Protected Sub OnTextChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Protected Overloads Sub OnTextChanged(ByVal sender As Object, ByVal e As EventArgs)
         If sender.GetType Is GetType(SyntaxEditor) Then
             Dim synedit As SyntaxEditor = CType(sender, SyntaxEditor)
             ' Text changes while the editor lacks focus, such as loading a panel, leave the

@@ -334,7 +334,7 @@ Partial Friend Class JoinsSelectionDialog
         ''' high on a 21 px stride below a 23 px title. Example: 2 PK and 1 FK buttons end at 86,
         ''' giving a height of 91.
         ''' </summary>
-        Public Sub CreateControl(ByVal keys As Hashtable, diagramWidth As Integer)
+        Public Overloads Sub CreateControl(ByVal keys As Hashtable, diagramWidth As Integer)
             Me.BackColor = SystemColors.ControlLightLight
             Me.BorderStyle = BorderStyle.FixedSingle
             'Find Name

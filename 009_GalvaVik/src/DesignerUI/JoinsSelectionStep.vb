@@ -2057,7 +2057,7 @@ Partial Class JoinsSelectionStep
         ''' one-line name and three one-line fields give posY = 23 + 3 × 21 = 86 and a 91 px
         ''' diagram.
         ''' </summary>
-        Public Sub CreateControl(ByVal keys As Hashtable, ByVal diagramWidth As Integer, Optional ByVal disableButtons As Boolean = False)
+        Public Overloads Sub CreateControl(ByVal keys As Hashtable, ByVal diagramWidth As Integer, Optional ByVal disableButtons As Boolean = False)
             Me._DiagramWidth = diagramWidth
             Me.BackColor = SystemColors.ControlLightLight
             Me.BorderStyle = BorderStyle.FixedSingle

@@ -76,7 +76,7 @@ Namespace DesignerUI
         ' GHI 4416 - don't reconstruct the controls everytime the tab is selected.
         ' Once created, just check/uncheck the controls based on the component
         ' attribute.
-        Public Sub Refresh() Implements IFormulaPanel.Refresh
+        Public Shadows Sub Refresh() Implements IFormulaPanel.Refresh
             ' Each qualifying sibling is added to _checkBoxControls, and Dictionary.Add throws on
             ' a name already present. Initialize must therefore have reset the dictionary before
             ' this runs for a component.

@@ -19,7 +19,7 @@ Partial Class RoleManagerConfigStep
     Private stringNameList As List(Of String)
     Private _isListUpdating As Boolean = False
     Private _showToEditNote As Boolean = False
-    Friend isInitialized As Boolean = False
+    Friend Shadows isInitialized As Boolean = False
 
     Friend Class RoleConnString
         'This is an internal way to store roles connection strings.
@@ -44,7 +44,7 @@ Partial Class RoleManagerConfigStep
         ''' <summary>
         ''' Copies every field from s1 into this instance; it compares nothing.
         ''' </summary>
-        Friend Sub Equals(ByVal s1 As RoleConnString)
+        Friend Overloads Sub Equals(ByVal s1 As RoleConnString)
             Me.name = s1.name
             Me.cString = s1.cString
             Me.doNotReconstruct = s1.doNotReconstruct

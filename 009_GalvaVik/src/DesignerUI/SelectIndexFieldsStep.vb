@@ -881,11 +881,11 @@ Partial Public Class SelectIndexFieldsStep
 
     End Function
 
-    Public Sub OnValidateStep(ByVal e As System.ComponentModel.CancelEventArgs)
+    Public Shadows Sub OnValidateStep(ByVal e As System.ComponentModel.CancelEventArgs)
         Validate(e)
     End Sub
 
-    Private Sub Validate(ByVal e As CancelEventArgs)
+    Private Overloads Sub Validate(ByVal e As CancelEventArgs)
         _errorMsg = ""
 
         If Not IsInitialized Then

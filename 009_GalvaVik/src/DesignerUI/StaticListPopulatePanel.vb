@@ -72,7 +72,7 @@ Friend Class StaticListPopulatePanel
     ''' <summary>
     ''' The snapshot taken after populating is the baseline that Save compares against.
     ''' </summary>
-    Public Sub Refresh() Implements IFormulaPanel.Refresh
+    Public Shadows Sub Refresh() Implements IFormulaPanel.Refresh
         PopulateStaticList()
         _prevStaticList = GetCurrentStaticList()
     End Sub

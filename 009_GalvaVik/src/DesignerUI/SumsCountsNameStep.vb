@@ -85,10 +85,10 @@ Public Class SumsCountsNameStep
         UpdateExample()
     End Sub
 
-    Public Sub OnValidateStep(ByVal e As System.ComponentModel.CancelEventArgs)
+    Public Shadows Sub OnValidateStep(ByVal e As System.ComponentModel.CancelEventArgs)
         Validate(e)
     End Sub
-    Private Sub Validate(ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Overloads Sub Validate(ByVal e As System.ComponentModel.CancelEventArgs)
         If String.IsNullOrEmpty(tbxDSName.Text.Trim) Then
             MessageBox.Show("Empty name is not allowed.", "Select unique name", MessageBoxButtons.OK, MessageBoxIcon.Error)
             e.Cancel = True

@@ -343,7 +343,7 @@ Partial Public Class TableQueryPanel
     ''' Insert always adds from lbLeft and Delete always removes from lbRight, whichever list has
     ''' focus.
     ''' </summary>
-    Private Sub KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles lbRight.KeyDown, lbLeft.KeyDown
+    Private Shadows Sub KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles lbRight.KeyDown, lbLeft.KeyDown
         If e.KeyCode = Keys.Insert Then
             btnAdd.PerformClick()
         End If

@@ -114,7 +114,7 @@ End Class
    End Property
 
    <Description("The palette of the bar, column, or pie."), DisplayName("Palette")> <Category("[Application generation]")> _
-    Public Property Palette() As Global.System.Web.UI.DataVisualization.Charting.ChartColorPalette
+    Public Shadows Property Palette() As Global.System.Web.UI.DataVisualization.Charting.ChartColorPalette
       Get
          ' Before any assignment this gives the enum's zero value.
          Return CType(Me._Palette, Global.System.Web.UI.DataVisualization.Charting.ChartColorPalette)

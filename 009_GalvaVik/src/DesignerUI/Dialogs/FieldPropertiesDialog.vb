@@ -51,7 +51,7 @@ Partial Friend Class FieldPropertiesDialog
     Public Shared myTableInfo As TableSchemaManager
     Public Shared myKeysInfo As ArrayList
     Public Shared myScmgr As SchemaManager
-    Public Shared owner As System.Windows.Forms.Form
+    Public Shadows Shared owner As System.Windows.Forms.Form
     Friend Shared myFK As TabUtils.FKInfo
     Public Shared _previousValidationType As String = ""
     Public Shared _previousDBSquenece As String = ""

@@ -1178,7 +1178,7 @@ Namespace DesignerUI.Dialogs
         ''' are cleared, before CheckforSameURL runs. Any match found afterwards sets validateURL
         ''' back to False.
         ''' </summary>
-        Private Sub validate(ByVal expand As Boolean)
+        Private Shadows Sub validate(ByVal expand As Boolean)
             Me.validateURL = True
             Me.linkedList.Clear()
             ChangeColor(tvSiteMapNodes.Nodes(0))

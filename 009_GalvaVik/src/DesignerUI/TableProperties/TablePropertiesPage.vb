@@ -68,7 +68,7 @@ Friend Class TablePropertiesPage
     ''' </summary>
     Friend Shared scmgr As SchemaManager = Nothing
 
-    Friend Shared hide As Boolean = False
+    Friend Shadows Shared hide As Boolean = False
 
     ''' <summary>
     ''' This is read once when the class is first initialized, so later changes to MainForm.Instance
