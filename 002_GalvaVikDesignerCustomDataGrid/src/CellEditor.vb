@@ -755,7 +755,7 @@ Public Class CellEditor
         UpdateToolbarState()
     End Sub
 
-    Public Property Text() As String
+    Public Shadows Property Text() As String
         Get
             Return editor.Text
         End Get

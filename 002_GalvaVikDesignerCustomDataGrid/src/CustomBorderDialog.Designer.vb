@@ -214,7 +214,7 @@ Partial Class CustomBorderDialog
     Friend WithEvents CancelBtn As System.Windows.Forms.Button
     Friend WithEvents DataGridViewTextBoxColumn1 As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents DataGridViewTextBoxColumn2 As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents contextMenu As System.Windows.Forms.ContextMenuStrip
+    Friend Shadows WithEvents contextMenu As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents deleteMI As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents helpBtn As System.Windows.Forms.Button
     Friend WithEvents topCB As System.Windows.Forms.ComboBox

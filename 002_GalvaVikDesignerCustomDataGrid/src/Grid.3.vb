@@ -683,7 +683,7 @@ Partial Public Class Grid
 
     End Sub
 
-    Public Sub SelectAll()
+    Public Overloads Sub SelectAll()
     End Sub
 
     Public Function IsMultipleCellSelected() As Boolean

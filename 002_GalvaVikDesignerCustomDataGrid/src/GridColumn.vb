@@ -23,7 +23,7 @@ Public Class GridColumn
     End Property
 
     Private _selected As Boolean
-    Public Property Selected() As Boolean
+    Public Shadows Property Selected() As Boolean
         Get
             Return _selected
         End Get

@@ -95,7 +95,7 @@ Public Class GridRow
         End Get
     End Property
 
-    Public Property Selected() As Boolean
+    Public Shadows Property Selected() As Boolean
         Get
             Return _selected
         End Get

@@ -184,7 +184,7 @@
     Friend WithEvents CancelBtn As System.Windows.Forms.Button
     Friend WithEvents DataGridViewTextBoxColumn1 As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents DataGridViewTextBoxColumn2 As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents contextMenu As System.Windows.Forms.ContextMenuStrip
+    Friend Shadows WithEvents contextMenu As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents deleteMI As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents attrListLL As System.Windows.Forms.LinkLabel
     Friend WithEvents helpBtn As System.Windows.Forms.Button

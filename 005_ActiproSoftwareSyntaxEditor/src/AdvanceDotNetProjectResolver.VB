@@ -584,7 +584,7 @@ Public Class AdvanceDotNetProjectResolver
         _stopIntellisenseLoading = True
     End Sub
 
-    Public Sub Dispose()
+    Public Overloads Sub Dispose()
         If Me._enableSemanticParser Then
             _disposing = True
             SemanticParserService.Stop()
