@@ -15,7 +15,7 @@ Namespace Data
     '
     'default format for boolean.
     '
-    Public Const DEFAULT_FORMAT As String = "Yes,No"
+    Public Shadows Const DEFAULT_FORMAT As String = "Yes,No"
 
     Public Overrides ReadOnly Property ColumnType() As ColumnTypes
         Get

@@ -101,21 +101,21 @@ Namespace Data
             MyBase.Insert(index, value)
         End Sub
 
-        Public Shared Function FixedSize(ByVal al As ColumnList) As ColumnList
+        Public Overloads Shared Function FixedSize(ByVal al As ColumnList) As ColumnList
             If al.IsFixedSize Then
                 Return al
             End If
             Return al
         End Function
 
-        Public Shared Function [ReadOnly](ByVal al As ColumnList) As ColumnList
+        Public Overloads Shared Function [ReadOnly](ByVal al As ColumnList) As ColumnList
             If al.IsReadOnly Then
                 Return al
             End If
             Return al
         End Function
 
-        Public Shared Function Synchronized(ByVal al As ColumnList) As ColumnList
+        Public Overloads Shared Function Synchronized(ByVal al As ColumnList) As ColumnList
             If al.IsSynchronized Then
                 Return al
             End If

@@ -721,11 +721,11 @@ Namespace Data
             Return result
         End Function
 
-        Public Shared Function FormatVal(ByVal value As Object) As String
+        Public Overloads Shared Function FormatVal(ByVal value As Object) As String
             Return FormatVal(value, Nothing)
         End Function
 
-        Public Shared Function FormatVal(ByVal value As Object, ByVal format As String) As String
+        Public Overloads Shared Function FormatVal(ByVal value As Object, ByVal format As String) As String
             ' Country values are plain names, so formatting is a CStr conversion of the value.
             Return CStr(value)
         End Function

@@ -495,7 +495,7 @@ Namespace Data
         ''' In these public formats, "-" turns dashes on and "X" turns masking on. The digit
         ''' grouping itself comes from the length-specific formats below.
         ''' </summary>
-        Public Const DEFAULT_FORMAT As String = "####-####-####-####"
+        Public Shadows Const DEFAULT_FORMAT As String = "####-####-####-####"
         Public Const DEFAULT_FORMAT_NODASH As String = "################"
         Public Const FORMAT_LAST4 As String = "XXXX-XXXX-XXXX-####"
         Public Const FORMAT_LAST4_NODASH As String = "XXXXXXXXXXXX####"

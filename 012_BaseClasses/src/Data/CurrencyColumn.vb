@@ -85,7 +85,7 @@ Namespace Data
 		''' <summary>
 		''' The display format is empty, while ToDisplayStringFormat and the shared methods use "C".
 		''' </summary>
-		Public Const DEFAULT_FORMAT As String = ""
+		Public Shadows Const DEFAULT_FORMAT As String = ""
 		
 	End Class
  

@@ -250,7 +250,7 @@ Namespace Data
         ''' <summary>
         ''' "O" is the round-trip pattern, which keeps the full date, time and offset information.
         ''' </summary>
-        Public Const DEFAULT_FORMAT As String = "O"
+        Public Shadows Const DEFAULT_FORMAT As String = "O"
 	End Class
  
 End Namespace

@@ -480,11 +480,11 @@ Namespace Data
 
 		' Taken from ColumnTypeTemplate. Its signature includes a
 		' columnName parameter.
-		Public Shared Function ParseVal(ByVal columnName As String, ByVal value As String, ByVal outType As TypeCode) As Object
+		Public Overloads Shared Function ParseVal(ByVal columnName As String, ByVal value As String, ByVal outType As TypeCode) As Object
 			Return EmailColumn.ParseVal(columnName, value, outType, Nothing)
 		End Function
 
-		Public Shared Function ParseVal(ByVal columnName As String, ByVal value As String, ByVal outType As TypeCode, ByVal format As String) As Object
+		Public Overloads Shared Function ParseVal(ByVal columnName As String, ByVal value As String, ByVal outType As TypeCode, ByVal format As String) As Object
 
 			' outType and format are ignored. A null or invalid address throws, and a valid one is
 			' returned unchanged as a String.
@@ -495,11 +495,11 @@ Namespace Data
 			Return value
 		End Function
 
-		Public Shared Function FormatVal(ByVal value As Object) As String
+		Public Overloads Shared Function FormatVal(ByVal value As Object) As String
 			Return CType(value, String)
 		End Function
 
-		Public Shared Function FormatVal(ByVal value As Object, ByVal format As String) As String
+		Public Overloads Shared Function FormatVal(ByVal value As Object, ByVal format As String) As String
 			Return CType(value, String)
 		End Function
 	End Class

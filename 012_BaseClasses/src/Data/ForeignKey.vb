@@ -420,7 +420,7 @@ Namespace Data
 		''' <param name="record"></param>
 		''' <returns></returns>
 		''' <remarks></remarks>
-		Public Function ToDisplayString(ByVal record As IPrimaryKeyRecord) As String
+		Public Overloads Function ToDisplayString(ByVal record As IPrimaryKeyRecord) As String
 			' item cannot be Nothing and must be a PrimaryKey object
 			If (Information.IsNothing(record)) Then
 				Throw New ArgumentNullException()

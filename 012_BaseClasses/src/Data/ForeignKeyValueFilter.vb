@@ -190,7 +190,7 @@ Namespace Data
         ''' De-serializes the internal XML. We have to create a new object locally, as we are in a Shared Method.
         ''' </summary>
         ''' <remarks></remarks>
-        Public Shared Function DeSerializeFromXml(ByVal myElementStr As String) As ForeignKeyValueFilter
+        Public Overloads Shared Function DeSerializeFromXml(ByVal myElementStr As String) As ForeignKeyValueFilter
             Dim myElement As XmlElement = XmlDataObjectDefinition.MakeXmlElementFromString(myElementStr)
 
             ' First get the value of the key

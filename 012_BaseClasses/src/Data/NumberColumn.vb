@@ -755,7 +755,7 @@ Namespace Data
         Private _Scale As Short
         Private _EnforceScale As Boolean = False
 
-        Public Shared DEFAULT_FORMAT As String = ""
+        Public Shadows Shared DEFAULT_FORMAT As String = ""
     End Class
 
 End Namespace

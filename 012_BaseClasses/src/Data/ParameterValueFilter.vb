@@ -321,7 +321,7 @@ Public Class ParameterValueFilter
 	''' Reads the element layout written by SerializeToXml. The operator text must exactly match a
 	''' ComparisonOperator member name, because Enum.Parse is called with ignoreCase False.
 	''' </summary>
-	Public Shared Function DeSerializeFromXml(ByVal myElementStr As String) As ParameterValueFilter
+	Public Overloads Shared Function DeSerializeFromXml(ByVal myElementStr As String) As ParameterValueFilter
 
 		Dim myDocElement As XmlElement = XmlDataObjectDefinition.MakeXmlElementFromString(myElementStr)
 

@@ -50,22 +50,22 @@ Namespace Data
         End Function
 
 
-        Public Shared Function ParseVal(ByVal columnName As String, ByVal value As String, ByVal outType As TypeCode) As Object
+        Public Overloads Shared Function ParseVal(ByVal columnName As String, ByVal value As String, ByVal outType As TypeCode) As Object
             Return ParseVal(columnName, value, outType, Nothing)
         End Function 'ParseVal
 
 
-        Public Shared Function ParseVal(ByVal columnName As String, ByVal value As String, ByVal outType As TypeCode, ByVal format As String) As Object
+        Public Overloads Shared Function ParseVal(ByVal columnName As String, ByVal value As String, ByVal outType As TypeCode, ByVal format As String) As Object
             ' The text is returned unchanged; columnName, outType and format are ignored.
             Return value
         End Function
 
 
-        Public Shared Function FormatVal(ByVal value As Object) As String
+        Public Overloads Shared Function FormatVal(ByVal value As Object) As String
             Return FormatVal(value, Nothing)
         End Function
 
-        Public Shared Function FormatVal(ByVal value As Object, ByVal format As String) As String
+        Public Overloads Shared Function FormatVal(ByVal value As Object, ByVal format As String) As String
             ' This always returns the masked resource text for any value, including Nothing, and
             ' any format, so the stored value never appears in the result.
             Return BaseClasses.Resources.RU.GetStdMsg(Resources.RU.StdMsg.MaskedPasswordText)

@@ -13,7 +13,7 @@ Namespace Data
 #Region "Constants"
 
         '''<summary>This constant is a format string that will output a number with up to 10 decimal places</summary>
-        Public Const DEFAULT_FORMAT As String = "0.##########\%"
+        Public Shadows Const DEFAULT_FORMAT As String = "0.##########\%"
 
 #End Region
 

@@ -185,7 +185,7 @@ Public Class PrimaryKeyValueFilter
 		Return True
 	End Function
 
-	Public Shared Function DeSerializeFromXml(ByVal myElementStr As String) As PrimaryKeyValueFilter
+	Public Overloads Shared Function DeSerializeFromXml(ByVal myElementStr As String) As PrimaryKeyValueFilter
 
 		Dim myDocElement As XmlElement = XmlDataObjectDefinition.MakeXmlElementFromString(myElementStr)
 

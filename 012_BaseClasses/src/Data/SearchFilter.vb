@@ -341,7 +341,7 @@ Public Class SearchFilter
 		Return True
 	End Function
 
-	Public Shared Function DeSerializeFromXml(ByVal myElementStr As String) As SearchFilter
+	Public Overloads Shared Function DeSerializeFromXml(ByVal myElementStr As String) As SearchFilter
 
 		Dim myDocElement As XmlElement = XmlDataObjectDefinition.MakeXmlElementFromString(myElementStr)
 		Dim al As String = XmlDataObjectDefinition.DeserializeElementNode(myDocElement, IML_TAG_COLUMN_ALIAS)

@@ -93,7 +93,7 @@ Namespace Data
             Return (Not StringUtils.InvariantUCase(Column.TableDefinition.Name).Equals(StringUtils.InvariantUCase(table.Name))) AndAlso False
         End Function
 
-        Public Shared Function DeSerializeFromXml(ByVal myElementStr As String) As SignedInUserFilter
+        Public Overloads Shared Function DeSerializeFromXml(ByVal myElementStr As String) As SignedInUserFilter
             Dim xElem As XmlElement = XmlDataObjectDefinition.MakeXmlElementFromString(myElementStr)
 
             Dim pCol As BaseColumn = XmlDataObjectDefinition.DeserializeColumnFromXmlElement(xElem("Col"))

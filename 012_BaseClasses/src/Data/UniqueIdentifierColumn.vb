@@ -14,7 +14,7 @@ Namespace Data
 #Region "Constants"
 
         '''<summary>This constant is a format string that will output as XXXXXXXX-XXXX-XXXX-XXXX-XXXXXXXXXXXX</summary>
-        Public Shared DEFAULT_FORMAT As String = ""
+        Public Shadows Shared DEFAULT_FORMAT As String = ""
 
 #End Region
 

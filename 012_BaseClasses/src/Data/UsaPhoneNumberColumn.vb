@@ -169,7 +169,7 @@ Namespace Data
         ''' <returns>The converted value</returns>
         ''' <remarks>
         ''' </remarks>
-        Public Shared Function ParseVal(ByVal columnName As String, ByVal value As String, ByVal outType As TypeCode) As Object
+        Public Overloads Shared Function ParseVal(ByVal columnName As String, ByVal value As String, ByVal outType As TypeCode) As Object
             Return UsaPhoneNumberColumn.ParseVal(columnName, value, outType, Nothing)
         End Function
 
@@ -185,7 +185,7 @@ Namespace Data
         ''' <returns>The converted value</returns>
         ''' <remarks>
         ''' </remarks>
-        Public Shared Function ParseVal(ByVal columnName As String, ByVal value As String, ByVal outType As TypeCode, ByVal format As String) As Object
+        Public Overloads Shared Function ParseVal(ByVal columnName As String, ByVal value As String, ByVal outType As TypeCode, ByVal format As String) As Object
             Dim parsedStr As String
             Try
                 parsedStr = ""
@@ -263,7 +263,7 @@ Namespace Data
         ''' <returns>The formatted value</returns>
         ''' <remarks>
         ''' </remarks>
-        Public Shared Function FormatVal(ByVal value As Object) As String
+        Public Overloads Shared Function FormatVal(ByVal value As Object) As String
             Return FormatVal(value, Nothing)
         End Function
 
@@ -275,7 +275,7 @@ Namespace Data
         ''' <returns>The formatted value</returns>
         ''' <remarks>
         ''' </remarks>
-        Public Shared Function FormatVal(ByVal value As Object, ByVal format As String) As String
+        Public Overloads Shared Function FormatVal(ByVal value As Object, ByVal format As String) As String
             ' No reformatting is done here, because ParseVal has already stored the value in
             ' display form.
             Return CStr(value)

@@ -20,7 +20,7 @@ Namespace Data
         ''' "s" is the two-letter abbreviation and "S" is the full state name. These are used both
         ''' as DbFormat and as display formats.
         ''' </summary>
-        Public Const DEFAULT_FORMAT As String = ""
+        Public Shadows Const DEFAULT_FORMAT As String = ""
         Public Const STATE_FORMAT_SHORT As String = "s"
         Public Const STATE_FORMAT_LONG As String = "S"
 

@@ -259,11 +259,11 @@ Namespace Data
 
 #Region "Static methods"
 
-        Public Shared Function ParseVal(ByVal columnName As String, ByVal value As String, ByVal outType As TypeCode) As Object
+        Public Overloads Shared Function ParseVal(ByVal columnName As String, ByVal value As String, ByVal outType As TypeCode) As Object
             Return UsaZipCodeColumn.ParseVal(columnName, value, outType, Nothing)
         End Function
 
-        Public Shared Function ParseVal(ByVal columnName As String, ByVal value As String, ByVal outType As TypeCode, ByVal format As String) As Object
+        Public Overloads Shared Function ParseVal(ByVal columnName As String, ByVal value As String, ByVal outType As TypeCode, ByVal format As String) As Object
             ' This only validates. The input is returned unchanged and outType and format are
             ' ignored.
             If Not UsaZipCodeColumn.IsValidZipValue(value) Then
@@ -273,11 +273,11 @@ Namespace Data
             Return value
         End Function
 
-        Public Shared Function FormatVal(ByVal value As Object) As String
+        Public Overloads Shared Function FormatVal(ByVal value As Object) As String
             Return FormatVal(value, Nothing)
         End Function
 
-        Public Shared Function FormatVal(ByVal value As Object, ByVal format As String) As String
+        Public Overloads Shared Function FormatVal(ByVal value As Object, ByVal format As String) As String
 
             ' No hyphen is inserted here, unlike in FormatValue.
             Return CStr(value)

@@ -24,7 +24,7 @@ Public Class BaseUserControl
 #Region "Section for Submit, Cancel, Commit, Rollback"
 
  
-	Public Overridable Sub CommitTransaction(ByVal sender As Object)
+	Public Shadows Overridable Sub CommitTransaction(ByVal sender As Object)
 
 		DbUtils.CommitTransaction()
 

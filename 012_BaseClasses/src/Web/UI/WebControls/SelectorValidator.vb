@@ -19,7 +19,7 @@ Namespace Web.UI.WebControls
 		''' Hides the inherited property. Code that reaches the validator through a base type sees
 		''' the base value instead.
 		''' </summary>
-		Public Property ControlToValidate() As String
+		Public Shadows Property ControlToValidate() As String
 			Get
 				Return _ControlToValidate
 			End Get
