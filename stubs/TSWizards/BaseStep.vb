@@ -179,7 +179,7 @@ Public Class BaseStep
     End Sub
 
     ''' <summary>Called by the wizard each time the step becomes the current one.</summary>
-    Friend Sub Enter(ByVal e As ShowStepEventArgs)
+    Friend Shadows Sub Enter(ByVal e As ShowStepEventArgs)
         If Not _initializeRaised Then
             _initializeRaised = True
             OnInitializeStep(EventArgs.Empty)
