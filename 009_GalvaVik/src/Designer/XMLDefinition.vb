@@ -548,7 +548,7 @@ Namespace Designer
             Dim node As XmlElement
             node = rootNode.Item(tag)
             If node IsNot Nothing Then
-                Dim att As XmlAttribute = node.Attributes.ItemOf(attribute)
+                Dim att As XmlAttribute = node.Attributes.Item(attribute)
                 If att IsNot Nothing Then
                     value = att.InnerText
                 End If
