@@ -322,7 +322,7 @@ Partial Friend Class CommonUtils
         Dim DataSource As String
         Dim connectingString As String
 
-        Dim fname As String = SharedUtils.GetDesignerPath("..\Connectivity Verification", "ConnectionTesting35.sdf")
+        Dim fname As String = SharedUtils.GetCombinedPath("Connectivity Verification", "", "ConnectionTesting35.sdf")
         Dim fl As New FileInfo(fname)
         ' This runs outside the Try, so any exception here reaches the caller instead of returning
         ' False. The read-only flag is cleared so the provider can open the file for writing.
@@ -354,7 +354,7 @@ Partial Friend Class CommonUtils
         Dim DataSource As String
         Dim connectingString As String
 
-        Dim fname As String = SharedUtils.GetDesignerPath("..\Connectivity Verification", "ConnectionTesting40.sdf")
+        Dim fname As String = SharedUtils.GetCombinedPath("Connectivity Verification", "", "ConnectionTesting40.sdf")
         Dim fl As New FileInfo(fname)
         ' This runs outside the Try, so an exception here reaches the caller instead of returning
         ' False.
