@@ -990,7 +990,7 @@ Namespace DesignerUI
     Friend Shared Sub InitializeTopicMaps()
       Dim pathProduct As String = "/help"
       Dim pathDesigner As String = SharedUtils.GetDesignerPath("", "")
-      Dim pathXml As String = pathDesigner & "\HelpMap.xml"
+      Dim pathXml As String = Path.Combine(pathDesigner, "HelpMap.xml")
       If File.Exists(pathXml) Then
         Dim xpathDoc As XmlDocument
         Dim helpMapNode As XmlNode
