@@ -546,6 +546,20 @@ Partial Friend Class MainForm
 
 #Region "Tools Menu"
 
+    ''' <summary>
+    ''' The Customize items were moved into Tools (InitializeCustomizeMenu), so one handler serves both menus. The
+    ''' code customization wizard and Configure Menu act on the current page, so they are enabled only while an
+    ''' application is open with a page in the designer; the other items keep the state ContextManager gives them.
+    ''' While the UI is locked or a build runs, the lock or the build decides.
+    ''' </summary>
+    Private Sub miTools_Popup(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miTools.Popup, miCustomize.Popup
+        Debug.WriteLine("miTools_Popup")
+        If ContextManager.IsUILocked OrElse BuildProgressEventHandler.BuildInProgress Then Return
+        Dim hasPage As Boolean = ApplicationFunctions.IsApplicationOpen() AndAlso Not CurrentDesignAndPreviewPage Is Nothing
+        miCustomize_CodeCustomizationWizard.Enabled = hasPage
+        miTools_MenuWizard.Enabled = hasPage
+    End Sub
+
     Private Sub miTools_ApplicationWizard_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miTools_ApplicationWizard.Click
         If DialogIsOpen = True Then Exit Sub
         ToolsMenuHandler.ApplicationWizard()
