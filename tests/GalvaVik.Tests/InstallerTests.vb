@@ -101,31 +101,9 @@ Public Class InstallerTests
         Dim result As Integer = -1
         Dim ui As New Thread(
             Sub()
-                Dim busy As Boolean = False
-                Dim timer As New System.Windows.Forms.Timer() With {.Interval = 200}
-                AddHandler timer.Tick,
-                    Sub()
-                        Dim forms As Form() = Application.OpenForms.Cast(Of Form)().ToArray()
-                        Dim box As Form = forms.FirstOrDefault(Function(f) f.GetType().Name.Contains("MessageBox"))
-                        If box IsNot Nothing Then
-                            captions.Add(box.Text)
-                            box.Close()
-                        ElseIf Not busy AndAlso steps.Count > 0 Then
-                            Dim dialog As Form = forms.FirstOrDefault(Function(f) f.Visible)
-                            If dialog IsNot Nothing Then
-                                ' Run outside the tick: Mono's timer does not tick again while its handler runs.
-                                busy = True
-                                Dim [step] As Action(Of Form) = steps.Dequeue()
-                                dialog.BeginInvoke(New MethodInvoker(Sub()
-                                                                         [step](dialog)
-                                                                         busy = False
-                                                                     End Sub))
-                            End If
-                        End If
-                    End Sub
-                timer.Start()
-                result = ApplicationInstallerHost.InstallHost.Main({Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ApplicationInstaller.dll")}.Concat(parameters).ToArray())
-                timer.Stop()
+                captions.AddRange(ModalDialogs.Drive(Of Form)(
+                    Sub() result = ApplicationInstallerHost.InstallHost.Main({Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ApplicationInstaller.dll")}.Concat(parameters).ToArray()),
+                    steps.ToArray()))
             End Sub)
         ui.SetApartmentState(ApartmentState.STA)
         ui.Start()

@@ -12,24 +12,10 @@ Public Class DesignerStartTests
     Public Class MainWindowStart
         Inherits MarshalByRefObject
 
-        Private Shared Sub Pump(seconds As Double)
-            Dim until As DateTime = DateTime.Now.AddSeconds(seconds)
-            While DateTime.Now < until
-                Application.DoEvents()
-                Threading.Thread.Sleep(20)
-            End While
-        End Sub
-
         ' Creates MainForm(args) as the program does and shows it; returns what the window holds.
         Public Function Open(screenshot As String) As String()
-            ' The constructor reads the framework from the current application settings: before an application is open
-            ' they are the defaults.
-            GalvaVik.Designer.AppInfoSettings.ReplaceWith(GalvaVik.Designer.AppInfoSettings.CreateApplicationSettings(New GalvaVik.Designer.AppwizardOptions()))
-            Dim form As New MainForm(New String() {})
-            GetType(MainForm).GetField("_initialActivation", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, False)
-            form.Show()
-            ContextManager.SetNoOpenApplication()
-            Pump(3)
+            Dim form As MainForm = DesignerWindow.Show()
+            DesignerWindow.Pump(2)
             Dim parts As New List(Of String)
             For Each item As MenuItem In form.Menu.MenuItems
                 parts.Add("menu:" & item.Text)
