@@ -936,7 +936,7 @@ Namespace Data
 				If selectCol.ExpandForeignKeyColums OrElse (Not IsNothing(orderBy) AndAlso orderBy.ExpandForeignKeyColums) Then
 					expandableForeignKey = tColumn.TableDefinition.GetExpandableNonCompositeForeignKey(tColumn)
 				End If
-				If Not IsNothing(expandableForeignKey) AndAlso selectCol.ExpandForeignKeyColums AndAlso (expandableForeignKey.PrimaryKeyDisplayColumns.Length <> 1) Then
+				If Not IsNothing(expandableForeignKey) AndAlso selectCol.ExpandForeignKeyColums AndAlso (expandableForeignKey.GetPrimaryKeyDisplayColumns().Length <> 1) Then
 					Throw New ArgumentException("Can't return expanded values for a column with multiple 'display as' columns.", "selectCol") 
 				End If
 				' A DISTINCT select may sort only by the selected column. Common SQL engines

@@ -268,7 +268,7 @@ Namespace Data
                 End If
 
                 'Validate number of records in resultset
-                If totalCount < 1 Then
+                If valueList.Count < 1 Then
                     'If record is not found, throw an exception
                     Dim msg As String = RU.GetErrMsg(RU.ErrRes.GetRecord).Replace("{ID}", id.ToString)
                     ' Both zero matches and more than one match are logged as warnings and thrown,

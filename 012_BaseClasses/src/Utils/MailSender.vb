@@ -247,7 +247,7 @@ Namespace Utils
                 End If
                 ' An empty Body is accepted when at least one alternate view exists, as after
                 ' SetContentFromUrl.
-                If Me.Body.Length + Me.AlternateViews.Count < 1 Then
+                If Len(Me.Body) + Me.AlternateViews.Count < 1 Then
                     Throw New InvalidOperationException("You need to set up (content).")
                 End If
 

@@ -184,22 +184,30 @@ Public Class BaseClassesDatabaseTests
         Dim order As New OrderBy(False, False)
         order.Add(Col(Orders, "CustomerID"), OrderByItem.OrderDir.Asc)
         Assert.Equal({"1", "2", "3"}, table.GetColumnValues(customers, Nothing, order, 0, 100))
+        ' Expanded to the customer's name: the keys, ordered by the name.
+        Dim expanded As New SqlBuilderColumnSelection(True, True)
+        expanded.AddColumn(Col(Orders, "CustomerID"))
+        Dim byName As New OrderBy(True, False)
+        byName.Add(Col(Orders, "CustomerID"), OrderByItem.OrderDir.Desc)
+        Assert.Equal({"3", "2", "1"}, table.GetColumnValues(expanded, Nothing, byName, 0, 100))
     End Sub
 
     ''' <summary>
     ''' The aggregate data source a chart reads (B6): the amounts summed per customer, as the
-    ''' customer column and the total column.
+    ''' customer's name (joined) and the total column.
     ''' </summary>
     <Fact>
     Public Sub AggregateDataSource()
         Dim table As Business.OrdersTable = Business.OrdersTable.Instance
         Dim source As New DataSource("AmountByCustomer", table)
-        source.AddSelectItem(New SelectItem(Col(Orders, "CustomerID"), table, False, "Customer"))
+        Dim customers As Business.CustomersTable = Business.CustomersTable.Instance
+        source.AddJoin(Col(Orders, "CustomerID"), table, Col(customers.TableDefinition, "CustomerID"), customers)
+        source.AddSelectItem(New SelectItem(Col(customers.TableDefinition, "Name"), customers, False, "Customer"))
         source.AddSelectItem(New SelectItem(SelectItem.Operation.SUM, New SelectItem(Col(Orders, "Amount"), table, False), "Total"))
         source.AddAggregateOrderBy("Customer", OrderByItem.OrderDir.Asc)
         source.LoadData(True)
-        Assert.Equal("", source.ErrorMessage)
-        Assert.Equal({"1", "2", "3"}, source.GetStringColumn("Customer"))
+        If source.ErrorMessage <> "" Then Throw New Exception(source.ErrorMessage)
+        Assert.Equal({"Ann", "Bob", "Cid"}, source.GetStringColumn("Customer"))
         Assert.Equal({45D, 70D, 30D}, source.GetDecimalColumn("Total"))
     End Sub
 

@@ -728,7 +728,7 @@ Namespace Data.SqlProvider
 				If fromDataSource Then
 					' The primary key columns are already in the selection if it is tested.
 					Dim gby As New GroupBy(passThreeGroupBy.ExpandForeignKeyColums, passThreeGroupBy.IsCaseInSensitive)
-					gby.AddColumns(passThreeGroupBy)
+					gby.AddColumns(CType(passThreeGroupBy.Clone(), GroupBy))
 
 					Dim col2 As SqlBuilderColumnOperation
 					For Each col As SqlBuilderColumnOperation In newWrkngselctn.Items
@@ -759,12 +759,7 @@ Namespace Data.SqlProvider
 						col2 = newWrkngselctn.GetColumn(col.Column)
 						col.AliasInfo = New IdentifierAliasInfo()
 						If col2 IsNot Nothing AndAlso col2.AliasInfo IsNot Nothing Then
-							If Not (String.Equals(col.Column.TableDefinition.TableCodeName, table.TableCodeName, StringComparison.InvariantCultureIgnoreCase)) Then
-								col.AliasInfo.CurrentTableAlias = col.Column.PhysicalTableAlias
-
-							Else
-								col.AliasInfo.CurrentTableAlias = col2.AliasInfo.CurrentTableAlias
-							End If
+							col.AliasInfo.CurrentTableAlias = col2.AliasInfo.CurrentTableAlias
 							col.AliasInfo.CurrentColumnAlias = col2.AliasInfo.CurrentColumnAlias
 						End If
 					Next
