@@ -664,7 +664,8 @@ Public Class CellEditor
                     If Not oldV = "" AndAlso oldV(oldV.Length - 1) = Chr(59) Then
                         valHasSemiColonAtTheEnd = True
                     End If
-                    extCss.Value = oldV
+                    ' Mono's CssStyleCollection.Add appends to the text as it stands: end it with ';'.
+                    extCss.Value = If(oldV = "" OrElse valHasSemiColonAtTheEnd, oldV, oldV & ";")
                     If postfix = "" Then
                         extCss.Remove(prefix)
                     Else

@@ -98,7 +98,17 @@ Namespace ActiproSoftware.SyntaxEditor
             End If
         End Sub
 
-        ' Typing, pasting and Text assignments on the box are edits of the document.
+        ' Setting the editor's text loads it into the document, as setting Document.Text does.
+        Public Overrides Property Text As String
+            Get
+                Return MyBase.Text
+            End Get
+            Set(ByVal value As String)
+                If _document Is Nothing Then MyBase.Text = value Else _document.Text = value
+            End Set
+        End Property
+
+        ' Typing and pasting in the box are edits of the document.
         Protected Overrides Sub OnTextChanged(ByVal e As EventArgs)
             If Not _showing AndAlso _document IsNot Nothing Then _document.TextEdited(MyBase.Text)
             MyBase.OnTextChanged(e)

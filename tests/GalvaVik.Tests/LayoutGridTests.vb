@@ -216,6 +216,10 @@ Public Class LayoutGridTests
 
         cellEditor.Undo()
         Assert.Equal("<GEN:FIELDVALUE NAME=""A""/>", cellEditor.Text)
+        ' The cell's text as loaded is no edit: nothing is left to undo.
+        Assert.False(cellEditor.CanUndo)
+        cellEditor.Undo()
+        Assert.Equal("<GEN:FIELDVALUE NAME=""A""/>", cellEditor.Text)
         cellEditor.Redo()
         cellEditor.CommitChanges()
         Assert.Equal("<GEN:FIELDVALUE NAME=""E""/>", _editor.GetDataLayout().Row(0).Cell(0).Value)
@@ -251,14 +255,33 @@ Public Class LayoutGridTests
         dlg.Dispose()
     End Sub
 
+    ''' <summary>
+    ''' The cell editor's Custom border entry: the dialog reads the cell's four widths, and its
+    ''' widths go back into the cell's style with a solid border.
+    ''' </summary>
     <Fact>
     Public Sub BorderDialogReadsAndGivesBackTheFourWidths()
-        Dim dlg As New CustomBorderDialog()
-        dlg.Reinitialize("1px   2px 3px 4px")
-        Assert.Equal("1px 2px 3px 4px", dlg.BorderWidth)
-        dlg.Reinitialize("5px")
-        Assert.Equal("5px 2px 3px 4px", dlg.BorderWidth)
-        dlg.Dispose()
+        Dim dl As New DataLayout
+        dl.Name = "Panel1"
+        dl.Type = LayoutType.RecordPanel
+        dl.Row = {Row(RowSectionType.None, Cell("<GEN:FIELDVALUE NAME=""A""/>", "style", "border-width:1px   2px 3px 4px"))}
+        _editor.Initialize(New BaseLayout(dl, Cdf.Constants.DeviceSizeEnum.Large), Nothing)
+        _editor.CurrentGrid.CurrentCell = _editor.CurrentGrid.GetCell(0, 0)
+        _editor.UpdateCellEditor(False)
+        Dim cellEditor As CellEditor = _editor.CurrentCellEditor
+        Dim read As String = Nothing
+        _form.BeginInvoke(Sub()
+                              Dim dlg As CustomBorderDialog = Application.OpenForms.OfType(Of CustomBorderDialog)().Single()
+                              read = dlg.BorderWidth
+                              dlg.Reinitialize("5px")
+                              CType(dlg.Controls.Find("OKBtn", True)(0), Button).PerformClick()
+                          End Sub)
+        Dim border As ToolStripDropDownItem = cellEditor.Controls.OfType(Of ToolStrip)().SelectMany(Function(s) s.Items.OfType(Of ToolStripDropDownItem)()).Single(Function(i) i.DropDownItems.ContainsKey("borderCustomMI"))
+        border.DropDownItems("borderCustomMI").PerformClick()
+
+        Assert.Equal("1px 2px 3px 4px", read)
+        cellEditor.CommitChanges()
+        Assert.Equal("border-width:5px 2px 3px 4px;border-style:solid", _editor.GetDataLayout().Row(0).Cell(0).GetAttributeValue("style"))
     End Sub
 
 End Class
