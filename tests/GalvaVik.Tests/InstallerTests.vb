@@ -28,9 +28,7 @@ Public Class InstallerTests
         File.WriteAllText(Path.Combine(_app, "Web.config"),
             "<?xml version=""1.0"" encoding=""utf-8""?><configuration>" &
             "<appSettings><add key=""ApplicationName"" value=""Shop"" /><add key=""DefaultPageUrl"" value=""/Shop/Default.aspx"" /></appSettings>" &
-            "<connectionStrings><add name=""DatabaseShop1"" providerName=""MySql.Data.MySqlClient"" connectionString=""Server=" & _db("server").ToString() &
-            ";Port=" & _db("port").ToString() & ";Database=" & _db("database").ToString() & ";Uid=" & _db("uid").ToString() & ";Pwd=wrong"" /></connectionStrings>" &
-            "<system.web><compilation debug=""false"" /></system.web></configuration>")
+            ShopConnectionWithWrongPassword() & "<system.web><compilation debug=""false"" /></system.web></configuration>")
         Dim captions As New List(Of String)
         Dim steps As New Queue(Of Action(Of Form))
         ' The user tests the connection as found (wrong password), types the right password, tests again and
@@ -49,17 +47,26 @@ Public Class InstallerTests
         Assert.Contains("/Store/Default.aspx", config)
         Dim doc As New Xml.XmlDocument()
         doc.LoadXml(config)
-        Dim saved As New DbConnectionStringBuilder() With {
-            .ConnectionString = doc.SelectSingleNode("configuration/connectionStrings/add[@name='DatabaseShop1']/@connectionString").Value}
-        Assert.Equal(_db("pwd").ToString(), saved("pwd").ToString())
+        Assert.Equal(_db("pwd").ToString(), SavedPassword(doc))
     End Sub
+
+    Private Function ShopConnectionWithWrongPassword() As String
+        Return "<connectionStrings><add name=""DatabaseShop1"" providerName=""MySql.Data.MySqlClient"" connectionString=""Server=" & _db("server").ToString() &
+            ";Port=" & _db("port").ToString() & ";Database=" & _db("database").ToString() & ";Uid=" & _db("uid").ToString() & ";Pwd=wrong"" /></connectionStrings>"
+    End Function
+
+    Private Shared Function SavedPassword(ByVal webConfig As Xml.XmlDocument) As String
+        Dim saved As New DbConnectionStringBuilder() With {
+            .ConnectionString = webConfig.SelectSingleNode("configuration/connectionStrings/add[@name='DatabaseShop1']/@connectionString").Value}
+        Return saved("pwd").ToString()
+    End Function
 
     <Fact>
     Public Sub SharePointInstallTrimsWebConfigAndCopiesNewAssembliesThemesAndResources()
         Dim sp As String = _app & "_sp"
         File.WriteAllText(Path.Combine(_app, "Web.config"),
             "<configuration><appSettings><add key=""ApplicationName"" value=""Shop"" /><add key=""WebServer"" value=""http://localhost/Shop"" /></appSettings>" &
-            "<system.web><siteMap defaultProvider=""Menu""><providers><add name=""Menu"" type=""MenuXmlSiteMapProvider"" /></providers></siteMap>" &
+            ShopConnectionWithWrongPassword() & "<system.web><siteMap defaultProvider=""Menu""><providers><add name=""Menu"" type=""MenuXmlSiteMapProvider"" /></providers></siteMap>" &
             "<roleManager enabled=""true"" /><authentication mode=""Forms"" /><customErrors mode=""On"" /><pages /></system.web></configuration>")
         For Each f As String In {"Bin/Shop.dll", "Bin/Microsoft.SharePoint.dll", "Bin/Old.dll", "App_Themes/Blue/Style.css", "App_Themes/Blue/core.css",
                                  "App_GlobalResources/Shop.resx", "App_GlobalResources/Shop.txt"}
@@ -73,6 +80,11 @@ Public Class InstallerTests
         File.WriteAllText(Path.Combine(sp, "Web.config"), "<configuration><appSettings /><system.web /></configuration>")
         Dim steps As New Queue(Of Action(Of Form))
         steps.Enqueue(Sub(f) Click(f, "btnOK")) ' the SharePoint paths dialog, filled from /Dir and /Vdir
+        ' The connections dialog: the user types the right password and saves.
+        steps.Enqueue(Sub(f)
+                          Field(f, "tbxPassword").Text = _db("pwd").ToString()
+                          Click(f, "btnOK")
+                      End Sub)
 
         Try
             Assert.Equal(0, RunInstaller(steps, New List(Of String), "/Dir=" & _app, "/Vdir=" & sp, "/SP=true"))
@@ -81,6 +93,7 @@ Public Class InstallerTests
             doc.Load(Path.Combine(_app, "Web.config"))
             Assert.Equal("newPath", doc.SelectSingleNode("configuration/appSettings/add[@key='WebServer']/@value").Value)
             Assert.Equal("true", doc.SelectSingleNode("configuration/system.web/pages/@enableViewState").Value)
+            Assert.Equal(_db("pwd").ToString(), SavedPassword(doc))
             For Each removed As String In {"siteMap", "roleManager", "authentication", "customErrors"}
                 Assert.Null(doc.SelectSingleNode("configuration/system.web/" & removed))
             Next

@@ -277,6 +277,8 @@ Public Class ApplicationInstaller
             MessageBox.Show("Exception: " & ex.Message)
             ' Not worried if the database connections fail.
         End Try
+        ' The dialog saved the connections in Web.config: go on from the file as it now is.
+        configSettings = New WebConfigSettings(fi)
 
         '----------------------------------------------------------------------------------------
         ' Removing unused sections of web.config before commiting the file
