@@ -449,7 +449,8 @@ Public Class Utils
         Try
             ' Unlike the getters, the value is not lowercased here, so existing declarations
             ' keep their case. A parse failure is swallowed and the edit is still applied.
-            Style.Value = cssValue
+            ' Mono's CssStyleCollection.Add appends to the text as it stands: end it with ';'.
+            Style.Value = If(cssValue = "" OrElse cssValue.EndsWith(";"), cssValue, cssValue & ";")
         Catch ex As Exception
 
         End Try
@@ -525,7 +526,7 @@ Public Class Utils
         End Select
         style = CSharpUtilities.CssStyleTools.Create
         Try
-            style.Value = cssValue
+            style.Value = If(cssValue = "" OrElse cssValue.EndsWith(";"), cssValue, cssValue & ";")
         Catch ex As Exception
 
         End Try

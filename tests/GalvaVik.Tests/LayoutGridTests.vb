@@ -257,10 +257,11 @@ Public Class LayoutGridTests
 
     ''' <summary>
     ''' The cell editor's Custom border entry: the dialog reads the cell's four widths, and its
-    ''' widths go back into the cell's style with a solid border.
+    ''' widths go back into the cell's style with a solid border; the grid's align entries add
+    ''' to that style.
     ''' </summary>
     <Fact>
-    Public Sub BorderDialogReadsAndGivesBackTheFourWidths()
+    Public Sub BorderDialogAndAlignEntriesGiveWellFormedCellStyle()
         Dim dl As New DataLayout
         dl.Name = "Panel1"
         dl.Type = LayoutType.RecordPanel
@@ -282,6 +283,9 @@ Public Class LayoutGridTests
         Assert.Equal("1px 2px 3px 4px", read)
         cellEditor.CommitChanges()
         Assert.Equal("border-width:5px 2px 3px 4px;border-style:solid", _editor.GetDataLayout().Row(0).Cell(0).GetAttributeValue("style"))
+        _editor.CurrentGrid.alignCenterMI_Click(Nothing, EventArgs.Empty)
+        _editor.CurrentGrid.alignMiddleMI_Click(Nothing, EventArgs.Empty)
+        Assert.Equal("border-width:5px 2px 3px 4px;border-style:solid;text-align:center;vertical-align:middle;", _editor.GetDataLayout().Row(0).Cell(0).GetAttributeValue("style"))
     End Sub
 
 End Class
