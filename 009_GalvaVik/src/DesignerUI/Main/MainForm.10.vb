@@ -663,6 +663,7 @@ ShowSecurityOff:
   End Sub
 
   Private Sub MainForm_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    If Exiting Then Return
     If Not OnExit(False) Then
       e.Cancel = True
     End If
