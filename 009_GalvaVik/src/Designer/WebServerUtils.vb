@@ -1597,7 +1597,7 @@ Namespace Designer
                 Return MainForm.Instance.PortNumber.ToString()
             End If
 
-            Dim port As String = MainForm.Instance.PortNumber.ToString
+            Dim port As String = MainForm.Instance.PortNumber
             If IsNothing(port) OrElse _
             port.Trim() = "" OrElse _
             port = "-1" OrElse _
