@@ -141,7 +141,7 @@ Friend Class EditMenuHandler
         Dim designPageDataGridEditor As Designer.CustomDataGrid.DataGridEditor
         Dim currentPage As DesignAndPreviewPage
         currentPage = mainFrm.CurrentDesignAndPreviewPage
-        designPageDataGridEditor = currentPage.blockEditor.DataGridEditor1
+        If currentPage IsNot Nothing Then designPageDataGridEditor = currentPage.blockEditor.DataGridEditor1
         Dim senderMenuItem As MenuItem = CType(sender, MenuItem)
 
         ' The window handle is read from Win32 focus, and the framework control is looked up from
