@@ -1,0 +1,64 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports GalvaVik.Designer
+Imports GalvaVik.DesignerUI
+Imports GalvaVik.DesignerUI.Main
+
+' D5, D6: the File menu's open, save, close and exit, from the main window behind the licence (as DesignerStartTests
+' starts it) in the install domain.
+<Collection("WinForms")>
+Public Class FileMenuTests
+
+    Public Class FileMenu
+        Inherits MarshalByRefObject
+
+        Private Shared Sub Pump(seconds As Double)
+            Dim until As DateTime = DateTime.Now.AddSeconds(seconds)
+            While DateTime.Now < until
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            End While
+        End Sub
+
+        Private Shared Function ShowMainForm() As MainForm
+            AppInfoSettings.ReplaceWith(AppInfoSettings.CreateApplicationSettings(New AppwizardOptions()))
+            Dim form As New MainForm(New String() {})
+            GetType(MainForm).GetField("_initialActivation", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, False)
+            form.Show()
+            ContextManager.SetNoOpenApplication()
+            Pump(1)
+            Return form
+        End Function
+
+        ' File > Exit: the window closes once, and the designer settings and both docking layouts are written.
+        Public Function ExitSavesTheSettings() As String()
+            Dim form As MainForm = ShowMainForm()
+            Dim started As DateTime = DateTime.Now.AddSeconds(-1)
+            Dim settings As String = SharedUtils.GetDesignerPath("", "Designer.config")
+            Dim docking As String() = {SharedUtils.GetDesignerPath("", "") & "\Docking.config", SharedUtils.GetDesignerPath("", "") & "\Docking2.config"}
+            For Each f As String In docking
+                File.Delete(f)
+            Next
+            form.miView_SeeAlso.Checked = Not form.miView_SeeAlso.Checked
+            form.miFile_Exit.PerformClick()
+            Pump(1)
+            DesignerSettings.ReInitialize(Nothing)
+            Return {"closed:" & form.IsDisposed.ToString(),
+                    "settings:" & (File.GetLastWriteTime(settings) >= started).ToString(),
+                    "seeAlso:" & (DesignerSettings.Current.ViewSeeAlso = form.miView_SeeAlso.Checked).ToString(),
+                    "docking:" & docking.All(Function(f) File.Exists(f)).ToString()}
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub ExitClosesOnceAndSavesTheSettings()
+        Dim domain As AppDomain = Nothing
+        Dim menu As FileMenu = DesignerInstall.Create(Of FileMenu)(domain)
+        Try
+            Assert.Equal({"closed:True", "settings:True", "seeAlso:True", "docking:True"}, menu.ExitSavesTheSettings())
+        Finally
+            AppDomain.Unload(domain)
+        End Try
+    End Sub
+
+End Class
