@@ -218,6 +218,7 @@ Public Class BaseWizard
         s.StepEnabled = enabled
         Dim crumb As BreadCrumb = CType(_breadCrumbs(s.Name), BreadCrumb)
         If crumb IsNot Nothing Then crumb.SetEnabled(enabled)
+        UpdateButtons()
     End Sub
 
     Private Sub LayoutCrumbs()
