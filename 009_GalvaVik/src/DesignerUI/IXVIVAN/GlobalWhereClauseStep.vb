@@ -175,6 +175,7 @@ Public Class GlobalWhereClauseStep
         Else
             tempstr = False
         End If
+        If tempWhere.Apply <> tempstr Then GlobalWhereClauseCache.IsUpdated = True
 
         If e.NewValue = CheckState.Checked Then
             tempWhere.Apply = True
