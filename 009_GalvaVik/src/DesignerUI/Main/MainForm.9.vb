@@ -614,7 +614,7 @@ Partial Friend Class MainForm
 		Telescope.btnExpand.Visible = False
 		Telescope.SetTelescopeTabSelected()
 		Telescope.tabsNavigator.NavigatorMode = ComponentFactory.Krypton.Navigator.NavigatorMode.OutlookFull
-		Dim CodeDoc As New CodeDocDialog(Telescope) With {.Text = objTreeView.SelectedNode.Text + " - Code Documentation Viewer"}
+		Dim CodeDoc As New CodeDocDialog(Telescope) With {.Text = objTreeView.SelectedNode?.Text + " - Code Documentation Viewer"}
 		Dim resources As ComponentResourceManager = New ComponentResourceManager(GetType(MainForm))
 		CodeDoc.Icon = CType(resources.GetObject("$this.Icon"), Icon)
 		CodeDoc.BringToFront()
