@@ -707,7 +707,7 @@ Namespace DesignerUI
                 Dim currentNode As DesignerTreeNode = MainForm.Instance.objTreeView.CurrentSelectedNode
                 ' IndexOf is case-sensitive, so only nodes whose text contains "AssemblyInfo"
                 ' exactly refresh the property page.
-                If currentNode.Text.IndexOf("AssemblyInfo") >= 0 Then
+                If currentNode IsNot Nothing AndAlso currentNode.Text.IndexOf("AssemblyInfo") >= 0 Then
                     'This assumes that there will never be other file type with the name 
                     'of assemblyinfo.vb in the App root directory
                     ' Refresh assembly info (properties) page
