@@ -615,6 +615,7 @@ Friend Class ConfigureStartPageDialog
                 selectedPage = 0
             End If
 
+            If tabSmall.Visible Then
             If cmbMobileForbiddenPage.Text = cmbMobileStartPage.Text OrElse _
                 cmbMobileForbiddenPage.Text = cmbMobileSignInPage.Text OrElse _
                 cmbMobileForbiddenPage.Text = cmbMobileSignOutPage.Text Then
@@ -629,6 +630,7 @@ Friend Class ConfigureStartPageDialog
                 allowProceed = False
                 message = "Your Error page cannot be the same page as your Sign In, Sign Out or Start pages.  Please change your Error page."
                 selectedPage = 1
+            End If
             End If
         End If
 
