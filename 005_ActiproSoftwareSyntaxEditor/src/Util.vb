@@ -73,7 +73,7 @@ Public Class SyntaxEditorUtils
         ' A caller that passes Nothing keeps Nothing; otherwise rootInfo points at the "\cs"
         ' or "\vb" subfolder.
         If Not IsNothing(rootInfo) Then
-            rootInfo = New System.IO.DirectoryInfo(customizationDirectory & directory)
+            rootInfo = New System.IO.DirectoryInfo(System.IO.Path.Combine(customizationDirectory, directory.TrimStart("\"c)))
         End If
     End Sub
 
