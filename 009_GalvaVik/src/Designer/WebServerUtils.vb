@@ -1208,9 +1208,9 @@ Namespace Designer
 			If Not MainForm.Instance.WebServerProcessId = -1 Then
 				Try
 					Dim proc As Process = Process.GetProcessById(MainForm.Instance.WebServerProcessId)
-                    ' An exited or unresponsive process clears the id. If GetProcessById throws,
-                    ' the result is False and the id is kept.
-                    If Not (proc.HasExited OrElse Not (proc.Responding)) Then
+                    ' An exited process clears the id. If GetProcessById throws, the result is False
+                    ' and the id is kept. (The server has no window, so Responding would tell nothing.)
+                    If Not proc.HasExited Then
                         Return True
                     Else
 						MainForm.Instance.WebServerProcessId = -1
