@@ -342,10 +342,8 @@ Partial Class DeploymentTools
                 Return -1
             End If
 
-            ' devenv.com is given without a path, and with UseShellExecute off it is looked up in
-            ' this process's current directory, not in WorkingDirectory, so this must stay before
-            ' both Start calls. The change is process-wide and stays in effect after the method
-            ' returns.
+            ' The change is process-wide and stays in effect after the method returns. devenv.com
+            ' is named with its folder: Mono looks a bare name up on the PATH only.
             System.IO.Directory.SetCurrentDirectory(vsBuildFolder)
 
             CheckForSPSearchDLL()
@@ -360,7 +358,7 @@ Partial Class DeploymentTools
             ' .vdproj when that solution is missing.
             If genDeploymentInstaller Then
                 prc.StartInfo.WorkingDirectory = vsBuildFolder
-                prc.StartInfo.FileName = "devenv.com"
+                prc.StartInfo.FileName = Path.Combine(vsBuildFolder, "devenv.com")
                 ' For example, with a solution present this gives "<app>.sln" /build Release;
                 ' without one, the project file is built instead.
                 prc.StartInfo.Arguments = String.Format(options, BaseClasses.Utils.MiscUtils.IIff(solutionExists, vsSolutionFile, vsProjectFile))
@@ -380,7 +378,7 @@ Partial Class DeploymentTools
             End If
 
             prc.StartInfo.WorkingDirectory = vsBuildFolder
-            prc.StartInfo.FileName = "devenv.com"
+            prc.StartInfo.FileName = Path.Combine(vsBuildFolder, "devenv.com")
             prc.StartInfo.Arguments = String.Format(options, BaseClasses.Utils.MiscUtils.IIff(solutionExists, vsSolutionFile, vsProjectFile))
 
             Try

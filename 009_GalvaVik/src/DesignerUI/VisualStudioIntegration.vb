@@ -183,7 +183,7 @@ Friend Class VisualStudioIntegration
         Dim projectFilename As String = ""
         ' A directory C:\Apps\Shop with application name Shop gives C:\Apps\Shop\Shop.sln, which
         ' is quoted if it contains a space.
-        If UseProjectFile Then projectFilename = applicationDir & "\" & applicationName & ".sln"
+        If UseProjectFile Then projectFilename = System.IO.Path.Combine(applicationDir, applicationName & ".sln")
         If projectFilename.IndexOf(" ") >= 0 Then projectFilename = """" & projectFilename & """"
         CurrentProcess.StartInfo.Arguments &= projectFilename
         

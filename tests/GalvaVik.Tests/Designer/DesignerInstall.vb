@@ -33,6 +33,18 @@ Friend Module DesignerInstall
         File.Copy(GetType(DesignerInstall).Assembly.Location, Path.Combine(target, "Main", "bin", "GalvaVik.Tests.dll"))
         _root = target
         FrameworkInstallRoot(Path.Combine(target, "Microsoft.NET", "Framework"))
+        VisualStudioInstallDir(Path.Combine(RepoRoot(), "stubs", "VisualStudio", "devenv", "bin", config, "net48"))
+    End Sub
+
+    ' An installed Visual Studio records its IDE folder (InstallDir, devenv.com) and the IDE (Setup\VS, EnvironmentPath)
+    ' per version; here its stand-in, for the versions the designer maps its frameworks to (2008-2012).
+    Private Sub VisualStudioInstallDir(folder As String)
+        For Each version As String In {"9.0", "10.0", "11.0"}
+            Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\Microsoft\VisualStudio\" & version)
+                key.SetValue("InstallDir", folder & Path.DirectorySeparatorChar)
+                key.CreateSubKey("Setup\VS").SetValue("EnvironmentPath", Path.Combine(folder, "devenv.exe"))
+            End Using
+        Next
     End Sub
 
     ' Windows records the .NET Framework's install root in the registry, with a folder per version under it.
