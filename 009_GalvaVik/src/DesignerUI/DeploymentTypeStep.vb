@@ -397,10 +397,11 @@ Public Class DeploymentTypeStep
 
         End If
 
-        ' Cleared before SetInfoText and before any later user click. SetInfoText is called
-        ' explicitly because the suppressed handler did not run it.
+        ' Cleared before SetInfoText and before any later user click. DeploymentStepsInit and
+        ' SetInfoText are called explicitly because the suppressed handler did not run them.
         _initializeRadioButtonsFlg = False
 
+        DeploymentWizardDialog.Instance.CurrentWizard.DeploymentStepsInit()
         SetInfoText()
     End Sub
 
