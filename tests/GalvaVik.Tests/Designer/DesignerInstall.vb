@@ -55,6 +55,12 @@ Friend Module DesignerInstall
         Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\Microsoft\.NetFramework")
             key.SetValue("InstallRoot", folder & Path.DirectorySeparatorChar)
         End Using
+        ' and its setup records the versions installed.
+        For Each version As String() In {({"v2.0.50727", "2.0.50727.4927"}), ({"v3.5", "3.5.30729.4926"}), ({"v4\Full", "4.0.30319"})}
+            Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\Microsoft\NET Framework Setup\NDP\" & version(0))
+                key.SetValue("Version", version(1))
+            End Using
+        Next
     End Sub
 
     ' An instance of T made in a new AppDomain based on the install's Main\bin; unload the domain when done.
