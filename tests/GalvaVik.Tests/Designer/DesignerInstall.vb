@@ -34,6 +34,8 @@ Friend Module DesignerInstall
         _root = target
         FrameworkInstallRoot(Path.Combine(target, "Microsoft.NET", "Framework"))
         VisualStudioInstallDir(Path.Combine(RepoRoot(), "stubs", "VisualStudio", "devenv", "bin", config, "net48"))
+        ' Mono's ASP.NET compiles Visual Basic pages with vbnc, found on the PATH.
+        Environment.SetEnvironmentVariable("PATH", Path.Combine(RepoRoot(), "stubs", "MonoBasic", "vbnc", "bin", config, "net48") & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
     End Sub
 
     ' An installed Visual Studio records its IDE folder (InstallDir, devenv.com) and the IDE (Setup\VS, EnvironmentPath)
