@@ -2,7 +2,7 @@
 ' compile Visual Basic pages and code files; Debian no longer ships it. It takes vbnc's (vbc's) command line
 ' (/target, /out, /r, /imports, /rootnamespace, /define, sources…), compiles with the Roslyn Visual Basic compiler
 ' against the references named (looked up beside the running runtime's framework when not given with a folder),
-' writes the assembly, prints each error as "file(line,column) : error BCnnnn: text" and ends with 0 when the
+' writes the assembly, prints each error as "file(line,column) : Error BCnnnn: text" (the form Mono reads back) and ends with 0 when the
 ' compile succeeded, 1 otherwise.
 Imports Microsoft.CodeAnalysis
 Imports Microsoft.CodeAnalysis.VisualBasic
@@ -39,7 +39,7 @@ Module Compiler
         End Using
         For Each d As Diagnostic In result.Diagnostics.Where(Function(x) x.Severity = DiagnosticSeverity.Error)
             Dim place As FileLinePositionSpan = d.Location.GetLineSpan()
-            Console.WriteLine("{0}({1},{2}) : error {3}: {4}", place.Path, place.StartLinePosition.Line + 1, place.StartLinePosition.Character + 1, d.Id, d.GetMessage())
+            Console.WriteLine("{0}({1},{2}) : Error {3}: {4}", place.Path, place.StartLinePosition.Line + 1, place.StartLinePosition.Character + 1, d.Id, d.GetMessage())
         Next
         Return If(result.Success, 0, 1)
     End Function

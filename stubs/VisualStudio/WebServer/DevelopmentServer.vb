@@ -2,10 +2,8 @@
 ' "WebDev.WebServer /port:N /path:<application folder> [/vpath:/name]", it serves the application at
 ' http://localhost:N/<vpath> with Mono's ASP.NET runtime until the process is ended. Requests are taken by an
 ' HttpListener and run by HttpRuntime in an application domain set up as System.Web.Hosting.ApplicationHost sets it
-' up (that one loads the host type by name from the application's bin, where this program does not lie); when
-' ASP.NET unloads that domain (a changed bin or web.config), the next request makes a new one.
+' up (AspNetDomain); when ASP.NET unloads that domain (a changed bin or web.config), the next request makes a new one.
 Imports System.Net
-Imports System.Reflection
 Imports System.Web
 Imports System.Web.Hosting
 
@@ -39,10 +37,10 @@ Module DevelopmentServer
             Dim request As New RequestData(context.Request)
             Dim response As ResponseData
             Try
-                If site Is Nothing Then site = SiteHost.Create(vpath, physical)
+                If site Is Nothing Then site = AspNetDomain.Create(Of SiteHost)(vpath, physical)
                 response = site.Process(request)
             Catch ex As AppDomainUnloadedException
-                site = SiteHost.Create(vpath, physical)
+                site = AspNetDomain.Create(Of SiteHost)(vpath, physical)
                 response = site.Process(request)
             End Try
             response.WriteTo(context.Response)
@@ -107,32 +105,6 @@ End Class
 ' Lives in the application's domain and runs each request through HttpRuntime.
 Public Class SiteHost
     Inherits MarshalByRefObject
-
-    Public Shared Function Create(ByVal vpath As String, ByVal physical As String) As SiteHost
-        Dim id As String = "WebDev" & DateTime.Now.Ticks.ToString("x")
-        Dim config As String = Path.Combine(physical, "web.config")
-        For Each name As String In {"Web.config", "Web.Config"}
-            If File.Exists(Path.Combine(physical, name)) Then config = Path.Combine(physical, name)
-        Next
-        Dim dynamicBase As String = Path.Combine(Path.GetTempPath(), Environment.UserName & "-temp-aspnet-" & id)
-        Dim setup As New AppDomainSetup With {.ApplicationBase = physical, .ConfigurationFile = config, .PrivateBinPath = "bin",
-            .PrivateBinPathProbe = "*", .ApplicationName = id, .DynamicBase = dynamicBase, .CachePath = dynamicBase, .DisallowCodeDownload = True}
-        Directory.CreateDirectory(setup.DynamicBase)
-        Dim domain As AppDomain = AppDomain.CreateDomain(id, Nothing, setup)
-        If Not physical.EndsWith(Path.DirectorySeparatorChar) Then physical &= Path.DirectorySeparatorChar
-        domain.SetData(".appDomain", "*")
-        domain.SetData(".appPath", physical)
-        domain.SetData(".appVPath", vpath)
-        domain.SetData(".appId", id)
-        domain.SetData(".domainId", id)
-        domain.SetData(".hostingVirtualPath", vpath)
-        domain.SetData(".hostingInstallDir", Path.GetDirectoryName(GetType(Object).Assembly.Location))
-        domain.SetData("DataDirectory", Path.Combine(physical, "App_Data"))
-        domain.SetData(".:!MonoAspNetHostedApp!:.", "yes")
-        Dim setHosting As MethodInfo = GetType(ApplicationHost).GetMethod("SetHostingEnvironment", BindingFlags.NonPublic Or BindingFlags.Static)
-        domain.DoCallBack(CType([Delegate].CreateDelegate(GetType(CrossAppDomainDelegate), setHosting), CrossAppDomainDelegate))
-        Return CType(domain.CreateInstanceFromAndUnwrap(GetType(SiteHost).Assembly.Location, GetType(SiteHost).FullName), SiteHost)
-    End Function
 
     Public Function Process(ByVal request As RequestData) As ResponseData
         Dim worker As New ListenerWorkerRequest(request)

@@ -3,7 +3,9 @@
 ' compiles each Visual Basic or C# project of the solution for real with the Roslyn compilers (the references its
 ' project file lists, from its HintPath or the framework folder of the running runtime) and answers as devenv does:
 ' per project a "Build started" line, the compiler's errors as "file(line,col): error CODE: text", the output
-' assembly, a closing "========== Build: ..." count, exit code 0 when every project built and 1 otherwise.
+' assembly, a closing "========== Build: ..." count, exit code 0 when every project built and 1 otherwise. A web site
+' (a folder, no project file) is built as ASP.NET builds it: each page, user control and master page is compiled
+' with its code file and App_Code by the ASP.NET runtime in an application domain for that folder.
 ' Started without /build it stands in for the IDE: a window named after the solution that lists its projects and
 ' the files it was asked to open, open until it is closed.
 Imports System.Windows.Forms
@@ -36,17 +38,16 @@ Public Module DevEnv
         Return If(failed = 0, 0, 1)
     End Function
 
-    ' The project files a solution names (relative to it); Nothing for a web site, which has none to build.
+    ' The project files and web site folders a solution names (relative to it); Nothing for a web site that is not a
+    ' folder here (one served by IIS), which is passed over.
     Friend Function SolutionProjects(ByVal solution As String) As List(Of String)
         Dim projects As New List(Of String)
         For Each line As String In File.ReadAllLines(solution)
             If Not line.StartsWith("Project(") Then Continue For
             Dim parts As String() = line.Split(""""c)
-            If parts(1).Equals(WebSiteProject, StringComparison.OrdinalIgnoreCase) Then
-                projects.Add(Nothing)
-            Else
-                projects.Add(Path.GetFullPath(Path.Combine(Path.GetDirectoryName(solution), parts(5).Replace("\"c, Path.DirectorySeparatorChar))))
-            End If
+            Dim target As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(solution), parts(5).Replace("\"c, Path.DirectorySeparatorChar)))
+            If parts(1).Equals(WebSiteProject, StringComparison.OrdinalIgnoreCase) AndAlso Not Directory.Exists(target) Then target = Nothing
+            projects.Add(target)
         Next
         Return projects
     End Function
@@ -86,6 +87,7 @@ Public Module DevEnv
     End Function
 
     Private Function Build(ByVal projectFile As String, ByVal configuration As String) As Boolean
+        If Directory.Exists(projectFile) Then Return BuildWebSite(projectFile, configuration)
         Dim folder As String = Path.GetDirectoryName(projectFile)
         Dim project As XDocument = XDocument.Load(projectFile)
         Dim props As Dictionary(Of String, String) = Properties(project, configuration)
@@ -142,6 +144,15 @@ Public Module DevEnv
         Return result.Success
     End Function
 
+    Private Function BuildWebSite(ByVal folder As String, ByVal configuration As String) As Boolean
+        Console.WriteLine("------ Build started: Web site: {0}, Configuration: {1} Any CPU ------", folder, configuration)
+        Dim errors As String() = AspNetDomain.Create(Of WebSiteBuilder)("/", folder).Build()
+        For Each line As String In errors
+            Console.WriteLine(line)
+        Next
+        Return errors.Length = 0
+    End Function
+
     Private Function VisualBasicCompile(ByVal assemblyName As String, ByVal kind As OutputKind, ByVal sources As List(Of String), ByVal references As List(Of MetadataReference), ByVal props As Dictionary(Of String, String), ByVal importNames As IEnumerable(Of String)) As Compilation
         Dim options As New VisualBasic.VisualBasicCompilationOptions(kind,
             rootNamespace:=If(props.ContainsKey("RootNamespace"), props("RootNamespace"), ""),
@@ -167,6 +178,36 @@ Public Module DevEnv
     End Function
 
 End Module
+
+' Compiles a web site's pages, user controls and master pages (with their code files and App_Code) in the site's
+' ASP.NET application domain and returns the errors in devenv's form.
+Public Class WebSiteBuilder
+    Inherits MarshalByRefObject
+
+    Public Function Build() As String()
+        Dim root As String = System.Web.HttpRuntime.AppDomainAppPath
+        Dim errors As New List(Of String)
+        ' The application starts as on its first request, when ASP.NET compiles App_Code, the global resources and
+        ' Global.asax; then each page is compiled within a request for the site's root, through which ASP.NET maps paths.
+        System.Web.HttpRuntime.ProcessRequest(New System.Web.Hosting.SimpleWorkerRequest("", "", New StringWriter()))
+        System.Web.HttpContext.Current = New System.Web.HttpContext(New System.Web.Hosting.SimpleWorkerRequest("", "", New StringWriter()))
+        For Each file As String In Directory.GetFiles(root, "*.*", SearchOption.AllDirectories)
+            If Not {".aspx", ".ascx", ".master"}.Contains(Path.GetExtension(file).ToLowerInvariant()) Then Continue For
+            Dim virtualPath As String = "/" & file.Substring(root.Length).TrimStart(Path.DirectorySeparatorChar).Replace(Path.DirectorySeparatorChar, "/"c)
+            Try
+                System.Web.Compilation.BuildManager.GetCompiledType(virtualPath)
+            Catch ex As System.Web.HttpException
+                ' The compiler's message (as "CODE: text") is the innermost exception's.
+                Dim inner As Exception = ex
+                While inner.InnerException IsNot Nothing
+                    inner = inner.InnerException
+                End While
+                errors.Add(String.Format("{0} : error {1}", virtualPath, If(inner Is ex, "ASP0000: " & ex.Message, inner.Message)))
+            End Try
+        Next
+        Return errors.ToArray()
+    End Function
+End Class
 
 ' The IDE's window: named after the solution (as Visual Studio's title begins with it), listing the solution's
 ' projects and the files it was asked to open.
