@@ -36,6 +36,13 @@ Friend Module DesignerInstall
         VisualStudioInstallDir(Path.Combine(RepoRoot(), "stubs", "VisualStudio", "devenv", "bin", config, "net48"))
         ' Mono's ASP.NET compiles Visual Basic pages with vbnc, found on the PATH.
         Environment.SetEnvironmentVariable("PATH", Path.Combine(RepoRoot(), "stubs", "MonoBasic", "vbnc", "bin", config, "net48") & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
+        ' Windows records the browser that opens .htm files (the designer browses with it).
+        Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\Classes\.htm")
+            key.SetValue("", "htmlfile")
+        End Using
+        Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\Classes\htmlfile\shell\open\command")
+            key.SetValue("", Path.Combine(RepoRoot(), "stubs", "InternetExplorer", "iexplore", "bin", config, "net48", "iexplore.exe") & " %1")
+        End Using
     End Sub
 
     ' An installed Visual Studio records its IDE folder (InstallDir, devenv.com) and the IDE (Setup\VS, EnvironmentPath)
