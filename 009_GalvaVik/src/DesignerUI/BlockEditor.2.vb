@@ -261,7 +261,7 @@ Partial Class BlockEditor
 
     End Sub
 
-    Private Sub DataGridEditor1_TagChangingOnQuickEditor(ByVal e As ChangeOnQEEventArgs)
+    Private Sub DataGridEditor1_TagChangingOnQuickEditor(ByVal e As ChangeOnQEEventArgs) Handles DataGridEditor1.GenTagChangingOnQuickEditor
 
         ' The removed tag is handled before the added one. A Nothing or empty tag is skipped.
         If (Not e.RemovededTag Is Nothing) AndAlso e.RemovededTag.Length > 0 Then
@@ -290,7 +290,7 @@ Partial Class BlockEditor
     ''' a focused SyntaxEditor, then the design and preview tab. If none applies, the buttons keep
     ''' their state.
     ''' </summary>
-    Private Sub RequireToolbarButtonChange()
+    Private Sub RequireToolbarButtonChange() Handles DataGridEditor1.RequireUndoRedoButtonChange
         Dim controlInFocus As Control = Nothing
         ' Maps the native focused window to its Windows Forms control. This can be Nothing when
         ' focus is outside a managed control.
@@ -320,7 +320,7 @@ Partial Class BlockEditor
         End If
     End Sub
 
-    Private Sub DataGridEditor1_RemoveFromGrid(ByVal e As CustomDataGrid.RemoveFromGridEventArgs)
+    Private Sub DataGridEditor1_RemoveFromGrid(ByVal e As CustomDataGrid.RemoveFromGridEventArgs) Handles DataGridEditor1.RemoveFromGrid
         If e Is Nothing Then
             Return
         End If

@@ -144,7 +144,7 @@ Partial Friend Class BlockEditor
 
     End Sub
 
-    Private Sub DataGridEditor1_NewControlDropping(ByVal e As DropEventArgs)
+    Private Sub DataGridEditor1_NewControlDropping(ByVal e As DropEventArgs) Handles DataGridEditor1.NewControlDropping
         Dim html() As String = Nothing
         Try
             'The lock is set here because whenever the page is being saved, this program is called again to ensure
@@ -265,7 +265,7 @@ Partial Friend Class BlockEditor
         End Try
     End Sub
 
-    Private Sub DataGridEditor1_LayoutChanged(ByVal e As LayoutChangedArgs)
+    Private Sub DataGridEditor1_LayoutChanged(ByVal e As LayoutChangedArgs) Handles DataGridEditor1.LayoutChanged
         'There is no need to update node because I dont want the naming reference to wrongly jump tags in the tree view by just performing
         'action on the grid. The tree is controlled by action on the tree. The grid is controlled by the tree.
         CurrentDataLayout = e.Layout
@@ -294,7 +294,7 @@ Partial Friend Class BlockEditor
         Me.DataSourceTab.ResetOnNextVisit(comp, True)
     End Sub
 
-    Private Sub DataGridEditor1_CurrentTagChanged()
+    Private Sub DataGridEditor1_CurrentTagChanged() Handles DataGridEditor1.CellSelectionChanged
         MainForm.Instance.CurrentStateManager.Position = (Me.DataGridEditor.CurrentGrid.Position)
 
         ' Make sure only one tag/span is selected at a time.

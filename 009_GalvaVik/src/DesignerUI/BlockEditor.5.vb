@@ -25,7 +25,7 @@ Partial Friend Class BlockEditor
     ''' a mismatch they leave ReturnObj untouched, so the caller keeps whatever value it set before
     ''' sending.
     ''' </summary>
-    Private Sub SendCommand(ByVal command As DataGridCommand)
+    Private Sub SendCommand(ByVal command As DataGridCommand) Handles DataGridEditor1.SendCommand
         Dim main As MainForm = MainForm.Instance
         Select Case command.Command
             Case CommandType.AddAccordion

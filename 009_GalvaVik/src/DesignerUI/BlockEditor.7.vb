@@ -168,7 +168,7 @@ Namespace DesignerUI
             End Try
         End Sub
 
-        Private Sub PropertyGrid_PropertyValueChanged(ByVal s As Object, ByVal e As PropertyValueChangedEventArgs)
+        Private Sub PropertyGrid_PropertyValueChanged(ByVal s As Object, ByVal e As PropertyValueChangedEventArgs) Handles PropertySheet.PropertyValueChanged
             '// Try to detect if we have a property grid mismatch condition, in which case we clean up and exit
             Dim newValue As String = ""
             Dim oldValue As String = ""
@@ -351,7 +351,7 @@ Namespace DesignerUI
             End Get
         End Property
 
-        Private Sub PropertySheet_DropdownSelectionChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Private Sub PropertySheet_DropdownSelectionChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PropertySheet.DropdownSelectionChanged
 
             ' SyncLock is re-entrant on the same thread, so the flag is what stops nested calls.
             ' Refreshing the grid or selecting a tag below can raise this event again, and those

@@ -602,7 +602,7 @@ Partial Friend Class BlockEditor
         Me.TabControl1.ResumeLayout()        ' do not remove this, it speeds up the loading of many tabs of the block editor
     End Sub
 
-    Private Sub TabControl1_Resize(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TabControl1_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles TabControl1.Resize
         If (Me.TabControl1.Pages.Count = 0) OrElse (Me.TabControl1.SelectedPage Is Nothing) Then Exit Sub
         If (_ProgrammaticTabChange) Then Exit Sub
     End Sub
@@ -611,7 +611,7 @@ Partial Friend Class BlockEditor
     ''' Only user-made selections reach this point. The chosen page name is stored before the tabs
     ''' are rebuilt, so RefreshTabs keeps it.
     ''' </summary>
-    Private Sub TabControl1_SelectedPageChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TabControl1_SelectedPageChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TabControl1.SelectedPageChanged
         If (Me.TabControl1.SelectedPage Is Nothing) Then Exit Sub
         If (_ProgrammaticTabChange) Then Exit Sub
         _selectedTabPageName = Me.TabControl1.SelectedPage.Name
