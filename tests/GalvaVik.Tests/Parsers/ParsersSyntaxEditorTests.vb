@@ -21,7 +21,7 @@ Public Class ParsersSyntaxEditorTests
         Dim root As DirectoryInfo = New DirectoryInfo(".")
         SyntaxEditorUtils.LoadSyntaxFile(editor, System.Management.CodeLanguage.VB, LanguageFolder(), "/custom", root)
         Assert.Equal("VBDotNet", editor.Document.Language.Key)
-        Assert.Equal("/custom\vb", root.ToString())
+        Assert.Equal(Path.Combine("/custom", "vb"), root.ToString())
     End Sub
 
     <Fact>
