@@ -400,10 +400,10 @@ Partial Friend Class DeploymentTools
         Dim attNode As XmlAttribute
         For Each binAdd In providers
             ' Settings for the providers to be added
-            attNode = binAdd.Attributes.Item("type")
+            attNode = binAdd.Attributes.ItemOf("type")
             attNode.Value = "System.Web.XmlSiteMapProvider"
 
-            attNode = binAdd.Attributes.Item("siteMapFile")
+            attNode = binAdd.Attributes.ItemOf("siteMapFile")
             siteMapFileAttr = attNode.Value
             ' At lest for our situation the path should be Menu Panels\<App name>_menu.sitemap"
             tenPos = siteMapFileAttr.IndexOf("Menu Panels")
@@ -416,7 +416,7 @@ Partial Friend Class DeploymentTools
 
             ' Need to make sure no securityTrimmedEnabled
             chAttr = "securityTrimmingEnabled"
-            secAttr = binAdd.Attributes.Item(chAttr)
+            secAttr = binAdd.Attributes.ItemOf(chAttr)
             If Not (IsNothing(secAttr)) Then
                 ' securityTrimmingEnabled is dropped from every copied provider when present.
                 binAdd.Attributes.Remove(secAttr)

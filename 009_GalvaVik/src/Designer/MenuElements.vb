@@ -208,7 +208,7 @@ Class MenuElements
                                             If Not IsNothing(menuNode.ParentNode) AndAlso Not IsNothing(menuNode.ParentNode.ParentNode) AndAlso Not IsNothing(menuNode.ParentNode.ParentNode.ParentNode) AndAlso menuNode.ParentNode.ParentNode.ParentNode.ToString() = "System.Xml.XmlDocument" Then
                                                 ' We found a top level menu item. It is safe to use the Attributes.Item here. 
 
-                                                menuTitle = menuNode.Attributes.Item(MenuElements.ATTRIBUTE_TITLE).Value
+                                                menuTitle = menuNode.Attributes.ItemOf(MenuElements.ATTRIBUTE_TITLE).Value
                                                 maxMenuLen = maxMenuLen + LocalizeString(menuTitle).Length
                                                 ' The 2 per existing item is added only when the new
                                                 ' item has an image. The existing items' own

@@ -383,14 +383,14 @@ Partial Class MigrationUtils
         For Each node As XmlNode In doc.SelectNodes("root/data")
             'Skip elements relating to translator name/company 
             'and the language specific to app
-            If "[Language][Translator:Name][Translator:Company]".IndexOf("[" & node.Attributes.Item("name").Value & "]") < 0 Then
+            If "[Language][Translator:Name][Translator:Company]".IndexOf("[" & node.Attributes.ItemOf("name").Value & "]") < 0 Then
                 Dim valueNode As XmlNode = node.SelectSingleNode("value")
                 If valueNode IsNot Nothing Then
                     ' The first data element with a given name wins and later duplicates are
                     ' ignored, so Add never throws. Entries without a value child are left out
                     ' entirely.
-                    If Not table.Contains(node.Attributes.Item("name").Value) Then
-                        table.Add(node.Attributes.Item("name").Value, valueNode.InnerText)
+                    If Not table.Contains(node.Attributes.ItemOf("name").Value) Then
+                        table.Add(node.Attributes.ItemOf("name").Value, valueNode.InnerText)
                     End If
                 End If
             End If

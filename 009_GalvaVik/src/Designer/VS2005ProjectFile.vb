@@ -861,8 +861,8 @@ Namespace Designer
             ' kind create new substring
             Dim relativeFileName As String
 
-            If fileNode.Attributes.Count > 0 AndAlso Not IsNothing(fileNode.Attributes.Item(VS2005ProjectFile.PROJ_INCLUDE_PATH)) Then
-                relativeFileName = fileNode.Attributes.Item(VS2005ProjectFile.PROJ_INCLUDE_PATH).Value
+            If fileNode.Attributes.Count > 0 AndAlso Not IsNothing(fileNode.Attributes.ItemOf(VS2005ProjectFile.PROJ_INCLUDE_PATH)) Then
+                relativeFileName = fileNode.Attributes.ItemOf(VS2005ProjectFile.PROJ_INCLUDE_PATH).Value
             Else
                 Return Nothing
             End If

@@ -497,7 +497,7 @@ Namespace Designer
 			End If
 
 			Dim xNode As System.Xml.XmlAttribute
-			xNode = sgnode.Attributes.Item(attrName)
+			xNode = sgnode.Attributes.ItemOf(attrName)
 			If IsNothing(xNode) Then
 				Return False
 			End If

@@ -69,8 +69,8 @@ Namespace Designer
 							If Not IsNothing(sysWeb) Then
 								Dim sessionStateEl As XmlElement = sysWeb.Item("sessionState")
 								If Not IsNothing(sessionStateEl) Then
-									If Not IsNothing(sessionStateEl.Attributes.Item("mode")) Then
-										SessionState = sessionStateEl.Attributes.Item("mode").Value
+									If Not IsNothing(sessionStateEl.Attributes.ItemOf("mode")) Then
+										SessionState = sessionStateEl.Attributes.ItemOf("mode").Value
 									End If
 								End If
 							End If
