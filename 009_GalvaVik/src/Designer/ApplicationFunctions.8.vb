@@ -239,8 +239,8 @@ Partial Friend Class ApplicationFunctions
 		' Delete the existing Troubleshooting folder to be replaced by the latest version from the app template
 		Dim isContinue As Boolean = True
 		Const troubleshootingFolderName As String = "Troubleshooting"
-		Dim troubleshooting As String = SharedUtils.GetApplicationDirectory & "\" & troubleshootingFolderName
-		Dim p As String = troubleshooting & "\OnlineHelp.js"
+		Dim troubleshooting As String = System.IO.Path.Combine(SharedUtils.GetApplicationDirectory, troubleshootingFolderName)
+		Dim p As String = System.IO.Path.Combine(troubleshooting, "OnlineHelp.js")
 		If System.IO.File.Exists(p) Then
 			Dim contents As String = CommonUtils.ReadTextFile(p)
 			' The version is the text between `version = "` and the next quote.
@@ -284,7 +284,7 @@ Partial Friend Class ApplicationFunctions
 		' folder that exists without OnlineHelp.js is left as is.
 		If Not System.IO.Directory.Exists(troubleshooting) Then
 			' copy troubleshooting from the template to the project.
-			Dim troubleshootingTemplate As String = GetApplicationProjectTemplatePath() & "\" & troubleshootingFolderName
+			Dim troubleshootingTemplate As String = System.IO.Path.Combine(GetApplicationProjectTemplatePath(), troubleshootingFolderName)
 			If System.IO.Directory.Exists(troubleshootingTemplate) Then
 				Dim issues As List(Of String) = GalvaVik.DesignerUI.PageBuilder.PageUtils.IsDirectoryWritable(troubleshooting, True, False, True, "save", False)
 				If issues Is Nothing OrElse issues.Count = 0 Then
