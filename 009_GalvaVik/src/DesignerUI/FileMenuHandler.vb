@@ -591,6 +591,9 @@ Namespace DesignerUI
 
                 DesignerSettings.Current.FrameworkVersion = AppInfoSettings.Current.GetFrameworkFromString()
 
+                ' IntelliSense loads the types of the application that is now open.
+                MainForm.Instance.DotNetProjectResolver.InitializeIntellisense(SharedUtils.GetApplicationDirectory(), 0, ApplicationFunctions.GetLinkedTables().Count)
+
                 ' Do a GC to remove data model
                 GC.Collect()
 
