@@ -260,8 +260,8 @@ Namespace Data
 
                 ' RESTful logic
                 If BaseClasses.Configuration.ApplicationSettings.Current.RestfulEnabled Then
-                    ' Start index 0 and count 1 fetch at most one row, while totalCount (ByRef)
-                    ' receives how many rows matched.
+                    ' Start index 0 and count 1 fetch at most one row; the rows read tell whether
+                    ' the record was found (totalCount is passed as 1, so no count is run).
                     valueList = NetUtils.PostGetList(Table, columnOps, getColumns, requestedColumns, Nothing, filter, Nothing, Nothing, 0, 1, totalCount, False, DataAdapter.DisableStoredProcedures, "", False)
                 Else
                     valueList = DataAdapter.GetRecordValues(Table, columnOps, getColumns, requestedColumns, Nothing, filter, Nothing, Nothing, 0, 1, totalCount, False)
