@@ -12,7 +12,7 @@ Public Class FileMenuTests
     Public Class FileMenu
         Inherits MarshalByRefObject
 
-        Private Shared Sub Pump(seconds As Double)
+        Friend Shared Sub Pump(seconds As Double)
             Dim until As DateTime = DateTime.Now.AddSeconds(seconds)
             While DateTime.Now < until
                 Application.DoEvents()
@@ -20,7 +20,7 @@ Public Class FileMenuTests
             End While
         End Sub
 
-        Private Shared Function ShowMainForm() As MainForm
+        Friend Shared Function ShowMainForm() As MainForm
             AppInfoSettings.ReplaceWith(AppInfoSettings.CreateApplicationSettings(New AppwizardOptions()))
             Dim form As New MainForm(New String() {})
             GetType(MainForm).GetField("_initialActivation", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, False)
