@@ -752,9 +752,9 @@ Partial Friend Class ApplicationFunctions
                 Dim normalPage As String = reportFile.Name.Replace(reportFile.Extension, ".aspx")
                 Dim mobilePage As String = reportFile.Name.Replace(reportFile.Extension, ".ascx")
 
-                If File.Exists(directoryName & "\" & normalPage) Then
+                If File.Exists(Path.Combine(directoryName, normalPage)) Then
                     Return True
-                ElseIf File.Exists(directoryName & "\" & mobilePage) Then
+                ElseIf File.Exists(Path.Combine(directoryName, mobilePage)) Then
                     Return True
                 Else
                     Return False
@@ -779,9 +779,9 @@ Partial Friend Class ApplicationFunctions
                     Dim normalPage As String = reportFile.Name.Replace(reportFile.Extension, ".aspx")
                     Dim mobilePage As String = reportFile.Name.Replace(reportFile.Extension, ".ascx")
 
-                    If File.Exists(directoryName & "\" & normalPage) Then
+                    If File.Exists(Path.Combine(directoryName, normalPage)) Then
                         Return True
-                    ElseIf File.Exists(directoryName & "\" & mobilePage) Then
+                    ElseIf File.Exists(Path.Combine(directoryName, mobilePage)) Then
                         Return True
                     Else
                         Return False

@@ -174,7 +174,7 @@ Friend Class AssemblyInfoEditor
                 projectDir = "App_Code"
             End If
 
-            _assemblyInfoPath = SharedUtils.GetApplicationDirectory & "\" & projectDir & "\" & "AssemblyInfo." & CommonUtils.GetCodeFileExtension(ApplicationFunctions.GetApplicationCodeLanguage)
+            _assemblyInfoPath = IO.Path.Combine(SharedUtils.GetApplicationDirectory, projectDir, "AssemblyInfo." & CommonUtils.GetCodeFileExtension(ApplicationFunctions.GetApplicationCodeLanguage))
 
             If (IO.File.Exists(_assemblyInfoPath)) Then
                 _assemblyInfoContent = SharedUtils.GetFileContent(_assemblyInfoPath)
