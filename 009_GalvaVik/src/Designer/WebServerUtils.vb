@@ -69,8 +69,8 @@ Namespace Designer
 							If Not IsNothing(sysWeb) Then
 								Dim sessionStateEl As XmlElement = sysWeb.Item("sessionState")
 								If Not IsNothing(sessionStateEl) Then
-									If Not IsNothing(sessionStateEl.Attributes.Item("mode")) Then
-										SessionState = sessionStateEl.Attributes.Item("mode").Value
+									If Not IsNothing(sessionStateEl.Attributes.ItemOf("mode")) Then
+										SessionState = sessionStateEl.Attributes.ItemOf("mode").Value
 									End If
 								End If
 							End If
@@ -1208,9 +1208,9 @@ Namespace Designer
 			If Not MainForm.Instance.WebServerProcessId = -1 Then
 				Try
 					Dim proc As Process = Process.GetProcessById(MainForm.Instance.WebServerProcessId)
-                    ' An exited or unresponsive process clears the id. If GetProcessById throws,
-                    ' the result is False and the id is kept.
-                    If Not (proc.HasExited OrElse Not (proc.Responding)) Then
+                    ' An exited process clears the id. If GetProcessById throws, the result is False
+                    ' and the id is kept. (The server has no window, so Responding would tell nothing.)
+                    If Not proc.HasExited Then
                         Return True
                     Else
 						MainForm.Instance.WebServerProcessId = -1
@@ -1597,7 +1597,7 @@ Namespace Designer
                 Return MainForm.Instance.PortNumber.ToString()
             End If
 
-            Dim port As String = MainForm.Instance.PortNumber.ToString
+            Dim port As String = MainForm.Instance.PortNumber
             If IsNothing(port) OrElse _
             port.Trim() = "" OrElse _
             port = "-1" OrElse _

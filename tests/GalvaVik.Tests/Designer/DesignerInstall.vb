@@ -33,6 +33,27 @@ Friend Module DesignerInstall
         File.Copy(GetType(DesignerInstall).Assembly.Location, Path.Combine(target, "Main", "bin", "GalvaVik.Tests.dll"))
         _root = target
         FrameworkInstallRoot(Path.Combine(target, "Microsoft.NET", "Framework"))
+        VisualStudioInstallDir(Path.Combine(RepoRoot(), "stubs", "VisualStudio", "devenv", "bin", config, "net48"))
+        ' Mono's ASP.NET compiles Visual Basic pages with vbnc, found on the PATH.
+        Environment.SetEnvironmentVariable("PATH", Path.Combine(RepoRoot(), "stubs", "MonoBasic", "vbnc", "bin", config, "net48") & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
+        ' Windows records the browser that opens .htm files (the designer browses with it).
+        Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\Classes\.htm")
+            key.SetValue("", "htmlfile")
+        End Using
+        Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\Classes\htmlfile\shell\open\command")
+            key.SetValue("", Path.Combine(RepoRoot(), "stubs", "InternetExplorer", "iexplore", "bin", config, "net48", "iexplore.exe") & " %1")
+        End Using
+    End Sub
+
+    ' An installed Visual Studio records its IDE folder (InstallDir, devenv.com) and the IDE (Setup\VS, EnvironmentPath)
+    ' per version; here its stand-in, for the versions the designer maps its frameworks to (2008-2012).
+    Private Sub VisualStudioInstallDir(folder As String)
+        For Each version As String In {"9.0", "10.0", "11.0"}
+            Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\Microsoft\VisualStudio\" & version)
+                key.SetValue("InstallDir", folder & Path.DirectorySeparatorChar)
+                key.CreateSubKey("Setup\VS").SetValue("EnvironmentPath", Path.Combine(folder, "devenv.exe"))
+            End Using
+        Next
     End Sub
 
     ' Windows records the .NET Framework's install root in the registry, with a folder per version under it.
@@ -43,6 +64,12 @@ Friend Module DesignerInstall
         Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\Microsoft\.NetFramework")
             key.SetValue("InstallRoot", folder & Path.DirectorySeparatorChar)
         End Using
+        ' and its setup records the versions installed.
+        For Each version As String() In {({"v2.0.50727", "2.0.50727.4927"}), ({"v3.5", "3.5.30729.4926"}), ({"v4\Full", "4.0.30319"})}
+            Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\Microsoft\NET Framework Setup\NDP\" & version(0))
+                key.SetValue("Version", version(1))
+            End Using
+        Next
     End Sub
 
     ' An instance of T made in a new AppDomain based on the install's Main\bin; unload the domain when done.
