@@ -1825,7 +1825,7 @@ Friend Class PanelTemplateManager
 
             ' These extension tests are case-sensitive.
             If templateFullPath.EndsWith(".xsl") OrElse templateFullPath.EndsWith(".xml") Then
-                Dim filePathList As String() = templateFullPath.Split("\"c)
+                Dim filePathList As String() = templateFullPath.Split("\"c, Path.DirectorySeparatorChar)
                 If templateTheme Is Nothing OrElse templateTheme.Trim = "" Then
                     allTheme = AppInfoSettings.Current.GetOptionValue("Theme", Nothing, Constants.DeviceSizeEnum.Large)
                 Else
