@@ -156,7 +156,7 @@ Namespace Designer
 
                     'NOTE THAT IN DEVELOPER (non-export) MODE YOU CAN SIMPLY CHECK FOR A GLOBAL.ASAX
                     ' check for global.asax file in each of the parents.
-                    parentGlobalAsax = parentDirectoryInfo.FullName + "\Global.asax"
+                    parentGlobalAsax = Path.Combine(parentDirectoryInfo.FullName, "Global.asax")
                     If File.Exists(parentGlobalAsax) Then
                         validationMessage = "There already appears to be an ASP.NET web application in " & _
                                             "<dir>" & ". "
@@ -166,10 +166,10 @@ Namespace Designer
                     ' THAT THERE IS A DEPLOYED APP AT THAT POINT: THE APPINFO.XML AND GLOBAL.ASAX
 
                     Dim globalAsax, appInfo, parentSourceGlobalAsax, parentSourceAppInfo As String
-                    parentSourceAppInfo = parentDirectoryInfo.FullName & "\Source\AppInfo.xml"
-                    parentSourceGlobalAsax = parentDirectoryInfo.FullName & "\Source\Global.asax"
-                    appInfo = parentDirectoryInfo.FullName & "\AppInfo.xml"
-                    globalAsax = parentDirectoryInfo.FullName & "\Global.asax"
+                    parentSourceAppInfo = Path.Combine(parentDirectoryInfo.FullName, "Source", "AppInfo.xml")
+                    parentSourceGlobalAsax = Path.Combine(parentDirectoryInfo.FullName, "Source", "Global.asax")
+                    appInfo = Path.Combine(parentDirectoryInfo.FullName, "AppInfo.xml")
+                    globalAsax = Path.Combine(parentDirectoryInfo.FullName, "Global.asax")
 
                     ' Two layouts count as an existing application: a source layout, with
                     ' AppInfo.xml under Source and no Global.asax beside it, or a deployed layout,
@@ -187,10 +187,10 @@ Namespace Designer
                     Dim globalAsax1, appInfo1, sourceGlobalAsax, sourceAppInfo1 As String
                     ' The target folder itself is checked inside the ancestor loop, so it is
                     ' checked again for each ancestor, and only when it has at least one parent.
-                    sourceAppInfo1 = di.FullName & "\Source\AppInfo.xml"
-                    sourceGlobalAsax = di.FullName & "\Source\Global.asax"
-                    appInfo1 = di.FullName & "\AppInfo.xml"
-                    globalAsax1 = di.FullName & "\Global.asax"
+                    sourceAppInfo1 = Path.Combine(di.FullName, "Source", "AppInfo.xml")
+                    sourceGlobalAsax = Path.Combine(di.FullName, "Source", "Global.asax")
+                    appInfo1 = Path.Combine(di.FullName, "AppInfo.xml")
+                    globalAsax1 = Path.Combine(di.FullName, "Global.asax")
 
                     If File.Exists(sourceAppInfo1) AndAlso (Not File.Exists(sourceGlobalAsax)) Then
                         validationMessage = "There already appears to be an GalvaVik Designer application in " & _
