@@ -73,7 +73,6 @@ Namespace DesignerUI
 
         Friend Sub New()
             _workThread = New System.Threading.Thread(AddressOf Me.LogProcess)
-            _workThread.Name = "BaseAppWizardThread" & GalvaVik.Designer.CommonUtils.LogID(False)
         End Sub
 
 #End Region
@@ -81,7 +80,8 @@ Namespace DesignerUI
 #Region "Thread Methods"
 
         Friend Overridable Sub Start()
-            If Not IsNothing(Name) Then _workThread.Name = Name
+            ' A thread's name can be set once: the subclass's name, else a numbered default.
+            _workThread.Name = If(Name, "BaseAppWizardThread" & GalvaVik.Designer.CommonUtils.LogID(False))
             ' A Thread can be started only once. A second Start call throws ThreadStateException.
             _workThread.Start()
         End Sub
