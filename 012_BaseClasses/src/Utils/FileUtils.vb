@@ -354,7 +354,7 @@ Namespace Utils
                 End If
 
                 ' copy or move the file to the destination directory
-                Dim sourceFilename As String = currFile.Substring(currFile.LastIndexOf("\" & "", StringComparison.InvariantCulture) + 1)
+                Dim sourceFilename As String = Path.GetFileName(currFile)
                 Dim sDestinationFileName As String = destinationDirectory & "\" & sourceFilename
                 Dim deleted As Boolean = False
 
@@ -414,7 +414,7 @@ Namespace Utils
             ' recursively make the same calls on the subdirectory
             Dim dirs() As String = Directory.GetDirectories(sourceDirectory)
             For Each dir As String In dirs
-                Dim sNewFolderName As String = dir.Substring(dir.LastIndexOf("\" & "", StringComparison.InvariantCulture) + 1)
+                Dim sNewFolderName As String = Path.GetFileName(dir)
                 ' The same options and list go down every level, so the list must hold full
                 ' destination paths at every depth.
                 DirectoryOperation(dir, destinationDirectory & "\" & sNewFolderName, overwriteExistingFiles, forceWritable, operation, notOverwriteList)
