@@ -1249,9 +1249,9 @@ Namespace Designer
 
             addFileReferenceForFileNeeded = False
 
-            applicationDirectory = filePath.Substring(0, filePath.LastIndexOf("\"))
+            applicationDirectory = Path.GetDirectoryName(filePath)
 
-            fileName = filePath.Substring(filePath.LastIndexOf("\") + 1)
+            fileName = Path.GetFileName(filePath)
             Dim fileExtension As String = fileName.Substring(fileName.IndexOf(".", StringComparison.InvariantCulture) + 1).ToLower(System.Globalization.CultureInfo.InvariantCulture)
 
             Dim pageClassType As String = "Codebehind"
