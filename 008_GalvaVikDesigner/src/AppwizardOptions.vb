@@ -321,14 +321,14 @@ Public Class AppwizardOptions
 
             appClone.RemoveStylesFromOption(appClone.optiongroup)
             Dim serializer As New System.Xml.Serialization.XmlSerializer(GetType(AppwizardOptions))
-            ' path must contain a backslash. The scratch folder is the file's directory plus
-            ' \Temp; for example, C:\Proj\AppInfo.xml uses C:\Proj\Temp\__appinfo__.xml.
-            Dim tempFolderPath As String = path.Substring(0, path.LastIndexOf("\")) + "\Temp"
+            ' The scratch folder is the file's directory plus Temp; for example, C:\Proj\AppInfo.xml uses
+            ' C:\Proj\Temp\__appinfo__.xml.
+            Dim tempFolderPath As String = IO.Path.Combine(IO.Path.GetDirectoryName(path), "Temp")
 
             If Not Directory.Exists(tempFolderPath) Then
                 Directory.CreateDirectory(tempFolderPath)
             End If
-            Dim tempFilePath As String = path.Substring(0, path.LastIndexOf("\")) + "\Temp\__appinfo__.xml"
+            Dim tempFilePath As String = IO.Path.Combine(tempFolderPath, "__appinfo__.xml")
 
             ' File.Delete fails on a read-only file, so the flag is cleared first.
             If File.Exists(tempFilePath) Then
