@@ -35,13 +35,20 @@ Friend Module DesignerInstall
         FrameworkInstallRoot(Path.Combine(target, "Microsoft.NET", "Framework"))
     End Sub
 
-    ' Windows records the .NET Framework's install root in the registry, with a folder per version under it.
+    ' Windows records the .NET Framework's install root in the registry, with a folder per version under it, and
+    ' its setup keys.
     Private Sub FrameworkInstallRoot(folder As String)
         For Each version As String In {"v2.0.50727", "v3.5", "v4.0.30319"}
             Directory.CreateDirectory(Path.Combine(folder, version))
         Next
         Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\Microsoft\.NetFramework")
             key.SetValue("InstallRoot", folder & Path.DirectorySeparatorChar)
+        End Using
+        ' The setup key of the installed .NET Framework 4.8 (Mono's profile), which Windows' installer records.
+        Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Full")
+            key.SetValue("Version", "4.8.03761")
+            key.SetValue("Install", 1)
+            key.SetValue("Release", 528040)
         End Using
     End Sub
 

@@ -12,14 +12,6 @@ Public Class DesignerStartTests
     Public Class MainWindowStart
         Inherits MarshalByRefObject
 
-        Private Shared Sub Pump(seconds As Double)
-            Dim until As DateTime = DateTime.Now.AddSeconds(seconds)
-            While DateTime.Now < until
-                Application.DoEvents()
-                Threading.Thread.Sleep(20)
-            End While
-        End Sub
-
         ' Creates MainForm(args) as the program does and shows it; returns what the window holds.
         Public Function Open(screenshot As String) As String()
             ' The constructor reads the framework from the current application settings: before an application is open
@@ -29,7 +21,7 @@ Public Class DesignerStartTests
             GetType(MainForm).GetField("_initialActivation", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, False)
             form.Show()
             ContextManager.SetNoOpenApplication()
-            Pump(3)
+            DesignerSession.Pump(3)
             Dim parts As New List(Of String)
             For Each item As MenuItem In form.Menu.MenuItems
                 parts.Add("menu:" & item.Text)

@@ -1,0 +1,377 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports GalvaVik.DesignerUI
+Imports GalvaVik.DesignerUI.Main
+Imports MySql.Data.MySqlClient
+
+' The application fixture: an application the designer made itself, once per test run.
+'
+' Contract for designer tests that need an application:
+' - DesignerFixture.ApplicationFolder() gives the folder of the application (under designer-app in the test output
+'   folder). The first call makes it: it creates the MariaDB database <database of GALVAVIK_TEST_MYSQL>_app with
+'   the tables Customers, Products, Orders (foreign keys to Customers and Products) and OrderNotes (no keys), then
+'   runs File > New > Application from the main window behind the licence, in the install domain (DesignerInstall),
+'   through the wizard's steps to Finish: page style Riesling, a MySQL connection, the tables Customers, Products and
+'   Orders with the pages the style gives them, name GalvaVikApp. Later calls return the same folder. Tests must not
+'   change it; copy it (CopyApplication) to change an application.
+' - DesignerFixture.Open(Of T)(domain) makes a T (a class of the test that inherits DesignerSession) in a new install
+'   domain, starts the main window there and opens the fixture's application (or the folder given) through
+'   File > Open's path (FileMenuHandler.OpenApplication); the T's own methods then run in that domain, with
+'   MainForm.Instance open on the application. Unload the domain when done (AppDomain.Unload(domain)).
+' - DesignerSession (in the install domain) offers Start, OpenApplication(folder), Pump(seconds), WaitFor(condition),
+'   and a watch on dialogs: every message box shown is closed and its caption and text kept in Messages; Answer(text)
+'   queues the button (DialogResult) to give the next message box whose text holds that text.
+' - DesignerFixture.Database gives the connection string of the fixture's database (the tables above; OrderNotes
+'   left out of the application, for tests that add a table).
+Friend Module DesignerFixture
+
+    Friend Const AppName As String = "GalvaVikApp"
+
+    Private _folder As String
+    Private _failure As String
+
+    ''' <summary>The connection string of the fixture's own database (the test database's name + "_app").</summary>
+    Friend Function Database() As String
+        Dim main As New MySqlConnectionStringBuilder(If(Environment.GetEnvironmentVariable("GALVAVIK_TEST_MYSQL"),
+            "Server=127.0.0.1;Port=3306;Database=galvavik_test;Uid=galvavik;Pwd=galvavik;"))
+        main.Database &= "_app"
+        Return main.ConnectionString
+    End Function
+
+    Private Sub MakeTables()
+        Dim builder As New MySqlConnectionStringBuilder(Database())
+        Dim name As String = builder.Database
+        builder.Database = ""
+        Using cn As New MySqlConnection(builder.ConnectionString)
+            cn.Open()
+            For Each sql As String In {"DROP DATABASE IF EXISTS `" & name & "`", "CREATE DATABASE `" & name & "`", "USE `" & name & "`",
+                "CREATE TABLE Customers (CustomerID int NOT NULL AUTO_INCREMENT PRIMARY KEY, Name varchar(50) NOT NULL, City varchar(50))",
+                "CREATE TABLE Products (ProductID int NOT NULL AUTO_INCREMENT PRIMARY KEY, Name varchar(50) NOT NULL, Price decimal(10,2))",
+                "CREATE TABLE Orders (OrderID int NOT NULL AUTO_INCREMENT PRIMARY KEY, CustomerID int NOT NULL, ProductID int NOT NULL, Quantity int, OrderDate datetime, " &
+                    "FOREIGN KEY (CustomerID) REFERENCES Customers(CustomerID), FOREIGN KEY (ProductID) REFERENCES Products(ProductID))",
+                "CREATE TABLE OrderNotes (OrderID int, Note varchar(200))",
+                "INSERT INTO Customers (Name, City) VALUES ('Ann', 'Oslo'), ('Bob', 'Bergen')",
+                "INSERT INTO Products (Name, Price) VALUES ('Pen', 2.50), ('Pad', 4.00)",
+                "INSERT INTO Orders (CustomerID, ProductID, Quantity, OrderDate) VALUES (1, 1, 3, '2026-01-01'), (2, 2, 1, '2026-01-02')"}
+                Using cmd As New MySqlCommand(sql, cn)
+                    cmd.ExecuteNonQuery()
+                End Using
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>The folder of the application the designer made (made on the first call of the run).</summary>
+    Friend Function ApplicationFolder() As String
+        SyncLock GetType(DesignerFixture)
+            If _folder Is Nothing AndAlso _failure Is Nothing Then
+                Dim folder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", AppName)
+                If Directory.Exists(Path.GetDirectoryName(folder)) Then Directory.Delete(Path.GetDirectoryName(folder), True)
+                Directory.CreateDirectory(Path.GetDirectoryName(folder))
+                MakeTables()
+                Dim domain As AppDomain = Nothing
+                Dim maker As NewApplicationSession = DesignerInstall.Create(Of NewApplicationSession)(domain)
+                Try
+                    Dim log As String() = maker.Make(folder, Database())
+                    If File.Exists(Path.Combine(folder, "AppInfo.xml")) Then _folder = folder Else _failure = String.Join(Environment.NewLine, log)
+                Finally
+                    AppDomain.Unload(domain)
+                End Try
+            End If
+            If _folder Is Nothing Then Throw New InvalidOperationException("The designer made no application: " & _failure)
+            Return _folder
+        End SyncLock
+    End Function
+
+    ''' <summary>A T in a new install domain, with the main window open on the application (the fixture's by default).</summary>
+    Friend Function Open(Of T As DesignerSession)(ByRef domain As AppDomain, Optional folder As String = Nothing) As T
+        If folder Is Nothing Then folder = ApplicationFolder()
+        Dim session As T = DesignerInstall.Create(Of T)(domain)
+        session.Start()
+        session.OpenApplication(folder)
+        Return session
+    End Function
+
+    ''' <summary>A copy of the fixture's application in a folder of its own, for a test that changes it.</summary>
+    Friend Function CopyApplication(target As String) As String
+        Dim source As String = ApplicationFolder()
+        If Directory.Exists(target) Then Directory.Delete(target, True)
+        For Each d As String In Directory.GetDirectories(source, "*", SearchOption.AllDirectories)
+            Directory.CreateDirectory(d.Replace(source, target))
+        Next
+        Directory.CreateDirectory(target)
+        For Each f As String In Directory.GetFiles(source, "*", SearchOption.AllDirectories)
+            File.Copy(f, f.Replace(source, target))
+        Next
+        Return target
+    End Function
+
+End Module
+
+''' <summary>The main window in the install domain, and a watch on the dialogs it shows.</summary>
+Public Class DesignerSession
+    Inherits MarshalByRefObject
+
+    Private ReadOnly _messages As New List(Of String)
+    Private ReadOnly _answers As New List(Of KeyValuePair(Of String, DialogResult))
+    Private _watch As Timer
+
+    Public Overrides Function InitializeLifetimeService() As Object
+        Return Nothing
+    End Function
+
+    ''' <summary>Captions and texts of the message boxes shown so far ("caption: text").</summary>
+    Public ReadOnly Property Messages As String()
+        Get
+            SyncLock _messages
+                Return _messages.ToArray()
+            End SyncLock
+        End Get
+    End Property
+
+    ''' <summary>The next message box whose text holds the text is answered with the result (others are closed).</summary>
+    Public Sub Answer(text As String, result As DialogResult)
+        _answers.Add(New KeyValuePair(Of String, DialogResult)(text, result))
+    End Sub
+
+    Public Shared Sub Pump(seconds As Double)
+        Dim until As DateTime = DateTime.Now.AddSeconds(seconds)
+        While DateTime.Now < until
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+    End Sub
+
+    ''' <summary>Pumps until the condition holds or the seconds pass; returns whether it holds.</summary>
+    Public Shared Function WaitFor(condition As Func(Of Boolean), seconds As Double) As Boolean
+        Dim until As DateTime = DateTime.Now.AddSeconds(seconds)
+        While Not condition()
+            If DateTime.Now > until Then Return False
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+        Return True
+    End Function
+
+    ''' <summary>The text a message box shows (Mono's message box draws it from a field of its own).</summary>
+    Private Shared Function BoxText(box As Form) As String
+        Dim texts As New List(Of String)
+        For Each f As FieldInfo In box.GetType().GetFields(BindingFlags.NonPublic Or BindingFlags.Instance)
+            If f.FieldType Is GetType(String) Then
+                Dim value As String = CStr(f.GetValue(box))
+                If Not String.IsNullOrEmpty(value) AndAlso value <> box.Text Then texts.Add(value)
+            End If
+        Next
+        Return String.Join(" ", texts)
+    End Function
+
+    Private Sub Watch(sender As Object, e As EventArgs)
+        For Each box As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+            If Not box.Visible Then Continue For
+            Dim text As String
+            If box.GetType().Name.Contains("MessageBox") Then
+                text = BoxText(box)
+            ElseIf box.GetType().Name.Contains("Exception") Then
+                ' An exception no handler took, as the Windows Forms exception dialog shows it.
+                text = String.Join(" ", box.Controls.Cast(Of Control)().Select(Function(c) c.Text))
+            Else
+                Continue For
+            End If
+            SyncLock _messages
+                _messages.Add(box.Text & ": " & text)
+            End SyncLock
+            Dim result As DialogResult = DialogResult.Cancel
+            Dim answer As KeyValuePair(Of String, DialogResult) = _answers.FirstOrDefault(Function(a) text.Contains(a.Key))
+            If answer.Key IsNot Nothing Then
+                _answers.Remove(answer)
+                result = answer.Value
+            End If
+            ' A box shown from a worker thread runs on that thread.
+            box.BeginInvoke(New MethodInvoker(Sub()
+                                                  box.DialogResult = result
+                                                  box.Close()
+                                              End Sub))
+        Next
+    End Sub
+
+    ''' <summary>Creates MainForm as the program does past the licence (as DesignerStartTests) and shows it.</summary>
+    Public Overridable Sub Start()
+        ' Before an application is open the settings are the defaults of the install's page style.
+        GalvaVik.Designer.AppInfoSettings.ReplaceWith(GalvaVik.Designer.AppInfoSettings.CreateApplicationSettings())
+        Dim form As New MainForm(New String() {})
+        GetType(MainForm).GetField("_initialActivation", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, False)
+        form.Show()
+        ContextManager.SetNoOpenApplication()
+        _watch = New Timer() With {.Interval = 100}
+        AddHandler _watch.Tick, AddressOf Watch
+        _watch.Start()
+        Pump(2)
+    End Sub
+
+    ''' <summary>File > Open of the folder (FileMenuHandler.OpenApplication); returns whether the application is open.</summary>
+    Public Function OpenApplication(folder As String) As Boolean
+        FileMenuHandler.OpenApplication(folder, False)
+        Return WaitFor(Function() GalvaVik.Designer.ApplicationFunctions.GetApplicationName() = Path.GetFileName(folder) AndAlso
+                                 FileMenuHandler._OpenApplicationStage = "0", 120)
+    End Function
+
+    ''' <summary>Names of the nodes of Application Explorer's trees, depth first ("parent/child").</summary>
+    Public Function ExplorerNodes() As String()
+        Dim names As New List(Of String)
+        Dim add As Action(Of TreeNodeCollection, String) = Nothing
+        add = Sub(nodes, prefix)
+                  For Each n As TreeNode In nodes
+                      names.Add(prefix & n.Text)
+                      add(n.Nodes, prefix & n.Text & "/")
+                  Next
+              End Sub
+        Dim controls As New Queue(Of Control)({CType(MainForm.Instance.objTreeView, Control)})
+        While controls.Count > 0
+            Dim c As Control = controls.Dequeue()
+            If TypeOf c Is TreeView Then add(CType(c, TreeView).Nodes, "")
+            For Each child As Control In c.Controls
+                controls.Enqueue(child)
+            Next
+        End While
+        Return names.ToArray()
+    End Function
+
+End Class
+
+''' <summary>File > New > Application through the wizard's steps, as a user goes through them.</summary>
+Public Class NewApplicationSession
+    Inherits DesignerSession
+
+    Private _log As New List(Of String)
+
+    Private Sub Log(text As String)
+        SyncLock _log
+            _log.Add(text)
+        End SyncLock
+    End Sub
+
+    Public Function Make(folder As String, connectionString As String) As String()
+        Start()
+        Dim db As New MySqlConnectionStringBuilder(connectionString)
+        Dim visits As New Dictionary(Of String, Integer)
+        Dim busy As Boolean = False
+        Dim finished As Boolean = False
+        Dim deadline As DateTime = DateTime.Now.AddSeconds(60)
+        Dim driver As New Timer() With {.Interval = 300}
+        AddHandler driver.Tick,
+            Sub()
+                Dim dlg As AppWizardDlg = MainForm.Instance.AppWizDialog
+                If busy OrElse dlg Is Nothing OrElse Not dlg.Visible OrElse dlg.AppWiz.CurrentStep Is Nothing Then Return
+                Dim wizard As AppWizard = dlg.AppWiz
+                Dim name As String = dlg.CurrentStepName()
+                If DateTime.Now > deadline Then
+                    Log("stopped on " & name & " (" & String.Join(" | ", Messages) & ")")
+                    driver.Stop()
+                    wizard.CancelClicked()
+                    Return
+                End If
+                busy = True
+                dlg.BeginInvoke(New MethodInvoker(
+                    Sub()
+                        Try
+                            Dim visit As Integer = If(visits.ContainsKey(name), visits(name), 0) + 1
+                            visits(name) = visit
+                            If visit = 1 Then Log("step " & name)
+                            If name = "Step3" AndAlso visit = 1 Then
+                                ' Next with no table selected: the wizard's own message.
+                            ElseIf name = "Step3" AndAlso visit > 2 Then
+                                ' Next refused on the licence's table limit (0 without a licence): the test begins past
+                                ' that check, where the wizard goes on to the next step.
+                                Log("past the table limit: " & Messages.LastOrDefault())
+                                wizard.SetCurrentStep(wizard.Step4, TSWizards.BaseWizard.StepDirection.Forwards)
+                                Return
+                            ElseIf visit = 1 OrElse name = "Step3" Then
+                                DoStep(wizard, name, db, folder)
+                            End If
+                            If name = "Step7" Then
+                                finished = True
+                                CType(wizard.Controls.Find("finish", True)(0), Button).PerformClick()
+                            Else
+                                wizard.NextButton.PerformClick()
+                            End If
+                        Catch ex As Exception
+                            Log("error in " & name & ": " & ex.ToString())
+                        Finally
+                            busy = False
+                        End Try
+                    End Sub))
+            End Sub
+        driver.Start()
+        Try
+            FileMenuHandler.NewApplication()
+        Catch ex As Exception
+            Log("NewApplication: " & ex.ToString())
+        End Try
+        driver.Stop()
+        Log("wizard closed")
+        Try
+            If finished Then WaitFor(Function() File.Exists(Path.Combine(folder, "AppInfo.xml")) AndAlso
+                           GalvaVik.Designer.ApplicationFunctions.GetApplicationName() = AppName, 60)
+            Pump(5)
+        Catch ex As Exception
+            Log("after Finish: " & ex.ToString())
+        End Try
+        Log("forms: " & String.Join(", ", Application.OpenForms.Cast(Of Form)().Select(Function(f) f.GetType().Name & "[" & f.Text & "," & f.Visible & "]")))
+        If Directory.Exists(folder) Then Log("files: " & String.Join(", ", Directory.GetFiles(folder, "*", SearchOption.AllDirectories).Take(60)))
+        Dim boxes As New Queue(Of Control)({CType(MainForm.Instance, Control)})
+        While boxes.Count > 0
+            Dim c As Control = boxes.Dequeue()
+            If TypeOf c Is TextBoxBase AndAlso c.Text.Length > 0 Then Log("text " & c.Name & ": " & Right(c.Text, 3000))
+            For Each child As Control In c.Controls
+                boxes.Enqueue(child)
+            Next
+        End While
+        For Each m As String In Messages
+            Log("message " & m)
+        Next
+        Return _log.ToArray()
+    End Function
+
+    Private Const AppName As String = DesignerFixture.AppName
+
+    Private Sub DoStep(wizard As AppWizard, name As String, db As MySqlConnectionStringBuilder, folder As String)
+        Select Case name
+            Case "Step2"
+                Dim servers As DatabaseServerSelection = wizard.Step2.userDatabaseServerSelection1
+                servers.rbtnMySql.Checked = True
+                Dim info As ConnectionInfoMySQL = CType(servers.ConnectionInfoControl, ConnectionInfoMySQL)
+                info.tbxServer.Text = db.Server
+                info.tbxPort.Text = db.Port.ToString()
+                info.tbxUserName.Text = db.UserID
+                info.txtPassword.Text = db.Password
+            Case "Step3"
+                Dim tree As TreeView = wizard.Step3.userDatabaseTableSelection.trvAvailableTables
+                For Each server As TreeNode In tree.Nodes
+                    server.Expand()
+                    For Each database As TreeNode In server.Nodes
+                        Log("database node " & database.Text)
+                        If database.Text = db.Database Then
+                            database.Expand()
+                            For Each kind As TreeNode In database.Nodes
+                                kind.Expand()
+                                For Each table As TreeNode In kind.Nodes
+                                    Log("table node " & table.Text)
+                                    If {"Customers", "Products", "Orders"}.Contains(table.Text) Then table.Checked = True
+                                Next
+                            Next
+                        End If
+                    Next
+                Next
+            Case "Step7"
+                Dim languages As LanguageSetupStep = wizard.Step7
+                Log("languages " & languages.lbxLanguages.Items.Count & ", selected " & languages.lbxSelectedLanguages.Items.Count)
+                If languages.lbxSelectedLanguages.Items.Count = 0 AndAlso languages.lbxLanguages.Items.Count > 0 Then
+                    languages.lbxLanguages.SelectedIndex = 0
+                    languages.btnAdd.PerformClick()
+                End If
+            Case "Step6"
+                wizard.Step6.txtAppName.Text = AppName
+                wizard.Step6.txtAppDirectory.Text = folder
+        End Select
+    End Sub
+
+End Class
