@@ -56,7 +56,8 @@ Friend Module DesignerInstall
         Next
     End Sub
 
-    ' Windows records the .NET Framework's install root in the registry, with a folder per version under it.
+    ' Windows records the .NET Framework's install root in the registry, with a folder per version under it, and
+    ' its setup keys.
     Private Sub FrameworkInstallRoot(folder As String)
         For Each version As String In {"v2.0.50727", "v3.5", "v4.0.30319"}
             Directory.CreateDirectory(Path.Combine(folder, version))
@@ -65,11 +66,17 @@ Friend Module DesignerInstall
             key.SetValue("InstallRoot", folder & Path.DirectorySeparatorChar)
         End Using
         ' and its setup records the versions installed.
-        For Each version As String() In {({"v2.0.50727", "2.0.50727.4927"}), ({"v3.5", "3.5.30729.4926"}), ({"v4\Full", "4.0.30319"})}
+        For Each version As String() In {({"v2.0.50727", "2.0.50727.4927"}), ({"v3.5", "3.5.30729.4926"})}
             Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\Microsoft\NET Framework Setup\NDP\" & version(0))
                 key.SetValue("Version", version(1))
             End Using
         Next
+        ' The setup key of the installed .NET Framework 4.8 (Mono's profile), which Windows' installer records.
+        Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Full")
+            key.SetValue("Version", "4.8.03761")
+            key.SetValue("Install", 1)
+            key.SetValue("Release", 528040)
+        End Using
     End Sub
 
     ' An instance of T made in a new AppDomain based on the install's Main\bin; unload the domain when done.
