@@ -105,6 +105,8 @@ Public Class HelpMenuTests
         File.Delete(browsed)
         Environment.SetEnvironmentVariable("GALVAVIK_TEST_BROWSED", browsed)
         Dim classes As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\Classes")
+        DesignerInstall.Root() ' the install records its browser first; this test's stands in for it, then gives it back
+        Dim recorded As Object = classes.CreateSubKey("htmlfile\shell\open\command").GetValue("")
         Try
             ' Mono writes registry changes out a few seconds later; the designer's domain reads them from disk.
             For Each entry As String() In {New String() {".htm", "htmlfile"}, New String() {"htmlfile\shell\open\command", browser}}
@@ -115,14 +117,19 @@ Public Class HelpMenuTests
             Next
             Assert.Empty(Run(Function(m) m.OnlineHelpAndTutorial()))
         Finally
-            classes.DeleteSubKeyTree(".htm", False)
-            classes.DeleteSubKeyTree("htmlfile", False)
+            ' The browser the install records (DesignerInstall) opens .htm files again for the tests after this one.
+            Using key As Microsoft.Win32.RegistryKey = classes.CreateSubKey("htmlfile\shell\open\command")
+                key.SetValue("", If(recorded, ""))
+                key.Flush()
+            End Using
             classes.Close()
         End Try
         Dim addresses As String() = File.ReadAllLines(browsed)
+        ' Each address is written by a process of its own, in whichever order they run.
+        Array.Sort(addresses)
         Assert.Equal(2, addresses.Length)
-        Assert.Matches("^http://[^ ]+/WebHelp/OnlineHelp_Part_1\.htm$", addresses(0))
-        Assert.Matches("^http://[^ ]+/WebHelp/OnlineCodeCustomizationTutorial\.htm$", addresses(1))
+        Assert.Matches("^http://[^ ]+/WebHelp/OnlineCodeCustomizationTutorial\.htm$", addresses(0))
+        Assert.Matches("^http://[^ ]+/WebHelp/OnlineHelp_Part_1\.htm$", addresses(1))
     End Sub
 
     <Fact>
