@@ -11,7 +11,7 @@ Public Class ExplorerTests
         ' The URL Set as Start Page and Set As Default Master report takes the development server's port; before any
         ' server has given one, MainForm.PortNumber is Nothing and a free port is taken.
         Public Function PortBeforeAnyServer() As String
-            Dim form As DesignerUI.Main.MainForm = FileMenuTests.FileMenu.ShowMainForm()
+            Dim form As DesignerUI.Main.MainForm = DesignerWindow.Show()
             Try
                 Return (form.PortNumber Is Nothing).ToString() & ":" & WebServerUtils.GetWebServerPortNumber(False)
             Finally

@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports GalvaVik.Designer
 Imports GalvaVik.DesignerUI
@@ -12,27 +11,9 @@ Public Class FileMenuTests
     Public Class FileMenu
         Inherits MarshalByRefObject
 
-        Friend Shared Sub Pump(seconds As Double)
-            Dim until As DateTime = DateTime.Now.AddSeconds(seconds)
-            While DateTime.Now < until
-                Application.DoEvents()
-                Threading.Thread.Sleep(20)
-            End While
-        End Sub
-
-        Friend Shared Function ShowMainForm() As MainForm
-            AppInfoSettings.ReplaceWith(AppInfoSettings.CreateApplicationSettings(New AppwizardOptions()))
-            Dim form As New MainForm(New String() {})
-            GetType(MainForm).GetField("_initialActivation", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, False)
-            form.Show()
-            ContextManager.SetNoOpenApplication()
-            Pump(1)
-            Return form
-        End Function
-
         ' File > Exit: the window closes once, and the designer settings and both docking layouts are written.
         Public Function ExitSavesTheSettings() As String()
-            Dim form As MainForm = ShowMainForm()
+            Dim form As MainForm = DesignerWindow.Show()
             Dim started As DateTime = DateTime.Now.AddSeconds(-1)
             Dim settings As String = SharedUtils.GetDesignerPath("", "Designer.config")
             Dim docking As String() = {SharedUtils.GetDesignerPath("", "") & "\Docking.config", SharedUtils.GetDesignerPath("", "") & "\Docking2.config"}
@@ -41,7 +22,7 @@ Public Class FileMenuTests
             Next
             form.miView_SeeAlso.Checked = Not form.miView_SeeAlso.Checked
             form.miFile_Exit.PerformClick()
-            Pump(1)
+            DesignerWindow.Pump(1)
             DesignerSettings.ReInitialize(Nothing)
             Return {"closed:" & form.IsDisposed.ToString(),
                     "settings:" & (File.GetLastWriteTime(settings) >= started).ToString(),
