@@ -431,9 +431,9 @@ Partial Class ApplicationFunctions
         ' update conn if user has changed the web config connection strings.
         Dim updateConn As Boolean = False
 
-        ' The bin folder is created if absent. Errors here are ignored.
+        ' The Bin folder (the spelling the open checks for) is created if absent. Errors here are ignored.
         Try
-            Dim binDir As String = SharedUtils.GetApplicationPath("bin", "")
+            Dim binDir As String = SharedUtils.GetApplicationPath("Bin", "")
             If Not Directory.Exists(binDir) Then
                 Directory.CreateDirectory(binDir)
             End If
