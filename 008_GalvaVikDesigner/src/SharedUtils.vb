@@ -708,17 +708,17 @@ Public Module SharedUtils
 
         If Not IsNothing(mainDirectoryName) AndAlso mainDirectoryName <> "" Then
             ' Each part has its backslashes trimmed because Path.Combine drops everything
-            ' before a part that starts with a backslash. Parts that are Nothing or empty are
+            ' before a part that starts with a backslash; the others become this host's separator. Parts that are Nothing or empty are
             ' skipped.
-            codePath = Path.Combine(codePath, mainDirectoryName.Trim("\"c))
+            codePath = Path.Combine(codePath, mainDirectoryName.Trim("\"c).Replace("\"c, Path.DirectorySeparatorChar))
         End If
 
         If Not IsNothing(subDirectoryName) AndAlso subDirectoryName <> "" Then
-            codePath = Path.Combine(codePath, subDirectoryName.Trim("\"c))
+            codePath = Path.Combine(codePath, subDirectoryName.Trim("\"c).Replace("\"c, Path.DirectorySeparatorChar))
         End If
 
         If Not fileName Is Nothing AndAlso fileName.Trim() <> "" Then
-            codePath = Path.Combine(codePath, fileName.Trim("\"c))
+            codePath = Path.Combine(codePath, fileName.Trim("\"c).Replace("\"c, Path.DirectorySeparatorChar))
         End If
 
         Return codePath
