@@ -1042,11 +1042,11 @@ Namespace Designer
             End If
         End Function
 
-        Friend Sub UpdateMiscAttribute(ByRef rootNode As XmlElement, ByVal tag As miscTags, ByVal attribute As String, ByVal value As Object)
+        Friend Overloads Sub UpdateMiscAttribute(ByRef rootNode As XmlElement, ByVal tag As miscTags, ByVal attribute As String, ByVal value As Object)
             Me.UpdateMiscAttribute(rootNode, GetTag(tag), attribute, CStr(value))
         End Sub
 
-        Friend Function CreateOrUpdateData(ByVal rootNode As XmlElement, ByVal parentTag As parentTags, ByVal tag As columnTags, ByVal internalName As String, ByVal value As Object) As XmlElement
+        Friend Overloads Function CreateOrUpdateData(ByVal rootNode As XmlElement, ByVal parentTag As parentTags, ByVal tag As columnTags, ByVal internalName As String, ByVal value As Object) As XmlElement
             If (IsNothing(value)) Then
                 Return CreateOrUpdateData(rootNode, GetTag(parentTag), GetTag(tag), internalName, Nothing)
             Else
