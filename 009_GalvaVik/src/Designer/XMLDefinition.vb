@@ -390,7 +390,7 @@ Namespace Designer
                 Exit Sub
             Else
                 If Not IsNothing(value) Then
-                    Dim att As XmlAttribute = node.Attributes.Item(attribute)
+                    Dim att As XmlAttribute = node.Attributes(attribute)
                     If att Is Nothing Then
                         node.SetAttribute(attribute, value)
                     Else
@@ -548,7 +548,7 @@ Namespace Designer
             Dim node As XmlElement
             node = rootNode.Item(tag)
             If node IsNot Nothing Then
-                Dim att As XmlAttribute = node.Attributes.Item(attribute)
+                Dim att As XmlAttribute = node.Attributes(attribute)
                 If att IsNot Nothing Then
                     value = att.InnerText
                 End If
