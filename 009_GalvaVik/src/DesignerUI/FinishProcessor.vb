@@ -61,10 +61,6 @@ Friend Class FinishProcessor
     ''' </summary>
     Friend Sub ProcessAddTables()
         Try
-            ' The tables of a new application come with a connection not yet in its web.config.
-            For Each table As SchemaManagement.TableToManage In _tablesToProcessList
-                If table.Connection.ConnectionName = DatabaseConnectionList.ConnectionNamePlaceholder Then ApplicationFunctions.AddNewConnection(table.Connection)
-            Next
             Dim pageThread As New TableSelectionThread(_creatingNewApp, _schemaMgr, _predefinedMgr, _tablesToProcessList, Nothing, _
                                                        _panelTemplatesPerPage, _finalWork, _buildDlg, _showErrorMsg, _appWiz, _run)
             pageThread.Start()
