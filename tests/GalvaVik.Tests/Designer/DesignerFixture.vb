@@ -18,7 +18,7 @@ Imports MySql.Data.MySqlClient
 '   domain, starts the main window there and opens the fixture's application (or the folder given) through
 '   File > Open's path (FileMenuHandler.OpenApplication); the T's own methods then run in that domain, with
 '   MainForm.Instance open on the application. Unload the domain when done (AppDomain.Unload(domain)).
-' - DesignerSession (in the install domain) offers Start, OpenApplication(folder), Pump(seconds), WaitFor(condition),
+' - DesignerSession (in the install domain) offers Start, OpenApplication(folder), WaitFor(condition) (DesignerWindow.Pump pumps),
 '   and a watch on dialogs: every message box shown is closed and its caption and text kept in Messages; Answer(text)
 '   queues the button (DialogResult) to give the next message box whose text holds that text.
 ' - DesignerFixture.Database gives the connection string of the fixture's database (the tables above; OrderNotes
@@ -133,14 +133,6 @@ Public Class DesignerSession
         _answers.Add(New KeyValuePair(Of String, DialogResult)(text, result))
     End Sub
 
-    Public Shared Sub Pump(seconds As Double)
-        Dim until As DateTime = DateTime.Now.AddSeconds(seconds)
-        While DateTime.Now < until
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        End While
-    End Sub
-
     ''' <summary>Pumps until the condition holds or the seconds pass; returns whether it holds.</summary>
     Public Shared Function WaitFor(condition As Func(Of Boolean), seconds As Double) As Boolean
         Dim until As DateTime = DateTime.Now.AddSeconds(seconds)
@@ -204,7 +196,7 @@ Public Class DesignerSession
         _watch = New Timer() With {.Interval = 100}
         AddHandler _watch.Tick, AddressOf Watch
         _watch.Start()
-        Pump(2)
+        DesignerWindow.Pump(2)
     End Sub
 
     ''' <summary>File > Open of the folder (FileMenuHandler.OpenApplication); returns whether the application is open.</summary>
@@ -311,7 +303,7 @@ Public Class NewApplicationSession
         Try
             If finished Then WaitFor(Function() File.Exists(Path.Combine(folder, "AppInfo.xml")) AndAlso
                            GalvaVik.Designer.ApplicationFunctions.GetApplicationName() = AppName, 60)
-            Pump(5)
+            DesignerWindow.Pump(5)
         Catch ex As Exception
             Log("after Finish: " & ex.ToString())
         End Try
