@@ -169,6 +169,12 @@ Namespace Designer.SchemaManagement
                 _Action = MigrationAction.UnLink
             ElseIf _Linked Is Nothing Then
                 _Action = MigrationAction.Link
+                ' A table linked for the first time takes its names from the naming policy.
+                Dim uniqueName As String = TableNamingManager.GetTableUniqueName(_Connection.DatabaseServer, _Connection.DatabaseName, _InDatabase.Owner, _TableName)
+                _InDatabase.TableCodeName = TableNamingManager.GetTableCodeNameFromTableUniqueName(uniqueName)
+                _InDatabase.FolderName = TableNamingManager.GetFolderNameFromTableUniqueName(uniqueName)
+                _InDatabase.MenuName = TableNamingManager.GetMenuNameFromTableUniqueName(uniqueName)
+                _InDatabase.QSPath = TableNamingManager.GetQSPathFromTableUniqueName(uniqueName)
             Else
                 CompareColumns()
                 CompareForeignKeys()
