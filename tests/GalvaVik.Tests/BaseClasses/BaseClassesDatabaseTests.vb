@@ -51,7 +51,14 @@ Public Class BaseClassesDatabaseTests
     ''' Runs the statements in order on one connection of their own.
     ''' </summary>
     Private Shared Sub Execute(ByVal ParamArray statements() As String)
-        Using cn As New MySqlConnection(ConnectionString)
+        ExecuteOn(ConnectionString, statements)
+    End Sub
+
+    ''' <summary>
+    ''' Runs the statements in order on one connection of their own to the server (and database) the string names.
+    ''' </summary>
+    Friend Shared Sub ExecuteOn(ByVal connection As String, ByVal ParamArray statements() As String)
+        Using cn As New MySqlConnection(connection)
             cn.Open()
             For Each sql As String In statements
                 Using cmd As New MySqlCommand(sql, cn)

@@ -32,8 +32,7 @@ Friend Module DesignerFixture
 
     ''' <summary>The connection string of the fixture's own database (the test database's name + "_app").</summary>
     Friend Function Database() As String
-        Dim main As New MySqlConnectionStringBuilder(If(Environment.GetEnvironmentVariable("GALVAVIK_TEST_MYSQL"),
-            "Server=127.0.0.1;Port=3306;Database=galvavik_test;Uid=galvavik;Pwd=galvavik;"))
+        Dim main As New MySqlConnectionStringBuilder(BaseClassesDatabaseTests.ConnectionString)
         main.Database &= "_app"
         Return main.ConnectionString
     End Function
@@ -42,22 +41,15 @@ Friend Module DesignerFixture
         Dim builder As New MySqlConnectionStringBuilder(Database())
         Dim name As String = builder.Database
         builder.Database = ""
-        Using cn As New MySqlConnection(builder.ConnectionString)
-            cn.Open()
-            For Each sql As String In {"DROP DATABASE IF EXISTS `" & name & "`", "CREATE DATABASE `" & name & "`", "USE `" & name & "`",
-                "CREATE TABLE Customers (CustomerID int NOT NULL AUTO_INCREMENT PRIMARY KEY, Name varchar(50) NOT NULL, City varchar(50))",
-                "CREATE TABLE Products (ProductID int NOT NULL AUTO_INCREMENT PRIMARY KEY, Name varchar(50) NOT NULL, Price decimal(10,2))",
-                "CREATE TABLE Orders (OrderID int NOT NULL AUTO_INCREMENT PRIMARY KEY, CustomerID int NOT NULL, ProductID int NOT NULL, Quantity int, OrderDate datetime, " &
-                    "FOREIGN KEY (CustomerID) REFERENCES Customers(CustomerID), FOREIGN KEY (ProductID) REFERENCES Products(ProductID))",
-                "CREATE TABLE OrderNotes (OrderID int, Note varchar(200))",
-                "INSERT INTO Customers (Name, City) VALUES ('Ann', 'Oslo'), ('Bob', 'Bergen')",
-                "INSERT INTO Products (Name, Price) VALUES ('Pen', 2.50), ('Pad', 4.00)",
-                "INSERT INTO Orders (CustomerID, ProductID, Quantity, OrderDate) VALUES (1, 1, 3, '2026-01-01'), (2, 2, 1, '2026-01-02')"}
-                Using cmd As New MySqlCommand(sql, cn)
-                    cmd.ExecuteNonQuery()
-                End Using
-            Next
-        End Using
+        BaseClassesDatabaseTests.ExecuteOn(builder.ConnectionString, "DROP DATABASE IF EXISTS `" & name & "`", "CREATE DATABASE `" & name & "`", "USE `" & name & "`",
+            "CREATE TABLE Customers (CustomerID int NOT NULL AUTO_INCREMENT PRIMARY KEY, Name varchar(50) NOT NULL, City varchar(50))",
+            "CREATE TABLE Products (ProductID int NOT NULL AUTO_INCREMENT PRIMARY KEY, Name varchar(50) NOT NULL, Price decimal(10,2))",
+            "CREATE TABLE Orders (OrderID int NOT NULL AUTO_INCREMENT PRIMARY KEY, CustomerID int NOT NULL, ProductID int NOT NULL, Quantity int, OrderDate datetime, " &
+                "FOREIGN KEY (CustomerID) REFERENCES Customers(CustomerID), FOREIGN KEY (ProductID) REFERENCES Products(ProductID))",
+            "CREATE TABLE OrderNotes (OrderID int, Note varchar(200))",
+            "INSERT INTO Customers (Name, City) VALUES ('Ann', 'Oslo'), ('Bob', 'Bergen')",
+            "INSERT INTO Products (Name, Price) VALUES ('Pen', 2.50), ('Pad', 4.00)",
+            "INSERT INTO Orders (CustomerID, ProductID, Quantity, OrderDate) VALUES (1, 1, 3, '2026-01-01'), (2, 2, 1, '2026-01-02')")
     End Sub
 
     ''' <summary>The folder of the application the designer made (made on the first call of the run).</summary>

@@ -1,15 +1,13 @@
 Imports BaseClasses.Configuration
 Imports GalvaVik.Designer
 Imports GalvaVik.Designer.SchemaManagement
-Imports MySql.Data.MySqlClient
 
 ' D3, D7: the designer reads each table of a database connection through SchemaLookup.GetTableSchema into a table
 ' definition (a Definition document with its columns and keys), here from the MariaDB in GALVAVIK_TEST_MYSQL, in the
 ' install folder (DesignerInstall) with no application open.
 Public Class SchemaLookupTests
 
-    Private Shared ReadOnly ConnectionString As String =
-        If(Environment.GetEnvironmentVariable("GALVAVIK_TEST_MYSQL"), "Server=127.0.0.1;Port=3306;Database=galvavik_test;Uid=galvavik;Pwd=galvavik;")
+    Private Shared ReadOnly ConnectionString As String = BaseClassesDatabaseTests.ConnectionString
 
     Public Class TableScan
         Inherits MarshalByRefObject
@@ -28,15 +26,8 @@ Public Class SchemaLookupTests
 
     <Fact>
     Public Sub ReadsATableDefinitionFromMariaDB()
-        Using cn As New MySqlConnection(ConnectionString)
-            cn.Open()
-            For Each sql As String In {"DROP TABLE IF EXISTS SchemaProducts",
-                                       "CREATE TABLE SchemaProducts (ProductID int NOT NULL AUTO_INCREMENT PRIMARY KEY, Name varchar(40) NOT NULL, Price decimal(10,2))"}
-                Using cmd As New MySqlCommand(sql, cn)
-                    cmd.ExecuteNonQuery()
-                End Using
-            Next
-        End Using
+        BaseClassesDatabaseTests.ExecuteOn(ConnectionString, "DROP TABLE IF EXISTS SchemaProducts",
+            "CREATE TABLE SchemaProducts (ProductID int NOT NULL AUTO_INCREMENT PRIMARY KEY, Name varchar(40) NOT NULL, Price decimal(10,2))")
         Dim domain As AppDomain = Nothing
         Dim scan As TableScan = DesignerInstall.Create(Of TableScan)(domain)
         Try
