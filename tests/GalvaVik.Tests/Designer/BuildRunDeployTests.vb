@@ -65,13 +65,7 @@ Public Class BuildRunDeployTests
 
     ' What a call on the designer in its own install domain returns.
     Private Shared Function InDesigner(work As Func(Of Designer, String)) As String
-        Dim domain As AppDomain = Nothing
-        Dim d As Designer = DesignerInstall.Create(Of Designer)(domain)
-        Try
-            Return work(d)
-        Finally
-            AppDomain.Unload(domain)
-        End Try
+        Return DesignerInstall.Run(work)
     End Function
 
     ' D35: with no IIS here the designer says so and opens no registration dialog.

@@ -86,4 +86,15 @@ Friend Module DesignerInstall
         Return CType(domain.CreateInstanceFromAndUnwrap(Path.Combine(bin, "GalvaVik.Tests.dll"), GetType(T).FullName), T)
     End Function
 
+    ' What the body returns from a T made in a new install domain, which is unloaded afterwards.
+    Friend Function Run(Of T As MarshalByRefObject, TResult)(body As Func(Of T, TResult)) As TResult
+        Dim domain As AppDomain = Nothing
+        Dim instance As T = Create(Of T)(domain)
+        Try
+            Return body(instance)
+        Finally
+            AppDomain.Unload(domain)
+        End Try
+    End Function
+
 End Module

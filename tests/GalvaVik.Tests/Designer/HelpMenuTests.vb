@@ -68,13 +68,7 @@ Public Class HelpMenuTests
     End Class
 
     Private Shared Function Run(Of TResult)(body As Func(Of HelpMenu, TResult)) As TResult
-        Dim domain As AppDomain = Nothing
-        Dim menu As HelpMenu = DesignerInstall.Create(Of HelpMenu)(domain)
-        Try
-            Return body(menu)
-        Finally
-            AppDomain.Unload(domain)
-        End Try
+        Return DesignerInstall.Run(body)
     End Function
 
     <Fact>
