@@ -861,11 +861,13 @@ Namespace DesignerUI.Main
 		''' </summary>
 		Friend Sub ProcessBuildApplicationOnAppwiz(ByRef buildDlg As GalvaVik.Designer.BuildStatusDialog, ByVal appwiz As AppWizard, ByVal wait As Threading.AutoResetEvent)
 			' Runs the build for the application wizard with the wizard dialog as owner. On
-			' failure, if the build is still flagged in progress, a failed BuildCompleteEventArgs
+			' failure (a refused build never starts, so it never signals wait) wait is signalled,
+			' and if the build is still flagged in progress, a failed BuildCompleteEventArgs
 			' is raised on the UI thread so nothing waiting for completion is left waiting.
 			If (buildDlg Is Nothing) Then
 				' Without a dialog, BuildAll is passed as False.
 				If (Not BuildMenuHandler.BuildApplication(False, False, False, False, Nothing, DesignerSettings.Current.UsePreCompilation, Me.AppWizDialog, buildDlg, wait, False, True, False)) Then
+					If wait IsNot Nothing Then wait.Set()
 					If MainForm.Instance IsNot Nothing AndAlso BuildProgressEventHandler.BuildInProgress Then
 						' Invoke blocks this thread until the UI thread has raised the event.
 						MainForm.Instance.Invoke(MainForm.Instance.RaiseBuildCompleteEvent, New Object() {Nothing, New BuildCompleteEventArgs(False, False)})
@@ -873,6 +875,7 @@ Namespace DesignerUI.Main
 				End If
 			Else
 				If (Not BuildMenuHandler.BuildApplication(False, buildDlg.BuildAll, False, False, Nothing, DesignerSettings.Current.UsePreCompilation, Me.AppWizDialog, buildDlg, wait, False, True, False)) Then
+					If wait IsNot Nothing Then wait.Set()
 					' A created dialog is closed. If it was never created, the designer UI is
 					' unlocked directly through Invoke instead.
 					If (buildDlg.Created) Then
