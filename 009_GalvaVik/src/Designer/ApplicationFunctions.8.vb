@@ -305,7 +305,7 @@ Partial Friend Class ApplicationFunctions
 		Dim jsBlock As GalvaVik.DesignerUI.CodeParser.BlockBoundary
 		Const filename As String = "ApplicationWebForm.js"
 		Dim dir As String = SharedUtils.GetApplicationDirectory()
-		Dim fi As New System.IO.FileInfo(dir & "\" & filename)
+		Dim fi As New System.IO.FileInfo(System.IO.Path.Combine(dir, filename))
 		If Not fi.Exists Then
 			' A False result from the conditional copy leaves the file untouched and ends the
 			' check.
@@ -438,7 +438,7 @@ Partial Friend Class ApplicationFunctions
 	Private Shared Function GetjsFileFromTemplates(ByVal fi As System.IO.FileInfo) As Boolean
 		Dim tfi As IO.FileInfo
 		Dim tdir As String = GetApplicationProjectTemplatePath()
-		tfi = New IO.FileInfo(tdir & "\" & fi.Name)
+		tfi = New IO.FileInfo(IO.Path.Combine(tdir, fi.Name))
 		If Not tfi.Exists Then
 			Throw New System.Exception(fi.Name & " is not in the application templates.")
 		End If
