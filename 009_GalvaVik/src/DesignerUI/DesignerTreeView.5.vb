@@ -146,7 +146,8 @@ Namespace DesignerUI
 
 					If Not IsNothing(_dataAccessLayerNode) Then
 						dbTree.Nodes.Remove(_databaseLayerNode)
-						dbTree.Nodes.Insert(1, _databaseLayerNode)
+						' Second place, or last when the tree holds fewer nodes (Mono's Insert refuses an index past the end).
+						dbTree.Nodes.Insert(Math.Min(1, dbTree.Nodes.Count), _databaseLayerNode)
 					End If
 				End If
 
