@@ -1,0 +1,34 @@
+' D3: File > New > Application through the wizard's steps to Finish writes the application (DesignerFixture makes it),
+' and File > Open of its folder opens it, again after File > Close.
+<Collection("WinForms")>
+Public Class DesignerNewApplicationTests
+
+    <Fact>
+    Public Sub NewApplicationWritesTheApplicationAndOpenOpensIt()
+        Dim folder As String = DesignerFixture.ApplicationFolder()
+        Assert.True(File.Exists(Path.Combine(folder, "AppInfo.xml")))
+        Assert.Contains("theme=""Riesling""", File.ReadAllText(Path.Combine(folder, "Web.config")))
+        Dim result As String() = DesignerInstall.Run(Function(session As ReopenSession) session.OpenCloseOpen(folder))
+        Assert.True(result(0) = "open, closed, open", String.Join(Environment.NewLine, result))
+        Assert.Contains("Presentation Layer (Pages)/Master Pages/Blank.master", result)
+        ' The only box: the edition's build limit refuses the live preview's build (the licence stays in force).
+        Assert.All(result.Where(Function(line) line.Contains(": ")), Sub(box) Assert.StartsWith("Trial Edition build limit reached", box))
+    End Sub
+
+End Class
+
+''' <summary>File > Open of the folder, File > Close, File > Open again.</summary>
+Public Class ReopenSession
+    Inherits DesignerSession
+
+    ''' <summary>"open, closed, open" as it went, then the message boxes shown and Application Explorer's nodes.</summary>
+    Public Function OpenCloseOpen(folder As String) As String()
+        Start()
+        Dim steps As New List(Of String) From {If(OpenApplication(folder), "open", "not open")}
+        GalvaVik.DesignerUI.FileMenuHandler.CloseApplication(False)
+        steps.Add(If(String.IsNullOrEmpty(GalvaVik.Designer.ApplicationFunctions.GetApplicationName()), "closed", "not closed"))
+        steps.Add(If(OpenApplication(folder), "open", "not open"))
+        Return {String.Join(", ", steps)}.Concat(Messages).Concat(ExplorerNodes()).ToArray()
+    End Function
+
+End Class
