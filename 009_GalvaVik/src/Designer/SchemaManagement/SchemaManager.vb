@@ -167,7 +167,10 @@ Namespace Designer.SchemaManagement
                    String.Equals(connection.DatabaseName, databaseName, StringComparison.InvariantCultureIgnoreCase)
         End Function
 
-        ''' <summary>Gives the linked tables of the old connection the connection's current name.</summary>
+        ''' <summary>
+        ''' Gives the linked tables of the old connection, and the tables scanned from its database (which
+        ''' PerformChanges links), the connection's current name.
+        ''' </summary>
         Friend Sub UpdateConnectionNames(ByVal connection As BaseClasses.Configuration.DatabaseConnection)
             For Each def As XmlTableDefinition In GetCurrentlyLinkedTableDefinitions(False)
                 If def.Connection IsNot Nothing AndAlso SameDatabase(connection, def.Connection.DatabaseServer, def.Connection.DatabaseName) _
@@ -175,6 +178,13 @@ Namespace Designer.SchemaManagement
                     def.ConnectionName = connection.ConnectionName
                     def.Connection = connection
                     If def.FilePath <> "" Then def.SaveXML(def.FilePath)
+                End If
+            Next
+            For Each mgr As TableSchemaManager In _ManagerKeys.Values
+                Dim scanned As XmlTableDefinition = mgr.TableDefinitionInDatabase
+                If scanned IsNot Nothing AndAlso mgr.Connection IsNot Nothing AndAlso SameDatabase(connection, mgr.Connection.DatabaseServer, mgr.DatabaseName) Then
+                    scanned.ConnectionName = connection.ConnectionName
+                    scanned.Connection = connection
                 End If
             Next
         End Sub
@@ -286,8 +296,9 @@ Namespace Designer.SchemaManagement
             Return mgr.TableDefintionAccordingToSchema
         End Function
 
-        Friend Shared Function GetTableSchema(ByVal tableName As String, ByVal databaseName As String, ByVal connection As BaseClasses.Configuration.DatabaseConnection, ByVal skipExtendedSchemaScanning As Boolean) As XmlTableDefinition
-            If databaseName IsNot Nothing AndAlso databaseName <> "" Then connection.DatabaseName = databaseName
+        ''' <summary>The table as its database has it; without a connection, the one of that name is used.</summary>
+        Friend Shared Function GetTableSchema(ByVal tableName As String, ByVal connectionName As String, ByVal connection As BaseClasses.Configuration.DatabaseConnection, ByVal skipExtendedSchemaScanning As Boolean) As XmlTableDefinition
+            If connection Is Nothing Then Return SchemaLookup.GetTableSchema(tableName, connectionName, skipExtendedSchemaScanning)
             Return SchemaLookup.GetTableSchema(tableName, connection, skipExtendedSchemaScanning)
         End Function
 
