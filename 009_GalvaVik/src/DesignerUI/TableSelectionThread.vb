@@ -22,6 +22,8 @@ Namespace DesignerUI
             Me.finalWork = finalWork
             Me.showErrorMsg = showErrorMsg
             Me.buildDlg = buildDlg
+            ' The pages made count on the status dialog.
+            schemaMgr.IncrementCounter = AddressOf buildDlg.IncrementCounter
             errors = New ArrayList
             Me.appwiz = appwiz
         End Sub
