@@ -467,8 +467,9 @@ Friend Class XSLTGenerator
             _XslArguments.AddParam("gUIFile", "", pageNameWithoutPath)
 
             ' A new instance is made for every generation and kept in a Shared field, so that
-            ' field reflects the most recent call.
+            ' field reflects the most recent call; the template calls it as its extension object.
             _CodeGenFuncs = New XSLTCodeGenFunctions()
+            _XslArguments.AddExtensionObject("urn:XSLTCodeGenFunctions", _CodeGenFuncs)
 
             Dim sTime As DateTime = Now
 
