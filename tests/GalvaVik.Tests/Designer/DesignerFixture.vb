@@ -184,11 +184,32 @@ Public Class DesignerSession
         Dim form As New MainForm(New String() {})
         GetType(MainForm).GetField("_initialActivation", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, False)
         form.Show()
+        BeginPastOpenLimit(form)
         ContextManager.SetNoOpenApplication()
         _watch = New Timer() With {.Interval = 100}
         AddHandler _watch.Tick, AddressOf Watch
         _watch.Start()
         DesignerWindow.Pump(2)
+    End Sub
+
+    ''' <summary>
+    ''' The open's last check refuses an application with more tables or pages than the edition allows (none without a
+    ''' licence). The test begins just past that check: on that refusal the open goes on as it does after the check
+    ''' (IsOpenSuccessful, then FileMenuHandler.EndOpenApplication with success).
+    ''' </summary>
+    Private Shared Sub BeginPastOpenLimit(form As MainForm)
+        GetType(MainForm).GetField("_EndOpenApplication", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, New MainForm.EndOpenApplicationDelegate(
+            Sub(success, ex, enableMenus, openTab, clearWizard, usedDialog, newApp)
+                Dim limits As New List(Of String) From {
+                    GalvaVik.Designer.LicenseFeatures.LimitMessage(GalvaVik.Designer.LicenseFeatures.LimitType.Tables, MainForm.Instance.NumberOfTables),
+                    GalvaVik.Designer.LicenseFeatures.LimitMessage(GalvaVik.Designer.LicenseFeatures.LimitType.Pages, MainForm.Instance.NumberOfPages)}
+                If Not success AndAlso ex IsNot Nothing AndAlso limits.Contains(ex.Message) Then
+                    MainForm.IsOpenSuccessful = True
+                    success = True
+                    ex = Nothing
+                End If
+                FileMenuHandler.EndOpenApplication(success, ex, enableMenus, openTab, clearWizard, usedDialog, newApp)
+            End Sub))
     End Sub
 
     ''' <summary>File > Open of the folder (FileMenuHandler.OpenApplication); returns whether the application is open.</summary>

@@ -7,10 +7,14 @@ Public Class DesignerNewApplicationTests
     Public Sub NewApplicationWritesTheApplicationAndOpenOpensIt()
         Dim folder As String = DesignerFixture.ApplicationFolder()
         Assert.True(File.Exists(Path.Combine(folder, "AppInfo.xml")))
-        Assert.Contains("theme=""Riesling""", File.ReadAllText(Path.Combine(folder, "Web.config")))
+        Dim config As String = File.ReadAllText(Path.Combine(folder, "Web.config"))
+        Assert.Contains("theme=""Riesling""", config)
+        Assert.Contains("Database=" & New MySql.Data.MySqlClient.MySqlConnectionStringBuilder(DesignerFixture.Database()).Database, config)
+        Assert.True(File.Exists(Path.Combine(folder, "App_Code", "Data Access Layer", "Orders.xml")))
         Dim result As String() = DesignerInstall.Run(Function(session As ReopenSession) session.OpenCloseOpen(folder))
         Assert.True(result(0) = "open, closed, open", String.Join(Environment.NewLine, result))
         Assert.Contains("Presentation Layer (Pages)/Master Pages/Blank.master", result)
+        Assert.Contains(result, Function(node) node.StartsWith("Presentation Layer (Pages)/Orders/Show-Orders-Table."))
         ' The only box: the edition's build limit refuses the live preview's build (the licence stays in force).
         Assert.All(result.Where(Function(line) line.Contains(": ")), Sub(box) Assert.StartsWith("Trial Edition build limit reached", box))
     End Sub
