@@ -59,6 +59,9 @@ Friend Class AppWizard
         MyBase.New()
         Me.Mode = mode
         Me.BuildMode = mode
+        ' Editing, the settings are the open application's (Shown sets them again): a wizard opened on
+        ' a later step (File > New > Page opens on Step3) reads them before it is shown.
+        If mode <> EditMode.NewApplication Then AISettings = AppInfoSettings.Current
         Me.FirstStepName = If(String.IsNullOrEmpty(initialVisibleStep), "Step0", initialVisibleStep)
         CreateOptionControls()
         CreateSteps()
