@@ -115,6 +115,9 @@ Friend Class AppWizard
 
     Friend ReadOnly Property DefaultConnections() As DatabaseConnection()
         Get
+            ' A wizard opened on a later step (File > New > Page opens on Step3) reads the servers
+            ' from Step2, whose list is loaded when it is first shown.
+            If Not Step2.IsVisibleOnce Then Step2.OnShowStep(Nothing)
             Return Step2.DefaultConnections
         End Get
     End Property
