@@ -104,6 +104,7 @@ Public Class DesignerSession
     Inherits MarshalByRefObject
 
     Private ReadOnly _messages As New List(Of String)
+    Protected ReadOnly _log As New List(Of String)
     Private ReadOnly _answers As New List(Of KeyValuePair(Of String, DialogResult))
     Private _watch As Timer
 
@@ -177,6 +178,79 @@ Public Class DesignerSession
         Next
     End Sub
 
+    Protected Sub Log(text As String)
+        SyncLock _log
+            _log.Add(text)
+        End SyncLock
+    End Sub
+
+    ''' <summary>
+    ''' Runs start, which shows the Application Wizard modally, while a timer drives the wizard as a user would: each
+    ''' time a step shows, act(wizard, step name, visit) does what the user does there and returns the button then
+    ''' pressed ("next", "finish", or Nothing). Past the seconds the wizard is cancelled.
+    ''' </summary>
+    Friend Sub DriveWizard(start As Action, act As Func(Of AppWizard, String, Integer, String), Optional seconds As Double = 60)
+        Dim visits As New Dictionary(Of String, Integer)
+        Dim busy As Boolean = False
+        Dim deadline As DateTime = DateTime.Now.AddSeconds(seconds)
+        Dim driver As New Timer() With {.Interval = 300}
+        AddHandler driver.Tick,
+            Sub()
+                Dim dlg As AppWizardDlg = MainForm.Instance.AppWizDialog
+                If busy OrElse dlg Is Nothing OrElse Not dlg.Visible OrElse dlg.AppWiz.CurrentStep Is Nothing Then Return
+                Dim wizard As AppWizard = dlg.AppWiz
+                Dim name As String = dlg.CurrentStepName()
+                If DateTime.Now > deadline Then
+                    Log("stopped on " & name & " (" & String.Join(" | ", Messages) & ")")
+                    driver.Stop()
+                    wizard.CancelClicked()
+                    Return
+                End If
+                busy = True
+                dlg.BeginInvoke(New MethodInvoker(
+                    Sub()
+                        Try
+                            Dim visit As Integer = If(visits.ContainsKey(name), visits(name), 0) + 1
+                            visits(name) = visit
+                            Select Case act(wizard, name, visit)
+                                Case "next" : wizard.NextButton.PerformClick()
+                                Case "finish" : CType(wizard.Controls.Find("finish", True)(0), Button).PerformClick()
+                            End Select
+                        Catch ex As Exception
+                            Log("error in " & name & ": " & ex.ToString())
+                        Finally
+                            busy = False
+                        End Try
+                    End Sub))
+            End Sub
+        driver.Start()
+        Try
+            start()
+        Catch ex As Exception
+            Log("wizard: " & ex.ToString())
+        End Try
+        driver.Stop()
+    End Sub
+
+    ''' <summary>
+    ''' The tables step refuses Next on the licence's table limit (0 without a licence): the test begins past that
+    ''' check, where the wizard goes on to the next step.
+    ''' </summary>
+    Friend Sub PastTableLimit(wizard As AppWizard)
+        Log("past the table limit: " & Messages.LastOrDefault())
+        wizard.SetCurrentStep(wizard.Step4, TSWizards.BaseWizard.StepDirection.Forwards)
+    End Sub
+
+    ''' <summary>On the languages step (Step7), adds the first language offered when none is selected.</summary>
+    Friend Sub ChooseLanguage(wizard As AppWizard)
+        Dim languages As LanguageSetupStep = wizard.Step7
+        Log("languages " & languages.lbxLanguages.Items.Count & ", selected " & languages.lbxSelectedLanguages.Items.Count)
+        If languages.lbxSelectedLanguages.Items.Count = 0 AndAlso languages.lbxLanguages.Items.Count > 0 Then
+            languages.lbxLanguages.SelectedIndex = 0
+            languages.btnAdd.PerformClick()
+        End If
+    End Sub
+
     ''' <summary>Creates MainForm as the program does past the licence (as DesignerStartTests) and shows it.</summary>
     Public Overridable Sub Start()
         ' Before an application is open the settings are the defaults of the install's page style.
@@ -246,72 +320,25 @@ End Class
 Public Class NewApplicationSession
     Inherits DesignerSession
 
-    Private _log As New List(Of String)
-
-    Private Sub Log(text As String)
-        SyncLock _log
-            _log.Add(text)
-        End SyncLock
-    End Sub
-
     Public Function Make(folder As String, connectionString As String) As String()
         Start()
         Dim db As New MySqlConnectionStringBuilder(connectionString)
-        Dim visits As New Dictionary(Of String, Integer)
-        Dim busy As Boolean = False
         Dim finished As Boolean = False
-        Dim deadline As DateTime = DateTime.Now.AddSeconds(60)
-        Dim driver As New Timer() With {.Interval = 300}
-        AddHandler driver.Tick,
-            Sub()
-                Dim dlg As AppWizardDlg = MainForm.Instance.AppWizDialog
-                If busy OrElse dlg Is Nothing OrElse Not dlg.Visible OrElse dlg.AppWiz.CurrentStep Is Nothing Then Return
-                Dim wizard As AppWizard = dlg.AppWiz
-                Dim name As String = dlg.CurrentStepName()
-                If DateTime.Now > deadline Then
-                    Log("stopped on " & name & " (" & String.Join(" | ", Messages) & ")")
-                    driver.Stop()
-                    wizard.CancelClicked()
-                    Return
+        DriveWizard(AddressOf FileMenuHandler.NewApplication,
+            Function(wizard, name, visit)
+                If visit = 1 Then Log("step " & name)
+                If name = "Step3" AndAlso visit = 1 Then
+                    ' Next with no table selected: the wizard's own message.
+                ElseIf name = "Step3" AndAlso visit > 2 Then
+                    PastTableLimit(wizard)
+                    Return Nothing
+                ElseIf visit = 1 OrElse name = "Step3" Then
+                    DoStep(wizard, name, db, folder)
                 End If
-                busy = True
-                dlg.BeginInvoke(New MethodInvoker(
-                    Sub()
-                        Try
-                            Dim visit As Integer = If(visits.ContainsKey(name), visits(name), 0) + 1
-                            visits(name) = visit
-                            If visit = 1 Then Log("step " & name)
-                            If name = "Step3" AndAlso visit = 1 Then
-                                ' Next with no table selected: the wizard's own message.
-                            ElseIf name = "Step3" AndAlso visit > 2 Then
-                                ' Next refused on the licence's table limit (0 without a licence): the test begins past
-                                ' that check, where the wizard goes on to the next step.
-                                Log("past the table limit: " & Messages.LastOrDefault())
-                                wizard.SetCurrentStep(wizard.Step4, TSWizards.BaseWizard.StepDirection.Forwards)
-                                Return
-                            ElseIf visit = 1 OrElse name = "Step3" Then
-                                DoStep(wizard, name, db, folder)
-                            End If
-                            If name = "Step7" Then
-                                finished = True
-                                CType(wizard.Controls.Find("finish", True)(0), Button).PerformClick()
-                            Else
-                                wizard.NextButton.PerformClick()
-                            End If
-                        Catch ex As Exception
-                            Log("error in " & name & ": " & ex.ToString())
-                        Finally
-                            busy = False
-                        End Try
-                    End Sub))
-            End Sub
-        driver.Start()
-        Try
-            FileMenuHandler.NewApplication()
-        Catch ex As Exception
-            Log("NewApplication: " & ex.ToString())
-        End Try
-        driver.Stop()
+                If name <> "Step7" Then Return "next"
+                finished = True
+                Return "finish"
+            End Function)
         Log("wizard closed")
         Try
             If finished Then WaitFor(Function() File.Exists(Path.Combine(folder, "AppInfo.xml")) AndAlso
@@ -367,12 +394,7 @@ Public Class NewApplicationSession
                     Next
                 Next
             Case "Step7"
-                Dim languages As LanguageSetupStep = wizard.Step7
-                Log("languages " & languages.lbxLanguages.Items.Count & ", selected " & languages.lbxSelectedLanguages.Items.Count)
-                If languages.lbxSelectedLanguages.Items.Count = 0 AndAlso languages.lbxLanguages.Items.Count > 0 Then
-                    languages.lbxLanguages.SelectedIndex = 0
-                    languages.btnAdd.PerformClick()
-                End If
+                ChooseLanguage(wizard)
             Case "Step6"
                 wizard.Step6.txtAppName.Text = AppName
                 wizard.Step6.txtAppDirectory.Text = folder

@@ -1,0 +1,48 @@
+Imports System.Windows.Forms
+Imports GalvaVik.DesignerUI.Main
+Imports MySql.Data.MySqlClient
+
+' D4: the Application Wizard on an open application (a copy of the fixture's), from the main window's menus.
+<Collection("WinForms")>
+Public Class DesignerApplicationWizardTests
+
+    Private Shared Function Copy(name As String) As String
+        Return DesignerFixture.CopyApplication(Path.Combine(Path.GetDirectoryName(Path.GetDirectoryName(DesignerFixture.ApplicationFolder())), name, DesignerFixture.AppName))
+    End Function
+
+    <Fact>
+    Public Sub ApplicationWizardEditsTheOpenApplicationAndFinishKeepsIt()
+        Dim folder As String = Copy("designer-edit")
+        Dim result As String() = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.EditAndFinish(folder))
+        Dim report As String = String.Join(Environment.NewLine, result)
+        Assert.True(result(0) = "open, EditAppliction, closed, open", report)
+        Assert.Contains(result, Function(node) node.StartsWith("Presentation Layer (Pages)/Orders/Show-Orders-Table."))
+        Assert.Contains("Database=" & New MySqlConnectionStringBuilder(DesignerFixture.Database()).Database, File.ReadAllText(Path.Combine(folder, "Web.config")))
+        Assert.All(result.Where(Function(line) line.Contains(": ")), Sub(box) Assert.StartsWith("Trial Edition build limit reached", box))
+    End Sub
+
+End Class
+
+''' <summary>The Application Wizard driven on the open application.</summary>
+Public Class ApplicationWizardSession
+    Inherits DesignerSession
+
+    ''' <summary>Tools > Application Wizard, Next through its steps, Finish: the steps seen, whether the application stays open.</summary>
+    Public Function EditAndFinish(folder As String) As String()
+        Start()
+        Dim steps As New List(Of String) From {If(OpenApplication(folder), "open", "not open")}
+        DriveWizard(Sub() MainForm.Instance.miTools_ApplicationWizard.PerformClick(),
+            Function(wizard, name, visit)
+                If visit = 1 Then Log("step " & name)
+                If Not steps.Contains(wizard.Mode.ToString()) Then steps.Add(wizard.Mode.ToString())
+                If name <> "Step7" Then Return "next"
+                ChooseLanguage(wizard)
+                Return "finish"
+            End Function)
+        steps.Add(If(MainForm.Instance.AppWizDialog Is Nothing OrElse Not MainForm.Instance.AppWizDialog.Visible, "closed", "not closed"))
+        steps.Add(If(WaitFor(Function() GalvaVik.Designer.ApplicationFunctions.GetApplicationName() = Path.GetFileName(folder), 30), "open", "not open"))
+        DesignerWindow.Pump(3)
+        Return {String.Join(", ", steps)}.Concat(_log).Concat(Messages).Concat(ExplorerNodes()).ToArray()
+    End Function
+
+End Class
