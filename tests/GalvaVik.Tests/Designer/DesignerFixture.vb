@@ -251,6 +251,25 @@ Public Class DesignerSession
         End If
     End Sub
 
+    ''' <summary>On the tables step (Step3), checks the named tables of the database.</summary>
+    Friend Sub CheckTables(wizard As AppWizard, database As String, ParamArray tables As String())
+        For Each server As TreeNode In wizard.Step3.userDatabaseTableSelection.trvAvailableTables.Nodes
+            server.Expand()
+            For Each base As TreeNode In server.Nodes
+                Log("database node " & base.Text)
+                If base.Text <> database Then Continue For
+                base.Expand()
+                For Each kind As TreeNode In base.Nodes
+                    kind.Expand()
+                    For Each table As TreeNode In kind.Nodes
+                        Log("table node " & table.Text)
+                        If tables.Contains(table.Text) Then table.Checked = True
+                    Next
+                Next
+            Next
+        Next
+    End Sub
+
     ''' <summary>Creates MainForm as the program does past the licence (as DesignerStartTests) and shows it.</summary>
     Public Overridable Sub Start()
         ' Before an application is open the settings are the defaults of the install's page style.
@@ -376,23 +395,7 @@ Public Class NewApplicationSession
                 info.tbxUserName.Text = db.UserID
                 info.txtPassword.Text = db.Password
             Case "Step3"
-                Dim tree As TreeView = wizard.Step3.userDatabaseTableSelection.trvAvailableTables
-                For Each server As TreeNode In tree.Nodes
-                    server.Expand()
-                    For Each database As TreeNode In server.Nodes
-                        Log("database node " & database.Text)
-                        If database.Text = db.Database Then
-                            database.Expand()
-                            For Each kind As TreeNode In database.Nodes
-                                kind.Expand()
-                                For Each table As TreeNode In kind.Nodes
-                                    Log("table node " & table.Text)
-                                    If {"Customers", "Products", "Orders"}.Contains(table.Text) Then table.Checked = True
-                                Next
-                            Next
-                        End If
-                    Next
-                Next
+                CheckTables(wizard, db.Database, "Customers", "Products", "Orders")
             Case "Step7"
                 ChooseLanguage(wizard)
             Case "Step6"
