@@ -1,7 +1,8 @@
 Imports GalvaVik.DesignerUI.Main
 Imports MySql.Data.MySqlClient
 
-' D4, D8: the Application Wizard on an open application (a copy of the fixture's), from the main window's menus.
+' D4, D7, D8: the Application Wizard and the Database menu on an open application (a copy of the fixture's), from the
+' main window's menus.
 <Collection("WinForms")>
 Public Class DesignerApplicationWizardTests
 
@@ -33,11 +34,46 @@ Public Class DesignerApplicationWizardTests
         Assert.Contains(result, Function(node) node.StartsWith("Presentation Layer (Pages)/Orders/Show-Orders-Table."))
     End Sub
 
+    <Fact>
+    Public Sub NewDatabaseConnectionAndVirtualForeignKey()
+        Dim folder As String = Copy("designer-connection")
+        Dim builder As New MySqlConnectionStringBuilder(DesignerFixture.Database())
+        Dim second As String = builder.Database & "2"
+        builder.Database = ""
+        BaseClassesDatabaseTests.ExecuteOn(builder.ConnectionString, "DROP DATABASE IF EXISTS `" & second & "`", "CREATE DATABASE `" & second & "`",
+            "CREATE TABLE `" & second & "`.Notes (NoteID int NOT NULL AUTO_INCREMENT PRIMARY KEY, Note varchar(200))")
+        Dim result As String() = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.AddConnectionAndKey(folder, DesignerFixture.Database(), second))
+        Dim report As String = String.Join(Environment.NewLine, result)
+        Assert.True(File.ReadAllText(Path.Combine(folder, "Web.config")).Contains("Data Source=localhost;Port=" & builder.Port & ";Database=" & second & ";"), report)
+        Dim orders As String = File.ReadAllText(Path.Combine(folder, "App_Code", "Data Access Layer", "Orders.xml"))
+        Assert.True(orders.Contains("<columnFKName>FK_Orders_Quantity_Products</columnFKName>"), report)
+        Assert.Contains("<foreignKeyType>Implicit</foreignKeyType>", orders)
+        ' The only boxes: the edition's table and build limits, which the test begins past.
+        Assert.All(result.Where(Function(line) line.Contains(": ")), Sub(box) Assert.Contains("This edition of GalvaVik Designer is limited to 0", box))
+    End Sub
+
 End Class
 
 ''' <summary>The Application Wizard driven on the open application.</summary>
 Public Class ApplicationWizardSession
     Inherits DesignerSession
+
+    ''' <summary>
+    ''' Starts the main window and opens the folder. Finish of the tables step checks once per opened application
+    ''' that an unlicensed designer works on the sample databases (TableSelectionThread,
+    ''' LicenseFeatures.IsFreeUsingSampleDB): the session begins past that check, as the designer is once it made it.
+    ''' </summary>
+    Private Sub OpenPastSampleCheck(folder As String)
+        Start()
+        Log("open " & OpenApplication(folder))
+        GalvaVik.Designer.SharedUtils.MustVerifyFUSD = False
+    End Sub
+
+    ''' <summary>Waits until the wizard's Finish has done its work.</summary>
+    Private Sub WaitForFinish()
+        WaitFor(Function() Not MainForm.Instance.AppWizDialog.AppWiz.IsFinishRunning, 60)
+        DesignerWindow.Pump(3)
+    End Sub
 
     ''' <summary>Tools > Application Wizard, Next through its steps, Finish: the steps seen, whether the application stays open.</summary>
     Public Function EditAndFinish(folder As String) As String()
@@ -59,12 +95,7 @@ Public Class ApplicationWizardSession
 
     ''' <summary>File > New > Page: OrderNotes of the database checked on the tables step, Finish.</summary>
     Public Function AddTablePages(folder As String, database As String) As String()
-        Start()
-        Log("open " & OpenApplication(folder))
-        ' Finish checks once per opened application that an unlicensed designer works on the sample databases
-        ' (TableSelectionThread, LicenseFeatures.IsFreeUsingSampleDB): the test begins past that check, as the
-        ' designer is once it has made it.
-        GalvaVik.Designer.SharedUtils.MustVerifyFUSD = False
+        OpenPastSampleCheck(folder)
         Dim db As String = New MySqlConnectionStringBuilder(database).Database
         DriveWizard(Sub() MainForm.Instance.miFile_New_Page.PerformClick(),
             Function(wizard, name, visit)
@@ -77,8 +108,7 @@ Public Class ApplicationWizardSession
                 CheckTables(wizard, db, "OrderNotes")
                 Return "next"
             End Function)
-        WaitFor(Function() Not MainForm.Instance.AppWizDialog.AppWiz.IsFinishRunning, 60)
-        DesignerWindow.Pump(3)
+        WaitForFinish()
         ' The edition refuses the build after Finish, which would refresh Application Explorer: opened again, the
         ' application shows what Finish wrote.
         GalvaVik.DesignerUI.FileMenuHandler.CloseApplication(False)
@@ -86,4 +116,59 @@ Public Class ApplicationWizardSession
         Return _log.Concat(Messages).Concat(ExplorerNodes()).ToArray()
     End Function
 
+    ''' <summary>
+    ''' File > New > Database Server Connection: a MySQL server added under another name (localhost), verified on
+    ''' Next, the table Notes of its second database checked, Finish; then Database > New Virtual Foreign Key from
+    ''' Orders.Quantity to Products.
+    ''' </summary>
+    Public Function AddConnectionAndKey(folder As String, database As String, second As String) As String()
+        OpenPastSampleCheck(folder)
+        Dim db As New MySqlConnectionStringBuilder(database)
+        DriveWizard(Sub() MainForm.Instance.miFile_New_DatabaseConnection.PerformClick(),
+            Function(wizard, name, visit)
+                Log("step " & name & " " & visit)
+                If name = "Step2" AndAlso visit = 1 Then
+                    ' Add..., then OK in the Add Server dialog: past its edition check (multiple databases), what OK does.
+                    Dim servers As GalvaVik.DesignerUI.DatabaseServerSelection = wizard.Step2.userDatabaseServerSelection1
+                    servers.AddNewServer(BaseClasses.Configuration.DatabaseConnection.ServerType.MySQL)
+                    Dim info As GalvaVik.DesignerUI.ConnectionInfoMySQL = CType(servers.ConnectionInfoControl, GalvaVik.DesignerUI.ConnectionInfoMySQL)
+                    info.tbxServer.Text = "localhost"
+                    info.tbxPort.Text = db.Port.ToString()
+                    info.tbxUserName.Text = db.UserID
+                    info.txtPassword.Text = db.Password
+                    Return "next"
+                ElseIf name = "Step3" AndAlso visit = 1 Then
+                    CheckTables(wizard, "localhost:" & db.Port & "\" & second, "Notes")
+                    Return "next"
+                ElseIf name = "Step3" Then
+                    PastTableLimit(wizard)
+                    Return Nothing
+                End If
+                Return If(visit > 1, Nothing, "finish")
+            End Function)
+        WaitForFinish()
+        Drive(Sub() MainForm.Instance.miDatabase_New_VirtualForeignKey.PerformClick(),
+            Function() System.Windows.Forms.Application.OpenForms.OfType(Of GalvaVik.DesignerUI.MultiDatabaseDialog)().FirstOrDefault(),
+            Sub(dlg)
+                Dim pick = Function(list As System.Windows.Forms.ComboBox, text As String) As Boolean
+                               For i As Integer = 0 To list.Items.Count - 1
+                                   If list.Items(i).ToString() = text Then
+                                       If list.SelectedIndex <> i Then list.SelectedIndex = i
+                                       Return True
+                                   End If
+                               Next
+                               Return False
+                           End Function
+                If pick(dlg.DBFTGroup.tblDBGroup.cmbServers, db.Server & ":" & db.Port) AndAlso pick(dlg.DBFTGroup.tblDBGroup.cmbDatabase, db.Database) AndAlso
+                   pick(dlg.DBFTGroup.tblDBGroup.cmbTable, "Orders") AndAlso
+                   pick(dlg.DBFTGroup.cmbField, "Quantity") AndAlso pick(dlg.cmbTableName, "Products") AndAlso dlg.cmbFieldName.SelectedItem IsNot Nothing Then
+                    dlg.AcceptButton.PerformClick()
+                End If
+            End Sub,
+            Sub(dlg) dlg.Close(), 30)
+        DesignerWindow.Pump(3)
+        Return _log.Where(Function(line) Not line.Contains(" node ")).Concat(Messages).ToArray()
+    End Function
+
 End Class
+

@@ -185,39 +185,30 @@ Public Class DesignerSession
     End Sub
 
     ''' <summary>
-    ''' Runs start, which shows the Application Wizard modally, while a timer drives the wizard as a user would: each
-    ''' time a step shows, act(wizard, step name, visit) does what the user does there and returns the button then
-    ''' pressed ("next", "finish", or Nothing). Past the seconds the wizard is cancelled.
+    ''' Runs start, which shows a modal dialog, while a timer acts in it as a user would: while find gives the dialog
+    ''' shown, act(dialog) runs on the dialog's thread, one act at a time. Past the seconds the dialog is cancelled.
     ''' </summary>
-    Friend Sub DriveWizard(start As Action, act As Func(Of AppWizard, String, Integer, String), Optional seconds As Double = 60)
-        Dim visits As New Dictionary(Of String, Integer)
+    Friend Sub Drive(Of TForm As Form)(start As Action, find As Func(Of TForm), act As Action(Of TForm), cancel As Action(Of TForm), Optional seconds As Double = 60)
         Dim busy As Boolean = False
         Dim deadline As DateTime = DateTime.Now.AddSeconds(seconds)
         Dim driver As New Timer() With {.Interval = 300}
         AddHandler driver.Tick,
             Sub()
-                Dim dlg As AppWizardDlg = MainForm.Instance.AppWizDialog
-                If busy OrElse dlg Is Nothing OrElse Not dlg.Visible OrElse dlg.AppWiz.CurrentStep Is Nothing Then Return
-                Dim wizard As AppWizard = dlg.AppWiz
-                Dim name As String = dlg.CurrentStepName()
+                Dim dlg As TForm = find()
+                If busy OrElse dlg Is Nothing OrElse Not dlg.Visible Then Return
                 If DateTime.Now > deadline Then
-                    Log("stopped on " & name & " (" & String.Join(" | ", Messages) & ")")
+                    Log("stopped on " & dlg.Text & " (" & String.Join(" | ", Messages) & ")")
                     driver.Stop()
-                    wizard.CancelClicked()
+                    cancel(dlg)
                     Return
                 End If
                 busy = True
                 dlg.BeginInvoke(New MethodInvoker(
                     Sub()
                         Try
-                            Dim visit As Integer = If(visits.ContainsKey(name), visits(name), 0) + 1
-                            visits(name) = visit
-                            Select Case act(wizard, name, visit)
-                                Case "next" : wizard.NextButton.PerformClick()
-                                Case "finish" : CType(wizard.Controls.Find("finish", True)(0), Button).PerformClick()
-                            End Select
+                            act(dlg)
                         Catch ex As Exception
-                            Log("error in " & name & ": " & ex.ToString())
+                            Log("error in " & dlg.Text & ": " & ex.ToString())
                         Finally
                             busy = False
                         End Try
@@ -227,9 +218,30 @@ Public Class DesignerSession
         Try
             start()
         Catch ex As Exception
-            Log("wizard: " & ex.ToString())
+            Log("dialog: " & ex.ToString())
         End Try
         driver.Stop()
+    End Sub
+
+    ''' <summary>
+    ''' Drives the Application Wizard that start shows (Drive): each time a step shows, act(wizard, step name, visit)
+    ''' does what the user does there and returns the button then pressed ("next", "finish", or Nothing).
+    ''' </summary>
+    Friend Sub DriveWizard(start As Action, act As Func(Of AppWizard, String, Integer, String), Optional seconds As Double = 60)
+        Dim visits As New Dictionary(Of String, Integer)
+        Drive(start,
+            Function() If(MainForm.Instance.AppWizDialog IsNot Nothing AndAlso MainForm.Instance.AppWizDialog.AppWiz.CurrentStep IsNot Nothing, MainForm.Instance.AppWizDialog, Nothing),
+            Sub(dlg)
+                Dim wizard As AppWizard = dlg.AppWiz
+                Dim name As String = dlg.CurrentStepName()
+                Dim visit As Integer = If(visits.ContainsKey(name), visits(name), 0) + 1
+                visits(name) = visit
+                Select Case act(wizard, name, visit)
+                    Case "next" : wizard.NextButton.PerformClick()
+                    Case "finish" : CType(wizard.Controls.Find("finish", True)(0), Button).PerformClick()
+                End Select
+            End Sub,
+            Sub(dlg) dlg.AppWiz.CancelClicked(), seconds)
     End Sub
 
     ''' <summary>
@@ -251,13 +263,13 @@ Public Class DesignerSession
         End If
     End Sub
 
-    ''' <summary>On the tables step (Step3), checks the named tables of the database.</summary>
+    ''' <summary>On the tables step (Step3), checks the named tables of the database (its name, or "server\database").</summary>
     Friend Sub CheckTables(wizard As AppWizard, database As String, ParamArray tables As String())
         For Each server As TreeNode In wizard.Step3.userDatabaseTableSelection.trvAvailableTables.Nodes
             server.Expand()
             For Each base As TreeNode In server.Nodes
                 Log("database node " & base.Text)
-                If base.Text <> database Then Continue For
+                If base.Text <> database AndAlso base.FullPath <> database Then Continue For
                 base.Expand()
                 For Each kind As TreeNode In base.Nodes
                     kind.Expand()
