@@ -872,6 +872,8 @@ Namespace Designer.SchemaManagement
         ''' of tables in use afterwards.
         ''' </summary>
         Friend Shared Function SetInUse(ByVal table As XmlTableDefinition, ByVal tables As IEnumerable(Of XmlTableDefinition), ByVal visited As String, ByVal followParents As Boolean) As Integer
+            ' Callers that hold no list (TableHandler.AddNewVirtualForeignKey) mean the application's linked tables.
+            If tables Is Nothing Then tables = Common.SchemaMgr.GetCurrentlyLinkedTableDefinitions(False)
             If table IsNot Nothing AndAlso Not ("|" & visited & "|").Contains("|" & table.TableName & "|") Then
                 table.InUse = True
                 If followParents Then
