@@ -1126,14 +1126,14 @@ Namespace DesignerUI
                                                          DatabaseConnectionList.RetrievalType.ByDirectory)
 
             ' Set the default value and show the Create Query dialog
-            Dim newQueryDialog As MultiDatabaseDialog
+            Dim newQueryDialog As Dialogs.VirtualForeignKeyDialog
             Dim scMgr As SchemaManager
             scMgr = Common.SchemaMgr()
             Dim connections() As BaseClasses.Configuration.DatabaseConnection = _
             CType(dbConnList.GetArrayList().ToArray(GetType(BaseClasses.Configuration.DatabaseConnection)), BaseClasses.Configuration.DatabaseConnection())
             Dim serverNames As Hashtable = Nothing
 
-            newQueryDialog = New MultiDatabaseDialog(scMgr, connections, serverNames)
+            newQueryDialog = New Dialogs.VirtualForeignKeyDialog(scMgr, connections, serverNames)
             Dim selectedConnection As BaseClasses.Configuration.DatabaseConnection
             Dim tableSC As TableSchemaManager
             Dim selectedTableName As String

@@ -46,7 +46,7 @@ Public Class DesignerApplicationWizardTests
         Dim report As String = String.Join(Environment.NewLine, result)
         Assert.True(File.ReadAllText(Path.Combine(folder, "Web.config")).Contains("Data Source=localhost;Port=" & builder.Port & ";Database=" & second & ";"), report)
         Dim orders As String = File.ReadAllText(Path.Combine(folder, "App_Code", "Data Access Layer", "Orders.xml"))
-        Assert.True(orders.Contains("<columnFKName>FK_Orders_Quantity_Products</columnFKName>"), report)
+        Assert.True(orders.Contains("<columnFKName>VFK_Orders_Quantity_1</columnFKName>"), report)
         Assert.Contains("<foreignKeyType>Implicit</foreignKeyType>", orders)
         ' The only boxes: the edition's table and build limits, which the test begins past.
         Assert.All(result.Where(Function(line) line.Contains(": ")), Sub(box) Assert.Contains("This edition of GalvaVik Designer is limited to 0", box))
@@ -148,7 +148,7 @@ Public Class ApplicationWizardSession
             End Function)
         WaitForFinish()
         Drive(Sub() MainForm.Instance.miDatabase_New_VirtualForeignKey.PerformClick(),
-            Function() System.Windows.Forms.Application.OpenForms.OfType(Of GalvaVik.DesignerUI.MultiDatabaseDialog)().FirstOrDefault(),
+            Function() System.Windows.Forms.Application.OpenForms.OfType(Of GalvaVik.DesignerUI.Dialogs.VirtualForeignKeyDialog)().FirstOrDefault(),
             Sub(dlg)
                 Dim pick = Function(list As System.Windows.Forms.ComboBox, text As String) As Boolean
                                For i As Integer = 0 To list.Items.Count - 1
@@ -162,7 +162,7 @@ Public Class ApplicationWizardSession
                 If pick(dlg.DBFTGroup.tblDBGroup.cmbServers, db.Server & ":" & db.Port) AndAlso pick(dlg.DBFTGroup.tblDBGroup.cmbDatabase, db.Database) AndAlso
                    pick(dlg.DBFTGroup.tblDBGroup.cmbTable, "Orders") AndAlso
                    pick(dlg.DBFTGroup.cmbField, "Quantity") AndAlso pick(dlg.cmbTableName, "Products") AndAlso dlg.cmbFieldName.SelectedItem IsNot Nothing Then
-                    dlg.AcceptButton.PerformClick()
+                    dlg.btnOk.PerformClick()
                 End If
             End Sub,
             Sub(dlg) dlg.Close(), 30)
