@@ -21,6 +21,9 @@ Imports MySql.Data.MySqlClient
 ' - DesignerSession (in the install domain) offers Start, OpenApplication(folder), WaitFor(condition) (DesignerWindow.Pump pumps),
 '   and a watch on dialogs: every message box shown is closed and its caption and text kept in Messages; Answer(text)
 '   queues the button (DialogResult) to give the next message box whose text holds that text.
+'   Drive(start, find, act, cancel) runs a menu handler that shows a modal dialog and acts in the dialog from a timer;
+'   DriveWizard does so for the Application Wizard step by step, with CheckTables (tables step), PastTableLimit and
+'   ChooseLanguage (languages step) for what a user does there; Log keeps notes for a test's report.
 ' - DesignerFixture.Database gives the connection string of the fixture's database (the tables above; OrderNotes
 '   left out of the application, for tests that add a table).
 Friend Module DesignerFixture
