@@ -808,10 +808,13 @@ Namespace DesignerUI
                         Designer.CodeGenerator.CodeGenThread.Terminate()
 
                         ' Remove this event handler before the user switches applications as in new app wizard.
-                        RemoveHandler _FileSystemWatcher.Changed, AddressOf FileSystemEventHandler
-                        RemoveHandler _FileSystemWatcher.Created, AddressOf FileSystemEventHandler
-                        RemoveHandler _FileSystemWatcher.Deleted, AddressOf FileSystemEventHandler
-                        RemoveHandler _FileSystemWatcher.Renamed, AddressOf FileSystemEventHandler
+                        ' The watcher exists once File > Open succeeded; an application Finish opened has none.
+                        If _FileSystemWatcher IsNot Nothing Then
+                            RemoveHandler _FileSystemWatcher.Changed, AddressOf FileSystemEventHandler
+                            RemoveHandler _FileSystemWatcher.Created, AddressOf FileSystemEventHandler
+                            RemoveHandler _FileSystemWatcher.Deleted, AddressOf FileSystemEventHandler
+                            RemoveHandler _FileSystemWatcher.Renamed, AddressOf FileSystemEventHandler
+                        End If
 
                     End If
 
