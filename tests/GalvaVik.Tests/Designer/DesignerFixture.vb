@@ -194,8 +194,9 @@ Public Class DesignerSession
     ''' <summary>File > Open of the folder (FileMenuHandler.OpenApplication); returns whether the application is open.</summary>
     Public Function OpenApplication(folder As String) As Boolean
         FileMenuHandler.OpenApplication(folder, False)
-        Return WaitFor(Function() GalvaVik.Designer.ApplicationFunctions.GetApplicationName() = Path.GetFileName(folder) AndAlso
-                                 FileMenuHandler._OpenApplicationStage = "0", 120)
+        ' The open has ended (or was refused) once its stage is back at "0".
+        Return WaitFor(Function() FileMenuHandler._OpenApplicationStage = "0", 120) AndAlso
+            GalvaVik.Designer.ApplicationFunctions.GetApplicationName() = Path.GetFileName(folder)
     End Function
 
     ''' <summary>Names of the nodes of Application Explorer's trees, depth first ("parent/child").</summary>
