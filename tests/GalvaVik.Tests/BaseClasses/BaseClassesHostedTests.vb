@@ -2,10 +2,11 @@ Imports System.Web
 Imports System.Web.Hosting
 
 ''' <summary>
-''' The library's messages in a web application hosted by Mono's ASP.NET (B21): a handler of the
-''' application asks RU for an error message, which comes from the application's
-''' App_GlobalResources/BaseClasses.resx with its named placeholder filled in; a record read by
-''' a key that is not there (B2) fails with the library's message.
+''' The library's messages in a web application hosted by Mono's ASP.NET (B21), whose BaseClasses.dll
+''' and App_GlobalResources/BaseClasses.resx come from the designer's install (BaseClasses/Bin), as
+''' a generated application's do: a handler of the application asks RU for an error message, which
+''' comes with its named placeholder filled in, and every message RU names is there; a record read
+''' by a key that is not there (B2) fails with the library's message.
 ''' </summary>
 Partial Public Class BaseClassesDatabaseTests
 
@@ -19,6 +20,10 @@ Partial Public Class BaseClassesDatabaseTests
         End Property
 
         Public Sub ProcessRequest(ByVal context As HttpContext) Implements IHttpHandler.ProcessRequest
+            If context.Request.QueryString("missing") IsNot Nothing Then
+                context.Response.Write(String.Join(",", BaseClasses.Resources.RU.ValidatePredefinedResources()))
+                Return
+            End If
             If context.Request.QueryString("order") Is Nothing Then
                 context.Response.Write(BaseClasses.Resources.RU.GetErrMsg_MissingConnectionString(context.Request.QueryString("name")))
                 Return
@@ -50,21 +55,19 @@ Partial Public Class BaseClassesDatabaseTests
         Dim folder As String = Path.Combine(Path.GetTempPath(), "galvavik-hosted")
         Directory.CreateDirectory(Path.Combine(folder, "bin"))
         Directory.CreateDirectory(Path.Combine(folder, "App_GlobalResources"))
-        For Each dll As String In {"GalvaVik.Tests.dll", "BaseClasses.dll", "Newtonsoft.Json.dll", "MySql.Data.dll"}
+        For Each dll As String In {"GalvaVik.Tests.dll", "Newtonsoft.Json.dll", "MySql.Data.dll"}
             File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, dll), Path.Combine(folder, "bin", dll), True)
         Next
+        Dim install As String = Path.Combine(DesignerInstall.Root(), "BaseClasses", "Bin")
+        File.Copy(Path.Combine(install, "BaseClasses.dll"), Path.Combine(folder, "bin", "BaseClasses.dll"), True)
+        File.Copy(Path.Combine(install, "BaseClasses.resx"), Path.Combine(folder, "App_GlobalResources", "BaseClasses.resx"), True)
         File.WriteAllText(Path.Combine(folder, "web.config"), "<?xml version=""1.0""?><configuration><system.web><httpHandlers><add verb=""*"" path=""message.axd"" type=""" & GetType(MessageHandler).AssemblyQualifiedName & """ /></httpHandlers></system.web>" &
             "<connectionStrings><add name=""TestDb"" connectionString=""" & ConnectionString & """ providerName=""MySql.Data.MySqlClient"" /></connectionStrings></configuration>")
-        File.WriteAllText(Path.Combine(folder, "App_GlobalResources", "BaseClasses.resx"), "<?xml version=""1.0"" encoding=""utf-8""?><root>" &
-            "<resheader name=""resmimetype""><value>text/microsoft-resx</value></resheader><resheader name=""version""><value>2.0</value></resheader>" &
-            "<resheader name=""reader""><value>" & GetType(Resources.ResXResourceReader).AssemblyQualifiedName & "</value></resheader>" &
-            "<resheader name=""writer""><value>" & GetType(Resources.ResXResourceWriter).AssemblyQualifiedName & "</value></resheader>" &
-            "<data name=""Err:MissingConnectionString""><value>The connection {ConnectionName} is missing.</value></data>" &
-            "<data name=""Err:GetRecord""><value>No record {ID}.</value></data></root>")
         Dim site As Host = CType(ApplicationHost.CreateApplicationHost(GetType(Host), "/", folder), Host)
         Try
-            Assert.Equal("The connection Sales is missing.", site.Get("message.axd", "name=Sales"))
-            Assert.Matches("^Exception: No record <key>.*99", site.Get("message.axd", "order=99"))
+            Assert.Equal("The connection string Sales is missing from the configuration.", site.Get("message.axd", "name=Sales"))
+            Assert.Equal("", site.Get("message.axd", "missing=1"))
+            Assert.Matches("^Exception: Record <key>.*99.* was not found\.$", site.Get("message.axd", "order=99"))
         Finally
             AppDomain.Unload(site.Domain())
         End Try
