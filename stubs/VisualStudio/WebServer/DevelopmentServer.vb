@@ -144,6 +144,17 @@ Public Class ListenerWorkerRequest
     Public Overrides Function GetUriPath() As String
         Return _request.Path
     End Function
+    ' The file is the whole path: SimpleWorkerRequest takes what follows the first "/" of its page as path info, which
+    ' would leave a page in a folder of the application (Troubleshooting/default.html) looked for as the folder.
+    Public Overrides Function GetFilePath() As String
+        Return _request.Path
+    End Function
+    Public Overrides Function GetPathInfo() As String
+        Return ""
+    End Function
+    Public Overrides Function GetFilePathTranslated() As String
+        Return MapPath(_request.Path)
+    End Function
     Public Overrides Function GetLocalAddress() As String
         Return _request.LocalAddress
     End Function
