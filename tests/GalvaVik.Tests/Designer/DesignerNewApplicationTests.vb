@@ -11,6 +11,9 @@ Public Class DesignerNewApplicationTests
         Assert.Contains("theme=""Riesling""", config)
         Assert.Contains("Database=" & New MySql.Data.MySqlClient.MySqlConnectionStringBuilder(DesignerFixture.Database()).Database, config)
         Assert.True(File.Exists(Path.Combine(folder, "App_Code", "Data Access Layer", "Orders.xml")))
+        ' The library's messages, which the application's BaseClasses reads from App_GlobalResources.
+        Assert.Equal(File.ReadAllText(Path.Combine(DesignerInstall.Root(), "BaseClasses", "Bin", "BaseClasses.resx")),
+                     File.ReadAllText(Path.Combine(folder, "App_GlobalResources", "BaseClasses.resx")))
         Dim result As String() = DesignerInstall.Run(Function(session As ReopenSession) session.OpenCloseOpen(folder))
         Assert.True(result(0) = "open, closed, open", String.Join(Environment.NewLine, result))
         Assert.Contains("Presentation Layer (Pages)/Master Pages/Blank.master", result)
