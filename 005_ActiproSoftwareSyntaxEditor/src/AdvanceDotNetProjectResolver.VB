@@ -116,7 +116,7 @@ Public Class AdvanceDotNetProjectResolver
     Private Sub LoadExternalReference()
         If _stopIntellisenseLoading Then Exit Sub
         Dim namespaceRegex As Regex = New Regex("<\s*add\s*namespace\s*=\s*\""\s*[\w|\d|\.]*\s*\""\s*/>")
-        Dim webConfigPath As String = _appDir + "\web.config"
+        Dim webConfigPath As String = _appDir + "\Web.config"
         Dim hash As Hashtable = New Hashtable
         If File.Exists(webConfigPath) = True Then
             Dim webconfigContent As String = Nothing
@@ -228,7 +228,7 @@ Public Class AdvanceDotNetProjectResolver
 
     Private Sub LoadDllReference()
         If _stopIntellisenseLoading Then Exit Sub
-        Dim files() As String = Directory.GetFiles(_appDir + "\bin", "*.*", SearchOption.AllDirectories)
+        Dim files() As String = Directory.GetFiles(_appDir + "\Bin", "*.*", SearchOption.AllDirectories)
         Dim statusbarText(0) As Object
         statusbarText(0) = "Updating intellisense..."
         Try
@@ -481,6 +481,7 @@ Public Class AdvanceDotNetProjectResolver
     End Sub
 
     Private Sub AddFiles(ByRef filelist As Hashtable, ByVal dir As String)
+        If Not Directory.Exists(dir) Then Exit Sub
         Dim files() As String = Directory.GetFiles(dir, "*.*", SearchOption.AllDirectories)
         Dim file As String
         For Each file In files
