@@ -67,6 +67,17 @@ Public Class HelpMenuTests
         End Function
     End Class
 
+    ' Tools opened with the application fixture open: the items that act on an application.
+    Public Class ToolsSession
+        Inherits DesignerSession
+
+        Public Function ToolsEnabled() As String()
+            Dim form As MainForm = MainForm.Instance
+            GetType(MenuItem).GetMethod("OnPopup", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(form.miTools, {EventArgs.Empty})
+            Return form.miTools.MenuItems.Cast(Of MenuItem)().Where(Function(i) i.Text <> "-" AndAlso i.Enabled).Select(Function(i) i.Text).ToArray()
+        End Function
+    End Class
+
     Private Shared Function Run(Of TResult)(body As Func(Of HelpMenu, TResult)) As TResult
         Return DesignerInstall.Run(body)
     End Function
@@ -129,6 +140,19 @@ Public Class HelpMenuTests
     <Fact>
     Public Sub ToolsWithNoApplicationLeavesTheApplicationItemsDisabled()
         Assert.Empty(Run(Function(m) m.ToolsWithNoApplication()))
+    End Sub
+
+    <Fact>
+    Public Sub ToolsWithTheApplicationOpenEnablesTheApplicationItems()
+        Dim domain As AppDomain = Nothing
+        Try
+            Dim enabled As String() = DesignerFixture.Open(Of ToolsSession)(domain).ToolsEnabled()
+            Assert.Contains("Application &Wizard...", enabled)
+            Assert.Contains("Configure &Application...", enabled)
+            Assert.Contains("S&ynchronize Database Schema", enabled)
+        Finally
+            If domain IsNot Nothing Then AppDomain.Unload(domain)
+        End Try
     End Sub
 
 End Class
