@@ -42,4 +42,26 @@ Public Class FileMenuTests
         End Try
     End Sub
 
+    ' D5: File > Open Recent Applications lists the application opened last; its item opens it again after File > Close.
+    Public Class RecentSession
+        Inherits DesignerSession
+
+        Public Function ReopenFromRecent(folder As String) As String()
+            Start()
+            OpenApplication(folder)
+            FileMenuHandler.CloseApplication(False)
+            Dim items As MenuItem() = MainForm.Instance.miFile_RecentApplications.MenuItems.Cast(Of MenuItem)().ToArray()
+            Dim closed As Boolean = String.IsNullOrEmpty(ApplicationFunctions.GetApplicationName())
+            items(0).PerformClick()
+            Dim open As Boolean = WaitFor(Function() ApplicationFunctions.GetApplicationName() = Path.GetFileName(folder) AndAlso FileMenuHandler._OpenApplicationStage = "0", 120)
+            Return {items(0).Text, "closed:" & closed, "open:" & open}
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub RecentApplicationsOpenTheApplicationAgain()
+        Dim folder As String = DesignerFixture.ApplicationFolder()
+        Assert.Equal({"&1 " & folder, "closed:True", "open:True"}, DesignerInstall.Run(Function(s As RecentSession) s.ReopenFromRecent(folder)))
+    End Sub
+
 End Class
