@@ -608,7 +608,7 @@ Namespace DesignerUI
 				  New EntityChangeEventArgs(EntityChangeEventArgs.EntityType.PageLayout, EntityChangeEventArgs.EntityAction.Added, layoutFile, False)
 				Main.MainForm.Instance.MainEntityChangeHandler.RaiseEntityChangeEvent(Main.MainForm.Instance, e2)
 
-				Dim shortFileName As String = newFileName.Substring(newFileName.LastIndexOf("\") + 1)
+				Dim shortFileName As String = Path.GetFileName(newFileName)
 				' The copy is looked up only under the original node's parent. If it is not found
 				' there, no node is selected or renamed.
 				Dim newNode As DesignerTreeNode = CType(parentNode.FindNode(shortFileName, False), DesignerTreeNode)
