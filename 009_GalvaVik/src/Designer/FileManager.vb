@@ -126,9 +126,8 @@ Namespace Designer
                 MessageBox.Show("Rename is not allowed on " & fileName & " because it has no associated layout file.", "Rename Not Allowed", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Return True
             End If
-            ' The new name must stay in the same folder: the text up to the last backslash must
-            ' match. A name without a backslash makes Substring raise ArgumentOutOfRangeException.
-            If IsNothing(newFileName) OrElse newFileName.Substring(0, newFileName.LastIndexOf("\", StringComparison.InvariantCulture)) <> fileName.Substring(0, fileName.LastIndexOf("\", StringComparison.InvariantCulture)) Then
+            ' The new name must stay in the same folder.
+            If IsNothing(newFileName) OrElse Path.GetDirectoryName(newFileName) <> Path.GetDirectoryName(fileName) Then
                 Throw New ArgumentException("Invalid newFileName passed to RenamePage: " & newFileName)
             End If
 
