@@ -83,6 +83,16 @@ Friend Module DesignerFixture
         Return session
     End Function
 
+    ''' <summary>What the body returns from a T opened on the application (Open), whose domain is unloaded afterwards.</summary>
+    Friend Function Run(Of T As DesignerSession, TResult)(body As Func(Of T, TResult), Optional folder As String = Nothing) As TResult
+        Dim domain As AppDomain = Nothing
+        Try
+            Return body(Open(Of T)(domain, folder))
+        Finally
+            If domain IsNot Nothing Then AppDomain.Unload(domain)
+        End Try
+    End Function
+
     ''' <summary>A copy of the fixture's application in a folder of its own, for a test that changes it.</summary>
     Friend Function CopyApplication(target As String) As String
         Dim source As String = ApplicationFolder()

@@ -20,12 +20,7 @@ Public Class DesignerIntelliSenseTests
 
     <Fact>
     Public Sub OpeningAnApplicationLoadsItsAssemblies()
-        Dim domain As AppDomain = Nothing
-        Try
-            Assert.Contains("BaseClasses", DesignerFixture.Open(Of IntelliSenseSession)(domain).References())
-        Finally
-            If domain IsNot Nothing Then AppDomain.Unload(domain)
-        End Try
+        Assert.Contains("BaseClasses", DesignerFixture.Run(Function(s As IntelliSenseSession) s.References()))
     End Sub
 
 End Class

@@ -1,4 +1,8 @@
+Imports System.Reflection
+Imports System.Windows.Forms
 Imports GalvaVik.Designer
+Imports GalvaVik.DesignerUI
+Imports GalvaVik.DesignerUI.Main
 
 ' D10: Application Explorer's context menu and the rules its handlers rest on, from the main window behind the licence
 ' in the install domain.
@@ -11,7 +15,7 @@ Public Class ExplorerTests
         ' The URL Set as Start Page and Set As Default Master report takes the development server's port; before any
         ' server has given one, MainForm.PortNumber is Nothing and a free port is taken.
         Public Function PortBeforeAnyServer() As String
-            Dim form As DesignerUI.Main.MainForm = DesignerWindow.Show()
+            Dim form As MainForm = DesignerWindow.Show()
             Try
                 Return (form.PortNumber Is Nothing).ToString() & ":" & WebServerUtils.GetWebServerPortNumber(False)
             Finally
@@ -31,6 +35,77 @@ Public Class ExplorerTests
         Finally
             AppDomain.Unload(domain)
         End Try
+    End Sub
+
+    ' D10 on a copy of the application fixture, as the user goes: Set as Start Page, Copy (the copy's label opens for
+    ' its name), the new name typed, Delete of it.
+    Public Class PagesSession
+        Inherits DesignerSession
+
+        Public Function StartCopyRenameDelete(folder As String) As String()
+            Dim log As New List(Of String)
+            Dim tree As DesignerTreeView = MainForm.Instance.objTreeView
+            tree.SelectedNode = tree.FindNodeByNodePath("Presentation Layer (Pages)\Customers\Show-Customers.ascx")
+            tree.miSetAsStartPage.PerformClick()
+            log.Add("start " & ApplicationFunctions.GetStartPage(Cdf.Constants.DeviceSizeEnum.Large))
+            tree.miCopy.PerformClick()
+            DesignerWindow.Pump(1)
+            Dim copy As TreeNode = tree.SelectedNode
+            log.Add("copy " & copy.Text & " " & File.Exists(Path.Combine(folder, "Customers", "Copy-of-Show-Customers.xml")))
+            ' The name typed into the label's edit box, then Enter.
+            Dim box As Control = CType(GetType(TreeView).GetField("edit_text_box", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(copy.TreeView), Control)
+            box.Text = "Renamed-Customers.ascx"
+            Answer("renaming an ASCX control", DialogResult.OK)
+            copy.EndEdit(False)
+            DesignerWindow.Pump(1)
+            log.Add("renamed " & tree.SelectedNode.Text & " " & File.Exists(Path.Combine(folder, "Customers", "Renamed-Customers.xml")))
+            Answer("deleting an ASCX control", DialogResult.OK)
+            Answer("Are you sure you want to delete", DialogResult.Yes)
+            tree.miDelete.PerformClick()
+            DesignerWindow.Pump(1)
+            log.Add("deleted " & Not File.Exists(Path.Combine(folder, "Customers", "Renamed-Customers.xml")))
+            log.AddRange(ExplorerNodes().Where(Function(n) n.StartsWith("Presentation Layer (Pages)/Customers/")))
+            Return log.ToArray()
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub SetAsStartPageCopyRenameAndDeleteAPage()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app-pages", DesignerFixture.AppName))
+        Dim pages As String = "Presentation Layer (Pages)/Customers/"
+        Assert.Equal({"start Customers/Show-Customers.ascx", "copy Copy-of-Show-Customers.ascx True", "renamed Renamed-Customers.ascx True", "deleted True",
+                      pages & "Add-Customers.ascx", pages & "Edit-Customers.ascx", pages & "Show-Customers.ascx", pages & "Show-Customers-Table.ascx"},
+                     DesignerFixture.Run(Function(s As PagesSession) s.StartCopyRenameDelete(folder), folder))
+    End Sub
+
+    ' D9 on a copy of the application fixture: New > Blank Page from the toolbar and the context menu's New Control
+    ' (ASCX) with the Customers folder selected, New Master Page with Master Pages selected; each definition written.
+    Public Class NewPagesSession
+        Inherits DesignerSession
+
+        Public Function NewPageControlAndMaster(folder As String) As String()
+            Dim tree As DesignerTreeView = MainForm.Instance.objTreeView
+            tree.SelectedNode = tree.FindNodeByNodePath("Presentation Layer (Pages)\Customers")
+            MainForm.Instance.ContextMenuNew.Items.Cast(Of ToolStripItem)().First(Function(i) i.Text = "Blank Page").PerformClick()
+            tree.SelectedNode = tree.FindNodeByNodePath("Presentation Layer (Pages)\Customers")
+            tree.miNewASCXPage.PerformClick()
+            tree.SelectedNode = tree.FindNodeByNodePath("Presentation Layer (Pages)\Master Pages")
+            tree.miNewMasterPage.PerformClick()
+            DesignerWindow.Pump(1)
+            Return Directory.GetFiles(folder, "MyPage*", SearchOption.AllDirectories).Select(Function(f) f.Substring(folder.Length + 1)).OrderBy(Function(f) f).
+                Concat(ExplorerNodes().Where(Function(n) n.Contains("/MyPage"))).ToArray()
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub NewPageControlAndMasterPageAreWrittenAndShown()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app-new", DesignerFixture.AppName))
+        Dim made As String() = DesignerFixture.Run(Function(s As NewPagesSession) s.NewPageControlAndMaster(folder), folder)
+        Assert.Equal({Path.Combine("Customers", "MyPage.xml"), Path.Combine("Customers", "MyPage1.xml"), Path.Combine("Master Pages", "MyPage2.xml")}, made.Take(3))
+        ' The page's kind comes from its definition's Self, which the install's plain page definitions leave empty.
+        Assert.Contains(made, Function(n) n.StartsWith("Presentation Layer (Pages)/Customers/MyPage."))
+        Assert.Contains("Presentation Layer (Pages)/Customers/MyPage1.ascx", made)
+        Assert.Contains("Presentation Layer (Pages)/Master Pages/MyPage2.master", made)
     End Sub
 
 End Class

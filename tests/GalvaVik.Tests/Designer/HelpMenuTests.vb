@@ -144,15 +144,10 @@ Public Class HelpMenuTests
 
     <Fact>
     Public Sub ToolsWithTheApplicationOpenEnablesTheApplicationItems()
-        Dim domain As AppDomain = Nothing
-        Try
-            Dim enabled As String() = DesignerFixture.Open(Of ToolsSession)(domain).ToolsEnabled()
-            Assert.Contains("Application &Wizard...", enabled)
-            Assert.Contains("Configure &Application...", enabled)
-            Assert.Contains("S&ynchronize Database Schema", enabled)
-        Finally
-            If domain IsNot Nothing Then AppDomain.Unload(domain)
-        End Try
+        Dim enabled As String() = DesignerFixture.Run(Function(s As ToolsSession) s.ToolsEnabled())
+        Assert.Contains("Application &Wizard...", enabled)
+        Assert.Contains("Configure &Application...", enabled)
+        Assert.Contains("S&ynchronize Database Schema", enabled)
     End Sub
 
 End Class
