@@ -1,0 +1,88 @@
+Imports System.Runtime.InteropServices
+Imports System.Windows.Forms
+Imports GalvaVik.DesignerUI
+Imports GalvaVik.DesignerUI.Main
+
+' D11: the Edit menu in a code file of the application fixture (a copy, with a class of the user's own in its Business
+' Layer, as the edition's build limit leaves it no generated code): cut, paste, undo, find and replace.
+<Collection("WinForms")>
+Public Class EditMenuTests
+
+    ''' <summary>A copy of the fixture with App_Code/Business Layer/Notes.cs, a class of the user's own.</summary>
+    Friend Shared Function ApplicationWithCodeFile(name As String) As String
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name, DesignerFixture.AppName))
+        Directory.CreateDirectory(Path.Combine(folder, "App_Code", "Business Layer"))
+        File.WriteAllText(Path.Combine(folder, "App_Code", "Business Layer", "Notes.cs"), "namespace GalvaVikApp" & vbLf & "{" & vbLf & "    public class Notes" & vbLf & "    {" & vbLf & "        public string Title = ""first"";" & vbLf & "    }" & vbLf & "}" & vbLf)
+        Return folder
+    End Function
+
+    Public Class CodeFileSession
+        Inherits DesignerSession
+
+        <DllImport("libX11")> Private Shared Function XOpenDisplay(name As IntPtr) As IntPtr
+        End Function
+        <DllImport("libX11")> Private Shared Function XSetInputFocus(display As IntPtr, window As IntPtr, revert As Integer, time As IntPtr) As Integer
+        End Function
+        <DllImport("libX11")> Private Shared Function XCloseDisplay(display As IntPtr) As Integer
+        End Function
+
+        ''' <summary>Business Layer > Notes.cs selected in Application Explorer, and its editor given the keyboard focus.</summary>
+        Public Function OpenCodeFile() As TextBoxBase
+            Dim tree As DesignerTreeView = MainForm.Instance.objTreeView
+            Dim layer As TreeNode = tree.FindNodeByNodePath("Business Layer")
+            layer.Expand()
+            tree.SelectedNode = layer.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "Notes.cs")
+            DesignerWindow.Pump(1)
+            Dim editor As TextBoxBase = Nothing
+            Dim controls As New Queue(Of Control)({CType(MainForm.Instance, Control)})
+            While controls.Count > 0
+                Dim c As Control = controls.Dequeue()
+                If TypeOf c Is ActiproSoftware.SyntaxEditor.SyntaxEditor AndAlso c.Visible Then editor = CType(c, TextBoxBase)
+                For Each child As Control In c.Controls
+                    controls.Enqueue(child)
+                Next
+            End While
+            ' What a window manager does when the user clicks into the window.
+            Dim display As IntPtr = XOpenDisplay(IntPtr.Zero)
+            XSetInputFocus(display, MainForm.Instance.Handle, 2, IntPtr.Zero)
+            XCloseDisplay(display)
+            DesignerWindow.Pump(0.5)
+            editor.Focus()
+            Return editor
+        End Function
+
+        Public Function CutPasteUndoFindReplace() As String()
+            Dim form As MainForm = MainForm.Instance
+            Dim editor As TextBoxBase = OpenCodeFile()
+            ' The field's line after each command.
+            Dim line As Func(Of String) = Function() editor.Text.Split(ChrW(10)).First(Function(l) l.Contains("public string")).Trim()
+            Dim texts As New List(Of String)
+            editor.Select(editor.Text.IndexOf("first"), 5)
+            form.miEdit_Cut.PerformClick()
+            texts.Add(line())
+            editor.Select(editor.Text.IndexOf("""""") + 1, 0)
+            form.miEdit_Paste.PerformClick()
+            texts.Add(line())
+            form.miEdit_Undo.PerformClick()
+            texts.Add(line())
+            form.miEdit_Find.PerformClick()
+            Dim find As Form = Application.OpenForms.Cast(Of Form)().First(Function(f) f.Text = "Find and Replace")
+            Dim boxes As TextBox() = find.Controls.OfType(Of TextBox)().ToArray()
+            boxes(0).Text = "title"
+            boxes(1).Text = "Heading"
+            find.Controls.OfType(Of Button)().First(Function(b) b.Text = "Find Next").PerformClick()
+            texts.Add(editor.SelectedText)
+            find.Controls.OfType(Of Button)().First(Function(b) b.Text = "Replace All").PerformClick()
+            texts.Add(line())
+            Return texts.ToArray()
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub CutPasteUndoFindAndReplaceInACodeFile()
+        Dim folder As String = ApplicationWithCodeFile("designer-app-edit")
+        Dim texts As String() = DesignerFixture.Run(Function(s As CodeFileSession) s.CutPasteUndoFindReplace(), folder)
+        Assert.Equal({"public string Title = """";", "public string Title = ""first"";", "public string Title = """";", "Title", "public string Heading = """";"}, texts.Take(5))
+    End Sub
+
+End Class
