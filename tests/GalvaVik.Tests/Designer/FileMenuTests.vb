@@ -42,4 +42,48 @@ Public Class FileMenuTests
         End Try
     End Sub
 
+    ' D5: File > Open Recent Applications lists the application opened last; its item opens it again after File > Close.
+    Public Class RecentSession
+        Inherits DesignerSession
+
+        Public Function ReopenFromRecent(folder As String) As String()
+            Start()
+            OpenApplication(folder)
+            FileMenuHandler.CloseApplication(False)
+            Dim items As MenuItem() = MainForm.Instance.miFile_RecentApplications.MenuItems.Cast(Of MenuItem)().ToArray()
+            Dim closed As Boolean = String.IsNullOrEmpty(ApplicationFunctions.GetApplicationName())
+            items(0).PerformClick()
+            Dim open As Boolean = WaitFor(Function() ApplicationFunctions.GetApplicationName() = Path.GetFileName(folder) AndAlso FileMenuHandler._OpenApplicationStage = "0", 120)
+            Return {items(0).Text, "closed:" & closed, "open:" & open}
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub RecentApplicationsOpenTheApplicationAgain()
+        Dim folder As String = DesignerFixture.ApplicationFolder()
+        Assert.Equal({"&1 " & folder, "closed:True", "open:True"}, DesignerInstall.Run(Function(s As RecentSession) s.ReopenFromRecent(folder)))
+    End Sub
+
+    ' D6: a change typed into a code file, File > Save, then File > Close.
+    Public Class SaveSession
+        Inherits EditMenuTests.CodeFileSession
+
+        Public Function TypeSaveAndClose(file As String) As String()
+            Dim editor As TextBoxBase = OpenCodeFile()
+            editor.Select(editor.Text.IndexOf("first"), 5)
+            editor.SelectedText = "second"
+            MainForm.Instance.miFile_Save.PerformClick()
+            Dim saved As String = IO.File.ReadAllText(file)
+            MainForm.Instance.miFile_CloseApplication.PerformClick()
+            Return {"saved:" & saved.Contains("Title = ""second"""), "closed:" & String.IsNullOrEmpty(ApplicationFunctions.GetApplicationName())}.Concat(Messages.Where(Function(m) Not m.StartsWith("Trial Edition build limit"))).ToArray()
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub SaveWritesTheChangeAndCloseClosesTheApplication()
+        Dim folder As String = EditMenuTests.ApplicationWithCodeFile("designer-app-save")
+        Dim file As String = Path.Combine(folder, "App_Code", "Business Layer", "Notes.cs")
+        Assert.Equal({"saved:True", "closed:True"}, DesignerFixture.Run(Function(s As SaveSession) s.TypeSaveAndClose(file), folder))
+    End Sub
+
 End Class
