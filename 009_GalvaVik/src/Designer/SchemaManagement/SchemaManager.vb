@@ -519,6 +519,7 @@ Namespace Designer.SchemaManagement
                             If def Is Nothing Then Throw New Exception("Table " & table.TableName & " was not found in database " & mgr.DatabaseName & ".")
                             Dim path As String = DefinitionFilePath(table.TableName, mgr.CurrentlyLinkedTableDefintion)
                             def.InUse = table.InUse OrElse (mgr.CurrentlyLinkedTableDefintion IsNot Nothing AndAlso mgr.CurrentlyLinkedTableDefintion.InUse)
+                            def.Definition.SetAppShortName(ApplicationName)
                             If mgr.CurrentlyLinkedTableDefintion IsNot Nothing Then KeepUserSettings(mgr.CurrentlyLinkedTableDefintion, def, mgr)
                             def.SaveXML(path)
                             mgr.CurrentlyLinkedTableDefintion = def
