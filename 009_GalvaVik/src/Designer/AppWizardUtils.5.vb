@@ -641,11 +641,11 @@ afterSettingTheme:
             Dim tablesToMan As New Hashtable(MAX_VIRTUAL_DIRECTORY_LENGTH)
             For Each table As XmlTableDefinition In selectedTables
                 Dim fks() As ForeignKey = schemaMgr.GetTableAllForeignKeyReferences(table.TableName, table.Connection)
-                Dim ttm As New TableToManage(table.TableName, table.Connection, False)
+                Dim ttm As New TableToManage(table.TableName, table.Connection, True)
                 ' Keyed by table name only, so a same-named table on a second connection is not
-                ' added; the first entry wins.
-                If Not tablesToMan.ContainsKey(table.TableName) Then
-                    tablesToMan.Add(table.TableName, ttm)
+                ' added; the first selected entry wins over a related child entry.
+                If Not tablesToMan.ContainsKey(table.TableName) OrElse Not CType(tablesToMan(table.TableName), TableToManage).InUse Then
+                    tablesToMan(table.TableName) = ttm
                 End If
                 For Each fk As ForeignKey In fks
                     If Not tablesToMan.ContainsKey(fk.ChildTableName) Then
