@@ -1,0 +1,54 @@
+Imports GalvaVik.DesignerUI.Main
+
+' D30: Build > Rebuild All of a copy of the fixture's application, begun just past BuildMenuHandler.BuildApplication's
+' build limit (the status dialog made with the arguments Rebuild All gives it).
+<Collection("WinForms")>
+Public Class BuildApplicationTests
+
+    Private Shared Function Build(cancel As Boolean) As String()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(Path.GetTempPath(), "i36build", DesignerFixture.AppName))
+        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, cancel))
+        Dim written As String() = Directory.GetFiles(Path.Combine(folder, "App_Code"), "*.cs", SearchOption.AllDirectories).Select(AddressOf Path.GetFileName).ToArray()
+        Return result.Concat(written).Concat(If(File.Exists(Path.Combine(folder, "Bin", DesignerFixture.AppName & ".dll")), {"compiled"}, {})).ToArray()
+    End Function
+
+    ' The build writes each table's definition, database access, table and record classes and compiles the project.
+    <Fact>
+    Public Sub RebuildAllWritesTheDataAccessOfEachTableAndCompiles()
+        Dim result As String() = Build(False)
+        Dim shown As String = String.Join(Environment.NewLine, result)
+        Assert.True(result(0) = "Finished." AndAlso result.Contains("compiled"), shown)
+        For Each table As String In {"Customers", "Products", "Orders"}
+            For Each kind As String In {"Definition.cs", "SqlAccess.cs", "Record.cs", "Access.cs"}
+                Assert.True(result.Any(Function(f) f.StartsWith(table) AndAlso f.EndsWith(kind)), table & " " & kind & ": " & shown)
+            Next
+        Next
+    End Sub
+
+    ' Cancel on the build's first message: the build stops at the next step, before the compile.
+    <Fact>
+    Public Sub CancelStopsTheBuildBeforeTheCompile()
+        Dim result As String() = Build(True)
+        Assert.True(result(0) = "Canceled." AndAlso Not result.Contains("compiled"), String.Join(Environment.NewLine, result))
+    End Sub
+
+End Class
+
+''' <summary>Opens the application and builds it in the status dialog Build > Rebuild All shows.</summary>
+Public Class BuildSession
+    Inherits DesignerSession
+
+    ''' <summary>The dialog's last progress message, then its errors and the message boxes shown.</summary>
+    Public Function RebuildAll(folder As String, cancel As Boolean) As String()
+        Start()
+        OpenApplication(folder)
+        Dim dialog As New GalvaVik.Designer.BuildStatusDialog(False, True, False, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False)
+        dialog.Show()
+        WaitFor(Function()
+                    If cancel AndAlso dialog.btnCancel.Enabled AndAlso dialog.lblProgressMessage.Text <> "Building the application..." Then dialog.btnCancel.PerformClick()
+                    Return GalvaVik.DesignerUI.BuildMenuHandler.CancelableThread Is Nothing AndAlso dialog._allowClose
+                End Function, 300)
+        Return {dialog.lblProgressMessage.Text}.Concat(dialog._errors.Cast(Of String)()).Concat(Messages).ToArray()
+    End Function
+
+End Class
