@@ -87,9 +87,9 @@ Public Class HelpMenuTests
     End Sub
 
     ' The registered browser (HKLM Software\Classes\htmlfile, as Windows records it) is a script that writes each address
-    ' it is handed to the file GALVAVIK_TEST_BROWSED names.
-    <Fact>
-    Public Sub OnlineHelpAndTheTutorialHandTheBrowserAHelpAddress()
+    ' it is handed to the file GALVAVIK_TEST_BROWSED names: the addresses browsed while the work runs, sorted (each is
+    ' written by a process of its own, in whichever order they run).
+    Friend Shared Function BrowsedBy(work As Action) As String()
         Dim folder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "browser")
         Directory.CreateDirectory(folder)
         Dim browser As String = Path.Combine(folder, "browser")
@@ -109,7 +109,7 @@ Public Class HelpMenuTests
                     key.Flush()
                 End Using
             Next
-            Assert.Empty(Run(Function(m) m.OnlineHelpAndTutorial()))
+            work()
         Finally
             ' The browser the install records (DesignerInstall) opens .htm files again for the tests after this one.
             Using key As Microsoft.Win32.RegistryKey = classes.CreateSubKey("htmlfile\shell\open\command")
@@ -118,9 +118,14 @@ Public Class HelpMenuTests
             End Using
             classes.Close()
         End Try
-        Dim addresses As String() = File.ReadAllLines(browsed)
-        ' Each address is written by a process of its own, in whichever order they run.
+        Dim addresses As String() = If(File.Exists(browsed), File.ReadAllLines(browsed), New String() {})
         Array.Sort(addresses)
+        Return addresses
+    End Function
+
+    <Fact>
+    Public Sub OnlineHelpAndTheTutorialHandTheBrowserAHelpAddress()
+        Dim addresses As String() = BrowsedBy(Sub() Assert.Empty(Run(Function(m) m.OnlineHelpAndTutorial())))
         Assert.Equal(2, addresses.Length)
         Assert.Matches("^http://[^ ]+/WebHelp/OnlineCodeCustomizationTutorial\.htm$", addresses(0))
         Assert.Matches("^http://[^ ]+/WebHelp/OnlineHelp_Part_1\.htm$", addresses(1))

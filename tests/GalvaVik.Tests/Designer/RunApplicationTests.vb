@@ -1,0 +1,44 @@
+Imports GalvaVik.DesignerUI.Main
+
+' D34: the application's pages through the web-server stand-in, from the Build menu, on a copy of the fixture's
+' application (the open copies the page style's Troubleshooting folder into it).
+<Collection("WinForms")>
+Public Class RunApplicationTests
+
+    ' Build > Troubleshooting Wizard (localhost) starts the web server and browses the troubleshooting page it serves.
+    <Fact>
+    Public Sub TroubleshootingWizardBrowsesTheTroubleshootingPageTheWebServerServes()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(Path.GetTempPath(), "i36run", DesignerFixture.AppName))
+        Dim result As String() = Nothing
+        Dim browsed As String() = HelpMenuTests.BrowsedBy(Sub() result = DesignerInstall.Run(Function(session As RunSession) session.Troubleshoot(folder)))
+        Assert.True(browsed.Length = 1 AndAlso browsed(0).EndsWith("/Troubleshooting/default.html"), String.Join(Environment.NewLine, browsed.Concat(result)))
+        Assert.True(result(0) = "served", String.Join(Environment.NewLine, result))
+    End Sub
+
+End Class
+
+''' <summary>Opens the application and runs its pages on the web-server stand-in.</summary>
+Public Class RunSession
+    Inherits DesignerSession
+
+    ''' <summary>Whether the address browsed was served (then the page or error), and the message boxes shown.</summary>
+    Public Function Troubleshoot(folder As String) As String()
+        Start()
+        OpenApplication(folder)
+        MainForm.Instance.miBuild_RunTroubleShootingWizard.PerformClick()
+        Dim browsed As String = Environment.GetEnvironmentVariable("GALVAVIK_TEST_BROWSED")
+        WaitFor(Function() File.Exists(browsed), 30)
+        Dim page As String
+        Try
+            Using client As New Net.WebClient()
+                page = "served" & vbLf & client.DownloadString(File.ReadAllLines(browsed)(0))
+            End Using
+        Catch ex As Exception
+            page = ex.ToString()
+        Finally
+            GalvaVik.Designer.WebServerUtils.WebServerStop()
+        End Try
+        Return page.Split(vbLf(0)).Concat(Messages).ToArray()
+    End Function
+
+End Class
