@@ -33,7 +33,7 @@ Friend Class VisualStudioIntegration
         As Integer
     
     Private CurrentProcess As Process
-    Private FilesToOpen As ArrayList
+    Private FilesToOpen As New ArrayList
     
     ''' <summary>
     ''' Only .vb and .cs names are queued, and the extension check ignores case. A path containing a
