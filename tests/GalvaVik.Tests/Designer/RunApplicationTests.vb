@@ -1,3 +1,4 @@
+Imports System.Diagnostics
 Imports GalvaVik.DesignerUI.Main
 
 ' D34: the application's pages through the web-server stand-in, from the Build menu, on a copy of the fixture's
@@ -15,11 +16,41 @@ Public Class RunApplicationTests
         Assert.True(result(0) = "served", String.Join(Environment.NewLine, result))
     End Sub
 
+    ' D29: Tools > Launch Visual Studio starts the Visual Studio stand-in the registry records, on the application.
+    <Fact>
+    Public Sub LaunchVisualStudioStartsTheIdeOnTheApplication()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(Path.GetTempPath(), "i36run", DesignerFixture.AppName))
+        Dim result As String() = DesignerInstall.Run(Function(session As RunSession) session.LaunchVisualStudio(folder))
+        Assert.True(result(0).Contains("devenv.exe") AndAlso result(0).Contains(folder), String.Join(Environment.NewLine, result))
+    End Sub
+
 End Class
 
 ''' <summary>Opens the application and runs its pages on the web-server stand-in.</summary>
 Public Class RunSession
     Inherits DesignerSession
+
+    ''' <summary>The command line of the IDE started on the application (which is then closed), and the message boxes.</summary>
+    Public Function LaunchVisualStudio(folder As String) As String()
+        Start()
+        OpenApplication(folder)
+        MainForm.Instance.miCustomize_LaunchVisualStudio.PerformClick()
+        Dim ide As Process = Nothing
+        Dim commandLine As String = ""
+        WaitFor(Function()
+                    For Each p As Process In Process.GetProcesses()
+                        Try
+                            commandLine = File.ReadAllText("/proc/" & p.Id & "/cmdline").Replace(ChrW(0), " ")
+                        Catch ex As IOException
+                            Continue For
+                        End Try
+                        If commandLine.Contains("devenv.exe") AndAlso commandLine.Contains(folder) Then ide = p : Return True
+                    Next
+                    Return False
+                End Function, 30)
+        If ide IsNot Nothing Then ide.Kill()
+        Return {If(ide Is Nothing, "no IDE", commandLine)}.Concat(Messages).ToArray()
+    End Function
 
     ''' <summary>Whether the address browsed was served (then the page or error), and the message boxes shown.</summary>
     Public Function Troubleshoot(folder As String) As String()
