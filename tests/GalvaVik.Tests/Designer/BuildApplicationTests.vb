@@ -1,3 +1,4 @@
+Imports System.Windows.Forms
 Imports GalvaVik.DesignerUI.Main
 
 ' D30: Build > Rebuild All of a copy of the fixture's application, begun just past BuildMenuHandler.BuildApplication's
@@ -32,6 +33,14 @@ Public Class BuildApplicationTests
         Assert.True(result(0) = "Canceled." AndAlso Not result.Contains("compiled"), String.Join(Environment.NewLine, result))
     End Sub
 
+    ' D31: Build > Regenerate Stored Procedures runs in the status dialog up to the edition's build limit, which refuses
+    ' it (the regeneration checks the limit itself, first thing, so no test goes past it).
+    <Fact>
+    Public Sub RegenerateStoredProceduresStopsAtTheBuildLimit()
+        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RegenerateStoredProcedures(DesignerFixture.ApplicationFolder()))
+        Assert.True(result(0) = "Finished with errors." AndAlso result(1).StartsWith("This edition of GalvaVik Designer is limited to 0 builds"), String.Join(Environment.NewLine, result))
+    End Sub
+
 End Class
 
 ''' <summary>Opens the application and builds it in the status dialog Build > Rebuild All shows.</summary>
@@ -48,7 +57,30 @@ Public Class BuildSession
                     If cancel AndAlso dialog.btnCancel.Enabled AndAlso dialog.lblProgressMessage.Text <> "Building the application..." Then dialog.btnCancel.PerformClick()
                     Return GalvaVik.DesignerUI.BuildMenuHandler.CancelableThread Is Nothing AndAlso dialog._allowClose
                 End Function, 300)
+        Return Shown(dialog)
+    End Function
+
+    Private Function Shown(dialog As GalvaVik.Designer.BuildStatusDialog) As String()
         Return {dialog.lblProgressMessage.Text}.Concat(dialog._errors.Cast(Of String)()).Concat(Messages).ToArray()
+    End Function
+
+    ''' <summary>Build > Regenerate Stored Procedures: what its status dialog shows when the job is done (it is then closed).</summary>
+    Public Function RegenerateStoredProcedures(folder As String) As String()
+        Start()
+        OpenApplication(folder)
+        Dim result As String() = Nothing
+        Dim closer As New Timer With {.Interval = 100}
+        AddHandler closer.Tick, Sub()
+                                    Dim dialog As GalvaVik.Designer.BuildStatusDialog = Application.OpenForms.OfType(Of GalvaVik.Designer.BuildStatusDialog)().FirstOrDefault()
+                                    If dialog Is Nothing OrElse Not dialog._allowClose Then Return
+                                    closer.Stop()
+                                    result = Shown(dialog)
+                                    dialog.btnClose.PerformClick()
+                                End Sub
+        closer.Start()
+        MainForm.Instance.miBuild_RegenerateStoredProcedures.PerformClick()
+        closer.Dispose()
+        Return result
     End Function
 
 End Class
