@@ -13,14 +13,14 @@ Public Class BuildApplicationTests
         Return result.Concat(written).Concat(If(File.Exists(Path.Combine(folder, "Bin", DesignerFixture.AppName & ".dll")), {"compiled"}, {})).ToArray()
     End Function
 
-    ' The build writes each table's definition, database access, table and record classes and compiles the project.
+    ' The build writes each table's definition, database access and record classes and compiles the project.
     <Fact>
     Public Sub RebuildAllWritesTheDataAccessOfEachTableAndCompiles()
         Dim result As String() = Build(False)
         Dim shown As String = String.Join(Environment.NewLine, result)
         Assert.True(result(0) = "Finished." AndAlso result.Contains("compiled"), shown)
         For Each table As String In {"Customers", "Products", "Orders"}
-            For Each kind As String In {"Definition.cs", "SqlAccess.cs", "Record.cs", "Access.cs"}
+            For Each kind As String In {"Definition.cs", "SqlAccess.cs", "Record.cs"}
                 Assert.True(result.Any(Function(f) f.StartsWith(table) AndAlso f.EndsWith(kind)), table & " " & kind & ": " & shown)
             Next
         Next
