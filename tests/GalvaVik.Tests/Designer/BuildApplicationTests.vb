@@ -1,0 +1,86 @@
+Imports System.Windows.Forms
+Imports GalvaVik.DesignerUI.Main
+
+' D30: Build > Rebuild All of a copy of the fixture's application, begun just past BuildMenuHandler.BuildApplication's
+' build limit (the status dialog made with the arguments Rebuild All gives it).
+<Collection("WinForms")>
+Public Class BuildApplicationTests
+
+    Private Shared Function Build(cancel As Boolean) As String()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(Path.GetTempPath(), "i36build", DesignerFixture.AppName))
+        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, cancel))
+        Dim written As String() = Directory.GetFiles(Path.Combine(folder, "App_Code"), "*.cs", SearchOption.AllDirectories).Select(AddressOf Path.GetFileName).ToArray()
+        Return result.Concat(written).Concat(If(File.Exists(Path.Combine(folder, "Bin", DesignerFixture.AppName & ".dll")), {"compiled"}, {})).ToArray()
+    End Function
+
+    ' The build writes each table's definition, database access and record classes and compiles the project.
+    <Fact>
+    Public Sub RebuildAllWritesTheDataAccessOfEachTableAndCompiles()
+        Dim result As String() = Build(False)
+        Dim shown As String = String.Join(Environment.NewLine, result)
+        Assert.True(result(0) = "Finished." AndAlso result.Contains("compiled"), shown)
+        For Each table As String In {"Customers", "Products", "Orders"}
+            For Each kind As String In {"Definition.cs", "SqlAccess.cs", "Record.cs"}
+                Assert.True(result.Any(Function(f) f.StartsWith(table) AndAlso f.EndsWith(kind)), table & " " & kind & ": " & shown)
+            Next
+        Next
+    End Sub
+
+    ' Cancel on the build's first message: the build stops at the next step, before the compile.
+    <Fact>
+    Public Sub CancelStopsTheBuildBeforeTheCompile()
+        Dim result As String() = Build(True)
+        Assert.True(result(0) = "Canceled." AndAlso Not result.Contains("compiled"), String.Join(Environment.NewLine, result))
+    End Sub
+
+    ' D31: Build > Regenerate Stored Procedures runs in the status dialog up to the edition's build limit, which refuses
+    ' it (the regeneration checks the limit itself, first thing, so no test goes past it).
+    <Fact>
+    Public Sub RegenerateStoredProceduresStopsAtTheBuildLimit()
+        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RegenerateStoredProcedures(DesignerFixture.ApplicationFolder()))
+        Assert.True(result(0) = "Finished with errors." AndAlso result(1).StartsWith("This edition of GalvaVik Designer is limited to 0 builds"), String.Join(Environment.NewLine, result))
+    End Sub
+
+End Class
+
+''' <summary>Opens the application and builds it in the status dialog Build > Rebuild All shows.</summary>
+Public Class BuildSession
+    Inherits DesignerSession
+
+    ''' <summary>The dialog's last progress message, then its errors and the message boxes shown.</summary>
+    Public Function RebuildAll(folder As String, cancel As Boolean) As String()
+        Start()
+        OpenApplication(folder)
+        Dim dialog As New GalvaVik.Designer.BuildStatusDialog(False, True, False, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False)
+        dialog.Show()
+        WaitFor(Function()
+                    If cancel AndAlso dialog.btnCancel.Enabled AndAlso dialog.lblProgressMessage.Text <> "Building the application..." Then dialog.btnCancel.PerformClick()
+                    Return GalvaVik.DesignerUI.BuildMenuHandler.CancelableThread Is Nothing AndAlso dialog._allowClose
+                End Function, 300)
+        Return Shown(dialog)
+    End Function
+
+    Private Function Shown(dialog As GalvaVik.Designer.BuildStatusDialog) As String()
+        Return {dialog.lblProgressMessage.Text}.Concat(dialog._errors.Cast(Of String)()).Concat(Messages).ToArray()
+    End Function
+
+    ''' <summary>Build > Regenerate Stored Procedures: what its status dialog shows when the job is done (it is then closed).</summary>
+    Public Function RegenerateStoredProcedures(folder As String) As String()
+        Start()
+        OpenApplication(folder)
+        Dim result As String() = Nothing
+        Dim closer As New Timer With {.Interval = 100}
+        AddHandler closer.Tick, Sub()
+                                    Dim dialog As GalvaVik.Designer.BuildStatusDialog = Application.OpenForms.OfType(Of GalvaVik.Designer.BuildStatusDialog)().FirstOrDefault()
+                                    If dialog Is Nothing OrElse Not dialog._allowClose Then Return
+                                    closer.Stop()
+                                    result = Shown(dialog)
+                                    dialog.btnClose.PerformClick()
+                                End Sub
+        closer.Start()
+        MainForm.Instance.miBuild_RegenerateStoredProcedures.PerformClick()
+        closer.Dispose()
+        Return result
+    End Function
+
+End Class
