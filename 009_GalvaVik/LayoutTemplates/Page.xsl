@@ -1,9 +1,27 @@
 <?xml version="1.0" encoding="utf-8"?>
 <!-- Page definition to layout definition (PageCreator: compiled at start, run for each new page; the result is read back as a LayoutDefinition).
-     Plainest form: a layout definition with no layouts. -->
+     Plainest form: the page's layout (PageLayout, named as the page) holds a row for each panel, whose cell places the panel
+     (a GEN tag of its name); each panel's layout (PanelLayout) is one row of one empty cell. -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform">
   <xsl:output method="xml" indent="yes" omit-xml-declaration="yes" />
-  <xsl:template match="/">
-    <LayoutDefinition />
+  <xsl:template match="/PageDefinition">
+    <LayoutDefinition>
+      <Layout Name="{Self/Name}" Type="PageLayout" PanelControlName="{Self/Name}">
+        <xsl:for-each select="Panels/Panel">
+          <Row>
+            <Cell>
+              <Value>&lt;GEN:Panel NAME="<xsl:value-of select="Name" />"/&gt;</Value>
+            </Cell>
+          </Row>
+        </xsl:for-each>
+      </Layout>
+      <xsl:for-each select="Panels/Panel">
+        <Layout Name="{Name}" Type="PanelLayout" PanelControlName="{Name}">
+          <Row>
+            <Cell />
+          </Row>
+        </Layout>
+      </xsl:for-each>
+    </LayoutDefinition>
   </xsl:template>
 </xsl:stylesheet>

@@ -1,13 +1,28 @@
 <?xml version="1.0" encoding="utf-8"?>
 <!-- Page definition to component definition (PageCreator: compiled at start, run for each new page with gOutputType and gCheckSum).
-     Plainest form: the page's component definition with no contained components. -->
+     Plainest form: of the designer's version (11.1.0, that of its libraries), the page (Self: Type Page, its Name) composed of its panels, each a component of its name bound to its table
+     (Type Table for a panel of many records, Record for one). -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns="http://www.galvavik.com/designer">
   <xsl:output method="xml" indent="yes" omit-xml-declaration="yes" />
   <xsl:param name="gOutputType" select="'CBF'" />
   <xsl:param name="gCheckSum" select="''" />
-  <xsl:template match="/">
+  <xsl:template match="/PageDefinition">
     <ComponentDefinition>
       <Generator>GalvaVik Designer</Generator>
+      <Version>11.1.0</Version>
+      <Self>
+        <Type>Page</Type>
+        <Name><xsl:value-of select="Self/Name" /></Name>
+      </Self>
+      <ComposedOf>
+        <xsl:for-each select="Panels/Panel">
+          <ContainedComponent>
+            <Name><xsl:value-of select="Name" /></Name>
+            <Type><xsl:choose><xsl:when test="contains(PanelType, 'Multiple')">Table</xsl:when><xsl:otherwise>Record</xsl:otherwise></xsl:choose></Type>
+            <Table><xsl:value-of select="TableName" /></Table>
+          </ContainedComponent>
+        </xsl:for-each>
+      </ComposedOf>
     </ComponentDefinition>
   </xsl:template>
 </xsl:stylesheet>
