@@ -289,9 +289,9 @@ Partial Friend Class BlockEditor
         'Insert or Delete
         MainForm.Instance.CurrentStateManager.UpdateUndoBuffer(UndoKind, position, False, False, False)
         DesignAndPreviewPage.RefreshBreadCrumb()
-        ' The data source tab is reset against the compositor of the grid's current tag.
+        ' The data source tab (made once a control's row is shown) is reset against the compositor of the grid's current tag.
         Dim comp As ComponentAttributeGroup = CompDef.GetCompositor(DataGridEditor1.CurrentGrid.CurrentTagID, True)
-        Me.DataSourceTab.ResetOnNextVisit(comp, True)
+        Me.DataSourceTab?.ResetOnNextVisit(comp, True)
     End Sub
 
     Private Sub DataGridEditor1_CurrentTagChanged() Handles DataGridEditor1.CellSelectionChanged

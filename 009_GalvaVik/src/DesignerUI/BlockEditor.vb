@@ -152,10 +152,10 @@ Partial Friend Class BlockEditor
         End If
 
         ' This runs on every call, even when the grid was not rebuilt, so the data source tab
-        ' follows the grid's current tag.
+        ' follows the grid's current tag. There is no data source tab until a control's row is shown.
         Dim booFlexCrud As ComponentAttributeGroup
         booFlexCrud = CompDef.GetCompositor(DataGridEditor1.CurrentGrid.CurrentTagID, True)
-        DataSourceTab.ResetOnNextVisit(booFlexCrud, True)
+        DataSourceTab?.ResetOnNextVisit(booFlexCrud, True)
 
         ' The layout's Name is recorded, not its PanelControlName, and it is compared with dL.Name
         ' on the next call.
