@@ -494,6 +494,8 @@ Partial Class DesignAndPreviewPage
 
     Friend Function SetSelectedTreeNode(ByVal nodeName As String, ByVal toRefreshBlockEditor As Boolean) As TreeNode
         If nodeName Is Nothing OrElse nodeName.Trim = "" Then Return Nothing
+        ' While the block editor refreshes (its grid raising tag changes) the tree stays on the layout the editor shows.
+        If _inRefreshBlockEditor Then Return Nothing
 
         ' If the value is the same as existing, also need to 'refresh' in order to re-sync with java script
         ' need to commit the changes here because 'RefreshBlockEditor' calls UpdateUndoBuffer
