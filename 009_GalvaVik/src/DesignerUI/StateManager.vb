@@ -155,7 +155,11 @@ Friend Class StateManager
         currentHTMLEditor = Nothing
         _fileTimes.Clear()
         RetrieveStateFromFiles(True, True)
-        If Not _buffers.ContainsKey(id) Then _buffers(id) = New UndoBuffer
+        ' A page's undo steps begin with the page as read, the state the first change's undo returns to.
+        If Not _buffers.ContainsKey(id) Then
+            _buffers(id) = New UndoBuffer
+            UpdateUndoBuffer("", Nothing, False, False, True)
+        End If
         UpdateButtons(False)
     End Sub
 
