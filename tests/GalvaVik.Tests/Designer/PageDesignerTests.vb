@@ -6,17 +6,50 @@ Imports GalvaVik.DesignerUI.Main
 <Collection("WinForms")>
 Public Class PageDesignerTests
 
-    ' D12: View > Layout Editor, Live Preview and Databases switch the view of the selected page.
+    ' D12: View > Databases, Live Preview and Layout Editor switch the view of the selected page.
     <Fact>
     Public Sub ViewMenuSwitchesTheViewOfTheSelectedPage()
-        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "Views", DesignerFixture.AppName))
-        Dim views As String() = DesignerInstall.Run(Function(session As PageSession) session.SwitchViews(folder, "Customers", "Show-Customers-Table"))
-        Dim all As String = String.Join(Environment.NewLine, views)
-        Assert.True(views.Length = 3, all)
-        Assert.True(views(0) = "Layout E&ditor: checked, explorer Pages, editor shown", all)
-        Assert.True(views(1) = "&Live Preview: checked, explorer Pages, browser shown", all)
-        Assert.True(views(2) = "D&atabases: checked, explorer Databases, browser shown", all)
+        Dim folder As String = Copy("Views")
+        ' The designer keeps the view last chosen in its settings for its next start: they are put back after.
+        Dim settings As String = Path.Combine(DesignerInstall.Root(), "Designer", "Designer.config")
+        Dim kept As String = File.ReadAllText(settings)
+        Dim views As String()
+        Try
+            views = DesignerInstall.Run(Function(session As PageSession) session.SwitchViews(folder, "Customers", "Show-Customers-Table"))
+        Finally
+            File.WriteAllText(settings, kept)
+        End Try
+        Assert.Equal({"D&atabases: checked, explorer Databases, browser shown",
+                      "&Live Preview: checked, explorer Pages, browser shown",
+                      "Layout E&ditor: checked, explorer Pages, editor shown"}, views)
     End Sub
+
+    ' D14: the page opens in the layout editor with its grid, toolbox tabs and property sheet (View > Toolbox and Properties);
+    ' a row inserted above the page's panel changes the page's layout, and File > Save writes it to the page's file.
+    <Fact>
+    Public Sub InsertedRowIsSavedToThePageFile()
+        Dim folder As String = Copy("Layout")
+        Assert.Equal({"Show-Customers-Table: 1 rows, first <GEN:Panel NAME=""CustomersTableControl""/>; grid, toolbox Reports && Forms|ASPX && Other Controls, property sheet",
+                      "Show-Customers-Table: 2 rows, first ; grid, toolbox Reports && Forms|ASPX && Other Controls, property sheet"},
+                     DesignerInstall.Run(Function(session As PageSession) session.InsertRowAndSave(folder, "Customers", "Show-Customers-Table")))
+        Dim saved As New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Customers", "Show-Customers-Table.xml"))
+        Dim layout As GalvaVik.Designer.DataLayout = GalvaVik.Designer.LayoutDefinition.GetLayoutFromString(saved.GetLayoutDefinition()).GetLayoutByType(GalvaVik.Designer.LayoutType.PageLayout)
+        Assert.Equal(2, layout.Row.Length)
+        Assert.Contains("CustomersTableControl", layout.Row(1).Cell(0).Value)
+    End Sub
+
+    ' D11 on a layout: Edit > Undo takes back the inserted row, Edit > Redo puts it in again.
+    <Fact>
+    Public Sub UndoAndRedoOfAnInsertedRow()
+        Dim folder As String = Copy("Undo")
+        Assert.Equal({"inserted: 2 rows, undo True, redo False", "undone: 1 rows, undo False, redo True", "redone: 2 rows, undo True, redo False"},
+                     DesignerInstall.Run(Function(session As PageSession) session.InsertRowUndoRedo(folder, "Customers", "Show-Customers-Table")))
+    End Sub
+
+    ' A copy of the application fixture of the test's own.
+    Private Shared Function Copy(name As String) As String
+        Return DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", name, DesignerFixture.AppName))
+    End Function
 
 End Class
 
@@ -32,7 +65,7 @@ Public Class PageSession
         SelectPage(pageFolder, page)
         Dim form As MainForm = MainForm.Instance
         Dim views As New List(Of String)
-        For Each item As MenuItem In {form.miView_DesignMode, form.miView_LivePreview, form.miView_TablesAndFields}
+        For Each item As MenuItem In {form.miView_TablesAndFields, form.miView_LivePreview, form.miView_DesignMode}
             item.PerformClick()
             DesignerWindow.Pump(2)
             Dim p As DesignAndPreviewPage = form.CurrentDesignAndPreviewPage
@@ -40,8 +73,93 @@ Public Class PageSession
             views.Add(item.Text & ": " & If(checks = item.Text, "checked", "checked " & checks) & ", explorer " & form.objTreeView.SelectedPage.Text & ", " &
                       If(p.PreviewPanel.Controls.Contains(p.BlockEditPanel), "editor", "") & If(p.VBrowser IsNot Nothing AndAlso p.VBrowser.Parent IsNot Nothing, "browser", "") & " shown")
         Next
-        Return views.Concat(Messages.Where(Function(m) Not m.StartsWith("Trial Edition build limit reached"))).ToArray()
+        Return views.Concat(Boxes()).ToArray()
     End Function
+
+    ''' <summary>The page open in the layout editor (View > Layout Editor, Toolbox, Properties) as it shows, a row inserted
+    ''' above its first row (the grid's row menu) as it shows then, and File > Save.</summary>
+    Public Function InsertRowAndSave(folder As String, pageFolder As String, page As String) As String()
+        OpenInLayoutEditor(folder, pageFolder, page)
+        Dim form As MainForm = MainForm.Instance
+        form.miView_Toolbox.PerformClick()
+        form.miView_Property.PerformClick()
+        DesignerWindow.Pump(1)
+        Dim steps As New List(Of String) From {Layout() & Panes()}
+        InsertRowAbove()
+        steps.Add(Layout() & Panes())
+        form.miFile_Save.PerformClick()
+        DesignerWindow.Pump(1)
+        Return steps.Concat(Boxes()).ToArray()
+    End Function
+
+    ''' <summary>A row inserted in the page's layout, then Edit > Undo and Edit > Redo with the grid focused.</summary>
+    Public Function InsertRowUndoRedo(folder As String, pageFolder As String, page As String) As String()
+        OpenInLayoutEditor(folder, pageFolder, page)
+        Dim form As MainForm = MainForm.Instance
+        Dim steps As New List(Of String)
+        Dim rows As Func(Of String) = Function() Layout().Split(":"c)(1).Split(","c)(0) & ", undo " & form.miEdit_Undo.Enabled & ", redo " & form.miEdit_Redo.Enabled
+        InsertRowAbove()
+        steps.Add("inserted:" & rows())
+        Activate(form)
+        form.CurrentDesignAndPreviewPage.blockEditor.DataGridEditor1.CurrentGrid.Focus()
+        For Each item As MenuItem In {form.miEdit_Undo, form.miEdit_Redo}
+            item.PerformClick()
+            DesignerWindow.Pump(1)
+            steps.Add(If(item Is form.miEdit_Undo, "undone:", "redone:") & rows())
+        Next
+        Return steps.Concat(Boxes()).ToArray()
+    End Function
+
+    ''' <summary>The message boxes shown but the edition's build limit refusing the live preview's build.</summary>
+    Private Function Boxes() As IEnumerable(Of String)
+        Return Messages.Where(Function(m) Not m.StartsWith("Trial Edition build limit reached"))
+    End Function
+
+    Private Sub OpenInLayoutEditor(folder As String, pageFolder As String, page As String)
+        Start()
+        If Not OpenApplication(folder) Then Throw New InvalidOperationException("not open: " & String.Join(" | ", Messages))
+        SelectPage(pageFolder, page)
+        MainForm.Instance.miView_DesignMode.PerformClick()
+        DesignerWindow.Pump(2)
+    End Sub
+
+    ''' <summary>The layout the block editor edits: its name, rows and the first row's cells.</summary>
+    Private Function Layout() As String
+        Dim dl As GalvaVik.Designer.DataLayout = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.CurrentDataLayout
+        If dl Is Nothing Then Return "no layout"
+        Return dl.Name & ": " & If(dl.Row Is Nothing, 0, dl.Row.Length) & " rows, first " & If(dl.Row Is Nothing OrElse dl.Row.Length = 0, "", String.Join("|", dl.Row(0).Cell.Select(Function(c) c.Value)))
+    End Function
+
+    ''' <summary>What the block editor shows: its grid, the toolbox's tabs, its property sheet.</summary>
+    Private Function Panes() As String
+        Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
+        Return String.Join(", ", {If(editor.DataGridEditor1.Visible, "; grid", "; no grid"),
+                                  "toolbox " & If(editor.TabControl1.Visible, String.Join("|", editor.TabControl1.Pages.Cast(Of Control)().Select(Function(t) t.Text)), "hidden"),
+                                  If(editor.PropertySheet.Visible, "property sheet", "no property sheet")})
+    End Function
+
+    ''' <summary>The grid's menu on the empty cell beside the first (a right click on it), Insert Row > Above.</summary>
+    Private Sub InsertRowAbove()
+        Dim grid As GalvaVik.Designer.CustomDataGrid.Grid = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DataGridEditor1.CurrentGrid
+        Dim cell As System.Drawing.Rectangle = grid.GetCellDisplayRectangle(1, 0, False)
+        GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New MouseEventArgs(MouseButtons.Right, 1, cell.X + cell.Width \ 2, cell.Y + cell.Height \ 2, 0)})
+        DesignerWindow.Pump(0.5)
+        grid.insertRowAboveMI_Click(Nothing, EventArgs.Empty)
+        DesignerWindow.Pump(1)
+    End Sub
+
+    <Runtime.InteropServices.DllImport("libX11")>
+    Private Shared Function XSetInputFocus(display As IntPtr, window As IntPtr, revertTo As Integer, time As IntPtr) As Integer
+    End Function
+
+    ''' <summary>What a window manager does when the user clicks in the form: gives its window the input focus (the form
+    ''' becomes the active form).</summary>
+    Private Shared Sub Activate(form As Form)
+        Dim display As IntPtr = CType(GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11").GetField("DisplayHandle", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), IntPtr)
+        Dim hwnd As Object = GetType(Form).Assembly.GetType("System.Windows.Forms.Hwnd").GetMethod("ObjectFromHandle").Invoke(Nothing, {form.Handle})
+        XSetInputFocus(display, CType(hwnd.GetType().GetProperty("WholeWindow").GetValue(hwnd), IntPtr), 2, IntPtr.Zero)
+        DesignerWindow.Pump(0.5)
+    End Sub
 
     ''' <summary>Selects the page's node in its folder under Presentation Layer (Pages) in Application Explorer.</summary>
     Public Sub SelectPage(pageFolder As String, page As String)
