@@ -1,0 +1,97 @@
+Imports System.Windows.Forms
+Imports System.Xml
+Imports GalvaVik.DesignerUI
+Imports GalvaVik.DesignerUI.Main
+
+' D27: the Build dialogs on a copy of the fixture's application (DesignerFixture), each through its menu item; the
+' results are read in the application's files.
+<Collection("WinForms")>
+Public Class ToolsDialogsTests
+
+    Public Class ToolsSession
+        Inherits DesignerSession
+
+        ' Build > Assembly Information: a version out of range is refused, then a good one and a product are saved.
+        Public Sub EditAssemblyInfo(badVersion As String, version As String, product As String)
+            ModalDialogs.Drive(Of AssemblyInfoDialog)(AddressOf MainForm.Instance.miDeploy_EditAssemblyInfo.PerformClick,
+                Sub(d)
+                    d.tbxVersion.Text = badVersion
+                    d.btnOk.PerformClick()
+                    d.tbxVersion.Text = version
+                    d.tbxProduct.Text = product
+                    d.btnOk.PerformClick()
+                End Sub)
+        End Sub
+
+        ' Build > View State: the session location (a licensed choice: the test begins past the check that disables
+        ' it) is saved; returns whether the dialog shows it again.
+        Public Function ViewStateInSession() As Boolean
+            ModalDialogs.Drive(Of TuningDialog)(AddressOf MainForm.Instance.miBuild_RunTuningDialog.PerformClick,
+                Sub(d)
+                    d.btnSession.Checked = True
+                    d.btnOK.PerformClick()
+                End Sub)
+            Dim shown As Boolean = False
+            ModalDialogs.Drive(Of TuningDialog)(AddressOf MainForm.Instance.miBuild_RunTuningDialog.PerformClick,
+                Sub(d)
+                    shown = d.btnSession.Checked AndAlso d.btnSession.Enabled
+                    d.btnCancel.PerformClick()
+                End Sub)
+            Return shown
+        End Function
+
+        ' Build > Tracing: tracing for all users and event logging on.
+        Public Sub TraceAndLog()
+            ModalDialogs.Drive(Of DebugDialog)(AddressOf MainForm.Instance.miBuild_RunDebugDialog.PerformClick,
+                Sub(d)
+                    d.chkTrace.Checked = True
+                    d.btnAllUsers.Checked = True
+                    d.chkLog.Checked = True
+                    d.btnOK.PerformClick()
+                End Sub)
+        End Sub
+    End Class
+
+    ' Runs the check on a session open on a copy of the fixture's application, in a folder of the job's own.
+    Private Shared Sub OnCopy(job As String, check As Action(Of ToolsSession, String))
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", job, DesignerFixture.AppName))
+        DesignerInstall.Run(Function(tools As ToolsSession)
+                                tools.Start()
+                                Assert.True(tools.OpenApplication(folder), String.Join(Environment.NewLine, tools.Messages))
+                                check(tools, folder)
+                                Return True
+                            End Function)
+    End Sub
+
+    Friend Shared Function WebConfig(folder As String) As XmlDocument
+        Dim doc As New XmlDocument()
+        doc.Load(Path.Combine(folder, "Web.config"))
+        Return doc
+    End Function
+
+    Friend Shared Function AppSetting(folder As String, key As String) As String
+        Dim node As XmlNode = WebConfig(folder).SelectSingleNode("/configuration/appSettings/add[@key='" & key & "']/@value")
+        Return If(node Is Nothing, Nothing, node.Value)
+    End Function
+
+    <Fact>
+    Public Sub AssemblyInformationViewStateAndTracingAreWritten()
+        OnCopy("build",
+            Sub(tools, folder)
+                tools.EditAssemblyInfo("1.300.0", "2.1.*", "Tools Test")
+                Assert.Contains(tools.Messages, Function(m) m.StartsWith("Invalid Version String"))
+                Dim info As String = File.ReadAllText(Directory.GetFiles(folder, "AssemblyInfo.*", SearchOption.AllDirectories).Single())
+                Assert.Contains("AssemblyVersion(""2.1.*"")", info)
+                Assert.Contains("AssemblyProduct(""Tools Test"")", info)
+
+                Assert.True(tools.ViewStateInSession())
+                Assert.Equal("Session", AppSetting(folder, "ViewStateLocation"))
+
+                tools.TraceAndLog()
+                Dim trace As XmlElement = CType(WebConfig(folder).SelectSingleNode("/configuration/system.web/trace"), XmlElement)
+                Assert.Equal({"true", "false"}, {trace.GetAttribute("enabled"), trace.GetAttribute("localOnly")})
+                Assert.Equal({"true", "true"}, {AppSetting(folder, "TraceDatabaseCommands"), AppSetting(folder, "LogDatabaseCommands")})
+            End Sub)
+    End Sub
+
+End Class
