@@ -3,7 +3,7 @@ Imports System.Xml
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.Main
 
-' D27: the Build dialogs on a copy of the fixture's application (DesignerFixture), each through its menu item; the
+' D26, D27: the Tools and Build dialogs on a copy of the fixture's application (DesignerFixture), each through its menu item; the
 ' results are read in the application's files.
 <Collection("WinForms")>
 Public Class ToolsDialogsTests
@@ -50,6 +50,52 @@ Public Class ToolsDialogsTests
                     d.btnOK.PerformClick()
                 End Sub)
         End Sub
+
+        ' Tools > E-mail Server: OK with the settings is refused without the SendEmail licence feature; returns the
+        ' refusal's text (its own dialog, closed as its user would).
+        Public Function EmailRefused(host As String, port As String, from As String) As String
+            Dim refusal As String = Nothing
+            Dim closer As New Timer() With {.Interval = 200}
+            AddHandler closer.Tick,
+                Sub()
+                    For Each box As FeatureMessage In Application.OpenForms.OfType(Of FeatureMessage)().Where(Function(f) f.Visible).ToArray()
+                        refusal = String.Join(" ", box.Controls.Cast(Of Control)().Select(Function(c) c.Text))
+                        box.Close()
+                    Next
+                End Sub
+            closer.Start()
+            ModalDialogs.Drive(Of GalvaVik.Designer.EmailServerSetup)(AddressOf MainForm.Instance.miTools_EmailServerSetup.PerformClick,
+                Sub(d)
+                    d.txtHost.Text = host
+                    d.txtPortNumber.Text = port
+                    d.txtEmailAddress.Text = from
+                    d.rbtnDefaultCredentials.Checked = True
+                    d.OK_Button.PerformClick()
+                    d.Cancel_Button.PerformClick()
+                End Sub)
+            closer.Stop()
+            Return refusal
+        End Function
+
+        ' Past that check the settings are written as OK writes them; the dialog opened again shows them.
+        Public Function EmailWrittenAndShown(host As String, port As String, from As String) As String()
+            Dim settings As New GalvaVik.Designer.WebConfigSettings(False)
+            Dim smtp As XmlElement = CType(settings.GetMailSettingsElement("smtp"), XmlElement)
+            smtp.SetAttribute("from", from)
+            Dim network As XmlElement = If(smtp("network"), CType(smtp.AppendChild(settings.CreateNewXmlElement("network")), XmlElement))
+            network.SetAttribute("host", host)
+            network.SetAttribute("port", port)
+            network.SetAttribute("defaultCredentials", "true")
+            settings.SetEmailSettingsElement("smtp", smtp)
+            settings.Save(False)
+            Dim shown As String() = Nothing
+            ModalDialogs.Drive(Of GalvaVik.Designer.EmailServerSetup)(AddressOf MainForm.Instance.miTools_EmailServerSetup.PerformClick,
+                Sub(d)
+                    shown = {d.txtHost.Text, d.txtPortNumber.Text, d.txtEmailAddress.Text, d.rbtnDefaultCredentials.Checked.ToString()}
+                    d.Cancel_Button.PerformClick()
+                End Sub)
+            Return shown
+        End Function
     End Class
 
     ' Runs the check on a session open on a copy of the fixture's application, in a folder of the job's own.
@@ -91,6 +137,20 @@ Public Class ToolsDialogsTests
                 Dim trace As XmlElement = CType(WebConfig(folder).SelectSingleNode("/configuration/system.web/trace"), XmlElement)
                 Assert.Equal({"true", "false"}, {trace.GetAttribute("enabled"), trace.GetAttribute("localOnly")})
                 Assert.Equal({"true", "true"}, {AppSetting(folder, "TraceDatabaseCommands"), AppSetting(folder, "LogDatabaseCommands")})
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub EmailSettingsAreRefusedWithoutTheFeatureAndReadBack()
+        OnCopy("email",
+            Sub(tools, folder)
+                Dim before As String = WebConfig(folder).OuterXml
+                Assert.False(String.IsNullOrEmpty(tools.EmailRefused("mail.localhost", "2525", "app@localhost")))
+                Assert.Equal(before, WebConfig(folder).OuterXml)
+                Dim shown As String() = tools.EmailWrittenAndShown("mail.localhost", "2525", "app@localhost")
+                Dim network As XmlElement = CType(WebConfig(folder).SelectSingleNode("/configuration/system.net/mailSettings/smtp[@from='app@localhost']/network"), XmlElement)
+                Assert.Equal({"mail.localhost", "2525"}, {network.GetAttribute("host"), network.GetAttribute("port")})
+                Assert.Equal({"mail.localhost", "2525", "app@localhost", "True"}, shown)
             End Sub)
     End Sub
 
