@@ -3,7 +3,7 @@ Imports System.Xml
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.Main
 
-' D26, D27: the Tools and Build dialogs on a copy of the fixture's application (DesignerFixture), each through its menu item; the
+' D22, D26, D27: the Help, Tools and Build dialogs on a copy of the fixture's application (DesignerFixture), each through its menu item; the
 ' results are read in the application's files.
 <Collection("WinForms")>
 Public Class ToolsDialogsTests
@@ -96,6 +96,28 @@ Public Class ToolsDialogsTests
                 End Sub)
             Return shown
         End Function
+        ' Help > Code Docs with no node selected; returns the viewer's tree nodes.
+        Public Function CodeDocs() As String()
+            Dim tree As GalvaVik.DesignerUI.DesignerTreeView = MainForm.Instance.objTreeView
+            tree.SelectedNode = Nothing
+            MainForm.Instance.miCustomize_CodeTelescope.PerformClick()
+            DesignerWindow.Pump(2)
+            Dim viewer As Form = Application.OpenForms.OfType(Of CodeDocDialog)().FirstOrDefault()
+            If viewer Is Nothing Then Return {}
+            Dim names As New List(Of String)
+            Dim add As Action(Of TreeNodeCollection) = Nothing
+            add = Sub(nodes)
+                      For Each n As TreeNode In nodes
+                          names.Add(n.Text)
+                          add(n.Nodes)
+                      Next
+                  End Sub
+            For Each view As TreeView In viewer.Controls.Find("TreeView1", True).OfType(Of TreeView)()
+                add(view.Nodes)
+            Next
+            viewer.Close()
+            Return names.ToArray()
+        End Function
     End Class
 
     ' Runs the check on a session open on a copy of the fixture's application, in a folder of the job's own.
@@ -151,6 +173,16 @@ Public Class ToolsDialogsTests
                 Dim network As XmlElement = CType(WebConfig(folder).SelectSingleNode("/configuration/system.net/mailSettings/smtp[@from='app@localhost']/network"), XmlElement)
                 Assert.Equal({"mail.localhost", "2525"}, {network.GetAttribute("host"), network.GetAttribute("port")})
                 Assert.Equal({"mail.localhost", "2525", "app@localhost", "True"}, shown)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub CodeDocsOpenWithNoNodeSelected()
+        OnCopy("code-docs",
+            Sub(tools, folder)
+                Dim layers As String() = tools.CodeDocs()
+                Assert.Contains(layers, Function(n) n.StartsWith("Presentation Layer"))
+                Assert.Contains(layers, Function(n) n.StartsWith("Data Access Layer"))
             End Sub)
     End Sub
 
