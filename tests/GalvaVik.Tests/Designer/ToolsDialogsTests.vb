@@ -1,0 +1,189 @@
+Imports System.Windows.Forms
+Imports System.Xml
+Imports GalvaVik.DesignerUI
+Imports GalvaVik.DesignerUI.Main
+
+' D22, D26, D27: the Help, Tools and Build dialogs on a copy of the fixture's application (DesignerFixture), each through its menu item; the
+' results are read in the application's files.
+<Collection("WinForms")>
+Public Class ToolsDialogsTests
+
+    Public Class ToolsSession
+        Inherits DesignerSession
+
+        ' Build > Assembly Information: a version out of range is refused, then a good one and a product are saved.
+        Public Sub EditAssemblyInfo(badVersion As String, version As String, product As String)
+            ModalDialogs.Drive(Of AssemblyInfoDialog)(AddressOf MainForm.Instance.miDeploy_EditAssemblyInfo.PerformClick,
+                Sub(d)
+                    d.tbxVersion.Text = badVersion
+                    d.btnOk.PerformClick()
+                    d.tbxVersion.Text = version
+                    d.tbxProduct.Text = product
+                    d.btnOk.PerformClick()
+                End Sub)
+        End Sub
+
+        ' Build > View State: the session location (a licensed choice: the test begins past the check that disables
+        ' it) is saved; returns whether the dialog shows it again.
+        Public Function ViewStateInSession() As Boolean
+            ModalDialogs.Drive(Of TuningDialog)(AddressOf MainForm.Instance.miBuild_RunTuningDialog.PerformClick,
+                Sub(d)
+                    d.btnSession.Checked = True
+                    d.btnOK.PerformClick()
+                End Sub)
+            Dim shown As Boolean = False
+            ModalDialogs.Drive(Of TuningDialog)(AddressOf MainForm.Instance.miBuild_RunTuningDialog.PerformClick,
+                Sub(d)
+                    shown = d.btnSession.Checked AndAlso d.btnSession.Enabled
+                    d.btnCancel.PerformClick()
+                End Sub)
+            Return shown
+        End Function
+
+        ' Build > Tracing: tracing for all users and event logging on.
+        Public Sub TraceAndLog()
+            ModalDialogs.Drive(Of DebugDialog)(AddressOf MainForm.Instance.miBuild_RunDebugDialog.PerformClick,
+                Sub(d)
+                    d.chkTrace.Checked = True
+                    d.btnAllUsers.Checked = True
+                    d.chkLog.Checked = True
+                    d.btnOK.PerformClick()
+                End Sub)
+        End Sub
+
+        ' Tools > E-mail Server: OK with the settings is refused without the SendEmail licence feature; returns the
+        ' refusal's text (its own dialog, closed as its user would).
+        Public Function EmailRefused(host As String, port As String, from As String) As String
+            Dim refusal As String = Nothing
+            Dim closer As New Timer() With {.Interval = 200}
+            AddHandler closer.Tick,
+                Sub()
+                    For Each box As FeatureMessage In Application.OpenForms.OfType(Of FeatureMessage)().Where(Function(f) f.Visible).ToArray()
+                        refusal = String.Join(" ", box.Controls.Cast(Of Control)().Select(Function(c) c.Text))
+                        box.Close()
+                    Next
+                End Sub
+            closer.Start()
+            ModalDialogs.Drive(Of GalvaVik.Designer.EmailServerSetup)(AddressOf MainForm.Instance.miTools_EmailServerSetup.PerformClick,
+                Sub(d)
+                    d.txtHost.Text = host
+                    d.txtPortNumber.Text = port
+                    d.txtEmailAddress.Text = from
+                    d.rbtnDefaultCredentials.Checked = True
+                    d.OK_Button.PerformClick()
+                    d.Cancel_Button.PerformClick()
+                End Sub)
+            closer.Stop()
+            Return refusal
+        End Function
+
+        ' Past that check the settings are written as OK writes them; the dialog opened again shows them.
+        Public Function EmailWrittenAndShown(host As String, port As String, from As String) As String()
+            Dim settings As New GalvaVik.Designer.WebConfigSettings(False)
+            Dim smtp As XmlElement = CType(settings.GetMailSettingsElement("smtp"), XmlElement)
+            smtp.SetAttribute("from", from)
+            Dim network As XmlElement = If(smtp("network"), CType(smtp.AppendChild(settings.CreateNewXmlElement("network")), XmlElement))
+            network.SetAttribute("host", host)
+            network.SetAttribute("port", port)
+            network.SetAttribute("defaultCredentials", "true")
+            settings.SetEmailSettingsElement("smtp", smtp)
+            settings.Save(False)
+            Dim shown As String() = Nothing
+            ModalDialogs.Drive(Of GalvaVik.Designer.EmailServerSetup)(AddressOf MainForm.Instance.miTools_EmailServerSetup.PerformClick,
+                Sub(d)
+                    shown = {d.txtHost.Text, d.txtPortNumber.Text, d.txtEmailAddress.Text, d.rbtnDefaultCredentials.Checked.ToString()}
+                    d.Cancel_Button.PerformClick()
+                End Sub)
+            Return shown
+        End Function
+        ' Help > Code Docs with no node selected; returns the viewer's tree nodes.
+        Public Function CodeDocs() As String()
+            Dim tree As GalvaVik.DesignerUI.DesignerTreeView = MainForm.Instance.objTreeView
+            tree.SelectedNode = Nothing
+            MainForm.Instance.miCustomize_CodeTelescope.PerformClick()
+            DesignerWindow.Pump(2)
+            Dim viewer As Form = Application.OpenForms.OfType(Of CodeDocDialog)().FirstOrDefault()
+            If viewer Is Nothing Then Return {}
+            Dim names As New List(Of String)
+            Dim add As Action(Of TreeNodeCollection) = Nothing
+            add = Sub(nodes)
+                      For Each n As TreeNode In nodes
+                          names.Add(n.Text)
+                          add(n.Nodes)
+                      Next
+                  End Sub
+            For Each view As TreeView In viewer.Controls.Find("TreeView1", True).OfType(Of TreeView)()
+                add(view.Nodes)
+            Next
+            viewer.Close()
+            Return names.ToArray()
+        End Function
+    End Class
+
+    ' Runs the check on a session open on a copy of the fixture's application, in a folder of the job's own.
+    Private Shared Sub OnCopy(job As String, check As Action(Of ToolsSession, String))
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", job, DesignerFixture.AppName))
+        DesignerInstall.Run(Function(tools As ToolsSession)
+                                tools.Start()
+                                Assert.True(tools.OpenApplication(folder), String.Join(Environment.NewLine, tools.Messages))
+                                check(tools, folder)
+                                Return True
+                            End Function)
+    End Sub
+
+    Friend Shared Function WebConfig(folder As String) As XmlDocument
+        Dim doc As New XmlDocument()
+        doc.Load(Path.Combine(folder, "Web.config"))
+        Return doc
+    End Function
+
+    Friend Shared Function AppSetting(folder As String, key As String) As String
+        Dim node As XmlNode = WebConfig(folder).SelectSingleNode("/configuration/appSettings/add[@key='" & key & "']/@value")
+        Return If(node Is Nothing, Nothing, node.Value)
+    End Function
+
+    <Fact>
+    Public Sub AssemblyInformationViewStateAndTracingAreWritten()
+        OnCopy("build",
+            Sub(tools, folder)
+                tools.EditAssemblyInfo("1.300.0", "2.1.*", "Tools Test")
+                Assert.Contains(tools.Messages, Function(m) m.StartsWith("Invalid Version String"))
+                Dim info As String = File.ReadAllText(Directory.GetFiles(folder, "AssemblyInfo.*", SearchOption.AllDirectories).Single())
+                Assert.Contains("AssemblyVersion(""2.1.*"")", info)
+                Assert.Contains("AssemblyProduct(""Tools Test"")", info)
+
+                Assert.True(tools.ViewStateInSession())
+                Assert.Equal("Session", AppSetting(folder, "ViewStateLocation"))
+
+                tools.TraceAndLog()
+                Dim trace As XmlElement = CType(WebConfig(folder).SelectSingleNode("/configuration/system.web/trace"), XmlElement)
+                Assert.Equal({"true", "false"}, {trace.GetAttribute("enabled"), trace.GetAttribute("localOnly")})
+                Assert.Equal({"true", "true"}, {AppSetting(folder, "TraceDatabaseCommands"), AppSetting(folder, "LogDatabaseCommands")})
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub EmailSettingsAreRefusedWithoutTheFeatureAndReadBack()
+        OnCopy("email",
+            Sub(tools, folder)
+                Dim before As String = WebConfig(folder).OuterXml
+                Assert.False(String.IsNullOrEmpty(tools.EmailRefused("mail.localhost", "2525", "app@localhost")))
+                Assert.Equal(before, WebConfig(folder).OuterXml)
+                Dim shown As String() = tools.EmailWrittenAndShown("mail.localhost", "2525", "app@localhost")
+                Dim network As XmlElement = CType(WebConfig(folder).SelectSingleNode("/configuration/system.net/mailSettings/smtp[@from='app@localhost']/network"), XmlElement)
+                Assert.Equal({"mail.localhost", "2525"}, {network.GetAttribute("host"), network.GetAttribute("port")})
+                Assert.Equal({"mail.localhost", "2525", "app@localhost", "True"}, shown)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub CodeDocsOpenWithNoNodeSelected()
+        OnCopy("code-docs",
+            Sub(tools, folder)
+                Dim layers As String() = tools.CodeDocs()
+                Assert.Contains(layers, Function(n) n.StartsWith("Presentation Layer"))
+                Assert.Contains(layers, Function(n) n.StartsWith("Data Access Layer"))
+            End Sub)
+    End Sub
+
+End Class
