@@ -20,7 +20,7 @@ Public Class BuildApplicationTests
         Dim shown As String = String.Join(Environment.NewLine, result)
         Assert.True(result(0) = "Finished." AndAlso result.Contains("compiled"), shown)
         For Each table As String In {"Customers", "Products", "Orders"}
-            For Each kind As String In {"Definition.cs", "SqlAccess.cs", "Record.cs"}
+            For Each kind As String In {"Definition.cs", "SqlTable.cs", "Record.cs"}
                 Assert.True(result.Any(Function(f) f.StartsWith(table) AndAlso f.EndsWith(kind)), table & " " & kind & ": " & shown)
             Next
         Next

@@ -114,6 +114,7 @@ Namespace Designer.SchemaManagement
 
         Friend Function GetCurrentlyLinkedTableDefinition(ByVal tableName As String) As XmlTableDefinition
             If tableName Is Nothing Then Return Nothing
+            If TableNamingManager.IsTableUniqueName(tableName) Then tableName = TableNamingManager.GetTableNameFromTableUniqueName(tableName)
             EnsureRefreshed()
             Dim def As XmlTableDefinition = Nothing
             If _Linked.TryGetValue(tableName, def) Then Return def
