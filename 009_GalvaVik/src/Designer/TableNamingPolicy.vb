@@ -151,7 +151,9 @@ Partial Friend Class TableNamingPolicy
         ' name and updated in place.
         _NamingDT.Rows.Add(dr)
 
-        drs = TableNamingPolicy._Naming2DT.Select("TableUniqueName='" & SharedUtils.CorrectSQL(tdf.TableName) & "'")
+        ' The definition file holds the table's own name; the names below are asked for by its unique name.
+        Dim tableUniqueName As String = Me.GetTableUniqueName(tdf.ConnectionName, tdf.Owner, Me.GetTableNameFromTableUniqueName(tdf.TableName))
+        drs = TableNamingPolicy._Naming2DT.Select("TableUniqueName='" & SharedUtils.CorrectSQL(tableUniqueName) & "'")
         If (drs.Length = 0) Then
             dr = TableNamingPolicy._Naming2DT.NewRow()
             TableNamingPolicy._Naming2DT.Rows.Add(dr)
@@ -172,7 +174,7 @@ Partial Friend Class TableNamingPolicy
         ' throw.
         dr(_QSLowerCaseFileNameColumn) = qsPath.ToLowerInvariant().Substring(qsPath.LastIndexOf("/"c) + 1, qsPath.Length - qsPath.LastIndexOf("/"c) - 6)
         dr(_TableCodeNameColumn) = tdf.TableCodeName
-        dr(_TableUniqueNameColumn) = tdf.TableName
+        dr(_TableUniqueNameColumn) = tableUniqueName
 
         ' reset MultiDBInfoMgr so it will be refreshed next time.
         _MultiDBInfoMgr.Reset()

@@ -21,7 +21,7 @@ Public Class BuildApplicationTests
         Assert.True(result(0) = "Finished." AndAlso result.Contains("compiled"), shown)
         For Each table As String In {"Customers", "Products", "Orders"}
             For Each kind As String In {"Definition.cs", "SqlTable.cs", "Record.cs"}
-                Assert.True(result.Any(Function(f) f.StartsWith(table) AndAlso f.EndsWith(kind)), table & " " & kind & ": " & shown)
+                Assert.True(result.Contains(table & kind), table & kind & ": " & shown)
             Next
         Next
     End Sub
