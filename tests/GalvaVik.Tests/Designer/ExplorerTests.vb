@@ -45,7 +45,7 @@ Public Class ExplorerTests
         Public Function StartCopyRenameDelete(folder As String) As String()
             Dim log As New List(Of String)
             Dim tree As DesignerTreeView = MainForm.Instance.objTreeView
-            tree.SelectedNode = tree.FindNodeByNodePath("Presentation Layer (Pages)\Customers\Show-Customers.ascx")
+            tree.SelectedNode = tree.FindNodeByNodePath("Presentation Layer (Pages)\Customers\Show-Customers.aspx")
             tree.miSetAsStartPage.PerformClick()
             log.Add("start " & ApplicationFunctions.GetStartPage(Cdf.Constants.DeviceSizeEnum.Large))
             tree.miCopy.PerformClick()
@@ -54,7 +54,7 @@ Public Class ExplorerTests
             log.Add("copy " & copy.Text & " " & File.Exists(Path.Combine(folder, "Customers", "Copy-of-Show-Customers.xml")))
             ' The name typed into the label's edit box, then Enter.
             Dim box As Control = CType(GetType(TreeView).GetField("edit_text_box", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(copy.TreeView), Control)
-            box.Text = "Renamed-Customers.ascx"
+            box.Text = "Renamed-Customers.aspx"
             Answer("renaming an ASCX control", DialogResult.OK)
             copy.EndEdit(False)
             DesignerWindow.Pump(1)
@@ -73,8 +73,8 @@ Public Class ExplorerTests
     Public Sub SetAsStartPageCopyRenameAndDeleteAPage()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app-pages", DesignerFixture.AppName))
         Dim pages As String = "Presentation Layer (Pages)/Customers/"
-        Assert.Equal({"start Customers/Show-Customers.ascx", "copy Copy-of-Show-Customers.ascx True", "renamed Renamed-Customers.ascx True", "deleted True",
-                      pages & "Add-Customers.ascx", pages & "Edit-Customers.ascx", pages & "Show-Customers.ascx", pages & "Show-Customers-Table.ascx"},
+        Assert.Equal({"start Customers/Show-Customers.aspx", "copy Copy-of-Show-Customers.aspx True", "renamed Renamed-Customers.aspx True", "deleted True",
+                      pages & "Add-Customers.aspx", pages & "Edit-Customers.aspx", pages & "Show-Customers.aspx", pages & "Show-Customers-Table.aspx"},
                      DesignerFixture.Run(Function(s As PagesSession) s.StartCopyRenameDelete(folder), folder))
     End Sub
 
