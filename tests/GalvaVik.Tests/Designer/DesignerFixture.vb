@@ -348,14 +348,9 @@ Public Class DesignerSession
                       add(n.Nodes, prefix & n.Text & "/")
                   Next
               End Sub
-        Dim controls As New Queue(Of Control)({CType(MainForm.Instance.objTreeView, Control)})
-        While controls.Count > 0
-            Dim c As Control = controls.Dequeue()
-            If TypeOf c Is TreeView Then add(CType(c, TreeView).Nodes, "")
-            For Each child As Control In c.Controls
-                controls.Enqueue(child)
-            Next
-        End While
+        For Each tree As TreeView In DesignerWindow.AllControls(MainForm.Instance.objTreeView).OfType(Of TreeView)()
+            add(tree.Nodes, "")
+        Next
         Return names.ToArray()
     End Function
 
@@ -394,14 +389,9 @@ Public Class NewApplicationSession
         End Try
         Log("forms: " & String.Join(", ", Application.OpenForms.Cast(Of Form)().Select(Function(f) f.GetType().Name & "[" & f.Text & "," & f.Visible & "]")))
         If Directory.Exists(folder) Then Log("files: " & String.Join(", ", Directory.GetFiles(folder, "*", SearchOption.AllDirectories).Take(60)))
-        Dim boxes As New Queue(Of Control)({CType(MainForm.Instance, Control)})
-        While boxes.Count > 0
-            Dim c As Control = boxes.Dequeue()
-            If TypeOf c Is TextBoxBase AndAlso c.Text.Length > 0 Then Log("text " & c.Name & ": " & Right(c.Text, 3000))
-            For Each child As Control In c.Controls
-                boxes.Enqueue(child)
-            Next
-        End While
+        For Each box As TextBoxBase In DesignerWindow.AllControls(MainForm.Instance).OfType(Of TextBoxBase)().Where(Function(b) b.Text.Length > 0)
+            Log("text " & box.Name & ": " & Right(box.Text, 3000))
+        Next
         For Each m As String In Messages
             Log("message " & m)
         Next

@@ -20,15 +20,7 @@ Public Class DesignerStartTests
             For Each item As MenuItem In form.Menu.MenuItems
                 parts.Add("menu:" & item.Text)
             Next
-            Dim toolbarItems As Integer = 0
-            Dim controls As New Queue(Of Control)(form.Controls.Cast(Of Control)())
-            While controls.Count > 0
-                Dim c As Control = controls.Dequeue()
-                If TypeOf c Is ToolStrip AndAlso Not TypeOf c Is MenuStrip Then toolbarItems += CType(c, ToolStrip).Items.Count
-                For Each child As Control In c.Controls
-                    controls.Enqueue(child)
-                Next
-            End While
+            Dim toolbarItems As Integer = DesignerWindow.AllControls(form).OfType(Of ToolStrip)().Where(Function(t) Not TypeOf t Is MenuStrip).Sum(Function(t) t.Items.Count)
             parts.Add("toolbar:" & (toolbarItems > 0).ToString())
             parts.Add("explorer:" & form.objDockingManager.Contents.Cast(Of Object)().Contains(form.objTreeViewContent).ToString())
             parts.Add("output:" & form.objOutputAreaDockingManager.Contents.Cast(Of Object)().Contains(form.objOutputAreaContent).ToString())

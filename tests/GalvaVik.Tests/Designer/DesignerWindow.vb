@@ -28,4 +28,28 @@ Friend Module DesignerWindow
         Return form
     End Function
 
+    ' The control and every control under it, breadth first.
+    Friend Function AllControls(root As Control) As List(Of Control)
+        Dim found As New List(Of Control) From {root}
+        Dim i As Integer = 0
+        While i < found.Count
+            found.AddRange(found(i).Controls.Cast(Of Control)())
+            i += 1
+        End While
+        Return found
+    End Function
+
+    <Runtime.InteropServices.DllImport("libX11")>
+    Private Function XSetInputFocus(display As IntPtr, window As IntPtr, revertTo As Integer, time As IntPtr) As Integer
+    End Function
+
+    ' What a window manager does when the user clicks in the form: gives its window the input focus (the form becomes
+    ' the active form).
+    Friend Sub GiveInputFocus(form As Form)
+        Dim display As IntPtr = CType(GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11").GetField("DisplayHandle", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), IntPtr)
+        Dim hwnd As Object = GetType(Form).Assembly.GetType("System.Windows.Forms.Hwnd").GetMethod("ObjectFromHandle").Invoke(Nothing, {form.Handle})
+        XSetInputFocus(display, CType(hwnd.GetType().GetProperty("WholeWindow").GetValue(hwnd), IntPtr), 2, IntPtr.Zero)
+        Pump(0.5)
+    End Sub
+
 End Module

@@ -1,4 +1,3 @@
-Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.Main
@@ -19,13 +18,6 @@ Public Class EditMenuTests
     Public Class CodeFileSession
         Inherits DesignerSession
 
-        <DllImport("libX11")> Private Shared Function XOpenDisplay(name As IntPtr) As IntPtr
-        End Function
-        <DllImport("libX11")> Private Shared Function XSetInputFocus(display As IntPtr, window As IntPtr, revert As Integer, time As IntPtr) As Integer
-        End Function
-        <DllImport("libX11")> Private Shared Function XCloseDisplay(display As IntPtr) As Integer
-        End Function
-
         ''' <summary>Business Layer > Notes.cs selected in Application Explorer, and its editor given the keyboard focus.</summary>
         Public Function OpenCodeFile() As TextBoxBase
             Dim tree As DesignerTreeView = MainForm.Instance.objTreeView
@@ -33,20 +25,8 @@ Public Class EditMenuTests
             layer.Expand()
             tree.SelectedNode = layer.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "Notes.cs")
             DesignerWindow.Pump(1)
-            Dim editor As TextBoxBase = Nothing
-            Dim controls As New Queue(Of Control)({CType(MainForm.Instance, Control)})
-            While controls.Count > 0
-                Dim c As Control = controls.Dequeue()
-                If TypeOf c Is ActiproSoftware.SyntaxEditor.SyntaxEditor AndAlso c.Visible Then editor = CType(c, TextBoxBase)
-                For Each child As Control In c.Controls
-                    controls.Enqueue(child)
-                Next
-            End While
-            ' What a window manager does when the user clicks into the window.
-            Dim display As IntPtr = XOpenDisplay(IntPtr.Zero)
-            XSetInputFocus(display, MainForm.Instance.Handle, 2, IntPtr.Zero)
-            XCloseDisplay(display)
-            DesignerWindow.Pump(0.5)
+            Dim editor As TextBoxBase = DesignerWindow.AllControls(MainForm.Instance).OfType(Of ActiproSoftware.SyntaxEditor.SyntaxEditor)().Last(Function(c) c.Visible)
+            DesignerWindow.GiveInputFocus(MainForm.Instance)
             editor.Focus()
             Return editor
         End Function

@@ -100,7 +100,7 @@ Public Class PageSession
         Dim rows As Func(Of String) = Function() Layout().Split(":"c)(1).Split(","c)(0) & ", undo " & form.miEdit_Undo.Enabled & ", redo " & form.miEdit_Redo.Enabled
         InsertRowAbove()
         steps.Add("inserted:" & rows())
-        Activate(form)
+        DesignerWindow.GiveInputFocus(form)
         form.CurrentDesignAndPreviewPage.blockEditor.DataGridEditor1.CurrentGrid.Focus()
         For Each item As MenuItem In {form.miEdit_Undo, form.miEdit_Redo}
             item.PerformClick()
@@ -148,30 +148,10 @@ Public Class PageSession
         DesignerWindow.Pump(1)
     End Sub
 
-    <Runtime.InteropServices.DllImport("libX11")>
-    Private Shared Function XSetInputFocus(display As IntPtr, window As IntPtr, revertTo As Integer, time As IntPtr) As Integer
-    End Function
-
-    ''' <summary>What a window manager does when the user clicks in the form: gives its window the input focus (the form
-    ''' becomes the active form).</summary>
-    Private Shared Sub Activate(form As Form)
-        Dim display As IntPtr = CType(GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11").GetField("DisplayHandle", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), IntPtr)
-        Dim hwnd As Object = GetType(Form).Assembly.GetType("System.Windows.Forms.Hwnd").GetMethod("ObjectFromHandle").Invoke(Nothing, {form.Handle})
-        XSetInputFocus(display, CType(hwnd.GetType().GetProperty("WholeWindow").GetValue(hwnd), IntPtr), 2, IntPtr.Zero)
-        DesignerWindow.Pump(0.5)
-    End Sub
-
     ''' <summary>Selects the page's node in its folder under Presentation Layer (Pages) in Application Explorer.</summary>
     Public Sub SelectPage(pageFolder As String, page As String)
         Dim trees As New List(Of TreeView)
-        Dim controls As New Queue(Of Control)({CType(MainForm.Instance.objTreeView, Control)})
-        While controls.Count > 0
-            Dim c As Control = controls.Dequeue()
-            If TypeOf c Is TreeView Then trees.Add(CType(c, TreeView))
-            For Each child As Control In c.Controls
-                controls.Enqueue(child)
-            Next
-        End While
+        trees.AddRange(DesignerWindow.AllControls(MainForm.Instance.objTreeView).OfType(Of TreeView)())
         Dim pages As TreeNode = trees.SelectMany(Function(t) t.Nodes.Cast(Of TreeNode)()).First(Function(n) n.Text = "Presentation Layer (Pages)")
         Dim node As TreeNode = pages.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = pageFolder).Nodes.Cast(Of TreeNode)().First(Function(n) Path.GetFileNameWithoutExtension(n.Text) = page)
         node.TreeView.SelectedNode = node
