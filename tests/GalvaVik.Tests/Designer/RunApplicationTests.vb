@@ -24,6 +24,21 @@ Public Class RunApplicationTests
         Assert.True(result(0).Contains("devenv.exe") AndAlso result(0).Contains(folder), String.Join(Environment.NewLine, result))
     End Sub
 
+    ' D32: Build > Run Application builds first, which the edition's build limit refuses; past it, as the build does when
+    ' it is done, the application runs on the web-server stand-in: the designer sees the server running, the address it
+    ' browses is on that server, which serves the application's files, and stopping the server ends it. (The table pages
+    ' are not served yet: the build does not yet get as far as writing them, issue 26.)
+    <Fact>
+    Public Sub RunApplicationServesTheApplicationUntilTheServerIsStopped()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(Path.GetTempPath(), "i42run", DesignerFixture.AppName))
+        Dim result As String() = Nothing
+        Dim browsed As String() = HelpMenuTests.BrowsedBy(Sub() result = DesignerInstall.Run(Function(session As RunSession) session.Run(folder)))
+        Dim shown As String = String.Join(Environment.NewLine, browsed.Concat(result))
+        Assert.True(result(0).StartsWith("Trial Edition build limit reached: This edition of GalvaVik Designer is limited to 0 builds"), shown)
+        Assert.True(browsed.Length = 1 AndAlso browsed(0) = result(1) & "default.aspx", shown)
+        Assert.True(result(2) = "running" AndAlso result(3) = File.ReadAllText(Path.Combine(folder, "ApplicationWebForm.js")) AndAlso result(4) = "stopped", shown)
+    End Sub
+
 End Class
 
 ''' <summary>Opens the application and runs its pages on the web-server stand-in.</summary>
@@ -50,6 +65,39 @@ Public Class RunSession
                 End Function, 30)
         If ide IsNot Nothing Then ide.Kill()
         Return {If(ide Is Nothing, "no IDE", commandLine)}.Concat(Messages).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' Build > Run Application, then what the build does once it has built the application (it runs it): the build
+    ''' limit's message, the application's address on the server, whether the designer sees the server running, the
+    ''' application's script as the server serves it, whether the server has ended once stopped, the other messages.
+    ''' </summary>
+    Public Function Run(folder As String) As String()
+        Start()
+        OpenApplication(folder)
+        MainForm.Instance.miBuild_RunApplication.PerformClick()
+        Dim refused As String = Messages.FirstOrDefault()
+        MainForm.Instance.Invoke(MainForm.Instance.RunApplication)
+        Dim running As Boolean = GalvaVik.Designer.WebServerUtils.WebServerRunning()
+        Dim server As Integer = MainForm.Instance.WebServerProcessId
+        Dim root As String = GalvaVik.Designer.ApplicationFunctions.GetUrl("")
+        Dim script As String
+        Try
+            Using client As New Net.WebClient()
+                script = client.DownloadString(root & "ApplicationWebForm.js")
+            End Using
+        Catch ex As Net.WebException
+            script = ex.ToString()
+        End Try
+        GalvaVik.Designer.WebServerUtils.WebServerStop()
+        Dim stopped As Boolean = WaitFor(Function()
+                                             Try
+                                                 Return Process.GetProcessById(server).HasExited
+                                             Catch ex As ArgumentException
+                                                 Return True
+                                             End Try
+                                         End Function, 10)
+        Return {refused, root, If(running, "running", "not running"), script, If(stopped, "stopped", "not stopped")}.Concat(Messages.Skip(1)).ToArray()
     End Function
 
     ''' <summary>Whether the address browsed was served (then the page or error), and the message boxes shown.</summary>
