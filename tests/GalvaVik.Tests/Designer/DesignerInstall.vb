@@ -34,6 +34,7 @@ Friend Module DesignerInstall
         _root = target
         FrameworkInstallRoot(Path.Combine(target, "Microsoft.NET", "Framework"))
         VisualStudioInstallDir(Path.Combine(RepoRoot(), "stubs", "VisualStudio", "devenv", "bin", config, "net48"))
+        WebDeploymentProjects(Path.Combine(target, "Program Files"))
         ' Mono's ASP.NET compiles Visual Basic pages with vbnc, found on the PATH.
         Environment.SetEnvironmentVariable("PATH", Path.Combine(RepoRoot(), "stubs", "MonoBasic", "vbnc", "bin", config, "net48") & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
         ' Windows records the browser that opens .htm files (the designer browses with it).
@@ -54,6 +55,15 @@ Friend Module DesignerInstall
                 key.CreateSubKey("Setup\VS").SetValue("EnvironmentPath", Path.Combine(folder, "devenv.exe"))
             End Using
         Next
+    End Sub
+
+    ' Windows records its Program Files folder, where the Web Deployment Projects add-in of Visual Studio 2008 has its
+    ' MSBuild folder (the deployment wizard's prerequisite); here the add-in's folder for the Visual Studio stand-in.
+    Private Sub WebDeploymentProjects(programFiles As String)
+        Directory.CreateDirectory(Path.Combine(programFiles, "MSBuild", "Microsoft", "WebDeployment", "v9.0"))
+        Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\Microsoft\Windows\CurrentVersion")
+            key.SetValue("ProgramFilesDir", programFiles)
+        End Using
     End Sub
 
     ' Windows records the .NET Framework's install root in the registry, with a folder per version under it, and
