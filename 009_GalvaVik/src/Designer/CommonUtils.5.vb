@@ -136,9 +136,9 @@ Namespace Designer
                 Dim VSVersion As String
 
                 programFilesDir = installationRegkey.GetValue("ProgramFilesDir").ToString
-                ' The trailing backslash is needed because the version folder is appended by plain
+                ' The trailing separator is needed because the version folder is appended by plain
                 ' concatenation.
-                WebDeploymentProjectsDir = [String].Concat(programFilesDir, "\MSBuild\Microsoft\WebDeployment\")
+                WebDeploymentProjectsDir = IO.Path.Combine(programFilesDir, "MSBuild", "Microsoft", "WebDeployment") & IO.Path.DirectorySeparatorChar
 
                 whichFramework = AppInfoSettings.Current.GetFrameworkFromString()
                 VSVersion = VS2005SolutionFile.GetVSVersion()

@@ -80,4 +80,76 @@ Public Class BuildRunDeployTests
         Assert.Equal("Step0 CreateDeploymentFolder next:True", InDesigner(Function(d) d.DeploymentTypeStep()))
     End Sub
 
+    ' D36: Tools > Deployment Wizard to a deployment folder on a copy of the fixture, through its steps (the
+    ' prerequisites, Visual Studio 2008 and its Web Deployment Projects add-in, found): Finish is refused without the
+    ' deployment features and nothing is deployed; past that check Finish closes the wizard with OK and the deployment
+    ' runs (DeploymentFolder.CreateDeploymentFolder), as far as AddWebDeploymentProject, which reads the install's
+    ' deployment project templates: not shipped yet (issue 26), so the deployment reports them missing.
+    <Fact>
+    Public Sub DeploymentWizardPastTheLicenceDeploysToAFolder()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(Path.GetTempPath(), "i42deploy", DesignerFixture.AppName))
+        Dim result As String() = DesignerInstall.Run(Function(session As DeploySession) session.DeployToFolder(folder))
+        Dim shown As String = String.Join(Environment.NewLine, result)
+        Dim refused As Integer = Array.FindIndex(result, Function(line) line.StartsWith("refused:"))
+        Dim deployed As Integer = Array.FindIndex(result, Function(line) line.StartsWith("Deployment: "))
+        Assert.True(refused > 0 AndAlso result(refused).Contains("The create deployment folder feature is not available"), shown)
+        Assert.True(deployed > refused AndAlso result(deployed).Contains("ProjectTemplates/VS2008/deployment"), shown)
+        Assert.Equal(1, result.Count(Function(line) line.StartsWith("Deployment: ")))
+        Assert.StartsWith("folder " & folder & "_Deploy", result.Last())
+    End Sub
+
+End Class
+
+''' <summary>Opens the application and deploys it through the deployment wizard.</summary>
+Public Class DeploySession
+    Inherits DesignerSession
+
+    ''' <summary>
+    ''' Tools > Deployment Wizard through its steps to Finish, which the licence refuses; then again, and past the check
+    ''' at Finish (the steps' validation and saving, then OK as Finish gives), the deployment; the steps shown, the
+    ''' refusal, the message boxes and the deployment folder the wizard saved.
+    ''' </summary>
+    Public Function DeployToFolder(folder As String) As String()
+        Start()
+        OpenApplication(folder)
+        Dim opened As Integer = Messages.Length
+        ' The licence's refusal is a dialog of its own, closed as its user would.
+        Dim closer As New Timer() With {.Interval = 200}
+        AddHandler closer.Tick, Sub()
+                                    For Each box As FeatureMessage In Application.OpenForms.OfType(Of FeatureMessage)().Where(Function(f) f.Visible).ToArray()
+                                        Log("refused: " & String.Join(" ", box.Controls.Cast(Of Control)().Select(Function(c) c.Text.Trim())))
+                                        box.Close()
+                                    Next
+                                End Sub
+        closer.Start()
+        For Each pastLicence As Boolean In {False, True}
+            Drive(Sub() MainForm.Instance.miDeploy_DeploymentWizard.PerformClick(),
+                  Function() If(DeploymentWizardDialog.Instance IsNot Nothing AndAlso DeploymentWizardDialog.Instance.Visible, DeploymentWizardDialog.Instance, Nothing),
+                  Sub(dlg)
+                      Dim wizard As DeploymentWizard = dlg.CurrentWizard
+                      If wizard.Parent Is Nothing Then
+                          ' No window manager activates the dialog here; its Activated handler shows the wizard.
+                          GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(dlg, {EventArgs.Empty})
+                          Return
+                      End If
+                      Log("step " & wizard.GetCurrentStep().Name & " next:" & wizard.NextEnabled & " finish:" & wizard.FinishEnabled)
+                      If Not wizard.FinishEnabled Then
+                          CType(wizard.WizardNextButton, Button).PerformClick()
+                      ElseIf Not pastLicence Then
+                          CType(wizard.Controls.Find("finish", True)(0), Button).PerformClick()
+                      ElseIf CBool(GetType(DeploymentWizard).GetMethod("ValidateSteps", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(wizard, Nothing)) Then
+                          GetType(DeploymentWizard).GetMethod("SaveSettings", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(wizard, Nothing)
+                          dlg.DialogResult = DialogResult.OK
+                      End If
+                  End Sub,
+                  Sub(dlg) dlg.Close(), 120)
+            _log.AddRange(Messages.Skip(opened))
+            opened = Messages.Length
+        Next
+        closer.Dispose()
+        Dim deployed As String = CStr(GalvaVik.Designer.AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
+        Log("folder " & deployed)
+        Return _log.ToArray()
+    End Function
+
 End Class
