@@ -34,7 +34,7 @@ Public Class RunApplicationTests
         Dim result As String() = Nothing
         Dim browsed As String() = HelpMenuTests.BrowsedBy(Sub() result = DesignerInstall.Run(Function(session As RunSession) session.Run(folder)))
         Dim shown As String = String.Join(Environment.NewLine, browsed.Concat(result))
-        Assert.True(result(0).StartsWith("Trial Edition build limit reached: This edition of GalvaVik Designer is limited to 0 builds"), shown)
+        Assert.True(result(0) IsNot Nothing AndAlso result(0).StartsWith("Trial Edition build limit reached: This edition of GalvaVik Designer is limited to 0 builds"), shown)
         Assert.True(browsed.Length = 1 AndAlso browsed(0) = result(1) & "default.aspx", shown)
         Assert.True(result(2) = "running" AndAlso result(3) = File.ReadAllText(Path.Combine(folder, "ApplicationWebForm.js")) AndAlso result(4) = "stopped", shown)
     End Sub
@@ -75,8 +75,10 @@ Public Class RunSession
     Public Function Run(folder As String) As String()
         Start()
         OpenApplication(folder)
+        ' (The open shows the build limit's message too: it builds the page it shows.)
+        Dim opened As Integer = Messages.Length
         MainForm.Instance.miBuild_RunApplication.PerformClick()
-        Dim refused As String = Messages.FirstOrDefault()
+        Dim refused As String = Messages.Skip(opened).FirstOrDefault()
         MainForm.Instance.Invoke(MainForm.Instance.RunApplication)
         Dim running As Boolean = GalvaVik.Designer.WebServerUtils.WebServerRunning()
         Dim server As Integer = MainForm.Instance.WebServerProcessId
@@ -97,7 +99,7 @@ Public Class RunSession
                                                  Return True
                                              End Try
                                          End Function, 10)
-        Return {refused, root, If(running, "running", "not running"), script, If(stopped, "stopped", "not stopped")}.Concat(Messages.Skip(1)).ToArray()
+        Return {refused, root, If(running, "running", "not running"), script, If(stopped, "stopped", "not stopped")}.Concat(Messages.Skip(opened + 1)).ToArray()
     End Function
 
     ''' <summary>Whether the address browsed was served (then the page or error), and the message boxes shown.</summary>
