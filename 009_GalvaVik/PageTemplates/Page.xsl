@@ -1,6 +1,6 @@
 <?xml version="1.0" encoding="utf-8"?>
 <!-- Page definition to component definition (PageCreator: compiled at start, run for each new page with gOutputType and gCheckSum).
-     Plainest form: of the designer's version (11.1.0, that of its libraries), the page (Self: its Type, Page when it names none, and its Name) composed of its panels, each a component of its name bound to its table
+     Plainest form: of the designer's version (11.1.0, that of its libraries), the page (Self: its Type, Page when it names none, its Name and the folder its files are generated in) composed of its panels, each a component of its name bound to its table
      (Type Table for a panel of many records, Record for one). -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns="http://www.galvavik.com/designer">
   <xsl:output method="xml" indent="yes" omit-xml-declaration="yes" />
@@ -13,6 +13,7 @@
       <Self>
         <Type><xsl:choose><xsl:when test="normalize-space(Self/Type)"><xsl:value-of select="Self/Type" /></xsl:when><xsl:otherwise>Page</xsl:otherwise></xsl:choose></Type>
         <Name><xsl:value-of select="Self/Name" /></Name>
+        <GenerateDirectory><xsl:value-of select="Self/GenerateDirectory" /></GenerateDirectory>
       </Self>
       <ComposedOf>
         <xsl:for-each select="Panels/Panel">

@@ -168,7 +168,8 @@ Namespace Designer
                 Return
             End If
             _doneTimer.Stop()
-            JobDone()
+            ' The worker's last messages were posted before it ended (Mono may tick the timer first).
+            BeginInvoke(New MethodInvoker(AddressOf JobDone))
         End Sub
 
         ''' <summary>

@@ -18,6 +18,7 @@ Partial Friend Class PageDefinitionPopulator
         Dim tableUIName As String = CommonUtils.ConvertDBNameToUIName(TableDef.TableName, True)
         With PageDef.Self
             .Name = PreDefPageProps.DestinationLayoutPageName
+            .GenerateDirectory = PreDefPageProps.DestinationDirectory
             .Layout = PreDefPageProps.DestinationDirectory & "\" & PreDefPageProps.DestinationLayoutPageName & ".html"
             .Title = PageDef.ReplaceTableName(.Title, tableUIName)
             .PageTitle = PageDef.ReplaceTableName(.PageTitle, tableUIName)

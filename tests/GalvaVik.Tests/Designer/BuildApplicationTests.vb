@@ -9,19 +9,24 @@ Public Class BuildApplicationTests
     Private Shared Function Build(cancel As Boolean) As String()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(Path.GetTempPath(), "i36build", DesignerFixture.AppName))
         Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, cancel))
-        Dim written As String() = Directory.GetFiles(Path.Combine(folder, "App_Code"), "*.cs", SearchOption.AllDirectories).Select(AddressOf Path.GetFileName).ToArray()
-        Return result.Concat(written).Concat(If(File.Exists(Path.Combine(folder, "Bin", DesignerFixture.AppName & ".dll")), {"compiled"}, {})).ToArray()
+        Dim written As IEnumerable(Of String) = Directory.GetFiles(folder, "*.*", SearchOption.AllDirectories).Where(Function(f) f.EndsWith(".cs") OrElse f.EndsWith(".aspx")).Select(AddressOf Path.GetFileName)
+        ' The types the compile put in the application's Bin.
+        Dim assembly As String = Path.Combine(folder, "Bin", DesignerFixture.AppName & ".dll")
+        Dim compiled As IEnumerable(Of String) = If(File.Exists(assembly), Reflection.Assembly.Load(File.ReadAllBytes(assembly)).GetTypes().Select(Function(t) t.FullName), {})
+        Return result.Concat(written).Concat(compiled).ToArray()
     End Function
 
-    ' The build writes each table's definition, database access and record classes and compiles the project.
-    <Fact(Skip:="Since the page templates make real pages the build ends before the compile (no Bin/GalvaVikApp.dll); the data-access classes are still written. Issue 26.")>
-    Public Sub RebuildAllWritesTheDataAccessOfEachTableAndCompiles()
+    ' The build writes each table's pages with their code-behind and its definition, database access and record
+    ' classes, and compiles them into the application's Bin.
+    <Fact>
+    Public Sub RebuildAllWritesThePagesAndDataAccessOfEachTableAndCompiles()
         Dim result As String() = Build(False)
         Dim shown As String = String.Join(Environment.NewLine, result)
-        Assert.True(result(0) = "Finished." AndAlso result.Contains("compiled"), shown)
+        Assert.True(result(0) = "Finished.", shown)
         For Each table As String In {"Customers", "Products", "Orders"}
-            For Each kind As String In {"Definition.cs", "SqlTable.cs", "Record.cs"}
-                Assert.True(result.Contains(table & kind), table & kind & ": " & shown)
+            For Each name As String In {"Show-" & table & "-Table.aspx", "Edit-" & table & ".aspx.cs", table & "Definition.cs", table & "SqlTable.cs", table & "Record.cs",
+                                        "GalvaVikApp.UI.Show_" & table & "_Table", "GalvaVikApp.UI.Add_" & table, "GalvaVikApp.Data." & table & "SqlTable", "GalvaVikApp.Business." & table & "Record"}
+                Assert.True(result.Contains(name), name & ": " & shown)
             Next
         Next
     End Sub
@@ -30,7 +35,7 @@ Public Class BuildApplicationTests
     <Fact>
     Public Sub CancelStopsTheBuildBeforeTheCompile()
         Dim result As String() = Build(True)
-        Assert.True(result(0) = "Canceled." AndAlso Not result.Contains("compiled"), String.Join(Environment.NewLine, result))
+        Assert.True(result(0) = "Canceled." AndAlso Not result.Any(Function(r) r.StartsWith("GalvaVikApp.")), String.Join(Environment.NewLine, result))
     End Sub
 
     ' D31: Build > Regenerate Stored Procedures runs in the status dialog up to the edition's build limit, which refuses
