@@ -396,7 +396,8 @@ Friend Class StateManager
     End Function
 
     Private Function WriteFile(ByVal filePath As String, ByVal content As String, ByVal prompt As Boolean, ByVal action As String) As Boolean
-        If filePath = "" OrElse content Is Nothing OrElse (content = "" AndAlso Not File.Exists(filePath)) Then Return True
+        ' An empty state read before the file was written (the build writes a new page's code files) leaves it as it is.
+        If filePath = "" OrElse content Is Nothing OrElse (content = "" AndAlso (Not File.Exists(filePath) OrElse IsChanged(filePath))) Then Return True
         If Not PageUtils.AreFileAndStringIdentical(filePath, content) Then
             If Not PageUtils.IsWriteAllowed(filePath, False, prompt, action, False) Then Return False
             SharedUtils.WriteTextFile(filePath, content, False, True, "UTF8")

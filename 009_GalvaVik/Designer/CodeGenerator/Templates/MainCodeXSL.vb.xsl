@@ -2,7 +2,8 @@
 <!-- Component definition to Visual Basic code (XSLTGenerator: compiled once, run on a page's or user control's
      definition with gCodeType Page, UserControl, IUserControl, PageControls or UserControlControls). Plainest form: the
      code-behind class the markup's directive inherits (<namespace>.UI.<Self/Name>, '-' as '_') on the BaseClasses page
-     or user control, its interface, and no separate controls class. -->
+     or user control, its interface, and the controls class of each panel it is composed of
+     (in <namespace>.UI.Controls.<class>, the namespace the markup registers), a plain panel. -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform">
   <xsl:output method="text" />
   <xsl:param name="gNamespace" />
@@ -24,6 +25,15 @@
       </xsl:when>
       <xsl:when test="$gCodeType = 'IUserControl'">
         <xsl:value-of select="concat($gCommentPrefix, ' Generated.&#10;Namespace ', $gNamespace, '.UI&#10;    Public Interface I', $class, '&#10;    End Interface&#10;End Namespace&#10;')" />
+      </xsl:when>
+      <xsl:when test="$gCodeType = 'PageControls' or $gCodeType = 'UserControlControls'">
+        <xsl:if test="/*/*[local-name() = 'ComposedOf']/*">
+          <xsl:value-of select="concat($gCommentPrefix, ' Generated.&#10;Namespace ', $gNamespace, '.UI.Controls.', $class, '&#10;')" />
+          <xsl:for-each select="/*/*[local-name() = 'ComposedOf']/*/*[local-name() = 'Name']">
+            <xsl:value-of select="concat('    Public Class ', ., '&#10;        Inherits System.Web.UI.WebControls.Panel&#10;    End Class&#10;')" />
+          </xsl:for-each>
+          <xsl:text>End Namespace&#10;</xsl:text>
+        </xsl:if>
       </xsl:when>
     </xsl:choose>
   </xsl:template>
