@@ -189,7 +189,11 @@ Public Class WebSiteBuilder
         Dim errors As New List(Of String)
         ' The application starts as on its first request, when ASP.NET compiles App_Code, the global resources and
         ' Global.asax; then each page is compiled within a request for the site's root, through which ASP.NET maps paths.
-        System.Web.HttpRuntime.ProcessRequest(New System.Web.Hosting.SimpleWorkerRequest("", "", New StringWriter()))
+        Dim start As New StringWriter()
+        System.Web.HttpRuntime.ProcessRequest(New System.Web.Hosting.SimpleWorkerRequest("", "", start))
+        ' An application whose App_Code does not compile answers with ASP.NET's error page, which lists the errors as
+        ' the compiler gave them.
+        errors.AddRange(System.Text.RegularExpressions.Regex.Matches(System.Web.HttpUtility.HtmlDecode(start.ToString()), "[^<>\r\n]+\(\d+,\d+\): error [^<\r\n]+").Cast(Of System.Text.RegularExpressions.Match)().Select(Function(m) m.Value).Distinct())
         System.Web.HttpContext.Current = New System.Web.HttpContext(New System.Web.Hosting.SimpleWorkerRequest("", "", New StringWriter()))
         For Each file As String In Directory.GetFiles(root, "*.*", SearchOption.AllDirectories)
             If Not {".aspx", ".ascx", ".master"}.Contains(Path.GetExtension(file).ToLowerInvariant()) Then Continue For

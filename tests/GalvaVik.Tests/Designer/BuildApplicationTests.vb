@@ -6,8 +6,9 @@ Imports GalvaVik.DesignerUI.Main
 <Collection("WinForms")>
 Public Class BuildApplicationTests
 
-    Private Shared Function Build(cancel As Boolean) As String()
+    Private Shared Function Build(cancel As Boolean, Optional ownPage As String = Nothing) As String()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(Path.GetTempPath(), "i36build", DesignerFixture.AppName))
+        If ownPage IsNot Nothing Then File.WriteAllText(Path.Combine(folder, "Own.aspx"), ownPage)
         Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, cancel))
         Dim written As IEnumerable(Of String) = Directory.GetFiles(folder, "*.*", SearchOption.AllDirectories).Where(Function(f) f.EndsWith(".cs") OrElse f.EndsWith(".aspx")).Select(AddressOf Path.GetFileName)
         ' The types the compile put in the application's Bin.
@@ -29,6 +30,13 @@ Public Class BuildApplicationTests
                 Assert.True(result.Contains(name), name & ": " & shown)
             Next
         Next
+    End Sub
+
+    ' A compile error in a page of the application's own is reported with its page, and the build finishes with errors.
+    <Fact>
+    Public Sub RebuildAllReportsTheCompileErrors()
+        Dim result As String() = Build(False, "<%@ Page Language=""C#"" %><% int x = ; %>")
+        Assert.True(result(0) = "Finished with errors." AndAlso result.Any(Function(r) r.Contains("Own.aspx") AndAlso r.Contains("CS1525")), String.Join(Environment.NewLine, result))
     End Sub
 
     ' Cancel on the build's first message: the build stops at the next step, before the compile.
