@@ -419,10 +419,9 @@ Friend Class VS2005SolutionFile
 
     Friend Function SelectProjectForFile(ByVal fullName As String) As VS2005ProjectFile
         '-- The order of the project files determines this choice: << must match order in AppInfo settings >>.
-        ' A web site's one project takes the layers' files too.
-        If fullName.Contains("Business Layer") AndAlso Me.ProjectFiles.Count > 2 Then
+        If fullName.Contains("Business Layer") Then
             Return Me.ProjectFiles(2)
-        ElseIf fullName.Contains("Data Access Layer") AndAlso Me.ProjectFiles.Count > 1 Then
+        ElseIf fullName.Contains("Data Access Layer") Then
             Return Me.ProjectFiles(1)
         Else
             Return Me.ProjectFiles(0)

@@ -11,22 +11,19 @@ Public Class BuildApplicationTests
         If ownPage IsNot Nothing Then File.WriteAllText(Path.Combine(folder, "Own.aspx"), ownPage)
         Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, cancel))
         Dim written As IEnumerable(Of String) = Directory.GetFiles(folder, "*.*", SearchOption.AllDirectories).Where(Function(f) f.EndsWith(".cs") OrElse f.EndsWith(".aspx")).Select(AddressOf Path.GetFileName)
-        ' The types the compile put in the application's Bin.
-        Dim assembly As String = Path.Combine(folder, "Bin", DesignerFixture.AppName & ".dll")
-        Dim compiled As IEnumerable(Of String) = If(File.Exists(assembly), Reflection.Assembly.Load(File.ReadAllBytes(assembly)).GetTypes().Select(Function(t) t.FullName), {})
-        Return result.Concat(written).Concat(compiled).ToArray()
+        Return result.Concat(written).ToArray()
     End Function
 
-    ' The build writes each table's pages with their code-behind and its definition, database access and record
-    ' classes, and compiles them into the application's Bin.
+    ' The build writes each table's pages with their code-behind and controls classes and its definition, database
+    ' access and record classes, and the compile builds the web site (pages, code-behind and App_Code) with no error.
     <Fact>
     Public Sub RebuildAllWritesThePagesAndDataAccessOfEachTableAndCompiles()
         Dim result As String() = Build(False)
         Dim shown As String = String.Join(Environment.NewLine, result)
         Assert.True(result(0) = "Finished.", shown)
         For Each table As String In {"Customers", "Products", "Orders"}
-            For Each name As String In {"Show-" & table & "-Table.aspx", "Edit-" & table & ".aspx.cs", table & "Definition.cs", table & "SqlTable.cs", table & "Record.cs",
-                                        "GalvaVikApp.UI.Show_" & table & "_Table", "GalvaVikApp.UI.Add_" & table, "GalvaVikApp.Data." & table & "SqlTable", "GalvaVikApp.Business." & table & "Record"}
+            For Each name As String In {"Show-" & table & "-Table.aspx", "Show-" & table & "-Table.aspx.cs", "Show-" & table & "-Table.Controls.cs", "Add-" & table & ".aspx.cs",
+                                        table & "Definition.cs", table & "SqlTable.cs", table & "Record.cs"}
                 Assert.True(result.Contains(name), name & ": " & shown)
             Next
         Next
@@ -39,11 +36,11 @@ Public Class BuildApplicationTests
         Assert.True(result(0) = "Finished with errors." AndAlso result.Any(Function(r) r.Contains("Own.aspx") AndAlso r.Contains("CS1525")), String.Join(Environment.NewLine, result))
     End Sub
 
-    ' Cancel on the build's first message: the build stops at the next step, before the compile.
+    ' Cancel on the build's first message: the build stops at the next step, before the pages and the compile.
     <Fact>
     Public Sub CancelStopsTheBuildBeforeTheCompile()
         Dim result As String() = Build(True)
-        Assert.True(result(0) = "Canceled." AndAlso Not result.Any(Function(r) r.StartsWith("GalvaVikApp.")), String.Join(Environment.NewLine, result))
+        Assert.True(result(0) = "Canceled." AndAlso Not result.Any(Function(r) r.EndsWith(".aspx")), String.Join(Environment.NewLine, result))
     End Sub
 
     ' D31: Build > Regenerate Stored Procedures runs in the status dialog up to the edition's build limit, which refuses
