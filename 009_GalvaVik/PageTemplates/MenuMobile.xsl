@@ -1,6 +1,6 @@
 <?xml version="1.0" encoding="utf-8"?>
 <!-- Menu transform (MenuTransform: compiled at start; run on MenuMobile.xml with OutputType CBF or LAYOUTDEF, gCheckSum, gMenuType
-     and the menu code generator under urn:MenuTransformCodeGen). Plainest form: the menu's component definition with no
+     and the menu code generator under urn:MenuTransformCodeGen). Plainest form: the menu's component definition (of the designer's version, 11.1.0) with no
      contained components, and a layout definition with no layouts. -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform">
   <xsl:output method="xml" indent="yes" omit-xml-declaration="yes" />
@@ -15,6 +15,7 @@
       <xsl:otherwise>
         <ComponentDefinition xmlns="http://www.galvavik.com/designer">
           <Generator>GalvaVik Designer</Generator>
+          <Version>11.1.0</Version>
         </ComponentDefinition>
       </xsl:otherwise>
     </xsl:choose>

@@ -17,8 +17,11 @@ Namespace Cdf
         Private _groups As Specialized.OrderedDictionary
         Private _cdfPath As String
 
+        ''' <summary>
+        ''' A new definition, of the designer's version (a file without one counts as made before 6.2).
+        ''' </summary>
         Public Sub New()
-            FromStrXml("<ComponentDefinition xmlns=""" & ComponentAttributeGroup.CdfNamespace & """><Generator>GalvaVik Designer</Generator><Self /></ComponentDefinition>")
+            FromStrXml("<ComponentDefinition xmlns=""" & ComponentAttributeGroup.CdfNamespace & """><Generator>GalvaVik Designer</Generator><Version>" & SharedUtils.GetVersionMajorMinorBuild() & "</Version><Self /></ComponentDefinition>")
         End Sub
 
         ''' <summary>
