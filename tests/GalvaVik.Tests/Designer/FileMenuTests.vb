@@ -1,3 +1,4 @@
+Imports System.Reflection
 Imports System.Windows.Forms
 Imports GalvaVik.Designer
 Imports GalvaVik.DesignerUI
@@ -62,6 +63,76 @@ Public Class FileMenuTests
     Public Sub RecentApplicationsOpenTheApplicationAgain()
         Dim folder As String = DesignerFixture.ApplicationFolder()
         Assert.Equal({"&1 " & folder, "closed:True", "open:True"}, DesignerInstall.Run(Function(s As RecentSession) s.ReopenFromRecent(folder)))
+    End Sub
+
+    ' D5: an application last saved by an older designer (a copy of the fixture whose AppInfo.xml and one page name
+    ' 10.2.1): File > Open leads to the migration wizard.
+    Public Class MigrationSession
+        Inherits DesignerSession
+
+        ' The steps MigrateApplication runs past its licence check for a 10.2.1 application, in its order.
+        Private Shared ReadOnly Steps As String() = {"MigrateAll", "MigrateAppWizardOptionsForBefore_11_0_0", "Migrate_11_0_0", "Migrate_11_0_1", "Migrate_11_1_0", "MigrateCBFVersion", "MigrateAppInfoDisplayNameDescription", "UpdateAppOptionsValue"}
+
+        ' File > Open of the folder; act runs in the migration wizard once it shows (its activation, raised as a window manager would, builds the wizard).
+        Private Function OpenInWizard(folder As String, act As Action(Of MigrationWizardDialog, MigrationWizard)) As Boolean
+            Dim shown As Boolean = False
+            Drive(Sub() OpenApplication(folder),
+                  Function() Application.OpenForms.OfType(Of MigrationWizardDialog)().FirstOrDefault(),
+                  Sub(dlg)
+                      If shown Then Return
+                      shown = True
+                      GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(dlg, {EventArgs.Empty})
+                      act(dlg, dlg.Controls.OfType(Of MigrationWizard)().First())
+                  End Sub,
+                  Sub(dlg) dlg.Close())
+            Return shown
+        End Function
+
+        Public Function OpenOlder(folder As String) As String()
+            Start()
+            Dim info As String = Path.Combine(folder, "AppInfo.xml")
+            Dim page As String = Path.Combine(folder, "Customers", "Show-Customers.xml")
+            Dim result As New List(Of String)
+            ' As it is: Finish is refused without the Migration licence feature (its FeatureMessage), and the open ends.
+            Dim refusal As String = ""
+            Dim closer As New Timer() With {.Interval = 200}
+            AddHandler closer.Tick, Sub()
+                                        For Each box As FeatureMessage In Application.OpenForms.OfType(Of FeatureMessage)().Where(Function(f) f.Visible).ToArray()
+                                            refusal &= String.Join(" ", box.Controls.Cast(Of Control)().Select(Function(c) c.Text))
+                                            box.Close()
+                                        Next
+                                    End Sub
+            closer.Start()
+            result.Add("wizard:" & OpenInWizard(folder, Sub(dlg, wizard) GetType(MigrationWizard).GetMethod("OnFinishClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(wizard, {EventArgs.Empty})))
+            closer.Stop()
+            result.Add("refused:" & refusal.Contains("Migration feature") & ", open:" & (GalvaVik.Designer.ApplicationFunctions.GetApplicationName() = Path.GetFileName(folder)) & ", " & AppInfoVersion(info))
+            ' Past the checks: the migration's steps (its real pass, as MigrateThread runs it), then Finish closes the wizard with OK.
+            result.Add("wizard:" & OpenInWizard(folder,
+                Sub(dlg, wizard)
+                    MigrationUtils.TestMode = False
+                    For Each name As String In Steps
+                        GetType(MigrationUtils).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, Type.EmptyTypes, Nothing).Invoke(MainForm.Instance.CurrentMigrationUtils, Nothing)
+                    Next
+                    dlg.DialogResult = DialogResult.OK
+                End Sub))
+            result.Add("open:" & (GalvaVik.Designer.ApplicationFunctions.GetApplicationName() = Path.GetFileName(folder)) & ", " & AppInfoVersion(info) & ", page " & New GalvaVik.Designer.Cdf.ComponentDefinition(page).GetVersion().ToString())
+            Return result.Concat(_log).ToArray()
+        End Function
+
+        Private Shared Function AppInfoVersion(file As String) As String
+            Dim doc As New Xml.XmlDocument()
+            doc.Load(file)
+            Return doc.SelectSingleNode("//option[@name='Version']/value").InnerText
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub AnOlderApplicationOpensInTheMigrationWizard()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app-migrate", DesignerFixture.AppName))
+        For Each f As String In {Path.Combine(folder, "AppInfo.xml"), Path.Combine(folder, "Customers", "Show-Customers.xml")}
+            File.WriteAllText(f, Text.RegularExpressions.Regex.Replace(File.ReadAllText(f), "(<option name=""Version"">\s*<value>|<Version>)11\.1\.0<", "${1}10.2.1<"))
+        Next
+        Assert.Equal({"wizard:True", "refused:True, open:False, 10.2.1", "wizard:True", "open:True, 11.1.0, page 11.1.0"}, DesignerInstall.Run(Function(s As MigrationSession) s.OpenOlder(folder)).Take(4))
     End Sub
 
 End Class
