@@ -65,6 +65,28 @@ Public Class FileMenuTests
         Assert.Equal({"&1 " & folder, "closed:True", "open:True"}, DesignerInstall.Run(Function(s As RecentSession) s.ReopenFromRecent(folder)))
     End Sub
 
+    ' D6: a change typed into a code file, File > Save, then File > Close.
+    Public Class SaveSession
+        Inherits EditMenuTests.CodeFileSession
+
+        Public Function TypeSaveAndClose(file As String) As String()
+            Dim editor As TextBoxBase = OpenCodeFile()
+            editor.Select(editor.Text.IndexOf("first"), 5)
+            editor.SelectedText = "second"
+            MainForm.Instance.miFile_Save.PerformClick()
+            Dim saved As String = IO.File.ReadAllText(file)
+            MainForm.Instance.miFile_CloseApplication.PerformClick()
+            Return {"saved:" & saved.Contains("Title = ""second"""), "closed:" & String.IsNullOrEmpty(ApplicationFunctions.GetApplicationName())}.Concat(Messages.Where(Function(m) Not m.StartsWith("Trial Edition build limit"))).ToArray()
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub SaveWritesTheChangeAndCloseClosesTheApplication()
+        Dim folder As String = EditMenuTests.ApplicationWithCodeFile("designer-app-save")
+        Dim file As String = Path.Combine(folder, "App_Code", "Business Layer", "Notes.cs")
+        Assert.Equal({"saved:True", "closed:True"}, DesignerFixture.Run(Function(s As SaveSession) s.TypeSaveAndClose(file), folder))
+    End Sub
+
     ' D5: an application last saved by an older designer (a copy of the fixture whose AppInfo.xml and one page name
     ' 10.2.1): File > Open leads to the migration wizard.
     Public Class MigrationSession
