@@ -1,7 +1,7 @@
 <?xml version="1.0" encoding="utf-8"?>
 <!-- Page definition to component definition (PageCreator: compiled at start, run for each new page with gOutputType and gCheckSum).
      Plainest form: of the designer's version (11.1.0, that of its libraries), the page (Self: its Type, Page when it names none, and its Name) composed of its panels, each a component of its name bound to its table
-     (Type Table for a panel of many records, Record for one). -->
+     (Type Table for a panel of many records, Record for one), of its style (PanelStyle, the prototype in Designer/PanelStyles.xml the layout editor reads) when it names one. -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns="http://www.galvavik.com/designer">
   <xsl:output method="xml" indent="yes" omit-xml-declaration="yes" />
   <xsl:param name="gOutputType" select="'CBF'" />
@@ -19,6 +19,7 @@
           <ContainedComponent>
             <Name><xsl:value-of select="Name" /></Name>
             <Type><xsl:choose><xsl:when test="contains(PanelType, 'Multiple')">Table</xsl:when><xsl:otherwise>Record</xsl:otherwise></xsl:choose></Type>
+            <xsl:if test="@StyleName"><PanelStyle><xsl:value-of select="@StyleName" /></PanelStyle></xsl:if>
             <Table><xsl:value-of select="TableName" /></Table>
           </ContainedComponent>
         </xsl:for-each>

@@ -46,6 +46,19 @@ Public Class PageDesignerTests
                      DesignerInstall.Run(Function(session As PageSession) session.InsertRowUndoRedo(folder, "Customers", "Show-Customers-Table")))
     End Sub
 
+    ' D14: a field dropped from the toolbox's Fields tab onto the panel's cell changes the panel's layout, and File > Save
+    ' writes it to the page's file.
+    <Fact>
+    Public Sub DroppedFieldIsSavedToThePageFile()
+        Dim folder As String = Copy("Drop")
+        Assert.Equal({"CustomersTableControl: 1 rows, first ", "CustomersTableControl: 1 rows, first <GEN:FIELDVALUE NAME=""City"" />"},
+                     DesignerInstall.Run(Function(session As PageSession) session.DropFieldAndSave(folder, "Customers", "Show-Customers-Table", "CustomersTableControl", "City")))
+        Dim saved As New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Customers", "Show-Customers-Table.xml"))
+        Dim layout As GalvaVik.Designer.DataLayout = GalvaVik.Designer.LayoutDefinition.GetLayoutFromString(saved.GetLayoutDefinition()).GetDataLayout("CustomersTableControl", GalvaVik.Designer.LayoutType.PanelLayout)
+        Assert.Contains("<GEN:FIELDVALUE NAME=""City"" />", layout.Row(0).Cell(0).Value)
+        Assert.True(saved.IsCompositorExisting("City"))
+    End Sub
+
     ' A copy of the application fixture of the test's own.
     Private Shared Function Copy(name As String) As String
         Return DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", name, DesignerFixture.AppName))
@@ -109,6 +122,51 @@ Public Class PageSession
         Next
         Return steps.Concat(Boxes()).ToArray()
     End Function
+
+    ''' <summary>The page's panel opened in the layout editor, the field dragged from the Fields tab of the toolbox and dropped
+    ''' on the panel's first cell, and File > Save.</summary>
+    Public Function DropFieldAndSave(folder As String, pageFolder As String, page As String, panel As String, field As String) As String()
+        OpenPanel(folder, pageFolder, page, panel)
+        Dim steps As New List(Of String) From {Layout()}
+        Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
+        DropOnFirstCell(editor.FTab.trFields, ToolboxNode(editor.FTab.trFields, "Fields", "Fields for", field))
+        steps.Add(Layout())
+        MainForm.Instance.miFile_Save.PerformClick()
+        DesignerWindow.Pump(1)
+        Return steps.Concat(Boxes()).ToArray()
+    End Function
+
+    ''' <summary>The page open in the layout editor with the toolbox shown (View > Toolbox), and its panel chosen in the
+    ''' navigation list above the grid.</summary>
+    Private Sub OpenPanel(folder As String, pageFolder As String, page As String, panel As String)
+        OpenInLayoutEditor(folder, pageFolder, page)
+        MainForm.Instance.miView_Toolbox.PerformClick()
+        GetType(QuickNavigationList).GetMethod("TreeForm_Selected", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(MainForm.Instance.CurrentDesignAndPreviewPage.DropDownNavigationList, {panel})
+        DesignerWindow.Pump(2)
+    End Sub
+
+    ''' <summary>The node of this text under a node whose text begins with group, in the toolbox tab (its title beginning
+    ''' with tab) that holds the tree, the tab chosen.</summary>
+    Private Function ToolboxNode(tree As TreeView, tab As String, group As String, text As String) As TreeNode
+        Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
+        editor.TabControl1.SelectedPage = editor.TabControl1.Pages.Cast(Of Control)().First(Function(t) t.Text.StartsWith(tab))
+        DesignerWindow.Pump(1)
+        Dim groupNode As TreeNode = tree.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text.StartsWith(group))
+        groupNode.Expand()
+        Return groupNode.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = text)
+    End Function
+
+    ''' <summary>The node dragged from its toolbox tree (the tree focused in the main window) and dropped on the middle of
+    ''' the grid's first cell.</summary>
+    Private Sub DropOnFirstCell(tree As TreeView, node As TreeNode)
+        DesignerWindow.GiveInputFocus(MainForm.Instance)
+        tree.Focus()
+        Dim grid As GalvaVik.Designer.CustomDataGrid.Grid = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DataGridEditor1.CurrentGrid
+        Dim cell As System.Drawing.Rectangle = grid.GetCellDisplayRectangle(0, 0, False)
+        Dim screen As System.Drawing.Point = grid.PointToScreen(New System.Drawing.Point(cell.X + cell.Width \ 2, cell.Y + cell.Height \ 2))
+        GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New DragEventArgs(New DataObject(node), 0, screen.X, screen.Y, DragDropEffects.Copy, DragDropEffects.Copy)})
+        DesignerWindow.Pump(1)
+    End Sub
 
     ''' <summary>The message boxes shown but the edition's build limit refusing the live preview's build.</summary>
     Private Function Boxes() As IEnumerable(Of String)
