@@ -120,11 +120,18 @@ Friend Class TableNamingManager
 
     Friend Shared Function GetSchemaAndTablesDisplayText(ByVal connectionName As String, ByVal tableDef As List(Of SchemaManagement.XmlTableDefinition), Optional ByVal omitSchemaNameIfPossible As Boolean = False) As BaseClasses.Data.NameAndDisplay()
         ' An empty list gives a zero-length array, and the loop does not run.
+        ' The policy names tables by their unique names (connection%schema.table); a definition that holds the table's
+        ' own name is named so, and keeps it as the name its callers find it by.
         Dim tables(tableDef.Count - 1) As String
         For i As Integer = 0 To tableDef.Count - 1
             tables(i) = (tableDef(i)).TableName
+            If Not IsTableUniqueName(tables(i)) Then tables(i) = GetTableUniqueName(tableDef(i).ConnectionName, tableDef(i).Owner, tables(i))
         Next
-        Return myTableNamingPolicy.GetSchemaAndTablesDisplayText(connectionName, tables, omitSchemaNameIfPossible)
+        Dim result As BaseClasses.Data.NameAndDisplay() = myTableNamingPolicy.GetSchemaAndTablesDisplayText(connectionName, tables, omitSchemaNameIfPossible)
+        For i As Integer = 0 To tableDef.Count - 1
+            If result(i) IsNot Nothing Then result(i) = New BaseClasses.Data.NameAndDisplay(tableDef(i).TableName, result(i).DisplayText)
+        Next
+        Return result
     End Function
 
     Friend Overloads Shared Function GetDatabaseAndTableDisplayText(ByVal tableUniqueName As String, ByVal tableToMans As GalvaVik.Designer.SchemaManagement.TableToManage()) As String
