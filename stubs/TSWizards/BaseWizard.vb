@@ -302,11 +302,12 @@ Public Class BaseWizard
         If _currentStep IsNot Nothing Then _currentStep.DoFinish()
     End Sub
 
-    ''' <summary>Cancel closes the dialog the wizard sits in, with DialogResult.Cancel.</summary>
+    ''' <summary>Cancel closes the dialog the wizard sits in, with DialogResult.Cancel; a dialog already closing with a
+    ''' result (Finish's OK, whose closing the wizard dialogs cancel the wizard on) keeps it.</summary>
     Protected Overridable Sub OnCancelClicked(ByVal e As EventArgs)
         Dim form As Form = FindForm()
         If form Is Nothing Then Return
-        form.DialogResult = DialogResult.Cancel
+        If form.DialogResult = DialogResult.None Then form.DialogResult = DialogResult.Cancel
         If Not form.Modal Then form.Close()
     End Sub
 
