@@ -54,10 +54,29 @@ Public Class PageDesignerTests
         Assert.Equal({"CustomersTableControl: 1 rows, first ", "CustomersTableControl: 1 rows, first <GEN:FIELDVALUE NAME=""City"" />"},
                      DesignerInstall.Run(Function(session As PageSession) session.DropFieldAndSave(folder, "Customers", "Show-Customers-Table", "CustomersTableControl", "City")))
         Dim saved As New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Customers", "Show-Customers-Table.xml"))
-        Dim layout As GalvaVik.Designer.DataLayout = GalvaVik.Designer.LayoutDefinition.GetLayoutFromString(saved.GetLayoutDefinition()).GetDataLayout("CustomersTableControl", GalvaVik.Designer.LayoutType.PanelLayout)
-        Assert.Contains("<GEN:FIELDVALUE NAME=""City"" />", layout.Row(0).Cell(0).Value)
+        Assert.Contains("<GEN:FIELDVALUE NAME=""City"" />", PanelCell(saved, "CustomersTableControl"))
         Assert.True(saved.IsCompositorExisting("City"))
     End Sub
+
+    ' D17: the sum of a field dropped from the Fields tab opens the sums and counts wizard; its Finish (begun past the
+    ' AggregateFunctions check) adds the sum and the query it reads to the page, the sum placed on the cell, and File > Save
+    ' writes them.
+    <Fact>
+    Public Sub SumsWizardAddsASumToThePage()
+        Dim folder As String = Copy("Sum")
+        Assert.Equal({"OrdersTableControl: 1 rows, first ", "wizard: QuantitySumQuery", "OrdersTableControl: 1 rows, first <GEN:LITERAL NAME=""QuantitySumControl""/>"},
+                     DesignerInstall.Run(Function(session As PageSession) session.DropSumAndSave(folder, "Orders", "Show-Orders-Table", "OrdersTableControl", "Sum of", "Orders", "Sum of Quantity")))
+        Dim saved As New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Orders", "Show-Orders-Table.xml"))
+        Assert.Contains("<GEN:LITERAL NAME=""QuantitySumControl""/>", PanelCell(saved, "OrdersTableControl"))
+        Dim query As GalvaVik.Designer.Cdf.ComponentAttributeGroup = saved.GetCompositor("QuantitySumQuery", False)
+        Assert.Equal("Orders", query.GetAttribute("Table"))
+        Assert.True(saved.IsCompositorExisting("QuantitySumControl"))
+    End Sub
+
+    ' The first cell of the panel's layout in the page's file.
+    Private Shared Function PanelCell(saved As GalvaVik.Designer.Cdf.ComponentDefinition, panel As String) As String
+        Return GalvaVik.Designer.LayoutDefinition.GetLayoutFromString(saved.GetLayoutDefinition()).GetDataLayout(panel, GalvaVik.Designer.LayoutType.PanelLayout).Row(0).Cell(0).Value
+    End Function
 
     ' A copy of the application fixture of the test's own.
     Private Shared Function Copy(name As String) As String
@@ -136,6 +155,55 @@ Public Class PageSession
         Return steps.Concat(Boxes()).ToArray()
     End Function
 
+    ''' <summary>The sum of a field (the toolbox path to it under the Fields tab) dropped on the panel's first cell; in the
+    ''' sums and counts wizard that opens, Finish past its AggregateFunctions check, and File > Save. Returns the layout
+    ''' before and after and the name the wizard proposed.</summary>
+    Public Function DropSumAndSave(folder As String, pageFolder As String, page As String, panel As String, ParamArray path As String()) As String()
+        OpenPanel(folder, pageFolder, page, panel)
+        Dim steps As New List(Of String) From {Layout()}
+        Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
+        Dim node As TreeNode = ToolboxNode(editor.FTab.trFields, "Fields", path)
+        Drive(Of SumsCountsWizardDialog)(Sub() DropOnFirstCell(editor.FTab.trFields, node),
+            Function() Application.OpenForms.OfType(Of SumsCountsWizardDialog)().FirstOrDefault(),
+            Sub(d)
+                ' The window manager activates the dialog shown, which then makes its wizard.
+                If d.CurrentWizard Is Nothing Then
+                    GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(d, {EventArgs.Empty})
+                    Return
+                End If
+                steps.Add("wizard: " & CType(Field(d.CurrentWizard, "_step0"), SumsCountsNameStep).tbxDSName.Text)
+                SumsFinishPastCheck(d)
+            End Sub,
+            Sub(d) d.Close())
+        steps.Add(Layout())
+        MainForm.Instance.miFile_Save.PerformClick()
+        DesignerWindow.Pump(1)
+        Return steps.Concat(Boxes()).ToArray()
+    End Function
+
+    ''' <summary>What the sums and counts wizard's Finish does past its AggregateFunctions check (OnFinishClicked) for a
+    ''' total outside a repeater: the steps validated, no joins, the data source named as the first step shows it and
+    ''' registered, and the dialog closed with the Finish button's result.</summary>
+    Private Shared Sub SumsFinishPastCheck(d As SumsCountsWizardDialog)
+        Dim wizard As SumsCountsWizard = d.CurrentWizard
+        If Not CBool(GetType(SumsCountsWizard).GetMethod("ValidateSteps", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(wizard, Nothing)) Then Return
+        Dim name As String = CType(Field(wizard, "_step0"), SumsCountsNameStep).tbxDSName.Text.Trim()
+        Field(wizard, "_DSName") = name
+        Field(wizard, "_JoinedTableAlias") = ""
+        MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.GetUniqueName(name, True, True)
+        d.DialogResult = DialogResult.OK
+    End Sub
+
+    ''' <summary>A private field of the object.</summary>
+    Private Shared Property Field(o As Object, name As String) As Object
+        Get
+            Return o.GetType().GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(o)
+        End Get
+        Set(value As Object)
+            o.GetType().GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(o, value)
+        End Set
+    End Property
+
     ''' <summary>The page open in the layout editor with the toolbox shown (View > Toolbox), and its panel chosen in the
     ''' navigation list above the grid.</summary>
     Private Sub OpenPanel(folder As String, pageFolder As String, page As String, panel As String)
@@ -145,15 +213,20 @@ Public Class PageSession
         DesignerWindow.Pump(2)
     End Sub
 
-    ''' <summary>The node of this text under a node whose text begins with group, in the toolbox tab (its title beginning
-    ''' with tab) that holds the tree, the tab chosen.</summary>
-    Private Function ToolboxNode(tree As TreeView, tab As String, group As String, text As String) As TreeNode
+    ''' <summary>The node at the end of the path (each step the first node whose text begins with it, expanded) in the
+    ''' toolbox tab (its title beginning with tab) that holds the tree, the tab chosen.</summary>
+    Private Function ToolboxNode(tree As TreeView, tab As String, ParamArray path As String()) As TreeNode
         Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
         editor.TabControl1.SelectedPage = editor.TabControl1.Pages.Cast(Of Control)().First(Function(t) t.Text.StartsWith(tab))
         DesignerWindow.Pump(1)
-        Dim groupNode As TreeNode = tree.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text.StartsWith(group))
-        groupNode.Expand()
-        Return groupNode.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = text)
+        Dim nodes As TreeNodeCollection = tree.Nodes
+        Dim node As TreeNode = Nothing
+        For Each p As String In path
+            node = nodes.Cast(Of TreeNode)().First(Function(n) n.Text.StartsWith(p))
+            node.Expand()
+            nodes = node.Nodes
+        Next
+        Return node
     End Function
 
     ''' <summary>The node dragged from its toolbox tree (the tree focused in the main window) and dropped on the middle of
