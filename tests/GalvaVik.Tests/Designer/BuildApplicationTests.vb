@@ -6,31 +6,41 @@ Imports GalvaVik.DesignerUI.Main
 <Collection("WinForms")>
 Public Class BuildApplicationTests
 
-    Private Shared Function Build(cancel As Boolean) As String()
+    Private Shared Function Build(cancel As Boolean, Optional ownPage As String = Nothing) As String()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(Path.GetTempPath(), "i36build", DesignerFixture.AppName))
+        If ownPage IsNot Nothing Then File.WriteAllText(Path.Combine(folder, "Own.aspx"), ownPage)
         Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, cancel))
-        Dim written As String() = Directory.GetFiles(Path.Combine(folder, "App_Code"), "*.cs", SearchOption.AllDirectories).Select(AddressOf Path.GetFileName).ToArray()
-        Return result.Concat(written).Concat(If(File.Exists(Path.Combine(folder, "Bin", DesignerFixture.AppName & ".dll")), {"compiled"}, {})).ToArray()
+        Dim written As IEnumerable(Of String) = Directory.GetFiles(folder, "*.*", SearchOption.AllDirectories).Where(Function(f) f.EndsWith(".cs") OrElse f.EndsWith(".aspx")).Select(AddressOf Path.GetFileName)
+        Return result.Concat(written).ToArray()
     End Function
 
-    ' The build writes each table's definition, database access and record classes and compiles the project.
-    <Fact(Skip:="Since the page templates make real pages the build ends before the compile (no Bin/GalvaVikApp.dll); the data-access classes are still written. Issue 26.")>
-    Public Sub RebuildAllWritesTheDataAccessOfEachTableAndCompiles()
+    ' The build writes each table's pages with their code-behind and controls classes and its definition, database
+    ' access and record classes, and the compile builds the web site (pages, code-behind and App_Code) with no error.
+    <Fact>
+    Public Sub RebuildAllWritesThePagesAndDataAccessOfEachTableAndCompiles()
         Dim result As String() = Build(False)
         Dim shown As String = String.Join(Environment.NewLine, result)
-        Assert.True(result(0) = "Finished." AndAlso result.Contains("compiled"), shown)
+        Assert.True(result(0) = "Finished.", shown)
         For Each table As String In {"Customers", "Products", "Orders"}
-            For Each kind As String In {"Definition.cs", "SqlTable.cs", "Record.cs"}
-                Assert.True(result.Contains(table & kind), table & kind & ": " & shown)
+            For Each name As String In {"Show-" & table & "-Table.aspx", "Show-" & table & "-Table.aspx.cs", "Show-" & table & "-Table.Controls.cs", "Add-" & table & ".aspx.cs",
+                                        table & "Definition.cs", table & "SqlTable.cs", table & "Record.cs"}
+                Assert.True(result.Contains(name), name & ": " & shown)
             Next
         Next
     End Sub
 
-    ' Cancel on the build's first message: the build stops at the next step, before the compile.
+    ' A compile error in a page of the application's own is reported with its page, and the build finishes with errors.
+    <Fact>
+    Public Sub RebuildAllReportsTheCompileErrors()
+        Dim result As String() = Build(False, "<%@ Page Language=""C#"" %><% int x = ; %>")
+        Assert.True(result(0) = "Finished with errors." AndAlso result.Any(Function(r) r.Contains("Own.aspx") AndAlso r.Contains("CS1525")), String.Join(Environment.NewLine, result))
+    End Sub
+
+    ' Cancel on the build's first message: the build stops at the next step, before the pages and the compile.
     <Fact>
     Public Sub CancelStopsTheBuildBeforeTheCompile()
         Dim result As String() = Build(True)
-        Assert.True(result(0) = "Canceled." AndAlso Not result.Contains("compiled"), String.Join(Environment.NewLine, result))
+        Assert.True(result(0) = "Canceled." AndAlso Not result.Any(Function(r) r.EndsWith(".aspx")), String.Join(Environment.NewLine, result))
     End Sub
 
     ' D31: Build > Regenerate Stored Procedures runs in the status dialog up to the edition's build limit, which refuses

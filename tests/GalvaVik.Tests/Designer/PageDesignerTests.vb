@@ -46,6 +46,38 @@ Public Class PageDesignerTests
                      DesignerInstall.Run(Function(session As PageSession) session.InsertRowUndoRedo(folder, "Customers", "Show-Customers-Table")))
     End Sub
 
+    ' D14: a field dropped from the toolbox's Fields tab onto the panel's cell changes the panel's layout, and File > Save
+    ' writes it to the page's file.
+    <Fact>
+    Public Sub DroppedFieldIsSavedToThePageFile()
+        Dim folder As String = Copy("Drop")
+        Assert.Equal({"CustomersTableControl: 1 rows, first ", "CustomersTableControl: 1 rows, first <GEN:FIELDVALUE NAME=""City"" />"},
+                     DesignerInstall.Run(Function(session As PageSession) session.DropFieldAndSave(folder, "Customers", "Show-Customers-Table", "CustomersTableControl", "City")))
+        Dim saved As New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Customers", "Show-Customers-Table.xml"))
+        Assert.Contains("<GEN:FIELDVALUE NAME=""City"" />", PanelCell(saved, "CustomersTableControl"))
+        Assert.True(saved.IsCompositorExisting("City"))
+    End Sub
+
+    ' D17: the sum of a field dropped from the Fields tab opens the sums and counts wizard; its Finish (begun past the
+    ' AggregateFunctions check) adds the sum and the query it reads to the page, the sum placed on the cell, and File > Save
+    ' writes them.
+    <Fact>
+    Public Sub SumsWizardAddsASumToThePage()
+        Dim folder As String = Copy("Sum")
+        Assert.Equal({"OrdersTableControl: 1 rows, first ", "wizard: QuantitySumQuery", "OrdersTableControl: 1 rows, first <GEN:LITERAL NAME=""QuantitySumControl""/>"},
+                     DesignerInstall.Run(Function(session As PageSession) session.DropSumAndSave(folder, "Orders", "Show-Orders-Table", "OrdersTableControl", "Sum of", "Orders", "Sum of Quantity")))
+        Dim saved As New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Orders", "Show-Orders-Table.xml"))
+        Assert.Contains("<GEN:LITERAL NAME=""QuantitySumControl""/>", PanelCell(saved, "OrdersTableControl"))
+        Dim query As GalvaVik.Designer.Cdf.ComponentAttributeGroup = saved.GetCompositor("QuantitySumQuery", False)
+        Assert.Equal("Orders", query.GetAttribute("Table"))
+        Assert.True(saved.IsCompositorExisting("QuantitySumControl"))
+    End Sub
+
+    ' The first cell of the panel's layout in the page's file.
+    Private Shared Function PanelCell(saved As GalvaVik.Designer.Cdf.ComponentDefinition, panel As String) As String
+        Return GalvaVik.Designer.LayoutDefinition.GetLayoutFromString(saved.GetLayoutDefinition()).GetDataLayout(panel, GalvaVik.Designer.LayoutType.PanelLayout).Row(0).Cell(0).Value
+    End Function
+
     ' A copy of the application fixture of the test's own.
     Private Shared Function Copy(name As String) As String
         Return DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", name, DesignerFixture.AppName))
@@ -109,6 +141,105 @@ Public Class PageSession
         Next
         Return steps.Concat(Boxes()).ToArray()
     End Function
+
+    ''' <summary>The page's panel opened in the layout editor, the field dragged from the Fields tab of the toolbox and dropped
+    ''' on the panel's first cell, and File > Save.</summary>
+    Public Function DropFieldAndSave(folder As String, pageFolder As String, page As String, panel As String, field As String) As String()
+        OpenPanel(folder, pageFolder, page, panel)
+        Dim steps As New List(Of String) From {Layout()}
+        Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
+        DropOnFirstCell(editor.FTab.trFields, ToolboxNode(editor.FTab.trFields, "Fields", "Fields for", field))
+        steps.Add(Layout())
+        MainForm.Instance.miFile_Save.PerformClick()
+        DesignerWindow.Pump(1)
+        Return steps.Concat(Boxes()).ToArray()
+    End Function
+
+    ''' <summary>The sum of a field (the toolbox path to it under the Fields tab) dropped on the panel's first cell; in the
+    ''' sums and counts wizard that opens, Finish past its AggregateFunctions check, and File > Save. Returns the layout
+    ''' before and after and the name the wizard proposed.</summary>
+    Public Function DropSumAndSave(folder As String, pageFolder As String, page As String, panel As String, ParamArray path As String()) As String()
+        OpenPanel(folder, pageFolder, page, panel)
+        Dim steps As New List(Of String) From {Layout()}
+        Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
+        Dim node As TreeNode = ToolboxNode(editor.FTab.trFields, "Fields", path)
+        Drive(Of SumsCountsWizardDialog)(Sub() DropOnFirstCell(editor.FTab.trFields, node),
+            Function() Application.OpenForms.OfType(Of SumsCountsWizardDialog)().FirstOrDefault(),
+            Sub(d)
+                ' The window manager activates the dialog shown, which then makes its wizard.
+                If d.CurrentWizard Is Nothing Then
+                    GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(d, {EventArgs.Empty})
+                    Return
+                End If
+                steps.Add("wizard: " & CType(Field(d.CurrentWizard, "_step0"), SumsCountsNameStep).tbxDSName.Text)
+                SumsFinishPastCheck(d)
+            End Sub,
+            Sub(d) d.Close())
+        steps.Add(Layout())
+        MainForm.Instance.miFile_Save.PerformClick()
+        DesignerWindow.Pump(1)
+        Return steps.Concat(Boxes()).ToArray()
+    End Function
+
+    ''' <summary>What the sums and counts wizard's Finish does past its AggregateFunctions check (OnFinishClicked) for a
+    ''' total outside a repeater: the steps validated, no joins, the data source named as the first step shows it and
+    ''' registered, and the dialog closed with the Finish button's result.</summary>
+    Private Shared Sub SumsFinishPastCheck(d As SumsCountsWizardDialog)
+        Dim wizard As SumsCountsWizard = d.CurrentWizard
+        If Not CBool(GetType(SumsCountsWizard).GetMethod("ValidateSteps", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(wizard, Nothing)) Then Return
+        Dim name As String = CType(Field(wizard, "_step0"), SumsCountsNameStep).tbxDSName.Text.Trim()
+        Field(wizard, "_DSName") = name
+        Field(wizard, "_JoinedTableAlias") = ""
+        MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.GetUniqueName(name, True, True)
+        d.DialogResult = DialogResult.OK
+    End Sub
+
+    ''' <summary>A private field of the object.</summary>
+    Private Shared Property Field(o As Object, name As String) As Object
+        Get
+            Return o.GetType().GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(o)
+        End Get
+        Set(value As Object)
+            o.GetType().GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(o, value)
+        End Set
+    End Property
+
+    ''' <summary>The page open in the layout editor with the toolbox shown (View > Toolbox), and its panel chosen in the
+    ''' navigation list above the grid.</summary>
+    Private Sub OpenPanel(folder As String, pageFolder As String, page As String, panel As String)
+        OpenInLayoutEditor(folder, pageFolder, page)
+        MainForm.Instance.miView_Toolbox.PerformClick()
+        GetType(QuickNavigationList).GetMethod("TreeForm_Selected", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(MainForm.Instance.CurrentDesignAndPreviewPage.DropDownNavigationList, {panel})
+        DesignerWindow.Pump(2)
+    End Sub
+
+    ''' <summary>The node at the end of the path (each step the first node whose text begins with it, expanded) in the
+    ''' toolbox tab (its title beginning with tab) that holds the tree, the tab chosen.</summary>
+    Private Function ToolboxNode(tree As TreeView, tab As String, ParamArray path As String()) As TreeNode
+        Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
+        editor.TabControl1.SelectedPage = editor.TabControl1.Pages.Cast(Of Control)().First(Function(t) t.Text.StartsWith(tab))
+        DesignerWindow.Pump(1)
+        Dim nodes As TreeNodeCollection = tree.Nodes
+        Dim node As TreeNode = Nothing
+        For Each p As String In path
+            node = nodes.Cast(Of TreeNode)().First(Function(n) n.Text.StartsWith(p))
+            node.Expand()
+            nodes = node.Nodes
+        Next
+        Return node
+    End Function
+
+    ''' <summary>The node dragged from its toolbox tree (the tree focused in the main window) and dropped on the middle of
+    ''' the grid's first cell.</summary>
+    Private Sub DropOnFirstCell(tree As TreeView, node As TreeNode)
+        DesignerWindow.GiveInputFocus(MainForm.Instance)
+        tree.Focus()
+        Dim grid As GalvaVik.Designer.CustomDataGrid.Grid = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DataGridEditor1.CurrentGrid
+        Dim cell As System.Drawing.Rectangle = grid.GetCellDisplayRectangle(0, 0, False)
+        Dim screen As System.Drawing.Point = grid.PointToScreen(New System.Drawing.Point(cell.X + cell.Width \ 2, cell.Y + cell.Height \ 2))
+        GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New DragEventArgs(New DataObject(node), 0, screen.X, screen.Y, DragDropEffects.Copy, DragDropEffects.Copy)})
+        DesignerWindow.Pump(1)
+    End Sub
 
     ''' <summary>The message boxes shown but the edition's build limit refusing the live preview's build.</summary>
     Private Function Boxes() As IEnumerable(Of String)
