@@ -6,10 +6,11 @@ Imports GalvaVik.DesignerUI.Main
 <Collection("WinForms")>
 Public Class BuildApplicationTests
 
-    Private Shared Function Build(cancel As Boolean, Optional ownPage As String = Nothing) As String()
+    Private Shared Function Build(cancel As Boolean, Optional ownPage As String = Nothing, Optional served As String = Nothing) As String()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(Path.GetTempPath(), "i36build", DesignerFixture.AppName))
         If ownPage IsNot Nothing Then File.WriteAllText(Path.Combine(folder, "Own.aspx"), ownPage)
-        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, cancel))
+        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, cancel, served))
+        If served IsNot Nothing Then Return result
         Dim written As IEnumerable(Of String) = Directory.GetFiles(folder, "*.*", SearchOption.AllDirectories).Where(Function(f) f.EndsWith(".cs") OrElse f.EndsWith(".aspx")).Select(AddressOf Path.GetFileName)
         Return result.Concat(written).ToArray()
     End Function
@@ -27,6 +28,30 @@ Public Class BuildApplicationTests
                 Assert.True(result.Contains(name), name & ": " & shown)
             Next
         Next
+    End Sub
+
+    ' The built table page shows the table's records: a row the test put in the fixture's Customers table is in the
+    ' page the web server started after the build serves.
+    <Fact>
+    Public Sub RebuiltTablePageShowsTheTableRecords()
+        Dim name As String = "Rebuilt" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        DesignerFixture.ApplicationFolder()
+        Using cn As New MySql.Data.MySqlClient.MySqlConnection(DesignerFixture.Database())
+            cn.Open()
+            Dim insert As New MySql.Data.MySqlClient.MySqlCommand("INSERT INTO Customers (Name, City) VALUES (@name, @city)", cn)
+            insert.Parameters.AddWithValue("@name", name)
+            insert.Parameters.AddWithValue("@city", "Narvik")
+            insert.ExecuteNonQuery()
+            Try
+                Dim result As String() = Build(False, Nothing, "Customers/Show-Customers-Table.aspx")
+                Dim page As String = result(result.Length - 1)
+                Assert.True(result(0) = "Finished." AndAlso page.Contains("<td>" & name & "</td><td>Narvik</td>") AndAlso page.Contains("<td>Bergen</td>"), String.Join(Environment.NewLine, result))
+            Finally
+                Dim remove As New MySql.Data.MySqlClient.MySqlCommand("DELETE FROM Customers WHERE Name = @name", cn)
+                remove.Parameters.AddWithValue("@name", name)
+                remove.ExecuteNonQuery()
+            End Try
+        End Using
     End Sub
 
     ' A compile error in a page of the application's own is reported with its page, and the build finishes with errors.
@@ -57,8 +82,9 @@ End Class
 Public Class BuildSession
     Inherits DesignerSession
 
-    ''' <summary>The dialog's last progress message, then its errors and the message boxes shown.</summary>
-    Public Function RebuildAll(folder As String, cancel As Boolean) As String()
+    ''' <summary>The dialog's last progress message, then its errors and the message boxes shown; with a page, last
+    ''' what the web server started after the build answers for it (or the error).</summary>
+    Public Function RebuildAll(folder As String, cancel As Boolean, Optional page As String = Nothing) As String()
         Start()
         OpenApplication(folder)
         Dim dialog As New GalvaVik.Designer.BuildStatusDialog(False, True, False, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False)
@@ -67,7 +93,21 @@ Public Class BuildSession
                     If cancel AndAlso dialog.btnCancel.Enabled AndAlso dialog.lblProgressMessage.Text <> "Building the application..." Then dialog.btnCancel.PerformClick()
                     Return GalvaVik.DesignerUI.BuildMenuHandler.CancelableThread Is Nothing AndAlso dialog._allowClose
                 End Function, 300)
-        Return Shown(dialog)
+        If page Is Nothing Then Return Shown(dialog)
+        Dim answer As String
+        Try
+            GalvaVik.Designer.WebServerUtils.WebServerStart()
+            Using client As New Net.WebClient With {.Encoding = Text.Encoding.UTF8}
+                answer = client.DownloadString("http://localhost:" & MainForm.Instance.PortNumber & "/" & page)
+            End Using
+        Catch ex As Net.WebException When ex.Response IsNot Nothing
+            answer = New StreamReader(ex.Response.GetResponseStream()).ReadToEnd()
+        Catch ex As Exception
+            answer = ex.ToString()
+        Finally
+            GalvaVik.Designer.WebServerUtils.WebServerStop()
+        End Try
+        Return Shown(dialog).Concat({answer}).ToArray()
     End Function
 
     Private Function Shown(dialog As GalvaVik.Designer.BuildStatusDialog) As String()

@@ -1,9 +1,41 @@
 <?xml version="1.0" encoding="utf-8"?>
-<!-- Layout definition to ASP.NET markup (ASPGenerator: compiled at start, run on a panel's layout definition).
-     Plainest form: the text the layout holds, as it stands. -->
-<xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform">
+<!-- Layout definition to ASP.NET markup (ASPGenerator: compiled at start, run on a panel's layout definition with its
+     ASPCodeGenFunctions as extension object urn:ASPCodeGenFunctions). Plainest form: the page's layout as the HTML
+     layout block ImlComponent.CreateLayoutFile keeps, a table of its rows and cells (a page's in a document whose
+     head and form run at the server, as the theme and the controls need); a cell that places a panel
+     (GEN:Panel NAME) holds the panel's control (GEN:Table of that name around the panel's layout), and each cell's GEN
+     tags are turned into ASP.NET markup by ProcessGenTags. -->
+<xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns:gen="urn:ASPCodeGenFunctions">
   <xsl:output method="text" />
   <xsl:template match="/">
-    <xsl:value-of select="." />
+    <xsl:variable name="page" select="//Layout[1]/@Type = 'PageLayout'" />
+    <xsl:text>&lt;Layout Type="HTML"&gt;</xsl:text>
+    <xsl:if test="$page">&lt;html&gt;&lt;head runat="server"&gt;&lt;title&gt;<xsl:value-of select="//Layout[1]/@Name" />&lt;/title&gt;&lt;/head&gt;&lt;body&gt;&lt;form id="Form1" runat="server"&gt;</xsl:if>
+    <xsl:apply-templates select="//Layout[1]" />
+    <xsl:if test="$page">&lt;/form&gt;&lt;/body&gt;&lt;/html&gt;</xsl:if>
+    <xsl:text>&lt;/Layout&gt;</xsl:text>
+  </xsl:template>
+
+  <xsl:template match="Layout">
+    <xsl:text>&#10;&lt;table&gt;</xsl:text>
+    <xsl:for-each select="Row">
+      <xsl:text>&#10;&lt;tr&gt;</xsl:text>
+      <xsl:for-each select="Cell">
+        <xsl:text>&lt;td&gt;</xsl:text>
+        <xsl:variable name="panel" select="substring-before(substring-after(Value, '&lt;GEN:Panel NAME=&quot;'), '&quot;')" />
+        <xsl:choose>
+          <xsl:when test="$panel != ''">
+            <xsl:variable name="layout"><xsl:apply-templates select="//Layout[@Name = $panel]" /></xsl:variable>
+            <xsl:value-of select="gen:ProcessGenTags(concat('&lt;GEN:Table NAME=&quot;', $panel, '&quot;&gt;', $layout, '&lt;/GEN:Table&gt;'))" />
+          </xsl:when>
+          <xsl:otherwise>
+            <xsl:value-of select="gen:ProcessGenTags(string(Value))" />
+          </xsl:otherwise>
+        </xsl:choose>
+        <xsl:text>&lt;/td&gt;</xsl:text>
+      </xsl:for-each>
+      <xsl:text>&lt;/tr&gt;</xsl:text>
+    </xsl:for-each>
+    <xsl:text>&#10;&lt;/table&gt;&#10;</xsl:text>
   </xsl:template>
 </xsl:stylesheet>

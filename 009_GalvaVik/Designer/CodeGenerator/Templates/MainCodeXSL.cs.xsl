@@ -3,7 +3,8 @@
      gCodeType Page, UserControl, IUserControl, PageControls or UserControlControls). Plainest form: the code-behind
      class the markup's directive inherits (<namespace>.UI.<Self/Name>, '-' as '_') on the BaseClasses page or user
      control, its interface, and the controls class of each panel it is composed of
-     (in <namespace>.UI.Controls.<class>, the namespace the markup registers), a plain panel. -->
+     (in <namespace>.UI.Controls.<class>, the namespace the markup registers), a panel; a table's panel renders a table
+     of the table's records (the first 100, through BaseClasses' GetRecordList) before its contents. -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform">
   <xsl:output method="text" />
   <xsl:param name="gNamespace" />
@@ -29,8 +30,20 @@
       <xsl:when test="$gCodeType = 'PageControls' or $gCodeType = 'UserControlControls'">
         <xsl:if test="/*/*[local-name() = 'ComposedOf']/*">
           <xsl:value-of select="concat($gCommentPrefix, ' Generated.&#10;namespace ', $gNamespace, '.UI.Controls.', $class, '&#10;{&#10;')" />
-          <xsl:for-each select="/*/*[local-name() = 'ComposedOf']/*/*[local-name() = 'Name']">
-            <xsl:value-of select="concat('    public class ', ., ' : System.Web.UI.WebControls.Panel&#10;    {&#10;    }&#10;')" />
+          <xsl:for-each select="/*/*[local-name() = 'ComposedOf']/*">
+            <xsl:value-of select="concat('    public class ', *[local-name() = 'Name'], ' : System.Web.UI.WebControls.Panel&#10;    {&#10;')" />
+            <xsl:if test="*[local-name() = 'Type'] = 'Table'">
+              <xsl:variable name="table" select="concat($gNamespace, '.Business.', *[local-name() = 'Table'], 'Table')" />
+              <xsl:value-of select="concat('        protected override void RenderContents(System.Web.UI.HtmlTextWriter writer)&#10;        {&#10;',
+                '            writer.Write(&quot;&lt;table&gt;&quot;);&#10;',
+                '            foreach (BaseClasses.Data.BaseRecord record in ', $table, '.Instance.GetRecordList(null, null, 0, 100))&#10;            {&#10;',
+                '                writer.Write(&quot;&lt;tr&gt;&quot;);&#10;',
+                '                foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;',
+                '                    writer.Write(&quot;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(record.GetValue(column).ToString()) + &quot;&lt;/td&gt;&quot;);&#10;',
+                '                writer.Write(&quot;&lt;/tr&gt;&quot;);&#10;            }&#10;',
+                '            writer.Write(&quot;&lt;/table&gt;&quot;);&#10;            base.RenderContents(writer);&#10;        }&#10;')" />
+            </xsl:if>
+            <xsl:text>    }&#10;</xsl:text>
           </xsl:for-each>
           <xsl:text>}&#10;</xsl:text>
         </xsl:if>

@@ -95,6 +95,7 @@ Namespace Designer.CodeGenerator
 			Dim buf As New StringWriter()
 			' A new argument list per call keeps parameters from an earlier run out of this one.
 			_XslArgs = New XsltArgumentList()
+			_XslArgs.AddExtensionObject("urn:ASPCodeGenFunctions", helperFns)
 			_ASP_XSLTransform.Transform(layoutDefFilename, _XslArgs, buf)
 			Return buf.ToString()
 		End Function
