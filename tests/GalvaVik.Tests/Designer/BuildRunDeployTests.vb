@@ -98,6 +98,22 @@ Public Class BuildRunDeployTests
         Assert.StartsWith("folder " & folder & "_Deploy", result.Last())
     End Sub
 
+    ' D31: Build > Regenerate Stored Procedures on a copy of the fixture whose connection entry is SQL Server's (no server
+    ' here): past the build limit and the stored-procedure feature, which this edition refuses, the SQL Server branch
+    ' names each table's procedures after the table, and the connection check reports the server unreachable, which
+    ' ends the regeneration.
+    <Fact>
+    Public Sub RegenerateStoredProceduresOnSqlServerNamesEachTablesProcedures()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(Path.GetTempPath(), "i42sp", DesignerFixture.AppName))
+        Dim config As String = Path.Combine(folder, "Web.config")
+        File.WriteAllText(config, System.Text.RegularExpressions.Regex.Replace(File.ReadAllText(config), "providerName=""[^""]*"" connectionString=""[^""]*""",
+            "providerName=""System.Data.SqlClient"" connectionString=""Data Source=localhost,1;Initial Catalog=GalvaVikApp;User ID=galvavik;Password=galvavik;Connect Timeout=2"""))
+        Dim result As String() = DesignerInstall.Run(Function(session As StoredProceduresSession) session.SqlServer(folder))
+        Dim shown As String = String.Join(Environment.NewLine, result)
+        Assert.True(result.Take(3).SequenceEqual({"Customers MS_SQL_SERVER pGalvaVikAppCustomers", "Orders MS_SQL_SERVER pGalvaVikAppOrders", "Products MS_SQL_SERVER pGalvaVikAppProducts"}), shown)
+        Assert.True(result(3).StartsWith("False: Unable to connect to GalvaVikApp database on localhost,1 server."), shown)
+    End Sub
+
 End Class
 
 ''' <summary>Opens the application and deploys it through the deployment wizard.</summary>
@@ -150,6 +166,29 @@ Public Class DeploySession
         Dim deployed As String = CStr(GalvaVik.Designer.AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
         Log("folder " & deployed)
         Return _log.ToArray()
+    End Function
+
+End Class
+''' <summary>Build > Regenerate Stored Procedures past its checks, on an application whose connection is SQL Server's.</summary>
+Public Class StoredProceduresSession
+    Inherits DesignerSession
+
+    ''' <summary>
+    ''' What the regeneration uses past the build limit and the stored-procedure feature: each table's server type and
+    ''' the base name of its procedures (the SQL Server branch names each file and procedure so), then the connection
+    ''' check's answer, which aborts the regeneration here with no server.
+    ''' </summary>
+    Public Function SqlServer(folder As String) As String()
+        Start()
+        OpenApplication(folder)
+        For Each t As GalvaVik.Designer.SchemaManagement.XmlTableDefinition In GalvaVik.Designer.ApplicationFunctions.GetLinkedTables(True, True).OrderBy(Function(d) d.TableName)
+            Log(t.TableName & " " & t.Connection.TypeOfServer.ToString() & " " & GalvaVik.Designer.NamingPolicy.GetStoredProcedureBasename(t))
+        Next
+        For Each connection As BaseClasses.Configuration.DatabaseConnection In New GalvaVik.Designer.DatabaseConnectionList().GetArrayList()
+            Dim failure As String = ""
+            Log(GalvaVik.Designer.SchemaLookup.VerifyConnection(connection, failure, True, False) & ": " & failure)
+        Next
+        Return _log.Concat(Messages).ToArray()
     End Function
 
 End Class
