@@ -17,7 +17,7 @@ Imports MySql.Data.MySqlClient
 ' - DesignerFixture.Open(Of T)(domain) makes a T (a class of the test that inherits DesignerSession) in a new install
 '   domain, starts the main window there and opens the fixture's application (or the folder given) through
 '   File > Open's path (FileMenuHandler.OpenApplication); the T's own methods then run in that domain, with
-'   MainForm.Instance open on the application. Unload the domain when done (AppDomain.Unload(domain)).
+'   MainForm.Instance open on the application. Unload the domain when done (DesignerInstall.Unload(domain), which closes the main window first).
 ' - DesignerSession (in the install domain) offers Start, OpenApplication(folder), WaitFor(condition) (DesignerWindow.Pump pumps),
 '   and a watch on dialogs: every message box shown is closed and its caption and text kept in Messages; Answer(text)
 '   queues the button (DialogResult) to give the next message box whose text holds that text.
@@ -69,7 +69,7 @@ Friend Module DesignerFixture
                     Dim log As String() = maker.Make(folder, Database())
                     If File.Exists(Path.Combine(folder, "AppInfo.xml")) Then _folder = folder Else _failure = String.Join(Environment.NewLine, log)
                 Finally
-                    AppDomain.Unload(domain)
+                    DesignerInstall.Unload(domain)
                 End Try
             End If
             If _folder Is Nothing Then Throw New InvalidOperationException("The designer made no application: " & _failure)
@@ -92,7 +92,7 @@ Friend Module DesignerFixture
         Try
             Return body(Open(Of T)(domain, folder))
         Finally
-            If domain IsNot Nothing Then AppDomain.Unload(domain)
+            If domain IsNot Nothing Then DesignerInstall.Unload(domain)
         End Try
     End Function
 

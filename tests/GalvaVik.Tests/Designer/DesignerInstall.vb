@@ -93,8 +93,23 @@ Friend Module DesignerInstall
         Try
             Return body(instance)
         Finally
-            AppDomain.Unload(domain)
+            Unload(domain)
         End Try
     End Function
+
+    ' Unloads a domain made by Create once the designer's main window in it is closed as the program's end closes it:
+    ' its Dispose stops the IntelliSense loader's calls into the window (a file watcher's Invoke left waiting for the
+    ' window's thread, which no longer pumps, kept Mono's unload from ending).
+    Friend Sub Unload(domain As AppDomain)
+        domain.DoCallBack(AddressOf CloseMainWindow)
+        AppDomain.Unload(domain)
+    End Sub
+
+    Private Sub CloseMainWindow()
+        If GalvaVik.DesignerUI.Main.MainForm.Instance Is Nothing Then Return
+        DesignerWindow.Pump(0.5)
+        GalvaVik.DesignerUI.Main.MainForm.Instance.Dispose()
+        DesignerWindow.Pump(0.5)
+    End Sub
 
 End Module
