@@ -1281,9 +1281,9 @@ Namespace Designer
 				' Only the inner XML of the serialized root is copied, so the serializer's root
 				' element name and any attributes it put on that root are not kept.
 				newNode.InnerXml = templateDocument.DocumentElement.InnerXml
-				' Item(2) counts the document's own top-level nodes, including any declaration and
-				' comments, so the position depends on what precedes the root.
-				_configXML.ChildNodes.Item(2).AppendChild(CType(newNode, XmlNode))
+				' The section goes back under the root element (the template's third top-level node,
+				' after its declaration and comment, which a rewrite of the file may drop).
+				_configXML.DocumentElement.AppendChild(CType(newNode, XmlNode))
 
 				'save web.config file
 				_configXML.Save(FilePath)

@@ -3,7 +3,7 @@ Imports System.Xml
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.Main
 
-' D22, D26, D27: the Help, Tools and Build dialogs on a copy of the fixture's application (DesignerFixture), each through its menu item; the
+' D20, D22, D26, D27: the Help, Tools and Build dialogs on a copy of the fixture's application (DesignerFixture), each through its menu item; the
 ' results are read in the application's files.
 <Collection("WinForms")>
 Public Class ToolsDialogsTests
@@ -96,6 +96,30 @@ Public Class ToolsDialogsTests
                 End Sub)
             Return shown
         End Function
+
+        ' Tools > Batch Wizard, Finish: with add, a global WHERE clause is added on the first step (its editor);
+        ' without, the first clause's Apply is unchecked. A dialog Finish leaves open is closed.
+        Public Sub BatchWhereClause(add As Boolean)
+            ModalDialogs.Drive(Of IXVIVAN.BatchMeisterDialog)(AddressOf MainForm.Instance.miTools_BatchMeisterWizard.PerformClick,
+                Sub(d)
+                    Dim wizard As IXVIVAN.BatchMeisterWizard = d.CurrentWizard
+                    Dim whereStep As IXVIVAN.GlobalWhereClauseStep = CType(wizard.Steps("Step1"), IXVIVAN.GlobalWhereClauseStep)
+                    If add Then
+                        ModalDialogs.Drive(Of IXVIVAN.GlobalWhereClauseEditor)(AddressOf whereStep.btnAdd.PerformClick,
+                            Sub(editor)
+                                editor.cmbColumnName.SelectedIndex = editor.cmbColumnName.Items.Count - 1
+                                editor.cmbOperator.SelectedIndex = 0
+                                editor.txtFormula.Text = "1"
+                                editor.btnOK.PerformClick()
+                            End Sub)
+                    Else
+                        whereStep.cbxStrings.SetItemChecked(0, False)
+                    End If
+                    wizard.Controls.Find("finish", True).OfType(Of Button)().First().PerformClick()
+                End Sub,
+                Sub(d) d.Close())
+        End Sub
+
         ' Help > Code Docs with no node selected; returns the viewer's tree nodes.
         Public Function CodeDocs() As String()
             Dim tree As GalvaVik.DesignerUI.DesignerTreeView = MainForm.Instance.objTreeView
@@ -173,6 +197,17 @@ Public Class ToolsDialogsTests
                 Dim network As XmlElement = CType(WebConfig(folder).SelectSingleNode("/configuration/system.net/mailSettings/smtp[@from='app@localhost']/network"), XmlElement)
                 Assert.Equal({"mail.localhost", "2525"}, {network.GetAttribute("host"), network.GetAttribute("port")})
                 Assert.Equal({"mail.localhost", "2525", "app@localhost", "True"}, shown)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub BatchWizardSavesAWhereClauseAndItsApply()
+        OnCopy("batch",
+            Sub(tools, folder)
+                tools.BatchWhereClause(True)
+                Assert.Equal("true", WebConfig(folder).SelectSingleNode("/configuration/DataAccessLayerWhereClause/WhereClauses/WhereClause/Apply").InnerText)
+                tools.BatchWhereClause(False)
+                Assert.Equal("false", WebConfig(folder).SelectSingleNode("/configuration/DataAccessLayerWhereClause/WhereClauses/WhereClause/Apply").InnerText)
             End Sub)
     End Sub
 
