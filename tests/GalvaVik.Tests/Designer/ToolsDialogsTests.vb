@@ -3,8 +3,8 @@ Imports System.Xml
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.Main
 
-' D20, D22, D26, D27: the Help, Tools and Build dialogs on a copy of the fixture's application (DesignerFixture), each through its menu item; the
-' results are read in the application's files.
+' D20, D22, D23, D25-D27: the Help, Tools and Build dialogs on a copy of the fixture's application (DesignerFixture),
+' each through its menu item; the results are read in the application's files.
 <Collection("WinForms")>
 Public Class ToolsDialogsTests
 
@@ -120,6 +120,36 @@ Public Class ToolsDialogsTests
                 Sub(d) d.Close())
         End Sub
 
+        ' Tools > Configure Start Page (activated as a window manager would): another page as start page, OK; returns it.
+        Public Function ChangeStartPage() As String
+            Dim chosen As String = Nothing
+            WaitFor(Function() ExplorerNodes().Any(Function(n) n.StartsWith("Presentation Layer (Pages)/Products/")), 60)
+            ModalDialogs.Drive(Of ConfigureStartPageDialog)(AddressOf MainForm.Instance.miTools_ConfigureStartPage.PerformClick,
+                Sub(d)
+                    ' What a window manager raises when the dialog is shown (Activated fills the dialog's lists).
+                    GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(d, {EventArgs.Empty})
+                    Dim taken As String() = {d.cmbStartPage.Text, d.cmbErrorPage.Text, d.cmbForbiddenPage.Text, d.cmbSignInPage.Text, d.cmbSignOutPage.Text}
+                    chosen = d.cmbStartPage.Items.Cast(Of Object)().Select(Function(i) d.cmbStartPage.GetItemText(i)).Last(Function(t) Not taken.Contains(t))
+                    d.cmbStartPage.Text = chosen
+                    d.btnOk.PerformClick()
+                End Sub,
+                Sub(d) d.Close())
+            Return chosen
+        End Function
+
+        ' Tools > Configure Application: the named option (in the grid's tables) is given the value, OK.
+        Public Sub ConfigureApplication(name As String, value As String)
+            ModalDialogs.Drive(Of AppWizardOptionsDialog)(AddressOf MainForm.Instance.miTools_ApplicationOptions.PerformClick,
+                Sub(d)
+                    Dim find As Func(Of GalvaVik.Designer.PropertyTable, GalvaVik.Designer.PropertySpec) = Nothing
+                    find = Function(table) table.Properties.Cast(Of GalvaVik.Designer.PropertySpec)().Select(
+                               Function(p) If(p.Name = name, p, If(TypeOf p.Value Is GalvaVik.Designer.PropertyTable, find(CType(p.Value, GalvaVik.Designer.PropertyTable)), Nothing))).FirstOrDefault(Function(p) p IsNot Nothing)
+                    find(CType(d.gridControl.SelectedObject, GalvaVik.Designer.PropertyTable)).Value = value
+                    d.btnOk.PerformClick()
+                End Sub,
+                Sub(d) d.Close())
+        End Sub
+
         ' Help > Code Docs with no node selected; returns the viewer's tree nodes.
         Public Function CodeDocs() As String()
             Dim tree As GalvaVik.DesignerUI.DesignerTreeView = MainForm.Instance.objTreeView
@@ -208,6 +238,30 @@ Public Class ToolsDialogsTests
                 Assert.Equal("true", WebConfig(folder).SelectSingleNode("/configuration/DataAccessLayerWhereClause/WhereClauses/WhereClause/Apply").InnerText)
                 tools.BatchWhereClause(False)
                 Assert.Equal("false", WebConfig(folder).SelectSingleNode("/configuration/DataAccessLayerWhereClause/WhereClauses/WhereClause/Apply").InnerText)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub StartPageIsSavedWithTheMobileTabHidden()
+        OnCopy("start-page",
+            Sub(tools, folder)
+                Dim chosen As String = tools.ChangeStartPage()
+                Assert.Equal(chosen, AppSetting(folder, "DefaultPageUrl"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ConfigureApplicationSavesAChangedOption()
+        OnCopy("options",
+            Sub(tools, folder)
+                tools.ConfigureApplication("EncryptURL", "true")
+                Dim info As New XmlDocument()
+                info.Load(Path.Combine(folder, "AppInfo.xml"))
+                Assert.Equal("true", info.SelectSingleNode("//optiongroup[@name='GeneralAppOptions']/optiongroup[@name='Security']/option[@name='EncryptURL']/value").InnerText)
+                Assert.Equal("true", AppSetting(folder, "URLParametersEncrypted"))
+                ' OK also keeps the options as the page style's own: put back for the tests that follow.
+                tools.ConfigureApplication("EncryptURL", "false")
+                Assert.Equal("false", AppSetting(folder, "URLParametersEncrypted"))
             End Sub)
     End Sub
 
