@@ -1,8 +1,9 @@
 <?xml version="1.0" encoding="utf-8"?>
 <!-- Menu transform (MenuTransform: compiled at start; run on Menu.xml with OutputType CBF or LAYOUTDEF, gCheckSum, gMenuType
-     and the menu code generator under urn:MenuTransformCodeGen). Plainest form: the menu's component definition with no
-     contained components, and a layout definition with no layouts. -->
-<xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform">
+     and the menu code generator under urn:MenuTransformCodeGen). Plainest form: the menu's component definition with two
+     buttons per menu item, the item and its highlighted form (name, the menu item control, text, page and roles, as
+     PredefinedMenuBuilder and the menu editor read them back), and a layout of one row with a cell per item. -->
+<xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns:mc="urn:MenuTransformCodeGen" exclude-result-prefixes="mc">
   <xsl:output method="xml" indent="yes" omit-xml-declaration="yes" />
   <xsl:param name="OutputType" select="'CBF'" />
   <xsl:param name="gCheckSum" select="''" />
@@ -10,13 +11,70 @@
   <xsl:template match="/">
     <xsl:choose>
       <xsl:when test="$OutputType = 'LAYOUTDEF'">
-        <LayoutDefinition />
+        <LayoutDefinition>
+          <Layout Name="{mc:GetMenuName()}" Type="PageLayout" PanelControlName="{mc:GetMenuName()}">
+            <Row Type="None">
+              <xsl:call-template name="MenuCells">
+                <xsl:with-param name="i" select="1" />
+              </xsl:call-template>
+            </Row>
+          </Layout>
+        </LayoutDefinition>
       </xsl:when>
       <xsl:otherwise>
         <ComponentDefinition xmlns="http://www.galvavik.com/designer">
           <Generator>GalvaVik Designer</Generator>
+          <ComposedOf>
+            <xsl:call-template name="MenuItems">
+              <xsl:with-param name="i" select="1" />
+            </xsl:call-template>
+          </ComposedOf>
         </ComponentDefinition>
       </xsl:otherwise>
     </xsl:choose>
+  </xsl:template>
+  <xsl:template name="MenuCells">
+    <xsl:param name="i" />
+    <xsl:if test="$i &lt;= mc:GetTableList()">
+      <Cell><Value>&lt;GEN:Button NAME="<xsl:value-of select="mc:GetMenuComponent('MenuItem', $i)" />"/&gt;</Value></Cell>
+      <xsl:call-template name="MenuCells">
+        <xsl:with-param name="i" select="$i + 1" />
+      </xsl:call-template>
+    </xsl:if>
+  </xsl:template>
+  <xsl:template name="MenuItems">
+    <xsl:param name="i" />
+    <xsl:if test="$i &lt;= mc:GetTableList()">
+      <xsl:call-template name="MenuButton">
+        <xsl:with-param name="name" select="mc:GetMenuComponent('MenuItem', $i)" />
+        <xsl:with-param name="i" select="$i" />
+      </xsl:call-template>
+      <xsl:call-template name="MenuButton">
+        <xsl:with-param name="name" select="mc:GetMenuComponent('MenuItemHilited', $i)" />
+        <xsl:with-param name="i" select="$i" />
+      </xsl:call-template>
+      <xsl:call-template name="MenuItems">
+        <xsl:with-param name="i" select="$i + 1" />
+      </xsl:call-template>
+    </xsl:if>
+  </xsl:template>
+  <xsl:template name="MenuButton">
+    <xsl:param name="name" />
+    <xsl:param name="i" />
+    <ContainedComponent xmlns="http://www.galvavik.com/designer">
+      <Name><xsl:value-of select="$name" /></Name>
+      <Type>Button</Type>
+      <Layout>
+        <xsl:choose>
+          <xsl:when test="mc:IsHorizontalMenu()">..\Shared\Menu_Item.ascx</xsl:when>
+          <xsl:otherwise>..\Shared\Menu_ItemVertical.ascx</xsl:otherwise>
+        </xsl:choose>
+      </Layout>
+      <PassthroughAttributes>
+        <Attribute><Name>Button-Text</Name><Value><xsl:value-of select="mc:GetMenuText($i)" /></Value></Attribute>
+        <Attribute><Name>Button-RedirectURL</Name><Value><xsl:value-of select="mc:GetRedirectURL($i)" /></Value></Attribute>
+        <Attribute><Name>RequiredRoles</Name><Value><xsl:value-of select="mc:GetRequireRoles($i)" /></Value></Attribute>
+      </PassthroughAttributes>
+    </ContainedComponent>
   </xsl:template>
 </xsl:stylesheet>

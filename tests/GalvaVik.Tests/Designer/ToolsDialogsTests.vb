@@ -3,7 +3,7 @@ Imports System.Xml
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.Main
 
-' D20, D22, D23, D25-D27: the Help, Tools and Build dialogs on a copy of the fixture's application (DesignerFixture),
+' D20, D22-D27: the Help, Tools and Build dialogs on a copy of the fixture's application (DesignerFixture),
 ' each through its menu item; the results are read in the application's files.
 <Collection("WinForms")>
 Public Class ToolsDialogsTests
@@ -150,6 +150,27 @@ Public Class ToolsDialogsTests
                 Sub(d) d.Close())
         End Sub
 
+        ' Configure Menu (Application Explorer's menu on the application's menu panel): the menu editor inserts a menu item
+        ' to the page, OK.
+        Public Sub InsertMenuItem(text As String, page As String)
+            Dim pages As TreeNode = DesignerWindow.AllControls(MainForm.Instance.objTreeView).OfType(Of TreeView)().SelectMany(Function(t) t.Nodes.Cast(Of TreeNode)()).First(Function(n) n.Text = "Presentation Layer (Pages)")
+            Dim menu As TreeNode = pages.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "Menu Panels").Nodes(0)
+            menu.TreeView.SelectedNode = menu
+            DesignerWindow.Pump(1)
+            ModalDialogs.Drive(Of Dialogs.MenuEditorDialog)(AddressOf MainForm.Instance.objTreeView.miConfigure.PerformClick,
+                Sub(d)
+                    ModalDialogs.Drive(Of AddEditMenuItem)(AddressOf d.btnInsert.PerformClick,
+                        Sub(item)
+                            item.txtMenuName.Text = text
+                            item.txtRedirectURL.Text = page
+                            item.btnOK.PerformClick()
+                        End Sub,
+                        Sub(item) item.Close())
+                    d.btnOk.PerformClick()
+                End Sub,
+                Sub(d) d.Close())
+        End Sub
+
         ' Help > Code Docs with no node selected; returns the viewer's tree nodes.
         Public Function CodeDocs() As String()
             Dim tree As GalvaVik.DesignerUI.DesignerTreeView = MainForm.Instance.objTreeView
@@ -262,6 +283,25 @@ Public Class ToolsDialogsTests
                 ' OK also keeps the options as the page style's own: put back for the tests that follow.
                 tools.ConfigureApplication("EncryptURL", "false")
                 Assert.Equal("false", AppSetting(folder, "URLParametersEncrypted"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ConfigureMenuWritesAnInsertedItemToTheMenuFile()
+        OnCopy("menu",
+            Sub(tools, folder)
+                Dim pages As Func(Of String()) =
+                    Function()
+                        Dim menu As New XmlDocument()
+                        menu.Load(Path.Combine(folder, "Menu Panels", "Menu.xml"))
+                        Dim names As New XmlNamespaceManager(menu.NameTable)
+                        names.AddNamespace("cbf", "http://www.galvavik.com/designer")
+                        Return menu.SelectNodes("//cbf:ContainedComponent[substring(cbf:Name, string-length(cbf:Name) - 7) = 'MenuItem']/cbf:PassthroughAttributes/cbf:Attribute[cbf:Name='Button-RedirectURL']/cbf:Value", names).Cast(Of XmlNode)().Select(Function(n) n.InnerText).ToArray()
+                    End Function
+                Dim before As String() = pages()
+                Assert.NotEmpty(before)
+                tools.InsertMenuItem("Products", "../Products/Show-Products-Table.aspx")
+                Assert.Equal(before.Concat({"../Products/Show-Products-Table.aspx"}).OrderBy(Function(p) p), pages().OrderBy(Function(p) p))
             End Sub)
     End Sub
 
