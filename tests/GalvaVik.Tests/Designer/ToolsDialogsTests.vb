@@ -3,8 +3,8 @@ Imports System.Xml
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.Main
 
-' D22, D26, D27: the Help, Tools and Build dialogs on a copy of the fixture's application (DesignerFixture), each through its menu item; the
-' results are read in the application's files.
+' D20, D22-D27: the Help, Tools and Build dialogs on a copy of the fixture's application (DesignerFixture),
+' each through its menu item; the results are read in the application's files.
 <Collection("WinForms")>
 Public Class ToolsDialogsTests
 
@@ -96,6 +96,81 @@ Public Class ToolsDialogsTests
                 End Sub)
             Return shown
         End Function
+
+        ' Tools > Batch Wizard, Finish: with add, a global WHERE clause is added on the first step (its editor);
+        ' without, the first clause's Apply is unchecked. A dialog Finish leaves open is closed.
+        Public Sub BatchWhereClause(add As Boolean)
+            ModalDialogs.Drive(Of IXVIVAN.BatchMeisterDialog)(AddressOf MainForm.Instance.miTools_BatchMeisterWizard.PerformClick,
+                Sub(d)
+                    Dim wizard As IXVIVAN.BatchMeisterWizard = d.CurrentWizard
+                    Dim whereStep As IXVIVAN.GlobalWhereClauseStep = CType(wizard.Steps("Step1"), IXVIVAN.GlobalWhereClauseStep)
+                    If add Then
+                        ModalDialogs.Drive(Of IXVIVAN.GlobalWhereClauseEditor)(AddressOf whereStep.btnAdd.PerformClick,
+                            Sub(editor)
+                                editor.cmbColumnName.SelectedIndex = editor.cmbColumnName.Items.Count - 1
+                                editor.cmbOperator.SelectedIndex = 0
+                                editor.txtFormula.Text = "1"
+                                editor.btnOK.PerformClick()
+                            End Sub)
+                    Else
+                        whereStep.cbxStrings.SetItemChecked(0, False)
+                    End If
+                    wizard.Controls.Find("finish", True).OfType(Of Button)().First().PerformClick()
+                End Sub,
+                Sub(d) d.Close())
+        End Sub
+
+        ' Tools > Configure Start Page (activated as a window manager would): another page as start page, OK; returns it.
+        Public Function ChangeStartPage() As String
+            Dim chosen As String = Nothing
+            WaitFor(Function() ExplorerNodes().Any(Function(n) n.StartsWith("Presentation Layer (Pages)/Products/")), 60)
+            ModalDialogs.Drive(Of ConfigureStartPageDialog)(AddressOf MainForm.Instance.miTools_ConfigureStartPage.PerformClick,
+                Sub(d)
+                    ' What a window manager raises when the dialog is shown (Activated fills the dialog's lists).
+                    GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(d, {EventArgs.Empty})
+                    Dim taken As String() = {d.cmbStartPage.Text, d.cmbErrorPage.Text, d.cmbForbiddenPage.Text, d.cmbSignInPage.Text, d.cmbSignOutPage.Text}
+                    chosen = d.cmbStartPage.Items.Cast(Of Object)().Select(Function(i) d.cmbStartPage.GetItemText(i)).Last(Function(t) Not taken.Contains(t))
+                    d.cmbStartPage.Text = chosen
+                    d.btnOk.PerformClick()
+                End Sub,
+                Sub(d) d.Close())
+            Return chosen
+        End Function
+
+        ' Tools > Configure Application: the named option (in the grid's tables) is given the value, OK.
+        Public Sub ConfigureApplication(name As String, value As String)
+            ModalDialogs.Drive(Of AppWizardOptionsDialog)(AddressOf MainForm.Instance.miTools_ApplicationOptions.PerformClick,
+                Sub(d)
+                    Dim find As Func(Of GalvaVik.Designer.PropertyTable, GalvaVik.Designer.PropertySpec) = Nothing
+                    find = Function(table) table.Properties.Cast(Of GalvaVik.Designer.PropertySpec)().Select(
+                               Function(p) If(p.Name = name, p, If(TypeOf p.Value Is GalvaVik.Designer.PropertyTable, find(CType(p.Value, GalvaVik.Designer.PropertyTable)), Nothing))).FirstOrDefault(Function(p) p IsNot Nothing)
+                    find(CType(d.gridControl.SelectedObject, GalvaVik.Designer.PropertyTable)).Value = value
+                    d.btnOk.PerformClick()
+                End Sub,
+                Sub(d) d.Close())
+        End Sub
+
+        ' Configure Menu (Application Explorer's menu on the application's menu panel): the menu editor inserts a menu item
+        ' to the page, OK.
+        Public Sub InsertMenuItem(text As String, page As String)
+            Dim pages As TreeNode = DesignerWindow.AllControls(MainForm.Instance.objTreeView).OfType(Of TreeView)().SelectMany(Function(t) t.Nodes.Cast(Of TreeNode)()).First(Function(n) n.Text = "Presentation Layer (Pages)")
+            Dim menu As TreeNode = pages.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "Menu Panels").Nodes(0)
+            menu.TreeView.SelectedNode = menu
+            DesignerWindow.Pump(1)
+            ModalDialogs.Drive(Of Dialogs.MenuEditorDialog)(AddressOf MainForm.Instance.objTreeView.miConfigure.PerformClick,
+                Sub(d)
+                    ModalDialogs.Drive(Of AddEditMenuItem)(AddressOf d.btnInsert.PerformClick,
+                        Sub(item)
+                            item.txtMenuName.Text = text
+                            item.txtRedirectURL.Text = page
+                            item.btnOK.PerformClick()
+                        End Sub,
+                        Sub(item) item.Close())
+                    d.btnOk.PerformClick()
+                End Sub,
+                Sub(d) d.Close())
+        End Sub
+
         ' Help > Code Docs with no node selected; returns the viewer's tree nodes.
         Public Function CodeDocs() As String()
             Dim tree As GalvaVik.DesignerUI.DesignerTreeView = MainForm.Instance.objTreeView
@@ -173,6 +248,60 @@ Public Class ToolsDialogsTests
                 Dim network As XmlElement = CType(WebConfig(folder).SelectSingleNode("/configuration/system.net/mailSettings/smtp[@from='app@localhost']/network"), XmlElement)
                 Assert.Equal({"mail.localhost", "2525"}, {network.GetAttribute("host"), network.GetAttribute("port")})
                 Assert.Equal({"mail.localhost", "2525", "app@localhost", "True"}, shown)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub BatchWizardSavesAWhereClauseAndItsApply()
+        OnCopy("batch",
+            Sub(tools, folder)
+                tools.BatchWhereClause(True)
+                Assert.Equal("true", WebConfig(folder).SelectSingleNode("/configuration/DataAccessLayerWhereClause/WhereClauses/WhereClause/Apply").InnerText)
+                tools.BatchWhereClause(False)
+                Assert.Equal("false", WebConfig(folder).SelectSingleNode("/configuration/DataAccessLayerWhereClause/WhereClauses/WhereClause/Apply").InnerText)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub StartPageIsSavedWithTheMobileTabHidden()
+        OnCopy("start-page",
+            Sub(tools, folder)
+                Dim chosen As String = tools.ChangeStartPage()
+                Assert.Equal(chosen, AppSetting(folder, "DefaultPageUrl"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ConfigureApplicationSavesAChangedOption()
+        OnCopy("options",
+            Sub(tools, folder)
+                tools.ConfigureApplication("EncryptURL", "true")
+                Dim info As New XmlDocument()
+                info.Load(Path.Combine(folder, "AppInfo.xml"))
+                Assert.Equal("true", info.SelectSingleNode("//optiongroup[@name='GeneralAppOptions']/optiongroup[@name='Security']/option[@name='EncryptURL']/value").InnerText)
+                Assert.Equal("true", AppSetting(folder, "URLParametersEncrypted"))
+                ' OK also keeps the options as the page style's own: put back for the tests that follow.
+                tools.ConfigureApplication("EncryptURL", "false")
+                Assert.Equal("false", AppSetting(folder, "URLParametersEncrypted"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ConfigureMenuWritesAnInsertedItemToTheMenuFile()
+        OnCopy("menu",
+            Sub(tools, folder)
+                Dim pages As Func(Of String()) =
+                    Function()
+                        Dim menu As New XmlDocument()
+                        menu.Load(Path.Combine(folder, "Menu Panels", "Menu.xml"))
+                        Dim names As New XmlNamespaceManager(menu.NameTable)
+                        names.AddNamespace("cbf", "http://www.galvavik.com/designer")
+                        Return menu.SelectNodes("//cbf:ContainedComponent[substring(cbf:Name, string-length(cbf:Name) - 7) = 'MenuItem']/cbf:PassthroughAttributes/cbf:Attribute[cbf:Name='Button-RedirectURL']/cbf:Value", names).Cast(Of XmlNode)().Select(Function(n) n.InnerText).ToArray()
+                    End Function
+                Dim before As String() = pages()
+                Assert.NotEmpty(before)
+                tools.InsertMenuItem("Products", "../Products/Show-Products-Table.aspx")
+                Assert.Equal(before.Concat({"../Products/Show-Products-Table.aspx"}).OrderBy(Function(p) p), pages().OrderBy(Function(p) p))
             End Sub)
     End Sub
 
