@@ -142,7 +142,7 @@ Public Class ToolsDialogsTests
         Return If(node Is Nothing, Nothing, node.Value)
     End Function
 
-    <Fact(Skip:="Hangs in the whole run (after the e-mail test); passes alone. Issue 28.")>
+    <Fact>
     Public Sub AssemblyInformationViewStateAndTracingAreWritten()
         OnCopy("build",
             Sub(tools, folder)
