@@ -122,8 +122,12 @@ Public Class ToolsDialogsTests
 
     ' Runs the check on a session open on a copy of the fixture's application, in a folder of the job's own.
     Private Shared Sub OnCopy(job As String, check As Action(Of ToolsSession, String))
+        OnCopy(Of ToolsSession)(job, check)
+    End Sub
+
+    Friend Shared Sub OnCopy(Of T As ToolsSession)(job As String, check As Action(Of T, String))
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", job, DesignerFixture.AppName))
-        DesignerInstall.Run(Function(tools As ToolsSession)
+        DesignerInstall.Run(Function(tools As T)
                                 tools.Start()
                                 Assert.True(tools.OpenApplication(folder), String.Join(Environment.NewLine, tools.Messages))
                                 check(tools, folder)

@@ -644,7 +644,7 @@ Namespace Designer.SchemaManagement
         Friend Function GetPrimaryColumns() As ArrayList
             Dim keys As New ArrayList
             For Each c As ColumnDefinition In _Columns
-                If c.PrimaryKey OrElse c.VirtualPrimayKey Then keys.Add(c)
+                If c.PrimaryKey OrElse c.VirtualPrimayKey Then keys.Add(c.DisplayName)
             Next
             Return keys
         End Function
