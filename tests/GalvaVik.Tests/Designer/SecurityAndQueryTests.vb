@@ -129,7 +129,7 @@ Public Class SecurityAndQueryTests
 
     ' D19: Next goes on once role-based security is chosen (the path SetPath sets), the type is in the web.config at
     ' once, and the users step lists the application's tables (RichListItem shows them through the naming policy).
-    <Fact(Skip:="Passes alone; in a run the next designer test's host stops (no progress) after it, as after D27's. Issue 28.")>
+    <Fact>
     Public Sub SecurityWizardGoesOnToTheUsersStep()
         ToolsDialogsTests.OnCopy(Of SecuritySession)("security-wizard",
             Sub(tools, folder)
@@ -138,7 +138,7 @@ Public Class SecurityAndQueryTests
     End Sub
 
     ' D13
-    <Fact(Skip:="Passes alone; in the whole run its host stops (no progress for four minutes) after the Tools dialog tests. Issue 28.")>
+    <Fact>
     Public Sub SecuritySwitchesBothWaysFromMenuAndToolbar()
         ToolsDialogsTests.OnCopy(Of SecuritySession)("security",
             Sub(tools, folder)
