@@ -24,6 +24,17 @@ Public Class PageDesignerTests
                       "Layout E&ditor: checked, explorer Pages, editor shown"}, views)
     End Sub
 
+    ' D12: View > Live Preview of a page not yet built asks for a build (refused at the edition's build limit); the build
+    ' begun past the limit ends successfully, and its end loads the page's address on the web server into the browser.
+    <Fact>
+    Public Sub LivePreviewLoadsThePageAfterItsBuild()
+        Dim folder As String = Copy("Preview")
+        Dim result As String() = DesignerInstall.Run(Function(session As PageSession) session.LivePreview(folder, "Customers", "Show-Customers-Table"))
+        Dim shown As String = String.Join(Environment.NewLine, result)
+        Assert.True(result.Length > 3 AndAlso result(0) = "Finished., build True" AndAlso result(2) = "html" AndAlso result.Skip(3).All(Function(m) m.StartsWith("Trial Edition build limit reached")), shown)
+        Assert.True(result(1).StartsWith("http://localhost:") AndAlso result(1).EndsWith("/Customers/Show-Customers-Table.aspx"), shown)
+    End Sub
+
     ' D14: the page opens in the layout editor with its grid, toolbox tabs and property sheet (View > Toolbox and Properties);
     ' a row inserted above the page's panel changes the page's layout, and File > Save writes it to the page's file.
     <Fact>
@@ -106,6 +117,29 @@ Public Class PageSession
                       If(p.PreviewPanel.Controls.Contains(p.BlockEditPanel), "editor", "") & If(p.VBrowser IsNot Nothing AndAlso p.VBrowser.Parent IsNot Nothing, "browser", "") & " shown")
         Next
         Return views.Concat(Boxes()).ToArray()
+    End Function
+
+    ''' <summary>View > Live Preview of the page, whose build stops at the edition's build limit, then the build begun past
+    ''' the limit in the status dialog BuildMenuHandler.BuildApplication makes for it. Returns the dialog's last message
+    ''' with the build-complete events' success, the address the browser loaded and whether the server's answer was HTML,
+    ''' and the message boxes.</summary>
+    Public Function LivePreview(folder As String, pageFolder As String, page As String) As String()
+        Start()
+        If Not OpenApplication(folder) Then Return Messages
+        SelectPage(pageFolder, page)
+        Dim form As MainForm = MainForm.Instance
+        Dim built As String = ""
+        AddHandler form.BuildComplete, Sub(sender As Object, args As BuildCompleteEventArgs) built &= ", build " & args.BuildWasSuccessful
+        form.miView_LivePreview.PerformClick()
+        DesignerWindow.Pump(2)
+        Dim dialog As New GalvaVik.Designer.BuildStatusDialog(False, DesignAndPreviewPage.BuildAll, False, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False)
+        dialog.Show()
+        WaitFor(Function() BuildMenuHandler.CancelableThread Is Nothing AndAlso dialog._allowClose, 300)
+        Dim browser As VirtualBrowser = form.CurrentDesignAndPreviewPage.VBrowser
+        WaitFor(Function() Not String.IsNullOrEmpty(browser.GetAbsoluteUrl()), 30)
+        Dim html As String = If(browser.AxWebBrowser2.WebView.GetHtml(), "")
+        GalvaVik.Designer.WebServerUtils.WebServerStop()
+        Return {dialog.lblProgressMessage.Text & built, browser.GetAbsoluteUrl(), If(html.Contains("<html"), "html", "no html")}.Concat(Messages).ToArray()
     End Function
 
     ''' <summary>The page open in the layout editor (View > Layout Editor, Toolbox, Properties) as it shows, a row inserted
