@@ -1,6 +1,6 @@
 <?xml version="1.0" encoding="utf-8"?>
 <!-- Menu transform (MenuTransform: compiled at start; run on Menu.xml with OutputType CBF or LAYOUTDEF, gCheckSum, gMenuType
-     and the menu code generator under urn:MenuTransformCodeGen). Plainest form: the menu's component definition (of the designer's version, 11.1.0; a Menu named as the menu file, generated in Menu Panels, as the build asks of a component) with two
+     and the menu code generator under urn:MenuTransformCodeGen). Plainest form: the menu's component definition (of the designer's version, 11.1.0; its type Menu, which the component table reads) with two
      buttons per menu item, the item and its highlighted form (name, the menu item control, text, page and roles, as
      PredefinedMenuBuilder and the menu editor read them back), and a layout of one row with a cell per item. -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns:mc="urn:MenuTransformCodeGen" exclude-result-prefixes="mc">
@@ -27,8 +27,6 @@
           <Version>11.1.0</Version>
           <Self>
             <Type>Menu</Type>
-            <Name><xsl:value-of select="mc:GetMenuName()" /></Name>
-            <GenerateDirectory>Menu Panels</GenerateDirectory>
           </Self>
           <ComposedOf>
             <xsl:call-template name="MenuItems">
