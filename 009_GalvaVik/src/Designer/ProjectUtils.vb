@@ -1588,8 +1588,8 @@ Namespace Designer
             Dim newDepSetupProjDir As String
             Dim setupFolderName As String
             setupFolderName = CommonUtils.GetFramework20SetupFolderName
-            Dim newDeploymentDir As String = createDir & "\" & newDeploymentFolderName
-            newDepSetupProjDir = createDir & "\" & setupFolderName
+            Dim newDeploymentDir As String = Path.Combine(createDir, newDeploymentFolderName)
+            newDepSetupProjDir = Path.Combine(createDir, setupFolderName)
 
             Dim fileList As ArrayList = New ArrayList
 

@@ -1,4 +1,5 @@
 Imports System.Reflection
+Imports System.Xml.Linq
 Imports System.Windows.Forms
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.Main
@@ -83,19 +84,23 @@ Public Class BuildRunDeployTests
     ' D36: Tools > Deployment Wizard to a deployment folder on a copy of the fixture, through its steps (the
     ' prerequisites, Visual Studio 2008 and its Web Deployment Projects add-in, found): Finish is refused without the
     ' deployment features and nothing is deployed; past that check Finish closes the wizard with OK and the deployment
-    ' runs (DeploymentFolder.CreateDeploymentFolder), as far as AddWebDeploymentProject, which reads the install's
-    ' deployment project templates: not shipped yet (issue 26), so the deployment reports them missing.
+    ' runs (DeploymentFolder.CreateDeploymentFolder): AddWebDeploymentProject writes the web deployment project from
+    ' the install's template (the web site's folder in, the deployment folder out), then the build refuses at the
+    ' edition's build limit.
     <Fact>
     Public Sub DeploymentWizardPastTheLicenceDeploysToAFolder()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(Path.GetTempPath(), "i42deploy", DesignerFixture.AppName))
         Dim result As String() = DesignerInstall.Run(Function(session As DeploySession) session.DeployToFolder(folder))
         Dim shown As String = String.Join(Environment.NewLine, result)
         Dim refused As Integer = Array.FindIndex(result, Function(line) line.StartsWith("refused:"))
-        Dim deployed As Integer = Array.FindIndex(result, Function(line) line.StartsWith("Deployment: "))
+        Dim limit As Integer = Array.FindIndex(result, Function(line) line.StartsWith("Trial Edition build limit reached: "))
         Assert.True(refused > 0 AndAlso result(refused).Contains("The create deployment folder feature is not available"), shown)
-        Assert.True(deployed > refused AndAlso result(deployed).Contains("ProjectTemplates/VS2008/deployment"), shown)
-        Assert.Equal(1, result.Count(Function(line) line.StartsWith("Deployment: ")))
+        Assert.True(limit > refused, shown)
         Assert.StartsWith("folder " & folder & "_Deploy", result.Last())
+        Dim deployFolder As String = Path.Combine(result.Last().Substring("folder ".Length), "deploy")
+        Dim project As XElement = XDocument.Load(Path.Combine(deployFolder, "deploy.wdproj")).Root.Elements().First()
+        Assert.Equal(folder, project.Elements().First(Function(e) e.Name.LocalName = "SourceWebPhysicalPath").Value)
+        Assert.Equal(deployFolder, project.Elements().First(Function(e) e.Name.LocalName = "OutputPath").Value)
     End Sub
 
     ' D31: Build > Regenerate Stored Procedures on a copy of the fixture whose connection entry is SQL Server's (no server
