@@ -1,9 +1,8 @@
 <?xml version="1.0" encoding="utf-8"?>
 <!-- Menu transform (MenuTransform: compiled at start; run on Menu.xml with OutputType CBF or LAYOUTDEF, gCheckSum, gMenuType
-     and the menu code generator under urn:MenuTransformCodeGen). Plainest form: the menu's component definition (of the designer's version, 11.1.0; its type Menu, which the component table reads) with two
-     buttons per menu item, the item and its highlighted form (name, the menu item control, text, page and roles, as
-     PredefinedMenuBuilder and the menu editor read them back), and a layout of one row with a cell per item. -->
-<xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns:mc="urn:MenuTransformCodeGen" exclude-result-prefixes="mc">
+     and the menu code generator under urn:MenuTransformCodeGen). Plainest form: the menu's component definition (of the designer's version, 11.1.0; a Menu named as the menu
+     file, generated in Menu Panels, as the build asks of a component) with no contained components, and a layout definition with no layouts. -->
+<xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns:cg="urn:MenuTransformCodeGen" exclude-result-prefixes="cg">
   <xsl:output method="xml" indent="yes" omit-xml-declaration="yes" />
   <xsl:param name="OutputType" select="'CBF'" />
   <xsl:param name="gCheckSum" select="''" />
@@ -11,15 +10,7 @@
   <xsl:template match="/">
     <xsl:choose>
       <xsl:when test="$OutputType = 'LAYOUTDEF'">
-        <LayoutDefinition>
-          <Layout Name="{mc:GetMenuName()}" Type="PageLayout" PanelControlName="{mc:GetMenuName()}">
-            <Row Type="None">
-              <xsl:call-template name="MenuCells">
-                <xsl:with-param name="i" select="1" />
-              </xsl:call-template>
-            </Row>
-          </Layout>
-        </LayoutDefinition>
+        <LayoutDefinition />
       </xsl:when>
       <xsl:otherwise>
         <ComponentDefinition xmlns="http://www.galvavik.com/designer">
@@ -27,58 +18,11 @@
           <Version>11.1.0</Version>
           <Self>
             <Type>Menu</Type>
+            <Name><xsl:value-of select="cg:GetMenuName()" /></Name>
+            <GenerateDirectory>Menu Panels</GenerateDirectory>
           </Self>
-          <ComposedOf>
-            <xsl:call-template name="MenuItems">
-              <xsl:with-param name="i" select="1" />
-            </xsl:call-template>
-          </ComposedOf>
         </ComponentDefinition>
       </xsl:otherwise>
     </xsl:choose>
-  </xsl:template>
-  <xsl:template name="MenuCells">
-    <xsl:param name="i" />
-    <xsl:if test="$i &lt;= mc:GetTableList()">
-      <Cell><Value>&lt;GEN:Button NAME="<xsl:value-of select="mc:GetMenuComponent('MenuItem', $i)" />"/&gt;</Value></Cell>
-      <xsl:call-template name="MenuCells">
-        <xsl:with-param name="i" select="$i + 1" />
-      </xsl:call-template>
-    </xsl:if>
-  </xsl:template>
-  <xsl:template name="MenuItems">
-    <xsl:param name="i" />
-    <xsl:if test="$i &lt;= mc:GetTableList()">
-      <xsl:call-template name="MenuButton">
-        <xsl:with-param name="name" select="mc:GetMenuComponent('MenuItem', $i)" />
-        <xsl:with-param name="i" select="$i" />
-      </xsl:call-template>
-      <xsl:call-template name="MenuButton">
-        <xsl:with-param name="name" select="mc:GetMenuComponent('MenuItemHilited', $i)" />
-        <xsl:with-param name="i" select="$i" />
-      </xsl:call-template>
-      <xsl:call-template name="MenuItems">
-        <xsl:with-param name="i" select="$i + 1" />
-      </xsl:call-template>
-    </xsl:if>
-  </xsl:template>
-  <xsl:template name="MenuButton">
-    <xsl:param name="name" />
-    <xsl:param name="i" />
-    <ContainedComponent xmlns="http://www.galvavik.com/designer">
-      <Name><xsl:value-of select="$name" /></Name>
-      <Type>Button</Type>
-      <Layout>
-        <xsl:choose>
-          <xsl:when test="mc:IsHorizontalMenu()">..\Shared\Menu_Item.ascx</xsl:when>
-          <xsl:otherwise>..\Shared\Menu_ItemVertical.ascx</xsl:otherwise>
-        </xsl:choose>
-      </Layout>
-      <PassthroughAttributes>
-        <Attribute><Name>Button-Text</Name><Value><xsl:value-of select="mc:GetMenuText($i)" /></Value></Attribute>
-        <Attribute><Name>Button-RedirectURL</Name><Value><xsl:value-of select="mc:GetRedirectURL($i)" /></Value></Attribute>
-        <Attribute><Name>RequiredRoles</Name><Value><xsl:value-of select="mc:GetRequireRoles($i)" /></Value></Attribute>
-      </PassthroughAttributes>
-    </ContainedComponent>
   </xsl:template>
 </xsl:stylesheet>
