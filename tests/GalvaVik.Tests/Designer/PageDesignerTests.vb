@@ -126,6 +126,11 @@ Public Class PageSession
     Public Function LivePreview(folder As String, pageFolder As String, page As String) As String()
         Start()
         If Not OpenApplication(folder) Then Return Messages
+        ' The application is built first (Rebuild All, past its limit), as the page's code calls the data-access classes only a whole build writes.
+        Dim rebuild As New GalvaVik.Designer.BuildStatusDialog(False, True, False, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False)
+        rebuild.Show()
+        WaitFor(Function() BuildMenuHandler.CancelableThread Is Nothing AndAlso rebuild._allowClose, 300)
+        rebuild.Close()
         SelectPage(pageFolder, page)
         Dim form As MainForm = MainForm.Instance
         Dim built As String = ""
