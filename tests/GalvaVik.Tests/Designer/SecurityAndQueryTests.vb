@@ -77,8 +77,8 @@ Public Class SecurityAndQueryTests
 
         ' A new query (TableHandler.CreateQuery): a name in use is given first, then the name; in the query builder the
         ' table and a field are chosen, and on the WHERE step (PageBuilderQueryPanel) the query is renamed and the
-        ' virtual primary key prompt opened. Returns the panel's query name before and after the rename and the fields
-        ' the prompt offers; the builder is then closed.
+        ' virtual primary key prompt opened, then Finish. Returns the panel's query name before and after the rename, the
+        ' fields the prompt offers and any error the builder met.
         Public Function NewQuery(taken As String, name As String, renamed As String, table As String) As String()
             Dim seen As New List(Of String)
             Drive(Of Form)(AddressOf TableHandler.CreateQuery,
@@ -120,9 +120,10 @@ Public Class SecurityAndQueryTests
                             seen.Add(String.Join(",", DesignerWindow.AllControls(v).OfType(Of ListBox)().SelectMany(Function(l) l.Items.Cast(Of Object)().Select(Function(i) l.GetItemText(i)))))
                             v.btnCancel.PerformClick()
                         End Sub)
-                    f.Close()
+                    CType(wizard.Controls.Find("finish", True)(0), Button).PerformClick()
                 End Sub,
                 Sub(f) f.Close(), 60)
+            seen.AddRange(_log)
             Return seen.ToArray()
         End Function
     End Class
@@ -147,7 +148,8 @@ Public Class SecurityAndQueryTests
     End Sub
 
     ' D16: NewQueryDialog refuses a table's name with its message and stays open; the query builder's WHERE step renames
-    ' the query and its virtual primary key prompt lists the chosen table's fields.
+    ' the query and its virtual primary key prompt lists the chosen table's fields; Finish writes the query's definition
+    ' into the application's Data Access Layer, the chosen key column with its implicit key to the table.
     <Fact>
     Public Sub NewQueryChecksItsNameAndTheBuilderRenamesIt()
         ToolsDialogsTests.OnCopy(Of SecuritySession)("query",
@@ -155,6 +157,10 @@ Public Class SecurityAndQueryTests
                 Assert.Equal({"CustomerQuery", "RenamedQuery", "Customers.CustomerID,Customers.Name,Customers.City"},
                              tools.NewQuery("Customers", "CustomerQuery", "RenamedQuery", "Customers"))
                 Assert.Contains(tools.Messages, Function(m) m = "Duplicate Name: There is already a table or view named 'Customers' in this application.")
+                Dim query As New Xml.XmlDocument()
+                query.Load(Path.Combine(folder, "App_Code", "Data Access Layer", "RenamedQuery.xml"))
+                Assert.Equal({"VIRTUAL", "RenamedQuery", "CustomerID", "Customers"},
+                             {"/XMLDefinition/@Type", "/XMLDefinition/TableName", "//Column/columnName", "//Column//columnFKTable"}.Select(Function(x) query.SelectSingleNode(x).InnerText))
             End Sub)
     End Sub
 

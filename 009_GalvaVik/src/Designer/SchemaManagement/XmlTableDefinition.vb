@@ -551,7 +551,7 @@ Namespace Designer.SchemaManagement
                 sourceColumn.ValidateInsertingRecordFormula, sourceColumn.ValidateUpdatingRecordFormula, sourceColumn.ExcludeFromPage, _
                 sourceColumn.ApplyLabelText, sourceColumn.ApplyDefaultValue, sourceColumn.ApplyDFKA)
             AddColumn(col)
-            Return col
+            Return CType(_Columns(_Columns.Count - 1), ColumnDefinition)
         End Function
 
         ''' <summary>Removes a column, and the foreign keys it is part of, by internal name.</summary>
