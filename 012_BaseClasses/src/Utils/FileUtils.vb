@@ -699,9 +699,11 @@ Namespace Utils
                 Next i
             End If
 
-            ' Reached when no base segments were kept. Path.GetFullPath resolves a relative
-            ' basePath against the process's current directory.
+            ' Reached when no base segments were kept, or the base is rooted at "/". Path.GetFullPath
+            ' resolves a relative basePath against the process's current directory; a base that is a
+            ' file is resolved from its folder.
             If newPath.StartsWith("\", StringComparison.InvariantCulture) Then
+                If File.Exists(basePath) Then basePath = System.IO.Path.GetDirectoryName(basePath)
                 Return System.IO.Path.GetFullPath(System.IO.Path.Combine(basePath, path))
             Else
                 Return newPath

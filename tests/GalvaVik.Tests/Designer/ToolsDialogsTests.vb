@@ -290,7 +290,7 @@ Public Class ToolsDialogsTests
             End Sub)
     End Sub
 
-    <Fact(Skip:="The menu's items are buttons on the page style's shared Menu_Item control, which does not ship: with them in Menu.xsl the build's compile fails on Menu Panels/Menu.ascx. Issue 28.")>
+    <Fact>
     Public Sub ConfigureMenuWritesAnInsertedItemToTheMenuFile()
         OnCopy("menu",
             Sub(tools, folder)
