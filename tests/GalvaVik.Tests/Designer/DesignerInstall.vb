@@ -34,6 +34,10 @@ Friend Module DesignerInstall
         _root = target
         FrameworkInstallRoot(Path.Combine(target, "Microsoft.NET", "Framework"))
         VisualStudioInstallDir(Path.Combine(RepoRoot(), "stubs", "VisualStudio", "devenv", "bin", config, "net48"))
+        ' Each framework version's folder has its MSBuild, which builds the Web Deployment Projects add-in's projects.
+        For Each version As String In Directory.GetDirectories(Path.Combine(target, "Microsoft.NET", "Framework"))
+            File.Copy(Path.Combine(RepoRoot(), "stubs", "VisualStudio", "msbuild", "bin", config, "net48", "msbuild.exe"), Path.Combine(version, "msbuild.exe"))
+        Next
         WebDeploymentProjects(Path.Combine(target, "Program Files"))
         ' Mono's ASP.NET compiles Visual Basic pages with vbnc, found on the PATH.
         Environment.SetEnvironmentVariable("PATH", Path.Combine(RepoRoot(), "stubs", "MonoBasic", "vbnc", "bin", config, "net48") & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
