@@ -661,7 +661,7 @@ Namespace Designer
         ''' separator.
         ''' </summary>
         Friend Shared Function GetDeploymentProjectFolder() As String
-            Return (CType(AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, DeviceSizeEnum.Large), String) + "\" + GetFramework20DeploymentFolderName & "\")
+            Return Path.Combine(CType(AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, DeviceSizeEnum.Large), String), GetFramework20DeploymentFolderName) & Path.DirectorySeparatorChar
         End Function
 
         ''' <summary>

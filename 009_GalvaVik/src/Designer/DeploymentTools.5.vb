@@ -37,7 +37,7 @@ Namespace Designer
             End If
 
             'msbuild.exe is located in the framework folder
-            Dim msbuild As String = CommonUtils.GetFrameworkDirectory(selFramework, False) + "\msbuild.exe"
+            Dim msbuild As String = Path.Combine(CommonUtils.GetFrameworkDirectory(selFramework, False), "msbuild.exe")
 
             Dim deploymentProjectName As String = CommonUtils.GetFramework20DeploymentFolderName() + ".wdproj"
             Dim deploymentProjectPath As String = CommonUtils.GetDeploymentProjectFolder() + deploymentProjectName

@@ -6,6 +6,7 @@
 ' assembly, a closing "========== Build: ..." count, exit code 0 when every project built and 1 otherwise. A web site
 ' (a folder, no project file) is built as ASP.NET builds it: each page, user control and master page is compiled
 ' with its code file and App_Code by the ASP.NET runtime in an application domain for that folder.
+' A solution or project that is not there is reported as devenv reports it, and nothing is built.
 ' Started without /build it stands in for the IDE: a window named after the solution that lists its projects and
 ' the files it was asked to open, open until it is closed.
 Imports System.Windows.Forms
@@ -23,7 +24,12 @@ Public Module DevEnv
         End If
         Dim configuration As String = If(buildAt + 1 < args.Length, args(buildAt + 1), "Debug")
         Dim target As String = Path.GetFullPath(args(0))
-        Dim projects As List(Of String) = If(target.EndsWith(".sln", StringComparison.OrdinalIgnoreCase), SolutionProjects(target), New List(Of String) From {target})
+        Dim projects As New List(Of String)
+        If Not File.Exists(target) Then
+            Console.WriteLine("The following files were specified on the command line:{0}    {1}{0}These files could not be found and will not be loaded.", Environment.NewLine, target)
+        Else
+            projects = If(target.EndsWith(".sln", StringComparison.OrdinalIgnoreCase), SolutionProjects(target), New List(Of String) From {target})
+        End If
         Dim built, failed, skipped As Integer
         For Each project As String In projects
             If project Is Nothing Then
@@ -178,40 +184,6 @@ Public Module DevEnv
     End Function
 
 End Module
-
-' Compiles a web site's pages, user controls and master pages (with their code files and App_Code) in the site's
-' ASP.NET application domain and returns the errors in devenv's form.
-Public Class WebSiteBuilder
-    Inherits MarshalByRefObject
-
-    Public Function Build() As String()
-        Dim root As String = System.Web.HttpRuntime.AppDomainAppPath
-        Dim errors As New List(Of String)
-        ' The application starts as on its first request, when ASP.NET compiles App_Code, the global resources and
-        ' Global.asax; then each page is compiled within a request for the site's root, through which ASP.NET maps paths.
-        Dim start As New StringWriter()
-        System.Web.HttpRuntime.ProcessRequest(New System.Web.Hosting.SimpleWorkerRequest("", "", start))
-        ' An application whose App_Code does not compile answers with ASP.NET's error page, which lists the errors as
-        ' the compiler gave them.
-        errors.AddRange(System.Text.RegularExpressions.Regex.Matches(System.Web.HttpUtility.HtmlDecode(start.ToString()), "[^<>\r\n]+\(\d+,\d+\): error [^<\r\n]+").Cast(Of System.Text.RegularExpressions.Match)().Select(Function(m) m.Value).Distinct())
-        System.Web.HttpContext.Current = New System.Web.HttpContext(New System.Web.Hosting.SimpleWorkerRequest("", "", New StringWriter()))
-        For Each file As String In Directory.GetFiles(root, "*.*", SearchOption.AllDirectories)
-            If Not {".aspx", ".ascx", ".master"}.Contains(Path.GetExtension(file).ToLowerInvariant()) Then Continue For
-            Dim virtualPath As String = "/" & file.Substring(root.Length).TrimStart(Path.DirectorySeparatorChar).Replace(Path.DirectorySeparatorChar, "/"c)
-            Try
-                System.Web.Compilation.BuildManager.GetCompiledType(virtualPath)
-            Catch ex As System.Web.HttpException
-                ' The compiler's message (as "CODE: text") is the innermost exception's.
-                Dim inner As Exception = ex
-                While inner.InnerException IsNot Nothing
-                    inner = inner.InnerException
-                End While
-                errors.Add(String.Format("{0} : error {1}", virtualPath, If(inner Is ex, "ASP0000: " & ex.Message, inner.Message)))
-            End Try
-        Next
-        Return errors.ToArray()
-    End Function
-End Class
 
 ' The IDE's window: named after the solution (as Visual Studio's title begins with it), listing the solution's
 ' projects and the files it was asked to open.

@@ -81,15 +81,19 @@ Public Class BuildRunDeployTests
         Assert.Equal("Step0 CreateDeploymentFolder next:True", InDesigner(Function(d) d.DeploymentTypeStep()))
     End Sub
 
-    ' D36: Tools > Deployment Wizard to a deployment folder on a copy of the fixture, through its steps (the
+    ' D36: Tools > Deployment Wizard to a deployment folder on a copy of the fixture (built), through its steps (the
     ' prerequisites, Visual Studio 2008 and its Web Deployment Projects add-in, found): Finish is refused without the
     ' deployment features and nothing is deployed; past that check Finish closes the wizard with OK and the deployment
     ' runs (DeploymentFolder.CreateDeploymentFolder): AddWebDeploymentProject writes the web deployment project from
     ' the install's template (the web site's folder in, the deployment folder out), then the build refuses at the
-    ' edition's build limit.
+    ' edition's build limit; past it the build with the deployment installer builds that project, and the deployment
+    ' folder holds the built application: its pages, and its bin with App_Code compiled.
     <Fact>
     Public Sub DeploymentWizardPastTheLicenceDeploysToAFolder()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(Path.GetTempPath(), "i42deploy", DesignerFixture.AppName))
+        For Each earlier As String In Directory.GetDirectories(Path.GetDirectoryName(folder), DesignerFixture.AppName & "_Deploy*")
+            Directory.Delete(earlier, True)
+        Next
         Dim result As String() = DesignerInstall.Run(Function(session As DeploySession) session.DeployToFolder(folder))
         Dim shown As String = String.Join(Environment.NewLine, result)
         Dim refused As Integer = Array.FindIndex(result, Function(line) line.StartsWith("refused:"))
@@ -101,6 +105,9 @@ Public Class BuildRunDeployTests
         Dim project As XElement = XDocument.Load(Path.Combine(deployFolder, "deploy.wdproj")).Root.Elements().First()
         Assert.Equal(folder, project.Elements().First(Function(e) e.Name.LocalName = "SourceWebPhysicalPath").Value)
         Assert.Equal(deployFolder, project.Elements().First(Function(e) e.Name.LocalName = "OutputPath").Value)
+        Assert.Contains("build Finished. ", result)
+        Assert.True(File.Exists(Path.Combine(deployFolder, "Customers", "Show-Customers-Table.aspx")), shown)
+        Assert.Single(Directory.GetFiles(Path.Combine(deployFolder, "Bin"), "App_Code.*.dll"))
     End Sub
 
     ' D31: Build > Regenerate Stored Procedures on a copy of the fixture whose connection entry is SQL Server's (no server
@@ -126,13 +133,16 @@ Public Class DeploySession
     Inherits DesignerSession
 
     ''' <summary>
-    ''' Tools > Deployment Wizard through its steps to Finish, which the licence refuses; then again, and past the check
-    ''' at Finish (the steps' validation and saving, then OK as Finish gives), the deployment; the steps shown, the
-    ''' refusal, the message boxes and the deployment folder the wizard saved.
+    ''' On the application built, Tools > Deployment Wizard through its steps to Finish, which the licence refuses; then
+    ''' again, and past the check at Finish (the steps' validation and saving, then OK as Finish gives), the deployment,
+    ''' and past its build limit the build; the steps shown, the refusal, the message boxes, the build's end and errors
+    ''' and the deployment folder the wizard saved.
     ''' </summary>
     Public Function DeployToFolder(folder As String) As String()
         Start()
         OpenApplication(folder)
+        ' Built first (Rebuild All, past its limit): the data-access classes the pages call are written by a whole build.
+        Build(New GalvaVik.Designer.BuildStatusDialog(False, True, False, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False)).Close()
         Dim opened As Integer = Messages.Length
         ' The licence's refusal is a dialog of its own, closed as its user would.
         Dim closer As New Timer() With {.Interval = 200}
@@ -168,9 +178,21 @@ Public Class DeploySession
             opened = Messages.Length
         Next
         closer.Dispose()
+        ' Past the build limit: the build BuildApplication starts for CreateDeploymentFolder (its arguments, the
+        ' deployment installer's build with it) in its status dialog.
+        Dim dialog As GalvaVik.Designer.BuildStatusDialog = Build(New GalvaVik.Designer.BuildStatusDialog(True, False, True, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False))
+        Log("build " & dialog.lblProgressMessage.Text & " " & String.Join(" | ", dialog._errors.Cast(Of String)()))
+        _log.AddRange(Messages.Skip(opened))
         Dim deployed As String = CStr(GalvaVik.Designer.AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
         Log("folder " & deployed)
         Return _log.ToArray()
+    End Function
+
+    ' The status dialog's build, shown and waited for.
+    Private Shared Function Build(dialog As GalvaVik.Designer.BuildStatusDialog) As GalvaVik.Designer.BuildStatusDialog
+        dialog.Show()
+        WaitFor(Function() GalvaVik.DesignerUI.BuildMenuHandler.CancelableThread Is Nothing AndAlso dialog._allowClose, 300)
+        Return dialog
     End Function
 
 End Class
