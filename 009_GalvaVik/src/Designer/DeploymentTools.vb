@@ -486,6 +486,9 @@ Namespace Designer
         ''' result is False when it was cancelled or a step reported an error.
         ''' </summary>
         Friend Shared Function BuildApplication(ByVal regenerateFilesOlderThan As DateTime, ByVal genDocComments As Boolean, ByVal genDeploymentInstaller As Boolean, ByVal usePreCompilation As Boolean, ByVal messageDelegate As StatusMessageEventHandler, ByVal incrementDelegate As BuildStatusDialog.IncrementCounterDelegate, ByVal enableCancelButtonDelegate As BuildStatusDialog.EnableCancelButtonDelegate, ByVal buildCurrentPage As Boolean) As Boolean
+            ' While the application's RegenerateAll option asks for it (unset until a build succeeds), every file is
+            ' regenerated, as the pages are (BuildProcessor) and the stored procedures' regeneration does.
+            If AppInfoSettings.Current.GetOptionBoolean("RegenerateAll", Nothing, True) Then regenerateFilesOlderThan = DateTime.MaxValue
             If Not IsNothing(enableCancelButtonDelegate) Then enableCancelButtonDelegate(True)
             ShowMessage(messageDelegate, "Building application " & ApplicationFunctions.GetApplicationName() & "...", StatusMessage.MessageLevel.Information, StatusMessage.MessagePriority.Normal)
 

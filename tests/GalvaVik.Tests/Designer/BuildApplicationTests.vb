@@ -34,7 +34,16 @@ Public Class BuildApplicationTests
     ' page the web server started after the build serves.
     <Fact>
     Public Sub RebuiltTablePageShowsTheTableRecords()
-        Dim name As String = "Rebuilt" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        WithCustomer(Sub(name)
+                         Dim result As String() = Build(False, Nothing, "Customers/Show-Customers-Table.aspx")
+                         Dim page As String = result(result.Length - 1)
+                         Assert.True(result(0) = "Finished." AndAlso page.Contains("<td>" & name & "</td><td>Narvik</td>") AndAlso page.Contains("<td>Bergen</td>"), String.Join(Environment.NewLine, result))
+                     End Sub)
+    End Sub
+
+    ''' <summary>Runs work while the fixture's Customers table holds a row (in Narvik) of the name work is given.</summary>
+    Friend Shared Sub WithCustomer(work As Action(Of String))
+        Dim name As String = "Row" & Guid.NewGuid().ToString("N").Substring(0, 8)
         DesignerFixture.ApplicationFolder()
         Using cn As New MySql.Data.MySqlClient.MySqlConnection(DesignerFixture.Database())
             cn.Open()
@@ -43,9 +52,7 @@ Public Class BuildApplicationTests
             insert.Parameters.AddWithValue("@city", "Narvik")
             insert.ExecuteNonQuery()
             Try
-                Dim result As String() = Build(False, Nothing, "Customers/Show-Customers-Table.aspx")
-                Dim page As String = result(result.Length - 1)
-                Assert.True(result(0) = "Finished." AndAlso page.Contains("<td>" & name & "</td><td>Narvik</td>") AndAlso page.Contains("<td>Bergen</td>"), String.Join(Environment.NewLine, result))
+                work(name)
             Finally
                 Dim remove As New MySql.Data.MySqlClient.MySqlCommand("DELETE FROM Customers WHERE Name = @name", cn)
                 remove.Parameters.AddWithValue("@name", name)
@@ -94,20 +101,23 @@ Public Class BuildSession
                     Return GalvaVik.DesignerUI.BuildMenuHandler.CancelableThread Is Nothing AndAlso dialog._allowClose
                 End Function, 300)
         If page Is Nothing Then Return Shown(dialog)
-        Dim answer As String
+        GalvaVik.Designer.WebServerUtils.WebServerStart()
+        Dim answer As String = Served("http://localhost:" & MainForm.Instance.PortNumber & "/" & page)
+        GalvaVik.Designer.WebServerUtils.WebServerStop()
+        Return Shown(dialog).Concat({answer}).ToArray()
+    End Function
+
+    ''' <summary>What the web server answers for the address (its error page too), or the error.</summary>
+    Friend Shared Function Served(address As String) As String
         Try
-            GalvaVik.Designer.WebServerUtils.WebServerStart()
             Using client As New Net.WebClient With {.Encoding = Text.Encoding.UTF8}
-                answer = client.DownloadString("http://localhost:" & MainForm.Instance.PortNumber & "/" & page)
+                Return client.DownloadString(address)
             End Using
         Catch ex As Net.WebException When ex.Response IsNot Nothing
-            answer = New StreamReader(ex.Response.GetResponseStream()).ReadToEnd()
+            Return New StreamReader(ex.Response.GetResponseStream()).ReadToEnd()
         Catch ex As Exception
-            answer = ex.ToString()
-        Finally
-            GalvaVik.Designer.WebServerUtils.WebServerStop()
+            Return ex.ToString()
         End Try
-        Return Shown(dialog).Concat({answer}).ToArray()
     End Function
 
     Private Function Shown(dialog As GalvaVik.Designer.BuildStatusDialog) As String()

@@ -24,19 +24,23 @@ Public Class RunApplicationTests
         Assert.True(result(0).Contains("devenv.exe") AndAlso result(0).Contains(folder), String.Join(Environment.NewLine, result))
     End Sub
 
-    ' D32: Build > Run Application builds first, which the edition's build limit refuses; past it, as the build does when
-    ' it is done, the application runs on the web-server stand-in: the designer sees the server running, the address it
-    ' browses is on that server, which serves the application's files, and stopping the server ends it. (The table pages
-    ' are not served yet: the build does not yet get as far as writing them, issue 26.)
+    ' D32: Build > Run Application builds first (the run option "build before running"), which the edition's build
+    ' limit refuses; past it, the build Run starts writes the pages and data-access classes of the application's tables
+    ' and then runs the application on the web-server stand-in: the designer sees the server running, the address it
+    ' browses is on that server, a table page it serves shows the rows the test put in the table, and stopping the
+    ' server ends it.
     <Fact>
-    Public Sub RunApplicationServesTheApplicationUntilTheServerIsStopped()
+    Public Sub RunApplicationServesTheTablePagesUntilTheServerIsStopped()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(Path.GetTempPath(), "i42run", DesignerFixture.AppName))
-        Dim result As String() = Nothing
-        Dim browsed As String() = HelpMenuTests.BrowsedBy(Sub() result = DesignerInstall.Run(Function(session As RunSession) session.Run(folder)))
-        Dim shown As String = String.Join(Environment.NewLine, browsed.Concat(result))
-        Assert.True(result(0) IsNot Nothing AndAlso result(0).StartsWith("Trial Edition build limit reached: This edition of GalvaVik Designer is limited to 0 builds"), shown)
-        Assert.True(browsed.Length = 1 AndAlso browsed(0) = result(1) & "default.aspx", shown)
-        Assert.True(result(2) = "running" AndAlso result(3) = File.ReadAllText(Path.Combine(folder, "ApplicationWebForm.js")) AndAlso result(4) = "stopped", shown)
+        BuildApplicationTests.WithCustomer(
+            Sub(name)
+                Dim result As String() = Nothing
+                Dim browsed As String() = HelpMenuTests.BrowsedBy(Sub() result = DesignerInstall.Run(Function(session As RunSession) session.Run(folder, "Customers/Show-Customers-Table.aspx")))
+                Dim shown As String = String.Join(Environment.NewLine, browsed.Concat(result))
+                Assert.True(result(0) IsNot Nothing AndAlso result(0).StartsWith("Trial Edition build limit reached: This edition of GalvaVik Designer is limited to 0 builds"), shown)
+                Assert.True(browsed.Length = 1 AndAlso browsed(0) = result(1) & "default.aspx", shown)
+                Assert.True(result(2) = "running" AndAlso result(3).Contains("<td>" & name & "</td><td>Narvik</td>") AndAlso result(4) = "stopped", shown)
+            End Sub)
     End Sub
 
 End Class
@@ -68,29 +72,26 @@ Public Class RunSession
     End Function
 
     ''' <summary>
-    ''' Build > Run Application, then what the build does once it has built the application (it runs it): the build
-    ''' limit's message, the application's address on the server, whether the designer sees the server running, the
-    ''' application's script as the server serves it, whether the server has ended once stopped, the other messages.
+    ''' Build > Run Application, then, past the build limit, the build it starts in the status dialog, which runs the
+    ''' application when it has built it: the build limit's message, the application's address on the server, whether
+    ''' the designer sees the server running, the page as the server serves it, whether the server has ended once
+    ''' stopped, then the build's last message and errors and the other messages.
     ''' </summary>
-    Public Function Run(folder As String) As String()
+    Public Function Run(folder As String, page As String) As String()
         Start()
         OpenApplication(folder)
         ' (The open shows the build limit's message too: it builds the page it shows.)
         Dim opened As Integer = Messages.Length
         MainForm.Instance.miBuild_RunApplication.PerformClick()
         Dim refused As String = Messages.Skip(opened).FirstOrDefault()
-        MainForm.Instance.Invoke(MainForm.Instance.RunApplication)
+        ' The status dialog with the arguments Run's build (BuildMenuHandler.BuildApplication) gives it.
+        Dim dialog As New GalvaVik.Designer.BuildStatusDialog(False, False, False, True, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False)
+        dialog.Show()
+        WaitFor(Function() GalvaVik.DesignerUI.BuildMenuHandler.CancelableThread Is Nothing AndAlso dialog._allowClose, 300)
         Dim running As Boolean = GalvaVik.Designer.WebServerUtils.WebServerRunning()
         Dim server As Integer = MainForm.Instance.WebServerProcessId
         Dim root As String = GalvaVik.Designer.ApplicationFunctions.GetUrl("")
-        Dim script As String
-        Try
-            Using client As New Net.WebClient()
-                script = client.DownloadString(root & "ApplicationWebForm.js")
-            End Using
-        Catch ex As Net.WebException
-            script = ex.ToString()
-        End Try
+        Dim answer As String = BuildSession.Served(root & page)
         GalvaVik.Designer.WebServerUtils.WebServerStop()
         Dim stopped As Boolean = WaitFor(Function()
                                              Try
@@ -99,7 +100,7 @@ Public Class RunSession
                                                  Return True
                                              End Try
                                          End Function, 10)
-        Return {refused, root, If(running, "running", "not running"), script, If(stopped, "stopped", "not stopped")}.Concat(Messages.Skip(opened + 1)).ToArray()
+        Return {refused, root, If(running, "running", "not running"), answer, If(stopped, "stopped", "not stopped"), dialog.lblProgressMessage.Text}.Concat(dialog._errors.Cast(Of String)()).Concat(Messages.Skip(opened + 1)).ToArray()
     End Function
 
     ''' <summary>Whether the address browsed was served (then the page or error), and the message boxes shown.</summary>
