@@ -41,6 +41,15 @@ Public Class BuildApplicationTests
                      End Sub)
     End Sub
 
+    ' A built record page shows its record's fields: the page for the customer its address names (the key under the
+    ' table's name, as the designer links a record page) shows that customer's name and city.
+    <Fact>
+    Public Sub RebuiltRecordPageShowsTheRecordFields()
+        Dim result As String() = Build(False, Nothing, "Customers/Show-Customers.aspx?Customers=2")
+        Dim page As String = result(result.Length - 1)
+        Assert.True(result(0) = "Finished." AndAlso page.Contains("<tr><td>Name</td><td>Bob</td></tr><tr><td>City</td><td>Bergen</td></tr>") AndAlso Not page.Contains("Oslo"), String.Join(Environment.NewLine, result))
+    End Sub
+
     ''' <summary>Runs work while the fixture's Customers table holds a row (in Narvik) of the name work is given.</summary>
     Friend Shared Sub WithCustomer(work As Action(Of String))
         Dim name As String = "Row" & Guid.NewGuid().ToString("N").Substring(0, 8)

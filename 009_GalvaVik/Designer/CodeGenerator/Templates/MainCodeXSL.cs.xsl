@@ -4,7 +4,9 @@
      class the markup's directive inherits (<namespace>.UI.<Self/Name>, '-' as '_') on the BaseClasses page or user
      control, its interface, and the controls class of each panel it is composed of
      (in <namespace>.UI.Controls.<class>, the namespace the markup registers), a panel; a table's panel renders a table
-     of the table's records (the first 100, through BaseClasses' GetRecordList) before its contents. -->
+     of the table's records (the first 100, through BaseClasses' GetRecordList) before its contents, a record's panel a
+     table of its record's fields, each column's name and value, of the record whose key the page's address gives under
+     the table's name (as the designer's links to a record page give it; no key, as on an add page: no values). -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform">
   <xsl:output method="text" />
   <xsl:param name="gNamespace" />
@@ -41,6 +43,16 @@
                 '                foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;',
                 '                    writer.Write(&quot;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(record.GetValue(column).ToString()) + &quot;&lt;/td&gt;&quot;);&#10;',
                 '                writer.Write(&quot;&lt;/tr&gt;&quot;);&#10;            }&#10;',
+                '            writer.Write(&quot;&lt;/table&gt;&quot;);&#10;            base.RenderContents(writer);&#10;        }&#10;')" />
+            </xsl:if>
+            <xsl:if test="*[local-name() = 'Type'] = 'Record'">
+              <xsl:variable name="table" select="concat($gNamespace, '.Business.', *[local-name() = 'Table'], 'Table')" />
+              <xsl:value-of select="concat('        protected override void RenderContents(System.Web.UI.HtmlTextWriter writer)&#10;        {&#10;',
+                '            string id = this.Page.Request.QueryString[&quot;', *[local-name() = 'Table'], '&quot;];&#10;',
+                '            BaseClasses.IRecord record = id == null ? null : ', $table, '.Instance.GetRecordData(id, false);&#10;',
+                '            writer.Write(&quot;&lt;table&gt;&quot;);&#10;',
+                '            foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;',
+                '                writer.Write(&quot;&lt;tr&gt;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(column.Name) + &quot;&lt;/td&gt;&lt;td&gt;&quot; + (record == null ? &quot;&quot; : System.Web.HttpUtility.HtmlEncode(record.GetValue(column).ToString())) + &quot;&lt;/td&gt;&lt;/tr&gt;&quot;);&#10;',
                 '            writer.Write(&quot;&lt;/table&gt;&quot;);&#10;            base.RenderContents(writer);&#10;        }&#10;')" />
             </xsl:if>
             <xsl:text>    }&#10;</xsl:text>
