@@ -103,12 +103,7 @@ Public Class BuildSession
     Public Function RebuildAll(folder As String, cancel As Boolean, Optional page As String = Nothing) As String()
         Start()
         OpenApplication(folder)
-        Dim dialog As New GalvaVik.Designer.BuildStatusDialog(False, True, False, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False)
-        dialog.Show()
-        WaitFor(Function()
-                    If cancel AndAlso dialog.btnCancel.Enabled AndAlso dialog.lblProgressMessage.Text <> "Building the application..." Then dialog.btnCancel.PerformClick()
-                    Return GalvaVik.DesignerUI.BuildMenuHandler.CancelableThread Is Nothing AndAlso dialog._allowClose
-                End Function, 300)
+        Dim dialog As GalvaVik.Designer.BuildStatusDialog = Build(New GalvaVik.Designer.BuildStatusDialog(False, True, False, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False), cancel)
         If page Is Nothing Then Return Shown(dialog)
         GalvaVik.Designer.WebServerUtils.WebServerStart()
         Dim answer As String = Served("http://localhost:" & MainForm.Instance.PortNumber & "/" & page)

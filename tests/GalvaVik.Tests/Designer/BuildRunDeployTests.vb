@@ -81,7 +81,7 @@ Public Class BuildRunDeployTests
         Assert.Equal("Step0 CreateDeploymentFolder next:True", InDesigner(Function(d) d.DeploymentTypeStep()))
     End Sub
 
-    ' D36: Tools > Deployment Wizard to a deployment folder on a copy of the fixture (built), through its steps (the
+    ' D36: Tools > Deployment Wizard to a deployment folder on a copy of the fixture, through its steps (the
     ' prerequisites, Visual Studio 2008 and its Web Deployment Projects add-in, found): Finish is refused without the
     ' deployment features and nothing is deployed; past that check Finish closes the wizard with OK and the deployment
     ' runs (DeploymentFolder.CreateDeploymentFolder): AddWebDeploymentProject writes the web deployment project from
@@ -133,7 +133,7 @@ Public Class DeploySession
     Inherits DesignerSession
 
     ''' <summary>
-    ''' On the application built, Tools > Deployment Wizard through its steps to Finish, which the licence refuses; then
+    ''' Tools > Deployment Wizard through its steps to Finish, which the licence refuses; then
     ''' again, and past the check at Finish (the steps' validation and saving, then OK as Finish gives), the deployment,
     ''' and past its build limit the build; the steps shown, the refusal, the message boxes, the build's end and errors
     ''' and the deployment folder the wizard saved.
@@ -141,8 +141,6 @@ Public Class DeploySession
     Public Function DeployToFolder(folder As String) As String()
         Start()
         OpenApplication(folder)
-        ' Built first (Rebuild All, past its limit): the data-access classes the pages call are written by a whole build.
-        Build(New GalvaVik.Designer.BuildStatusDialog(False, True, False, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False)).Close()
         Dim opened As Integer = Messages.Length
         ' The licence's refusal is a dialog of its own, closed as its user would.
         Dim closer As New Timer() With {.Interval = 200}
@@ -186,13 +184,6 @@ Public Class DeploySession
         Dim deployed As String = CStr(GalvaVik.Designer.AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
         Log("folder " & deployed)
         Return _log.ToArray()
-    End Function
-
-    ' The status dialog's build, shown and waited for.
-    Private Shared Function Build(dialog As GalvaVik.Designer.BuildStatusDialog) As GalvaVik.Designer.BuildStatusDialog
-        dialog.Show()
-        WaitFor(Function() GalvaVik.DesignerUI.BuildMenuHandler.CancelableThread Is Nothing AndAlso dialog._allowClose, 300)
-        Return dialog
     End Function
 
 End Class

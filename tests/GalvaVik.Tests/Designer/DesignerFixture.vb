@@ -150,6 +150,17 @@ Public Class DesignerSession
         Return True
     End Function
 
+    ''' <summary>The build in the status dialog (made with the arguments its menu item gives it), shown and waited for;
+    ''' with cancel, Cancel is pressed once the build's first step has begun.</summary>
+    Friend Shared Function Build(dialog As GalvaVik.Designer.BuildStatusDialog, Optional cancel As Boolean = False) As GalvaVik.Designer.BuildStatusDialog
+        dialog.Show()
+        WaitFor(Function()
+                    If cancel AndAlso dialog.btnCancel.Enabled AndAlso dialog.lblProgressMessage.Text <> "Building the application..." Then dialog.btnCancel.PerformClick()
+                    Return GalvaVik.DesignerUI.BuildMenuHandler.CancelableThread Is Nothing AndAlso dialog._allowClose
+                End Function, 300)
+        Return dialog
+    End Function
+
     ''' <summary>The text a message box shows (Mono's message box draws it from a field of its own).</summary>
     Private Shared Function BoxText(box As Form) As String
         Dim texts As New List(Of String)

@@ -126,20 +126,13 @@ Public Class PageSession
     Public Function LivePreview(folder As String, pageFolder As String, page As String) As String()
         Start()
         If Not OpenApplication(folder) Then Return Messages
-        ' The application is built first (Rebuild All, past its limit), as the page's code calls the data-access classes only a whole build writes.
-        Dim rebuild As New GalvaVik.Designer.BuildStatusDialog(False, True, False, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False)
-        rebuild.Show()
-        WaitFor(Function() BuildMenuHandler.CancelableThread Is Nothing AndAlso rebuild._allowClose, 300)
-        rebuild.Close()
         SelectPage(pageFolder, page)
         Dim form As MainForm = MainForm.Instance
         Dim built As String = ""
         AddHandler form.BuildComplete, Sub(sender As Object, args As BuildCompleteEventArgs) built &= ", build " & args.BuildWasSuccessful
         form.miView_LivePreview.PerformClick()
         DesignerWindow.Pump(2)
-        Dim dialog As New GalvaVik.Designer.BuildStatusDialog(False, DesignAndPreviewPage.BuildAll, False, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False)
-        dialog.Show()
-        WaitFor(Function() BuildMenuHandler.CancelableThread Is Nothing AndAlso dialog._allowClose, 300)
+        Dim dialog As GalvaVik.Designer.BuildStatusDialog = Build(New GalvaVik.Designer.BuildStatusDialog(False, DesignAndPreviewPage.BuildAll, False, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False))
         Dim browser As VirtualBrowser = form.CurrentDesignAndPreviewPage.VBrowser
         WaitFor(Function() Not String.IsNullOrEmpty(browser.GetAbsoluteUrl()), 30)
         Dim html As String = If(browser.AxWebBrowser2.WebView.GetHtml(), "")

@@ -85,9 +85,7 @@ Public Class RunSession
         MainForm.Instance.miBuild_RunApplication.PerformClick()
         Dim refused As String = Messages.Skip(opened).FirstOrDefault()
         ' The status dialog with the arguments Run's build (BuildMenuHandler.BuildApplication) gives it.
-        Dim dialog As New GalvaVik.Designer.BuildStatusDialog(False, False, False, True, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False)
-        dialog.Show()
-        WaitFor(Function() GalvaVik.DesignerUI.BuildMenuHandler.CancelableThread Is Nothing AndAlso dialog._allowClose, 300)
+        Dim dialog As GalvaVik.Designer.BuildStatusDialog = Build(New GalvaVik.Designer.BuildStatusDialog(False, False, False, True, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False))
         Dim running As Boolean = GalvaVik.Designer.WebServerUtils.WebServerRunning()
         Dim server As Integer = MainForm.Instance.WebServerProcessId
         Dim root As String = GalvaVik.Designer.ApplicationFunctions.GetUrl("")
