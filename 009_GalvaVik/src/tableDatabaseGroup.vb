@@ -541,7 +541,7 @@ Friend Class tableDatabaseGroup
                     If tdef.Connection.DatabaseName = databaseName Then
                         If tdef.Connection.DatabaseServer = con.DatabaseServer Then
                             Dim index As Integer
-                            index = tableList.Items.Add(New RichListItem(tdef.TableName, tdef.TableName, con))
+                            index = tableList.Items.Add(New RichListItem(TableNamingManager.GetTableUniqueName(tdef), TableNamingManager.GetTableUniqueName(tdef), con))
                             ' tableCount only needs to tell none, one and several linked tables
                             ' apart, so it stops at 2. tableIndex2Select is used only when exactly
                             ' one was found.
@@ -563,7 +563,7 @@ Friend Class tableDatabaseGroup
                 Dim tables() As TableItem = AppWizardUtils.GetTables(con, includeDesignTimeTables)
 
                 For Each tbl As TableItem In tables
-                    Dim name As String = tbl.Name
+                    Dim name As String = TableNamingManager.GetTableUniqueName(con.ConnectionName, "", tbl.Name)
                     Dim disp As String = tbl.Name
                     If tbl.TableType <> TableItem.TableTypeEnum.Query OrElse addQuery Then
                         Dim index As Integer = tableList.Items.Add(New RichListItem(name, disp, con))

@@ -1027,11 +1027,7 @@ Namespace Designer
             If (Not IsNothing(tbfDef.TableStoredProcPrefix) AndAlso tbfDef.TableStoredProcPrefix.Length > 0) Then
                 Return tbfDef.TableStoredProcPrefix
             End If
-            ' The naming policy knows a table by its unique name (connection%schema.table); a definition that holds the
-            ' table's own name is named so.
-            Dim tableName As String = tbfDef.TableName
-            If Not TableNamingManager.IsTableUniqueName(tableName) Then tableName = TableNamingManager.GetTableUniqueName(tbfDef.ConnectionName, tbfDef.Owner, tableName)
-            Dim result = GetStoredProcedureBasename(tableName, tbfDef.Connection)
+            Dim result = GetStoredProcedureBasename(TableNamingManager.GetTableUniqueName(tbfDef), tbfDef.Connection)
             Return result
         End Function
 

@@ -62,6 +62,12 @@ Friend Class TableNamingManager
         Return myTableNamingPolicy.GetTableUniqueName(server, database, schema, table)
     End Function
 
+    ''' <summary>The unique name (connection%schema.table) of a table definition, whose file holds the table's own name.</summary>
+    Friend Overloads Shared Function GetTableUniqueName(ByVal tableDef As SchemaManagement.XmlTableDefinition) As String
+        If IsTableUniqueName(tableDef.TableName) Then Return tableDef.TableName
+        Return GetTableUniqueName(tableDef.ConnectionName, tableDef.Owner, tableDef.TableName)
+    End Function
+
     Friend Overloads Shared Function GetTableCodeNameFromTableUniqueName(ByVal tableUniqueName As String) As String
         Return myTableNamingPolicy.GetTableCodeNameFromTableUniqueName(tableUniqueName)
     End Function
@@ -120,12 +126,10 @@ Friend Class TableNamingManager
 
     Friend Shared Function GetSchemaAndTablesDisplayText(ByVal connectionName As String, ByVal tableDef As List(Of SchemaManagement.XmlTableDefinition), Optional ByVal omitSchemaNameIfPossible As Boolean = False) As BaseClasses.Data.NameAndDisplay()
         ' An empty list gives a zero-length array, and the loop does not run.
-        ' The policy names tables by their unique names (connection%schema.table); a definition that holds the table's
-        ' own name is named so, and keeps it as the name its callers find it by.
+        ' The result keeps each definition's own name, which its callers find it by.
         Dim tables(tableDef.Count - 1) As String
         For i As Integer = 0 To tableDef.Count - 1
-            tables(i) = (tableDef(i)).TableName
-            If Not IsTableUniqueName(tables(i)) Then tables(i) = GetTableUniqueName(tableDef(i).ConnectionName, tableDef(i).Owner, tables(i))
+            tables(i) = GetTableUniqueName(tableDef(i))
         Next
         Dim result As BaseClasses.Data.NameAndDisplay() = myTableNamingPolicy.GetSchemaAndTablesDisplayText(connectionName, tables, omitSchemaNameIfPossible)
         For i As Integer = 0 To tableDef.Count - 1

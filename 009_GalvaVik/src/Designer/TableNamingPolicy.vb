@@ -151,8 +151,8 @@ Partial Friend Class TableNamingPolicy
         ' name and updated in place.
         _NamingDT.Rows.Add(dr)
 
-        ' The definition file holds the table's own name; the names below are asked for by its unique name.
-        Dim tableUniqueName As String = Me.GetTableUniqueName(tdf.ConnectionName, tdf.Owner, Me.GetTableNameFromTableUniqueName(tdf.TableName))
+        ' The names below are asked for by the table's unique name.
+        Dim tableUniqueName As String = TableNamingManager.GetTableUniqueName(tdf)
         drs = TableNamingPolicy._Naming2DT.Select("TableUniqueName='" & SharedUtils.CorrectSQL(tableUniqueName) & "'")
         If (drs.Length = 0) Then
             dr = TableNamingPolicy._Naming2DT.NewRow()

@@ -532,7 +532,7 @@ Partial Public Class SelectIndexFieldsStep
                     Me.cbxField2.Enabled = False
 
                     ''includes all fields
-                    Dim label As String = TableNamingManager.GetDatabaseAndTableDisplayText(tableDefinition.TableName)
+                    Dim label As String = TableNamingManager.GetDatabaseAndTableDisplayText(TableNamingManager.GetTableUniqueName(tableDefinition))
                     currentListItem = New RichListItem(label, tableDefinition.TableName, tableDefinition)
                     If _CurrentWizard.Payload IsNot Nothing AndAlso _CurrentWizard.Payload.TargetTable IsNot Nothing Then
                         If tableDefinition.TableName = _CurrentWizard.Payload.TargetTable.TableName Then
@@ -549,7 +549,7 @@ Partial Public Class SelectIndexFieldsStep
                 tableFieldList = tableDefinition.GetFields(True)
                 If tableFieldList IsNot Nothing AndAlso tableFieldList.Count > 0 Then
 
-                    Dim Label As String = TableNamingManager.GetDatabaseAndTableDisplayText(tableDefinition.TableName)
+                    Dim Label As String = TableNamingManager.GetDatabaseAndTableDisplayText(TableNamingManager.GetTableUniqueName(tableDefinition))
                     listitem = New RichListItem(Label, tableDefinition.TableName, tableDefinition)
                     Me.cbxTable2.Items.Add(listitem)
                     If _CurrentWizard.Payload IsNot Nothing AndAlso _CurrentWizard.Payload.TargetTable IsNot Nothing Then

@@ -1,3 +1,4 @@
+Imports System.IO
 Imports System.Windows.Forms
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.Main
@@ -13,9 +14,11 @@ Public Class SecurityAndQueryTests
 
         ' Tools > Security Wizard: Next from the introduction, role-based security chosen on the type step; returns
         ' whether Next is enabled then, the step Next leads to, the AuthenticationType the web.config holds on it and the
-        ' tables the users step offers; then the dialog is closed.
+        ' tables the users step offers; there Customers is the users table, on the roles step Orders the roles table, and
+        ' the pages step (returned) is finished. A step shown again (refused) closes the dialog.
         Public Function RoleBasedSecurity(folder As String) As String()
             Dim seen As New List(Of String)
+            Dim shown As New List(Of String)
             Drive(Of SecurityWizardTypeDialog)(AddressOf MainForm.Instance.miTools_RoleBasedSecurity.PerformClick,
                 Function() Application.OpenForms.OfType(Of SecurityWizardTypeDialog)().FirstOrDefault(),
                 Sub(d)
@@ -25,6 +28,8 @@ Public Class SecurityAndQueryTests
                         GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(d, {EventArgs.Empty})
                         Return
                     End If
+                    If shown.Contains(wizard.CurrentStep.Name) Then d.Close() : Return
+                    shown.Add(wizard.CurrentStep.Name)
                     Select Case wizard.CurrentStep.Name
                         Case "Intro"
                             CType(wizard.WizardNextButton, Button).PerformClick()
@@ -32,17 +37,34 @@ Public Class SecurityAndQueryTests
                             wizard.rbtnRBS.Checked = True
                             seen.Add(wizard.WizardNextButton.Enabled.ToString())
                             CType(wizard.WizardNextButton, Button).PerformClick()
-                        Case Else
+                        Case "Step1"
                             seen.Add(wizard.CurrentStep.Name)
                             seen.Add(ToolsDialogsTests.AppSetting(folder, "AuthenticationType"))
                             Dim users As UserTableStep = CType(wizard.CurrentStep, UserTableStep)
                             seen.Add(String.Join(",", users.tblDBGroup.cmbTable.Items.Cast(Of Object)().Select(Function(i) i.ToString())))
-                            d.Close()
+                            Choose(users.tblDBGroup.cmbTable, "Customers")
+                            users.cmbUserIDField.Text = "CustomerID"
+                            users.cmbUserNameField.Text = "Name"
+                            users.cmbPasswordField.Text = "City"
+                            CType(wizard.WizardNextButton, Button).PerformClick()
+                        Case "Step2"
+                            Dim roles As RolesTableStep = CType(wizard.CurrentStep, RolesTableStep)
+                            Choose(roles.tblDBGroup.cmbTable, "Orders")
+                            roles.cmbUserIDField.Text = "CustomerID"
+                            roles.cmbRoleIDField.Text = "ProductID"
+                            CType(wizard.WizardNextButton, Button).PerformClick()
+                        Case Else
+                            seen.Add(wizard.CurrentStep.Name)
+                            CType(wizard.Controls.Find("finish", True)(0), Button).PerformClick()
                     End Select
                 End Sub,
                 Sub(d) d.Close(), 60)
             Return seen.ToArray()
         End Function
+
+        Private Shared Sub Choose(tables As ComboBox, table As String)
+            tables.SelectedItem = tables.Items.Cast(Of Object)().First(Function(i) i.ToString() = table)
+        End Sub
 
         ' View > Enable Application Security (menu), then its toolbar button, each twice; returns SecurityDisabled after
         ' each click. Security is on first as the Security Wizard's Finish leaves it (the type in the web.config), and the
@@ -128,12 +150,19 @@ Public Class SecurityAndQueryTests
     End Class
 
     ' D19: Next goes on once role-based security is chosen (the path SetPath sets), the type is in the web.config at
-    ' once, and the users step lists the application's tables (RichListItem shows them through the naming policy).
+    ' once, and the users step lists the application's tables (RichListItem shows them through the naming policy) by
+    ' the unique names its check asks for; Finish writes the role management to the web.config and marks the users and
+    ' roles tables with their fields in their definitions.
     <Fact>
-    Public Sub SecurityWizardGoesOnToTheUsersStep()
+    Public Sub SecurityWizardFinishesRoleBasedSecurity()
         ToolsDialogsTests.OnCopy(Of SecuritySession)("security-wizard",
             Sub(tools, folder)
-                Assert.Equal({"True", "Step1", "ProprietorySecurity", "<Please select a table>,Customers,OrderNotes,Orders,Products"}, tools.RoleBasedSecurity(folder))
+                Assert.Equal({"True", "Step1", "ProprietorySecurity", "<Please select a table>,Customers,OrderNotes,Orders,Products", "Step3"}, tools.RoleBasedSecurity(folder))
+                Assert.Equal("ProprietoryRoles", ToolsDialogsTests.AppSetting(folder, "RoleManagement"))
+                Dim tables As String = Path.Combine(folder, "App_Code", "Data Access Layer")
+                Assert.Contains("<IsUserTable>Y</IsUserTable>", File.ReadAllText(Path.Combine(tables, "Customers.xml")))
+                Assert.Contains("<UserUserNameField>Name</UserUserNameField>", File.ReadAllText(Path.Combine(tables, "Customers.xml")))
+                Assert.Contains("<RoleRoleID>ProductID</RoleRoleID>", File.ReadAllText(Path.Combine(tables, "Orders.xml")))
             End Sub)
     End Sub
 
