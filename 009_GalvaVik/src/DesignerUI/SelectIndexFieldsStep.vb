@@ -660,7 +660,7 @@ Partial Public Class SelectIndexFieldsStep
 
             Dim dictEntry As Collections.DictionaryEntry
             For Each dictEntry In tablesWithJoins
-                Dim Label As String = TableNamingManager.GetDatabaseAndTableDisplayText(DirectCast(dictEntry.Key, String))
+                Dim Label As String = TableNamingManager.GetDatabaseAndTableDisplayText(TableNamingManager.GetTableUniqueName(Designer.SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(DirectCast(dictEntry.Key, String))))
                 currentListItem = New RichListItem(Label, DirectCast(dictEntry.Key, String), dictEntry.Value)
                 If Not String.IsNullOrEmpty(_SelectedTable) AndAlso _
                     dictEntry.Key.ToString() = _SelectedTable Then

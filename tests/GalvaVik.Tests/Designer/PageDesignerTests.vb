@@ -84,6 +84,16 @@ Public Class PageDesignerTests
         Assert.True(saved.IsCompositorExisting("QuantitySumControl"))
     End Sub
 
+    ' D18 as far as it goes here: the Charts tab's table dropped on the panel opens the charts wizard, whose index step
+    ' lists the linked tables by their display names (through their unique names). Entering that step draws its
+    ' preview chart, which Mono's System.Windows.Forms.DataVisualization cannot (TitleCollection.Add(String) is missing
+    ' from it), so the wizard goes no further on this machine.
+    <Fact>
+    Public Sub ChartsWizardListsTheTablesOnItsIndexStep()
+        Assert.Equal({"<Please select a table>", "Customers", "Orders", "Products"},
+                     DesignerInstall.Run(Function(session As PageSession) session.DropChartTables(Copy("Chart"), "Orders", "Show-Orders-Table", "OrdersTableControl", "Orders")))
+    End Sub
+
     ' The first cell of the panel's layout in the page's file.
     Private Shared Function PanelCell(saved As GalvaVik.Designer.Cdf.ComponentDefinition, panel As String) As String
         Return GalvaVik.Designer.LayoutDefinition.GetLayoutFromString(saved.GetLayoutDefinition()).GetDataLayout(panel, GalvaVik.Designer.LayoutType.PanelLayout).Row(0).Cell(0).Value
@@ -218,6 +228,32 @@ Public Class PageSession
         MainForm.Instance.miFile_Save.PerformClick()
         DesignerWindow.Pump(1)
         Return steps.Concat(Boxes()).ToArray()
+    End Function
+
+    ''' <summary>The table (a node of the Charts tab) dropped on the panel's first cell: the tables the charts wizard's
+    ''' index step offers, reached by Next from the chart type step; the dialog is then closed.</summary>
+    Public Function DropChartTables(folder As String, pageFolder As String, page As String, panel As String, table As String) As String()
+        OpenPanel(folder, pageFolder, page, panel)
+        Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
+        Dim node As TreeNode = ToolboxNode(editor.CTab.trFields, "Charts", table)
+        Dim tables As String() = Nothing
+        Drive(Of ChartsWizardDialog)(Sub() DropOnFirstCell(editor.CTab.trFields, node),
+            Function() Application.OpenForms.OfType(Of ChartsWizardDialog)().FirstOrDefault(),
+            Sub(d)
+                If d.CurrentWizard Is Nothing Then
+                    GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(d, {EventArgs.Empty})
+                    Return
+                End If
+                Dim index As SelectIndexFieldsStep = TryCast(d.CurrentWizard.CurrentStep, SelectIndexFieldsStep)
+                If index Is Nothing Then
+                    CType(d.CurrentWizard.WizardNextButton(), Button).PerformClick()
+                    Return
+                End If
+                tables = index.cbxTable.Items.Cast(Of Object)().Select(Function(i) i.ToString()).ToArray()
+                d.Close()
+            End Sub,
+            Sub(d) d.Close())
+        Return tables
     End Function
 
     ''' <summary>What the sums and counts wizard's Finish does past its AggregateFunctions check (OnFinishClicked) for a
