@@ -541,7 +541,7 @@ Friend Class tableDatabaseGroup
                     If tdef.Connection.DatabaseName = databaseName Then
                         If tdef.Connection.DatabaseServer = con.DatabaseServer Then
                             Dim index As Integer
-                            index = tableList.Items.Add(New RichListItem(TableNamingManager.GetTableUniqueName(tdef), TableNamingManager.GetTableUniqueName(tdef), con))
+                            index = tableList.Items.Add(New RichListItem(TableNamingManager.GetTableUniqueName(tdef), tdef.TableName, con))
                             ' tableCount only needs to tell none, one and several linked tables
                             ' apart, so it stops at 2. tableIndex2Select is used only when exactly
                             ' one was found.
