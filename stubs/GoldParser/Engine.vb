@@ -241,7 +241,8 @@ Namespace GalvaVik.Designer.GoldParser
         End Sub
 
         Private Sub AddErrors(ByVal diagnostics As IEnumerable(Of Diagnostic), ByVal root As SyntaxNode, ByVal kindName As Func(Of SyntaxToken, String))
-            For Each d As Diagnostic In diagnostics.Where(Function(x) x.Severity = DiagnosticSeverity.Error)
+            ' A modifier out of place (CS0106, e.g. on a method outside any class) is no syntax error of the grammar.
+            For Each d As Diagnostic In diagnostics.Where(Function(x) x.Severity = DiagnosticSeverity.Error AndAlso x.Id <> "CS0106")
                 Dim position As Integer = d.Location.SourceSpan.Start
                 Dim message As ParseMessage = If(d.Id = "CS1035", ParseMessage.CommentError, ParseMessage.SyntaxError)
                 _events.Add(New ParseEvent With {.Kind = 1, .Position = position, .Message = message,
@@ -308,6 +309,10 @@ Namespace GalvaVik.Designer.GoldParser
                 ElseIf TypeOf node Is CSS.MethodDeclarationSyntax AndAlso CType(node, CSS.MethodDeclarationSyntax).Body IsNot Nothing Then
                     Dim m As CSS.MethodDeclarationSyntax = CType(node, CSS.MethodDeclarationSyntax)
                     rule = "MethodBlock" : open = m.Body.OpenBraceToken : close = m.Body.CloseBraceToken : name = m.Identifier.Span
+                ElseIf TypeOf node Is CSS.LocalFunctionStatementSyntax AndAlso TypeOf node.Parent Is CSS.GlobalStatementSyntax AndAlso CType(node, CSS.LocalFunctionStatementSyntax).Body IsNot Nothing Then
+                    ' A method outside any class (a code fragment) is a top-level function to Roslyn.
+                    Dim f As CSS.LocalFunctionStatementSyntax = CType(node, CSS.LocalFunctionStatementSyntax)
+                    rule = "MethodBlock" : open = f.Body.OpenBraceToken : close = f.Body.CloseBraceToken : name = f.Identifier.Span
                 ElseIf TypeOf node Is CSS.ConstructorDeclarationSyntax AndAlso CType(node, CSS.ConstructorDeclarationSyntax).Body IsNot Nothing Then
                     Dim c As CSS.ConstructorDeclarationSyntax = CType(node, CSS.ConstructorDeclarationSyntax)
                     rule = "MethodBlock" : open = c.Body.OpenBraceToken : close = c.Body.CloseBraceToken : name = c.Identifier.Span

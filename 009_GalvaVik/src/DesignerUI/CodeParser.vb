@@ -1975,7 +1975,7 @@ Namespace DesignerUI
             Dim componentAttributeGroup As Designer.Cdf.ComponentAttributeGroup
             Dim tableName, componentAttributeGroupType As String
 
-            Dim componentAttributeGroups As Collections.Generic.IDictionary(Of String, Designer.Cdf.ComponentAttributeGroup) = cdf.GetAttributeGroups()
+            Dim componentAttributeGroups As IDictionary = cdf.GetAttributeGroups()
             Dim tableList As ArrayList = New ArrayList
 
             For Each componentAttributeGroup In componentAttributeGroups.Values
@@ -2065,7 +2065,7 @@ Namespace DesignerUI
             End If
 
             Dim tableList As ArrayList = GetListOfTableNamesFromComponentDefinition(cbf)
-            Dim componentAttributeGroups As Collections.Generic.IDictionary(Of String, Designer.Cdf.ComponentAttributeGroup) = cbf.GetAttributeGroups()
+            Dim componentAttributeGroups As IDictionary = cbf.GetAttributeGroups()
 
             For Each componentAttributeGroup In componentAttributeGroups.Values
                 tableName = componentAttributeGroup.GetAttribute("Name", Nothing)
@@ -2114,7 +2114,7 @@ Namespace DesignerUI
             Dim tableList As ArrayList
             tableList = GetListOfTableNamesFromComponentDefinition(cbf)
 
-            Dim componentAttributeGroups As Collections.Generic.IDictionary(Of String, Designer.Cdf.ComponentAttributeGroup)
+            Dim componentAttributeGroups As IDictionary
             componentAttributeGroups = cbf.GetAttributeGroups()
 
             For Each componentAttributeGroup In componentAttributeGroups.Values

@@ -312,6 +312,12 @@ Namespace DesignerUI
 			Dim pageNode As DesignerTreeNode = AddNodeToCodeTree(folderNode, Path.GetFileName(pageFile), image, image, nodeType, DesignerTreeNode.TreeNodeStatusType.Active, False)
 			pageNode.Tag = pageFile
 			pageNode.CBFFile = layoutFile
+			' The page's code-behind (Home.aspx.vb or .cs) stands under it, shown in the page class tab.
+			Dim codeBehind As String = TabInterface.getCodePathForPageTabPage(pageFile)
+			If File.Exists(codeBehind) Then
+				Dim csharp As Boolean = codeBehind.EndsWith(".cs")
+				AddNodeToCodeTree(pageNode, Path.GetFileName(codeBehind), If(csharp, 18, 17), If(csharp, 18, 17), If(csharp, DesignerTreeNode.TreeNodeType.CSharpCodeBehind, DesignerTreeNode.TreeNodeType.VisualBasicCodeBehind), DesignerTreeNode.TreeNodeStatusType.Active, False).Tag = codeBehind
+			End If
 		End Sub
 
 		''' <summary>

@@ -326,8 +326,8 @@ Namespace DesignerUI
             If Not IsNothing(path) Then
                 ' Only the last path segment is searched for, recursively under the chosen root.
                 ' The first node with that name wins.
-                If path.LastIndexOf("\") >= 0 Then
-                    path = path.Substring(path.LastIndexOf("\") + 1)
+                If path.LastIndexOfAny("\/".ToCharArray()) >= 0 Then
+                    path = path.Substring(path.LastIndexOfAny("\/".ToCharArray()) + 1)
                 End If
                 Dim node As DesignerTreeNode = CType(root.FindNode(path, True), DesignerTreeNode)
                 If Not IsNothing(node) Then

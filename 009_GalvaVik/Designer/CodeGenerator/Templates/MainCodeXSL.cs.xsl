@@ -1,7 +1,7 @@
 <?xml version="1.0" encoding="utf-8"?>
 <!-- Component definition to C# code (XSLTGenerator: compiled once, run on a page's or user control's definition with
      gCodeType Page, UserControl, IUserControl, PageControls or UserControlControls). Plainest form: the code-behind
-     class the markup's directive inherits (<namespace>.UI.<Self/Name>, '-' as '_') on the BaseClasses page or user
+     class the markup's directive inherits (<namespace>.UI.<Self/Name>, '-' as '_', its Section 1 region the code customizations go in) on the BaseClasses page or user
      control, its interface, and the controls class of each panel it is composed of
      (in <namespace>.UI.Controls.<class>, the namespace the markup registers), a panel; a table's panel renders a table
      of the table's records (the first 100, through BaseClasses' GetRecordList) before its contents. -->
@@ -53,6 +53,6 @@
 
   <xsl:template name="class">
     <xsl:param name="base" />
-    <xsl:value-of select="concat($gCommentPrefix, ' Generated; yours to change.&#10;namespace ', $gNamespace, '.UI&#10;{&#10;    public partial class ', $class, ' : ', $base, '&#10;    {&#10;    }&#10;}&#10;')" />
+    <xsl:value-of select="concat($gCommentPrefix, ' Generated; yours to change.&#10;namespace ', $gNamespace, '.UI&#10;{&#10;    public partial class ', $class, ' : ', $base, '&#10;    {&#10;#region &quot;Section 1: Place your customizations here.&quot;&#10;#endregion&#10;    }&#10;}&#10;')" />
   </xsl:template>
 </xsl:stylesheet>
