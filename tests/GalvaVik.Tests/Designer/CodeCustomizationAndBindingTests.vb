@@ -2,8 +2,7 @@ Imports System.Windows.Forms
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.Main
 
-' D21 and D15 on a copy of the fixture's application (DesignerFixture): Tools > Code Customization on a built page,
-' and the binding wizard from the page's properties (Layout File > Bind).
+' D21 on a copy of the fixture's application (DesignerFixture): Tools > Code Customization on a built page.
 <Collection("WinForms")>
 Public Class CodeCustomizationAndBindingTests
 
