@@ -108,7 +108,7 @@ Partial Friend Class ChartsTab
     ''' <summary>
     ''' Adds the wizard's chart and its data source to the CDF, in the control hosting the node
     ''' selected in the page object tree, and returns the chart's name. The data source takes the
-    ''' wizard's selects, cluster, top count and joins (the second list joins the panel's table);
+    ''' wizard's selects with the aggregate it plots, cluster, top count and joins (the second list joins the panel's table);
     ''' the chart takes its type, look and titles, and the select aliases it plots.
     ''' </summary>
     Private Function AddChartToCBF(ByVal wizard As ChartsWizard, ByVal insideItemTemplate As Boolean) As String
@@ -138,9 +138,16 @@ Partial Friend Class ChartsTab
         End If
         Dim indexLabel As String = ""
         Dim valueData As String = ""
-        If wizard.SelectItems IsNot Nothing Then
-            dataSource.Selects = wizard.SelectItems.ToArray()
-            For Each selectItem As GalvaVik.Designer.Cdf.Generated.SelectType In wizard.SelectItems
+        ' The wizard's selects are the index's; the value the chart plots is the payload's aggregate, read as the preview reads it.
+        Dim selects As New List(Of GalvaVik.Designer.Cdf.Generated.SelectType)
+        If wizard.SelectItems IsNot Nothing Then selects.AddRange(wizard.SelectItems)
+        If wizard.Payload.TargetTable IsNot Nothing AndAlso selects.TrueForAll(Function(s) s.SQLOperation = GalvaVik.Designer.Cdf.Generated.SQLOperationType.None) Then
+            selects.Add(CommonUtils.GetSelectType(wizard.Payload))
+            If Not String.IsNullOrEmpty(wizard.JoinedTableAlias) Then selects(selects.Count - 1).TableAlias = wizard.JoinedTableAlias
+        End If
+        If selects.Count > 0 Then
+            dataSource.Selects = selects.ToArray()
+            For Each selectItem As GalvaVik.Designer.Cdf.Generated.SelectType In selects
                 Dim selectName As String = If(String.IsNullOrEmpty(selectItem.SelectAs), selectItem.Field, selectItem.SelectAs)
                 If selectItem.SQLOperation = GalvaVik.Designer.Cdf.Generated.SQLOperationType.None Then
                     If indexLabel = "" Then indexLabel = selectName

@@ -1145,7 +1145,11 @@ Namespace DesignerUI
                 Me._parentDlg.DialogResult = DialogResult.None
                 Return
             End If
+            FinishLicensed()
+        End Sub
 
+        ''' <summary>What Finish does once Charting is licensed: the steps validated, their choices taken.</summary>
+        Private Sub FinishLicensed()
             'this is the way to update the final step
             If ValidateSteps() = False Then
                 Me._parentDlg.DialogResult = DialogResult.None

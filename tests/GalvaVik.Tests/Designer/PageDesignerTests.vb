@@ -84,14 +84,29 @@ Public Class PageDesignerTests
         Assert.True(saved.IsCompositorExisting("QuantitySumControl"))
     End Sub
 
-    ' D18 as far as it goes here: the Charts tab's table dropped on the panel opens the charts wizard, whose index step
-    ' lists the linked tables by their display names (through their unique names). Entering that step draws its
-    ' preview chart, which Mono's System.Windows.Forms.DataVisualization cannot (TitleCollection.Add(String) is missing
-    ' from it), so the wizard goes no further on this machine.
+    ' D18: the Charts tab's table dropped on the panel opens the charts wizard; its index step lists the linked tables by
+    ' their display names and draws its preview chart (on the chart stand-in beside the program, not Mono's copy); a column
+    ' of the table chosen, the wizard's Finish (begun past its Charting check) adds to the page the chart of the count of
+    ' orders by that column and the query it reads, the chart placed on the cell, and File > Save writes them.
+    ' The preview's live query falls back to sample data with a warning (left open: see ChartsWizard.GetLabelsArray's
+    ' order-by), which the assertion leaves out.
     <Fact>
-    Public Sub ChartsWizardListsTheTablesOnItsIndexStep()
-        Assert.Equal({"<Please select a table>", "Customers", "Orders", "Products"},
-                     DesignerInstall.Run(Function(session As PageSession) session.DropChartTables(Copy("Chart"), "Orders", "Show-Orders-Table", "OrdersTableControl", "Orders")))
+    Public Sub ChartsWizardAddsAChartOfATableColumnToThePage()
+        Dim folder As String = Copy("Chart")
+        Dim steps As String() = DesignerInstall.Run(Function(session As PageSession) session.DropChartAndSave(folder, "Orders", "Show-Orders-Table", "OrdersTableControl", "Orders", "Orders", "Quantity"))
+        Assert.Equal({"OrdersTableControl: 1 rows, first ",
+                      "tables: <Please select a table>|Customers|Orders|Products, preview Chart from bin/System.Windows.Forms.DataVisualization.dll",
+                      "fields: <Please select a field>|CustomerID|OrderDate|OrderID|ProductID|Quantity",
+                      "OrdersTableControl: 1 rows, first <asp:chart id=""OrdersCountChart"" runat=""server"" />"},
+                     steps.Where(Function(s) Not s.StartsWith("Slow database response")))
+        Dim saved As New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Orders", "Show-Orders-Table.xml"))
+        Assert.Contains("<asp:chart id=""OrdersCountChart"" runat=""server"" />", PanelCell(saved, "OrdersTableControl"))
+        Dim chart As GalvaVik.Designer.Cdf.ComponentAttributeGroup = saved.GetCompositor("OrdersCountChart", False)
+        Assert.Equal({"System.Web.UI.DataVisualization.Charting.Chart", "OrdersCountQuery", "Quantity", "OrdersCount"},
+                     {chart.GetAttribute("ControlClass"), chart.GetPropertyString("DataSourceName"), chart.GetPropertyString("Formula:IndexLabel"), chart.GetPropertyString("Formula:ValueData")})
+        Dim query As GalvaVik.Designer.Cdf.ComponentAttributeGroup = saved.GetCompositor("OrdersCountQuery", False)
+        Assert.Equal("Orders", query.GetAttribute("Table"))
+        Assert.Equal({"Quantity None", " CountOf"}, query.Selects.Select(Function(s) s.Field & " " & s.SQLOperation.ToString()))
     End Sub
 
     ' The first cell of the panel's layout in the page's file.
@@ -223,13 +238,14 @@ Public Class PageSession
         Return steps.Concat(Boxes()).ToArray()
     End Function
 
-    ''' <summary>The table (a node of the Charts tab) dropped on the panel's first cell: the tables the charts wizard's
-    ''' index step offers, reached by Next from the chart type step; the dialog is then closed.</summary>
-    Public Function DropChartTables(folder As String, pageFolder As String, page As String, panel As String, table As String) As String()
+    ''' <summary>The table (a node of the Charts tab) dropped on the panel's first cell; in the charts wizard that opens, the
+    ''' index step's table and column chosen, Next to the options step, Finish past its Charting check, and File > Save.
+    ''' Returns the layout before and after, and the tables the index step offered with its preview chart.</summary>
+    Public Function DropChartAndSave(folder As String, pageFolder As String, page As String, panel As String, table As String, indexTable As String, indexField As String) As String()
         OpenPanel(folder, pageFolder, page, panel)
+        Dim steps As New List(Of String) From {Layout()}
         Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
         Dim node As TreeNode = ToolboxNode(editor.CTab.trFields, "Charts", table)
-        Dim tables As String() = Nothing
         Drive(Of ChartsWizardDialog)(Sub() DropOnFirstCell(editor.CTab.trFields, node),
             Function() Application.OpenForms.OfType(Of ChartsWizardDialog)().FirstOrDefault(),
             Sub(d)
@@ -238,15 +254,29 @@ Public Class PageSession
                     Return
                 End If
                 Dim index As SelectIndexFieldsStep = TryCast(d.CurrentWizard.CurrentStep, SelectIndexFieldsStep)
-                If index Is Nothing Then
-                    CType(d.CurrentWizard.WizardNextButton(), Button).PerformClick()
+                If index IsNot Nothing AndAlso index.cbxField.Items.Count <= 1 Then
+                    Dim preview As Control = index.pnlChart.Controls.Cast(Of Control)().FirstOrDefault()
+                    steps.Add("tables: " & String.Join("|", index.cbxTable.Items.Cast(Of Object)().Select(Function(i) i.ToString())) & ", preview " & If(preview Is Nothing, "none", preview.GetType().Name & " from " & Path.GetFileName(Path.GetDirectoryName(preview.GetType().Assembly.Location)) & "/" & Path.GetFileName(preview.GetType().Assembly.Location)))
+                    index.cbxTable.SelectedItem = index.cbxTable.Items.Cast(Of Object)().First(Function(i) i.ToString() = indexTable)
                     Return
                 End If
-                tables = index.cbxTable.Items.Cast(Of Object)().Select(Function(i) i.ToString()).ToArray()
-                d.Close()
+                If index IsNot Nothing AndAlso index.cbxField.SelectedIndex < 1 Then
+                    steps.Add("fields: " & String.Join("|", index.cbxField.Items.Cast(Of Object)().Select(Function(i) i.ToString())))
+                    index.cbxField.SelectedItem = index.cbxField.Items.Cast(Of Object)().First(Function(i) i.ToString() = indexField)
+                    Return
+                End If
+                If TypeOf d.CurrentWizard.CurrentStep Is ChartOptionsStep Then
+                    d.DialogResult = DialogResult.OK
+                    GetType(ChartsWizard).GetMethod("FinishLicensed", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(d.CurrentWizard, Nothing)
+                    Return
+                End If
+                CType(d.CurrentWizard.WizardNextButton(), Button).PerformClick()
             End Sub,
             Sub(d) d.Close())
-        Return tables
+        steps.Add(Layout())
+        MainForm.Instance.miFile_Save.PerformClick()
+        DesignerWindow.Pump(1)
+        Return steps.Concat(Boxes()).ToArray()
     End Function
 
     ''' <summary>What the sums and counts wizard's Finish does past its AggregateFunctions check (OnFinishClicked) for a
