@@ -321,7 +321,7 @@ Namespace Designer
                 ' COUNT with no field becomes a count over an ItemType.All item of the aggregate
                 ' table instead of over a single column.
                 If selectItemAggregate.SQLOperation = SQLOperationType.CountOf AndAlso String.IsNullOrEmpty(selectItemAggregate.Field) Then
-                    aggSelectItem = New BaseClasses.Data.SelectItem(SQLOperationType.CountOf.ToString(), New BaseClasses.Data.SelectItem(BaseClasses.Data.SelectItem.ItemType.AllColumns, aKeylessTable, selectItemAggregate.SelectAs, selectItemAggregate.TableAlias), selectItemAggregate.SelectAs)
+                    aggSelectItem = New BaseClasses.Data.SelectItem(BaseClasses.Data.SelectItem.Operation.COUNT, New BaseClasses.Data.SelectItem(BaseClasses.Data.SelectItem.ItemType.AllColumns, aKeylessTable, selectItemAggregate.SelectAs, selectItemAggregate.TableAlias), selectItemAggregate.SelectAs)
                 Else
                     Dim aggSelectItemColumn As BaseClasses.Data.BaseColumn = Nothing
                     For Each c As BaseClasses.Data.BaseColumn In aKeylessTable.TableDefinition.ColumnList

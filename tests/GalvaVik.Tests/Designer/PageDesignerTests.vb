@@ -86,10 +86,9 @@ Public Class PageDesignerTests
 
     ' D18: the Charts tab's table dropped on the panel opens the charts wizard; its index step lists the linked tables by
     ' their display names and draws its preview chart (on the chart stand-in beside the program, not Mono's copy); a column
-    ' of the table chosen, the wizard's Finish (begun past its Charting check) adds to the page the chart of the count of
-    ' orders by that column and the query it reads, the chart placed on the cell, and File > Save writes them.
-    ' The preview's live query falls back to sample data with a warning (left open: see ChartsWizard.GetLabelsArray's
-    ' order-by), which the assertion leaves out.
+    ' of the table chosen, the preview shows the count of orders by it from the database, and the wizard's Finish (begun
+    ' past its Charting check) adds that chart and the query it reads to the page, the chart placed on the cell, and
+    ' File > Save writes them.
     <Fact>
     Public Sub ChartsWizardAddsAChartOfATableColumnToThePage()
         Dim folder As String = Copy("Chart")
@@ -97,8 +96,9 @@ Public Class PageDesignerTests
         Assert.Equal({"OrdersTableControl: 1 rows, first ",
                       "tables: <Please select a table>|Customers|Orders|Products, preview Chart from bin/System.Windows.Forms.DataVisualization.dll",
                       "fields: <Please select a field>|CustomerID|OrderDate|OrderID|ProductID|Quantity",
+                      "preview: 1 1, 3 1",
                       "OrdersTableControl: 1 rows, first <asp:chart id=""OrdersCountChart"" runat=""server"" />"},
-                     steps.Where(Function(s) Not s.StartsWith("Slow database response")))
+                     steps)
         Dim saved As New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Orders", "Show-Orders-Table.xml"))
         Assert.Contains("<asp:chart id=""OrdersCountChart"" runat=""server"" />", PanelCell(saved, "OrdersTableControl"))
         Dim chart As GalvaVik.Designer.Cdf.ComponentAttributeGroup = saved.GetCompositor("OrdersCountChart", False)
@@ -240,7 +240,8 @@ Public Class PageSession
 
     ''' <summary>The table (a node of the Charts tab) dropped on the panel's first cell; in the charts wizard that opens, the
     ''' index step's table and column chosen, Next to the options step, Finish past its Charting check, and File > Save.
-    ''' Returns the layout before and after, and the tables the index step offered with its preview chart.</summary>
+    ''' Returns the layout before and after, the tables and fields the index step offered, its preview chart and the points
+    ''' it shows for the column chosen (label and value).</summary>
     Public Function DropChartAndSave(folder As String, pageFolder As String, page As String, panel As String, table As String, indexTable As String, indexField As String) As String()
         OpenPanel(folder, pageFolder, page, panel)
         Dim steps As New List(Of String) From {Layout()}
@@ -263,6 +264,11 @@ Public Class PageSession
                 If index IsNot Nothing AndAlso index.cbxField.SelectedIndex < 1 Then
                     steps.Add("fields: " & String.Join("|", index.cbxField.Items.Cast(Of Object)().Select(Function(i) i.ToString())))
                     index.cbxField.SelectedItem = index.cbxField.Items.Cast(Of Object)().First(Function(i) i.ToString() = indexField)
+                    Return
+                End If
+                If index IsNot Nothing AndAlso Not steps.Last().StartsWith("preview:") Then
+                    Dim chart As System.Windows.Forms.DataVisualization.Charting.Chart = index.pnlChart.Controls.OfType(Of System.Windows.Forms.DataVisualization.Charting.Chart)().First()
+                    steps.Add("preview: " & String.Join(", ", chart.Series(0).Points.Select(Function(p) p.AxisLabel & " " & p.YValues(0))))
                     Return
                 End If
                 If TypeOf d.CurrentWizard.CurrentStep Is ChartOptionsStep Then
