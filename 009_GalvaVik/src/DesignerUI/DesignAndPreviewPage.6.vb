@@ -544,15 +544,16 @@ Partial Friend Class DesignAndPreviewPage
         Dim treeCopy As TreeView = LayoutChangeUtils.CloneTree(pageObjectTree)
 
         Dim dl As DataLayout = GetDataLayoutFromNode(treeCopy.Nodes(0))
-        ' The root's own layout is preferred when it is a GridView. Otherwise the first GridView
-        ' layout in LD is used, and Nothing is returned when there is none.
-        If Not dl Is Nothing AndAlso dl.Type = LayoutType.GridView Then
+        ' The root's own layout is preferred when it is the page's layout (PageLayout, as the page
+        ' tree takes its root). Otherwise the first PageLayout in LD is used, and Nothing is
+        ' returned when there is none.
+        If Not dl Is Nothing AndAlso dl.Type = LayoutType.PageLayout Then
             Return LayoutChangeUtils.BuildTreeWithPrologEpilog(treeCopy.Nodes(0), dl)
         End If
 
         If Not MainForm.Instance.CurrentStateManager.LD Is Nothing Then
             For Each l As DataLayout In MainForm.Instance.CurrentStateManager.LD.Layout
-                If l.Type = LayoutType.GridView Then
+                If l.Type = LayoutType.PageLayout Then
                     Return LayoutChangeUtils.BuildTreeWithPrologEpilog(treeCopy.Nodes(0), l)
                 End If
             Next

@@ -2,7 +2,8 @@ Imports System.Windows.Forms
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.Main
 
-' D21 on a copy of the fixture's application (DesignerFixture): Tools > Code Customization on a built page.
+' D21 on a copy of the fixture's application (DesignerFixture): Tools > Code Customization on a built page; D15: the
+' binding wizard on a page's component, opened from the layout editor's property sheet.
 <Collection("WinForms")>
 Public Class CodeCustomizationAndBindingTests
 
@@ -67,6 +68,57 @@ Public Class CodeCustomizationAndBindingTests
                                 Assert.Contains("public void SetPageTitle(string title)", File.ReadAllText(result(3)))
                                 Return True
                             End Function)
+    End Sub
+
+    Public Class BindingSession
+        Inherits PageSession
+
+        ' The field's label (the toolbox's Fields tab, Labels for the table) dropped on the panel's first cell, the label
+        ' chosen in the property sheet's list of the page's controls and its Configure button pressed; in the binding
+        ' wizard, act, then OK; last File > Save.
+        Friend Function ConfigureDroppedLabel(folder As String, panel As String, field As String, act As Func(Of BindingWizard, String)) As String()
+            OpenPanel(folder, "Customers", "Show-Customers-Table", panel)
+            ' The property sheet shown (View > Properties).
+            MainForm.Instance.miView_Property.PerformClick()
+            DesignerWindow.Pump(1)
+            Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
+            DropOnFirstCell(editor.FTab.trFields, ToolboxNode(editor.FTab.trFields, "Fields", "Labels for", field))
+            Dim list As ComboBox = editor.PropertySheet.ControlDropdown
+            Dim steps As New List(Of String) From {"list " & String.Join("|", list.Items.Cast(Of Object)().Select(Function(i) i.ToString()))}
+            list.SelectedIndex = list.Items.Cast(Of Object)().ToList().FindIndex(Function(i) i.ToString() <> "PAGE")
+            DesignerWindow.Pump(1)
+            Dim configure As Button = editor.PropertySheet.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Text = "Configure...")
+            steps.Add("selected " & editor.PropertySheet.SelectedControlName & ", configure " & If(configure Is Nothing, "none", configure.Enabled.ToString()))
+            If configure Is Nothing Then Return steps.Concat(Messages).ToArray()
+            Drive(Of BindingWizard)(AddressOf configure.PerformClick,
+                Function() Application.OpenForms.OfType(Of BindingWizard)().FirstOrDefault(),
+                Sub(d)
+                    steps.Add(act(d))
+                    d.btnOK.PerformClick()
+                End Sub,
+                Sub(d) d.Close())
+            MainForm.Instance.miFile_Save.PerformClick()
+            DesignerWindow.Pump(1)
+            Return steps.Concat(Messages).ToArray()
+        End Function
+    End Class
+
+    ' D15: the binding wizard opened by the Configure button of the property sheet on a field's label dropped on a page's
+    ' panel in the layout editor; its display style and text, changed on its Display tab, are in the page's file after OK
+    ' and File > Save.
+    <Fact>
+    Public Sub BindingWizardChangesTheTextOfAFieldLabel()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", "binding", DesignerFixture.AppName))
+        Dim result As String() = DesignerInstall.Run(Function(session As BindingSession) session.ConfigureDroppedLabel(folder, "CustomersTableControl", "City",
+            Function(d As BindingWizard)
+                Dim styles As FieldLabelStyleBinder = d.tabpageStyles.Controls.OfType(Of FieldLabelStyleBinder)().First()
+                styles.txtLabelText.Text = "Home town"
+                styles.rbtnLabel.PerformClick()
+                Return d.tabctrlBinderMain.SelectedTab.Title
+            End Function))
+        Assert.Equal({"list CityLabel|PAGE", "selected CityLabel, configure True", "Display"}, result.Where(Function(m) Not m.StartsWith("Trial Edition build limit reached")))
+        Dim label As GalvaVik.Designer.Cdf.ComponentAttributeGroup = New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Customers", "Show-Customers-Table.xml")).GetCompositor("CityLabel", False)
+        Assert.Equal({"Label", "Home town"}, {label.Type, label.GetProperty("Text").Value})
     End Sub
 
 End Class

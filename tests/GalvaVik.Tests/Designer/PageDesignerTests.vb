@@ -274,7 +274,7 @@ Public Class PageSession
 
     ''' <summary>The page open in the layout editor with the toolbox shown (View > Toolbox), and its panel chosen in the
     ''' navigation list above the grid.</summary>
-    Private Sub OpenPanel(folder As String, pageFolder As String, page As String, panel As String)
+    Protected Sub OpenPanel(folder As String, pageFolder As String, page As String, panel As String)
         OpenInLayoutEditor(folder, pageFolder, page)
         MainForm.Instance.miView_Toolbox.PerformClick()
         GetType(QuickNavigationList).GetMethod("TreeForm_Selected", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(MainForm.Instance.CurrentDesignAndPreviewPage.DropDownNavigationList, {panel})
@@ -283,7 +283,7 @@ Public Class PageSession
 
     ''' <summary>The node at the end of the path (each step the first node whose text begins with it, expanded) in the
     ''' toolbox tab (its title beginning with tab) that holds the tree, the tab chosen.</summary>
-    Private Function ToolboxNode(tree As TreeView, tab As String, ParamArray path As String()) As TreeNode
+    Protected Function ToolboxNode(tree As TreeView, tab As String, ParamArray path As String()) As TreeNode
         Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
         editor.TabControl1.SelectedPage = editor.TabControl1.Pages.Cast(Of Control)().First(Function(t) t.Text.StartsWith(tab))
         DesignerWindow.Pump(1)
@@ -299,7 +299,7 @@ Public Class PageSession
 
     ''' <summary>The node dragged from its toolbox tree (the tree focused in the main window) and dropped on the middle of
     ''' the grid's first cell.</summary>
-    Private Sub DropOnFirstCell(tree As TreeView, node As TreeNode)
+    Protected Sub DropOnFirstCell(tree As TreeView, node As TreeNode)
         DesignerWindow.GiveInputFocus(MainForm.Instance)
         tree.Focus()
         Dim grid As GalvaVik.Designer.CustomDataGrid.Grid = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DataGridEditor1.CurrentGrid
