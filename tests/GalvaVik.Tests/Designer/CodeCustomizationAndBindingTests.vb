@@ -10,14 +10,6 @@ Public Class CodeCustomizationAndBindingTests
     Public Class CustomizationSession
         Inherits BuildSession
 
-        ' The page selected in Application Explorer.
-        Public Sub SelectPage(pageFolder As String, page As String)
-            Dim pages As TreeNode = DesignerWindow.AllControls(MainForm.Instance.objTreeView).OfType(Of TreeView)().SelectMany(Function(t) t.Nodes.Cast(Of TreeNode)()).First(Function(n) n.Text = "Presentation Layer (Pages)")
-            Dim node As TreeNode = pages.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = pageFolder).Nodes.Cast(Of TreeNode)().First(Function(n) Path.GetFileNameWithoutExtension(n.Text) = page)
-            node.TreeView.SelectedNode = node
-            DesignerWindow.Pump(2)
-        End Sub
-
         ' Tools > Code Customization Wizard on the page: returns the customization the wizard's tree selects, then Finish
         ' is pressed (refused without the CodeCustomization licence feature) and the wizard goes on past that check as
         ' Finish does; last the file it changed, then saved (File > Save).

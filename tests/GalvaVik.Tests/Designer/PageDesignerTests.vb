@@ -383,14 +383,4 @@ Public Class PageSession
         DesignerWindow.Pump(1)
     End Sub
 
-    ''' <summary>Selects the page's node in its folder under Presentation Layer (Pages) in Application Explorer.</summary>
-    Public Sub SelectPage(pageFolder As String, page As String)
-        Dim trees As New List(Of TreeView)
-        trees.AddRange(DesignerWindow.AllControls(MainForm.Instance.objTreeView).OfType(Of TreeView)())
-        Dim pages As TreeNode = trees.SelectMany(Function(t) t.Nodes.Cast(Of TreeNode)()).First(Function(n) n.Text = "Presentation Layer (Pages)")
-        Dim node As TreeNode = pages.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = pageFolder).Nodes.Cast(Of TreeNode)().First(Function(n) Path.GetFileNameWithoutExtension(n.Text) = page)
-        node.TreeView.SelectedNode = node
-        DesignerWindow.Pump(1)
-    End Sub
-
 End Class
