@@ -143,14 +143,7 @@ Public Class DeploySession
         OpenApplication(folder)
         Dim opened As Integer = Messages.Length
         ' The licence's refusal is a dialog of its own, closed as its user would.
-        Dim closer As New Timer() With {.Interval = 200}
-        AddHandler closer.Tick, Sub()
-                                    For Each box As FeatureMessage In Application.OpenForms.OfType(Of FeatureMessage)().Where(Function(f) f.Visible).ToArray()
-                                        Log("refused: " & String.Join(" ", box.Controls.Cast(Of Control)().Select(Function(c) c.Text.Trim())))
-                                        box.Close()
-                                    Next
-                                End Sub
-        closer.Start()
+        Dim closer As Timer = ClosingRefusals(Sub(text) Log("refused: " & text))
         For Each pastLicence As Boolean In {False, True}
             Drive(Sub() MainForm.Instance.miDeploy_DeploymentWizard.PerformClick(),
                   Function() If(DeploymentWizardDialog.Instance IsNot Nothing AndAlso DeploymentWizardDialog.Instance.Visible, DeploymentWizardDialog.Instance, Nothing),

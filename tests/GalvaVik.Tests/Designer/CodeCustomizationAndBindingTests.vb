@@ -17,15 +17,7 @@ Public Class CodeCustomizationAndBindingTests
             SelectPage(pageFolder, page)
             Dim seen As New List(Of String)
             ' The refusal is its own dialog, closed as its user would.
-            Dim closer As New Timer() With {.Interval = 200}
-            AddHandler closer.Tick,
-                Sub()
-                    For Each box As FeatureMessage In Application.OpenForms.OfType(Of FeatureMessage)().Where(Function(f) f.Visible).ToArray()
-                        seen.Add(String.Join(" ", box.Controls.Cast(Of Control)().Select(Function(c) c.Text)))
-                        box.Close()
-                    Next
-                End Sub
-            closer.Start()
+            Dim closer As Timer = ClosingRefusals(AddressOf seen.Add)
             ModalDialogs.Drive(Of CustomizationWizardDialog)(AddressOf MainForm.Instance.miCustomize_CodeCustomizationWizard.PerformClick,
                 Sub(d)
                     Dim wizard As CustomizationWizard = d.CurrentWizard

@@ -161,6 +161,20 @@ Public Class DesignerSession
         Return dialog
     End Function
 
+    ''' <summary>Closes each licence refusal (its own dialog, FeatureMessage) as its user would and hands on its text;
+    ''' the timer doing it is started, for the caller to stop.</summary>
+    Friend Shared Function ClosingRefusals(refused As Action(Of String)) As Timer
+        Dim closer As New Timer() With {.Interval = 200}
+        AddHandler closer.Tick, Sub()
+                                    For Each box As FeatureMessage In Application.OpenForms.OfType(Of FeatureMessage)().Where(Function(f) f.Visible).ToArray()
+                                        refused(String.Join(" ", box.Controls.Cast(Of Control)().Select(Function(c) c.Text)))
+                                        box.Close()
+                                    Next
+                                End Sub
+        closer.Start()
+        Return closer
+    End Function
+
     ''' <summary>The text a message box shows (Mono's message box draws it from a field of its own).</summary>
     Private Shared Function BoxText(box As Form) As String
         Dim texts As New List(Of String)

@@ -117,14 +117,7 @@ Public Class FileMenuTests
             Dim result As New List(Of String)
             ' As it is: Finish is refused without the Migration licence feature (its FeatureMessage), and the open ends.
             Dim refusal As String = ""
-            Dim closer As New Timer() With {.Interval = 200}
-            AddHandler closer.Tick, Sub()
-                                        For Each box As FeatureMessage In Application.OpenForms.OfType(Of FeatureMessage)().Where(Function(f) f.Visible).ToArray()
-                                            refusal &= String.Join(" ", box.Controls.Cast(Of Control)().Select(Function(c) c.Text))
-                                            box.Close()
-                                        Next
-                                    End Sub
-            closer.Start()
+            Dim closer As Timer = ClosingRefusals(Sub(text) refusal &= text)
             result.Add("wizard:" & OpenInWizard(folder, Sub(dlg, wizard) GetType(MigrationWizard).GetMethod("OnFinishClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(wizard, {EventArgs.Empty})))
             closer.Stop()
             result.Add("refused:" & refusal.Contains("Migration feature") & ", open:" & (GalvaVik.Designer.ApplicationFunctions.GetApplicationName() = Path.GetFileName(folder)) & ", " & AppInfoVersion(info))

@@ -55,15 +55,7 @@ Public Class ToolsDialogsTests
         ' refusal's text (its own dialog, closed as its user would).
         Public Function EmailRefused(host As String, port As String, from As String) As String
             Dim refusal As String = Nothing
-            Dim closer As New Timer() With {.Interval = 200}
-            AddHandler closer.Tick,
-                Sub()
-                    For Each box As FeatureMessage In Application.OpenForms.OfType(Of FeatureMessage)().Where(Function(f) f.Visible).ToArray()
-                        refusal = String.Join(" ", box.Controls.Cast(Of Control)().Select(Function(c) c.Text))
-                        box.Close()
-                    Next
-                End Sub
-            closer.Start()
+            Dim closer As Timer = ClosingRefusals(Sub(text) refusal = text)
             ModalDialogs.Drive(Of GalvaVik.Designer.EmailServerSetup)(AddressOf MainForm.Instance.miTools_EmailServerSetup.PerformClick,
                 Sub(d)
                     d.txtHost.Text = host
