@@ -122,12 +122,10 @@ Partial Public Class FilterWizard
         If Not _Payload Is Nothing Then
             Dim smPayload As BlockEditor.SumsAndCountsPayload = CreateSumsAndCountsPayloadFromFiltersPayloadForJoinsStep()
             _step0 = New JoinsSelectionStep(smPayload, _CurrentTablename, RaiseSelectionCompletedEvent, RaiseSelectionStartedEvent, False)
-            ' Only the payload path sets this flag. On the table-list path it keeps its current
-            ' value (False unless set).
-            _IsMultipleJoinsListed = _step0.IsMultipleJoinLists
         Else
             _step0 = New JoinsSelectionStep(_TableList, _CurrentTablename, Nothing, Nothing, RaiseSelectionCompletedEvent, RaiseSelectionStartedEvent, False, _SelectedJoinList, 6, _ForFilters)
         End If
+        _IsMultipleJoinsListed = _step0.IsMultipleJoinLists
 
         ' With several join lists the choice is not known yet. It is captured from the step in
         ' OnFinishClicked.
