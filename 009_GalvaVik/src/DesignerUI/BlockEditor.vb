@@ -596,6 +596,7 @@ Partial Friend Class BlockEditor
                     ts.RefreshTab(Me)
                 End If
             Next
+            CType(Me.TabControl1.SelectedPage, BaseToolBoxTab).RefreshTab(Me)
             _selectedTabPageName = Me.TabControl1.SelectedPage.Name
         End Try
 
