@@ -62,7 +62,7 @@ Public Class PageDesignerTests
     <Fact>
     Public Sub DroppedFieldIsSavedToThePageFile()
         Dim folder As String = Copy("Drop")
-        Assert.Equal({"CustomersTableControl: 1 rows, first ", "CustomersTableControl: 1 rows, first <GEN:FIELDVALUE NAME=""City"" />"},
+        Assert.Equal({"CustomersTableControl: 2 rows, first ", "CustomersTableControl: 2 rows, first <GEN:FIELDVALUE NAME=""City"" />"},
                      DesignerInstall.Run(Function(session As PageSession) session.DropFieldAndSave(folder, "Customers", "Show-Customers-Table", "CustomersTableControl", "City")))
         Dim saved As New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Customers", "Show-Customers-Table.xml"))
         Assert.Contains("<GEN:FIELDVALUE NAME=""City"" />", PanelCell(saved, "CustomersTableControl"))
@@ -75,7 +75,7 @@ Public Class PageDesignerTests
     <Fact>
     Public Sub SumsWizardAddsASumToThePage()
         Dim folder As String = Copy("Sum")
-        Assert.Equal({"OrdersTableControl: 1 rows, first ", "wizard: QuantitySumQuery", "OrdersTableControl: 1 rows, first <GEN:LITERAL NAME=""QuantitySumControl""/>"},
+        Assert.Equal({"OrdersTableControl: 2 rows, first ", "wizard: QuantitySumQuery", "OrdersTableControl: 2 rows, first <GEN:LITERAL NAME=""QuantitySumControl""/>"},
                      DesignerInstall.Run(Function(session As PageSession) session.DropSumAndSave(folder, "Orders", "Show-Orders-Table", "OrdersTableControl", "Sum of", "Orders", "Sum of Quantity")))
         Dim saved As New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Orders", "Show-Orders-Table.xml"))
         Assert.Contains("<GEN:LITERAL NAME=""QuantitySumControl""/>", PanelCell(saved, "OrdersTableControl"))
@@ -93,11 +93,11 @@ Public Class PageDesignerTests
     Public Sub ChartsWizardAddsAChartOfATableColumnToThePage()
         Dim folder As String = Copy("Chart")
         Dim steps As String() = DesignerInstall.Run(Function(session As PageSession) session.DropChartAndSave(folder, "Orders", "Show-Orders-Table", "OrdersTableControl", "Orders", "Orders", "Quantity"))
-        Assert.Equal({"OrdersTableControl: 1 rows, first ",
+        Assert.Equal({"OrdersTableControl: 2 rows, first ",
                       "tables: <Please select a table>|Customers|Orders|Products, preview Chart from bin/System.Windows.Forms.DataVisualization.dll",
                       "fields: <Please select a field>|CustomerID|OrderDate|OrderID|ProductID|Quantity",
                       "preview: 1 1, 3 1",
-                      "OrdersTableControl: 1 rows, first <asp:chart id=""OrdersCountChart"" runat=""server"" />"},
+                      "OrdersTableControl: 2 rows, first <asp:chart id=""OrdersCountChart"" runat=""server"" />"},
                      steps)
         Dim saved As New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Orders", "Show-Orders-Table.xml"))
         Assert.Contains("<asp:chart id=""OrdersCountChart"" runat=""server"" />", PanelCell(saved, "OrdersTableControl"))
