@@ -1,7 +1,8 @@
 <?xml version="1.0" encoding="utf-8"?>
 <!-- Page definition to component definition (PageCreator: compiled at start, run for each new page with gOutputType and gCheckSum).
      Plainest form: of the designer's version (11.1.0, that of its libraries), the page (Self: its Type, Page when it names none, its Name and the folder its files are generated in) composed of its panels, each a component of its name bound to its table
-     (Type Table for a panel of many records, Record for one), of its style (PanelStyle, the prototype in Designer/PanelStyles.xml the layout editor reads) when it names one. -->
+     (Type Table for a panel of many records, Record for one), of its style (PanelStyle, the prototype in Designer/PanelStyles.xml the layout editor reads) when it names one,
+     and a component for each of its filters' controls (its name, or its from and to names for a range), of the filter's type on its field and table. -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns="http://www.galvavik.com/designer">
   <xsl:output method="xml" indent="yes" omit-xml-declaration="yes" />
   <xsl:param name="gOutputType" select="'CBF'" />
@@ -22,6 +23,14 @@
             <Type><xsl:choose><xsl:when test="contains(PanelType, 'Multiple')">Table</xsl:when><xsl:otherwise>Record</xsl:otherwise></xsl:choose></Type>
             <xsl:if test="@StyleName"><PanelStyle><xsl:value-of select="@StyleName" /></PanelStyle></xsl:if>
             <Table><xsl:value-of select="TableName" /></Table>
+          </ContainedComponent>
+        </xsl:for-each>
+        <xsl:for-each select="Panels/Panel/Filters/Filter/*[self::Name or self::FromFilterName or self::ToFilterName][normalize-space()]">
+          <ContainedComponent>
+            <Name><xsl:value-of select="." /></Name>
+            <Type><xsl:value-of select="../FilterType" /></Type>
+            <Field><xsl:value-of select="../FieldName" /></Field>
+            <Table><xsl:value-of select="../TableName" /></Table>
           </ContainedComponent>
         </xsl:for-each>
       </ComposedOf>

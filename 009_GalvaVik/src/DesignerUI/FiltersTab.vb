@@ -556,17 +556,13 @@ Partial Friend Class FiltersTab
         Dim treeObject As FiltersTreeObject = CType(e.TreeNode.Tag, FiltersTreeObject)
         Dim pageTable As XmlTableDefinition = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.TableDefinition
         Dim jList As List(Of BlockEditor.Join) = Nothing
-        Dim drpDwnList As New List(Of String)
-        Dim isJoinList As Boolean = True
 
         Dim pageNeedsTable As Boolean
         Dim isPanelsFilterTable As Boolean
         Dim isParentTbl As Boolean
         Dim pagebuilderAction As Boolean
 
-        Dim filterTdef As XmlTableDefinition
         Dim filterFKeys As List(Of String)
-        Dim result1 As FiltersWizardDialog
 
         Try
             Select Case treeObject.FilterType
@@ -634,41 +630,7 @@ Partial Friend Class FiltersTab
                         Return Nothing
                     End If
                     If pagebuilderAction Then
-
-                        ' Only a table other than the layout table, and not already part of a
-                        ' virtual page table, needs a join path to the page. The wizard dialog is
-                        ' shown only when more than one join path is listed. Otherwise its single
-                        ' selection is taken without prompting.
-                        If (Not treeObject.TableName.Equals(BEditor.CurLayoutTable) And isParentTbl = False) Then
-
-                            filterTdef = Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(treeObject.TableName)
-                            XmlTableDefinition.SetInUse(filterTdef, Nothing, "", True)
-
-                            If pageTable.Type = TABLETYPES.VIRTUAL Then
-                                result1 = New FiltersWizardDialog(filterFKeys, treeObject.TableName, Nothing, True)
-                            Else
-                                drpDwnList.Add(BEditor.CurLayoutTable)
-                                result1 = New FiltersWizardDialog(drpDwnList, treeObject.TableName, Nothing, True)
-
-                            End If
-
-                            If result1 IsNot Nothing Then
-                                If (result1.wizardControl._IsMultipleJoinsListed = True) Then
-                                    Dim dlgReturn As DialogResult = result1.ShowDialog()
-                                    ' Cancel or Abort drops nothing, and no control is added.
-                                    If dlgReturn = Windows.Forms.DialogResult.Abort OrElse dlgReturn = Windows.Forms.DialogResult.Cancel Then
-                                        Return Nothing
-                                    End If
-                                End If
-                                jList = result1.CurrentWizard.SelectedModifiedJoinList
-                                ' With no join list, active is passed as False, which makes
-                                ' AddCtrlToCBF store an empty ControlsToFilter on the compositor.
-                                If jList Is Nothing Then
-                                    isJoinList = False
-                                End If
-                            End If
-                        End If
-                        AddCtrlToCBF(treeObject, pageTable, jList, MainForm.Instance.CurrentDesignAndPreviewPage.GetInsideitemTemplateOfCurrentLayout(e.SectionName), isJoinList)
+                        If Not DropLicensed(e, treeObject, pageTable, isParentTbl, filterFKeys) Then Return Nothing
                     Else
                         Return Nothing
                     End If
@@ -702,6 +664,54 @@ Partial Friend Class FiltersTab
             result.Html = arrHtml
         End If
         Return result
+    End Function
+
+    ''' <summary>
+    ''' A dropdown filter's drop past the AdvanceFiltering check: the join path to the page, the
+    ''' filter added to the CDF. False when the wizard is cancelled.
+    ''' </summary>
+    Friend Function DropLicensed(ByVal e As DropEventArgs, ByVal treeObject As FiltersTreeObject, ByVal pageTable As XmlTableDefinition, ByVal isParentTbl As Boolean, ByVal filterFKeys As List(Of String)) As Boolean
+        Dim jList As List(Of BlockEditor.Join) = Nothing
+        Dim drpDwnList As New List(Of String)
+        Dim isJoinList As Boolean = True
+        Dim filterTdef As XmlTableDefinition
+        Dim result1 As FiltersWizardDialog
+
+        ' Only a table other than the layout table, and not already part of a
+        ' virtual page table, needs a join path to the page. The wizard dialog is
+        ' shown only when more than one join path is listed. Otherwise its single
+        ' selection is taken without prompting.
+        If (Not treeObject.TableName.Equals(BEditor.CurLayoutTable) And isParentTbl = False) Then
+
+            filterTdef = Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(treeObject.TableName)
+            XmlTableDefinition.SetInUse(filterTdef, Nothing, "", True)
+
+            If pageTable.Type = TABLETYPES.VIRTUAL Then
+                result1 = New FiltersWizardDialog(filterFKeys, treeObject.TableName, Nothing, True)
+            Else
+                drpDwnList.Add(BEditor.CurLayoutTable)
+                result1 = New FiltersWizardDialog(drpDwnList, treeObject.TableName, Nothing, True)
+
+            End If
+
+            If result1 IsNot Nothing Then
+                If (result1.wizardControl._IsMultipleJoinsListed = True) Then
+                    Dim dlgReturn As DialogResult = result1.ShowDialog()
+                    ' Cancel or Abort drops nothing, and no control is added.
+                    If dlgReturn = Windows.Forms.DialogResult.Abort OrElse dlgReturn = Windows.Forms.DialogResult.Cancel Then
+                        Return False
+                    End If
+                End If
+                jList = result1.CurrentWizard.SelectedModifiedJoinList
+                ' With no join list, active is passed as False, which makes
+                ' AddCtrlToCBF store an empty ControlsToFilter on the compositor.
+                If jList Is Nothing Then
+                    isJoinList = False
+                End If
+            End If
+        End If
+        AddCtrlToCBF(treeObject, pageTable, jList, MainForm.Instance.CurrentDesignAndPreviewPage.GetInsideitemTemplateOfCurrentLayout(e.SectionName), isJoinList)
+        Return True
     End Function
 
 #End Region
