@@ -31,7 +31,7 @@ Public Class BuildRunDeployTests
                                        Dim modal As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f IsNot _form AndAlso f.Modal)
                                        If modal Is Nothing Then Return
                                        timer.Stop()
-                                       GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(modal, {EventArgs.Empty})
+                                       DesignerSession.Activate(modal)
                                        Application.DoEvents()
                                        result = answer(modal)
                                    End Sub
@@ -151,7 +151,7 @@ Public Class DeploySession
                       Dim wizard As DeploymentWizard = dlg.CurrentWizard
                       If wizard.Parent Is Nothing Then
                           ' No window manager activates the dialog here; its Activated handler shows the wizard.
-                          GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(dlg, {EventArgs.Empty})
+                          Activate(dlg)
                           Return
                       End If
                       Log("step " & wizard.GetCurrentStep().Name & " next:" & wizard.NextEnabled & " finish:" & wizard.FinishEnabled)

@@ -175,6 +175,11 @@ Public Class DesignerSession
         Return closer
     End Function
 
+    ''' <summary>Raises the dialog's activation, as a window manager would on showing it (there is none under Xvfb).</summary>
+    Friend Shared Sub Activate(dialog As Form)
+        GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(dialog, {EventArgs.Empty})
+    End Sub
+
     ''' <summary>The text a message box shows (Mono's message box draws it from a field of its own).</summary>
     Private Shared Function BoxText(box As Form) As String
         Dim texts As New List(Of String)

@@ -103,7 +103,7 @@ Public Class FileMenuTests
                   Sub(dlg)
                       If shown Then Return
                       shown = True
-                      GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(dlg, {EventArgs.Empty})
+                      Activate(dlg)
                       act(dlg, dlg.Controls.OfType(Of MigrationWizard)().First())
                   End Sub,
                   Sub(dlg) dlg.Close())

@@ -225,7 +225,7 @@ Public Class PageSession
             Sub(d)
                 ' The window manager activates the dialog shown, which then makes its wizard.
                 If d.CurrentWizard Is Nothing Then
-                    GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(d, {EventArgs.Empty})
+                    Activate(d)
                     Return
                 End If
                 steps.Add("wizard: " & CType(Field(d.CurrentWizard, "_step0"), SumsCountsNameStep).tbxDSName.Text)
@@ -251,7 +251,7 @@ Public Class PageSession
             Function() Application.OpenForms.OfType(Of ChartsWizardDialog)().FirstOrDefault(),
             Sub(d)
                 If d.CurrentWizard Is Nothing Then
-                    GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(d, {EventArgs.Empty})
+                    Activate(d)
                     Return
                 End If
                 Dim index As SelectIndexFieldsStep = TryCast(d.CurrentWizard.CurrentStep, SelectIndexFieldsStep)

@@ -25,7 +25,7 @@ Public Class SecurityAndQueryTests
                     Dim wizard As SecurityWizard = d.CurrentWizard
                     If wizard Is Nothing Then
                         ' What a window manager gives the dialog shown: its activation (the wizard is made then).
-                        GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(d, {EventArgs.Empty})
+                        Activate(d)
                         Return
                     End If
                     If shown.Contains(wizard.CurrentStep.Name) Then d.Close() : Return

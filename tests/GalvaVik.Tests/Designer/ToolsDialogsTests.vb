@@ -119,7 +119,7 @@ Public Class ToolsDialogsTests
             ModalDialogs.Drive(Of ConfigureStartPageDialog)(AddressOf MainForm.Instance.miTools_ConfigureStartPage.PerformClick,
                 Sub(d)
                     ' What a window manager raises when the dialog is shown (Activated fills the dialog's lists).
-                    GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(d, {EventArgs.Empty})
+                    Activate(d)
                     Dim taken As String() = {d.cmbStartPage.Text, d.cmbErrorPage.Text, d.cmbForbiddenPage.Text, d.cmbSignInPage.Text, d.cmbSignOutPage.Text}
                     chosen = d.cmbStartPage.Items.Cast(Of Object)().Select(Function(i) d.cmbStartPage.GetItemText(i)).Last(Function(t) Not taken.Contains(t))
                     d.cmbStartPage.Text = chosen
