@@ -268,7 +268,8 @@ Public Class PageSession
                 End If
                 If index IsNot Nothing AndAlso Not steps.Last().StartsWith("preview:") Then
                     Dim chart As System.Windows.Forms.DataVisualization.Charting.Chart = index.pnlChart.Controls.OfType(Of System.Windows.Forms.DataVisualization.Charting.Chart)().First()
-                    steps.Add("preview: " & String.Join(", ", chart.Series(0).Points.Select(Function(p) p.AxisLabel & " " & p.YValues(0))))
+                    ' The preview orders its points by count; points of equal count come in the database's order.
+                    steps.Add("preview: " & String.Join(", ", chart.Series(0).Points.Select(Function(p) p.AxisLabel & " " & p.YValues(0)).OrderBy(Function(t) t)))
                     Return
                 End If
                 If TypeOf d.CurrentWizard.CurrentStep Is ChartOptionsStep Then
