@@ -242,7 +242,7 @@ Public Class PageSession
             Sub(d)
                 ' The window manager activates the dialog shown, which then makes its wizard.
                 If d.CurrentWizard Is Nothing Then
-                    GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(d, {EventArgs.Empty})
+                    Activate(d)
                     Return
                 End If
                 steps.Add("wizard: " & CType(Field(d.CurrentWizard, "_step0"), SumsCountsNameStep).tbxDSName.Text)
@@ -268,7 +268,7 @@ Public Class PageSession
             Function() Application.OpenForms.OfType(Of ChartsWizardDialog)().FirstOrDefault(),
             Sub(d)
                 If d.CurrentWizard Is Nothing Then
-                    GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(d, {EventArgs.Empty})
+                    Activate(d)
                     Return
                 End If
                 Dim index As SelectIndexFieldsStep = TryCast(d.CurrentWizard.CurrentStep, SelectIndexFieldsStep)
@@ -285,7 +285,8 @@ Public Class PageSession
                 End If
                 If index IsNot Nothing AndAlso Not steps.Last().StartsWith("preview:") Then
                     Dim chart As System.Windows.Forms.DataVisualization.Charting.Chart = index.pnlChart.Controls.OfType(Of System.Windows.Forms.DataVisualization.Charting.Chart)().First()
-                    steps.Add("preview: " & String.Join(", ", chart.Series(0).Points.Select(Function(p) p.AxisLabel & " " & p.YValues(0))))
+                    ' The preview orders its points by count; points of equal count come in the database's order.
+                    steps.Add("preview: " & String.Join(", ", chart.Series(0).Points.Select(Function(p) p.AxisLabel & " " & p.YValues(0)).OrderBy(Function(t) t)))
                     Return
                 End If
                 If TypeOf d.CurrentWizard.CurrentStep Is ChartOptionsStep Then
