@@ -100,7 +100,7 @@ Public Class CodeCustomizationAndBindingTests
                 styles.rbtnLabel.PerformClick()
                 Return d.tabctrlBinderMain.SelectedTab.Title
             End Function))
-        Assert.Equal({"list CityLabel|PAGE", "selected CityLabel, configure True", "Display"}, result.Where(Function(m) Not m.StartsWith("Trial Edition build limit reached")))
+        Assert.Equal({"list CityLabel|Filters|PAGE", "selected CityLabel, configure True", "Display"}, result.Where(Function(m) Not m.StartsWith("Trial Edition build limit reached")))
         Dim label As GalvaVik.Designer.Cdf.ComponentAttributeGroup = New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Customers", "Show-Customers-Table.xml")).GetCompositor("CityLabel", False)
         Assert.Equal({"Label", "Home town"}, {label.Type, label.GetProperty("Text").Value})
     End Sub
