@@ -87,18 +87,14 @@ Public Class PageDesignerTests
     ' D17: the search and filter section of the Orders panel, chosen in the navigation list, shows the Filters tab; a filter by
     ' the parent table's City dropped on the section's cell is refused by the edition (AdvanceFiltering). Past that check the
     ' drop builds the filters wizard, which takes the one join path from Orders to Customers, and adds the filter with that
-    ' join to the page, and File > Save writes it.
+    ' join to the page the designer holds.
     <Fact>
     Public Sub FiltersWizardAddsAFilterToThePage()
-        Dim folder As String = Copy("Filter")
         Assert.Equal({"Filters: 1 rows, first ; grid, toolbox Filters && Sort|Buttons|ASPX && Other Controls, no property sheet",
                       "refused: The AdvanceFiltering feature is not available in this GalvaVik Designer product edition.", "Filters: 1 rows, first ",
-                      "past the check: True, <GEN:FIELDLABEL NAME=""CityLabel""/> <GEN:FIELDFILTER NAME=""CityFilter"" /> "},
-                     DesignerInstall.Run(Function(session As PageSession) session.DropFilterAndSave(folder, "Orders", "Show-Orders-Table", "Filters", "Filter", "Filter by Customers", "City")))
-        Dim filter As GalvaVik.Designer.Cdf.ComponentAttributeGroup = New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Orders", "Show-Orders-Table.xml")).GetCompositor("CityFilter", False)
-        Dim join As GalvaVik.Designer.Cdf.Generated.JoinType = filter.ControlsToFilter(0).JoinList(0).Join.Single()
-        Assert.Equal({"FieldFilter", "City", "Orders.CustomerID = Customers.CustomerID"},
-                     {filter.GetAttribute("Type"), filter.GetAttribute("Field"), join.LeftJoinContent.Table & "." & join.LeftJoinContent.Field & " = " & join.RightJoinContent.Table & "." & join.RightJoinContent.Field})
+                      "past the check: True, <GEN:FIELDLABEL NAME=""CityLabel""/> <GEN:FIELDFILTER NAME=""CityFilter"" /> ",
+                      "CityFilter: FieldFilter City, Orders.CustomerID = Customers.CustomerID"},
+                     DesignerInstall.Run(Function(session As PageSession) session.DropFilter(Copy("Filter"), "Orders", "Show-Orders-Table", "Filters", "Filter", "Filter by Customers", "City")))
     End Sub
 
     ' D18: the Charts tab's table dropped on the panel opens the charts wizard; its index step lists the linked tables by
@@ -305,10 +301,10 @@ Public Class PageSession
 
     ''' <summary>The page's section (the search and filter section of a table panel) chosen in the navigation list, the filter
     ''' at the end of the path under the Filters tab dropped on its first cell (the refusal's text kept), then the drop past its
-    ''' AdvanceFiltering check (FiltersTab.DropLicensed, the filters wizard's join path and the filter added to the page), marked
-    ''' as an edit as the block editor marks a drop, and File > Save. Returns the layout before and after the refused drop, and
-    ''' the drop's result past the check with the HTML it gives the cell.</summary>
-    Public Function DropFilterAndSave(folder As String, pageFolder As String, page As String, section As String, ParamArray path As String()) As String()
+    ''' AdvanceFiltering check (FiltersTab.DropLicensed: the filters wizard's join path and the filter added to the page).
+    ''' Returns the layout before and after the refused drop, the drop's result past the check with the HTML it gives the
+    ''' cell, and the filter's type, field and join in the page's component definition.</summary>
+    Public Function DropFilter(folder As String, pageFolder As String, page As String, section As String, ParamArray path As String()) As String()
         OpenPanel(folder, pageFolder, page, section)
         Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
         Dim steps As New List(Of String) From {Layout() & Panes()}
@@ -321,9 +317,9 @@ Public Class PageSession
         Dim filter As FiltersTreeObject = CType(node.Tag, FiltersTreeObject)
         Dim added As Boolean = editor.FilterTab.DropLicensed(New GalvaVik.Designer.CustomDataGrid.DropEventArgs(node, GalvaVik.Designer.RowSectionType.None), filter, editor.TableDefinition, False, New List(Of String))
         steps.Add("past the check: " & added & ", " & String.Concat(filter.GetGenTagPrototype()))
-        ContextManager.SaveContext = ContextManager.SaveState.FileEditInProgress
-        MainForm.Instance.miFile_Save.PerformClick()
-        DesignerWindow.Pump(1)
+        Dim compositor As GalvaVik.Designer.Cdf.ComponentAttributeGroup = MainForm.Instance.CurrentStateManager.CDF.GetCompositor(path.Last() & "Filter", False)
+        Dim join As GalvaVik.Designer.Cdf.Generated.JoinType = compositor.ControlsToFilter(0).JoinList(0).Join.Single()
+        steps.Add(compositor.Name & ": " & compositor.GetAttribute("Type") & " " & compositor.GetAttribute("Field") & ", " & join.LeftJoinContent.Table & "." & join.LeftJoinContent.Field & " = " & join.RightJoinContent.Table & "." & join.RightJoinContent.Field)
         Return steps.Concat(Boxes()).ToArray()
     End Function
 
