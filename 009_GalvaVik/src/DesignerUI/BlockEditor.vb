@@ -589,11 +589,11 @@ Partial Friend Class BlockEditor
             Me.TabControl1.SelectedPage.Height = Me.TabControl1.Height
 
             ' The selection is restored by the display Text captured before the rebuild, while
-            ' _selectedTabPageName stores the page Name.
+            ' _selectedTabPageName stores the page Name. The selected tab is then built, whether
+            ' restored or, when no tab keeps that Text, the one the control selected.
             For Each ts As BaseToolBoxTab In Me.TabControl1.Pages
                 If ts.Text = selectedTabName Then
                     Me.TabControl1.SelectedPage = ts
-                    ts.RefreshTab(Me)
                 End If
             Next
             CType(Me.TabControl1.SelectedPage, BaseToolBoxTab).RefreshTab(Me)
