@@ -1193,7 +1193,10 @@ Namespace Designer
                             Dim connname As String = TableNamingManager.GetConnectionName(servername, fktable, -1)
                             str = TableNamingManager.GetTableUniqueName(connname, fktable, myTextNode.Value)
                         Else
-                            str = TableNamingManager.GetTableUniqueName(connectionName, fktable, myTextNode.Value)
+                            ' A linked key table is named as its definition names it (a MySQL key gives its database
+                            ' as the owner, which its definition does not hold).
+                            Dim fkDef As SchemaManagement.XmlTableDefinition = SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(myTextNode.Value, connectionName, Nothing)
+                            str = If(fkDef Is Nothing, TableNamingManager.GetTableUniqueName(connectionName, fktable, myTextNode.Value), TableNamingManager.GetTableUniqueName(fkDef))
                         End If
 
                         ' The unique name is HTML-encoded first, and only the encoded text is

@@ -546,9 +546,10 @@ Namespace Designer
                         menuProps.TableName = tableDef.TableName
                         menuProps.ServerName = tableDef.Connection.DatabaseServer
                         menuProps.DatabaseName = tableDef.Connection.DatabaseName
-                        ' Menu text is filled from the table name only when it is blank.
+                        ' Menu text is filled from the table's menu name only when it is blank; the naming policy knows
+                        ' the table by its unique name on the connection of its server and database (as when it was linked).
                         If (menuProps.MenuText.Trim() = "") Then
-                            menuProps.MenuText = TableNamingManager.GetMenuNameFromTableUniqueName(tableDef.TableName)
+                            menuProps.MenuText = TableNamingManager.GetMenuNameFromTableUniqueName(TableNamingManager.GetTableUniqueName(menuProps.ServerName, menuProps.DatabaseName, tableDef.Owner, tableDef.TableName))
                         End If
                         menuProps.DestinationDirectory = defaultPageForMenuUrl.DestinationDirectory
                         menuProps.DestinationFileName = defaultPageForMenuUrl.DestinationLayoutPageName

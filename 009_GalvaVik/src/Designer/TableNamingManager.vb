@@ -68,20 +68,29 @@ Friend Class TableNamingManager
         Return GetTableUniqueName(tableDef.ConnectionName, tableDef.Owner, tableDef.TableName)
     End Function
 
+    ''' <summary>The unique name of a table given by its unique name or by its own name (as pages and definitions name
+    ''' it: that of its linked definition); a name of no linked table is returned as it is.</summary>
+    Friend Overloads Shared Function GetTableUniqueName(ByVal tableName As String) As String
+        If tableName = "" OrElse IsTableUniqueName(tableName) Then Return tableName
+        Dim tableDef As SchemaManagement.XmlTableDefinition = SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(tableName)
+        If tableDef Is Nothing Then Return tableName
+        Return GetTableUniqueName(tableDef)
+    End Function
+
     Friend Overloads Shared Function GetTableCodeNameFromTableUniqueName(ByVal tableUniqueName As String) As String
-        Return myTableNamingPolicy.GetTableCodeNameFromTableUniqueName(tableUniqueName)
+        Return myTableNamingPolicy.GetTableCodeNameFromTableUniqueName(GetTableUniqueName(tableUniqueName))
     End Function
 
     Friend Shared Function GetQSPathFromTableUniqueName(ByVal tableUniqueName As String) As String
-        Return myTableNamingPolicy.GetQSPathFromTableUniqueName(tableUniqueName)
+        Return myTableNamingPolicy.GetQSPathFromTableUniqueName(GetTableUniqueName(tableUniqueName))
     End Function
 
     Friend Overloads Shared Function GetFolderNameFromTableUniqueName(ByVal tableUniqueName As String) As String
-        Return myTableNamingPolicy.GetFolderNameFromTableUniqueName(tableUniqueName)
+        Return myTableNamingPolicy.GetFolderNameFromTableUniqueName(GetTableUniqueName(tableUniqueName))
     End Function
 
     Friend Overloads Shared Function GetMenuNameFromTableUniqueName(ByVal tableUniqueName As String) As String
-        Return myTableNamingPolicy.GetMenuNameFromTableUniqueName(tableUniqueName)
+        Return myTableNamingPolicy.GetMenuNameFromTableUniqueName(GetTableUniqueName(tableUniqueName))
     End Function
 
     Friend Overloads Shared Function GetTbfFileNameFromTableUniqueName(ByVal tableUniqueName As String) As String
@@ -151,11 +160,11 @@ Friend Class TableNamingManager
     End Function
 
     Friend Overloads Shared Function GetFieldDisplayText(ByVal tableUniqueName As String, ByVal field As String) As String
-        Return myTableNamingPolicy.GetFieldDisplayText(tableUniqueName, field)
+        Return myTableNamingPolicy.GetFieldDisplayText(GetTableUniqueName(tableUniqueName), field)
     End Function
 
     Friend Shared Function GetFieldsDisplayText(ByVal tableUniqueName As String, ByVal field As String()) As BaseClasses.Data.NameAndDisplay()
-        Return myTableNamingPolicy.GetFieldsDisplayText(tableUniqueName, field)
+        Return myTableNamingPolicy.GetFieldsDisplayText(GetTableUniqueName(tableUniqueName), field)
     End Function
 
     Friend Overloads Shared Function GetConnectionName(ByVal serverName As String, ByVal databaseName As String, ByVal type As BaseClasses.Configuration.DatabaseConnection.ServerType) As String

@@ -688,15 +688,15 @@ Namespace DesignerUI
         End Sub
 
         ''' <summary>
-        ''' Keys are gathered first and removed afterwards, because changing a SortedList while
-        ''' enumerating it invalidates the enumerator. The prefix test ignores case, so
+        ''' Keys are gathered from the compositor's list (a copy) and removed from the compositor
+        ''' afterwards. The prefix test ignores case, so
         ''' "SendEmailTo" and "sendemailfrom" both go. Unlike RemovePassthrough, this sets neither
         ''' CbfIsDirty nor PassthroughsHaveChanged.
         ''' </summary>
         Friend Sub RemoveSendEmailPassthrough()
             If Me.ComponentDef.IsCompositorExisting(Me.CurrentCompositorName) Then
                 Dim comp As ComponentAttributeGroup = Me.ComponentDef.GetCompositor(Me.CurrentCompositorName, False)
-                Dim passthroughList As SortedList = comp.PassthroughList
+                Dim passthroughList As IDictionary = comp.PassthroughList
                 If passthroughList IsNot Nothing Then
                     Dim aDicEnumerator As IDictionaryEnumerator = passthroughList.GetEnumerator
                     Dim sendEmailList As New ArrayList
@@ -706,7 +706,7 @@ Namespace DesignerUI
                         End If
                     End While
                     For Each sendEmailKey As String In sendEmailList
-                        passthroughList.Remove(sendEmailKey)
+                        comp.RemoveProperty(sendEmailKey)
                     Next
                 End If
             End If

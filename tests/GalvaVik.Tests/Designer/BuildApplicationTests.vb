@@ -28,6 +28,18 @@ Public Class BuildApplicationTests
                 Assert.True(result.Contains(name), name & ": " & shown)
             Next
         Next
+        ' The key tables of Orders are named by the classes the data access has for them.
+        Dim orders As String = File.ReadAllText(Path.Combine(Path.GetTempPath(), "i36build", DesignerFixture.AppName, "App_Code", "Data Access Layer", "OrdersDefinition.cs"))
+        Assert.True(orders.Contains(".Business.CustomersTable, App_Code") AndAlso orders.Contains(".Business.ProductsTable, App_Code"), orders)
+    End Sub
+
+    ' Tables named Roles and Users (Users with a foreign key to Roles; the data access names Roles' classes Roles1...): the
+    ' second application is rebuilt and compiled, and both table pages list their rows.
+    <Fact>
+    Public Sub RebuiltApplicationOfRolesAndUsersServesTheirTablePages()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(Path.GetTempPath(), "second-build", DesignerFixture.AppName), DesignerFixture.SecondApplicationFolder())
+        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Roles/Show-Roles-Table.aspx", "Users/Show-Users-Table.aspx"))
+        Assert.True(result(0) = "Finished." AndAlso result(result.Length - 2).Contains("<td>1</td><td>Admin</td>") AndAlso result(result.Length - 1).Contains("<td>Bob</td><td>2</td>"), String.Join(Environment.NewLine, result))
     End Sub
 
     ' The built table page shows the table's records: a row the test put in the fixture's Customers table is in the
@@ -98,17 +110,17 @@ End Class
 Public Class BuildSession
     Inherits DesignerSession
 
-    ''' <summary>The dialog's last progress message, then its errors and the message boxes shown; with a page, last
-    ''' what the web server started after the build answers for it (or the error).</summary>
-    Public Function RebuildAll(folder As String, cancel As Boolean, Optional page As String = Nothing) As String()
+    ''' <summary>The dialog's last progress message, then its errors and the message boxes shown; with pages, last
+    ''' what the web server started after the build answers for each (or the error).</summary>
+    Public Function RebuildAll(folder As String, cancel As Boolean, ParamArray pages As String()) As String()
         Start()
         OpenApplication(folder)
         Dim dialog As GalvaVik.Designer.BuildStatusDialog = Build(New GalvaVik.Designer.BuildStatusDialog(False, True, False, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False), cancel)
-        If page Is Nothing Then Return Shown(dialog)
+        If pages.Length = 0 OrElse pages(0) Is Nothing Then Return Shown(dialog)
         GalvaVik.Designer.WebServerUtils.WebServerStart()
-        Dim answer As String = Served("http://localhost:" & MainForm.Instance.PortNumber & "/" & page)
+        Dim answers As String() = pages.Select(Function(page) Served("http://localhost:" & MainForm.Instance.PortNumber & "/" & page)).ToArray()
         GalvaVik.Designer.WebServerUtils.WebServerStop()
-        Return Shown(dialog).Concat({answer}).ToArray()
+        Return Shown(dialog).Concat(answers).ToArray()
     End Function
 
     ''' <summary>What the web server answers for the address (its error page too), or the error.</summary>

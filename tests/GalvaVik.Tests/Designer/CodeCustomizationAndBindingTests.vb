@@ -57,16 +57,16 @@ Public Class CodeCustomizationAndBindingTests
     Public Class BindingSession
         Inherits PageSession
 
-        ' The field's label (the toolbox's Fields tab, Labels for the table) dropped on the panel's first cell, the label
-        ' chosen in the property sheet's list of the page's controls and its Configure button pressed; in the binding
-        ' wizard, act, then OK; last File > Save.
-        Friend Function ConfigureDroppedLabel(folder As String, panel As String, field As String, act As Func(Of BindingWizard, String)) As String()
+        ' The field's label or value (the toolbox's Fields tab, group "Labels for" or "Fields for" the table) dropped on the
+        ' panel's first cell, chosen in the property sheet's list of the page's controls and its Configure button pressed;
+        ' in the binding wizard, act, then OK; last File > Save.
+        Friend Function ConfigureDropped(folder As String, panel As String, group As String, field As String, act As Func(Of BindingWizard, String)) As String()
             OpenPanel(folder, "Customers", "Show-Customers-Table", panel)
             ' The property sheet shown (View > Properties).
             MainForm.Instance.miView_Property.PerformClick()
             DesignerWindow.Pump(1)
             Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
-            DropOnFirstCell(editor.FTab.trFields, ToolboxNode(editor.FTab.trFields, "Fields", "Labels for", field))
+            DropOnFirstCell(editor.FTab.trFields, ToolboxNode(editor.FTab.trFields, "Fields", group, field))
             Dim list As ComboBox = editor.PropertySheet.ControlDropdown
             Dim steps As New List(Of String) From {"list " & String.Join("|", list.Items.Cast(Of Object)().Select(Function(i) i.ToString()))}
             list.SelectedIndex = list.Items.Cast(Of Object)().ToList().FindIndex(Function(i) i.ToString() <> "PAGE")
@@ -87,22 +87,46 @@ Public Class CodeCustomizationAndBindingTests
         End Function
     End Class
 
+    ''' <summary>ConfigureDropped on the Customers table page's panel of a copy of the fixture's application (tools-apps/copy):
+    ''' the steps seen; saved is the dropped control as the page's file holds it after File > Save.</summary>
+    Private Shared Function ConfigureOnCopy(copy As String, group As String, field As String, control As String, act As Func(Of BindingWizard, String), ByRef saved As GalvaVik.Designer.Cdf.ComponentAttributeGroup) As String()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", copy, DesignerFixture.AppName))
+        Dim result As String() = DesignerInstall.Run(Function(session As BindingSession) session.ConfigureDropped(folder, "CustomersTableControl", group, field, act))
+        saved = New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Customers", "Show-Customers-Table.xml")).GetCompositor(control, False)
+        Return result
+    End Function
+
     ' D15: the binding wizard opened by the Configure button of the property sheet on a field's label dropped on a page's
     ' panel in the layout editor; its display style and text, changed on its Display tab, are in the page's file after OK
     ' and File > Save.
     <Fact>
     Public Sub BindingWizardChangesTheTextOfAFieldLabel()
-        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", "binding", DesignerFixture.AppName))
-        Dim result As String() = DesignerInstall.Run(Function(session As BindingSession) session.ConfigureDroppedLabel(folder, "CustomersTableControl", "City",
+        Dim label As GalvaVik.Designer.Cdf.ComponentAttributeGroup = Nothing
+        Dim result As String() = ConfigureOnCopy("binding", "Labels for", "City", "CityLabel",
             Function(d As BindingWizard)
                 Dim styles As FieldLabelStyleBinder = d.tabpageStyles.Controls.OfType(Of FieldLabelStyleBinder)().First()
                 styles.txtLabelText.Text = "Home town"
                 styles.rbtnLabel.PerformClick()
                 Return d.tabctrlBinderMain.SelectedTab.Title
-            End Function))
+            End Function, label)
         Assert.Equal({"list CityLabel|Filters|PAGE", "selected CityLabel, configure True", "Display"}, result.Where(Function(m) Not m.StartsWith("Trial Edition build limit reached")))
-        Dim label As GalvaVik.Designer.Cdf.ComponentAttributeGroup = New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Customers", "Show-Customers-Table.xml")).GetCompositor("CityLabel", False)
         Assert.Equal({"Label", "Home town"}, {label.Type, label.GetProperty("Text").Value})
+    End Sub
+
+    ' D15 on a field's value (the page names its table by the table's own name, the naming policy by its unique name):
+    ' the binding wizard opens on its Control Type tab with the field, and the display style chosen there is in the page.
+    <Fact>
+    Public Sub BindingWizardChangesTheDisplayStyleOfAFieldValue()
+        Dim value As GalvaVik.Designer.Cdf.ComponentAttributeGroup = Nothing
+        Dim result As String() = ConfigureOnCopy("binding-value", "Fields for", "City", "City",
+            Function(d As BindingWizard)
+                With d.tabpageControlType.Controls.OfType(Of FieldValueTypeBinder)().First()
+                    .rbtnDSTextBox.PerformClick()
+                    Return d.tabctrlBinderMain.SelectedTab.Title & ": " & .lblTableField.Text
+                End With
+            End Function, value)
+        Assert.True(result.Contains("Control Type: Customers.City"), String.Join(Environment.NewLine, result))
+        Assert.Equal({"FieldValue", "TextBox"}, {value.Type, value.GetAttribute("FieldDisplayStyle")})
     End Sub
 
 End Class

@@ -24,6 +24,8 @@ Imports MySql.Data.MySqlClient
 '   Drive(start, find, act, cancel) runs a menu handler that shows a modal dialog and acts in the dialog from a timer;
 '   DriveWizard does so for the Application Wizard step by step, with CheckTables (tables step), PastTableLimit and
 '   ChooseLanguage (languages step) for what a user does there; Log keeps notes for a test's report.
+' - DesignerFixture.SecondApplicationFolder() gives a second application made the same way (once per run) on the tables
+'   Roles and Users (a foreign key to Roles) of the database <database of GALVAVIK_TEST_MYSQL>_roles.
 ' - DesignerFixture.Database gives the connection string of the fixture's database (the tables above; OrderNotes
 '   left out of the application, for tests that add a table).
 Friend Module DesignerFixture
@@ -32,6 +34,7 @@ Friend Module DesignerFixture
 
     Private _folder As String
     Private _failure As String
+    Private _second As String
 
     ''' <summary>The connection string of the fixture's own database (the test database's name + "_app").</summary>
     Friend Function Database() As String
@@ -40,11 +43,16 @@ Friend Module DesignerFixture
         Return main.ConnectionString
     End Function
 
-    Private Sub MakeTables()
-        Dim builder As New MySqlConnectionStringBuilder(Database())
+    ''' <summary>The database (made anew) with the tables the statements make.</summary>
+    Private Sub MakeTables(database As String, ParamArray statements As String())
+        Dim builder As New MySqlConnectionStringBuilder(database)
         Dim name As String = builder.Database
         builder.Database = ""
-        BaseClassesDatabaseTests.ExecuteOn(builder.ConnectionString, "DROP DATABASE IF EXISTS `" & name & "`", "CREATE DATABASE `" & name & "`", "USE `" & name & "`",
+        BaseClassesDatabaseTests.ExecuteOn(builder.ConnectionString, {"DROP DATABASE IF EXISTS `" & name & "`", "CREATE DATABASE `" & name & "`", "USE `" & name & "`"}.Concat(statements).ToArray())
+    End Sub
+
+    Private Sub MakeTables()
+        MakeTables(Database(),
             "CREATE TABLE Customers (CustomerID int NOT NULL AUTO_INCREMENT PRIMARY KEY, Name varchar(50) NOT NULL, City varchar(50))",
             "CREATE TABLE Products (ProductID int NOT NULL AUTO_INCREMENT PRIMARY KEY, Name varchar(50) NOT NULL, Price decimal(10,2))",
             "CREATE TABLE Orders (OrderID int NOT NULL AUTO_INCREMENT PRIMARY KEY, CustomerID int NOT NULL, ProductID int NOT NULL, Quantity int, OrderDate datetime, " &
@@ -63,17 +71,46 @@ Friend Module DesignerFixture
                 If Directory.Exists(Path.GetDirectoryName(folder)) Then Directory.Delete(Path.GetDirectoryName(folder), True)
                 Directory.CreateDirectory(Path.GetDirectoryName(folder))
                 MakeTables()
-                Dim domain As AppDomain = Nothing
-                Dim maker As NewApplicationSession = DesignerInstall.Create(Of NewApplicationSession)(domain)
-                Try
-                    Dim log As String() = maker.Make(folder, Database())
-                    If File.Exists(Path.Combine(folder, "AppInfo.xml")) Then _folder = folder Else _failure = String.Join(Environment.NewLine, log)
-                Finally
-                    DesignerInstall.Unload(domain)
-                End Try
+                _failure = MakeApplication(folder, Database(), "Customers", "Products", "Orders")
+                If _failure Is Nothing Then _folder = folder
             End If
             If _folder Is Nothing Then Throw New InvalidOperationException("The designer made no application: " & _failure)
             Return _folder
+        End SyncLock
+    End Function
+
+    ''' <summary>New Application in the folder on the database's tables: Nothing when it wrote the application, else its log.</summary>
+    Private Function MakeApplication(folder As String, database As String, ParamArray tables As String()) As String
+        Dim domain As AppDomain = Nothing
+        Dim maker As NewApplicationSession = DesignerInstall.Create(Of NewApplicationSession)(domain)
+        Try
+            Dim log As String() = maker.Make(folder, database, tables)
+            Return If(File.Exists(Path.Combine(folder, "AppInfo.xml")), Nothing, String.Join(Environment.NewLine, log))
+        Finally
+            DesignerInstall.Unload(domain)
+        End Try
+    End Function
+
+    ''' <summary>A second application made as the first (GalvaVikApp under designer-second-app, once per run), on the tables
+    ''' Roles and Users (a foreign key to Roles) of the database <fixture's database>_roles; tests copy it to change it.</summary>
+    Friend Function SecondApplicationFolder() As String
+        SyncLock GetType(DesignerFixture)
+            Dim folder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-second-app", AppName)
+            If _second Is Nothing Then
+                If Directory.Exists(Path.GetDirectoryName(folder)) Then Directory.Delete(Path.GetDirectoryName(folder), True)
+                Directory.CreateDirectory(Path.GetDirectoryName(folder))
+                Dim roles As New MySqlConnectionStringBuilder(Database())
+                roles.Database &= "_roles"
+                MakeTables(roles.ConnectionString,
+                    "CREATE TABLE Roles (RoleID int NOT NULL AUTO_INCREMENT PRIMARY KEY, Name varchar(50) NOT NULL)",
+                    "CREATE TABLE Users (UserID int NOT NULL AUTO_INCREMENT PRIMARY KEY, Name varchar(50) NOT NULL, RoleID int NOT NULL, FOREIGN KEY (RoleID) REFERENCES Roles(RoleID))",
+                    "INSERT INTO Roles (Name) VALUES ('Admin'), ('Guest')",
+                    "INSERT INTO Users (Name, RoleID) VALUES ('Ann', 1), ('Bob', 2)")
+                Dim failure As String = MakeApplication(folder, roles.ConnectionString, "Roles", "Users")
+                If failure IsNot Nothing Then Throw New InvalidOperationException("The designer made no application: " & failure)
+                _second = folder
+            End If
+            Return folder
         End SyncLock
     End Function
 
@@ -96,9 +133,9 @@ Friend Module DesignerFixture
         End Try
     End Function
 
-    ''' <summary>A copy of the fixture's application in a folder of its own, for a test that changes it.</summary>
-    Friend Function CopyApplication(target As String) As String
-        Dim source As String = ApplicationFolder()
+    ''' <summary>A copy of the fixture's application (or the one in source) in a folder of its own, for a test that changes it.</summary>
+    Friend Function CopyApplication(target As String, Optional source As String = Nothing) As String
+        If source Is Nothing Then source = ApplicationFolder()
         If Directory.Exists(target) Then Directory.Delete(target, True)
         For Each d As String In Directory.GetDirectories(source, "*", SearchOption.AllDirectories)
             Directory.CreateDirectory(d.Replace(source, target))
@@ -400,7 +437,10 @@ End Class
 Public Class NewApplicationSession
     Inherits DesignerSession
 
-    Public Function Make(folder As String, connectionString As String) As String()
+    Private _tables As String()
+
+    Public Function Make(folder As String, connectionString As String, ParamArray tables As String()) As String()
+        _tables = tables
         Start()
         Dim db As New MySqlConnectionStringBuilder(connectionString)
         Dim finished As Boolean = False
@@ -451,7 +491,7 @@ Public Class NewApplicationSession
                 info.tbxUserName.Text = db.UserID
                 info.txtPassword.Text = db.Password
             Case "Step3"
-                CheckTables(wizard, db.Database, "Customers", "Products", "Orders")
+                CheckTables(wizard, db.Database, _tables)
             Case "Step7"
                 ChooseLanguage(wizard)
             Case "Step6"

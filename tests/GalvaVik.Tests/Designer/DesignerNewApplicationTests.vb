@@ -14,6 +14,11 @@ Public Class DesignerNewApplicationTests
         ' The library's messages, which the application's BaseClasses reads from App_GlobalResources.
         Assert.Equal(File.ReadAllText(Path.Combine(DesignerInstall.Root(), "BaseClasses", "Bin", "BaseClasses.resx")),
                      File.ReadAllText(Path.Combine(folder, "App_GlobalResources", "BaseClasses.resx")))
+        ' The menu's items carry their tables' menu names.
+        Dim ns As Xml.Linq.XNamespace = "http://www.galvavik.com/designer"
+        Dim menu As IEnumerable(Of String) = Xml.Linq.XDocument.Load(Path.Combine(folder, "Menu Panels", "Menu.xml")).Descendants(ns + "Attribute").
+            Where(Function(a) a.Element(ns + "Name").Value = "Button-Text").Select(Function(a) a.Element(ns + "Value").Value.Trim())
+        Assert.Equal({"Customers", "Orders", "Products"}, menu.Distinct().OrderBy(Function(t) t))
         Dim result As String() = DesignerInstall.Run(Function(session As ReopenSession) session.OpenCloseOpen(folder))
         Assert.True(result(0) = "open, closed, open", String.Join(Environment.NewLine, result))
         Assert.Contains("Presentation Layer (Pages)/Master Pages/Blank.master", result)

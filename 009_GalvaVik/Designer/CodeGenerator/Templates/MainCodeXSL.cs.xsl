@@ -4,10 +4,10 @@
      class the markup's directive inherits (<namespace>.UI.<Self/Name>, '-' as '_', its Section 1 region the code customizations go in) on the BaseClasses page or user
      control, its interface, and the controls class of each panel it is composed of
      (in <namespace>.UI.Controls.<class>, the namespace the markup registers), a panel; a table's panel renders a table
-     of the table's records (the first 100, through BaseClasses' GetRecordList) before its contents, a record's panel a
+     of the table's records (the table's class named by the naming policy the data access is built with; the first 100, through BaseClasses' GetRecordList) before its contents, a record's panel a
      table of its record's fields, each column's name and value, of the record whose key the page's address gives under
      the table's name (as the designer's links to a record page give it; no key, as on an add page: no values). -->
-<xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform">
+<xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns:cg="urn:XSLTCodeGenFunctions">
   <xsl:output method="text" />
   <xsl:param name="gNamespace" />
   <xsl:param name="gCodeType" />
@@ -35,7 +35,7 @@
           <xsl:for-each select="/*/*[local-name() = 'ComposedOf']/*">
             <xsl:value-of select="concat('    public class ', *[local-name() = 'Name'], ' : System.Web.UI.WebControls.Panel&#10;    {&#10;')" />
             <xsl:if test="*[local-name() = 'Type'] = 'Table'">
-              <xsl:variable name="table" select="concat($gNamespace, '.Business.', *[local-name() = 'Table'], 'Table')" />
+              <xsl:variable name="table" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']))" />
               <xsl:value-of select="concat('        protected override void RenderContents(System.Web.UI.HtmlTextWriter writer)&#10;        {&#10;',
                 '            writer.Write(&quot;&lt;table&gt;&quot;);&#10;',
                 '            foreach (BaseClasses.Data.BaseRecord record in ', $table, '.Instance.GetRecordList(null, null, 0, 100))&#10;            {&#10;',
@@ -46,7 +46,7 @@
                 '            writer.Write(&quot;&lt;/table&gt;&quot;);&#10;            base.RenderContents(writer);&#10;        }&#10;')" />
             </xsl:if>
             <xsl:if test="*[local-name() = 'Type'] = 'Record'">
-              <xsl:variable name="table" select="concat($gNamespace, '.Business.', *[local-name() = 'Table'], 'Table')" />
+              <xsl:variable name="table" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']))" />
               <xsl:value-of select="concat('        protected override void RenderContents(System.Web.UI.HtmlTextWriter writer)&#10;        {&#10;',
                 '            string id = this.Page.Request.QueryString[&quot;', *[local-name() = 'Table'], '&quot;];&#10;',
                 '            BaseClasses.IRecord record = id == null ? null : ', $table, '.Instance.GetRecordData(id, false);&#10;',
