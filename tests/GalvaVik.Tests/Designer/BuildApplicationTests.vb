@@ -38,8 +38,11 @@ Public Class BuildApplicationTests
     <Fact>
     Public Sub RebuiltApplicationOfRolesAndUsersServesTheirTablePages()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(Path.GetTempPath(), "second-build", DesignerFixture.AppName), DesignerFixture.SecondApplicationFolder())
-        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Roles/Show-Roles-Table.aspx", "Users/Show-Users-Table.aspx"))
-        Assert.True(result(0) = "Finished." AndAlso result(result.Length - 2).Contains("<td>1</td><td>Admin</td>") AndAlso result(result.Length - 1).Contains("<td>Bob</td><td>2</td>"), String.Join(Environment.NewLine, result))
+        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Roles/Show-Roles-Table.aspx", "Users/Show-Users-Table.aspx", "Notes/Show-Notes-Table.aspx", "UserNames/Show-UserNames-Table.aspx"))
+        Dim shown As String = String.Join(Environment.NewLine, result)
+        Assert.True(result(0) = "Finished." AndAlso result(result.Length - 4).Contains("<td>1</td><td>Admin</td>") AndAlso result(result.Length - 3).Contains("<td>Bob</td><td>2</td>"), shown)
+        ' The table without a key and the view: their data access is written and compiled, and their table pages list their rows.
+        Assert.True(result(result.Length - 2).Contains("<td>First note</td>") AndAlso result(result.Length - 1).Contains("<td>Ann</td>"), shown)
     End Sub
 
     ' The built table page shows the table's records: a row the test put in the fixture's Customers table is in the

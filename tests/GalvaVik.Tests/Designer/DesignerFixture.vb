@@ -25,7 +25,8 @@ Imports MySql.Data.MySqlClient
 '   DriveWizard does so for the Application Wizard step by step, with CheckTables (tables step), PastTableLimit and
 '   ChooseLanguage (languages step) for what a user does there; Log keeps notes for a test's report.
 ' - DesignerFixture.SecondApplicationFolder() gives a second application made the same way (once per run) on the tables
-'   Roles and Users (a foreign key to Roles) of the database <database of GALVAVIK_TEST_MYSQL>_roles.
+'   Roles and Users (a foreign key to Roles), Notes (no key) and the view UserNames of the database
+'   <database of GALVAVIK_TEST_MYSQL>_roles.
 ' - DesignerFixture.Database gives the connection string of the fixture's database (the tables above; OrderNotes
 '   left out of the application, for tests that add a table).
 Friend Module DesignerFixture
@@ -92,7 +93,8 @@ Friend Module DesignerFixture
     End Function
 
     ''' <summary>A second application made as the first (GalvaVikApp under designer-second-app, once per run), on the tables
-    ''' Roles and Users (a foreign key to Roles) of the database <fixture's database>_roles; tests copy it to change it.</summary>
+    ''' Roles and Users (a foreign key to Roles), Notes (no key) and the view UserNames of the database <fixture's database>_roles;
+    ''' tests copy it to change it.</summary>
     Friend Function SecondApplicationFolder() As String
         SyncLock GetType(DesignerFixture)
             Dim folder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-second-app", AppName)
@@ -105,8 +107,11 @@ Friend Module DesignerFixture
                     "CREATE TABLE Roles (RoleID int NOT NULL AUTO_INCREMENT PRIMARY KEY, Name varchar(50) NOT NULL)",
                     "CREATE TABLE Users (UserID int NOT NULL AUTO_INCREMENT PRIMARY KEY, Name varchar(50) NOT NULL, RoleID int NOT NULL, FOREIGN KEY (RoleID) REFERENCES Roles(RoleID))",
                     "INSERT INTO Roles (Name) VALUES ('Admin'), ('Guest')",
-                    "INSERT INTO Users (Name, RoleID) VALUES ('Ann', 1), ('Bob', 2)")
-                Dim failure As String = MakeApplication(folder, roles.ConnectionString, "Roles", "Users")
+                    "INSERT INTO Users (Name, RoleID) VALUES ('Ann', 1), ('Bob', 2)",
+                    "CREATE TABLE Notes (Note varchar(50))",
+                    "INSERT INTO Notes (Note) VALUES ('First note')",
+                    "CREATE VIEW UserNames AS SELECT Name FROM Users")
+                Dim failure As String = MakeApplication(folder, roles.ConnectionString, "Roles", "Users", "Notes", "UserNames")
                 If failure IsNot Nothing Then Throw New InvalidOperationException("The designer made no application: " & failure)
                 _second = folder
             End If

@@ -6,7 +6,8 @@
      (in <namespace>.UI.Controls.<class>, the namespace the markup registers), a panel; a table's panel renders a table
      of the table's records (the table's class named by the naming policy the data access is built with; the first 100, through BaseClasses' GetRecordList) before its contents, a record's panel a
      table of its record's fields, each column's name and value, of the record whose key the page's address gives under
-     the table's name (as the designer's links to a record page give it; no key, as on an add page: no values). -->
+     the table's name (as the designer's links to a record page give it; no key, as on an add page, or a table without
+     one: no values). -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns:cg="urn:XSLTCodeGenFunctions">
   <xsl:output method="text" />
   <xsl:param name="gNamespace" />
@@ -49,7 +50,8 @@
               <xsl:variable name="table" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']))" />
               <xsl:value-of select="concat('        protected override void RenderContents(System.Web.UI.HtmlTextWriter writer)&#10;        {&#10;',
                 '            string id = this.Page.Request.QueryString[&quot;', *[local-name() = 'Table'], '&quot;];&#10;',
-                '            BaseClasses.IRecord record = id == null ? null : ', $table, '.Instance.GetRecordData(id, false);&#10;',
+                '            BaseClasses.IPrimaryKeyTable keyed = ', $table, '.Instance as BaseClasses.IPrimaryKeyTable;&#10;',
+                '            BaseClasses.IRecord record = id == null || keyed == null ? null : keyed.GetRecordData(id, false);&#10;',
                 '            writer.Write(&quot;&lt;table&gt;&quot;);&#10;',
                 '            foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;',
                 '                writer.Write(&quot;&lt;tr&gt;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(column.Name) + &quot;&lt;/td&gt;&lt;td&gt;&quot; + (record == null ? &quot;&quot; : System.Web.HttpUtility.HtmlEncode(record.GetValue(column).ToString())) + &quot;&lt;/td&gt;&lt;/tr&gt;&quot;);&#10;',
