@@ -43,6 +43,11 @@ Public Class BuildApplicationTests
         Assert.True(result(0) = "Finished." AndAlso result(result.Length - 4).Contains("<td>1</td><td>Admin</td>") AndAlso result(result.Length - 3).Contains("<td>Bob</td><td>2</td>"), shown)
         ' The table without a key and the view: their data access is written and compiled, and their table pages list their rows.
         Assert.True(result(result.Length - 2).Contains("<td>First note</td>") AndAlso result(result.Length - 1).Contains("<td>Ann</td>"), shown)
+        ' The generated pages hold ASP.NET markup alone: no layout block and no GEN tag the build turns into it.
+        For Each page As String In Directory.GetFiles(folder, "*.aspx", SearchOption.AllDirectories)
+            Dim markup As String = File.ReadAllText(page)
+            Assert.False(markup.Contains("<Layout") OrElse markup.Contains("GEN:"), page & ": " & markup)
+        Next
     End Sub
 
     ' The built table page shows the table's records: a row the test put in the fixture's Customers table is in the

@@ -208,7 +208,7 @@ Namespace Designer.CodeGenerator
             ASPXParser.Parse(unparsedOutput)
 
             'STEP 2 update the parse tree
-            Dim GenandAspTagsArrayList As ArrayList = ASPXParser.GenAndAspInCurrentDomLevel
+            Dim GenandAspTagsArrayList As ArrayList = ASPXParser.GenAndAspInAllDomLevel
             Dim LayoutLTagsArrayList As ArrayList = ASPXParser.GetTagByName("Layout")
 
             'STEP 2 begin the recursive cleanup
@@ -233,7 +233,10 @@ Namespace Designer.CodeGenerator
                 For Each layouttag As Parser.Tag In LayoutLTagsArrayList
                     If layouttag.GetAttribute("Type").Equals(initialPageLayout, StringComparison.InvariantCultureIgnoreCase) Then
                         Dim htmlWriter As New AspxTextWriter(New System.IO.StringWriter)
-                        Parser.Tag.WriteTraverse(layouttag, htmlWriter)
+                        ' The layout's content, without the Layout element that marks it.
+                        For Each child As Parser.Tag In layouttag.ChildTags.ToArrayList()
+                            Parser.Tag.WriteTraverse(child, htmlWriter)
+                        Next
                         htmlWriter.Flush()
                         Dim layoutcode As String
                         layoutcode = htmlWriter.InnerWriter.ToString
