@@ -1,6 +1,7 @@
 <?xml version="1.0" encoding="utf-8"?>
 <!-- Page definition to layout definition (PageCreator: compiled at start, run for each new page; the result is read back as a LayoutDefinition).
-     Plainest form: the page's layout (PageLayout, named as the page) holds a row for each panel, whose cell places the panel
+     Plainest form: the page's layout (PageLayout, named as the page; on a master page, its prolog and epilog the content
+     of the master's one placeholder, PageSection) holds a row for each panel, whose cell places the panel
      (a GEN tag of its name); each panel's layout (PanelLayout) is one row of one empty cell, and a table panel's a second row
      placing its search and filter section (a GEN:Group of the panel's SearchGroupName), whose layout (SearchAndFilterSection,
      of the panel) is one row of one empty cell. -->
@@ -9,6 +10,10 @@
   <xsl:template match="/PageDefinition">
     <LayoutDefinition>
       <Layout Name="{Self/Name}" Type="PageLayout" PanelControlName="{Self/Name}">
+        <xsl:if test="normalize-space(Self/MasterLayout)">
+          <Prolog>&lt;asp:Content ContentPlaceHolderID="PageSection" runat="server"&gt;</Prolog>
+          <Epilog>&lt;/asp:Content&gt;</Epilog>
+        </xsl:if>
         <xsl:for-each select="Panels/Panel">
           <Row>
             <Cell>

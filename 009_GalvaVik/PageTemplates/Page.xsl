@@ -1,6 +1,6 @@
 <?xml version="1.0" encoding="utf-8"?>
 <!-- Page definition to component definition (PageCreator: compiled at start, run for each new page with gOutputType and gCheckSum).
-     Plainest form: of the designer's version (11.1.0, that of its libraries), the page (Self: its Type, Page when it names none, its Name and the folder its files are generated in) composed of its panels, each a component of its name bound to its table
+     Plainest form: of the designer's version (11.1.0, that of its libraries), the page (Self: its Type, Page when it names none, its Name, the folder its files are generated in and the master page it takes, if any) composed of its panels, each a component of its name bound to its table
      (Type Table for a panel of many records, Record for one), of its style (PanelStyle, the prototype in Designer/PanelStyles.xml the layout editor reads) when it names one,
      and a component for each of its filters' controls (its name, or its from and to names for a range), of the filter's type on its field and table. -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns="http://www.galvavik.com/designer">
@@ -15,6 +15,7 @@
         <Type><xsl:choose><xsl:when test="normalize-space(Self/Type)"><xsl:value-of select="Self/Type" /></xsl:when><xsl:otherwise>Page</xsl:otherwise></xsl:choose></Type>
         <Name><xsl:value-of select="Self/Name" /></Name>
         <GenerateDirectory><xsl:value-of select="Self/GenerateDirectory" /></GenerateDirectory>
+        <xsl:if test="normalize-space(Self/MasterLayout)"><MasterLayout><xsl:value-of select="Self/MasterLayout" /></MasterLayout></xsl:if>
       </Self>
       <ComposedOf>
         <xsl:for-each select="Panels/Panel">

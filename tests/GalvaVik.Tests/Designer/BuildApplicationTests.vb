@@ -33,20 +33,22 @@ Public Class BuildApplicationTests
         Assert.True(orders.Contains(".Business.CustomersTable, App_Code") AndAlso orders.Contains(".Business.ProductsTable, App_Code"), orders)
     End Sub
 
-    ' Tables named Roles and Users (Users with a foreign key to Roles; the data access names Roles' classes Roles1...): the
-    ' second application is rebuilt and compiled, and both table pages list their rows.
+    ' The second application: tables named Roles and Users (Users with a foreign key to Roles; the data access names Roles'
+    ' classes Roles1...), a table without a key and a view. It is rebuilt and compiled, and each table page lists its rows.
     <Fact>
-    Public Sub RebuiltApplicationOfRolesAndUsersServesTheirTablePages()
-        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(Path.GetTempPath(), "second-build", DesignerFixture.AppName), DesignerFixture.SecondApplicationFolder())
+    Public Sub RebuiltSecondApplicationServesEachTablePage()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "build-apps", "second", DesignerFixture.AppName), DesignerFixture.SecondApplicationFolder())
         Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Roles/Show-Roles-Table.aspx", "Users/Show-Users-Table.aspx", "Notes/Show-Notes-Table.aspx", "UserNames/Show-UserNames-Table.aspx"))
         Dim shown As String = String.Join(Environment.NewLine, result)
         Assert.True(result(0) = "Finished." AndAlso result(result.Length - 4).Contains("<td>1</td><td>Admin</td>") AndAlso result(result.Length - 3).Contains("<td>Bob</td><td>2</td>"), shown)
         ' The table without a key and the view: their data access is written and compiled, and their table pages list their rows.
         Assert.True(result(result.Length - 2).Contains("<td>First note</td>") AndAlso result(result.Length - 1).Contains("<td>Ann</td>"), shown)
-        ' The generated pages hold ASP.NET markup alone: no layout block and no GEN tag the build turns into it.
+        ' The generated pages hold ASP.NET markup alone (no layout block, no GEN tag the build turns into it) and take the
+        ' default master page, which the build writes of the page style's Blank.
+        Assert.True(File.Exists(Path.Combine(folder, "Master Pages", "Blank.master")), shown)
         For Each page As String In Directory.GetFiles(folder, "*.aspx", SearchOption.AllDirectories)
             Dim markup As String = File.ReadAllText(page)
-            Assert.False(markup.Contains("<Layout") OrElse markup.Contains("GEN:"), page & ": " & markup)
+            Assert.False(markup.Contains("<Layout") OrElse markup.Contains("GEN:") OrElse Not markup.Contains("MasterPageFile=""../Master Pages/Blank.master"""), page & ": " & markup)
         Next
     End Sub
 

@@ -1,17 +1,20 @@
 <?xml version="1.0" encoding="utf-8"?>
 <!-- Layout definition to ASP.NET markup (ASPGenerator: compiled at start, run on a panel's layout definition with its
      ASPCodeGenFunctions as extension object urn:ASPCodeGenFunctions). Plainest form: the page's layout as the HTML
-     layout block ImlComponent.CreateLayoutFile keeps, a table of its rows and cells (a page's in a document whose
-     head and form run at the server, as the theme and the controls need); a cell that places a panel
+     layout block ImlComponent.CreateLayoutFile keeps, a table of its rows and cells between the layout's prolog and
+     epilog (a master page's, or a page's that takes none, in a document whose head and form run at the server, as the
+     theme and the controls need; a page on a master has its content in its prolog and epilog); a cell that places a panel
      (GEN:Panel NAME) holds the panel's control (GEN:Table of that name around the panel's layout), and each cell's GEN
      tags are turned into ASP.NET markup by ProcessGenTags. -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns:gen="urn:ASPCodeGenFunctions">
   <xsl:output method="text" />
   <xsl:template match="/">
-    <xsl:variable name="page" select="//Layout[1]/@Type = 'PageLayout'" />
+    <xsl:variable name="page" select="(//Layout[1]/@Type = 'PageLayout' and not(normalize-space(//Layout[1]/Prolog))) or //Layout[1]/@Type = 'MasterPageLayout'" />
     <xsl:text>&lt;Layout Type="HTML"&gt;</xsl:text>
     <xsl:if test="$page">&lt;html&gt;&lt;head runat="server"&gt;&lt;title&gt;<xsl:value-of select="//Layout[1]/@Name" />&lt;/title&gt;&lt;/head&gt;&lt;body&gt;&lt;form id="Form1" runat="server"&gt;</xsl:if>
+    <xsl:value-of select="//Layout[1]/Prolog" />
     <xsl:apply-templates select="//Layout[1]" />
+    <xsl:value-of select="//Layout[1]/Epilog" />
     <xsl:if test="$page">&lt;/form&gt;&lt;/body&gt;&lt;/html&gt;</xsl:if>
     <xsl:text>&lt;/Layout&gt;</xsl:text>
   </xsl:template>
