@@ -6,8 +6,12 @@ Imports GalvaVik.DesignerUI.Main
 <Collection("WinForms")>
 Public Class BuildApplicationTests
 
+    ''' <summary>The copy of the fixture's application the tests build, in the test output folder (the temporary folder
+    ''' is shared by every test run on the machine).</summary>
+    Private Shared ReadOnly BuiltCopy As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "build-apps", "fixture", DesignerFixture.AppName)
+
     Private Shared Function Build(cancel As Boolean, Optional ownPage As String = Nothing, Optional served As String = Nothing) As String()
-        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(Path.GetTempPath(), "i36build", DesignerFixture.AppName))
+        Dim folder As String = DesignerFixture.CopyApplication(BuiltCopy)
         If ownPage IsNot Nothing Then File.WriteAllText(Path.Combine(folder, "Own.aspx"), ownPage)
         Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, cancel, served))
         If served IsNot Nothing Then Return result
@@ -29,7 +33,7 @@ Public Class BuildApplicationTests
             Next
         Next
         ' The key tables of Orders are named by the classes the data access has for them.
-        Dim orders As String = File.ReadAllText(Path.Combine(Path.GetTempPath(), "i36build", DesignerFixture.AppName, "App_Code", "Data Access Layer", "OrdersDefinition.cs"))
+        Dim orders As String = File.ReadAllText(Path.Combine(BuiltCopy, "App_Code", "Data Access Layer", "OrdersDefinition.cs"))
         Assert.True(orders.Contains(".Business.CustomersTable, App_Code") AndAlso orders.Contains(".Business.ProductsTable, App_Code"), orders)
     End Sub
 
