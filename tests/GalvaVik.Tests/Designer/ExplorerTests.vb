@@ -79,7 +79,8 @@ Public Class ExplorerTests
     End Sub
 
     ' D9 on a copy of the application fixture: New > Blank Page from the toolbar and the context menu's New Control
-    ' (ASCX) with the Customers folder selected, New Master Page with Master Pages selected; each definition written.
+    ' (ASCX) with the Customers folder selected, New Master Page and New Master Mobile Page with Master Pages selected;
+    ' each definition written (the mobile master's from the page style's mobile master, for small screens).
     Public Class NewPagesSession
         Inherits DesignerSession
 
@@ -91,6 +92,8 @@ Public Class ExplorerTests
             tree.miNewASCXPage.PerformClick()
             tree.SelectedNode = tree.FindNodeByNodePath("Presentation Layer (Pages)\Master Pages")
             tree.miNewMasterPage.PerformClick()
+            tree.SelectedNode = tree.FindNodeByNodePath("Presentation Layer (Pages)\Master Pages")
+            tree.miNewMobileMasterPage.PerformClick()
             DesignerWindow.Pump(1)
             Return Directory.GetFiles(folder, "MyPage*", SearchOption.AllDirectories).Select(Function(f) f.Substring(folder.Length + 1)).OrderBy(Function(f) f).
                 Concat(ExplorerNodes().Where(Function(n) n.Contains("/MyPage"))).ToArray()
@@ -106,6 +109,8 @@ Public Class ExplorerTests
         Assert.Contains(made, Function(n) n.StartsWith("Presentation Layer (Pages)/Customers/MyPage."))
         Assert.Contains("Presentation Layer (Pages)/Customers/MyPage1.ascx", made)
         Assert.Contains("Presentation Layer (Pages)/Master Pages/MyPage2.master", made)
+        Assert.Contains(Path.Combine("Master Pages", "MyPageMobile.xml"), made)
+        Assert.Contains("<DeviceSize>Small</DeviceSize>", File.ReadAllText(Path.Combine(folder, "Master Pages", "MyPageMobile.xml")))
     End Sub
 
 End Class

@@ -27,8 +27,9 @@ Public Class RunApplicationTests
     ' D32: Build > Run Application builds first (the run option "build before running"), which the edition's build
     ' limit refuses; past it, the build Run starts writes the pages and data-access classes of the application's tables
     ' and then runs the application on the web-server stand-in: the designer sees the server running, the address it
-    ' browses is on that server, a table page it serves shows the rows the test put in the table, and stopping the
-    ' server ends it.
+    ' browses (the application's default.aspx) is on that server and serves the start page (Shared/Default.aspx while
+    ' none is set: the application's name), a table page it serves shows the rows the test put in the table, and
+    ' stopping the server ends it.
     <Fact>
     Public Sub RunApplicationServesTheTablePagesUntilTheServerIsStopped()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(Path.GetTempPath(), "i42run", DesignerFixture.AppName))
@@ -39,7 +40,8 @@ Public Class RunApplicationTests
                 Dim shown As String = String.Join(Environment.NewLine, browsed.Concat(result))
                 Assert.True(result(0) IsNot Nothing AndAlso result(0).StartsWith("Trial Edition build limit reached: This edition of GalvaVik Designer is limited to 0 builds"), shown)
                 Assert.True(browsed.Length = 1 AndAlso browsed(0) = result(1) & "default.aspx", shown)
-                Assert.True(result(2) = "running" AndAlso result(3).Contains("<td>" & name & "</td><td>Narvik</td>") AndAlso result(4) = "stopped", shown)
+                Assert.True(result(2) = "running" AndAlso result(3).Contains("<td>" & name & "</td><td>Narvik</td>") AndAlso result(5) = "stopped", shown)
+                Assert.True(result(4).Contains("<h1>" & DesignerFixture.AppName & "</h1>"), shown)
             End Sub)
     End Sub
 
@@ -74,8 +76,9 @@ Public Class RunSession
     ''' <summary>
     ''' Build > Run Application, then, past the build limit, the build it starts in the status dialog, which runs the
     ''' application when it has built it: the build limit's message, the application's address on the server, whether
-    ''' the designer sees the server running, the page as the server serves it, whether the server has ended once
-    ''' stopped, then the build's last message and errors and the other messages.
+    ''' the designer sees the server running, the page as the server serves it, what the application's default.aspx
+    ''' serves, whether the server has ended once stopped, then the build's last message and errors and the other
+    ''' messages.
     ''' </summary>
     Public Function Run(folder As String, page As String) As String()
         Start()
@@ -90,6 +93,7 @@ Public Class RunSession
         Dim server As Integer = MainForm.Instance.WebServerProcessId
         Dim root As String = GalvaVik.Designer.ApplicationFunctions.GetUrl("")
         Dim answer As String = BuildSession.Served(root & page)
+        Dim served As String = BuildSession.Served(root & "default.aspx")
         GalvaVik.Designer.WebServerUtils.WebServerStop()
         Dim stopped As Boolean = WaitFor(Function()
                                              Try
@@ -98,7 +102,7 @@ Public Class RunSession
                                                  Return True
                                              End Try
                                          End Function, 10)
-        Return {refused, root, If(running, "running", "not running"), answer, If(stopped, "stopped", "not stopped"), dialog.lblProgressMessage.Text}.Concat(dialog._errors.Cast(Of String)()).Concat(Messages.Skip(opened + 1)).ToArray()
+        Return {refused, root, If(running, "running", "not running"), answer, served, If(stopped, "stopped", "not stopped"), dialog.lblProgressMessage.Text}.Concat(dialog._errors.Cast(Of String)()).Concat(Messages.Skip(opened + 1)).ToArray()
     End Function
 
     ''' <summary>Whether the address browsed was served (then the page or error), and the message boxes shown.</summary>

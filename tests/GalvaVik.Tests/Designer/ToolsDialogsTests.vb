@@ -11,7 +11,8 @@ Public Class ToolsDialogsTests
     Public Class ToolsSession
         Inherits DesignerSession
 
-        ' Build > Assembly Information: a version out of range is refused, then a good one and a product are saved.
+        ' Build > Assembly Information: a version out of range is refused, then a good one, the product, and the
+        ' company, description and trademark named after it are saved.
         Public Sub EditAssemblyInfo(badVersion As String, version As String, product As String)
             ModalDialogs.Drive(Of AssemblyInfoDialog)(AddressOf MainForm.Instance.miDeploy_EditAssemblyInfo.PerformClick,
                 Sub(d)
@@ -19,6 +20,9 @@ Public Class ToolsDialogsTests
                     d.btnOk.PerformClick()
                     d.tbxVersion.Text = version
                     d.tbxProduct.Text = product
+                    d.tbxCompany.Text = product & " Company"
+                    d.tbxDescription.Text = product & " Description"
+                    d.tbxTrademark.Text = product & " Trademark"
                     d.btnOk.PerformClick()
                 End Sub)
         End Sub
@@ -222,6 +226,9 @@ Public Class ToolsDialogsTests
                 Dim info As String = File.ReadAllText(Directory.GetFiles(folder, "AssemblyInfo.*", SearchOption.AllDirectories).Single())
                 Assert.Contains("AssemblyVersion(""2.1.*"")", info)
                 Assert.Contains("AssemblyProduct(""Tools Test"")", info)
+                Assert.Contains("AssemblyCompany(""Tools Test Company"")", info)
+                Assert.Contains("AssemblyDescription(""Tools Test Description"")", info)
+                Assert.Contains("AssemblyTrademark(""Tools Test Trademark"")", info)
 
                 Assert.True(tools.ViewStateInSession())
                 Assert.Equal("Session", AppSetting(folder, "ViewStateLocation"))
