@@ -81,12 +81,19 @@ Namespace Designer
 #Region "private members"
 
         Private Sub TryToDeploy()
-            Dim deploymentSucceded As Boolean = False
             ' Start creates the agent and runs its Start, which for most agents performs the whole
             ' build on this thread before any progress dialog. A False result with no error
             ' message ends here silently; a non-empty error message arrives as an exception.
             If Not Me.Start() Then Exit Sub
+            DeployStarted()
+        End Sub
 
+        ''' <summary>
+        ''' The deployment once its agent has started: the agent's Deploy (through the progress dialog
+        ''' when it counts steps), then its Finish.
+        ''' </summary>
+        Private Sub DeployStarted()
+            Dim deploymentSucceded As Boolean = False
             Dim message As String
             Dim errorMessage As String = ""
             ' A positive step count selects the progress dialog: the file count for the
@@ -508,6 +515,16 @@ Namespace Designer
                     If Not CreateDeploymentFolder() Then
                         Return False
                     End If
+                Catch ex As System.Exception
+                    errMsg = "Publish to Cloud failed. " + ex.Message
+                    Return False
+                End Try
+                Return Connect()
+            End Function
+
+            ''' <summary>Past the deployment folder and its build: the connection to the FTP server the folder is published to.</summary>
+            Friend Function Connect() As Boolean
+                Try
                     Dim lsFTPServerPath As String = CStr(AppInfoSettings.Current.GetOptionValue("FTPServerPath", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
                     Dim lsFTPUser As String = CStr(AppInfoSettings.Current.GetOptionValue("FTPUser", Nothing, Cdf.Constants.DeviceSizeEnum.Large))
                     Dim serverName As String

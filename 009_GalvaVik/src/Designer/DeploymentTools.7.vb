@@ -524,9 +524,7 @@ Namespace Designer
                 ' Hidden and system files are skipped; subdirectories are copied regardless of
                 ' their attributes.
                 If attrHidden <= 0 AndAlso attrSystem <= 0 Then
-                    ' Source paths are local, so the file name is whatever follows the last
-                    ' backslash.
-                    sourceFileName = sourceFile.Substring(sourceFile.LastIndexOf("\", StringComparison.InvariantCulture) + 1)
+                    sourceFileName = Path.GetFileName(sourceFile)
                     Copy(sourceFile, destinationDirectory, sourceFileName)
                     If worker IsNot Nothing Then
                         ' The value 50 is fixed, so progress events mark only that a file was
@@ -545,7 +543,7 @@ Namespace Designer
                     e.Cancel = True
                     Exit Sub
                 End If
-                Dim dirtoCopyName As String = directoryName.Substring(directoryName.LastIndexOf("\", StringComparison.InvariantCulture) + 1)
+                Dim dirtoCopyName As String = Path.GetFileName(directoryName)
                 ' The destination path uses the subclass's separator; for FTP it stays relative to
                 ' the base dir.
                 DirectoryCopy(directoryName, BuildDestinationPath(destinationDirectory, dirtoCopyName), worker, e)

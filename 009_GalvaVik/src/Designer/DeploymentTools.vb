@@ -513,6 +513,10 @@ Namespace Designer
             If errorCount = 0 AndAlso genDeploymentInstaller Then
                 errorCount = CompileFrameworkDeploymentProject(messageDelegate)
             End If
+            ' The MSI deployment (GenerateMSIInstaller) then builds its setup project into the installer file.
+            If errorCount = 0 AndAlso genDeploymentInstaller AndAlso AppInfoSettings.Current.GetOptionBoolean("GenerateMSIInstaller", Nothing, False) Then
+                errorCount = CompileFrameworkInstaller(messageDelegate)
+            End If
             If errorCount = 0 Then
                 ShowMessage(messageDelegate, "Build complete.", StatusMessage.MessageLevel.Success, StatusMessage.MessagePriority.Normal)
             End If

@@ -158,6 +158,7 @@ Public Class CloudStep
 
     Private Sub CloudStep_InitializeStep(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.InitializeStep
         Call InitializeDefaultValues()
+        Me.IsInitialized = True
         txtServerPath.Focus()
     End Sub
 

@@ -88,6 +88,7 @@ Public Class PublishToLocalServerStep
 
     Private Sub PublishToLocalServerStep_InitializeStep(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.InitializeStep
         InitializeDefaultValues()
+        Me.IsInitialized = True
         txtServerPath.Focus()
     End Sub
 

@@ -5,10 +5,15 @@
 ' per project a "Build started" line, the compiler's errors as "file(line,col): error CODE: text", the output
 ' assembly, a closing "========== Build: ..." count, exit code 0 when every project built and 1 otherwise. A web site
 ' (a folder, no project file) is built as ASP.NET builds it: each page, user control and master page is compiled
-' with its code file and App_Code by the ASP.NET runtime in an application domain for that folder.
+' with its code file and App_Code by the ASP.NET runtime in an application domain for that folder. A setup project
+' (.vdproj) stands in for Windows Installer, which is not here: the installer file its configuration names
+' (OutputFilename, beside the project) is written as a zip archive of the folder its web application folder takes its
+' files from (SourcePath).
 ' A solution or project that is not there is reported as devenv reports it, and nothing is built.
 ' Started without /build it stands in for the IDE: a window named after the solution that lists its projects and
 ' the files it was asked to open, open until it is closed.
+Imports System.IO.Compression
+Imports System.Text.RegularExpressions
 Imports System.Windows.Forms
 Imports Microsoft.CodeAnalysis
 
@@ -23,7 +28,8 @@ Public Module DevEnv
             Return 0
         End If
         Dim configuration As String = If(buildAt + 1 < args.Length, args(buildAt + 1), "Debug")
-        Dim target As String = Path.GetFullPath(args(0))
+        ' The path as the designer gives it, with Windows' separators.
+        Dim target As String = Path.GetFullPath(args(0).Replace("\"c, Path.DirectorySeparatorChar))
         Dim projects As New List(Of String)
         If Not File.Exists(target) Then
             Console.WriteLine("The following files were specified on the command line:{0}    {1}{0}These files could not be found and will not be loaded.", Environment.NewLine, target)
@@ -94,6 +100,7 @@ Public Module DevEnv
 
     Private Function Build(ByVal projectFile As String, ByVal configuration As String) As Boolean
         If Directory.Exists(projectFile) Then Return BuildWebSite(projectFile, configuration)
+        If projectFile.EndsWith(".vdproj", StringComparison.OrdinalIgnoreCase) Then Return BuildSetup(projectFile, configuration.Split("|"c)(0))
         Dim folder As String = Path.GetDirectoryName(projectFile)
         Dim project As XDocument = XDocument.Load(projectFile)
         Dim props As Dictionary(Of String, String) = Properties(project, configuration)
@@ -157,6 +164,26 @@ Public Module DevEnv
             Console.WriteLine(line)
         Next
         Return errors.Length = 0
+    End Function
+
+    ' A setup project's values are written "Name" = "8:value" (backslashes doubled), in nested blocks.
+    Private Function BuildSetup(ByVal projectFile As String, ByVal configuration As String) As Boolean
+        Console.WriteLine("------ Build started: Project: {0}, Configuration: {1} ------", Path.GetFileNameWithoutExtension(projectFile), configuration)
+        Dim text As String = File.ReadAllText(projectFile)
+        Dim output As Match = Regex.Match(text, """" & configuration & """\s*\{[^}]*""OutputFilename"" = ""8:([^""]*)""")
+        Dim source As Match = Regex.Match(text, """SourcePath"" = ""8:([^""]*)""")
+        Dim folder As String = Path.GetDirectoryName(projectFile)
+        Dim site As String = If(source.Success, LocalPath(folder, source.Groups(1).Value.Replace("\\", "\")), Nothing)
+        If Not output.Success OrElse site Is Nothing OrElse Not Directory.Exists(site) Then
+            Console.WriteLine("{0} : error : No installer file is named for {1}, or the folder its files come from is not there.", projectFile, configuration)
+            Return False
+        End If
+        Dim installer As String = LocalPath(folder, output.Groups(1).Value.Replace("\\", "\"))
+        Directory.CreateDirectory(Path.GetDirectoryName(installer))
+        If File.Exists(installer) Then File.Delete(installer)
+        ZipFile.CreateFromDirectory(site, installer)
+        Console.WriteLine("Building file '{0}'...", installer)
+        Return True
     End Function
 
     Private Function VisualBasicCompile(ByVal assemblyName As String, ByVal kind As OutputKind, ByVal sources As List(Of String), ByVal references As List(Of MetadataReference), ByVal props As Dictionary(Of String, String), ByVal importNames As IEnumerable(Of String)) As Compilation

@@ -1,3 +1,4 @@
+Imports System.Diagnostics
 Imports System.Reflection
 Imports System.Xml.Linq
 Imports System.Windows.Forms
@@ -90,10 +91,7 @@ Public Class BuildRunDeployTests
     ' folder holds the built application: its pages, and its bin with App_Code compiled.
     <Fact>
     Public Sub DeploymentWizardPastTheLicenceDeploysToAFolder()
-        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(Path.GetTempPath(), "i42deploy", DesignerFixture.AppName))
-        For Each earlier As String In Directory.GetDirectories(Path.GetDirectoryName(folder), DesignerFixture.AppName & "_Deploy*")
-            Directory.Delete(earlier, True)
-        Next
+        Dim folder As String = ToDeploy("i42deploy")
         Dim result As String() = DesignerInstall.Run(Function(session As DeploySession) session.DeployToFolder(folder))
         Dim shown As String = String.Join(Environment.NewLine, result)
         Dim refused As Integer = Array.FindIndex(result, Function(line) line.StartsWith("refused:"))
@@ -108,6 +106,60 @@ Public Class BuildRunDeployTests
         Assert.Contains("build Finished. ", result)
         Assert.True(File.Exists(Path.Combine(deployFolder, "Customers", "Show-Customers-Table.aspx")), shown)
         Assert.Single(Directory.GetFiles(Path.Combine(deployFolder, "Bin"), "App_Code.*.dll"))
+    End Sub
+
+    ' A copy of the fixture in the temporary folder's subfolder, with no deployment folder beside it from earlier runs.
+    Private Shared Function ToDeploy(name As String) As String
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(Path.GetTempPath(), name, DesignerFixture.AppName))
+        For Each earlier As String In Directory.GetDirectories(Path.GetDirectoryName(folder), DesignerFixture.AppName & "_Deploy*")
+            Directory.Delete(earlier, True)
+        Next
+        Return folder
+    End Function
+
+    ' D36: the wizard's Windows Installer choice, past Finish's licence check and the build limit as above: the
+    ' deployment folder gets the solution and the setup project of the install's templates, and the build with the
+    ' deployment installer builds the setup project (the Visual Studio stand-in, in Windows Installer's place) into the
+    ' installer file the wizard names (CommonUtils.GetMSIFileName), which carries the deployed site.
+    <Fact>
+    Public Sub DeploymentWizardPastTheLicenceBuildsTheMsiInstaller()
+        Dim folder As String = ToDeploy("i37msi")
+        Dim result As String() = DesignerInstall.Run(Function(session As DeploySession) session.DeployToFolder(folder, msi:=True))
+        Dim installer As String = Path.Combine(result.Last().Substring("folder ".Length), "setup", DesignerFixture.AppName & ".msi")
+        Assert.True(result.Contains("build Finished. ") AndAlso File.Exists(installer), String.Join(Environment.NewLine, result))
+        Using archive As IO.Compression.ZipArchive = IO.Compression.ZipFile.OpenRead(installer)
+            Assert.Contains("Customers/Show-Customers-Table.aspx", archive.Entries.Select(Function(e) e.FullName))
+        End Using
+    End Sub
+
+    ' D36: the wizard's FTP choice, to an FTP server on this machine (Debian's python3-pyftpdlib, run for this test):
+    ' past Finish's licence check and the build limit, the publishing connects and uploads the deployment folder into
+    ' the server's folder the address names.
+    <Fact>
+    Public Sub DeploymentWizardPastTheLicencePublishesByFtp()
+        Dim folder As String = ToDeploy("i37ftp")
+        Dim root As String = Path.Combine(Path.GetDirectoryName(folder), "server")
+        If Directory.Exists(root) Then Directory.Delete(root, True)
+        Directory.CreateDirectory(root)
+        Dim server As Process = Process.Start(New ProcessStartInfo("/usr/bin/python3", "-m pyftpdlib -i 127.0.37.21 -p 21 -w -u galvavik -P galvavik -d """ & root & """") With {.UseShellExecute = False, .RedirectStandardError = True})
+        Try
+            server.BeginErrorReadLine()
+            Assert.True(DesignerSession.WaitFor(Function()
+                                                    Try
+                                                        Using client As New Net.Sockets.TcpClient("127.0.37.21", 21)
+                                                            Return True
+                                                        End Using
+                                                    Catch ex As Net.Sockets.SocketException
+                                                        Return server.HasExited
+                                                    End Try
+                                                End Function, 20) AndAlso Not server.HasExited, "no FTP server")
+            Dim result As String() = DesignerInstall.Run(Function(session As DeploySession) session.DeployToFolder(folder, ftp:={"ftp://127.0.37.21/site", "galvavik", "galvavik"}))
+            Dim shown As String = String.Join(Environment.NewLine, result)
+            Assert.True(result.Contains("connected True"), shown)
+            Assert.True(File.Exists(Path.Combine(root, "site", "deploy", "Customers", "Show-Customers-Table.aspx")), shown)
+        Finally
+            server.Kill()
+        End Try
     End Sub
 
     ' D31: Build > Regenerate Stored Procedures on a copy of the fixture whose connection entry is SQL Server's (no server
@@ -136,9 +188,12 @@ Public Class DeploySession
     ''' Tools > Deployment Wizard through its steps to Finish, which the licence refuses; then
     ''' again, and past the check at Finish (the steps' validation and saving, then OK as Finish gives), the deployment,
     ''' and past its build limit the build; the steps shown, the refusal, the message boxes, the build's end and errors
-    ''' and the deployment folder the wizard saved.
+    ''' and the deployment folder the wizard saved. With an FTP address (ftp://host/folder, user and password) the
+    ''' deployment is published there (the type step's FTP choice and the FTP step's values, as a user gives them), and
+    ''' past the build the publishing goes on (PublishToCloud.Connect, then the deployment through its progress dialog,
+    ''' which closes when done); with msi the type step's Windows Installer choice.
     ''' </summary>
-    Public Function DeployToFolder(folder As String) As String()
+    Public Function DeployToFolder(folder As String, Optional msi As Boolean = False, Optional ftp As String() = Nothing) As String()
         Start()
         OpenApplication(folder)
         Dim opened As Integer = Messages.Length
@@ -154,7 +209,16 @@ Public Class DeploySession
                           Activate(dlg)
                           Return
                       End If
-                      Log("step " & wizard.GetCurrentStep().Name & " next:" & wizard.NextEnabled & " finish:" & wizard.FinishEnabled)
+                      Dim current As TSWizards.BaseStep = wizard.GetCurrentStep()
+                      If TypeOf current Is DeploymentTypeStep Then
+                          If msi Then CType(current, DeploymentTypeStep).rbtnMSI.Checked = True
+                          If ftp IsNot Nothing Then CType(current, DeploymentTypeStep).rbtnCloud.Checked = True
+                      ElseIf TypeOf current Is CloudStep Then
+                          CType(current, CloudStep).txtServerPath.Text = ftp(0)
+                          CType(current, CloudStep).txtUserName.Text = ftp(1)
+                          CType(current, CloudStep).txtPassword.Text = ftp(2)
+                      End If
+                      Log("step " & current.Name & " next:" & wizard.NextEnabled & " finish:" & wizard.FinishEnabled)
                       If Not wizard.FinishEnabled Then
                           CType(wizard.WizardNextButton, Button).PerformClick()
                       ElseIf Not pastLicence Then
@@ -174,6 +238,21 @@ Public Class DeploySession
         Dim dialog As GalvaVik.Designer.BuildStatusDialog = Build(New GalvaVik.Designer.BuildStatusDialog(True, False, True, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False))
         Log("build " & dialog.lblProgressMessage.Text & " " & String.Join(" | ", dialog._errors.Cast(Of String)()))
         _log.AddRange(Messages.Skip(opened))
+        opened = Messages.Length
+        If ftp IsNot Nothing Then
+            Dim deployment As New GalvaVik.Designer.ApplicationDeployment()
+            Dim agent As Object = Activator.CreateInstance(GetType(GalvaVik.Designer.ApplicationDeployment).GetNestedType("PublishToCloud", BindingFlags.NonPublic), True)
+            GetType(GalvaVik.Designer.ApplicationDeployment).GetField("deploymentAgent", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(deployment, agent)
+            Log("connected " & CStr(agent.GetType().GetMethod("Connect", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(agent, Nothing)))
+            ' The progress dialog's "close when complete", as its user ticks it.
+            GalvaVik.Designer.DesignerSettings.Current.BuildDialogAutoClose = True
+            Drive(Sub() GetType(GalvaVik.Designer.ApplicationDeployment).GetMethod("DeployStarted", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(deployment, Nothing),
+                  Function() Application.OpenForms.OfType(Of GalvaVik.DesignerUI.Dialogs.ProgressDialog)().FirstOrDefault(),
+                  Sub(progress)
+                  End Sub,
+                  Sub(progress) progress.Close(), 120)
+            _log.AddRange(Messages.Skip(opened))
+        End If
         Dim deployed As String = CStr(GalvaVik.Designer.AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
         Log("folder " & deployed)
         Return _log.ToArray()
