@@ -1500,37 +1500,18 @@ Namespace Utils
 										If (ValueTypeKeyValue.Name = "ValueType") Then
 											valueType = CInt(ValueTypeKeyValue.Value.ToString)
 										End If
-										Select Case valueType
-											Case CType(BaseClasses.Data.ValueType.AutoNumber, Integer), CType(BaseClasses.Data.ValueType.Lookup, Integer), CType(BaseClasses.Data.ValueType.Numeric, Integer)
-												' CInt throws OverflowException for values outside
-												' the Integer range.
-												recVal.ColumnValues(c).Value = CInt(ColumnValueKeyValuePair.Value.ToString)
-											Case CType(BaseClasses.Data.ValueType.Text, Integer)
-												recVal.ColumnValues(c).Value = ColumnValueKeyValuePair.Value.ToString
-											Case CType(BaseClasses.Data.ValueType.Binary, Integer)
-												' Binary values must be valid Base64; anything else
-												' throws a FormatException.
-												recVal.ColumnValues(c).Value = Convert.FromBase64String(ColumnValueKeyValuePair.Value.ToString)
-											Case CType(BaseClasses.Data.ValueType.File, Integer)
-												' File values that are not valid Base64 are kept as
-												' the text itself instead of failing.
+										' The server writes ColumnValue.ValueType, the TypeCode of the value it read.
+										Select Case CType(valueType, TypeCode)
+											Case TypeCode.Object
+												' Byte arrays come as Base64 text; other objects (a Guid) keep their text.
 												Try
 													recVal.ColumnValues(c).Value = Convert.FromBase64String(ColumnValueKeyValuePair.Value.ToString)
 												Catch
 													recVal.ColumnValues(c).Value = ColumnValueKeyValuePair.Value.ToString
 												End Try
-											Case CType(BaseClasses.Data.ValueType.Boolean, Integer)
-												recVal.ColumnValues(c).Value = Convert.ToBoolean(ColumnValueKeyValuePair.Value.ToString)
-											Case CType(BaseClasses.Data.ValueType.SmallNumeric, Integer)
-											Case CType(BaseClasses.Data.ValueType.DateWithoutTimeValue, Integer)
-												recVal.ColumnValues(c).Value = Convert.ToDateTime(ColumnValueKeyValuePair.Value.ToString)
-											Case CType(BaseClasses.Data.ValueType.Currency, Integer)
-											Case CType(BaseClasses.Data.ValueType.BigNumeric, Integer)
-												recVal.ColumnValues(c).Value = Convert.ToDecimal(ColumnValueKeyValuePair.Value.ToString)
-											Case CType(BaseClasses.Data.ValueType.BigFloating, Integer)
-												recVal.ColumnValues(c).Value = Convert.ToDouble(ColumnValueKeyValuePair.Value.ToString)
-											Case CType(BaseClasses.Data.ValueType.SmallFloating, Integer)
-											Case CType(BaseClasses.Data.ValueType.UserId, Integer)
+											Case Else
+												' A text that does not convert to the type gives Nothing.
+												recVal.ColumnValues(c) = New BaseClasses.Data.ColumnValue(ColumnValueKeyValuePair.Value.ToString, CType(valueType, TypeCode))
 										End Select
 									End If
 									c = c + 1

@@ -5,20 +5,27 @@ Imports BaseClasses.Data
 Imports BaseClasses.Utils
 
 ''' <summary>
-''' REST mode (B20): a request to the Web API is signed with the keys and its body encrypted,
-''' and a table reads its records from the Web API, as a small listener on 127.0.0.1 checks.
+''' REST mode (B20): a request to the Web API is signed with the keys and its body encrypted, as
+''' a small listener on 127.0.0.1 checks; BaseClassesHostedTests reads records from a hosted Web API.
 ''' </summary>
 <Collection("BaseClasses")>
 Public Class BaseClassesRestTests
 
     ''' <summary>
+    ''' A port of 127.0.0.1 that no one listens on.
+    ''' </summary>
+    Friend Shared Function FreePort() As Integer
+        Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        FreePort = CType(probe.LocalEndpoint, IPEndPoint).Port
+        probe.Stop()
+    End Function
+
+    ''' <summary>
     ''' An HTTP listener started on a free port of 127.0.0.1; host is its address.
     ''' </summary>
     Private Shared Function StartListener(ByRef host As String) As HttpListener
-        Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        probe.Start()
-        host = "http://127.0.0.1:" & CType(probe.LocalEndpoint, IPEndPoint).Port & "/"
-        probe.Stop()
+        host = "http://127.0.0.1:" & FreePort() & "/"
         Dim listener As New HttpListener()
         listener.Prefixes.Add(host)
         listener.Start()
@@ -66,44 +73,6 @@ Public Class BaseClassesRestTests
             settings.RestfulPrivateKey = CStr(saved(2))
             settings.RestfulEnforcePublicPrivateKey = CBool(saved(3))
             settings.RestfulEnforceEncryption = CBool(saved(4))
-        End Try
-    End Sub
-
-    ''' <summary>
-    ''' A page of records read in REST mode: the table posts its query to the Web API, and the
-    ''' JSON it answers is parsed into records and the total.
-    ''' </summary>
-    <Fact>
-    Public Sub RecordsFromJson()
-        UseProgramSettings()
-        Dim host As String = Nothing
-        Dim settings As ApplicationSettings = ApplicationSettings.Current
-        Dim saved As Object() = {settings.RestfulHost, settings.RestfulEnabled}
-        Dim listener As HttpListener = StartListener(host)
-        Try
-            settings.RestfulHost = host
-            settings.RestfulEnabled = True
-            Dim records As String = "[{""ColumnValues"":[{""Value"":""7"",""ValueType"":1},{""Value"":""2"",""ValueType"":2},{""Value"":""12.5"",""ValueType"":11},{""Value"":""2026-03-14"",""ValueType"":9},{""Value"":""rush"",""ValueType"":4}]},{""Key"":""totalRows"",""Value"":""31""}]"
-            Dim seen As Task(Of String) = Task.Run(Function()
-                                                       Dim context As HttpListenerContext = listener.GetContext()
-                                                       Dim reply As Byte() = Text.Encoding.UTF8.GetBytes(Newtonsoft.Json.JsonConvert.SerializeObject(records))
-                                                       context.Response.OutputStream.Write(reply, 0, reply.Length)
-                                                       context.Response.Close()
-                                                       Return context.Request.Url.AbsolutePath
-                                                   End Function)
-            Dim where As New WhereClause()
-            where.iAND(Col(Orders, "Note"), BaseFilter.ComparisonOperator.Contains, "rush")
-            Dim total As Integer
-            Dim page As Collections.ArrayList = Business.OrdersTable.Instance.GetRecordList(where.GetFilter(), Nothing, 0, 10, total)
-
-            Assert.Equal("/Controllers/Orders/PostGetRecordList", seen.Result)
-            Assert.Equal(31, total)
-            Dim order As Business.OrdersRecord = Assert.IsType(Of Business.OrdersRecord)(Assert.Single(page))
-            Assert.Equal({"7", "2", "12.5", "rush"}, {"OrderID", "CustomerID", "Amount", "Note"}.Select(Function(c) CStr(order.GetValue(Col(Orders, c)).Value)).ToArray())
-        Finally
-            listener.Stop()
-            settings.RestfulHost = CStr(saved(0))
-            settings.RestfulEnabled = CBool(saved(1))
         End Try
     End Sub
 
