@@ -29,9 +29,15 @@ Namespace System.Data.SqlServerCe
             End Set
         End Property
 
+        ''' <summary>
+        ''' The database file the Data Source names, as SQL Server Compact gives it.
+        ''' </summary>
         Public Overrides ReadOnly Property Database As String
             Get
-                Return Inner.Database
+                Dim builder As New DbConnectionStringBuilder() With {.ConnectionString = ConnectionString}
+                Dim file As Object = Nothing
+                builder.TryGetValue("Data Source", file)
+                Return CStr(file)
             End Get
         End Property
 

@@ -7,6 +7,7 @@ Imports BaseClasses.Web
 Imports BaseClasses.Web.UI
 Imports BaseClasses.Web.UI.ViewState
 Imports MySql.Data.MySqlClient
+Imports Provider = BaseClasses.Data.SqlProvider.SqlProvider
 
 ''' <summary>
 ''' BaseClasses with its settings and connection in web.config, as a generated application has
@@ -19,12 +20,21 @@ Partial Public Class BaseClassesDatabaseTests
         Inherits MarshalByRefObject
 
         ''' <summary>
-        ''' The TestDb connection as the settings give it (B14), and a table that reads through it.
+        ''' The TestDb connection as the settings give it (B14), and a table that reads through it;
+        ''' the SQL CE connection TestCe (B10) typed by the settings and by its open connection, whose
+        ''' commands and data adapter write and read its rows.
         ''' </summary>
         Public Function Connection() As String()
             Dim settings As ApplicationSettings = ApplicationSettings.Current
             Dim conn As DatabaseConnection = settings.GetConnections().Single(Function(c) c.ConnectionName = "TestDb")
-            Return {settings.GetConnectionType("TestDb").ToString(), conn.TypeOfServer.ToString(), conn.DatabaseName, CStr(Business.OrdersTable.Instance.GetRecordListCount(Nothing, Nothing, Nothing, Nothing))}
+            Dim ce As IDbConnection = Provider.GetConnectionByName("TestCe")
+            ce.Open()
+            Provider.GetCommand("CREATE TABLE Customers (CustomerID int, Name nvarchar(50)); INSERT INTO Customers VALUES (1, 'Ann'), (2, 'Bob')", ce).ExecuteNonQuery()
+            Dim rows As New DataSet()
+            Provider.FillDataAdapter(Provider.GetDataAdapter(Provider.GetCommand("SELECT Name FROM Customers ORDER BY CustomerID", ce), ce), rows, 0, 10, "Customers")
+            ce.Close()
+            Return {settings.GetConnectionType("TestDb").ToString(), conn.TypeOfServer.ToString(), conn.DatabaseName, CStr(Business.OrdersTable.Instance.GetRecordListCount(Nothing, Nothing, Nothing, Nothing)),
+                    settings.GetConnectionType("TestCe").ToString(), Provider.GetConnectionType(ce).ToString(), String.Join(",", rows.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))}
         End Function
 
         ''' <summary>
@@ -95,15 +105,17 @@ Partial Public Class BaseClassesDatabaseTests
 
     ''' <summary>
     ''' Runs job in a new application domain whose configuration is a web.config with the
-    ''' application's settings and the TestDb connection. MySql.Data 6.9 cannot read MariaDB's
-    ''' utf8mb3 procedure metadata, so the connection takes procedure parameters as given.
+    ''' application's settings, the TestDb connection and a SQL CE file's. MySql.Data 6.9 cannot read
+    ''' MariaDB's utf8mb3 procedure metadata, so the connection takes procedure parameters as given.
     ''' </summary>
     Private Shared Function InWebApp(Of T)(ByVal job As Func(Of WebApp, T)) As T
         Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "galvavik-webapp")
         IO.Directory.CreateDirectory(folder)
+        IO.File.Delete(IO.Path.Combine(folder, "Test.sdf"))
         Dim webConfig As String = IO.Path.Combine(folder, "web.config")
         IO.File.WriteAllText(webConfig, "<?xml version=""1.0""?><configuration><appSettings><add key=""ApplicationNamespace"" value=""GalvaVik.Tests"" /><add key=""ApplicationName"" value=""GalvaVik"" /></appSettings>" &
-            "<connectionStrings><add name=""TestDb"" connectionString=""" & ConnectionString.TrimEnd(";"c) & ";Use Procedure Bodies=false;"" providerName=""MySql.Data.MySqlClient"" /></connectionStrings></configuration>")
+            "<connectionStrings><add name=""TestDb"" connectionString=""" & ConnectionString.TrimEnd(";"c) & ";Use Procedure Bodies=false;"" providerName=""MySql.Data.MySqlClient"" />" &
+            "<add name=""TestCe"" connectionString=""Data Source=" & IO.Path.Combine(folder, "Test.sdf") & """ providerName=""System.Data.SqlServerCe"" /></connectionStrings></configuration>")
         Dim setup As AppDomainSetup = AppDomain.CurrentDomain.SetupInformation
         setup.ConfigurationFile = webConfig
         Dim domain As AppDomain = AppDomain.CreateDomain("webapp", Nothing, setup)
@@ -116,7 +128,7 @@ Partial Public Class BaseClassesDatabaseTests
 
     <Fact>
     Public Sub MySqlConnectionFromWebConfig()
-        Assert.Equal({"MYSQLCLIENT", "MYSQL", "galvavik_test", "5"}, InWebApp(Function(app) app.Connection()))
+        Assert.Equal({"MYSQLCLIENT", "MYSQL", New MySqlConnectionStringBuilder(ConnectionString).Database, "5", "SQLCECLIENT", "SQLCECLIENT", "Ann,Bob"}, InWebApp(Function(app) app.Connection()))
     End Sub
 
     <Fact>
