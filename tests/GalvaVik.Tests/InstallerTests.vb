@@ -23,22 +23,31 @@ Public Class InstallerTests
         Directory.Delete(_app, True)
     End Sub
 
+    ''' <summary>
+    ''' Both connections of a web.config that removes an inherited connection and names its site map provider are
+    ''' edited and saved with OK; a second install opens the web.config the first wrote and saves it again.
+    ''' </summary>
     <Fact>
     Public Sub InstallRewritesAppPathAndTheDialogTestsAndSavesTheMySqlConnection()
         File.WriteAllText(Path.Combine(_app, "Web.config"),
             "<?xml version=""1.0"" encoding=""utf-8""?><configuration>" &
             "<appSettings><add key=""ApplicationName"" value=""Shop"" /><add key=""DefaultPageUrl"" value=""/Shop/Default.aspx"" /></appSettings>" &
-            ShopConnectionWithWrongPassword() & "<system.web><compilation debug=""false"" /></system.web></configuration>")
+            "<connectionStrings><remove name=""LocalSqlServer"" />" & ShopConnectionWithWrongPassword("DatabaseShop1") & ShopConnectionWithWrongPassword("DatabaseShop2") & "</connectionStrings>" &
+            "<system.web><compilation debug=""false"" /><siteMap defaultProvider=""Menu""><providers><add name=""Menu"" type=""System.Web.XmlSiteMapProvider"" siteMapFile=""Menu.sitemap"" /></providers></siteMap></system.web></configuration>")
         Dim captions As New List(Of String)
         Dim steps As New Queue(Of Action(Of Form))
-        ' The user tests the connection as found (wrong password), types the right password, tests again and
-        ' saves with OK.
+        ' The user tests the first connection as found (wrong password), types the right password, tests again,
+        ' types another password for the second connection and saves with OK.
         steps.Enqueue(Sub(f) Click(f, "btnTestConnection"))
         steps.Enqueue(Sub(f)
                           Field(f, "tbxPassword").Text = _db("pwd").ToString()
                           Click(f, "btnTestConnection")
                       End Sub)
-        steps.Enqueue(Sub(f) Click(f, "btnOK"))
+        steps.Enqueue(Sub(f)
+                          CType(Field(f, "lbxConnections"), ListBox).SelectedIndex = 1
+                          Field(f, "tbxPassword").Text = "second"
+                          Click(f, "btnOK")
+                      End Sub)
 
         Assert.Equal(0, RunInstaller(steps, captions, "/Dir=" & _app, "/Vdir=Store", "/Framework=v4_0"))
 
@@ -47,17 +56,25 @@ Public Class InstallerTests
         Assert.Contains("/Store/Default.aspx", config)
         Dim doc As New Xml.XmlDocument()
         doc.LoadXml(config)
-        Assert.Equal(_db("pwd").ToString(), SavedPassword(doc))
+        Assert.Equal({_db("pwd").ToString(), "second"}, {SavedPassword(doc), SavedPassword(doc, "DatabaseShop2")})
+
+        captions.Clear()
+        Assert.Equal(0, RunInstaller(New Queue(Of Action(Of Form))(New Action(Of Form)() {Sub(f) Click(f, "btnOK")}), captions, "/Dir=" & _app, "/Vdir=Store", "/Framework=v4_0"))
+        Assert.Empty(captions)
+        doc.Load(Path.Combine(_app, "Web.config"))
+        Assert.Equal({_db("pwd").ToString(), "second"}, {SavedPassword(doc), SavedPassword(doc, "DatabaseShop2")})
+        Assert.NotNull(doc.SelectSingleNode("configuration/connectionStrings/remove[@name='LocalSqlServer']"))
+        Assert.Equal("Menu.sitemap", doc.SelectSingleNode("configuration/system.web/siteMap/providers/add[@name='Menu']/@siteMapFile")?.Value)
     End Sub
 
-    Private Function ShopConnectionWithWrongPassword() As String
-        Return "<connectionStrings><add name=""DatabaseShop1"" providerName=""MySql.Data.MySqlClient"" connectionString=""Server=" & _db("server").ToString() &
-            ";Port=" & _db("port").ToString() & ";Database=" & _db("database").ToString() & ";Uid=" & _db("uid").ToString() & ";Pwd=wrong"" /></connectionStrings>"
+    Private Function ShopConnectionWithWrongPassword(ByVal name As String) As String
+        Return "<add name=""" & name & """ providerName=""MySql.Data.MySqlClient"" connectionString=""Server=" & _db("server").ToString() &
+            ";Port=" & _db("port").ToString() & ";Database=" & _db("database").ToString() & ";Uid=" & _db("uid").ToString() & ";Pwd=wrong"" />"
     End Function
 
-    Private Shared Function SavedPassword(ByVal webConfig As Xml.XmlDocument) As String
+    Private Shared Function SavedPassword(ByVal webConfig As Xml.XmlDocument, Optional ByVal name As String = "DatabaseShop1") As String
         Dim saved As New DbConnectionStringBuilder() With {
-            .ConnectionString = webConfig.SelectSingleNode("configuration/connectionStrings/add[@name='DatabaseShop1']/@connectionString").Value}
+            .ConnectionString = webConfig.SelectSingleNode("configuration/connectionStrings/add[@name='" & name & "']/@connectionString").Value}
         Return saved("pwd").ToString()
     End Function
 
@@ -66,7 +83,7 @@ Public Class InstallerTests
         Dim sp As String = _app & "_sp"
         File.WriteAllText(Path.Combine(_app, "Web.config"),
             "<configuration><appSettings><add key=""ApplicationName"" value=""Shop"" /><add key=""WebServer"" value=""http://localhost/Shop"" /></appSettings>" &
-            ShopConnectionWithWrongPassword() & "<system.web><siteMap defaultProvider=""Menu""><providers><add name=""Menu"" type=""MenuXmlSiteMapProvider"" /></providers></siteMap>" &
+            "<connectionStrings>" & ShopConnectionWithWrongPassword("DatabaseShop1") & "</connectionStrings><system.web><siteMap defaultProvider=""Menu""><providers><add name=""Menu"" type=""MenuXmlSiteMapProvider"" /></providers></siteMap>" &
             "<roleManager enabled=""true"" /><authentication mode=""Forms"" /><customErrors mode=""On"" /><pages /></system.web></configuration>")
         For Each f As String In {"Bin/Shop.dll", "Bin/Microsoft.SharePoint.dll", "Bin/Old.dll", "App_Themes/Blue/Style.css", "App_Themes/Blue/core.css",
                                  "App_GlobalResources/Shop.resx", "App_GlobalResources/Shop.txt"}

@@ -15,8 +15,8 @@ Namespace GalvaVik.Installer
 ''' <summary>
 ''' Wraps one web.config in two ways. Each instance edits an XmlDocument for app settings and
 ''' system.web elements. The shared members hold System.Configuration sections (siteMap,
-''' roleManager, connection strings) that are kept for the whole wizard and written back by
-''' UpdateWebConfig.
+''' roleManager, connection strings) that are kept for the whole wizard; UpdateWebConfig writes
+''' the connection strings back.
 ''' </summary>
 Friend Class WebConfigSettings
     
@@ -88,8 +88,7 @@ Friend Class WebConfigSettings
     End Property
     
     ''' <summary>
-    ''' Starts as an empty section so UpdateWebConfig has something to merge before any load.
-    ''' LoadWebConfig replaces it.
+    ''' Starts as an empty section; LoadWebConfig replaces it with the file's.
     ''' </summary>
     Private Shared _SiteMapContent As SiteMapSection = New SiteMapSection()
     
@@ -120,8 +119,8 @@ Friend Class WebConfigSettings
     Private Shared _ConnectionStringsToRemove As ConnectionStringsSection = New ConnectionStringsSection()
     
     ''' <summary>
-    ''' Entries here are removed from the file by UpdateWebConfig, after the merge. Every successful
-    ''' LoadWebConfig resets it to an empty section.
+    ''' Entries here are removed from the file by UpdateWebConfig, after the connections are set. Every
+    ''' successful LoadWebConfig resets it to an empty section.
     ''' </summary>
     Friend Shared Property ConnectionStringsToRemove() As ConnectionStringsSection
         Get
@@ -578,9 +577,8 @@ Friend Class WebConfigSettings
     End Function
     
     ''' <summary>
-    ''' Reopens the file, merges the shared sections into the freshly read ones and saves. Every
-    ''' failure, including the lock check below, reaches the caller as the "does not exist"
-    ''' ArgumentException.
+    ''' Reopens the file and writes the shared connection strings into it. Every failure, including
+    ''' the lock check below, reaches the caller as the "does not exist" ArgumentException.
     ''' </summary>
     Friend Shared Sub UpdateWebConfig()
         ' Open the web.config file.
@@ -606,64 +604,39 @@ Friend Class WebConfigSettings
             If newSiteMapSection.SectionInformation.IsLocked = False _
                         And newRoleManagerSection.SectionInformation.IsLocked = False _
                         And newConnectionStringsSection.SectionInformation.IsLocked = False Then
-                If Not (SiteMapContent Is Nothing) Then
-                    newSiteMapSection.DefaultProvider = SiteMapContent.DefaultProvider
-                    For Each newstProvider As ProviderSettings In SiteMapContent.Providers
-                        newSiteMapSection.Providers.Add(newstProvider)
-                    Next
-                End If
-                
-                If Not (RoleManagerSection Is Nothing) Then
-                    newRoleManagerSection.Enabled = RoleManagerSection.Enabled
-                    newRoleManagerSection.DefaultProvider = RoleManagerSection.DefaultProvider
-                    newRoleManagerSection.CacheRolesInCookie = RoleManagerSection.CacheRolesInCookie
-                    
-                    ' Cookie attributes are copied only when roles are cached in a cookie.
-                    ' Otherwise the file's existing cookie attributes stay as they are.
-                    If (RoleManagerSection.CacheRolesInCookie = True) Then
-                        newRoleManagerSection.CookieName = RoleManagerSection.CookieName
-                        newRoleManagerSection.CookiePath = RoleManagerSection.CookiePath
-                        newRoleManagerSection.CookieProtection = RoleManagerSection.CookieProtection
-                        newRoleManagerSection.CookieRequireSSL = RoleManagerSection.CookieRequireSSL
-                        newRoleManagerSection.CookieSlidingExpiration = RoleManagerSection.CookieSlidingExpiration
-                        newRoleManagerSection.CookieTimeout = RoleManagerSection.CookieTimeout
-                        newRoleManagerSection.CreatePersistentCookie = RoleManagerSection.CreatePersistentCookie
-                        newRoleManagerSection.MaxCachedResults = RoleManagerSection.MaxCachedResults
-                        newRoleManagerSection.Domain = RoleManagerSection.Domain
-                    End If
-                    
-                    For Each newProvider As ProviderSettings In RoleManagerSection.Providers
-                        newRoleManagerSection.Providers.Add(newProvider)
-                    Next
-                End If
-                
+                ' Mono's Configuration.Save drops the file's <remove> elements and its providers' settings:
+                ' the connections are set in the file itself, which keeps the rest as it is. The site map
+                ' and role manager sections the installer holds are the file's own and stay as they are.
                 If Not (ConnectionStrings Is Nothing) Then
+                    Dim doc As New XmlDocument()
+                    doc.PreserveWhitespace = True
+                    doc.Load(cfg.FilePath)
+                    Dim section As XmlNode = doc.SelectSingleNode("configuration/connectionStrings")
+                    If section Is Nothing Then section = doc.DocumentElement.AppendChild(doc.CreateElement("connectionStrings"))
                     Dim cs As ConnectionStringSettings
                     For Each cs In ConnectionStrings.ConnectionStrings
-                        ' The entry is found by its name, as .NET's IndexOf does (Mono's compares every value).
-                        Dim existing As ConnectionStringSettings = newConnectionStringsSection.ConnectionStrings(cs.Name)
-                        Dim index As Integer = -1
-                        If existing IsNot Nothing Then
-                            index = newConnectionStringsSection.ConnectionStrings.IndexOf(existing)
+                        Dim entry As XmlElement = CType(section.SelectSingleNode("add[@name='" & cs.Name & "']"), XmlElement)
+                        ' Only entries of the file whose name starts with "Database" (case-sensitive)
+                        ' are updated in place; an entry neither the file nor its parents hold is
+                        ' added. For example, "DatabaseMain" keeps its position and gets the new
+                        ' string and provider, while a new "Reports" is added.
+                        If newConnectionStringsSection.ConnectionStrings(cs.Name) Is Nothing Then
+                            entry = CType(section.AppendChild(doc.CreateElement("add")), XmlElement)
+                            entry.SetAttribute("name", cs.Name)
+                        ElseIf entry Is Nothing OrElse Not cs.Name.StartsWith("Database") Then
+                            Continue For
                         End If
-                        ' Only matching entries whose name starts with "Database" (case-sensitive)
-                        ' are updated in place. For example, "DatabaseMain" keeps its position and
-                        ' gets the new string and provider, while "Reports" is added.
-                        If (index >= 0) AndAlso (cs.Name.StartsWith("Database")) Then
-                            newConnectionStringsSection.ConnectionStrings(index).ConnectionString = cs.ConnectionString
-                            newConnectionStringsSection.ConnectionStrings(index).ProviderName = cs.ProviderName
-                        Else
-                            newConnectionStringsSection.ConnectionStrings.Add(cs)
-                        End If
+                        entry.SetAttribute("connectionString", cs.ConnectionString)
+                        entry.SetAttribute("providerName", cs.ProviderName)
                     Next
                     
                     ' LLPROD-3854: Remove obsolete connections from generated web.config file.
                     For Each cs In ConnectionStringsToRemove.ConnectionStrings
-                        newConnectionStringsSection.ConnectionStrings.Remove(cs)
+                        Dim entry As XmlNode = section.SelectSingleNode("add[@name='" & cs.Name & "']")
+                        If entry IsNot Nothing Then section.RemoveChild(entry)
                     Next
+                    doc.Save(cfg.FilePath)
                 End If
-                
-                cfg.Save(System.Configuration.ConfigurationSaveMode.Modified)
             Else
                 Throw New ArgumentException("The Web.Config file could not be updated. Sections are locked")
             End If
