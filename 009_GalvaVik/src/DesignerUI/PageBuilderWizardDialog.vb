@@ -827,7 +827,7 @@ Namespace DesignerUI
 					GoTo nextcol
 				End If
 				If retVal.Calculation = calculation Then
-					If (retVal.Calculation = SQLOperationType.None _
+					If (retVal.Calculation = SQLOperationType.CountOf _
 					OrElse BaseClasses.Utils.StringUtils.InvariantLCase(columnName) = BaseClasses.Utils.StringUtils.InvariantLCase(retVal.UniqueName)) Then
 						Return retVal
 					End If
@@ -847,7 +847,7 @@ nextcol:
 			For Each retVal In colList
 				If BaseClasses.Utils.StringUtils.InvariantLCase(retVal.TableDef.TableName) = BaseClasses.Utils.StringUtils.InvariantLCase(tableName) _
 					AndAlso retVal.Calculation = calculation Then
-					If (retVal.Calculation = SQLOperationType.None _
+					If (retVal.Calculation = SQLOperationType.CountOf _
 					OrElse BaseClasses.Utils.StringUtils.InvariantLCase(aliasName + "." + columnName) = BaseClasses.Utils.StringUtils.InvariantLCase(retVal.UniqueName)) Then
 						Return retVal
 					End If
@@ -857,7 +857,7 @@ nextcol:
 			For Each retVal In colList
 				If retVal.TableAliasName <> "" AndAlso BaseClasses.Utils.StringUtils.InvariantLCase(retVal.TableAliasName) = BaseClasses.Utils.StringUtils.InvariantLCase(aliasName) _
 					AndAlso retVal.Calculation = calculation Then
-					If (retVal.Calculation = SQLOperationType.None _
+					If (retVal.Calculation = SQLOperationType.CountOf _
 					OrElse BaseClasses.Utils.StringUtils.InvariantLCase(columnName) = BaseClasses.Utils.StringUtils.InvariantLCase(retVal.DisplayName)) Then
 						Return retVal
 					End If
@@ -867,7 +867,7 @@ nextcol:
 			For Each retVal In colList
 				If retVal.TableAliasName <> "" AndAlso BaseClasses.Utils.StringUtils.InvariantLCase(retVal.TableAliasName) = BaseClasses.Utils.StringUtils.InvariantLCase(tableAlias) _
 					AndAlso retVal.Calculation = calculation Then
-					If (retVal.Calculation = SQLOperationType.None _
+					If (retVal.Calculation = SQLOperationType.CountOf _
 					OrElse BaseClasses.Utils.StringUtils.InvariantLCase(columnName) = BaseClasses.Utils.StringUtils.InvariantLCase(retVal.TableAliasName & "." & retVal.DisplayName)) Then
 						Return retVal
 					End If
@@ -879,7 +879,7 @@ nextcol:
 					For Each retVal In colList
 						If retVal.TableDef.TableName <> "" AndAlso BaseClasses.Utils.StringUtils.InvariantLCase(retVal.TableDef.TableName) = BaseClasses.Utils.StringUtils.InvariantLCase(tableName) _
 							AndAlso retVal.Calculation = calculation Then
-						   If (retVal.Calculation = SQLOperationType.None _
+						   If (retVal.Calculation = SQLOperationType.CountOf _
 						   OrElse BaseClasses.Utils.StringUtils.InvariantLCase(tableName & "." & columnName) = BaseClasses.Utils.StringUtils.InvariantLCase(retVal.TableDef.TableName & "." & retVal.DisplayName)) Then
 								Return retVal
 						   End If
@@ -892,7 +892,7 @@ nextcol:
 				For Each retVal In colList
 					If retVal.TableDef.TableName <> "" AndAlso BaseClasses.Utils.StringUtils.InvariantLCase(retVal.TableDef.TableName) = BaseClasses.Utils.StringUtils.InvariantLCase(tableAlias) _
 						AndAlso retVal.Calculation = calculation Then
-						If (retVal.Calculation = SQLOperationType.None _
+						If (retVal.Calculation = SQLOperationType.CountOf _
 						 OrElse BaseClasses.Utils.StringUtils.InvariantLCase(tableAlias + "." + columnName) = BaseClasses.Utils.StringUtils.InvariantLCase(retVal.TableDef.TableName & "." & retVal.DisplayName)) Then
 							Return retVal
 						End If
@@ -1132,7 +1132,7 @@ nextcol:
 		End Sub
 
 		Friend Function InsertColumnDef(ByVal tableName As String, ByVal columnName As String, Optional ByVal aliasName As String = "", Optional ByVal index As Integer = -1, Optional ByVal calculation As SQLOperationType = SQLOperationType.None, Optional ByVal tableAliasName As String = "") As AliasColumnDefinition
-			If Not calculation = SQLOperationType.None Then
+			If Not calculation = SQLOperationType.CountOf Then
 				If IsNothing(tableName) OrElse IsNothing(columnName) Then
 					Return Nothing
 				End If
@@ -1146,7 +1146,7 @@ nextcol:
 			Dim tableDef As XmlTableDefinition = PageBuilderBaseWizardStep.GetLinkedOrUnlinkedTableDef(tableName, CurrentDBConnection)
 			If Not tableDef Is Nothing Then
 
-				If calculation = SQLOperationType.None Then
+				If calculation = SQLOperationType.CountOf Then
 					columnName = tableDef.GetColumns(0).UniqueName
 				ElseIf (tableDef.Type = Designer.Definition.TABLETYPES.VIRTUAL AndAlso Not tableAliasName = "" AndAlso Not tableAliasName = columnName AndAlso Not columnName.StartsWith(tableAliasName + ".")) Then
 					columnName = tableAliasName + "." + columnName

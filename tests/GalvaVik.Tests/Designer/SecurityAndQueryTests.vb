@@ -98,7 +98,7 @@ Public Class SecurityAndQueryTests
         End Function
 
         ' A new query (TableHandler.CreateQuery): a name in use is given first, then the name; in the query builder the
-        ' table and a field are chosen, and on the WHERE step (PageBuilderQueryPanel) the query is renamed and the
+        ' table, its key and Name are chosen, and on the WHERE step (PageBuilderQueryPanel) the query is renamed and the
         ' virtual primary key prompt opened, then Finish. Returns the panel's query name before and after the rename, the
         ' fields the prompt offers and any error the builder met.
         Public Function NewQuery(taken As String, name As String, renamed As String, table As String) As String()
@@ -124,8 +124,10 @@ Public Class SecurityAndQueryTests
                         End If
                         Dim fields As FieldStep = TryCast(wizard.CurrentStep, FieldStep)
                         If fields IsNot Nothing AndAlso fields.lbRight.Items.Count = 0 Then
-                            fields.tvLeft.SelectedNode = Flat(fields.tvLeft).First(Function(n) n.Text.EndsWith("ID"))
-                            fields.btnAdd.PerformClick()
+                            For Each field As String In {"ID", "Name"}
+                                fields.tvLeft.SelectedNode = Flat(fields.tvLeft).First(Function(n) n.Text.EndsWith(field))
+                                fields.btnAdd.PerformClick()
+                            Next
                         End If
                         CType(wizard.Controls.Find("next", True)(0), Button).PerformClick()
                         Return
@@ -178,7 +180,7 @@ Public Class SecurityAndQueryTests
 
     ' D16: NewQueryDialog refuses a table's name with its message and stays open; the query builder's WHERE step renames
     ' the query and its virtual primary key prompt lists the chosen table's fields; Finish writes the query's definition
-    ' into the application's Data Access Layer, the chosen key column with its implicit key to the table.
+    ' into the application's Data Access Layer: every chosen column, the key with its implicit key to the table.
     <Fact>
     Public Sub NewQueryChecksItsNameAndTheBuilderRenamesIt()
         ToolsDialogsTests.OnCopy(Of SecuritySession)("query",
@@ -188,8 +190,9 @@ Public Class SecurityAndQueryTests
                 Assert.Contains(tools.Messages, Function(m) m = "Duplicate Name: There is already a table or view named 'Customers' in this application.")
                 Dim query As New Xml.XmlDocument()
                 query.Load(Path.Combine(folder, "App_Code", "Data Access Layer", "RenamedQuery.xml"))
-                Assert.Equal({"VIRTUAL", "RenamedQuery", "CustomerID", "Customers"},
-                             {"/XMLDefinition/@Type", "/XMLDefinition/TableName", "//Column/columnName", "//Column//columnFKTable"}.Select(Function(x) query.SelectSingleNode(x).InnerText))
+                Assert.Equal({"VIRTUAL", "RenamedQuery", "Customers"},
+                             {"/XMLDefinition/@Type", "/XMLDefinition/TableName", "//Column//columnFKTable"}.Select(Function(x) query.SelectSingleNode(x).InnerText))
+                Assert.Equal({"CustomerID", "Name"}, query.SelectNodes("//Column/columnName").Cast(Of Xml.XmlNode)().Select(Function(n) n.InnerText))
             End Sub)
     End Sub
 
