@@ -44,12 +44,12 @@ Public Class BaseWizard
         _logoBox = New PictureBox()
         back = NewButton("back", "< &Back", 190)
         [next] = NewButton("next", "&Next >", 270)
-        finish = NewButton("finish", "Finish", 350)
+        finish = New FinishButton()
+        SetUpButton(finish, "finish", "Finish", 350)
         cancel = NewButton("cancel", "Cancel", 430)
         help = NewButton("help", "&Help", 510)
         video = NewButton("video", "&Video", 8)
         video.Anchor = AnchorStyles.Top Or AnchorStyles.Left
-        finish.DialogResult = DialogResult.OK
 
         bottomPanel.SuspendLayout()
         SuspendLayout()
@@ -76,13 +76,51 @@ Public Class BaseWizard
 
     Private Shared Function NewButton(ByVal name As String, ByVal text As String, ByVal left As Integer) As Button
         Dim b As New Button()
+        SetUpButton(b, name, text, left)
+        Return b
+    End Function
+
+    Private Shared Sub SetUpButton(ByVal b As Button, ByVal name As String, ByVal text As String, ByVal left As Integer)
         b.Name = name
         b.Text = text
         b.Size = New Size(75, 23)
         b.Location = New Point(left, 8)
         b.Anchor = AnchorStyles.Top Or AnchorStyles.Right
-        Return b
-    End Function
+    End Sub
+
+    ''' <summary>
+    ''' Finish carries no result of its own; a wizard that closes its dialog with one sets it on the button. As a Windows
+    ''' Forms button does, it gives that result to the dialog before the wizard's Finish runs, which may set the dialog's
+    ''' result back to None to stay open. Mono closes a modal dialog as soon as its result is set, so the result is held
+    ''' in the dialog's own field while the wizard decides, and given to the dialog once it has.
+    ''' </summary>
+    Private Class FinishButton
+        Inherits Button
+
+        Private Shared ReadOnly ResultField As Reflection.FieldInfo = If(GetType(Form).GetField("dialog_result", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance),
+                                                                       GetType(Form).GetField("dialogResult", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance))
+
+        Protected Overrides Sub OnClick(ByVal e As EventArgs)
+            Dim result As DialogResult = DialogResult
+            Dim form As Form = FindForm()
+            If result = DialogResult.None OrElse form Is Nothing OrElse ResultField Is Nothing Then
+                MyBase.OnClick(e)
+                Return
+            End If
+            ResultField.SetValue(form, result)
+            DialogResult = DialogResult.None
+            Try
+                MyBase.OnClick(e)
+            Finally
+                DialogResult = result
+            End Try
+            Dim decided As DialogResult = form.DialogResult
+            If decided <> DialogResult.None Then
+                ResultField.SetValue(form, DialogResult.None)
+                form.DialogResult = decided
+            End If
+        End Sub
+    End Class
 
 #Region "Properties"
 

@@ -69,13 +69,15 @@ Public Class PageDesignerTests
         Assert.True(saved.IsCompositorExisting("City"))
     End Sub
 
-    ' D17: the sum of a field dropped from the Fields tab opens the sums and counts wizard; its Finish (begun past the
-    ' AggregateFunctions check) adds the sum and the query it reads to the page, the sum placed on the cell, and File > Save
+    ' D17: the sum of a field dropped from the Fields tab opens the sums and counts wizard; its Finish, refused by the edition
+    ' (AggregateFunctions), leaves the wizard open with its name; begun past that check, Finish adds the sum and the query it reads to the page, the sum placed on the cell, and File > Save
     ' writes them.
     <Fact>
     Public Sub SumsWizardAddsASumToThePage()
         Dim folder As String = Copy("Sum")
-        Assert.Equal({"OrdersTableControl: 2 rows, first ", "wizard: QuantitySumQuery", "OrdersTableControl: 2 rows, first <GEN:LITERAL NAME=""QuantitySumControl""/>"},
+        Assert.Equal({"OrdersTableControl: 2 rows, first ", "wizard: QuantitySumQuery",
+                      "refused: The AggregateFunctions feature is not available in this GalvaVik Designer product edition.", "still open: QuantitySumQuery",
+                      "OrdersTableControl: 2 rows, first <GEN:LITERAL NAME=""QuantitySumControl""/>"},
                      DesignerInstall.Run(Function(session As PageSession) session.DropSumAndSave(folder, "Orders", "Show-Orders-Table", "OrdersTableControl", "Sum of", "Orders", "Sum of Quantity")))
         Dim saved As New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Orders", "Show-Orders-Table.xml"))
         Assert.Contains("<GEN:LITERAL NAME=""QuantitySumControl""/>", PanelCell(saved, "OrdersTableControl"))
@@ -99,8 +101,8 @@ Public Class PageDesignerTests
 
     ' D18: the Charts tab's table dropped on the panel opens the charts wizard; its index step lists the linked tables by
     ' their display names and draws its preview chart (on the chart stand-in beside the program, not Mono's copy); a column
-    ' of the table chosen, the preview shows the count of orders by it from the database, and the wizard's Finish (begun
-    ' past its Charting check) adds that chart and the query it reads to the page, the chart placed on the cell, and
+    ' of the table chosen, the preview shows the count of orders by it from the database; the wizard's Finish, refused by
+    ' the edition (Charting), leaves it open with the column chosen, and begun past that check, Finish adds that chart and the query it reads to the page, the chart placed on the cell, and
     ' File > Save writes them.
     <Fact>
     Public Sub ChartsWizardAddsAChartOfATableColumnToThePage()
@@ -110,6 +112,7 @@ Public Class PageDesignerTests
                       "tables: <Please select a table>|Customers|Orders|Products, preview Chart from bin/System.Windows.Forms.DataVisualization.dll",
                       "fields: <Please select a field>|CustomerID|OrderDate|OrderID|ProductID|Quantity",
                       "preview: 1 1, 3 1",
+                      "refused: The Charting feature is not available in this GalvaVik Designer product edition.", "still open: Orders.Quantity",
                       "OrdersTableControl: 2 rows, first <asp:chart id=""OrdersCountChart"" runat=""server"" />"},
                      steps)
         Dim saved As New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Orders", "Show-Orders-Table.xml"))
@@ -226,8 +229,9 @@ Public Class PageSession
     End Function
 
     ''' <summary>The sum of a field (the toolbox path to it under the Fields tab) dropped on the panel's first cell; in the
-    ''' sums and counts wizard that opens, Finish past its AggregateFunctions check, and File > Save. Returns the layout
-    ''' before and after and the name the wizard proposed.</summary>
+    ''' sums and counts wizard that opens, Finish (refused by the edition), then Finish past its AggregateFunctions check,
+    ''' and File > Save. Returns the layout before and after, the name the wizard proposed, the refusal and the name the
+    ''' wizard still shows after it.</summary>
     Public Function DropSumAndSave(folder As String, pageFolder As String, page As String, panel As String, ParamArray path As String()) As String()
         OpenPanel(folder, pageFolder, page, panel)
         Dim steps As New List(Of String) From {Layout()}
@@ -241,7 +245,13 @@ Public Class PageSession
                     Activate(d)
                     Return
                 End If
-                steps.Add("wizard: " & CType(Field(d.CurrentWizard, "_step0"), SumsCountsNameStep).tbxDSName.Text)
+                Dim name As String = CType(Field(d.CurrentWizard, "_step0"), SumsCountsNameStep).tbxDSName.Text
+                If Not steps.Last().StartsWith("refused") Then
+                    steps.Add("wizard: " & name)
+                    steps.Add(RefusedFinish(d.CurrentWizard))
+                    Return
+                End If
+                steps.Add("still open: " & name)
                 SumsFinishPastCheck(d)
             End Sub,
             Sub(d) d.Close())
@@ -252,9 +262,10 @@ Public Class PageSession
     End Function
 
     ''' <summary>The table (a node of the Charts tab) dropped on the panel's first cell; in the charts wizard that opens, the
-    ''' index step's table and column chosen, Next to the options step, Finish past its Charting check, and File > Save.
-    ''' Returns the layout before and after, the tables and fields the index step offered, its preview chart and the points
-    ''' it shows for the column chosen (label and value).</summary>
+    ''' index step's table and column chosen, Next to the options step, Finish (refused by the edition), then Finish past
+    ''' its Charting check, and File > Save. Returns the layout before and after, the tables and fields the index step
+    ''' offered, its preview chart and the points it shows for the column chosen (label and value), the refusal and the
+    ''' table and column the wizard still holds after it.</summary>
     Public Function DropChartAndSave(folder As String, pageFolder As String, page As String, panel As String, table As String, indexTable As String, indexField As String) As String()
         OpenPanel(folder, pageFolder, page, panel)
         Dim steps As New List(Of String) From {Layout()}
@@ -286,6 +297,12 @@ Public Class PageSession
                     Return
                 End If
                 If TypeOf d.CurrentWizard.CurrentStep Is ChartOptionsStep Then
+                    If Not steps.Last().StartsWith("refused") Then
+                        steps.Add(RefusedFinish(d.CurrentWizard))
+                        Return
+                    End If
+                    Dim chosen As SelectIndexFieldsStep = d.CurrentWizard.Steps.Values.OfType(Of SelectIndexFieldsStep)().Single()
+                    steps.Add("still open: " & chosen.cbxTable.Text & "." & chosen.cbxField.Text)
                     d.DialogResult = DialogResult.OK
                     GetType(ChartsWizard).GetMethod("FinishLicensed", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(d.CurrentWizard, Nothing)
                     Return
@@ -321,6 +338,15 @@ Public Class PageSession
         Dim join As GalvaVik.Designer.Cdf.Generated.JoinType = compositor.ControlsToFilter(0).JoinList(0).Join.Single()
         steps.Add(compositor.Name & ": " & compositor.GetAttribute("Type") & " " & compositor.GetAttribute("Field") & ", " & join.LeftJoinContent.Table & "." & join.LeftJoinContent.Field & " = " & join.RightJoinContent.Table & "." & join.RightJoinContent.Field)
         Return steps.Concat(Boxes()).ToArray()
+    End Function
+
+    ''' <summary>The wizard's Finish pressed: the edition's refusal closed as its user would; returns its feature line.</summary>
+    Private Shared Function RefusedFinish(wizard As TSWizards.BaseWizard) As String
+        Dim refusal As String = "refused: none"
+        Dim closer As Timer = ClosingRefusals(Sub(text) refusal = "refused: " & text.Split({vbCr, vbLf}, StringSplitOptions.RemoveEmptyEntries).First(Function(l) l.Contains("feature")).Trim())
+        CType(wizard.Controls.Find("finish", True)(0), Button).PerformClick()
+        closer.Stop()
+        Return refusal
     End Function
 
     ''' <summary>What the sums and counts wizard's Finish does past its AggregateFunctions check (OnFinishClicked) for a
