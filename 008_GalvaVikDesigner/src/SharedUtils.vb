@@ -1665,9 +1665,9 @@ Public Module SharedUtils
         End If
         filePath = ""
         If hasLeftToRightStyleFile Then
-            filePath = appDir & "\Styles\Style.css"
+            filePath = IO.Path.Combine(appDir, "Styles", "Style.css")
         ElseIf hasDefaultStyleFile Then
-            filePath = appDir & "\Styles\BaseStyles.css"
+            filePath = IO.Path.Combine(appDir, "Styles", "BaseStyles.css")
         Else
             ' This branch needs AppInfoSettings.Current to be set, because it is read without
             ' a null check.
@@ -1682,7 +1682,7 @@ Public Module SharedUtils
             ' Only the first colour is tried. If its BaseStyles.css is missing, the answer is
             ' False without looking at the other colours.
             For Each colorTheme As String In entireThemeColorList
-                filePath = appDir & "\App_Themes\" & colorTheme & "\BaseStyles.css"
+                filePath = IO.Path.Combine(appDir, "App_Themes", colorTheme, "BaseStyles.css")
                 If IO.File.Exists(filePath) Then
                     Exit For
                 Else

@@ -494,9 +494,15 @@ Partial Friend Class ApplicationFunctions
     End Sub
 
 	Friend Shared Sub SetRestfulEnabled(ByVal value As String)
+		Dim settings As New WebConfigSettings(False)
+		settings.SetAppSetting(ApplicationSettings.ConfigurationKey.RestfulEnabled, value)
+		settings.Save(False)
 	End Sub
 
 	Friend Shared Sub SetRestfulHost(ByVal value As String)
+		Dim settings As New WebConfigSettings(False)
+		settings.SetAppSetting(ApplicationSettings.ConfigurationKey.RestfulHost, value)
+		settings.Save(False)
 	End Sub
 
     Friend Shared Sub SetURLEncrypted(ByVal value As String)

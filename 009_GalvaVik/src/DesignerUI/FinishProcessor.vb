@@ -252,6 +252,7 @@ Friend Class FinishProcessor
                     End If
                     'Do nothing for now.
                 End Try
+                ProcessAppInfoForEditMode()
             End If
             ProcessAddTables()
         End If
@@ -375,6 +376,19 @@ Friend Class FinishProcessor
 
         Return True
     End Function
+
+    ''' <summary>
+    ''' The options of the steps written to the application being edited, on the edit path of the application's
+    ''' creation (AppInfoThread in edit mode: culture, text direction, RESTful files, framework and generation
+    ''' options), after any change of type, code language or framework; then the RESTful choice in its Web.config.
+    ''' </summary>
+    Private Sub ProcessAppInfoForEditMode()
+        BaseClasses.Configuration.ApplicationSettings.Current.RestfulEnabled = _appWiz.Step6.UseRestfulAPI
+        Dim appInfoThread As New AppInfoThread(_appWiz, _appWiz.Step6, True, _appName, _appNameSpace, _directoryName, _applicationType, _spType, _virtualDirectoryName, _newCodeLang, _theme, _formatting, _messages, _isRightToLeftLanguage, _newFramework, _compiler, _generateStoredProcedures, _generateEntityFramework, _multiLingual, _selectedLanguages, _buildDlg, _vsForSolutionFile)
+        appInfoThread.Start()
+        appInfoThread.WorkThread.Join()
+        ApplicationFunctions.SetRestfulEnabled(_appWiz.Step6.UseRestfulAPI.ToString())
+    End Sub
 
     ' Perform any suqsequent app info and code change.
     Private Sub ProcessAppInfoAndCodeChange()

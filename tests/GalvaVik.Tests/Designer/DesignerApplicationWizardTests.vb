@@ -19,6 +19,8 @@ Public Class DesignerApplicationWizardTests
         Assert.Contains(result, Function(node) node.StartsWith("Presentation Layer (Pages)/Orders/Show-Orders-Table."))
         Assert.Contains("Database=" & New MySqlConnectionStringBuilder(DesignerFixture.Database()).Database, File.ReadAllText(Path.Combine(folder, "Web.config")))
         Assert.All(result.Where(Function(line) line.Contains(": ")), Sub(box) Assert.StartsWith("Trial Edition build limit reached", box))
+        Assert.Equal("True", ToolsDialogsTests.AppSetting(folder, "RestfulEnabled"))
+        Assert.Contains("direction: rtl;", File.ReadAllText(Path.Combine(folder, "App_Themes", "Riesling", "BaseStyles.css")))
     End Sub
 
 
@@ -75,7 +77,8 @@ Public Class ApplicationWizardSession
         DesignerWindow.Pump(3)
     End Sub
 
-    ''' <summary>Tools > Application Wizard, Next through its steps, Finish: the steps seen, whether the application stays open.</summary>
+    ''' <summary>Tools > Application Wizard, Next through its steps (the RESTful API served, right-to-left text), Finish: the
+    ''' steps seen, whether the application stays open.</summary>
     Public Function EditAndFinish(folder As String) As String()
         Start()
         Dim steps As New List(Of String) From {If(OpenApplication(folder), "open", "not open")}
@@ -83,11 +86,14 @@ Public Class ApplicationWizardSession
             Function(wizard, name, visit)
                 If visit = 1 Then Log("step " & name)
                 If Not steps.Contains(wizard.Mode.ToString()) Then steps.Add(wizard.Mode.ToString())
+                If name = "Step6" Then wizard.Step6.cbxRESTful.Checked = True
                 If name <> "Step7" Then Return "next"
                 ChooseLanguage(wizard)
+                wizard.Step7.rbRightToLeft.Checked = True
                 Return "finish"
             End Function)
         steps.Add(If(MainForm.Instance.AppWizDialog Is Nothing OrElse Not MainForm.Instance.AppWizDialog.Visible, "closed", "not closed"))
+        WaitForFinish()
         steps.Add(If(WaitFor(Function() GalvaVik.Designer.ApplicationFunctions.GetApplicationName() = Path.GetFileName(folder), 30), "open", "not open"))
         DesignerWindow.Pump(3)
         Return {String.Join(", ", steps)}.Concat(_log).Concat(Messages).Concat(ExplorerNodes()).ToArray()
