@@ -49,11 +49,14 @@ Public Class PageDesignerTests
         Assert.Contains("CustomersTableControl", layout.Row(1).Cell(0).Value)
     End Sub
 
-    ' D11 on a layout: Edit > Undo takes back the inserted row, Edit > Redo puts it in again.
+    ' D11 on a layout: Edit > Undo takes back the inserted row, Edit > Redo puts it in again; the cell holding the panel,
+    ' selected (a right click), Edit > Copy, and pasted on the empty cell beside it (Edit > Paste) lands there, the rest of
+    ' the page's layout as it was.
     <Fact>
     Public Sub UndoAndRedoOfAnInsertedRow()
         Dim folder As String = Copy("Undo")
-        Assert.Equal({"inserted: 2 rows, undo True, redo False", "undone: 1 rows, undo False, redo True", "redone: 2 rows, undo True, redo False"},
+        Assert.Equal({"inserted: 2 rows, undo True, redo False", "undone: 1 rows, undo False, redo True", "redone: 2 rows, undo True, redo False",
+                      "pasted: | / <GEN:Panel NAME=""CustomersTableControl""/>|<GEN:Panel NAME=""CustomersTableControl""/>"},
                      DesignerInstall.Run(Function(session As PageSession) session.InsertRowUndoRedo(folder, "Customers", "Show-Customers-Table")))
     End Sub
 
@@ -197,7 +200,8 @@ Public Class PageSession
         Return steps.Concat(Boxes()).ToArray()
     End Function
 
-    ''' <summary>A row inserted in the page's layout, then Edit > Undo and Edit > Redo with the grid focused.</summary>
+    ''' <summary>A row inserted in the page's layout, then Edit > Undo and Edit > Redo with the grid focused; then the panel's
+    ''' cell copied and pasted on the cell to its right (Edit menu), and the page's layout as the page now holds it.</summary>
     Public Function InsertRowUndoRedo(folder As String, pageFolder As String, page As String) As String()
         OpenInLayoutEditor(folder, pageFolder, page)
         Dim form As MainForm = MainForm.Instance
@@ -212,8 +216,32 @@ Public Class PageSession
             DesignerWindow.Pump(1)
             steps.Add(If(item Is form.miEdit_Undo, "undone:", "redone:") & rows())
         Next
+        RightClickCell(0, 1)
+        EditMenu(form.miEdit_Copy)
+        RightClickCell(1, 1)
+        EditMenu(form.miEdit_Paste)
+        Dim pageLayout As GalvaVik.Designer.DataLayout = GalvaVik.Designer.LayoutDefinition.GetLayoutFromString(form.CurrentDesignAndPreviewPage.blockEditor.CompDef.GetLayoutDefinition()).GetLayoutByType(GalvaVik.Designer.LayoutType.PageLayout)
+        steps.Add("pasted: " & String.Join(" / ", pageLayout.Row.Select(Function(r) String.Join("|", r.Cell.Select(Function(c) c.Value)))))
         Return steps.Concat(Boxes()).ToArray()
     End Function
+
+    ''' <summary>The Edit menu opened (its items enabled for the focused control) and the item clicked.</summary>
+    Private Shared Sub EditMenu(item As MenuItem)
+        GetType(MenuItem).GetMethod("OnPopup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(item.Parent, {EventArgs.Empty})
+        item.PerformClick()
+        DesignerWindow.Pump(1)
+    End Sub
+
+    ''' <summary>A right click on the grid's cell (column, row), which selects it, and its menu closed again.</summary>
+    Private Shared Sub RightClickCell(column As Integer, row As Integer)
+        Dim grid As GalvaVik.Designer.CustomDataGrid.Grid = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DataGridEditor1.CurrentGrid
+        Dim cell As System.Drawing.Rectangle = grid.GetCellDisplayRectangle(column, row, False)
+        GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New MouseEventArgs(MouseButtons.Right, 1, cell.X + cell.Width \ 2, cell.Y + cell.Height \ 2, 0)})
+        DesignerWindow.Pump(0.5)
+        CType(GetType(GalvaVik.Designer.CustomDataGrid.Grid).GetField("cellMenu", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(grid), ContextMenuStrip).Close()
+        DesignerWindow.GiveInputFocus(MainForm.Instance)
+        grid.Focus()
+    End Sub
 
     ''' <summary>The page's panel opened in the layout editor, the field dragged from the Fields tab of the toolbox and dropped
     ''' on the panel's first cell, and File > Save.</summary>
