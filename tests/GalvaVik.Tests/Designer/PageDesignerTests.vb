@@ -49,11 +49,14 @@ Public Class PageDesignerTests
         Assert.Contains("CustomersTableControl", layout.Row(1).Cell(0).Value)
     End Sub
 
-    ' D11 on a layout: Edit > Undo takes back the inserted row, Edit > Redo puts it in again.
+    ' D11 on a layout: Edit > Undo takes back the inserted row, Edit > Redo puts it in again; the cell holding the panel,
+    ' selected (a right click), Edit > Copy, and pasted on the empty cell beside it (Edit > Paste) lands there, the rest of
+    ' the page's layout as it was.
     <Fact>
     Public Sub UndoAndRedoOfAnInsertedRow()
         Dim folder As String = Copy("Undo")
-        Assert.Equal({"inserted: 2 rows, undo True, redo False", "undone: 1 rows, undo False, redo True", "redone: 2 rows, undo True, redo False"},
+        Assert.Equal({"inserted: 2 rows, undo True, redo False", "undone: 1 rows, undo False, redo True", "redone: 2 rows, undo True, redo False",
+                      "pasted: | / <GEN:Panel NAME=""CustomersTableControl""/>|<GEN:Panel NAME=""CustomersTableControl""/>"},
                      DesignerInstall.Run(Function(session As PageSession) session.InsertRowUndoRedo(folder, "Customers", "Show-Customers-Table")))
     End Sub
 
@@ -69,13 +72,15 @@ Public Class PageDesignerTests
         Assert.True(saved.IsCompositorExisting("City"))
     End Sub
 
-    ' D17: the sum of a field dropped from the Fields tab opens the sums and counts wizard; its Finish (begun past the
-    ' AggregateFunctions check) adds the sum and the query it reads to the page, the sum placed on the cell, and File > Save
+    ' D17: the sum of a field dropped from the Fields tab opens the sums and counts wizard; its Finish, refused by the edition
+    ' (AggregateFunctions), leaves the wizard open with its name; begun past that check, Finish adds the sum and the query it reads to the page, the sum placed on the cell, and File > Save
     ' writes them.
     <Fact>
     Public Sub SumsWizardAddsASumToThePage()
         Dim folder As String = Copy("Sum")
-        Assert.Equal({"OrdersTableControl: 2 rows, first ", "wizard: QuantitySumQuery", "OrdersTableControl: 2 rows, first <GEN:LITERAL NAME=""QuantitySumControl""/>"},
+        Assert.Equal({"OrdersTableControl: 2 rows, first ", "wizard: QuantitySumQuery",
+                      "refused: The AggregateFunctions feature is not available in this GalvaVik Designer product edition.", "still open: QuantitySumQuery",
+                      "OrdersTableControl: 2 rows, first <GEN:LITERAL NAME=""QuantitySumControl""/>"},
                      DesignerInstall.Run(Function(session As PageSession) session.DropSumAndSave(folder, "Orders", "Show-Orders-Table", "OrdersTableControl", "Sum of", "Orders", "Sum of Quantity")))
         Dim saved As New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Orders", "Show-Orders-Table.xml"))
         Assert.Contains("<GEN:LITERAL NAME=""QuantitySumControl""/>", PanelCell(saved, "OrdersTableControl"))
@@ -99,8 +104,8 @@ Public Class PageDesignerTests
 
     ' D18: the Charts tab's table dropped on the panel opens the charts wizard; its index step lists the linked tables by
     ' their display names and draws its preview chart (on the chart stand-in beside the program, not Mono's copy); a column
-    ' of the table chosen, the preview shows the count of orders by it from the database, and the wizard's Finish (begun
-    ' past its Charting check) adds that chart and the query it reads to the page, the chart placed on the cell, and
+    ' of the table chosen, the preview shows the count of orders by it from the database; the wizard's Finish, refused by
+    ' the edition (Charting), leaves it open with the column chosen, and begun past that check, Finish adds that chart and the query it reads to the page, the chart placed on the cell, and
     ' File > Save writes them.
     <Fact>
     Public Sub ChartsWizardAddsAChartOfATableColumnToThePage()
@@ -110,6 +115,7 @@ Public Class PageDesignerTests
                       "tables: <Please select a table>|Customers|Orders|Products, preview Chart from bin/System.Windows.Forms.DataVisualization.dll",
                       "fields: <Please select a field>|CustomerID|OrderDate|OrderID|ProductID|Quantity",
                       "preview: 1 1, 3 1",
+                      "refused: The Charting feature is not available in this GalvaVik Designer product edition.", "still open: Orders.Quantity",
                       "OrdersTableControl: 2 rows, first <asp:chart id=""OrdersCountChart"" runat=""server"" />"},
                      steps)
         Dim saved As New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Orders", "Show-Orders-Table.xml"))
@@ -194,7 +200,8 @@ Public Class PageSession
         Return steps.Concat(Boxes()).ToArray()
     End Function
 
-    ''' <summary>A row inserted in the page's layout, then Edit > Undo and Edit > Redo with the grid focused.</summary>
+    ''' <summary>A row inserted in the page's layout, then Edit > Undo and Edit > Redo with the grid focused; then the panel's
+    ''' cell copied and pasted on the cell to its right (Edit menu), and the page's layout as the page now holds it.</summary>
     Public Function InsertRowUndoRedo(folder As String, pageFolder As String, page As String) As String()
         OpenInLayoutEditor(folder, pageFolder, page)
         Dim form As MainForm = MainForm.Instance
@@ -209,8 +216,32 @@ Public Class PageSession
             DesignerWindow.Pump(1)
             steps.Add(If(item Is form.miEdit_Undo, "undone:", "redone:") & rows())
         Next
+        RightClickCell(0, 1)
+        EditMenu(form.miEdit_Copy)
+        RightClickCell(1, 1)
+        EditMenu(form.miEdit_Paste)
+        Dim pageLayout As GalvaVik.Designer.DataLayout = GalvaVik.Designer.LayoutDefinition.GetLayoutFromString(form.CurrentDesignAndPreviewPage.blockEditor.CompDef.GetLayoutDefinition()).GetLayoutByType(GalvaVik.Designer.LayoutType.PageLayout)
+        steps.Add("pasted: " & String.Join(" / ", pageLayout.Row.Select(Function(r) String.Join("|", r.Cell.Select(Function(c) c.Value)))))
         Return steps.Concat(Boxes()).ToArray()
     End Function
+
+    ''' <summary>The Edit menu opened (its items enabled for the focused control) and the item clicked.</summary>
+    Private Shared Sub EditMenu(item As MenuItem)
+        GetType(MenuItem).GetMethod("OnPopup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(item.Parent, {EventArgs.Empty})
+        item.PerformClick()
+        DesignerWindow.Pump(1)
+    End Sub
+
+    ''' <summary>A right click on the grid's cell (column, row), which selects it, and its menu closed again.</summary>
+    Private Shared Sub RightClickCell(column As Integer, row As Integer)
+        Dim grid As GalvaVik.Designer.CustomDataGrid.Grid = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DataGridEditor1.CurrentGrid
+        Dim cell As System.Drawing.Rectangle = grid.GetCellDisplayRectangle(column, row, False)
+        GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New MouseEventArgs(MouseButtons.Right, 1, cell.X + cell.Width \ 2, cell.Y + cell.Height \ 2, 0)})
+        DesignerWindow.Pump(0.5)
+        CType(GetType(GalvaVik.Designer.CustomDataGrid.Grid).GetField("cellMenu", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(grid), ContextMenuStrip).Close()
+        DesignerWindow.GiveInputFocus(MainForm.Instance)
+        grid.Focus()
+    End Sub
 
     ''' <summary>The page's panel opened in the layout editor, the field dragged from the Fields tab of the toolbox and dropped
     ''' on the panel's first cell, and File > Save.</summary>
@@ -226,8 +257,9 @@ Public Class PageSession
     End Function
 
     ''' <summary>The sum of a field (the toolbox path to it under the Fields tab) dropped on the panel's first cell; in the
-    ''' sums and counts wizard that opens, Finish past its AggregateFunctions check, and File > Save. Returns the layout
-    ''' before and after and the name the wizard proposed.</summary>
+    ''' sums and counts wizard that opens, Finish (refused by the edition), then Finish past its AggregateFunctions check,
+    ''' and File > Save. Returns the layout before and after, the name the wizard proposed, the refusal and the name the
+    ''' wizard still shows after it.</summary>
     Public Function DropSumAndSave(folder As String, pageFolder As String, page As String, panel As String, ParamArray path As String()) As String()
         OpenPanel(folder, pageFolder, page, panel)
         Dim steps As New List(Of String) From {Layout()}
@@ -241,7 +273,13 @@ Public Class PageSession
                     Activate(d)
                     Return
                 End If
-                steps.Add("wizard: " & CType(Field(d.CurrentWizard, "_step0"), SumsCountsNameStep).tbxDSName.Text)
+                Dim name As String = CType(Field(d.CurrentWizard, "_step0"), SumsCountsNameStep).tbxDSName.Text
+                If Not steps.Last().StartsWith("refused") Then
+                    steps.Add("wizard: " & name)
+                    steps.Add(RefusedFinish(d.CurrentWizard))
+                    Return
+                End If
+                steps.Add("still open: " & name)
                 SumsFinishPastCheck(d)
             End Sub,
             Sub(d) d.Close())
@@ -252,9 +290,10 @@ Public Class PageSession
     End Function
 
     ''' <summary>The table (a node of the Charts tab) dropped on the panel's first cell; in the charts wizard that opens, the
-    ''' index step's table and column chosen, Next to the options step, Finish past its Charting check, and File > Save.
-    ''' Returns the layout before and after, the tables and fields the index step offered, its preview chart and the points
-    ''' it shows for the column chosen (label and value).</summary>
+    ''' index step's table and column chosen, Next to the options step, Finish (refused by the edition), then Finish past
+    ''' its Charting check, and File > Save. Returns the layout before and after, the tables and fields the index step
+    ''' offered, its preview chart and the points it shows for the column chosen (label and value), the refusal and the
+    ''' table and column the wizard still holds after it.</summary>
     Public Function DropChartAndSave(folder As String, pageFolder As String, page As String, panel As String, table As String, indexTable As String, indexField As String) As String()
         OpenPanel(folder, pageFolder, page, panel)
         Dim steps As New List(Of String) From {Layout()}
@@ -286,6 +325,12 @@ Public Class PageSession
                     Return
                 End If
                 If TypeOf d.CurrentWizard.CurrentStep Is ChartOptionsStep Then
+                    If Not steps.Last().StartsWith("refused") Then
+                        steps.Add(RefusedFinish(d.CurrentWizard))
+                        Return
+                    End If
+                    Dim chosen As SelectIndexFieldsStep = d.CurrentWizard.Steps.Values.OfType(Of SelectIndexFieldsStep)().Single()
+                    steps.Add("still open: " & chosen.cbxTable.Text & "." & chosen.cbxField.Text)
                     d.DialogResult = DialogResult.OK
                     GetType(ChartsWizard).GetMethod("FinishLicensed", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(d.CurrentWizard, Nothing)
                     Return
@@ -321,6 +366,15 @@ Public Class PageSession
         Dim join As GalvaVik.Designer.Cdf.Generated.JoinType = compositor.ControlsToFilter(0).JoinList(0).Join.Single()
         steps.Add(compositor.Name & ": " & compositor.GetAttribute("Type") & " " & compositor.GetAttribute("Field") & ", " & join.LeftJoinContent.Table & "." & join.LeftJoinContent.Field & " = " & join.RightJoinContent.Table & "." & join.RightJoinContent.Field)
         Return steps.Concat(Boxes()).ToArray()
+    End Function
+
+    ''' <summary>The wizard's Finish pressed: the edition's refusal closed as its user would; returns its feature line.</summary>
+    Private Shared Function RefusedFinish(wizard As TSWizards.BaseWizard) As String
+        Dim refusal As String = "refused: none"
+        Dim closer As Timer = ClosingRefusals(Sub(text) refusal = "refused: " & text.Split({vbCr, vbLf}, StringSplitOptions.RemoveEmptyEntries).First(Function(l) l.Contains("feature")).Trim())
+        CType(wizard.Controls.Find("finish", True)(0), Button).PerformClick()
+        closer.Stop()
+        Return refusal
     End Function
 
     ''' <summary>What the sums and counts wizard's Finish does past its AggregateFunctions check (OnFinishClicked) for a
