@@ -47,10 +47,11 @@ Public Class BuildApplicationTests
         Assert.True(result(0) = "Finished." AndAlso result(result.Length - 4).Contains("<td>1</td><td>Admin</td>") AndAlso result(result.Length - 3).Contains("<td>Bob</td><td>2</td>"), shown)
         ' The table without a key and the view: their data access is written and compiled, and their table pages list their rows.
         Assert.True(result(result.Length - 2).Contains("<td>First note</td>") AndAlso result(result.Length - 1).Contains("<td>Ann</td>"), shown)
-        ' The generated pages hold ASP.NET markup alone (no layout block, no GEN tag the build turns into it) and take the
-        ' default master page, which the build writes of the page style's Blank.
+        ' The generated pages (each beside its definition; the web site template's own pages are copied as they are) hold
+        ' ASP.NET markup alone (no layout block, no GEN tag the build turns into it) and take the default master page,
+        ' which the build writes of the page style's Blank.
         Assert.True(File.Exists(Path.Combine(folder, "Master Pages", "Blank.master")), shown)
-        For Each page As String In Directory.GetFiles(folder, "*.aspx", SearchOption.AllDirectories)
+        For Each page As String In Directory.GetFiles(folder, "*.aspx", SearchOption.AllDirectories).Where(Function(f) File.Exists(Path.ChangeExtension(f, ".xml")))
             Dim markup As String = File.ReadAllText(page)
             Assert.False(markup.Contains("<Layout") OrElse markup.Contains("GEN:") OrElse Not markup.Contains("MasterPageFile=""../Master Pages/Blank.master"""), page & ": " & markup)
         Next
