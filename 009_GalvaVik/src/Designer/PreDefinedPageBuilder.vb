@@ -27,7 +27,7 @@ Namespace Designer
         End Sub
 
         Friend Sub New(ByVal predefinedPageProps As PreDefinedPageProperties, ByVal overwriteCDF As Boolean, ByVal reportStatusProc As SchemaManagement.StatusMessage.ReportStatusCallBack)
-            PreDefinedPageProps = predefinedPageProps
+            Me.PreDefinedPageProps = predefinedPageProps
             Me.ReportStatusProc = reportStatusProc
 
             ' If the .xml exists and overwriting is not requested, it is loaded here, and BindSelf
@@ -164,7 +164,7 @@ Namespace Designer
         ''' page for the page's device size. It reads PanelProps, so PanelProps must be set. The
         ''' three methods below follow the same pattern.
         ''' </summary>
-        Private Sub SetApplicationSignInPage()
+        Friend Sub SetApplicationSignInPage()
             Dim signInPageUrl As String = CommonUtils.GetApplicationPathURL(Path.GetFileName(PreDefinedPageProps.DestinationLayoutPageDirectory), PreDefinedPageProps.DestinationLayoutPageName & ".aspx")
             Dim businessRuleSignInPage As String = PreDefinedPageProps.PanelProps.PanelTemplateObj.FilePath
             ApplicationFunctions.SetSignInPage(PreDefinedPageProps.DeviceSize, signInPageUrl)
@@ -182,7 +182,7 @@ Namespace Designer
             ApplicationFunctions.SetSendUserInfoPage(PreDefinedPageProps.DeviceSize, SendUserInfoPageUrl)
         End Sub
 
-        Private Sub SetApplicationSignOutPage()
+        Friend Sub SetApplicationSignOutPage()
             Dim signOutpageUrl As String = CommonUtils.GetApplicationPathURL(Path.GetFileName(PreDefinedPageProps.DestinationLayoutPageDirectory), PreDefinedPageProps.DestinationLayoutPageName & ".aspx")
             Dim businessRuleSignOutPage As String = PreDefinedPageProps.PanelProps.PanelTemplateObj.FilePath
             ApplicationFunctions.SetSignedOutPage(PreDefinedPageProps.DeviceSize, signOutpageUrl)

@@ -63,7 +63,7 @@ Namespace Designer
             If (ApplicationSourceDirectory Is Nothing) Then
                Return (Nothing)
             End If
-            Return (ApplicationSourceDirectory + "\" + DestinationDirectory)
+            Return IO.Path.Combine(ApplicationSourceDirectory, DestinationDirectory)
          End Get
       End Property
 

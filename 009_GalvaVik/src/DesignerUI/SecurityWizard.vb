@@ -295,6 +295,10 @@ Friend Class SecurityWizard
                     For Each def As XmlTableDefinition In Designer.SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinitions(False)
                         If def.FilePath <> "" Then def.SaveXML(def.FilePath)
                     Next
+                    ' BaseClasses' sign-in reads the users from the table class this names.
+                    Dim settings As New WebConfigSettings(False)
+                    settings.SetAppSetting(ApplicationSettings.ConfigurationKey.UserIdentityTable, NamingPolicy.GetTableAccessTypeName(TableNamingManager.GetTableUniqueName(LinkedTable(UserTableUniqueName))))
+                    settings.Save(False)
                 Case "ActiveDirectory"
                     _roleManagerStep.SaveSettings(validation)
                 Case "SharePoint"
@@ -343,14 +347,32 @@ Friend Class SecurityWizard
 
 #Region "Sign-in and signed-out pages"
 
-    ''' <summary>Makes the application's sign-in page for the device size from the project template where it is missing.</summary>
+    ''' <summary>
+    ''' Makes the application's sign-in page for the device size from the project template where it
+    ''' is missing; with no sign-in page set yet, the page builder sets the security folder's
+    ''' SignIn page.
+    ''' </summary>
     Friend Shared Sub CreateSignInPages(ByVal deviceSize As DeviceSizeEnum)
+        If String.IsNullOrEmpty(ApplicationFunctions.GetSignInPage(deviceSize)) Then SecurityPageBuilder(deviceSize, "Sign In", "SignIn").SetApplicationSignInPage()
         CreatePageFromTemplate(ApplicationFunctions.GetSignInPage(deviceSize))
     End Sub
 
     Friend Shared Sub CreateSignOutPages(ByVal deviceSize As DeviceSizeEnum)
+        If String.IsNullOrEmpty(ApplicationFunctions.GetSignedOutPage(deviceSize)) Then SecurityPageBuilder(deviceSize, "Sign Out", "SignOut").SetApplicationSignOutPage()
         CreatePageFromTemplate(ApplicationFunctions.GetSignedOutPage(deviceSize))
     End Sub
+
+    ''' <summary>The page builder of the application's page of the panel type in its security folder.</summary>
+    Private Shared Function SecurityPageBuilder(ByVal deviceSize As DeviceSizeEnum, ByVal panelType As String, ByVal pageName As String) As PreDefinedPageBuilder
+        Dim page As New PreDefinedPageProperties()
+        page.ApplicationSourceDirectory = SharedUtils.GetApplicationDirectory()
+        page.DestinationDirectory = ApplicationFunctions.GetSecurityDirectory(False)
+        page.DestinationLayoutPageName = pageName
+        page.DeviceSize = deviceSize
+        page.PanelProps.PanelTemplateObj = New PanelTemplate()
+        page.PanelProps.PanelTemplateObj.PanelType = panelType
+        Return New PreDefinedPageBuilder(page, Nothing)
+    End Function
 
     ''' <summary>
     ''' Copies the page's files (layout, definition, page and its code-behind) from the project
@@ -359,13 +381,13 @@ Friend Class SecurityWizard
     ''' </summary>
     Private Shared Sub CreatePageFromTemplate(ByVal pageUrl As String)
         If String.IsNullOrEmpty(pageUrl) Then Return
-        Dim relative As String = pageUrl.Replace("/", "\").TrimStart("."c, "\"c)
+        Dim relative As String = pageUrl.Replace("/"c, Path.DirectorySeparatorChar).TrimStart("."c, Path.DirectorySeparatorChar)
         Dim basePath As String = relative.Substring(0, relative.Length - Path.GetExtension(relative).Length)
         Dim language As String = "vb"
         If AppInfoSettings.Current.GetCodeLanguageFromString() = System.Management.CodeLanguage.CSharp Then language = "cs"
         For Each ext As String In New String() {".html", ".xml", Path.GetExtension(relative), Path.GetExtension(relative) & "." & language}
-            Dim source As String = ApplicationFunctions.GetApplicationProjectTemplatePath() & "\" & basePath & ext
-            Dim target As String = SharedUtils.GetApplicationDirectory() & "\" & basePath & ext
+            Dim source As String = Path.Combine(ApplicationFunctions.GetApplicationProjectTemplatePath(), basePath & ext)
+            Dim target As String = Path.Combine(SharedUtils.GetApplicationDirectory(), basePath & ext)
             If Not File.Exists(source) OrElse File.Exists(target) Then Continue For
             Directory.CreateDirectory(Path.GetDirectoryName(target))
             Dim text As New System.Text.StringBuilder(CommonUtils.ReadTextFile(source))
