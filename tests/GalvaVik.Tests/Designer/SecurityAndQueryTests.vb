@@ -62,6 +62,61 @@ Public Class SecurityAndQueryTests
             Return seen.ToArray()
         End Function
 
+        ' Tools > Configure Start Page (activated as a window manager would): whether its sign-in list is enabled, and the
+        ' pages its sign-in and sign-out lists offer; then closed.
+        Public Function SignInPagesOffered() As String()
+            Dim offered As String() = Nothing
+            ModalDialogs.Drive(Of ConfigureStartPageDialog)(AddressOf MainForm.Instance.miTools_ConfigureStartPage.PerformClick,
+                Sub(d)
+                    Activate(d)
+                    offered = {d.cmbSignInPage.Enabled.ToString()}.Concat({d.cmbSignInPage, d.cmbSignOutPage}.Select(Function(c) String.Join(",", c.Items.Cast(Of Object)().Select(Function(i) c.GetItemText(i))))).ToArray()
+                    d.Close()
+                End Sub,
+                Sub(d) d.Close())
+            Return offered
+        End Function
+
+        ' Build > Rebuild All, begun past its build limit (BuildApplicationTests), then on the web server: the address an
+        ' anonymous request for the page is sent to, and the page the user's sign-in there goes on to; last the build's
+        ' progress message and errors.
+        Public Function SignInToPage(page As String, user As String, password As String) As String()
+            Dim dialog As GalvaVik.Designer.BuildStatusDialog = Build(New GalvaVik.Designer.BuildStatusDialog(False, True, False, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False))
+            Dim built As String() = {dialog.lblProgressMessage.Text}.Concat(dialog._errors.Cast(Of String)()).ToArray()
+            GalvaVik.Designer.WebServerUtils.WebServerStart()
+            Try
+                Dim cookies As New Net.CookieContainer()
+                Dim signIn As Net.HttpWebResponse = Served("http://localhost:" & MainForm.Instance.PortNumber & "/" & page, cookies, Nothing)
+                Dim form As String = New StreamReader(signIn.GetResponseStream()).ReadToEnd()
+                Dim fields As New List(Of String)
+                For Each hidden As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(form, "<input type=""hidden"" name=""([^""]*)"" id=""[^""]*"" value=""([^""]*)""")
+                    fields.Add(hidden.Groups(1).Value & "=" & Uri.EscapeDataString(Net.WebUtility.HtmlDecode(hidden.Groups(2).Value)))
+                Next
+                fields.AddRange({"UserName=" & Uri.EscapeDataString(user), "Password=" & Uri.EscapeDataString(password), "SignInButton=Sign+In"})
+                Dim shown As Net.HttpWebResponse = Served(signIn.ResponseUri.ToString(), cookies, String.Join("&", fields))
+                Return {signIn.ResponseUri.PathAndQuery, New StreamReader(shown.GetResponseStream()).ReadToEnd()}.Concat(built).ToArray()
+            Finally
+                GalvaVik.Designer.WebServerUtils.WebServerStop()
+            End Try
+        End Function
+
+        ' The answer to a GET of the address (a POST of the form fields given), redirects followed, with the cookies kept.
+        Private Shared Function Served(address As String, cookies As Net.CookieContainer, posted As String) As Net.HttpWebResponse
+            Dim request As Net.HttpWebRequest = CType(Net.WebRequest.Create(address), Net.HttpWebRequest)
+            request.CookieContainer = cookies
+            If posted IsNot Nothing Then
+                request.Method = "POST"
+                request.ContentType = "application/x-www-form-urlencoded"
+                Using body As New StreamWriter(request.GetRequestStream())
+                    body.Write(posted)
+                End Using
+            End If
+            Try
+                Return CType(request.GetResponse(), Net.HttpWebResponse)
+            Catch ex As Net.WebException When ex.Response IsNot Nothing
+                Return CType(ex.Response, Net.HttpWebResponse)
+            End Try
+        End Function
+
         Private Shared Sub Choose(tables As ComboBox, table As String)
             tables.SelectedItem = tables.Items.Cast(Of Object)().First(Function(i) i.ToString() = table)
         End Sub
@@ -152,8 +207,12 @@ Public Class SecurityAndQueryTests
 
     ' D19: Next goes on once role-based security is chosen (the path SetPath sets), the type is in the web.config at
     ' once, and the users step lists the application's tables (RichListItem shows them through the naming policy) by
-    ' the unique names its check asks for; Finish writes the role management to the web.config and marks the users and
-    ' roles tables with their fields in their definitions.
+    ' the unique names its check asks for; Finish writes the role management to the web.config, marks the users and
+    ' roles tables with their fields in their definitions, names the users table's class for BaseClasses' sign-in and
+    ' sets the security folder's sign-in and sign-out pages (PreDefinedPageBuilder), which are in the application and
+    ' which Configure Start Page offers. A table page that requires a sign-in (LoginRequired in its definition, as the
+    ' pages step saves it) is built by Rebuild All; the web server sends an anonymous request for it to the sign-in
+    ' page, and a customer signed in there with the password the users table holds (City) sees the page.
     <Fact>
     Public Sub SecurityWizardFinishesRoleBasedSecurity()
         ToolsDialogsTests.OnCopy(Of SecuritySession)("security-wizard",
@@ -164,6 +223,20 @@ Public Class SecurityAndQueryTests
                 Assert.Contains("<IsUserTable>Y</IsUserTable>", File.ReadAllText(Path.Combine(tables, "Customers.xml")))
                 Assert.Contains("<UserUserNameField>Name</UserUserNameField>", File.ReadAllText(Path.Combine(tables, "Customers.xml")))
                 Assert.Contains("<RoleRoleID>ProductID</RoleRoleID>", File.ReadAllText(Path.Combine(tables, "Orders.xml")))
+                Assert.Equal({"GalvaVikApp.Business.CustomersTable, App_Code", "Security/SignIn.aspx", "Security/SignOut.aspx"},
+                             {"UserIdentityTable", "SignInPageUrl", "SignedOutPageUrl"}.Select(Function(k) ToolsDialogsTests.AppSetting(folder, k)))
+                Assert.True({"SignIn.aspx", "SignIn.aspx.cs", "SignOut.aspx", "SignOut.aspx.cs"}.All(Function(f) File.Exists(Path.Combine(folder, "Security", f))))
+                Assert.Equal({"True", "Security/SignIn.aspx", "Security/SignOut.aspx"}, tools.SignInPagesOffered())
+
+                Dim page As New Xml.XmlDocument()
+                page.Load(Path.Combine(folder, "Customers", "Show-Customers-Table.xml"))
+                page.DocumentElement("Self").AppendChild(page.CreateElement("LoginRequired", page.DocumentElement.NamespaceURI)).InnerText = "NOT_ANONYMOUS"
+                page.Save(Path.Combine(folder, "Customers", "Show-Customers-Table.xml"))
+                Dim served As String() = tools.SignInToPage("Customers/Show-Customers-Table.aspx", "Ann", "Oslo")
+                Dim shown As String = String.Join(Environment.NewLine, served.Concat(tools.Messages))
+                Assert.True(served(2) = "Finished.", shown)
+                Assert.True(served(0) = "/Security/SignIn.aspx?ReturnUrl=%2fCustomers%2fShow-Customers-Table.aspx", shown)
+                Assert.True(served(1).Contains("<td>Ann</td><td>Oslo</td>"), shown)
             End Sub)
     End Sub
 

@@ -6,7 +6,9 @@
      (in <namespace>.UI.Controls.<class>, the namespace the markup registers), a panel; a table's panel renders a table
      of the table's records (the first 100, through BaseClasses' GetRecordList) before its contents, a record's panel a
      table of its record's fields, each column's name and value, of the record whose key the page's address gives under
-     the table's name (as the designer's links to a record page give it; no key, as on an add page: no values). -->
+     the table's name (as the designer's links to a record page give it; no key, as on an add page: no values). A page
+     whose definition requires a sign-in (Self/LoginRequired, the roles the security wizard gives it) is authorized on
+     load (BaseClasses' BasePage.Authorize sends a visitor not signed in to the sign-in page). -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform">
   <xsl:output method="text" />
   <xsl:param name="gNamespace" />
@@ -19,6 +21,7 @@
       <xsl:when test="$gCodeType = 'Page'">
         <xsl:call-template name="class">
           <xsl:with-param name="base">BaseClasses.Web.UI.BasePage</xsl:with-param>
+          <xsl:with-param name="roles" select="string(/*/*[local-name() = 'Self']/*[local-name() = 'LoginRequired'])" />
         </xsl:call-template>
       </xsl:when>
       <xsl:when test="$gCodeType = 'UserControl'">
@@ -65,6 +68,11 @@
 
   <xsl:template name="class">
     <xsl:param name="base" />
-    <xsl:value-of select="concat($gCommentPrefix, ' Generated; yours to change.&#10;namespace ', $gNamespace, '.UI&#10;{&#10;    public partial class ', $class, ' : ', $base, '&#10;    {&#10;#region &quot;Section 1: Place your customizations here.&quot;&#10;#endregion&#10;    }&#10;}&#10;')" />
+    <xsl:param name="roles" />
+    <xsl:value-of select="concat($gCommentPrefix, ' Generated; yours to change.&#10;namespace ', $gNamespace, '.UI&#10;{&#10;    public partial class ', $class, ' : ', $base, '&#10;    {&#10;')" />
+    <xsl:if test="$roles != ''">
+      <xsl:value-of select="concat('        protected override void OnLoad(System.EventArgs e)&#10;        {&#10;            this.Authorize(@&quot;', $roles, '&quot;);&#10;            base.OnLoad(e);&#10;        }&#10;')" />
+    </xsl:if>
+    <xsl:text>#region "Section 1: Place your customizations here."&#10;#endregion&#10;    }&#10;}&#10;</xsl:text>
   </xsl:template>
 </xsl:stylesheet>
