@@ -77,11 +77,12 @@ Public Class BuildApplicationTests
         Assert.True(result(0) = "Finished with errors." AndAlso result.Any(Function(r) r.Contains("Own.aspx") AndAlso r.Contains("CS1525")), String.Join(Environment.NewLine, result))
     End Sub
 
-    ' Cancel on the build's first message: the build stops at the next step, before the pages and the compile.
+    ' Cancel on the build's first message: the build stops at the next step, before the pages and the compile (the
+    ' only pages are the sign-in and sign-out pages New Application copies from the web site template).
     <Fact>
     Public Sub CancelStopsTheBuildBeforeTheCompile()
         Dim result As String() = Build(True)
-        Assert.True(result(0) = "Canceled." AndAlso Not result.Any(Function(r) r.EndsWith(".aspx")), String.Join(Environment.NewLine, result))
+        Assert.True(result(0) = "Canceled." AndAlso result.Where(Function(r) r.EndsWith(".aspx")).All(Function(r) r = "SignIn.aspx" OrElse r = "SignOut.aspx"), String.Join(Environment.NewLine, result))
     End Sub
 
     ' D31: Build > Regenerate Stored Procedures runs in the status dialog up to the edition's build limit, which refuses
