@@ -681,7 +681,7 @@ Namespace Designer
                                 Dim userDFKA As String = ""
                                 isUserEmailVirtual = (deployableTableDef.Type = Definition.TABLETYPES.VIRTUAL)
                                 If deployableTableDef.IsRoleTable Then
-                                    theRoleTableName = deployableTableDef.TableName
+                                    theRoleTableName = TableNamingManager.GetTableUniqueName(deployableTableDef)
                                     tableAccessVBCode = NamingPolicy.GetTableAccessClassName(theRoleTableName) & ".Instance"
                                     Exit For
                                 End If

@@ -230,15 +230,20 @@ Friend Class SecurityWizard
         Return Designer.SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(roleColumn.ForeignKey.ParentTable)
     End Function
 
-    ''' <summary>Marks the chosen user and role tables (and only them) with the fields chosen.</summary>
+    ''' <summary>
+    ''' Marks the chosen user and role tables (and only them) with the fields chosen, and as user-type
+    ''' tables, among which the build looks for the roles table.
+    ''' </summary>
     Private Sub ApplyTables()
         Dim userDef As XmlTableDefinition = LinkedTable(UserTableUniqueName)
         Dim roleDef As XmlTableDefinition = LinkedTable(SelectedTable(_rolesStep.tblDBGroup.cmbTable))
         For Each def As XmlTableDefinition In Designer.SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinitions(False)
             If def IsNot userDef AndAlso def.Definition.GetIsUserTable() Then def.Definition.SetIsUserTable(False)
             If def IsNot roleDef AndAlso def.IsRoleTable Then def.Definition.SetIsRoleTable(False)
+            If def IsNot userDef AndAlso def IsNot roleDef AndAlso Definition.isUserType(def.GetTableType()) Then def.Type = Definition.SetUserType(def.GetTableType(), False)
         Next
         If userDef IsNot Nothing Then
+            userDef.Type = Definition.SetUserType(userDef.GetTableType(), True)
             userDef.Definition.SetIsUserTable(True)
             userDef.Definition.SetUserUserIDField(_userStep.UserIDField)
             userDef.Definition.SetUserUserNameField(_userStep.UserNameField)
@@ -246,6 +251,7 @@ Friend Class SecurityWizard
             userDef.Definition.SetUserEmailField(_userStep.EmailField)
         End If
         If roleDef IsNot Nothing Then
+            roleDef.Type = Definition.SetUserType(roleDef.GetTableType(), True)
             roleDef.Definition.SetIsRoleTable(True)
             roleDef.Definition.SetRoleUserIDField(_rolesStep.UserIDField)
             roleDef.Definition.SetRoleRoleIDField(_rolesStep.RoleIDField)

@@ -210,9 +210,10 @@ Public Class SecurityAndQueryTests
     ' the unique names its check asks for; Finish writes the role management to the web.config, marks the users and
     ' roles tables with their fields in their definitions, names the users table's class for BaseClasses' sign-in and
     ' sets the security folder's sign-in and sign-out pages (PreDefinedPageBuilder), which are in the application and
-    ' which Configure Start Page offers. A table page that requires a sign-in (LoginRequired in its definition, as the
-    ' pages step saves it) is built by Rebuild All; the web server sends an anonymous request for it to the sign-in
-    ' page, and a customer signed in there with the password the users table holds (City) sees the page.
+    ' which Configure Start Page offers. A table page that requires role 1 (LoginRequired in its definition, as the
+    ' pages step saves it; a ProductID of the roles table, Orders) is built by Rebuild All; the web server sends an
+    ' anonymous request for it to the sign-in page, and Ann, who ordered product 1, signed in there with the password
+    ' the users table holds (her City) sees the page.
     <Fact>
     Public Sub SecurityWizardFinishesRoleBasedSecurity()
         ToolsDialogsTests.OnCopy(Of SecuritySession)("security-wizard",
@@ -230,7 +231,7 @@ Public Class SecurityAndQueryTests
 
                 Dim page As New Xml.XmlDocument()
                 page.Load(Path.Combine(folder, "Customers", "Show-Customers-Table.xml"))
-                page.DocumentElement("Self").AppendChild(page.CreateElement("LoginRequired", page.DocumentElement.NamespaceURI)).InnerText = "NOT_ANONYMOUS"
+                page.DocumentElement("Self").AppendChild(page.CreateElement("LoginRequired", page.DocumentElement.NamespaceURI)).InnerText = "1"
                 page.Save(Path.Combine(folder, "Customers", "Show-Customers-Table.xml"))
                 Dim served As String() = tools.SignInToPage("Customers/Show-Customers-Table.aspx", "Ann", "Oslo")
                 Dim shown As String = String.Join(Environment.NewLine, served.Concat(tools.Messages))
