@@ -209,8 +209,8 @@ Public Class SecurityAndQueryTests
     ' once, and the users step lists the application's tables (RichListItem shows them through the naming policy) by
     ' the unique names its check asks for; Finish writes the role management to the web.config, marks the users and
     ' roles tables with their fields in their definitions, names the users table's class for BaseClasses' sign-in and
-    ' sets the security folder's sign-in and sign-out pages (PreDefinedPageBuilder), which are in the application and
-    ' which Configure Start Page offers. A table page that requires role 1 (LoginRequired in its definition, as the
+    ' sets the security folder's sign-in and sign-out pages (PreDefinedPageBuilder), which it copies from the web site
+    ' template into an application that lacks them (here removed first) and which Configure Start Page offers. A table page that requires role 1 (LoginRequired in its definition, as the
     ' pages step saves it; a ProductID of the roles table, Orders) is built by Rebuild All; the web server sends an
     ' anonymous request for it to the sign-in page, and Ann, who ordered product 1, signed in there with the password
     ' the users table holds (her City) sees the page.
@@ -218,6 +218,7 @@ Public Class SecurityAndQueryTests
     Public Sub SecurityWizardFinishesRoleBasedSecurity()
         ToolsDialogsTests.OnCopy(Of SecuritySession)("security-wizard",
             Sub(tools, folder)
+                Directory.Delete(Path.Combine(folder, "Security"), True)
                 Assert.Equal({"True", "Step1", "ProprietorySecurity", "<Please select a table>,Customers,OrderNotes,Orders,Products", "Step3"}, tools.RoleBasedSecurity(folder))
                 Assert.Equal("ProprietoryRoles", ToolsDialogsTests.AppSetting(folder, "RoleManagement"))
                 Dim tables As String = Path.Combine(folder, "App_Code", "Data Access Layer")
