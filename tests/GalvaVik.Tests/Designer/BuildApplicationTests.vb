@@ -104,7 +104,8 @@ Public Class BuildApplicationTests
         Assert.True(result(0) = "Finished with errors." AndAlso result.Any(Function(r) r.Contains("Own.aspx") AndAlso r.Contains("CS1525")), String.Join(Environment.NewLine, result))
     End Sub
 
-    ' Cancel on the build's first message: the build stops at the next step, before the pages and the compile.
+    ' Cancel on the build's first message: the build stops at the next step, before the pages and the compile (the
+    ' only pages are the sign-in and sign-out pages New Application copies from the web site template).
     <Fact>
     Public Sub CancelStopsTheBuildBeforeTheCompile()
         Dim result As String() = Build(True)
