@@ -164,8 +164,8 @@ Namespace DesignerUI
 			End If
 			RefreshButtonsStatus()
 
-			' When the milestone check fails, the application always exits here. If
-			' MilestoneFailed also holds, OnExit(False) runs first. The message is "Done" followed
+			' When the milestone check fails, the application always exits here, MilestoneFailed
+			' running OnExit(False) first. The message is "Done" followed
 			' by the summary letters in brackets, which MilestoneUpdateResult filled in above.
 			If GalvaVik.Tools.LicenseManager.MilestoneCheckResult() <> True Then
 				Dim rnn As String = "Done"
@@ -173,7 +173,6 @@ Namespace DesignerUI
 				If HelpMenuHandler.MilestoneFailed() = True Then
 					Dim cooties As DialogResult = _
 						System.Windows.Forms.MessageBox.Show(rnn)
-					Main.MainForm.Instance.OnExit(False)
 				End If
 				GalvaVik.Tools.XheoLicensedComponent.ClearAll()
 				Dim response As DialogResult = _

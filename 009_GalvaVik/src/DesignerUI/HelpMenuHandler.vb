@@ -898,8 +898,8 @@ Namespace DesignerUI
       Dim aboutDlg As New AboutDialog()
       aboutDlg.ShowDialog()
       Cursor.Current = oldCursor
-      ' A failed milestone check ends the session. MilestoneFailed shows its own conflict message
-      ' and always returns True, so the summary text follows before OnExit and Application.Exit.
+      ' A failed milestone check ends the session. MilestoneFailed shows its own conflict message,
+      ' runs OnExit and always returns True, so the summary text follows before Application.Exit.
       If Not LicenseManager.MilestoneCheckResult() Then
         Dim msg As String
         msg = "Done"
@@ -908,7 +908,6 @@ Namespace DesignerUI
         Dim bb As Boolean = MilestoneFailed()
         If bb Then
           MessageBox.Show(msg)
-          MainForm.Instance.OnExit(False)
         End If
         XheoLicensedComponent.ClearAll()
         MessageBox.Show(msg)

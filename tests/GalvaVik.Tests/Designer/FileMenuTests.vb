@@ -65,26 +65,37 @@ Public Class FileMenuTests
         Assert.Equal({"&1 " & folder, "closed:True", "open:True"}, DesignerInstall.Run(Function(s As RecentSession) s.ReopenFromRecent(folder)))
     End Sub
 
-    ' D6: a change typed into a code file, File > Save, then File > Close.
+    ' D6: a change typed into a code file, File > Save, then File > Close, then File > Exit: the window closes, and the
+    ' designer settings and both docking layouts are written.
     Public Class SaveSession
         Inherits EditMenuTests.CodeFileSession
 
-        Public Function TypeSaveAndClose(file As String) As String()
+        Public Function TypeSaveCloseAndExit(file As String) As String()
             Dim editor As TextBoxBase = OpenCodeFile()
             editor.Select(editor.Text.IndexOf("first"), 5)
             editor.SelectedText = "second"
             MainForm.Instance.miFile_Save.PerformClick()
             Dim saved As String = IO.File.ReadAllText(file)
             MainForm.Instance.miFile_CloseApplication.PerformClick()
-            Return {"saved:" & saved.Contains("Title = ""second"""), "closed:" & String.IsNullOrEmpty(ApplicationFunctions.GetApplicationName())}.Concat(Messages.Where(Function(m) Not m.StartsWith("Trial Edition build limit"))).ToArray()
+            Dim closed As String = "closed:" & String.IsNullOrEmpty(ApplicationFunctions.GetApplicationName())
+            Dim started As DateTime = DateTime.Now.AddSeconds(-1)
+            Dim docking As String() = {SharedUtils.GetDesignerPath("", "") & "\Docking.config", SharedUtils.GetDesignerPath("", "") & "\Docking2.config"}
+            For Each f As String In docking
+                IO.File.Delete(f)
+            Next
+            MainForm.Instance.miFile_Exit.PerformClick()
+            DesignerWindow.Pump(1)
+            Return {"saved:" & saved.Contains("Title = ""second"""), closed, "exited:" & MainForm.Instance.IsDisposed,
+                    "settings:" & (IO.File.GetLastWriteTime(SharedUtils.GetDesignerPath("", "Designer.config")) >= started),
+                    "docking:" & docking.All(Function(f) IO.File.Exists(f))}.Concat(Messages.Where(Function(m) Not m.StartsWith("Trial Edition build limit"))).ToArray()
         End Function
     End Class
 
     <Fact>
-    Public Sub SaveWritesTheChangeAndCloseClosesTheApplication()
+    Public Sub SaveWritesTheChangeAndCloseThenExitEndTheDesigner()
         Dim folder As String = EditMenuTests.ApplicationWithCodeFile("designer-app-save")
         Dim file As String = Path.Combine(folder, "App_Code", "Business Layer", "Notes.cs")
-        Assert.Equal({"saved:True", "closed:True"}, DesignerFixture.Run(Function(s As SaveSession) s.TypeSaveAndClose(file), folder))
+        Assert.Equal({"saved:True", "closed:True", "exited:True", "settings:True", "docking:True"}, DesignerFixture.Run(Function(s As SaveSession) s.TypeSaveCloseAndExit(file), folder))
     End Sub
 
     ' D5: an application last saved by an older designer (a copy of the fixture whose AppInfo.xml and one page name

@@ -91,7 +91,7 @@ Namespace DesignerUI.Main
 		''' </summary>
 		Friend Function OnExit(Optional ByVal cancelFlg As Boolean = False) As Boolean
 
-			If SharedUtils.IsCameleonTheme(AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", DeviceSizeEnum.Large)) Then
+			If AppInfoSettings.Current IsNot Nothing AndAlso SharedUtils.IsCameleonTheme(AppInfoSettings.Current.GetOptionString("Theme", Nothing, "", DeviceSizeEnum.Large)) Then
 				Dim config As New WebConfigSettings(False)
 				Dim themeFromConfig As String = config.GetSystemSetting("pages", "theme")
 				If Not String.IsNullOrEmpty(themeFromConfig) Then
@@ -161,7 +161,7 @@ Namespace DesignerUI.Main
 
 				Try
 					'Get the Application Name
-					Dim ApplicationName As String = AppInfoSettings.Current.GetOptionString("Name", Nothing, "", DeviceSizeEnum.Large)
+					Dim ApplicationName As String = If(AppInfoSettings.Current Is Nothing, "", AppInfoSettings.Current.GetOptionString("Name", Nothing, "", DeviceSizeEnum.Large))
 					If ApplicationName <> "" Then
 						FileMenuHandler.CloseApplication(False, True)
 					End If
