@@ -1082,8 +1082,8 @@ Namespace DesignerUI
       If File.Exists(helpFile) Then
         Help.ShowHelp(callingControl, helpFile, HelpNavigator.Topic, helpTopic)
       Else
-        ' Help.ShowHelp also accepts a web address in place of a file path.
-        Help.ShowHelp(callingControl, helpUrl, HelpNavigator.Topic, helpTopic)
+        ' The topic's page on the web help, beside helpUrl.
+        WebBrowserUtils.Browse(New Uri(New Uri(helpUrl), helpTopic).ToString())
       End If
       TracingUtils.LogTracingMessage("Help:" & callerKey, False, 1)
       Cursor.Current = oldCursor

@@ -30,31 +30,48 @@ Public Class HelpMenuTests
             Return parts.ToArray()
         End Function
 
-        ' Help ▸ System Information: the text the dialog shows.
-        Public Function SystemInformation() As String
+        ' The text read in the dialog the Help menu's item shows.
+        Private Shared Function DialogText(Of T As Form)(item As Func(Of MainForm, MenuItem), read As Func(Of T, String)) As String
             Dim form As MainForm = DesignerWindow.Show()
             Dim text As String = Nothing
-            ModalDialogs.Drive(Of SystemInfoDialog)(
-                Sub() form.miHelp_SystemInfo.PerformClick(),
+            ModalDialogs.Drive(Of T)(
+                Sub() item(form).PerformClick(),
                 Sub(d)
-                    text = d.infoTB.Text
+                    text = read(d)
                     d.Close()
                 End Sub)
             form.Dispose()
             Return text
         End Function
 
-        ' Help ▸ Online Help ▸ Part 1 and Help ▸ Your Application Documentation ▸ Code Customization Tutorial; returns the
-        ' messages shown.
+        ' Help ▸ System Information: the text the dialog shows.
+        Public Function SystemInformation() As String
+            Return DialogText(Of SystemInfoDialog)(Function(f) f.miHelp_SystemInfo, Function(d) d.infoTB.Text)
+        End Function
+
+        ' Help ▸ Online Help ▸ Part 1, Help ▸ Formulas, Help ▸ Your Application Documentation ▸ Code Customization Tutorial
+        ' and the Help button of Help ▸ Activate's dialog; returns the messages shown.
         Public Function OnlineHelpAndTutorial() As String()
             Dim form As MainForm = DesignerWindow.Show()
             Dim captions As List(Of String) = ModalDialogs.Drive(Of MainForm)(
                 Sub()
                     form.miHelp_Part_1.PerformClick()
+                    form.miHelp_Part_4Formula.PerformClick()
                     form.miCustomize_Tutorial.PerformClick()
                 End Sub)
+            captions.AddRange(ModalDialogs.Drive(Of ActivationDialog)(
+                Sub() form.miHelp_Activate.PerformClick(),
+                Sub(d)
+                    ActivationDialog.Activate1Form.btnHelp.PerformClick()
+                    ActivationDialog.Activate1Form.btnCancel.PerformClick()
+                End Sub))
             form.Dispose()
             Return captions.ToArray()
+        End Function
+
+        ' Help ▸ About: the version the dialog shows.
+        Public Function AboutVersion() As String
+            Return DialogText(Of AboutDialog)(Function(f) f.miHelp_About, Function(d) d.VersionLabelControl.Text)
         End Function
 
         ' Tools opened with no application: the items that act on an application or its page.
@@ -137,9 +154,17 @@ Public Class HelpMenuTests
     <Fact>
     Public Sub OnlineHelpAndTheTutorialHandTheBrowserAHelpAddress()
         Dim addresses As String() = BrowsedBy(Sub() Assert.Empty(Run(Function(m) m.OnlineHelpAndTutorial())))
-        Assert.Equal(2, addresses.Length)
-        Assert.Matches("^http://[^ ]+/WebHelp/OnlineCodeCustomizationTutorial\.htm$", addresses(0))
-        Assert.Matches("^http://[^ ]+/WebHelp/OnlineHelp_Part_1\.htm$", addresses(1))
+        Assert.Equal(4, addresses.Length)
+        Assert.Matches("^http://[^ ]+/WebHelp/Activate\.htm$", addresses(0))
+        Assert.Matches("^http://[^ ]+/WebHelp/OnlineCodeCustomizationTutorial\.htm$", addresses(1))
+        Assert.Matches("^http://[^ ]+/WebHelp/OnlineHelp_Part_1\.htm$", addresses(2))
+        Assert.Matches("^http://[^ ]+/WebHelp/OnlineHelp_Part_4_Formula\.htm$", addresses(3))
+    End Sub
+
+    ' D2: the version the designer states.
+    <Fact>
+    Public Sub AboutShowsTheDesignersVersion()
+        Assert.Equal("Version 11.1.0.0", Run(Function(m) m.AboutVersion()))
     End Sub
 
     <Fact>
