@@ -163,7 +163,7 @@ Namespace DesignerUI
 					subDirs = System.IO.Directory.GetDirectories(appDirName)
 					Dim databasesInApp As ArrayList
 					For Each dir In subDirs
-						dirName = dir.Substring(dir.LastIndexOf("\") + 1)
+						dirName = System.IO.Path.GetFileName(dir)
 						' Reserved folders and those that hold no pages are skipped before
 						' the name checks below.
 						If Not GalvaVik.Designer.ApplicationFunctions.IsReservedApplicationFolder(dirName, False) AndAlso _
@@ -176,7 +176,7 @@ Namespace DesignerUI
 								Continue For
 							End If
 
-							pageTemplatePath = appDirName & "\" & dirName
+							pageTemplatePath = System.IO.Path.Combine(appDirName, dirName)
 							Dim prefix As String
 							databasesInApp = GetDatabasesInApp()
 							' The database prefix appears only with two or more databases. For

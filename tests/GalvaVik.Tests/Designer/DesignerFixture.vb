@@ -381,17 +381,20 @@ Public Class DesignerSession
     ''' <summary>Names of the nodes of Application Explorer's trees, depth first ("parent/child").</summary>
     Public Function ExplorerNodes() As String()
         Dim names As New List(Of String)
-        Dim add As Action(Of TreeNodeCollection, String) = Nothing
-        add = Sub(nodes, prefix)
-                  For Each n As TreeNode In nodes
-                      names.Add(prefix & n.Text)
-                      add(n.Nodes, prefix & n.Text & "/")
-                  Next
-              End Sub
         For Each tree As TreeView In DesignerWindow.AllControls(MainForm.Instance.objTreeView).OfType(Of TreeView)()
-            add(tree.Nodes, "")
+            names.AddRange(NodePaths(tree.Nodes, ""))
         Next
         Return names.ToArray()
+    End Function
+
+    ''' <summary>Names of the nodes and of all nodes under them, depth first, each after the prefix ("prefix" + "parent/child").</summary>
+    Friend Shared Function NodePaths(nodes As TreeNodeCollection, prefix As String) As List(Of String)
+        Dim names As New List(Of String)
+        For Each n As TreeNode In nodes
+            names.Add(prefix & n.Text)
+            names.AddRange(NodePaths(n.Nodes, prefix & n.Text & "/"))
+        Next
+        Return names
     End Function
 
 End Class

@@ -163,26 +163,26 @@ Public Class ToolsDialogsTests
                 Sub(d) d.Close())
         End Sub
 
-        ' Help > Code Docs with no node selected; returns the viewer's tree nodes.
+        ' Help > Code Docs with no node selected; returns the viewer's tree nodes, and each layer's once the layer is
+        ' double-clicked in a viewer opened again ("layer/parent/node").
         Public Function CodeDocs() As String()
-            Dim tree As GalvaVik.DesignerUI.DesignerTreeView = MainForm.Instance.objTreeView
-            tree.SelectedNode = Nothing
-            MainForm.Instance.miCustomize_CodeTelescope.PerformClick()
-            DesignerWindow.Pump(2)
-            Dim viewer As Form = Application.OpenForms.OfType(Of CodeDocDialog)().FirstOrDefault()
-            If viewer Is Nothing Then Return {}
             Dim names As New List(Of String)
-            Dim add As Action(Of TreeNodeCollection) = Nothing
-            add = Sub(nodes)
-                      For Each n As TreeNode In nodes
-                          names.Add(n.Text)
-                          add(n.Nodes)
-                      Next
-                  End Sub
-            For Each view As TreeView In viewer.Controls.Find("TreeView1", True).OfType(Of TreeView)()
-                add(view.Nodes)
+            For Each layer As String In {Nothing, "Presentation Layer...", "Data Access Layer..."}
+                Dim tree As GalvaVik.DesignerUI.DesignerTreeView = MainForm.Instance.objTreeView
+                tree.SelectedNode = Nothing
+                MainForm.Instance.miCustomize_CodeTelescope.PerformClick()
+                DesignerWindow.Pump(2)
+                Dim viewer As Form = Application.OpenForms.OfType(Of CodeDocDialog)().FirstOrDefault()
+                If viewer Is Nothing Then Return {}
+                Dim view As TreeView = viewer.Controls.Find("TreeView1", True).OfType(Of TreeView)().First()
+                If layer IsNot Nothing Then
+                    view.SelectedNode = view.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = layer)
+                    GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(view, {EventArgs.Empty})
+                    WaitFor(Function() view.Nodes.Count > 0 AndAlso view.Nodes(0).Text.StartsWith("...") AndAlso view.Nodes(0).Nodes.Count > 0, 10)
+                End If
+                names.AddRange(NodePaths(view.Nodes, If(layer Is Nothing, "", layer & "/")))
+                viewer.Close()
             Next
-            viewer.Close()
             Return names.ToArray()
         End Function
     End Class
@@ -308,6 +308,11 @@ Public Class ToolsDialogsTests
                 Dim layers As String() = tools.CodeDocs()
                 Assert.Contains(layers, Function(n) n.StartsWith("Presentation Layer"))
                 Assert.Contains(layers, Function(n) n.StartsWith("Data Access Layer"))
+                ' Zoomed in, the presentation layer lists the pages under their tables' folders, the data access layer
+                ' the application's tables under their connection.
+                Assert.Contains("Presentation Layer.../...Presentation Layer/Customers/Show-Customers.aspx...", layers)
+                Assert.Contains("Presentation Layer.../...Presentation Layer/Orders/Edit-Orders.aspx...", layers)
+                Assert.Contains(layers, Function(n) n.StartsWith("Data Access Layer.../...Data Access Layer/") AndAlso n.EndsWith("/Tables/Customers"))
             End Sub)
     End Sub
 
