@@ -499,11 +499,11 @@ Namespace DesignerUI
                 ' Sibling files are found by swapping the extension. For example,
                 ' "c:\app\orders.aspx" leads to "c:\app\orders.html" for the layout and
                 ' "c:\app\orders.xml" for the definition.
-                Dim pagePath As String = page.ToLower()
+                Dim pagePath As String = page
                 If pagePath.EndsWith(".aspx") Then
                     pagePath = pagePath.Replace(".aspx", ".html")
                 End If
-                Dim xmlPagePath As String = page.ToLowerInvariant()
+                Dim xmlPagePath As String = page
                 If xmlPagePath.EndsWith(".aspx") Then
                     xmlPagePath = xmlPagePath.Replace(".aspx", ".xml")
                 End If

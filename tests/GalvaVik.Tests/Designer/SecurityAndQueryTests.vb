@@ -15,7 +15,8 @@ Public Class SecurityAndQueryTests
         ' Tools > Security Wizard: Next from the introduction, role-based security chosen on the type step; returns
         ' whether Next is enabled then, the step Next leads to, the AuthenticationType the web.config holds on it and the
         ' tables the users step offers; there Customers is the users table, on the roles step Orders the roles table, and
-        ' the pages step (returned) is finished. A step shown again (refused) closes the dialog.
+        ' the pages step (returned, with the number of pages its grid lists) is finished. A step shown again (refused)
+        ' closes the dialog.
         Public Function RoleBasedSecurity(folder As String) As String()
             Dim seen As New List(Of String)
             Dim shown As New List(Of String)
@@ -55,6 +56,7 @@ Public Class SecurityAndQueryTests
                             CType(wizard.WizardNextButton, Button).PerformClick()
                         Case Else
                             seen.Add(wizard.CurrentStep.Name)
+                            seen.Add(CType(CType(wizard.CurrentStep, PagesSecurityStep).dgPages.DataSource, Data.DataView).Count & " pages")
                             CType(wizard.Controls.Find("finish", True)(0), Button).PerformClick()
                     End Select
                 End Sub,
@@ -152,13 +154,13 @@ Public Class SecurityAndQueryTests
 
     ' D19: Next goes on once role-based security is chosen (the path SetPath sets), the type is in the web.config at
     ' once, and the users step lists the application's tables (RichListItem shows them through the naming policy) by
-    ' the unique names its check asks for; Finish writes the role management to the web.config and marks the users and
-    ' roles tables with their fields in their definitions.
+    ' the unique names its check asks for; the pages step lists the application's pages; Finish writes the role
+    ' management to the web.config and marks the users and roles tables with their fields in their definitions.
     <Fact>
     Public Sub SecurityWizardFinishesRoleBasedSecurity()
         ToolsDialogsTests.OnCopy(Of SecuritySession)("security-wizard",
             Sub(tools, folder)
-                Assert.Equal({"True", "Step1", "ProprietorySecurity", "<Please select a table>,Customers,OrderNotes,Orders,Products", "Step3"}, tools.RoleBasedSecurity(folder))
+                Assert.Equal({"True", "Step1", "ProprietorySecurity", "<Please select a table>,Customers,OrderNotes,Orders,Products", "Step3", "12 pages"}, tools.RoleBasedSecurity(folder))
                 Assert.Equal("ProprietoryRoles", ToolsDialogsTests.AppSetting(folder, "RoleManagement"))
                 Dim tables As String = Path.Combine(folder, "App_Code", "Data Access Layer")
                 Assert.Contains("<IsUserTable>Y</IsUserTable>", File.ReadAllText(Path.Combine(tables, "Customers.xml")))
