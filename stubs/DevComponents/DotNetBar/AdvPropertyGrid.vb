@@ -1,6 +1,6 @@
 ' Stand-in for DevComponents.DotNetBar.AdvPropertyGrid, ePropertySort and ePropertyGridHelpType: a
 ' property grid, the Windows Forms PropertyGrid; the sort and help settings hand on to
-' PropertySort and HelpVisible.
+' PropertySort and HelpVisible. Its designer code brackets the settings in BeginInit/EndInit.
 
 Namespace DotNetBar
 
@@ -17,6 +17,7 @@ Namespace DotNetBar
 
     Public Class AdvPropertyGrid
         Inherits PropertyGrid
+        Implements System.ComponentModel.ISupportInitialize
 
         Private _gridLinesColor As Color = SystemColors.InactiveBorder
         Private _searchBoxVisible As Boolean = True
@@ -66,6 +67,12 @@ Namespace DotNetBar
                 _searchBoxVisible = value
             End Set
         End Property
+
+        Public Sub BeginInit() Implements System.ComponentModel.ISupportInitialize.BeginInit
+        End Sub
+
+        Public Sub EndInit() Implements System.ComponentModel.ISupportInitialize.EndInit
+        End Sub
 
     End Class
 

@@ -78,6 +78,37 @@ Public Class ExplorerTests
                      DesignerFixture.Run(Function(s As PagesSession) s.StartCopyRenameDelete(folder), folder))
     End Sub
 
+    ' D10 on a copy of the application fixture: Include in Application on a table node of Application Explorer's
+    ' database tree (its properties shown when it is selected); returns the table's Include in application value and
+    ' the messages shown.
+    Public Class IncludeSession
+        Inherits DesignerSession
+
+        Public Function IncludeTable(table As String) As String()
+            Dim tree As DesignerTreeView = MainForm.Instance.objTreeView
+            Dim all As New List(Of TreeNode)
+            Dim add As Action(Of TreeNode) = Sub(n)
+                                                 all.Add(n)
+                                                 For Each c As TreeNode In n.Nodes
+                                                     add(c)
+                                                 Next
+                                             End Sub
+            add(tree.DatabaseNode)
+            Dim node As TreeNode = all.First(Function(n) n.Text = table AndAlso CType(n, DesignerTreeNode).NodeType = DesignerTreeNode.TreeNodeType.DatabaseTable)
+            tree.SelectedNode = node
+            DesignerWindow.Pump(1)
+            tree.miIncludeInApplication.PerformClick()
+            DesignerWindow.Pump(1)
+            Return {GalvaVik.DesignerUI.TableProperties.TablePropertiesPage.tableProperties.IncludeInApplication}.Concat(Messages.Where(Function(m) Not m.StartsWith("Trial Edition build limit"))).ToArray()
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub IncludeInApplicationOnATable()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app-include", DesignerFixture.AppName))
+        Assert.Equal({"Yes"}, DesignerFixture.Run(Function(s As IncludeSession) s.IncludeTable("Customers"), folder))
+    End Sub
+
     ' D9 on a copy of the application fixture: New > Blank Page from the toolbar and the context menu's New Control
     ' (ASCX) with the Customers folder selected, New Master Page with Master Pages selected; each definition written.
     Public Class NewPagesSession

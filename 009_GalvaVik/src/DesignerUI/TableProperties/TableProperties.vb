@@ -73,9 +73,9 @@ Namespace DesignerUI.TableProperties
                 Dim propertyReadOnlyAttrib As PropertyDescriptor = TypeDescriptor.GetProperties(Me.GetType())("IncludeInApplication")
                 readOnlyAttrib = CType(propertyReadOnlyAttrib.Attributes(GetType(ReadOnlyAttribute)), ReadOnlyAttribute)
 
-                ' This depends on ReadOnlyAttribute keeping its private field named isReadOnly. If
-                ' GetField finds no such field it returns Nothing, and the next line throws.
-                Dim field As System.Reflection.FieldInfo = readOnlyAttrib.GetType().GetField("isReadOnly", BindingFlags.Instance Or BindingFlags.NonPublic)
+                ' ReadOnlyAttribute's one instance field holds its value (isReadOnly on .NET, the
+                ' IsReadOnly property's backing field on Mono).
+                Dim field As System.Reflection.FieldInfo = readOnlyAttrib.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic)(0)
                 field.SetValue(readOnlyAttrib, TableProperties.IncludeInApplication_ReadOnly)
                 _includeInApplication = value
             End Set
@@ -95,7 +95,7 @@ Namespace DesignerUI.TableProperties
                 Dim propertyReadOnlyAttrib As PropertyDescriptor = TypeDescriptor.GetProperties(Me.GetType())("PagingMethod")
                 readOnlyAttrib = CType(propertyReadOnlyAttrib.Attributes(GetType(ReadOnlyAttribute)), ReadOnlyAttribute)
 
-                Dim field As System.Reflection.FieldInfo = readOnlyAttrib.GetType().GetField("isReadOnly", BindingFlags.Instance Or BindingFlags.NonPublic)
+                Dim field As System.Reflection.FieldInfo = readOnlyAttrib.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic)(0)
                 field.SetValue(readOnlyAttrib, TableProperties.PagingMethod_Readonly)
                 _pagingMethod = value
             End Set
@@ -111,7 +111,7 @@ Namespace DesignerUI.TableProperties
                 Dim propertyReadOnlyAttrib As PropertyDescriptor = TypeDescriptor.GetProperties(Me.GetType())("AllowInsertUpdateDelete")
                 readOnlyAttrib = CType(propertyReadOnlyAttrib.Attributes(GetType(ReadOnlyAttribute)), ReadOnlyAttribute)
 
-                Dim field As System.Reflection.FieldInfo = readOnlyAttrib.GetType().GetField("isReadOnly", BindingFlags.Instance Or BindingFlags.NonPublic)
+                Dim field As System.Reflection.FieldInfo = readOnlyAttrib.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic)(0)
                 field.SetValue(readOnlyAttrib, TableProperties.AllowInsertUpdateDelete_ReadOnly)
                 _allowInsertUpdateDelete = value
             End Set
@@ -135,7 +135,7 @@ Namespace DesignerUI.TableProperties
                 Dim propertyReadOnlyAttrib As PropertyDescriptor = TypeDescriptor.GetProperties(Me.GetType())("QSPath")
                 readOnlyAttrib = CType(propertyReadOnlyAttrib.Attributes(GetType(ReadOnlyAttribute)), ReadOnlyAttribute)
 
-                Dim field As System.Reflection.FieldInfo = readOnlyAttrib.GetType().GetField("isReadOnly", BindingFlags.Instance Or BindingFlags.NonPublic)
+                Dim field As System.Reflection.FieldInfo = readOnlyAttrib.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic)(0)
                 field.SetValue(readOnlyAttrib, TableProperties.Default_Folder_Readonly)
                 _qsPath = value
             End Set
@@ -153,7 +153,7 @@ Namespace DesignerUI.TableProperties
                 Dim propertyReadOnlyAttrib As PropertyDescriptor = TypeDescriptor.GetProperties(Me.GetType())("FolderName")
                 readOnlyAttrib = CType(propertyReadOnlyAttrib.Attributes(GetType(ReadOnlyAttribute)), ReadOnlyAttribute)
 
-                Dim field As System.Reflection.FieldInfo = readOnlyAttrib.GetType().GetField("isReadOnly", BindingFlags.Instance Or BindingFlags.NonPublic)
+                Dim field As System.Reflection.FieldInfo = readOnlyAttrib.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic)(0)
                 field.SetValue(readOnlyAttrib, TableProperties.Default_Folder_Readonly)
                 _folderName = value
             End Set
@@ -171,7 +171,7 @@ Namespace DesignerUI.TableProperties
                 Dim propertyReadOnlyAttrib As PropertyDescriptor = TypeDescriptor.GetProperties(Me.GetType())("MenuName")
                 readOnlyAttrib = CType(propertyReadOnlyAttrib.Attributes(GetType(ReadOnlyAttribute)), ReadOnlyAttribute)
 
-                Dim field As System.Reflection.FieldInfo = readOnlyAttrib.GetType().GetField("isReadOnly", BindingFlags.Instance Or BindingFlags.NonPublic)
+                Dim field As System.Reflection.FieldInfo = readOnlyAttrib.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic)(0)
                 field.SetValue(readOnlyAttrib, TableProperties.Default_Menu_Readonly)
 
                 _menuName = value
