@@ -82,7 +82,7 @@ Partial Class MigrationUtils
             Next
 
             ' update BaseClasses resource files
-            directory = New DirectoryInfo(_appPath & "\bin")
+            directory = New DirectoryInfo(Path.Combine(_appPath, "Bin"))
             ' BaseClasses resources always live in bin, regardless of framework version.
             fileList = FileUtils.FindFiles(directory, "BaseClasses.*.resx", False)
             For Each fi As FileInfo In fileList
@@ -265,7 +265,7 @@ Partial Class MigrationUtils
             Next
 
             ' update BaseClasses resource files
-            directory = New DirectoryInfo(_appPath & "\bin")
+            directory = New DirectoryInfo(Path.Combine(_appPath, "Bin"))
             fileList = FileUtils.FindFiles(directory, "BaseClasses.*.resx", False)
             For Each fi As FileInfo In fileList
                 resxName = fi.FullName

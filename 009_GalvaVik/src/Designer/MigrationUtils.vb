@@ -384,7 +384,11 @@ Namespace Designer
             If Not LicenseFeatures.IsFeatureEnabled(LicenseFeatures.Features.Migration) Then
                 Return False
             End If
+            Return MigrateApplicationLicensed()
+        End Function
 
+        ''' <summary>What MigrateApplication does once Migration is licensed.</summary>
+        Friend Function MigrateApplicationLicensed() As Boolean
             ' With test mode on and read-only overwriting allowed, this returns success without
             ' touching any files.
             If TestMode AndAlso MainForm.Instance.CanOverwriteReadOnlyFiles Then

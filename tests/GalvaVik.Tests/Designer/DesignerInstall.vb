@@ -39,8 +39,11 @@ Friend Module DesignerInstall
             File.Copy(Path.Combine(RepoRoot(), "stubs", "VisualStudio", "msbuild", "bin", config, "net48", "msbuild.exe"), Path.Combine(version, "msbuild.exe"))
         Next
         WebDeploymentProjects(Path.Combine(target, "Program Files"))
-        ' Mono's ASP.NET compiles Visual Basic pages with vbnc, found on the PATH.
-        Environment.SetEnvironmentVariable("PATH", Path.Combine(RepoRoot(), "stubs", "MonoBasic", "vbnc", "bin", config, "net48") & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
+        ' Mono's ASP.NET compiles Visual Basic pages with vbnc, and the designer sets files read-only or writable with
+        ' Windows' attrib, both found on the PATH.
+        For Each tool As String In {Path.Combine("MonoBasic", "vbnc"), Path.Combine("Windows", "attrib")}
+            Environment.SetEnvironmentVariable("PATH", Path.Combine(RepoRoot(), "stubs", tool, "bin", config, "net48") & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
+        Next
         ' Windows records the browser that opens .htm files (the designer browses with it).
         Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\Classes\.htm")
             key.SetValue("", "htmlfile")

@@ -103,9 +103,6 @@ Public Class FileMenuTests
     Public Class MigrationSession
         Inherits DesignerSession
 
-        ' The steps MigrateApplication runs past its licence check for a 10.2.1 application, in its order.
-        Private Shared ReadOnly Steps As String() = {"MigrateAll", "MigrateAppWizardOptionsForBefore_11_0_0", "Migrate_11_0_0", "Migrate_11_0_1", "Migrate_11_1_0", "MigrateCBFVersion", "MigrateAppInfoDisplayNameDescription", "UpdateAppOptionsValue"}
-
         ' File > Open of the folder; act runs in the migration wizard once it shows (its activation, raised as a window manager would, builds the wizard).
         Private Function OpenInWizard(folder As String, act As Action(Of MigrationWizardDialog, MigrationWizard)) As Boolean
             Dim shown As Boolean = False
@@ -132,13 +129,12 @@ Public Class FileMenuTests
             result.Add("wizard:" & OpenInWizard(folder, Sub(dlg, wizard) GetType(MigrationWizard).GetMethod("OnFinishClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(wizard, {EventArgs.Empty})))
             closer.Stop()
             result.Add("refused:" & refusal.Contains("Migration feature") & ", open:" & (GalvaVik.Designer.ApplicationFunctions.GetApplicationName() = Path.GetFileName(folder)) & ", " & AppInfoVersion(info))
-            ' Past the checks: the migration's steps (its real pass, as MigrateThread runs it), then Finish closes the wizard with OK.
+            ' Past the checks: the migration from just past its licence check (MigrateApplicationLicensed, the real pass as
+            ' MigrateThread runs it) ends without error, then Finish closes the wizard with OK.
             result.Add("wizard:" & OpenInWizard(folder,
                 Sub(dlg, wizard)
                     MigrationUtils.TestMode = False
-                    For Each name As String In Steps
-                        GetType(MigrationUtils).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, Type.EmptyTypes, Nothing).Invoke(MainForm.Instance.CurrentMigrationUtils, Nothing)
-                    Next
+                    Log("migrated:" & MainForm.Instance.CurrentMigrationUtils.MigrateApplicationLicensed())
                     dlg.DialogResult = DialogResult.OK
                 End Sub))
             result.Add("open:" & (GalvaVik.Designer.ApplicationFunctions.GetApplicationName() = Path.GetFileName(folder)) & ", " & AppInfoVersion(info) & ", page " & New GalvaVik.Designer.Cdf.ComponentDefinition(page).GetVersion().ToString())
@@ -158,7 +154,7 @@ Public Class FileMenuTests
         For Each f As String In {Path.Combine(folder, "AppInfo.xml"), Path.Combine(folder, "Customers", "Show-Customers.xml")}
             File.WriteAllText(f, Text.RegularExpressions.Regex.Replace(File.ReadAllText(f), "(<option name=""Version"">\s*<value>|<Version>)11\.1\.0<", "${1}10.2.1<"))
         Next
-        Assert.Equal({"wizard:True", "refused:True, open:False, 10.2.1", "wizard:True", "open:True, 11.1.0, page 11.1.0"}, DesignerInstall.Run(Function(s As MigrationSession) s.OpenOlder(folder)).Take(4))
+        Assert.Equal({"wizard:True", "refused:True, open:False, 10.2.1", "wizard:True", "open:True, 11.1.0, page 11.1.0", "migrated:True"}, DesignerInstall.Run(Function(s As MigrationSession) s.OpenOlder(folder)))
     End Sub
 
 End Class
