@@ -84,6 +84,18 @@ Public Class ExplorerTests
     Public Class IncludeSession
         Inherits DesignerSession
 
+        ' The designer starts with the docking layouts the install ships (none), Application Explorer and the database
+        ' tree in view (View > Databases), whatever an earlier test's File > Exit saved: an exit with no application
+        ' open saves the Explorer hidden, and the database tree, never shown then, takes no selection.
+        Public Overrides Sub Start()
+            For Each layout As String In {"\Docking.config", "\Docking2.config"}
+                File.Delete(SharedUtils.GetDesignerPath("", "") & layout)
+            Next
+            DesignerSettings.Current.ViewTablesAndFields = True
+            DesignerSettings.Current.ViewAppExplorer = True
+            MyBase.Start()
+        End Sub
+
         Public Function IncludeTable(table As String) As String()
             Dim tree As DesignerTreeView = MainForm.Instance.objTreeView
             Dim all As New List(Of TreeNode)
