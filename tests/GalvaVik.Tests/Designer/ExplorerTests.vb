@@ -78,6 +78,49 @@ Public Class ExplorerTests
                      DesignerFixture.Run(Function(s As PagesSession) s.StartCopyRenameDelete(folder), folder))
     End Sub
 
+    ' D10 on a copy of the application fixture: Include in Application on a table node of Application Explorer's
+    ' database tree (its properties shown when it is selected); returns the table's Include in application value and
+    ' the messages shown.
+    Public Class IncludeSession
+        Inherits DesignerSession
+
+        ' The designer starts with the docking layouts the install ships (none), Application Explorer and the database
+        ' tree in view (View > Databases), whatever an earlier test's File > Exit saved: an exit with no application
+        ' open saves the Explorer hidden, and the database tree, never shown then, takes no selection.
+        Public Overrides Sub Start()
+            For Each layout As String In {"\Docking.config", "\Docking2.config"}
+                File.Delete(SharedUtils.GetDesignerPath("", "") & layout)
+            Next
+            DesignerSettings.Current.ViewTablesAndFields = True
+            DesignerSettings.Current.ViewAppExplorer = True
+            MyBase.Start()
+        End Sub
+
+        Public Function IncludeTable(table As String) As String()
+            Dim tree As DesignerTreeView = MainForm.Instance.objTreeView
+            Dim all As New List(Of TreeNode)
+            Dim add As Action(Of TreeNode) = Sub(n)
+                                                 all.Add(n)
+                                                 For Each c As TreeNode In n.Nodes
+                                                     add(c)
+                                                 Next
+                                             End Sub
+            add(tree.DatabaseNode)
+            Dim node As TreeNode = all.First(Function(n) n.Text = table AndAlso CType(n, DesignerTreeNode).NodeType = DesignerTreeNode.TreeNodeType.DatabaseTable)
+            tree.SelectedNode = node
+            DesignerWindow.Pump(1)
+            tree.miIncludeInApplication.PerformClick()
+            DesignerWindow.Pump(1)
+            Return {GalvaVik.DesignerUI.TableProperties.TablePropertiesPage.tableProperties.IncludeInApplication}.Concat(Messages.Where(Function(m) Not m.StartsWith("Trial Edition build limit"))).ToArray()
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub IncludeInApplicationOnATable()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app-include", DesignerFixture.AppName))
+        Assert.Equal({"Yes"}, DesignerFixture.Run(Function(s As IncludeSession) s.IncludeTable("Customers"), folder))
+    End Sub
+
     ' D9 on a copy of the application fixture: New > Blank Page from the toolbar and the context menu's New Control
     ' (ASCX) with the Customers folder selected, New Master Page and New Master Mobile Page with Master Pages selected;
     ' each definition written (the mobile master's from the page style's mobile master, for small screens).

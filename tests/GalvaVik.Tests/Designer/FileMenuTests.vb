@@ -65,35 +65,43 @@ Public Class FileMenuTests
         Assert.Equal({"&1 " & folder, "closed:True", "open:True"}, DesignerInstall.Run(Function(s As RecentSession) s.ReopenFromRecent(folder)))
     End Sub
 
-    ' D6: a change typed into a code file, File > Save, then File > Close.
+    ' D6: a change typed into a code file, File > Save, then File > Close, then File > Exit: the window closes, and the
+    ' designer settings and both docking layouts are written.
     Public Class SaveSession
         Inherits EditMenuTests.CodeFileSession
 
-        Public Function TypeSaveAndClose(file As String) As String()
+        Public Function TypeSaveCloseAndExit(file As String) As String()
             Dim editor As TextBoxBase = OpenCodeFile()
             editor.Select(editor.Text.IndexOf("first"), 5)
             editor.SelectedText = "second"
             MainForm.Instance.miFile_Save.PerformClick()
             Dim saved As String = IO.File.ReadAllText(file)
             MainForm.Instance.miFile_CloseApplication.PerformClick()
-            Return {"saved:" & saved.Contains("Title = ""second"""), "closed:" & String.IsNullOrEmpty(ApplicationFunctions.GetApplicationName())}.Concat(Messages.Where(Function(m) Not m.StartsWith("Trial Edition build limit"))).ToArray()
+            Dim closed As String = "closed:" & String.IsNullOrEmpty(ApplicationFunctions.GetApplicationName())
+            Dim started As DateTime = DateTime.Now.AddSeconds(-1)
+            Dim docking As String() = {SharedUtils.GetDesignerPath("", "") & "\Docking.config", SharedUtils.GetDesignerPath("", "") & "\Docking2.config"}
+            For Each f As String In docking
+                IO.File.Delete(f)
+            Next
+            MainForm.Instance.miFile_Exit.PerformClick()
+            DesignerWindow.Pump(1)
+            Return {"saved:" & saved.Contains("Title = ""second"""), closed, "exited:" & MainForm.Instance.IsDisposed,
+                    "settings:" & (IO.File.GetLastWriteTime(SharedUtils.GetDesignerPath("", "Designer.config")) >= started),
+                    "docking:" & docking.All(Function(f) IO.File.Exists(f))}.Concat(Messages.Where(Function(m) Not m.StartsWith("Trial Edition build limit"))).ToArray()
         End Function
     End Class
 
     <Fact>
-    Public Sub SaveWritesTheChangeAndCloseClosesTheApplication()
+    Public Sub SaveWritesTheChangeAndCloseThenExitEndTheDesigner()
         Dim folder As String = EditMenuTests.ApplicationWithCodeFile("designer-app-save")
         Dim file As String = Path.Combine(folder, "App_Code", "Business Layer", "Notes.cs")
-        Assert.Equal({"saved:True", "closed:True"}, DesignerFixture.Run(Function(s As SaveSession) s.TypeSaveAndClose(file), folder))
+        Assert.Equal({"saved:True", "closed:True", "exited:True", "settings:True", "docking:True"}, DesignerFixture.Run(Function(s As SaveSession) s.TypeSaveCloseAndExit(file), folder))
     End Sub
 
     ' D5: an application last saved by an older designer (a copy of the fixture whose AppInfo.xml and one page name
     ' 10.2.1): File > Open leads to the migration wizard.
     Public Class MigrationSession
         Inherits DesignerSession
-
-        ' The steps MigrateApplication runs past its licence check for a 10.2.1 application, in its order.
-        Private Shared ReadOnly Steps As String() = {"MigrateAll", "MigrateAppWizardOptionsForBefore_11_0_0", "Migrate_11_0_0", "Migrate_11_0_1", "Migrate_11_1_0", "MigrateCBFVersion", "MigrateAppInfoDisplayNameDescription", "UpdateAppOptionsValue"}
 
         ' File > Open of the folder; act runs in the migration wizard once it shows (its activation, raised as a window manager would, builds the wizard).
         Private Function OpenInWizard(folder As String, act As Action(Of MigrationWizardDialog, MigrationWizard)) As Boolean
@@ -121,13 +129,12 @@ Public Class FileMenuTests
             result.Add("wizard:" & OpenInWizard(folder, Sub(dlg, wizard) GetType(MigrationWizard).GetMethod("OnFinishClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(wizard, {EventArgs.Empty})))
             closer.Stop()
             result.Add("refused:" & refusal.Contains("Migration feature") & ", open:" & (GalvaVik.Designer.ApplicationFunctions.GetApplicationName() = Path.GetFileName(folder)) & ", " & AppInfoVersion(info))
-            ' Past the checks: the migration's steps (its real pass, as MigrateThread runs it), then Finish closes the wizard with OK.
+            ' Past the checks: the migration from just past its licence check (MigrateApplicationLicensed, the real pass as
+            ' MigrateThread runs it) ends without error, then Finish closes the wizard with OK.
             result.Add("wizard:" & OpenInWizard(folder,
                 Sub(dlg, wizard)
                     MigrationUtils.TestMode = False
-                    For Each name As String In Steps
-                        GetType(MigrationUtils).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, Type.EmptyTypes, Nothing).Invoke(MainForm.Instance.CurrentMigrationUtils, Nothing)
-                    Next
+                    Log("migrated:" & MainForm.Instance.CurrentMigrationUtils.MigrateApplicationLicensed())
                     dlg.DialogResult = DialogResult.OK
                 End Sub))
             result.Add("open:" & (GalvaVik.Designer.ApplicationFunctions.GetApplicationName() = Path.GetFileName(folder)) & ", " & AppInfoVersion(info) & ", page " & New GalvaVik.Designer.Cdf.ComponentDefinition(page).GetVersion().ToString())
@@ -147,7 +154,7 @@ Public Class FileMenuTests
         For Each f As String In {Path.Combine(folder, "AppInfo.xml"), Path.Combine(folder, "Customers", "Show-Customers.xml")}
             File.WriteAllText(f, Text.RegularExpressions.Regex.Replace(File.ReadAllText(f), "(<option name=""Version"">\s*<value>|<Version>)11\.1\.0<", "${1}10.2.1<"))
         Next
-        Assert.Equal({"wizard:True", "refused:True, open:False, 10.2.1", "wizard:True", "open:True, 11.1.0, page 11.1.0"}, DesignerInstall.Run(Function(s As MigrationSession) s.OpenOlder(folder)).Take(4))
+        Assert.Equal({"wizard:True", "refused:True, open:False, 10.2.1", "wizard:True", "open:True, 11.1.0, page 11.1.0", "migrated:True"}, DesignerInstall.Run(Function(s As MigrationSession) s.OpenOlder(folder)))
     End Sub
 
 End Class
