@@ -118,7 +118,16 @@ Public Class ExplorerTests
     <Fact>
     Public Sub IncludeInApplicationOnATable()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app-include", DesignerFixture.AppName))
-        Assert.Equal({"Yes"}, DesignerFixture.Run(Function(s As IncludeSession) s.IncludeTable("Customers"), folder))
+        ' The settings and layouts this session's exit saves (the database tree in view) are put back as they were: with
+        ' them, the next sessions' File > Open failed ("Unable to Open Application"), a fault not yet followed.
+        Dim saved As Dictionary(Of String, String) = {"Designer.config", "Docking.config", "Docking2.config"}.Select(Function(f) Path.Combine(DesignerInstall.Root(), "Designer", f)).ToDictionary(Function(f) f, Function(f) If(File.Exists(f), File.ReadAllText(f), Nothing))
+        Try
+            Assert.Equal({"Yes"}, DesignerFixture.Run(Function(s As IncludeSession) s.IncludeTable("Customers"), folder))
+        Finally
+            For Each f As KeyValuePair(Of String, String) In saved
+                If f.Value Is Nothing Then File.Delete(f.Key) Else File.WriteAllText(f.Key, f.Value)
+            Next
+        End Try
     End Sub
 
     ' D9 on a copy of the application fixture: New > Blank Page from the toolbar and the context menu's New Control
