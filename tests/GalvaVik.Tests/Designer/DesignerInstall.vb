@@ -124,6 +124,8 @@ Friend Module DesignerInstall
 
     Private Sub CloseMainWindow()
         If GalvaVik.DesignerUI.Main.MainForm.Instance Is Nothing Then Return
+        ' The development server the session started ends with it, as the program's exit (closing the application) ends it.
+        GalvaVik.Designer.WebServerUtils.WebServerStop()
         DesignerWindow.Pump(0.5)
         GalvaVik.DesignerUI.Main.MainForm.Instance.Dispose()
         DesignerWindow.Pump(0.5)

@@ -84,8 +84,11 @@ Public Class ParsersSyntaxEditorTests
             Assert.Equal(New String() {"OrdersTable"}, content.GetTypeNames(data))
             Assert.True(WaitFor(Function() resolver.ExternalReferences.Count >= 2))
 
+            ' Saved anew: the resolver takes every second Created or Changed (a save on Windows raises two Changed, a
+            ' rewrite here one or two as inotify merges them); a new file raises Created, then Changed.
+            File.Delete(business)
             File.WriteAllText(business, "Public Class Orders" & vbCrLf & "End Class" & vbCrLf & "Public Module OrdersRules" & vbCrLf & "End Module")
-            Assert.True(WaitFor(Function() content.GetTypeNames(business).Length = 2))
+            Assert.True(WaitFor(Function() If(content.GetTypeNames(business), {}).Length = 2))
             Assert.Equal("OrdersRules", content.GetTypeNames(business)(1))
 
             File.Delete(page)
