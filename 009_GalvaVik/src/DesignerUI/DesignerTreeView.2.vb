@@ -280,6 +280,8 @@ Partial Friend Class DesignerTreeView
     ''' for the application being opened.
     ''' </summary>
     Friend Sub Clear()
+        ' Mono's Nodes.Clear keeps a selected node below the top level as SelectedNode, out of any tree.
+        codeTree.SelectedNode = Nothing
         codeTree.Nodes.Clear()
         dbTree.Nodes.Clear()
         _rootNode = Nothing

@@ -118,11 +118,14 @@ Public Class ExplorerTests
     <Fact>
     Public Sub IncludeInApplicationOnATable()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app-include", DesignerFixture.AppName))
-        ' The settings and layouts this session's exit saves (the database tree in view) are put back as they were: with
-        ' them, the next sessions' File > Open failed ("Unable to Open Application"), a fault not yet followed.
+        ' The settings and layouts this session's exit saves (the database tree in view) are put back as they were, for the
+        ' tests after it.
         Dim saved As Dictionary(Of String, String) = {"Designer.config", "Docking.config", "Docking2.config"}.Select(Function(f) Path.Combine(DesignerInstall.Root(), "Designer", f)).ToDictionary(Function(f) f, Function(f) If(File.Exists(f), File.ReadAllText(f), Nothing))
         Try
             Assert.Equal({"Yes"}, DesignerFixture.Run(Function(s As IncludeSession) s.IncludeTable("Customers"), folder))
+            ' With them, the next session opens the application again after closing it (the start page's node, selected
+            ' before, had stayed the tree's selection out of the tree: "Unable to Open Application").
+            Assert.Equal("open, closed, open", DesignerInstall.Run(Function(session As ReopenSession) session.OpenCloseOpen(folder))(0))
         Finally
             For Each f As KeyValuePair(Of String, String) In saved
                 If f.Value Is Nothing Then File.Delete(f.Key) Else File.WriteAllText(f.Key, f.Value)
