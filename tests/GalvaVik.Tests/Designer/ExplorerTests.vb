@@ -79,8 +79,8 @@ Public Class ExplorerTests
     End Sub
 
     ' D10 on a copy of the application fixture: Include in Application on a table node of Application Explorer's
-    ' database tree (its properties shown when it is selected); returns the table's Include in application value and
-    ' the messages shown.
+    ' database tree (its properties shown when it is selected), confirmed; returns the table's Include in application
+    ' value and the messages shown (without include, the value as the selection shows it).
     Public Class IncludeSession
         Inherits DesignerSession
 
@@ -96,7 +96,7 @@ Public Class ExplorerTests
             MyBase.Start()
         End Sub
 
-        Public Function IncludeTable(table As String) As String()
+        Public Function IncludeTable(table As String, include As Boolean) As String()
             Dim tree As DesignerTreeView = MainForm.Instance.objTreeView
             Dim all As New List(Of TreeNode)
             Dim add As Action(Of TreeNode) = Sub(n)
@@ -109,7 +109,10 @@ Public Class ExplorerTests
             Dim node As TreeNode = all.First(Function(n) n.Text = table AndAlso CType(n, DesignerTreeNode).NodeType = DesignerTreeNode.TreeNodeType.DatabaseTable)
             tree.SelectedNode = node
             DesignerWindow.Pump(1)
-            tree.miIncludeInApplication.PerformClick()
+            If include Then
+                Answer("Including this table", DialogResult.OK)
+                tree.miIncludeInApplication.PerformClick()
+            End If
             DesignerWindow.Pump(1)
             Return {GalvaVik.DesignerUI.TableProperties.TablePropertiesPage.tableProperties.IncludeInApplication}.Concat(Messages.Where(Function(m) Not m.StartsWith("Trial Edition build limit"))).ToArray()
         End Function
@@ -121,8 +124,13 @@ Public Class ExplorerTests
         ' The settings and layouts this session's exit saves (the database tree in view) are put back as they were, for the
         ' tests after it.
         Dim saved As Dictionary(Of String, String) = {"Designer.config", "Docking.config", "Docking2.config"}.Select(Function(f) Path.Combine(DesignerInstall.Root(), "Designer", f)).ToDictionary(Function(f) f, Function(f) If(File.Exists(f), File.ReadAllText(f), Nothing))
+        ' The table out of use, as its definition file says.
+        Dim definition As String = Path.Combine(folder, "App_Code", "Data Access Layer", "Customers.xml")
+        File.WriteAllText(definition, File.ReadAllText(definition).Replace("</XMLDefinition>", "<InUse>N</InUse></XMLDefinition>"))
         Try
-            Assert.Equal({"Yes"}, DesignerFixture.Run(Function(s As IncludeSession) s.IncludeTable("Customers"), folder))
+            Assert.Equal("Yes", DesignerFixture.Run(Function(s As IncludeSession) s.IncludeTable("Customers", True), folder)(0))
+            Assert.DoesNotContain("<InUse>", File.ReadAllText(definition))
+            Assert.Equal({"Yes"}, DesignerFixture.Run(Function(s As IncludeSession) s.IncludeTable("Customers", False), folder))
             ' With them, the next session opens the application again after closing it (the start page's node, selected
             ' before, had stayed the tree's selection out of the tree: "Unable to Open Application").
             Assert.Equal("open, closed, open", DesignerInstall.Run(Function(session As ReopenSession) session.OpenCloseOpen(folder))(0))

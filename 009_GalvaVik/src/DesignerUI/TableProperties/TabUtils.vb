@@ -745,6 +745,7 @@ Namespace DesignerUI.TableProperties
 					' as a new link.
 					If schemaInfo.InUse = False Then
 						Tabl.XmlTableDefinition.SetInUse(schemaInfo, Nothing, "", False)
+						ApplicationFunctions.SaveSourceXML(schemaInfo)
 						RaiseEntityChangeEvent(EntityChangeEventArgs.EntityType.Table, EntityChangeEventArgs.EntityAction.Added, Designer.AppWizardUtils.JoinConnectionTable(connectionName, tableName), True)
 						theMainForm.objMainStatusBar.Text = tableName & " has been added to this application."
 					End If
