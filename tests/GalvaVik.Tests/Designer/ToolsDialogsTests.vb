@@ -167,22 +167,26 @@ Public Class ToolsDialogsTests
                 Sub(d) d.Close())
         End Sub
 
-        ' Help > Code Docs with no node selected; returns the viewer's tree nodes, and each layer's once the layer is
-        ' double-clicked in a viewer opened again ("layer/parent/node").
-        Public Function CodeDocs() As String()
+        ' Help > Code Docs on the application built (Rebuild All, begun past its build limit), with no node selected:
+        ' returns the viewer's tree nodes, and each layer's once the layer is double-clicked in a viewer opened again
+        ' ("layer/parent/node"), with the heading of its tree ("layer: heading"); last the viewer's nodes with the page of
+        ' Application Explorer selected ("page/parent/node").
+        Public Function CodeDocs(page As String) As String()
+            Build(New GalvaVik.Designer.BuildStatusDialog(False, True, False, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False))
             Dim names As New List(Of String)
-            For Each layer As String In {Nothing, "Presentation Layer...", "Data Access Layer..."}
+            For Each layer As String In {Nothing, "Presentation Layer...", "Business Layer...", "Data Access Layer...", page}
                 Dim tree As GalvaVik.DesignerUI.DesignerTreeView = MainForm.Instance.objTreeView
-                tree.SelectedNode = Nothing
+                tree.SelectedNode = If(layer = page, tree.FindNodeByNodePath("Presentation Layer (Pages)\" & page), Nothing)
                 MainForm.Instance.miCustomize_CodeTelescope.PerformClick()
                 DesignerWindow.Pump(2)
                 Dim viewer As Form = Application.OpenForms.OfType(Of CodeDocDialog)().FirstOrDefault()
                 If viewer Is Nothing Then Return {}
                 Dim view As TreeView = viewer.Controls.Find("TreeView1", True).OfType(Of TreeView)().First()
-                If layer IsNot Nothing Then
+                If layer IsNot Nothing AndAlso layer <> page Then
                     view.SelectedNode = view.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = layer)
                     GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(view, {EventArgs.Empty})
                     WaitFor(Function() view.Nodes.Count > 0 AndAlso view.Nodes(0).Text.StartsWith("...") AndAlso view.Nodes(0).Nodes.Count > 0, 10)
+                    names.Add(layer & ": " & DesignerWindow.AllControls(viewer).OfType(Of GalvaVik.DesignerUI.codeTelescopeUserControl)().First().lblTreeView.Text)
                 End If
                 names.AddRange(NodePaths(view.Nodes, If(layer Is Nothing, "", layer & "/")))
                 viewer.Close()
@@ -309,17 +313,23 @@ Public Class ToolsDialogsTests
     End Sub
 
     <Fact>
-    Public Sub CodeDocsOpenWithNoNodeSelected()
+    Public Sub CodeDocsOpenTheLayersOfABuiltApplicationAndASelectedPage()
         OnCopy("code-docs",
             Sub(tools, folder)
-                Dim layers As String() = tools.CodeDocs()
+                Dim layers As String() = tools.CodeDocs("Customers\Show-Customers.aspx")
                 Assert.Contains(layers, Function(n) n.StartsWith("Presentation Layer"))
                 Assert.Contains(layers, Function(n) n.StartsWith("Data Access Layer"))
-                ' Zoomed in, the presentation layer lists the pages under their tables' folders, the data access layer
-                ' the application's tables under their connection.
+                ' Zoomed in, the presentation layer lists the pages under their tables' folders, the business layer each
+                ' table's classes, the data access layer the application's tables under their connection with their
+                ' classes, each under its heading.
                 Assert.Contains("Presentation Layer.../...Presentation Layer/Customers/Show-Customers.aspx...", layers)
                 Assert.Contains("Presentation Layer.../...Presentation Layer/Orders/Edit-Orders.aspx...", layers)
-                Assert.Contains(layers, Function(n) n.StartsWith("Data Access Layer.../...Data Access Layer/") AndAlso n.EndsWith("/Tables/Customers"))
+                Assert.Contains("Business Layer...: Classes", layers)
+                Assert.Contains("Business Layer.../...Business Layer/Customers/CustomersRecord", layers)
+                Assert.Contains("Data Access Layer...: Tables and Views", layers)
+                Assert.Contains(layers, Function(n) n.StartsWith("Data Access Layer.../...Data Access Layer/") AndAlso n.EndsWith("/Tables/Customers/CustomersSqlTable"))
+                ' With a page selected, the viewer opens on its classes.
+                Assert.Contains("Customers\Show-Customers.aspx/...Classes/Show_Customers (Page Class)", layers)
             End Sub)
     End Sub
 
