@@ -371,9 +371,9 @@ Namespace Designer
                     Dim xmldoc As New XmlDocument
                     Dim cbfString As String
                     ' Every ".." becomes the application directory. So a layout value like
-                    ' "../Master Pages/Home.master" turns into a full path with backslashes, then
-                    ' its ".xml" layout file.
-                    cbfPath = cbfPath.Replace("..", SharedUtils.GetApplicationDirectory()).Replace("/", "\")
+                    ' "../Master Pages/Home.master" turns into a full path with the host's
+                    ' separators, then its ".xml" layout file.
+                    cbfPath = cbfPath.Replace("..", SharedUtils.GetApplicationDirectory()).Replace("/", "\").Replace("\"c, Path.DirectorySeparatorChar)
                     'Short Circuit: Replace the .html with .xml before checking the cache
                     cbfPath = cbfPath.Replace(".html", ".xml").Replace(".master", ".xml")
                     'Verify that the Layout Definition is in the Cache

@@ -143,7 +143,8 @@ Public Class ExplorerTests
 
     ' D9 on a copy of the application fixture: New > Blank Page from the toolbar and the context menu's New Control
     ' (ASCX) with the Customers folder selected, New Master Page and New Master Mobile Page with Master Pages selected;
-    ' each definition written (the mobile master's from the page style's mobile master, for small screens).
+    ' each definition written (the mobile master's from the page style's Mobile Master Pages, as the application's
+    ' BlankMobile master is for small screens).
     Public Class NewPagesSession
         Inherits DesignerSession
 

@@ -2679,12 +2679,12 @@ Namespace DesignerUI.PageBuilder
 
             If Not fileName.ToLowerInvariant.EndsWith(".xml") Then
                 Dim position As Integer = fileName.LastIndexOf("."c)
-                Dim slash As Integer = fileName.LastIndexOf("\"c)
+                Dim slash As Integer = fileName.LastIndexOfAny({"\"c, System.IO.Path.DirectorySeparatorChar})
                 If position < 0 Then
                     fileName = fileName & ".xml"
                 ElseIf position > slash Then
                     ' The extension is replaced only when the last dot comes after the last
-                    ' backslash, so a dot in a folder name is not taken for an extension. Example:
+                    ' separator, so a dot in a folder name is not taken for an extension. Example:
                     ' "C:\my.folder\Main" becomes "C:\my.folder\Main.xml", not "C:\my.xml".
                     fileName = fileName.Substring(0, position) & ".xml"
                 Else
