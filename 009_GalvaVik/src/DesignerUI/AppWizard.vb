@@ -329,6 +329,9 @@ Friend Class AppWizard
         FinishProcessing = True
         IsFinishRunning = True
         Cursor = Cursors.WaitCursor
+        ' A wizard opened on a later step (File > New > Page, New Database Server Connection) never showed the
+        ' application step: it takes the application's own values, as on its first show.
+        If Not Step6.IsVisibleOnce Then Step6.OnShowStep(Nothing)
         Dim settings As DesignerSettings = DesignerSettings.Current
         Dim processor As New FinishProcessor(CreatingNewApp, Me, _
             settings.CodeLanguage, settings.FrameworkVersion, _

@@ -1,3 +1,4 @@
+Imports System.Xml
 Imports GalvaVik.DesignerUI.Main
 Imports MySql.Data.MySqlClient
 
@@ -8,6 +9,25 @@ Public Class DesignerApplicationWizardTests
 
     Private Shared Function Copy(name As String) As String
         Return DesignerFixture.CopyApplication(Path.Combine(Path.GetDirectoryName(Path.GetDirectoryName(DesignerFixture.ApplicationFolder())), name, DesignerFixture.AppName))
+    End Function
+
+    ''' <summary>A copy of the fixture's application serving the RESTful API (RestfulEnabled in its Web.config).</summary>
+    Private Shared Function RestfulCopy(name As String) As String
+        Dim folder As String = Copy(name)
+        Dim config As XmlDocument = ToolsDialogsTests.WebConfig(folder)
+        Dim setting As XmlElement = config.CreateElement("add")
+        setting.SetAttribute("key", "RestfulEnabled")
+        setting.SetAttribute("value", "True")
+        config.SelectSingleNode("/configuration/appSettings").AppendChild(setting)
+        config.Save(Path.Combine(folder, "Web.config"))
+        Return folder
+    End Function
+
+    ''' <summary>What the application step shows of the application: RestfulEnabled and the virtual directory.</summary>
+    Private Shared Function ApplicationStepValues(folder As String) As String
+        Dim info As New XmlDocument()
+        info.Load(Path.Combine(folder, "AppInfo.xml"))
+        Return ToolsDialogsTests.AppSetting(folder, "RestfulEnabled") & " " & info.SelectSingleNode("/*/option[@name='VirtualDirectory']/value").InnerText
     End Function
 
     <Fact>
@@ -23,10 +43,25 @@ Public Class DesignerApplicationWizardTests
         Assert.Contains("direction: rtl;", File.ReadAllText(Path.Combine(folder, "App_Themes", "Riesling", "BaseStyles.css")))
     End Sub
 
+    ' D4: the wizard in edit mode adding a table writes the menu anew on the item controls the application has (the
+    ' menu's definition says it is horizontal, as the page style's is), and the application builds.
+    <Fact>
+    Public Sub ApplicationWizardAddingATableKeepsTheMenuItemControls()
+        Dim folder As String = Copy("designer-edit-table")
+        Dim result As String() = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.AddTableAndFinish(folder, DesignerFixture.Database(), "OrderNotes"))
+        Assert.True(result.Any(Function(node) node.StartsWith("Presentation Layer (Pages)/OrderNotes/Show-OrderNotes-Table.")), String.Join(Environment.NewLine, result))
+        Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False))
+        Assert.True(built(0) = "Finished.", String.Join(Environment.NewLine, built))
+        Dim menu As New XmlDocument()
+        menu.Load(Path.Combine(folder, "Menu Panels", "Menu.xml"))
+        Dim items As String() = menu.SelectNodes("//*[local-name()='Layout']").Cast(Of XmlNode)().Select(Function(layout) layout.InnerText).ToArray()
+        Assert.Equal(8, items.Length)
+        Assert.All(items, Sub(item) Assert.True(File.Exists(Path.Combine(folder, "Menu Panels", item.Replace("\", "/"))), item))
+    End Sub
 
     <Fact>
     Public Sub NewPageAddsThePagesOfATable()
-        Dim folder As String = Copy("designer-page")
+        Dim folder As String = RestfulCopy("designer-page")
         Dim result As String() = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.AddTablePages(folder, DesignerFixture.Database()))
         Dim report As String = String.Join(Environment.NewLine, result)
         Assert.True(File.Exists(Path.Combine(folder, "App_Code", "Data Access Layer", "OrderNotes.xml")), report)
@@ -34,11 +69,13 @@ Public Class DesignerApplicationWizardTests
         ' The only boxes: the edition's table and build limits, which the test begins past.
         Assert.All(result.Where(Function(line) line.Contains(": ")), Sub(box) Assert.Contains("This edition of GalvaVik Designer is limited to 0", box))
         Assert.Contains(result, Function(node) node.StartsWith("Presentation Layer (Pages)/Orders/Show-Orders-Table."))
+        ' The application step, never shown, leaves the application's own values.
+        Assert.Equal("True " & DesignerFixture.AppName, ApplicationStepValues(folder))
     End Sub
 
     <Fact>
     Public Sub NewDatabaseConnectionAndVirtualForeignKey()
-        Dim folder As String = Copy("designer-connection")
+        Dim folder As String = RestfulCopy("designer-connection")
         Dim builder As New MySqlConnectionStringBuilder(DesignerFixture.Database())
         Dim second As String = builder.Database & "2"
         builder.Database = ""
@@ -50,8 +87,11 @@ Public Class DesignerApplicationWizardTests
         Dim orders As String = File.ReadAllText(Path.Combine(folder, "App_Code", "Data Access Layer", "Orders.xml"))
         Assert.True(orders.Contains("<columnFKName>VFK_Orders_Quantity_1</columnFKName>"), report)
         Assert.Contains("<foreignKeyType>Implicit</foreignKeyType>", orders)
-        ' The only boxes: the edition's table and build limits, which the test begins past.
-        Assert.All(result.Where(Function(line) line.Contains(": ")), Sub(box) Assert.Contains("This edition of GalvaVik Designer is limited to 0", box))
+        Assert.Equal("True " & DesignerFixture.AppName, ApplicationStepValues(folder))
+        ' The only boxes: the virtual foreign key's refusal of OK with no table chosen (the dialog stays open and takes
+        ' the key after it), and the edition's table and build limits, which the test begins past.
+        Assert.True(result.Count(Function(line) line.StartsWith("Invalid Table Name: ")) = 1, report)
+        Assert.All(result.Where(Function(line) line.Contains(": ") AndAlso Not line.StartsWith("Invalid Table Name: ")), Sub(box) Assert.Contains("This edition of GalvaVik Designer is limited to 0", box))
     End Sub
 
 End Class
@@ -99,6 +139,29 @@ Public Class ApplicationWizardSession
         Return {String.Join(", ", steps)}.Concat(_log).Concat(Messages).Concat(ExplorerNodes()).ToArray()
     End Function
 
+    ''' <summary>Tools > Application Wizard: the table of the database checked on the tables step, Next through the
+    ''' steps, Finish.</summary>
+    Public Function AddTableAndFinish(folder As String, database As String, table As String) As String()
+        OpenPastSampleCheck(folder)
+        DriveWizard(Sub() MainForm.Instance.miTools_ApplicationWizard.PerformClick(),
+            Function(wizard, name, visit)
+                If name = "Step3" AndAlso visit = 1 Then
+                    CheckTables(wizard, New MySqlConnectionStringBuilder(database).Database, table)
+                ElseIf name = "Step3" Then
+                    PastTableLimit(wizard)
+                    Return Nothing
+                ElseIf name = "Step7" Then
+                    ChooseLanguage(wizard)
+                    Return "finish"
+                End If
+                Return "next"
+            End Function)
+        WaitForFinish()
+        GalvaVik.DesignerUI.FileMenuHandler.CloseApplication(False)
+        Log("reopen " & OpenApplication(folder))
+        Return _log.Concat(Messages).Concat(ExplorerNodes()).ToArray()
+    End Function
+
     ''' <summary>File > New > Page: OrderNotes of the database checked on the tables step, Finish.</summary>
     Public Function AddTablePages(folder As String, database As String) As String()
         OpenPastSampleCheck(folder)
@@ -124,8 +187,8 @@ Public Class ApplicationWizardSession
 
     ''' <summary>
     ''' File > New > Database Server Connection: a MySQL server added under another name (localhost), verified on
-    ''' Next, the table Notes of its second database checked, Finish; then Database > New Virtual Foreign Key from
-    ''' Orders.Quantity to Products.
+    ''' Next, the table Notes of its second database checked, Finish; then Database > New Virtual Foreign Key: OK with
+    ''' nothing chosen, then from Orders.Quantity to Products.
     ''' </summary>
     Public Function AddConnectionAndKey(folder As String, database As String, second As String) As String()
         OpenPastSampleCheck(folder)
@@ -153,9 +216,15 @@ Public Class ApplicationWizardSession
                 Return If(visit > 1, Nothing, "finish")
             End Function)
         WaitForFinish()
+        Dim refused As Boolean = False
         Drive(Sub() MainForm.Instance.miDatabase_New_VirtualForeignKey.PerformClick(),
             Function() System.Windows.Forms.Application.OpenForms.OfType(Of GalvaVik.DesignerUI.Dialogs.VirtualForeignKeyDialog)().FirstOrDefault(),
             Sub(dlg)
+                If Not refused Then
+                    refused = True
+                    dlg.btnOk.PerformClick()
+                    Return
+                End If
                 Dim pick = Function(list As System.Windows.Forms.ComboBox, text As String) As Boolean
                                For i As Integer = 0 To list.Items.Count - 1
                                    If list.Items(i).ToString() = text Then

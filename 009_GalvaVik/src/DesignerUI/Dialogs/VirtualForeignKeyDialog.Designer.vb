@@ -254,7 +254,6 @@ Partial Class VirtualForeignKeyDialog
         '
         'btnOk
         '
-        Me.btnOk.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.btnOk.FlatStyle = System.Windows.Forms.FlatStyle.System
         Me.btnOk.Location = New System.Drawing.Point(131, 8)
         Me.btnOk.Name = "btnOk"

@@ -638,9 +638,9 @@ Friend Class VirtualForeignKeyDialog
     End Sub
 
     ''' <summary>
-    ''' Button clicks reach this handler after the form's DialogResult is already OK, because btnOk
-    ''' carries DialogResult.OK. Every check that must keep the dialog open therefore sets
-    ''' DialogResult back to None before it returns.
+    ''' btnOk carries no DialogResult (a modal dialog closes as soon as its result is set): the
+    ''' handler sets OK where it accepts, and every check that must keep the dialog open leaves it
+    ''' at None.
     ''' </summary>
     Private Sub btnOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOk.Click
         Dim errorMessage As String
@@ -846,6 +846,7 @@ Friend Class VirtualForeignKeyDialog
             Dim columnTarget As ColumnDefinition = mytbl.GetColumnByAnyName(saveFieldName1)
 
             If columnSource Is Nothing Or columnTarget Is Nothing Then
+                DialogResult = System.Windows.Forms.DialogResult.OK
                 Exit Sub
             End If
 
@@ -888,7 +889,7 @@ Friend Class VirtualForeignKeyDialog
             Else
                 _dlgInfo.Fki.TargetUniqueFieldName = Me.cmbFieldName.Text
             End If
-            ' OK is set again because the earlier prompts may have left it at None.
+            ' The dialog accepts: OK closes it.
             DialogResult = System.Windows.Forms.DialogResult.OK
             ' Abort replaces OK when multiple databases are not supported and FindConnection
             ' reports True. The StateManager update is then skipped.
@@ -898,6 +899,7 @@ Friend Class VirtualForeignKeyDialog
             End If
             StateManager.ChangeType = StateManager.BuildStatus.None
         Catch
+            DialogResult = System.Windows.Forms.DialogResult.OK
         Finally
             ' The Finally restores the cursor on every exit, including the early returns.
             Me.Cursor = Cursors.Default
