@@ -367,6 +367,9 @@ Friend Class FinishProcessor
             appInfoThread.Start()
             ' The creation runs on the main form's thread; the theme and the tables wait for it.
             appInfoThread.WorkThread.Join()
+            ' The application step's RESTful choice, as the edit path records it.
+            BaseClasses.Configuration.ApplicationSettings.Current.RestfulEnabled = _appWiz.Step6.UseRestfulAPI
+            ApplicationFunctions.SetRestfulEnabled(_appWiz.Step6.UseRestfulAPI.ToString())
 
 
         Catch ex As Exception

@@ -7,20 +7,10 @@ Imports MySql.Data.MySqlClient
 <Collection("WinForms")>
 Public Class DesignerApplicationWizardTests
 
-    Private Shared Function Copy(name As String) As String
-        Return DesignerFixture.CopyApplication(Path.Combine(Path.GetDirectoryName(Path.GetDirectoryName(DesignerFixture.ApplicationFolder())), name, DesignerFixture.AppName))
-    End Function
-
-    ''' <summary>A copy of the fixture's application serving the RESTful API (RestfulEnabled in its Web.config).</summary>
-    Private Shared Function RestfulCopy(name As String) As String
-        Dim folder As String = Copy(name)
-        Dim config As XmlDocument = ToolsDialogsTests.WebConfig(folder)
-        Dim setting As XmlElement = config.CreateElement("add")
-        setting.SetAttribute("key", "RestfulEnabled")
-        setting.SetAttribute("value", "True")
-        config.SelectSingleNode("/configuration/appSettings").AppendChild(setting)
-        config.Save(Path.Combine(folder, "Web.config"))
-        Return folder
+    ''' <summary>A copy of the fixture's application (or of the one in source).</summary>
+    Private Shared Function Copy(name As String, Optional source As String = Nothing) As String
+        If source Is Nothing Then source = DesignerFixture.ApplicationFolder()
+        Return DesignerFixture.CopyApplication(Path.Combine(Path.GetDirectoryName(Path.GetDirectoryName(source)), name, DesignerFixture.AppName), source)
     End Function
 
     ''' <summary>What the application step shows of the application: RestfulEnabled and the virtual directory.</summary>
@@ -61,7 +51,9 @@ Public Class DesignerApplicationWizardTests
 
     <Fact>
     Public Sub NewPageAddsThePagesOfATable()
-        Dim folder As String = RestfulCopy("designer-page")
+        ' D7/D8: on an application New Application made with the RESTful API, whose application step New Page never shows.
+        Dim folder As String = Copy("designer-page", DesignerFixture.RestfulApplicationFolder())
+        Assert.Equal("True " & DesignerFixture.AppName, ApplicationStepValues(folder))
         Dim result As String() = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.AddTablePages(folder, DesignerFixture.Database()))
         Dim report As String = String.Join(Environment.NewLine, result)
         Assert.True(File.Exists(Path.Combine(folder, "App_Code", "Data Access Layer", "OrderNotes.xml")), report)
@@ -75,7 +67,7 @@ Public Class DesignerApplicationWizardTests
 
     <Fact>
     Public Sub NewDatabaseConnectionAndVirtualForeignKey()
-        Dim folder As String = RestfulCopy("designer-connection")
+        Dim folder As String = Copy("designer-connection", DesignerFixture.RestfulApplicationFolder())
         Dim builder As New MySqlConnectionStringBuilder(DesignerFixture.Database())
         Dim second As String = builder.Database & "2"
         builder.Database = ""

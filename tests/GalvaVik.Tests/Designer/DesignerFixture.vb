@@ -27,6 +27,8 @@ Imports MySql.Data.MySqlClient
 ' - DesignerFixture.SecondApplicationFolder() gives a second application made the same way (once per run) on the tables
 '   Roles and Users (a foreign key to Roles), Notes (no key) and the view UserNames of the database
 '   <database of GALVAVIK_TEST_MYSQL>_roles.
+' - DesignerFixture.RestfulApplicationFolder() gives an application made as the first (once per run) with the RESTful API
+'   chosen on the application step.
 ' - DesignerFixture.Database gives the connection string of the fixture's database (the tables above; OrderNotes
 '   left out of the application, for tests that add a table).
 Friend Module DesignerFixture
@@ -36,6 +38,7 @@ Friend Module DesignerFixture
     Private _folder As String
     Private _failure As String
     Private _second As String
+    Private _restful As String
 
     ''' <summary>The connection string of the fixture's own database (the test database's name + "_app").</summary>
     Friend Function Database() As String
@@ -72,7 +75,7 @@ Friend Module DesignerFixture
                 If Directory.Exists(Path.GetDirectoryName(folder)) Then Directory.Delete(Path.GetDirectoryName(folder), True)
                 Directory.CreateDirectory(Path.GetDirectoryName(folder))
                 MakeTables()
-                _failure = MakeApplication(folder, Database(), "Customers", "Products", "Orders")
+                _failure = MakeApplication(folder, Database(), False, "Customers", "Products", "Orders")
                 If _failure Is Nothing Then _folder = folder
             End If
             If _folder Is Nothing Then Throw New InvalidOperationException("The designer made no application: " & _failure)
@@ -80,10 +83,12 @@ Friend Module DesignerFixture
         End SyncLock
     End Function
 
-    ''' <summary>New Application in the folder on the database's tables: Nothing when it wrote the application, else its log.</summary>
-    Private Function MakeApplication(folder As String, database As String, ParamArray tables As String()) As String
+    ''' <summary>New Application in the folder on the database's tables (with the RESTful API where restful is set): Nothing
+    ''' when it wrote the application, else its log.</summary>
+    Private Function MakeApplication(folder As String, database As String, restful As Boolean, ParamArray tables As String()) As String
         Dim domain As AppDomain = Nothing
         Dim maker As NewApplicationSession = DesignerInstall.Create(Of NewApplicationSession)(domain)
+        maker.Restful = restful
         Try
             Dim log As String() = maker.Make(folder, database, tables)
             Return If(File.Exists(Path.Combine(folder, "AppInfo.xml")), Nothing, String.Join(Environment.NewLine, log))
@@ -97,10 +102,7 @@ Friend Module DesignerFixture
     ''' tests copy it to change it.</summary>
     Friend Function SecondApplicationFolder() As String
         SyncLock GetType(DesignerFixture)
-            Dim folder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-second-app", AppName)
             If _second Is Nothing Then
-                If Directory.Exists(Path.GetDirectoryName(folder)) Then Directory.Delete(Path.GetDirectoryName(folder), True)
-                Directory.CreateDirectory(Path.GetDirectoryName(folder))
                 Dim roles As New MySqlConnectionStringBuilder(Database())
                 roles.Database &= "_roles"
                 MakeTables(roles.ConnectionString,
@@ -111,12 +113,33 @@ Friend Module DesignerFixture
                     "CREATE TABLE Notes (Note varchar(50))",
                     "INSERT INTO Notes (Note) VALUES ('First note')",
                     "CREATE VIEW UserNames AS SELECT Name FROM Users")
-                Dim failure As String = MakeApplication(folder, roles.ConnectionString, "Roles", "Users", "Notes", "UserNames")
-                If failure IsNot Nothing Then Throw New InvalidOperationException("The designer made no application: " & failure)
-                _second = folder
+                _second = MadeApplication("designer-second-app", roles.ConnectionString, False, "Roles", "Users", "Notes", "UserNames")
             End If
-            Return folder
+            Return _second
         End SyncLock
+    End Function
+
+    ''' <summary>An application made as the first (GalvaVikApp under designer-restful-app, once per run) with the RESTful API
+    ''' chosen on the application step; tests copy it to change it.</summary>
+    Friend Function RestfulApplicationFolder() As String
+        SyncLock GetType(DesignerFixture)
+            If _restful Is Nothing Then
+                ApplicationFolder()
+                _restful = MadeApplication("designer-restful-app", Database(), True, "Customers", "Products", "Orders")
+            End If
+            Return _restful
+        End SyncLock
+    End Function
+
+    ''' <summary>New Application in GalvaVikApp under the named folder (made anew) of the test output folder: the
+    ''' application's folder; throws when the designer wrote no application.</summary>
+    Private Function MadeApplication(name As String, database As String, restful As Boolean, ParamArray tables As String()) As String
+        Dim folder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name, AppName)
+        If Directory.Exists(Path.GetDirectoryName(folder)) Then Directory.Delete(Path.GetDirectoryName(folder), True)
+        Directory.CreateDirectory(Path.GetDirectoryName(folder))
+        Dim failure As String = MakeApplication(folder, database, restful, tables)
+        If failure IsNot Nothing Then Throw New InvalidOperationException("The designer made no application: " & failure)
+        Return folder
     End Function
 
     ''' <summary>A T in a new install domain, with the main window open on the application (the fixture's by default).</summary>
@@ -447,6 +470,9 @@ Public Class NewApplicationSession
 
     Private _tables As String()
 
+    ''' <summary>Whether the application step's RESTful API is chosen.</summary>
+    Public Property Restful As Boolean
+
     Public Function Make(folder As String, connectionString As String, ParamArray tables As String()) As String()
         _tables = tables
         Start()
@@ -505,6 +531,7 @@ Public Class NewApplicationSession
             Case "Step6"
                 wizard.Step6.txtAppName.Text = AppName
                 wizard.Step6.txtAppDirectory.Text = folder
+                wizard.Step6.cbxRESTful.Checked = Restful
         End Select
     End Sub
 
