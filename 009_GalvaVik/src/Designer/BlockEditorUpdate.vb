@@ -38,7 +38,7 @@ Namespace Designer
         ''' literal, label, text box and order sort tags take the block editor's own rules
         ''' (BlockEditor.InsertComponent); every other named GEN tag becomes a component of the type
         ''' its tag names (GEN:FIELDVALUE a FieldValue, GEN:IMAGEBUTTON an ImageButton...), on the
-        ''' object's table and field. A name the CBF already holds is left as it is. A blank panel
+        ''' object's table and field (a field label also with its text). A name the CBF already holds is left as it is. A blank panel
         ''' dropped into a blank panel header also gets its blank layout.
         ''' </summary>
         Friend Sub AddCtrlToCBF(ByVal insideItemTemplate As Boolean, ByVal sectionType As RowSectionType)
@@ -90,6 +90,14 @@ Namespace Designer
                 End If
                 If Not String.IsNullOrEmpty(_curTreeObject.FieldName) Then
                     attrGroup.FieldName = _curTreeObject.FieldName
+                End If
+                ' A field label also takes its table, field and text where its binders read them (the
+                ' passthroughs PanelBinder.BindFieldLabel writes for a label).
+                If componentType = Generated.ComponentType.FieldLabel AndAlso Not String.IsNullOrEmpty(_curTreeObject.TableName) Then
+                    Dim column As ColumnDefinition = SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(_curTreeObject.TableName).GetColumnByAnyName(_curTreeObject.FieldName)
+                    attrGroup.CreateOrUpdatePassthroughAttribute("InternalUse:Table", column.TableDef.TableName)
+                    attrGroup.CreateOrUpdatePassthroughAttribute("InternalUse:Field", column.UniqueName)
+                    attrGroup.CreateOrUpdatePassthroughAttribute("Text", PanelBinder.GetDisplayName(column, Nothing))
                 End If
                 attrGroup.InsideItemTemplate = insideItemTemplate
                 Dim internalTreatAs As String = BlockEditor.GetInternalTreatAs(insideItemTemplate, tag.Name)

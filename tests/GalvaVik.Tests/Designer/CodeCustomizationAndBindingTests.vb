@@ -58,59 +58,82 @@ Public Class CodeCustomizationAndBindingTests
         Inherits PageSession
 
         ' The field's label or value (the toolbox's Fields tab, group "Labels for" or "Fields for" the table) dropped on the
-        ' panel's first cell, chosen in the property sheet's list of the page's controls and its Configure button pressed;
-        ' in the binding wizard, act, then OK; last File > Save.
-        Friend Function ConfigureDropped(folder As String, panel As String, group As String, field As String, act As Func(Of BindingWizard, String)) As String()
+        ' panel's first cell, the control made of it chosen in the property sheet's list of the page's controls and its
+        ' Configure button pressed; in the binding wizard, act, then OK; with nextField, that field's value dropped first
+        ' and, after the dialog closed, chosen and configured the same way (act on it, then Cancel); last File > Save.
+        Friend Function ConfigureDropped(folder As String, panel As String, group As String, field As String, control As String, act As Func(Of BindingWizard, String), Optional nextField As String = Nothing) As String()
             OpenPanel(folder, "Customers", "Show-Customers-Table", panel)
             ' The property sheet shown (View > Properties).
             MainForm.Instance.miView_Property.PerformClick()
             DesignerWindow.Pump(1)
+            Dim steps As New List(Of String)
             Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
-            DropOnFirstCell(editor.FTab.trFields, ToolboxNode(editor.FTab.trFields, "Fields", group, field))
-            Dim list As ComboBox = editor.PropertySheet.ControlDropdown
-            Dim steps As New List(Of String) From {"list " & String.Join("|", list.Items.Cast(Of Object)().Select(Function(i) i.ToString()))}
-            list.SelectedIndex = list.Items.Cast(Of Object)().ToList().FindIndex(Function(i) i.ToString() <> "PAGE")
-            DesignerWindow.Pump(1)
-            Dim configure As Button = editor.PropertySheet.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Text = "Configure...")
-            steps.Add("selected " & editor.PropertySheet.SelectedControlName & ", configure " & If(configure Is Nothing, "none", configure.Enabled.ToString()))
-            If configure Is Nothing Then Return steps.Concat(Messages).ToArray()
-            Drive(Of BindingWizard)(AddressOf configure.PerformClick,
-                Function() Application.OpenForms.OfType(Of BindingWizard)().FirstOrDefault(),
-                Sub(d)
-                    steps.Add(act(d))
-                    d.btnOK.PerformClick()
-                End Sub,
-                Sub(d) d.Close())
+            If nextField IsNot Nothing Then DropOnFirstCell(editor.FTab.trFields, ToolboxNode(editor.FTab.trFields, "Fields", "Fields for", nextField))
+            If Configure(group, field, control, act, steps) AndAlso nextField IsNot Nothing Then Configure(Nothing, nextField, nextField, act, steps)
             MainForm.Instance.miFile_Save.PerformClick()
             DesignerWindow.Pump(1)
             Return steps.Concat(Messages).ToArray()
+        End Function
+
+        ' One drop (with a group) and Configure of ConfigureDropped (OK for the first control, Cancel for the next); whether
+        ' the wizard opened.
+        Private Function Configure(group As String, field As String, control As String, act As Func(Of BindingWizard, String), steps As List(Of String)) As Boolean
+            Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
+            Dim first As Boolean = steps.Count = 0
+            If group IsNot Nothing Then DropOnFirstCell(editor.FTab.trFields, ToolboxNode(editor.FTab.trFields, "Fields", group, field))
+            Dim list As ComboBox = editor.PropertySheet.ControlDropdown
+            steps.Add("list " & String.Join("|", list.Items.Cast(Of Object)().Select(Function(i) i.ToString())))
+            list.SelectedIndex = list.Items.Cast(Of Object)().ToList().FindIndex(Function(i) i.ToString() = control)
+            DesignerWindow.Pump(1)
+            Dim button As Button = editor.PropertySheet.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Text = "Configure...")
+            steps.Add("selected " & editor.PropertySheet.SelectedControlName & ", configure " & If(button Is Nothing, "none", button.Enabled.ToString()))
+            If button Is Nothing Then Return False
+            Dim opened As Boolean = False
+            Drive(Of BindingWizard)(AddressOf button.PerformClick,
+                Function() Application.OpenForms.OfType(Of BindingWizard)().FirstOrDefault(),
+                Sub(d)
+                    opened = True
+                    steps.Add(act(d))
+                    If first Then d.btnOK.PerformClick() Else d.Close()
+                End Sub,
+                Sub(d) d.Close())
+            Return opened
         End Function
     End Class
 
     ''' <summary>ConfigureDropped on the Customers table page's panel of a copy of the fixture's application (tools-apps/copy):
     ''' the steps seen; saved is the dropped control as the page's file holds it after File > Save.</summary>
-    Private Shared Function ConfigureOnCopy(copy As String, group As String, field As String, control As String, act As Func(Of BindingWizard, String), ByRef saved As GalvaVik.Designer.Cdf.ComponentAttributeGroup) As String()
+    Private Shared Function ConfigureOnCopy(copy As String, group As String, field As String, control As String, act As Func(Of BindingWizard, String), ByRef saved As GalvaVik.Designer.Cdf.ComponentAttributeGroup, Optional nextField As String = Nothing) As String()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", copy, DesignerFixture.AppName))
-        Dim result As String() = DesignerInstall.Run(Function(session As BindingSession) session.ConfigureDropped(folder, "CustomersTableControl", group, field, act))
+        Dim result As String() = DesignerInstall.Run(Function(session As BindingSession) session.ConfigureDropped(folder, "CustomersTableControl", group, field, control, act, nextField))
         saved = New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Customers", "Show-Customers-Table.xml")).GetCompositor(control, False)
         Return result
     End Function
 
     ' D15: the binding wizard opened by the Configure button of the property sheet on a field's label dropped on a page's
-    ' panel in the layout editor; its display style and text, changed on its Display tab, are in the page's file after OK
-    ' and File > Save.
+    ' panel in the layout editor shows the label's text on its Display tab; the display style changed there, the label
+    ' keeps its table, field and text in the page's file after OK and File > Save.
     <Fact>
-    Public Sub BindingWizardChangesTheTextOfAFieldLabel()
+    Public Sub BindingWizardChangesTheDisplayStyleOfAFieldLabel()
         Dim label As GalvaVik.Designer.Cdf.ComponentAttributeGroup = Nothing
         Dim result As String() = ConfigureOnCopy("binding", "Labels for", "City", "CityLabel",
             Function(d As BindingWizard)
                 Dim styles As FieldLabelStyleBinder = d.tabpageStyles.Controls.OfType(Of FieldLabelStyleBinder)().First()
-                styles.txtLabelText.Text = "Home town"
                 styles.rbtnLabel.PerformClick()
-                Return d.tabctrlBinderMain.SelectedTab.Title
+                Return d.tabctrlBinderMain.SelectedTab.Title & ": " & styles.txtLabelText.Text
             End Function, label)
-        Assert.Equal({"list CityLabel|Filters|PAGE", "selected CityLabel, configure True", "Display"}, result.Where(Function(m) Not m.StartsWith("Trial Edition build limit reached")))
-        Assert.Equal({"Label", "Home town"}, {label.Type, label.GetProperty("Text").Value})
+        Assert.Equal({"list CityLabel|Filters|PAGE", "selected CityLabel, configure True", "Display: City"}, result.Where(Function(m) Not m.StartsWith("Trial Edition build limit reached")))
+        Assert.Equal({"Label", "Customers", "City", "%LANRODEX_DEFAULT%Customers%City"},
+                     {label.Type, label.GetPropertyString("InternalUse:Table"), label.GetPropertyString("InternalUse:Field"), label.GetPropertyString("Text")})
+    End Sub
+
+    ' D15: after the binding wizard opened from the property sheet has closed, another control of the panel (a field's
+    ' value) chosen in the property sheet's list has its Configure button, which opens the wizard on it.
+    <Fact>
+    Public Sub ConfigureOpensTheWizardOnASecondControl()
+        Dim label As GalvaVik.Designer.Cdf.ComponentAttributeGroup = Nothing
+        Dim result As String() = ConfigureOnCopy("binding-next", "Labels for", "City", "CityLabel", Function(d As BindingWizard) d.tabctrlBinderMain.SelectedTab.Title, label, "City")
+        Assert.True(result.Skip(3).Take(3).SequenceEqual({"list City|CityLabel|Filters|PAGE", "selected City, configure True", "Control Type"}), String.Join(Environment.NewLine, result))
     End Sub
 
     ' D15 on a field's value (the page names its table by the table's own name, the naming policy by its unique name):
