@@ -331,11 +331,13 @@ Partial Public Class FilterWizard
     End Sub
 
     ''' <summary>
-    ''' Adds the only step. Finish starts disabled until SelectionCompleted enables it.
+    ''' Adds the only step, which draws its join paths when it shows. Finish starts disabled until
+    ''' SelectionCompleted enables it.
     ''' </summary>
     Private Sub LoadSteps_01(Optional ByVal loadStep1 As Boolean = True)
         If loadStep1 Then
             Dim image As System.Drawing.Image = MainForm.LoadImageResource("SumsCountsJoins.png")
+            AddHandler _step0.ShowStep, AddressOf _step0.JoinsSelectionDialog_Shown
             AddStep("Step0", _step0, image, image, "Joins", False)
             Dim crumb As BreadCrumb = CType(BreadCrumbs(_step0.Name), BreadCrumb)
             crumb.SetEnabled(True)

@@ -27,6 +27,8 @@ Imports MySql.Data.MySqlClient
 ' - DesignerFixture.SecondApplicationFolder() gives a second application made the same way (once per run) on the tables
 '   Roles and Users (a foreign key to Roles), Notes (no key) and the view UserNames of the database
 '   <database of GALVAVIK_TEST_MYSQL>_roles.
+' - DesignerFixture.LoansApplicationFolder() gives a third one on the tables Members and Loans (two foreign keys to
+'   Members) of the database <database of GALVAVIK_TEST_MYSQL>_loans.
 ' - DesignerFixture.Database gives the connection string of the fixture's database (the tables above; OrderNotes
 '   left out of the application, for tests that add a table).
 Friend Module DesignerFixture
@@ -35,7 +37,7 @@ Friend Module DesignerFixture
 
     Private _folder As String
     Private _failure As String
-    Private _second As String
+    Private ReadOnly _made As New HashSet(Of String)
 
     ''' <summary>The connection string of the fixture's own database (the test database's name + "_app").</summary>
     Friend Function Database() As String
@@ -96,24 +98,42 @@ Friend Module DesignerFixture
     ''' Roles and Users (a foreign key to Roles), Notes (no key) and the view UserNames of the database <fixture's database>_roles;
     ''' tests copy it to change it.</summary>
     Friend Function SecondApplicationFolder() As String
+        Return MadeApplication("designer-second-app", "_roles", {"Roles", "Users", "Notes", "UserNames"},
+            "CREATE TABLE Roles (RoleID int NOT NULL AUTO_INCREMENT PRIMARY KEY, Name varchar(50) NOT NULL)",
+            "CREATE TABLE Users (UserID int NOT NULL AUTO_INCREMENT PRIMARY KEY, Name varchar(50) NOT NULL, RoleID int NOT NULL, FOREIGN KEY (RoleID) REFERENCES Roles(RoleID))",
+            "INSERT INTO Roles (Name) VALUES ('Admin'), ('Guest')",
+            "INSERT INTO Users (Name, RoleID) VALUES ('Ann', 1), ('Bob', 2)",
+            "CREATE TABLE Notes (Note varchar(50))",
+            "INSERT INTO Notes (Note) VALUES ('First note')",
+            "CREATE VIEW UserNames AS SELECT Name FROM Users")
+    End Function
+
+    ''' <summary>A third application made as the first (GalvaVikApp under designer-loans-app, once per run), on the tables
+    ''' Members and Loans (two foreign keys to Members: two join paths between them) of the database
+    ''' <fixture's database>_loans; tests copy it to change it.</summary>
+    Friend Function LoansApplicationFolder() As String
+        Return MadeApplication("designer-loans-app", "_loans", {"Members", "Loans"},
+            "CREATE TABLE Members (MemberID int NOT NULL AUTO_INCREMENT PRIMARY KEY, MemberName varchar(50) NOT NULL)",
+            "CREATE TABLE Loans (LoanID int NOT NULL AUTO_INCREMENT PRIMARY KEY, BorrowerID int NOT NULL, GuarantorID int NOT NULL, " &
+                "FOREIGN KEY (BorrowerID) REFERENCES Members(MemberID), FOREIGN KEY (GuarantorID) REFERENCES Members(MemberID))",
+            "INSERT INTO Members (MemberName) VALUES ('Ann'), ('Bob')",
+            "INSERT INTO Loans (BorrowerID, GuarantorID) VALUES (1, 2)")
+    End Function
+
+    ''' <summary>The application (made once per run) in the folder of that name in the test output folder, on the tables of
+    ''' the database <fixture's database><suffix>, which the statements make anew.</summary>
+    Private Function MadeApplication(name As String, suffix As String, tables As String(), ParamArray statements As String()) As String
         SyncLock GetType(DesignerFixture)
-            Dim folder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-second-app", AppName)
-            If _second Is Nothing Then
+            Dim folder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name, AppName)
+            If Not _made.Contains(name) Then
                 If Directory.Exists(Path.GetDirectoryName(folder)) Then Directory.Delete(Path.GetDirectoryName(folder), True)
                 Directory.CreateDirectory(Path.GetDirectoryName(folder))
-                Dim roles As New MySqlConnectionStringBuilder(Database())
-                roles.Database &= "_roles"
-                MakeTables(roles.ConnectionString,
-                    "CREATE TABLE Roles (RoleID int NOT NULL AUTO_INCREMENT PRIMARY KEY, Name varchar(50) NOT NULL)",
-                    "CREATE TABLE Users (UserID int NOT NULL AUTO_INCREMENT PRIMARY KEY, Name varchar(50) NOT NULL, RoleID int NOT NULL, FOREIGN KEY (RoleID) REFERENCES Roles(RoleID))",
-                    "INSERT INTO Roles (Name) VALUES ('Admin'), ('Guest')",
-                    "INSERT INTO Users (Name, RoleID) VALUES ('Ann', 1), ('Bob', 2)",
-                    "CREATE TABLE Notes (Note varchar(50))",
-                    "INSERT INTO Notes (Note) VALUES ('First note')",
-                    "CREATE VIEW UserNames AS SELECT Name FROM Users")
-                Dim failure As String = MakeApplication(folder, roles.ConnectionString, "Roles", "Users", "Notes", "UserNames")
+                Dim db As New MySqlConnectionStringBuilder(Database())
+                db.Database &= suffix
+                MakeTables(db.ConnectionString, statements)
+                Dim failure As String = MakeApplication(folder, db.ConnectionString, tables)
                 If failure IsNot Nothing Then Throw New InvalidOperationException("The designer made no application: " & failure)
-                _second = folder
+                _made.Add(name)
             End If
             Return folder
         End SyncLock
