@@ -103,16 +103,17 @@ Public Class PageDesignerTests
     End Sub
 
     ' D17 across a join: on the Loans table page of an application whose Loans has two keys to Members, a filter by the
-    ' member's name dropped past the AdvanceFiltering check opens the filters wizard, whose diagram shows the join paths
-    ' from Loans to Members with the first path selected; Finish adds the filter with that join, and File > Save writes it.
+    ' member's name dropped past the AdvanceFiltering check opens the filters wizard, whose diagram shows the join from
+    ' Loans to Members with the first path selected (Finish enabled); the other path chosen there (Change Path, the
+    ' guarantor's key), Finish adds the filter with that join, and File > Save writes it.
     <Fact>
     Public Sub FiltersWizardChoosesAJoinPathForAFilter()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "FilterJoin", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
         Dim steps As String() = DesignerInstall.Run(Function(session As PageSession) session.DropFilter(folder, "Loans", "Show-Loans-Table", "Filters", "Filter", "Filter by Members", "MemberName"))
-        Assert.True(steps.Length = 6 AndAlso steps(3) = "wizard: Loans | Members | , finish True", String.Join(Environment.NewLine, steps))
+        Assert.True(steps.Length = 7 AndAlso steps(3) = "wizard: Loans | Members | , finish True" AndAlso steps(4) = steps(3), String.Join(Environment.NewLine, steps))
         Dim saved As GalvaVik.Designer.Cdf.ComponentAttributeGroup = New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Loans", "Show-Loans-Table.xml")).GetCompositor("MemberNameFilter", False)
         Dim join As GalvaVik.Designer.Cdf.Generated.JoinType = saved.ControlsToFilter(0).JoinList(0).Join.Single()
-        Assert.Equal("FieldFilter MemberName, Loans.BorrowerID = Members.MemberID", saved.GetAttribute("Type") & " " & saved.GetAttribute("Field") & ", " & join.LeftJoinContent.Table & "." & join.LeftJoinContent.Field & " = " & join.RightJoinContent.Table & "." & join.RightJoinContent.Field)
+        Assert.Equal("FieldFilter MemberName, Loans.GuarantorID = Members.MemberID", saved.GetAttribute("Type") & " " & saved.GetAttribute("Field") & ", " & join.LeftJoinContent.Table & "." & join.LeftJoinContent.Field & " = " & join.RightJoinContent.Table & "." & join.RightJoinContent.Field)
     End Sub
 
     ' D18: the Charts tab's table dropped on the panel opens the charts wizard; its index step lists the linked tables by
@@ -360,10 +361,10 @@ Public Class PageSession
     ''' <summary>The page's section (the search and filter section of a table panel) chosen in the navigation list, the filter
     ''' at the end of the path under the Filters tab dropped on its first cell (the refusal's text kept), then the drop past its
     ''' AdvanceFiltering check (FiltersTab.DropLicensed: the filters wizard's join path and the filter added to the page),
-    ''' a row inserted and File > Save. Returns the layout before and after the refused drop, the tables the filters wizard's join diagrams
-    ''' show in their first three panels and whether its Finish is enabled (when it is shown: more than one join path), the
-    ''' drop's result past the check with the HTML it gives the cell, and the filter's type, field and join in the page's
-    ''' component definition.</summary>
+    ''' a row inserted and File > Save. Returns the layout before and after the refused drop, the tables the filters
+    ''' wizard's join diagrams show in their first three panels and whether its Finish is enabled, as shown and after
+    ''' another path was chosen (when it is shown: more than one join path), the drop's result past the check with the HTML
+    ''' it gives the cell, and the filter's type, field and join in the page's component definition.</summary>
     Public Function DropFilter(folder As String, pageFolder As String, page As String, section As String, ParamArray path As String()) As String()
         OpenPanel(folder, pageFolder, page, section)
         Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
@@ -376,7 +377,9 @@ Public Class PageSession
         steps.Add(Layout())
         Dim filter As FiltersTreeObject = CType(node.Tag, FiltersTreeObject)
         Dim added As Boolean = False
-        ' With more than one join path the filters wizard shows them: the path it selects first taken, Finish.
+        Dim changed As Boolean = False
+        ' With more than one join path the filters wizard shows them: Change Path, the last key of the page's table
+        ' clicked (the path through it chosen), Finish.
         Drive(Of FiltersWizardDialog)(Sub() added = editor.FilterTab.DropLicensed(New GalvaVik.Designer.CustomDataGrid.DropEventArgs(node, GalvaVik.Designer.RowSectionType.None), filter, editor.TableDefinition, False, New List(Of String)),
             Function() Application.OpenForms.OfType(Of FiltersWizardDialog)().FirstOrDefault(),
             Sub(d)
@@ -387,6 +390,12 @@ Public Class PageSession
                 Dim joins As JoinsSelectionStep = CType(d.CurrentWizard.CurrentStep, JoinsSelectionStep)
                 steps.Add("wizard: " & String.Join(" | ", {joins.pnl1Table, joins.pnl2Table, joins.pnl3Table}.Select(Function(p) String.Join(",", p.Controls.Cast(Of Control)().Where(Function(c) c.GetType().Name = "TableDiagram").Select(Function(c) c.GetType().GetProperty("TableName").GetValue(c))))) &
                           ", finish " & d.CurrentWizard.WizardFinishButton.Enabled)
+                If Not changed Then
+                    changed = True
+                    joins.btnEditJoins.PerformClick()
+                    DesignerWindow.AllControls(joins.pnl1Table).OfType(Of Button)().Last().PerformClick()
+                    Return
+                End If
                 CType(d.CurrentWizard.WizardFinishButton, Button).PerformClick()
             End Sub,
             Sub(d) d.Close())
