@@ -77,6 +77,40 @@ Public Class BuildApplicationTests
         Assert.True(result(0) = "Finished." AndAlso page.Contains("<tr><td>Name</td><td>Bob</td></tr><tr><td>City</td><td>Bergen</td></tr>") AndAlso Not page.Contains("Oslo"), String.Join(Environment.NewLine, result))
     End Sub
 
+    ' D30, D32: the built Add and Edit pages of Orders (foreign keys to Customers and Products) save their inputs. The
+    ' Add page inserts an order and goes on to the table page, which lists it; the Edit page of an order shows its values
+    ' and saves the changed ones; a text in the number column Quantity is refused with BaseClasses' message and nothing
+    ' is written.
+    <Fact>
+    Public Sub RebuiltAddAndEditPagesSaveTheRecord()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "build-apps", "save", DesignerFixture.AppName))
+        Dim mark As Integer = New Random().Next(100000, 900000)
+        Using cn As New MySql.Data.MySqlClient.MySqlConnection(DesignerFixture.Database())
+            cn.Open()
+            Dim sql As Func(Of String, Object) = Function(text)
+                                                     Dim command As New MySql.Data.MySqlClient.MySqlCommand(text, cn)
+                                                     command.Parameters.AddWithValue("@mark", mark)
+                                                     Return command.ExecuteScalar()
+                                                 End Function
+            sql("INSERT INTO Orders (CustomerID, ProductID, Quantity) VALUES (1, 1, @mark)")
+            Dim edited As String = sql("SELECT LAST_INSERT_ID()").ToString()
+            Try
+                Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndSave(folder,
+                    "Orders/Add-Orders.aspx|2|1|" & (mark + 1) & "|", "Orders/Edit-Orders.aspx?Orders=" & edited & "|2|2|" & (mark + 2) & "|", "Orders/Add-Orders.aspx|2|1|many|"))
+                Dim shown As String = String.Join(Environment.NewLine, result)
+                Assert.True(result(0) = "Finished.", shown)
+                Dim added As String = CStr(sql("SELECT CONCAT(OrderID, ',', CustomerID, ',', ProductID) FROM Orders WHERE Quantity = @mark + 1"))
+                Assert.True(added IsNot Nothing AndAlso added.EndsWith(",2,1") AndAlso result(result.Length - 5).StartsWith("/Orders/Show-Orders-Table.aspx") AndAlso
+                            result(result.Length - 5).Contains("<td>" & added.Split(","c)(0) & "</td><td>2</td><td>1</td><td>" & (mark + 1) & "</td>"), shown)
+                Assert.True(result(result.Length - 4).Contains("value=""" & mark & """") AndAlso CStr(sql("SELECT CONCAT(CustomerID, ',', ProductID, ',', Quantity) FROM Orders WHERE OrderID = " & edited)) = "2,2," & (mark + 2), shown)
+                Assert.True(result(result.Length - 1).StartsWith("/Orders/Add-Orders.aspx") AndAlso result(result.Length - 1).Contains("Quantity") AndAlso
+                            CLng(sql("SELECT COUNT(*) FROM Orders WHERE Quantity >= @mark")) = 2, shown)
+            Finally
+                sql("DELETE FROM Orders WHERE Quantity >= @mark")
+            End Try
+        End Using
+    End Sub
+
     ''' <summary>Runs work while the fixture's Customers table holds a row (in Narvik) of the name work is given.</summary>
     Friend Shared Sub WithCustomer(work As Action(Of String))
         Dim name As String = "Row" & Guid.NewGuid().ToString("N").Substring(0, 8)
@@ -139,6 +173,40 @@ Public Class BuildSession
         Dim answers As String() = pages.Select(Function(page) Served("http://localhost:" & MainForm.Instance.PortNumber & "/" & page)).ToArray()
         GalvaVik.Designer.WebServerUtils.WebServerStop()
         Return Shown(dialog).Concat(answers).ToArray()
+    End Function
+
+    ''' <summary>Rebuild All, then on the web server each form ("address|value|value..."): the page is read and posted
+    ''' back with the values in its enabled text inputs, in their order, and its Save button; returns the build's message
+    ''' and errors, the message boxes, then for each form the page read and the page the post ends on (after its address).</summary>
+    Public Function RebuildAllAndSave(folder As String, ParamArray forms As String()) As String()
+        Dim built As String() = RebuildAll(folder, False)
+        Dim pages As New List(Of String)
+        GalvaVik.Designer.WebServerUtils.WebServerStart()
+        Try
+            For Each form As String In forms
+                Dim address As String = "http://localhost:" & MainForm.Instance.PortNumber & "/" & form.Split("|"c)(0)
+                Dim values As New Queue(Of String)(form.Split("|"c).Skip(1))
+                Dim cookies As New Net.CookieContainer()
+                Dim page As String
+                Using read As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address, cookies, Nothing)
+                    page = New StreamReader(read.GetResponseStream()).ReadToEnd()
+                End Using
+                Dim fields As New List(Of String)
+                For Each input As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(page, "<input [^>]*>")
+                    Dim name As String = Text.RegularExpressions.Regex.Match(input.Value, " name=""([^""]*)""").Groups(1).Value
+                    Dim value As String = Net.WebUtility.HtmlDecode(Text.RegularExpressions.Regex.Match(input.Value, " value=""([^""]*)""").Groups(1).Value)
+                    If input.Value.Contains("disabled") Then Continue For
+                    If input.Value.Contains("type=""text""") Then value = values.Dequeue()
+                    If Not input.Value.Contains("type=""submit""") OrElse value = "Save" Then fields.Add(name & "=" & Uri.EscapeDataString(value))
+                Next
+                Using saved As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address, cookies, String.Join("&", fields))
+                    pages.AddRange({page, saved.ResponseUri.PathAndQuery & vbLf & New StreamReader(saved.GetResponseStream()).ReadToEnd()})
+                End Using
+            Next
+        Finally
+            GalvaVik.Designer.WebServerUtils.WebServerStop()
+        End Try
+        Return built.Concat(pages).ToArray()
     End Function
 
     ''' <summary>What the web server answers for the address (its error page too), or the error.</summary>

@@ -102,7 +102,7 @@ Public Class SecurityAndQueryTests
         End Function
 
         ' The answer to a GET of the address (a POST of the form fields given), redirects followed, with the cookies kept.
-        Private Shared Function Served(address As String, cookies As Net.CookieContainer, posted As String) As Net.HttpWebResponse
+        Friend Shared Function Served(address As String, cookies As Net.CookieContainer, posted As String) As Net.HttpWebResponse
             Dim request As Net.HttpWebRequest = CType(Net.WebRequest.Create(address), Net.HttpWebRequest)
             request.CookieContainer = cookies
             If posted IsNot Nothing Then

@@ -7,7 +7,11 @@
      of the table's records (the table's class named by the naming policy the data access is built with; the first 100, through BaseClasses' GetRecordList) before its contents, a record's panel a
      table of its record's fields, each column's name and value, of the record whose key the page's address gives under
      the table's name (as the designer's links to a record page give it; no key, as on an add page, or a table without
-     one: no values). A page whose definition requires a sign-in (Self/LoginRequired, the roles the security wizard
+     one: no values). The record panel of an Add or Edit record page (PanelStyle AddRec_DTB_Parent, EditRec_DTB_Parent)
+     gives each field an input (the Edit page's filled with its record's values; read-only columns disabled) and a Save
+     button: the new or read record takes the inputs through BaseClasses (SetString, IsValidValue) and is saved in a
+     transaction, then the page goes on to the table's Show Table page; a value BaseClasses refuses shows its message
+     and nothing is saved. A page whose definition requires a sign-in (Self/LoginRequired, the roles the security wizard
      gives it) is authorized on load (BaseClasses' BasePage.Authorize sends a visitor not signed in to the sign-in page). -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns:cg="urn:XSLTCodeGenFunctions">
   <xsl:output method="text" />
@@ -36,7 +40,10 @@
         <xsl:if test="/*/*[local-name() = 'ComposedOf']/*">
           <xsl:value-of select="concat($gCommentPrefix, ' Generated.&#10;namespace ', $gNamespace, '.UI.Controls.', $class, '&#10;{&#10;')" />
           <xsl:for-each select="/*/*[local-name() = 'ComposedOf']/*">
-            <xsl:value-of select="concat('    public class ', *[local-name() = 'Name'], ' : System.Web.UI.WebControls.Panel&#10;    {&#10;')" />
+            <xsl:variable name="edits" select="*[local-name() = 'PanelStyle'] = 'AddRec_DTB_Parent' or *[local-name() = 'PanelStyle'] = 'EditRec_DTB_Parent'" />
+            <xsl:value-of select="concat('    public class ', *[local-name() = 'Name'], ' : System.Web.UI.WebControls.Panel')" />
+            <xsl:if test="$edits">, System.Web.UI.INamingContainer</xsl:if>
+            <xsl:text>&#10;    {&#10;</xsl:text>
             <xsl:if test="*[local-name() = 'Type'] = 'Table'">
               <xsl:variable name="table" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']))" />
               <xsl:value-of select="concat('        protected override void RenderContents(System.Web.UI.HtmlTextWriter writer)&#10;        {&#10;',
@@ -48,7 +55,56 @@
                 '                writer.Write(&quot;&lt;/tr&gt;&quot;);&#10;            }&#10;',
                 '            writer.Write(&quot;&lt;/table&gt;&quot;);&#10;            base.RenderContents(writer);&#10;        }&#10;')" />
             </xsl:if>
-            <xsl:if test="*[local-name() = 'Type'] = 'Record'">
+            <xsl:if test="*[local-name() = 'Type'] = 'Record' and $edits">
+              <xsl:variable name="table" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']))" />
+              <xsl:variable name="id">
+                <xsl:choose>
+                  <xsl:when test="*[local-name() = 'PanelStyle'] = 'EditRec_DTB_Parent'">this.Page.Request.QueryString[&quot;<xsl:value-of select="*[local-name() = 'Table']" />&quot;]</xsl:when>
+                  <xsl:otherwise>null</xsl:otherwise>
+                </xsl:choose>
+              </xsl:variable>
+              <xsl:value-of select="concat('        private System.Collections.Generic.List&lt;System.Web.UI.WebControls.TextBox&gt; inputs = new System.Collections.Generic.List&lt;System.Web.UI.WebControls.TextBox&gt;();&#10;',
+                '        private System.Web.UI.WebControls.Label message = new System.Web.UI.WebControls.Label();&#10;&#10;',
+                '        private BaseClasses.IRecord Read(bool writable)&#10;        {&#10;',
+                '            string id = ', $id, ';&#10;',
+                '            BaseClasses.IPrimaryKeyTable keyed = ', $table, '.Instance as BaseClasses.IPrimaryKeyTable;&#10;',
+                '            return id == null || keyed == null ? null : keyed.GetRecordData(id, writable);&#10;        }&#10;&#10;',
+                '        protected override void OnInit(System.EventArgs e)&#10;        {&#10;            base.OnInit(e);&#10;',
+                '            BaseClasses.IRecord record = this.Read(false);&#10;',
+                '            this.Controls.Add(this.message);&#10;',
+                '            this.Controls.Add(new System.Web.UI.LiteralControl(&quot;&lt;table&gt;&quot;));&#10;',
+                '            foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;            {&#10;',
+                '                System.Web.UI.WebControls.TextBox input = new System.Web.UI.WebControls.TextBox();&#10;',
+                '                input.ID = &quot;Value&quot; + this.inputs.Count;&#10;',
+                '                input.Enabled = !column.IsValuesReadOnly;&#10;',
+                '                if (record != null)&#10;                    input.Text = record.GetString(column);&#10;',
+                '                this.inputs.Add(input);&#10;',
+                '                this.Controls.Add(new System.Web.UI.LiteralControl(&quot;&lt;tr&gt;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(column.Name) + &quot;&lt;/td&gt;&lt;td&gt;&quot;));&#10;',
+                '                this.Controls.Add(input);&#10;',
+                '                this.Controls.Add(new System.Web.UI.LiteralControl(&quot;&lt;/td&gt;&lt;/tr&gt;&quot;));&#10;            }&#10;',
+                '            this.Controls.Add(new System.Web.UI.LiteralControl(&quot;&lt;/table&gt;&quot;));&#10;',
+                '            System.Web.UI.WebControls.Button save = new System.Web.UI.WebControls.Button();&#10;',
+                '            save.ID = &quot;Save&quot;;&#10;            save.Text = &quot;Save&quot;;&#10;            save.Click += this.Save;&#10;',
+                '            this.Controls.Add(save);&#10;        }&#10;&#10;',
+                '        private void Save(object sender, System.EventArgs e)&#10;        {&#10;',
+                '            BaseClasses.Utils.DbUtils.StartTransaction();&#10;            try&#10;            {&#10;',
+                '                BaseClasses.IRecord record = this.Read(true);&#10;',
+                '                if (record == null)&#10;                    record = ', $table, '.Instance.CreateRecord();&#10;',
+                '                int i = 0;&#10;',
+                '                foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;                {&#10;',
+                '                    if (!column.IsValuesReadOnly)&#10;                    {&#10;',
+                '                        record.SetString(this.inputs[i].Text, column);&#10;',
+                '                        if (!column.IsValidValue(record.GetValue(column)))&#10;',
+                '                            throw new System.Exception(BaseClasses.Resources.RU.GetErrMsg_InvalidColumnValue(column));&#10;                    }&#10;',
+                '                    i++;&#10;                }&#10;',
+                '                record.Save();&#10;                BaseClasses.Utils.DbUtils.CommitTransaction();&#10;            }&#10;',
+                '            catch (System.Exception ex)&#10;            {&#10;',
+                '                BaseClasses.Utils.DbUtils.RollBackTransaction();&#10;',
+                '                this.message.Text = System.Web.HttpUtility.HtmlEncode(ex.Message);&#10;                return;&#10;            }&#10;',
+                '            finally&#10;            {&#10;                BaseClasses.Utils.DbUtils.EndTransaction();&#10;            }&#10;',
+                '            this.Page.Response.Redirect(&quot;Show-', substring-after(/*/*[local-name() = 'Self']/*[local-name() = 'Name'], '-'), '-Table.aspx&quot;);&#10;        }&#10;')" />
+            </xsl:if>
+            <xsl:if test="*[local-name() = 'Type'] = 'Record' and not($edits)">
               <xsl:variable name="table" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']))" />
               <xsl:value-of select="concat('        protected override void RenderContents(System.Web.UI.HtmlTextWriter writer)&#10;        {&#10;',
                 '            string id = this.Page.Request.QueryString[&quot;', *[local-name() = 'Table'], '&quot;];&#10;',
