@@ -25,7 +25,7 @@ Imports MySql.Data.MySqlClient
 '   DriveWizard does so for the Application Wizard step by step, with CheckTables (tables step), PastTableLimit and
 '   ChooseLanguage (languages step) for what a user does there; Log keeps notes for a test's report.
 ' - DesignerFixture.SecondApplicationFolder() gives a second application made the same way (once per run) on the tables
-'   Roles and Users (a foreign key to Roles), Notes (no key) and the view UserNames of the database
+'   Roles and Users (UserID, UserName, RoleID: a foreign key to Roles, UserPassword), Notes (no key) and the view UserNames of the database
 '   <database of GALVAVIK_TEST_MYSQL>_roles.
 ' - DesignerFixture.Database gives the connection string of the fixture's database (the tables above; OrderNotes
 '   left out of the application, for tests that add a table).
@@ -105,12 +105,12 @@ Friend Module DesignerFixture
                 roles.Database &= "_roles"
                 MakeTables(roles.ConnectionString,
                     "CREATE TABLE Roles (RoleID int NOT NULL AUTO_INCREMENT PRIMARY KEY, Name varchar(50) NOT NULL)",
-                    "CREATE TABLE Users (UserID int NOT NULL AUTO_INCREMENT PRIMARY KEY, Name varchar(50) NOT NULL, RoleID int NOT NULL, FOREIGN KEY (RoleID) REFERENCES Roles(RoleID))",
+                    "CREATE TABLE Users (UserID int NOT NULL AUTO_INCREMENT PRIMARY KEY, UserName varchar(50) NOT NULL, RoleID int NOT NULL, UserPassword varchar(50), FOREIGN KEY (RoleID) REFERENCES Roles(RoleID))",
                     "INSERT INTO Roles (Name) VALUES ('Admin'), ('Guest')",
-                    "INSERT INTO Users (Name, RoleID) VALUES ('Ann', 1), ('Bob', 2)",
+                    "INSERT INTO Users (UserName, RoleID, UserPassword) VALUES ('Ann', 1, 'ann-pw'), ('Bob', 2, 'bob-pw')",
                     "CREATE TABLE Notes (Note varchar(50))",
                     "INSERT INTO Notes (Note) VALUES ('First note')",
-                    "CREATE VIEW UserNames AS SELECT Name FROM Users")
+                    "CREATE VIEW UserNames AS SELECT UserName FROM Users")
                 Dim failure As String = MakeApplication(folder, roles.ConnectionString, "Roles", "Users", "Notes", "UserNames")
                 If failure IsNot Nothing Then Throw New InvalidOperationException("The designer made no application: " & failure)
                 _second = folder

@@ -14,10 +14,12 @@ Public Class SecurityAndQueryTests
 
         ' Tools > Security Wizard: Next from the introduction, role-based security chosen on the type step; returns
         ' whether Next is enabled then, the step Next leads to, the AuthenticationType the web.config holds on it and the
-        ' tables the users step offers; there Customers is the users table, on the roles step Orders the roles table, and
-        ' the pages step (returned, with the number of pages its grid lists) is finished. A step shown again (refused)
-        ' closes the dialog.
-        Public Function RoleBasedSecurity(folder As String) As String()
+        ' tables the users step offers; there the users table is chosen with its user id, name and password fields, on
+        ' the roles step the roles table with its user id and role fields (Customers, CustomerID, Name, City, Orders,
+        ' CustomerID, ProductID when none are given), and the pages step (returned, with the number of pages its grid
+        ' lists) is finished. A step shown again (refused) closes the dialog.
+        Public Function RoleBasedSecurity(folder As String, ParamArray choices As String()) As String()
+            If choices.Length = 0 Then choices = {"Customers", "CustomerID", "Name", "City", "Orders", "CustomerID", "ProductID"}
             Dim seen As New List(Of String)
             Dim shown As New List(Of String)
             Drive(Of SecurityWizardTypeDialog)(AddressOf MainForm.Instance.miTools_RoleBasedSecurity.PerformClick,
@@ -43,16 +45,16 @@ Public Class SecurityAndQueryTests
                             seen.Add(ToolsDialogsTests.AppSetting(folder, "AuthenticationType"))
                             Dim users As UserTableStep = CType(wizard.CurrentStep, UserTableStep)
                             seen.Add(String.Join(",", users.tblDBGroup.cmbTable.Items.Cast(Of Object)().Select(Function(i) i.ToString())))
-                            Choose(users.tblDBGroup.cmbTable, "Customers")
-                            users.cmbUserIDField.Text = "CustomerID"
-                            users.cmbUserNameField.Text = "Name"
-                            users.cmbPasswordField.Text = "City"
+                            Choose(users.tblDBGroup.cmbTable, choices(0))
+                            users.cmbUserIDField.Text = choices(1)
+                            users.cmbUserNameField.Text = choices(2)
+                            users.cmbPasswordField.Text = choices(3)
                             CType(wizard.WizardNextButton, Button).PerformClick()
                         Case "Step2"
                             Dim roles As RolesTableStep = CType(wizard.CurrentStep, RolesTableStep)
-                            Choose(roles.tblDBGroup.cmbTable, "Orders")
-                            roles.cmbUserIDField.Text = "CustomerID"
-                            roles.cmbRoleIDField.Text = "ProductID"
+                            Choose(roles.tblDBGroup.cmbTable, choices(4))
+                            roles.cmbUserIDField.Text = choices(5)
+                            roles.cmbRoleIDField.Text = choices(6)
                             CType(wizard.WizardNextButton, Button).PerformClick()
                         Case Else
                             seen.Add(wizard.CurrentStep.Name)
@@ -78,24 +80,38 @@ Public Class SecurityAndQueryTests
             Return offered
         End Function
 
-        ' Build > Rebuild All, begun past its build limit (BuildApplicationTests), then on the web server: the address an
-        ' anonymous request for the page is sent to, and the page the user's sign-in there goes on to; last the build's
-        ' progress message and errors.
-        Public Function SignInToPage(page As String, user As String, password As String) As String()
+        ' Build > Rebuild All, begun past its build limit (BuildApplicationTests): the build's progress message and errors.
+        Public Function RebuildAll() As String()
             Dim dialog As GalvaVik.Designer.BuildStatusDialog = Build(New GalvaVik.Designer.BuildStatusDialog(False, True, False, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False))
-            Dim built As String() = {dialog.lblProgressMessage.Text}.Concat(dialog._errors.Cast(Of String)()).ToArray()
+            Return {dialog.lblProgressMessage.Text}.Concat(dialog._errors.Cast(Of String)()).ToArray()
+        End Function
+
+        ' Rebuild All, then on the web server: the address an anonymous request for the page is sent to, then for each
+        ' user and password given, the address, status and text of the page that user's sign-in there goes on to (a
+        ' refused sign-in: the sign-in page); last the build's progress message and errors.
+        Public Function SignInToPage(page As String, ParamArray userAndPassword As String()) As String()
+            Dim built As String() = RebuildAll()
+            Dim seen As New List(Of String)
             GalvaVik.Designer.WebServerUtils.WebServerStart()
             Try
-                Dim cookies As New Net.CookieContainer()
-                Dim signIn As Net.HttpWebResponse = Served("http://localhost:" & MainForm.Instance.PortNumber & "/" & page, cookies, Nothing)
-                Dim form As String = New StreamReader(signIn.GetResponseStream()).ReadToEnd()
-                Dim fields As New List(Of String)
-                For Each hidden As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(form, "<input type=""hidden"" name=""([^""]*)"" id=""[^""]*"" value=""([^""]*)""")
-                    fields.Add(hidden.Groups(1).Value & "=" & Uri.EscapeDataString(Net.WebUtility.HtmlDecode(hidden.Groups(2).Value)))
+                For i As Integer = 0 To userAndPassword.Length - 1 Step 2
+                    Dim cookies As New Net.CookieContainer()
+                    Dim form, signIn As String
+                    Using answer As Net.HttpWebResponse = Served("http://localhost:" & MainForm.Instance.PortNumber & "/" & page, cookies, Nothing)
+                        form = New StreamReader(answer.GetResponseStream()).ReadToEnd()
+                        signIn = answer.ResponseUri.ToString()
+                        If i = 0 Then seen.Add(answer.ResponseUri.PathAndQuery)
+                    End Using
+                    Dim fields As New List(Of String)
+                    For Each hidden As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(form, "<input type=""hidden"" name=""([^""]*)"" id=""[^""]*"" value=""([^""]*)""")
+                        fields.Add(hidden.Groups(1).Value & "=" & Uri.EscapeDataString(Net.WebUtility.HtmlDecode(hidden.Groups(2).Value)))
+                    Next
+                    fields.AddRange({"UserName=" & Uri.EscapeDataString(userAndPassword(i)), "Password=" & Uri.EscapeDataString(userAndPassword(i + 1)), "SignInButton=Sign+In"})
+                    Using shown As Net.HttpWebResponse = Served(signIn, cookies, String.Join("&", fields))
+                        seen.Add(shown.ResponseUri.PathAndQuery & " " & CInt(shown.StatusCode) & vbLf & New StreamReader(shown.GetResponseStream()).ReadToEnd())
+                    End Using
                 Next
-                fields.AddRange({"UserName=" & Uri.EscapeDataString(user), "Password=" & Uri.EscapeDataString(password), "SignInButton=Sign+In"})
-                Dim shown As Net.HttpWebResponse = Served(signIn.ResponseUri.ToString(), cookies, String.Join("&", fields))
-                Return {signIn.ResponseUri.PathAndQuery, New StreamReader(shown.GetResponseStream()).ReadToEnd()}.Concat(built).ToArray()
+                Return seen.Concat(built).ToArray()
             Finally
                 GalvaVik.Designer.WebServerUtils.WebServerStop()
             End Try
@@ -244,6 +260,35 @@ Public Class SecurityAndQueryTests
                 Assert.True(served(0) = "/Security/SignIn.aspx?ReturnUrl=%2fCustomers%2fShow-Customers-Table.aspx", shown)
                 Assert.True(served(1).Contains("<td>Ann</td><td>Oslo</td>"), shown)
             End Sub)
+    End Sub
+
+    ' D19 on the second application, whose users table Users has the columns UserID, UserName, UserPassword and RoleID,
+    ' built once before the wizard: the wizard makes Users the users and roles table and the users table page requires
+    ' role 1. Rebuild All compiles (the user members the data access adds do not take the names of the column
+    ' accessors) and writes the page's authorization into its existing code-behind: an anonymous request goes to the
+    ' sign-in page, where a wrong password is refused; Ann (role 1) sees the page, Bob (role 2) the forbidden page.
+    <Fact>
+    Public Sub SignInAfterTheWizardOnAnApplicationBuiltBefore()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", "sign-in", DesignerFixture.AppName), DesignerFixture.SecondApplicationFolder())
+        Dim before As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False))
+        Assert.True(before(0) = "Finished.", String.Join(Environment.NewLine, before))
+        DesignerInstall.Run(Function(tools As SecuritySession)
+                                tools.Start()
+                                Assert.True(tools.OpenApplication(folder), String.Join(Environment.NewLine, tools.Messages))
+                                tools.RoleBasedSecurity(folder, "Users", "UserID", "UserName", "UserPassword", "Users", "UserID", "RoleID")
+                                Dim page As New Xml.XmlDocument()
+                                page.Load(Path.Combine(folder, "Users", "Show-Users-Table.xml"))
+                                page.DocumentElement("Self").AppendChild(page.CreateElement("LoginRequired", page.DocumentElement.NamespaceURI)).InnerText = "1"
+                                page.Save(Path.Combine(folder, "Users", "Show-Users-Table.xml"))
+                                Dim served As String() = tools.SignInToPage("Users/Show-Users-Table.aspx", "Ann", "wrong", "Ann", "ann-pw", "Bob", "bob-pw")
+                                Dim shown As String = String.Join(Environment.NewLine, served.Concat(tools.Messages))
+                                Assert.True(served(4) = "Finished.", shown)
+                                Assert.True(served(0) = "/Security/SignIn.aspx?ReturnUrl=%2fUsers%2fShow-Users-Table.aspx", shown)
+                                Assert.True(served(1).StartsWith("/Security/SignIn.aspx") AndAlso served(1).Contains("The user name or password is not valid."), shown)
+                                Assert.True(served(2).StartsWith("/Users/Show-Users-Table.aspx 200") AndAlso served(2).Contains("<td>Ann</td><td>1</td>"), shown)
+                                Assert.True(served(3).StartsWith("/Shared/Forbidden.aspx 200") AndAlso Not served(3).Contains("<td>Ann</td>"), shown)
+                                Return True
+                            End Function)
     End Sub
 
     ' D13

@@ -12,7 +12,8 @@
      button: the new or read record takes the inputs through BaseClasses (SetString, IsValidValue) and is saved in a
      transaction, then the page goes on to the table's Show Table page; a value BaseClasses refuses shows its message
      and nothing is saved. A page whose definition requires a sign-in (Self/LoginRequired, the roles the security wizard
-     gives it) is authorized on load (BaseClasses' BasePage.Authorize sends a visitor not signed in to the sign-in page). -->
+     gives it) is authorized on load (BaseClasses' BasePage.Authorize sends a visitor not signed in to the sign-in page), in the
+     Section 1 region, which a rebuild merges into an existing code-behind. -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns:cg="urn:XSLTCodeGenFunctions">
   <xsl:output method="text" />
   <xsl:param name="gNamespace" />
@@ -127,9 +128,10 @@
     <xsl:param name="base" />
     <xsl:param name="roles" />
     <xsl:value-of select="concat($gCommentPrefix, ' Generated; yours to change.&#10;namespace ', $gNamespace, '.UI&#10;{&#10;    public partial class ', $class, ' : ', $base, '&#10;    {&#10;')" />
+    <xsl:text>#region "Section 1: Place your customizations here."&#10;</xsl:text>
     <xsl:if test="$roles != ''">
       <xsl:value-of select="concat('        protected override void OnLoad(System.EventArgs e)&#10;        {&#10;            this.Authorize(@&quot;', $roles, '&quot;);&#10;            base.OnLoad(e);&#10;        }&#10;')" />
     </xsl:if>
-    <xsl:text>#region "Section 1: Place your customizations here."&#10;#endregion&#10;    }&#10;}&#10;</xsl:text>
+    <xsl:text>#endregion&#10;    }&#10;}&#10;</xsl:text>
   </xsl:template>
 </xsl:stylesheet>

@@ -918,9 +918,10 @@ SkipLogic:
                         If newCodeParser.IsMethodInSection(SECTION1_PREFIX, methodInfo) Then
                             ' Generated methods that already exist are left as they are, so edits
                             ' made to them survive. Only methods new to the generated code are
-                            ' inserted.
+                            ' inserted, each on lines of its own (the method's code ends at its last
+                            ' character, and the region's end follows at insertPosition).
                             If Not existingGeneratedMethods.Contains(methodInfo.Name) Then
-                                existingCodeParser.InsertCodeAtCursor(insertPosition, newCodeParser.GetMethodCode(typeInfo.Name, methodInfo.Name))
+                                existingCodeParser.InsertCodeAtCursor(insertPosition, newCodeParser.GetMethodCode(typeInfo.Name, methodInfo.Name) & vbNewLine)
                                 bNeedToWrite = True
                             End If
                         End If
