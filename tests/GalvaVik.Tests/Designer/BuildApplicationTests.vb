@@ -169,6 +169,8 @@ Public Class BuildSession
         OpenApplication(folder)
         Dim dialog As GalvaVik.Designer.BuildStatusDialog = Build(New GalvaVik.Designer.BuildStatusDialog(False, True, False, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False), cancel)
         If pages.Length = 0 OrElse pages(0) Is Nothing Then Return Shown(dialog)
+        ' The server the open started for its page preview is ended first (a second start would leave it running).
+        GalvaVik.Designer.WebServerUtils.WebServerStop()
         GalvaVik.Designer.WebServerUtils.WebServerStart()
         Dim answers As String() = pages.Select(Function(page) Served("http://localhost:" & MainForm.Instance.PortNumber & "/" & page)).ToArray()
         GalvaVik.Designer.WebServerUtils.WebServerStop()
@@ -181,6 +183,8 @@ Public Class BuildSession
     Public Function RebuildAllAndSave(folder As String, ParamArray forms As String()) As String()
         Dim built As String() = RebuildAll(folder, False)
         Dim pages As New List(Of String)
+        ' The server the open started for its page preview is ended first (a second start would leave it running).
+        GalvaVik.Designer.WebServerUtils.WebServerStop()
         GalvaVik.Designer.WebServerUtils.WebServerStart()
         Try
             For Each form As String In forms

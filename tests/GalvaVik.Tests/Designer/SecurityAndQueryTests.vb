@@ -92,6 +92,8 @@ Public Class SecurityAndQueryTests
         Public Function SignInToPage(page As String, ParamArray userAndPassword As String()) As String()
             Dim built As String() = RebuildAll()
             Dim seen As New List(Of String)
+            ' The server the open started for its page preview is ended first (a second start would leave it running).
+            GalvaVik.Designer.WebServerUtils.WebServerStop()
             GalvaVik.Designer.WebServerUtils.WebServerStart()
             Try
                 For i As Integer = 0 To userAndPassword.Length - 1 Step 2
