@@ -34,7 +34,10 @@ Friend Class TableNamingManager
 
 #Region "Methods for Getting one representation from another"
 
+    ''' <summary>The definition file of a table given by its own name (as definitions name it) or by its unique name
+    ''' (connection%schema.table), which the file list keeps by its connection, schema and table.</summary>
     Friend Overloads Shared Function GetTbfFileName(ByVal tableUniqueName As String) As String
+        If IsTableUniqueName(tableUniqueName) Then Return myTableNamingPolicy.GetTbfFileNameFromTableUniqueName(tableUniqueName)
         Return myTableNamingPolicy.GetTbfFileName(tableUniqueName)
     End Function
 

@@ -369,6 +369,12 @@ Public Class DesignerSession
 
     ''' <summary>Creates MainForm as the program does past the licence (as DesignerStartTests) and shows it.</summary>
     Public Overridable Sub Start()
+        ' The program's start, GalvaVik.exe's Main, runs in this domain as in the program's own, which has it as its entry
+        ' assembly (BaseClasses asks for one to tell the designer from a web site), and is refused at the licence gate.
+        Try
+            AppDomain.CurrentDomain.ExecuteAssembly(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "GalvaVik.exe"))
+        Catch ex As System.ComponentModel.LicenseException
+        End Try
         ' Before an application is open the settings are the defaults of the install's page style.
         GalvaVik.Designer.AppInfoSettings.ReplaceWith(GalvaVik.Designer.AppInfoSettings.CreateApplicationSettings())
         Dim form As New MainForm(New String() {})

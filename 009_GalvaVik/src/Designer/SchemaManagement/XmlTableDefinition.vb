@@ -832,6 +832,8 @@ Namespace Designer.SchemaManagement
             Me.CanCreateRecords(XmlDefinition.DataSources.Database) = False
             Me.CanEditRecords(XmlDefinition.DataSources.Database) = False
             Me.CanDeleteRecords(XmlDefinition.DataSources.Database) = False
+            ' As a table linked for the first time, the query takes its quick selector path from the naming policy.
+            Me.QSPath = TableNamingManager.GetQSPathFromTableUniqueName(TableNamingManager.GetTableUniqueName(connectionName, "", queryName))
         End Sub
 
 #End Region

@@ -560,11 +560,13 @@ Namespace DesignerUI.TableProperties
 		''' <summary>
 		''' An already-linked table counts as linkable without a scan. Otherwise the table is only
 		''' scanned, not linked, and any internal error reported during the scan makes it
-		''' unlinkable. A name that is not unique returns False and leaves errorMessage unchanged.
+		''' unlinkable. A linked table's own name (as the table lists carry it) stands for its unique
+		''' name; any other name that is not unique returns False and leaves errorMessage unchanged.
 		''' </summary>
 		Friend Shared Function IsTableLinkable(tableName As String, connection As BaseClasses.Configuration.DatabaseConnection, Optional ByRef errorMessage As String = "") As Boolean
 			_isLinkable = True
 
+			tableName = GalvaVik.Designer.TableNamingManager.GetTableUniqueName(tableName)
 			If GalvaVik.Designer.TableNamingManager.IsTableUniqueName(tableName) = False Then
 				Return False
 			End If
