@@ -156,9 +156,10 @@ Public Class SecurityAndQueryTests
 
         ' A new query (TableHandler.CreateQuery): a name in use is given first, then the name; in the query builder the
         ' table, its key and Name are chosen, and on the WHERE step (PageBuilderQueryPanel) the query is renamed and the
-        ' virtual primary key prompt opened, then Finish. Returns the panel's query name before and after the rename, the
-        ' fields the prompt offers and any error the builder met.
-        Public Function NewQuery(taken As String, name As String, renamed As String, table As String) As String()
+        ' virtual primary key prompt opened, then Finish; with a filter (table, field, operator, value), Add WHERE Clause
+        ' adds it first. Returns the panel's query name before and after the rename, the fields the prompt offers and any
+        ' error the builder met.
+        Public Function NewQuery(taken As String, name As String, renamed As String, table As String, ParamArray filter As String()) As String()
             Dim seen As New List(Of String)
             Drive(Of Form)(AddressOf TableHandler.CreateQuery,
                 Function() Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Visible AndAlso (TypeOf f Is Dialogs.NewQueryDialog OrElse TypeOf f Is PageBuilderWizardDialog)),
@@ -190,6 +191,18 @@ Public Class SecurityAndQueryTests
                         Return
                     End If
                     seen.Add(panel.lblQueryName.Text)
+                    If filter.Length > 0 Then
+                        seen.AddRange(ModalDialogs.Drive(Of FilterClauseEditor)(AddressOf panel.pnlWhereClauses.Controls.OfType(Of Button)().First(Function(b) b.Text = "&Add WHERE Clause...").PerformClick,
+                            Sub(e)
+                                Dim lhs As DatabaseTableFieldGroup = e.dbTblFieldGrpLHS
+                                lhs.tblDBGroup.cmbTable.SelectedItem = lhs.tblDBGroup.cmbTable.Items.Cast(Of Object)().First(Function(i) i.ToString() = filter(0))
+                                lhs.cmbField.SelectedItem = lhs.cmbField.Items.Cast(Of Object)().First(Function(i) i.ToString() = filter(1))
+                                e.cmbOperator.SelectedItem = e.cmbOperator.Items.Cast(Of Web.UI.WebControls.ListItem)().First(Function(i) i.Text = filter(2))
+                                e.rbtnFormula.PerformClick()
+                                e.txtFormula.Text = filter(3)
+                                e.btnOK.PerformClick()
+                            End Sub, Sub(e) e.Close()))
+                    End If
                     ModalDialogs.Drive(Of RenameQueryDialog)(AddressOf panel.btnRenameQuery.PerformClick,
                         Sub(r)
                             r.txtNewQueryName.Text = renamed
@@ -271,6 +284,30 @@ Public Class SecurityAndQueryTests
                              {"/XMLDefinition/@Type", "/XMLDefinition/TableName", "//Column//columnFKTable"}.Select(Function(x) query.SelectSingleNode(x).InnerText))
                 Assert.Equal({"CustomerID", "Name"}, query.SelectNodes("//Column/columnName").Cast(Of Xml.XmlNode)().Select(Function(n) n.InnerText))
             End Sub)
+    End Sub
+
+    ' D16, D5, D30: a new query on two columns of Customers with a filter on a field of the table (CustomerID greater
+    ' than 1) is saved with both; the application opens again, and Rebuild All writes the query's data access (its
+    ' table class filtering its rows by the query's filter) and compiles it with the tables'.
+    <Fact>
+    Public Sub QueryIsSavedOpensAgainAndBuilds()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", "query-build", DesignerFixture.AppName))
+        Dim made As String() = DesignerInstall.Run(Function(tools As SecuritySession)
+                                                      tools.Start()
+                                                      tools.OpenApplication(folder)
+                                                      Return tools.NewQuery("Customers", "CustomerQuery", "BobQuery", "Customers", "Customers", "CustomerID", "is greater than", "1").Concat(tools.Messages).ToArray()
+                                                  End Function)
+        Dim query As New Xml.XmlDocument()
+        query.Load(Path.Combine(folder, "App_Code", "Data Access Layer", "BobQuery.xml"))
+        Assert.True({"CustomerID", "Name"}.SequenceEqual(query.SelectNodes("//Column/columnName").Cast(Of Xml.XmlNode)().Select(Function(n) n.InnerText)), String.Join(Environment.NewLine, made))
+        Assert.Equal({"[Customers].[CustomerID]", ">", "1"}, {"Field", "Operator", "Operand/Value"}.Select(Function(x) query.SelectSingleNode("//WhereClause/" & x).InnerText))
+
+        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False))
+        Dim shown As String = String.Join(Environment.NewLine, result)
+        Assert.True(result(0) = "Finished.", shown)
+        Dim tables As String = File.ReadAllText(Path.Combine(folder, "App_Code", "Business Layer", "BaseBobQueryQuery.cs"))
+        Assert.True(tables.Contains(": BaseClasses.Data.VirtualTable") AndAlso tables.Contains("BaseClasses.Data.BaseFilter.ComparisonOperator.Greater_Than"), tables)
+        Assert.True({"BobQuerySqlQuery.cs", "BobQueryDefinition.cs", "CustomersSqlTable.cs"}.All(Function(f) File.Exists(Path.Combine(folder, "App_Code", "Data Access Layer", f))), shown)
     End Sub
 
 End Class
