@@ -156,7 +156,10 @@ Friend Class ApplicationType
                 ' With REST already enabled, the SharePoint nodes are grayed. Gray ForeColor is
                 ' the only disabled marker; the check handlers refuse gray nodes.
                 If ApplicationFunctions.GetRestfulEnabled Then
+                    ' The application's own choice is shown, not checked as by the user (which would move it to .NET 4.5).
+                    _isAtInit = True
                     Restapi.Checked = True
+                    _isAtInit = False
                     ''greyout the other options 
                     MSsharept.ForeColor = Color.Gray
                     MSsharept10.ForeColor = Color.Gray

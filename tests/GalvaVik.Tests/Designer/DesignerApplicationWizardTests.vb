@@ -33,15 +33,17 @@ Public Class DesignerApplicationWizardTests
         Assert.Contains("direction: rtl;", File.ReadAllText(Path.Combine(folder, "App_Themes", "Riesling", "BaseStyles.css")))
     End Sub
 
-    ' D4: the wizard in edit mode adding a table writes the menu anew on the item controls the application has (the
-    ' menu's definition says it is horizontal, as the page style's is), and the application builds.
+    ' D4: on an application New Application made with the RESTful API, the wizard in edit mode adding a table writes the
+    ' menu anew on the item controls the application has (the menu's definition says it is horizontal, as the page
+    ' style's is), and the application builds, with a RESTful controller for each table (OrderNotes has no key).
     <Fact>
     Public Sub ApplicationWizardAddingATableKeepsTheMenuItemControls()
-        Dim folder As String = Copy("designer-edit-table")
+        Dim folder As String = Copy("designer-edit-table", DesignerFixture.RestfulApplicationFolder())
         Dim result As String() = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.AddTableAndFinish(folder, DesignerFixture.Database(), "OrderNotes"))
         Assert.True(result.Any(Function(node) node.StartsWith("Presentation Layer (Pages)/OrderNotes/Show-OrderNotes-Table.")), String.Join(Environment.NewLine, result))
         Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False))
         Assert.True(built(0) = "Finished.", String.Join(Environment.NewLine, built))
+        Assert.True(File.Exists(Path.Combine(folder, "App_Code", "Controllers", "BaseOrderNotesController.cs")), String.Join(Environment.NewLine, built))
         Dim menu As New XmlDocument()
         menu.Load(Path.Combine(folder, "Menu Panels", "Menu.xml"))
         Dim items As String() = menu.SelectNodes("//*[local-name()='Layout']").Cast(Of XmlNode)().Select(Function(layout) layout.InnerText).ToArray()
