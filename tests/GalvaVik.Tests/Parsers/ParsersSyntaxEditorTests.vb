@@ -84,10 +84,11 @@ Public Class ParsersSyntaxEditorTests
             Assert.Equal(New String() {"OrdersTable"}, content.GetTypeNames(data))
             Assert.True(WaitFor(Function() resolver.ExternalReferences.Count >= 2))
 
-            ' Saved anew: the resolver takes every second Created or Changed (a save on Windows raises two Changed, a
-            ' rewrite here one or two as inotify merges them); a new file raises Created, then Changed.
-            File.Delete(business)
-            File.WriteAllText(business, "Public Class Orders" & vbCrLf & "End Class" & vbCrLf & "Public Module OrdersRules" & vbCrLf & "End Module")
+            ' Saved as an editor saves in one step: written beside it as a .tmp file, whose events the resolver passes over,
+            ' and put in its place (Renamed). A rewrite's Created, Changed and Deleted come here in any order within a batch,
+            ' and the resolver takes every second Created or Changed (as a save on Windows raises two).
+            File.WriteAllText(business & ".tmp", "Public Class Orders" & vbCrLf & "End Class" & vbCrLf & "Public Module OrdersRules" & vbCrLf & "End Module")
+            File.Replace(business & ".tmp", business, Nothing)
             Assert.True(WaitFor(Function() If(content.GetTypeNames(business), {}).Length = 2))
             Assert.Equal("OrdersRules", content.GetTypeNames(business)(1))
 
