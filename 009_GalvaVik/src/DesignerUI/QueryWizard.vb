@@ -1725,10 +1725,10 @@ Partial Friend Class QueryWizard
                 _showStep = New ShowStep()
             End If
 
-            ' The step control is looked up in Controls by its step name. Exceptions are reported
-            ' and swallowed, so one failing step does not stop InitializeMasterList from creating
+            ' The step just made is added under its step name. Exceptions are reported and
+            ' swallowed, so one failing step does not stop InitializeMasterList from creating
             ' the rest.
-            AddStep(stepName, CType(Me.Controls(stepName), TSWizards.BaseStep), Me.StepEnableImg(stepName), Me.StepDisableImg(stepName), Me.StepDescription(stepName), inSumStep)
+            AddStep(stepName, Me(stepName), Me.StepEnableImg(stepName), Me.StepDisableImg(stepName), Me.StepDescription(stepName), inSumStep)
         Catch ex As Exception
             PagePropertiesPageUtils.HandleException(ex)
         End Try

@@ -238,6 +238,30 @@ Public Class SecurityAndQueryTests
             seen.AddRange(_log)
             Return seen.ToArray()
         End Function
+
+        ' The page's panel in the layout editor, its query wizard opened at the FROM step (BlockEditor's FROM item):
+        ' the step it shows and the tables it lists as selected, or the first line of each error the program's error
+        ' dialog shows (closed); then the wizard is closed.
+        Public Function PanelQueryWizard(pageFolder As String, page As String, panel As String) As String()
+            SelectPage(pageFolder, page)
+            MainForm.Instance.miView_DesignMode.PerformClick()
+            DesignerWindow.Pump(2)
+            Dim seen As New List(Of String)
+            Drive(Of Form)(Sub() BlockEditor.ShowQueryWizardDialog(panel, "TablesStep"),
+                Function() Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Visible AndAlso (TypeOf f Is PageBuilderWizardDialog OrElse f.GetType().Name = "GlobalErrorDialog")),
+                Sub(f)
+                    If TypeOf f Is PageBuilderWizardDialog Then
+                        Dim wizard As TSWizards.BaseWizard = DesignerWindow.AllControls(f).OfType(Of TSWizards.BaseWizard)().First()
+                        seen.Add(wizard.CurrentStep.Name)
+                        seen.Add(String.Join(",", DesignerWindow.AllControls(wizard.CurrentStep).OfType(Of DatabaseTableSelection)().SelectMany(Function(t) Flat(t.tvSelectedTables)).Select(Function(n) n.Text)))
+                    Else
+                        seen.Add(DesignerWindow.AllControls(f).Select(Function(c) c.Text).First(Function(t) t.Contains("Exception")).Split(CChar(vbLf))(0))
+                    End If
+                    f.Close()
+                End Sub,
+                Sub(f) f.Close(), 60)
+            Return seen.ToArray()
+        End Function
     End Class
 
     ' D19: Next goes on once role-based security is chosen (the path SetPath sets), the type is in the web.config at
@@ -330,6 +354,17 @@ Public Class SecurityAndQueryTests
                 Assert.Equal({"VIRTUAL", "RenamedQuery", "Customers"},
                              {"/XMLDefinition/@Type", "/XMLDefinition/TableName", "//Column//columnFKTable"}.Select(Function(x) query.SelectSingleNode(x).InnerText))
                 Assert.Equal({"CustomerID", "Name"}, query.SelectNodes("//Column/columnName").Cast(Of Xml.XmlNode)().Select(Function(n) n.InnerText))
+            End Sub)
+    End Sub
+
+    ' D16: a table panel's query wizard (the FROM item on the Customers table page's panel) opens at its FROM step with
+    ' the panel's table selected (each of its steps was added as Nothing, the program's error dialog shown for each).
+    <Fact>
+    Public Sub PanelQueryWizardOpensAtItsFromStep()
+        ToolsDialogsTests.OnCopy(Of SecuritySession)("query-wizard",
+            Sub(tools, folder)
+                Dim database As String = New MySql.Data.MySqlClient.MySqlConnectionStringBuilder(DesignerFixture.Database()).Database
+                Assert.Equal({"TablesStep", "Tables," & database & ".Customers,Views"}, tools.PanelQueryWizard("Customers", "Show-Customers-Table", "CustomersTableControl"))
             End Sub)
     End Sub
 
