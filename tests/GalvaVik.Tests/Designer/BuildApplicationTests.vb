@@ -169,11 +169,8 @@ Public Class BuildSession
         OpenApplication(folder)
         Dim dialog As GalvaVik.Designer.BuildStatusDialog = Build(New GalvaVik.Designer.BuildStatusDialog(False, True, False, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False), cancel)
         If pages.Length = 0 OrElse pages(0) Is Nothing Then Return Shown(dialog)
-        ' The server the open started for its page preview is ended first (a second start would leave it running).
-        GalvaVik.Designer.WebServerUtils.WebServerStop()
-        GalvaVik.Designer.WebServerUtils.WebServerStart()
-        Dim answers As String() = pages.Select(Function(page) Served("http://localhost:" & MainForm.Instance.PortNumber & "/" & page)).ToArray()
-        GalvaVik.Designer.WebServerUtils.WebServerStop()
+        Dim answers As String() = Nothing
+        OnWebServer(Sub() answers = pages.Select(Function(page) Served("http://localhost:" & MainForm.Instance.PortNumber & "/" & page)).ToArray())
         Return Shown(dialog).Concat(answers).ToArray()
     End Function
 
@@ -183,33 +180,29 @@ Public Class BuildSession
     Public Function RebuildAllAndSave(folder As String, ParamArray forms As String()) As String()
         Dim built As String() = RebuildAll(folder, False)
         Dim pages As New List(Of String)
-        ' The server the open started for its page preview is ended first (a second start would leave it running).
-        GalvaVik.Designer.WebServerUtils.WebServerStop()
-        GalvaVik.Designer.WebServerUtils.WebServerStart()
-        Try
-            For Each form As String In forms
-                Dim address As String = "http://localhost:" & MainForm.Instance.PortNumber & "/" & form.Split("|"c)(0)
-                Dim values As New Queue(Of String)(form.Split("|"c).Skip(1))
-                Dim cookies As New Net.CookieContainer()
-                Dim page As String
-                Using read As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address, cookies, Nothing)
-                    page = New StreamReader(read.GetResponseStream()).ReadToEnd()
-                End Using
-                Dim fields As New List(Of String)
-                For Each input As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(page, "<input [^>]*>")
-                    Dim name As String = Text.RegularExpressions.Regex.Match(input.Value, " name=""([^""]*)""").Groups(1).Value
-                    Dim value As String = Net.WebUtility.HtmlDecode(Text.RegularExpressions.Regex.Match(input.Value, " value=""([^""]*)""").Groups(1).Value)
-                    If input.Value.Contains("disabled") Then Continue For
-                    If input.Value.Contains("type=""text""") Then value = values.Dequeue()
-                    If Not input.Value.Contains("type=""submit""") OrElse value = "Save" Then fields.Add(name & "=" & Uri.EscapeDataString(value))
+        OnWebServer(
+            Sub()
+                For Each form As String In forms
+                    Dim address As String = "http://localhost:" & MainForm.Instance.PortNumber & "/" & form.Split("|"c)(0)
+                    Dim values As New Queue(Of String)(form.Split("|"c).Skip(1))
+                    Dim cookies As New Net.CookieContainer()
+                    Dim page As String
+                    Using read As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address, cookies, Nothing)
+                        page = New StreamReader(read.GetResponseStream()).ReadToEnd()
+                    End Using
+                    Dim fields As New List(Of String)
+                    For Each input As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(page, "<input [^>]*>")
+                        Dim name As String = Text.RegularExpressions.Regex.Match(input.Value, " name=""([^""]*)""").Groups(1).Value
+                        Dim value As String = Net.WebUtility.HtmlDecode(Text.RegularExpressions.Regex.Match(input.Value, " value=""([^""]*)""").Groups(1).Value)
+                        If input.Value.Contains("disabled") Then Continue For
+                        If input.Value.Contains("type=""text""") Then value = values.Dequeue()
+                        If Not input.Value.Contains("type=""submit""") OrElse value = "Save" Then fields.Add(name & "=" & Uri.EscapeDataString(value))
+                    Next
+                    Using saved As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address, cookies, String.Join("&", fields))
+                        pages.AddRange({page, saved.ResponseUri.PathAndQuery & vbLf & New StreamReader(saved.GetResponseStream()).ReadToEnd()})
+                    End Using
                 Next
-                Using saved As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address, cookies, String.Join("&", fields))
-                    pages.AddRange({page, saved.ResponseUri.PathAndQuery & vbLf & New StreamReader(saved.GetResponseStream()).ReadToEnd()})
-                End Using
-            Next
-        Finally
-            GalvaVik.Designer.WebServerUtils.WebServerStop()
-        End Try
+            End Sub)
         Return built.Concat(pages).ToArray()
     End Function
 

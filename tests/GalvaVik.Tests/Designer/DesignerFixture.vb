@@ -199,6 +199,18 @@ Public Class DesignerSession
         Return Nothing
     End Function
 
+    ''' <summary>Work done on the development server, started for it and stopped after it; the server the open started
+    ''' for its page preview is ended first (a second start would leave it running).</summary>
+    Protected Sub OnWebServer(work As Action)
+        GalvaVik.Designer.WebServerUtils.WebServerStop()
+        GalvaVik.Designer.WebServerUtils.WebServerStart()
+        Try
+            work()
+        Finally
+            GalvaVik.Designer.WebServerUtils.WebServerStop()
+        End Try
+    End Sub
+
     ''' <summary>Captions and texts of the message boxes shown so far ("caption: text").</summary>
     Public ReadOnly Property Messages As String()
         Get

@@ -92,31 +92,27 @@ Public Class SecurityAndQueryTests
         Public Function SignInToPage(page As String, ParamArray userAndPassword As String()) As String()
             Dim built As String() = RebuildAll()
             Dim seen As New List(Of String)
-            ' The server the open started for its page preview is ended first (a second start would leave it running).
-            GalvaVik.Designer.WebServerUtils.WebServerStop()
-            GalvaVik.Designer.WebServerUtils.WebServerStart()
-            Try
-                For i As Integer = 0 To userAndPassword.Length - 1 Step 2
-                    Dim cookies As New Net.CookieContainer()
-                    Dim form, signIn As String
-                    Using answer As Net.HttpWebResponse = Served("http://localhost:" & MainForm.Instance.PortNumber & "/" & page, cookies, Nothing)
-                        form = New StreamReader(answer.GetResponseStream()).ReadToEnd()
-                        signIn = answer.ResponseUri.ToString()
-                        If i = 0 Then seen.Add(answer.ResponseUri.PathAndQuery)
-                    End Using
-                    Dim fields As New List(Of String)
-                    For Each hidden As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(form, "<input type=""hidden"" name=""([^""]*)"" id=""[^""]*"" value=""([^""]*)""")
-                        fields.Add(hidden.Groups(1).Value & "=" & Uri.EscapeDataString(Net.WebUtility.HtmlDecode(hidden.Groups(2).Value)))
+            OnWebServer(
+                Sub()
+                    For i As Integer = 0 To userAndPassword.Length - 1 Step 2
+                        Dim cookies As New Net.CookieContainer()
+                        Dim form, signIn As String
+                        Using answer As Net.HttpWebResponse = Served("http://localhost:" & MainForm.Instance.PortNumber & "/" & page, cookies, Nothing)
+                            form = New StreamReader(answer.GetResponseStream()).ReadToEnd()
+                            signIn = answer.ResponseUri.ToString()
+                            If i = 0 Then seen.Add(answer.ResponseUri.PathAndQuery)
+                        End Using
+                        Dim fields As New List(Of String)
+                        For Each hidden As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(form, "<input type=""hidden"" name=""([^""]*)"" id=""[^""]*"" value=""([^""]*)""")
+                            fields.Add(hidden.Groups(1).Value & "=" & Uri.EscapeDataString(Net.WebUtility.HtmlDecode(hidden.Groups(2).Value)))
+                        Next
+                        fields.AddRange({"UserName=" & Uri.EscapeDataString(userAndPassword(i)), "Password=" & Uri.EscapeDataString(userAndPassword(i + 1)), "SignInButton=Sign+In"})
+                        Using shown As Net.HttpWebResponse = Served(signIn, cookies, String.Join("&", fields))
+                            seen.Add(shown.ResponseUri.PathAndQuery & " " & CInt(shown.StatusCode) & vbLf & New StreamReader(shown.GetResponseStream()).ReadToEnd())
+                        End Using
                     Next
-                    fields.AddRange({"UserName=" & Uri.EscapeDataString(userAndPassword(i)), "Password=" & Uri.EscapeDataString(userAndPassword(i + 1)), "SignInButton=Sign+In"})
-                    Using shown As Net.HttpWebResponse = Served(signIn, cookies, String.Join("&", fields))
-                        seen.Add(shown.ResponseUri.PathAndQuery & " " & CInt(shown.StatusCode) & vbLf & New StreamReader(shown.GetResponseStream()).ReadToEnd())
-                    End Using
-                Next
-                Return seen.Concat(built).ToArray()
-            Finally
-                GalvaVik.Designer.WebServerUtils.WebServerStop()
-            End Try
+                End Sub)
+            Return seen.Concat(built).ToArray()
         End Function
 
         ' The answer to a GET of the address (a POST of the form fields given), redirects followed, with the cookies kept.
