@@ -1269,6 +1269,8 @@ Partial Friend Class QueryWizard
         masterStepList.Add(QueryStepName)
         masterStepList.Add(OrderByStepName)
         masterStepList.Add(FinishStepName)
+        ' The steps this panel's wizard validates and offers as breadcrumbs.
+        stepNamesList = GetStepList(Me.CurrentControlCBF)
 
         Dim stepName As String
         For Each stepName In masterStepList

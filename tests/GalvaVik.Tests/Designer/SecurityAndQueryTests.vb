@@ -237,7 +237,8 @@ Public Class SecurityAndQueryTests
 
         ' The page's panel in the layout editor, its query wizard opened at the FROM step (BlockEditor's FROM item):
         ' the step it shows and the tables it lists as selected, or the first line of each error the program's error
-        ' dialog shows (closed); then the wizard is closed.
+        ' dialog shows (closed); then Next is pressed to the last step, each step shown added, and Finish there (after
+        ' an error, the wizard is closed).
         Public Function PanelQueryWizard(pageFolder As String, page As String, panel As String) As String()
             SelectPage(pageFolder, page)
             MainForm.Instance.miView_DesignMode.PerformClick()
@@ -249,14 +250,21 @@ Public Class SecurityAndQueryTests
                     If TypeOf f Is PageBuilderWizardDialog Then
                         Dim wizard As TSWizards.BaseWizard = DesignerWindow.AllControls(f).OfType(Of TSWizards.BaseWizard)().First()
                         seen.Add(wizard.CurrentStep.Name)
-                        seen.Add(String.Join(",", DesignerWindow.AllControls(wizard.CurrentStep).OfType(Of DatabaseTableSelection)().SelectMany(Function(t) Flat(t.tvSelectedTables)).Select(Function(n) n.Text)))
-                    Else
-                        seen.Add(DesignerWindow.AllControls(f).Select(Function(c) c.Text).First(Function(t) t.Contains("Exception")).Split(CChar(vbLf))(0))
+                        If seen.Count = 1 Then seen.Add(String.Join(",", DesignerWindow.AllControls(wizard.CurrentStep).OfType(Of DatabaseTableSelection)().SelectMany(Function(t) Flat(t.tvSelectedTables)).Select(Function(n) n.Text)))
+                        If seen.Any(Function(t) t.Contains("Exception")) Then
+                            f.Close()
+                            Return
+                        End If
+                        Dim nextButton As Button = CType(wizard.Controls.Find("next", True)(0), Button)
+                        ' Pressed after this act, so that an error dialog it shows is found and closed.
+                        f.BeginInvoke(New MethodInvoker(AddressOf CType(wizard.Controls.Find(If(nextButton.Enabled, "next", "finish"), True)(0), Button).PerformClick))
+                        Return
                     End If
+                    seen.Add(DesignerWindow.AllControls(f).Select(Function(c) c.Text).First(Function(t) t.Contains("Exception")).Split(CChar(vbLf))(0))
                     f.Close()
                 End Sub,
                 Sub(f) f.Close(), 60)
-            Return seen.ToArray()
+            Return seen.Concat(_log).ToArray()
         End Function
     End Class
 
@@ -354,13 +362,15 @@ Public Class SecurityAndQueryTests
     End Sub
 
     ' D16: a table panel's query wizard (the FROM item on the Customers table page's panel) opens at its FROM step with
-    ' the panel's table selected (each of its steps was added as Nothing, the program's error dialog shown for each).
+    ' the panel's table selected (each of its steps was added as Nothing, the program's error dialog shown for each),
+    ' goes on through its steps and finishes (its validation read a list of the panel's steps that was never made).
     <Fact>
-    Public Sub PanelQueryWizardOpensAtItsFromStep()
+    Public Sub PanelQueryWizardOpensAtItsFromStepAndFinishes()
         ToolsDialogsTests.OnCopy(Of SecuritySession)("query-wizard",
             Sub(tools, folder)
                 Dim database As String = New MySql.Data.MySqlClient.MySqlConnectionStringBuilder(DesignerFixture.Database()).Database
-                Assert.Equal({"TablesStep", "Tables," & database & ".Customers,Views"}, tools.PanelQueryWizard("Customers", "Show-Customers-Table", "CustomersTableControl"))
+                Assert.Equal({"TablesStep", "Tables," & database & ".Customers,Views", "FieldStep", "QueryStep", "OrderByStep", "QueryFinishStep"},
+                             tools.PanelQueryWizard("Customers", "Show-Customers-Table", "CustomersTableControl"))
             End Sub)
     End Sub
 
