@@ -602,7 +602,8 @@ Friend Class tableDatabaseGroup
         If Not IsNothing(_validTablesForLeft) Then
             For Each tablename As String In _validTablesForLeft
                 Dim tableDef As XmlTableDefinition = PageBuilderBaseWizardStep.GetLinkedOrUnlinkedTableDef(tablename, con)
-                Dim displayText As String = tablename
+                ' A page names a table by its own name; the item, as the linked tables', takes the unique name.
+                Dim displayText As String = TableNamingManager.GetTableUniqueName(tablename)
                 Dim TableUniqueName As String = tablename
                 If IsNothing(tableDef) Then
                     Continue For
@@ -612,8 +613,8 @@ Friend Class tableDatabaseGroup
                     ' added yet.
                     If Me.FindItemByTableUniqueName(displayText, tableList, -1) < 0 Then
                         ' A valid table is added only under the connection whose name is encoded
-                        ' in its unique name. Its display text is the name passed in, and its
-                        ' Value is the definition's TableName.
+                        ' in its unique name. Its text is that unique name, and its Value is the
+                        ' definition's TableName.
                         If con.ConnectionName = TableNamingManager.GetConnectionNameFromTableUniqueName(displayText) Then
                             Dim item As New RichListItem(displayText, TableUniqueName, con)
                             tableList.Items.Add(item)

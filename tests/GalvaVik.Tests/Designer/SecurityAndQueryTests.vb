@@ -205,18 +205,7 @@ Public Class SecurityAndQueryTests
                         Return
                     End If
                     seen.Add(panel.lblQueryName.Text)
-                    If filter.Length > 0 Then
-                        seen.AddRange(ModalDialogs.Drive(Of FilterClauseEditor)(AddressOf panel.pnlWhereClauses.Controls.OfType(Of Button)().First(Function(b) b.Text = "&Add WHERE Clause...").PerformClick,
-                            Sub(e)
-                                Dim lhs As DatabaseTableFieldGroup = e.dbTblFieldGrpLHS
-                                lhs.tblDBGroup.cmbTable.SelectedItem = lhs.tblDBGroup.cmbTable.Items.Cast(Of Object)().First(Function(i) i.ToString() = filter(0))
-                                lhs.cmbField.SelectedItem = lhs.cmbField.Items.Cast(Of Object)().First(Function(i) i.ToString() = filter(1))
-                                e.cmbOperator.SelectedItem = e.cmbOperator.Items.Cast(Of Web.UI.WebControls.ListItem)().First(Function(i) i.Text = filter(2))
-                                e.rbtnFormula.PerformClick()
-                                e.txtFormula.Text = filter(3)
-                                e.btnOK.PerformClick()
-                            End Sub, Sub(e) e.Close()))
-                    End If
+                    If filter.Length > 0 Then seen.AddRange(AddWhereClause(panel, filter))
                     ModalDialogs.Drive(Of RenameQueryDialog)(AddressOf panel.btnRenameQuery.PerformClick,
                         Sub(r)
                             r.txtNewQueryName.Text = renamed
@@ -235,11 +224,31 @@ Public Class SecurityAndQueryTests
             Return seen.ToArray()
         End Function
 
+        ' The WHERE step's Add WHERE Clause (FilterClauseEditor) with the filter (table, field, operator, value); returns
+        ' the captions of the messages shown. An editor that does not list the table is closed.
+        Private Function AddWhereClause(panel As PageBuilderQueryPanel, filter As String()) As List(Of String)
+            Return ModalDialogs.Drive(Of FilterClauseEditor)(AddressOf panel.pnlWhereClauses.Controls.OfType(Of Button)().First(Function(b) b.Text = "&Add WHERE Clause...").PerformClick,
+                Sub(e)
+                    Dim lhs As DatabaseTableFieldGroup = e.dbTblFieldGrpLHS
+                    Dim table As Object = lhs.tblDBGroup.cmbTable.Items.Cast(Of Object)().FirstOrDefault(Function(i) i.ToString() = filter(0))
+                    If table Is Nothing Then
+                        e.Close()
+                        Return
+                    End If
+                    lhs.tblDBGroup.cmbTable.SelectedItem = table
+                    lhs.cmbField.SelectedItem = lhs.cmbField.Items.Cast(Of Object)().First(Function(i) i.ToString() = filter(1))
+                    e.cmbOperator.SelectedItem = e.cmbOperator.Items.Cast(Of Web.UI.WebControls.ListItem)().First(Function(i) i.Text = filter(2))
+                    e.rbtnFormula.PerformClick()
+                    e.txtFormula.Text = filter(3)
+                    e.btnOK.PerformClick()
+                End Sub, Sub(e) e.Close())
+        End Function
+
         ' The page's panel in the layout editor, its query wizard opened at the FROM step (BlockEditor's FROM item):
         ' the step it shows and the tables it lists as selected, or the first line of each error the program's error
-        ' dialog shows (closed); then Next is pressed to the last step, each step shown added, and Finish there (after
-        ' an error, the wizard is closed).
-        Public Function PanelQueryWizard(pageFolder As String, page As String, panel As String) As String()
+        ' dialog shows (closed); then Next is pressed to the last step, each step shown added (on the WHERE step, the
+        ' filter given), and Finish there (after an error, the wizard is closed).
+        Public Function PanelQueryWizard(pageFolder As String, page As String, panel As String, ParamArray filter As String()) As String()
             SelectPage(pageFolder, page)
             MainForm.Instance.miView_DesignMode.PerformClick()
             DesignerWindow.Pump(2)
@@ -255,6 +264,8 @@ Public Class SecurityAndQueryTests
                             f.Close()
                             Return
                         End If
+                        Dim where As PageBuilderQueryPanel = DesignerWindow.AllControls(wizard.CurrentStep).OfType(Of PageBuilderQueryPanel)().FirstOrDefault(Function(p) p.Visible)
+                        If where IsNot Nothing AndAlso filter.Length > 0 Then seen.AddRange(AddWhereClause(where, filter))
                         Dim nextButton As Button = CType(wizard.Controls.Find("next", True)(0), Button)
                         ' Pressed after this act, so that an error dialog it shows is found and closed.
                         f.BeginInvoke(New MethodInvoker(AddressOf CType(wizard.Controls.Find(If(nextButton.Enabled, "next", "finish"), True)(0), Button).PerformClick))
@@ -363,14 +374,23 @@ Public Class SecurityAndQueryTests
 
     ' D16: a table panel's query wizard (the FROM item on the Customers table page's panel) opens at its FROM step with
     ' the panel's table selected (each of its steps was added as Nothing, the program's error dialog shown for each),
-    ' goes on through its steps and finishes (its validation read a list of the panel's steps that was never made).
+    ' goes on through its steps, its WHERE step adding a where clause on the panel's table (the clause editor listed no
+    ' table: the page names it by its own name), and Finish (its validation read a list of the panel's steps that was
+    ' never made) writes the clause into the panel's query in the page.
     <Fact>
-    Public Sub PanelQueryWizardOpensAtItsFromStepAndFinishes()
+    Public Sub PanelQueryWizardSavesAWhereClauseInThePage()
         ToolsDialogsTests.OnCopy(Of SecuritySession)("query-wizard",
             Sub(tools, folder)
                 Dim database As String = New MySql.Data.MySqlClient.MySqlConnectionStringBuilder(DesignerFixture.Database()).Database
                 Assert.Equal({"TablesStep", "Tables," & database & ".Customers,Views", "FieldStep", "QueryStep", "OrderByStep", "QueryFinishStep"},
-                             tools.PanelQueryWizard("Customers", "Show-Customers-Table", "CustomersTableControl"))
+                             tools.PanelQueryWizard("Customers", "Show-Customers-Table", "CustomersTableControl", "Customers", "CustomerID", "is greater than", "1"))
+                Dim page As New Xml.XmlDocument()
+                page.Load(Path.Combine(folder, "Customers", "Show-Customers-Table.xml"))
+                Dim names As New Xml.XmlNamespaceManager(page.NameTable)
+                names.AddNamespace("c", page.DocumentElement.NamespaceURI)
+                Dim where As Xml.XmlNode = page.SelectSingleNode("//c:ContainedComponent[c:Name='CustomersTableControl']/c:QueryDefinition/c:WhereClause", names)
+                Assert.NotNull(where)
+                Assert.Equal({"[CustomerID]", ">", "1"}, {where("Field").InnerText.Substring(where("Field").InnerText.LastIndexOf("[")), where("Operator").InnerText, where("Operand")("Value").InnerText})
             End Sub)
     End Sub
 
