@@ -78,10 +78,10 @@ Public Class BasePage
     ''' <summary>
     ''' Checks the signed-in user against the page's roles: a visitor who is not signed in is sent
     ''' to the sign-in page (back to this page afterwards), a user without the role to the
-    ''' forbidden page. No roles means the page is open.
+    ''' forbidden page. No roles, or the SecurityDisabled setting on, means the page is open.
     ''' </summary>
     Public Sub Authorize(ByVal roles As String)
-        If String.IsNullOrEmpty(roles) Then Return
+        If String.IsNullOrEmpty(roles) OrElse ApplicationSettings.Current.SecurityDisabled Then Return
         Select Case Me.CurrentSecurity.ValidateCurrentUser(roles)
             Case SecurityControls.ValidationResults.NotValidated
                 Me.Response.Redirect(ApplicationSettings.Current.SignInPageUrl & "?ReturnUrl=" & HttpUtility.UrlEncode(Me.Request.RawUrl))
