@@ -243,8 +243,9 @@ Friend Class TabInterface
     ''' <summary>
     ''' Puts codeToInsert into the parser's text at insertionPosition, in place of codeToReplace where
     ''' given (which must stand there), and parses it again. saveToDisk writes the file; jumpToCodeTab
-    ''' shows the new text in the code tab, the cursor at cursorPosition. lineNumberAfterTelescope
-    ''' gets the cursor's line (1-based).
+    ''' shows the new text in the code tab, the cursor at cursorPosition, except during a build: the
+    ''' build merges generated code on its own thread and writes the file itself, and the code tab is
+    ''' the UI thread's. lineNumberAfterTelescope gets the cursor's line (1-based).
     ''' </summary>
     Friend Shared Function InsertCode(ByVal parser As CodeParser, ByVal filePath As String, ByVal codeToInsert As String, _
             ByVal insertionPosition As Integer, ByVal cursorPosition As Integer, ByVal scrollPosition As Integer, _
@@ -267,7 +268,7 @@ Friend Class TabInterface
         If cursorPosition >= 0 Then
             lineNumberAfterTelescope = parser.GetNumberOfCarriageReturns(contents.Substring(0, Math.Min(cursorPosition, contents.Length))) + 1
         End If
-        If jumpToCodeTab Then
+        If jumpToCodeTab AndAlso Not BuildProgressEventHandler.BuildInProgress Then
             Dim source As PagePropertiesSourcePage = ShowFile(filePath, saveToDisk)
             If source Is Nothing Then Return False
             If Not saveToDisk Then source.SourceControl.Document.Text = contents

@@ -17,7 +17,8 @@ Public Class SecurityAndQueryTests
         ' tables the users step offers; there the users table is chosen with its user id, name and password fields, on
         ' the roles step the roles table with its user id and role fields (Customers, CustomerID, Name, City, Orders,
         ' CustomerID, ProductID when none are given), and the pages step (returned, with the number of pages its grid
-        ' lists) is finished. A step shown again (refused) closes the dialog.
+        ' lists) is finished, after a role (its name, choices(7)) is given there to the pages whose definitions' names
+        ' follow it (GiveRole). A step shown again (refused) closes the dialog.
         Public Function RoleBasedSecurity(folder As String, ParamArray choices As String()) As String()
             If choices.Length = 0 Then choices = {"Customers", "CustomerID", "Name", "City", "Orders", "CustomerID", "ProductID"}
             Dim seen As New List(Of String)
@@ -59,12 +60,25 @@ Public Class SecurityAndQueryTests
                         Case Else
                             seen.Add(wizard.CurrentStep.Name)
                             seen.Add(CType(CType(wizard.CurrentStep, PagesSecurityStep).dgPages.DataSource, Data.DataView).Count & " pages")
+                            If choices.Length > 7 Then GiveRole(CType(wizard.CurrentStep, PagesSecurityStep), choices(7), choices.Skip(8).ToArray())
                             CType(wizard.Controls.Find("finish", True)(0), Button).PerformClick()
                     End Select
                 End Sub,
                 Sub(d) d.Close(), 60)
             Return seen.ToArray()
         End Function
+
+        ' On the pages step: every page ticked (Select all pages), then those but the pages given (their definitions'
+        ' names) unticked, the role (its name) ticked in the roles list and Set pressed.
+        Private Shared Sub GiveRole(pages As PagesSecurityStep, role As String, names As String())
+            pages.chkSelectAll.Checked = True
+            For row As Integer = 0 To CType(pages.dgPages.DataSource, Data.DataView).Count - 1
+                If Not names.Any(Function(n) CStr(pages.dgPages(row, 7)).EndsWith(n, StringComparison.OrdinalIgnoreCase)) Then pages.dgPages(row, 0) = False
+            Next
+            Dim roles As TreeView = CType(pages.SecuritySettings1, SecuritySettings).mstvRoles
+            roles.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = role).Checked = True
+            pages.btnSet.PerformClick()
+        End Sub
 
         ' Tools > Configure Start Page (activated as a window manager would): whether its sign-in list is enabled, and the
         ' pages its sign-in and sign-out lists offer; then closed.
@@ -86,22 +100,28 @@ Public Class SecurityAndQueryTests
             Return {dialog.lblProgressMessage.Text}.Concat(dialog._errors.Cast(Of String)()).ToArray()
         End Function
 
-        ' Rebuild All, then on the web server: the address an anonymous request for the page is sent to, then for each
-        ' user and password given, the address, status and text of the page that user's sign-in there goes on to (a
-        ' refused sign-in: the sign-in page); last the build's progress message and errors.
+        ' Rebuild All, then SignIns; last the build's progress message and errors.
         Public Function SignInToPage(page As String, ParamArray userAndPassword As String()) As String()
             Dim built As String() = RebuildAll()
+            Return SignIns(page, userAndPassword).Concat(built).ToArray()
+        End Function
+
+        ' On the web server: the address, status and text of the page an anonymous request for the page ends at, then
+        ' for each user and password given, those of the page that user's sign-in there goes on to (a refused sign-in:
+        ' the sign-in page).
+        Public Function SignIns(page As String, ParamArray userAndPassword As String()) As String()
             Dim seen As New List(Of String)
             OnWebServer(
                 Sub()
-                    For i As Integer = 0 To userAndPassword.Length - 1 Step 2
+                    For i As Integer = -2 To userAndPassword.Length - 1 Step 2
                         Dim cookies As New Net.CookieContainer()
                         Dim form, signIn As String
                         Using answer As Net.HttpWebResponse = Served("http://localhost:" & MainForm.Instance.PortNumber & "/" & page, cookies, Nothing)
                             form = New StreamReader(answer.GetResponseStream()).ReadToEnd()
                             signIn = answer.ResponseUri.ToString()
-                            If i = 0 Then seen.Add(answer.ResponseUri.PathAndQuery)
+                            If i < 0 Then seen.Add(answer.ResponseUri.PathAndQuery & " " & CInt(answer.StatusCode) & vbLf & form)
                         End Using
+                        If i < 0 Then Continue For
                         Dim fields As New List(Of String)
                         For Each hidden As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(form, "<input type=""hidden"" name=""([^""]*)"" id=""[^""]*"" value=""([^""]*)""")
                             fields.Add(hidden.Groups(1).Value & "=" & Uri.EscapeDataString(Net.WebUtility.HtmlDecode(hidden.Groups(2).Value)))
@@ -112,7 +132,7 @@ Public Class SecurityAndQueryTests
                         End Using
                     Next
                 End Sub)
-            Return seen.Concat(built).ToArray()
+            Return seen.ToArray()
         End Function
 
         ' The answer to a GET of the address (a POST of the form fields given), redirects followed, with the cookies kept.
@@ -151,6 +171,12 @@ Public Class SecurityAndQueryTests
                 values.Add(ToolsDialogsTests.AppSetting(folder, "SecurityDisabled"))
             Next
             Return values.ToArray()
+        End Function
+
+        ' View > Enable Application Security once; returns SecurityDisabled after it.
+        Public Function SwitchSecurityFromMenu(folder As String) As String
+            MainForm.Instance.miView_SecurityEnabled.PerformClick()
+            Return ToolsDialogsTests.AppSetting(folder, "SecurityDisabled")
         End Function
 
         ' A tree's nodes, all expanded, depth first.
@@ -311,16 +337,19 @@ Public Class SecurityAndQueryTests
                 Dim served As String() = tools.SignInToPage("Customers/Show-Customers-Table.aspx", "Ann", "Oslo")
                 Dim shown As String = String.Join(Environment.NewLine, served.Concat(tools.Messages))
                 Assert.True(served(2) = "Finished.", shown)
-                Assert.True(served(0) = "/Security/SignIn.aspx?ReturnUrl=%2fCustomers%2fShow-Customers-Table.aspx", shown)
+                Assert.True(served(0).StartsWith("/Security/SignIn.aspx?ReturnUrl=%2fCustomers%2fShow-Customers-Table.aspx 200"), shown)
                 Assert.True(served(1).Contains("<td>Ann</td><td>Oslo</td>"), shown)
             End Sub)
     End Sub
 
-    ' D19 on the second application, whose users table Users has the columns UserID, UserName, UserPassword and RoleID,
-    ' built once before the wizard: the wizard makes Users the users and roles table and the users table page requires
-    ' role 1. Rebuild All compiles (the user members the data access adds do not take the names of the column
-    ' accessors) and writes the page's authorization into its existing code-behind: an anonymous request goes to the
-    ' sign-in page, where a wrong password is refused; Ann (role 1) sees the page, Bob (role 2) the forbidden page.
+    ' D19, D13 on the second application, whose users table Users has the columns UserID, UserName, UserPassword and
+    ' RoleID, built once before the wizard: the wizard makes Users the users and roles table and gives role 1 to
+    ' the Users and Roles table pages on its pages step. Rebuild All compiles (the user members the data access adds do
+    ' not take the names of the column accessors) and merges each page's authorization into its existing code-behind
+    ' with no prompt (the merge selected each page in Application Explorer from the build thread, and the next one asked
+    ' to save the one before); an anonymous request goes to the sign-in page, where a wrong password is refused; Ann
+    ' (role 1) sees the pages, Bob (role 2) the forbidden page. With View > Enable Application Security off, the pages
+    ' open to anonymous visitors (BasePage.Authorize did not read SecurityDisabled); on again, they are enforced.
     <Fact>
     Public Sub SignInAfterTheWizardOnAnApplicationBuiltBefore()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", "sign-in", DesignerFixture.AppName), DesignerFixture.SecondApplicationFolder())
@@ -329,18 +358,30 @@ Public Class SecurityAndQueryTests
         DesignerInstall.Run(Function(tools As SecuritySession)
                                 tools.Start()
                                 Assert.True(tools.OpenApplication(folder), String.Join(Environment.NewLine, tools.Messages))
-                                tools.RoleBasedSecurity(folder, "Users", "UserID", "UserName", "UserPassword", "Users", "UserID", "RoleID")
-                                Dim page As New Xml.XmlDocument()
-                                page.Load(Path.Combine(folder, "Users", "Show-Users-Table.xml"))
-                                page.DocumentElement("Self").AppendChild(page.CreateElement("LoginRequired", page.DocumentElement.NamespaceURI)).InnerText = "1"
-                                page.Save(Path.Combine(folder, "Users", "Show-Users-Table.xml"))
+                                Dim wiz = tools.RoleBasedSecurity(folder, "Users", "UserID", "UserName", "UserPassword", "Users", "UserID", "RoleID", "1", "Show-Users-Table.xml", "Show-Roles-Table.xml")
                                 Dim served As String() = tools.SignInToPage("Users/Show-Users-Table.aspx", "Ann", "wrong", "Ann", "ann-pw", "Bob", "bob-pw")
                                 Dim shown As String = String.Join(Environment.NewLine, served.Concat(tools.Messages))
                                 Assert.True(served(4) = "Finished.", shown)
-                                Assert.True(served(0) = "/Security/SignIn.aspx?ReturnUrl=%2fUsers%2fShow-Users-Table.aspx", shown)
+                                Assert.False(tools.Messages.Any(Function(m) m.StartsWith("Save Changes?")), shown)
+                                Assert.True({"Users/Show-Users-Table", "Roles/Show-Roles-Table"}.All(Function(p) File.ReadAllText(Path.Combine(folder, p & ".aspx.cs")).Contains("this.Authorize(@""1"");")), shown)
+                                Assert.True(served(0).StartsWith("/Security/SignIn.aspx?ReturnUrl=%2fUsers%2fShow-Users-Table.aspx 200"), shown)
                                 Assert.True(served(1).StartsWith("/Security/SignIn.aspx") AndAlso served(1).Contains("The user name or password is not valid."), shown)
                                 Assert.True(served(2).StartsWith("/Users/Show-Users-Table.aspx 200") AndAlso served(2).Contains("<td>Ann</td><td>1</td>"), shown)
                                 Assert.True(served(3).StartsWith("/Shared/Forbidden.aspx 200") AndAlso Not served(3).Contains("<td>Ann</td>"), shown)
+                                Dim roles As String() = tools.SignIns("Roles/Show-Roles-Table.aspx", "Bob", "bob-pw", "Ann", "ann-pw")
+                                shown = String.Join(Environment.NewLine, roles)
+                                Assert.True(roles(0).StartsWith("/Security/SignIn.aspx?ReturnUrl=%2fRoles%2fShow-Roles-Table.aspx 200"), shown)
+                                Assert.True(roles(1).StartsWith("/Shared/Forbidden.aspx 200") AndAlso Not roles(1).Contains("<td>Admin</td>"), shown)
+                                Assert.True(roles(2).StartsWith("/Roles/Show-Roles-Table.aspx 200") AndAlso roles(2).Contains("<td>Admin</td>"), shown)
+
+                                Assert.Equal("True", tools.SwitchSecurityFromMenu(folder))
+                                Dim open As String() = {"Users/Show-Users-Table.aspx", "Roles/Show-Roles-Table.aspx"}.Select(Function(p) tools.SignIns(p)(0)).ToArray()
+                                Assert.Equal("False", tools.SwitchSecurityFromMenu(folder))
+                                Dim enforced As String = tools.SignIns("Roles/Show-Roles-Table.aspx")(0)
+                                shown = String.Join(Environment.NewLine, open.Concat({enforced}))
+                                Assert.True(open(0).StartsWith("/Users/Show-Users-Table.aspx 200") AndAlso open(0).Contains("<td>Ann</td>"), shown)
+                                Assert.True(open(1).StartsWith("/Roles/Show-Roles-Table.aspx 200") AndAlso open(1).Contains("<td>Admin</td>"), shown)
+                                Assert.True(enforced.StartsWith("/Security/SignIn.aspx?ReturnUrl=%2fRoles%2fShow-Roles-Table.aspx 200"), shown)
                                 Return True
                             End Function)
     End Sub
