@@ -87,12 +87,19 @@ Friend Module DesignerFixture
     ''' <summary>New Application in the folder on the database's tables (with the RESTful API where restful is set): Nothing
     ''' when it wrote the application, else its log.</summary>
     Private Function MakeApplication(folder As String, database As String, restful As Boolean, ParamArray tables As String()) As String
+        Dim log As String() = NewApplication(folder, database, restful, Nothing, tables)
+        Return If(File.Exists(Path.Combine(folder, "AppInfo.xml")), Nothing, String.Join(Environment.NewLine, log))
+    End Function
+
+    ''' <summary>The log of New Application in the folder on the database's tables (with the RESTful API where restful is
+    ''' set, and the type step's SharePoint version checked where one is given: "SharePoint 2007" or "SharePoint 2010").</summary>
+    Friend Function NewApplication(folder As String, database As String, restful As Boolean, sharePoint As String, ParamArray tables As String()) As String()
         Dim domain As AppDomain = Nothing
         Dim maker As NewApplicationSession = DesignerInstall.Create(Of NewApplicationSession)(domain)
         maker.Restful = restful
+        maker.SharePoint = sharePoint
         Try
-            Dim log As String() = maker.Make(folder, database, tables)
-            Return If(File.Exists(Path.Combine(folder, "AppInfo.xml")), Nothing, String.Join(Environment.NewLine, log))
+            Return maker.Make(folder, database, tables)
         Finally
             DesignerInstall.Unload(domain)
         End Try
@@ -500,6 +507,9 @@ Public Class NewApplicationSession
     ''' <summary>Whether the application step's RESTful API is chosen.</summary>
     Public Property Restful As Boolean
 
+    ''' <summary>The SharePoint version the type step checks (its node's text), or Nothing.</summary>
+    Public Property SharePoint As String
+
     Public Function Make(folder As String, connectionString As String, ParamArray tables As String()) As String()
         _tables = tables
         Start()
@@ -555,6 +565,13 @@ Public Class NewApplicationSession
                 CheckTables(wizard, db.Database, _tables)
             Case "Step7"
                 ChooseLanguage(wizard)
+            Case "Step5"
+                If SharePoint IsNot Nothing Then
+                    ' The user's click on the version's check box.
+                    Dim version As TreeNode = If(SharePoint.EndsWith("2010"), wizard.Step5.MSsharept10, wizard.Step5.MSsharept07)
+                    version.Checked = True
+                    Log("type " & version.Text & " " & version.Checked & ", page style " & wizard.Step1.SelectedTheme)
+                End If
             Case "Step6"
                 wizard.Step6.txtAppName.Text = AppName
                 wizard.Step6.txtAppDirectory.Text = folder
