@@ -127,7 +127,13 @@ Public Module DevEnv
         Next
         Dim sources As New List(Of String)
         For Each item As XElement In Items(project, "Compile")
-            sources.Add(LocalPath(folder, item.Attribute("Include").Value))
+            Dim include As String = item.Attribute("Include").Value
+            If include.Contains("*") Then
+                ' A wildcard (*.cs, or **\*.cs for every folder under the project's) names the files it matches.
+                sources.AddRange(Directory.GetFiles(folder, Path.GetFileName(include.Replace("\"c, Path.DirectorySeparatorChar)), If(include.Contains("**"), SearchOption.AllDirectories, SearchOption.TopDirectoryOnly)))
+            Else
+                sources.Add(LocalPath(folder, include))
+            End If
         Next
         Dim compilation As Compilation
         If projectFile.EndsWith(".csproj", StringComparison.OrdinalIgnoreCase) Then

@@ -17,15 +17,32 @@ Public Class SharePointApplicationTests
 
     ' SharePoint 2010: Finish writes the application from the install's SP2010 project template (it failed on the missing
     ' template folder, leaving AppInfo.xml alone) in the page style the type step chose, Inherited2010, with the table
-    ' pages' definitions.
+    ' pages' definitions. Rebuild All compiles it as the web application project it is (the template's project, which the
+    ' Visual Studio stand-in builds): its pages' code-behind, controls and data access into Bin\GalvaVikApp.dll.
     <Fact>
     Public Sub NewSharePoint2010ApplicationIsWrittenBuiltAndDeployed()
-        Dim folder As String = Made("sp2010-app", "SharePoint 2010")
+        Dim folder As String = WrittenAndBuilt("sp2010-app", "SharePoint 2010", "Inherited2010")
+    End Sub
+
+    ' SharePoint 2007: written from the SP2007 template in the Inherited page style, and built as above.
+    <Fact>
+    Public Sub NewSharePoint2007ApplicationIsWrittenAndBuilt()
+        WrittenAndBuilt("sp2007-app", "SharePoint 2007", "Inherited")
+    End Sub
+
+    ''' <summary>The application New Application made with the SharePoint version, checked as written in the page style and
+    ''' built by Rebuild All.</summary>
+    Private Shared Function WrittenAndBuilt(name As String, version As String, pageStyle As String) As String
+        Dim folder As String = Made(name, version)
         Dim info As XElement = XElement.Load(Path.Combine(folder, "AppInfo.xml"))
         Dim shown As String = info.ToString()
-        Assert.True(OptionValue(info, "Theme") = "Inherited2010" AndAlso OptionValue(info, "SharePointType") = "SharePoint 2010", shown)
-        Assert.True(File.Exists(Path.Combine(folder, "Customers", "Show-Customers-Table.xml")) AndAlso File.Exists(Path.Combine(folder, "App_Themes", "Inherited2010", "_Core.css")), shown)
-    End Sub
+        Assert.True(OptionValue(info, "Theme") = pageStyle AndAlso OptionValue(info, "SharePointType") = version, shown)
+        Assert.True(File.Exists(Path.Combine(folder, "Customers", "Show-Customers-Table.xml")) AndAlso File.Exists(Path.Combine(folder, "App_Themes", pageStyle, "_Core.css")), shown)
+        Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False))
+        shown = String.Join(Environment.NewLine, built)
+        Assert.True(built(0) = "Finished." AndAlso File.Exists(Path.Combine(folder, "Bin", DesignerFixture.AppName & ".dll")), shown)
+        Return folder
+    End Function
 
     Private Shared Function OptionValue(info As XElement, name As String) As String
         Return info.Descendants("option").First(Function(o) CStr(o.Attribute("name")) = name).Element("value").Value
