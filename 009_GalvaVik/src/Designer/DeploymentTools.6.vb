@@ -48,7 +48,7 @@ Partial Friend Class DeploymentTools
             spFolder = "14"
         End If
 
-        layoutsPath = System.IO.Path.Combine(deployPath, spFolder + "\Template\Layouts")
+        layoutsPath = System.IO.Path.Combine(deployPath, spFolder, "Template", "Layouts")
         layoutsPath = System.IO.Path.Combine(layoutsPath, appName)
 
         ' We need to handle renames differently because the copy action did not remove the target files - so file.copy does not work
@@ -207,7 +207,7 @@ Partial Friend Class DeploymentTools
 
 
         binPath = System.IO.Path.Combine(layoutsPath, "Bin")
-        binPath80 = System.IO.Path.Combine(deployPath, "80\Bin")
+        binPath80 = System.IO.Path.Combine(deployPath, "80", "Bin")
 
         System.IO.Directory.CreateDirectory(binPath80)
 
@@ -247,7 +247,7 @@ Partial Friend Class DeploymentTools
         Dim sTemp As String
 
         'Process/Create new directory for App_Theme files
-        tgtPath = System.IO.Path.Combine(deployPath, "80\wpresources\" & appName & "\App_Themes")
+        tgtPath = System.IO.Path.Combine(deployPath, "80", "wpresources", appName, "App_Themes")
         System.IO.Directory.CreateDirectory(tgtPath)
 
         For Each themePage In themeDirectories
@@ -255,7 +255,7 @@ Partial Friend Class DeploymentTools
             ' Then the rest of the page paths
             ' make copies
 
-            sTemp = themePage.Replace(themePath & "\", "")
+            sTemp = Path.GetFileName(themePage)
 
             ' The comparison ignores case so that an already prefixed folder is not prefixed again
             ' on a later run. "Blue" becomes "MyAppBlue", while "myappBlue" is left as it is.
@@ -272,7 +272,7 @@ Partial Friend Class DeploymentTools
 
         Dim sDestFile As String
         For Each themePage In themeDirectories
-            sFolder = themePage.Replace(themePath & "\", "")
+            sFolder = Path.GetFileName(themePage)
             sPath80 = System.IO.Path.Combine(tgtPath, sFolder)
 
             ' A theme folder that already exists under wpresources is skipped as a whole. Its
@@ -300,7 +300,7 @@ Partial Friend Class DeploymentTools
         GlobalPath = SharedUtils.GetApplicationPath("App_GlobalResources", Nothing, "")
         If System.IO.Directory.Exists(GlobalPath) Then
             Dim rsxPath As String
-            rsxPath = System.IO.Path.Combine(deployPath, "80\wpresources\" & appName & "\App_GlobalResources")
+            rsxPath = System.IO.Path.Combine(deployPath, "80", "wpresources", appName, "App_GlobalResources")
             System.IO.Directory.CreateDirectory(rsxPath)
 
             files = System.IO.Directory.GetFiles(GlobalPath)
@@ -430,7 +430,7 @@ Partial Friend Class DeploymentTools
 
         Dim sMenuPath As String
         ' The result is written to 80\wpresources\<app>\config\<app>_menu.config.
-        sMenuPath = System.IO.Path.Combine(deployPath, "80\wpresources\" + appName + "\config\" + appName + "_menu.config")
+        sMenuPath = System.IO.Path.Combine(deployPath, "80", "wpresources", appName, "config", appName + "_menu.config")
 
         SharedUtils.WriteXmlFile(sMenuPath, xSiteMapDoc)
 

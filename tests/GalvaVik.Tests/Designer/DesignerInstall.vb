@@ -39,6 +39,10 @@ Friend Module DesignerInstall
             File.Copy(Path.Combine(RepoRoot(), "stubs", "VisualStudio", "msbuild", "bin", config, "net48", "msbuild.exe"), Path.Combine(version, "msbuild.exe"))
         Next
         WebDeploymentProjects(Path.Combine(target, "Program Files"))
+        ' WSPBuilder Extensions installs in its Program Files folder, where the SharePoint deployment finds it.
+        Dim wspBuilder As String = Path.Combine(target, "Program Files", "WSPTools", "WSPBuilderExtensions")
+        Directory.CreateDirectory(wspBuilder)
+        File.Copy(Path.Combine(RepoRoot(), "stubs", "WSPBuilder", "bin", config, "net48", "WSPBuilder.exe"), Path.Combine(wspBuilder, "WSPBuilder.exe"))
         ' Mono's ASP.NET compiles Visual Basic pages with vbnc, and the designer sets files read-only or writable with
         ' Windows' attrib, both found on the PATH.
         For Each tool As String In {Path.Combine("MonoBasic", "vbnc"), Path.Combine("Windows", "attrib")}

@@ -22,6 +22,18 @@ Public Class SharePointApplicationTests
     <Fact>
     Public Sub NewSharePoint2010ApplicationIsWrittenBuiltAndDeployed()
         Dim folder As String = WrittenAndBuilt("sp2010-app", "SharePoint 2010", "Inherited2010")
+        ' The Deployment Wizard's SharePoint choice, past Finish's licence check and the build limit: the build with the
+        ' deployment installer compiles the application, the web deployment project copies it into the hive's layouts
+        ' folder, DeployInSharePoint lays out the web application's files, and WSPBuilder packs them.
+        Dim deployed As String() = DesignerInstall.Run(Function(session As DeploySession) session.DeployToFolder(folder))
+        Dim shown As String = String.Join(Environment.NewLine, deployed)
+        Dim package As String = Path.Combine(deployed.Last().Substring("folder ".Length), "deploy", DesignerFixture.AppName & ".wsp")
+        Assert.True(deployed.Contains("build Finished. ") AndAlso File.Exists(package), shown)
+        Using archive As IO.Compression.ZipArchive = IO.Compression.ZipFile.OpenRead(package)
+            Dim entries As String() = archive.Entries.Select(Function(e) e.FullName).ToArray()
+            Assert.True(entries.Contains("14/Template/Layouts/GalvaVikApp/Customers/Show-Customers-Table.aspx") AndAlso entries.Contains("80/Bin/GalvaVikApp.dll") AndAlso
+                        entries.Contains("80/wpresources/GalvaVikApp/config/GalvaVikApp_menu.config"), String.Join(Environment.NewLine, entries))
+        End Using
     End Sub
 
     ' SharePoint 2007: written from the SP2007 template in the Inherited page style, and built as above.
