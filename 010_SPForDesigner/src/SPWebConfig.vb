@@ -113,8 +113,8 @@ Friend Class SPWebConfig
 				End If
 			Next
 
-			' With neither attribute present, the name becomes add[@=''].
-			Call AddChildNode("add[@" & xattname & "='" & xattvalue & "']", xp, nd.OuterXml)
+			' With neither attribute present, the node is named by its element alone, e.g. providers.
+			Call AddChildNode(If(xattname = "", nd.Name, "add[@" & xattname & "='" & xattvalue & "']"), xp, nd.OuterXml)
 		End If
 
 	End Sub

@@ -20,7 +20,7 @@ Partial Friend Class DeploymentTools
     ''' <summary>
     ''' Moves the generated application from the layouts copy into the server layout. It renames
     ''' pages and master pages, trims and rewrites Web.config, and copies dlls to 80\Bin. It also
-    ''' copies themes and .resx files to 80\wpresources\&lt;app&gt;, adds stylesheet links to
+    ''' copies themes and .resx files to 80\resources\&lt;app&gt;, adds stylesheet links to
     ''' desktop pages, and writes the menu site-map config.
     ''' </summary>
     Private Shared Sub DeployInSharePoint(ByVal deployPath As String, ByVal appName As String)
@@ -247,7 +247,7 @@ Partial Friend Class DeploymentTools
         Dim sTemp As String
 
         'Process/Create new directory for App_Theme files
-        tgtPath = System.IO.Path.Combine(deployPath, "80", "wpresources", appName, "App_Themes")
+        tgtPath = System.IO.Path.Combine(deployPath, "80", "resources", appName, "App_Themes")
         System.IO.Directory.CreateDirectory(tgtPath)
 
         For Each themePage In themeDirectories
@@ -275,7 +275,7 @@ Partial Friend Class DeploymentTools
             sFolder = Path.GetFileName(themePage)
             sPath80 = System.IO.Path.Combine(tgtPath, sFolder)
 
-            ' A theme folder that already exists under wpresources is skipped as a whole. Its
+            ' A theme folder that already exists under resources is skipped as a whole. Its
             ' files are not refreshed.
             If Not System.IO.Directory.Exists(sPath80) Then
                 System.IO.Directory.CreateDirectory(sPath80)
@@ -300,7 +300,7 @@ Partial Friend Class DeploymentTools
         GlobalPath = SharedUtils.GetApplicationPath("App_GlobalResources", Nothing, "")
         If System.IO.Directory.Exists(GlobalPath) Then
             Dim rsxPath As String
-            rsxPath = System.IO.Path.Combine(deployPath, "80", "wpresources", appName, "App_GlobalResources")
+            rsxPath = System.IO.Path.Combine(deployPath, "80", "resources", appName, "App_GlobalResources")
             System.IO.Directory.CreateDirectory(rsxPath)
 
             files = System.IO.Directory.GetFiles(GlobalPath)
@@ -429,8 +429,8 @@ Partial Friend Class DeploymentTools
         Next
 
         Dim sMenuPath As String
-        ' The result is written to 80\wpresources\<app>\config\<app>_menu.config.
-        sMenuPath = System.IO.Path.Combine(deployPath, "80", "wpresources", appName, "config", appName + "_menu.config")
+        ' The result is written to 80\resources\<app>\config\<app>_Menu.config, where the SharePoint feature reads it.
+        sMenuPath = System.IO.Path.Combine(deployPath, "80", "resources", appName, "config", appName + "_Menu.config")
 
         SharedUtils.WriteXmlFile(sMenuPath, xSiteMapDoc)
 

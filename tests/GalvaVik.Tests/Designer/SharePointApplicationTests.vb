@@ -1,3 +1,4 @@
+Imports System.IO.Compression
 Imports System.Xml.Linq
 ' D3, D36: File > New > Application with a SharePoint version checked on the type step, on the fixture's database.
 <Collection("WinForms")>
@@ -32,8 +33,39 @@ Public Class SharePointApplicationTests
         Using archive As IO.Compression.ZipArchive = IO.Compression.ZipFile.OpenRead(package)
             Dim entries As String() = archive.Entries.Select(Function(e) e.FullName).ToArray()
             Assert.True(entries.Contains("14/Template/Layouts/GalvaVikApp/Customers/Show-Customers-Table.aspx") AndAlso entries.Contains("80/Bin/GalvaVikApp.dll") AndAlso
-                        entries.Contains("80/wpresources/GalvaVikApp/config/GalvaVikApp_menu.config"), String.Join(Environment.NewLine, entries))
+                        entries.Contains("80/resources/GalvaVikApp/config/GalvaVikApp_Menu.config"), String.Join(Environment.NewLine, entries))
         End Using
+        ' The package deployed to a SharePoint web application (its folder, with the web.config SharePoint gives it) as
+        ' SharePoint deploys a solution (the hive's layouts under _layouts, the 80 folder's files in the web application's
+        ' folder), and the feature activated there as 010's host does it: the site serves the table page with its rows.
+        Dim site As String = Path.Combine(Path.GetDirectoryName(folder), "sharepoint-site")
+        Directory.CreateDirectory(site)
+        File.WriteAllText(Path.Combine(site, "web.config"),
+            "<configuration><system.web><trust level=""WSS_Minimal"" /><compilation debug=""true"" /><httpModules /><httpHandlers /></system.web>" &
+            "<system.webServer><modules /><handlers /></system.webServer></configuration>")
+        Using archive As IO.Compression.ZipArchive = IO.Compression.ZipFile.OpenRead(package)
+            For Each entry As IO.Compression.ZipArchiveEntry In archive.Entries
+                Dim target As String = Nothing
+                If entry.FullName.StartsWith("14/Template/Layouts/") Then target = Path.Combine(site, "_layouts", entry.FullName.Substring("14/Template/Layouts/".Length))
+                If entry.FullName.StartsWith("80/") Then target = Path.Combine(site, entry.FullName.Substring("80/".Length))
+                If target Is Nothing Then Continue For
+                Directory.CreateDirectory(Path.GetDirectoryName(target))
+                entry.ExtractToFile(target)
+            Next
+        End Using
+        Assert.Equal(0, SPForDesignerHost.SPHost.Main({site, DesignerFixture.AppName & "_Deploy"}))
+        Dim port As Integer = BaseClassesRestTests.FreePort()
+        Dim server As Diagnostics.Process = Diagnostics.Process.Start(Path.Combine(DesignerInstall.Root(), "WebServer", "WebDev.WebServer.EXE"), "/port:" & port & " /path:""" & site & """")
+        Try
+            Dim page As String = Nothing
+            DesignerSession.WaitFor(Function()
+                                        page = BuildSession.Served("http://127.0.0.1:" & port & "/_layouts/GalvaVikApp/Customers/Show-Customers-Table.aspx")
+                                        Return Not page.Contains("refused")
+                                    End Function, 60)
+            Assert.True(page.Contains("<td>Ann</td><td>Oslo</td>") AndAlso page.Contains("<td>Bergen</td>"), page)
+        Finally
+            server.Kill()
+        End Try
     End Sub
 
     ' SharePoint 2007: written from the SP2007 template in the Inherited page style, and built as above.
