@@ -7,6 +7,9 @@ Public Class WebSiteBuilder
     Public Function Build() As String()
         Dim root As String = System.Web.HttpRuntime.AppDomainAppPath
         Dim errors As New List(Of String)
+        ' Mono's ASP.NET writes a failed compile's output to the error output as well (its "DEBUG MODE MESSAGE"); devenv
+        ' and MSBuild write there none but their own errors, so in this domain it goes nowhere.
+        Console.SetError(TextWriter.Null)
         ' The application starts as on its first request, when ASP.NET compiles App_Code, the global resources and
         ' Global.asax; then each page is compiled within a request for the site's root, through which ASP.NET maps paths.
         Dim start As New StringWriter()

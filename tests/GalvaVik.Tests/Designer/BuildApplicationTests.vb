@@ -10,9 +10,9 @@ Public Class BuildApplicationTests
     ''' is shared by every test run on the machine).</summary>
     Private Shared ReadOnly BuiltCopy As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "build-apps", "fixture", DesignerFixture.AppName)
 
-    Private Shared Function Build(cancel As Boolean, Optional ownPage As String = Nothing, Optional served As String = Nothing) As String()
+    Private Shared Function Build(cancel As Boolean, Optional tableCode As String = Nothing, Optional served As String = Nothing) As String()
         Dim folder As String = DesignerFixture.CopyApplication(BuiltCopy)
-        If ownPage IsNot Nothing Then File.WriteAllText(Path.Combine(folder, "Own.aspx"), ownPage)
+        If tableCode IsNot Nothing Then File.WriteAllText(Path.Combine(folder, "Customers", "Show-Customers-Table.aspx.cs"), tableCode)
         Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, cancel, served))
         If served IsNot Nothing Then Return result
         Dim written As IEnumerable(Of String) = Directory.GetFiles(folder, "*.*", SearchOption.AllDirectories).Where(Function(f) f.EndsWith(".cs") OrElse f.EndsWith(".aspx")).Select(AddressOf Path.GetFileName)
@@ -131,11 +131,15 @@ Public Class BuildApplicationTests
         End Using
     End Sub
 
-    ' A compile error in a page of the application's own is reported with its page, and the build finishes with errors.
+    ' D30: a compile error in a page's code file (its customization section, which the build keeps) is reported with its
+    ' page, as one error, and the build finishes with errors.
     <Fact>
     Public Sub RebuildAllReportsTheCompileErrors()
-        Dim result As String() = Build(False, "<%@ Page Language=""C#"" %><% int x = ; %>")
-        Assert.True(result(0) = "Finished with errors." AndAlso result.Any(Function(r) r.Contains("Own.aspx") AndAlso r.Contains("CS1525")), String.Join(Environment.NewLine, result))
+        Dim result As String() = Build(False, String.Join(vbLf, "namespace GalvaVikApp.UI", "{", "    public partial class Show_Customers_Table : BaseClasses.Web.UI.BasePage",
+            "    {", "#region ""Section 1: Place your customizations here.""", "        int x = ""text"";", "#endregion", "    }", "}"))
+        Dim shown As String = String.Join(Environment.NewLine, result)
+        Assert.True(result(0) = "Finished with errors." AndAlso result.Any(Function(r) r.Contains("Show-Customers-Table.aspx") AndAlso r.Contains("CS0029")), shown)
+        Assert.True(result.Contains("1 error(s), 0 warning(s)."), shown)
     End Sub
 
     ' Cancel on the build's first message: the build stops at the next step, before the pages and the compile (the
@@ -162,8 +166,8 @@ End Class
 Public Class BuildSession
     Inherits DesignerSession
 
-    ''' <summary>The dialog's last progress message, then its errors and the message boxes shown; with pages, last
-    ''' what the web server started after the build answers for each (or the error).</summary>
+    ''' <summary>The dialog's last progress message, then its errors, the message boxes shown and its count of errors;
+    ''' with pages, last what the web server started after the build answers for each (or the error).</summary>
     Public Function RebuildAll(folder As String, cancel As Boolean, ParamArray pages As String()) As String()
         Start()
         OpenApplication(folder)
@@ -220,7 +224,7 @@ Public Class BuildSession
     End Function
 
     Private Function Shown(dialog As GalvaVik.Designer.BuildStatusDialog) As String()
-        Return {dialog.lblProgressMessage.Text}.Concat(dialog._errors.Cast(Of String)()).Concat(Messages).ToArray()
+        Return {dialog.lblProgressMessage.Text}.Concat(dialog._errors.Cast(Of String)()).Concat(Messages).Concat({dialog.lblErrorMessage.Text}).ToArray()
     End Function
 
     ''' <summary>Build > Regenerate Stored Procedures: what its status dialog shows when the job is done (it is then closed).</summary>
