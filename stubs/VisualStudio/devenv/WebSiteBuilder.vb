@@ -34,9 +34,4 @@ Public Class WebSiteBuilder
         Next
         Return errors.ToArray()
     End Function
-
-    ' The files of the assemblies ASP.NET compiled App_Code into.
-    Public Function CodeAssemblies() As String()
-        Return System.Web.Compilation.BuildManager.CodeAssemblies.Cast(Of System.Reflection.Assembly)().Select(Function(a) a.Location).ToArray()
-    End Function
 End Class

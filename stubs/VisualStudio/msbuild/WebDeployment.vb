@@ -1,8 +1,9 @@
 ' Stand-in for MSBuild building a web deployment project with Visual Studio 2008's Web Deployment Projects targets:
 ' "msbuild <project>.wdproj /p:Configuration=<configuration>" builds the project's source web site (SourceWebPhysicalPath)
-' as ASP.NET builds it and copies it to the project's OutputPath: the pages, their code files and the content as they
-' are, App_Code as the assembly ASP.NET compiled it into, in the site's bin. It answers as MSBuild does: the
-' compiler's errors as "file(line,col): error CODE: text", "Build succeeded." or "Build FAILED.", exit code 0 or 1.
+' as ASP.NET builds it and copies it to the project's OutputPath: the pages, their code files, App_Code and the content
+' as they are, which ASP.NET compiles on the first request as it does the development site (Mono's ASP.NET finds the
+' controls a page registers by namespace alone only in the App_Code it compiled itself). It answers as MSBuild does:
+' the compiler's errors as "file(line,col): error CODE: text", "Build succeeded." or "Build FAILED.", exit code 0 or 1.
 Public Module WebDeployment
 
     Public Function Main(ByVal args As String()) As Integer
@@ -23,16 +24,11 @@ Public Module WebDeployment
             Console.WriteLine("Build FAILED.")
             Return 1
         End If
-        Dim bin As String = If(Directory.GetDirectories(site).Select(AddressOf Path.GetFileName).FirstOrDefault(Function(d) d.Equals("bin", StringComparison.OrdinalIgnoreCase)), "bin")
         For Each source As String In Directory.GetFiles(site, "*", SearchOption.AllDirectories)
             Dim relative As String = source.Substring(site.Length).TrimStart(Path.DirectorySeparatorChar)
-            If relative.StartsWith("App_Code" & Path.DirectorySeparatorChar) OrElse source.StartsWith(output & Path.DirectorySeparatorChar) Then Continue For
+            If source.StartsWith(output & Path.DirectorySeparatorChar) Then Continue For
             Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(output, relative)))
             File.Copy(source, Path.Combine(output, relative), True)
-        Next
-        Directory.CreateDirectory(Path.Combine(output, bin))
-        For Each assembly As String In builder.CodeAssemblies()
-            File.Copy(assembly, Path.Combine(output, bin, Path.GetFileName(assembly)), True)
         Next
         Console.WriteLine("Build succeeded.")
         Return 0

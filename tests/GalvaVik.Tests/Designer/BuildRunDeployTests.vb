@@ -88,24 +88,35 @@ Public Class BuildRunDeployTests
     ' runs (DeploymentFolder.CreateDeploymentFolder): AddWebDeploymentProject writes the web deployment project from
     ' the install's template (the web site's folder in, the deployment folder out), then the build refuses at the
     ' edition's build limit; past it the build with the deployment installer builds that project, and the deployment
-    ' folder holds the built application: its pages, and its bin with App_Code compiled.
+    ' folder holds the built application, which the install's development server serves as it does the application:
+    ' its Customers table page lists the rows, and its Add page saves a customer.
     <Fact>
     Public Sub DeploymentWizardPastTheLicenceDeploysToAFolder()
         Dim folder As String = ToDeploy("i42deploy")
-        Dim result As String() = DesignerInstall.Run(Function(session As DeploySession) session.DeployToFolder(folder))
+        Dim name As String = "Row" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim result As String() = DesignerInstall.Run(Function(session As DeploySession) session.DeployAndServe(folder, "Customers/Show-Customers-Table.aspx", "Customers/Add-Customers.aspx|" & name & "|Tromso"))
         Dim shown As String = String.Join(Environment.NewLine, result)
         Dim refused As Integer = Array.FindIndex(result, Function(line) line.StartsWith("refused:"))
         Dim limit As Integer = Array.FindIndex(result, Function(line) line.StartsWith("Trial Edition build limit reached: "))
         Assert.True(refused > 0 AndAlso result(refused).Contains("The create deployment folder feature is not available"), shown)
         Assert.True(limit > refused, shown)
-        Assert.StartsWith("folder " & folder & "_Deploy", result.Last())
-        Dim deployFolder As String = Path.Combine(result.Last().Substring("folder ".Length), "deploy")
+        Dim deployed As String = result(result.Length - 4)
+        Assert.StartsWith("folder " & folder & "_Deploy", deployed)
+        Dim deployFolder As String = Path.Combine(deployed.Substring("folder ".Length), "deploy")
         Dim project As XElement = XDocument.Load(Path.Combine(deployFolder, "deploy.wdproj")).Root.Elements().First()
         Assert.Equal(folder, project.Elements().First(Function(e) e.Name.LocalName = "SourceWebPhysicalPath").Value)
         Assert.Equal(deployFolder, project.Elements().First(Function(e) e.Name.LocalName = "OutputPath").Value)
         Assert.Contains("build Finished. ", result)
-        Assert.True(File.Exists(Path.Combine(deployFolder, "Customers", "Show-Customers-Table.aspx")), shown)
-        Assert.Single(Directory.GetFiles(Path.Combine(deployFolder, "Bin"), "App_Code.*.dll"))
+        Using cn As New MySql.Data.MySqlClient.MySqlConnection(DesignerFixture.Database())
+            cn.Open()
+            Dim command As New MySql.Data.MySqlClient.MySqlCommand("SELECT City FROM Customers WHERE Name = @name", cn)
+            command.Parameters.AddWithValue("@name", name)
+            Dim city As Object = command.ExecuteScalar()
+            command.CommandText = "DELETE FROM Customers WHERE Name = @name"
+            command.ExecuteNonQuery()
+            Assert.True(result(result.Length - 3).Contains("<td>Ann</td><td>Oslo</td>") AndAlso result(result.Length - 3).Contains("<td>Bob</td><td>Bergen</td>"), shown)
+            Assert.True("Tromso".Equals(city) AndAlso result(result.Length - 1).StartsWith("/Customers/Show-Customers-Table.aspx"), shown)
+        End Using
     End Sub
 
     ' A copy of the fixture in the temporary folder's subfolder, with no deployment folder beside it from earlier runs.
@@ -120,7 +131,7 @@ Public Class BuildRunDeployTests
     ' D36: the wizard's Windows Installer choice, past Finish's licence check and the build limit as above: the
     ' deployment folder gets the solution and the setup project of the install's templates, and the build with the
     ' deployment installer builds the setup project (the Visual Studio stand-in, in Windows Installer's place) into the
-    ' installer file the wizard names (CommonUtils.GetMSIFileName), which carries the deployed site.
+    ' installer file the wizard names (CommonUtils.GetMSIFileName), which carries the deployed site (App_Code with it).
     <Fact>
     Public Sub DeploymentWizardPastTheLicenceBuildsTheMsiInstaller()
         Dim folder As String = ToDeploy("i37msi")
@@ -129,6 +140,7 @@ Public Class BuildRunDeployTests
         Assert.True(result.Contains("build Finished. ") AndAlso File.Exists(installer), String.Join(Environment.NewLine, result))
         Using archive As IO.Compression.ZipArchive = IO.Compression.ZipFile.OpenRead(installer)
             Assert.Contains("Customers/Show-Customers-Table.aspx", archive.Entries.Select(Function(e) e.FullName))
+            Assert.Contains("App_Code/Customers/Show-Customers-Table.Controls.cs", archive.Entries.Select(Function(e) e.FullName))
         End Using
     End Sub
 
@@ -256,6 +268,19 @@ Public Class DeploySession
         Dim deployed As String = CStr(GalvaVik.Designer.AppInfoSettings.Current.GetOptionValue("DefaultDeploymentFolder", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large))
         Log("folder " & deployed)
         Return _log.ToArray()
+    End Function
+
+    ''' <summary>DeployToFolder, then on the development server started on the deployed site (the deployment folder's
+    ''' deploy folder): what it answers for the page, then the page read and the page the post ends on for each form
+    ''' (BuildSession.Saved).</summary>
+    Public Function DeployAndServe(folder As String, page As String, ParamArray forms As String()) As String()
+        Dim deployed As String() = DeployToFolder(folder)
+        Dim served As New List(Of String)
+        OnWebServer(Sub()
+                        served.Add(BuildSession.Served("http://localhost:" & MainForm.Instance.PortNumber & "/" & page))
+                        served.AddRange(forms.SelectMany(AddressOf BuildSession.Saved))
+                    End Sub, Path.Combine(deployed.Last().Substring("folder ".Length), "deploy"))
+        Return deployed.Concat(served).ToArray()
     End Function
 
 End Class

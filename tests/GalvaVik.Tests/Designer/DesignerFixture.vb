@@ -199,11 +199,16 @@ Public Class DesignerSession
         Return Nothing
     End Function
 
-    ''' <summary>Work done on the development server, started for it and stopped after it; the server the open started
-    ''' for its page preview is ended first (a second start would leave it running).</summary>
-    Protected Sub OnWebServer(work As Action)
+    ''' <summary>Work done on the development server (on the open application, or on the folder given), started for it
+    ''' and stopped after it; the server the open started for its page preview is ended first (a second start would
+    ''' leave it running).</summary>
+    Protected Sub OnWebServer(work As Action, Optional folder As String = Nothing)
         GalvaVik.Designer.WebServerUtils.WebServerStop()
-        GalvaVik.Designer.WebServerUtils.WebServerStart()
+        If folder Is Nothing Then
+            GalvaVik.Designer.WebServerUtils.WebServerStart()
+        Else
+            GalvaVik.Designer.WebServerUtils.Framework20WebServerStart(folder)
+        End If
         Try
             work()
         Finally
