@@ -70,11 +70,12 @@ Namespace DesignerUI
                     _virtualDirectoryName, _codeLang, _theme, _formatting, _messages, _isRightToLeftLanguage, _framework, _compiler, _
                     _generateStoredProcedures, _generateEntityFramework, _multiLingual, _selectedLanguages, done, _
                     AppWizard.AISettings, _spType, _vsForSolutionFile}
-                MainForm.Instance.BeginInvoke(GalvaVik.Designer.AppWizardUtils.UpdateApplication, args)
+                MainForm.Instance.Invoke(GalvaVik.Designer.AppWizardUtils.UpdateApplication, args)
                 done.WaitOne()
                 _Status = True
             Catch ex As Exception
                 _Status = False
+                WizardUtils.ShowErrors(Nothing, "Application Wizard", New ArrayList(New String() {ex.GetBaseException().Message}))
             End Try
         End Sub
     End Class

@@ -257,7 +257,7 @@ Friend Class FinishProcessor
             ProcessAddTables()
         End If
 
-        If _creatingNewApp Then
+        If saved Then
             Dim appType As ApplicationProjectType = AppInfoSettings.Current.GetAppType()
             If appType <> ApplicationProjectType.WebSite Then
                 'Update VS Project File with correct Image References
@@ -367,6 +367,11 @@ Friend Class FinishProcessor
             appInfoThread.Start()
             ' The creation runs on the main form's thread; the theme and the tables wait for it.
             appInfoThread.WorkThread.Join()
+            If Not appInfoThread.Status Then
+                _appWiz.Cursor = Cursors.Default
+                _finalWork(_predefinedMgr, 1, False, False, False, False, Nothing, Nothing)
+                Return False
+            End If
             ' The application step's RESTful choice, as the edit path records it.
             BaseClasses.Configuration.ApplicationSettings.Current.RestfulEnabled = _appWiz.Step6.UseRestfulAPI
             ApplicationFunctions.SetRestfulEnabled(_appWiz.Step6.UseRestfulAPI.ToString())

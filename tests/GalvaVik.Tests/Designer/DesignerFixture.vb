@@ -500,11 +500,15 @@ Public Class NewApplicationSession
     ''' <summary>Whether the application step's RESTful API is chosen.</summary>
     Public Property Restful As Boolean
 
+    ''' <summary>Whether the type step's RESTful API node is checked.</summary>
+    Public Property TypeRestful As Boolean
+
     Public Function Make(folder As String, connectionString As String, ParamArray tables As String()) As String()
         _tables = tables
         Start()
         Dim db As New MySqlConnectionStringBuilder(connectionString)
         Dim finished As Boolean = False
+        Dim shown As Integer = 0
         DriveWizard(AddressOf FileMenuHandler.NewApplication,
             Function(wizard, name, visit)
                 If visit = 1 Then Log("step " & name)
@@ -518,12 +522,15 @@ Public Class NewApplicationSession
                 End If
                 If name <> "Step7" Then Return "next"
                 finished = True
+                shown = Messages.Length
                 Return "finish"
             End Function)
         Log("wizard closed")
         Try
-            If finished Then WaitFor(Function() File.Exists(Path.Combine(folder, "AppInfo.xml")) AndAlso
-                           GalvaVik.Designer.ApplicationFunctions.GetApplicationName() = AppName, 60)
+            ' Until the application is open, or the wizard has said why it is not.
+            If finished Then WaitFor(Function() (File.Exists(Path.Combine(folder, "AppInfo.xml")) AndAlso
+                           GalvaVik.Designer.ApplicationFunctions.GetApplicationName() = AppName) OrElse
+                           Messages.Skip(shown).Any(Function(m) m.StartsWith("Application Wizard:")), 60)
             DesignerWindow.Pump(5)
         Catch ex As Exception
             Log("after Finish: " & ex.ToString())
@@ -553,6 +560,8 @@ Public Class NewApplicationSession
                 info.txtPassword.Text = db.Password
             Case "Step3"
                 CheckTables(wizard, db.Database, _tables)
+            Case "Step5"
+                If TypeRestful Then wizard.Step5.Restapi.Checked = True
             Case "Step7"
                 ChooseLanguage(wizard)
             Case "Step6"
