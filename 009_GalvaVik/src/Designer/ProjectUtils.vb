@@ -307,9 +307,9 @@ Namespace Designer
             For Each f As String In Directory.GetFiles(restfulDllFolder)
                 ' Each DLL keeps its own file name in bin, so the set of DLLs is whatever the
                 ' restful DLL folder holds.
-                fileName = f.Substring(f.LastIndexOf("\") + 1)
+                fileName = Path.GetFileName(f)
                 sourcePath = CommonUtils.GetRestfulDllPath(vsVersion, fileName)
-                result = SharedUtils.GetApplicationPath("bin", fileName, "")
+                result = SharedUtils.GetApplicationPath("Bin", fileName, "")
                 ' The target's current read-only state is passed on to the conditional copy.
                 Dim isReadOnly As Boolean = BaseClasses.Utils.FileUtils.IsFileHasAttributes(result, FileAttributes.ReadOnly)
                 If Not deploy Then

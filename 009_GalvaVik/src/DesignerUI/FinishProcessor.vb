@@ -361,6 +361,8 @@ Friend Class FinishProcessor
             Logging.TracingUtils.LogTracingMessage("Application Wizard:" & _appWiz.Step6.Name & ": Started Processing Thread", False, 1)
 
             Dim autoevent As New Threading.AutoResetEvent(False)
+            ' The application step's RESTful choice, which the creation's RESTful files follow, as the edit path records it.
+            BaseClasses.Configuration.ApplicationSettings.Current.RestfulEnabled = _appWiz.Step6.UseRestfulAPI
             ' The values passed here come from the constructor, while the validation above reads
             ' the Step6 text boxes directly.
             Dim appInfoThread As New AppInfoThread(_appWiz, _appWiz.Step6, False, _appName, _appNameSpace, _directoryName, _applicationType, _spType, _virtualDirectoryName, _newCodeLang, _theme, _formatting, _messages, _isRightToLeftLanguage, _newFramework, _compiler, _generateStoredProcedures, _generateEntityFramework, _multiLingual, _selectedLanguages, _buildDlg, _vsForSolutionFile)
@@ -372,8 +374,6 @@ Friend Class FinishProcessor
                 _finalWork(_predefinedMgr, 1, False, False, False, False, Nothing, Nothing)
                 Return False
             End If
-            ' The application step's RESTful choice, as the edit path records it.
-            BaseClasses.Configuration.ApplicationSettings.Current.RestfulEnabled = _appWiz.Step6.UseRestfulAPI
             ApplicationFunctions.SetRestfulEnabled(_appWiz.Step6.UseRestfulAPI.ToString())
 
 

@@ -31,6 +31,8 @@ Imports MySql.Data.MySqlClient
 '   Members) of the database <database of GALVAVIK_TEST_MYSQL>_loans.
 ' - DesignerFixture.RestfulApplicationFolder() gives an application made as the first (once per run) with the RESTful API
 '   chosen on the application step.
+' - DesignerFixture.WebApiApplicationFolder() gives one made the same way with the type step's RESTful API node checked
+'   instead (an application on .NET 4.5).
 ' - DesignerFixture.Database gives the connection string of the fixture's database (the tables above; OrderNotes
 '   left out of the application, for tests that add a table).
 Friend Module DesignerFixture
@@ -76,7 +78,7 @@ Friend Module DesignerFixture
                 If Directory.Exists(Path.GetDirectoryName(folder)) Then Directory.Delete(Path.GetDirectoryName(folder), True)
                 Directory.CreateDirectory(Path.GetDirectoryName(folder))
                 MakeTables()
-                _failure = MakeApplication(folder, Database(), False, "Customers", "Products", "Orders")
+                _failure = MakeApplication(folder, Database(), Nothing, "Customers", "Products", "Orders")
                 If _failure Is Nothing Then _folder = folder
             End If
             If _folder Is Nothing Then Throw New InvalidOperationException("The designer made no application: " & _failure)
@@ -84,12 +86,16 @@ Friend Module DesignerFixture
         End SyncLock
     End Function
 
-    ''' <summary>New Application in the folder on the database's tables (with the RESTful API where restful is set): Nothing
+    ''' <summary>Where New Application chooses the RESTful API: the application step's box, or the type step's node.</summary>
+    Private Const ApplicationStep As String = "application step", TypeStep As String = "type step"
+
+    ''' <summary>New Application in the folder on the database's tables (with the RESTful API where restful names the step): Nothing
     ''' when it wrote the application, else its log.</summary>
-    Private Function MakeApplication(folder As String, database As String, restful As Boolean, ParamArray tables As String()) As String
+    Private Function MakeApplication(folder As String, database As String, restful As String, ParamArray tables As String()) As String
         Dim domain As AppDomain = Nothing
         Dim maker As NewApplicationSession = DesignerInstall.Create(Of NewApplicationSession)(domain)
-        maker.Restful = restful
+        maker.Restful = restful = ApplicationStep
+        maker.TypeRestful = restful = TypeStep
         Try
             Dim log As String() = maker.Make(folder, database, tables)
             Return If(File.Exists(Path.Combine(folder, "AppInfo.xml")), Nothing, String.Join(Environment.NewLine, log))
@@ -102,7 +108,7 @@ Friend Module DesignerFixture
     ''' Roles and Users (UserID, UserName, RoleID: a foreign key to Roles, UserPassword), Notes (no key) and the view UserNames of the database <fixture's database>_roles;
     ''' tests copy it to change it.</summary>
     Friend Function SecondApplicationFolder() As String
-        Return MadeApplication("designer-second-app", "_roles", False, {"Roles", "Users", "Notes", "UserNames"},
+        Return MadeApplication("designer-second-app", "_roles", Nothing, {"Roles", "Users", "Notes", "UserNames"},
             "CREATE TABLE Roles (RoleID int NOT NULL AUTO_INCREMENT PRIMARY KEY, Name varchar(50) NOT NULL)",
             "CREATE TABLE Users (UserID int NOT NULL AUTO_INCREMENT PRIMARY KEY, UserName varchar(50) NOT NULL, RoleID int NOT NULL, UserPassword varchar(50), FOREIGN KEY (RoleID) REFERENCES Roles(RoleID))",
             "INSERT INTO Roles (Name) VALUES ('Admin'), ('Guest')",
@@ -116,7 +122,7 @@ Friend Module DesignerFixture
     ''' Members and Loans (two foreign keys to Members: two join paths between them) of the database
     ''' <fixture's database>_loans; tests copy it to change it.</summary>
     Friend Function LoansApplicationFolder() As String
-        Return MadeApplication("designer-loans-app", "_loans", False, {"Members", "Loans"},
+        Return MadeApplication("designer-loans-app", "_loans", Nothing, {"Members", "Loans"},
             "CREATE TABLE Members (MemberID int NOT NULL AUTO_INCREMENT PRIMARY KEY, MemberName varchar(50) NOT NULL)",
             "CREATE TABLE Loans (LoanID int NOT NULL AUTO_INCREMENT PRIMARY KEY, BorrowerID int NOT NULL, GuarantorID int NOT NULL, " &
                 "FOREIGN KEY (BorrowerID) REFERENCES Members(MemberID), FOREIGN KEY (GuarantorID) REFERENCES Members(MemberID))",
@@ -128,13 +134,20 @@ Friend Module DesignerFixture
     ''' chosen on the application step; tests copy it to change it.</summary>
     Friend Function RestfulApplicationFolder() As String
         ApplicationFolder()
-        Return MadeApplication("designer-restful-app", "", True, {"Customers", "Products", "Orders"})
+        Return MadeApplication("designer-restful-app", "", ApplicationStep, {"Customers", "Products", "Orders"})
     End Function
 
-    ''' <summary>The application (made once per run, with the RESTful API where restful is set) in the folder of that name in
+    ''' <summary>An application made as the first (GalvaVikApp under designer-webapi-app, once per run) with the type step's
+    ''' RESTful API node checked (so on .NET 4.5); tests copy it to change it.</summary>
+    Friend Function WebApiApplicationFolder() As String
+        ApplicationFolder()
+        Return MadeApplication("designer-webapi-app", "", TypeStep, {"Customers", "Products", "Orders"})
+    End Function
+
+    ''' <summary>The application (made once per run, with the RESTful API where restful names the step) in the folder of that name in
     ''' the test output folder, on the tables of the database <fixture's database><suffix>, which the statements (if any)
     ''' make anew.</summary>
-    Private Function MadeApplication(name As String, suffix As String, restful As Boolean, tables As String(), ParamArray statements As String()) As String
+    Private Function MadeApplication(name As String, suffix As String, restful As String, tables As String(), ParamArray statements As String()) As String
         SyncLock GetType(DesignerFixture)
             Dim folder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name, AppName)
             If Not _made.Contains(name) Then
@@ -530,7 +543,7 @@ Public Class NewApplicationSession
             ' Until the application is open, or the wizard has said why it is not.
             If finished Then WaitFor(Function() (File.Exists(Path.Combine(folder, "AppInfo.xml")) AndAlso
                            GalvaVik.Designer.ApplicationFunctions.GetApplicationName() = AppName) OrElse
-                           Messages.Skip(shown).Any(Function(m) m.StartsWith("Application Wizard:")), 60)
+                           Messages.Skip(shown).Any(Function(m) m.Contains("Failed to create the application.")), 60)
             DesignerWindow.Pump(5)
         Catch ex As Exception
             Log("after Finish: " & ex.ToString())
@@ -567,7 +580,7 @@ Public Class NewApplicationSession
             Case "Step6"
                 wizard.Step6.txtAppName.Text = AppName
                 wizard.Step6.txtAppDirectory.Text = folder
-                wizard.Step6.cbxRESTful.Checked = Restful
+                If Restful Then wizard.Step6.cbxRESTful.Checked = True
         End Select
     End Sub
 

@@ -27,20 +27,25 @@ Public Class DesignerNewApplicationTests
         Assert.All(result.Where(Function(line) line.Contains(": ")), Sub(box) Assert.StartsWith("Trial Edition build limit reached", box))
     End Sub
 
-    ' A creation that fails says why: here the install's template of the application (a web site in C#) is missing.
+    ' A creation that fails says why: here the install's template of the application (a web site in C#, of the Visual
+    ' Studio version of either framework the designer may be set to) is missing.
     <Fact>
     Public Sub NewApplicationThatFailsShowsWhy()
         DesignerFixture.ApplicationFolder()
-        Dim template As String = Path.Combine(DesignerInstall.Root(), "ProjectTemplates", "VS2008", "WS", "cs")
+        Dim templates As String() = {"VS2008", "VS2012"}.Select(Function(vs) Path.Combine(DesignerInstall.Root(), "ProjectTemplates", vs, "WS", "cs")).ToArray()
         Dim folder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-failed-app", DesignerFixture.AppName)
         If Directory.Exists(folder) Then Directory.Delete(folder, True)
         Dim domain As AppDomain = Nothing
         Dim log As String()
-        Directory.Move(template, template & "-hidden")
+        For Each template As String In templates
+            Directory.Move(template, template & "-hidden")
+        Next
         Try
             log = DesignerInstall.Create(Of NewApplicationSession)(domain).Make(folder, DesignerFixture.Database(), "Customers")
         Finally
-            Directory.Move(template & "-hidden", template)
+            For Each template As String In templates
+                Directory.Move(template & "-hidden", template)
+            Next
             If domain IsNot Nothing Then DesignerInstall.Unload(domain)
         End Try
         Assert.True(log.Any(Function(line) line.StartsWith("message Application Wizard:") AndAlso line.Contains("The template application directory [")),
