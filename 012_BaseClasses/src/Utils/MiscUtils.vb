@@ -3286,7 +3286,9 @@ Namespace Utils
 							join = BaseClasses.Data.BaseFilter.DeSerializeFromXml(value.Value)
 						End If
 					Case "filter"
-						finalFilter = BaseClasses.Data.BaseFilter.DeSerializeFromXml(value.Value)
+						If (Not String.IsNullOrEmpty(value.Value)) Then
+							finalFilter = BaseClasses.Data.BaseFilter.DeSerializeFromXml(value.Value)
+						End If
 					Case "groupBy"
 						If (Not String.IsNullOrEmpty(value.Value)) Then
 							groupBy = BaseClasses.Data.GroupBy.DeSerializeFromXml(value.Value)
@@ -3327,7 +3329,9 @@ Namespace Utils
 							join = BaseClasses.Data.BaseFilter.DeSerializeFromXml(value.Value)
 						End If	
 					Case "filter"
-						finalFilter = BaseClasses.Data.BaseFilter.DeSerializeFromXml(value.Value)					
+						If (Not String.IsNullOrEmpty(value.Value)) Then
+							finalFilter = BaseClasses.Data.BaseFilter.DeSerializeFromXml(value.Value)
+						End If
 				End Select
 			Next
 		End Sub							

@@ -1351,15 +1351,19 @@ Namespace Utils
 			' returns 0.
 			Try
 				Dim values As New List(Of KeyValuePair(Of String, String))
-				' distinctSelection and filter are dereferenced and must not be Nothing. join is
-				' optional and is sent as "" when absent.
+				' distinctSelection is dereferenced and must not be Nothing. join and filter are
+				' optional and are sent as "" when absent.
 				values.Add(New KeyValuePair(Of String, String)("distinctSelection", distinctSelection.SerializeToXml("rootnode").OuterXml))
 				If (Not IsNothing(join)) Then
 					values.Add(New KeyValuePair(Of String, String)("join", join.SerializeToXml("rootnode").OuterXml))
 				Else
 					values.Add(New KeyValuePair(Of String, String)("join", ""))
 				End If
-				values.Add(New KeyValuePair(Of String, String)("filter", filter.SerializeToXml("rootnode").OuterXml))
+				If (Not IsNothing(filter)) Then
+					values.Add(New KeyValuePair(Of String, String)("filter", filter.SerializeToXml("rootnode").OuterXml))
+				Else
+					values.Add(New KeyValuePair(Of String, String)("filter", ""))
+				End If
 				Dim result As String = PostRequest(values, "PostGetCount", table.TableCodeName)
 				' The endpoint returns the count as a JSON string, so the quotes are stripped:
 				' "42" with quotes becomes 42. CInt limits it to the Integer range and throws
@@ -1578,15 +1582,18 @@ Namespace Utils
 			Else
 				values.Add(New KeyValuePair(Of String, String)("SelectColumns", jsonString))
 			End If
-			' An absent join, groupBy or orderBy is still sent as an empty string, so the keys are
-			' always present. finalFilter must not be Nothing, and neither may the selections when
-			' no jsonString is given.
+			' An absent join, filter, groupBy or orderBy is still sent as an empty string, so the keys
+			' are always present. The selections must not be Nothing when no jsonString is given.
 			If (Not IsNothing(join)) Then
 				values.Add(New KeyValuePair(Of String, String)("join", join.SerializeToXml("rootnode").OuterXml))
 			Else
 				values.Add(New KeyValuePair(Of String, String)("join", ""))
 			End If
-			values.Add(New KeyValuePair(Of String, String)("filter", finalFilter.SerializeToXml("rootnode").OuterXml))
+			If (Not IsNothing(finalFilter)) Then
+				values.Add(New KeyValuePair(Of String, String)("filter", finalFilter.SerializeToXml("rootnode").OuterXml))
+			Else
+				values.Add(New KeyValuePair(Of String, String)("filter", ""))
+			End If
 			If (Not IsNothing(groupBy)) Then
 				values.Add(New KeyValuePair(Of String, String)("groupBy", groupBy.SerializeToXml("rootnode").OuterXml))
 			Else

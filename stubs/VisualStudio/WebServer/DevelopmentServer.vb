@@ -1,4 +1,5 @@
-' Stand-in for the ASP.NET Development Server (WebDev.WebServer.EXE), which comes with Visual Studio. Started as
+' Stand-in for the ASP.NET Development Server (WebDev.WebServer.EXE), which comes with Visual Studio, and for IIS Express
+' (iisexpress.exe), which the designer starts with the same arguments for an application on .NET 4.5. Started as
 ' "WebDev.WebServer /port:N /path:<application folder> [/vpath:/name]", it serves the application at
 ' http://localhost:N/<vpath> with Mono's ASP.NET runtime until the process is ended. Requests are taken by an
 ' HttpListener and run by HttpRuntime in an application domain set up as System.Web.Hosting.ApplicationHost sets it
@@ -31,21 +32,34 @@ Module DevelopmentServer
             Console.Error.WriteLine("Port " & port & " is in use: " & ex.Message)
             Return 1
         End Try
-        Dim site As SiteHost = Nothing
         While True
             Dim context As HttpListenerContext = listener.GetContext()
-            Dim request As New RequestData(context.Request)
-            Dim response As ResponseData
-            Try
-                If site Is Nothing Then site = AspNetDomain.Create(Of SiteHost)(vpath, physical)
-                response = site.Process(request)
-            Catch ex As AppDomainUnloadedException
-                site = AspNetDomain.Create(Of SiteHost)(vpath, physical)
-                response = site.Process(request)
-            End Try
-            response.WriteTo(context.Response)
+            ' Each request on a thread of its own, as the server takes them: a page may ask the application's own
+            ' RESTful API on this server while its request runs.
+            Threading.ThreadPool.QueueUserWorkItem(Sub() Serve(context, vpath, physical))
         End While
     End Function
+
+    Private _site As SiteHost
+    Private ReadOnly _siteLock As New Object()
+
+    ''' <summary>The application's domain (made anew by the first request after ASP.NET unloaded it) answers the request.</summary>
+    Private Sub Serve(ByVal context As HttpListenerContext, ByVal vpath As String, ByVal physical As String)
+        Dim request As New RequestData(context.Request)
+        Dim response As ResponseData = Nothing
+        Dim site As SiteHost = Nothing
+        While response Is Nothing
+            SyncLock _siteLock
+                If _site Is Nothing OrElse _site Is site Then _site = AspNetDomain.Create(Of SiteHost)(vpath, physical)
+                site = _site
+            End SyncLock
+            Try
+                response = site.Process(request)
+            Catch ex As AppDomainUnloadedException
+            End Try
+        End While
+        response.WriteTo(context.Response)
+    End Sub
 
 End Module
 

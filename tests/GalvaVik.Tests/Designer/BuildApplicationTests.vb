@@ -180,8 +180,14 @@ Public Class BuildSession
     Public Function RebuildAllAndSave(folder As String, ParamArray forms As String()) As String()
         Dim built As String() = RebuildAll(folder, False)
         Dim pages As New List(Of String)
-        OnWebServer(
-            Sub()
+        OnWebServer(Sub() pages.AddRange(SaveForms(forms)))
+        Return built.Concat(pages).ToArray()
+    End Function
+
+    ''' <summary>On the web server started, each form saved as RebuildAllAndSave says: for each, the page read and the
+    ''' page the post ends on (after its address).</summary>
+    Protected Function SaveForms(forms As String()) As List(Of String)
+        Dim pages As New List(Of String)
                 For Each form As String In forms
                     Dim address As String = "http://localhost:" & MainForm.Instance.PortNumber & "/" & form.Split("|"c)(0)
                     Dim values As New Queue(Of String)(form.Split("|"c).Skip(1))
@@ -202,8 +208,7 @@ Public Class BuildSession
                         pages.AddRange({page, saved.ResponseUri.PathAndQuery & vbLf & New StreamReader(saved.GetResponseStream()).ReadToEnd()})
                     End Using
                 Next
-            End Sub)
-        Return built.Concat(pages).ToArray()
+        Return pages
     End Function
 
     ''' <summary>What the web server answers for the address (its error page too), or the error.</summary>

@@ -1,17 +1,96 @@
-' D3, D4: an application New Application made with the type step's RESTful API (.NET 4.5): its pages read and save
-' their records through the application's own controllers.
+Imports MySql.Data.MySqlClient
+
+' D3, D4: an application New Application made with the type step's RESTful API (.NET 4.5) is written, builds, and its
+' pages read and save their records through the application's own controllers.
 <Collection("WinForms")>
 Public Class RestfulApiTests
 
+    ' The application's own controller of Customers (its "yours to change" class, written before the build as its user
+    ' would) notes each request it answers, and keeps the body of the page's request for the list of records.
+    Private Const Controller As String = "namespace GalvaVikApp.Business
+{
+    public class CustomersController : BaseCustomersController
+    {
+        public override void ProcessRequest(System.Web.HttpContext context)
+        {
+            string method = System.IO.Path.GetFileName(context.Request.Path);
+            System.IO.File.AppendAllText(context.Server.MapPath(""~/Temp/requests.txt""), method + ""\n"");
+            if (method == ""PostGetRecordList"")
+            {
+                context.Request.SaveAs(context.Server.MapPath(""~/Temp/list.json""), false);
+                context.Request.InputStream.Position = 0;
+            }
+            base.ProcessRequest(context);
+        }
+    }
+}"
+
     <Fact>
-    Public Sub RestfulApplicationIsWrittenAndBuilds()
+    Public Sub RestfulApplicationIsBuiltAndServedThroughItsControllers()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "build-apps", "webapi", DesignerFixture.AppName), DesignerFixture.WebApiApplicationFolder())
-        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False))
-        Dim shown As String = String.Join(Environment.NewLine, result.Concat(Directory.GetFiles(folder, "*", SearchOption.AllDirectories)))
-        Assert.True(result(0) = "Finished.", shown)
-        Assert.True(File.Exists(Path.Combine(folder, "App_Code", "Controllers", "BaseCustomersController.cs")), shown)
-        Assert.True(File.Exists(Path.Combine(folder, "App_Code", "App_Start", "WebApiConfig.cs")), shown)
-        Assert.True(File.Exists(Path.Combine(folder, "Bin", "Newtonsoft.Json.dll")), shown)
+        Directory.CreateDirectory(Path.Combine(folder, "App_Code", "Controllers"))
+        File.WriteAllText(Path.Combine(folder, "App_Code", "Controllers", "CustomersController.cs"), Controller)
+        Dim name As String = "Rest" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Using cn As New MySqlConnection(DesignerFixture.Database())
+            cn.Open()
+            Dim sql As Func(Of String, Object) = Function(text)
+                                                     Dim command As New MySqlCommand(text, cn)
+                                                     command.Parameters.AddWithValue("@name", name)
+                                                     Return command.ExecuteScalar()
+                                                 End Function
+            Try
+                Dim result As String() = DesignerInstall.Run(Function(session As RestfulSession) session.BuildServeAndAsk(folder,
+                    "Customers/Add-Customers.aspx|" & name & "|Tromso|", "Customers/Edit-Customers.aspx?Customers=2|Bob|" & name & "|"))
+                Dim shown As String = String.Join(Environment.NewLine, result)
+                Assert.True(result(0) = "Finished.", shown)
+                For Each written As String In {Path.Combine("App_Code", "Controllers", "BaseCustomersController.cs"), Path.Combine("App_Code", "App_Start", "WebApiConfig.cs"), Path.Combine("Bin", "Newtonsoft.Json.dll")}
+                    Assert.True(File.Exists(Path.Combine(folder, written)), written & ": " & shown)
+                Next
+                ' The Add page saved the customer and went on to the table page, which lists it with the others.
+                Assert.True(CStr(sql("SELECT City FROM Customers WHERE Name = @name")) = "Tromso" AndAlso result(result.Length - 4).StartsWith("/Customers/Show-Customers-Table.aspx") AndAlso
+                            result(result.Length - 4).Contains("<td>" & name & "</td><td>Tromso</td>") AndAlso result(result.Length - 4).Contains("<td>Ann</td><td>Oslo</td>"), shown)
+                ' The Edit page showed customer 2 and saved the changed city.
+                Assert.True(result(result.Length - 3).Contains("value=""Bergen""") AndAlso CStr(sql("SELECT City FROM Customers WHERE CustomerID = 2")) = name, shown)
+                ' All of it through the application's own controller.
+                Dim requests As String() = File.ReadAllLines(Path.Combine(folder, "Temp", "requests.txt"))
+                Assert.True(requests.Contains("PostGetRecordList") AndAlso requests.Contains("PostEditRecord"), String.Join(" ", requests) & Environment.NewLine & shown)
+                ' The page's request for records, asked again: the answer BaseClasses reads (JSON text of a JSON list of
+                ' records with their column values, and the total).
+                Dim records As Newtonsoft.Json.Linq.JArray = Newtonsoft.Json.Linq.JArray.Parse(CStr(Newtonsoft.Json.JsonConvert.DeserializeObject(result(result.Length - 1))))
+                Assert.True(records.Any(Function(r) r.ToString().Contains(name)) AndAlso records.Last.ToString().Contains("totalRows"), result(result.Length - 1))
+            Finally
+                sql("DELETE FROM Customers WHERE Name = @name")
+                sql("UPDATE Customers SET City = 'Bergen' WHERE CustomerID = 2")
+            End Try
+        End Using
     End Sub
+
+End Class
+
+''' <summary>Rebuild All and the forms saved on the web server (BuildSession.RebuildAllAndSave), then the body the page
+''' posted for its list of records posted again to the controller.</summary>
+Public Class RestfulSession
+    Inherits BuildSession
+
+    Public Function BuildServeAndAsk(folder As String, ParamArray forms As String()) As String()
+        Dim result As New List(Of String)(RebuildAll(folder, False))
+        OnWebServer(Sub()
+                        result.AddRange(SaveForms(forms))
+                        Dim body As String = Path.Combine(folder, "Temp", "list.json")
+                        result.Add(If(File.Exists(body), Served("http://localhost:" & GalvaVik.DesignerUI.Main.MainForm.Instance.PortNumber & "/Controllers/Customers/PostGetRecordList", File.ReadAllText(body)), "(no request for records)"))
+                    End Sub)
+        Return result.ToArray()
+    End Function
+
+    ''' <summary>What the web server answers to the text posted to the address (its error page too).</summary>
+    Private Shared Function Served(address As String, posted As String) As String
+        Using client As New Net.WebClient()
+            Try
+                Return client.UploadString(address, posted)
+            Catch ex As Net.WebException When ex.Response IsNot Nothing
+                Return New StreamReader(ex.Response.GetResponseStream()).ReadToEnd()
+            End Try
+        End Using
+    End Function
 
 End Class

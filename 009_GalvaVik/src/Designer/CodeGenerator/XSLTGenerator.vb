@@ -50,13 +50,14 @@ Friend Class XSLTGenerator
 
         Select Case codeLanguage
             Case System.Management.CodeLanguage.CSharp, System.Management.CodeLanguage.VB
-                ' Framework versions 1.0 through 4.0 are accepted here. initalizedInformation
+                ' Framework versions 1.0 through 4.5 are accepted here. initalizedInformation
                 ' accepts only 1.0, 1.1 and 2.0.
                 If dotNetFramework <> DesignerSettings.WhichFrameworkVersion.v1_0 AndAlso _
                     dotNetFramework <> DesignerSettings.WhichFrameworkVersion.v1_1 AndAlso _
                     dotNetFramework <> DesignerSettings.WhichFrameworkVersion.v2_0 AndAlso _
                     dotNetFramework <> DesignerSettings.WhichFrameworkVersion.v3_5 AndAlso _
-                    dotNetFramework <> DesignerSettings.WhichFrameworkVersion.v4_0 Then
+                    dotNetFramework <> DesignerSettings.WhichFrameworkVersion.v4_0 AndAlso _
+                    dotNetFramework <> DesignerSettings.WhichFrameworkVersion.v4_5 Then
                     Throw New Exception("The framework version " & dotNetFramework.ToString & _
                                         " is not supported.")
                 End If
