@@ -133,14 +133,29 @@ Public Class ApplicationWizardSession
         Return {String.Join(", ", steps)}.Concat(_log).Concat(Messages).Concat(ExplorerNodes()).ToArray()
     End Function
 
+    ''' <summary>Tools > Application Wizard, Next through the steps as they show the application, Finish.</summary>
+    Public Function NextAndFinish(folder As String) As String()
+        FinishWizard(folder, Nothing, Nothing)
+        Return _log.Concat(Messages).ToArray()
+    End Function
+
     ''' <summary>Tools > Application Wizard: the table of the database checked on the tables step, Next through the
     ''' steps, Finish.</summary>
     Public Function AddTableAndFinish(folder As String, database As String, table As String) As String()
+        FinishWizard(folder, database, table)
+        GalvaVik.DesignerUI.FileMenuHandler.CloseApplication(False)
+        Log("reopen " & OpenApplication(folder))
+        Return _log.Concat(Messages).Concat(ExplorerNodes()).ToArray()
+    End Function
+
+    ''' <summary>Tools > Application Wizard: the table of the database (if any) checked on the tables step, Next through
+    ''' the steps, Finish, and its work waited for.</summary>
+    Private Sub FinishWizard(folder As String, database As String, table As String)
         OpenPastSampleCheck(folder)
         DriveWizard(Sub() MainForm.Instance.miTools_ApplicationWizard.PerformClick(),
             Function(wizard, name, visit)
                 If name = "Step3" AndAlso visit = 1 Then
-                    CheckTables(wizard, New MySqlConnectionStringBuilder(database).Database, table)
+                    If table IsNot Nothing Then CheckTables(wizard, New MySqlConnectionStringBuilder(database).Database, table)
                 ElseIf name = "Step3" Then
                     PastTableLimit(wizard)
                     Return Nothing
@@ -151,10 +166,7 @@ Public Class ApplicationWizardSession
                 Return "next"
             End Function)
         WaitForFinish()
-        GalvaVik.DesignerUI.FileMenuHandler.CloseApplication(False)
-        Log("reopen " & OpenApplication(folder))
-        Return _log.Concat(Messages).Concat(ExplorerNodes()).ToArray()
-    End Function
+    End Sub
 
     ''' <summary>File > New > Page: OrderNotes of the database checked on the tables step, Finish.</summary>
     Public Function AddTablePages(folder As String, database As String) As String()

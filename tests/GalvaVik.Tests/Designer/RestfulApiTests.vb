@@ -65,6 +65,21 @@ Public Class RestfulApiTests
         End Using
     End Sub
 
+    ' D4: Tools > Application Wizard on that application, Next through its steps and Finish, keeps its RESTful API
+    ' (on .NET 4.5, with its files), and it still builds.
+    <Fact>
+    Public Sub ApplicationWizardKeepsTheApplicationRestful()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "build-apps", "webapi-edit", DesignerFixture.AppName), DesignerFixture.WebApiApplicationFolder())
+        Dim edited As String() = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.NextAndFinish(folder))
+        Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False))
+        Dim shown As String = String.Join(Environment.NewLine, edited.Concat(built))
+        Dim info As New Xml.XmlDocument()
+        info.Load(Path.Combine(folder, "AppInfo.xml"))
+        Assert.True(ToolsDialogsTests.AppSetting(folder, "RestfulEnabled") = "True" AndAlso info.SelectSingleNode("/*/option[@name='FrameworkVersion']/value").InnerText.Trim() = "v4_5", shown)
+        Assert.True(built(0) = "Finished." AndAlso File.Exists(Path.Combine(folder, "App_Code", "App_Start", "WebApiConfig.cs")) AndAlso
+                    File.Exists(Path.Combine(folder, "Bin", "Newtonsoft.Json.dll")) AndAlso File.Exists(Path.Combine(folder, "Customers", "Show-Customers-Table.aspx")), shown)
+    End Sub
+
 End Class
 
 ''' <summary>Rebuild All and the forms saved on the web server (BuildSession.RebuildAllAndSave), then the body the page
