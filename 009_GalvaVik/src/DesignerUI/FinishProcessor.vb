@@ -257,7 +257,7 @@ Friend Class FinishProcessor
             ProcessAddTables()
         End If
 
-        If _creatingNewApp Then
+        If saved Then
             Dim appType As ApplicationProjectType = AppInfoSettings.Current.GetAppType()
             If appType <> ApplicationProjectType.WebSite Then
                 'Update VS Project File with correct Image References
@@ -361,14 +361,19 @@ Friend Class FinishProcessor
             Logging.TracingUtils.LogTracingMessage("Application Wizard:" & _appWiz.Step6.Name & ": Started Processing Thread", False, 1)
 
             Dim autoevent As New Threading.AutoResetEvent(False)
+            ' The application step's RESTful choice, which the creation's RESTful files follow, as the edit path records it.
+            BaseClasses.Configuration.ApplicationSettings.Current.RestfulEnabled = _appWiz.Step6.UseRestfulAPI
             ' The values passed here come from the constructor, while the validation above reads
             ' the Step6 text boxes directly.
             Dim appInfoThread As New AppInfoThread(_appWiz, _appWiz.Step6, False, _appName, _appNameSpace, _directoryName, _applicationType, _spType, _virtualDirectoryName, _newCodeLang, _theme, _formatting, _messages, _isRightToLeftLanguage, _newFramework, _compiler, _generateStoredProcedures, _generateEntityFramework, _multiLingual, _selectedLanguages, _buildDlg, _vsForSolutionFile)
             appInfoThread.Start()
             ' The creation runs on the main form's thread; the theme and the tables wait for it.
             appInfoThread.WorkThread.Join()
-            ' The application step's RESTful choice, as the edit path records it.
-            BaseClasses.Configuration.ApplicationSettings.Current.RestfulEnabled = _appWiz.Step6.UseRestfulAPI
+            If Not appInfoThread.Status Then
+                _appWiz.Cursor = Cursors.Default
+                _finalWork(_predefinedMgr, 1, False, False, False, False, Nothing, Nothing)
+                Return False
+            End If
             ApplicationFunctions.SetRestfulEnabled(_appWiz.Step6.UseRestfulAPI.ToString())
 
 

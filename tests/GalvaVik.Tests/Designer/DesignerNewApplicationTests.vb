@@ -27,6 +27,31 @@ Public Class DesignerNewApplicationTests
         Assert.All(result.Where(Function(line) line.Contains(": ")), Sub(box) Assert.StartsWith("Trial Edition build limit reached", box))
     End Sub
 
+    ' A creation that fails says why: here the install's template of the application (a web site in C#, of the Visual
+    ' Studio version of either framework the designer may be set to) is missing.
+    <Fact>
+    Public Sub NewApplicationThatFailsShowsWhy()
+        DesignerFixture.ApplicationFolder()
+        Dim templates As String() = {"VS2008", "VS2012"}.Select(Function(vs) Path.Combine(DesignerInstall.Root(), "ProjectTemplates", vs, "WS", "cs")).ToArray()
+        Dim folder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-failed-app", DesignerFixture.AppName)
+        If Directory.Exists(folder) Then Directory.Delete(folder, True)
+        Dim domain As AppDomain = Nothing
+        Dim log As String()
+        For Each template As String In templates
+            Directory.Move(template, template & "-hidden")
+        Next
+        Try
+            log = DesignerInstall.Create(Of NewApplicationSession)(domain).Make(folder, DesignerFixture.Database(), "Customers")
+        Finally
+            For Each template As String In templates
+                Directory.Move(template & "-hidden", template)
+            Next
+            If domain IsNot Nothing Then DesignerInstall.Unload(domain)
+        End Try
+        Assert.True(log.Any(Function(line) line.StartsWith("message Application Wizard:") AndAlso line.Contains("The template application directory [")),
+                    String.Join(Environment.NewLine, log))
+    End Sub
+
 End Class
 
 ''' <summary>File > Open of the folder, File > Close, File > Open again.</summary>

@@ -11,7 +11,7 @@ Public Class SharePointApplicationTests
         Dim folder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name, DesignerFixture.AppName)
         If Directory.Exists(Path.GetDirectoryName(folder)) Then Directory.Delete(Path.GetDirectoryName(folder), True)
         Directory.CreateDirectory(Path.GetDirectoryName(folder))
-        Dim log As String() = DesignerFixture.NewApplication(folder, DesignerFixture.Database(), False, version, "Customers", "Products", "Orders")
+        Dim log As String() = DesignerFixture.NewApplication(folder, DesignerFixture.Database(), Nothing, version, "Customers", "Products", "Orders")
         Assert.True(File.Exists(Path.Combine(folder, "Web.config")), String.Join(Environment.NewLine, log))
         Return folder
     End Function
