@@ -15,6 +15,11 @@ Public Class WhereClause
     Public Property IgnoreGlobalWhereClause() As Boolean
 
     ''' <summary>
+    ''' Cleared where a value the query needs is not chosen (a formula giving --PLEASE_SELECT-- or --ANY--): no rows are read.
+    ''' </summary>
+    Public Property RunQuery() As Boolean = True
+
+    ''' <summary>
     ''' Combines filter with the clause; a Nothing filter leaves the clause as it is.
     ''' </summary>
     Public Sub AddFilter(ByVal filter As BaseFilter, ByVal op As CompoundFilter.CompoundingOperators)

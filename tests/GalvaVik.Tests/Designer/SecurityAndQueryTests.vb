@@ -86,6 +86,14 @@ Public Class SecurityAndQueryTests
             Return {dialog.lblProgressMessage.Text}.Concat(dialog._errors.Cast(Of String)()).ToArray()
         End Function
 
+        ' Rebuild All, then what the web server answers for each page given (after the build's progress message and errors).
+        Public Function RebuildAllAndServe(ParamArray pages As String()) As String()
+            Dim built As String() = RebuildAll()
+            Dim answers As String() = Nothing
+            OnWebServer(Sub() answers = pages.Select(Function(page) BuildSession.Served("http://localhost:" & MainForm.Instance.PortNumber & "/" & page)).ToArray())
+            Return built.Concat(answers).ToArray()
+        End Function
+
         ' Rebuild All, then on the web server: the address an anonymous request for the page is sent to, then for each
         ' user and password given, the address, status and text of the page that user's sign-in there goes on to (a
         ' refused sign-in: the sign-in page); last the build's progress message and errors.
@@ -247,8 +255,9 @@ Public Class SecurityAndQueryTests
         ' The page's panel in the layout editor, its query wizard opened at the FROM step (BlockEditor's FROM item):
         ' the step it shows and the tables it lists as selected, or the first line of each error the program's error
         ' dialog shows (closed); then Next is pressed to the last step, each step shown added (on the WHERE step, the
-        ' filter given), and Finish there (after an error, the wizard is closed).
-        Public Function PanelQueryWizard(pageFolder As String, page As String, panel As String, ParamArray filter As String()) As String()
+        ' filters given, four values each; on the ORDER BY step, the first sort descending on the field sort names, if
+        ' any), and Finish there (after an error, the wizard is closed).
+        Public Function PanelQueryWizard(pageFolder As String, page As String, panel As String, sort As String, ParamArray filter As String()) As String()
             SelectPage(pageFolder, page)
             MainForm.Instance.miView_DesignMode.PerformClick()
             DesignerWindow.Pump(2)
@@ -265,7 +274,16 @@ Public Class SecurityAndQueryTests
                             Return
                         End If
                         Dim where As PageBuilderQueryPanel = DesignerWindow.AllControls(wizard.CurrentStep).OfType(Of PageBuilderQueryPanel)().FirstOrDefault(Function(p) p.Visible)
-                        If where IsNot Nothing AndAlso filter.Length > 0 Then seen.AddRange(AddWhereClause(where, filter))
+                        If where IsNot Nothing Then
+                            For i As Integer = 0 To filter.Length - 1 Step 4
+                                seen.AddRange(AddWhereClause(where, filter.Skip(i).Take(4).ToArray()))
+                            Next
+                        End If
+                        Dim order As OrderByStep = DesignerWindow.AllControls(wizard.CurrentStep).OfType(Of OrderByStep)().FirstOrDefault()
+                        If order IsNot Nothing AndAlso sort IsNot Nothing Then
+                            order.cmbSort1.SelectedItem = order.cmbSort1.Items.Cast(Of Object)().First(Function(i) order.cmbSort1.GetItemText(i).EndsWith(sort))
+                            order.rbtnSort1Descending.Checked = True
+                        End If
                         Dim nextButton As Button = CType(wizard.Controls.Find("next", True)(0), Button)
                         ' Pressed after this act, so that an error dialog it shows is found and closed.
                         f.BeginInvoke(New MethodInvoker(AddressOf CType(wizard.Controls.Find(If(nextButton.Enabled, "next", "finish"), True)(0), Button).PerformClick))
@@ -383,7 +401,7 @@ Public Class SecurityAndQueryTests
             Sub(tools, folder)
                 Dim database As String = New MySql.Data.MySqlClient.MySqlConnectionStringBuilder(DesignerFixture.Database()).Database
                 Assert.Equal({"TablesStep", "Tables," & database & ".Customers,Views", "FieldStep", "QueryStep", "OrderByStep", "QueryFinishStep"},
-                             tools.PanelQueryWizard("Customers", "Show-Customers-Table", "CustomersTableControl", "Customers", "CustomerID", "is greater than", "1"))
+                             tools.PanelQueryWizard("Customers", "Show-Customers-Table", "CustomersTableControl", Nothing, "Customers", "CustomerID", "is greater than", "1"))
                 Dim page As New Xml.XmlDocument()
                 page.Load(Path.Combine(folder, "Customers", "Show-Customers-Table.xml"))
                 Dim names As New Xml.XmlNamespaceManager(page.NameTable)
@@ -392,6 +410,39 @@ Public Class SecurityAndQueryTests
                 Assert.NotNull(where)
                 Assert.Equal({"[CustomerID]", ">", "1"}, {where("Field").InnerText.Substring(where("Field").InnerText.LastIndexOf("[")), where("Operator").InnerText, where("Operand")("Value").InnerText})
             End Sub)
+    End Sub
+
+    ' D16: the panel query wizard on the Customers table page's panel saves CustomerID greater than 1 and City equal to
+    ' "Oslo" with ORDER BY Name descending; the rebuilt page lists the customers of Oslo after the first, by name
+    ' descending (the first, Ann of Oslo, and Bob of Bergen not).
+    <Fact>
+    Public Sub RebuiltTablePageListsThePanelQueryRows()
+        Dim mark As String = Guid.NewGuid().ToString("N").Substring(0, 6)
+        DesignerFixture.ApplicationFolder()
+        Using cn As New MySql.Data.MySqlClient.MySqlConnection(DesignerFixture.Database())
+            cn.Open()
+            Dim sql As Action(Of String) = Sub(text)
+                                               Dim command As New MySql.Data.MySqlClient.MySqlCommand(text, cn)
+                                               command.Parameters.AddWithValue("@mark", mark)
+                                               command.ExecuteNonQuery()
+                                           End Sub
+            sql("INSERT INTO Customers (Name, City) VALUES (CONCAT('Cy', @mark), 'Oslo'), (CONCAT('Di', @mark), 'Oslo')")
+            Try
+                ToolsDialogsTests.OnCopy(Of SecuritySession)("panel-query",
+                    Sub(tools, folder)
+                        tools.PanelQueryWizard("Customers", "Show-Customers-Table", "CustomersTableControl", "Name",
+                                               "Customers", "CustomerID", "is greater than", "1", "Customers", "City", "is equal to", """Oslo""")
+                        Dim served As String() = tools.RebuildAllAndServe("Customers/Show-Customers-Table.aspx")
+                        Dim page As String = served(served.Length - 1)
+                        Dim shown As String = String.Join(Environment.NewLine, served.Concat(tools.Messages))
+                        Assert.True(served(0) = "Finished.", shown)
+                        Assert.True(page.Contains("<td>Di" & mark & "</td>") AndAlso page.IndexOf("<td>Di" & mark & "</td>") < page.IndexOf("<td>Cy" & mark & "</td>"), shown)
+                        Assert.False(page.Contains("<td>Ann</td>") OrElse page.Contains("<td>Bob</td>"), shown)
+                    End Sub)
+            Finally
+                sql("DELETE FROM Customers WHERE Name IN (CONCAT('Cy', @mark), CONCAT('Di', @mark))")
+            End Try
+        End Using
     End Sub
 
     ' D16, D5, D30: a new query on two columns of Customers with a filter on a field of the table (CustomerID greater

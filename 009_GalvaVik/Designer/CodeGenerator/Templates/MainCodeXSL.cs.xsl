@@ -4,7 +4,9 @@
      class the markup's directive inherits (<namespace>.UI.<Self/Name>, '-' as '_', its Section 1 region the code customizations go in) on the BaseClasses page or user
      control, its interface, and the controls class of each panel it is composed of
      (in <namespace>.UI.Controls.<class>, the namespace the markup registers), a panel; a table's panel renders a table
-     of the table's records (the table's class named by the naming policy the data access is built with; the first 100, through BaseClasses' GetRecordList) before its contents, a record's panel a
+     of the table's records (the table's class named by the naming policy the data access is built with; the first 100, through BaseClasses' GetRecordList, of those
+     the panel's query selects, in its order: its QueryDefinition as the designer writes it into a WhereClause, whose formulas
+     are taken as constants, and its OrderBys) before its contents, a record's panel a
      table of its record's fields, each column's name and value, of the record whose key the page's address gives under
      the table's name (as the designer's links to a record page give it; no key, as on an add page, or a table without
      one: no values). The record panel of an Add or Edit record page (PanelStyle AddRec_DTB_Parent, EditRec_DTB_Parent)
@@ -20,6 +22,7 @@
   <xsl:param name="gCodeType" />
   <xsl:param name="gCommentPrefix" />
   <xsl:variable name="class" select="translate(/*/*[local-name() = 'Self']/*[local-name() = 'Name'], '-', '_')" />
+  <xsl:variable name="definition" select="concat(/*/*[local-name() = 'Self']/*[local-name() = 'GenerateDirectory'], '/', /*/*[local-name() = 'Self']/*[local-name() = 'Name'], '.xml')" />
 
   <xsl:template match="/">
     <xsl:choose>
@@ -39,7 +42,7 @@
       </xsl:when>
       <xsl:when test="$gCodeType = 'PageControls' or $gCodeType = 'UserControlControls'">
         <xsl:if test="/*/*[local-name() = 'ComposedOf']/*">
-          <xsl:value-of select="concat($gCommentPrefix, ' Generated.&#10;namespace ', $gNamespace, '.UI.Controls.', $class, '&#10;{&#10;')" />
+          <xsl:value-of select="concat($gCommentPrefix, ' Generated.&#10;namespace ', $gNamespace, '.UI.Controls.', $class, '&#10;{&#10;    using BaseClasses.Data;&#10;&#10;')" />
           <xsl:for-each select="/*/*[local-name() = 'ComposedOf']/*">
             <xsl:variable name="edits" select="*[local-name() = 'PanelStyle'] = 'AddRec_DTB_Parent' or *[local-name() = 'PanelStyle'] = 'EditRec_DTB_Parent'" />
             <xsl:value-of select="concat('    public class ', *[local-name() = 'Name'], ' : System.Web.UI.WebControls.Panel')" />
@@ -47,9 +50,23 @@
             <xsl:text>&#10;    {&#10;</xsl:text>
             <xsl:if test="*[local-name() = 'Type'] = 'Table'">
               <xsl:variable name="table" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']))" />
-              <xsl:value-of select="concat('        protected override void RenderContents(System.Web.UI.HtmlTextWriter writer)&#10;        {&#10;',
+              <xsl:value-of select="concat('        private BaseClasses.Data.WhereClause CreateWhereClause()&#10;        {&#10;            ',
+                cg:GetQueryDefinitionCode($definition, *[local-name() = 'Name']), '        }&#10;&#10;',
+                '        private string EvaluateFormula(string formula, bool format)&#10;        {&#10;',
+                '            formula = formula.Trim();&#10;',
+                '            if (formula.Length &gt; 1 &amp;&amp; formula.StartsWith(&quot;\&quot;&quot;) &amp;&amp; formula.EndsWith(&quot;\&quot;&quot;))&#10;',
+                '                return formula.Substring(1, formula.Length - 2).Replace(&quot;\&quot;\&quot;&quot;, &quot;\&quot;&quot;);&#10;',
+                '            return formula;&#10;        }&#10;&#10;',
+                '        protected override void RenderContents(System.Web.UI.HtmlTextWriter writer)&#10;        {&#10;',
+                '            BaseClasses.Data.WhereClause whereClause = this.CreateWhereClause();&#10;',
+                '            BaseClasses.Data.OrderBy orderBy = new BaseClasses.Data.OrderBy(false, false);&#10;')" />
+              <xsl:for-each select="*[local-name() = 'OrderBys']/*">
+                <xsl:value-of select="concat('            orderBy.Add(', $table, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'ColumnName'], '&quot;), OrderByItem.OrderDir.', *[local-name() = 'Direction'], ');&#10;')" />
+              </xsl:for-each>
+              <xsl:value-of select="concat('',
                 '            writer.Write(&quot;&lt;table&gt;&quot;);&#10;',
-                '            foreach (BaseClasses.Data.BaseRecord record in ', $table, '.Instance.GetRecordList(null, null, 0, 100))&#10;            {&#10;',
+                '            if (whereClause == null || whereClause.RunQuery)&#10;',
+                '            foreach (BaseClasses.Data.BaseRecord record in ', $table, '.Instance.GetRecordList(null, whereClause == null ? null : whereClause.GetFilter(), null, orderBy, 0, 100))&#10;            {&#10;',
                 '                writer.Write(&quot;&lt;tr&gt;&quot;);&#10;',
                 '                foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;',
                 '                    writer.Write(&quot;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(record.GetValue(column).ToString()) + &quot;&lt;/td&gt;&quot;);&#10;',
