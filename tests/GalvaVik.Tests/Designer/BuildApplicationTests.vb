@@ -183,27 +183,32 @@ Public Class BuildSession
         OnWebServer(
             Sub()
                 For Each form As String In forms
-                    Dim address As String = "http://localhost:" & MainForm.Instance.PortNumber & "/" & form.Split("|"c)(0)
-                    Dim values As New Queue(Of String)(form.Split("|"c).Skip(1))
-                    Dim cookies As New Net.CookieContainer()
-                    Dim page As String
-                    Using read As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address, cookies, Nothing)
-                        page = New StreamReader(read.GetResponseStream()).ReadToEnd()
-                    End Using
-                    Dim fields As New List(Of String)
-                    For Each input As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(page, "<input [^>]*>")
-                        Dim name As String = Text.RegularExpressions.Regex.Match(input.Value, " name=""([^""]*)""").Groups(1).Value
-                        Dim value As String = Net.WebUtility.HtmlDecode(Text.RegularExpressions.Regex.Match(input.Value, " value=""([^""]*)""").Groups(1).Value)
-                        If input.Value.Contains("disabled") Then Continue For
-                        If input.Value.Contains("type=""text""") Then value = values.Dequeue()
-                        If Not input.Value.Contains("type=""submit""") OrElse value = "Save" Then fields.Add(name & "=" & Uri.EscapeDataString(value))
-                    Next
-                    Using saved As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address, cookies, String.Join("&", fields))
-                        pages.AddRange({page, saved.ResponseUri.PathAndQuery & vbLf & New StreamReader(saved.GetResponseStream()).ReadToEnd()})
-                    End Using
+                    pages.AddRange(Save("http://localhost:" & MainForm.Instance.PortNumber & "/" & form.Split("|"c)(0), form.Split("|"c).Skip(1)))
                 Next
             End Sub)
         Return built.Concat(pages).ToArray()
+    End Function
+
+    ''' <summary>The page at the address read and posted back with the values in its enabled text inputs, in their order,
+    ''' and its Save button: the page read and the page the post ends on (after its address).</summary>
+    Friend Shared Function Save(address As String, values As IEnumerable(Of String)) As String()
+        Dim queue As New Queue(Of String)(values)
+        Dim cookies As New Net.CookieContainer()
+        Dim page As String
+        Using read As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address, cookies, Nothing)
+            page = New StreamReader(read.GetResponseStream()).ReadToEnd()
+        End Using
+        Dim fields As New List(Of String)
+        For Each input As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(page, "<input [^>]*>")
+            Dim name As String = Text.RegularExpressions.Regex.Match(input.Value, " name=""([^""]*)""").Groups(1).Value
+            Dim value As String = Net.WebUtility.HtmlDecode(Text.RegularExpressions.Regex.Match(input.Value, " value=""([^""]*)""").Groups(1).Value)
+            If input.Value.Contains("disabled") Then Continue For
+            If input.Value.Contains("type=""text""") Then value = queue.Dequeue()
+            If Not input.Value.Contains("type=""submit""") OrElse value = "Save" Then fields.Add(name & "=" & Uri.EscapeDataString(value))
+        Next
+        Using saved As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address, cookies, String.Join("&", fields))
+            Return {page, saved.ResponseUri.PathAndQuery & vbLf & New StreamReader(saved.GetResponseStream()).ReadToEnd()}
+        End Using
     End Function
 
     ''' <summary>What the web server answers for the address (its error page too), or the error.</summary>

@@ -94,6 +94,37 @@ Public Class SecurityAndQueryTests
             Return built.Concat(answers).ToArray()
         End Function
 
+        ' Rebuild All, then on the web server for each round ("table page|row text|value..."): the links of the table
+        ' page's row that holds the row text (its Show link, then its Edit link), the page the first opens, and the page
+        ' the second opens read and saved with the values (BuildSession.Save); a round "encrypt" turns Configure
+        ' Application's URL parameter encryption on for the rounds after it (off again at the end).
+        Public Function FollowRecordLinks(ParamArray rounds As String()) As String()
+            Dim seen As New List(Of String)(RebuildAll())
+            For Each round As String In rounds
+                If round = "encrypt" Then
+                    ConfigureApplication("EncryptURL", "true")
+                    Continue For
+                End If
+                Dim parts As String() = round.Split("|"c)
+                OnWebServer(
+                    Sub()
+                        Dim folder As String = "http://localhost:" & MainForm.Instance.PortNumber & "/" & parts(0).Substring(0, parts(0).LastIndexOf("/"c) + 1)
+                        Dim table As String = BuildSession.Served("http://localhost:" & MainForm.Instance.PortNumber & "/" & parts(0))
+                        Dim row As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Matches(table, "<tr>.*?</tr>").Cast(Of Text.RegularExpressions.Match)().FirstOrDefault(Function(r) r.Value.Contains(parts(1)))
+                        Dim links As String() = Text.RegularExpressions.Regex.Matches(If(row Is Nothing, "", row.Value), "href=""([^""]*)""").Cast(Of Text.RegularExpressions.Match)().Select(Function(l) Net.WebUtility.HtmlDecode(l.Groups(1).Value)).ToArray()
+                        If links.Length < 2 Then
+                            seen.Add(table)
+                            Return
+                        End If
+                        seen.AddRange(links)
+                        seen.Add(BuildSession.Served(folder & links(0)))
+                        seen.AddRange(BuildSession.Save(folder & links(1), parts.Skip(2)))
+                    End Sub)
+            Next
+            If rounds.Contains("encrypt") Then ConfigureApplication("EncryptURL", "false")
+            Return seen.ToArray()
+        End Function
+
         ' Rebuild All, then on the web server: the address an anonymous request for the page is sent to, then for each
         ' user and password given, the address, status and text of the page that user's sign-in there goes on to (a
         ' refused sign-in: the sign-in page); last the build's progress message and errors.
@@ -443,6 +474,48 @@ Public Class SecurityAndQueryTests
                 sql("DELETE FROM Customers WHERE Name IN (CONCAT('Cy', @mark), CONCAT('Di', @mark))")
             End Try
         End Using
+    End Sub
+
+    ' D32: the rebuilt table pages link each row to its Show and Edit record pages, under the table's name with
+    ' BaseClasses' key: the Members page (a key of one column) by the plain key, Bob's Show page showing him; the Shifts
+    ' page (a key of two columns) by the key's XML form, which the record pages read past ASP.NET's request validation:
+    ' shift 2 of member 1 opens on the Show page, and its Edit page saves the changed hours into that row alone. With
+    ' Configure Application's URL parameter encryption on, the key in the links is encrypted by BaseClasses' Crypto with
+    ' the application's URL key (none set: the default provider and an empty key), and the Edit page it opens saves that row.
+    <Fact>
+    Public Sub RebuiltTablePagesLinkEachRowToItsRecordPages()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", "record-links", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
+        Dim database As New MySql.Data.MySqlClient.MySqlConnectionStringBuilder(DesignerFixture.Database())
+        database.Database &= "_loans"
+        Try
+            Dim seen As String() = DesignerInstall.Run(Function(tools As SecuritySession)
+                                                           tools.Start()
+                                                           Assert.True(tools.OpenApplication(folder), String.Join(Environment.NewLine, tools.Messages))
+                                                           Return tools.FollowRecordLinks("Members/Show-Members-Table.aspx|<td>Bob</td>|Bob", "Shifts/Show-Shifts-Table.aspx|<td>1</td><td>2</td><td>6</td>|1|2|16", "encrypt",
+                                                                                          "Shifts/Show-Shifts-Table.aspx|<td>1</td><td>2</td><td>16</td>|1|2|26").Concat(tools.Messages).ToArray()
+                                                       End Function)
+            Dim shown As String = String.Join(Environment.NewLine, seen)
+            Dim key As String = "<key><cv><c>MemberID</c><v>1</v></cv><cv><c>ShiftNo</c><v>2</v></cv></key>"
+            Assert.True(seen(0) = "Finished.", shown)
+            Assert.True(seen(1) = "Show-Members.aspx?Members=2" AndAlso seen(2) = "Edit-Members.aspx?Members=2" AndAlso seen(3).Contains("<td>Member Name</td><td>Bob</td>"), shown)
+            Assert.True(Net.WebUtility.UrlDecode(seen(6)) = "Show-Shifts.aspx?Shifts=" & key AndAlso Net.WebUtility.UrlDecode(seen(7)) = "Edit-Shifts.aspx?Shifts=" & key, shown)
+            Assert.True(seen(8).Contains("<td>Hours</td><td>6</td>") AndAlso seen(9).Contains("value=""6""") AndAlso seen(10).StartsWith("/Shifts/Show-Shifts-Table.aspx"), shown)
+            Dim encrypted As String = seen(11).Substring(seen(11).IndexOf("=") + 1)
+            Assert.True(New BaseClasses.Utils.Crypto(BaseClasses.Utils.Crypto.Providers.DES).Decrypt(encrypted, "", True) = key AndAlso seen(12) = "Edit-Shifts.aspx?Shifts=" & encrypted, shown)
+            Assert.True(seen(13).Contains("<td>Hours</td><td>16</td>") AndAlso seen(15).StartsWith("/Shifts/Show-Shifts-Table.aspx"), shown)
+            Using cn As New MySql.Data.MySqlClient.MySqlConnection(database.ConnectionString)
+                cn.Open()
+                Dim hours As New List(Of String)
+                Using read As MySql.Data.MySqlClient.MySqlDataReader = New MySql.Data.MySqlClient.MySqlCommand("SELECT Hours FROM Shifts ORDER BY MemberID, ShiftNo", cn).ExecuteReader()
+                    While read.Read()
+                        hours.Add(read(0).ToString())
+                    End While
+                End Using
+                Assert.True(String.Join(",", hours) = "8,26,7", shown)
+            End Using
+        Finally
+            BaseClassesDatabaseTests.ExecuteOn(database.ConnectionString, "UPDATE Shifts SET Hours = 6 WHERE MemberID = 1 AND ShiftNo = 2")
+        End Try
     End Sub
 
     ' D16, D5, D30: a new query on two columns of Customers with a filter on a field of the table (CustomerID greater

@@ -15,13 +15,19 @@
      transaction, then the page goes on to the table's Show Table page; a value BaseClasses refuses shows its message
      and nothing is saved. A page whose definition requires a sign-in (Self/LoginRequired, the roles the security wizard
      gives it) is authorized on load (BaseClasses' BasePage.Authorize sends a visitor not signed in to the sign-in page), in the
-     Section 1 region, which a rebuild merges into an existing code-behind. -->
+     Section 1 region, which a rebuild merges into an existing code-behind. A table's panel ends each row with links to
+     its table's Show and Edit record pages beside it, where they are, giving the record's key under the table's name in
+     BaseClasses' key form (PrimaryKey.FormatValue; with the application's URLParametersEncrypted, encrypted by
+     BaseClasses' Crypto with its URLEncryptionKey), which the record panels read back (the address not validated: a key
+     of more than one column has the XML form, which ASP.NET's request validation refuses; the record page, in its
+     Section 1 region, reads the address for a post back only on a post). -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns:cg="urn:XSLTCodeGenFunctions">
   <xsl:output method="text" />
   <xsl:param name="gNamespace" />
   <xsl:param name="gCodeType" />
   <xsl:param name="gCommentPrefix" />
-  <xsl:variable name="class" select="translate(/*/*[local-name() = 'Self']/*[local-name() = 'Name'], '-', '_')" />
+  <xsl:variable name="page" select="string(/*/*[local-name() = 'Self']/*[local-name() = 'Name'])" />
+  <xsl:variable name="class" select="translate($page, '-', '_')" />
   <xsl:variable name="definition" select="concat(/*/*[local-name() = 'Self']/*[local-name() = 'GenerateDirectory'], '/', /*/*[local-name() = 'Self']/*[local-name() = 'Name'], '.xml')" />
 
   <xsl:template match="/">
@@ -30,6 +36,7 @@
         <xsl:call-template name="class">
           <xsl:with-param name="base">BaseClasses.Web.UI.BasePage</xsl:with-param>
           <xsl:with-param name="roles" select="string(/*/*[local-name() = 'Self']/*[local-name() = 'LoginRequired'])" />
+          <xsl:with-param name="keyed" select="/*/*[local-name() = 'ComposedOf']/*[*[local-name() = 'Type'] = 'Record' and *[local-name() = 'PanelStyle'] != 'AddRec_DTB_Parent']" />
         </xsl:call-template>
       </xsl:when>
       <xsl:when test="$gCodeType = 'UserControl'">
@@ -48,15 +55,34 @@
             <xsl:value-of select="concat('    public class ', *[local-name() = 'Name'], ' : System.Web.UI.WebControls.Panel')" />
             <xsl:if test="$edits">, System.Web.UI.INamingContainer</xsl:if>
             <xsl:text>&#10;    {&#10;</xsl:text>
+            <xsl:if test="*[local-name() = 'Type'] = 'Record'">
+              <xsl:value-of select="concat('        private string RecordKey()&#10;        {&#10;',
+                '            string id = this.Page.Request.Unvalidated.QueryString[&quot;', *[local-name() = 'Table'], '&quot;];&#10;',
+                '            return id != null &amp;&amp; BaseClasses.Configuration.ApplicationSettings.Current.URLParametersEncrypted ? new BaseClasses.Utils.Crypto().Decrypt(id, BaseClasses.Configuration.ApplicationSettings.Current.URLEncryptionKey, false) : id;&#10;        }&#10;&#10;')" />
+            </xsl:if>
             <xsl:if test="*[local-name() = 'Type'] = 'Table'">
               <xsl:variable name="table" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']))" />
+              <xsl:variable name="name" select="substring-after($page, '-')" />
+              <xsl:variable name="records" select="substring($name, 1, string-length($name) - string-length('-Table'))" />
+              <xsl:variable name="where">
+                <xsl:choose>
+                  <xsl:when test="*[local-name() = 'QueryDefinition']"><xsl:value-of select="cg:GetQueryDefinitionCode($definition, *[local-name() = 'Name'])" /></xsl:when>
+                  <xsl:otherwise>return null;&#10;</xsl:otherwise>
+                </xsl:choose>
+              </xsl:variable>
               <xsl:value-of select="concat('        private BaseClasses.Data.WhereClause CreateWhereClause()&#10;        {&#10;            ',
-                cg:GetQueryDefinitionCode($definition, *[local-name() = 'Name']), '        }&#10;&#10;',
+                $where, '        }&#10;&#10;',
                 '        private string EvaluateFormula(string formula, bool format)&#10;        {&#10;',
                 '            formula = formula.Trim();&#10;',
                 '            if (formula.Length &gt; 1 &amp;&amp; formula.StartsWith(&quot;\&quot;&quot;) &amp;&amp; formula.EndsWith(&quot;\&quot;&quot;))&#10;',
                 '                return formula.Substring(1, formula.Length - 2).Replace(&quot;\&quot;\&quot;&quot;, &quot;\&quot;&quot;);&#10;',
                 '            return formula;&#10;        }&#10;&#10;',
+                '        private string Link(string page, string text, BaseClasses.Data.BaseRecord record)&#10;        {&#10;',
+                '            BaseClasses.IPrimaryKeyRecord keyed = record as BaseClasses.IPrimaryKeyRecord;&#10;',
+                '            if (keyed == null || !System.IO.File.Exists(this.Page.Server.MapPath(page)))&#10;                return &quot;&quot;;&#10;',
+                '            string id = ', $table, '.Instance.TableDefinition.PrimaryKey.FormatValue(keyed.GetID());&#10;',
+                '            id = BaseClasses.Configuration.ApplicationSettings.Current.URLParametersEncrypted ? new BaseClasses.Utils.Crypto().Encrypt(id, BaseClasses.Configuration.ApplicationSettings.Current.URLEncryptionKey, true) : System.Web.HttpUtility.UrlEncode(id);&#10;',
+                '            return &quot;&lt;td&gt;&lt;a href=\&quot;&quot; + page + &quot;?', *[local-name() = 'Table'], '=&quot; + id + &quot;\&quot;&gt;&quot; + text + &quot;&lt;/a&gt;&lt;/td&gt;&quot;;&#10;        }&#10;&#10;',
                 '        protected override void RenderContents(System.Web.UI.HtmlTextWriter writer)&#10;        {&#10;',
                 '            BaseClasses.Data.WhereClause whereClause = this.CreateWhereClause();&#10;',
                 '            BaseClasses.Data.OrderBy orderBy = new BaseClasses.Data.OrderBy(false, false);&#10;')" />
@@ -70,14 +96,14 @@
                 '                writer.Write(&quot;&lt;tr&gt;&quot;);&#10;',
                 '                foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;',
                 '                    writer.Write(&quot;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(record.GetValue(column).ToString()) + &quot;&lt;/td&gt;&quot;);&#10;',
-                '                writer.Write(&quot;&lt;/tr&gt;&quot;);&#10;            }&#10;',
+                '                writer.Write(this.Link(&quot;Show-', $records, '.aspx&quot;, &quot;Show&quot;, record) + this.Link(&quot;Edit-', $records, '.aspx&quot;, &quot;Edit&quot;, record) + &quot;&lt;/tr&gt;&quot;);&#10;            }&#10;',
                 '            writer.Write(&quot;&lt;/table&gt;&quot;);&#10;            base.RenderContents(writer);&#10;        }&#10;')" />
             </xsl:if>
             <xsl:if test="*[local-name() = 'Type'] = 'Record' and $edits">
               <xsl:variable name="table" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']))" />
               <xsl:variable name="id">
                 <xsl:choose>
-                  <xsl:when test="*[local-name() = 'PanelStyle'] = 'EditRec_DTB_Parent'">this.Page.Request.QueryString[&quot;<xsl:value-of select="*[local-name() = 'Table']" />&quot;]</xsl:when>
+                  <xsl:when test="*[local-name() = 'PanelStyle'] = 'EditRec_DTB_Parent'">this.RecordKey()</xsl:when>
                   <xsl:otherwise>null</xsl:otherwise>
                 </xsl:choose>
               </xsl:variable>
@@ -125,7 +151,7 @@
             <xsl:if test="*[local-name() = 'Type'] = 'Record' and not($edits)">
               <xsl:variable name="table" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']))" />
               <xsl:value-of select="concat('        protected override void RenderContents(System.Web.UI.HtmlTextWriter writer)&#10;        {&#10;',
-                '            string id = this.Page.Request.QueryString[&quot;', *[local-name() = 'Table'], '&quot;];&#10;',
+                '            string id = this.RecordKey();&#10;',
                 '            BaseClasses.IPrimaryKeyTable keyed = ', $table, '.Instance as BaseClasses.IPrimaryKeyTable;&#10;',
                 '            BaseClasses.IRecord record = id == null || keyed == null ? null : keyed.GetRecordData(id, false);&#10;',
                 '            writer.Write(&quot;&lt;table&gt;&quot;);&#10;',
@@ -144,10 +170,15 @@
   <xsl:template name="class">
     <xsl:param name="base" />
     <xsl:param name="roles" />
+    <xsl:param name="keyed" />
     <xsl:value-of select="concat($gCommentPrefix, ' Generated; yours to change.&#10;namespace ', $gNamespace, '.UI&#10;{&#10;    public partial class ', $class, ' : ', $base, '&#10;    {&#10;')" />
     <xsl:text>#region "Section 1: Place your customizations here."&#10;</xsl:text>
     <xsl:if test="$roles != ''">
       <xsl:value-of select="concat('        protected override void OnLoad(System.EventArgs e)&#10;        {&#10;            this.Authorize(@&quot;', $roles, '&quot;);&#10;            base.OnLoad(e);&#10;        }&#10;')" />
+    </xsl:if>
+    <xsl:if test="$keyed">
+      <xsl:value-of select="concat('        protected override System.Collections.Specialized.NameValueCollection DeterminePostBackMode()&#10;        {&#10;',
+        '            return this.Request.HttpMethod == &quot;POST&quot; ? base.DeterminePostBackMode() : null;&#10;        }&#10;')" />
     </xsl:if>
     <xsl:text>#endregion&#10;    }&#10;}&#10;</xsl:text>
   </xsl:template>
