@@ -211,6 +211,35 @@ Public Class BuildSession
         End Using
     End Function
 
+    ''' <summary>Rebuild All, then on the web server the page read and posted back once for each choice, with the choice in
+    ''' its list and its Filter button: the build's message and errors, the message boxes, the page read and the page each
+    ''' post gives.</summary>
+    Public Function RebuildAllAndFilter(folder As String, page As String, ParamArray choices As String()) As String()
+        Dim built As String() = RebuildAll(folder, False)
+        Dim pages As New List(Of String)
+        OnWebServer(
+            Sub()
+                Dim address As String = "http://localhost:" & MainForm.Instance.PortNumber & "/" & page
+                Dim cookies As New Net.CookieContainer()
+                Using read As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address, cookies, Nothing)
+                    pages.Add(New StreamReader(read.GetResponseStream()).ReadToEnd())
+                End Using
+                Dim fields As New List(Of String)
+                For Each input As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(pages(0), "<input [^>]*>")
+                    Dim name As String = Text.RegularExpressions.Regex.Match(input.Value, " name=""([^""]*)""").Groups(1).Value
+                    Dim value As String = Net.WebUtility.HtmlDecode(Text.RegularExpressions.Regex.Match(input.Value, " value=""([^""]*)""").Groups(1).Value)
+                    If input.Value.Contains("type=""hidden""") OrElse value = "Filter" Then fields.Add(name & "=" & Uri.EscapeDataString(value))
+                Next
+                Dim list As String = Text.RegularExpressions.Regex.Match(pages(0), "<select name=""([^""]*)""").Groups(1).Value
+                For Each choice As String In choices
+                    Using posted As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address, cookies, String.Join("&", fields.Concat({list & "=" & Uri.EscapeDataString(choice)})))
+                        pages.Add(New StreamReader(posted.GetResponseStream()).ReadToEnd())
+                    End Using
+                Next
+            End Sub)
+        Return built.Concat(pages).ToArray()
+    End Function
+
     ''' <summary>What the web server answers for the address (its error page too), or the error.</summary>
     Friend Shared Function Served(address As String) As String
         Try

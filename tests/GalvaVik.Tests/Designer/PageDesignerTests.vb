@@ -116,6 +116,21 @@ Public Class PageDesignerTests
         Assert.Equal("FieldFilter MemberName, Loans.GuarantorID = Members.MemberID", saved.GetAttribute("Type") & " " & saved.GetAttribute("Field") & ", " & join.LeftJoinContent.Table & "." & join.LeftJoinContent.Field & " = " & join.RightJoinContent.Table & "." & join.RightJoinContent.Field)
     End Sub
 
+    ' D17 on the served page: the filter by the member's name across the guarantor's join, added as above, lists the
+    ' members' names on the rebuilt Loans table page; Bob chosen (the one loan's guarantor) lists the loan, Ann (its
+    ' borrower, not its guarantor) none.
+    <Fact>
+    Public Sub BuiltFilterAcrossAJoinNarrowsTheRows()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "FilterServed", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
+        DesignerInstall.Run(Function(session As PageSession) session.DropFilter(folder, "Loans", "Show-Loans-Table", "Filters", "Filter", "Filter by Members", "MemberName"))
+        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndFilter(folder, "Loans/Show-Loans-Table.aspx", "Bob", "Ann"))
+        Dim shown As String = String.Join(Environment.NewLine, result)
+        Dim loan As String = "<td>1</td><td>1</td><td>2</td>"
+        Assert.True(result(0) = "Finished." AndAlso result(result.Length - 3).Contains(loan), shown)
+        Assert.True(result(result.Length - 3).Contains(">Ann</option>") AndAlso result(result.Length - 3).Contains(">Bob</option>"), shown)
+        Assert.True(result(result.Length - 2).Contains(loan) AndAlso Not result(result.Length - 1).Contains(loan) AndAlso result(result.Length - 1).Contains("<table></table>"), shown)
+    End Sub
+
     ' D18: the Charts tab's table dropped on the panel opens the charts wizard; its index step lists the linked tables by
     ' their display names and draws its preview chart (on the chart stand-in beside the program, not Mono's copy); a column
     ' of the table chosen, the preview shows the count of orders by it from the database; the wizard's Finish, refused by

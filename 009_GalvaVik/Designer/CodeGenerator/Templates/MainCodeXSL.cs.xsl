@@ -6,7 +6,9 @@
      (in <namespace>.UI.Controls.<class>, the namespace the markup registers), a panel; a table's panel renders a table
      of the table's records (the table's class named by the naming policy the data access is built with; the first 100, through BaseClasses' GetRecordList, of those
      the panel's query selects, in its order: its QueryDefinition as the designer writes it into a WhereClause, whose formulas
-     are taken as constants, and its OrderBys) before its contents, a record's panel a
+     are taken as constants, and its OrderBys, narrowed by the page's filters of its table: each FieldFilter a list of its
+     field's values in the table its join reaches, which, chosen and posted with the Filter button, adds the join's
+     ColumnJoinFilter and a ColumnValueFilter on that field) before its contents (the filters' lists and button), a record's panel a
      table of its record's fields, each column's name and value, of the record whose key the page's address gives under
      the table's name (as the designer's links to a record page give it; no key, as on an add page, or a table without
      one: no values). The record panel of an Add or Edit record page (PanelStyle AddRec_DTB_Parent, EditRec_DTB_Parent)
@@ -64,6 +66,7 @@
               <xsl:variable name="table" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']))" />
               <xsl:variable name="name" select="substring-after($page, '-')" />
               <xsl:variable name="records" select="substring($name, 1, string-length($name) - string-length('-Table'))" />
+              <xsl:variable name="filters" select="../*[*[local-name() = 'Type'] = 'FieldFilter' and *[local-name() = 'Table'] = current()/*[local-name() = 'Table']]" />
               <xsl:variable name="where">
                 <xsl:choose>
                   <xsl:when test="*[local-name() = 'QueryDefinition']"><xsl:value-of select="cg:GetQueryDefinitionCode($definition, *[local-name() = 'Name'])" /></xsl:when>
@@ -82,9 +85,42 @@
                 '            if (keyed == null || !System.IO.File.Exists(this.Page.Server.MapPath(page)))&#10;                return &quot;&quot;;&#10;',
                 '            string id = ', $table, '.Instance.TableDefinition.PrimaryKey.FormatValue(keyed.GetID());&#10;',
                 '            id = BaseClasses.Configuration.ApplicationSettings.Current.URLParametersEncrypted ? new BaseClasses.Utils.Crypto().Encrypt(id, BaseClasses.Configuration.ApplicationSettings.Current.URLEncryptionKey, true) : System.Web.HttpUtility.UrlEncode(id);&#10;',
-                '            return &quot;&lt;td&gt;&lt;a href=\&quot;&quot; + page + &quot;?', *[local-name() = 'Table'], '=&quot; + id + &quot;\&quot;&gt;&quot; + text + &quot;&lt;/a&gt;&lt;/td&gt;&quot;;&#10;        }&#10;&#10;',
-                '        protected override void RenderContents(System.Web.UI.HtmlTextWriter writer)&#10;        {&#10;',
+                '            return &quot;&lt;td&gt;&lt;a href=\&quot;&quot; + page + &quot;?', *[local-name() = 'Table'], '=&quot; + id + &quot;\&quot;&gt;&quot; + text + &quot;&lt;/a&gt;&lt;/td&gt;&quot;;&#10;        }&#10;&#10;')" />
+              <xsl:if test="$filters">
+                <xsl:for-each select="$filters">
+                  <xsl:value-of select="concat('        private System.Web.UI.WebControls.DropDownList ', *[local-name() = 'Name'], ' = new System.Web.UI.WebControls.DropDownList();&#10;')" />
+                </xsl:for-each>
+                <xsl:text>&#10;        protected override void OnInit(System.EventArgs e)&#10;        {&#10;            base.OnInit(e);&#10;</xsl:text>
+                <xsl:for-each select="$filters">
+                  <xsl:variable name="joined" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'ControlsToFilter']/*/*[local-name() = 'JoinList']/*[local-name() = 'TableToJoin'] | *[local-name() = 'Table'][not(../*[local-name() = 'ControlsToFilter']/*/*[local-name() = 'JoinList']/*[local-name() = 'TableToJoin'])]))" />
+                  <xsl:value-of select="concat('            this.', *[local-name() = 'Name'], '.ID = &quot;', *[local-name() = 'Name'], '&quot;;&#10;',
+                    '            this.', *[local-name() = 'Name'], '.Items.Add(&quot;&quot;);&#10;',
+                    '            foreach (BaseClasses.Data.BaseRecord record in ', $joined, '.Instance.GetRecordList(null, null, null, null, 0, 1000))&#10;            {&#10;',
+                    '                string value = record.GetString(', $joined, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'Field'], '&quot;));&#10;',
+                    '                if (this.', *[local-name() = 'Name'], '.Items.FindByValue(value) == null)&#10;',
+                    '                    this.', *[local-name() = 'Name'], '.Items.Add(value);&#10;            }&#10;',
+                    '            this.Controls.Add(new System.Web.UI.LiteralControl(System.Web.HttpUtility.HtmlEncode(', $joined, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'Field'], '&quot;).Name) + &quot; &quot;));&#10;',
+                    '            this.Controls.Add(this.', *[local-name() = 'Name'], ');&#10;')" />
+                </xsl:for-each>
+                <xsl:text>            System.Web.UI.WebControls.Button button = new System.Web.UI.WebControls.Button();&#10;            button.ID = "FilterButton";&#10;            button.Text = "Filter";&#10;            this.Controls.Add(button);&#10;        }&#10;&#10;</xsl:text>
+              </xsl:if>
+              <xsl:value-of select="concat('        protected override void RenderContents(System.Web.UI.HtmlTextWriter writer)&#10;        {&#10;',
                 '            BaseClasses.Data.WhereClause whereClause = this.CreateWhereClause();&#10;',
+                '            BaseClasses.Data.BaseFilter join = null;&#10;',
+                '            BaseClasses.Data.BaseFilter filter = whereClause == null ? null : whereClause.GetFilter();&#10;')" />
+              <xsl:for-each select="$filters">
+                <xsl:variable name="step" select="*[local-name() = 'ControlsToFilter']/*/*[local-name() = 'JoinList']/*[local-name() = 'Join'][1]" />
+                <xsl:variable name="joined" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'ControlsToFilter']/*/*[local-name() = 'JoinList']/*[local-name() = 'TableToJoin'] | *[local-name() = 'Table'][not(../*[local-name() = 'ControlsToFilter']/*/*[local-name() = 'JoinList']/*[local-name() = 'TableToJoin'])]))" />
+                <xsl:value-of select="concat('            if (this.', *[local-name() = 'Name'], '.SelectedValue != &quot;&quot;)&#10;            {&#10;')" />
+                <xsl:for-each select="$step">
+                  <xsl:value-of select="concat('                join = BaseClasses.Data.BaseFilter.CombineFilters(BaseClasses.Data.CompoundFilter.CompoundingOperators.And_Operator, join, new BaseClasses.Data.ColumnJoinFilter(',
+                    $gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'LeftJoinContent']/*[local-name() = 'Table']), '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'LeftJoinContent']/*[local-name() = 'Field'], '&quot;), ',
+                    $gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'RightJoinContent']/*[local-name() = 'Table']), '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'RightJoinContent']/*[local-name() = 'Field'], '&quot;), BaseClasses.Data.BaseFilter.ComparisonOperator.EqualsTo, false));&#10;')" />
+                </xsl:for-each>
+                <xsl:value-of select="concat('                filter = BaseClasses.Data.BaseFilter.CombineFilters(BaseClasses.Data.CompoundFilter.CompoundingOperators.And_Operator, filter, new BaseClasses.Data.ColumnValueFilter(',
+                  $joined, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'Field'], '&quot;), this.', *[local-name() = 'Name'], '.SelectedValue, BaseClasses.Data.BaseFilter.ComparisonOperator.EqualsTo, false));&#10;            }&#10;')" />
+              </xsl:for-each>
+              <xsl:value-of select="concat('',
                 '            BaseClasses.Data.OrderBy orderBy = new BaseClasses.Data.OrderBy(false, false);&#10;')" />
               <xsl:for-each select="*[local-name() = 'OrderBys']/*">
                 <xsl:value-of select="concat('            orderBy.Add(', $table, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'ColumnName'], '&quot;), OrderByItem.OrderDir.', *[local-name() = 'Direction'], ');&#10;')" />
@@ -92,7 +128,7 @@
               <xsl:value-of select="concat('',
                 '            writer.Write(&quot;&lt;table&gt;&quot;);&#10;',
                 '            if (whereClause == null || whereClause.RunQuery)&#10;',
-                '            foreach (BaseClasses.Data.BaseRecord record in ', $table, '.Instance.GetRecordList(null, whereClause == null ? null : whereClause.GetFilter(), null, orderBy, 0, 100))&#10;            {&#10;',
+                '            foreach (BaseClasses.Data.BaseRecord record in ', $table, '.Instance.GetRecordList(join, filter, null, orderBy, 0, 100))&#10;            {&#10;',
                 '                writer.Write(&quot;&lt;tr&gt;&quot;);&#10;',
                 '                foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;',
                 '                    writer.Write(&quot;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(record.GetValue(column).ToString()) + &quot;&lt;/td&gt;&quot;);&#10;',
