@@ -211,9 +211,9 @@ Public Class BuildSession
         End Using
     End Function
 
-    ''' <summary>Rebuild All, then on the web server the page read and posted back once for each choice, with the choice in
-    ''' its list and its Filter button: the build's message and errors, the message boxes, the page read and the page each
-    ''' post gives.</summary>
+    ''' <summary>Rebuild All, then on the web server the page read and posted back once for each choice ("control=value|..."),
+    ''' with each value in the list or text input whose name ends with its control's, and the Filter button: the build's
+    ''' message and errors, the message boxes, the page read and the page each post gives.</summary>
     Public Function RebuildAllAndFilter(folder As String, page As String, ParamArray choices As String()) As String()
         Dim built As String() = RebuildAll(folder, False)
         Dim pages As New List(Of String)
@@ -230,9 +230,10 @@ Public Class BuildSession
                     Dim value As String = Net.WebUtility.HtmlDecode(Text.RegularExpressions.Regex.Match(input.Value, " value=""([^""]*)""").Groups(1).Value)
                     If input.Value.Contains("type=""hidden""") OrElse value = "Filter" Then fields.Add(name & "=" & Uri.EscapeDataString(value))
                 Next
-                Dim list As String = Text.RegularExpressions.Regex.Match(pages(0), "<select name=""([^""]*)""").Groups(1).Value
+                Dim names As String() = Text.RegularExpressions.Regex.Matches(pages(0), " name=""([^""]*)""").Cast(Of Text.RegularExpressions.Match)().Select(Function(m) m.Groups(1).Value).ToArray()
                 For Each choice As String In choices
-                    Using posted As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address, cookies, String.Join("&", fields.Concat({list & "=" & Uri.EscapeDataString(choice)})))
+                    Dim chosen As IEnumerable(Of String) = choice.Split("|"c).Select(Function(c) names.First(Function(n) n.EndsWith("$" & c.Split("="c)(0))) & "=" & Uri.EscapeDataString(c.Split("="c)(1)))
+                    Using posted As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address, cookies, String.Join("&", fields.Concat(chosen)))
                         pages.Add(New StreamReader(posted.GetResponseStream()).ReadToEnd())
                     End Using
                 Next

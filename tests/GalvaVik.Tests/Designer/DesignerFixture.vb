@@ -28,7 +28,7 @@ Imports MySql.Data.MySqlClient
 '   Roles and Users (UserID, UserName, RoleID: a foreign key to Roles, UserPassword), Notes (no key) and the view UserNames of the database
 '   <database of GALVAVIK_TEST_MYSQL>_roles.
 ' - DesignerFixture.LoansApplicationFolder() gives a third one on the tables Members and Loans (two foreign keys to
-'   Members) and Shifts (a key of two columns, MemberID and ShiftNo) of the database <database of GALVAVIK_TEST_MYSQL>_loans.
+'   Members, and Days; three loans of 10, 5 and 20 days, all borrowed by member 1 with member 2 as guarantor) and Shifts (a key of two columns, MemberID and ShiftNo) of the database <database of GALVAVIK_TEST_MYSQL>_loans.
 ' - DesignerFixture.RestfulApplicationFolder() gives an application made as the first (once per run) with the RESTful API
 '   chosen on the application step.
 ' - DesignerFixture.Database gives the connection string of the fixture's database (the tables above; OrderNotes
@@ -118,10 +118,10 @@ Friend Module DesignerFixture
     Friend Function LoansApplicationFolder() As String
         Return MadeApplication("designer-loans-app", "_loans", False, {"Members", "Loans", "Shifts"},
             "CREATE TABLE Members (MemberID int NOT NULL AUTO_INCREMENT PRIMARY KEY, MemberName varchar(50) NOT NULL)",
-            "CREATE TABLE Loans (LoanID int NOT NULL AUTO_INCREMENT PRIMARY KEY, BorrowerID int NOT NULL, GuarantorID int NOT NULL, " &
+            "CREATE TABLE Loans (LoanID int NOT NULL AUTO_INCREMENT PRIMARY KEY, BorrowerID int NOT NULL, GuarantorID int NOT NULL, Days int, " &
                 "FOREIGN KEY (BorrowerID) REFERENCES Members(MemberID), FOREIGN KEY (GuarantorID) REFERENCES Members(MemberID))",
             "INSERT INTO Members (MemberName) VALUES ('Ann'), ('Bob')",
-            "INSERT INTO Loans (BorrowerID, GuarantorID) VALUES (1, 2)",
+            "INSERT INTO Loans (BorrowerID, GuarantorID, Days) VALUES (1, 2, 10), (1, 2, 5), (1, 2, 20)",
             "CREATE TABLE Shifts (MemberID int NOT NULL, ShiftNo int NOT NULL, Hours int, PRIMARY KEY (MemberID, ShiftNo))",
             "INSERT INTO Shifts (MemberID, ShiftNo, Hours) VALUES (1, 1, 8), (1, 2, 6), (2, 1, 7)")
     End Function

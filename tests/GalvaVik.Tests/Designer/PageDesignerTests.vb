@@ -116,19 +116,22 @@ Public Class PageDesignerTests
         Assert.Equal("FieldFilter MemberName, Loans.GuarantorID = Members.MemberID", saved.GetAttribute("Type") & " " & saved.GetAttribute("Field") & ", " & join.LeftJoinContent.Table & "." & join.LeftJoinContent.Field & " = " & join.RightJoinContent.Table & "." & join.RightJoinContent.Field)
     End Sub
 
-    ' D17 on the served page: the filter by the member's name across the guarantor's join, added as above, lists the
-    ' members' names on the rebuilt Loans table page; Bob chosen (the one loan's guarantor) lists the loan, Ann (its
-    ' borrower, not its guarantor) none.
+    ' D17 on the served page: the filter by the member's name across the guarantor's join and the From/To filter on the
+    ' loan's days, added as above, are on the rebuilt Loans table page, the first listing the members' names; Bob chosen
+    ' (the guarantor of the three loans) lists them, Ann (their borrower, not their guarantor) none, and Bob with days
+    ' from 6 to 15 the loan of 10 days alone.
     <Fact>
-    Public Sub BuiltFilterAcrossAJoinNarrowsTheRows()
+    Public Sub BuiltFiltersNarrowTheRows()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "FilterServed", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
-        DesignerInstall.Run(Function(session As PageSession) session.DropFilter(folder, "Loans", "Show-Loans-Table", "Filters", "Filter", "Filter by Members", "MemberName"))
-        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndFilter(folder, "Loans/Show-Loans-Table.aspx", "Bob", "Ann"))
+        DesignerInstall.Run(Function(session As PageSession) session.DropFilters(folder, "Loans", "Show-Loans-Table", "Filters", "Filter|Filter by Members|MemberName", "Filter|Filter by Loans|Days"))
+        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndFilter(folder, "Loans/Show-Loans-Table.aspx",
+                                                                                                                 "MemberNameFilter=Bob", "MemberNameFilter=Ann", "MemberNameFilter=Bob|DaysFromFilter=6|DaysToFilter=15"))
         Dim shown As String = String.Join(Environment.NewLine, result)
-        Dim loan As String = "<td>1</td><td>1</td><td>2</td>"
-        Assert.True(result(0) = "Finished." AndAlso result(result.Length - 3).Contains(loan), shown)
-        Assert.True(result(result.Length - 3).Contains(">Ann</option>") AndAlso result(result.Length - 3).Contains(">Bob</option>"), shown)
-        Assert.True(result(result.Length - 2).Contains(loan) AndAlso Not result(result.Length - 1).Contains(loan) AndAlso result(result.Length - 1).Contains("<table></table>"), shown)
+        Dim loans As String() = {"<td>1</td><td>1</td><td>2</td><td>10</td>", "<td>2</td><td>1</td><td>2</td><td>5</td>", "<td>3</td><td>1</td><td>2</td><td>20</td>"}
+        Dim read As String = result(result.Length - 4)
+        Assert.True(result(0) = "Finished." AndAlso loans.All(Function(l) read.Contains(l)) AndAlso read.Contains(">Ann</option>") AndAlso read.Contains(">Bob</option>"), shown)
+        Assert.True(loans.All(Function(l) result(result.Length - 3).Contains(l)) AndAlso Not loans.Any(Function(l) result(result.Length - 2).Contains(l)), shown)
+        Assert.True(result(result.Length - 1).Contains(loans(0)) AndAlso Not result(result.Length - 1).Contains(loans(1)) AndAlso Not result(result.Length - 1).Contains(loans(2)), shown)
     End Sub
 
     ' D18: the Charts tab's table dropped on the panel opens the charts wizard; its index step lists the linked tables by
@@ -381,9 +384,26 @@ Public Class PageSession
     ''' another path was chosen (when it is shown: more than one join path), the drop's result past the check with the HTML
     ''' it gives the cell, and the filter's type, field and join in the page's component definition.</summary>
     Public Function DropFilter(folder As String, pageFolder As String, page As String, section As String, ParamArray path As String()) As String()
+        Return DropFilters(folder, pageFolder, page, section, String.Join("|", path))
+    End Function
+
+    ''' <summary>DropFilter for each filter path ("Filter|Filter by Members|MemberName") in turn, then a row inserted and
+    ''' File > Save.</summary>
+    Public Function DropFilters(folder As String, pageFolder As String, page As String, section As String, ParamArray paths As String()) As String()
         OpenPanel(folder, pageFolder, page, section)
-        Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
         Dim steps As New List(Of String) From {Layout() & Panes()}
+        For Each path As String In paths
+            DropOne(steps, path.Split("|"c))
+        Next
+        ' The drop past the check leaves the layout as it was: a row inserted edits the page, which File > Save writes.
+        InsertRowAbove()
+        MainForm.Instance.miFile_Save.PerformClick()
+        DesignerWindow.Pump(1)
+        Return steps.Concat(Boxes()).ToArray()
+    End Function
+
+    Private Sub DropOne(steps As List(Of String), path As String())
+        Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
         Dim node As TreeNode = ToolboxNode(editor.FilterTab.trFields, "Filters", path)
         Dim closer As Timer = ClosingRefusals(Sub(text) steps.Add("refused: " & text.Split({vbCr, vbLf}, StringSplitOptions.RemoveEmptyEntries).First(Function(l) l.Contains("feature")).Trim()))
         DropOnFirstCell(editor.FilterTab.trFields, node)
@@ -415,15 +435,13 @@ Public Class PageSession
             End Sub,
             Sub(d) d.Close())
         steps.Add("past the check: " & added & ", " & String.Concat(filter.GetGenTagPrototype()))
-        Dim compositor As GalvaVik.Designer.Cdf.ComponentAttributeGroup = MainForm.Instance.CurrentStateManager.CDF.GetCompositor(path.Last() & "Filter", False)
-        Dim join As GalvaVik.Designer.Cdf.Generated.JoinType = compositor.ControlsToFilter(0).JoinList(0).Join.Single()
-        steps.Add(compositor.Name & ": " & compositor.GetAttribute("Type") & " " & compositor.GetAttribute("Field") & ", " & join.LeftJoinContent.Table & "." & join.LeftJoinContent.Field & " = " & join.RightJoinContent.Table & "." & join.RightJoinContent.Field)
-        ' The drop past the check leaves the layout as it was: a row inserted edits the page, which File > Save writes.
-        InsertRowAbove()
-        MainForm.Instance.miFile_Save.PerformClick()
-        DesignerWindow.Pump(1)
-        Return steps.Concat(Boxes()).ToArray()
-    End Function
+        ' A filter across a join (a range filter has two, From and To, on the page's own table).
+        If MainForm.Instance.CurrentStateManager.CDF.IsCompositorExisting(path.Last() & "Filter") Then
+            Dim compositor As GalvaVik.Designer.Cdf.ComponentAttributeGroup = MainForm.Instance.CurrentStateManager.CDF.GetCompositor(path.Last() & "Filter", False)
+            Dim join As GalvaVik.Designer.Cdf.Generated.JoinType = compositor.ControlsToFilter(0).JoinList(0).Join.Single()
+            steps.Add(compositor.Name & ": " & compositor.GetAttribute("Type") & " " & compositor.GetAttribute("Field") & ", " & join.LeftJoinContent.Table & "." & join.LeftJoinContent.Field & " = " & join.RightJoinContent.Table & "." & join.RightJoinContent.Field)
+        End If
+    End Sub
 
     ''' <summary>The wizard's Finish pressed: the edition's refusal closed as its user would; returns its feature line.</summary>
     Private Shared Function RefusedFinish(wizard As TSWizards.BaseWizard) As String

@@ -8,7 +8,9 @@
      the panel's query selects, in its order: its QueryDefinition as the designer writes it into a WhereClause, whose formulas
      are taken as constants, and its OrderBys, narrowed by the page's filters of its table: each FieldFilter a list of its
      field's values in the table its join reaches, which, chosen and posted with the Filter button, adds the join's
-     ColumnJoinFilter and a ColumnValueFilter on that field) before its contents (the filters' lists and button), a record's panel a
+     ColumnJoinFilter and a ColumnValueFilter on that field; a range filter's From and To (its TextBox style, or its
+     FromFilter and ToFilter names, which is all the saved page keeps of them) a text input each, whose value adds a
+     ColumnValueFilter on the field, at least the From and at most the To) before its contents (the filters and button), a record's panel a
      table of its record's fields, each column's name and value, of the record whose key the page's address gives under
      the table's name (as the designer's links to a record page give it; no key, as on an add page, or a table without
      one: no values). The record panel of an Add or Edit record page (PanelStyle AddRec_DTB_Parent, EditRec_DTB_Parent)
@@ -66,7 +68,7 @@
               <xsl:variable name="table" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']))" />
               <xsl:variable name="name" select="substring-after($page, '-')" />
               <xsl:variable name="records" select="substring($name, 1, string-length($name) - string-length('-Table'))" />
-              <xsl:variable name="filters" select="../*[*[local-name() = 'Type'] = 'FieldFilter' and *[local-name() = 'Table'] = current()/*[local-name() = 'Table']]" />
+              <xsl:variable name="filters" select="../*[*[local-name() = 'Type'] = 'FieldFilter' and (*[local-name() = 'Table'] | *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:Table']/*[local-name() = 'Value']) = current()/*[local-name() = 'Table']]" />
               <xsl:variable name="where">
                 <xsl:choose>
                   <xsl:when test="*[local-name() = 'QueryDefinition']"><xsl:value-of select="cg:GetQueryDefinitionCode($definition, *[local-name() = 'Name'])" /></xsl:when>
@@ -88,18 +90,34 @@
                 '            return &quot;&lt;td&gt;&lt;a href=\&quot;&quot; + page + &quot;?', *[local-name() = 'Table'], '=&quot; + id + &quot;\&quot;&gt;&quot; + text + &quot;&lt;/a&gt;&lt;/td&gt;&quot;;&#10;        }&#10;&#10;')" />
               <xsl:if test="$filters">
                 <xsl:for-each select="$filters">
-                  <xsl:value-of select="concat('        private System.Web.UI.WebControls.DropDownList ', *[local-name() = 'Name'], ' = new System.Web.UI.WebControls.DropDownList();&#10;')" />
+                  <xsl:variable name="passthrough" select="*[local-name() = 'PassthroughAttributes']/*" />
+                  <xsl:variable name="range" select="substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 9) = 'FromFilter' or substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 7) = 'ToFilter'" />
+                  <xsl:variable name="style" select="concat(string(*[local-name() = 'FieldDisplayStyle'] | $passthrough[*[local-name() = 'Name'] = 'FieldDisplayStyle']/*[local-name() = 'Value']), substring('TextBox', 1, 7 * $range))" />
+                  <xsl:variable name="field" select="string(*[local-name() = 'Field'] | $passthrough[*[local-name() = 'Name'] = 'Field']/*[local-name() = 'Value'])" />
+                  <xsl:variable name="control">
+                    <xsl:choose>
+                      <xsl:when test="starts-with($style, 'TextBox')">System.Web.UI.WebControls.TextBox</xsl:when>
+                      <xsl:otherwise>System.Web.UI.WebControls.DropDownList</xsl:otherwise>
+                    </xsl:choose>
+                  </xsl:variable>
+                  <xsl:value-of select="concat('        private ', $control, ' ', *[local-name() = 'Name'], ' = new ', $control, '();&#10;')" />
                 </xsl:for-each>
                 <xsl:text>&#10;        protected override void OnInit(System.EventArgs e)&#10;        {&#10;            base.OnInit(e);&#10;</xsl:text>
                 <xsl:for-each select="$filters">
+                  <xsl:variable name="passthrough" select="*[local-name() = 'PassthroughAttributes']/*" />
+                  <xsl:variable name="range" select="substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 9) = 'FromFilter' or substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 7) = 'ToFilter'" />
+                  <xsl:variable name="style" select="concat(string(*[local-name() = 'FieldDisplayStyle'] | $passthrough[*[local-name() = 'Name'] = 'FieldDisplayStyle']/*[local-name() = 'Value']), substring('TextBox', 1, 7 * $range))" />
+                  <xsl:variable name="field" select="string(*[local-name() = 'Field'] | $passthrough[*[local-name() = 'Name'] = 'Field']/*[local-name() = 'Value'])" />
                   <xsl:variable name="joined" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'ControlsToFilter']/*/*[local-name() = 'JoinList']/*[local-name() = 'TableToJoin'] | *[local-name() = 'Table'][not(../*[local-name() = 'ControlsToFilter']/*/*[local-name() = 'JoinList']/*[local-name() = 'TableToJoin'])]))" />
-                  <xsl:value-of select="concat('            this.', *[local-name() = 'Name'], '.ID = &quot;', *[local-name() = 'Name'], '&quot;;&#10;',
-                    '            this.', *[local-name() = 'Name'], '.Items.Add(&quot;&quot;);&#10;',
+                  <xsl:value-of select="concat('            this.', *[local-name() = 'Name'], '.ID = &quot;', *[local-name() = 'Name'], '&quot;;&#10;')" />
+                  <xsl:if test="not(starts-with($style, 'TextBox'))">
+                  <xsl:value-of select="concat('            this.', *[local-name() = 'Name'], '.Items.Add(&quot;&quot;);&#10;',
                     '            foreach (BaseClasses.Data.BaseRecord record in ', $joined, '.Instance.GetRecordList(null, null, null, null, 0, 1000))&#10;            {&#10;',
-                    '                string value = record.GetString(', $joined, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'Field'], '&quot;));&#10;',
+                    '                string value = record.GetString(', $joined, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', $field, '&quot;));&#10;',
                     '                if (this.', *[local-name() = 'Name'], '.Items.FindByValue(value) == null)&#10;',
-                    '                    this.', *[local-name() = 'Name'], '.Items.Add(value);&#10;            }&#10;',
-                    '            this.Controls.Add(new System.Web.UI.LiteralControl(System.Web.HttpUtility.HtmlEncode(', $joined, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'Field'], '&quot;).Name) + &quot; &quot;));&#10;',
+                    '                    this.', *[local-name() = 'Name'], '.Items.Add(value);&#10;            }&#10;')" />
+                  </xsl:if>
+                  <xsl:value-of select="concat('            this.Controls.Add(new System.Web.UI.LiteralControl(System.Web.HttpUtility.HtmlEncode(', $joined, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', $field, '&quot;).Name) + &quot; &quot;));&#10;',
                     '            this.Controls.Add(this.', *[local-name() = 'Name'], ');&#10;')" />
                 </xsl:for-each>
                 <xsl:text>            System.Web.UI.WebControls.Button button = new System.Web.UI.WebControls.Button();&#10;            button.ID = "FilterButton";&#10;            button.Text = "Filter";&#10;            this.Controls.Add(button);&#10;        }&#10;&#10;</xsl:text>
@@ -109,16 +127,27 @@
                 '            BaseClasses.Data.BaseFilter join = null;&#10;',
                 '            BaseClasses.Data.BaseFilter filter = whereClause == null ? null : whereClause.GetFilter();&#10;')" />
               <xsl:for-each select="$filters">
+                <xsl:variable name="passthrough" select="*[local-name() = 'PassthroughAttributes']/*" />
+                <xsl:variable name="range" select="substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 9) = 'FromFilter' or substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 7) = 'ToFilter'" />
+                  <xsl:variable name="style" select="concat(string(*[local-name() = 'FieldDisplayStyle'] | $passthrough[*[local-name() = 'Name'] = 'FieldDisplayStyle']/*[local-name() = 'Value']), substring('TextBox', 1, 7 * $range))" />
+                  <xsl:variable name="field" select="string(*[local-name() = 'Field'] | $passthrough[*[local-name() = 'Name'] = 'Field']/*[local-name() = 'Value'])" />
                 <xsl:variable name="step" select="*[local-name() = 'ControlsToFilter']/*/*[local-name() = 'JoinList']/*[local-name() = 'Join'][1]" />
                 <xsl:variable name="joined" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'ControlsToFilter']/*/*[local-name() = 'JoinList']/*[local-name() = 'TableToJoin'] | *[local-name() = 'Table'][not(../*[local-name() = 'ControlsToFilter']/*/*[local-name() = 'JoinList']/*[local-name() = 'TableToJoin'])]))" />
-                <xsl:value-of select="concat('            if (this.', *[local-name() = 'Name'], '.SelectedValue != &quot;&quot;)&#10;            {&#10;')" />
+                <xsl:variable name="operator">
+                  <xsl:choose>
+                    <xsl:when test="$passthrough[*[local-name() = 'Name'] = 'FilterOperator']/*[local-name() = 'Value'] = '&gt;=' or substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 9) = 'FromFilter'">Greater_Than_Or_Equal</xsl:when>
+                    <xsl:when test="$passthrough[*[local-name() = 'Name'] = 'FilterOperator']/*[local-name() = 'Value'] = '&lt;=' or substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 7) = 'ToFilter'">Less_Than_Or_Equal</xsl:when>
+                    <xsl:otherwise>EqualsTo</xsl:otherwise>
+                  </xsl:choose>
+                </xsl:variable>
+                <xsl:value-of select="concat('            if (this.', *[local-name() = 'Name'], '.Text != &quot;&quot;)&#10;            {&#10;')" />
                 <xsl:for-each select="$step">
                   <xsl:value-of select="concat('                join = BaseClasses.Data.BaseFilter.CombineFilters(BaseClasses.Data.CompoundFilter.CompoundingOperators.And_Operator, join, new BaseClasses.Data.ColumnJoinFilter(',
                     $gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'LeftJoinContent']/*[local-name() = 'Table']), '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'LeftJoinContent']/*[local-name() = 'Field'], '&quot;), ',
                     $gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'RightJoinContent']/*[local-name() = 'Table']), '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'RightJoinContent']/*[local-name() = 'Field'], '&quot;), BaseClasses.Data.BaseFilter.ComparisonOperator.EqualsTo, false));&#10;')" />
                 </xsl:for-each>
                 <xsl:value-of select="concat('                filter = BaseClasses.Data.BaseFilter.CombineFilters(BaseClasses.Data.CompoundFilter.CompoundingOperators.And_Operator, filter, new BaseClasses.Data.ColumnValueFilter(',
-                  $joined, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'Field'], '&quot;), this.', *[local-name() = 'Name'], '.SelectedValue, BaseClasses.Data.BaseFilter.ComparisonOperator.EqualsTo, false));&#10;            }&#10;')" />
+                  $joined, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', $field, '&quot;), this.', *[local-name() = 'Name'], '.Text, BaseClasses.Data.BaseFilter.ComparisonOperator.', $operator, ', false));&#10;            }&#10;')" />
               </xsl:for-each>
               <xsl:value-of select="concat('',
                 '            BaseClasses.Data.OrderBy orderBy = new BaseClasses.Data.OrderBy(false, false);&#10;')" />
