@@ -116,13 +116,14 @@ Public Class PageDesignerTests
         Assert.Equal("FieldFilter MemberName, Loans.GuarantorID = Members.MemberID", saved.GetAttribute("Type") & " " & saved.GetAttribute("Field") & ", " & join.LeftJoinContent.Table & "." & join.LeftJoinContent.Field & " = " & join.RightJoinContent.Table & "." & join.RightJoinContent.Field)
     End Sub
 
-    ' D17 on the served page: the filter by the member's name across the guarantor's join and the From/To filter on the
-    ' loan's days, added as above, are on the rebuilt Loans table page, the first listing the members' names; Bob chosen
+    ' D17 on the served page: the sum of the loans' days, the filter by the member's name across the guarantor's join and
+    ' the From/To filter on the loan's days, added as above, are on the rebuilt Loans table page, the first listing the members' names; Bob chosen
     ' (the guarantor of the three loans) lists them, Ann (their borrower, not their guarantor) none, and Bob with days
     ' from 6 to 15 the loan of 10 days alone.
     <Fact>
     Public Sub BuiltFiltersNarrowTheRows()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "FilterServed", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
+        DesignerInstall.Run(Function(session As PageSession) session.DropSumAndSave(folder, "Loans", "Show-Loans-Table", "LoansTableControl", "Sum of", "Loans", "Sum of Days"))
         DesignerInstall.Run(Function(session As PageSession) session.DropFilters(folder, "Loans", "Show-Loans-Table", "Filters", "Filter|Filter by Members|MemberName", "Filter|Filter by Loans|Days"))
         Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndFilter(folder, "Loans/Show-Loans-Table.aspx",
                                                                                                                  "MemberNameFilter=Bob", "MemberNameFilter=Ann", "MemberNameFilter=Bob|DaysFromFilter=6|DaysToFilter=15"))
@@ -132,6 +133,9 @@ Public Class PageDesignerTests
         Assert.True(result(0) = "Finished." AndAlso loans.All(Function(l) read.Contains(l)) AndAlso read.Contains(">Ann</option>") AndAlso read.Contains(">Bob</option>"), shown)
         Assert.True(loans.All(Function(l) result(result.Length - 3).Contains(l)) AndAlso Not loans.Any(Function(l) result(result.Length - 2).Contains(l)), shown)
         Assert.True(result(result.Length - 1).Contains(loans(0)) AndAlso Not result(result.Length - 1).Contains(loans(1)) AndAlso Not result(result.Length - 1).Contains(loans(2)), shown)
+        ' The sum of the days (the sums wizard's, on the panel's first cell) is the total of the loans listed.
+        Dim total As Func(Of String, String) = Function(page) Text.RegularExpressions.Regex.Match(page, "<tr><td>\s*(\d+)\s*</td></tr>").Groups(1).Value
+        Assert.True(total(read) = "35" AndAlso total(result(result.Length - 3)) = "35" AndAlso total(result(result.Length - 2)) = "" AndAlso total(result(result.Length - 1)) = "10", shown)
     End Sub
 
     ' D18: the Charts tab's table dropped on the panel opens the charts wizard; its index step lists the linked tables by

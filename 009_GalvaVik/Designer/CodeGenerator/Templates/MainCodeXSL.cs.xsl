@@ -10,7 +10,9 @@
      field's values in the table its join reaches, which, chosen and posted with the Filter button, adds the join's
      ColumnJoinFilter and a ColumnValueFilter on that field; a range filter's From and To (its TextBox style, or its
      FromFilter and ToFilter names, which is all the saved page keeps of them) a text input each, whose value adds a
-     ColumnValueFilter on the field, at least the From and at most the To) before its contents (the filters and button), a record's panel a
+     ColumnValueFilter on the field, at least the From and at most the To) before its contents (the filters and button),
+     and gives each Literal of the page that looks up a sum of its table (the sums wizard's LOOKUP of its data source)
+     the total of the rows listed, through BaseClasses' GetColumnStatistics with the same filters, a record's panel a
      table of its record's fields, each column's name and value, of the record whose key the page's address gives under
      the table's name (as the designer's links to a record page give it; no key, as on an add page, or a table without
      one: no values). The record panel of an Add or Edit record page (PanelStyle AddRec_DTB_Parent, EditRec_DTB_Parent)
@@ -162,7 +164,20 @@
                 '                foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;',
                 '                    writer.Write(&quot;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(record.GetValue(column).ToString()) + &quot;&lt;/td&gt;&quot;);&#10;',
                 '                writer.Write(this.Link(&quot;Show-', $records, '.aspx&quot;, &quot;Show&quot;, record) + this.Link(&quot;Edit-', $records, '.aspx&quot;, &quot;Edit&quot;, record) + &quot;&lt;/tr&gt;&quot;);&#10;            }&#10;',
-                '            writer.Write(&quot;&lt;/table&gt;&quot;);&#10;            base.RenderContents(writer);&#10;        }&#10;')" />
+                '            writer.Write(&quot;&lt;/table&gt;&quot;);&#10;')" />
+              <xsl:variable name="panelTable" select="string(*[local-name() = 'Table'])" />
+              <xsl:for-each select="../*[*[local-name() = 'Type'] = 'Literal']">
+                <xsl:variable name="literal" select="string(*[local-name() = 'Name'])" />
+                <xsl:variable name="query" select="normalize-space(substring-before(substring-after(*[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:InitializeFormula']/*[local-name() = 'Value'], 'LOOKUP('), ','))" />
+                <xsl:for-each select="../*[*[local-name() = 'Name'] = $query]/*[local-name() = 'Selects']/*[*[local-name() = 'SQLOperation'] = 'Sum' and *[local-name() = 'Table'] = $panelTable]">
+                  <xsl:value-of select="concat('            System.Web.UI.ITextControl ', $literal, ' = this.FindControl(&quot;', $literal, '&quot;) as System.Web.UI.ITextControl;&#10;',
+                    '            if (', $literal, ' != null &amp;&amp; (whereClause == null || whereClause.RunQuery))&#10;            {&#10;',
+                    '                BaseClasses.Data.SqlBuilderColumnSelection sum = new BaseClasses.Data.SqlBuilderColumnSelection(false, false);&#10;',
+                    '                sum.AddColumn(', $table, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'Field'], '&quot;), BaseClasses.Data.SqlBuilderColumnOperation.OperationType.Sum);&#10;',
+                    '                ', $literal, '.Text = ', $table, '.Instance.GetColumnStatistics(sum, join, filter, null, null, 0, 100);&#10;            }&#10;')" />
+                </xsl:for-each>
+              </xsl:for-each>
+              <xsl:text>            base.RenderContents(writer);&#10;        }&#10;</xsl:text>
             </xsl:if>
             <xsl:if test="*[local-name() = 'Type'] = 'Record' and $edits">
               <xsl:variable name="table" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']))" />
