@@ -187,12 +187,10 @@ Public Class BuildSession
         Return built.Concat(pages).ToArray()
     End Function
 
-    ''' <summary>A form ("address|value|value...") on the running web server: the page is read and posted back with the
-    ''' values in its enabled text inputs, in their order, and its Save button; returns the page read and the page the
-    ''' post ends on (after its address).</summary>
-    Friend Shared Function Saved(form As String) As String()
-        Dim address As String = "http://localhost:" & MainForm.Instance.PortNumber & "/" & form.Split("|"c)(0)
-        Dim values As New Queue(Of String)(form.Split("|"c).Skip(1))
+    ''' <summary>The page at the address read and posted back with the values in its enabled text inputs, in their order,
+    ''' and its Save button: the page read and the page the post ends on (after its address).</summary>
+    Friend Shared Function Save(address As String, values As IEnumerable(Of String)) As String()
+        Dim queue As New Queue(Of String)(values)
         Dim cookies As New Net.CookieContainer()
         Dim page As String
         Using read As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address, cookies, Nothing)
@@ -203,12 +201,47 @@ Public Class BuildSession
             Dim name As String = Text.RegularExpressions.Regex.Match(input.Value, " name=""([^""]*)""").Groups(1).Value
             Dim value As String = Net.WebUtility.HtmlDecode(Text.RegularExpressions.Regex.Match(input.Value, " value=""([^""]*)""").Groups(1).Value)
             If input.Value.Contains("disabled") Then Continue For
-            If input.Value.Contains("type=""text""") Then value = values.Dequeue()
+            If input.Value.Contains("type=""text""") Then value = queue.Dequeue()
             If Not input.Value.Contains("type=""submit""") OrElse value = "Save" Then fields.Add(name & "=" & Uri.EscapeDataString(value))
         Next
-        Using answer As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address, cookies, String.Join("&", fields))
-            Return {page, answer.ResponseUri.PathAndQuery & vbLf & New StreamReader(answer.GetResponseStream()).ReadToEnd()}
+        Using saved As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address, cookies, String.Join("&", fields))
+            Return {page, saved.ResponseUri.PathAndQuery & vbLf & New StreamReader(saved.GetResponseStream()).ReadToEnd()}
         End Using
+    End Function
+
+    ''' <summary>Rebuild All, then on the web server the page read and posted back once for each choice ("control=value|..."),
+    ''' with each value in the list or text input whose name ends with its control's, and the Filter button: the build's
+    ''' message and errors, the message boxes, the page read and the page each post gives.</summary>
+    Public Function RebuildAllAndFilter(folder As String, page As String, ParamArray choices As String()) As String()
+        Dim built As String() = RebuildAll(folder, False)
+        Dim pages As New List(Of String)
+        OnWebServer(
+            Sub()
+                Dim address As String = "http://localhost:" & MainForm.Instance.PortNumber & "/" & page
+                Dim cookies As New Net.CookieContainer()
+                Using read As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address, cookies, Nothing)
+                    pages.Add(New StreamReader(read.GetResponseStream()).ReadToEnd())
+                End Using
+                Dim fields As New List(Of String)
+                For Each input As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(pages(0), "<input [^>]*>")
+                    Dim name As String = Text.RegularExpressions.Regex.Match(input.Value, " name=""([^""]*)""").Groups(1).Value
+                    Dim value As String = Net.WebUtility.HtmlDecode(Text.RegularExpressions.Regex.Match(input.Value, " value=""([^""]*)""").Groups(1).Value)
+                    If input.Value.Contains("type=""hidden""") OrElse value = "Filter" Then fields.Add(name & "=" & Uri.EscapeDataString(value))
+                Next
+                Dim names As String() = Text.RegularExpressions.Regex.Matches(pages(0), " name=""([^""]*)""").Cast(Of Text.RegularExpressions.Match)().Select(Function(m) m.Groups(1).Value).ToArray()
+                For Each choice As String In choices
+                    Dim chosen As IEnumerable(Of String) = choice.Split("|"c).Select(Function(c) names.First(Function(n) n.EndsWith("$" & c.Split("="c)(0))) & "=" & Uri.EscapeDataString(c.Split("="c)(1)))
+                    Using posted As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address, cookies, String.Join("&", fields.Concat(chosen)))
+                        pages.Add(New StreamReader(posted.GetResponseStream()).ReadToEnd())
+                    End Using
+                Next
+            End Sub)
+        Return built.Concat(pages).ToArray()
+    End Function
+
+    ''' <summary>A form ("address|value|value...") on the running web server read and saved (Save).</summary>
+    Friend Shared Function Saved(form As String) As String()
+        Return Save("http://localhost:" & MainForm.Instance.PortNumber & "/" & form.Split("|"c)(0), form.Split("|"c).Skip(1))
     End Function
 
     ''' <summary>What the web server answers for the address (its error page too), or the error.</summary>

@@ -4,7 +4,15 @@
      class the markup's directive inherits (<namespace>.UI.<Self/Name>, '-' as '_', its Section 1 region the code customizations go in) on the BaseClasses page or user
      control, its interface, and the controls class of each panel it is composed of
      (in <namespace>.UI.Controls.<class>, the namespace the markup registers), a panel; a table's panel renders a table
-     of the table's records (the table's class named by the naming policy the data access is built with; the first 100, through BaseClasses' GetRecordList) before its contents, a record's panel a
+     of the table's records (the table's class named by the naming policy the data access is built with; the first 100, through BaseClasses' GetRecordList, of those
+     the panel's query selects, in its order: its QueryDefinition as the designer writes it into a WhereClause, whose formulas
+     are taken as constants, and its OrderBys, narrowed by the page's filters of its table: each FieldFilter a list of its
+     field's values in the table its join reaches, which, chosen and posted with the Filter button, adds the join's
+     ColumnJoinFilter and a ColumnValueFilter on that field; a range filter's From and To (its TextBox style, or its
+     FromFilter and ToFilter names, which is all the saved page keeps of them) a text input each, whose value adds a
+     ColumnValueFilter on the field, at least the From and at most the To) before its contents (the filters and button),
+     and gives each Literal of the page that looks up a sum of its table (the sums wizard's LOOKUP of its data source)
+     the total of the rows listed, through BaseClasses' GetColumnStatistics with the same filters, a record's panel a
      table of its record's fields, each column's name and value, of the record whose key the page's address gives under
      the table's name (as the designer's links to a record page give it; no key, as on an add page, or a table without
      one: no values). The record panel of an Add or Edit record page (PanelStyle AddRec_DTB_Parent, EditRec_DTB_Parent)
@@ -13,13 +21,20 @@
      transaction, then the page goes on to the table's Show Table page; a value BaseClasses refuses shows its message
      and nothing is saved. A page whose definition requires a sign-in (Self/LoginRequired, the roles the security wizard
      gives it) is authorized on load (BaseClasses' BasePage.Authorize sends a visitor not signed in to the sign-in page), in the
-     Section 1 region, which a rebuild merges into an existing code-behind. -->
+     Section 1 region, which a rebuild merges into an existing code-behind. A table's panel ends each row with links to
+     its table's Show and Edit record pages beside it, where they are, giving the record's key under the table's name in
+     BaseClasses' key form (PrimaryKey.FormatValue; with the application's URLParametersEncrypted, encrypted by
+     BaseClasses' Crypto with its URLEncryptionKey), which the record panels read back (the address not validated: a key
+     of more than one column has the XML form, which ASP.NET's request validation refuses; the record page, in its
+     Section 1 region, reads the address for a post back only on a post). -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns:cg="urn:XSLTCodeGenFunctions">
   <xsl:output method="text" />
   <xsl:param name="gNamespace" />
   <xsl:param name="gCodeType" />
   <xsl:param name="gCommentPrefix" />
-  <xsl:variable name="class" select="translate(/*/*[local-name() = 'Self']/*[local-name() = 'Name'], '-', '_')" />
+  <xsl:variable name="page" select="string(/*/*[local-name() = 'Self']/*[local-name() = 'Name'])" />
+  <xsl:variable name="class" select="translate($page, '-', '_')" />
+  <xsl:variable name="definition" select="concat(/*/*[local-name() = 'Self']/*[local-name() = 'GenerateDirectory'], '/', /*/*[local-name() = 'Self']/*[local-name() = 'Name'], '.xml')" />
 
   <xsl:template match="/">
     <xsl:choose>
@@ -27,6 +42,7 @@
         <xsl:call-template name="class">
           <xsl:with-param name="base">BaseClasses.Web.UI.BasePage</xsl:with-param>
           <xsl:with-param name="roles" select="string(/*/*[local-name() = 'Self']/*[local-name() = 'LoginRequired'])" />
+          <xsl:with-param name="keyed" select="/*/*[local-name() = 'ComposedOf']/*[*[local-name() = 'Type'] = 'Record' and *[local-name() = 'PanelStyle'] != 'AddRec_DTB_Parent']" />
         </xsl:call-template>
       </xsl:when>
       <xsl:when test="$gCodeType = 'UserControl'">
@@ -39,28 +55,135 @@
       </xsl:when>
       <xsl:when test="$gCodeType = 'PageControls' or $gCodeType = 'UserControlControls'">
         <xsl:if test="/*/*[local-name() = 'ComposedOf']/*">
-          <xsl:value-of select="concat($gCommentPrefix, ' Generated.&#10;namespace ', $gNamespace, '.UI.Controls.', $class, '&#10;{&#10;')" />
+          <xsl:value-of select="concat($gCommentPrefix, ' Generated.&#10;namespace ', $gNamespace, '.UI.Controls.', $class, '&#10;{&#10;    using BaseClasses.Data;&#10;&#10;')" />
           <xsl:for-each select="/*/*[local-name() = 'ComposedOf']/*">
             <xsl:variable name="edits" select="*[local-name() = 'PanelStyle'] = 'AddRec_DTB_Parent' or *[local-name() = 'PanelStyle'] = 'EditRec_DTB_Parent'" />
             <xsl:value-of select="concat('    public class ', *[local-name() = 'Name'], ' : System.Web.UI.WebControls.Panel')" />
             <xsl:if test="$edits">, System.Web.UI.INamingContainer</xsl:if>
             <xsl:text>&#10;    {&#10;</xsl:text>
+            <xsl:if test="*[local-name() = 'Type'] = 'Record'">
+              <xsl:value-of select="concat('        private string RecordKey()&#10;        {&#10;',
+                '            string id = this.Page.Request.Unvalidated.QueryString[&quot;', *[local-name() = 'Table'], '&quot;];&#10;',
+                '            return id != null &amp;&amp; BaseClasses.Configuration.ApplicationSettings.Current.URLParametersEncrypted ? new BaseClasses.Utils.Crypto().Decrypt(id, BaseClasses.Configuration.ApplicationSettings.Current.URLEncryptionKey, false) : id;&#10;        }&#10;&#10;')" />
+            </xsl:if>
             <xsl:if test="*[local-name() = 'Type'] = 'Table'">
               <xsl:variable name="table" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']))" />
+              <xsl:variable name="name" select="substring-after($page, '-')" />
+              <xsl:variable name="records" select="substring($name, 1, string-length($name) - string-length('-Table'))" />
+              <xsl:variable name="filters" select="../*[*[local-name() = 'Type'] = 'FieldFilter' and (*[local-name() = 'Table'] | *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:Table']/*[local-name() = 'Value']) = current()/*[local-name() = 'Table']]" />
+              <xsl:variable name="where">
+                <xsl:choose>
+                  <xsl:when test="*[local-name() = 'QueryDefinition']"><xsl:value-of select="cg:GetQueryDefinitionCode($definition, *[local-name() = 'Name'])" /></xsl:when>
+                  <xsl:otherwise>return null;&#10;</xsl:otherwise>
+                </xsl:choose>
+              </xsl:variable>
+              <xsl:value-of select="concat('        private BaseClasses.Data.WhereClause CreateWhereClause()&#10;        {&#10;            ',
+                $where, '        }&#10;&#10;',
+                '        private string EvaluateFormula(string formula, bool format)&#10;        {&#10;',
+                '            formula = formula.Trim();&#10;',
+                '            if (formula.Length &gt; 1 &amp;&amp; formula.StartsWith(&quot;\&quot;&quot;) &amp;&amp; formula.EndsWith(&quot;\&quot;&quot;))&#10;',
+                '                return formula.Substring(1, formula.Length - 2).Replace(&quot;\&quot;\&quot;&quot;, &quot;\&quot;&quot;);&#10;',
+                '            return formula;&#10;        }&#10;&#10;',
+                '        private string Link(string page, string text, BaseClasses.Data.BaseRecord record)&#10;        {&#10;',
+                '            BaseClasses.IPrimaryKeyRecord keyed = record as BaseClasses.IPrimaryKeyRecord;&#10;',
+                '            if (keyed == null || !System.IO.File.Exists(this.Page.Server.MapPath(page)))&#10;                return &quot;&quot;;&#10;',
+                '            string id = ', $table, '.Instance.TableDefinition.PrimaryKey.FormatValue(keyed.GetID());&#10;',
+                '            id = BaseClasses.Configuration.ApplicationSettings.Current.URLParametersEncrypted ? new BaseClasses.Utils.Crypto().Encrypt(id, BaseClasses.Configuration.ApplicationSettings.Current.URLEncryptionKey, true) : System.Web.HttpUtility.UrlEncode(id);&#10;',
+                '            return &quot;&lt;td&gt;&lt;a href=\&quot;&quot; + page + &quot;?', *[local-name() = 'Table'], '=&quot; + id + &quot;\&quot;&gt;&quot; + text + &quot;&lt;/a&gt;&lt;/td&gt;&quot;;&#10;        }&#10;&#10;')" />
+              <xsl:if test="$filters">
+                <xsl:for-each select="$filters">
+                  <xsl:variable name="passthrough" select="*[local-name() = 'PassthroughAttributes']/*" />
+                  <xsl:variable name="range" select="substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 9) = 'FromFilter' or substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 7) = 'ToFilter'" />
+                  <xsl:variable name="style" select="concat(string(*[local-name() = 'FieldDisplayStyle'] | $passthrough[*[local-name() = 'Name'] = 'FieldDisplayStyle']/*[local-name() = 'Value']), substring('TextBox', 1, 7 * $range))" />
+                  <xsl:variable name="field" select="string(*[local-name() = 'Field'] | $passthrough[*[local-name() = 'Name'] = 'Field']/*[local-name() = 'Value'])" />
+                  <xsl:variable name="control">
+                    <xsl:choose>
+                      <xsl:when test="starts-with($style, 'TextBox')">System.Web.UI.WebControls.TextBox</xsl:when>
+                      <xsl:otherwise>System.Web.UI.WebControls.DropDownList</xsl:otherwise>
+                    </xsl:choose>
+                  </xsl:variable>
+                  <xsl:value-of select="concat('        private ', $control, ' ', *[local-name() = 'Name'], ' = new ', $control, '();&#10;')" />
+                </xsl:for-each>
+                <xsl:text>&#10;        protected override void OnInit(System.EventArgs e)&#10;        {&#10;            base.OnInit(e);&#10;</xsl:text>
+                <xsl:for-each select="$filters">
+                  <xsl:variable name="passthrough" select="*[local-name() = 'PassthroughAttributes']/*" />
+                  <xsl:variable name="range" select="substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 9) = 'FromFilter' or substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 7) = 'ToFilter'" />
+                  <xsl:variable name="style" select="concat(string(*[local-name() = 'FieldDisplayStyle'] | $passthrough[*[local-name() = 'Name'] = 'FieldDisplayStyle']/*[local-name() = 'Value']), substring('TextBox', 1, 7 * $range))" />
+                  <xsl:variable name="field" select="string(*[local-name() = 'Field'] | $passthrough[*[local-name() = 'Name'] = 'Field']/*[local-name() = 'Value'])" />
+                  <xsl:variable name="joined" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'ControlsToFilter']/*/*[local-name() = 'JoinList']/*[local-name() = 'TableToJoin'] | *[local-name() = 'Table'][not(../*[local-name() = 'ControlsToFilter']/*/*[local-name() = 'JoinList']/*[local-name() = 'TableToJoin'])]))" />
+                  <xsl:value-of select="concat('            this.', *[local-name() = 'Name'], '.ID = &quot;', *[local-name() = 'Name'], '&quot;;&#10;')" />
+                  <xsl:if test="not(starts-with($style, 'TextBox'))">
+                  <xsl:value-of select="concat('            this.', *[local-name() = 'Name'], '.Items.Add(&quot;&quot;);&#10;',
+                    '            foreach (BaseClasses.Data.BaseRecord record in ', $joined, '.Instance.GetRecordList(null, null, null, null, 0, 1000))&#10;            {&#10;',
+                    '                string value = record.GetString(', $joined, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', $field, '&quot;));&#10;',
+                    '                if (this.', *[local-name() = 'Name'], '.Items.FindByValue(value) == null)&#10;',
+                    '                    this.', *[local-name() = 'Name'], '.Items.Add(value);&#10;            }&#10;')" />
+                  </xsl:if>
+                  <xsl:value-of select="concat('            this.Controls.Add(new System.Web.UI.LiteralControl(System.Web.HttpUtility.HtmlEncode(', $joined, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', $field, '&quot;).Name) + &quot; &quot;));&#10;',
+                    '            this.Controls.Add(this.', *[local-name() = 'Name'], ');&#10;')" />
+                </xsl:for-each>
+                <xsl:text>            System.Web.UI.WebControls.Button button = new System.Web.UI.WebControls.Button();&#10;            button.ID = "FilterButton";&#10;            button.Text = "Filter";&#10;            this.Controls.Add(button);&#10;        }&#10;&#10;</xsl:text>
+              </xsl:if>
               <xsl:value-of select="concat('        protected override void RenderContents(System.Web.UI.HtmlTextWriter writer)&#10;        {&#10;',
+                '            BaseClasses.Data.WhereClause whereClause = this.CreateWhereClause();&#10;',
+                '            BaseClasses.Data.BaseFilter join = null;&#10;',
+                '            BaseClasses.Data.BaseFilter filter = whereClause == null ? null : whereClause.GetFilter();&#10;')" />
+              <xsl:for-each select="$filters">
+                <xsl:variable name="passthrough" select="*[local-name() = 'PassthroughAttributes']/*" />
+                <xsl:variable name="range" select="substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 9) = 'FromFilter' or substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 7) = 'ToFilter'" />
+                  <xsl:variable name="style" select="concat(string(*[local-name() = 'FieldDisplayStyle'] | $passthrough[*[local-name() = 'Name'] = 'FieldDisplayStyle']/*[local-name() = 'Value']), substring('TextBox', 1, 7 * $range))" />
+                  <xsl:variable name="field" select="string(*[local-name() = 'Field'] | $passthrough[*[local-name() = 'Name'] = 'Field']/*[local-name() = 'Value'])" />
+                <xsl:variable name="step" select="*[local-name() = 'ControlsToFilter']/*/*[local-name() = 'JoinList']/*[local-name() = 'Join'][1]" />
+                <xsl:variable name="joined" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'ControlsToFilter']/*/*[local-name() = 'JoinList']/*[local-name() = 'TableToJoin'] | *[local-name() = 'Table'][not(../*[local-name() = 'ControlsToFilter']/*/*[local-name() = 'JoinList']/*[local-name() = 'TableToJoin'])]))" />
+                <xsl:variable name="operator">
+                  <xsl:choose>
+                    <xsl:when test="$passthrough[*[local-name() = 'Name'] = 'FilterOperator']/*[local-name() = 'Value'] = '&gt;=' or substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 9) = 'FromFilter'">Greater_Than_Or_Equal</xsl:when>
+                    <xsl:when test="$passthrough[*[local-name() = 'Name'] = 'FilterOperator']/*[local-name() = 'Value'] = '&lt;=' or substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 7) = 'ToFilter'">Less_Than_Or_Equal</xsl:when>
+                    <xsl:otherwise>EqualsTo</xsl:otherwise>
+                  </xsl:choose>
+                </xsl:variable>
+                <xsl:value-of select="concat('            if (this.', *[local-name() = 'Name'], '.Text != &quot;&quot;)&#10;            {&#10;')" />
+                <xsl:for-each select="$step">
+                  <xsl:value-of select="concat('                join = BaseClasses.Data.BaseFilter.CombineFilters(BaseClasses.Data.CompoundFilter.CompoundingOperators.And_Operator, join, new BaseClasses.Data.ColumnJoinFilter(',
+                    $gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'LeftJoinContent']/*[local-name() = 'Table']), '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'LeftJoinContent']/*[local-name() = 'Field'], '&quot;), ',
+                    $gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'RightJoinContent']/*[local-name() = 'Table']), '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'RightJoinContent']/*[local-name() = 'Field'], '&quot;), BaseClasses.Data.BaseFilter.ComparisonOperator.EqualsTo, false));&#10;')" />
+                </xsl:for-each>
+                <xsl:value-of select="concat('                filter = BaseClasses.Data.BaseFilter.CombineFilters(BaseClasses.Data.CompoundFilter.CompoundingOperators.And_Operator, filter, new BaseClasses.Data.ColumnValueFilter(',
+                  $joined, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', $field, '&quot;), this.', *[local-name() = 'Name'], '.Text, BaseClasses.Data.BaseFilter.ComparisonOperator.', $operator, ', false));&#10;            }&#10;')" />
+              </xsl:for-each>
+              <xsl:value-of select="concat('',
+                '            BaseClasses.Data.OrderBy orderBy = new BaseClasses.Data.OrderBy(false, false);&#10;')" />
+              <xsl:for-each select="*[local-name() = 'OrderBys']/*">
+                <xsl:value-of select="concat('            orderBy.Add(', $table, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'ColumnName'], '&quot;), OrderByItem.OrderDir.', *[local-name() = 'Direction'], ');&#10;')" />
+              </xsl:for-each>
+              <xsl:value-of select="concat('',
                 '            writer.Write(&quot;&lt;table&gt;&quot;);&#10;',
-                '            foreach (BaseClasses.Data.BaseRecord record in ', $table, '.Instance.GetRecordList(null, null, 0, 100))&#10;            {&#10;',
+                '            if (whereClause == null || whereClause.RunQuery)&#10;',
+                '            foreach (BaseClasses.Data.BaseRecord record in ', $table, '.Instance.GetRecordList(join, filter, null, orderBy, 0, 100))&#10;            {&#10;',
                 '                writer.Write(&quot;&lt;tr&gt;&quot;);&#10;',
                 '                foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;',
                 '                    writer.Write(&quot;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(record.GetValue(column).ToString()) + &quot;&lt;/td&gt;&quot;);&#10;',
-                '                writer.Write(&quot;&lt;/tr&gt;&quot;);&#10;            }&#10;',
-                '            writer.Write(&quot;&lt;/table&gt;&quot;);&#10;            base.RenderContents(writer);&#10;        }&#10;')" />
+                '                writer.Write(this.Link(&quot;Show-', $records, '.aspx&quot;, &quot;Show&quot;, record) + this.Link(&quot;Edit-', $records, '.aspx&quot;, &quot;Edit&quot;, record) + &quot;&lt;/tr&gt;&quot;);&#10;            }&#10;',
+                '            writer.Write(&quot;&lt;/table&gt;&quot;);&#10;')" />
+              <xsl:variable name="panelTable" select="string(*[local-name() = 'Table'])" />
+              <xsl:for-each select="../*[*[local-name() = 'Type'] = 'Literal']">
+                <xsl:variable name="literal" select="string(*[local-name() = 'Name'])" />
+                <xsl:variable name="query" select="normalize-space(substring-before(substring-after(*[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:InitializeFormula']/*[local-name() = 'Value'], 'LOOKUP('), ','))" />
+                <xsl:for-each select="../*[*[local-name() = 'Name'] = $query]/*[local-name() = 'Selects']/*[*[local-name() = 'SQLOperation'] = 'Sum' and *[local-name() = 'Table'] = $panelTable]">
+                  <xsl:value-of select="concat('            System.Web.UI.ITextControl ', $literal, ' = this.FindControl(&quot;', $literal, '&quot;) as System.Web.UI.ITextControl;&#10;',
+                    '            if (', $literal, ' != null &amp;&amp; (whereClause == null || whereClause.RunQuery))&#10;            {&#10;',
+                    '                BaseClasses.Data.SqlBuilderColumnSelection sum = new BaseClasses.Data.SqlBuilderColumnSelection(false, false);&#10;',
+                    '                sum.AddColumn(', $table, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'Field'], '&quot;), BaseClasses.Data.SqlBuilderColumnOperation.OperationType.Sum);&#10;',
+                    '                ', $literal, '.Text = ', $table, '.Instance.GetColumnStatistics(sum, join, filter, null, null, 0, 100);&#10;            }&#10;')" />
+                </xsl:for-each>
+              </xsl:for-each>
+              <xsl:text>            base.RenderContents(writer);&#10;        }&#10;</xsl:text>
             </xsl:if>
             <xsl:if test="*[local-name() = 'Type'] = 'Record' and $edits">
               <xsl:variable name="table" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']))" />
               <xsl:variable name="id">
                 <xsl:choose>
-                  <xsl:when test="*[local-name() = 'PanelStyle'] = 'EditRec_DTB_Parent'">this.Page.Request.QueryString[&quot;<xsl:value-of select="*[local-name() = 'Table']" />&quot;]</xsl:when>
+                  <xsl:when test="*[local-name() = 'PanelStyle'] = 'EditRec_DTB_Parent'">this.RecordKey()</xsl:when>
                   <xsl:otherwise>null</xsl:otherwise>
                 </xsl:choose>
               </xsl:variable>
@@ -108,7 +231,7 @@
             <xsl:if test="*[local-name() = 'Type'] = 'Record' and not($edits)">
               <xsl:variable name="table" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']))" />
               <xsl:value-of select="concat('        protected override void RenderContents(System.Web.UI.HtmlTextWriter writer)&#10;        {&#10;',
-                '            string id = this.Page.Request.QueryString[&quot;', *[local-name() = 'Table'], '&quot;];&#10;',
+                '            string id = this.RecordKey();&#10;',
                 '            BaseClasses.IPrimaryKeyTable keyed = ', $table, '.Instance as BaseClasses.IPrimaryKeyTable;&#10;',
                 '            BaseClasses.IRecord record = id == null || keyed == null ? null : keyed.GetRecordData(id, false);&#10;',
                 '            writer.Write(&quot;&lt;table&gt;&quot;);&#10;',
@@ -127,10 +250,15 @@
   <xsl:template name="class">
     <xsl:param name="base" />
     <xsl:param name="roles" />
+    <xsl:param name="keyed" />
     <xsl:value-of select="concat($gCommentPrefix, ' Generated; yours to change.&#10;namespace ', $gNamespace, '.UI&#10;{&#10;    public partial class ', $class, ' : ', $base, '&#10;    {&#10;')" />
     <xsl:text>#region "Section 1: Place your customizations here."&#10;</xsl:text>
     <xsl:if test="$roles != ''">
       <xsl:value-of select="concat('        protected override void OnLoad(System.EventArgs e)&#10;        {&#10;            this.Authorize(@&quot;', $roles, '&quot;);&#10;            base.OnLoad(e);&#10;        }&#10;')" />
+    </xsl:if>
+    <xsl:if test="$keyed">
+      <xsl:value-of select="concat('        protected override System.Collections.Specialized.NameValueCollection DeterminePostBackMode()&#10;        {&#10;',
+        '            return this.Request.HttpMethod == &quot;POST&quot; ? base.DeterminePostBackMode() : null;&#10;        }&#10;')" />
     </xsl:if>
     <xsl:text>#endregion&#10;    }&#10;}&#10;</xsl:text>
   </xsl:template>
