@@ -11,16 +11,14 @@ Public Class RestfulApiTests
 {
     public class CustomersController : BaseCustomersController
     {
-        public override void ProcessRequest(System.Web.HttpContext context)
+        protected override System.Net.Http.HttpResponseMessage Respond(string method, System.Net.Http.HttpRequestMessage request)
         {
-            string method = System.IO.Path.GetFileName(context.Request.Path);
-            System.IO.File.AppendAllText(context.Server.MapPath(""~/Temp/requests.txt""), method + ""\n"");
+            System.IO.File.AppendAllText(System.Web.Hosting.HostingEnvironment.MapPath(""~/Temp/requests.txt""), method + ""\n"");
             if (method == ""PostGetRecordList"")
             {
-                context.Request.SaveAs(context.Server.MapPath(""~/Temp/list.json""), false);
-                context.Request.InputStream.Position = 0;
+                System.IO.File.WriteAllText(System.Web.Hosting.HostingEnvironment.MapPath(""~/Temp/list.json""), request.Content.ReadAsStringAsync().Result);
             }
-            base.ProcessRequest(context);
+            return base.Respond(method, request);
         }
     }
 }"
@@ -43,7 +41,7 @@ Public Class RestfulApiTests
                     "Customers/Add-Customers.aspx|" & name & "|Tromso|", "Customers/Edit-Customers.aspx?Customers=2|Bob|" & name & "|"))
                 Dim shown As String = String.Join(Environment.NewLine, result)
                 Assert.True(result(0) = "Finished.", shown)
-                For Each written As String In {Path.Combine("App_Code", "Controllers", "BaseCustomersController.cs"), Path.Combine("App_Code", "App_Start", "WebApiConfig.cs"), Path.Combine("Bin", "Newtonsoft.Json.dll")}
+                For Each written As String In {Path.Combine("App_Code", "Controllers", "BaseCustomersController.cs"), Path.Combine("App_Code", "App_Start", "WebApiConfig.cs"), Path.Combine("Bin", "Newtonsoft.Json.dll"), Path.Combine("Bin", "System.Web.Http.dll")}
                     Assert.True(File.Exists(Path.Combine(folder, written)), written & ": " & shown)
                 Next
                 ' The Add page saved the customer and went on to the table page, which lists it with the others.
