@@ -589,11 +589,10 @@ Public Class NewApplicationSession
                 info.txtPassword.Text = db.Password
             Case "Step3"
                 CheckTables(wizard, db.Database, _tables)
-            Case "Step5"
-                If TypeRestful Then wizard.Step5.Restapi.Checked = True
             Case "Step7"
                 ChooseLanguage(wizard)
             Case "Step5"
+                If TypeRestful Then wizard.Step5.Restapi.Checked = True
                 If SharePoint IsNot Nothing Then
                     ' The user's click on the version's check box.
                     Dim version As TreeNode = If(SharePoint.EndsWith("2010"), wizard.Step5.MSsharept10, wizard.Step5.MSsharept07)
