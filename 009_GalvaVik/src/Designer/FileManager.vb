@@ -243,8 +243,8 @@ Namespace Designer
                 ' The page name is the text before the first dot: Edit.xml and Edit.Summary.xml
                 ' both give Edit. For Delete the new name is empty, which is why only the new name
                 ' is checked for a dot.
-                Dim oldPageName As String = fileCBF.Substring(fileCBF.LastIndexOf("\", StringComparison.InvariantCulture) + 1)
-                Dim newPageName As String = newFileCBF.Substring(newFileCBF.LastIndexOf("\", StringComparison.InvariantCulture) + 1)
+                Dim oldPageName As String = fileCBF.Substring(fileCBF.LastIndexOfAny({"\"c, Path.DirectorySeparatorChar}) + 1)
+                Dim newPageName As String = newFileCBF.Substring(newFileCBF.LastIndexOfAny({"\"c, Path.DirectorySeparatorChar}) + 1)
                 oldPageName = oldPageName.Substring(0, oldPageName.IndexOf(".", StringComparison.InvariantCulture))
                 If newPageName.Contains(".") Then
                     newPageName = newPageName.Substring(0, newPageName.IndexOf(".", StringComparison.InvariantCulture))
@@ -289,6 +289,7 @@ Namespace Designer
                     fileCBFContents = StringContentsReplace(fileCBFContents, oldPageName, newPageName)
                     Dim fileCBFCDF As New ComponentDefinition()
                     fileCBFCDF.FromStrXml(fileCBFContents)
+                    SelfNodeReplace(fileCBFCDF, oldPageName, newPageName)
                     Select Case IsWriteAllowedWithCancel(newFileCBF, force, True, "saved")
                         Case DialogResult.Cancel
                             Return False

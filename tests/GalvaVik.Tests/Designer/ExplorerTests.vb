@@ -78,6 +78,46 @@ Public Class ExplorerTests
                      DesignerFixture.Run(Function(s As PagesSession) s.StartCopyRenameDelete(folder), folder))
     End Sub
 
+    ' D10 on a copy of the application fixture: Copy (Create a Duplicate) of one page, Rename of another (the name typed
+    ' into its label), then Rebuild All, begun past its build limit; returns the build's message and errors.
+    Public Class DuplicateRenameSession
+        Inherits DesignerSession
+
+        Public Function DuplicateRenameAndBuild(duplicated As String, renamed As String, newName As String) As String()
+            Dim tree As DesignerTreeView = MainForm.Instance.objTreeView
+            tree.SelectedNode = tree.FindNodeByNodePath("Presentation Layer (Pages)\" & duplicated)
+            tree.miCopy.PerformClick()
+            DesignerWindow.Pump(1)
+            tree.SelectedNode = tree.FindNodeByNodePath("Presentation Layer (Pages)\" & renamed)
+            tree.miRename.PerformClick()
+            Dim box As Control = CType(GetType(TreeView).GetField("edit_text_box", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(tree.SelectedNode.TreeView), Control)
+            box.Text = newName
+            Answer("renaming an ASCX control", DialogResult.OK)
+            tree.SelectedNode.EndEdit(False)
+            DesignerWindow.Pump(1)
+            Dim dialog As BuildStatusDialog = Build(New BuildStatusDialog(False, True, False, False, Nothing, DesignerSettings.Current.UsePreCompilation, Nothing, False))
+            Return {dialog.lblProgressMessage.Text}.Concat(dialog._errors.Cast(Of String)()).Concat(Messages).ToArray()
+        End Function
+    End Class
+
+    ' D10: the copy of a page and the renamed page each have their own name in their definition's Name (the name had
+    ' been taken after the last backslash of the definition's path: the copy got its whole path, the renamed page kept
+    ' the old name), and Rebuild All generates each as a class of that name beside the page it came from.
+    <Fact>
+    Public Sub DuplicateAndRenameBuildUnderTheirOwnNames()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app-duplicate", DesignerFixture.AppName))
+        Dim built As String() = DesignerFixture.Run(Function(s As DuplicateRenameSession) s.DuplicateRenameAndBuild("Customers\Show-Customers.aspx", "Products\Show-Products.aspx", "Products-Summary.aspx"), folder)
+        Dim shown As String = String.Join(Environment.NewLine, built)
+        Assert.True(built(0) = "Finished.", shown)
+        For Each page As String In {Path.Combine("Customers", "Copy-of-Show-Customers"), Path.Combine("Products", "Products-Summary")}
+            Dim name As String = Path.GetFileName(page)
+            Assert.Equal(name, New Cdf.ComponentDefinition(Path.Combine(folder, page & ".xml")).GetSelfAttribute("Name", Nothing))
+            Dim markup As String = File.ReadAllText(Path.Combine(folder, page & ".aspx"))
+            Assert.True(markup.Contains(name.Replace("-", "_")), markup)
+        Next
+        Assert.Contains("Show_Customers", File.ReadAllText(Path.Combine(folder, "Customers", "Show-Customers.aspx")))
+    End Sub
+
     ' D10 on a copy of the application fixture: Include in Application on a table node of Application Explorer's
     ' database tree (its properties shown when it is selected), confirmed; returns the table's Include in application
     ' value and the messages shown (without include, the value as the selection shows it).
