@@ -116,12 +116,13 @@ Namespace Designer
             Return _formulaTab
         End Function
 
-        ''' <summary>The data source tab, set to the control; Nothing when the name is no control of the page.</summary>
+        ''' <summary>The data source tab, set to the control; Nothing when the name is no control of the page. One tab serves
+        ''' every control: the editor keeps the tab pages it was first given (DataGridEditor.ResetTabs), and the tab it shows
+        ''' is the block editor's DataSourceTab, which the query wizard refreshes.</summary>
         Friend Shared Function GetDataSourceTab(ByVal controlName As String) As GalvaVik.DesignerUI.DataSourceTab
             Dim comp As Cdf.ComponentAttributeGroup = GetComp(controlName)
             If comp Is Nothing Then Return Nothing
-            If _dataSourceTab IsNot Nothing Then _dataSourceTab.Dispose()
-            _dataSourceTab = New GalvaVik.DesignerUI.DataSourceTab
+            If _dataSourceTab Is Nothing OrElse _dataSourceTab.IsDisposed Then _dataSourceTab = New GalvaVik.DesignerUI.DataSourceTab
             _dataSourceTab.ResetOnNextVisit(comp, True)
             Return _dataSourceTab
         End Function

@@ -244,16 +244,50 @@ Public Class SecurityAndQueryTests
                 End Sub, Sub(e) e.Close())
         End Function
 
-        ' The page's panel in the layout editor, its query wizard opened at the FROM step (BlockEditor's FROM item):
-        ' the step it shows and the tables it lists as selected, or the first line of each error the program's error
-        ' dialog shows (closed); then Next is pressed to the last step, each step shown added (on the WHERE step, the
-        ' filter given), and Finish there (after an error, the wizard is closed).
+        ' The page's panel in the layout editor, its query wizard opened at the FROM step (BlockEditor's FROM item) and
+        ' driven by DriveQueryWizard.
         Public Function PanelQueryWizard(pageFolder As String, page As String, panel As String, ParamArray filter As String()) As String()
             SelectPage(pageFolder, page)
             MainForm.Instance.miView_DesignMode.PerformClick()
             DesignerWindow.Pump(2)
+            Return DriveQueryWizard(Sub() BlockEditor.ShowQueryWizardDialog(panel, "TablesStep"), filter)
+        End Function
+
+        ' The page in the layout editor, the panel in its first cell right-clicked (the grid's current tag) and Data
+        ' Sources chosen in the cell's menu; on that tab, Edit pressed on the panel's query: the wizard driven as
+        ' PanelQueryWizard does, then the tab's text of the panel's query.
+        Public Function DataSourcesTabQueryWizard(pageFolder As String, page As String, ParamArray filter As String()) As String()
+            SelectPage(pageFolder, page)
+            MainForm.Instance.miView_DesignMode.PerformClick()
+            DesignerWindow.Pump(2)
+            Dim editor As GalvaVik.Designer.CustomDataGrid.DataGridEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DataGridEditor1
+            Dim grid As GalvaVik.Designer.CustomDataGrid.Grid = editor.CurrentGrid
+            Dim cell As System.Drawing.Rectangle = grid.GetCellDisplayRectangle(0, 0, False)
+            GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New MouseEventArgs(MouseButtons.Right, 1, cell.X + cell.Width \ 2, cell.Y + cell.Height \ 2, 0)})
+            DesignerWindow.Pump(0.5)
+            CType(GetType(GalvaVik.Designer.CustomDataGrid.Grid).GetField("cellMenu", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(grid), ContextMenuStrip).Close()
+            grid.dataSourcesMI_Click(Nothing, EventArgs.Empty)
+            DesignerWindow.Pump(1)
+            Dim tabs As Crownwood.DotNetMagic.Controls.TabControl = DesignerWindow.AllControls(editor).OfType(Of Crownwood.DotNetMagic.Controls.TabControl)().First(Function(t) t.Name = "tcEditorTabControl")
+            Dim titles As String = String.Join("|", tabs.TabPages.Cast(Of Crownwood.DotNetMagic.Controls.TabPage)().Select(Function(t) t.Title))
+            Dim sources As Crownwood.DotNetMagic.Controls.TabPage = tabs.TabPages.Cast(Of Crownwood.DotNetMagic.Controls.TabPage)().FirstOrDefault(Function(t) t.Title.Trim() = "Data Sources")
+            If sources Is Nothing Then Return {"tabs " & titles}
+            Dim shown As Func(Of DataSourcePanel) = Function() DesignerWindow.AllControls(sources).OfType(Of DataSourcePanel)().FirstOrDefault(Function(p) p.Visible)
+            If shown() Is Nothing Then Return {"tabs " & titles, "no query shown"}
+            Dim seen As List(Of String) = DriveQueryWizard(AddressOf shown().btnEdit.PerformClick, filter).ToList()
+            DesignerWindow.Pump(1)
+            seen.Insert(0, "tabs " & titles)
+            seen.Add(If(shown() Is Nothing, "no query shown", shown()._SQLPreview.Document.Text))
+            Return seen.ToArray()
+        End Function
+
+        ' The panel query wizard that start opens: the step it shows and (at the first) the tables it lists as selected,
+        ' or the first line of each error the program's error dialog shows (closed); then Next is pressed to the last step,
+        ' each step shown added (on the WHERE step, the filter given), and Finish there (after an error, the wizard is
+        ' closed).
+        Private Function DriveQueryWizard(start As Action, filter As String()) As String()
             Dim seen As New List(Of String)
-            Drive(Of Form)(Sub() BlockEditor.ShowQueryWizardDialog(panel, "TablesStep"),
+            Drive(Of Form)(start,
                 Function() Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Visible AndAlso (TypeOf f Is PageBuilderWizardDialog OrElse f.GetType().Name = "GlobalErrorDialog")),
                 Sub(f)
                     If TypeOf f Is PageBuilderWizardDialog Then
@@ -392,6 +426,28 @@ Public Class SecurityAndQueryTests
                 Assert.NotNull(where)
                 Assert.Equal({"[CustomerID]", ">", "1"}, {where("Field").InnerText.Substring(where("Field").InnerText.LastIndexOf("[")), where("Operator").InnerText, where("Operand")("Value").InnerText})
             End Sub)
+    End Sub
+
+    ' D16: the Data Sources tab of the Customers table page's panel (its cell chosen in the page's layout) shows the
+    ' panel's query (each control chosen had made a new tab and disposed the one the editor kept showing); its Edit opens
+    ' the panel's query wizard, whose Finish (it reads the block editor's tab) ends with no error, and the tab shows the
+    ' query with the WHERE clause added on the way.
+    <Fact>
+    Public Sub DataSourcesTabEditsThePanelQuery()
+        ' The tab shown is kept in the designer's settings for its next start: they are put back after.
+        Dim settings As String = Path.Combine(DesignerInstall.Root(), "Designer", "Designer.config")
+        Dim kept As String = File.ReadAllText(settings)
+        Try
+            ToolsDialogsTests.OnCopy(Of SecuritySession)("data-sources-tab",
+                Sub(tools, folder)
+                    Dim seen As String() = tools.DataSourcesTabQueryWizard("Customers", "Show-Customers-Table", "Customers", "CustomerID", "is greater than", "1")
+                    Dim shown As String = String.Join(Environment.NewLine, seen.Concat(tools.Messages))
+                    Assert.True(seen.Length > 3 AndAlso seen(1) = "QueryStep" AndAlso seen(seen.Length - 2) = "QueryFinishStep" AndAlso Not seen.Any(Function(t) t.Contains("Exception")), shown)
+                    Assert.True(seen.Last().Contains("CustomerID") AndAlso seen.Last().Contains("> 1"), shown)
+                End Sub)
+        Finally
+            File.WriteAllText(settings, kept)
+        End Try
     End Sub
 
     ' D16, D5, D30: a new query on two columns of Customers with a filter on a field of the table (CustomerID greater
