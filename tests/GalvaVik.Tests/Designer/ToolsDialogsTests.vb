@@ -193,6 +193,42 @@ Public Class ToolsDialogsTests
             Next
             Return names.ToArray()
         End Function
+
+        ' Help > Code Docs zoomed into the Data Access Layer (double-clicked there), the table's node under Tables selected:
+        ' the document the viewer's browser was given, transformed by the stylesheet it names, as a browser shows it.
+        Public Function TableCodeDocs(table As String) As String
+            MainForm.Instance.objTreeView.SelectedNode = Nothing
+            MainForm.Instance.miCustomize_CodeTelescope.PerformClick()
+            DesignerWindow.Pump(2)
+            Dim viewer As Form = Application.OpenForms.OfType(Of CodeDocDialog)().First()
+            Dim view As TreeView = viewer.Controls.Find("TreeView1", True).OfType(Of TreeView)().First()
+            view.SelectedNode = view.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "Data Access Layer...")
+            GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(view, {EventArgs.Empty})
+            WaitFor(Function() view.Nodes.Count > 0 AndAlso view.Nodes(0).Text.StartsWith("...") AndAlso view.Nodes(0).Nodes.Count > 0, 10)
+            Dim nodes As New List(Of TreeNode)
+            Dim add As Action(Of TreeNodeCollection) = Nothing
+            add = Sub(children)
+                      For Each n As TreeNode In children
+                          nodes.Add(n)
+                          add(n.Nodes)
+                      Next
+                  End Sub
+            add(view.Nodes)
+            view.SelectedNode = nodes.First(Function(n) n.Text = table AndAlso n.Parent IsNot Nothing AndAlso n.Parent.Text = "Tables")
+            DesignerWindow.Pump(1)
+            Dim browser As AxSHDocVw.AxWebBrowser = DesignerWindow.AllControls(viewer).OfType(Of AxSHDocVw.AxWebBrowser)().First()
+            viewer.Close()
+            Dim shown As New XmlDocument()
+            shown.LoadXml(browser.DocumentText.TrimStart(ChrW(&HFEFF)))
+            Dim stylesheet As XmlNode = shown.SelectSingleNode("processing-instruction('xml-stylesheet')")
+            If stylesheet Is Nothing Then Return browser.LocationURL & ": " & browser.DocumentText
+            Dim transform As New Xml.Xsl.XslCompiledTransform()
+            transform.Load(Text.RegularExpressions.Regex.Match(stylesheet.Value, "href=""([^""]*)""").Groups(1).Value)
+            Using page As New StringWriter()
+                transform.Transform(shown, Nothing, page)
+                Return page.ToString()
+            End Using
+        End Function
     End Class
 
     ' Runs the check on a session open on a copy of the fixture's application, in a folder of the job's own.
@@ -330,6 +366,9 @@ Public Class ToolsDialogsTests
                 Assert.Contains(layers, Function(n) n.StartsWith("Data Access Layer.../...Data Access Layer/") AndAlso n.EndsWith("/Tables/Customers/CustomersSqlTable"))
                 ' With a page selected, the viewer opens on its classes.
                 Assert.Contains("Customers\Show-Customers.aspx/...Classes/Show_Customers (Page Class)", layers)
+                ' A table's node shows the table's fields (D22).
+                Dim fields As String = tools.TableCodeDocs("Customers")
+                Assert.True({"<td>CustomerID</td>", "<td>Name</td>", "<td>City</td>"}.All(Function(f) fields.Contains(f)), fields)
             End Sub)
     End Sub
 
