@@ -137,7 +137,8 @@ Public Class CodeCustomizationAndBindingTests
     End Sub
 
     ' D15 on a field's value (the page names its table by the table's own name, the naming policy by its unique name):
-    ' the binding wizard opens on its Control Type tab with the field, and the display style chosen there is in the page.
+    ' the binding wizard opens on its Control Type tab with the field, and the display style chosen there is in the page;
+    ' Rebuild All writes the value's text box into the page (its passthrough properties read the install's exclusions, D30).
     <Fact>
     Public Sub BindingWizardChangesTheDisplayStyleOfAFieldValue()
         Dim value As GalvaVik.Designer.Cdf.ComponentAttributeGroup = Nothing
@@ -150,6 +151,10 @@ Public Class CodeCustomizationAndBindingTests
             End Function, value)
         Assert.True(result.Contains("Control Type: Customers.City"), String.Join(Environment.NewLine, result))
         Assert.Equal({"FieldValue", "TextBox"}, {value.Type, value.GetAttribute("FieldDisplayStyle")})
+        Dim folder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", "binding-value", DesignerFixture.AppName)
+        Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False))
+        Dim page As String = File.ReadAllText(Path.Combine(folder, "Customers", "Show-Customers-Table.aspx"))
+        Assert.True(page.Contains("<asp:TextBox runat=""server"" id=""City"""), String.Join(Environment.NewLine, built) & Environment.NewLine & page)
     End Sub
 
 End Class
