@@ -167,6 +167,15 @@ Namespace DesignerUI
             End If
             dlg.DBTables.Clear()
             dlg.AdditionalDBTables.Clear()
+            ' The steps' choices start empty for the table (each style chosen starts them again).
+            dlg.ColumnDefs = New ArrayList()
+            dlg.VPKColumns = New ArrayList()
+            dlg.RequiredButUnselectedColumns = New ArrayList()
+            dlg.SearchList = New ArrayList()
+            dlg.FilterList = New ArrayList()
+            dlg.SortList = New ArrayList()
+            dlg.PageTotalsList = New ArrayList()
+            dlg.GrandTotalsList = New ArrayList()
             dlg.IncomingTableName = _tableName
             Dim tableDef As XmlTableDefinition = GetLinkedOrUnlinkedTableDef(_tableName, dlg.CurrentDBConnection)
             If tableDef Is Nothing Then Return

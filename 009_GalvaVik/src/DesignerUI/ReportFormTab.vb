@@ -1070,6 +1070,8 @@ EndOfCheckForRTRDragNDrop:
                     panelInfo.name = MainForm.Instance.CurrentDesignAndPreviewPage.Name
 					panelInfo.panelType = panelTree.PanelType
                     Dim panelBuilderwizard As New PageBuilderWizardDialog(BEditor.MasterDict, panelInfo, BEditor.CurrentPanelName, panelTree.FK, panelTree.DatabaseConnection, panelTree.TableName, panelTree.TableCodeName, panelTree.IsRelated, posy, MainForm.Instance.CurrentDesignAndPreviewPage.GetInsideitemTemplateOfCurrentLayout(e.SectionName), panelTree.PanelGroupingType, CType(panelTree.ListOfFks, ArrayList))
+                    panelBuilderwizard.PanelList = New ToolBoxStyle() {toolbarStyle}
+                    panelBuilderwizard.TemplateList = PanelTemplateManager.GetStandardRecordAndTableTemplates()
                     If panelBuilderwizard.ShowDialog = DialogResult.OK Then
                         panelInfo = panelBuilderwizard.FinalPanelInfo
                         MainForm.Instance.CurrentDesignAndPreviewPage.Name = panelInfo.name
@@ -1086,7 +1088,7 @@ EndOfCheckForRTRDragNDrop:
                                 BEditor.MasterDict.Add(compName, "")
                             End If
                         Next
-                        If Not BEditor.MasterDict.ContainsKey(MainForm.Instance.CurrentDesignAndPreviewPage.Name) Then
+                        If Not BEditor.MasterDict.ContainsKey(StringUtils.InvariantUCase(MainForm.Instance.CurrentDesignAndPreviewPage.Name)) Then
                             BEditor.MasterDict.Add(StringUtils.InvariantUCase(MainForm.Instance.CurrentDesignAndPreviewPage.Name), "")
                         End If
 

@@ -353,6 +353,37 @@ Public Class DesignerSession
     End Sub
 
     ''' <summary>
+    ''' Drives a page builder wizard (the query or configuration wizard of a page's panel) that start shows (Drive): at
+    ''' each step shown its name is kept with the lines act(wizard) returns for what the user does there, then Next is
+    ''' pressed, or Finish where Next is disabled; the first line of an error the program's error dialog shows is kept,
+    ''' the dialog closed, and the wizard closed after it. Returns the lines kept, then the log.
+    ''' </summary>
+    Friend Function DrivePageBuilderWizard(start As Action, act As Func(Of TSWizards.BaseWizard, IEnumerable(Of String))) As String()
+        Dim seen As New List(Of String)
+        Drive(Of Form)(start,
+            Function() Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Visible AndAlso (TypeOf f Is PageBuilderWizardDialog OrElse f.GetType().Name = "GlobalErrorDialog")),
+            Sub(f)
+                If TypeOf f Is PageBuilderWizardDialog Then
+                    Dim wizard As TSWizards.BaseWizard = DesignerWindow.AllControls(f).OfType(Of TSWizards.BaseWizard)().First()
+                    If seen.Any(Function(t) t.Contains("Exception")) Then
+                        f.Close()
+                        Return
+                    End If
+                    seen.Add(wizard.CurrentStep.Name)
+                    seen.AddRange(act(wizard))
+                    Dim nextButton As Button = CType(wizard.Controls.Find("next", True)(0), Button)
+                    ' Pressed after this act, so that an error dialog it shows is found and closed.
+                    f.BeginInvoke(New MethodInvoker(AddressOf CType(wizard.Controls.Find(If(nextButton.Enabled, "next", "finish"), True)(0), Button).PerformClick))
+                    Return
+                End If
+                seen.Add(DesignerWindow.AllControls(f).Select(Function(c) c.Text).First(Function(t) t.Contains("Exception")).Split(CChar(vbLf))(0))
+                f.Close()
+            End Sub,
+            Sub(f) f.Close(), 60)
+        Return seen.Concat(_log).ToArray()
+    End Function
+
+    ''' <summary>
     ''' Drives the Application Wizard that start shows (Drive): each time a step shows, act(wizard, step name, visit)
     ''' does what the user does there and returns the button then pressed ("next", "finish", or Nothing).
     ''' </summary>

@@ -72,6 +72,30 @@ Public Class PageDesignerTests
         Assert.True(saved.IsCompositorExisting("City"))
     End Sub
 
+    ' D14: a table under Unrelated Tables of the toolbox's Reports and Forms tab (tagged with its panel style from the page
+    ' style's toolbox styles, which the style lacked) dropped on the page's layout opens the Configuration Wizard on the
+    ' table (the dialog now given its panel types and templates, the steps' lists made), which goes through its type,
+    ' style and fields steps; Finish adds the table's panel to the page (its name had been added twice to the page's
+    ' names) and the editor shows the new panel's layout; File > Save writes the panel to the page's file.
+    <Fact>
+    Public Sub DroppedTablePanelIsAddedToThePage()
+        Dim folder As String = Copy("TablePanel")
+        ' The toolbox shown is kept in the designer's settings for its next start: they are put back after.
+        Dim settings As String = Path.Combine(DesignerInstall.Root(), "Designer", "Designer.config")
+        Dim kept As String = File.ReadAllText(settings)
+        Dim steps As String()
+        Try
+            steps = DesignerInstall.Run(Function(session As PageSession) session.DropTablePanelAndSave(folder, "Customers", "Show-Customers-Table", "Data Entry Form for", "Unrelated Tables", "Products"))
+        Finally
+            File.WriteAllText(settings, kept)
+        End Try
+        Assert.Equal({"Show-Customers-Table: 1 rows, first <GEN:Panel NAME=""CustomersTableControl""/>", "tag PanelsTreeObject", "TypeStep", "StyleStep", "FieldStep",
+                      "ProductsTableControl: 2 rows, first "}, steps)
+        Dim saved As New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Customers", "Show-Customers-Table.xml"))
+        Assert.Contains("<GEN:TABLE NAME=""ProductsTableControl""/>", GalvaVik.Designer.LayoutDefinition.GetLayoutFromString(saved.GetLayoutDefinition()).GetLayoutByType(GalvaVik.Designer.LayoutType.PageLayout).Row(0).Cell(0).Value)
+        Assert.True(saved.IsCompositorExisting("ProductsTableControl"))
+    End Sub
+
     ' D17: the sum of a field dropped from the Fields tab opens the sums and counts wizard; its Finish, refused by the edition
     ' (AggregateFunctions), leaves the wizard open with its name; begun past that check, Finish adds the sum and the query it reads to the page, the sum placed on the cell, and File > Save
     ' writes them.
@@ -264,6 +288,35 @@ Public Class PageSession
         Dim steps As New List(Of String) From {Layout()}
         Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
         DropOnFirstCell(editor.FTab.trFields, ToolboxNode(editor.FTab.trFields, "Fields", "Fields for", field))
+        steps.Add(Layout())
+        MainForm.Instance.miFile_Save.PerformClick()
+        DesignerWindow.Pump(1)
+        Return steps.Concat(Boxes()).ToArray()
+    End Function
+
+    ''' <summary>The page open in the layout editor with the toolbox shown, the table at the end of the path under its
+    ''' Reports and Forms tab dropped on the first cell of the page's layout; the Configuration Wizard that opens driven
+    ''' through its steps (DrivePageBuilderWizard), the table's fields added on its fields step; then File > Save.
+    ''' Returns the layout before, the kind of the table node's tag, the wizard's steps and the layout after.</summary>
+    Public Function DropTablePanelAndSave(folder As String, pageFolder As String, page As String, ParamArray path As String()) As String()
+        OpenInLayoutEditor(folder, pageFolder, page)
+        MainForm.Instance.miView_Toolbox.PerformClick()
+        DesignerWindow.Pump(1)
+        Dim steps As New List(Of String) From {Layout()}
+        Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
+        Dim node As TreeNode = ToolboxNode(editor.PTab.trFields, "Reports", path)
+        steps.Add("tag " & If(node.Tag Is Nothing, "none", node.Tag.GetType().Name))
+        steps.AddRange(DrivePageBuilderWizard(Sub() DropOnFirstCell(editor.PTab.trFields, node),
+            Function(wizard)
+                Dim fields As FieldStep = TryCast(wizard.CurrentStep, FieldStep)
+                If fields IsNot Nothing AndAlso fields.lbRight.Items.Count = 0 Then
+                    For Each field As TreeNode In fields.tvLeft.Nodes.Cast(Of TreeNode)().ToArray()
+                        fields.tvLeft.SelectedNode = field
+                        fields.btnAdd.PerformClick()
+                    Next
+                End If
+                Return {}
+            End Function))
         steps.Add(Layout())
         MainForm.Instance.miFile_Save.PerformClick()
         DesignerWindow.Pump(1)

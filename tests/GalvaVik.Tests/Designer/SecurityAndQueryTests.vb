@@ -281,35 +281,19 @@ Public Class SecurityAndQueryTests
             Return seen.ToArray()
         End Function
 
-        ' The panel query wizard that start opens: the step it shows and (at the first) the tables it lists as selected,
-        ' or the first line of each error the program's error dialog shows (closed); then Next is pressed to the last step,
-        ' each step shown added (on the WHERE step, the filter given), and Finish there (after an error, the wizard is
-        ' closed).
+        ' The panel query wizard that start opens, driven through its steps (DrivePageBuilderWizard): at the first, the
+        ' tables it lists as selected; on the WHERE step, the filter given added.
         Private Function DriveQueryWizard(start As Action, filter As String()) As String()
-            Dim seen As New List(Of String)
-            Drive(Of Form)(start,
-                Function() Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Visible AndAlso (TypeOf f Is PageBuilderWizardDialog OrElse f.GetType().Name = "GlobalErrorDialog")),
-                Sub(f)
-                    If TypeOf f Is PageBuilderWizardDialog Then
-                        Dim wizard As TSWizards.BaseWizard = DesignerWindow.AllControls(f).OfType(Of TSWizards.BaseWizard)().First()
-                        seen.Add(wizard.CurrentStep.Name)
-                        If seen.Count = 1 Then seen.Add(String.Join(",", DesignerWindow.AllControls(wizard.CurrentStep).OfType(Of DatabaseTableSelection)().SelectMany(Function(t) Flat(t.tvSelectedTables)).Select(Function(n) n.Text)))
-                        If seen.Any(Function(t) t.Contains("Exception")) Then
-                            f.Close()
-                            Return
-                        End If
-                        Dim where As PageBuilderQueryPanel = DesignerWindow.AllControls(wizard.CurrentStep).OfType(Of PageBuilderQueryPanel)().FirstOrDefault(Function(p) p.Visible)
-                        If where IsNot Nothing AndAlso filter.Length > 0 Then seen.AddRange(AddWhereClause(where, filter))
-                        Dim nextButton As Button = CType(wizard.Controls.Find("next", True)(0), Button)
-                        ' Pressed after this act, so that an error dialog it shows is found and closed.
-                        f.BeginInvoke(New MethodInvoker(AddressOf CType(wizard.Controls.Find(If(nextButton.Enabled, "next", "finish"), True)(0), Button).PerformClick))
-                        Return
-                    End If
-                    seen.Add(DesignerWindow.AllControls(f).Select(Function(c) c.Text).First(Function(t) t.Contains("Exception")).Split(CChar(vbLf))(0))
-                    f.Close()
-                End Sub,
-                Sub(f) f.Close(), 60)
-            Return seen.Concat(_log).ToArray()
+            Dim first As Boolean = True
+            Return DrivePageBuilderWizard(start,
+                Function(wizard)
+                    Dim seen As New List(Of String)
+                    If first Then seen.Add(String.Join(",", DesignerWindow.AllControls(wizard.CurrentStep).OfType(Of DatabaseTableSelection)().SelectMany(Function(t) Flat(t.tvSelectedTables)).Select(Function(n) n.Text)))
+                    first = False
+                    Dim where As PageBuilderQueryPanel = DesignerWindow.AllControls(wizard.CurrentStep).OfType(Of PageBuilderQueryPanel)().FirstOrDefault(Function(p) p.Visible)
+                    If where IsNot Nothing AndAlso filter.Length > 0 Then seen.AddRange(AddWhereClause(where, filter))
+                    Return seen
+                End Function)
         End Function
     End Class
 
