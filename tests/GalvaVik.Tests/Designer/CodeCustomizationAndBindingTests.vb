@@ -154,7 +154,7 @@ Public Class CodeCustomizationAndBindingTests
         Dim folder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", "binding-value", DesignerFixture.AppName)
         Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False))
         Dim page As String = File.ReadAllText(Path.Combine(folder, "Customers", "Show-Customers-Table.aspx"))
-        Assert.True(page.Contains("<asp:TextBox runat=""server"" id=""City"""), String.Join(Environment.NewLine, built) & Environment.NewLine & page)
+        Assert.True(built(0) = "Finished." AndAlso page.Contains("<asp:TextBox runat=""server"" id=""City"""), String.Join(Environment.NewLine, built) & Environment.NewLine & page)
     End Sub
 
 End Class

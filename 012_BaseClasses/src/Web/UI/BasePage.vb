@@ -130,6 +130,13 @@ Public Class BasePage
     End Sub
 
     ''' <summary>
+    ''' The application's text for the resource key (AppResources), which generated page markup binds.
+    ''' </summary>
+    Public Function GetResourceValue(ByVal keyval As String, ByVal appName As String) As String
+        Return Resources.AppResources.GetResourceValue(keyval, appName)
+    End Function
+
+    ''' <summary>
     ''' The string resource name from the application's global resource file resxFileName;
     ''' Nothing when there is no such file or entry, or no request.
     ''' </summary>
