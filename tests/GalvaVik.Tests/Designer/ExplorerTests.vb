@@ -78,44 +78,69 @@ Public Class ExplorerTests
                      DesignerFixture.Run(Function(s As PagesSession) s.StartCopyRenameDelete(folder), folder))
     End Sub
 
-    ' D10 on a copy of the application fixture: Copy (Create a Duplicate) of one page, Rename of another (the name typed
-    ' into its label), then Rebuild All, begun past its build limit; returns the build's message and errors.
+    ' D10 on a copy of the application fixture: Copy (Create a Duplicate) of one page, Rename of others ("page|new name",
+    ' the name typed into its label), then Rebuild All, begun past its build limit; returns the build's message and
+    ' errors, then from the web server each page served with, after each, the pages of its rows' Show and Edit links
+    ' (their address, then the page), and last the form saved (BuildSession.Saved).
     Public Class DuplicateRenameSession
         Inherits DesignerSession
 
-        Public Function DuplicateRenameAndBuild(duplicated As String, renamed As String, newName As String) As String()
+        Public Function DuplicateRenameAndBuild(duplicated As String, renames As String(), served As String(), saved As String) As String()
             Dim tree As DesignerTreeView = MainForm.Instance.objTreeView
             tree.SelectedNode = tree.FindNodeByNodePath("Presentation Layer (Pages)\" & duplicated)
             tree.miCopy.PerformClick()
             DesignerWindow.Pump(1)
-            tree.SelectedNode = tree.FindNodeByNodePath("Presentation Layer (Pages)\" & renamed)
-            tree.miRename.PerformClick()
-            Dim box As Control = CType(GetType(TreeView).GetField("edit_text_box", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(tree.SelectedNode.TreeView), Control)
-            box.Text = newName
-            Answer("renaming an ASCX control", DialogResult.OK)
-            tree.SelectedNode.EndEdit(False)
-            DesignerWindow.Pump(1)
+            For Each rename As String In renames
+                tree.SelectedNode = tree.FindNodeByNodePath("Presentation Layer (Pages)\" & rename.Split("|"c)(0))
+                tree.miRename.PerformClick()
+                Dim box As Control = CType(GetType(TreeView).GetField("edit_text_box", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(tree.SelectedNode.TreeView), Control)
+                box.Text = rename.Split("|"c)(1)
+                Answer("renaming an ASCX control", DialogResult.OK)
+                tree.SelectedNode.EndEdit(False)
+                DesignerWindow.Pump(1)
+            Next
             Dim dialog As BuildStatusDialog = Build(New BuildStatusDialog(False, True, False, False, Nothing, DesignerSettings.Current.UsePreCompilation, Nothing, False))
-            Return {dialog.lblProgressMessage.Text}.Concat(dialog._errors.Cast(Of String)()).Concat(Messages).ToArray()
+            Dim pages As New List(Of String)
+            OnWebServer(Sub()
+                            Dim root As String = "http://localhost:" & MainForm.Instance.PortNumber
+                            For Each page As String In served
+                                Dim body As String = BuildSession.Served(root & "/" & page)
+                                pages.Add(body)
+                                pages.AddRange(Text.RegularExpressions.Regex.Matches(body, "<td><a href=""([^""]*)"">(Show|Edit)</a></td>").Cast(Of Text.RegularExpressions.Match)().Select(Function(m) m.Groups(1).Value & vbLf & BuildSession.Served(root & m.Groups(1).Value)))
+                            Next
+                            pages.AddRange(BuildSession.Saved(saved))
+                        End Sub)
+            Return {dialog.lblProgressMessage.Text}.Concat(dialog._errors.Cast(Of String)()).Concat(Messages).Concat(pages).ToArray()
         End Function
     End Class
 
-    ' D10: the copy of a page and the renamed page each have their own name in their definition's Name (the name had
+    ' D10, D32: the copy of a page and the renamed pages each have their own name in their definition's Name (the name had
     ' been taken after the last backslash of the definition's path: the copy got its whole path, the renamed page kept
-    ' the old name), and Rebuild All generates each as a class of that name beside the page it came from.
+    ' the old name), and Rebuild All generates each as a class of that name beside the page it came from. Served, the
+    ' copied and the renamed table page link each row to its table's record pages (the names had been made of the
+    ' holding page's name: Show-of-Show-Products.aspx), which open that row's record, and the renamed Edit page's Save
+    ' goes on to its table's page.
     <Fact>
     Public Sub DuplicateAndRenameBuildUnderTheirOwnNames()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app-duplicate", DesignerFixture.AppName))
-        Dim built As String() = DesignerFixture.Run(Function(s As DuplicateRenameSession) s.DuplicateRenameAndBuild("Customers\Show-Customers.aspx", "Products\Show-Products.aspx", "Products-Summary.aspx"), folder)
+        Dim built As String() = DesignerFixture.Run(Function(s As DuplicateRenameSession) s.DuplicateRenameAndBuild("Products\Show-Products-Table.aspx",
+            {"Orders\Show-Orders-Table.aspx|Orders-Summary.aspx", "Customers\Edit-Customers.aspx|Customer-Editor.aspx"},
+            {"Products/Copy-of-Show-Products-Table.aspx", "Orders/Orders-Summary.aspx"}, "Customers/Customer-Editor.aspx?Customers=2|Bob|Bergen"), folder)
         Dim shown As String = String.Join(Environment.NewLine, built)
         Assert.True(built(0) = "Finished.", shown)
-        For Each page As String In {Path.Combine("Customers", "Copy-of-Show-Customers"), Path.Combine("Products", "Products-Summary")}
+        For Each page As String In {Path.Combine("Products", "Copy-of-Show-Products-Table"), Path.Combine("Orders", "Orders-Summary"), Path.Combine("Customers", "Customer-Editor")}
             Dim name As String = Path.GetFileName(page)
             Assert.Equal(name, New Cdf.ComponentDefinition(Path.Combine(folder, page & ".xml")).GetSelfAttribute("Name", Nothing))
             Dim markup As String = File.ReadAllText(Path.Combine(folder, page & ".aspx"))
             Assert.True(markup.Contains(name.Replace("-", "_")), markup)
         Next
-        Assert.Contains("Show_Customers", File.ReadAllText(Path.Combine(folder, "Customers", "Show-Customers.aspx")))
+        Assert.Contains("Show_Products_Table", File.ReadAllText(Path.Combine(folder, "Products", "Show-Products-Table.aspx")))
+        Dim linked As Func(Of String, String) = Function(address) built.FirstOrDefault(Function(p) p.StartsWith(address & vbLf))
+        Assert.True(linked("/Products/Show-Products.aspx?Products=2") IsNot Nothing AndAlso linked("/Products/Show-Products.aspx?Products=2").Contains("<tr><td>Name</td><td>Pad</td></tr>"), shown)
+        Assert.True(linked("/Products/Edit-Products.aspx?Products=1") IsNot Nothing AndAlso linked("/Products/Edit-Products.aspx?Products=1").Contains("value=""Pen"""), shown)
+        Assert.True(linked("/Orders/Show-Orders.aspx?Orders=2") IsNot Nothing AndAlso linked("/Orders/Edit-Orders.aspx?Orders=2") IsNot Nothing AndAlso
+                    linked("/Orders/Show-Orders.aspx?Orders=2").Contains("<tr><td>Quantity</td><td>1</td></tr>"), shown)
+        Assert.True(built(built.Length - 1).StartsWith("/Customers/Show-Customers-Table.aspx") AndAlso built(built.Length - 1).Contains("<td>Bob</td><td>Bergen</td>"), shown)
     End Sub
 
     ' D10 on a copy of the application fixture: Include in Application on a table node of Application Explorer's

@@ -18,11 +18,12 @@
      one: no values). The record panel of an Add or Edit record page (PanelStyle AddRec_DTB_Parent, EditRec_DTB_Parent)
      gives each field an input (the Edit page's filled with its record's values; read-only columns disabled) and a Save
      button: the new or read record takes the inputs through BaseClasses (SetString, IsValidValue) and is saved in a
-     transaction, then the page goes on to the table's Show Table page; a value BaseClasses refuses shows its message
+     transaction, then the page goes on to the table's Show Table page (named so too); a value BaseClasses refuses shows its message
      and nothing is saved. A page whose definition requires a sign-in (Self/LoginRequired, the roles the security wizard
      gives it) is authorized on load (BaseClasses' BasePage.Authorize sends a visitor not signed in to the sign-in page), in the
      Section 1 region, which a rebuild merges into an existing code-behind. A table's panel ends each row with links to
-     its table's Show and Edit record pages beside it, where they are, giving the record's key under the table's name in
+     its table's Show and Edit record pages (in the table's folder, named for the table as the page types name them,
+     whatever the page holding the panel is called), where they are, giving the record's key under the table's name in
      BaseClasses' key form (PrimaryKey.FormatValue; with the application's URLParametersEncrypted, encrypted by
      BaseClasses' Crypto with its URLEncryptionKey), which the record panels read back (the address not validated: a key
      of more than one column has the XML form, which ASP.NET's request validation refuses; the record page, in its
@@ -68,8 +69,6 @@
             </xsl:if>
             <xsl:if test="*[local-name() = 'Type'] = 'Table'">
               <xsl:variable name="table" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']))" />
-              <xsl:variable name="name" select="substring-after($page, '-')" />
-              <xsl:variable name="records" select="substring($name, 1, string-length($name) - string-length('-Table'))" />
               <xsl:variable name="filters" select="../*[*[local-name() = 'Type'] = 'FieldFilter' and (*[local-name() = 'Table'] | *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:Table']/*[local-name() = 'Value']) = current()/*[local-name() = 'Table']]" />
               <xsl:variable name="where">
                 <xsl:choose>
@@ -163,7 +162,7 @@
                 '                writer.Write(&quot;&lt;tr&gt;&quot;);&#10;',
                 '                foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;',
                 '                    writer.Write(&quot;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(record.GetValue(column).ToString()) + &quot;&lt;/td&gt;&quot;);&#10;',
-                '                writer.Write(this.Link(&quot;Show-', $records, '.aspx&quot;, &quot;Show&quot;, record) + this.Link(&quot;Edit-', $records, '.aspx&quot;, &quot;Edit&quot;, record) + &quot;&lt;/tr&gt;&quot;);&#10;            }&#10;',
+                '                writer.Write(this.Link(this.ResolveUrl(&quot;', cg:GetTablePageURL(*[local-name() = 'Table'], 'Show{SEP}{TABLE_NAME}'), '&quot;), &quot;Show&quot;, record) + this.Link(this.ResolveUrl(&quot;', cg:GetTablePageURL(*[local-name() = 'Table'], 'Edit{SEP}{TABLE_NAME}'), '&quot;), &quot;Edit&quot;, record) + &quot;&lt;/tr&gt;&quot;);&#10;            }&#10;',
                 '            writer.Write(&quot;&lt;/table&gt;&quot;);&#10;')" />
               <xsl:variable name="panelTable" select="string(*[local-name() = 'Table'])" />
               <xsl:for-each select="../*[*[local-name() = 'Type'] = 'Literal']">
@@ -226,7 +225,7 @@
                 '                BaseClasses.Utils.DbUtils.RollBackTransaction();&#10;',
                 '                this.message.Text = System.Web.HttpUtility.HtmlEncode(ex.Message);&#10;                return;&#10;            }&#10;',
                 '            finally&#10;            {&#10;                BaseClasses.Utils.DbUtils.EndTransaction();&#10;            }&#10;',
-                '            this.Page.Response.Redirect(&quot;Show-', substring-after(/*/*[local-name() = 'Self']/*[local-name() = 'Name'], '-'), '-Table.aspx&quot;);&#10;        }&#10;')" />
+                '            this.Page.Response.Redirect(&quot;', cg:GetTablePageURL(*[local-name() = 'Table'], 'Show{SEP}{TABLE_NAME}{SEP}Table'), '&quot;);&#10;        }&#10;')" />
             </xsl:if>
             <xsl:if test="*[local-name() = 'Type'] = 'Record' and not($edits)">
               <xsl:variable name="table" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']))" />
