@@ -173,9 +173,14 @@ Public Class BuildSession
         OpenApplication(folder)
         Dim dialog As GalvaVik.Designer.BuildStatusDialog = Build(New GalvaVik.Designer.BuildStatusDialog(False, True, False, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False), cancel)
         If pages.Length = 0 OrElse pages(0) Is Nothing Then Return Shown(dialog)
+        Return Shown(dialog).Concat(Serve(pages)).ToArray()
+    End Function
+
+    ''' <summary>What the web server, started anew, answers for each page (or the error).</summary>
+    Public Function Serve(ParamArray pages As String()) As String()
         Dim answers As String() = Nothing
         OnWebServer(Sub() answers = pages.Select(Function(page) Served("http://localhost:" & MainForm.Instance.PortNumber & "/" & page)).ToArray())
-        Return Shown(dialog).Concat(answers).ToArray()
+        Return answers
     End Function
 
     ''' <summary>Rebuild All, then on the web server each form (Saved); returns the build's message and errors, the

@@ -12,7 +12,9 @@
      FromFilter and ToFilter names, which is all the saved page keeps of them) a text input each, whose value adds a
      ColumnValueFilter on the field, at least the From and at most the To) before its contents (the filters and button),
      and gives each Literal of the page that looks up a sum of its table (the sums wizard's LOOKUP of its data source)
-     the total of the rows listed, through BaseClasses' GetColumnStatistics with the same filters, a record's panel a
+     the total of the rows listed, through BaseClasses' GetColumnStatistics with the same filters, and each chart of the
+     page (the charts wizard's asp:chart) a point per row of the data source its DataSourceName names (its table's index
+     select or cluster, its aggregate and its Top count), computed by BaseClasses' DataSource, a record's panel a
      table of its record's fields, each column's name and value, of the record whose key the page's address gives under
      the table's name (as the designer's links to a record page give it; no key, as on an add page, or a table without
      one: no values). The record panel of an Add or Edit record page (PanelStyle AddRec_DTB_Parent, EditRec_DTB_Parent)
@@ -174,6 +176,38 @@
                     '                BaseClasses.Data.SqlBuilderColumnSelection sum = new BaseClasses.Data.SqlBuilderColumnSelection(false, false);&#10;',
                     '                sum.AddColumn(', $table, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'Field'], '&quot;), BaseClasses.Data.SqlBuilderColumnOperation.OperationType.Sum);&#10;',
                     '                ', $literal, '.Text = ', $table, '.Instance.GetColumnStatistics(sum, join, filter, null, null, 0, 100);&#10;            }&#10;')" />
+                </xsl:for-each>
+              </xsl:for-each>
+              <xsl:for-each select="../*[*[local-name() = 'ControlClass'] = 'System.Web.UI.DataVisualization.Charting.Chart']">
+                <xsl:variable name="chart" select="string(*[local-name() = 'Name'])" />
+                <xsl:variable name="passthrough" select="*[local-name() = 'PassthroughAttributes']/*" />
+                <xsl:variable name="label" select="string($passthrough[*[local-name() = 'Name'] = 'Formula:IndexLabel']/*[local-name() = 'Value'])" />
+                <xsl:variable name="value" select="string($passthrough[*[local-name() = 'Name'] = 'Formula:ValueData']/*[local-name() = 'Value'])" />
+                <xsl:for-each select="../*[*[local-name() = 'Name'] = $passthrough[*[local-name() = 'Name'] = 'DataSourceName']/*[local-name() = 'Value']]">
+                  <xsl:variable name="source" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']), '.Instance')" />
+                  <xsl:variable name="cluster" select="*[local-name() = 'Cluster']" />
+                  <xsl:variable name="aggregate" select="*[local-name() = 'Selects']/*[*[local-name() = 'SQLOperation'] != 'None'][1]" />
+                  <xsl:variable name="operation" select="substring-before(substring-after('CountOf:COUNT Sum:SUM Average:AVG Maximum:MAX Minimum:MIN ', concat($aggregate/*[local-name() = 'SQLOperation'], ':')), ' ')" />
+                  <xsl:variable name="item">
+                    <xsl:choose>
+                      <xsl:when test="string($aggregate/*[local-name() = 'Field']) = ''">new BaseClasses.Data.SelectItem(BaseClasses.Data.SelectItem.ItemType.AllColumns, <xsl:value-of select="concat($source, ', &quot;', $value, '&quot;)')" /></xsl:when>
+                      <xsl:otherwise><xsl:value-of select="concat('new BaseClasses.Data.SelectItem(', $source, '.TableDefinition.ColumnList.GetByAnyName(@&quot;', $aggregate/*[local-name() = 'Field'], '&quot;), ', $source, ', false, &quot;', $value, '&quot;)')" /></xsl:otherwise>
+                    </xsl:choose>
+                  </xsl:variable>
+                  <xsl:value-of select="concat('            System.Web.UI.DataVisualization.Charting.Chart ', $chart, ' = this.FindControl(&quot;', $chart, '&quot;) as System.Web.UI.DataVisualization.Charting.Chart;&#10;',
+                    '            if (', $chart, ' != null)&#10;            {&#10;',
+                    '                BaseClasses.Data.DataSource source = new BaseClasses.Data.DataSource(&quot;', *[local-name() = 'Name'], '&quot;, ', $source, ', ', number(concat('0', *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'Top']/*[local-name() = 'Value'])), ', 0);&#10;',
+                    '                BaseClasses.Data.SelectItem index = new BaseClasses.Data.SelectItem(', $source, '.TableDefinition.ColumnList.GetByAnyName(@&quot;', $cluster/*[local-name() = 'Field'], substring(*[local-name() = 'Selects']/*[*[local-name() = 'SQLOperation'] = 'None']/*[local-name() = 'Field'], 1, 1000 * not($cluster)), '&quot;), ', $source, ', false, &quot;', $label, '&quot;);&#10;')" />
+                  <xsl:choose>
+                    <xsl:when test="$cluster">
+                      <xsl:value-of select="concat('                source.SetClusters(index, ', number(concat('0', $cluster/*[local-name() = 'PeriodsShown'])), ', @&quot;', $cluster/*[local-name() = 'FirstStartDate'], '&quot;, @&quot;', $cluster/*[local-name() = 'Interval'], '&quot;);&#10;')" />
+                    </xsl:when>
+                    <xsl:otherwise>
+                      <xsl:value-of select="concat('                source.AddSelectItem(index);&#10;                source.AddAggregateOrderBy(&quot;', $value, '&quot;, OrderByItem.OrderDir.Asc);&#10;')" />
+                    </xsl:otherwise>
+                  </xsl:choose>
+                  <xsl:value-of select="concat('                source.AddSelectItem(new BaseClasses.Data.SelectItem(BaseClasses.Data.SelectItem.Operation.', $operation, ', ', $item, ', &quot;', $value, '&quot;));&#10;',
+                    '                ', $chart, '.Series.Add(&quot;Series1&quot;).Points.DataBindXY(', substring('source.GetFormatedCluster()', 1, 27 * boolean($cluster)), substring(concat('source.GetStringColumn(&quot;', $label, '&quot;)'), 1, 1000 * not($cluster)), ', source.GetDecimalColumn(&quot;', $value, '&quot;));&#10;            }&#10;')" />
                 </xsl:for-each>
               </xsl:for-each>
               <xsl:text>            base.RenderContents(writer);&#10;        }&#10;</xsl:text>
