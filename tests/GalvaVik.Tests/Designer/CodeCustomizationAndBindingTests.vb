@@ -61,8 +61,8 @@ Public Class CodeCustomizationAndBindingTests
         ' panel's first cell, the control made of it chosen in the property sheet's list of the page's controls and its
         ' Configure button pressed; in the binding wizard, act, then OK; with nextField, that field's value dropped first
         ' and, after the dialog closed, chosen and configured the same way (act on it, then Cancel); last File > Save.
-        Friend Function ConfigureDropped(folder As String, panel As String, group As String, field As String, control As String, act As Func(Of BindingWizard, String), Optional nextField As String = Nothing) As String()
-            OpenPanel(folder, "Customers", "Show-Customers-Table", panel)
+        Friend Function ConfigureDropped(folder As String, table As String, group As String, field As String, control As String, act As Func(Of BindingWizard, String), Optional nextField As String = Nothing) As String()
+            OpenPanel(folder, table, "Show-" & table & "-Table", table & "TableControl")
             ' The property sheet shown (View > Properties).
             MainForm.Instance.miView_Property.PerformClick()
             DesignerWindow.Pump(1)
@@ -101,12 +101,12 @@ Public Class CodeCustomizationAndBindingTests
         End Function
     End Class
 
-    ''' <summary>ConfigureDropped on the Customers table page's panel of a copy of the fixture's application (tools-apps/copy):
-    ''' the steps seen; saved is the dropped control as the page's file holds it after File > Save.</summary>
-    Private Shared Function ConfigureOnCopy(copy As String, group As String, field As String, control As String, act As Func(Of BindingWizard, String), ByRef saved As GalvaVik.Designer.Cdf.ComponentAttributeGroup, Optional nextField As String = Nothing) As String()
+    ''' <summary>ConfigureDropped on the table page's panel (Customers' by default) of a copy of the fixture's application
+    ''' (tools-apps/copy): the steps seen; saved is the dropped control as the page's file holds it after File > Save.</summary>
+    Private Shared Function ConfigureOnCopy(copy As String, group As String, field As String, control As String, act As Func(Of BindingWizard, String), ByRef saved As GalvaVik.Designer.Cdf.ComponentAttributeGroup, Optional nextField As String = Nothing, Optional table As String = "Customers") As String()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", copy, DesignerFixture.AppName))
-        Dim result As String() = DesignerInstall.Run(Function(session As BindingSession) session.ConfigureDropped(folder, "CustomersTableControl", group, field, control, act, nextField))
-        saved = New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Customers", "Show-Customers-Table.xml")).GetCompositor(control, False)
+        Dim result As String() = DesignerInstall.Run(Function(session As BindingSession) session.ConfigureDropped(folder, table, group, field, control, act, nextField))
+        saved = New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, table, "Show-" & table & "-Table.xml")).GetCompositor(control, False)
         Return result
     End Function
 
@@ -138,23 +138,27 @@ Public Class CodeCustomizationAndBindingTests
 
     ' D15 on a field's value (the page names its table by the table's own name, the naming policy by its unique name):
     ' the binding wizard opens on its Control Type tab with the field, and the display style chosen there is in the page;
-    ' Rebuild All writes the value's text box into the page (its passthrough properties read the install's exclusions, D30).
+    ' Rebuild All writes the value's text box into the page (its passthrough properties read the install's exclusions, D30),
+    ' a number's with its increment and decrement buttons, and the page is served.
     <Fact>
     Public Sub BindingWizardChangesTheDisplayStyleOfAFieldValue()
         Dim value As GalvaVik.Designer.Cdf.ComponentAttributeGroup = Nothing
-        Dim result As String() = ConfigureOnCopy("binding-value", "Fields for", "City", "City",
+        Dim result As String() = ConfigureOnCopy("binding-value", "Fields for", "Price", "Price",
             Function(d As BindingWizard)
                 With d.tabpageControlType.Controls.OfType(Of FieldValueTypeBinder)().First()
                     .rbtnDSTextBox.PerformClick()
                     Return d.tabctrlBinderMain.SelectedTab.Title & ": " & .lblTableField.Text
                 End With
-            End Function, value)
-        Assert.True(result.Contains("Control Type: Customers.City"), String.Join(Environment.NewLine, result))
+            End Function, value, Nothing, "Products")
+        Assert.True(result.Contains("Control Type: Products.Price"), String.Join(Environment.NewLine, result))
         Assert.Equal({"FieldValue", "TextBox"}, {value.Type, value.GetAttribute("FieldDisplayStyle")})
         Dim folder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", "binding-value", DesignerFixture.AppName)
-        Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False))
-        Dim page As String = File.ReadAllText(Path.Combine(folder, "Customers", "Show-Customers-Table.aspx"))
-        Assert.True(built(0) = "Finished." AndAlso page.Contains("<asp:TextBox runat=""server"" id=""City"""), String.Join(Environment.NewLine, built) & Environment.NewLine & page)
+        Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Products/Show-Products-Table.aspx"))
+        Dim page As String = File.ReadAllText(Path.Combine(folder, "Products", "Show-Products-Table.aspx"))
+        Assert.True(built(0) = "Finished." AndAlso page.Contains("<asp:TextBox runat=""server"" id=""Price"""), String.Join(Environment.NewLine, built) & Environment.NewLine & page)
+        ' Served, the page holds the text box (its buttons bound through the page's FindControlRecursively) among the rows'
+        ' prices.
+        Assert.True(built(built.Length - 1).Contains("<td>Pad</td><td>4.00</td>") AndAlso Text.RegularExpressions.Regex.IsMatch(built(built.Length - 1), "<input type=""text"" [^>]*name=""[^""]*\$Price"""), built(built.Length - 1))
     End Sub
 
 End Class

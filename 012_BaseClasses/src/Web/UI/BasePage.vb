@@ -137,6 +137,13 @@ Public Class BasePage
     End Function
 
     ''' <summary>
+    ''' The control of the id anywhere in the page (MiscUtils.FindControlRecursively), which generated page markup binds.
+    ''' </summary>
+    Public Function FindControlRecursively(ByVal id As String) As Control
+        Return MiscUtils.FindControlRecursively(Me, id)
+    End Function
+
+    ''' <summary>
     ''' The string resource name from the application's global resource file resxFileName;
     ''' Nothing when there is no such file or entry, or no request.
     ''' </summary>

@@ -52,6 +52,13 @@ Public Class BaseUserControl
 		End Get
 	End Property
 
+	''' <summary>
+	''' The control of the id anywhere in the user control (MiscUtils.FindControlRecursively), which generated markup binds.
+	''' </summary>
+	Public Function FindControlRecursively(ByVal id As String) As Control
+		Return MiscUtils.FindControlRecursively(Me, id)
+	End Function
+
 #End Region
 
 #Region " Web Form Designer Generated Code "
