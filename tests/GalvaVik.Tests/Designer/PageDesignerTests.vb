@@ -76,16 +76,20 @@ Public Class PageDesignerTests
     ' style's toolbox styles, which the style lacked) dropped on the page's layout opens the Configuration Wizard on the
     ' table (the dialog now given its panel types and templates, the steps' lists made), which goes through its type,
     ' style and fields steps; Finish adds the table's panel to the page (its name had been added twice to the page's
-    ' names) and the editor shows the new panel's layout; File > Save writes the panel to the page's file.
+    ' names) and the editor shows the new panel's layout; File > Save writes the panel to the page's file. A related table
+    ' (Orders, by its key to Customers) dropped on the page's panel goes the same way; Rebuild All then builds the page
+    ' with both (the one beside the page's panel in its cell had been left out of the markup, the related one nested in
+    ' itself: CS0102), and the served page lists the three tables' rows.
     <Fact>
     Public Sub DroppedTablePanelIsAddedToThePage()
         Dim folder As String = Copy("TablePanel")
         ' The toolbox shown is kept in the designer's settings for its next start: they are put back after.
         Dim settings As String = Path.Combine(DesignerInstall.Root(), "Designer", "Designer.config")
         Dim kept As String = File.ReadAllText(settings)
-        Dim steps As String()
+        Dim steps, related As String()
         Try
-            steps = DesignerInstall.Run(Function(session As PageSession) session.DropTablePanelAndSave(folder, "Customers", "Show-Customers-Table", "Data Entry Form for", "Unrelated Tables", "Products"))
+            steps = DesignerInstall.Run(Function(session As PageSession) session.DropTablePanelAndSave(folder, "Customers", "Show-Customers-Table", Nothing, "Data Entry Form for", "Unrelated Tables", "Products"))
+            related = DesignerInstall.Run(Function(session As PageSession) session.DropTablePanelAndSave(folder, "Customers", "Show-Customers-Table", "CustomersTableControl", "Data Entry Form for", "Orders"))
         Finally
             File.WriteAllText(settings, kept)
         End Try
@@ -94,6 +98,10 @@ Public Class PageDesignerTests
         Dim saved As New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Customers", "Show-Customers-Table.xml"))
         Assert.Contains("<GEN:TABLE NAME=""ProductsTableControl""/>", GalvaVik.Designer.LayoutDefinition.GetLayoutFromString(saved.GetLayoutDefinition()).GetLayoutByType(GalvaVik.Designer.LayoutType.PageLayout).Row(0).Cell(0).Value)
         Assert.True(saved.IsCompositorExisting("ProductsTableControl"))
+        Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Customers/Show-Customers-Table.aspx"))
+        Dim shown As String = String.Join(Environment.NewLine, related.Concat(built))
+        Assert.True(built(0) = "Finished." AndAlso built(built.Length - 1).Contains("<td>Ann</td><td>Oslo</td>") AndAlso built(built.Length - 1).Contains("<td>Pad</td><td>4.00</td>") AndAlso
+                    built(built.Length - 1).Contains("<td>2</td><td>2</td><td>2</td><td>1</td>"), shown)
     End Sub
 
     ' D17: the sum of a field dropped from the Fields tab opens the sums and counts wizard; its Finish, refused by the edition
@@ -317,13 +325,18 @@ Public Class PageSession
     End Function
 
     ''' <summary>The page open in the layout editor with the toolbox shown, the table at the end of the path under its
-    ''' Reports and Forms tab dropped on the first cell of the page's layout; the Configuration Wizard that opens driven
+    ''' Reports and Forms tab dropped on the first cell of the page's layout (or of the panel's, with a panel, opened as
+    ''' OpenPanel does); the Configuration Wizard that opens driven
     ''' through its steps (DrivePageBuilderWizard), the table's fields added on its fields step; then File > Save.
     ''' Returns the layout before, the kind of the table node's tag, the wizard's steps and the layout after.</summary>
-    Public Function DropTablePanelAndSave(folder As String, pageFolder As String, page As String, ParamArray path As String()) As String()
-        OpenInLayoutEditor(folder, pageFolder, page)
-        MainForm.Instance.miView_Toolbox.PerformClick()
-        DesignerWindow.Pump(1)
+    Public Function DropTablePanelAndSave(folder As String, pageFolder As String, page As String, panel As String, ParamArray path As String()) As String()
+        If panel IsNot Nothing Then
+            OpenPanel(folder, pageFolder, page, panel)
+        Else
+            OpenInLayoutEditor(folder, pageFolder, page)
+            MainForm.Instance.miView_Toolbox.PerformClick()
+            DesignerWindow.Pump(1)
+        End If
         Dim steps As New List(Of String) From {Layout()}
         Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
         Dim node As TreeNode = ToolboxNode(editor.PTab.trFields, "Reports", path)

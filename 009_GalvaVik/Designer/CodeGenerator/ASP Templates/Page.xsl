@@ -3,9 +3,9 @@
      ASPCodeGenFunctions as extension object urn:ASPCodeGenFunctions). Plainest form: the page's layout as the HTML
      layout block ImlComponent.CreateLayoutFile keeps, a table of its rows and cells between the layout's prolog and
      epilog (a master page's, or a page's that takes none, in a document whose head and form run at the server, as the
-     theme and the controls need; a page on a master has its content in its prolog and epilog); a cell that places a panel
-     (GEN:Panel NAME) holds the panel's control (GEN:Table of that name around the panel's layout), and each cell's GEN
-     tags are turned into ASP.NET markup by ProcessGenTags. -->
+     theme and the controls need; a page on a master has its content in its prolog and epilog); where a cell places a
+     panel (GEN:Panel NAME), the panel's control (GEN:Table of that name) is around the panel's layout, beside the rest of
+     the cell; the GEN tags of each cell and of the control are turned into ASP.NET markup by ProcessGenTags, once. -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns:gen="urn:ASPCodeGenFunctions">
   <xsl:output method="text" />
   <xsl:template match="/">
@@ -25,20 +25,33 @@
       <xsl:text>&#10;&lt;tr&gt;</xsl:text>
       <xsl:for-each select="Cell">
         <xsl:text>&lt;td&gt;</xsl:text>
-        <xsl:variable name="panel" select="substring-before(substring-after(Value, '&lt;GEN:Panel NAME=&quot;'), '&quot;')" />
-        <xsl:choose>
-          <xsl:when test="$panel != ''">
-            <xsl:variable name="layout"><xsl:apply-templates select="//Layout[@Name = $panel]" /></xsl:variable>
-            <xsl:value-of select="gen:ProcessGenTags(concat('&lt;GEN:Table NAME=&quot;', $panel, '&quot;&gt;', $layout, '&lt;/GEN:Table&gt;'))" />
-          </xsl:when>
-          <xsl:otherwise>
-            <xsl:value-of select="gen:ProcessGenTags(string(Value))" />
-          </xsl:otherwise>
-        </xsl:choose>
+        <xsl:call-template name="cell">
+          <xsl:with-param name="value" select="string(Value)" />
+        </xsl:call-template>
         <xsl:text>&lt;/td&gt;</xsl:text>
       </xsl:for-each>
       <xsl:text>&lt;/tr&gt;</xsl:text>
     </xsl:for-each>
     <xsl:text>&#10;&lt;/table&gt;&#10;</xsl:text>
+  </xsl:template>
+
+  <xsl:template name="cell">
+    <xsl:param name="value" />
+    <xsl:variable name="panel" select="substring-before(substring-after($value, '&lt;GEN:Panel NAME=&quot;'), '&quot;')" />
+    <xsl:choose>
+      <xsl:when test="$panel != ''">
+        <xsl:value-of select="gen:ProcessGenTags(substring-before($value, '&lt;GEN:Panel NAME=&quot;'))" />
+        <xsl:variable name="tags" select="gen:ProcessGenTags(concat('&lt;GEN:Table NAME=&quot;', $panel, '&quot;&gt;{LAYOUT}&lt;/GEN:Table&gt;'))" />
+        <xsl:value-of select="substring-before($tags, '{LAYOUT}')" />
+        <xsl:apply-templates select="//Layout[@Name = $panel]" />
+        <xsl:value-of select="substring-after($tags, '{LAYOUT}')" />
+        <xsl:call-template name="cell">
+          <xsl:with-param name="value" select="substring-after(substring-after($value, '&lt;GEN:Panel NAME=&quot;'), '&gt;')" />
+        </xsl:call-template>
+      </xsl:when>
+      <xsl:otherwise>
+        <xsl:value-of select="gen:ProcessGenTags($value)" />
+      </xsl:otherwise>
+    </xsl:choose>
   </xsl:template>
 </xsl:stylesheet>
