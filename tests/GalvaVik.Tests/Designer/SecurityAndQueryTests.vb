@@ -122,8 +122,8 @@ Public Class SecurityAndQueryTests
                 Dim parts As String() = round.Split("|"c)
                 OnWebServer(
                     Sub()
-                        Dim folder As String = "http://localhost:" & MainForm.Instance.PortNumber & "/" & parts(0).Substring(0, parts(0).LastIndexOf("/"c) + 1)
-                        Dim table As String = BuildSession.Served("http://localhost:" & MainForm.Instance.PortNumber & "/" & parts(0))
+                        Dim address As New Uri("http://localhost:" & MainForm.Instance.PortNumber & "/" & parts(0))
+                        Dim table As String = BuildSession.Served(address.AbsoluteUri)
                         Dim row As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Matches(table, "<tr>.*?</tr>").Cast(Of Text.RegularExpressions.Match)().FirstOrDefault(Function(r) r.Value.Contains(parts(1)))
                         Dim links As String() = Text.RegularExpressions.Regex.Matches(If(row Is Nothing, "", row.Value), "href=""([^""]*)""").Cast(Of Text.RegularExpressions.Match)().Select(Function(l) Net.WebUtility.HtmlDecode(l.Groups(1).Value)).ToArray()
                         If links.Length < 2 Then
@@ -131,8 +131,8 @@ Public Class SecurityAndQueryTests
                             Return
                         End If
                         seen.AddRange(links)
-                        seen.Add(BuildSession.Served(folder & links(0)))
-                        seen.AddRange(BuildSession.Save(folder & links(1), parts.Skip(2)))
+                        seen.Add(BuildSession.Served(New Uri(address, links(0)).AbsoluteUri))
+                        seen.AddRange(BuildSession.Save(New Uri(address, links(1)).AbsoluteUri, parts.Skip(2)))
                     End Sub)
             Next
             If rounds.Contains("encrypt") Then ConfigureApplication("EncryptURL", "false")
@@ -556,11 +556,11 @@ Public Class SecurityAndQueryTests
             Dim shown As String = String.Join(Environment.NewLine, seen)
             Dim key As String = "<key><cv><c>MemberID</c><v>1</v></cv><cv><c>ShiftNo</c><v>2</v></cv></key>"
             Assert.True(seen(0) = "Finished.", shown)
-            Assert.True(seen(1) = "Show-Members.aspx?Members=2" AndAlso seen(2) = "Edit-Members.aspx?Members=2" AndAlso seen(3).Contains("<td>Member Name</td><td>Bob</td>"), shown)
-            Assert.True(Net.WebUtility.UrlDecode(seen(6)) = "Show-Shifts.aspx?Shifts=" & key AndAlso Net.WebUtility.UrlDecode(seen(7)) = "Edit-Shifts.aspx?Shifts=" & key, shown)
+            Assert.True(seen(1) = "/Members/Show-Members.aspx?Members=2" AndAlso seen(2) = "/Members/Edit-Members.aspx?Members=2" AndAlso seen(3).Contains("<td>Member Name</td><td>Bob</td>"), shown)
+            Assert.True(Net.WebUtility.UrlDecode(seen(6)) = "/Shifts/Show-Shifts.aspx?Shifts=" & key AndAlso Net.WebUtility.UrlDecode(seen(7)) = "/Shifts/Edit-Shifts.aspx?Shifts=" & key, shown)
             Assert.True(seen(8).Contains("<td>Hours</td><td>6</td>") AndAlso seen(9).Contains("value=""6""") AndAlso seen(10).StartsWith("/Shifts/Show-Shifts-Table.aspx"), shown)
             Dim encrypted As String = seen(11).Substring(seen(11).IndexOf("=") + 1)
-            Assert.True(New BaseClasses.Utils.Crypto(BaseClasses.Utils.Crypto.Providers.DES).Decrypt(encrypted, "", True) = key AndAlso seen(12) = "Edit-Shifts.aspx?Shifts=" & encrypted, shown)
+            Assert.True(New BaseClasses.Utils.Crypto(BaseClasses.Utils.Crypto.Providers.DES).Decrypt(encrypted, "", True) = key AndAlso seen(12) = "/Shifts/Edit-Shifts.aspx?Shifts=" & encrypted, shown)
             Assert.True(seen(13).Contains("<td>Hours</td><td>16</td>") AndAlso seen(15).StartsWith("/Shifts/Show-Shifts-Table.aspx"), shown)
             Using cn As New MySql.Data.MySqlClient.MySqlConnection(database.ConnectionString)
                 cn.Open()

@@ -277,14 +277,14 @@ Namespace Designer.CodeGenerator
         End Function
 
         ''' <summary>
-        ''' The application-relative address of the table's page of a page type (its layout name, such as
+        ''' The address, from a page in a table's folder, of the table's page of a page type (its layout name, such as
         ''' "Show{SEP}{TABLE_NAME}{SEP}Table"): in the table's folder, named for the table, as the page types name the
-        ''' pages they make for a table (PredefinedPageManger.SetupDefaultLocation).
+        ''' pages they make for a table (PredefinedPageManger.SetupDefaultLocation, SetupDefaultTableProperties).
         ''' </summary>
         Public Function GetTablePageURL(ByVal tableName As String, ByVal pageLayoutName As String) As String
             Dim tableDef As XmlTableDefinition = Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(tableName)
             Dim separator As String = If(AppInfoSettings.Current.GetOriginalVersionAsVersion() < New Version(10, 0, 0), "", "-")
-            Return "~/" & PredefinedPageManger.GetFinalDirectoryName(tableDef) & "/" & AppWizardUtils.GetPageName(pageLayoutName.Replace("{SEP}", separator), tableDef.TableName) & ".aspx"
+            Return "../" & PredefinedPageManger.GetFinalDirectoryName(tableDef) & "/" & AppWizardUtils.GetPageName(pageLayoutName.Replace("{SEP}", separator), tableDef.TableName) & ".aspx"
         End Function
 
         ''' <summary>
