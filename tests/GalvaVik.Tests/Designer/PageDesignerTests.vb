@@ -326,8 +326,8 @@ Public Class PageSession
 
     ''' <summary>The page open in the layout editor with the toolbox shown, the table at the end of the path under its
     ''' Reports and Forms tab dropped on the first cell of the page's layout (or of the panel's, with a panel, opened as
-    ''' OpenPanel does); the Configuration Wizard that opens driven
-    ''' through its steps (DrivePageBuilderWizard), the table's fields added on its fields step; then File > Save.
+    ''' OpenPanel does); the Configuration Wizard that opens driven through its steps (DrivePageBuilderWizard), the
+    ''' table's fields added on its fields step; then File > Save.
     ''' Returns the layout before, the kind of the table node's tag, the wizard's steps and the layout after.</summary>
     Public Function DropTablePanelAndSave(folder As String, pageFolder As String, page As String, panel As String, ParamArray path As String()) As String()
         If panel IsNot Nothing Then
