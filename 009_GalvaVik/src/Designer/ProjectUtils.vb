@@ -284,9 +284,9 @@ Namespace Designer
         ''' <summary>
         ''' Acts only for framework 4.5 applications, and always on the current application's
         ''' folders, never on a folder passed in. With REST services enabled it copies the Web API
-        ''' DLLs into bin and creates App_Start\WebApiConfig from the template. With them disabled
-        ''' it deletes those DLLs, WebApiConfig, App_Start and Controllers, and removes the entries
-        ''' from the project.
+        ''' DLLs into bin, creates App_Start\WebApiConfig from the template and names its module in
+        ''' web.config. With them disabled it deletes those DLLs, WebApiConfig, its module's entry,
+        ''' App_Start and Controllers, and removes the entries from the project.
         ''' </summary>
         Friend Shared Sub CopyFilesForRestful(ByVal appType As SharedUtils.ApplicationProjectType, ByVal appCodeLang As CodeLanguage)
             If AppInfoSettings.Current.GetFrameworkFromString <> DesignerSettings.WhichFrameworkVersion.v4_5 Then
@@ -354,6 +354,17 @@ Namespace Designer
                 End If
 
             Next
+
+            ' The module that runs WebApiConfig (web.config's httpModules) comes and goes with it.
+            Dim webConfig As New WebConfigSettings(False)
+            If Not deploy Then
+                Dim modules As New XmlDocument()
+                modules.LoadXml("<httpModules><add name=""WebApiConfig"" type=""" & ApplicationFunctions.GetApplicationNamespace() & ".WebApiConfig"" /></httpModules>")
+                webConfig.SetSystemElement("httpModules", modules.DocumentElement)
+            Else
+                webConfig.RemoveSystemSetting("httpModules")
+            End If
+            webConfig.Save(False)
 
             'remove the App_Start file from the solution
             If deploy Then
@@ -2748,10 +2759,12 @@ Namespace Designer
         Friend Shared Function RemoveWebAPIAndControllers(ByVal projFile As VS2005ProjectFile, ByVal filePath As String, Optional ByVal appDirPath As String = "") As Boolean
 
             ' Removes only project entries; the files stay on disk. An empty appDirPath resolves
-            ' the Controllers folder of the current application, as elsewhere in this class.
+            ' the Controllers folder of the current application, as elsewhere in this class. A web
+            ' site has no project, so nothing to remove.
+            If projFile Is Nothing Then Return False
             projFile.RemoveFileReference(filePath, False)
             Dim contrrollerFolder As String = CommonUtils.GetPathForFolders(APPLICATION_CONTROLLERS, "", "", appDirPath)
-            If projFile IsNot Nothing AndAlso Directory.Exists(contrrollerFolder) Then
+            If Directory.Exists(contrrollerFolder) Then
                 Dim fileList() As String = Directory.GetFiles(contrrollerFolder)
                 Dim temp As String
                 For Each temp In fileList

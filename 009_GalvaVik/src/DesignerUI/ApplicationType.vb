@@ -160,6 +160,9 @@ Friend Class ApplicationType
                     _isAtInit = True
                     Restapi.Checked = True
                     _isAtInit = False
+                    ' The application step's box follows the node, as when the user checks it.
+                    AppWiz.Step6.cbxRESTful.Enabled = True
+                    AppWiz.Step6.cbxRESTful.Checked = True
                     ''greyout the other options 
                     MSsharept.ForeColor = Color.Gray
                     MSsharept10.ForeColor = Color.Gray

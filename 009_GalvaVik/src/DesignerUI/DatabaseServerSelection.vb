@@ -723,7 +723,7 @@ Partial Friend Class DatabaseServerSelection
         If Not (appWiz Is Nothing) AndAlso appWiz.CreatingNewApp Then
             validateNeeded = True
         Else
-            Dim s As String = Designer.SharedUtils.GetApplicationPath("", "Web.Config")
+            Dim s As String = Designer.SharedUtils.GetApplicationPath("", "Web.config")
             Dim t As String = Designer.CommonUtils.ReadTextFile(s)
             ' Plain, case-sensitive text search. The attribute must appear exactly as trust
             ' level="Full", in that spacing and quoting, to skip the question.

@@ -81,6 +81,8 @@ Partial Class FinishStep
         Me.cbxRESTful.Location = New System.Drawing.Point(170, 208)
         Me.cbxRESTful.Name = "cbxRESTful"
         Me.cbxRESTful.TabIndex = 6
+        ' Enabled by the type step's RESTful API node (ApplicationType), which keeps the box in step with it.
+        Me.cbxRESTful.Enabled = False
         Me.cbxRESTful.Text = "Serve a &RESTful API"
 
         '

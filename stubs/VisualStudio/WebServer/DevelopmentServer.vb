@@ -227,4 +227,9 @@ Public Class ListenerWorkerRequest
         Response.Body = _body.ToArray()
         Done.Set()
     End Sub
+    ' An error before the application runs (its App_Code does not compile) is answered with ASP.NET's error page, and
+    ' the request ended by closing the connection, with no EndOfRequest.
+    Public Overrides Sub CloseConnection()
+        EndOfRequest()
+    End Sub
 End Class

@@ -142,6 +142,16 @@ Public Class BuildApplicationTests
         Assert.True(result.Contains("1 error(s), 0 warning(s)."), shown)
     End Sub
 
+    ' A class of the application's own in App_Code that does not compile: the build finishes with its error, and the
+    ' web server (the development server's stand-in) answers a page with ASP.NET's compile error page.
+    <Fact>
+    Public Sub RebuiltSiteWhoseAppCodeFailsAnswersWithTheErrorPage()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "build-apps", "app-code", DesignerFixture.AppName))
+        File.WriteAllText(Path.Combine(folder, "App_Code", "Broken.cs"), "public class Broken { int x = ""text""; }")
+        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Customers/Show-Customers-Table.aspx"))
+        Assert.True(result(0) = "Finished with errors." AndAlso result(result.Length - 1).Contains("Compilation Error") AndAlso result(result.Length - 1).Contains("CS0029"), String.Join(Environment.NewLine, result))
+    End Sub
+
     ' Cancel on the build's first message: the build stops at the next step, before the pages and the compile (the
     ' only pages are the sign-in and sign-out pages New Application copies from the web site template).
     <Fact>

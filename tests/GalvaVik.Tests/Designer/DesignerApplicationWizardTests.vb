@@ -22,7 +22,7 @@ Public Class DesignerApplicationWizardTests
 
     <Fact>
     Public Sub ApplicationWizardEditsTheOpenApplicationAndFinishKeepsIt()
-        Dim folder As String = Copy("designer-edit")
+        Dim folder As String = Copy("designer-edit", DesignerFixture.WebApiApplicationFolder())
         Dim result As String() = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.EditAndFinish(folder))
         Dim report As String = String.Join(Environment.NewLine, result)
         Assert.True(result(0) = "open, EditAppliction, closed, open", report)
@@ -38,7 +38,7 @@ Public Class DesignerApplicationWizardTests
     ' style's is), and the application builds, with a RESTful controller for each table (OrderNotes has no key).
     <Fact>
     Public Sub ApplicationWizardAddingATableKeepsTheMenuItemControls()
-        Dim folder As String = Copy("designer-edit-table", DesignerFixture.RestfulApplicationFolder())
+        Dim folder As String = Copy("designer-edit-table", DesignerFixture.WebApiApplicationFolder())
         Dim result As String() = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.AddTableAndFinish(folder, DesignerFixture.Database(), "OrderNotes"))
         Assert.True(result.Any(Function(node) node.StartsWith("Presentation Layer (Pages)/OrderNotes/Show-OrderNotes-Table.")), String.Join(Environment.NewLine, result))
         Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False))
@@ -54,7 +54,7 @@ Public Class DesignerApplicationWizardTests
     <Fact>
     Public Sub NewPageAddsThePagesOfATable()
         ' D7/D8: on an application New Application made with the RESTful API, whose application step New Page never shows.
-        Dim folder As String = Copy("designer-page", DesignerFixture.RestfulApplicationFolder())
+        Dim folder As String = Copy("designer-page", DesignerFixture.WebApiApplicationFolder())
         Assert.Equal("True " & DesignerFixture.AppName, ApplicationStepValues(folder))
         Dim result As String() = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.AddTablePages(folder, DesignerFixture.Database()))
         Dim report As String = String.Join(Environment.NewLine, result)
@@ -69,7 +69,7 @@ Public Class DesignerApplicationWizardTests
 
     <Fact>
     Public Sub NewDatabaseConnectionAndVirtualForeignKey()
-        Dim folder As String = Copy("designer-connection", DesignerFixture.RestfulApplicationFolder())
+        Dim folder As String = Copy("designer-connection", DesignerFixture.WebApiApplicationFolder())
         Dim builder As New MySqlConnectionStringBuilder(DesignerFixture.Database())
         Dim second As String = builder.Database & "2"
         builder.Database = ""
@@ -111,7 +111,7 @@ Public Class ApplicationWizardSession
         DesignerWindow.Pump(3)
     End Sub
 
-    ''' <summary>Tools > Application Wizard, Next through its steps (the RESTful API served, right-to-left text), Finish: the
+    ''' <summary>Tools > Application Wizard, Next through its steps (right-to-left text), Finish: the
     ''' steps seen, whether the application stays open.</summary>
     Public Function EditAndFinish(folder As String) As String()
         Start()
@@ -120,7 +120,6 @@ Public Class ApplicationWizardSession
             Function(wizard, name, visit)
                 If visit = 1 Then Log("step " & name)
                 If Not steps.Contains(wizard.Mode.ToString()) Then steps.Add(wizard.Mode.ToString())
-                If name = "Step6" Then wizard.Step6.cbxRESTful.Checked = True
                 If name <> "Step7" Then Return "next"
                 ChooseLanguage(wizard)
                 wizard.Step7.rbRightToLeft.Checked = True
@@ -139,18 +138,20 @@ Public Class ApplicationWizardSession
         Return _log.Concat(Messages).ToArray()
     End Function
 
-    ''' <summary>Tools > Application Wizard: the table of the database checked on the tables step, Next through the
+    ''' <summary>Tools > Application Wizard: the table of the database (if any) checked on the tables step, the RESTful API
+    ''' (where restful is given) turned on by the type step's node or off by the application step's box, Next through the
     ''' steps, Finish.</summary>
-    Public Function AddTableAndFinish(folder As String, database As String, table As String) As String()
-        FinishWizard(folder, database, table)
+    Public Function AddTableAndFinish(folder As String, database As String, table As String, Optional restful As Boolean? = Nothing) As String()
+        FinishWizard(folder, database, table, restful)
         GalvaVik.DesignerUI.FileMenuHandler.CloseApplication(False)
         Log("reopen " & OpenApplication(folder))
         Return _log.Concat(Messages).Concat(ExplorerNodes()).ToArray()
     End Function
 
-    ''' <summary>Tools > Application Wizard: the table of the database (if any) checked on the tables step, Next through
-    ''' the steps, Finish, and its work waited for.</summary>
-    Private Sub FinishWizard(folder As String, database As String, table As String)
+    ''' <summary>Tools > Application Wizard: the table of the database (if any) checked on the tables step, the RESTful API
+    ''' (where restful is given) turned on or off as AddTableAndFinish does, the application step's box noted (enabled,
+    ''' checked), Next through the steps, Finish, and its work waited for.</summary>
+    Private Sub FinishWizard(folder As String, database As String, table As String, Optional restful As Boolean? = Nothing)
         OpenPastSampleCheck(folder)
         DriveWizard(Sub() MainForm.Instance.miTools_ApplicationWizard.PerformClick(),
             Function(wizard, name, visit)
@@ -159,6 +160,11 @@ Public Class ApplicationWizardSession
                 ElseIf name = "Step3" Then
                     PastTableLimit(wizard)
                     Return Nothing
+                ElseIf name = "Step5" AndAlso visit = 1 AndAlso restful.GetValueOrDefault() Then
+                    wizard.Step5.Restapi.Checked = True
+                ElseIf name = "Step6" AndAlso visit = 1 AndAlso restful.HasValue Then
+                    Log("RESTful box " & wizard.Step6.cbxRESTful.Enabled & " " & wizard.Step6.cbxRESTful.Checked)
+                    If Not restful.Value AndAlso wizard.Step6.cbxRESTful.Enabled Then wizard.Step6.cbxRESTful.Checked = False
                 ElseIf name = "Step7" Then
                     ChooseLanguage(wizard)
                     Return "finish"

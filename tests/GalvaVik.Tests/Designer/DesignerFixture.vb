@@ -29,10 +29,8 @@ Imports MySql.Data.MySqlClient
 '   <database of GALVAVIK_TEST_MYSQL>_roles.
 ' - DesignerFixture.LoansApplicationFolder() gives a third one on the tables Members and Loans (two foreign keys to
 '   Members, and Days; three loans of 10, 5 and 20 days, all borrowed by member 1 with member 2 as guarantor) and Shifts (a key of two columns, MemberID and ShiftNo) of the database <database of GALVAVIK_TEST_MYSQL>_loans.
-' - DesignerFixture.RestfulApplicationFolder() gives an application made as the first (once per run) with the RESTful API
-'   chosen on the application step.
-' - DesignerFixture.WebApiApplicationFolder() gives one made the same way with the type step's RESTful API node checked
-'   instead (an application on .NET 4.5).
+' - DesignerFixture.WebApiApplicationFolder() gives an application made as the first (once per run) with the type step's
+'   RESTful API node checked (an application on .NET 4.5; the application step's RESTful box follows that node).
 ' - DesignerFixture.Database gives the connection string of the fixture's database (the tables above; OrderNotes
 '   left out of the application, for tests that add a table).
 Friend Module DesignerFixture
@@ -86,8 +84,8 @@ Friend Module DesignerFixture
         End SyncLock
     End Function
 
-    ''' <summary>Where New Application chooses the RESTful API: the application step's box, or the type step's node.</summary>
-    Private Const ApplicationStep As String = "application step", TypeStep As String = "type step"
+    ''' <summary>Where New Application chooses the RESTful API: the type step's node.</summary>
+    Private Const TypeStep As String = "type step"
 
     ''' <summary>New Application in the folder on the database's tables (with the RESTful API where restful names the step): Nothing
     ''' when it wrote the application, else its log.</summary>
@@ -101,7 +99,6 @@ Friend Module DesignerFixture
     Friend Function NewApplication(folder As String, database As String, restful As String, sharePoint As String, ParamArray tables As String()) As String()
         Dim domain As AppDomain = Nothing
         Dim maker As NewApplicationSession = DesignerInstall.Create(Of NewApplicationSession)(domain)
-        maker.Restful = restful = ApplicationStep
         maker.TypeRestful = restful = TypeStep
         maker.SharePoint = sharePoint
         Try
@@ -137,13 +134,6 @@ Friend Module DesignerFixture
             "INSERT INTO Loans (BorrowerID, GuarantorID, Days) VALUES (1, 2, 10), (1, 2, 5), (1, 2, 20)",
             "CREATE TABLE Shifts (MemberID int NOT NULL, ShiftNo int NOT NULL, Hours int, PRIMARY KEY (MemberID, ShiftNo))",
             "INSERT INTO Shifts (MemberID, ShiftNo, Hours) VALUES (1, 1, 8), (1, 2, 6), (2, 1, 7)")
-    End Function
-
-    ''' <summary>An application made as the first (GalvaVikApp under designer-restful-app, once per run) with the RESTful API
-    ''' chosen on the application step; tests copy it to change it.</summary>
-    Friend Function RestfulApplicationFolder() As String
-        ApplicationFolder()
-        Return MadeApplication("designer-restful-app", "", ApplicationStep, {"Customers", "Products", "Orders"})
     End Function
 
     ''' <summary>An application made as the first (GalvaVikApp under designer-webapi-app, once per run) with the type step's
@@ -555,8 +545,10 @@ Public Class NewApplicationSession
 
     Private _tables As String()
 
-    ''' <summary>Whether the application step's RESTful API is chosen.</summary>
-    Public Property Restful As Boolean
+    ''' <summary>Instead of making the application: the application step's RESTful box noted (enabled, checked) at each of
+    ''' its shows, going back to the type step after the first to check its RESTful node, after the second to uncheck it,
+    ''' and cancelling the wizard after the third.</summary>
+    Public Property BoxWalk As Boolean
 
     ''' <summary>The SharePoint version the type step checks (its node's text), or Nothing.</summary>
     Public Property SharePoint As String
@@ -572,6 +564,14 @@ Public Class NewApplicationSession
         DriveWizard(AddressOf FileMenuHandler.NewApplication,
             Function(wizard, name, visit)
                 If visit = 1 Then Log("step " & name)
+                If BoxWalk AndAlso name = "Step6" Then
+                    Log("RESTful box " & wizard.Step6.cbxRESTful.Enabled & " " & wizard.Step6.cbxRESTful.Checked)
+                    If visit = 3 Then wizard.CancelClicked() Else CType(wizard.Controls.Find("back", True)(0), Button).PerformClick()
+                    Return Nothing
+                ElseIf BoxWalk AndAlso name = "Step5" AndAlso visit > 1 Then
+                    wizard.Step5.Restapi.Checked = visit = 2
+                    Return "next"
+                End If
                 If name = "Step3" AndAlso visit = 1 Then
                     ' Next with no table selected: the wizard's own message.
                 ElseIf name = "Step3" AndAlso visit > 2 Then
@@ -633,7 +633,6 @@ Public Class NewApplicationSession
             Case "Step6"
                 wizard.Step6.txtAppName.Text = AppName
                 wizard.Step6.txtAppDirectory.Text = folder
-                If Restful Then wizard.Step6.cbxRESTful.Checked = True
         End Select
     End Sub
 

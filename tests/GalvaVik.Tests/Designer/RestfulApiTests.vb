@@ -26,17 +26,9 @@ Public Class RestfulApiTests
     <Fact>
     Public Sub RestfulApplicationIsBuiltAndServedThroughItsControllers()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "build-apps", "webapi", DesignerFixture.AppName), DesignerFixture.WebApiApplicationFolder())
-        Directory.CreateDirectory(Path.Combine(folder, "App_Code", "Controllers"))
-        File.WriteAllText(Path.Combine(folder, "App_Code", "Controllers", "CustomersController.cs"), Controller)
-        Dim name As String = "Rest" & Guid.NewGuid().ToString("N").Substring(0, 8)
-        Using cn As New MySqlConnection(DesignerFixture.Database())
-            cn.Open()
-            Dim sql As Func(Of String, Object) = Function(text)
-                                                     Dim command As New MySqlCommand(text, cn)
-                                                     command.Parameters.AddWithValue("@name", name)
-                                                     Return command.ExecuteScalar()
-                                                 End Function
-            Try
+        WithCustomerName(
+            Sub(name, sql)
+                WriteController(folder)
                 Dim result As String() = DesignerInstall.Run(Function(session As RestfulSession) session.BuildServeAndAsk(folder,
                     "Customers/Add-Customers.aspx|" & name & "|Tromso|", "Customers/Edit-Customers.aspx?Customers=2|Bob|" & name & "|"))
                 Dim shown As String = String.Join(Environment.NewLine, result)
@@ -56,11 +48,87 @@ Public Class RestfulApiTests
                 ' records with their column values, and the total).
                 Dim records As Newtonsoft.Json.Linq.JArray = Newtonsoft.Json.Linq.JArray.Parse(CStr(Newtonsoft.Json.JsonConvert.DeserializeObject(result(result.Length - 1))))
                 Assert.True(records.Any(Function(r) r.ToString().Contains(name)) AndAlso records.Last.ToString().Contains("totalRows"), result(result.Length - 1))
+            End Sub)
+    End Sub
+
+    ''' <summary>The application's own controller of Customers (Controller) written into the application.</summary>
+    Private Shared Sub WriteController(folder As String)
+        Directory.CreateDirectory(Path.Combine(folder, "App_Code", "Controllers"))
+        File.WriteAllText(Path.Combine(folder, "App_Code", "Controllers", "CustomersController.cs"), Controller)
+    End Sub
+
+    ''' <summary>Runs work with a new customer name and a query on the fixture's database (its @name that name); the
+    ''' customer and order notes of that name are deleted afterwards, and customer 2 is in Bergen again.</summary>
+    Private Shared Sub WithCustomerName(work As Action(Of String, Func(Of String, Object)))
+        Dim name As String = "Rest" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Using cn As New MySqlConnection(DesignerFixture.Database())
+            cn.Open()
+            Dim sql As Func(Of String, Object) = Function(text)
+                                                     Dim command As New MySqlCommand(text, cn)
+                                                     command.Parameters.AddWithValue("@name", name)
+                                                     Return command.ExecuteScalar()
+                                                 End Function
+            Try
+                work(name, sql)
             Finally
                 sql("DELETE FROM Customers WHERE Name = @name")
+                sql("DELETE FROM OrderNotes WHERE Note = @name")
                 sql("UPDATE Customers SET City = 'Bergen' WHERE CustomerID = 2")
             End Try
         End Using
+    End Sub
+
+    ' D3: on New Application the application step's RESTful box can be checked only with the type step's RESTful API
+    ' node: disabled and unchecked without it, checked with it, and disabled and unchecked again once it is unchecked.
+    <Fact>
+    Public Sub ApplicationStepRestfulBoxFollowsTheTypeStep()
+        DesignerFixture.ApplicationFolder()
+        Dim domain As AppDomain = Nothing
+        Dim walker As NewApplicationSession = DesignerInstall.Create(Of NewApplicationSession)(domain)
+        walker.BoxWalk = True
+        Dim log As String()
+        Try
+            log = walker.Make(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "build-apps", "restful-box", DesignerFixture.AppName), DesignerFixture.Database(), "Customers")
+        Finally
+            DesignerInstall.Unload(domain)
+        End Try
+        Assert.True(log.Where(Function(line) line.StartsWith("RESTful box ")).SequenceEqual({"RESTful box False False", "RESTful box True True", "RESTful box False False"}), String.Join(Environment.NewLine, log))
+    End Sub
+
+    ' D4: Tools > Application Wizard on that application with the application step's RESTful box unchecked, OrderNotes
+    ' added in the same run, finishes with no error and leaves it without its RESTful API: no controllers, WebApiConfig,
+    ' module or Web API assemblies, RestfulEnabled False. Rebuild All finishes; its pages list, add and edit the rows
+    ' through BaseClasses directly, and OrderNotes' page lists its rows. The type step's node checked in the wizard again
+    ' gives the RESTful application back: built, its pages read and save through its own controller.
+    <Fact>
+    Public Sub ApplicationWizardTurnsTheRestfulApiOffAndOnAgain()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "build-apps", "webapi-off", DesignerFixture.AppName), DesignerFixture.WebApiApplicationFolder())
+        Dim webApi As String() = {Path.Combine("App_Code", "Controllers"), Path.Combine("App_Code", "App_Start"), Path.Combine("Bin", "System.Web.Http.dll"), Path.Combine("Bin", "System.Web.Http.WebHost.dll"), Path.Combine("Bin", "System.Net.Http.Formatting.dll")}
+        Dim present As Func(Of String, Boolean) = Function(f) File.Exists(Path.Combine(folder, f)) OrElse Directory.Exists(Path.Combine(folder, f))
+        WithCustomerName(
+            Sub(name, sql)
+                sql("INSERT INTO OrderNotes (OrderID, Note) VALUES (1, @name)")
+                Dim off As String() = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.AddTableAndFinish(folder, DesignerFixture.Database(), "OrderNotes", False))
+                Dim built As String() = DesignerInstall.Run(Function(session As RestfulSession) session.BuildServeAndAsk(folder,
+                    "Customers/Add-Customers.aspx|" & name & "|Tromso|", "Customers/Edit-Customers.aspx?Customers=2|Bob|" & name & "|", "OrderNotes/Show-OrderNotes-Table.aspx"))
+                Dim shown As String = String.Join(Environment.NewLine, off.Concat(built))
+                Assert.True(off.Contains("RESTful box True True") AndAlso Not off.Any(Function(line) line.Contains("Failed") OrElse line.Contains("Exception")), shown)
+                Assert.True(ToolsDialogsTests.AppSetting(folder, "RestfulEnabled") = "False" AndAlso Not File.ReadAllText(Path.Combine(folder, "Web.config")).Contains("WebApiConfig") AndAlso
+                            Not webApi.Any(present), shown)
+                ' Built and served through BaseClasses: the added customer listed, customer 2 edited, OrderNotes' row listed.
+                Assert.True(built(0) = "Finished." AndAlso built(built.Length - 1) = "(no request for records)", shown)
+                Assert.True(CStr(sql("SELECT City FROM Customers WHERE Name = @name")) = "Tromso" AndAlso built(built.Length - 5).Contains("<td>" & name & "</td><td>Tromso</td>") AndAlso
+                            CStr(sql("SELECT City FROM Customers WHERE CustomerID = 2")) = name AndAlso built(built.Length - 2).Contains("<td>" & name & "</td>"), shown)
+                ' On again, with the application's own controller of Customers.
+                Dim again As String() = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.AddTableAndFinish(folder, DesignerFixture.Database(), Nothing, True))
+                WriteController(folder)
+                Dim rebuilt As String() = DesignerInstall.Run(Function(session As RestfulSession) session.BuildServeAndAsk(folder, "Customers/Edit-Customers.aspx?Customers=2|Bob|Bergen|"))
+                shown = String.Join(Environment.NewLine, again.Concat(rebuilt))
+                Assert.True(again.Contains("RESTful box True True") AndAlso rebuilt(0) = "Finished." AndAlso ToolsDialogsTests.AppSetting(folder, "RestfulEnabled") = "True" AndAlso
+                            webApi.All(present) AndAlso File.ReadAllText(Path.Combine(folder, "Web.config")).Contains("WebApiConfig"), shown)
+                Dim requests As String() = File.ReadAllLines(Path.Combine(folder, "Temp", "requests.txt"))
+                Assert.True(requests.Contains("PostGetRecordList") AndAlso requests.Contains("PostEditRecord") AndAlso CStr(sql("SELECT City FROM Customers WHERE CustomerID = 2")) = "Bergen", String.Join(" ", requests) & Environment.NewLine & shown)
+            End Sub)
     End Sub
 
     ' D4: Tools > Application Wizard on that application, Next through its steps and Finish, keeps its RESTful API
@@ -80,15 +148,15 @@ Public Class RestfulApiTests
 
 End Class
 
-''' <summary>Rebuild All and the forms saved on the web server (BuildSession.RebuildAllAndSave), then the body the page
-''' posted for its list of records posted again to the controller.</summary>
+''' <summary>Rebuild All and the forms saved on the web server (BuildSession.RebuildAllAndSave; a page with no values
+''' is read only), then the body the page posted for its list of records posted again to the controller.</summary>
 Public Class RestfulSession
     Inherits BuildSession
 
     Public Function BuildServeAndAsk(folder As String, ParamArray forms As String()) As String()
         Dim result As New List(Of String)(RebuildAll(folder, False))
         OnWebServer(Sub()
-                        result.AddRange(forms.SelectMany(AddressOf Saved))
+                        result.AddRange(forms.SelectMany(Function(form) If(form.Contains("|"), Saved(form), {BuildSession.Served("http://localhost:" & GalvaVik.DesignerUI.Main.MainForm.Instance.PortNumber & "/" & form)})))
                         Dim body As String = Path.Combine(folder, "Temp", "list.json")
                         result.Add(If(File.Exists(body), Served("http://localhost:" & GalvaVik.DesignerUI.Main.MainForm.Instance.PortNumber & "/Controllers/Customers/PostGetRecordList", File.ReadAllText(body)), "(no request for records)"))
                     End Sub)
