@@ -220,7 +220,7 @@ Public Class BaseClassesDatabaseTests
 
     ''' <summary>
     ''' Export to delimited text: the column titles, then one line per record of the filter, with
-    ''' the foreign key's shown name next to it.
+    ''' the foreign key's shown name next to it and a NULL as an empty value.
     ''' </summary>
     <Fact>
     Public Sub ExportToDelimitedText()
@@ -228,12 +228,12 @@ Public Class BaseClassesDatabaseTests
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
         Try
             Dim where As New WhereClause()
-            where.iAND(Col(Orders, "CustomerID"), BaseFilter.ComparisonOperator.EqualsTo, "1")
+            where.iAND(Col(Orders, "CustomerID"), BaseFilter.ComparisonOperator.EqualsTo, "2")
             Dim text As String = Business.OrdersTable.Instance.ExportRecordData(where.GetFilter())
             Dim lines As String() = text.Split(New String() {vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
             Assert.Equal(3, lines.Length)
             Assert.Equal("""Order"",""Customer"",""Name"",""Amount"",""Order Date"",""Note""", lines(0))
-            Assert.Equal({"1,1,Ann,5.00,2026-01-01 00:00:00,rush", "4,1,Ann,40.00,2026-01-04 00:00:00,RUSH again"}, lines.Skip(1).OrderBy(Function(l) l).ToArray())
+            Assert.Equal({"2,2,Bob,20.00,2026-01-02 00:00:00,rush order", "5,2,Bob,50.00,2026-01-05 00:00:00,"}, lines.Skip(1).OrderBy(Function(l) l).ToArray())
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = culture
         End Try

@@ -2242,6 +2242,9 @@ Namespace Data.SqlProvider
 						selectSQLPart = "'""' || NVL({0}, '') || '""'"
 					End If
 
+				Case AdapterMetaData.SQLAdapterType.MySQL
+					selectSQLPart = "IFNULL({0}, '')"
+
 				Case Else
 					'+ for our reasons we will not convert the numeric and DateTime fields to varchar
 					'+ we will leave it as it is (it will be converted anyway from the dataReader)
