@@ -247,11 +247,9 @@ Public Class BuildSession
     ''' <summary>What the web server answers for the address (its error page too), or the error.</summary>
     Friend Shared Function Served(address As String) As String
         Try
-            Using client As New Net.WebClient With {.Encoding = Text.Encoding.UTF8}
-                Return client.DownloadString(address)
+            Using answer As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address, Nothing, Nothing)
+                Return New StreamReader(answer.GetResponseStream(), Text.Encoding.UTF8).ReadToEnd()
             End Using
-        Catch ex As Net.WebException When ex.Response IsNot Nothing
-            Return New StreamReader(ex.Response.GetResponseStream()).ReadToEnd()
         Catch ex As Exception
             Return ex.ToString()
         End Try

@@ -175,9 +175,11 @@ Public Class SecurityAndQueryTests
         End Function
 
         ' The answer to a GET of the address (a POST of the form fields given), redirects followed, with the cookies kept.
+        ' A page's first request compiles it, which on a busy machine takes longer than the default 100 seconds.
         Friend Shared Function Served(address As String, cookies As Net.CookieContainer, posted As String) As Net.HttpWebResponse
             Dim request As Net.HttpWebRequest = CType(Net.WebRequest.Create(address), Net.HttpWebRequest)
             request.CookieContainer = cookies
+            request.Timeout = 600000
             If posted IsNot Nothing Then
                 request.Method = "POST"
                 request.ContentType = "application/x-www-form-urlencoded"
