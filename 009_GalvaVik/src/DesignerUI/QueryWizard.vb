@@ -418,7 +418,7 @@ Partial Friend Class QueryWizard
     Protected Overrides Sub OnFinishClicked(ByVal e As System.EventArgs)
         'Save off the current ownerControl for the debug messages at the end.
         Dim oldOwnerControlComp As Cdf.ComponentAttributeGroup = _
-                    MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DataSourceTab.SelectedDataSourceComp
+                    MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DataSourceTab?.SelectedDataSourceComp
 
         MyBase.OnFinishClicked(e)
 
@@ -529,7 +529,7 @@ Partial Friend Class QueryWizard
         'Make sure the Query property get refreshed for the CurrentObject.
         'Don't call InitializeCurrentControlCBF since that method calls SelectTab on the DataSourceTab which results in focus changes being discarded.
 
-        MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DataSourceTab.ResetOnNextVisit(oldOwnerControlComp, False)
+        MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DataSourceTab?.ResetOnNextVisit(oldOwnerControlComp, False)
 
     End Sub
 
