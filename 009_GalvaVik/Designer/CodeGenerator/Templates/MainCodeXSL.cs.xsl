@@ -12,17 +12,20 @@
      FromFilter and ToFilter names, which is all the saved page keeps of them) a text input each, whose value adds a
      ColumnValueFilter on the field, at least the From and at most the To) before its contents (the filters and button),
      and gives each Literal of the page that looks up a sum of its table (the sums wizard's LOOKUP of its data source)
-     the total of the rows listed, through BaseClasses' GetColumnStatistics with the same filters, a record's panel a
+     the total of the rows listed, through BaseClasses' GetColumnStatistics with the same filters, and each chart of the
+     page (the charts wizard's asp:chart) a point per row of the data source its DataSourceName names (its table's index
+     select or cluster, its aggregate and its Top count), computed by BaseClasses' DataSource, a record's panel a
      table of its record's fields, each column's name and value, of the record whose key the page's address gives under
      the table's name (as the designer's links to a record page give it; no key, as on an add page, or a table without
      one: no values). The record panel of an Add or Edit record page (PanelStyle AddRec_DTB_Parent, EditRec_DTB_Parent)
      gives each field an input (the Edit page's filled with its record's values; read-only columns disabled) and a Save
      button: the new or read record takes the inputs through BaseClasses (SetString, IsValidValue) and is saved in a
-     transaction, then the page goes on to the table's Show Table page; a value BaseClasses refuses shows its message
+     transaction, then the page goes on to the table's Show Table page (named so too); a value BaseClasses refuses shows its message
      and nothing is saved. A page whose definition requires a sign-in (Self/LoginRequired, the roles the security wizard
      gives it) is authorized on load (BaseClasses' BasePage.Authorize sends a visitor not signed in to the sign-in page), in the
      Section 1 region, which a rebuild merges into an existing code-behind. A table's panel ends each row with links to
-     its table's Show and Edit record pages beside it, where they are, giving the record's key under the table's name in
+     its table's Show and Edit record pages (in the table's folder, named for the table as the page types name them,
+     whatever the page holding the panel is called), where they are, giving the record's key under the table's name in
      BaseClasses' key form (PrimaryKey.FormatValue; with the application's URLParametersEncrypted, encrypted by
      BaseClasses' Crypto with its URLEncryptionKey), which the record panels read back (the address not validated: a key
      of more than one column has the XML form, which ASP.NET's request validation refuses; the record page, in its
@@ -68,8 +71,6 @@
             </xsl:if>
             <xsl:if test="*[local-name() = 'Type'] = 'Table'">
               <xsl:variable name="table" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']))" />
-              <xsl:variable name="name" select="substring-after($page, '-')" />
-              <xsl:variable name="records" select="substring($name, 1, string-length($name) - string-length('-Table'))" />
               <xsl:variable name="filters" select="../*[*[local-name() = 'Type'] = 'FieldFilter' and (*[local-name() = 'Table'] | *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:Table']/*[local-name() = 'Value']) = current()/*[local-name() = 'Table']]" />
               <xsl:variable name="where">
                 <xsl:choose>
@@ -163,7 +164,7 @@
                 '                writer.Write(&quot;&lt;tr&gt;&quot;);&#10;',
                 '                foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;',
                 '                    writer.Write(&quot;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(record.GetValue(column).ToString()) + &quot;&lt;/td&gt;&quot;);&#10;',
-                '                writer.Write(this.Link(&quot;Show-', $records, '.aspx&quot;, &quot;Show&quot;, record) + this.Link(&quot;Edit-', $records, '.aspx&quot;, &quot;Edit&quot;, record) + &quot;&lt;/tr&gt;&quot;);&#10;            }&#10;',
+                '                writer.Write(this.Link(this.ResolveUrl(&quot;', cg:GetTablePageURL(*[local-name() = 'Table'], 'Show{SEP}{TABLE_NAME}'), '&quot;), &quot;Show&quot;, record) + this.Link(this.ResolveUrl(&quot;', cg:GetTablePageURL(*[local-name() = 'Table'], 'Edit{SEP}{TABLE_NAME}'), '&quot;), &quot;Edit&quot;, record) + &quot;&lt;/tr&gt;&quot;);&#10;            }&#10;',
                 '            writer.Write(&quot;&lt;/table&gt;&quot;);&#10;')" />
               <xsl:variable name="panelTable" select="string(*[local-name() = 'Table'])" />
               <xsl:for-each select="../*[*[local-name() = 'Type'] = 'Literal']">
@@ -175,6 +176,38 @@
                     '                BaseClasses.Data.SqlBuilderColumnSelection sum = new BaseClasses.Data.SqlBuilderColumnSelection(false, false);&#10;',
                     '                sum.AddColumn(', $table, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'Field'], '&quot;), BaseClasses.Data.SqlBuilderColumnOperation.OperationType.Sum);&#10;',
                     '                ', $literal, '.Text = ', $table, '.Instance.GetColumnStatistics(sum, join, filter, null, null, 0, 100);&#10;            }&#10;')" />
+                </xsl:for-each>
+              </xsl:for-each>
+              <xsl:for-each select="../*[*[local-name() = 'ControlClass'] = 'System.Web.UI.DataVisualization.Charting.Chart']">
+                <xsl:variable name="chart" select="string(*[local-name() = 'Name'])" />
+                <xsl:variable name="passthrough" select="*[local-name() = 'PassthroughAttributes']/*" />
+                <xsl:variable name="label" select="string($passthrough[*[local-name() = 'Name'] = 'Formula:IndexLabel']/*[local-name() = 'Value'])" />
+                <xsl:variable name="value" select="string($passthrough[*[local-name() = 'Name'] = 'Formula:ValueData']/*[local-name() = 'Value'])" />
+                <xsl:for-each select="../*[*[local-name() = 'Name'] = $passthrough[*[local-name() = 'Name'] = 'DataSourceName']/*[local-name() = 'Value']]">
+                  <xsl:variable name="source" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']), '.Instance')" />
+                  <xsl:variable name="cluster" select="*[local-name() = 'Cluster']" />
+                  <xsl:variable name="aggregate" select="*[local-name() = 'Selects']/*[*[local-name() = 'SQLOperation'] != 'None'][1]" />
+                  <xsl:variable name="operation" select="substring-before(substring-after('CountOf:COUNT Sum:SUM Average:AVG Maximum:MAX Minimum:MIN ', concat($aggregate/*[local-name() = 'SQLOperation'], ':')), ' ')" />
+                  <xsl:variable name="item">
+                    <xsl:choose>
+                      <xsl:when test="string($aggregate/*[local-name() = 'Field']) = ''">new BaseClasses.Data.SelectItem(BaseClasses.Data.SelectItem.ItemType.AllColumns, <xsl:value-of select="concat($source, ', &quot;', $value, '&quot;)')" /></xsl:when>
+                      <xsl:otherwise><xsl:value-of select="concat('new BaseClasses.Data.SelectItem(', $source, '.TableDefinition.ColumnList.GetByAnyName(@&quot;', $aggregate/*[local-name() = 'Field'], '&quot;), ', $source, ', false, &quot;', $value, '&quot;)')" /></xsl:otherwise>
+                    </xsl:choose>
+                  </xsl:variable>
+                  <xsl:value-of select="concat('            System.Web.UI.DataVisualization.Charting.Chart ', $chart, ' = this.FindControl(&quot;', $chart, '&quot;) as System.Web.UI.DataVisualization.Charting.Chart;&#10;',
+                    '            if (', $chart, ' != null)&#10;            {&#10;',
+                    '                BaseClasses.Data.DataSource source = new BaseClasses.Data.DataSource(&quot;', *[local-name() = 'Name'], '&quot;, ', $source, ', ', number(concat('0', *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'Top']/*[local-name() = 'Value'])), ', 0);&#10;',
+                    '                BaseClasses.Data.SelectItem index = new BaseClasses.Data.SelectItem(', $source, '.TableDefinition.ColumnList.GetByAnyName(@&quot;', $cluster/*[local-name() = 'Field'], substring(*[local-name() = 'Selects']/*[*[local-name() = 'SQLOperation'] = 'None']/*[local-name() = 'Field'], 1, 1000 * not($cluster)), '&quot;), ', $source, ', false, &quot;', $label, '&quot;);&#10;')" />
+                  <xsl:choose>
+                    <xsl:when test="$cluster">
+                      <xsl:value-of select="concat('                source.SetClusters(index, ', number(concat('0', $cluster/*[local-name() = 'PeriodsShown'])), ', @&quot;', $cluster/*[local-name() = 'FirstStartDate'], '&quot;, @&quot;', $cluster/*[local-name() = 'Interval'], '&quot;);&#10;')" />
+                    </xsl:when>
+                    <xsl:otherwise>
+                      <xsl:value-of select="concat('                source.AddSelectItem(index);&#10;                source.AddAggregateOrderBy(&quot;', $value, '&quot;, OrderByItem.OrderDir.Asc);&#10;')" />
+                    </xsl:otherwise>
+                  </xsl:choose>
+                  <xsl:value-of select="concat('                source.AddSelectItem(new BaseClasses.Data.SelectItem(BaseClasses.Data.SelectItem.Operation.', $operation, ', ', $item, ', &quot;', $value, '&quot;));&#10;',
+                    '                ', $chart, '.Series.Add(&quot;Series1&quot;).Points.DataBindXY(', substring('source.GetFormatedCluster()', 1, 27 * boolean($cluster)), substring(concat('source.GetStringColumn(&quot;', $label, '&quot;)'), 1, 1000 * not($cluster)), ', source.GetDecimalColumn(&quot;', $value, '&quot;));&#10;            }&#10;')" />
                 </xsl:for-each>
               </xsl:for-each>
               <xsl:text>            base.RenderContents(writer);&#10;        }&#10;</xsl:text>
@@ -226,7 +259,7 @@
                 '                BaseClasses.Utils.DbUtils.RollBackTransaction();&#10;',
                 '                this.message.Text = System.Web.HttpUtility.HtmlEncode(ex.Message);&#10;                return;&#10;            }&#10;',
                 '            finally&#10;            {&#10;                BaseClasses.Utils.DbUtils.EndTransaction();&#10;            }&#10;',
-                '            this.Page.Response.Redirect(&quot;Show-', substring-after(/*/*[local-name() = 'Self']/*[local-name() = 'Name'], '-'), '-Table.aspx&quot;);&#10;        }&#10;')" />
+                '            this.Page.Response.Redirect(&quot;', cg:GetTablePageURL(*[local-name() = 'Table'], 'Show{SEP}{TABLE_NAME}{SEP}Table'), '&quot;);&#10;        }&#10;')" />
             </xsl:if>
             <xsl:if test="*[local-name() = 'Type'] = 'Record' and not($edits)">
               <xsl:variable name="table" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']))" />
