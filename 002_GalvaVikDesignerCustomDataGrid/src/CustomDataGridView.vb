@@ -60,7 +60,7 @@ Public Enum CommandType
     IsSPAttachToEmbeddedForInSDT
     ShowDoubleClickProcessTag
     CommitChanges
-    CodeControlChanged
+    FindTagInComponentDefinition
     versionConflictPageRecreateContinue
     IsGenTagPresentInDesign
     SelectTagInTree
@@ -84,7 +84,7 @@ Public Enum CommandType
     ShowCellEditor = ExpandCellEditorTab
     ShowCustomizationCodeTabsEditor = ExpandCodeTab
     RowChanged = ResetAllTabs
-    FindTagInComponentDefinition = CurrentTagChanged
+    CodeControlChanged = CurrentTagChanged
 End Enum
 
 ''' <summary>

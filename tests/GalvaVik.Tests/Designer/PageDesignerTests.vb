@@ -72,14 +72,14 @@ Public Class PageDesignerTests
         Assert.True(saved.IsCompositorExisting("City"))
     End Sub
 
-    ' D14: a table under Unrelated Tables of the toolbox's Reports and Forms tab (tagged with its panel style from the page
-    ' style's toolbox styles, which the style lacked) dropped on the page's layout opens the Configuration Wizard on the
-    ' table (the dialog now given its panel types and templates, the steps' lists made), which goes through its type,
+    ' D14: a table under Unrelated Tables of the toolbox's Reports and Forms tab (tagged with its panel style from the
+    ' page style's toolbox styles, which the style lacked) dropped on the page's layout opens the Configuration Wizard on
+    ' the table (the dialog now given its panel types and templates, the steps' lists made), which goes through its type,
     ' style and fields steps; Finish adds the table's panel to the page (its name had been added twice to the page's
-    ' names) and the editor shows the new panel's layout; File > Save writes the panel to the page's file. A related table
-    ' (Orders, by its key to Customers) dropped on the page's panel goes the same way; Rebuild All then builds the page
-    ' with both (the one beside the page's panel in its cell had been left out of the markup, the related one nested in
-    ' itself: CS0102), and the served page lists the three tables' rows.
+    ' names) and the page's layout shows it in the cell it was dropped on; File > Save writes the panel to the page's
+    ' file. A related table (Orders, by its key to Customers) dropped on the page's panel goes the same way; Rebuild All
+    ' then builds the page with both (the one beside the page's panel in its cell had been left out of the markup, the
+    ' related one nested in itself: CS0102), and the served page lists the three tables' rows.
     <Fact>
     Public Sub DroppedTablePanelIsAddedToThePage()
         Dim folder As String = Copy("TablePanel")
@@ -93,8 +93,8 @@ Public Class PageDesignerTests
         Finally
             File.WriteAllText(settings, kept)
         End Try
-        Assert.Equal({"Show-Customers-Table: 1 rows, first <GEN:Panel NAME=""CustomersTableControl""/>", "tag PanelsTreeObject", "TypeStep", "StyleStep", "FieldStep",
-                      "ProductsTableControl: 2 rows, first "}, steps)
+        Assert.Equal({"Show-Customers-Table: 1 rows, first <GEN:Panel NAME=""CustomersTableControl""/>", "tag PanelsTreeObject", "TypeStep", "StyleStep", "FieldStep"}, steps.Take(5))
+        Assert.True(steps(5).StartsWith("Show-Customers-Table: 1 rows, first ") AndAlso steps(5).Contains("<GEN:TABLE NAME=""ProductsTableControl""/>"), steps(5))
         Dim saved As New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Customers", "Show-Customers-Table.xml"))
         Assert.Contains("<GEN:TABLE NAME=""ProductsTableControl""/>", GalvaVik.Designer.LayoutDefinition.GetLayoutFromString(saved.GetLayoutDefinition()).GetLayoutByType(GalvaVik.Designer.LayoutType.PageLayout).Row(0).Cell(0).Value)
         Assert.True(saved.IsCompositorExisting("ProductsTableControl"))

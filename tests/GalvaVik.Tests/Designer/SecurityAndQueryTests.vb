@@ -320,31 +320,33 @@ Public Class SecurityAndQueryTests
             Return DriveQueryWizard(Sub() BlockEditor.ShowQueryWizardDialog(panel, "TablesStep"), sort, filter)
         End Function
 
-        ' The page in the layout editor (View > Properties shown), its panel chosen in the property sheet's list of the
-        ' page's controls, then the empty cell beside the panel's clicked (the sheet keeps the panel; the block editor has
-        ' no Data Sources tab for an empty cell) and the panel's SQL query property's editor opened (the property's
-        ' button): the query wizard, driven as PanelQueryWizard does.
+        ' The page in the layout editor (View > Properties shown), the empty cell beside the panel's clicked, then the panel
+        ' chosen in the property sheet's list of the page's controls and its SQL query property's editor opened (the
+        ' property's button): the control the list shows then, the panel's Data source table property, then the query
+        ' wizard, driven as PanelQueryWizard does.
         Public Function PropertySheetQueryWizard(pageFolder As String, page As String, panel As String, sort As String, ParamArray filter As String()) As String()
             SelectPage(pageFolder, page)
             MainForm.Instance.miView_DesignMode.PerformClick()
             MainForm.Instance.miView_Property.PerformClick()
             DesignerWindow.Pump(2)
             Dim sheet As PropertySheet = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.PropertySheet
-            sheet.ControlDropdown.SelectedIndex = sheet.ControlDropdown.Items.Cast(Of Object)().ToList().FindIndex(Function(i) i.ToString() = panel)
-            DesignerWindow.Pump(1)
             Dim grid As GalvaVik.Designer.CustomDataGrid.Grid = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DataGridEditor1.CurrentGrid
             Dim cell As System.Drawing.Rectangle = grid.GetCellDisplayRectangle(1, 0, False)
             For Each press As String In {"OnMouseDown", "OnMouseUp"}
                 GetType(Control).GetMethod(press, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New MouseEventArgs(MouseButtons.Left, 1, cell.X + cell.Width \ 2, cell.Y + cell.Height \ 2, 0)})
             Next
             DesignerWindow.Pump(1)
+            sheet.ControlDropdown.SelectedIndex = sheet.ControlDropdown.Items.Cast(Of Object)().ToList().FindIndex(Function(i) i.ToString() = panel)
+            DesignerWindow.Pump(1)
             Dim root As GridItem = sheet.propertyGridEx1.SelectedGridItem
             While root.Parent IsNot Nothing
                 root = root.Parent
             End While
-            Dim query As GridItem = root.GridItems.Cast(Of GridItem)().SelectMany(Function(c) c.GridItems.Cast(Of GridItem)()).First(Function(i) i.Label = "SQL query")
+            Dim items As GridItem() = root.GridItems.Cast(Of GridItem)().SelectMany(Function(c) c.GridItems.Cast(Of GridItem)()).ToArray()
+            Dim query As GridItem = items.First(Function(i) i.Label = "SQL query")
             Dim editor As Drawing.Design.UITypeEditor = CType(query.PropertyDescriptor.GetEditor(GetType(Drawing.Design.UITypeEditor)), Drawing.Design.UITypeEditor)
-            Return DriveQueryWizard(Sub() editor.EditValue(CType(query, System.ComponentModel.ITypeDescriptorContext), CType(query, IServiceProvider), query.Value), sort, filter)
+            Return {sheet.SelectedControlName, CStr(items.First(Function(i) i.Label = "Data source table").Value)}.Concat(
+                DriveQueryWizard(Sub() editor.EditValue(CType(query, System.ComponentModel.ITypeDescriptorContext), CType(query, IServiceProvider), query.Value), sort, filter)).ToArray()
         End Function
 
         ' The page in the layout editor, the panel in its first cell right-clicked (the grid's current tag) and Data
@@ -531,9 +533,11 @@ Public Class SecurityAndQueryTests
             End Sub)
     End Sub
 
-    ' D16: the panel query wizard opened from the Customers table page's panel's SQL query property in the property sheet
-    ' (its Finish read the block editor's Data Sources tab, of which there is none while an empty cell of the layout is
-    ' chosen: a NullReferenceException, and the wizard stayed open) saves CustomerID greater than 1 and City equal to "Oslo" with ORDER BY Name descending; the rebuilt page
+    ' D16, D15: with an empty cell of the Customers table page's layout current, the panel chosen in the property sheet's
+    ' list is selected and stays in the list (the grid's tag change went to the handler that opens a panel's own layout,
+    ' which listed the panel's controls in its place); its Data source table property names its table (it read the
+    ' page's table name as a unique name: "Unknown server type!"), and the panel query wizard opened from its SQL query
+    ' property saves CustomerID greater than 1 and City equal to "Oslo" with ORDER BY Name descending; the rebuilt page
     ' lists the customers of Oslo after the first, by name descending (the first, Ann of Oslo, and Bob of Bergen not).
     <Fact>
     Public Sub RebuiltTablePageListsThePanelQueryRows()
@@ -555,6 +559,7 @@ Public Class SecurityAndQueryTests
                         Dim served As String() = tools.RebuildAllAndServe("Customers/Show-Customers-Table.aspx")
                         Dim page As String = served(served.Length - 1)
                         Dim shown As String = String.Join(Environment.NewLine, steps.Concat(served).Concat(tools.Messages))
+                        Assert.True(steps(0) = "CustomersTableControl" AndAlso steps(1) = "Customers", shown)
                         Assert.True(steps.Contains("QueryFinishStep") AndAlso Not steps.Any(Function(t) t.Contains("Exception")), shown)
                         Assert.True(served(0) = "Finished.", shown)
                         Assert.True(page.Contains("<td>Di" & mark & "</td>") AndAlso page.IndexOf("<td>Di" & mark & "</td>") < page.IndexOf("<td>Cy" & mark & "</td>"), shown)

@@ -54,7 +54,7 @@ DisplayName("Control type"), Description("The type of control to display.")> Pub
     ''' </summary>
     <DisplayName("Data source table"), Category("[Application generation]"), Description("Data Source Table")> Public ReadOnly Property bb() As Object
         Get
-            Return GalvaVik.Designer.TableNamingManager.GetDatabaseAndTableDisplayText(comp.TableName)
+            Return GalvaVik.Designer.TableNamingManager.GetDatabaseAndTableDisplayText(GalvaVik.Designer.TableNamingManager.GetTableUniqueName(comp.TableName))
         End Get
     End Property
 
