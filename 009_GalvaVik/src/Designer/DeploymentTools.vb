@@ -517,6 +517,12 @@ Namespace Designer
             If errorCount = 0 AndAlso genDeploymentInstaller AndAlso AppInfoSettings.Current.GetOptionBoolean("GenerateMSIInstaller", Nothing, False) Then
                 errorCount = CompileFrameworkInstaller(messageDelegate)
             End If
+            ' The generated files the build left as they were, being read-only (Build > Source Control's Alert), as the
+            ' stored procedures' regeneration shows them.
+            If ReadOnlyFiles.Count > 0 Then
+                ShowMessage(messageDelegate, PageUtils.GetTextForReadOnlyWarningMultipleFiles(ReadOnlyFiles, "Rebuild your application (Build, Rebuild All)", "overwrite", -1), StatusMessage.MessageLevel.Warning, StatusMessage.MessagePriority.Normal)
+                ReadOnlyFiles.Clear()
+            End If
             If errorCount = 0 Then
                 ShowMessage(messageDelegate, "Build complete.", StatusMessage.MessageLevel.Success, StatusMessage.MessagePriority.Normal)
             End If

@@ -63,4 +63,49 @@ Public Class SourceControlTests
         End Try
     End Sub
 
+    ' With Alert, Rebuild All leaves a generated data-access file made read-only (and changed) by hand as it is and names
+    ' it in the build's warnings (its path as the designer joins it, with "\"); with Overwrite, the next Rebuild All
+    ' rewrites it and warns of nothing.
+    <Fact>
+    Public Sub RebuildAllNamesTheReadOnlyFileItLeftAndOverwriteRewritesIt()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "build-apps", "read-only", DesignerFixture.AppName))
+        Dim file As String = Path.Combine(folder, "App_Code", "Data Access Layer", "BaseCustomersSqlTable.cs")
+        Dim checkedIn As String = "// Checked in." & vbLf & "namespace GalvaVikApp.Data { public class BaseCustomersSqlTable : BaseClasses.Data.SqlProvider.DynamicMySqlAdapter" &
+            " { public BaseCustomersSqlTable(string connectionName) : base(connectionName) { } } }"
+        IO.File.WriteAllText(file, checkedIn)
+        IO.File.SetAttributes(file, FileAttributes.ReadOnly)
+        Dim result As String() = DesignerFixture.Run(Function(session As ReadOnlyBuildSession) session.RebuildAll(file), folder)
+        Dim shown As String = String.Join(Environment.NewLine, result)
+        Assert.True(result(0) = "Finished.|0 error(s), 1 warning(s).|" & checkedIn AndAlso result(1).Replace("\", "/").Contains(file), shown)
+        Assert.True(result(2).StartsWith("Finished.||") AndAlso result(2).Contains("// Generated: the database access") AndAlso result(3) = "", shown)
+    End Sub
+
+    ''' <summary>Rebuild All after Build ▸ Source Control's Alert, then after its Overwrite: for each, the status dialog's
+    ''' last message, its count of errors and warnings and the file's text, then its warnings.</summary>
+    Public Class ReadOnlyBuildSession
+        Inherits DesignerSession
+
+        Public Function RebuildAll(file As String) As String()
+            Dim result As New List(Of String)
+            Try
+                For Each overwrite As Boolean In {False, True}
+                    ModalDialogs.Drive(Of SourceControl)(
+                        Sub() MainForm.Instance.miBuild_OverrideReadOnly.PerformClick(),
+                        Sub(d)
+                            d.rbnAlert.Checked = Not overwrite
+                            d.rbnOverwrite.Checked = overwrite
+                            d.btnOK.PerformClick()
+                        End Sub)
+                    Dim dialog As BuildStatusDialog = Build(New BuildStatusDialog(False, True, False, False, Nothing, DesignerSettings.Current.UsePreCompilation, Nothing, False))
+                    result.Add(dialog.lblProgressMessage.Text & "|" & dialog.lblErrorMessage.Text & "|" & IO.File.ReadAllText(file))
+                    result.Add(String.Join(vbLf, dialog._warnings.Cast(Of String)()))
+                    dialog.Close()
+                Next
+            Finally
+                DesignerSettings.Current.OverrideReadOnly = False
+            End Try
+            Return result.ToArray()
+        End Function
+    End Class
+
 End Class
