@@ -3222,7 +3222,7 @@ Namespace Utils
 			If Not String.IsNullOrEmpty(BaseClasses.Configuration.ApplicationSettings.Current.RestfulHost) Then
 				Return
 			End If
-			Dim startIndex As Integer = request.Url.AbsoluteUri.IndexOf(request.Url.AbsolutePath)
+			Dim startIndex As Integer = request.Url.AbsoluteUri.IndexOf(request.Url.AbsolutePath, request.Url.Scheme.Length + 3)
 
 			Dim url As String = request.Url.AbsoluteUri.Substring(0, startIndex + 1)
 		

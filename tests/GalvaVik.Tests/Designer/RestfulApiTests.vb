@@ -29,13 +29,14 @@ Public Class RestfulApiTests
         WithCustomerName(
             Sub(name, sql)
                 WriteController(folder)
-                Dim result As String() = DesignerInstall.Run(Function(session As RestfulSession) session.BuildServeAndAsk(folder,
+                Dim result As String() = DesignerInstall.Run(Function(session As RestfulSession) session.BuildServeAndAsk(folder, "",
                     "Customers/Add-Customers.aspx|" & name & "|Tromso|", "Customers/Edit-Customers.aspx?Customers=2|Bob|" & name & "|"))
                 Dim shown As String = String.Join(Environment.NewLine, result)
                 Assert.True(result(0) = "Finished.", shown)
                 For Each written As String In {Path.Combine("App_Code", "Controllers", "BaseCustomersController.cs"), Path.Combine("App_Code", "App_Start", "WebApiConfig.cs"), Path.Combine("Bin", "Newtonsoft.Json.dll"), Path.Combine("Bin", "System.Web.Http.dll")}
                     Assert.True(File.Exists(Path.Combine(folder, written)), written & ": " & shown)
                 Next
+                ' The server's first request was the site's root, which told BaseClasses where the API is (its RestfulHost).
                 ' The Add page saved the customer and went on to the table page, which lists it with the others.
                 Assert.True(CStr(sql("SELECT City FROM Customers WHERE Name = @name")) = "Tromso" AndAlso result(result.Length - 4).StartsWith("/Customers/Show-Customers-Table.aspx") AndAlso
                             result(result.Length - 4).Contains("<td>" & name & "</td><td>Tromso</td>") AndAlso result(result.Length - 4).Contains("<td>Ann</td><td>Oslo</td>"), shown)
