@@ -46,6 +46,14 @@ Module DevelopmentServer
     ''' <summary>The application's domain (made anew by the first request after ASP.NET unloaded it) answers the request.</summary>
     Private Sub Serve(ByVal context As HttpListenerContext, ByVal vpath As String, ByVal physical As String)
         Dim request As New RequestData(context.Request)
+        ' A folder's address ("/", "/Shared/") is served by the folder's default page, as the development server does; the
+        ' request's address stays the one asked.
+        Dim folder As String = Path.Combine(physical, Uri.UnescapeDataString(request.Path.Substring(Math.Min(request.Path.Length, vpath.TrimEnd("/"c).Length))).TrimStart("/"c))
+        If request.Path.EndsWith("/") AndAlso Directory.Exists(folder) Then
+            Dim files As IEnumerable(Of String) = Directory.GetFiles(folder).Select(AddressOf Path.GetFileName)
+            Dim page As String = {"default.aspx", "default.htm", "default.html"}.SelectMany(Function(name) files.Where(Function(file) String.Equals(file, name, StringComparison.OrdinalIgnoreCase))).FirstOrDefault()
+            If page IsNot Nothing Then request.FilePath = request.Path & page
+        End If
         Dim response As ResponseData = Nothing
         Dim site As SiteHost = Nothing
         While response Is Nothing
@@ -66,7 +74,7 @@ End Module
 ' What the listener took, handed to the application's domain.
 <Serializable>
 Public Class RequestData
-    Public Verb, RawUrl, Path, Query, Protocol, LocalAddress, RemoteAddress As String
+    Public Verb, RawUrl, Path, FilePath, Query, Protocol, LocalAddress, RemoteAddress As String
     Public LocalPort, RemotePort As Integer
     Public Headers As New List(Of String())
     Public Body As Byte()
@@ -75,6 +83,7 @@ Public Class RequestData
         Verb = request.HttpMethod
         RawUrl = request.RawUrl
         Path = request.Url.AbsolutePath
+        FilePath = Path
         Query = request.Url.Query.TrimStart("?"c)
         Protocol = "HTTP/" & request.ProtocolVersion.ToString()
         LocalAddress = request.LocalEndPoint.Address.ToString()
@@ -142,7 +151,7 @@ Public Class ListenerWorkerRequest
     Private ReadOnly _body As New MemoryStream()
 
     Public Sub New(ByVal request As RequestData)
-        MyBase.New(request.Path.Substring(Math.Min(request.Path.Length, HttpRuntime.AppDomainAppVirtualPath.TrimEnd("/"c).Length)).TrimStart("/"c), request.Query, Nothing)
+        MyBase.New(request.FilePath.Substring(Math.Min(request.FilePath.Length, HttpRuntime.AppDomainAppVirtualPath.TrimEnd("/"c).Length)).TrimStart("/"c), request.Query, Nothing)
         _request = request
     End Sub
 
@@ -161,13 +170,13 @@ Public Class ListenerWorkerRequest
     ' The file is the whole path: SimpleWorkerRequest takes what follows the first "/" of its page as path info, which
     ' would leave a page in a folder of the application (Troubleshooting/default.html) looked for as the folder.
     Public Overrides Function GetFilePath() As String
-        Return _request.Path
+        Return _request.FilePath
     End Function
     Public Overrides Function GetPathInfo() As String
         Return ""
     End Function
     Public Overrides Function GetFilePathTranslated() As String
-        Return MapPath(_request.Path)
+        Return MapPath(_request.FilePath)
     End Function
     Public Overrides Function GetLocalAddress() As String
         Return _request.LocalAddress

@@ -27,9 +27,9 @@ Public Class RunApplicationTests
     ' D32: Build > Run Application builds first (the run option "build before running"), which the edition's build
     ' limit refuses; past it, the build Run starts writes the pages and data-access classes of the application's tables
     ' and then runs the application on the web-server stand-in: the designer sees the server running, the address it
-    ' browses (the application's default.aspx) is on that server and serves the start page (Shared/Default.aspx while
-    ' none is set: the application's name), a table page it serves shows the rows the test put in the table, and
-    ' stopping the server ends it.
+    ' browses (the application's default.aspx) is on that server, the application's root (its default.aspx) serves the
+    ' start page (Shared/Default.aspx while none is set: the application's name), a table page it serves shows the rows
+    ' the test put in the table, and stopping the server ends it.
     <Fact>
     Public Sub RunApplicationServesTheTablePagesUntilTheServerIsStopped()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(Path.GetTempPath(), "i42run", DesignerFixture.AppName))
@@ -76,9 +76,9 @@ Public Class RunSession
     ''' <summary>
     ''' Build > Run Application, then, past the build limit, the build it starts in the status dialog, which runs the
     ''' application when it has built it: the build limit's message, the application's address on the server, whether
-    ''' the designer sees the server running, the page as the server serves it, what the application's default.aspx
-    ''' serves, whether the server has ended once stopped, then the build's last message and errors and the other
-    ''' messages.
+    ''' the designer sees the server running, the page as the server serves it, what the application's root (its
+    ''' default.aspx) serves, whether the server has ended once stopped, then the build's last message and errors and
+    ''' the other messages.
     ''' </summary>
     Public Function Run(folder As String, page As String) As String()
         Start()
@@ -93,7 +93,7 @@ Public Class RunSession
         Dim server As Integer = MainForm.Instance.WebServerProcessId
         Dim root As String = GalvaVik.Designer.ApplicationFunctions.GetUrl("")
         Dim answer As String = BuildSession.Served(root & page)
-        Dim served As String = BuildSession.Served(root & "default.aspx")
+        Dim served As String = BuildSession.Served(root)
         GalvaVik.Designer.WebServerUtils.WebServerStop()
         Dim stopped As Boolean = WaitFor(Function()
                                              Try
