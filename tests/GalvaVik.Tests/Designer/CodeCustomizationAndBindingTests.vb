@@ -60,9 +60,10 @@ Public Class CodeCustomizationAndBindingTests
         ' The field's label or value (the toolbox's Fields tab, group "Labels for" or "Fields for" the table) dropped on the
         ' panel's first cell, the control made of it chosen in the property sheet's list of the page's controls and its
         ' Configure button pressed; in the binding wizard, act, then OK; with nextField, that field's value dropped first
-        ' and, after the dialog closed, chosen and configured the same way (act on it, then Cancel); last File > Save.
-        Friend Function ConfigureDropped(folder As String, table As String, group As String, field As String, control As String, act As Func(Of BindingWizard, String), Optional nextField As String = Nothing) As String()
-            OpenPanel(folder, table, "Show-" & table & "-Table", table & "TableControl")
+        ' and, after the dialog closed, chosen and configured the same way (act on it, then Cancel); last File > Save. The
+        ' panel is the table page's, or with record the Show record page's.
+        Friend Function ConfigureDropped(folder As String, table As String, group As String, field As String, control As String, act As Func(Of BindingWizard, String), Optional nextField As String = Nothing, Optional record As Boolean = False) As String()
+            OpenPanel(folder, table, "Show-" & table & If(record, "", "-Table"), table & If(record, "RecordControl", "TableControl"))
             ' The property sheet shown (View > Properties).
             MainForm.Instance.miView_Property.PerformClick()
             DesignerWindow.Pump(1)
@@ -101,12 +102,12 @@ Public Class CodeCustomizationAndBindingTests
         End Function
     End Class
 
-    ''' <summary>ConfigureDropped on the table page's panel (Customers' by default) of a copy of the fixture's application
+    ''' <summary>ConfigureDropped on the table page's panel (Customers' by default; with record the Show record page's) of a copy of the fixture's application
     ''' (tools-apps/copy): the steps seen; saved is the dropped control as the page's file holds it after File > Save.</summary>
-    Private Shared Function ConfigureOnCopy(copy As String, group As String, field As String, control As String, act As Func(Of BindingWizard, String), ByRef saved As GalvaVik.Designer.Cdf.ComponentAttributeGroup, Optional nextField As String = Nothing, Optional table As String = "Customers") As String()
+    Private Shared Function ConfigureOnCopy(copy As String, group As String, field As String, control As String, act As Func(Of BindingWizard, String), ByRef saved As GalvaVik.Designer.Cdf.ComponentAttributeGroup, Optional nextField As String = Nothing, Optional table As String = "Customers", Optional record As Boolean = False) As String()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", copy, DesignerFixture.AppName))
-        Dim result As String() = DesignerInstall.Run(Function(session As BindingSession) session.ConfigureDropped(folder, table, group, field, control, act, nextField))
-        saved = New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, table, "Show-" & table & "-Table.xml")).GetCompositor(control, False)
+        Dim result As String() = DesignerInstall.Run(Function(session As BindingSession) session.ConfigureDropped(folder, table, group, field, control, act, nextField, record))
+        saved = New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, table, "Show-" & table & If(record, "", "-Table") & ".xml")).GetCompositor(control, False)
         Return result
     End Function
 
@@ -139,7 +140,8 @@ Public Class CodeCustomizationAndBindingTests
     ' D15 on a field's value (the page names its table by the table's own name, the naming policy by its unique name):
     ' the binding wizard opens on its Control Type tab with the field, and the display style chosen there is in the page;
     ' Rebuild All writes the value's text box into the page (its passthrough properties read the install's exclusions, D30),
-    ' a number's with its increment and decrement buttons, and the page is served.
+    ' a number's with its increment and decrement buttons, and the page is served. On the table panel the value is a
+    ' filter: 4.00 posted with the Filter button lists Pad alone, nothing posted both products.
     <Fact>
     Public Sub BindingWizardChangesTheDisplayStyleOfAFieldValue()
         Dim value As GalvaVik.Designer.Cdf.ComponentAttributeGroup = Nothing
@@ -153,12 +155,47 @@ Public Class CodeCustomizationAndBindingTests
         Assert.True(result.Contains("Control Type: Products.Price"), String.Join(Environment.NewLine, result))
         Assert.Equal({"FieldValue", "TextBox"}, {value.Type, value.GetAttribute("FieldDisplayStyle")})
         Dim folder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", "binding-value", DesignerFixture.AppName)
-        Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Products/Show-Products-Table.aspx"))
+        Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndFilter(folder, "Products/Show-Products-Table.aspx", "Price=4.00", "Price="))
         Dim page As String = File.ReadAllText(Path.Combine(folder, "Products", "Show-Products-Table.aspx"))
         Assert.True(built(0) = "Finished." AndAlso page.Contains("<asp:TextBox runat=""server"" id=""Price"""), String.Join(Environment.NewLine, built) & Environment.NewLine & page)
-        ' Served, the page holds the text box (its buttons bound through the page's FindControlRecursively) among the rows'
-        ' prices.
-        Assert.True(built(built.Length - 1).Contains("<td>Pad</td><td>4.00</td>") AndAlso Text.RegularExpressions.Regex.IsMatch(built(built.Length - 1), "<input type=""text"" [^>]*name=""[^""]*\$Price"""), built(built.Length - 1))
+        ' Served, the page holds the text box and its buttons (bound through the page's FindControlRecursively) among the
+        ' rows' prices.
+        Dim read As String = built(built.Length - 3)
+        Assert.True(read.Contains("<td>Pad</td><td>4.00</td>") AndAlso read.Contains("<td>Pen</td><td>2.50</td>") AndAlso TextBoxWithButtons(read, "Price") IsNot Nothing, read)
+        Assert.True(built(built.Length - 2).Contains("<td>Pad</td><td>4.00</td>") AndAlso Not built(built.Length - 2).Contains("<td>Pen</td>"), built(built.Length - 2))
+        Assert.True(built(built.Length - 1).Contains("<td>Pad</td><td>4.00</td>") AndAlso built(built.Length - 1).Contains("<td>Pen</td><td>2.50</td>"), built(built.Length - 1))
     End Sub
+
+    ' D15 on a record panel: Products' Name as a Literal and Price as a Text Box, each dropped on the Show record page's
+    ' panel and configured, show record 2's values on the served page: Pad, and 4.00 in the text box with its buttons.
+    <Fact>
+    Public Sub FieldValuesOnARecordPanelShowTheRecord()
+        Dim value As GalvaVik.Designer.Cdf.ComponentAttributeGroup = Nothing
+        Dim result As String() = ConfigureOnCopy("binding-record", "Fields for", "Name", "Name", Function(d As BindingWizard) Style(d, True), value, Nothing, "Products", True)
+        Dim folder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", "binding-record", DesignerFixture.AppName)
+        result = result.Concat(DesignerInstall.Run(Function(session As BindingSession) session.ConfigureDropped(folder, "Products", "Fields for", "Price", "Price", Function(d As BindingWizard) Style(d, False), Nothing, True))).ToArray()
+        Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Products/Show-Products.aspx?Products=2"))
+        Dim page As String = built(built.Length - 1)
+        Assert.True(built(0) = "Finished." AndAlso result.Contains("Products.Name") AndAlso result.Contains("Products.Price"), String.Join(Environment.NewLine, result.Concat(built)))
+        ' The record's own table shows Pad too: the Literal is the second.
+        Dim input As String = TextBoxWithButtons(page, "Price")
+        Assert.True(input IsNot Nothing AndAlso input.Contains(" value=""4.00""") AndAlso Text.RegularExpressions.Regex.Matches(page, ">\s*Pad\s*<").Count = 2, page)
+    End Sub
+
+    ''' <summary>The binding wizard's Literal or Text Box chosen on its Control Type tab; the table and field it shows.</summary>
+    Private Shared Function Style(d As BindingWizard, literal As Boolean) As String
+        With d.tabpageControlType.Controls.OfType(Of FieldValueTypeBinder)().First()
+            If literal Then .rbtnDSLiteral.PerformClick() Else .rbtnDSTextBox.PerformClick()
+            Return .lblTableField.Text
+        End With
+    End Function
+
+    ''' <summary>The served page's text input whose name ends with the field's, where the page also holds the increment
+    ''' and decrement buttons bound to it (by its id); else Nothing.</summary>
+    Private Shared Function TextBoxWithButtons(page As String, field As String) As String
+        Dim input As String = Text.RegularExpressions.Regex.Match(page, "<input [^>]*name=""[^""]*\$" & field & """[^>]*>").Value
+        Dim id As String = Text.RegularExpressions.Regex.Match(input, " id=""([^""]*)""").Groups(1).Value
+        Return If(input.Contains("type=""text""") AndAlso id <> "" AndAlso page.Contains("getElementById('" & id & "'),38)"), input, Nothing)
+    End Function
 
 End Class

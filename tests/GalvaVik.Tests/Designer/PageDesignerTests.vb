@@ -197,29 +197,33 @@ Public Class PageDesignerTests
     End Sub
 
     ' D18 on the served page: the chart of the count of loans by their days, added by the charts wizard as above on the
-    ' Loans table page, builds without errors, and the rebuilt page shows its points (label and value), those the wizard's
-    ' preview showed, read from the database; a loan's days changed changes them.
-    <Fact>
-    Public Sub BuiltChartShowsItsPoints()
-        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "ChartServed", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
-        Dim steps As String() = DesignerInstall.Run(Function(session As PageSession) session.DropChartAndSave(folder, "Loans", "Show-Loans-Table", "LoansTableControl", "Loans", "Loans", "Days"))
+    ' Loans table page or on its Show record page (no table panel), builds without errors, and the rebuilt page shows its
+    ' points (label and value), those the wizard's preview showed, read from the database; a loan's days changed changes
+    ' them, in the preview's order (by count, the largest first, as the wizard's default Smallest first reverses the
+    ' query's ascending order).
+    <Theory>
+    <InlineData("Show-Loans-Table", "LoansTableControl")>
+    <InlineData("Show-Loans", "LoansRecordControl")>
+    Public Sub BuiltChartShowsItsPoints(page As String, panel As String)
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "ChartServed" & page, DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
+        Dim steps As String() = DesignerInstall.Run(Function(session As PageSession) session.DropChartAndSave(folder, "Loans", page, panel, "Loans", "Loans", "Days"))
         Assert.True(steps(3) = "preview: 10 1, 20 1, 5 1", String.Join(Environment.NewLine, steps))
         Dim database As New MySql.Data.MySqlClient.MySqlConnectionStringBuilder(DesignerFixture.Database())
         database.Database &= "_loans"
         Dim result As String()
         Try
             result = DesignerInstall.Run(Function(session As BuildSession)
-                                             Dim built As String() = session.RebuildAll(folder, False, "Loans/Show-Loans-Table.aspx")
+                                             Dim built As String() = session.RebuildAll(folder, False, "Loans/" & page & ".aspx")
                                              BaseClassesDatabaseTests.ExecuteOn(database.ConnectionString, "UPDATE Loans SET Days = 10 WHERE Days = 5")
-                                             Return built.Concat(session.Serve("Loans/Show-Loans-Table.aspx")).ToArray()
+                                             Return built.Concat(session.Serve("Loans/" & page & ".aspx")).ToArray()
                                          End Function)
         Finally
             BaseClassesDatabaseTests.ExecuteOn(database.ConnectionString, "UPDATE Loans SET Days = 5 WHERE LoanID = 2")
         End Try
         Dim shown As String = String.Join(Environment.NewLine, result)
-        ' The chart's table: a row per point, its label and value.
-        Dim points As Func(Of String, String) = Function(page) String.Join(", ", Text.RegularExpressions.Regex.Matches(Text.RegularExpressions.Regex.Match(page, "LoansCountChart"">(.*?)</table>", Text.RegularExpressions.RegexOptions.Singleline).Groups(1).Value, "<td>([^<]*)</td><td>([^<]*)</td>").Cast(Of Text.RegularExpressions.Match)().Select(Function(m) m.Groups(1).Value & " " & m.Groups(2).Value).OrderBy(Function(t) t))
-        Assert.True(result(0) = "Finished." AndAlso points(result(result.Length - 2)) = "10 1, 20 1, 5 1" AndAlso points(result(result.Length - 1)) = "10 2, 20 1", shown)
+        ' The chart's table: a row per point, its label and value, in its order.
+        Dim points As Func(Of String, IEnumerable(Of String)) = Function(served) Text.RegularExpressions.Regex.Matches(Text.RegularExpressions.Regex.Match(served, "LoansCountChart"">(.*?)</table>", Text.RegularExpressions.RegexOptions.Singleline).Groups(1).Value, "<td>([^<]*)</td><td>([^<]*)</td>").Cast(Of Text.RegularExpressions.Match)().Select(Function(m) m.Groups(1).Value & " " & m.Groups(2).Value)
+        Assert.True(result(0) = "Finished." AndAlso String.Join(", ", points(result(result.Length - 2)).OrderBy(Function(t) t)) = "10 1, 20 1, 5 1" AndAlso String.Join(", ", points(result(result.Length - 1))) = "10 2, 20 1", shown)
     End Sub
 
     ' The first cell of the panel's layout in the page's file.

@@ -10,20 +10,26 @@
      field's values in the table its join reaches, which, chosen and posted with the Filter button, adds the join's
      ColumnJoinFilter and a ColumnValueFilter on that field; a range filter's From and To (its TextBox style, or its
      FromFilter and ToFilter names, which is all the saved page keeps of them) a text input each, whose value adds a
-     ColumnValueFilter on the field, at least the From and at most the To) before its contents (the filters and button),
+     ColumnValueFilter on the field, at least the From and at most the To; a field value on the table's panel outside its
+     rows, which the designer treats as a filter (InternalUse:TreatAs FieldFilter), the markup's own control, whose value
+     adds a ColumnValueFilter on its field) before its contents (the filters and button),
      and gives each Literal of the page that looks up a sum of its table (the sums wizard's LOOKUP of its data source)
-     the total of the rows listed, through BaseClasses' GetColumnStatistics with the same filters, and each chart of the
-     page (the charts wizard's asp:chart) a point per row of the data source its DataSourceName names (its table's index
-     select or cluster, its aggregate and its Top count), computed by BaseClasses' DataSource, a record's panel a
+     the total of the rows listed, through BaseClasses' GetColumnStatistics with the same filters; a record's panel a
      table of its record's fields, each column's name and value, of the record whose key the page's address gives under
      the table's name (as the designer's links to a record page give it; no key, as on an add page, or a table without
-     one: no values). The record panel of an Add or Edit record page (PanelStyle AddRec_DTB_Parent, EditRec_DTB_Parent)
+     one: no values), and gives each field value of its table in the layout (Literal, Label, Text Box...) its record's
+     value (BaseClasses' GetString). The first of these panels gives each chart of the page (the charts wizard's asp:chart)
+     a point per row of the data source its DataSourceName names (its table's index select or cluster, its aggregate
+     and its Top count), computed by BaseClasses' DataSource, in the order the wizard's preview shows them (the query's
+     ascending order by the aggregate, reversed unless the chart shows the largest first; a cluster's reversed for a Bar
+     chart). The record panel of an Add or Edit record page (PanelStyle AddRec_DTB_Parent, EditRec_DTB_Parent)
      gives each field an input (the Edit page's filled with its record's values; read-only columns disabled) and a Save
      button: the new or read record takes the inputs through BaseClasses (SetString, IsValidValue) and is saved in a
      transaction, then the page goes on to the table's Show Table page (named so too); a value BaseClasses refuses shows its message
      and nothing is saved. A page whose definition requires a sign-in (Self/LoginRequired, the roles the security wizard
-     gives it) is authorized on load (BaseClasses' BasePage.Authorize sends a visitor not signed in to the sign-in page), in the
-     Section 1 region, which a rebuild merges into an existing code-behind. A table's panel ends each row with links to
+     gives it) is authorized on load (BaseClasses' BasePage.Authorize sends a visitor not signed in to the sign-in page), and
+     each page binds on load (DataBind: the markup's data-binding expressions, such as a number's increment and decrement
+     buttons), in the Section 1 region, which a rebuild merges into an existing code-behind. A table's panel ends each row with links to
      its table's Show and Edit record pages (in the table's folder, named for the table as the page types name them,
      whatever the page holding the panel is called), where they are, giving the record's key under the table's name in
      BaseClasses' key form (PrimaryKey.FormatValue; with the application's URLParametersEncrypted, encrypted by
@@ -71,7 +77,7 @@
             </xsl:if>
             <xsl:if test="*[local-name() = 'Type'] = 'Table'">
               <xsl:variable name="table" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']))" />
-              <xsl:variable name="filters" select="../*[*[local-name() = 'Type'] = 'FieldFilter' and (*[local-name() = 'Table'] | *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:Table']/*[local-name() = 'Value']) = current()/*[local-name() = 'Table']]" />
+              <xsl:variable name="filters" select="../*[(*[local-name() = 'Type'] = 'FieldFilter' or *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:TreatAs']/*[local-name() = 'Value'] = 'FieldFilter') and (*[local-name() = 'Table'] | *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:Table']/*[local-name() = 'Value']) = current()/*[local-name() = 'Table']]" />
               <xsl:variable name="where">
                 <xsl:choose>
                   <xsl:when test="*[local-name() = 'QueryDefinition']"><xsl:value-of select="cg:GetQueryDefinitionCode($definition, *[local-name() = 'Name'])" /></xsl:when>
@@ -103,10 +109,15 @@
                       <xsl:otherwise>System.Web.UI.WebControls.DropDownList</xsl:otherwise>
                     </xsl:choose>
                   </xsl:variable>
-                  <xsl:value-of select="concat('        private ', $control, ' ', *[local-name() = 'Name'], ' = new ', $control, '();&#10;')" />
+                  <xsl:choose>
+                    <xsl:when test="$passthrough[*[local-name() = 'Name'] = 'InternalUse:TreatAs']/*[local-name() = 'Value'] = 'FieldFilter'">
+                      <xsl:value-of select="concat('        private System.Web.UI.ITextControl ', *[local-name() = 'Name'], '&#10;        {&#10;            get { return (System.Web.UI.ITextControl)this.FindControl(&quot;', *[local-name() = 'Name'], '&quot;); }&#10;        }&#10;')" />
+                    </xsl:when>
+                    <xsl:otherwise><xsl:value-of select="concat('        private ', $control, ' ', *[local-name() = 'Name'], ' = new ', $control, '();&#10;')" /></xsl:otherwise>
+                  </xsl:choose>
                 </xsl:for-each>
                 <xsl:text>&#10;        protected override void OnInit(System.EventArgs e)&#10;        {&#10;            base.OnInit(e);&#10;</xsl:text>
-                <xsl:for-each select="$filters">
+                <xsl:for-each select="$filters[not(*[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:TreatAs']/*[local-name() = 'Value'] = 'FieldFilter')]">
                   <xsl:variable name="passthrough" select="*[local-name() = 'PassthroughAttributes']/*" />
                   <xsl:variable name="range" select="substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 9) = 'FromFilter' or substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 7) = 'ToFilter'" />
                   <xsl:variable name="style" select="concat(string(*[local-name() = 'FieldDisplayStyle'] | $passthrough[*[local-name() = 'Name'] = 'FieldDisplayStyle']/*[local-name() = 'Value']), substring('TextBox', 1, 7 * $range))" />
@@ -178,38 +189,7 @@
                     '                ', $literal, '.Text = ', $table, '.Instance.GetColumnStatistics(sum, join, filter, null, null, 0, 100);&#10;            }&#10;')" />
                 </xsl:for-each>
               </xsl:for-each>
-              <xsl:for-each select="../*[*[local-name() = 'ControlClass'] = 'System.Web.UI.DataVisualization.Charting.Chart']">
-                <xsl:variable name="chart" select="string(*[local-name() = 'Name'])" />
-                <xsl:variable name="passthrough" select="*[local-name() = 'PassthroughAttributes']/*" />
-                <xsl:variable name="label" select="string($passthrough[*[local-name() = 'Name'] = 'Formula:IndexLabel']/*[local-name() = 'Value'])" />
-                <xsl:variable name="value" select="string($passthrough[*[local-name() = 'Name'] = 'Formula:ValueData']/*[local-name() = 'Value'])" />
-                <xsl:for-each select="../*[*[local-name() = 'Name'] = $passthrough[*[local-name() = 'Name'] = 'DataSourceName']/*[local-name() = 'Value']]">
-                  <xsl:variable name="source" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']), '.Instance')" />
-                  <xsl:variable name="cluster" select="*[local-name() = 'Cluster']" />
-                  <xsl:variable name="aggregate" select="*[local-name() = 'Selects']/*[*[local-name() = 'SQLOperation'] != 'None'][1]" />
-                  <xsl:variable name="operation" select="substring-before(substring-after('CountOf:COUNT Sum:SUM Average:AVG Maximum:MAX Minimum:MIN ', concat($aggregate/*[local-name() = 'SQLOperation'], ':')), ' ')" />
-                  <xsl:variable name="item">
-                    <xsl:choose>
-                      <xsl:when test="string($aggregate/*[local-name() = 'Field']) = ''">new BaseClasses.Data.SelectItem(BaseClasses.Data.SelectItem.ItemType.AllColumns, <xsl:value-of select="concat($source, ', &quot;', $value, '&quot;)')" /></xsl:when>
-                      <xsl:otherwise><xsl:value-of select="concat('new BaseClasses.Data.SelectItem(', $source, '.TableDefinition.ColumnList.GetByAnyName(@&quot;', $aggregate/*[local-name() = 'Field'], '&quot;), ', $source, ', false, &quot;', $value, '&quot;)')" /></xsl:otherwise>
-                    </xsl:choose>
-                  </xsl:variable>
-                  <xsl:value-of select="concat('            System.Web.UI.DataVisualization.Charting.Chart ', $chart, ' = this.FindControl(&quot;', $chart, '&quot;) as System.Web.UI.DataVisualization.Charting.Chart;&#10;',
-                    '            if (', $chart, ' != null)&#10;            {&#10;',
-                    '                BaseClasses.Data.DataSource source = new BaseClasses.Data.DataSource(&quot;', *[local-name() = 'Name'], '&quot;, ', $source, ', ', number(concat('0', *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'Top']/*[local-name() = 'Value'])), ', 0);&#10;',
-                    '                BaseClasses.Data.SelectItem index = new BaseClasses.Data.SelectItem(', $source, '.TableDefinition.ColumnList.GetByAnyName(@&quot;', $cluster/*[local-name() = 'Field'], substring(*[local-name() = 'Selects']/*[*[local-name() = 'SQLOperation'] = 'None']/*[local-name() = 'Field'], 1, 1000 * not($cluster)), '&quot;), ', $source, ', false, &quot;', $label, '&quot;);&#10;')" />
-                  <xsl:choose>
-                    <xsl:when test="$cluster">
-                      <xsl:value-of select="concat('                source.SetClusters(index, ', number(concat('0', $cluster/*[local-name() = 'PeriodsShown'])), ', @&quot;', $cluster/*[local-name() = 'FirstStartDate'], '&quot;, @&quot;', $cluster/*[local-name() = 'Interval'], '&quot;);&#10;')" />
-                    </xsl:when>
-                    <xsl:otherwise>
-                      <xsl:value-of select="concat('                source.AddSelectItem(index);&#10;                source.AddAggregateOrderBy(&quot;', $value, '&quot;, OrderByItem.OrderDir.Asc);&#10;')" />
-                    </xsl:otherwise>
-                  </xsl:choose>
-                  <xsl:value-of select="concat('                source.AddSelectItem(new BaseClasses.Data.SelectItem(BaseClasses.Data.SelectItem.Operation.', $operation, ', ', $item, ', &quot;', $value, '&quot;));&#10;',
-                    '                ', $chart, '.Series.Add(&quot;Series1&quot;).Points.DataBindXY(', substring('source.GetFormatedCluster()', 1, 27 * boolean($cluster)), substring(concat('source.GetStringColumn(&quot;', $label, '&quot;)'), 1, 1000 * not($cluster)), ', source.GetDecimalColumn(&quot;', $value, '&quot;));&#10;            }&#10;')" />
-                </xsl:for-each>
-              </xsl:for-each>
+              <xsl:call-template name="charts" />
               <xsl:text>            base.RenderContents(writer);&#10;        }&#10;</xsl:text>
             </xsl:if>
             <xsl:if test="*[local-name() = 'Type'] = 'Record' and $edits">
@@ -270,7 +250,14 @@
                 '            writer.Write(&quot;&lt;table&gt;&quot;);&#10;',
                 '            foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;',
                 '                writer.Write(&quot;&lt;tr&gt;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(column.Name) + &quot;&lt;/td&gt;&lt;td&gt;&quot; + (record == null ? &quot;&quot; : System.Web.HttpUtility.HtmlEncode(record.GetValue(column).ToString())) + &quot;&lt;/td&gt;&lt;/tr&gt;&quot;);&#10;',
-                '            writer.Write(&quot;&lt;/table&gt;&quot;);&#10;            base.RenderContents(writer);&#10;        }&#10;')" />
+                '            writer.Write(&quot;&lt;/table&gt;&quot;);&#10;')" />
+              <xsl:for-each select="../*[*[local-name() = 'Type'] = 'FieldValue' and *[local-name() = 'Table'] = current()/*[local-name() = 'Table'] and not(*[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:TreatAs']/*[local-name() = 'Value'] = 'FieldFilter')]">
+                <xsl:value-of select="concat('            System.Web.UI.ITextControl ', *[local-name() = 'Name'], ' = this.FindControl(&quot;', *[local-name() = 'Name'], '&quot;) as System.Web.UI.ITextControl;&#10;',
+                  '            if (', *[local-name() = 'Name'], ' != null &amp;&amp; record != null)&#10;',
+                  '                ', *[local-name() = 'Name'], '.Text = record.GetString(', $table, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'Field'], '&quot;));&#10;')" />
+              </xsl:for-each>
+              <xsl:call-template name="charts" />
+              <xsl:text>            base.RenderContents(writer);&#10;        }&#10;</xsl:text>
             </xsl:if>
             <xsl:text>    }&#10;</xsl:text>
           </xsl:for-each>
@@ -280,14 +267,61 @@
     </xsl:choose>
   </xsl:template>
 
+  <!-- Each chart of the page, filled by the first panel that renders (a table's or a shown record's). -->
+  <xsl:template name="charts">
+    <xsl:if test="not(preceding-sibling::*[*[local-name() = 'Type'] = 'Table' or (*[local-name() = 'Type'] = 'Record' and not(*[local-name() = 'PanelStyle'] = 'AddRec_DTB_Parent' or *[local-name() = 'PanelStyle'] = 'EditRec_DTB_Parent'))])">
+      <xsl:for-each select="../*[*[local-name() = 'ControlClass'] = 'System.Web.UI.DataVisualization.Charting.Chart']">
+        <xsl:variable name="chart" select="string(*[local-name() = 'Name'])" />
+        <xsl:variable name="passthrough" select="*[local-name() = 'PassthroughAttributes']/*" />
+        <xsl:variable name="label" select="string($passthrough[*[local-name() = 'Name'] = 'Formula:IndexLabel']/*[local-name() = 'Value'])" />
+        <xsl:variable name="value" select="string($passthrough[*[local-name() = 'Name'] = 'Formula:ValueData']/*[local-name() = 'Value'])" />
+        <xsl:for-each select="../*[*[local-name() = 'Name'] = $passthrough[*[local-name() = 'Name'] = 'DataSourceName']/*[local-name() = 'Value']]">
+          <xsl:variable name="source" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']), '.Instance')" />
+          <xsl:variable name="cluster" select="*[local-name() = 'Cluster']" />
+          <xsl:variable name="aggregate" select="*[local-name() = 'Selects']/*[*[local-name() = 'SQLOperation'] != 'None'][1]" />
+          <xsl:variable name="operation" select="substring-before(substring-after('CountOf:COUNT Sum:SUM Average:AVG Maximum:MAX Minimum:MIN ', concat($aggregate/*[local-name() = 'SQLOperation'], ':')), ' ')" />
+          <xsl:variable name="item">
+            <xsl:choose>
+              <xsl:when test="string($aggregate/*[local-name() = 'Field']) = ''">new BaseClasses.Data.SelectItem(BaseClasses.Data.SelectItem.ItemType.AllColumns, <xsl:value-of select="concat($source, ', &quot;', $value, '&quot;)')" /></xsl:when>
+              <xsl:otherwise><xsl:value-of select="concat('new BaseClasses.Data.SelectItem(', $source, '.TableDefinition.ColumnList.GetByAnyName(@&quot;', $aggregate/*[local-name() = 'Field'], '&quot;), ', $source, ', false, &quot;', $value, '&quot;)')" /></xsl:otherwise>
+            </xsl:choose>
+          </xsl:variable>
+          <xsl:value-of select="concat('            System.Web.UI.DataVisualization.Charting.Chart ', $chart, ' = this.FindControl(&quot;', $chart, '&quot;) as System.Web.UI.DataVisualization.Charting.Chart;&#10;',
+            '            if (', $chart, ' != null)&#10;            {&#10;',
+            '                BaseClasses.Data.DataSource source = new BaseClasses.Data.DataSource(&quot;', *[local-name() = 'Name'], '&quot;, ', $source, ', ', number(concat('0', *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'Top']/*[local-name() = 'Value'])), ', 0);&#10;',
+            '                BaseClasses.Data.SelectItem index = new BaseClasses.Data.SelectItem(', $source, '.TableDefinition.ColumnList.GetByAnyName(@&quot;', $cluster/*[local-name() = 'Field'], substring(*[local-name() = 'Selects']/*[*[local-name() = 'SQLOperation'] = 'None']/*[local-name() = 'Field'], 1, 1000 * not($cluster)), '&quot;), ', $source, ', false, &quot;', $label, '&quot;);&#10;')" />
+          <xsl:choose>
+            <xsl:when test="$cluster">
+              <xsl:value-of select="concat('                source.SetClusters(index, ', number(concat('0', $cluster/*[local-name() = 'PeriodsShown'])), ', @&quot;', $cluster/*[local-name() = 'FirstStartDate'], '&quot;, @&quot;', $cluster/*[local-name() = 'Interval'], '&quot;);&#10;')" />
+            </xsl:when>
+            <xsl:otherwise>
+              <xsl:value-of select="concat('                source.AddSelectItem(index);&#10;                source.AddAggregateOrderBy(&quot;', $value, '&quot;, OrderByItem.OrderDir.Asc);&#10;')" />
+            </xsl:otherwise>
+          </xsl:choose>
+          <xsl:value-of select="concat('                source.AddSelectItem(new BaseClasses.Data.SelectItem(BaseClasses.Data.SelectItem.Operation.', $operation, ', ', $item, ', &quot;', $value, '&quot;));&#10;',
+            '                string[] labels = ', substring('source.GetFormatedCluster()', 1, 27 * boolean($cluster)), substring(concat('source.GetStringColumn(&quot;', $label, '&quot;)'), 1, 1000 * not($cluster)), ';&#10;',
+            '                decimal[] values = source.GetDecimalColumn(&quot;', $value, '&quot;);&#10;')" />
+          <xsl:if test="($cluster and $passthrough[*[local-name() = 'Name'] = 'ChartType']/*[local-name() = 'Value'] = 'Bar') or (not($cluster) and not($passthrough[*[local-name() = 'Name'] = 'LargestFirst']/*[local-name() = 'Value'] = 'True'))">
+            <xsl:text>                if (labels != null &amp;&amp; values != null)&#10;                {&#10;                    System.Array.Reverse(labels);&#10;                    System.Array.Reverse(values);&#10;                }&#10;</xsl:text>
+          </xsl:if>
+          <xsl:value-of select="concat('                ', $chart, '.Series.Add(&quot;Series1&quot;).Points.DataBindXY(labels, values);&#10;            }&#10;')" />
+        </xsl:for-each>
+      </xsl:for-each>
+    </xsl:if>
+  </xsl:template>
+
   <xsl:template name="class">
     <xsl:param name="base" />
     <xsl:param name="roles" />
     <xsl:param name="keyed" />
     <xsl:value-of select="concat($gCommentPrefix, ' Generated; yours to change.&#10;namespace ', $gNamespace, '.UI&#10;{&#10;    public partial class ', $class, ' : ', $base, '&#10;    {&#10;')" />
     <xsl:text>#region "Section 1: Place your customizations here."&#10;</xsl:text>
-    <xsl:if test="$roles != ''">
-      <xsl:value-of select="concat('        protected override void OnLoad(System.EventArgs e)&#10;        {&#10;            this.Authorize(@&quot;', $roles, '&quot;);&#10;            base.OnLoad(e);&#10;        }&#10;')" />
+    <xsl:if test="$gCodeType = 'Page'">
+      <xsl:text>        protected override void OnLoad(System.EventArgs e)&#10;        {&#10;</xsl:text>
+      <xsl:if test="$roles != ''">
+        <xsl:value-of select="concat('            this.Authorize(@&quot;', $roles, '&quot;);&#10;')" />
+      </xsl:if>
+      <xsl:text>            base.OnLoad(e);&#10;            this.DataBind();&#10;        }&#10;</xsl:text>
     </xsl:if>
     <xsl:if test="$keyed">
       <xsl:value-of select="concat('        protected override System.Collections.Specialized.NameValueCollection DeterminePostBackMode()&#10;        {&#10;',
