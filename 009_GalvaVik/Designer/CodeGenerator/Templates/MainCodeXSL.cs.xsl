@@ -28,8 +28,8 @@
      transaction, then the page goes on to the table's Show Table page (named so too); a value BaseClasses refuses shows its message
      and nothing is saved. A page whose definition requires a sign-in (Self/LoginRequired, the roles the security wizard
      gives it) is authorized on load (BaseClasses' BasePage.Authorize sends a visitor not signed in to the sign-in page), and
-     each page binds on load (DataBind: the markup's data-binding expressions, such as a number's increment and decrement
-     buttons), in the Section 1 region, which a rebuild merges into an existing code-behind. A table's panel ends each row with links to
+     each page binds before it renders (DataBind: the markup's data-binding expressions, such as a number's increment and
+     decrement buttons), in the Section 1 region, which a rebuild merges into an existing code-behind. A table's panel ends each row with links to
      its table's Show and Edit record pages (in the table's folder, named for the table as the page types name them,
      whatever the page holding the panel is called), where they are, giving the record's key under the table's name in
      BaseClasses' key form (PrimaryKey.FormatValue; with the application's URLParametersEncrypted, encrypted by
@@ -316,12 +316,11 @@
     <xsl:param name="keyed" />
     <xsl:value-of select="concat($gCommentPrefix, ' Generated; yours to change.&#10;namespace ', $gNamespace, '.UI&#10;{&#10;    public partial class ', $class, ' : ', $base, '&#10;    {&#10;')" />
     <xsl:text>#region "Section 1: Place your customizations here."&#10;</xsl:text>
+    <xsl:if test="$roles != ''">
+      <xsl:value-of select="concat('        protected override void OnLoad(System.EventArgs e)&#10;        {&#10;            this.Authorize(@&quot;', $roles, '&quot;);&#10;            base.OnLoad(e);&#10;        }&#10;')" />
+    </xsl:if>
     <xsl:if test="$gCodeType = 'Page'">
-      <xsl:text>        protected override void OnLoad(System.EventArgs e)&#10;        {&#10;</xsl:text>
-      <xsl:if test="$roles != ''">
-        <xsl:value-of select="concat('            this.Authorize(@&quot;', $roles, '&quot;);&#10;')" />
-      </xsl:if>
-      <xsl:text>            base.OnLoad(e);&#10;            this.DataBind();&#10;        }&#10;</xsl:text>
+      <xsl:text>        protected override void OnPreRender(System.EventArgs e)&#10;        {&#10;            base.OnPreRender(e);&#10;            this.DataBind();&#10;        }&#10;</xsl:text>
     </xsl:if>
     <xsl:if test="$keyed">
       <xsl:value-of select="concat('        protected override System.Collections.Specialized.NameValueCollection DeterminePostBackMode()&#10;        {&#10;',
