@@ -683,6 +683,14 @@ Namespace Data
         End Sub
 
         ''' <summary>
+        ''' The value of a field's initialization or validation formula in the generated record, by
+        ''' its table's rule (BaseTable.EvaluateFormula); the record and format are not used by it.
+        ''' </summary>
+        Public Overridable Function EvaluateFormula(ByVal formula As String, ByVal record As BaseRecord, Optional ByVal format As String = Nothing) As String
+            Return Me.TableAccess.EvaluateFormula(formula)
+        End Function
+
+        ''' <summary>
         ''' Sets any object into the column.
         ''' </summary>
         ''' <param name="colName">The name of the column to set</param>

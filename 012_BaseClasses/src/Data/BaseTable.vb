@@ -778,6 +778,18 @@ Namespace Data
 		    Return Nothing
 		End Function
 
+		''' <summary>
+		''' The value of a formula of the generated data access (a global WHERE clause's, a field's
+		''' initialization or validation formula), by the rule the generated pages evaluate theirs:
+		''' the text after a leading "=", and a text in double quotes without them.
+		''' </summary>
+		Public Overridable Function EvaluateFormula(ByVal formula As String) As String
+			formula = formula.Trim()
+			If formula.StartsWith("=") Then formula = formula.Substring(1).Trim()
+			If formula.Length > 1 AndAlso formula.StartsWith("""") AndAlso formula.EndsWith("""") Then Return formula.Substring(1, formula.Length - 2).Replace("""""", """")
+			Return formula
+		End Function
+
 		
 		Public Overridable Function GetRecordListCount(ByVal join as BaseFilter, ByVal filter As BaseFilter, ByVal groupBy As GroupBy, ByVal orderBy As OrderBy) As Long Implements ITable.GetRecordListCount
             Try

@@ -93,28 +93,51 @@ Public Class ToolsDialogsTests
             Return shown
         End Function
 
-        ' Tools > Batch Wizard, Finish: with add, a global WHERE clause is added on the first step (its editor);
-        ' without, the first clause's Apply is unchecked. A dialog Finish leaves open is closed.
-        Public Sub BatchWhereClause(add As Boolean)
+        ' Tools > Batch Wizard, Finish: each global WHERE clause ("column|operator|formula") is added on the first step and
+        ' each formula ("column|event|formula") on the second (their editors; OK with no column first, which is refused);
+        ' with no clauses, every clause's Apply is unchecked. A dialog Finish leaves open is closed.
+        Public Sub Batch(clauses As String(), formulas As String())
             ModalDialogs.Drive(Of IXVIVAN.BatchMeisterDialog)(AddressOf MainForm.Instance.miTools_BatchMeisterWizard.PerformClick,
                 Sub(d)
                     Dim wizard As IXVIVAN.BatchMeisterWizard = d.CurrentWizard
                     Dim whereStep As IXVIVAN.GlobalWhereClauseStep = CType(wizard.Steps("Step1"), IXVIVAN.GlobalWhereClauseStep)
-                    If add Then
-                        ModalDialogs.Drive(Of IXVIVAN.GlobalWhereClauseEditor)(AddressOf whereStep.btnAdd.PerformClick,
+                    Dim formulaStep As IXVIVAN.InitializationFormulaStep = CType(wizard.Steps("Step2"), IXVIVAN.InitializationFormulaStep)
+                    If clauses Is Nothing Then
+                        For i As Integer = 0 To whereStep.cbxStrings.Items.Count - 1
+                            whereStep.cbxStrings.SetItemChecked(i, False)
+                        Next
+                    End If
+                    For Each entry As String() In If(clauses, {}).Select(Function(c) c.Split("|"c)).Concat(formulas.Select(Function(f) f.Split("|"c).Concat({""}).ToArray()))
+                        ' A step's Add is pressed while the step is shown: the formulas' after Next.
+                        If entry.Length = 4 AndAlso Not formulaStep.Visible Then CType(wizard.WizardNextButton, Button).PerformClick()
+                        Dim add As Button = If(entry.Length = 3, whereStep.btnAdd, formulaStep.btnAdd)
+                        ModalDialogs.Drive(Of IXVIVAN.GlobalWhereClauseEditor)(AddressOf add.PerformClick,
                             Sub(editor)
-                                editor.cmbColumnName.SelectedIndex = editor.cmbColumnName.Items.Count - 1
-                                editor.cmbOperator.SelectedIndex = 0
-                                editor.txtFormula.Text = "1"
+                                editor.btnOK.PerformClick()
+                                editor.cmbColumnName.SelectedIndex = editor.cmbColumnName.FindStringExact(entry(0))
+                                editor.cmbOperator.SelectedIndex = editor.cmbOperator.FindStringExact(entry(1))
+                                editor.lstOperator.SelectedIndex = editor.lstOperator.FindStringExact(entry(1))
+                                editor.txtFormula.Text = entry(2)
                                 editor.btnOK.PerformClick()
                             End Sub)
-                    Else
-                        whereStep.cbxStrings.SetItemChecked(0, False)
-                    End If
+                    Next
                     wizard.Controls.Find("finish", True).OfType(Of Button)().First().PerformClick()
                 End Sub,
                 Sub(d) d.Close())
         End Sub
+
+        ' Build > Rebuild All (past its build limit, as BuildSession builds), then on the web server each page read and
+        ' each form saved (BuildSession.Saved): the build's message and errors, then the pages.
+        Public Function RebuildAllAndServe(pages As String(), forms As String()) As String()
+            Dim dialog As GalvaVik.Designer.BuildStatusDialog = Build(New GalvaVik.Designer.BuildStatusDialog(False, True, False, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False))
+            Dim served As New List(Of String)({dialog.lblProgressMessage.Text & String.Join(Environment.NewLine, dialog._errors.Cast(Of String)())})
+            OnWebServer(Sub()
+                            served.AddRange(pages.Select(Function(page) BuildSession.Served("http://localhost:" & MainForm.Instance.PortNumber & "/" & page)))
+                            served.AddRange(forms.SelectMany(AddressOf BuildSession.Saved))
+                        End Sub)
+            dialog.btnClose.PerformClick()
+            Return served.ToArray()
+        End Function
 
         ' Tools > Configure Start Page (activated as a window manager would): another page as start page, OK; returns it.
         Public Function ChangeStartPage() As String
@@ -294,14 +317,44 @@ Public Class ToolsDialogsTests
             End Sub)
     End Sub
 
+    ' D20: the Batch Wizard's global WHERE clauses (Price > 3, Quantity > 1) and its formula = 8 for Quantity when
+    ' inserting are saved in Web.config and reach the rebuilt data access: the table pages list only the rows the clauses
+    ' pass, and an order added with Quantity left empty is saved with 8; with the clauses' Apply unchecked and a rebuild,
+    ' every row is listed again.
     <Fact>
-    Public Sub BatchWizardSavesAWhereClauseAndItsApply()
+    Public Sub BatchWizardWhereClausesAndFormulasReachTheBuiltApplication()
+        Dim last As Object = Nothing
+        Dim sql As Func(Of String, Object) = Function(text)
+                                                 Using cn As New MySql.Data.MySqlClient.MySqlConnection(DesignerFixture.Database())
+                                                     cn.Open()
+                                                     Dim command As New MySql.Data.MySqlClient.MySqlCommand(text, cn)
+                                                     command.Parameters.AddWithValue("@last", last)
+                                                     Return command.ExecuteScalar()
+                                                 End Using
+                                             End Function
         OnCopy("batch",
             Sub(tools, folder)
-                tools.BatchWhereClause(True)
-                Assert.Equal("true", WebConfig(folder).SelectSingleNode("/configuration/DataAccessLayerWhereClause/WhereClauses/WhereClause/Apply").InnerText)
-                tools.BatchWhereClause(False)
-                Assert.Equal("false", WebConfig(folder).SelectSingleNode("/configuration/DataAccessLayerWhereClause/WhereClauses/WhereClause/Apply").InnerText)
+                last = sql("SELECT MAX(OrderID) FROM Orders")
+                Try
+                    tools.Batch({"Price|is greater than|3", "Quantity|is greater than|1"}, {"Quantity|Inserting|= 8"})
+                    Assert.Contains(tools.Messages, Function(m) m.StartsWith("Invalid Column Name"))
+                    Dim config As XmlNode = WebConfig(folder).SelectSingleNode("/configuration/DataAccessLayerWhereClause")
+                    Assert.Equal({"true", "true"}, config.SelectNodes("WhereClauses/WhereClause/Apply").Cast(Of XmlNode)().Select(Function(n) n.InnerText))
+                    Assert.True(config.SelectSingleNode("Formulas/Formula[ColumnName='Quantity' and Event='Initialize when inserting' and Value='8']") IsNot Nothing, config.OuterXml & String.Join(Environment.NewLine, tools.Messages))
+                    Dim served As String() = tools.RebuildAllAndServe({"Products/Show-Products-Table.aspx"}, {"Orders/Add-Orders.aspx|2|2||"})
+                    Dim shown As String = String.Join(Environment.NewLine, served)
+                    Assert.True(served(0) = "Finished." AndAlso served(1).Contains("<td>Pad</td>") AndAlso Not served(1).Contains("<td>Pen</td>"), shown)
+                    Dim added As String = CStr(sql("SELECT CONCAT(OrderID, ',', Quantity) FROM Orders WHERE OrderID > @last"))
+                    Assert.True(added IsNot Nothing AndAlso added.EndsWith(",8"), shown)
+                    Assert.True(served(3).Contains("<td>1</td><td>1</td><td>1</td><td>3</td>") AndAlso served(3).Contains("<td>" & added.Split(","c)(0) & "</td><td>2</td><td>2</td><td>8</td>") AndAlso
+                                Not served(3).Contains("<td>2</td><td>2</td><td>2</td><td>1</td>"), shown)
+                    tools.Batch(Nothing, {})
+                    Assert.Equal({"false", "false"}, WebConfig(folder).SelectNodes("/configuration/DataAccessLayerWhereClause/WhereClauses/WhereClause/Apply").Cast(Of XmlNode)().Select(Function(n) n.InnerText))
+                    served = tools.RebuildAllAndServe({"Products/Show-Products-Table.aspx"}, {})
+                    Assert.True(served(0) = "Finished." AndAlso served(1).Contains("<td>Pad</td>") AndAlso served(1).Contains("<td>Pen</td>"), String.Join(Environment.NewLine, served))
+                Finally
+                    sql("DELETE FROM Orders WHERE OrderID > @last")
+                End Try
             End Sub)
     End Sub
 
