@@ -259,8 +259,9 @@ Public Class ToolsDialogsTests
         OnCopy(Of ToolsSession)(job, check)
     End Sub
 
-    Friend Shared Sub OnCopy(Of T As ToolsSession)(job As String, check As Action(Of T, String))
+    Friend Shared Sub OnCopy(Of T As ToolsSession)(job As String, check As Action(Of T, String), Optional prepare As Action(Of String) = Nothing)
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", job, DesignerFixture.AppName))
+        If prepare IsNot Nothing Then prepare(folder)
         DesignerInstall.Run(Function(tools As T)
                                 tools.Start()
                                 Assert.True(tools.OpenApplication(folder), String.Join(Environment.NewLine, tools.Messages))
@@ -317,10 +318,11 @@ Public Class ToolsDialogsTests
             End Sub)
     End Sub
 
-    ' D20: the Batch Wizard's global WHERE clauses (Price > 3, Quantity > 1) and its formula = 8 for Quantity when
-    ' inserting are saved in Web.config and reach the rebuilt data access: the table pages list only the rows the clauses
-    ' pass, and an order added with Quantity left empty is saved with 8; with the clauses' Apply unchecked and a rebuild,
-    ' every row is listed again.
+    ' D20: the Batch Wizard's global WHERE clauses (Price > 3, Quantity > 1) and its formulas (= 8 for Quantity when
+    ' inserting, a quoted text for City when reading) are saved in Web.config and reach the rebuilt data access: the table
+    ' pages list only the rows the clauses pass, the customers with the City the formula gives, and an order added with
+    ' Quantity left empty is saved with 8; Price's own formula (a field's formula of the Databases view) gives a product
+    ' added without a price its value. With the clauses' Apply unchecked and a rebuild, every row is listed again.
     <Fact>
     Public Sub BatchWizardWhereClausesAndFormulasReachTheBuiltApplication()
         Dim last As Object = Nothing
@@ -332,29 +334,40 @@ Public Class ToolsDialogsTests
                                                      Return command.ExecuteScalar()
                                                  End Using
                                              End Function
-        OnCopy("batch",
+        OnCopy(Of ToolsSession)("batch",
             Sub(tools, folder)
                 last = sql("SELECT MAX(OrderID) FROM Orders")
                 Try
-                    tools.Batch({"Price|is greater than|3", "Quantity|is greater than|1"}, {"Quantity|Inserting|= 8"})
+                    tools.Batch({"Price|is greater than|3", "Quantity|is greater than|1"}, {"Quantity|Inserting|= 8", "City|Reading|""Tromso"""})
                     Assert.Contains(tools.Messages, Function(m) m.StartsWith("Invalid Column Name"))
                     Dim config As XmlNode = WebConfig(folder).SelectSingleNode("/configuration/DataAccessLayerWhereClause")
                     Assert.Equal({"true", "true"}, config.SelectNodes("WhereClauses/WhereClause/Apply").Cast(Of XmlNode)().Select(Function(n) n.InnerText))
                     Assert.True(config.SelectSingleNode("Formulas/Formula[ColumnName='Quantity' and Event='Initialize when inserting' and Value='8']") IsNot Nothing, config.OuterXml & String.Join(Environment.NewLine, tools.Messages))
-                    Dim served As String() = tools.RebuildAllAndServe({"Products/Show-Products-Table.aspx"}, {"Orders/Add-Orders.aspx|2|2||"})
+                    Dim served As String() = tools.RebuildAllAndServe({"Products/Show-Products-Table.aspx", "Customers/Show-Customers-Table.aspx"}, {"Orders/Add-Orders.aspx|2|2||", "Products/Add-Products.aspx|Pencil|"})
                     Dim shown As String = String.Join(Environment.NewLine, served)
                     Assert.True(served(0) = "Finished." AndAlso served(1).Contains("<td>Pad</td>") AndAlso Not served(1).Contains("<td>Pen</td>"), shown)
                     Dim added As String = CStr(sql("SELECT CONCAT(OrderID, ',', Quantity) FROM Orders WHERE OrderID > @last"))
                     Assert.True(added IsNot Nothing AndAlso added.EndsWith(",8"), shown)
-                    Assert.True(served(3).Contains("<td>1</td><td>1</td><td>1</td><td>3</td>") AndAlso served(3).Contains("<td>" & added.Split(","c)(0) & "</td><td>2</td><td>2</td><td>8</td>") AndAlso
-                                Not served(3).Contains("<td>2</td><td>2</td><td>2</td><td>1</td>"), shown)
+                    Assert.True(served(4).Contains("<td>1</td><td>1</td><td>1</td><td>3</td>") AndAlso served(4).Contains("<td>" & added.Split(","c)(0) & "</td><td>2</td><td>2</td><td>8</td>") AndAlso
+                                Not served(4).Contains("<td>2</td><td>2</td><td>2</td><td>1</td>"), shown)
+                    Assert.True(served(2).Contains("<td>Bob</td><td>Tromso</td>") AndAlso Not served(2).Contains("Bergen"), shown)
+                    ' The field's own formula initializes its column as well.
+                    Assert.Equal(9.5D, CDec(sql("SELECT Price FROM Products WHERE Name = 'Pencil'")))
                     tools.Batch(Nothing, {})
                     Assert.Equal({"false", "false"}, WebConfig(folder).SelectNodes("/configuration/DataAccessLayerWhereClause/WhereClauses/WhereClause/Apply").Cast(Of XmlNode)().Select(Function(n) n.InnerText))
                     served = tools.RebuildAllAndServe({"Products/Show-Products-Table.aspx"}, {})
                     Assert.True(served(0) = "Finished." AndAlso served(1).Contains("<td>Pad</td>") AndAlso served(1).Contains("<td>Pen</td>"), String.Join(Environment.NewLine, served))
                 Finally
                     sql("DELETE FROM Orders WHERE OrderID > @last")
+                    sql("DELETE FROM Products WHERE Name = 'Pencil'")
                 End Try
+            End Sub,
+            Sub(folder)
+                ' Price's own formula when inserting, as the Databases view's Formula tab saves it in the table's definition
+                ' (that view's field properties fail on this host before the tab is shown).
+                Dim definition As String = Path.Combine(folder, "App_Code", "Data Access Layer", "Products.xml")
+                File.WriteAllText(definition, File.ReadAllText(definition).Replace("<columnName>Price</columnName>",
+                    "<columnName>Price</columnName><applyInitializeInsertingRecord>Y</applyInitializeInsertingRecord><insertingRecordFormula>= 9.5</insertingRecordFormula>"))
             End Sub)
     End Sub
 
