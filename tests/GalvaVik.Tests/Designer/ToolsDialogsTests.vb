@@ -94,30 +94,33 @@ Public Class ToolsDialogsTests
         End Function
 
         ' Tools > Batch Wizard, Finish: each global WHERE clause ("column|operator|formula") is added on the first step and
-        ' each formula ("column|event|formula") on the second (their editors; OK with no column first, which is refused);
-        ' with no clauses, every clause's Apply is unchecked. A dialog Finish leaves open is closed.
+        ' each formula ("step|column|event|formula": Step2 initializes, Step3 validates) on its step (their editors; OK with
+        ' no column first, which is refused); with no clauses, every clause's Apply is unchecked. A dialog Finish leaves
+        ' open is closed.
         Public Sub Batch(clauses As String(), formulas As String())
             ModalDialogs.Drive(Of IXVIVAN.BatchMeisterDialog)(AddressOf MainForm.Instance.miTools_BatchMeisterWizard.PerformClick,
                 Sub(d)
                     Dim wizard As IXVIVAN.BatchMeisterWizard = d.CurrentWizard
                     Dim whereStep As IXVIVAN.GlobalWhereClauseStep = CType(wizard.Steps("Step1"), IXVIVAN.GlobalWhereClauseStep)
-                    Dim formulaStep As IXVIVAN.InitializationFormulaStep = CType(wizard.Steps("Step2"), IXVIVAN.InitializationFormulaStep)
                     If clauses Is Nothing Then
                         For i As Integer = 0 To whereStep.cbxStrings.Items.Count - 1
                             whereStep.cbxStrings.SetItemChecked(i, False)
                         Next
                     End If
-                    For Each entry As String() In If(clauses, {}).Select(Function(c) c.Split("|"c)).Concat(formulas.Select(Function(f) f.Split("|"c).Concat({""}).ToArray()))
-                        ' A step's Add is pressed while the step is shown: the formulas' after Next.
-                        If entry.Length = 4 AndAlso Not formulaStep.Visible Then CType(wizard.WizardNextButton, Button).PerformClick()
-                        Dim add As Button = If(entry.Length = 3, whereStep.btnAdd, formulaStep.btnAdd)
+                    For Each entry As String() In If(clauses, {}).Select(Function(c) ("Step1|" & c).Split("|"c)).Concat(formulas.Select(Function(f) f.Split("|"c)))
+                        ' A step's Add is pressed while the step is shown: Next up to it.
+                        Dim shown As Control = wizard.Steps(entry(0))
+                        For i As Integer = 1 To 3
+                            If Not shown.Visible Then CType(wizard.WizardNextButton, Button).PerformClick()
+                        Next
+                        Dim add As Button = shown.Controls.Find("btnAdd", True).OfType(Of Button)().First()
                         ModalDialogs.Drive(Of IXVIVAN.GlobalWhereClauseEditor)(AddressOf add.PerformClick,
                             Sub(editor)
                                 editor.btnOK.PerformClick()
-                                editor.cmbColumnName.SelectedIndex = editor.cmbColumnName.FindStringExact(entry(0))
-                                editor.cmbOperator.SelectedIndex = editor.cmbOperator.FindStringExact(entry(1))
-                                editor.lstOperator.SelectedIndex = editor.lstOperator.FindStringExact(entry(1))
-                                editor.txtFormula.Text = entry(2)
+                                editor.cmbColumnName.SelectedIndex = editor.cmbColumnName.FindStringExact(entry(1))
+                                editor.cmbOperator.SelectedIndex = editor.cmbOperator.FindStringExact(entry(2))
+                                editor.lstOperator.SelectedIndex = editor.lstOperator.FindStringExact(entry(2))
+                                editor.txtFormula.Text = entry(3)
                                 editor.btnOK.PerformClick()
                             End Sub)
                     Next
@@ -319,10 +322,10 @@ Public Class ToolsDialogsTests
     End Sub
 
     ' D20: the Batch Wizard's global WHERE clauses (Price > 3, Quantity > 1) and its formulas (= 8 for Quantity when
-    ' inserting, a quoted text for City when reading) are saved in Web.config and reach the rebuilt data access: the table
+    ' inserting, quoted texts for City when reading and when updating) are saved in Web.config and reach the rebuilt data access: the table
     ' pages list only the rows the clauses pass, the customers with the City the formula gives, and an order added with
     ' Quantity left empty is saved with 8; Price's own formula (a field's formula of the Databases view) gives a product
-    ' added without a price its value. With the clauses' Apply unchecked and a rebuild, every row is listed again.
+    ' added without a price its value, and the City formula when updating refuses a customer's save with its text. With the clauses' Apply unchecked and a rebuild, every row is listed again.
     <Fact>
     Public Sub BatchWizardWhereClausesAndFormulasReachTheBuiltApplication()
         Dim last As Object = Nothing
@@ -338,12 +341,12 @@ Public Class ToolsDialogsTests
             Sub(tools, folder)
                 last = sql("SELECT MAX(OrderID) FROM Orders")
                 Try
-                    tools.Batch({"Price|is greater than|3", "Quantity|is greater than|1"}, {"Quantity|Inserting|= 8", "City|Reading|""Tromso"""})
+                    tools.Batch({"Price|is greater than|3", "Quantity|is greater than|1"}, {"Step2|Quantity|Inserting|= 8", "Step2|City|Reading|""Tromso""", "Step3|City|Updating|""Cities are fixed"""})
                     Assert.Contains(tools.Messages, Function(m) m.StartsWith("Invalid Column Name"))
                     Dim config As XmlNode = WebConfig(folder).SelectSingleNode("/configuration/DataAccessLayerWhereClause")
                     Assert.Equal({"true", "true"}, config.SelectNodes("WhereClauses/WhereClause/Apply").Cast(Of XmlNode)().Select(Function(n) n.InnerText))
                     Assert.True(config.SelectSingleNode("Formulas/Formula[ColumnName='Quantity' and Event='Initialize when inserting' and Value='8']") IsNot Nothing, config.OuterXml & String.Join(Environment.NewLine, tools.Messages))
-                    Dim served As String() = tools.RebuildAllAndServe({"Products/Show-Products-Table.aspx", "Customers/Show-Customers-Table.aspx"}, {"Orders/Add-Orders.aspx|2|2||", "Products/Add-Products.aspx|Pencil|"})
+                    Dim served As String() = tools.RebuildAllAndServe({"Products/Show-Products-Table.aspx", "Customers/Show-Customers-Table.aspx"}, {"Orders/Add-Orders.aspx|2|2||", "Products/Add-Products.aspx|Pencil|", "Customers/Edit-Customers.aspx?Customers=1|Ann|Narvik"})
                     Dim shown As String = String.Join(Environment.NewLine, served)
                     Assert.True(served(0) = "Finished." AndAlso served(1).Contains("<td>Pad</td>") AndAlso Not served(1).Contains("<td>Pen</td>"), shown)
                     Dim added As String = CStr(sql("SELECT CONCAT(OrderID, ',', Quantity) FROM Orders WHERE OrderID > @last"))
@@ -353,6 +356,8 @@ Public Class ToolsDialogsTests
                     Assert.True(served(2).Contains("<td>Bob</td><td>Tromso</td>") AndAlso Not served(2).Contains("Bergen"), shown)
                     ' The field's own formula initializes its column as well.
                     Assert.Equal(9.5D, CDec(sql("SELECT Price FROM Products WHERE Name = 'Pencil'")))
+                    ' A validation formula's message refuses the save.
+                    Assert.True(served(8).Contains("Cities are fixed") AndAlso CStr(sql("SELECT City FROM Customers WHERE CustomerID = 1")) = "Oslo", shown)
                     tools.Batch(Nothing, {})
                     Assert.Equal({"false", "false"}, WebConfig(folder).SelectNodes("/configuration/DataAccessLayerWhereClause/WhereClauses/WhereClause/Apply").Cast(Of XmlNode)().Select(Function(n) n.InnerText))
                     served = tools.RebuildAllAndServe({"Products/Show-Products-Table.aspx"}, {})
