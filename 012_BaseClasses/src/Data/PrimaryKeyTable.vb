@@ -286,6 +286,15 @@ Namespace Data
                 ' The record comes from the single fetched row and is marked saved, existing and
                 ' unchanged, so it is not written back unless modified.
                 record.RecordValue = CType(valueList(0), RecordValue)
+                'Notify the record that we just read it, before it is marked read-only (as
+                'GetRecordList does), so that handlers can set its values
+                Dim e As CancelEventArgs = New CancelEventArgs
+                ' A new CancelEventArgs starts with Cancel False, so OnReadRecord always runs
+                ' here.
+                If Not e.Cancel Then
+                    record.OnReadRecord(e)
+                End If
+
                 record.ClearValuesChanged()
                 record.IsSaved = True
                 record.IsExistsInDatabase = True
@@ -296,14 +305,6 @@ Namespace Data
                     ' Cached so later lookups of this key in the same transaction return this
                     ' instance.
                     transaction.CacheRecord(record, False)
-                End If
-
-                'Notify the record that we just read it
-                Dim e As CancelEventArgs = New CancelEventArgs
-                ' A new CancelEventArgs starts with Cancel False, so OnReadRecord always runs
-                ' here.
-                If Not e.Cancel Then
-                    record.OnReadRecord(e)
                 End If
 
                 Return record

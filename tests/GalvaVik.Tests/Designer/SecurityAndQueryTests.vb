@@ -221,7 +221,7 @@ Public Class SecurityAndQueryTests
         End Function
 
         ' A tree's nodes, all expanded, depth first.
-        Private Shared Function Flat(view As TreeView) As List(Of TreeNode)
+        Friend Shared Function Flat(view As TreeView) As List(Of TreeNode)
             view.ExpandAll()
             Dim all As New List(Of TreeNode)
             Dim add As Action(Of TreeNodeCollection) = Nothing

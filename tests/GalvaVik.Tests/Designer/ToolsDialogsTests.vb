@@ -129,6 +129,20 @@ Public Class ToolsDialogsTests
                 Sub(d) d.Close())
         End Sub
 
+        ' The Databases view (View > Databases): the table's field selected, on its Formula tab the formula ("category\node")
+        ' checked and given its text. The designer saves it before its next job (FileMenuHandler.Save, as Tools menu items do).
+        Public Sub FieldFormula(table As String, field As String, formula As String, text As String)
+            MainForm.Instance.miView_TablesAndFields.PerformClick()
+            Dim tree As TreeView = MainForm.Instance.objTreeView.DatabaseNode.TreeView
+            Dim tableNode As TreeNode = SecurityAndQueryTests.SecuritySession.Flat(tree).First(Function(n) n.Text = table AndAlso CType(n, DesignerTreeNode).NodeType = DesignerTreeNode.TreeNodeType.DatabaseTable)
+            tree.SelectedNode = tableNode.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = field)
+            DesignerWindow.Pump(1)
+            Dim tab As FormulaTabInDatabasesTab = WorkAreaManager.FormulaTabInsideDatabasesTab
+            Dim node As TreeNode = SecurityAndQueryTests.SecuritySession.Flat(tab.treeView).First(Function(n) n.FullPath = formula)
+            node.Checked = True
+            CType(node.Tag, GenericDatabaseFormulaPanel).tbFormula.Document.Text = text
+        End Sub
+
         ' Build > Rebuild All (past its build limit, as BuildSession builds), then on the web server each page read and
         ' each form saved (BuildSession.Saved): the build's message and errors, then the pages.
         Public Function RebuildAllAndServe(pages As String(), forms As String()) As String()
@@ -262,9 +276,8 @@ Public Class ToolsDialogsTests
         OnCopy(Of ToolsSession)(job, check)
     End Sub
 
-    Friend Shared Sub OnCopy(Of T As ToolsSession)(job As String, check As Action(Of T, String), Optional prepare As Action(Of String) = Nothing)
+    Friend Shared Sub OnCopy(Of T As ToolsSession)(job As String, check As Action(Of T, String))
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", job, DesignerFixture.AppName))
-        If prepare IsNot Nothing Then prepare(folder)
         DesignerInstall.Run(Function(tools As T)
                                 tools.Start()
                                 Assert.True(tools.OpenApplication(folder), String.Join(Environment.NewLine, tools.Messages))
@@ -324,8 +337,10 @@ Public Class ToolsDialogsTests
     ' D20: the Batch Wizard's global WHERE clauses (Price > 3, Quantity > 1) and its formulas (= 8 for Quantity when
     ' inserting, quoted texts for City when reading and when updating) are saved in Web.config and reach the rebuilt data access: the table
     ' pages list only the rows the clauses pass, the customers with the City the formula gives, and an order added with
-    ' Quantity left empty is saved with 8; Price's own formula (a field's formula of the Databases view) gives a product
-    ' added without a price its value, and the City formula when updating refuses a customer's save with its text. With the clauses' Apply unchecked and a rebuild, every row is listed again.
+    ' Quantity left empty is saved with 8, the customer's Edit page shows the City the formula when reading gives; Price's own
+    ' formula when inserting, set on the Databases view's Formula tab, gives a product added without a price its value, and
+    ' the City formula when updating refuses a customer's save with its text. With the clauses' Apply unchecked and a
+    ' rebuild, every row is listed again. The view chosen, kept in the designer's settings, is put back after.
     <Fact>
     Public Sub BatchWizardWhereClausesAndFormulasReachTheBuiltApplication()
         Dim last As Object = Nothing
@@ -337,43 +352,44 @@ Public Class ToolsDialogsTests
                                                      Return command.ExecuteScalar()
                                                  End Using
                                              End Function
-        OnCopy(Of ToolsSession)("batch",
-            Sub(tools, folder)
-                last = sql("SELECT MAX(OrderID) FROM Orders")
-                Try
-                    tools.Batch({"Price|is greater than|3", "Quantity|is greater than|1"}, {"Step2|Quantity|Inserting|= 8", "Step2|City|Reading|""Tromso""", "Step3|City|Updating|""Cities are fixed"""})
-                    Assert.Contains(tools.Messages, Function(m) m.StartsWith("Invalid Column Name"))
-                    Dim config As XmlNode = WebConfig(folder).SelectSingleNode("/configuration/DataAccessLayerWhereClause")
-                    Assert.Equal({"true", "true"}, config.SelectNodes("WhereClauses/WhereClause/Apply").Cast(Of XmlNode)().Select(Function(n) n.InnerText))
-                    Assert.True(config.SelectSingleNode("Formulas/Formula[ColumnName='Quantity' and Event='Initialize when inserting' and Value='8']") IsNot Nothing, config.OuterXml & String.Join(Environment.NewLine, tools.Messages))
-                    Dim served As String() = tools.RebuildAllAndServe({"Products/Show-Products-Table.aspx", "Customers/Show-Customers-Table.aspx"}, {"Orders/Add-Orders.aspx|2|2||", "Products/Add-Products.aspx|Pencil|", "Customers/Edit-Customers.aspx?Customers=1|Ann|Narvik"})
-                    Dim shown As String = String.Join(Environment.NewLine, served)
-                    Assert.True(served(0) = "Finished." AndAlso served(1).Contains("<td>Pad</td>") AndAlso Not served(1).Contains("<td>Pen</td>"), shown)
-                    Dim added As String = CStr(sql("SELECT CONCAT(OrderID, ',', Quantity) FROM Orders WHERE OrderID > @last"))
-                    Assert.True(added IsNot Nothing AndAlso added.EndsWith(",8"), shown)
-                    Assert.True(served(4).Contains("<td>1</td><td>1</td><td>1</td><td>3</td>") AndAlso served(4).Contains("<td>" & added.Split(","c)(0) & "</td><td>2</td><td>2</td><td>8</td>") AndAlso
-                                Not served(4).Contains("<td>2</td><td>2</td><td>2</td><td>1</td>"), shown)
-                    Assert.True(served(2).Contains("<td>Bob</td><td>Tromso</td>") AndAlso Not served(2).Contains("Bergen"), shown)
-                    ' The field's own formula initializes its column as well.
-                    Assert.Equal(9.5D, CDec(sql("SELECT Price FROM Products WHERE Name = 'Pencil'")))
-                    ' A validation formula's message refuses the save.
-                    Assert.True(served(8).Contains("Cities are fixed") AndAlso CStr(sql("SELECT City FROM Customers WHERE CustomerID = 1")) = "Oslo", shown)
-                    tools.Batch(Nothing, {})
-                    Assert.Equal({"false", "false"}, WebConfig(folder).SelectNodes("/configuration/DataAccessLayerWhereClause/WhereClauses/WhereClause/Apply").Cast(Of XmlNode)().Select(Function(n) n.InnerText))
-                    served = tools.RebuildAllAndServe({"Products/Show-Products-Table.aspx"}, {})
-                    Assert.True(served(0) = "Finished." AndAlso served(1).Contains("<td>Pad</td>") AndAlso served(1).Contains("<td>Pen</td>"), String.Join(Environment.NewLine, served))
-                Finally
-                    sql("DELETE FROM Orders WHERE OrderID > @last")
-                    sql("DELETE FROM Products WHERE Name = 'Pencil'")
-                End Try
-            End Sub,
-            Sub(folder)
-                ' Price's own formula when inserting, as the Databases view's Formula tab saves it in the table's definition
-                ' (that view's field properties fail on this host before the tab is shown).
-                Dim definition As String = Path.Combine(folder, "App_Code", "Data Access Layer", "Products.xml")
-                File.WriteAllText(definition, File.ReadAllText(definition).Replace("<columnName>Price</columnName>",
-                    "<columnName>Price</columnName><applyInitializeInsertingRecord>Y</applyInitializeInsertingRecord><insertingRecordFormula>= 9.5</insertingRecordFormula>"))
-            End Sub)
+        Dim settings As String = Path.Combine(DesignerInstall.Root(), "Designer", "Designer.config")
+        Dim kept As String = File.ReadAllText(settings)
+        Try
+            OnCopy(Of ToolsSession)("batch",
+                Sub(tools, folder)
+                    last = sql("SELECT MAX(OrderID) FROM Orders")
+                    Try
+                        tools.FieldFormula("Products", "Price", "Initialize when\Inserting", "9.5")
+                        tools.Batch({"Price|is greater than|3", "Quantity|is greater than|1"}, {"Step2|Quantity|Inserting|= 8", "Step2|City|Reading|""Tromso""", "Step3|City|Updating|""Cities are fixed"""})
+                        Assert.Contains("<insertingRecordFormula>= 9.5</insertingRecordFormula>", File.ReadAllText(Path.Combine(folder, "App_Code", "Data Access Layer", "Products.xml")))
+                        Assert.Contains(tools.Messages, Function(m) m.StartsWith("Invalid Column Name"))
+                        Dim config As XmlNode = WebConfig(folder).SelectSingleNode("/configuration/DataAccessLayerWhereClause")
+                        Assert.Equal({"true", "true"}, config.SelectNodes("WhereClauses/WhereClause/Apply").Cast(Of XmlNode)().Select(Function(n) n.InnerText))
+                        Assert.True(config.SelectSingleNode("Formulas/Formula[ColumnName='Quantity' and Event='Initialize when inserting' and Value='8']") IsNot Nothing, config.OuterXml & String.Join(Environment.NewLine, tools.Messages))
+                        Dim served As String() = tools.RebuildAllAndServe({"Products/Show-Products-Table.aspx", "Customers/Show-Customers-Table.aspx"}, {"Orders/Add-Orders.aspx|2|2||", "Products/Add-Products.aspx|Pencil|", "Customers/Edit-Customers.aspx?Customers=1|Ann|Narvik"})
+                        Dim shown As String = String.Join(Environment.NewLine, served)
+                        Assert.True(served(0) = "Finished." AndAlso served(1).Contains("<td>Pad</td>") AndAlso Not served(1).Contains("<td>Pen</td>"), shown)
+                        Dim added As String = CStr(sql("SELECT CONCAT(OrderID, ',', Quantity) FROM Orders WHERE OrderID > @last"))
+                        Assert.True(added IsNot Nothing AndAlso added.EndsWith(",8"), shown)
+                        Assert.True(served(4).Contains("<td>1</td><td>1</td><td>1</td><td>3</td>") AndAlso served(4).Contains("<td>" & added.Split(","c)(0) & "</td><td>2</td><td>2</td><td>8</td>") AndAlso
+                                    Not served(4).Contains("<td>2</td><td>2</td><td>2</td><td>1</td>"), shown)
+                        Assert.True(served(2).Contains("<td>Bob</td><td>Tromso</td>") AndAlso Not served(2).Contains("Bergen"), shown)
+                        ' The field's own formula initializes its column as well.
+                        Assert.Equal(9.5D, CDec(sql("SELECT Price FROM Products WHERE Name = 'Pencil'")))
+                        ' The Edit page shows the City read by the formula; a validation formula's message refuses the save.
+                        Assert.True(served(7).Contains("value=""Tromso""") AndAlso served(8).Contains("Cities are fixed") AndAlso CStr(sql("SELECT City FROM Customers WHERE CustomerID = 1")) = "Oslo", shown)
+                        tools.Batch(Nothing, {})
+                        Assert.Equal({"false", "false"}, WebConfig(folder).SelectNodes("/configuration/DataAccessLayerWhereClause/WhereClauses/WhereClause/Apply").Cast(Of XmlNode)().Select(Function(n) n.InnerText))
+                        served = tools.RebuildAllAndServe({"Products/Show-Products-Table.aspx"}, {})
+                        Assert.True(served(0) = "Finished." AndAlso served(1).Contains("<td>Pad</td>") AndAlso served(1).Contains("<td>Pen</td>"), String.Join(Environment.NewLine, served))
+                    Finally
+                        sql("DELETE FROM Orders WHERE OrderID > @last")
+                        sql("DELETE FROM Products WHERE Name = 'Pencil'")
+                    End Try
+                End Sub)
+        Finally
+            File.WriteAllText(settings, kept)
+        End Try
     End Sub
 
     <Fact>

@@ -151,10 +151,10 @@ Namespace DesignerUI.TableProperties
                 ' the change reaches every FieldProperties instance, matching the Shared flag it
                 ' copies.
                 att = desprop.Attributes.Item(GetType(ReadOnlyAttribute)) 'change the attribute to read only
-                ' isReadOnly is the private field behind ReadOnlyAttribute, which has no public
+                ' ReadOnlyField is the private field behind ReadOnlyAttribute, which has no public
                 ' setter. If the field is not found, fld is Nothing and SetValue throws before the
                 ' value below is stored.
-                Dim fld As System.Reflection.FieldInfo = att.GetType.GetField("isReadOnly", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                Dim fld As System.Reflection.FieldInfo = ReadOnlyField(att)
                 ' The flag is read only at the moment of the set. Changing DisplayFormat_ReadOnly
                 ' afterwards has no effect until DisplayFormat is assigned again, so set the flag
                 ' first and then assign.
@@ -165,6 +165,12 @@ Namespace DesignerUI.TableProperties
                 _displayFormat = Value
             End Set
         End Property
+
+        ' ReadOnlyAttribute's private flag: isReadOnly on .NET, <IsReadOnly>k__BackingField on Mono.
+        Private Shared Function ReadOnlyField(ByVal att As ReadOnlyAttribute) As System.Reflection.FieldInfo
+            Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            Return If(att.GetType.GetField("isReadOnly", flags), att.GetType.GetField("<IsReadOnly>k__BackingField", flags))
+        End Function
 
         'Textbox Columns
         'Property Definition
@@ -181,7 +187,7 @@ Namespace DesignerUI.TableProperties
                 ' first set the flag, not the ReadOnly(True) above, decides.
                 Dim desprop As PropertyDescriptor = TypeDescriptor.GetProperties(Me.GetType).Item("TextBoxColumns")
                 att = desprop.Attributes.Item(GetType(ReadOnlyAttribute)) 'change the attribute to read only
-                Dim fld As System.Reflection.FieldInfo = att.GetType.GetField("isReadOnly", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                Dim fld As System.Reflection.FieldInfo = ReadOnlyField(att)
                 fld.SetValue(att, FieldProperties.TextBoxColumns_ReadOnly)
 
                 _textBoxColumns = Value
@@ -202,7 +208,7 @@ Namespace DesignerUI.TableProperties
                 ' Driven by required_ReadOnly; the name string must stay "Required".
                 Dim desprop As PropertyDescriptor = TypeDescriptor.GetProperties(Me.GetType).Item("Required")
                 att = desprop.Attributes.Item(GetType(ReadOnlyAttribute)) 'change the attribute to read only
-                Dim fld As System.Reflection.FieldInfo = att.GetType.GetField("isReadOnly", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                Dim fld As System.Reflection.FieldInfo = ReadOnlyField(att)
                 fld.SetValue(att, FieldProperties.required_ReadOnly)
 
                 _required = Value
@@ -226,7 +232,7 @@ Namespace DesignerUI.TableProperties
 
                 Dim desprop As PropertyDescriptor = TypeDescriptor.GetProperties(Me.GetType).Item("DefaultValue")
                 att = desprop.Attributes.Item(GetType(ReadOnlyAttribute)) 'change the attribute to read only
-                Dim fld As System.Reflection.FieldInfo = att.GetType.GetField("isReadOnly", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                Dim fld As System.Reflection.FieldInfo = ReadOnlyField(att)
                 fld.SetValue(att, FieldProperties.DefaultValue_ReadOnly)
 
                 _defaultValue = Value
@@ -248,7 +254,7 @@ Namespace DesignerUI.TableProperties
                 ' Driven by PermittedValues_ReadOnly, copied on every set.
                 Dim desprop As PropertyDescriptor = TypeDescriptor.GetProperties(Me.GetType).Item("PermittedValues")
                 att = desprop.Attributes.Item(GetType(ReadOnlyAttribute)) 'change the attribute to read only
-                Dim fld As System.Reflection.FieldInfo = att.GetType.GetField("isReadOnly", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                Dim fld As System.Reflection.FieldInfo = ReadOnlyField(att)
                 fld.SetValue(att, FieldProperties.PermittedValues_ReadOnly)
 
                 _permittedValues = Value
@@ -323,7 +329,7 @@ Namespace DesignerUI.TableProperties
                 ' without the other makes Item return Nothing.
                 Dim desprop As PropertyDescriptor = TypeDescriptor.GetProperties(Me.GetType).Item("VitualPrimaryKey")
                 att = desprop.Attributes.Item(GetType(ReadOnlyAttribute)) 'change the attribute to read only
-                Dim fld As System.Reflection.FieldInfo = att.GetType.GetField("isReadOnly", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                Dim fld As System.Reflection.FieldInfo = ReadOnlyField(att)
                 fld.SetValue(att, FieldProperties.virtualPrimaryKey_ReadOnly)
 
                 _vitualPrimaryKey = Value
@@ -347,7 +353,7 @@ Namespace DesignerUI.TableProperties
 
                 Dim desprop As PropertyDescriptor = TypeDescriptor.GetProperties(Me.GetType).Item("UseDBSequence")
                 att = desprop.Attributes.Item(GetType(ReadOnlyAttribute)) 'change the attribute to read only
-                Dim fld As System.Reflection.FieldInfo = att.GetType.GetField("isReadOnly", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                Dim fld As System.Reflection.FieldInfo = ReadOnlyField(att)
                 fld.SetValue(att, FieldProperties.UseDBSequence_ReadOnly)
 
                 _useDBSequence = Value
@@ -412,7 +418,7 @@ Namespace DesignerUI.TableProperties
 
                 Dim desprop As PropertyDescriptor = TypeDescriptor.GetProperties(Me.GetType).Item("DisplayForeignKeyAs")
                 att = desprop.Attributes.Item(GetType(ReadOnlyAttribute)) 'change the attribute to read only
-                Dim fld As System.Reflection.FieldInfo = att.GetType.GetField("isReadOnly", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                Dim fld As System.Reflection.FieldInfo = ReadOnlyField(att)
                 fld.SetValue(att, FieldProperties.DFKA_ReadOnly)
 
                 _displayForeignKeyAs = Value
@@ -436,7 +442,7 @@ Namespace DesignerUI.TableProperties
                 ' Driven by StorageFormat_ReadOnly, copied on every set.
                 Dim desprop As PropertyDescriptor = TypeDescriptor.GetProperties(Me.GetType).Item("StorageFormat")
                 att = desprop.Attributes.Item(GetType(ReadOnlyAttribute)) 'change the attribute to read only
-                Dim fld As System.Reflection.FieldInfo = att.GetType.GetField("isReadOnly", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                Dim fld As System.Reflection.FieldInfo = ReadOnlyField(att)
                 fld.SetValue(att, FieldProperties.StorageFormat_ReadOnly)
 
                 _storageFormat = Value
@@ -455,7 +461,7 @@ Namespace DesignerUI.TableProperties
                 ' Driven by TrimSpaces_ReadOnly, copied on every set.
                 Dim desprop As PropertyDescriptor = TypeDescriptor.GetProperties(Me.GetType).Item("TrimSpaces")
                 att = desprop.Attributes.Item(GetType(ReadOnlyAttribute)) 'change the attribute to read only
-                Dim fld As System.Reflection.FieldInfo = att.GetType.GetField("isReadOnly", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                Dim fld As System.Reflection.FieldInfo = ReadOnlyField(att)
                 fld.SetValue(att, FieldProperties.TrimSpaces_ReadOnly)
 
                 _trimSpaces = Value
@@ -476,7 +482,7 @@ Namespace DesignerUI.TableProperties
                 ' Driven by CaseConversion_ReadOnly, copied on every set.
                 Dim desprop As PropertyDescriptor = TypeDescriptor.GetProperties(Me.GetType).Item("CaseConversion")
                 att = desprop.Attributes.Item(GetType(ReadOnlyAttribute)) 'change the attribute to read only
-                Dim fld As System.Reflection.FieldInfo = att.GetType.GetField("isReadOnly", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                Dim fld As System.Reflection.FieldInfo = ReadOnlyField(att)
                 fld.SetValue(att, FieldProperties.CaseConversion_ReadOnly)
 
                 _caseConversion = Value
