@@ -93,28 +93,68 @@ Public Class ToolsDialogsTests
             Return shown
         End Function
 
-        ' Tools > Batch Wizard, Finish: with add, a global WHERE clause is added on the first step (its editor);
-        ' without, the first clause's Apply is unchecked. A dialog Finish leaves open is closed.
-        Public Sub BatchWhereClause(add As Boolean)
+        ' Tools > Batch Wizard, Finish: each global WHERE clause ("column|operator|formula") is added on the first step and
+        ' each formula ("step|column|event|formula": Step2 initializes, Step3 validates) on its step (their editors; OK with
+        ' no column first, which is refused); with no clauses, every clause's Apply is unchecked. A dialog Finish leaves
+        ' open is closed.
+        Public Sub Batch(clauses As String(), formulas As String())
             ModalDialogs.Drive(Of IXVIVAN.BatchMeisterDialog)(AddressOf MainForm.Instance.miTools_BatchMeisterWizard.PerformClick,
                 Sub(d)
                     Dim wizard As IXVIVAN.BatchMeisterWizard = d.CurrentWizard
                     Dim whereStep As IXVIVAN.GlobalWhereClauseStep = CType(wizard.Steps("Step1"), IXVIVAN.GlobalWhereClauseStep)
-                    If add Then
-                        ModalDialogs.Drive(Of IXVIVAN.GlobalWhereClauseEditor)(AddressOf whereStep.btnAdd.PerformClick,
+                    If clauses Is Nothing Then
+                        For i As Integer = 0 To whereStep.cbxStrings.Items.Count - 1
+                            whereStep.cbxStrings.SetItemChecked(i, False)
+                        Next
+                    End If
+                    For Each entry As String() In If(clauses, {}).Select(Function(c) ("Step1|" & c).Split("|"c)).Concat(formulas.Select(Function(f) f.Split("|"c)))
+                        ' A step's Add is pressed while the step is shown: Next up to it.
+                        Dim shown As Control = wizard.Steps(entry(0))
+                        For i As Integer = 1 To 3
+                            If Not shown.Visible Then CType(wizard.WizardNextButton, Button).PerformClick()
+                        Next
+                        Dim add As Button = shown.Controls.Find("btnAdd", True).OfType(Of Button)().First()
+                        ModalDialogs.Drive(Of IXVIVAN.GlobalWhereClauseEditor)(AddressOf add.PerformClick,
                             Sub(editor)
-                                editor.cmbColumnName.SelectedIndex = editor.cmbColumnName.Items.Count - 1
-                                editor.cmbOperator.SelectedIndex = 0
-                                editor.txtFormula.Text = "1"
+                                editor.btnOK.PerformClick()
+                                editor.cmbColumnName.SelectedIndex = editor.cmbColumnName.FindStringExact(entry(1))
+                                editor.cmbOperator.SelectedIndex = editor.cmbOperator.FindStringExact(entry(2))
+                                editor.lstOperator.SelectedIndex = editor.lstOperator.FindStringExact(entry(2))
+                                editor.txtFormula.Text = entry(3)
                                 editor.btnOK.PerformClick()
                             End Sub)
-                    Else
-                        whereStep.cbxStrings.SetItemChecked(0, False)
-                    End If
+                    Next
                     wizard.Controls.Find("finish", True).OfType(Of Button)().First().PerformClick()
                 End Sub,
                 Sub(d) d.Close())
         End Sub
+
+        ' The Databases view (View > Databases): the table's field selected, on its Formula tab the formula ("category\node")
+        ' checked and given its text. The designer saves it before its next job (FileMenuHandler.Save, as Tools menu items do).
+        Public Sub FieldFormula(table As String, field As String, formula As String, text As String)
+            MainForm.Instance.miView_TablesAndFields.PerformClick()
+            Dim tree As TreeView = MainForm.Instance.objTreeView.DatabaseNode.TreeView
+            Dim tableNode As TreeNode = SecurityAndQueryTests.SecuritySession.Flat(tree).First(Function(n) n.Text = table AndAlso CType(n, DesignerTreeNode).NodeType = DesignerTreeNode.TreeNodeType.DatabaseTable)
+            tree.SelectedNode = tableNode.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = field)
+            DesignerWindow.Pump(1)
+            Dim tab As FormulaTabInDatabasesTab = WorkAreaManager.FormulaTabInsideDatabasesTab
+            Dim node As TreeNode = SecurityAndQueryTests.SecuritySession.Flat(tab.treeView).First(Function(n) n.FullPath = formula)
+            node.Checked = True
+            CType(node.Tag, GenericDatabaseFormulaPanel).tbFormula.Document.Text = text
+        End Sub
+
+        ' Build > Rebuild All (past its build limit, as BuildSession builds), then on the web server each page read and
+        ' each form saved (BuildSession.Saved): the build's message and errors, then the pages.
+        Public Function RebuildAllAndServe(pages As String(), forms As String()) As String()
+            Dim dialog As GalvaVik.Designer.BuildStatusDialog = Build(New GalvaVik.Designer.BuildStatusDialog(False, True, False, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False))
+            Dim served As New List(Of String)({dialog.lblProgressMessage.Text & String.Join(Environment.NewLine, dialog._errors.Cast(Of String)())})
+            OnWebServer(Sub()
+                            served.AddRange(pages.Select(Function(page) BuildSession.Served("http://localhost:" & MainForm.Instance.PortNumber & "/" & page)))
+                            served.AddRange(forms.SelectMany(AddressOf BuildSession.Saved))
+                        End Sub)
+            dialog.btnClose.PerformClick()
+            Return served.ToArray()
+        End Function
 
         ' Tools > Configure Start Page (activated as a window manager would): another page as start page, OK; returns it.
         Public Function ChangeStartPage() As String
@@ -294,15 +334,62 @@ Public Class ToolsDialogsTests
             End Sub)
     End Sub
 
+    ' D20: the Batch Wizard's global WHERE clauses (Price > 3, Quantity > 1) and its formulas (= 8 for Quantity when
+    ' inserting, quoted texts for City when reading and when updating) are saved in Web.config and reach the rebuilt data access: the table
+    ' pages list only the rows the clauses pass, the customers with the City the formula gives, and an order added with
+    ' Quantity left empty is saved with 8, the customer's Edit page shows the City the formula when reading gives; Price's own
+    ' formula when inserting, set on the Databases view's Formula tab, gives a product added without a price its value, and
+    ' the City formula when updating refuses a customer's save with its text. With the clauses' Apply unchecked and a
+    ' rebuild, every row is listed again. The view chosen, kept in the designer's settings, is put back after.
     <Fact>
-    Public Sub BatchWizardSavesAWhereClauseAndItsApply()
-        OnCopy("batch",
-            Sub(tools, folder)
-                tools.BatchWhereClause(True)
-                Assert.Equal("true", WebConfig(folder).SelectSingleNode("/configuration/DataAccessLayerWhereClause/WhereClauses/WhereClause/Apply").InnerText)
-                tools.BatchWhereClause(False)
-                Assert.Equal("false", WebConfig(folder).SelectSingleNode("/configuration/DataAccessLayerWhereClause/WhereClauses/WhereClause/Apply").InnerText)
-            End Sub)
+    Public Sub BatchWizardWhereClausesAndFormulasReachTheBuiltApplication()
+        Dim last As Object = Nothing
+        Dim sql As Func(Of String, Object) = Function(text)
+                                                 Using cn As New MySql.Data.MySqlClient.MySqlConnection(DesignerFixture.Database())
+                                                     cn.Open()
+                                                     Dim command As New MySql.Data.MySqlClient.MySqlCommand(text, cn)
+                                                     command.Parameters.AddWithValue("@last", last)
+                                                     Return command.ExecuteScalar()
+                                                 End Using
+                                             End Function
+        Dim settings As String = Path.Combine(DesignerInstall.Root(), "Designer", "Designer.config")
+        Dim kept As String = File.ReadAllText(settings)
+        Try
+            OnCopy(Of ToolsSession)("batch",
+                Sub(tools, folder)
+                    last = sql("SELECT MAX(OrderID) FROM Orders")
+                    Try
+                        tools.FieldFormula("Products", "Price", "Initialize when\Inserting", "9.5")
+                        tools.Batch({"Price|is greater than|3", "Quantity|is greater than|1"}, {"Step2|Quantity|Inserting|= 8", "Step2|City|Reading|""Tromso""", "Step3|City|Updating|""Cities are fixed"""})
+                        Assert.Contains("<insertingRecordFormula>= 9.5</insertingRecordFormula>", File.ReadAllText(Path.Combine(folder, "App_Code", "Data Access Layer", "Products.xml")))
+                        Assert.Contains(tools.Messages, Function(m) m.StartsWith("Invalid Column Name"))
+                        Dim config As XmlNode = WebConfig(folder).SelectSingleNode("/configuration/DataAccessLayerWhereClause")
+                        Assert.Equal({"true", "true"}, config.SelectNodes("WhereClauses/WhereClause/Apply").Cast(Of XmlNode)().Select(Function(n) n.InnerText))
+                        Assert.True(config.SelectSingleNode("Formulas/Formula[ColumnName='Quantity' and Event='Initialize when inserting' and Value='8']") IsNot Nothing, config.OuterXml & String.Join(Environment.NewLine, tools.Messages))
+                        Dim served As String() = tools.RebuildAllAndServe({"Products/Show-Products-Table.aspx", "Customers/Show-Customers-Table.aspx"}, {"Orders/Add-Orders.aspx|2|2||", "Products/Add-Products.aspx|Pencil|", "Customers/Edit-Customers.aspx?Customers=1|Ann|Narvik"})
+                        Dim shown As String = String.Join(Environment.NewLine, served)
+                        Assert.True(served(0) = "Finished." AndAlso served(1).Contains("<td>Pad</td>") AndAlso Not served(1).Contains("<td>Pen</td>"), shown)
+                        Dim added As String = CStr(sql("SELECT CONCAT(OrderID, ',', Quantity) FROM Orders WHERE OrderID > @last"))
+                        Assert.True(added IsNot Nothing AndAlso added.EndsWith(",8"), shown)
+                        Assert.True(served(4).Contains("<td>1</td><td>1</td><td>1</td><td>3</td>") AndAlso served(4).Contains("<td>" & added.Split(","c)(0) & "</td><td>2</td><td>2</td><td>8</td>") AndAlso
+                                    Not served(4).Contains("<td>2</td><td>2</td><td>2</td><td>1</td>"), shown)
+                        Assert.True(served(2).Contains("<td>Bob</td><td>Tromso</td>") AndAlso Not served(2).Contains("Bergen"), shown)
+                        ' The field's own formula initializes its column as well.
+                        Assert.Equal(9.5D, CDec(sql("SELECT Price FROM Products WHERE Name = 'Pencil'")))
+                        ' The Edit page shows the City read by the formula; a validation formula's message refuses the save.
+                        Assert.True(served(7).Contains("value=""Tromso""") AndAlso served(8).Contains("Cities are fixed") AndAlso CStr(sql("SELECT City FROM Customers WHERE CustomerID = 1")) = "Oslo", shown)
+                        tools.Batch(Nothing, {})
+                        Assert.Equal({"false", "false"}, WebConfig(folder).SelectNodes("/configuration/DataAccessLayerWhereClause/WhereClauses/WhereClause/Apply").Cast(Of XmlNode)().Select(Function(n) n.InnerText))
+                        served = tools.RebuildAllAndServe({"Products/Show-Products-Table.aspx"}, {})
+                        Assert.True(served(0) = "Finished." AndAlso served(1).Contains("<td>Pad</td>") AndAlso served(1).Contains("<td>Pen</td>"), String.Join(Environment.NewLine, served))
+                    Finally
+                        sql("DELETE FROM Orders WHERE OrderID > @last")
+                        sql("DELETE FROM Products WHERE Name = 'Pencil'")
+                    End Try
+                End Sub)
+        Finally
+            File.WriteAllText(settings, kept)
+        End Try
     End Sub
 
     <Fact>
