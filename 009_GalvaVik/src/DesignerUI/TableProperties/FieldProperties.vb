@@ -151,7 +151,7 @@ Namespace DesignerUI.TableProperties
                 ' the change reaches every FieldProperties instance, matching the Shared flag it
                 ' copies.
                 att = desprop.Attributes.Item(GetType(ReadOnlyAttribute)) 'change the attribute to read only
-                ' ReadOnlyField is the private field behind ReadOnlyAttribute, which has no public
+                ' ReadOnlyField gives the private field behind ReadOnlyAttribute, which has no public
                 ' setter. If the field is not found, fld is Nothing and SetValue throws before the
                 ' value below is stored.
                 Dim fld As System.Reflection.FieldInfo = ReadOnlyField(att)
