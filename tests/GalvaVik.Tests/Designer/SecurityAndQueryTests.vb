@@ -101,7 +101,7 @@ Public Class SecurityAndQueryTests
         End Function
 
         ' Rebuild All, then what the web server answers for each page given (after the build's progress message and errors).
-        Public Function RebuildAllAndServe(ParamArray pages As String()) As String()
+        Public Overloads Function RebuildAllAndServe(ParamArray pages As String()) As String()
             Dim built As String() = RebuildAll()
             Dim answers As String() = Nothing
             OnWebServer(Sub() answers = pages.Select(Function(page) BuildSession.Served("http://localhost:" & MainForm.Instance.PortNumber & "/" & page)).ToArray())
