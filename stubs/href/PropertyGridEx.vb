@@ -1,7 +1,9 @@
 ' Stand-in for href.Controls.PropGridEx.PropertyGridEx: a Windows Forms PropertyGrid that can hide
 ' properties by name (HiddenProperties) and draw a flat toolbar (DrawFlat). While an object is
 ' shown, a type description provider registered for that object alone leaves the hidden
-' properties out of its property list.
+' properties out of its property list. PropertyValueChanged gives the value the item had before
+' the edit as OldValue (Mono's grid gives the new value there): the grid keeps the value of the
+' item selected for editing, and of the item last changed.
 
 Namespace Controls.PropGridEx
 
@@ -11,6 +13,8 @@ Namespace Controls.PropGridEx
         Private _hiddenProperties As String() = New String() {}
         Private _selectedObject As Object
         Private _provider As HidingProvider
+        Private _itemBefore As String
+        Private _valueBefore As Object
 
         Public Property DrawFlat() As Boolean
             Get
@@ -54,7 +58,33 @@ Namespace Controls.PropGridEx
             End If
             MyBase.SelectedObject = value
             Refresh()
+            Remember(SelectedGridItem)
         End Sub
+
+        Protected Overrides Sub OnSelectedGridItemChanged(ByVal e As SelectedGridItemChangedEventArgs)
+            Remember(e.NewSelection)
+            MyBase.OnSelectedGridItemChanged(e)
+        End Sub
+
+        Protected Overrides Sub OnPropertyValueChanged(ByVal e As PropertyValueChangedEventArgs)
+            Dim oldValue As Object = e.OldValue
+            If e.ChangedItem IsNot Nothing AndAlso ItemPath(e.ChangedItem) = _itemBefore Then oldValue = _valueBefore
+            MyBase.OnPropertyValueChanged(New PropertyValueChangedEventArgs(e.ChangedItem, oldValue))
+            Remember(e.ChangedItem)
+        End Sub
+
+        ''' <summary>Keeps an item's value as it is now, to be given as the value before its next edit.</summary>
+        Private Sub Remember(ByVal item As GridItem)
+            _itemBefore = ItemPath(item)
+            _valueBefore = If(item Is Nothing, Nothing, item.Value)
+        End Sub
+
+        ''' <summary>The labels from the grid's root down to the item.</summary>
+        Private Shared Function ItemPath(ByVal item As GridItem) As String
+            If item Is Nothing Then Return Nothing
+            If item.Parent Is Nothing Then Return item.Label
+            Return ItemPath(item.Parent) & "/" & item.Label
+        End Function
 
         Private Class HidingProvider
             Inherits TypeDescriptionProvider
