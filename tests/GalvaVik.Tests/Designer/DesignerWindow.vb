@@ -52,4 +52,28 @@ Friend Module DesignerWindow
         Pump(0.5)
     End Sub
 
+    ' What a user does who selects a property in the grid and types a value (Enter): the item is selected and the text
+    ' given to the grid's own typed-edit path (GridEntry.SetValue), which converts it and raises PropertyValueChanged.
+    ' Returns the grid's error text, or Nothing.
+    Friend Function TypeInGrid(grid As PropertyGrid, label As String, text As String) As String
+        Dim root As GridItem = grid.SelectedGridItem
+        While root.Parent IsNot Nothing
+            root = root.Parent
+        End While
+        Dim items As New List(Of GridItem) From {root}
+        Dim i As Integer = 0
+        While i < items.Count
+            items.AddRange(items(i).GridItems.Cast(Of GridItem)())
+            i += 1
+        End While
+        Dim item As GridItem = items.First(Function(g) g.Label = label AndAlso g.GridItemType = GridItemType.Property)
+        item.Select()
+        Pump(0.2)
+        Dim setValue As MethodInfo = item.GetType().GetMethod("SetValue", {GetType(Object), GetType(String).MakeByRefType()})
+        Dim args As Object() = {text, Nothing}
+        setValue.Invoke(item, args)
+        Pump(0.5)
+        Return CStr(args(1))
+    End Function
+
 End Module
