@@ -333,9 +333,13 @@ Namespace Cdf
             End If
         End Sub
 
-        Public Sub AddOrModifyProperty(ByVal name As String, ByVal value As String, ByVal type As Generated.PassThroughValueType, ByVal ignoreCase As Boolean)
+        Public Sub AddOrModifyProperty(ByVal name As String, ByVal value As String, ByVal type As String, ByVal ignoreCase As Boolean)
             Dim existing As XmlElement = FindEntry(name, ignoreCase)
-            CreateOrUpdatePassthroughAttribute(If(existing Is Nothing, name, EntryPart(existing, "Name")), value, type.ToString())
+            CreateOrUpdatePassthroughAttribute(If(existing Is Nothing, name, EntryPart(existing, "Name")), value, type)
+        End Sub
+
+        Public Sub AddOrModifyProperty(ByVal name As String, ByVal value As String, ByVal type As Generated.PassThroughValueType, ByVal ignoreCase As Boolean)
+            AddOrModifyProperty(name, value, type.ToString(), ignoreCase)
         End Sub
 
         Public Sub RemoveProperty(ByVal name As String, Optional ByVal ignoreCase As Boolean = False)

@@ -349,6 +349,26 @@ Public Class SecurityAndQueryTests
                 DriveQueryWizard(Sub() editor.EditValue(CType(query, System.ComponentModel.ITypeDescriptorContext), CType(query, IServiceProvider), query.Value), sort, filter)).ToArray()
         End Function
 
+        ' On the property sheet as PropertySheetQueryWizard leaves it, each value typed (Enter) in the grid ("label=text"),
+        ' on the control chosen in the sheet's list before it ("control:"), then File > Save: for each value the grid's
+        ' error and the control the list shows then.
+        Public Function TypeInPropertySheet(ParamArray typed As String()) As String()
+            Dim sheet As PropertySheet = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.PropertySheet
+            Dim seen As New List(Of String)
+            For Each t As String In typed
+                If t.EndsWith(":") Then
+                    sheet.SelectedControlName = t.TrimEnd(":"c)
+                    DesignerWindow.Pump(1)
+                Else
+                    Dim typedError As String = DesignerWindow.TypeInGrid(sheet.propertyGridEx1, t.Split("="c)(0), t.Split("="c)(1))
+                    seen.Add(typedError & "|" & sheet.SelectedControlName)
+                End If
+            Next
+            MainForm.Instance.miFile_Save.PerformClick()
+            DesignerWindow.Pump(1)
+            Return seen.ToArray()
+        End Function
+
         ' The page in the layout editor, the panel in its first cell right-clicked (the grid's current tag) and Data
         ' Sources chosen in the cell's menu; on that tab, Edit pressed on the panel's query: the wizard driven as
         ' PanelQueryWizard does, then the tab's text of the panel's query.
@@ -537,8 +557,12 @@ Public Class SecurityAndQueryTests
     ' list is selected and stays in the list (the grid's tag change went to the handler that opens a panel's own layout,
     ' which listed the panel's controls in its place); its Data source table property names its table (it read the
     ' page's table name as a unique name: "Unknown server type!"), and the panel query wizard opened from its SQL query
-    ' property saves CustomerID greater than 1 and City equal to "Oslo" with ORDER BY Name descending; the rebuilt page
-    ' lists the customers of Oslo after the first, by name descending (the first, Ann of Oslo, and Bob of Bergen not).
+    ' property saves CustomerID greater than 1 and City equal to "Oslo" with ORDER BY Name descending. D12, D14: values
+    ' typed in the sheet reach the page (the grid gave the handler the new value as the old one, and it did nothing;
+    ' Number of rows then threw InvalidCastException): the panel's (ID) typed as a name the page uses (Filters) is
+    ' refused with the handler's message, its Number of rows and a new (ID) and the page's Pop-up CSS class are saved
+    ' (File > Save). The rebuilt page, its panel under the new ID, lists the customers of Oslo after the first, by name
+    ' descending (the first, Ann of Oslo, and Bob of Bergen not).
     <Fact>
     Public Sub RebuiltTablePageListsThePanelQueryRows()
         Dim mark As String = Guid.NewGuid().ToString("N").Substring(0, 6)
@@ -556,12 +580,18 @@ Public Class SecurityAndQueryTests
                     Sub(tools, folder)
                         Dim steps As String() = tools.PropertySheetQueryWizard("Customers", "Show-Customers-Table", "CustomersTableControl", "Name",
                                                                                "Customers", "CustomerID", "is greater than", "1", "Customers", "City", "is equal to", """Oslo""")
+                        Dim typed As String() = tools.TypeInPropertySheet("(ID)=Filters", "Number of rows=7", "(ID)=CustomerListControl", "PAGE:", "Pop-up CSS class=TypedPopup")
+                        Dim saved As New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Customers", "Show-Customers-Table.xml"))
                         Dim served As String() = tools.RebuildAllAndServe("Customers/Show-Customers-Table.aspx")
                         Dim page As String = served(served.Length - 1)
-                        Dim shown As String = String.Join(Environment.NewLine, steps.Concat(served).Concat(tools.Messages))
+                        Dim shown As String = String.Join(Environment.NewLine, steps.Concat(typed).Concat(served).Concat(tools.Messages))
                         Assert.True(steps(0) = "CustomersTableControl" AndAlso steps(1) = "Customers", shown)
                         Assert.True(steps.Contains("QueryFinishStep") AndAlso Not steps.Any(Function(t) t.Contains("Exception")), shown)
                         Assert.True(served(0) = "Finished.", shown)
+                        Assert.Equal({"|CustomersTableControl", "|CustomersTableControl", "|CustomerListControl", "|PAGE"}, typed)
+                        Assert.Contains("Invalid Name: The new name value already exist in the document.", tools.Messages)
+                        Assert.Equal({"TypedPopup", "7"}, {saved.GetSelfAttribute("PopupCssClass", Nothing), saved.GetCompositor("CustomerListControl", False).GetPropertyString("PageSize")})
+                        Assert.True(page.Contains("id=""ctl00_PageSection_CustomerListControl_"), shown)
                         Assert.True(page.Contains("<td>Di" & mark & "</td>") AndAlso page.IndexOf("<td>Di" & mark & "</td>") < page.IndexOf("<td>Cy" & mark & "</td>"), shown)
                         Assert.False(page.Contains("<td>Ann</td>") OrElse page.Contains("<td>Bob</td>"), shown)
                     End Sub)
