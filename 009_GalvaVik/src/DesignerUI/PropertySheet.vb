@@ -239,6 +239,8 @@ Namespace DesignerUI
                 Me.propertyGridEx1.CategoryForeColor = Color.FromArgb(48, 115, 165)
 
                 If Not tag Is Nothing Then
+                    ' The grid a Configure button hid is shown again, for the page too.
+                    Me.propertyGridEx1.Visible = True
                     ' These exact-case names match the page tags that SetPropertyGridListItem
                     ' parses.
                     If tag.Name = "GEN:PAGE" Then

@@ -72,6 +72,17 @@ Public Class PageDesignerTests
         Assert.True(saved.IsCompositorExisting("City"))
     End Sub
 
+    ' D12: in the property sheet, a field's label dropped on the panel chosen in the list shows its Configure button, and
+    ' the page chosen after it shows the page's properties again (the grid stayed hidden); a Pop-up CSS class typed there
+    ' is in the page, and Edit > Undo takes it back out of the page's file.
+    <Fact>
+    Public Sub PropertySheetShowsThePageAfterAFieldLabelAndUndoesATypedValue()
+        Dim folder As String = Copy("Sheet")
+        Assert.Equal({"CityLabel no grid", "PAGE grid", "PAGE grid TypedPopup", "CityLabel no grid"},
+                     DesignerInstall.Run(Function(session As PageSession) session.LabelThenPageTypedAndUndone(folder, "Customers", "Show-Customers-Table", "CustomersTableControl", "City", "Pop-up CSS class", "TypedPopup")))
+        Assert.DoesNotContain("TypedPopup", File.ReadAllText(Path.Combine(folder, "Customers", "Show-Customers-Table.xml")))
+    End Sub
+
     ' D14: a table under Unrelated Tables of the toolbox's Reports and Forms tab (tagged with its panel style from the
     ' page style's toolbox styles, which the style lacked) dropped on the page's layout opens the Configuration Wizard on
     ' the table (the dialog now given its panel types and templates, the steps' lists made), which goes through its type,
@@ -351,6 +362,34 @@ Public Class PageSession
         steps.Add(Layout())
         MainForm.Instance.miFile_Save.PerformClick()
         DesignerWindow.Pump(1)
+        Return steps.Concat(Boxes()).ToArray()
+    End Function
+
+    ''' <summary>The field's label dropped from the Fields tab of the toolbox on the panel's first cell and View > Properties;
+    ''' in the property sheet's list the label chosen, then the page, then the text typed (Enter) as the value of the
+    ''' page's property, and Edit > Undo (the grid focused): each time the control the list shows, whether the grid shows
+    ''' and the page's Pop-up CSS class.</summary>
+    Public Function LabelThenPageTypedAndUndone(folder As String, pageFolder As String, page As String, panel As String, field As String, label As String, text As String) As String()
+        OpenPanel(folder, pageFolder, page, panel)
+        Dim form As MainForm = MainForm.Instance
+        Dim editor As BlockEditor = form.CurrentDesignAndPreviewPage.blockEditor
+        DropOnFirstCell(editor.FTab.trFields, ToolboxNode(editor.FTab.trFields, "Fields", "Labels for", field))
+        form.miView_Property.PerformClick()
+        DesignerWindow.Pump(1)
+        Dim sheet As PropertySheet = editor.PropertySheet
+        Dim shown As Func(Of String) = Function() (sheet.SelectedControlName & If(sheet.propertyGridEx1.Visible, " grid ", " no grid ") & form.CurrentStateManager.CDF.GetSelfAttribute("PopupCssClass", "")).Trim()
+        Dim steps As New List(Of String)
+        For Each name As String In {sheet.ControlDropdown.Items.Cast(Of Object)().First(Function(i) i.ToString().StartsWith(field)).ToString(), "PAGE"}
+            sheet.SelectedControlName = name
+            DesignerWindow.Pump(1)
+            steps.Add(shown())
+        Next
+        steps.Add(DesignerWindow.TypeInGrid(sheet.propertyGridEx1, label, text) & shown())
+        DesignerWindow.GiveInputFocus(form)
+        editor.DataGridEditor1.CurrentGrid.Focus()
+        form.miEdit_Undo.PerformClick()
+        DesignerWindow.Pump(1)
+        steps.Add(shown())
         Return steps.Concat(Boxes()).ToArray()
     End Function
 
