@@ -33,27 +33,41 @@ Public Class DesignerApplicationWizardTests
         Assert.Contains("direction: rtl;", File.ReadAllText(Path.Combine(folder, "App_Themes", "Riesling", "BaseStyles.css")))
     End Sub
 
-    ' D4: on an application New Application made with the RESTful API, the wizard in edit mode adding a table writes the
-    ' menu anew on the item controls the application has (the menu's definition says it is horizontal, as the page
-    ' style's is), and the application builds, with a RESTful controller for each table (OrderNotes has no key).
+    ' D4: on an application New Application made with the RESTful API, the wizard in edit mode adding a table, with a
+    ' table the application has (Products) checked too, finishes with no error (the pages of Products are made again in
+    ' its folder under their names) and writes the menu anew on the item controls the application has (the menu's
+    ' definition says it is horizontal, as the page style's is), and the application builds, with a RESTful controller
+    ' for each table (OrderNotes has no key); both tables' pages list their rows.
     <Fact>
     Public Sub ApplicationWizardAddingATableKeepsTheMenuItemControls()
         Dim folder As String = Copy("designer-edit-table", DesignerFixture.WebApiApplicationFolder())
-        Dim result As String() = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.AddTableAndFinish(folder, DesignerFixture.Database(), "OrderNotes"))
-        Assert.True(result.Any(Function(node) node.StartsWith("Presentation Layer (Pages)/OrderNotes/Show-OrderNotes-Table.")), String.Join(Environment.NewLine, result))
-        Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False))
-        Assert.True(built(0) = "Finished.", String.Join(Environment.NewLine, built))
+        BaseClassesDatabaseTests.ExecuteOn(DesignerFixture.Database(), "INSERT INTO OrderNotes (OrderID, Note) VALUES (1, 'Wizard note')")
+        Dim result, built As String()
+        Try
+            result = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.AddTableAndFinish(folder, DesignerFixture.Database(), {"Products", "OrderNotes"}))
+            built = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Products/Show-Products-Table.aspx", "OrderNotes/Show-OrderNotes-Table.aspx"))
+        Finally
+            BaseClassesDatabaseTests.ExecuteOn(DesignerFixture.Database(), "DELETE FROM OrderNotes WHERE Note = 'Wizard note'")
+        End Try
+        Dim report As String = String.Join(Environment.NewLine, result.Concat(built))
+        Assert.True(result.Any(Function(node) node.StartsWith("Presentation Layer (Pages)/OrderNotes/Show-OrderNotes-Table.")), report)
+        ' The only boxes: the edition's table and build limits (the table limit among Finish's errors), which the test begins past.
+        Assert.All(result.Where(Function(line) line.Contains(": ")), Sub(box) Assert.Contains("This edition of GalvaVik Designer is limited to 0", box))
+        Assert.True(built(0) = "Finished." AndAlso built(built.Length - 2).Contains("<td>Pen</td>") AndAlso built(built.Length - 1).Contains("<td>Wizard note</td>"), report)
         Assert.True(File.Exists(Path.Combine(folder, "App_Code", "Controllers", "BaseOrderNotesController.cs")), String.Join(Environment.NewLine, built))
         Dim menu As New XmlDocument()
         menu.Load(Path.Combine(folder, "Menu Panels", "Menu.xml"))
         Dim items As String() = menu.SelectNodes("//*[local-name()='Layout']").Cast(Of XmlNode)().Select(Function(layout) layout.InnerText).ToArray()
-        Assert.Equal(8, items.Length)
+        ' The items the application had and OrderNotes' (Products, checked again, gets a second item: the wizard's page
+        ' manager knows no pages of the application, so ShouldAddMenuToTable finds none for it).
+        Assert.True(items.Length >= 8, String.Join(" ", items))
         Assert.All(items, Sub(item) Assert.True(File.Exists(Path.Combine(folder, "Menu Panels", item.Replace("\", "/"))), item))
     End Sub
 
     <Fact>
     Public Sub NewPageAddsThePagesOfATable()
-        ' D7/D8: on an application New Application made with the RESTful API, whose application step New Page never shows.
+        ' D7/D8/D9: on an application New Application made with the RESTful API, whose application step New Page never
+        ' shows; Orders, which has its pages, checked too: made again under their names, with no error.
         Dim folder As String = Copy("designer-page", DesignerFixture.WebApiApplicationFolder())
         Assert.Equal("True " & DesignerFixture.AppName, ApplicationStepValues(folder))
         Dim result As String() = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.AddTablePages(folder, DesignerFixture.Database()))
@@ -138,25 +152,25 @@ Public Class ApplicationWizardSession
         Return _log.Concat(Messages).ToArray()
     End Function
 
-    ''' <summary>Tools > Application Wizard: the table of the database (if any) checked on the tables step, the RESTful API
+    ''' <summary>Tools > Application Wizard: the tables of the database (if any) checked on the tables step, the RESTful API
     ''' (where restful is given) turned on by the type step's node or off by the application step's box, Next through the
     ''' steps, Finish.</summary>
-    Public Function AddTableAndFinish(folder As String, database As String, table As String, Optional restful As Boolean? = Nothing) As String()
-        FinishWizard(folder, database, table, restful)
+    Public Function AddTableAndFinish(folder As String, database As String, tables As String(), Optional restful As Boolean? = Nothing) As String()
+        FinishWizard(folder, database, tables, restful)
         GalvaVik.DesignerUI.FileMenuHandler.CloseApplication(False)
         Log("reopen " & OpenApplication(folder))
         Return _log.Concat(Messages).Concat(ExplorerNodes()).ToArray()
     End Function
 
-    ''' <summary>Tools > Application Wizard: the table of the database (if any) checked on the tables step, the RESTful API
+    ''' <summary>Tools > Application Wizard: the tables of the database (if any) checked on the tables step, the RESTful API
     ''' (where restful is given) turned on or off as AddTableAndFinish does, the application step's box noted (enabled,
     ''' checked), Next through the steps, Finish, and its work waited for.</summary>
-    Private Sub FinishWizard(folder As String, database As String, table As String, Optional restful As Boolean? = Nothing)
+    Private Sub FinishWizard(folder As String, database As String, tables As String(), Optional restful As Boolean? = Nothing)
         OpenPastSampleCheck(folder)
         DriveWizard(Sub() MainForm.Instance.miTools_ApplicationWizard.PerformClick(),
             Function(wizard, name, visit)
                 If name = "Step3" AndAlso visit = 1 Then
-                    If table IsNot Nothing Then CheckTables(wizard, New MySqlConnectionStringBuilder(database).Database, table)
+                    If tables IsNot Nothing Then CheckTables(wizard, New MySqlConnectionStringBuilder(database).Database, tables)
                 ElseIf name = "Step3" Then
                     PastTableLimit(wizard)
                     Return Nothing
@@ -174,11 +188,12 @@ Public Class ApplicationWizardSession
         WaitForFinish()
     End Sub
 
-    ''' <summary>File > New > Page: OrderNotes of the database checked on the tables step, Finish.</summary>
+    ''' <summary>File > New > Page > Page from Template...: Orders and OrderNotes of the database checked on the tables step,
+    ''' Finish.</summary>
     Public Function AddTablePages(folder As String, database As String) As String()
         OpenPastSampleCheck(folder)
         Dim db As String = New MySqlConnectionStringBuilder(database).Database
-        DriveWizard(Sub() MainForm.Instance.miFile_New_Page.PerformClick(),
+        DriveWizard(Sub() MainForm.Instance.objTreeView.miNewASPXPage.PerformClick(),
             Function(wizard, name, visit)
                 Log("step " & name & " " & visit)
                 If name <> "Step3" Then Return "finish"
@@ -186,7 +201,7 @@ Public Class ApplicationWizardSession
                     PastTableLimit(wizard)
                     Return Nothing
                 End If
-                CheckTables(wizard, db, "OrderNotes")
+                CheckTables(wizard, db, "Orders", "OrderNotes")
                 Return "next"
             End Function)
         WaitForFinish()

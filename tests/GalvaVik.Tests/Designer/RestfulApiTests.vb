@@ -109,7 +109,7 @@ Public Class RestfulApiTests
         WithCustomerName(
             Sub(name, sql)
                 sql("INSERT INTO OrderNotes (OrderID, Note) VALUES (1, @name)")
-                Dim off As String() = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.AddTableAndFinish(folder, DesignerFixture.Database(), "OrderNotes", False))
+                Dim off As String() = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.AddTableAndFinish(folder, DesignerFixture.Database(), {"OrderNotes"}, False))
                 Dim built As String() = DesignerInstall.Run(Function(session As RestfulSession) session.BuildServeAndAsk(folder,
                     "Customers/Add-Customers.aspx|" & name & "|Tromso|", "Customers/Edit-Customers.aspx?Customers=2|Bob|" & name & "|", "OrderNotes/Show-OrderNotes-Table.aspx"))
                 Dim shown As String = String.Join(Environment.NewLine, off.Concat(built))

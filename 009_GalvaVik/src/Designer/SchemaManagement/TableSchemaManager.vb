@@ -176,6 +176,11 @@ Namespace Designer.SchemaManagement
                 _InDatabase.MenuName = TableNamingManager.GetMenuNameFromTableUniqueName(uniqueName)
                 _InDatabase.QSPath = TableNamingManager.GetQSPathFromTableUniqueName(uniqueName)
             Else
+                ' A linked table keeps the names the application has for it.
+                _InDatabase.TableCodeName = _Linked.TableCodeName
+                _InDatabase.FolderName = _Linked.FolderName
+                _InDatabase.MenuName = _Linked.MenuName
+                _InDatabase.QSPath = _Linked.QSPath
                 CompareColumns()
                 CompareForeignKeys()
                 If _ColumnChanges.Count > 0 OrElse _FKChanges.Count > 0 Then
