@@ -853,6 +853,8 @@ Namespace DesignerUI
                     End If
                 End If
             End If
+            ' The Databases view's Formula tab is saved while a field is chosen, as the page's formula tab is above.
+            If WorkAreaManager.FormulaTabInsideDatabasesTab IsNot Nothing Then WorkAreaManager.FormulaTabInsideDatabasesTab.SaveDatabaseFormulaTab()
 
             Select Case ContextManager.SaveContext
                 Case ContextManager.SaveState.Disabled

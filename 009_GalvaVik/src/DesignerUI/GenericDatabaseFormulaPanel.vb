@@ -84,6 +84,8 @@ Namespace DesignerUI
             If _showing Then Return
             hasChanges = (tbFormula.Document.Text.Trim() <> _shownFormula.Trim())
             DummyButton.RaiseClick()
+            ' File > Save saves the typed formula, as an edit on the page's Formula tab enables it.
+            Main.MainForm.Instance.EnableOrDisableSaveButton(True)
         End Sub
 
         Private Sub lblHelpLink_LinkClicked(ByVal sender As Object, ByVal e As LinkLabelLinkClickedEventArgs) Handles lblHelpLink.LinkClicked

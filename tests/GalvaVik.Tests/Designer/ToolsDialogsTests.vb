@@ -129,18 +129,24 @@ Public Class ToolsDialogsTests
                 Sub(d) d.Close())
         End Sub
 
-        ' The Databases view (View > Databases): the table's field selected, on its Formula tab the formula ("category\node")
-        ' checked and given its text. The designer saves it before its next job (FileMenuHandler.Save, as Tools menu items do).
-        Public Sub FieldFormula(table As String, field As String, formula As String, text As String)
+        ' The Databases view (View > Databases): the table's field selected.
+        Public Sub SelectField(table As String, field As String)
             MainForm.Instance.miView_TablesAndFields.PerformClick()
             Dim tree As TreeView = MainForm.Instance.objTreeView.DatabaseNode.TreeView
             Dim tableNode As TreeNode = SecurityAndQueryTests.SecuritySession.Flat(tree).First(Function(n) n.Text = table AndAlso CType(n, DesignerTreeNode).NodeType = DesignerTreeNode.TreeNodeType.DatabaseTable)
             tree.SelectedNode = tableNode.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = field)
             DesignerWindow.Pump(1)
+        End Sub
+
+        ' The Databases view: the table's field selected, on its Formula tab the formula ("category\node") checked and given
+        ' its text, and File > Save (when enabled, as a user can click it).
+        Public Sub FieldFormula(table As String, field As String, formula As String, text As String)
+            SelectField(table, field)
             Dim tab As FormulaTabInDatabasesTab = WorkAreaManager.FormulaTabInsideDatabasesTab
             Dim node As TreeNode = SecurityAndQueryTests.SecuritySession.Flat(tab.treeView).First(Function(n) n.FullPath = formula)
             node.Checked = True
             CType(node.Tag, GenericDatabaseFormulaPanel).tbFormula.Document.Text = text
+            If MainForm.Instance.miFile_Save.Enabled Then MainForm.Instance.miFile_Save.PerformClick()
         End Sub
 
         ' Build > Rebuild All (past its build limit, as BuildSession builds), then on the web server each page read and
@@ -338,7 +344,8 @@ Public Class ToolsDialogsTests
     ' inserting, quoted texts for City when reading and when updating) are saved in Web.config and reach the rebuilt data access: the table
     ' pages list only the rows the clauses pass, the customers with the City the formula gives, and an order added with
     ' Quantity left empty is saved with 8, the customer's Edit page shows the City the formula when reading gives; Price's own
-    ' formula when inserting, set on the Databases view's Formula tab, gives a product added without a price its value, and
+    ' formula when inserting, typed on the Databases view's Formula tab and saved by File > Save with the field chosen,
+    ' gives a product added without a price its value, and
     ' the City formula when updating refuses a customer's save with its text. With the clauses' Apply unchecked and a
     ' rebuild, every row is listed again. The view chosen, kept in the designer's settings, is put back after.
     <Fact>
@@ -360,8 +367,8 @@ Public Class ToolsDialogsTests
                     last = sql("SELECT MAX(OrderID) FROM Orders")
                     Try
                         tools.FieldFormula("Products", "Price", "Initialize when\Inserting", "9.5")
-                        tools.Batch({"Price|is greater than|3", "Quantity|is greater than|1"}, {"Step2|Quantity|Inserting|= 8", "Step2|City|Reading|""Tromso""", "Step3|City|Updating|""Cities are fixed"""})
                         Assert.Contains("<insertingRecordFormula>= 9.5</insertingRecordFormula>", File.ReadAllText(Path.Combine(folder, "App_Code", "Data Access Layer", "Products.xml")))
+                        tools.Batch({"Price|is greater than|3", "Quantity|is greater than|1"}, {"Step2|Quantity|Inserting|= 8", "Step2|City|Reading|""Tromso""", "Step3|City|Updating|""Cities are fixed"""})
                         Assert.Contains(tools.Messages, Function(m) m.StartsWith("Invalid Column Name"))
                         Dim config As XmlNode = WebConfig(folder).SelectSingleNode("/configuration/DataAccessLayerWhereClause")
                         Assert.Equal({"true", "true"}, config.SelectNodes("WhereClauses/WhereClause/Apply").Cast(Of XmlNode)().Select(Function(n) n.InnerText))
