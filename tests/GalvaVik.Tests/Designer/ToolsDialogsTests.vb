@@ -129,14 +129,29 @@ Public Class ToolsDialogsTests
                 Sub(d) d.Close())
         End Sub
 
-        ' The Databases view (View > Databases): the table's field selected.
-        Public Sub SelectField(table As String, field As String)
+        ' The Databases view (View > Databases): the table's field selected; its properties as the grid holds them.
+        Public Function SelectField(table As String, field As String) As TableProperties.FieldProperties
             MainForm.Instance.miView_TablesAndFields.PerformClick()
             Dim tree As TreeView = MainForm.Instance.objTreeView.DatabaseNode.TreeView
             Dim tableNode As TreeNode = SecurityAndQueryTests.SecuritySession.Flat(tree).First(Function(n) n.Text = table AndAlso CType(n, DesignerTreeNode).NodeType = DesignerTreeNode.TreeNodeType.DatabaseTable)
             tree.SelectedNode = tableNode.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = field)
             DesignerWindow.Pump(1)
-        End Sub
+            Return CType(TableProperties.TablePropertiesPage.displayPropertiesPage.PropertyGrdiEx1.SelectedObject, TableProperties.FieldProperties)
+        End Function
+
+        ' On the Databases view, the field's property typed in its grid (Enter): the grid's error text, or Nothing.
+        Public Function TypeFieldProperty(table As String, field As String, label As String, text As String) As String
+            SelectField(table, field)
+            Return DesignerWindow.TypeInGrid(TableProperties.TablePropertiesPage.displayPropertiesPage.PropertyGrdiEx1, label, text)
+        End Function
+
+        ' The field's Text box columns and Required as its grid shows them, after File > Close and File > Open of the folder.
+        Public Function FieldPropertiesReopened(folder As String, table As String, field As String) As String()
+            MainForm.Instance.miFile_CloseApplication.PerformClick()
+            OpenApplication(folder)
+            Dim shown As TableProperties.FieldProperties = SelectField(table, field)
+            Return {shown.TextBoxColumns, shown.Required}
+        End Function
 
         ' The Databases view: the table's field selected, on its Formula tab the formula ("category\node") checked and given
         ' its text, and File > Save (when enabled, as a user can click it).
@@ -282,14 +297,21 @@ Public Class ToolsDialogsTests
         OnCopy(Of ToolsSession)(job, check)
     End Sub
 
+    ' The view chosen, kept in the designer's settings, is put back after.
     Friend Shared Sub OnCopy(Of T As ToolsSession)(job As String, check As Action(Of T, String))
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", job, DesignerFixture.AppName))
-        DesignerInstall.Run(Function(tools As T)
-                                tools.Start()
-                                Assert.True(tools.OpenApplication(folder), String.Join(Environment.NewLine, tools.Messages))
-                                check(tools, folder)
-                                Return True
-                            End Function)
+        Dim settings As String = Path.Combine(DesignerInstall.Root(), "Designer", "Designer.config")
+        Dim kept As String = File.ReadAllText(settings)
+        Try
+            DesignerInstall.Run(Function(tools As T)
+                                    tools.Start()
+                                    Assert.True(tools.OpenApplication(folder), String.Join(Environment.NewLine, tools.Messages))
+                                    check(tools, folder)
+                                    Return True
+                                End Function)
+        Finally
+            File.WriteAllText(settings, kept)
+        End Try
     End Sub
 
     Friend Shared Function WebConfig(folder As String) As XmlDocument
@@ -347,7 +369,7 @@ Public Class ToolsDialogsTests
     ' formula when inserting, typed on the Databases view's Formula tab and saved by File > Save with the field chosen,
     ' gives a product added without a price its value, and
     ' the City formula when updating refuses a customer's save with its text. With the clauses' Apply unchecked and a
-    ' rebuild, every row is listed again. The view chosen, kept in the designer's settings, is put back after.
+    ' rebuild, every row is listed again.
     <Fact>
     Public Sub BatchWizardWhereClausesAndFormulasReachTheBuiltApplication()
         Dim last As Object = Nothing
@@ -359,44 +381,59 @@ Public Class ToolsDialogsTests
                                                      Return command.ExecuteScalar()
                                                  End Using
                                              End Function
-        Dim settings As String = Path.Combine(DesignerInstall.Root(), "Designer", "Designer.config")
-        Dim kept As String = File.ReadAllText(settings)
-        Try
-            OnCopy(Of ToolsSession)("batch",
-                Sub(tools, folder)
-                    last = sql("SELECT MAX(OrderID) FROM Orders")
-                    Try
-                        tools.FieldFormula("Products", "Price", "Initialize when\Inserting", "9.5")
-                        Assert.Contains("<insertingRecordFormula>= 9.5</insertingRecordFormula>", File.ReadAllText(Path.Combine(folder, "App_Code", "Data Access Layer", "Products.xml")))
-                        tools.Batch({"Price|is greater than|3", "Quantity|is greater than|1"}, {"Step2|Quantity|Inserting|= 8", "Step2|City|Reading|""Tromso""", "Step3|City|Updating|""Cities are fixed"""})
-                        Assert.Contains(tools.Messages, Function(m) m.StartsWith("Invalid Column Name"))
-                        Dim config As XmlNode = WebConfig(folder).SelectSingleNode("/configuration/DataAccessLayerWhereClause")
-                        Assert.Equal({"true", "true"}, config.SelectNodes("WhereClauses/WhereClause/Apply").Cast(Of XmlNode)().Select(Function(n) n.InnerText))
-                        Assert.True(config.SelectSingleNode("Formulas/Formula[ColumnName='Quantity' and Event='Initialize when inserting' and Value='8']") IsNot Nothing, config.OuterXml & String.Join(Environment.NewLine, tools.Messages))
-                        Dim served As String() = tools.RebuildAllAndServe({"Products/Show-Products-Table.aspx", "Customers/Show-Customers-Table.aspx"}, {"Orders/Add-Orders.aspx|2|2||", "Products/Add-Products.aspx|Pencil|", "Customers/Edit-Customers.aspx?Customers=1|Ann|Narvik"})
-                        Dim shown As String = String.Join(Environment.NewLine, served)
-                        Assert.True(served(0) = "Finished." AndAlso served(1).Contains("<td>Pad</td>") AndAlso Not served(1).Contains("<td>Pen</td>"), shown)
-                        Dim added As String = CStr(sql("SELECT CONCAT(OrderID, ',', Quantity) FROM Orders WHERE OrderID > @last"))
-                        Assert.True(added IsNot Nothing AndAlso added.EndsWith(",8"), shown)
-                        Assert.True(served(4).Contains("<td>1</td><td>1</td><td>1</td><td>3</td>") AndAlso served(4).Contains("<td>" & added.Split(","c)(0) & "</td><td>2</td><td>2</td><td>8</td>") AndAlso
-                                    Not served(4).Contains("<td>2</td><td>2</td><td>2</td><td>1</td>"), shown)
-                        Assert.True(served(2).Contains("<td>Bob</td><td>Tromso</td>") AndAlso Not served(2).Contains("Bergen"), shown)
-                        ' The field's own formula initializes its column as well.
-                        Assert.Equal(9.5D, CDec(sql("SELECT Price FROM Products WHERE Name = 'Pencil'")))
-                        ' The Edit page shows the City read by the formula; a validation formula's message refuses the save.
-                        Assert.True(served(7).Contains("value=""Tromso""") AndAlso served(8).Contains("Cities are fixed") AndAlso CStr(sql("SELECT City FROM Customers WHERE CustomerID = 1")) = "Oslo", shown)
-                        tools.Batch(Nothing, {})
-                        Assert.Equal({"false", "false"}, WebConfig(folder).SelectNodes("/configuration/DataAccessLayerWhereClause/WhereClauses/WhereClause/Apply").Cast(Of XmlNode)().Select(Function(n) n.InnerText))
-                        served = tools.RebuildAllAndServe({"Products/Show-Products-Table.aspx"}, {})
-                        Assert.True(served(0) = "Finished." AndAlso served(1).Contains("<td>Pad</td>") AndAlso served(1).Contains("<td>Pen</td>"), String.Join(Environment.NewLine, served))
-                    Finally
-                        sql("DELETE FROM Orders WHERE OrderID > @last")
-                        sql("DELETE FROM Products WHERE Name = 'Pencil'")
-                    End Try
-                End Sub)
-        Finally
-            File.WriteAllText(settings, kept)
-        End Try
+        OnCopy(Of ToolsSession)("batch",
+            Sub(tools, folder)
+                last = sql("SELECT MAX(OrderID) FROM Orders")
+                Try
+                    tools.FieldFormula("Products", "Price", "Initialize when\Inserting", "9.5")
+                    Assert.Contains("<insertingRecordFormula>= 9.5</insertingRecordFormula>", File.ReadAllText(Path.Combine(folder, "App_Code", "Data Access Layer", "Products.xml")))
+                    tools.Batch({"Price|is greater than|3", "Quantity|is greater than|1"}, {"Step2|Quantity|Inserting|= 8", "Step2|City|Reading|""Tromso""", "Step3|City|Updating|""Cities are fixed"""})
+                    Assert.Contains(tools.Messages, Function(m) m.StartsWith("Invalid Column Name"))
+                    Dim config As XmlNode = WebConfig(folder).SelectSingleNode("/configuration/DataAccessLayerWhereClause")
+                    Assert.Equal({"true", "true"}, config.SelectNodes("WhereClauses/WhereClause/Apply").Cast(Of XmlNode)().Select(Function(n) n.InnerText))
+                    Assert.True(config.SelectSingleNode("Formulas/Formula[ColumnName='Quantity' and Event='Initialize when inserting' and Value='8']") IsNot Nothing, config.OuterXml & String.Join(Environment.NewLine, tools.Messages))
+                    Dim served As String() = tools.RebuildAllAndServe({"Products/Show-Products-Table.aspx", "Customers/Show-Customers-Table.aspx"}, {"Orders/Add-Orders.aspx|2|2||", "Products/Add-Products.aspx|Pencil|", "Customers/Edit-Customers.aspx?Customers=1|Ann|Narvik"})
+                    Dim shown As String = String.Join(Environment.NewLine, served)
+                    Assert.True(served(0) = "Finished." AndAlso served(1).Contains("<td>Pad</td>") AndAlso Not served(1).Contains("<td>Pen</td>"), shown)
+                    Dim added As String = CStr(sql("SELECT CONCAT(OrderID, ',', Quantity) FROM Orders WHERE OrderID > @last"))
+                    Assert.True(added IsNot Nothing AndAlso added.EndsWith(",8"), shown)
+                    Assert.True(served(4).Contains("<td>1</td><td>1</td><td>1</td><td>3</td>") AndAlso served(4).Contains("<td>" & added.Split(","c)(0) & "</td><td>2</td><td>2</td><td>8</td>") AndAlso
+                                Not served(4).Contains("<td>2</td><td>2</td><td>2</td><td>1</td>"), shown)
+                    Assert.True(served(2).Contains("<td>Bob</td><td>Tromso</td>") AndAlso Not served(2).Contains("Bergen"), shown)
+                    ' The field's own formula initializes its column as well.
+                    Assert.Equal(9.5D, CDec(sql("SELECT Price FROM Products WHERE Name = 'Pencil'")))
+                    ' The Edit page shows the City read by the formula; a validation formula's message refuses the save.
+                    Assert.True(served(7).Contains("value=""Tromso""") AndAlso served(8).Contains("Cities are fixed") AndAlso CStr(sql("SELECT City FROM Customers WHERE CustomerID = 1")) = "Oslo", shown)
+                    tools.Batch(Nothing, {})
+                    Assert.Equal({"false", "false"}, WebConfig(folder).SelectNodes("/configuration/DataAccessLayerWhereClause/WhereClauses/WhereClause/Apply").Cast(Of XmlNode)().Select(Function(n) n.InnerText))
+                    served = tools.RebuildAllAndServe({"Products/Show-Products-Table.aspx"}, {})
+                    Assert.True(served(0) = "Finished." AndAlso served(1).Contains("<td>Pad</td>") AndAlso served(1).Contains("<td>Pen</td>"), String.Join(Environment.NewLine, served))
+                Finally
+                    sql("DELETE FROM Orders WHERE OrderID > @last")
+                    sql("DELETE FROM Products WHERE Name = 'Pencil'")
+                End Try
+            End Sub)
+    End Sub
+
+    ' D12: on the Databases view, a field's Text box columns typed as 5000 is refused with its message (the designer sets
+    ' its largest, 1024); typed as 30, and Required as Yes, both are saved in the table's definition and shown again after
+    ' File > Close and Open.
+    <Fact>
+    Public Sub TypedFieldPropertiesAreSavedInTheTableDefinition()
+        OnCopy("field-properties",
+            Sub(tools, folder)
+                Dim definition As String = Path.Combine(folder, "App_Code", "Data Access Layer", "Customers.xml")
+                Assert.Null(tools.TypeFieldProperty("Customers", "City", "Text box columns", "5000"))
+                Assert.Contains(tools.Messages, Function(m) m.StartsWith("Value Too Large For Web Browser"))
+                Assert.DoesNotContain("5000", File.ReadAllText(definition))
+                Assert.Null(tools.TypeFieldProperty("Customers", "City", "Text box columns", "30"))
+                Assert.Null(tools.TypeFieldProperty("Customers", "City", "Required", "Yes"))
+                Dim saved As New XmlDocument()
+                saved.Load(definition)
+                Dim city As XmlElement = CType(saved.SelectSingleNode("//Column[columnName='City']"), XmlElement)
+                Assert.Equal({"30", "Y"}, {city("columnVisibleWidth").InnerText, city.GetAttribute("columnRequired")})
+                Assert.Equal({"30", "Yes"}, tools.FieldPropertiesReopened(folder, "Customers", "City"))
+            End Sub)
     End Sub
 
     <Fact>

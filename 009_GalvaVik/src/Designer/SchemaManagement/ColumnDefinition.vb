@@ -1790,6 +1790,9 @@ Namespace Designer.SchemaManagement
                     cdfDefinition.CreateOrUpdateColumnFK(columnTag, Integer.Parse(Me.InternalName), fk.Name, vl)
                 Next
                 cdfDefinition.CreateOrUpdateColumn(columnTag, Integer.Parse(Me.InternalName), vl)
+            ElseIf columnTag = Definition.columnTags.REQUIRED Then
+                ' Required is also written as the column element's attribute, where IsRequired reads it.
+                cdfDefinition.SetColumnRequired(cdfDefinition.CreateOrUpdateColumn(columnTag, Integer.Parse(Me.InternalName), vl), vl = "Y")
             Else
                 ' Integer.Parse requires InternalName to be integer text such as "7". Anything
                 ' else throws FormatException before the file is touched.
