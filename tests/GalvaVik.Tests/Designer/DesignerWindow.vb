@@ -30,10 +30,15 @@ Friend Module DesignerWindow
 
     ' The control and every control under it, breadth first.
     Friend Function AllControls(root As Control) As List(Of Control)
-        Dim found As New List(Of Control) From {root}
+        Return BreadthFirst(root, Function(c) c.Controls.Cast(Of Control)())
+    End Function
+
+    ' The root and everything under it, breadth first.
+    Friend Function BreadthFirst(Of T)(root As T, children As Func(Of T, IEnumerable(Of T))) As List(Of T)
+        Dim found As New List(Of T) From {root}
         Dim i As Integer = 0
         While i < found.Count
-            found.AddRange(found(i).Controls.Cast(Of Control)())
+            found.AddRange(children(found(i)))
             i += 1
         End While
         Return found
@@ -60,13 +65,7 @@ Friend Module DesignerWindow
         While root.Parent IsNot Nothing
             root = root.Parent
         End While
-        Dim items As New List(Of GridItem) From {root}
-        Dim i As Integer = 0
-        While i < items.Count
-            items.AddRange(items(i).GridItems.Cast(Of GridItem)())
-            i += 1
-        End While
-        Dim item As GridItem = items.First(Function(g) g.Label = label AndAlso g.GridItemType = GridItemType.Property)
+        Dim item As GridItem = BreadthFirst(root, Function(g) g.GridItems.Cast(Of GridItem)()).First(Function(g) g.Label = label AndAlso g.GridItemType = GridItemType.Property)
         item.Select()
         Pump(0.2)
         Dim setValue As MethodInfo = item.GetType().GetMethod("SetValue", {GetType(Object), GetType(String).MakeByRefType()})
