@@ -60,15 +60,16 @@ Public Class CodeCustomizationAndBindingTests
         ' The field's label or value (the toolbox's Fields tab, group "Labels for" or "Fields for" the table) dropped on the
         ' panel's first cell, the control made of it chosen in the property sheet's list of the page's controls and its
         ' Configure button pressed; in the binding wizard, act, then OK; with nextField, that field's value dropped first
-        ' and, after the dialog closed, chosen and configured the same way (act on it, then Cancel); last File > Save. The
-        ' panel is the table page's, or with record the Show record page's.
-        Friend Function ConfigureDropped(folder As String, table As String, group As String, field As String, control As String, act As Func(Of BindingWizard, String), Optional nextField As String = Nothing, Optional record As Boolean = False) As String()
+        ' and, after the dialog closed, chosen and configured the same way (act on it, then Cancel); with label, that field's
+        ' label dropped first as it is; last File > Save. The panel is the table page's, or with record the Show record page's.
+        Friend Function ConfigureDropped(folder As String, table As String, group As String, field As String, control As String, act As Func(Of BindingWizard, String), Optional nextField As String = Nothing, Optional record As Boolean = False, Optional label As String = Nothing) As String()
             OpenPanel(folder, table, "Show-" & table & If(record, "", "-Table"), table & If(record, "RecordControl", "TableControl"))
             ' The property sheet shown (View > Properties).
             MainForm.Instance.miView_Property.PerformClick()
             DesignerWindow.Pump(1)
             Dim steps As New List(Of String)
             Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
+            If label IsNot Nothing Then DropOnFirstCell(editor.FTab.trFields, ToolboxNode(editor.FTab.trFields, "Fields", "Labels for", label))
             If nextField IsNot Nothing Then DropOnFirstCell(editor.FTab.trFields, ToolboxNode(editor.FTab.trFields, "Fields", "Fields for", nextField))
             If Configure(group, field, control, act, steps) AndAlso nextField IsNot Nothing Then Configure(Nothing, nextField, nextField, act, steps)
             MainForm.Instance.miFile_Save.PerformClick()
@@ -104,9 +105,9 @@ Public Class CodeCustomizationAndBindingTests
 
     ''' <summary>ConfigureDropped on the table page's panel (Customers' by default; with record the Show record page's) of a copy of the fixture's application
     ''' (tools-apps/copy): the steps seen; saved is the dropped control as the page's file holds it after File > Save.</summary>
-    Private Shared Function ConfigureOnCopy(copy As String, group As String, field As String, control As String, act As Func(Of BindingWizard, String), ByRef saved As GalvaVik.Designer.Cdf.ComponentAttributeGroup, Optional nextField As String = Nothing, Optional table As String = "Customers", Optional record As Boolean = False) As String()
+    Private Shared Function ConfigureOnCopy(copy As String, group As String, field As String, control As String, act As Func(Of BindingWizard, String), ByRef saved As GalvaVik.Designer.Cdf.ComponentAttributeGroup, Optional nextField As String = Nothing, Optional table As String = "Customers", Optional record As Boolean = False, Optional label As String = Nothing) As String()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", copy, DesignerFixture.AppName))
-        Dim result As String() = DesignerInstall.Run(Function(session As BindingSession) session.ConfigureDropped(folder, table, group, field, control, act, nextField, record))
+        Dim result As String() = DesignerInstall.Run(Function(session As BindingSession) session.ConfigureDropped(folder, table, group, field, control, act, nextField, record, label))
         saved = New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, table, "Show-" & table & If(record, "", "-Table") & ".xml")).GetCompositor(control, False)
         Return result
     End Function
@@ -141,7 +142,8 @@ Public Class CodeCustomizationAndBindingTests
     ' the binding wizard opens on its Control Type tab with the field, and the display style chosen there is in the page;
     ' Rebuild All writes the value's text box into the page (its passthrough properties read the install's exclusions, D30),
     ' a number's with its increment and decrement buttons, and the page is served. On the table panel the value is a
-    ' filter: 4.00 posted with the Filter button lists Pad alone, nothing posted both products.
+    ' filter: 4.00 posted with the Filter button lists Pad alone, nothing posted both products. The field's label dropped
+    ' beside it as it is (the designer treats it as a filter too) shows its text on the served page, and is no filter.
     <Fact>
     Public Sub BindingWizardChangesTheDisplayStyleOfAFieldValue()
         Dim value As GalvaVik.Designer.Cdf.ComponentAttributeGroup = Nothing
@@ -151,7 +153,7 @@ Public Class CodeCustomizationAndBindingTests
                     .rbtnDSTextBox.PerformClick()
                     Return d.tabctrlBinderMain.SelectedTab.Title & ": " & .lblTableField.Text
                 End With
-            End Function, value, Nothing, "Products")
+            End Function, value, Nothing, "Products", label:="Price")
         Assert.True(result.Contains("Control Type: Products.Price"), String.Join(Environment.NewLine, result))
         Assert.Equal({"FieldValue", "TextBox"}, {value.Type, value.GetAttribute("FieldDisplayStyle")})
         Dim folder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", "binding-value", DesignerFixture.AppName)
@@ -162,6 +164,7 @@ Public Class CodeCustomizationAndBindingTests
         ' rows' prices.
         Dim read As String = built(built.Length - 3)
         Assert.True(read.Contains("<td>Pad</td><td>4.00</td>") AndAlso read.Contains("<td>Pen</td><td>2.50</td>") AndAlso TextBoxWithButtons(read, "Price") IsNot Nothing, read)
+        Assert.Matches("<span id=""[^""]*_PriceLabel"">Price</span>", read)
         Assert.True(built(built.Length - 2).Contains("<td>Pad</td><td>4.00</td>") AndAlso Not built(built.Length - 2).Contains("<td>Pen</td>"), built(built.Length - 2))
         Assert.True(built(built.Length - 1).Contains("<td>Pad</td><td>4.00</td>") AndAlso built(built.Length - 1).Contains("<td>Pen</td><td>2.50</td>"), built(built.Length - 1))
     End Sub

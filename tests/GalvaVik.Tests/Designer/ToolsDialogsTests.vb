@@ -417,7 +417,8 @@ Public Class ToolsDialogsTests
 
     ' D12: on the Databases view, a field's Text box columns typed as 5000 is refused with its message (the designer sets
     ' its largest, 1024); typed as 30, and Required as Yes, both are saved in the table's definition and shown again after
-    ' File > Close and Open.
+    ' File > Close and Open. Rebuild All gives the field's input on the served Add and Edit pages 30 columns, and another
+    ' field's the Text box columns its grid shows.
     <Fact>
     Public Sub TypedFieldPropertiesAreSavedInTheTableDefinition()
         OnCopy("field-properties",
@@ -433,6 +434,11 @@ Public Class ToolsDialogsTests
                 Dim city As XmlElement = CType(saved.SelectSingleNode("//Column[columnName='City']"), XmlElement)
                 Assert.Equal({"30", "Y"}, {city("columnVisibleWidth").InnerText, city.GetAttribute("columnRequired")})
                 Assert.Equal({"30", "Yes"}, tools.FieldPropertiesReopened(folder, "Customers", "City"))
+                Dim name As String = tools.FieldPropertiesReopened(folder, "Customers", "Name")(0)
+                Dim served As String() = tools.RebuildAllAndServe({"Customers/Add-Customers.aspx", "Customers/Edit-Customers.aspx?Customers=1"}, {})
+                ' The inputs are Value0 to Value2 in the table's order (CustomerID, Name, City): the size of one.
+                Dim size As Func(Of String, String, String) = Function(page, input) Text.RegularExpressions.Regex.Match(Text.RegularExpressions.Regex.Match(page, "<input [^>]*_" & input & """[^>]*>").Value, " size=""(\d+)""").Groups(1).Value
+                Assert.True(served(0) = "Finished." AndAlso name <> "" AndAlso served.Skip(1).All(Function(page) size(page, "Value2") = "30" AndAlso size(page, "Value1") = name), String.Join(Environment.NewLine, served))
             End Sub)
     End Sub
 

@@ -11,8 +11,9 @@
      ColumnJoinFilter and a ColumnValueFilter on that field; a range filter's From and To (its TextBox style, or its
      FromFilter and ToFilter names, which is all the saved page keeps of them) a text input each, whose value adds a
      ColumnValueFilter on the field, at least the From and at most the To; a field value on the table's panel outside its
-     rows, which the designer treats as a filter (InternalUse:TreatAs FieldFilter), the markup's own control, whose value
-     adds a ColumnValueFilter on its field) before its contents (the filters and button),
+     rows, which the designer treats as a filter (InternalUse:TreatAs FieldFilter, as it does a field label there, which is
+     no filter), the markup's own control, whose value adds a ColumnValueFilter on its field) before its contents (the
+     filters and button),
      and gives each Literal of the page that looks up a sum of its table (the sums wizard's LOOKUP of its data source)
      the total of the rows listed, through BaseClasses' GetColumnStatistics with the same filters; a record's panel a
      table of its record's fields, each column's name and value, of the record whose key the page's address gives under
@@ -23,7 +24,8 @@
      and its Top count), computed by BaseClasses' DataSource, in the order the wizard's preview shows them (the query's
      ascending order by the aggregate, reversed unless the chart shows the largest first; a cluster's reversed for a Bar
      chart). The record panel of an Add or Edit record page (PanelStyle AddRec_DTB_Parent, EditRec_DTB_Parent)
-     gives each field an input (the Edit page's filled with its record's values; read-only columns disabled) and a Save
+     gives each field an input (the Edit page's filled with its record's values; read-only columns disabled; as many
+     columns wide as the field's visible width, the Text box columns of the Databases view, or 25 without one) and a Save
      button: the new or read record takes the inputs through BaseClasses (SetString, IsValidValue) and is saved in a
      transaction, then the page goes on to the table's Show Table page (named so too); a value BaseClasses refuses shows its message
      and nothing is saved. A page whose definition requires a sign-in (Self/LoginRequired, the roles the security wizard
@@ -77,7 +79,7 @@
             </xsl:if>
             <xsl:if test="*[local-name() = 'Type'] = 'Table'">
               <xsl:variable name="table" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']))" />
-              <xsl:variable name="filters" select="../*[(*[local-name() = 'Type'] = 'FieldFilter' or *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:TreatAs']/*[local-name() = 'Value'] = 'FieldFilter') and (*[local-name() = 'Table'] | *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:Table']/*[local-name() = 'Value']) = current()/*[local-name() = 'Table']]" />
+              <xsl:variable name="filters" select="../*[(*[local-name() = 'Type'] = 'FieldFilter' or (*[local-name() = 'Type'] = 'FieldValue' and *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:TreatAs']/*[local-name() = 'Value'] = 'FieldFilter')) and (*[local-name() = 'Table'] | *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:Table']/*[local-name() = 'Value']) = current()/*[local-name() = 'Table']]" />
               <xsl:variable name="where">
                 <xsl:choose>
                   <xsl:when test="*[local-name() = 'QueryDefinition']"><xsl:value-of select="cg:GetQueryDefinitionCode($definition, *[local-name() = 'Name'])" /></xsl:when>
@@ -200,6 +202,11 @@
                   <xsl:otherwise>null</xsl:otherwise>
                 </xsl:choose>
               </xsl:variable>
+              <xsl:text>        private int Columns(BaseClasses.Data.BaseColumn column)&#10;        {&#10;</xsl:text>
+              <xsl:for-each select="cg:GetColumnVisibleWidths(*[local-name() = 'Table'])">
+                <xsl:value-of select="concat('            if (column == ', $table, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', @Name, '&quot;))&#10;                return ', @Width, ';&#10;')" />
+              </xsl:for-each>
+              <xsl:text>            return 25;&#10;        }&#10;&#10;</xsl:text>
               <xsl:value-of select="concat('        private System.Collections.Generic.List&lt;System.Web.UI.WebControls.TextBox&gt; inputs = new System.Collections.Generic.List&lt;System.Web.UI.WebControls.TextBox&gt;();&#10;',
                 '        private System.Web.UI.WebControls.Label message = new System.Web.UI.WebControls.Label();&#10;&#10;',
                 '        private BaseClasses.IRecord Read(bool writable)&#10;        {&#10;',
@@ -213,6 +220,7 @@
                 '            foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;            {&#10;',
                 '                System.Web.UI.WebControls.TextBox input = new System.Web.UI.WebControls.TextBox();&#10;',
                 '                input.ID = &quot;Value&quot; + this.inputs.Count;&#10;',
+                '                input.Columns = this.Columns(column);&#10;',
                 '                input.Enabled = !column.IsValuesReadOnly;&#10;',
                 '                if (record != null)&#10;                    input.Text = record.GetString(column);&#10;',
                 '                this.inputs.Add(input);&#10;',

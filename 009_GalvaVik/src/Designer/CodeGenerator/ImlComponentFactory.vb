@@ -189,10 +189,11 @@ Namespace Designer.CodeGenerator
                 Case "TEXT" : ImlNonPanel = New ImlText
                 Case "SEARCHFILTER" : ImlNonPanel = New ImlSearchFilter
                 Case "FIELDLABEL"
-                    ' A FIELDLABEL with no configured type defaults to a label.
+                    ' A FIELDLABEL with no configured type, or the FieldLabel type a dropped label is saved with,
+                    ' defaults to a label.
                     If controlType.Length > 0 Then
                         Select Case controlType
-                            Case Cdf.Generated.ComponentType.Label.ToString() : ImlNonPanel = New ImlLabelComponent
+                            Case Cdf.Generated.ComponentType.Label.ToString(), Cdf.Generated.ComponentType.FieldLabel.ToString() : ImlNonPanel = New ImlLabelComponent
                             Case Cdf.Generated.ComponentType.Literal.ToString() : ImlNonPanel = New ImlLiteral
                             Case Cdf.Generated.ComponentType.FieldSort.ToString() : ImlNonPanel = New ImlFieldSort
                             Case Else

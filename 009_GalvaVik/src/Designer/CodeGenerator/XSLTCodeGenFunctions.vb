@@ -102,6 +102,25 @@ Namespace Designer.CodeGenerator
         End Function
 
         ''' <summary>
+        ''' The columns of the table that have a visible width (ColumnDefinition.GetDefaultVisibleWidth: the Text box
+        ''' columns set on the Databases view, or the width its length gives), as Column nodes with the column's Name and
+        ''' Width, for a template to walk.
+        ''' </summary>
+        Public Function GetColumnVisibleWidths(ByVal tableName As String) As System.Xml.XPath.XPathNodeIterator
+            Dim widths As New System.Xml.XmlDocument()
+            widths.AppendChild(widths.CreateElement("Columns"))
+            For Each col As ColumnDefinition In GalvaVik.Designer.SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(tableName).GetColumns()
+                Dim width As String = ColumnDefinition.GetDefaultVisibleWidth(tableName, col.DisplayName)
+                If width Is Nothing Then Continue For
+                Dim column As System.Xml.XmlElement = widths.CreateElement("Column")
+                column.SetAttribute("Name", col.DisplayName)
+                column.SetAttribute("Width", width)
+                widths.DocumentElement.AppendChild(column)
+            Next
+            Return widths.CreateNavigator().Select("/Columns/Column")
+        End Function
+
+        ''' <summary>
         ''' Returns the text of an enum member to be written into generated report code. Any other
         ''' justification value falls through to Left.
         ''' </summary>
