@@ -2,6 +2,7 @@
 <!-- Page definition to component definition (PageCreator: compiled at start, run for each new page with gOutputType and gCheckSum).
      Plainest form: of the designer's version (11.1.0, that of its libraries), the page (Self: its Type, Page when it names none, its Name, the folder its files are generated in and the master page it takes, if any) composed of its panels, each a component of its name bound to its table
      (Type Table for a panel of many records, Record for one), of its style (PanelStyle, the prototype in Designer/PanelStyles.xml the layout editor reads) when it names one,
+     a table's with its Number of rows (PageSize) and its pagination, when it has one, a component of the pagination's name bound to it (InternalUse:TableControl, as BindPagination binds it),
      and a component for each of its filters' controls (its name, or its from and to names for a range), of the filter's type on its field and table. -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns="http://www.galvavik.com/designer">
   <xsl:output method="xml" indent="yes" omit-xml-declaration="yes" />
@@ -24,6 +25,15 @@
             <Type><xsl:choose><xsl:when test="contains(PanelType, 'Multiple')">Table</xsl:when><xsl:otherwise>Record</xsl:otherwise></xsl:choose></Type>
             <xsl:if test="@StyleName"><PanelStyle><xsl:value-of select="@StyleName" /></PanelStyle></xsl:if>
             <Table><xsl:value-of select="TableName" /></Table>
+            <xsl:if test="contains(PanelType, 'Multiple')"><PassthroughAttributes><Attribute><Name>PageSize</Name><Value><xsl:value-of select="PageSize" /></Value></Attribute></PassthroughAttributes></xsl:if>
+          </ContainedComponent>
+        </xsl:for-each>
+        <xsl:for-each select="Panels/Panel[contains(PanelType, 'Multiple') and normalize-space(Pagination)]">
+          <ContainedComponent>
+            <Name><xsl:value-of select="Pagination" /></Name>
+            <Type>Pagination</Type>
+            <Layout><xsl:value-of select="PaginationLayout" /></Layout>
+            <PassthroughAttributes><Attribute><Name>InternalUse:TableControl</Name><Value><xsl:value-of select="Name" /></Value></Attribute></PassthroughAttributes>
           </ContainedComponent>
         </xsl:for-each>
         <xsl:for-each select="Panels/Panel/Filters/Filter/*[self::Name or self::FromFilterName or self::ToFilterName][normalize-space()]">

@@ -77,6 +77,30 @@ Public Class BuildApplicationTests
         Assert.True(result(0) = "Finished." AndAlso page.Contains("<tr><td>Name</td><td>Bob</td></tr><tr><td>City</td><td>Bergen</td></tr>") AndAlso Not page.Contains("Oslo"), String.Join(Environment.NewLine, result))
     End Sub
 
+    ' D14, D16, D32: the built table page of a table of 25 rows pages them with the pager its definition binds to its
+    ' panel (New Application's page: Number of rows 10): rows 1-10 on page 1 of 3, Next 11-20 (whose Show and Edit links
+    ' open their records), Last 21-25, First 1-10 again; a page size of 5 typed in the pager gives 1-5 on page 1 of 5.
+    <Fact>
+    Public Sub RebuiltTablePagePagesThroughTheRows()
+        Dim mark As String = Guid.NewGuid().ToString("N").Substring(0, 6)
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "build-apps", "paged", DesignerFixture.AppName))
+        Dim names As String() = Enumerable.Range(1, 23).Select(Function(i) "Pg" & i.ToString("00") & mark).ToArray()
+        BaseClassesDatabaseTests.ExecuteOn(DesignerFixture.Database(), "INSERT INTO Customers (Name, City) VALUES " & String.Join(", ", names.Select(Function(n) "('" & n & "', 'Hamar')")))
+        Try
+            Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndPage(folder, "Customers/Show-Customers-Table.aspx", "NextPage", "@Pg11", "LastPage", "FirstPage", "PageSize=5|PageSizeButton"))
+            Dim shown As String = String.Join(Environment.NewLine, result)
+            Dim rows As Func(Of String, String) = Function(page) String.Join(",", Text.RegularExpressions.Regex.Matches(page, "<td>(Ann|Bob|Pg(\d\d))(" & mark & ")?</td>").Cast(Of Text.RegularExpressions.Match)().Select(Function(m) If(m.Groups(2).Success, m.Groups(2).Value, m.Groups(1).Value)))
+            Dim pager As Func(Of String, String) = Function(page) String.Join("/", {"CurrentPage", "TotalPages", "TotalItems"}.Select(Function(c) Text.RegularExpressions.Regex.Match(page, "<input(?=[^>]*Pagination\$" & c & """)[^>]*value=""(\d+)""|Pagination_" & c & """>(\d+)<").Groups.Cast(Of Text.RegularExpressions.Group)().Skip(1).FirstOrDefault(Function(g) g.Success)?.Value))
+            Assert.True(result(0) = "Finished.", shown)
+            Dim pages As String() = result.Skip(result.Length - 7).ToArray()
+            Assert.Equal({"Ann,Bob,01,02,03,04,05,06,07,08|1/3/25", "09,10,11,12,13,14,15,16,17,18|2/3/25"}, pages.Take(2).Select(Function(p) rows(p) & "|" & pager(p)))
+            Assert.True(pages(2).Contains("<td>Name</td><td>Pg11" & mark & "</td>") AndAlso pages(3).Contains("value=""Pg11" & mark & """"), shown)
+            Assert.Equal({"19,20,21,22,23|3/3/25", "Ann,Bob,01,02,03,04,05,06,07,08|1/3/25", "Ann,Bob,01,02,03|1/5/25"}, pages.Skip(4).Select(Function(p) rows(p) & "|" & pager(p)))
+        Finally
+            BaseClassesDatabaseTests.ExecuteOn(DesignerFixture.Database(), "DELETE FROM Customers WHERE City = 'Hamar'")
+        End Try
+    End Sub
+
     ' D30, D32: the built Add and Edit pages of Orders (foreign keys to Customers and Products) save their inputs. The
     ' Add page inserts an order and goes on to the table page, which lists it; the Edit page of an order shows its values
     ' and saves the changed ones; a text in the number column Quantity is refused with BaseClasses' message and nothing
@@ -249,6 +273,41 @@ Public Class BuildSession
                     Using posted As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address, cookies, String.Join("&", fields.Concat(chosen)))
                         pages.Add(New StreamReader(posted.GetResponseStream()).ReadToEnd())
                     End Using
+                Next
+            End Sub)
+        Return built.Concat(pages).ToArray()
+    End Function
+
+    ''' <summary>Rebuild All, then on the web server the page read, and for each step posted back from the page before it,
+    ''' its inputs as they are but for the step's ("control=value|control...": a text input given the value, a button
+    ''' pressed; the other buttons are not); a step "@text": the Show and Edit pages the links of the row holding the text
+    ''' open. Returns the build's message and errors, the message boxes, then the pages.</summary>
+    Public Function RebuildAllAndPage(folder As String, page As String, ParamArray steps As String()) As String()
+        Dim built As String() = RebuildAll(folder, False)
+        Dim pages As New List(Of String)
+        OnWebServer(
+            Sub()
+                Dim address As New Uri("http://localhost:" & MainForm.Instance.PortNumber & "/" & page)
+                Dim cookies As New Net.CookieContainer()
+                Dim table As String = ""
+                For Each [step] As String In {Nothing}.Concat(steps)
+                    If [step] IsNot Nothing AndAlso [step].StartsWith("@") Then
+                        Dim row As String = Text.RegularExpressions.Regex.Matches(table, "<tr>.*?</tr>").Cast(Of Text.RegularExpressions.Match)().First(Function(r) r.Value.Contains([step].Substring(1))).Value
+                        pages.AddRange(Text.RegularExpressions.Regex.Matches(row, "href=""([^""]*)""").Cast(Of Text.RegularExpressions.Match)().Select(Function(l) Served(New Uri(address, Net.WebUtility.HtmlDecode(l.Groups(1).Value)).AbsoluteUri)))
+                        Continue For
+                    End If
+                    Dim fields As New List(Of String)
+                    For Each input As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(table, "<input [^>]*>")
+                        Dim name As String = Text.RegularExpressions.Regex.Match(input.Value, " name=""([^""]*)""").Groups(1).Value
+                        Dim value As String = Net.WebUtility.HtmlDecode(Text.RegularExpressions.Regex.Match(input.Value, " value=""([^""]*)""").Groups(1).Value)
+                        Dim given As String = [step].Split("|"c).FirstOrDefault(Function(c) name.EndsWith("$" & c.Split("="c)(0)))
+                        If given IsNot Nothing AndAlso given.Contains("=") Then value = given.Split("="c)(1)
+                        If given IsNot Nothing OrElse Not input.Value.Contains("type=""submit""") Then fields.Add(name & "=" & Uri.EscapeDataString(value))
+                    Next
+                    Using answer As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address.AbsoluteUri, cookies, If([step] Is Nothing, Nothing, String.Join("&", fields)))
+                        table = New StreamReader(answer.GetResponseStream()).ReadToEnd()
+                    End Using
+                    pages.Add(table)
                 Next
             End Sub)
         Return built.Concat(pages).ToArray()

@@ -54,6 +54,8 @@ Public Class DesignerApplicationWizardTests
         ' The only boxes: the edition's table and build limits (the table limit among Finish's errors), which the test begins past.
         Assert.All(result.Where(Function(line) line.Contains(": ")), Sub(box) Assert.Contains("This edition of GalvaVik Designer is limited to 0", box))
         Assert.True(built(0) = "Finished." AndAlso built(built.Length - 2).Contains("<td>Pen</td>") AndAlso built(built.Length - 1).Contains("<td>Wizard note</td>"), report)
+        ' The wizard's table page pages its rows with the pager it binds (the one note: 1 item).
+        Assert.True(built(built.Length - 1).Contains("Pagination_TotalItems"">1<"), report)
         Assert.True(File.Exists(Path.Combine(folder, "App_Code", "Controllers", "BaseOrderNotesController.cs")), String.Join(Environment.NewLine, built))
         Dim menu As New XmlDocument()
         menu.Load(Path.Combine(folder, "Menu Panels", "Menu.xml"))
@@ -77,6 +79,8 @@ Public Class DesignerApplicationWizardTests
         ' The only boxes: the edition's table and build limits, which the test begins past.
         Assert.All(result.Where(Function(line) line.Contains(": ")), Sub(box) Assert.Contains("This edition of GalvaVik Designer is limited to 0", box))
         Assert.Contains(result, Function(node) node.StartsWith("Presentation Layer (Pages)/Orders/Show-Orders-Table."))
+        ' The table page made binds a pager to its panel.
+        Assert.Contains("<Type>Pagination</Type>", File.ReadAllText(Path.Combine(folder, "OrderNotes", "Show-OrderNotes-Table.xml")))
         ' The application step, never shown, leaves the application's own values.
         Assert.Equal("True " & DesignerFixture.AppName, ApplicationStepValues(folder))
     End Sub

@@ -162,7 +162,7 @@ Public Class PageDesignerTests
     ' D17 on the served page: the sum of the loans' days, the filter by the member's name across the guarantor's join and
     ' the From/To filter on the loan's days, added as above, are on the rebuilt Loans table page, the first listing the members' names; Bob chosen
     ' (the guarantor of the three loans) lists them, Ann (their borrower, not their guarantor) none, and Bob with days
-    ' from 6 to 15 the loan of 10 days alone.
+    ' from 6 to 15 the loan of 10 days alone, each counted by the table's pager.
     <Fact>
     Public Sub BuiltFiltersNarrowTheRows()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "FilterServed", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
@@ -179,6 +179,8 @@ Public Class PageDesignerTests
         ' The sum of the days (the sums wizard's, on the panel's first cell) is the total of the loans listed.
         Dim total As Func(Of String, String) = Function(page) Text.RegularExpressions.Regex.Match(page, "<tr><td>\s*(\d+)\s*</td></tr>").Groups(1).Value
         Assert.True(total(read) = "35" AndAlso total(result(result.Length - 3)) = "35" AndAlso total(result(result.Length - 2)) = "" AndAlso total(result(result.Length - 1)) = "10", shown)
+        ' The table's pager counts the loans the posted filters let through.
+        Assert.Equal({"3", "3", "0", "1"}, result.Skip(result.Length - 4).Select(Function(page) Text.RegularExpressions.Regex.Match(page, "Pagination_TotalItems"">(\d+)<").Groups(1).Value))
     End Sub
 
     ' D18: the Charts tab's table dropped on the panel opens the charts wizard; its index step lists the linked tables by

@@ -562,7 +562,7 @@ Public Class SecurityAndQueryTests
     ' Number of rows then threw InvalidCastException): the panel's (ID) typed as a name the page uses (Filters) is
     ' refused with the handler's message, its Number of rows and a new (ID) and the page's Pop-up CSS class are saved
     ' (File > Save). The rebuilt page, its panel under the new ID, lists the customers of Oslo after the first, by name
-    ' descending (the first, Ann of Oslo, and Bob of Bergen not).
+    ' descending (the first, Ann of Oslo, and Bob of Bergen not), 7 a page, its pager counting those the query selects.
     <Fact>
     Public Sub RebuiltTablePageListsThePanelQueryRows()
         Dim mark As String = Guid.NewGuid().ToString("N").Substring(0, 6)
@@ -574,7 +574,7 @@ Public Class SecurityAndQueryTests
                                                command.Parameters.AddWithValue("@mark", mark)
                                                command.ExecuteNonQuery()
                                            End Sub
-            sql("INSERT INTO Customers (Name, City) VALUES (CONCAT('Cy', @mark), 'Oslo'), (CONCAT('Di', @mark), 'Oslo')")
+            sql("INSERT INTO Customers (Name, City) VALUES (CONCAT('Cy', @mark), 'Oslo'), (CONCAT('Di', @mark), 'Oslo')" & String.Concat(Enumerable.Range(1, 7).Select(Function(i) ", (CONCAT('Aa" & i & "', @mark), 'Oslo')")))
             Try
                 ToolsDialogsTests.OnCopy(Of SecuritySession)("panel-query",
                     Sub(tools, folder)
@@ -594,9 +594,11 @@ Public Class SecurityAndQueryTests
                         Assert.True(page.Contains("id=""ctl00_PageSection_CustomerListControl_"), shown)
                         Assert.True(page.Contains("<td>Di" & mark & "</td>") AndAlso page.IndexOf("<td>Di" & mark & "</td>") < page.IndexOf("<td>Cy" & mark & "</td>"), shown)
                         Assert.False(page.Contains("<td>Ann</td>") OrElse page.Contains("<td>Bob</td>"), shown)
+                        ' Its pager counts the 9 customers the query selects, 7 a page: Aa7 to Aa3 after Di and Cy.
+                        Assert.True(page.Contains("Pagination_TotalPages"">2<") AndAlso page.Contains("Pagination_TotalItems"">9<") AndAlso page.Contains("<td>Aa3" & mark & "</td>") AndAlso Not page.Contains("<td>Aa2" & mark & "</td>"), shown)
                     End Sub)
             Finally
-                sql("DELETE FROM Customers WHERE Name IN (CONCAT('Cy', @mark), CONCAT('Di', @mark))")
+                sql("DELETE FROM Customers WHERE Name LIKE CONCAT('%', @mark)")
             End Try
         End Using
     End Sub

@@ -4,7 +4,9 @@
      class the markup's directive inherits (<namespace>.UI.<Self/Name>, '-' as '_', its Section 1 region the code customizations go in) on the BaseClasses page or user
      control, its interface, and the controls class of each panel it is composed of
      (in <namespace>.UI.Controls.<class>, the namespace the markup registers), a panel; a table's panel renders a table
-     of the table's records (the table's class named by the naming policy the data access is built with; the first 100, through BaseClasses' GetRecordList, of those
+     of the table's records (the table's class named by the naming policy the data access is built with; through BaseClasses' GetRecordList, a page of its Number of rows (PageSize, 10 when none is set) when the page binds a
+     Pagination to it (InternalUse:TableControl), whose plain pager (the buttons, text boxes and labels CreatePaginationComponent names, in a user control of the
+     pagination's name) goes to the first, previous, next or last page, to a page size typed, and shows the page, pages and items counted; else the first 100; of those
      the panel's query selects, in its order: its QueryDefinition as the designer writes it into a WhereClause, whose formulas
      are taken as constants, and its OrderBys, narrowed by the page's filters of its table: each FieldFilter a list of its
      field's values in the table its join reaches, which, chosen and posted with the Filter button, adds the join's
@@ -97,6 +99,42 @@
                 '            string id = ', $table, '.Instance.TableDefinition.PrimaryKey.FormatValue(keyed.GetID());&#10;',
                 '            id = BaseClasses.Configuration.ApplicationSettings.Current.URLParametersEncrypted ? new BaseClasses.Utils.Crypto().Encrypt(id, BaseClasses.Configuration.ApplicationSettings.Current.URLEncryptionKey, true) : System.Web.HttpUtility.UrlEncode(id);&#10;',
                 '            return &quot;&lt;td&gt;&lt;a href=\&quot;&quot; + page + &quot;?', *[local-name() = 'Table'], '=&quot; + id + &quot;\&quot;&gt;&quot; + text + &quot;&lt;/a&gt;&lt;/td&gt;&quot;;&#10;        }&#10;&#10;')" />
+              <xsl:variable name="pager" select="string(../*[*[local-name() = 'Type'] = 'Pagination' and *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:TableControl']/*[local-name() = 'Value'] = current()/*[local-name() = 'Name']]/*[local-name() = 'Name'])" />
+              <xsl:variable name="typed" select="number(concat('0', *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'PageSize']/*[local-name() = 'Value']))" />
+              <xsl:variable name="size">
+                <xsl:choose>
+                  <xsl:when test="$typed &gt;= 1"><xsl:value-of select="$typed" /></xsl:when>
+                  <xsl:otherwise>10</xsl:otherwise>
+                </xsl:choose>
+              </xsl:variable>
+              <xsl:if test="$pager != ''">
+                <xsl:value-of select="concat('        private System.Web.UI.WebControls.Button FirstPage = new System.Web.UI.WebControls.Button(), PreviousPage = new System.Web.UI.WebControls.Button(), NextPage = new System.Web.UI.WebControls.Button(), LastPage = new System.Web.UI.WebControls.Button(), PageSizeButton = new System.Web.UI.WebControls.Button();&#10;',
+                  '        private System.Web.UI.WebControls.TextBox CurrentPage = new System.Web.UI.WebControls.TextBox(), PageSize = new System.Web.UI.WebControls.TextBox();&#10;',
+                  '        private System.Web.UI.WebControls.Label TotalPages = new System.Web.UI.WebControls.Label(), TotalItems = new System.Web.UI.WebControls.Label();&#10;',
+                  '        private string command = &quot;&quot;;&#10;&#10;',
+                  '        protected override void OnLoad(System.EventArgs e)&#10;        {&#10;            base.OnLoad(e);&#10;',
+                  '            System.Web.UI.UserControl pager = new System.Web.UI.UserControl();&#10;',
+                  '            pager.ID = &quot;', $pager, '&quot;;&#10;            this.Controls.Add(pager);&#10;',
+                  '            this.Pager(pager, &quot;&quot;, this.FirstPage, &quot;FirstPage&quot;, &quot;&lt;&lt;&quot;);&#10;',
+                  '            this.Pager(pager, &quot; &quot;, this.PreviousPage, &quot;PreviousPage&quot;, &quot;&lt;&quot;);&#10;',
+                  '            this.Pager(pager, &quot; Page &quot;, this.CurrentPage, &quot;CurrentPage&quot;, null);&#10;',
+                  '            this.Pager(pager, &quot; of &quot;, this.TotalPages, &quot;TotalPages&quot;, null);&#10;',
+                  '            this.Pager(pager, &quot; &quot;, this.NextPage, &quot;NextPage&quot;, &quot;&gt;&quot;);&#10;',
+                  '            this.Pager(pager, &quot; &quot;, this.LastPage, &quot;LastPage&quot;, &quot;&gt;&gt;&quot;);&#10;',
+                  '            this.Pager(pager, &quot; Page size &quot;, this.PageSize, &quot;PageSize&quot;, null);&#10;',
+                  '            this.Pager(pager, &quot; &quot;, this.PageSizeButton, &quot;PageSizeButton&quot;, &quot;Go&quot;);&#10;',
+                  '            this.Pager(pager, &quot; Total items &quot;, this.TotalItems, &quot;TotalItems&quot;, null);&#10;        }&#10;&#10;',
+                  '        private void Pager(System.Web.UI.Control pager, string text, System.Web.UI.WebControls.WebControl control, string id, string caption)&#10;        {&#10;',
+                  '            pager.Controls.Add(new System.Web.UI.LiteralControl(text));&#10;',
+                  '            control.ID = id;&#10;            pager.Controls.Add(control);&#10;',
+                  '            System.Web.UI.WebControls.TextBox box = control as System.Web.UI.WebControls.TextBox;&#10;',
+                  '            if (box != null)&#10;                box.MaxLength = box.Columns = 3;&#10;',
+                  '            System.Web.UI.WebControls.Button button = control as System.Web.UI.WebControls.Button;&#10;',
+                  '            if (button == null)&#10;                return;&#10;',
+                  '            button.Text = caption;&#10;            button.CausesValidation = false;&#10;',
+                  '            button.CommandName = id == &quot;PageSizeButton&quot; ? &quot;PageSize&quot; : id;&#10;',
+                  '            button.Command += (sender, e) =&gt; this.command = e.CommandName;&#10;        }&#10;&#10;')" />
+              </xsl:if>
               <xsl:if test="$filters">
                 <xsl:for-each select="$filters">
                   <xsl:variable name="passthrough" select="*[local-name() = 'PassthroughAttributes']/*" />
@@ -168,10 +206,30 @@
               <xsl:for-each select="*[local-name() = 'OrderBys']/*">
                 <xsl:value-of select="concat('            orderBy.Add(', $table, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'ColumnName'], '&quot;), OrderByItem.OrderDir.', *[local-name() = 'Direction'], ');&#10;')" />
               </xsl:for-each>
+              <xsl:choose>
+                <xsl:when test="$pager != ''">
+                  <xsl:value-of select="concat('            int pageSize, pageIndex, count = 0;&#10;',
+                    '            if (!int.TryParse(this.PageSize.Text, out pageSize) || pageSize &lt; 1)&#10;                pageSize = ', $size, ';&#10;',
+                    '            if (!int.TryParse(this.CurrentPage.Text, out pageIndex))&#10;                pageIndex = 1;&#10;',
+                    '            if (whereClause == null || whereClause.RunQuery)&#10;',
+                    '                ', $table, '.Instance.GetRecordList(join, filter, null, orderBy, 0, 1, ref count);&#10;',
+                    '            int pages = System.Math.Max(1, (count + pageSize - 1) / pageSize);&#10;',
+                    '            if (this.command == &quot;FirstPage&quot; || this.command == &quot;PageSize&quot;)&#10;                pageIndex = 1;&#10;',
+                    '            if (this.command == &quot;PreviousPage&quot;)&#10;                pageIndex--;&#10;',
+                    '            if (this.command == &quot;NextPage&quot;)&#10;                pageIndex++;&#10;',
+                    '            if (this.command == &quot;LastPage&quot;)&#10;                pageIndex = pages;&#10;',
+                    '            pageIndex = System.Math.Max(1, System.Math.Min(pageIndex, pages)) - 1;&#10;',
+                    '            this.CurrentPage.Text = (pageIndex + 1).ToString();&#10;',
+                    '            this.TotalPages.Text = pages.ToString();&#10;',
+                    '            this.PageSize.Text = pageSize.ToString();&#10;',
+                    '            this.TotalItems.Text = count.ToString();&#10;')" />
+                </xsl:when>
+                <xsl:otherwise><xsl:text>            int pageIndex = 0, pageSize = 100;&#10;</xsl:text></xsl:otherwise>
+              </xsl:choose>
               <xsl:value-of select="concat('',
                 '            writer.Write(&quot;&lt;table&gt;&quot;);&#10;',
                 '            if (whereClause == null || whereClause.RunQuery)&#10;',
-                '            foreach (BaseClasses.Data.BaseRecord record in ', $table, '.Instance.GetRecordList(join, filter, null, orderBy, 0, 100))&#10;            {&#10;',
+                '            foreach (BaseClasses.Data.BaseRecord record in ', $table, '.Instance.GetRecordList(join, filter, null, orderBy, pageIndex, pageSize))&#10;            {&#10;',
                 '                writer.Write(&quot;&lt;tr&gt;&quot;);&#10;',
                 '                foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;',
                 '                    writer.Write(&quot;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(record.GetValue(column).ToString()) + &quot;&lt;/td&gt;&quot;);&#10;',
