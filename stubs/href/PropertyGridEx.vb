@@ -3,7 +3,9 @@
 ' shown, a type description provider registered for that object alone leaves the hidden
 ' properties out of its property list. PropertyValueChanged gives the value the item had before
 ' the edit as OldValue (Mono's grid gives the new value there): the grid keeps the value of the
-' item selected for editing, and of the item last changed.
+' item selected for editing, and of the item last changed. Text typed for a property declared As
+' Object is converted through the property's converter (Mono's grid stores the text as typed);
+' text the converter refuses is refused with the grid's message, and the value before is put back.
 
 Namespace Controls.PropGridEx
 
@@ -69,9 +71,28 @@ Namespace Controls.PropGridEx
         Protected Overrides Sub OnPropertyValueChanged(ByVal e As PropertyValueChangedEventArgs)
             Dim oldValue As Object = e.OldValue
             If e.ChangedItem IsNot Nothing AndAlso ItemPath(e.ChangedItem) = _itemBefore Then oldValue = _valueBefore
+            If Not Converted(e.ChangedItem, oldValue) Then Return
             MyBase.OnPropertyValueChanged(New PropertyValueChangedEventArgs(e.ChangedItem, oldValue))
             Remember(e.ChangedItem)
         End Sub
+
+        ''' <summary>Converts text typed for a property declared As Object through its converter; False when the
+        ''' converter refuses it: the message is shown and the value before the edit put back.</summary>
+        Private Function Converted(ByVal item As GridItem, ByVal oldValue As Object) As Boolean
+            Dim context As ITypeDescriptorContext = TryCast(item, ITypeDescriptorContext)
+            If context Is Nothing OrElse Not TypeOf item.Value Is String OrElse item.PropertyDescriptor.PropertyType IsNot GetType(Object) _
+                OrElse Not item.PropertyDescriptor.Converter.CanConvertFrom(context, GetType(String)) Then Return True
+            Try
+                Dim value As Object = item.PropertyDescriptor.Converter.ConvertFromString(context, CStr(item.Value))
+                If Not Equals(value, item.Value) Then item.PropertyDescriptor.SetValue(context.Instance, value)
+                Return True
+            Catch ex As Exception
+                item.PropertyDescriptor.SetValue(context.Instance, oldValue)
+                Refresh()
+                MessageBox.Show(Me, "Property value is not valid." & Environment.NewLine & Environment.NewLine & ex.Message, "Properties Window", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                Return False
+            End Try
+        End Function
 
         ''' <summary>Keeps an item's value as it is now, to be given as the value before its next edit.</summary>
         Private Sub Remember(ByVal item As GridItem)

@@ -9,7 +9,8 @@ Namespace DesignerUI
     ''' <summary>
     ''' Base of the Formula tab's column panels: one formula of the column _colDefinition, shown as
     ''' DefaultFormulaValue and saved into the column property named FormulaName with a leading
-    ''' "= " (the readers trim it off). Each edit clicks DummyButton, as in GenericFormulaPanel.
+    ''' "= " (the readers trim it off; an "=" typed before the formula is taken off first). Each edit
+    ''' clicks DummyButton, as in GenericFormulaPanel.
     ''' </summary>
     <System.Reflection.Obfuscation(Exclude:=True, ApplyToMembers:=True)> _
     Friend MustInherit Class GenericDatabaseFormulaPanel
@@ -70,7 +71,7 @@ Namespace DesignerUI
         ''' </summary>
         Public Function Save() As Boolean Implements IDatabaseFormulaPanel.Save
             If _colDefinition Is Nothing Then Return False
-            Dim formula As String = tbFormula.Document.Text.Trim()
+            Dim formula As String = tbFormula.Document.Text.Trim().TrimStart(New Char() {"="c, " "c})
             If formula = _shownFormula.Trim() Then Return False
             Dim prop As System.Reflection.PropertyInfo = _colDefinition.GetType().GetProperty(FormulaName)
             If prop Is Nothing OrElse Not prop.CanWrite Then Return False

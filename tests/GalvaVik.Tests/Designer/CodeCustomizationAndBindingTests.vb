@@ -61,7 +61,8 @@ Public Class CodeCustomizationAndBindingTests
         ' panel's first cell, the control made of it chosen in the property sheet's list of the page's controls and its
         ' Configure button pressed; in the binding wizard, act, then OK; with nextField, that field's value dropped first
         ' and, after the dialog closed, chosen and configured the same way (act on it, then Cancel); last File > Save. The
-        ' panel is the table page's, or with record the Show record page's.
+        ' panel is the table page's, or with record the Show record page's, whose Data source table (read while no control
+        ' of the panel is chosen: the panel's own property sheet is shown in its layout) follows the wizard's steps.
         Friend Function ConfigureDropped(folder As String, table As String, group As String, field As String, control As String, act As Func(Of BindingWizard, String), Optional nextField As String = Nothing, Optional record As Boolean = False) As String()
             OpenPanel(folder, table, "Show-" & table & If(record, "", "-Table"), table & If(record, "RecordControl", "TableControl"))
             ' The property sheet shown (View > Properties).
@@ -69,8 +70,11 @@ Public Class CodeCustomizationAndBindingTests
             DesignerWindow.Pump(1)
             Dim steps As New List(Of String)
             Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
+            Dim panelTable As String = Nothing
+            If record AndAlso editor.PropertySheet.SelectedControlName = "" Then panelTable = "Data source table " & CStr(DesignerWindow.GridProperty(editor.PropertySheet.propertyGridEx1, "Data source table").Value)
             If nextField IsNot Nothing Then DropOnFirstCell(editor.FTab.trFields, ToolboxNode(editor.FTab.trFields, "Fields", "Fields for", nextField))
             If Configure(group, field, control, act, steps) AndAlso nextField IsNot Nothing Then Configure(Nothing, nextField, nextField, act, steps)
+            If panelTable IsNot Nothing Then steps.Add(panelTable)
             MainForm.Instance.miFile_Save.PerformClick()
             DesignerWindow.Pump(1)
             Return steps.Concat(Messages).ToArray()
@@ -166,8 +170,9 @@ Public Class CodeCustomizationAndBindingTests
         Assert.True(built(built.Length - 1).Contains("<td>Pad</td><td>4.00</td>") AndAlso built(built.Length - 1).Contains("<td>Pen</td><td>2.50</td>"), built(built.Length - 1))
     End Sub
 
-    ' D15 on a record panel: Products' Name as a Literal and Price as a Text Box, each dropped on the Show record page's
-    ' panel and configured, show record 2's values on the served page: Pad, and 4.00 in the text box with its buttons.
+    ' D15 on a record panel: its property sheet's Data source table names its table (Products); Products' Name as a
+    ' Literal and Price as a Text Box, each dropped on the Show record page's panel and configured, show record 2's values
+    ' on the served page: Pad, and 4.00 in the text box with its buttons.
     <Fact>
     Public Sub FieldValuesOnARecordPanelShowTheRecord()
         Dim value As GalvaVik.Designer.Cdf.ComponentAttributeGroup = Nothing
@@ -176,7 +181,7 @@ Public Class CodeCustomizationAndBindingTests
         result = result.Concat(DesignerInstall.Run(Function(session As BindingSession) session.ConfigureDropped(folder, "Products", "Fields for", "Price", "Price", Function(d As BindingWizard) Style(d, False), Nothing, True))).ToArray()
         Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Products/Show-Products.aspx?Products=2"))
         Dim page As String = built(built.Length - 1)
-        Assert.True(built(0) = "Finished." AndAlso result.Contains("Products.Name") AndAlso result.Contains("Products.Price"), String.Join(Environment.NewLine, result.Concat(built)))
+        Assert.True(built(0) = "Finished." AndAlso result.Contains("Data source table Products") AndAlso result.Contains("Products.Name") AndAlso result.Contains("Products.Price"), String.Join(Environment.NewLine, result.Concat(built)))
         ' The record's own table shows Pad too: the Literal is the second.
         Dim input As String = TextBoxWithButtons(page, "Price")
         Assert.True(input IsNot Nothing AndAlso input.Contains(" value=""4.00""") AndAlso Text.RegularExpressions.Regex.Matches(page, ">\s*Pad\s*<").Count = 2, page)

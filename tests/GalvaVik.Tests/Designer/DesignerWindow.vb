@@ -61,11 +61,7 @@ Friend Module DesignerWindow
     ' given to the grid's own typed-edit path (GridEntry.SetValue), which converts it and raises PropertyValueChanged.
     ' Returns the grid's error text, or Nothing.
     Friend Function TypeInGrid(grid As PropertyGrid, label As String, text As String) As String
-        Dim root As GridItem = grid.SelectedGridItem
-        While root.Parent IsNot Nothing
-            root = root.Parent
-        End While
-        Dim item As GridItem = BreadthFirst(root, Function(g) g.GridItems.Cast(Of GridItem)()).First(Function(g) g.Label = label AndAlso g.GridItemType = GridItemType.Property)
+        Dim item As GridItem = GridProperty(grid, label)
         item.Select()
         Pump(0.2)
         Dim setValue As MethodInfo = item.GetType().GetMethod("SetValue", {GetType(Object), GetType(String).MakeByRefType()})
@@ -73,6 +69,15 @@ Friend Module DesignerWindow
         setValue.Invoke(item, args)
         Pump(0.5)
         Return CStr(args(1))
+    End Function
+
+    ' The grid's property item of the label.
+    Friend Function GridProperty(grid As PropertyGrid, label As String) As GridItem
+        Dim root As GridItem = grid.SelectedGridItem
+        While root.Parent IsNot Nothing
+            root = root.Parent
+        End While
+        Return BreadthFirst(root, Function(g) g.GridItems.Cast(Of GridItem)()).First(Function(g) g.Label = label AndAlso g.GridItemType = GridItemType.Property)
     End Function
 
 End Module

@@ -560,9 +560,10 @@ Public Class SecurityAndQueryTests
     ' property saves CustomerID greater than 1 and City equal to "Oslo" with ORDER BY Name descending. D12, D14: values
     ' typed in the sheet reach the page (the grid gave the handler the new value as the old one, and it did nothing;
     ' Number of rows then threw InvalidCastException): the panel's (ID) typed as a name the page uses (Filters) is
-    ' refused with the handler's message, its Number of rows and a new (ID) and the page's Pop-up CSS class are saved
-    ' (File > Save). The rebuilt page, its panel under the new ID, lists the customers of Oslo after the first, by name
-    ' descending (the first, Ann of Oslo, and Bob of Bergen not).
+    ' refused with the handler's message, its Number of rows typed as abc is refused with the grid's message (Mono's grid
+    ' kept the text of a property declared As Object, with no message), its Number of rows 7 and a new (ID) and the
+    ' page's Pop-up CSS class are saved (File > Save). The rebuilt page, its panel under the new ID, lists the customers
+    ' of Oslo after the first, by name descending (the first, Ann of Oslo, and Bob of Bergen not).
     <Fact>
     Public Sub RebuiltTablePageListsThePanelQueryRows()
         Dim mark As String = Guid.NewGuid().ToString("N").Substring(0, 6)
@@ -580,7 +581,7 @@ Public Class SecurityAndQueryTests
                     Sub(tools, folder)
                         Dim steps As String() = tools.PropertySheetQueryWizard("Customers", "Show-Customers-Table", "CustomersTableControl", "Name",
                                                                                "Customers", "CustomerID", "is greater than", "1", "Customers", "City", "is equal to", """Oslo""")
-                        Dim typed As String() = tools.TypeInPropertySheet("(ID)=Filters", "Number of rows=7", "(ID)=CustomerListControl", "PAGE:", "Pop-up CSS class=TypedPopup")
+                        Dim typed As String() = tools.TypeInPropertySheet("(ID)=Filters", "Number of rows=7", "Number of rows=abc", "(ID)=CustomerListControl", "PAGE:", "Pop-up CSS class=TypedPopup")
                         Dim saved As New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Customers", "Show-Customers-Table.xml"))
                         Dim served As String() = tools.RebuildAllAndServe("Customers/Show-Customers-Table.aspx")
                         Dim page As String = served(served.Length - 1)
@@ -588,8 +589,9 @@ Public Class SecurityAndQueryTests
                         Assert.True(steps(0) = "CustomersTableControl" AndAlso steps(1) = "Customers", shown)
                         Assert.True(steps.Contains("QueryFinishStep") AndAlso Not steps.Any(Function(t) t.Contains("Exception")), shown)
                         Assert.True(served(0) = "Finished.", shown)
-                        Assert.Equal({"|CustomersTableControl", "|CustomersTableControl", "|CustomerListControl", "|PAGE"}, typed)
+                        Assert.Equal({"|CustomersTableControl", "|CustomersTableControl", "|CustomersTableControl", "|CustomerListControl", "|PAGE"}, typed)
                         Assert.Contains("Invalid Name: The new name value already exist in the document.", tools.Messages)
+                        Assert.Contains(tools.Messages, Function(m) m.StartsWith("Properties Window: Property value is not valid."))
                         Assert.Equal({"TypedPopup", "7"}, {saved.GetSelfAttribute("PopupCssClass", Nothing), saved.GetCompositor("CustomerListControl", False).GetPropertyString("PageSize")})
                         Assert.True(page.Contains("id=""ctl00_PageSection_CustomerListControl_"), shown)
                         Assert.True(page.Contains("<td>Di" & mark & "</td>") AndAlso page.IndexOf("<td>Di" & mark & "</td>") < page.IndexOf("<td>Cy" & mark & "</td>"), shown)

@@ -366,8 +366,8 @@ Public Class ToolsDialogsTests
     ' inserting, quoted texts for City when reading and when updating) are saved in Web.config and reach the rebuilt data access: the table
     ' pages list only the rows the clauses pass, the customers with the City the formula gives, and an order added with
     ' Quantity left empty is saved with 8, the customer's Edit page shows the City the formula when reading gives; Price's own
-    ' formula when inserting, typed on the Databases view's Formula tab and saved by File > Save with the field chosen,
-    ' gives a product added without a price its value, and
+    ' formula when inserting, typed with its "=" on the Databases view's Formula tab and saved by File > Save with the
+    ' field chosen (with one "=": the tab put another before it), gives a product added without a price its value, and
     ' the City formula when updating refuses a customer's save with its text. With the clauses' Apply unchecked and a
     ' rebuild, every row is listed again.
     <Fact>
@@ -385,7 +385,7 @@ Public Class ToolsDialogsTests
             Sub(tools, folder)
                 last = sql("SELECT MAX(OrderID) FROM Orders")
                 Try
-                    tools.FieldFormula("Products", "Price", "Initialize when\Inserting", "9.5")
+                    tools.FieldFormula("Products", "Price", "Initialize when\Inserting", "= 9.5")
                     Assert.Contains("<insertingRecordFormula>= 9.5</insertingRecordFormula>", File.ReadAllText(Path.Combine(folder, "App_Code", "Data Access Layer", "Products.xml")))
                     tools.Batch({"Price|is greater than|3", "Quantity|is greater than|1"}, {"Step2|Quantity|Inserting|= 8", "Step2|City|Reading|""Tromso""", "Step3|City|Updating|""Cities are fixed"""})
                     Assert.Contains(tools.Messages, Function(m) m.StartsWith("Invalid Column Name"))

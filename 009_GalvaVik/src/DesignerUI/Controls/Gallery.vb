@@ -57,7 +57,7 @@ Namespace DesignerUI.Controls
             Get
                 ' This is display text for comp's table. The property is read-only, so the table
                 ' cannot be changed from the grid.
-                Return GalvaVik.Designer.TableNamingManager.GetDatabaseAndTableDisplayText(Me.comp.TableName)
+                Return GalvaVik.Designer.TableNamingManager.GetDatabaseAndTableDisplayText(GalvaVik.Designer.TableNamingManager.GetTableUniqueName(Me.comp.TableName))
             End Get
         End Property
 

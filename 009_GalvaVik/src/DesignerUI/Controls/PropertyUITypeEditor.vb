@@ -489,7 +489,7 @@ Namespace DesignerUI.Controls
         Public ReadOnly Property [Table]() As Object
             Get
                 ' Read-only text showing the database and table of comp.TableName.
-                Return TableNamingManager.GetDatabaseAndTableDisplayText(comp.TableName)
+                Return TableNamingManager.GetDatabaseAndTableDisplayText(TableNamingManager.GetTableUniqueName(comp.TableName))
             End Get
         End Property
 

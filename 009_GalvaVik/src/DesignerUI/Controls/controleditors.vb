@@ -513,7 +513,7 @@ Namespace DesignerUI.Controls
          DisplayName("Data source table")> _
         Public ReadOnly Property Table() As Object
             Get
-                Return TableNamingManager.GetDatabaseAndTableDisplayText(comp.TableName)
+                Return TableNamingManager.GetDatabaseAndTableDisplayText(TableNamingManager.GetTableUniqueName(comp.TableName))
             End Get
         End Property
 
