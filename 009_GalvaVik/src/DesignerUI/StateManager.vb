@@ -88,12 +88,14 @@ Friend Class StateManager
         End Set
     End Property
 
+    ''' <summary>Set by the designer's edits of the page class (and ControlFile of the controls class): the edit counts as newer than the file as it stands (WriteFile).</summary>
     Friend Property SourceCode() As String
         Get
             Return _sourceCode
         End Get
         Set(ByVal value As String)
             _sourceCode = value
+            NoteTime(SourceFilePath)
         End Set
     End Property
 
@@ -103,6 +105,7 @@ Friend Class StateManager
         End Get
         Set(ByVal value As String)
             _controlFile = value
+            NoteTime(ControlFilePath)
         End Set
     End Property
 
@@ -165,7 +168,7 @@ Friend Class StateManager
 
     ''' <summary>
     ''' Reads the page's files into the state: all of them where forceAll is set, else only those
-    ''' written since they were last read or stored. The definition (.xml) is read only where
+    ''' written since they were last read, stored or edited. The definition (.xml) is read only where
     ''' includeXml is set, so a migrated (proforma) definition in memory is kept.
     ''' </summary>
     Friend Sub RetrieveStateFromFiles(ByVal forceAll As Boolean, ByVal includeXml As Boolean)
@@ -396,8 +399,8 @@ Friend Class StateManager
     End Function
 
     Private Function WriteFile(ByVal filePath As String, ByVal content As String, ByVal prompt As Boolean, ByVal action As String) As Boolean
-        ' An empty state read before the file was written (the build writes a new page's code files) leaves it as it is.
-        If filePath = "" OrElse content Is Nothing OrElse (content = "" AndAlso (Not File.Exists(filePath) OrElse IsChanged(filePath))) Then Return True
+        ' A file written since the state read it or the designer edited it (by the build, or in another editor) is left as it is.
+        If filePath = "" OrElse content Is Nothing OrElse (content = "" AndAlso Not File.Exists(filePath)) OrElse IsChanged(filePath) Then Return True
         If Not PageUtils.AreFileAndStringIdentical(filePath, content) Then
             If Not PageUtils.IsWriteAllowed(filePath, False, prompt, action, False) Then Return False
             SharedUtils.WriteTextFile(filePath, content, False, True, "UTF8")

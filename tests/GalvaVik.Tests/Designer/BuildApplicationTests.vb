@@ -270,7 +270,7 @@ Public Class BuildSession
         End Try
     End Function
 
-    Private Function Shown(dialog As GalvaVik.Designer.BuildStatusDialog) As String()
+    Friend Function Shown(dialog As GalvaVik.Designer.BuildStatusDialog) As String()
         Return {dialog.lblProgressMessage.Text}.Concat(dialog._errors.Cast(Of String)()).Concat(Messages).Concat({dialog.lblErrorMessage.Text}).ToArray()
     End Function
 

@@ -37,6 +37,17 @@ Public Class CodeCustomizationAndBindingTests
             DesignerWindow.Pump(1)
             Return seen.ToArray()
         End Function
+
+        ' The page selected in Application Explorer, its code file changed in another editor (as after Tools > Launch Visual
+        ' Studio), then Build > Rebuild All (its save, then the edition's build limit) and the build begun past the limit:
+        ' what it shows.
+        Public Function ChangeOutsideAndRebuild(pageFolder As String, page As String, file As String, text As String) As String()
+            SelectPage(pageFolder, page)
+            IO.File.WriteAllText(file, text)
+            MainForm.Instance.miBuild_RebuildAll.PerformClick()
+            DesignerWindow.Pump(1)
+            Return Shown(Build(New GalvaVik.Designer.BuildStatusDialog(False, True, False, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False)))
+        End Function
     End Class
 
     <Fact>
@@ -45,11 +56,22 @@ Public Class CodeCustomizationAndBindingTests
         DesignerInstall.Run(Function(tools As CustomizationSession)
                                 Dim built As String() = tools.RebuildAll(folder, False)
                                 Assert.True(built(0) = "Finished.", String.Join(Environment.NewLine, built))
+                                ' The page's code is given a compile error in another editor before the page is chosen.
+                                Dim code As String = Path.Combine(folder, "Customers", "Show-Customers-Table.aspx.cs")
+                                File.WriteAllText(code, File.ReadAllText(code).Replace("#region ""Section 1: Place your customizations here.""", "#region ""Section 1: Place your customizations here.""" & vbLf & "        int harbours = ""Narvik"";"))
                                 Dim result As String() = tools.CustomizePage("Customers", "Show-Customers-Table")
                                 Assert.True(result.Length = 4 AndAlso result(2) = "True", String.Join(Environment.NewLine, result.Concat(tools.Messages)))
                                 Assert.Equal({"Page\Set Page Title", "True", Path.Combine(folder, "Customers", "Show-Customers-Table.aspx.cs")}, {result(0), result(2), result(3)})
                                 Assert.Contains("CodeCustomization feature is not available", result(1))
-                                Assert.Contains("public void SetPageTitle(string title)", File.ReadAllText(result(3)))
+                                ' The customization, shown in the code tab, is saved (File > Save) with the code as the designer read it.
+                                Dim saved As String = File.ReadAllText(result(3))
+                                Assert.True(saved.Contains("public void SetPageTitle(string title)") AndAlso saved.Contains("int harbours = ""Narvik"";"), saved)
+                                ' The error mended in another editor, the page still selected: the build uses the mended file and it
+                                ' stays so after the build (the designer wrote its own older copy back over it), with the customization.
+                                Dim rebuilt As String() = tools.ChangeOutsideAndRebuild("Customers", "Show-Customers-Table", result(3), saved.Replace("int harbours = ""Narvik"";", "string harbours = ""Narvik"";"))
+                                Dim after As String = File.ReadAllText(result(3))
+                                Assert.True(rebuilt(0) = "Finished." AndAlso after.Contains("string harbours = ""Narvik"";") AndAlso Not after.Contains("int harbours") AndAlso
+                                            after.Contains("public void SetPageTitle(string title)"), String.Join(Environment.NewLine, rebuilt) & Environment.NewLine & after)
                                 Return True
                             End Function)
     End Sub
