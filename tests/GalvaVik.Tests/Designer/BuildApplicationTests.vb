@@ -79,7 +79,8 @@ Public Class BuildApplicationTests
 
     ' D14, D16, D32: the built table page of a table of 25 rows pages them with the pager its definition binds to its
     ' panel (New Application's page: Number of rows 10): rows 1-10 on page 1 of 3, Next 11-20 (whose Show and Edit links
-    ' open their records), Last 21-25, First 1-10 again; a page size of 5 typed in the pager gives 1-5 on page 1 of 5.
+    ' open their records), Last 21-25, First 1-10 again; a page size of 5 typed in the pager gives 1-5 on page 1 of 5;
+    ' page 3 typed with Go gives 11-15, page 4 typed with Enter in the page box 16-20, size 10 typed with Go on page 2 11-20.
     <Fact>
     Public Sub RebuiltTablePagePagesThroughTheRows()
         Dim mark As String = Guid.NewGuid().ToString("N").Substring(0, 6)
@@ -87,15 +88,15 @@ Public Class BuildApplicationTests
         Dim names As String() = Enumerable.Range(1, 23).Select(Function(i) "Pg" & i.ToString("00") & mark).ToArray()
         BaseClassesDatabaseTests.ExecuteOn(DesignerFixture.Database(), "INSERT INTO Customers (Name, City) VALUES " & String.Join(", ", names.Select(Function(n) "('" & n & "', 'Hamar')")))
         Try
-            Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndPage(folder, "Customers/Show-Customers-Table.aspx", "NextPage", "@Pg11", "LastPage", "FirstPage", "PageSize=5|PageSizeButton"))
+            Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndPage(folder, "Customers/Show-Customers-Table.aspx", "NextPage", "@Pg11", "LastPage", "FirstPage", "PageSize=5|PageSizeButton", "CurrentPage=3|PageSizeButton", "CurrentPage=4|Enter", "CurrentPage=2|PageSize=10|PageSizeButton"))
             Dim shown As String = String.Join(Environment.NewLine, result)
             Dim rows As Func(Of String, String) = Function(page) String.Join(",", Text.RegularExpressions.Regex.Matches(page, "<td>(Ann|Bob|Pg(\d\d))(" & mark & ")?</td>").Cast(Of Text.RegularExpressions.Match)().Select(Function(m) If(m.Groups(2).Success, m.Groups(2).Value, m.Groups(1).Value)))
             Dim pager As Func(Of String, String) = Function(page) String.Join("/", {"CurrentPage", "TotalPages", "TotalItems"}.Select(Function(c) Text.RegularExpressions.Regex.Match(page, "<input(?=[^>]*Pagination\$" & c & """)[^>]*value=""(\d+)""|Pagination_" & c & """>(\d+)<").Groups.Cast(Of Text.RegularExpressions.Group)().Skip(1).FirstOrDefault(Function(g) g.Success)?.Value))
             Assert.True(result(0) = "Finished.", shown)
-            Dim pages As String() = result.Skip(result.Length - 7).ToArray()
+            Dim pages As String() = result.Skip(result.Length - 10).ToArray()
             Assert.Equal({"Ann,Bob,01,02,03,04,05,06,07,08|1/3/25", "09,10,11,12,13,14,15,16,17,18|2/3/25"}, pages.Take(2).Select(Function(p) rows(p) & "|" & pager(p)))
             Assert.True(pages(2).Contains("<td>Name</td><td>Pg11" & mark & "</td>") AndAlso pages(3).Contains("value=""Pg11" & mark & """"), shown)
-            Assert.Equal({"19,20,21,22,23|3/3/25", "Ann,Bob,01,02,03,04,05,06,07,08|1/3/25", "Ann,Bob,01,02,03|1/5/25"}, pages.Skip(4).Select(Function(p) rows(p) & "|" & pager(p)))
+            Assert.Equal({"19,20,21,22,23|3/3/25", "Ann,Bob,01,02,03,04,05,06,07,08|1/3/25", "Ann,Bob,01,02,03|1/5/25", "09,10,11,12,13|3/5/25", "14,15,16,17,18|4/5/25", "09,10,11,12,13,14,15,16,17,18|2/3/25"}, pages.Skip(4).Select(Function(p) rows(p) & "|" & pager(p)))
         Finally
             BaseClassesDatabaseTests.ExecuteOn(DesignerFixture.Database(), "DELETE FROM Customers WHERE City = 'Hamar'")
         End Try
@@ -280,8 +281,9 @@ Public Class BuildSession
 
     ''' <summary>Rebuild All, then on the web server the page read, and for each step posted back from the page before it,
     ''' its inputs as they are but for the step's ("control=value|control...": a text input given the value, a button
-    ''' pressed; the other buttons are not); a step "@text": the Show and Edit pages the links of the row holding the text
-    ''' open. Returns the build's message and errors, the message boxes, then the pages.</summary>
+    ''' pressed; the other buttons are not; "|Enter" last: Enter in the first control's input presses the button a browser's
+    ''' does); a step "@text": the Show and Edit pages the links of the row holding the text open. Returns the build's
+    ''' message and errors, the message boxes, then the pages.</summary>
     Public Function RebuildAllAndPage(folder As String, page As String, ParamArray steps As String()) As String()
         Dim built As String() = RebuildAll(folder, False)
         Dim pages As New List(Of String)
@@ -296,6 +298,7 @@ Public Class BuildSession
                         pages.AddRange(Text.RegularExpressions.Regex.Matches(row, "href=""([^""]*)""").Cast(Of Text.RegularExpressions.Match)().Select(Function(l) Served(New Uri(address, Net.WebUtility.HtmlDecode(l.Groups(1).Value)).AbsoluteUri)))
                         Continue For
                     End If
+                    If [step] IsNot Nothing AndAlso [step].EndsWith("|Enter") Then [step] = [step].Replace("|Enter", "|" & Entered(table, [step].Split("="c)(0)))
                     Dim fields As New List(Of String)
                     For Each input As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(table, "<input [^>]*>")
                         Dim name As String = Text.RegularExpressions.Regex.Match(input.Value, " name=""([^""]*)""").Groups(1).Value
@@ -311,6 +314,16 @@ Public Class BuildSession
                 Next
             End Sub)
         Return built.Concat(pages).ToArray()
+    End Function
+
+    ''' <summary>The button a browser's Enter in the page's text input of the control presses (its name's end): the one the
+    ''' innermost div around the input hands Enter to (WebForm_FireDefaultButton, a Panel's DefaultButton), else the form's
+    ''' first submit button.</summary>
+    Private Shared Function Entered(page As String, control As String) As String
+        Dim before As String = page.Substring(0, Text.RegularExpressions.Regex.Match(page, "<input [^>]*name=""[^""]*\$" & control & """").Index)
+        Dim around As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Matches(before, "<div [^>]*WebForm_FireDefaultButton\(event, (?:'|&#39;)([^'&]*)").Cast(Of Text.RegularExpressions.Match)().LastOrDefault(Function(m) Not before.Substring(m.Index).Contains("</div>"))
+        Dim button As String = Text.RegularExpressions.Regex.Matches(page.Substring(page.IndexOf("<form")), "<input [^>]*>").Cast(Of Text.RegularExpressions.Match)().First(Function(i) If(around Is Nothing, i.Value.Contains("type=""submit"""), i.Value.Contains("id=""" & around.Groups(1).Value & """"))).Value
+        Return Text.RegularExpressions.Regex.Match(button, " name=""[^""]*\$([^""$]*)""").Groups(1).Value
     End Function
 
     ''' <summary>A form ("address|value|value...") on the running web server read and saved (Save).</summary>
