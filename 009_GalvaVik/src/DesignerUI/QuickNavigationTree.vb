@@ -456,7 +456,7 @@ Friend Class QuickNavigationTree
             End If
         End If
 
-        newDoc.Load(SharedUtils.GetDesignerPath("Xml", "LayoutTypeImagePath.xml"))
+        newDoc.Load(SharedUtils.GetDesignerPath("XML", "LayoutTypeImagePath.xml"))
 
         Dim currentLayoutNode As System.Xml.XmlNode
         ' The keys are placed inside single quotes in the XPath, so a key containing an apostrophe
@@ -568,7 +568,8 @@ Friend Class QuickNavigationTree
             End If
         ElseIf Not node.Tag Is Nothing Then
             currentPageObject = CType(node.Tag, LayoutChangeUtils.PageTreeObject)
-            If Not currentPageObject.DataLayout.PanelControlName Is "" Then
+            ' A page's own layout names the page, no component of it: it takes the next panel's style.
+            If compDefinition.IsCompositorExisting(currentPageObject.DataLayout.PanelControlName) Then
                 Dim tempPageobject As LayoutChangeUtils.PageTreeObject = CType(node.Tag, LayoutChangeUtils.PageTreeObject)
                 compositor = compDefinition.GetCompositor(tempPageobject.DataLayout.PanelControlName, False)
                 panelstyleName = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.CompDef.GetCompositorAttribute(currentPageObject.DataLayout.PanelControlName, "PanelStyle")
@@ -656,10 +657,10 @@ Friend Class QuickNavigationTree
     End Function
 
     ''' <summary>
-    ''' Starts with the node itself and walks forward in visible order until a node has a non-empty
-    ''' PanelControlName. While the tree is fully expanded, visible order is preorder. Returns
-    ''' Nothing at the end of the visible nodes or at a node without a Tag. Recursion depth grows
-    ''' with each skipped node.
+    ''' Starts with the node itself and walks forward in visible order until a node's
+    ''' PanelControlName names a component of the page. While the tree is fully expanded, visible
+    ''' order is preorder. Returns Nothing at the end of the visible nodes or at a node without a
+    ''' Tag. Recursion depth grows with each skipped node.
     ''' </summary>
     Public Function GetTypeFromNextNodePanel(ByVal treeNode As TreeNode) As TreeNode
         If treeNode Is Nothing Then
@@ -668,7 +669,7 @@ Friend Class QuickNavigationTree
         Else
             Dim newTreeNode As TreeNode = treeNode
             Dim currentPageObject As LayoutChangeUtils.PageTreeObject = CType(treeNode.Tag, LayoutChangeUtils.PageTreeObject)
-            If currentPageObject.DataLayout.PanelControlName = "" Then
+            If Not MainForm.Instance.CurrentStateManager.CDF.IsCompositorExisting(currentPageObject.DataLayout.PanelControlName) Then
                 newTreeNode = GetTypeFromNextNodePanel(treeNode.NextVisibleNode)
             End If
             Return newTreeNode

@@ -135,6 +135,28 @@ Public Class BuildApplicationTests
         End Using
     End Sub
 
+    ' D3, D30: an application made on tables with columns named class and return (C# keywords, which the designer's
+    ' reserved words, Designer/ReservedWords.XML, were not in the install to rename: the data access did not compile,
+    ' CS1519) is rebuilt with no error; "/" and each table page are served, and the Add page of Lessons saves a row.
+    <Fact>
+    Public Sub RebuiltApplicationOfKeywordColumnsSavesARow()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "build-apps", "keywords", DesignerFixture.AppName), DesignerFixture.KeywordsApplicationFolder())
+        Dim mark As String = "Kw" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndSave(folder, "Lessons/Add-Lessons.aspx|" & mark & "|Title|").Concat(
+                                                         session.Serve("", "Lessons/Show-Lessons-Table.aspx", "event/Show-Event-Table.aspx")).ToArray())
+        Dim shown As String = String.Join(Environment.NewLine, result)
+        Assert.True(result(0) = "Finished." AndAlso Text.RegularExpressions.Regex.IsMatch(result(result.Length - 3), "<title>\s*GalvaVikApp\s*</title>") AndAlso
+                    result(result.Length - 2).Contains("<td>Math</td><td>Sums</td>") AndAlso result(result.Length - 1).Contains("<td>7</td>"), shown)
+        Dim database As New MySql.Data.MySqlClient.MySqlConnectionStringBuilder(DesignerFixture.Database())
+        database.Database &= "_keywords"
+        Using cn As New MySql.Data.MySqlClient.MySqlConnection(database.ConnectionString)
+            cn.Open()
+            Dim read As New MySql.Data.MySqlClient.MySqlCommand("SELECT Title FROM Lessons WHERE `class` = @mark", cn)
+            read.Parameters.AddWithValue("@mark", mark)
+            Assert.True(CStr(read.ExecuteScalar()) = "Title", shown)
+        End Using
+    End Sub
+
     ''' <summary>Runs work while the fixture's Customers table holds a row (in Narvik) of the name work is given.</summary>
     Friend Shared Sub WithCustomer(work As Action(Of String))
         Dim name As String = "Row" & Guid.NewGuid().ToString("N").Substring(0, 8)

@@ -29,6 +29,8 @@ Imports MySql.Data.MySqlClient
 '   <database of GALVAVIK_TEST_MYSQL>_roles.
 ' - DesignerFixture.LoansApplicationFolder() gives a third one on the tables Members and Loans (two foreign keys to
 '   Members, and Days; three loans of 10, 5 and 20 days, all borrowed by member 1 with member 2 as guarantor) and Shifts (a key of two columns, MemberID and ShiftNo) of the database <database of GALVAVIK_TEST_MYSQL>_loans.
+' - DesignerFixture.KeywordsApplicationFolder() gives one on the tables Lessons (a column class) and event (a column return) of
+'   the database <database of GALVAVIK_TEST_MYSQL>_keywords.
 ' - DesignerFixture.WebApiApplicationFolder() gives an application made as the first (once per run) with the type step's
 '   RESTful API node checked (an application on .NET 4.5; the application step's RESTful box follows that node).
 ' - DesignerFixture.Database gives the connection string of the fixture's database (the tables above; OrderNotes
@@ -134,6 +136,17 @@ Friend Module DesignerFixture
             "INSERT INTO Loans (BorrowerID, GuarantorID, Days) VALUES (1, 2, 10), (1, 2, 5), (1, 2, 20)",
             "CREATE TABLE Shifts (MemberID int NOT NULL, ShiftNo int NOT NULL, Hours int, PRIMARY KEY (MemberID, ShiftNo))",
             "INSERT INTO Shifts (MemberID, ShiftNo, Hours) VALUES (1, 1, 8), (1, 2, 6), (2, 1, 7)")
+    End Function
+
+    ''' <summary>An application made as the first (GalvaVikApp under designer-keywords-app, once per run) on the tables Lessons
+    ''' (a column named class) and event (a column named return), named with C# keywords, of the database
+    ''' <fixture's database>_keywords; tests copy it to change it.</summary>
+    Friend Function KeywordsApplicationFolder() As String
+        Return MadeApplication("designer-keywords-app", "_keywords", Nothing, {"Lessons", "event"},
+            "CREATE TABLE Lessons (LessonID int NOT NULL AUTO_INCREMENT PRIMARY KEY, `class` varchar(50), Title varchar(50))",
+            "CREATE TABLE `event` (EventID int NOT NULL AUTO_INCREMENT PRIMARY KEY, `return` int)",
+            "INSERT INTO Lessons (`class`, Title) VALUES ('Math', 'Sums')",
+            "INSERT INTO `event` (`return`) VALUES (7)")
     End Function
 
     ''' <summary>An application made as the first (GalvaVikApp under designer-webapi-app, once per run) with the type step's

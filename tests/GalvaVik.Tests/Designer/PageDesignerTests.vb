@@ -239,6 +239,18 @@ Public Class PageDesignerTests
         Assert.True(result(0) = "Finished." AndAlso String.Join(", ", points(result(result.Length - 2)).OrderBy(Function(t) t)) = "10 1, 20 1, 5 1" AndAlso String.Join(", ", points(result(result.Length - 1))) = "10 2, 20 1", shown)
     End Sub
 
+    ' D14: the navigation list above the layout of a Show Table and a Show record page, opened: each node hovered (the
+    ' tree's NodeMouseHover) and Down and Up pressed on it leave the designer open (the preview images file,
+    ' Designer/XML/LayoutTypeImagePath.xml, was not in the install: DirectoryNotFoundException; the page's node, whose
+    ' layout names the page, then NullReferenceException); the last node then clicked shows its layout.
+    <Fact>
+    Public Sub HoveringTheNavigationListKeepsTheDesignerOpen()
+        Assert.Equal({"Show-Customers-Table: Master page|Master page/Show-Customers-Table.aspx|Master page/Show-Customers-Table.aspx/CustomersTableControl|" &
+                      "Master page/Show-Customers-Table.aspx/CustomersTableControl/Filters, open True, Filters: 1 rows, first ",
+                      "Show-Customers: Master page|Master page/Show-Customers.aspx|Master page/Show-Customers.aspx/CustomersRecordControl, open True, CustomersRecordControl: 1 rows, first "},
+                     DesignerInstall.Run(Function(session As PageSession) session.HoverNavigationList(Copy("Hover"), "Customers", "Show-Customers-Table", "Show-Customers")))
+    End Sub
+
     ' The first cell of the panel's layout in the page's file.
     Private Shared Function PanelCell(saved As GalvaVik.Designer.Cdf.ComponentDefinition, panel As String) As String
         Return GalvaVik.Designer.LayoutDefinition.GetLayoutFromString(saved.GetLayoutDefinition()).GetDataLayout(panel, GalvaVik.Designer.LayoutType.PanelLayout).Row(0).Cell(0).Value
@@ -273,6 +285,47 @@ Public Class PageSession
         Next
         Return views.Concat(Boxes()).ToArray()
     End Function
+
+    ''' <summary>For each page, opened in the layout editor, its navigation list opened (the drop-down button): each node
+    ''' hovered (the tree's NodeMouseHover) and Down and Up pressed (its KeyDown), then the last node clicked. Returns per
+    ''' page the nodes, whether the main window is open and the layout the editor shows, then the message boxes.</summary>
+    Public Function HoverNavigationList(folder As String, pageFolder As String, ParamArray pages As String()) As String()
+        Start()
+        If Not OpenApplication(folder) Then Return Messages
+        Dim steps As New List(Of String)
+        For Each page As String In pages
+            SelectPage(pageFolder, page)
+            MainForm.Instance.miView_DesignMode.PerformClick()
+            DesignerWindow.Pump(2)
+            Dim list As QuickNavigationList = MainForm.Instance.CurrentDesignAndPreviewPage.DropDownNavigationList
+            list.btnDropDown.PerformClick()
+            DesignerWindow.Pump(1)
+            Dim tree As TreeView = list.treeForm.trvTree
+            For Each node As TreeNode In AllNodes(tree.Nodes)
+                Raise(tree, "OnNodeMouseHover", New TreeNodeMouseHoverEventArgs(node))
+                Raise(tree, "OnKeyDown", New KeyEventArgs(Keys.Down))
+                Raise(tree, "OnKeyDown", New KeyEventArgs(Keys.Up))
+            Next
+            Raise(tree, "OnNodeMouseClick", New TreeNodeMouseClickEventArgs(AllNodes(tree.Nodes).Last(), MouseButtons.Left, 1, 0, 0))
+            DesignerWindow.Pump(1)
+            steps.Add(page & ": " & String.Join("|", NodePaths(tree.Nodes, "")) & ", open " & MainForm.Instance.Visible & ", " & Layout())
+        Next
+        Return steps.Concat(Boxes()).ToArray()
+    End Function
+
+    Private Shared Iterator Function AllNodes(nodes As TreeNodeCollection) As IEnumerable(Of TreeNode)
+        For Each node As TreeNode In nodes
+            Yield node
+            For Each child As TreeNode In AllNodes(node.Nodes)
+                Yield child
+            Next
+        Next
+    End Function
+
+    Private Shared Sub Raise(control As Control, method As String, args As EventArgs)
+        GetType(TreeView).GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(control, {args})
+        DesignerWindow.Pump(0.2)
+    End Sub
 
     ''' <summary>View > Live Preview of the page, whose build stops at the edition's build limit, then the build begun past
     ''' the limit in the status dialog BuildMenuHandler.BuildApplication makes for it. Returns the dialog's last message
