@@ -362,13 +362,12 @@ Partial Public Class DataGridEditor
 
     Public Sub ResetTabs()
         ' The host fills dgc.ReturnObj while handling SendCommand. The returned value must be an
-        ' ArrayList of TabPage. Tabs are rebuilt only if the tab control is empty after the
-        ' command; if no handler sets ReturnObj, no tabs are added.
+        ' ArrayList of TabPage, which replace the tabs shown when they differ (each control chosen
+        ' has its own); if no handler sets ReturnObj, the tabs shown are kept.
         Dim dgc As New DataGridCommand(CommandType.ResetAllTabs)
         RaiseEvent SendCommand(dgc)
-        If tcEditorTabControl.TabPages.Count = 0 Then
+        If tcEditorTabControl.TabPages.Count = 0 OrElse (dgc.ReturnObj IsNot Nothing AndAlso Not ShowsTabs(CType(dgc.ReturnObj, ArrayList))) Then
             If Not IsNothing(tcEditorTabControl.Controls) Then
-                tpgLayoutTagEditor = tcEditorTabControl.Controls(dge_BaseTabName)
                 tcEditorTabControl.TabPages.Clear()
             End If
             dataGridView.Focus()
@@ -386,6 +385,15 @@ Partial Public Class DataGridEditor
             End If
         End If
     End Sub
+
+    ''' <summary>Whether the tab control shows these pages, in this order.</summary>
+    Private Function ShowsTabs(ByVal tabs As ArrayList) As Boolean
+        If tabs.Count <> tcEditorTabControl.TabPages.Count Then Return False
+        For i As Integer = 0 To tabs.Count - 1
+            If tabs(i) IsNot tcEditorTabControl.TabPages(i) Then Return False
+        Next
+        Return True
+    End Function
 
     Public Sub SetTabSelectedInDefaultSize(ByVal str As String)
         Dim tb As Crownwood.DotNetMagic.Controls.TabPage
@@ -412,9 +420,8 @@ Partial Public Class DataGridEditor
         ' Same rebuild as ResetTabs(), but the host is asked for the tabs of the named control.
         Dim dgc As New DataGridCommand(CommandType.ResetAllTabs, New Object() {ctrlName})
         RaiseEvent SendCommand(dgc)
-        If tcEditorTabControl.TabPages.Count = 0 Then
+        If tcEditorTabControl.TabPages.Count = 0 OrElse (dgc.ReturnObj IsNot Nothing AndAlso Not ShowsTabs(CType(dgc.ReturnObj, ArrayList))) Then
             If Not IsNothing(tcEditorTabControl.Controls) Then
-                tpgLayoutTagEditor = tcEditorTabControl.Controls(dge_BaseTabName)
                 tcEditorTabControl.TabPages.Clear()
             End If
             dataGridView.Focus()

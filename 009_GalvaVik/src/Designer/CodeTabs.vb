@@ -375,6 +375,9 @@ Partial Friend Class CodeTabs
             If Not Main.MainForm.Instance.CurrentStateManager.CDF Is Nothing Then
                 If (Main.MainForm.Instance.CurrentStateManager.CDF.IsCompositorExisting(ctrlName)) Then
                     comp = Main.MainForm.Instance.CurrentStateManager.CDF.GetCompositor(ctrlName, False)
+                ElseIf ctrlName = "PAGE" Then
+                    ' The page itself (the property sheet's PAGE) is no compositor: its Self names its type.
+                    comp = New GalvaVik.Designer.Cdf.ComponentAttributeGroup(ctrlName, Main.MainForm.Instance.CurrentStateManager.CDF.GetSelfAttribute("Type", "Page"))
                 End If
             End If
 

@@ -117,7 +117,7 @@ Namespace Designer
         End Function
 
         ''' <summary>The data source tab, set to the control; Nothing when the name is no control of the page. One tab serves
-        ''' every control: the editor keeps the tab pages it was first given (DataGridEditor.ResetTabs), and the tab it shows
+        ''' every control: the editor keeps the tab pages it shows while a control has the same (DataGridEditor.ResetTabs), and the tab it shows
         ''' is the block editor's DataSourceTab, which the query wizard refreshes.</summary>
         Friend Shared Function GetDataSourceTab(ByVal controlName As String) As GalvaVik.DesignerUI.DataSourceTab
             Dim comp As Cdf.ComponentAttributeGroup = GetComp(controlName)
@@ -127,13 +127,13 @@ Namespace Designer
             Return _dataSourceTab
         End Function
 
-        ''' <summary>The code tab of the control (or of the page, for a page method name); Nothing when no code applies to it.</summary>
+        ''' <summary>The code tab, set to the control (or the page, PAGE); one the code gives no code says so. One tab serves
+        ''' every control, as the data source tab does.</summary>
         Friend Shared Function GetCodeTab(ByVal controlName As String) As CodeTabs
             Dim page As GalvaVik.DesignerUI.DesignAndPreviewPage = GalvaVik.DesignerUI.Main.MainForm.Instance.CurrentDesignAndPreviewPage
             If page Is Nothing OrElse page.blockEditor Is Nothing OrElse page.blockEditor.CompDef Is Nothing OrElse controlName = "" Then Return Nothing
-            If _codeTab IsNot Nothing Then _codeTab.Dispose()
-            _codeTab = New CodeTabs
-            If Not _codeTab.InitializeTabs(page.blockEditor.CompDef, controlName) Then Return Nothing
+            If _codeTab Is Nothing OrElse _codeTab.IsDisposed Then _codeTab = New CodeTabs
+            If Not _codeTab.InitializeTabs(page.blockEditor.CompDef, controlName) Then _codeTab.lblUnbuiltApp.Visible = True
             Return _codeTab
         End Function
 

@@ -330,11 +330,9 @@ Partial Friend Class BlockEditor
     ''' </summary>
     ''' <remarks></remarks>
     Friend Sub CommitChanges()
-        ' The grid commits before the formula tab saves, so pending grid edits are written first.
+        ' The grid commits before the code and formula tabs save, so pending grid edits are written first.
         Me.DataGridEditor1.CommitChanges()
-        If Me._CurrentFormulaTab IsNot Nothing Then
-            Me._CurrentFormulaTab.Save(False)
-        End If
+        Me.CommitCodeAndConfigureTabChanges()
     End Sub
 End Class
 End Namespace

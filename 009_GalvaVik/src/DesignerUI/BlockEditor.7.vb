@@ -378,6 +378,8 @@ Namespace DesignerUI
                             If (sel OrElse selnew) Then
                                 DataGridEditor1.CurrentGrid.SetTagSelected(PropertySheet.SelectedControlName, True)
                             End If
+                            ' A control off the layout (the page) is not the grid's tag: its tabs are asked by name.
+                            If Not selnew Then DataGridEditor1.UpdateCodeTabs(PropertySheet.SelectedControlName, False)
                         End If
                         ' Assigning the property to itself passes the value through its setter
                         ' again.

@@ -1,7 +1,7 @@
 <?xml version="1.0" encoding="utf-8"?>
 <!-- Component definition to C# code (XSLTGenerator: compiled once, run on a page's or user control's definition with
      gCodeType Page, UserControl, IUserControl, PageControls or UserControlControls). Plainest form: the code-behind
-     class the markup's directive inherits (<namespace>.UI.<Self/Name>, '-' as '_', its Section 1 region the code customizations go in) on the BaseClasses page or user
+     class the markup's directive inherits (<namespace>.UI.<Self/Name>, '-' as '_', after a Using region, its Section 1 region the code customizations go in and a Section 2, as the code parser reads a code file) on the BaseClasses page or user
      control, its interface, and the controls class of each panel it is composed of
      (in <namespace>.UI.Controls.<class>, the namespace the markup registers), a panel; a table's panel renders a table
      of the table's records (the table's class named by the naming policy the data access is built with; through BaseClasses' GetRecordList, a page of its Number of rows (PageSize, 10 when none is set) when the page binds a
@@ -380,7 +380,7 @@
     <xsl:param name="base" />
     <xsl:param name="roles" />
     <xsl:param name="keyed" />
-    <xsl:value-of select="concat($gCommentPrefix, ' Generated; yours to change.&#10;namespace ', $gNamespace, '.UI&#10;{&#10;    public partial class ', $class, ' : ', $base, '&#10;    {&#10;')" />
+    <xsl:value-of select="concat($gCommentPrefix, ' Generated; yours to change.&#10;#region &quot;Using statements&quot;&#10;using System;&#10;#endregion&#10;namespace ', $gNamespace, '.UI&#10;{&#10;    public partial class ', $class, ' : ', $base, '&#10;    {&#10;')" />
     <xsl:text>#region "Section 1: Place your customizations here."&#10;</xsl:text>
     <xsl:if test="$roles != ''">
       <xsl:value-of select="concat('        protected override void OnLoad(System.EventArgs e)&#10;        {&#10;            this.Authorize(@&quot;', $roles, '&quot;);&#10;            base.OnLoad(e);&#10;        }&#10;')" />
@@ -392,6 +392,6 @@
       <xsl:value-of select="concat('        protected override System.Collections.Specialized.NameValueCollection DeterminePostBackMode()&#10;        {&#10;',
         '            return this.Request.HttpMethod == &quot;POST&quot; ? base.DeterminePostBackMode() : null;&#10;        }&#10;')" />
     </xsl:if>
-    <xsl:text>#endregion&#10;    }&#10;}&#10;</xsl:text>
+    <xsl:text>#endregion&#10;#region "Section 2: Do not modify this section."&#10;#endregion&#10;    }&#10;}&#10;</xsl:text>
   </xsl:template>
 </xsl:stylesheet>

@@ -1,7 +1,7 @@
 <?xml version="1.0" encoding="utf-8"?>
 <!-- Component definition to Visual Basic code (XSLTGenerator: compiled once, run on a page's or user control's
      definition with gCodeType Page, UserControl, IUserControl, PageControls or UserControlControls). Plainest form: the
-     code-behind class the markup's directive inherits (<namespace>.UI.<Self/Name>, '-' as '_', its Section 1 region the code
+     code-behind class the markup's directive inherits (<namespace>.UI.<Self/Name>, '-' as '_', its Section 1 region (and a Section 2, as the code parser reads a code file) the code
      customizations go in) on the BaseClasses page or user control, its interface, and the controls class of each panel it is composed of
      (in <namespace>.UI.Controls.<class>, the namespace the markup registers), a plain panel. -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform">
@@ -40,6 +40,6 @@
 
   <xsl:template name="class">
     <xsl:param name="base" />
-    <xsl:value-of select="concat($gCommentPrefix, ' Generated; yours to change.&#10;Namespace ', $gNamespace, '.UI&#10;    Partial Public Class ', $class, '&#10;        Inherits ', $base, '&#10;#Region &quot;Section 1: Place your customizations here.&quot;&#10;#End Region&#10;    End Class&#10;End Namespace&#10;')" />
+    <xsl:value-of select="concat($gCommentPrefix, ' Generated; yours to change.&#10;Namespace ', $gNamespace, '.UI&#10;    Partial Public Class ', $class, '&#10;        Inherits ', $base, '&#10;#Region &quot;Section 1: Place your customizations here.&quot;&#10;#End Region&#10;#Region &quot;Section 2: Do not modify this section.&quot;&#10;#End Region&#10;    End Class&#10;End Namespace&#10;')" />
   </xsl:template>
 </xsl:stylesheet>

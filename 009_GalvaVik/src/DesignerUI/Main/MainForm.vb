@@ -38,8 +38,8 @@ Partial Friend Class MainForm
     Private _dotNetProjectResolver As ActiproSoftware.SyntaxEditor.AdvanceDotNetProjectResolver
     ' Holds a reference to the Binding wizard's Mode
     Private _lastBinderMode As BindingWizard.BindingMode
-    ' Holds a reference to Customization item
-    Private _lastCustomizationItem As String
+    ' The view the Code tab shows, Code or Docs: Code until Docs is chosen
+    Private _lastCustomizationItem As String = "Code"
 
     ' Migration status form
     Private _undefinedAppinfoMigration As ArrayList
