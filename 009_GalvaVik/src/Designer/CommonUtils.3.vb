@@ -225,7 +225,7 @@ Namespace Designer
             If filepath.Contains(".") Then
                 Dim fileInfo As New FileInfo(filepath)
                 ' Keeps the name up to the first dot: "Orders.aspx.vb" gives "Orders". A path with
-                ' no dot leaves it "", which yields ".controls.vb".
+                ' no dot leaves it "", which yields ".Controls.vb".
                 controlFileName = fileInfo.Name.Substring(0, fileInfo.Name.IndexOf(".", StringComparison.InvariantCulture))
             End If
             Dim appType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
@@ -235,9 +235,9 @@ Namespace Designer
                 code = "App_Code\"
             End If
             ' Only the immediate parent folder name is kept: "C:\App\Shared\Orders.aspx" gives
-            ' "Shared\Orders.controls.vb", under App_Code for a WebSite.
+            ' "Shared\Orders.Controls.vb" (as the build names it), under App_Code for a WebSite.
             Dim directoryName As String = Directory.GetParent(filepath).Name
-            Dim controlFileUrl As String = SharedUtils.GetApplicationPath(code & directoryName & "\", controlFileName & ".controls.", "")
+            Dim controlFileUrl As String = SharedUtils.GetApplicationPath(code & directoryName & "\", controlFileName & ".Controls.", "")
             Dim language As System.Management.CodeLanguage = AppInfoSettings.Current.GetCodeLanguageFromString()
             If language = System.Management.CodeLanguage.CSharp Then
                 controlFileUrl &= "cs"

@@ -10,7 +10,7 @@ Namespace DesignerUI
 ''' The designer's state of the page being edited, kept by MainForm.CurrentStateManager: the page's
 ''' component definition (CDF) with its layout definition (LD), its page class (SourceCode) and its
 ''' controls class (ControlFile), read from and written to the page's files (Orders.xml,
-''' Orders.aspx.vb, Orders.controls.vb), and one undo buffer for each page visited.
+''' Orders.aspx.vb, Orders.Controls.vb), and one undo buffer for each page visited.
 ''' </summary>
 Friend Class StateManager
 
@@ -127,7 +127,7 @@ Friend Class StateManager
         End Get
     End Property
 
-    ''' <summary>The page's controls class, e.g. App_Code\Pages\Orders.controls.vb; "" with no page.</summary>
+    ''' <summary>The page's controls class, e.g. App_Code\Pages\Orders.Controls.vb; "" with no page.</summary>
     Friend ReadOnly Property ControlFilePath() As String
         Get
             If _currentPageID Is Nothing OrElse Not File.Exists(XMLFilePath) Then Return ""

@@ -3,7 +3,9 @@
      gCodeType Page, UserControl, IUserControl, PageControls or UserControlControls). Plainest form: the code-behind
      class the markup's directive inherits (<namespace>.UI.<Self/Name>, '-' as '_', after a Using region, its Section 1 region the code customizations go in and a Section 2, as the code parser reads a code file) on the BaseClasses page or user
      control, its interface, and the controls class of each panel it is composed of
-     (in <namespace>.UI.Controls.<class>, the namespace the markup registers), a panel; a table's panel renders a table
+     (in <namespace>.UI.Controls.<class>, the namespace the markup registers, after a Using region: in its Section 1 region,
+     which a rebuild keeps with the methods customized there, on its base class Base<Name> in Section 2, which a rebuild
+     rewrites, whose CreateWhereClause and RecordKey a customization overrides), a panel; a table's panel renders a table
      of the table's records (the table's class named by the naming policy the data access is built with; through BaseClasses' GetRecordList, a page of its Number of rows (PageSize, 10 when none is set) when the page binds a
      Pagination to it (InternalUse:TableControl), whose plain pager (the buttons, text boxes and labels CreatePaginationComponent names, in a user control of the
      pagination's name) goes to the first, previous, next or last page, to a page size typed, and shows the page, pages and items counted; else the first 100; of those
@@ -68,14 +70,18 @@
       </xsl:when>
       <xsl:when test="$gCodeType = 'PageControls' or $gCodeType = 'UserControlControls'">
         <xsl:if test="/*/*[local-name() = 'ComposedOf']/*">
-          <xsl:value-of select="concat($gCommentPrefix, ' Generated.&#10;namespace ', $gNamespace, '.UI.Controls.', $class, '&#10;{&#10;    using BaseClasses.Data;&#10;&#10;')" />
+          <xsl:value-of select="concat($gCommentPrefix, ' Generated.&#10;#region &quot;Using statements&quot;&#10;using System;&#10;#endregion&#10;namespace ', $gNamespace, '.UI.Controls.', $class, '&#10;{&#10;    using BaseClasses.Data;&#10;&#10;#region &quot;Section 1: Place your customizations here.&quot;&#10;')" />
+          <xsl:for-each select="/*/*[local-name() = 'ComposedOf']/*">
+            <xsl:value-of select="concat('    public class ', *[local-name() = 'Name'], ' : Base', *[local-name() = 'Name'], '&#10;    {&#10;    }&#10;')" />
+          </xsl:for-each>
+          <xsl:text>#endregion&#10;#region "Section 2: Do not modify this section."&#10;</xsl:text>
           <xsl:for-each select="/*/*[local-name() = 'ComposedOf']/*">
             <xsl:variable name="edits" select="*[local-name() = 'PanelStyle'] = 'AddRec_DTB_Parent' or *[local-name() = 'PanelStyle'] = 'EditRec_DTB_Parent'" />
-            <xsl:value-of select="concat('    public class ', *[local-name() = 'Name'], ' : System.Web.UI.WebControls.Panel')" />
+            <xsl:value-of select="concat('    public class Base', *[local-name() = 'Name'], ' : System.Web.UI.WebControls.Panel')" />
             <xsl:if test="$edits">, System.Web.UI.INamingContainer</xsl:if>
             <xsl:text>&#10;    {&#10;</xsl:text>
             <xsl:if test="*[local-name() = 'Type'] = 'Record'">
-              <xsl:value-of select="concat('        private string RecordKey()&#10;        {&#10;',
+              <xsl:value-of select="concat('        protected virtual string RecordKey()&#10;        {&#10;',
                 '            string id = this.Page.Request.Unvalidated.QueryString[&quot;', *[local-name() = 'Table'], '&quot;];&#10;',
                 '            return id != null &amp;&amp; BaseClasses.Configuration.ApplicationSettings.Current.URLParametersEncrypted ? new BaseClasses.Utils.Crypto().Decrypt(id, BaseClasses.Configuration.ApplicationSettings.Current.URLEncryptionKey, false) : id;&#10;        }&#10;&#10;')" />
             </xsl:if>
@@ -88,9 +94,9 @@
                   <xsl:otherwise>return null;&#10;</xsl:otherwise>
                 </xsl:choose>
               </xsl:variable>
-              <xsl:value-of select="concat('        private BaseClasses.Data.WhereClause CreateWhereClause()&#10;        {&#10;            ',
+              <xsl:value-of select="concat('        protected virtual BaseClasses.Data.WhereClause CreateWhereClause()&#10;        {&#10;            ',
                 $where, '        }&#10;&#10;',
-                '        private string EvaluateFormula(string formula, bool format)&#10;        {&#10;',
+                '        protected string EvaluateFormula(string formula, bool format)&#10;        {&#10;',
                 '            formula = formula.Trim();&#10;',
                 '            if (formula.Length &gt; 1 &amp;&amp; formula.StartsWith(&quot;\&quot;&quot;) &amp;&amp; formula.EndsWith(&quot;\&quot;&quot;))&#10;',
                 '                return formula.Substring(1, formula.Length - 2).Replace(&quot;\&quot;\&quot;&quot;, &quot;\&quot;&quot;);&#10;',
@@ -329,7 +335,7 @@
             </xsl:if>
             <xsl:text>    }&#10;</xsl:text>
           </xsl:for-each>
-          <xsl:text>}&#10;</xsl:text>
+          <xsl:text>#endregion&#10;}&#10;</xsl:text>
         </xsl:if>
       </xsl:when>
     </xsl:choose>
