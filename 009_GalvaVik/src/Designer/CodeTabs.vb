@@ -575,7 +575,7 @@ Partial Friend Class CodeTabs
                             End If
                             If (Not customizationCtrl.tpgCodeEditorTab Is Nothing) Then
                                 VBTagCode = tab.FunctionName.Replace("{ControlName}", ctrlName)
-                                Dim codeItem As New DesignAndPreviewPage.GotoItem(DesignAndPreviewPage.GotoItemType.PageClass, Main.MainForm.Instance.CurrentStateManager.CDF.GetSelfAttribute("Name", Nothing), VBTagCode, DesignAndPreviewPage.GotoItemAction.Edit, Nothing, DesignAndPreviewPage.GotoMenuType.None, "", False)
+                                Dim codeItem As New DesignAndPreviewPage.GotoItem(DesignAndPreviewPage.GotoItemType.PageClass, Main.MainForm.Instance.CurrentStateManager.CDF.GetSelfAttribute("Name", Nothing).Replace("-", "_"), VBTagCode, DesignAndPreviewPage.GotoItemAction.Edit, Nothing, DesignAndPreviewPage.GotoMenuType.None, "", False)
                                 Me.GotoItem = codeItem
 
                                 Me.Section1_Method_Code = GetCode(codeItem, "Section 1")
