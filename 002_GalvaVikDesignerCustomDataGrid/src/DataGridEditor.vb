@@ -362,13 +362,12 @@ Partial Public Class DataGridEditor
 
     Public Sub ResetTabs()
         ' The host fills dgc.ReturnObj while handling SendCommand. The returned value must be an
-        ' ArrayList of TabPage. Tabs are rebuilt only if the tab control is empty after the
-        ' command; if no handler sets ReturnObj, no tabs are added.
+        ' ArrayList of TabPage, which replace the tabs shown (those of the control chosen before);
+        ' if no handler sets ReturnObj, tabs are rebuilt only if the tab control is empty, with none.
         Dim dgc As New DataGridCommand(CommandType.ResetAllTabs)
         RaiseEvent SendCommand(dgc)
-        If tcEditorTabControl.TabPages.Count = 0 Then
+        If dgc.ReturnObj IsNot Nothing OrElse tcEditorTabControl.TabPages.Count = 0 Then
             If Not IsNothing(tcEditorTabControl.Controls) Then
-                tpgLayoutTagEditor = tcEditorTabControl.Controls(dge_BaseTabName)
                 tcEditorTabControl.TabPages.Clear()
             End If
             dataGridView.Focus()
@@ -412,9 +411,8 @@ Partial Public Class DataGridEditor
         ' Same rebuild as ResetTabs(), but the host is asked for the tabs of the named control.
         Dim dgc As New DataGridCommand(CommandType.ResetAllTabs, New Object() {ctrlName})
         RaiseEvent SendCommand(dgc)
-        If tcEditorTabControl.TabPages.Count = 0 Then
+        If dgc.ReturnObj IsNot Nothing OrElse tcEditorTabControl.TabPages.Count = 0 Then
             If Not IsNothing(tcEditorTabControl.Controls) Then
-                tpgLayoutTagEditor = tcEditorTabControl.Controls(dge_BaseTabName)
                 tcEditorTabControl.TabPages.Clear()
             End If
             dataGridView.Focus()

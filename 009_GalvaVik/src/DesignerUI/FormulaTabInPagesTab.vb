@@ -131,6 +131,9 @@ Partial Public Class FormulaTabInPagesTab
                     DirectCast(rootTreeNode.Tag, System.Windows.Forms.Control).Dispose()
                 End If
             Next
+            ' Mono's tree selects the next node as the selected one is removed (AfterSelect, which
+            ' the maps just rebuilt do not know): none is selected first.
+            Me.treeView.SelectedNode = Nothing
             Me.treeView.Nodes.Clear()
 
             ' Exiting here still runs the Finally block. With an empty tree, that shows the

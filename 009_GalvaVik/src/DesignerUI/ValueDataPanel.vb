@@ -48,4 +48,19 @@ Friend Class ValueDataPanel
         End If
     End Sub
 End Class
+' The chart's index label, the column of its data source whose values label the points: Formula:IndexLabel (which the build
+' reads), switched by Formula:ApplyIndexLabel.
+<System.Reflection.Obfuscation(Exclude:=True, ApplyToMembers:=True)> Friend Class IndexLabelPanel
+    Inherits ValueDataPanel
+    Public Overrides ReadOnly Property ApplyAttributeName() As String
+        Get
+            Return FormulaName.Replace(":", ":Apply")
+        End Get
+    End Property
+    Public Overrides ReadOnly Property FormulaName() As String
+        Get
+            Return "Formula:IndexLabel"
+        End Get
+    End Property
+End Class
 End Namespace

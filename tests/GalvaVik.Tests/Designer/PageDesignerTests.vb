@@ -239,6 +239,34 @@ Public Class PageDesignerTests
         Assert.True(result(0) = "Finished." AndAlso String.Join(", ", points(result(result.Length - 2)).OrderBy(Function(t) t)) = "10 1, 20 1, 5 1" AndAlso String.Join(", ", points(result(result.Length - 1))) = "10 2, 20 1", shown)
     End Sub
 
+    ' D14 (#83): the sums wizard's sum of the loans' days on the Loans table page, and the charts wizard's chart of the loans
+    ' by their days on the Loans record page, each chosen in the layout grid, show the block editor's Formulas tab (no
+    ' CustomizationTabs.xml: none; the tabs of the control chosen first were kept): the sum its initialize formula as the
+    ' wizard wrote it, the chart its value and index label. The chart's value changed there to the days is kept by File >
+    ' Save in the page's file, and the rebuilt page's chart plots the days (the value had only renamed the count); the
+    ' total is as before.
+    <Fact>
+    Public Sub FormulaTabShowsAndChangesTheChartsValue()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "FormulaTab", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
+        Dim settings As String = Path.Combine(DesignerInstall.Root(), "Designer", "Designer.config")
+        Dim kept As String = File.ReadAllText(settings)
+        Dim steps As String()
+        Try
+            DesignerInstall.Run(Function(session As PageSession) session.DropSumAndSave(folder, "Loans", "Show-Loans-Table", "LoansTableControl", "Sum of", "Loans", "Sum of Days"))
+            DesignerInstall.Run(Function(session As PageSession) session.DropChartAndSave(folder, "Loans", "Show-Loans", "LoansRecordControl", "Loans", "Loans", "Days"))
+            steps = DesignerInstall.Run(Function(session As PageSession) session.FormulasChosen(folder, "Loans", "Show-Loans-Table", "LoansTableControl", Nothing)).Concat(
+                    DesignerInstall.Run(Function(session As PageSession) session.FormulasChosen(folder, "Loans", "Show-Loans", "LoansRecordControl", "Days"))).ToArray()
+        Finally
+            File.WriteAllText(settings, kept)
+        End Try
+        Dim sum As String = New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Loans", "Show-Loans-Table.xml")).GetCompositor("DaysSumControl", False).GetPropertyString("InternalUse:InitializeFormula")
+        Assert.Equal({"DaysSumControl: Formulas, Initialize " & sum, "LoansCountChart: Formulas, Value Data LoansCount, Index Label Days"}, steps)
+        Assert.Equal("Days", New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Loans", "Show-Loans.xml")).GetCompositor("LoansCountChart", False).GetPropertyString("Formula:ValueData"))
+        Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Loans/Show-Loans-Table.aspx", "Loans/Show-Loans.aspx"))
+        Dim points As String = String.Join(", ", Text.RegularExpressions.Regex.Matches(Text.RegularExpressions.Regex.Match(built.Last(), "LoansCountChart"">(.*?)</table>", Text.RegularExpressions.RegexOptions.Singleline).Groups(1).Value, "<td>([^<]*)</td><td>([^<]*)</td>").Cast(Of Text.RegularExpressions.Match)().Select(Function(m) m.Groups(1).Value & " " & m.Groups(2).Value).OrderBy(Function(t) t))
+        Assert.True(built(0) = "Finished." AndAlso points = "10 10, 20 20, 5 5" AndAlso Text.RegularExpressions.Regex.Match(built(built.Length - 2), "<tr><td>\s*(\d+)\s*</td></tr>").Groups(1).Value = "35", String.Join(Environment.NewLine, built))
+    End Sub
+
     ' The first cell of the panel's layout in the page's file.
     Private Shared Function PanelCell(saved As GalvaVik.Designer.Cdf.ComponentDefinition, panel As String) As String
         Return GalvaVik.Designer.LayoutDefinition.GetLayoutFromString(saved.GetLayoutDefinition()).GetDataLayout(panel, GalvaVik.Designer.LayoutType.PanelLayout).Row(0).Cell(0).Value
@@ -515,6 +543,36 @@ Public Class PageSession
         MainForm.Instance.miFile_Save.PerformClick()
         DesignerWindow.Pump(1)
         Return steps.Concat(Boxes()).ToArray()
+    End Function
+
+    ''' <summary>The page's panel opened and the control in its first cell chosen there (a click on the cell): the block
+    ''' editor's first tab and, on its Formulas tab (chosen), each formula's node and text. With a value, the first formula
+    ''' typed as it, and File > Save.</summary>
+    Public Function FormulasChosen(folder As String, pageFolder As String, page As String, panel As String, value As String) As String()
+        OpenPanel(folder, pageFolder, page, panel)
+        Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
+        Dim grid As GalvaVik.Designer.CustomDataGrid.Grid = editor.DataGridEditor1.CurrentGrid
+        Dim cell As System.Drawing.Rectangle = grid.GetCellDisplayRectangle(0, 0, False)
+        For Each handler As String In {"OnMouseDown", "OnMouseUp"}
+            GetType(Control).GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New MouseEventArgs(MouseButtons.Left, 1, cell.X + 4, cell.Y + cell.Height \ 2, 0)})
+        Next
+        DesignerWindow.Pump(1)
+        Dim first As Crownwood.DotNetMagic.Controls.TabPage = DesignerWindow.AllControls(editor.DataGridEditor1).OfType(Of Crownwood.DotNetMagic.Controls.TabControl)().First().TabPages.Cast(Of Crownwood.DotNetMagic.Controls.TabPage)().First()
+        first.Selected = True
+        DesignerWindow.Pump(1)
+        Dim shown As String = grid.CurrentTagID & ": " & first.Title
+        Dim nodes As TreeNode() = If(editor.FormulaTab Is Nothing, {}, editor.FormulaTab.treeView.Nodes.Cast(Of TreeNode)().ToArray())
+        For Each node As TreeNode In nodes
+            editor.FormulaTab.treeView.SelectedNode = node
+            shown &= ", " & node.Text & " " & If(node.Checked, "", "(unchecked) ") & CType(node.Tag, GenericFormulaPanel).tbFormula.Document.Text
+        Next
+        If value IsNot Nothing AndAlso nodes.Length > 0 Then
+            editor.FormulaTab.treeView.SelectedNode = nodes(0)
+            CType(nodes(0).Tag, GenericFormulaPanel).tbFormula.Document.Text = value
+            MainForm.Instance.miFile_Save.PerformClick()
+            DesignerWindow.Pump(1)
+        End If
+        Return {shown}.Concat(Boxes()).ToArray()
     End Function
 
     ''' <summary>The page's section (the search and filter section of a table panel) chosen in the navigation list, the filter

@@ -346,10 +346,12 @@
           <xsl:variable name="cluster" select="*[local-name() = 'Cluster']" />
           <xsl:variable name="aggregate" select="*[local-name() = 'Selects']/*[*[local-name() = 'SQLOperation'] != 'None'][1]" />
           <xsl:variable name="operation" select="substring-before(substring-after('CountOf:COUNT Sum:SUM Average:AVG Maximum:MAX Minimum:MIN ', concat($aggregate/*[local-name() = 'SQLOperation'], ':')), ' ')" />
+          <!-- The aggregate under its own name (the chart's value formula where it has none): the value formula names the column plotted. -->
+          <xsl:variable name="as" select="concat($aggregate/*[local-name() = 'SelectAs'], substring($value, 1, 1000 * not(string($aggregate/*[local-name() = 'SelectAs']))))" />
           <xsl:variable name="item">
             <xsl:choose>
-              <xsl:when test="string($aggregate/*[local-name() = 'Field']) = ''">new BaseClasses.Data.SelectItem(BaseClasses.Data.SelectItem.ItemType.AllColumns, <xsl:value-of select="concat($source, ', &quot;', $value, '&quot;)')" /></xsl:when>
-              <xsl:otherwise><xsl:value-of select="concat('new BaseClasses.Data.SelectItem(', $source, '.TableDefinition.ColumnList.GetByAnyName(@&quot;', $aggregate/*[local-name() = 'Field'], '&quot;), ', $source, ', false, &quot;', $value, '&quot;)')" /></xsl:otherwise>
+              <xsl:when test="string($aggregate/*[local-name() = 'Field']) = ''">new BaseClasses.Data.SelectItem(BaseClasses.Data.SelectItem.ItemType.AllColumns, <xsl:value-of select="concat($source, ', &quot;', $as, '&quot;)')" /></xsl:when>
+              <xsl:otherwise><xsl:value-of select="concat('new BaseClasses.Data.SelectItem(', $source, '.TableDefinition.ColumnList.GetByAnyName(@&quot;', $aggregate/*[local-name() = 'Field'], '&quot;), ', $source, ', false, &quot;', $as, '&quot;)')" /></xsl:otherwise>
             </xsl:choose>
           </xsl:variable>
           <xsl:value-of select="concat('            System.Web.UI.DataVisualization.Charting.Chart ', $chart, ' = this.FindControl(&quot;', $chart, '&quot;) as System.Web.UI.DataVisualization.Charting.Chart;&#10;',
@@ -364,7 +366,7 @@
               <xsl:value-of select="concat('                source.AddSelectItem(index);&#10;                source.AddAggregateOrderBy(&quot;', $value, '&quot;, OrderByItem.OrderDir.Asc);&#10;')" />
             </xsl:otherwise>
           </xsl:choose>
-          <xsl:value-of select="concat('                source.AddSelectItem(new BaseClasses.Data.SelectItem(BaseClasses.Data.SelectItem.Operation.', $operation, ', ', $item, ', &quot;', $value, '&quot;));&#10;',
+          <xsl:value-of select="concat('                source.AddSelectItem(new BaseClasses.Data.SelectItem(BaseClasses.Data.SelectItem.Operation.', $operation, ', ', $item, ', &quot;', $as, '&quot;));&#10;',
             '                string[] labels = ', substring('source.GetFormatedCluster()', 1, 27 * boolean($cluster)), substring(concat('source.GetStringColumn(&quot;', $label, '&quot;)'), 1, 1000 * not($cluster)), ';&#10;',
             '                decimal[] values = source.GetDecimalColumn(&quot;', $value, '&quot;);&#10;')" />
           <xsl:if test="($cluster and $passthrough[*[local-name() = 'Name'] = 'ChartType']/*[local-name() = 'Value'] = 'Bar') or (not($cluster) and not($passthrough[*[local-name() = 'Name'] = 'LargestFirst']/*[local-name() = 'Value'] = 'True'))">
