@@ -117,8 +117,7 @@ Namespace Designer
         End Function
 
         ''' <summary>The data source tab, set to the control; Nothing when the name is no control of the page. One tab serves
-        ''' every control: the editor keeps the tab pages it was first given (DataGridEditor.ResetTabs), and the tab it shows
-        ''' is the block editor's DataSourceTab, which the query wizard refreshes.</summary>
+        ''' every control: the tab the editor shows is the block editor's DataSourceTab, which the query wizard refreshes.</summary>
         Friend Shared Function GetDataSourceTab(ByVal controlName As String) As GalvaVik.DesignerUI.DataSourceTab
             Dim comp As Cdf.ComponentAttributeGroup = GetComp(controlName)
             If comp Is Nothing Then Return Nothing

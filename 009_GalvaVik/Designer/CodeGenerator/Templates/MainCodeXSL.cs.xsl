@@ -346,7 +346,7 @@
           <xsl:variable name="cluster" select="*[local-name() = 'Cluster']" />
           <xsl:variable name="aggregate" select="*[local-name() = 'Selects']/*[*[local-name() = 'SQLOperation'] != 'None'][1]" />
           <xsl:variable name="operation" select="substring-before(substring-after('CountOf:COUNT Sum:SUM Average:AVG Maximum:MAX Minimum:MIN ', concat($aggregate/*[local-name() = 'SQLOperation'], ':')), ' ')" />
-          <!-- The aggregate under its own name (the chart's value formula where it has none): the value formula names the column plotted. -->
+          <!-- The aggregate keeps its own name (the value formula's where it has none); the value formula names the column plotted. -->
           <xsl:variable name="as" select="concat($aggregate/*[local-name() = 'SelectAs'], substring($value, 1, 1000 * not(string($aggregate/*[local-name() = 'SelectAs']))))" />
           <xsl:variable name="item">
             <xsl:choose>
