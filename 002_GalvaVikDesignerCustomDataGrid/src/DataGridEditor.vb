@@ -362,11 +362,12 @@ Partial Public Class DataGridEditor
 
     Public Sub ResetTabs()
         ' The host fills dgc.ReturnObj while handling SendCommand. The returned value must be an
-        ' ArrayList of TabPage, which replace the tabs shown (those of the control chosen before);
-        ' if no handler sets ReturnObj, tabs are rebuilt only if the tab control is empty, with none.
+        ' ArrayList of TabPage, which replace the tabs shown when they differ (those of the control
+        ' chosen before); if no handler sets ReturnObj, tabs are rebuilt only if the tab control is
+        ' empty, with none.
         Dim dgc As New DataGridCommand(CommandType.ResetAllTabs)
         RaiseEvent SendCommand(dgc)
-        If dgc.ReturnObj IsNot Nothing OrElse tcEditorTabControl.TabPages.Count = 0 Then
+        If tcEditorTabControl.TabPages.Count = 0 OrElse (dgc.ReturnObj IsNot Nothing AndAlso Not CType(dgc.ReturnObj, ArrayList).Cast(Of Object)().SequenceEqual(tcEditorTabControl.TabPages.Cast(Of Object)())) Then
             If Not IsNothing(tcEditorTabControl.Controls) Then
                 tcEditorTabControl.TabPages.Clear()
             End If
@@ -411,7 +412,7 @@ Partial Public Class DataGridEditor
         ' Same rebuild as ResetTabs(), but the host is asked for the tabs of the named control.
         Dim dgc As New DataGridCommand(CommandType.ResetAllTabs, New Object() {ctrlName})
         RaiseEvent SendCommand(dgc)
-        If dgc.ReturnObj IsNot Nothing OrElse tcEditorTabControl.TabPages.Count = 0 Then
+        If tcEditorTabControl.TabPages.Count = 0 OrElse (dgc.ReturnObj IsNot Nothing AndAlso Not CType(dgc.ReturnObj, ArrayList).Cast(Of Object)().SequenceEqual(tcEditorTabControl.TabPages.Cast(Of Object)())) Then
             If Not IsNothing(tcEditorTabControl.Controls) Then
                 tcEditorTabControl.TabPages.Clear()
             End If
