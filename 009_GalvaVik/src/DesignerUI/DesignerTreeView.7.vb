@@ -249,9 +249,9 @@ Partial Friend Class DesignerTreeView
 
         If Not IsNothing(node.Tag) Then
             ' Both sides are upper-cased invariantly, so matching ignores case. The Tag is
-            ' compared through ToString. A node without a Tag is not matched, but its children are
+            ' compared through ToString, "/" as "\" (paths on Mono). A node without a Tag is not matched, but its children are
             ' still searched.
-            If BaseClasses.Utils.StringUtils.InvariantUCase(node.Tag.ToString).EndsWith(BaseClasses.Utils.StringUtils.InvariantUCase(url), StringComparison.InvariantCulture) Then
+            If BaseClasses.Utils.StringUtils.InvariantUCase(node.Tag.ToString.Replace("/"c, "\"c)).EndsWith(BaseClasses.Utils.StringUtils.InvariantUCase(url), StringComparison.InvariantCulture) Then
                 Return node
             End If
         End If

@@ -13,7 +13,7 @@ Friend Class QuickNavigationTree
     Private imageToolTip As New CustomWindowPopup
     Private controlNameList As New ArrayList
     ''' <summary>
-    ''' Set while a click raises SelectedNode and closes the form, so the LostFocus raised during
+    ''' Set while a click raises SelectedNode and closes the form, or Escape closes it, so the LostFocus raised during
     ''' that sequence does not call Close again. It is Shared, so the flag is common to all
     ''' instances.
     ''' </summary>
@@ -168,7 +168,9 @@ Friend Class QuickNavigationTree
         Dim NextNodeChild As TreeNode = trvTree.SelectedNode.NextVisibleNode
         Dim NodeChild As TreeNode = trvTree.SelectedNode.PrevVisibleNode
         If e.KeyData = Keys.Escape Then
+            isClosing = True
             Me.Close()
+            isClosing = False
             Return
         ElseIf e.KeyData = Keys.Return Then
             If Not Me.trvTree Is Nothing AndAlso Not trvTree.SelectedNode Is Nothing Then

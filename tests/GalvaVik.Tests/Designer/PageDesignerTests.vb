@@ -242,12 +242,17 @@ Public Class PageDesignerTests
     ' D14: the navigation list above the layout of a Show Table and a Show record page, opened: each node hovered (the
     ' tree's NodeMouseHover) and Down and Up pressed on it leave the designer open (the preview images file,
     ' Designer/XML/LayoutTypeImagePath.xml, was not in the install: DirectoryNotFoundException; the page's node, whose
-    ' layout names the page, then NullReferenceException); the last node then clicked shows its layout.
+    ' layout names the page, then NullReferenceException); Escape then closes the list and leaves the page's layout shown
+    ' (it ended the designer: LostFocus closed the closing list again, a stack overflow); the last node clicked in the list
+    ' opened again shows its layout; Master page chosen in it opens the master page, as Application Explorer does (the
+    ' explorer's paths have "/" on Mono: "does not exist").
     <Fact>
     Public Sub HoveringTheNavigationListKeepsTheDesignerOpen()
         Assert.Equal({"Show-Customers-Table: Master page|Master page/Show-Customers-Table.aspx|Master page/Show-Customers-Table.aspx/CustomersTableControl|" &
-                      "Master page/Show-Customers-Table.aspx/CustomersTableControl/Filters, open True, Filters: 1 rows, first ",
-                      "Show-Customers: Master page|Master page/Show-Customers.aspx|Master page/Show-Customers.aspx/CustomersRecordControl, open True, CustomersRecordControl: 1 rows, first "},
+                      "Master page/Show-Customers-Table.aspx/CustomersTableControl/Filters, escape: open True list False, Show-Customers-Table: 1 rows, first <GEN:Panel NAME=""CustomersTableControl""/>, open True, Filters: 1 rows, first ",
+                      "Show-Customers-Table master page: Presentation Layer (Pages)\Master Pages\Blank.master, editing Blank",
+                      "Show-Customers: Master page|Master page/Show-Customers.aspx|Master page/Show-Customers.aspx/CustomersRecordControl, escape: open True list False, Show-Customers: 1 rows, first <GEN:Panel NAME=""CustomersRecordControl""/>, open True, CustomersRecordControl: 1 rows, first ",
+                      "Show-Customers master page: Presentation Layer (Pages)\Master Pages\Blank.master, editing Blank"},
                      DesignerInstall.Run(Function(session As PageSession) session.HoverNavigationList(Copy("Hover"), "Customers", "Show-Customers-Table", "Show-Customers")))
     End Sub
 
@@ -315,8 +320,10 @@ Public Class PageSession
     End Function
 
     ''' <summary>For each page, opened in the layout editor, its navigation list opened (the drop-down button): each node
-    ''' hovered (the tree's NodeMouseHover) and Down and Up pressed (its KeyDown), then the last node clicked. Returns per
-    ''' page the nodes, whether the main window is open and the layout the editor shows, then the message boxes.</summary>
+    ''' hovered (the tree's NodeMouseHover) and Down and Up pressed (its KeyDown), then Escape pressed; the list opened again
+    ''' and the last node clicked, then opened again and Master page clicked. Returns per page the nodes, after Escape and
+    ''' after the click whether the main window is open and the layout the editor shows, after Master page the node
+    ''' Application Explorer selects and the page the editor edits, then the message boxes.</summary>
     Public Function HoverNavigationList(folder As String, pageFolder As String, ParamArray pages As String()) As String()
         Start()
         If Not OpenApplication(folder) Then Return Messages
@@ -334,9 +341,13 @@ Public Class PageSession
                 Raise(tree, "OnKeyDown", New KeyEventArgs(Keys.Down))
                 Raise(tree, "OnKeyDown", New KeyEventArgs(Keys.Up))
             Next
-            Raise(tree, "OnNodeMouseClick", New TreeNodeMouseClickEventArgs(AllNodes(tree.Nodes).Last(), MouseButtons.Left, 1, 0, 0))
-            DesignerWindow.Pump(1)
-            steps.Add(page & ": " & String.Join("|", NodePaths(tree.Nodes, "")) & ", open " & MainForm.Instance.Visible & ", " & Layout())
+            Raise(tree, "OnKeyDown", New KeyEventArgs(Keys.Escape))
+            Dim escaped As String = ", escape: open " & MainForm.Instance.Visible & " list " & list.treeForm.Visible & ", " & Layout()
+            Dim nodes As String = String.Join("|", NodePaths(tree.Nodes, ""))
+            ClickNode(list, Function(t) AllNodes(t.Nodes).Last())
+            steps.Add(page & ": " & nodes & escaped & ", open " & MainForm.Instance.Visible & ", " & Layout())
+            ClickNode(list, Function(t) t.Nodes(0))
+            steps.Add(page & " master page: " & MainForm.Instance.objTreeView.SelectedNode.FullPath & ", editing " & MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.CompDef.GetSelfAttribute("Name", Nothing))
         Next
         Return steps.Concat(Boxes()).ToArray()
     End Function
@@ -349,6 +360,14 @@ Public Class PageSession
             Next
         Next
     End Function
+
+    ' The navigation list opened again and the node chosen (clicked) in it.
+    Private Shared Sub ClickNode(list As QuickNavigationList, node As Func(Of TreeView, TreeNode))
+        list.btnDropDown.PerformClick()
+        DesignerWindow.Pump(1)
+        Raise(list.treeForm.trvTree, "OnNodeMouseClick", New TreeNodeMouseClickEventArgs(node(list.treeForm.trvTree), MouseButtons.Left, 1, 0, 0))
+        DesignerWindow.Pump(1)
+    End Sub
 
     Private Shared Sub Raise(control As Control, method As String, args As EventArgs)
         GetType(TreeView).GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(control, {args})
