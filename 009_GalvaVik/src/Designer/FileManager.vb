@@ -492,8 +492,8 @@ EndOfCBF:
             Dim appType As String = AppInfoSettings.Current.GetOptionString("ApplicationType", Nothing, "", Constants.DeviceSizeEnum.Large)
             Dim projectTypeNum As SharedUtils.ApplicationProjectType = SharedUtils.GetAppTypeNum(appType)
             ' Only the two class files (.Controls and the I-prefixed file) move under App_Code,
-            ' and only for WebApplication projects.
-            If projectTypeNum = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
+            ' and only for Web Site projects, where the build writes them.
+            If projectTypeNum = SharedUtils.ApplicationProjectType.WebSite Then
                 codeGenDir = "App_Code\"
             End If
 
@@ -1065,7 +1065,7 @@ EndOfCBF:
         ''' <summary>
         ''' The name is replaced only when a listed character sits directly before it ('.', '"' or a
         ''' space) and another directly after it. A longer identifier such as EditHelper is
-        ''' therefore left alone when the name is Edit. Line ends match only as CRLF.
+        ''' therefore left alone when the name is Edit. Line ends match as the host writes them.
         ''' </summary>
         Private Shared Function ReplaceSourceFileClass(ByVal fileContents As String, ByVal oldStringClass As String, ByVal newStringClass As String) As String
 
@@ -1074,18 +1074,18 @@ EndOfCBF:
             fileContents = fileContents.Replace("." & oldStringClass & ")", "." & newStringClass & ")")
             fileContents = fileContents.Replace("." & oldStringClass & ",", "." & newStringClass & ",")
             fileContents = fileContents.Replace("." & oldStringClass & """", "." & newStringClass & """")
-            fileContents = fileContents.Replace("." & oldStringClass & vbCrLf, "." & newStringClass & vbCrLf)
+            fileContents = fileContents.Replace("." & oldStringClass & Environment.NewLine, "." & newStringClass & Environment.NewLine)
 
             fileContents = fileContents.Replace("""" & oldStringClass & " ", """" & newStringClass & " ")
             fileContents = fileContents.Replace("""" & oldStringClass & ".", """" & newStringClass & ".")
             fileContents = fileContents.Replace("""" & oldStringClass & """", """" & newStringClass & """")
-            fileContents = fileContents.Replace("""" & oldStringClass & vbCrLf, """" & newStringClass & vbCrLf)
+            fileContents = fileContents.Replace("""" & oldStringClass & Environment.NewLine, """" & newStringClass & Environment.NewLine)
 
             fileContents = fileContents.Replace(" " & oldStringClass & " ", " " & newStringClass & " ")
             fileContents = fileContents.Replace(" " & oldStringClass & ".", " " & newStringClass & ".")
             fileContents = fileContents.Replace(" " & oldStringClass & "(", " " & newStringClass & "(")
             fileContents = fileContents.Replace(" " & oldStringClass & ":", " " & newStringClass & ":")
-            fileContents = fileContents.Replace(" " & oldStringClass & vbCrLf, " " & newStringClass & vbCrLf)
+            fileContents = fileContents.Replace(" " & oldStringClass & Environment.NewLine, " " & newStringClass & Environment.NewLine)
 
             Return fileContents
         End Function

@@ -383,10 +383,10 @@ Friend Class EditMenuHandler
                     codeFilepath = "App_Code\"
                 End If
 
-                ' For ASP.NET projects "App_Code\" is inserted after the last backslash of the
+                ' For ASP.NET projects "App_Code\" is inserted after the last separator of the
                 ' page folder. For example, C:\Site\Pages becomes C:\Site\App_Code\Pages. Other
                 ' project types keep the folder unchanged.
-                Dim sGenCodeFilePath As String = sGenFilePath.Insert(sGenFilePath.LastIndexOf("\") + 1, codeFilepath)
+                Dim sGenCodeFilePath As String = sGenFilePath.Insert(sGenFilePath.LastIndexOfAny({"\"c, Path.DirectorySeparatorChar}) + 1, codeFilepath)
                 Dim sGenFileNoExt As String = Path.GetFileNameWithoutExtension(sGenFile)
 
                 ' Two code-behind names are listed for each page. With page Orders.aspx and
@@ -401,9 +401,9 @@ Friend Class EditMenuHandler
                     sCodeBehindFile = sGenFilePath & "\" & sGenFileNoExt & "." & sCodeExtension
                     sSafeCodeBehindFile = sGenFilePath & "\" & sGenFileNoExt & ".master." & sCodeExtension
                 End If
-                ' For the same page, the controls and interface files are Orders.controls.vb and
-                ' IOrders.vb in the code folder computed above.
-                sControlsFile = sGenCodeFilePath & "\" & sGenFileNoExt & ".controls." & sCodeExtension
+                ' For the same page, the controls and interface files are Orders.Controls.vb and
+                ' IOrders.vb in the code folder computed above (named as the build writes them).
+                sControlsFile = sGenCodeFilePath & "\" & sGenFileNoExt & ".Controls." & sCodeExtension
                 sInterfaceFile = sGenCodeFilePath & "\I" & sGenFileNoExt & "." & sCodeExtension
                 sSitemapFile = sGenFilePath & "\" & sGenFileNoExt & ".sitemap"
             End If

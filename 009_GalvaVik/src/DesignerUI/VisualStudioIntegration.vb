@@ -187,9 +187,10 @@ Friend Class VisualStudioIntegration
         If projectFilename.IndexOf(" ") >= 0 Then projectFilename = """" & projectFilename & """"
         CurrentProcess.StartInfo.Arguments &= projectFilename
         
-        ' Queued files were already quoted where needed, so each is appended after a single space.
+        ' Queued files were already quoted where needed, so each is appended after a single space,
+        ' with the host's separator (a "\" escapes the next character in Mono's argument split).
         For Each v In FilesToOpen
-            CurrentProcess.StartInfo.Arguments &= " " & CStr(v)
+            CurrentProcess.StartInfo.Arguments &= " " & CStr(v).Replace("\"c, System.IO.Path.DirectorySeparatorChar)
         Next
         Return True
     End Function

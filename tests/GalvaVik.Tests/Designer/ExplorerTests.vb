@@ -79,13 +79,14 @@ Public Class ExplorerTests
     End Sub
 
     ' D10 on a copy of the application fixture: Copy (Create a Duplicate) of one page, Rename of others ("page|new name",
-    ' the name typed into its label), then Rebuild All, begun past its build limit; returns the build's message and
-    ' errors, then from the web server each page served with, after each, the pages of its rows' Show and Edit links
-    ' (their address, then the page), and last the form saved (BuildSession.Saved).
+    ' the name typed into its label), then Rebuild All, begun past its build limit, and Delete of a page, confirmed;
+    ' returns the build's message and errors, the messages shown, then from the web server each page served with, after
+    ' each, the pages of its rows' Show and Edit links (their address, then the page), and last the form saved
+    ' (BuildSession.Saved).
     Public Class DuplicateRenameSession
         Inherits DesignerSession
 
-        Public Function DuplicateRenameAndBuild(duplicated As String, renames As String(), served As String(), saved As String) As String()
+        Public Function DuplicateRenameAndBuild(duplicated As String, renames As String(), served As String(), saved As String, deleted As String) As String()
             Dim tree As DesignerTreeView = MainForm.Instance.objTreeView
             tree.SelectedNode = tree.FindNodeByNodePath("Presentation Layer (Pages)\" & duplicated)
             tree.miCopy.PerformClick()
@@ -110,6 +111,10 @@ Public Class ExplorerTests
                             Next
                             pages.AddRange(BuildSession.Saved(saved))
                         End Sub)
+            tree.SelectedNode = tree.FindNodeByNodePath("Presentation Layer (Pages)\" & deleted)
+            Answer("Are you sure you want to delete", DialogResult.Yes)
+            tree.miDelete.PerformClick()
+            DesignerWindow.Pump(1)
             Return {dialog.lblProgressMessage.Text}.Concat(dialog._errors.Cast(Of String)()).Concat(Messages).Concat(pages).ToArray()
         End Function
     End Class
@@ -119,15 +124,22 @@ Public Class ExplorerTests
     ' the old name), and Rebuild All generates each as a class of that name beside the page it came from. Served, the
     ' copied and the renamed table page link each row to its table's record pages (the names had been made of the
     ' holding page's name: Show-of-Show-Products.aspx), which open that row's record, and the renamed Edit page's Save
-    ' goes on to its table's page.
+    ' goes on to its table's page. The built table page renamed takes its controls file along, with the line typed into
+    ' its table panel's Code tab (#88), which the renamed page then serves; a built page deleted (Add-Orders), its
+    ' controls file is listed and removed.
     <Fact>
     Public Sub DuplicateAndRenameBuildUnderTheirOwnNames()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app-duplicate", DesignerFixture.AppName))
+        Assert.Equal("Finished.", DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False))(0))
+        DesignerInstall.Run(Function(session As BlockEditorCodeTabTests.CodeTabSession) session.TypeInCode(folder, "Orders", "Show-Orders-Table", "OrdersTableControl|{|this.Page.Response.Write(""Rows of Tromso"");"))
         Dim built As String() = DesignerFixture.Run(Function(s As DuplicateRenameSession) s.DuplicateRenameAndBuild("Products\Show-Products-Table.aspx",
             {"Orders\Show-Orders-Table.aspx|Orders-Summary.aspx", "Customers\Edit-Customers.aspx|Customer-Editor.aspx"},
-            {"Products/Copy-of-Show-Products-Table.aspx", "Orders/Orders-Summary.aspx"}, "Customers/Customer-Editor.aspx?Customers=2|Bob|Bergen"), folder)
+            {"Products/Copy-of-Show-Products-Table.aspx", "Orders/Orders-Summary.aspx"}, "Customers/Customer-Editor.aspx?Customers=2|Bob|Bergen", "Orders\Add-Orders.aspx"), folder)
         Dim shown As String = String.Join(Environment.NewLine, built)
         Assert.True(built(0) = "Finished.", shown)
+        Dim controls As String = Path.Combine(folder, "App_Code", "Orders", "Add-Orders.Controls.cs")
+        Assert.True(built.Any(Function(p) p.Contains("Rows of Tromso")) AndAlso Not File.Exists(Path.Combine(folder, "App_Code", "Orders", "Show-Orders-Table.Controls.cs")), shown)
+        Assert.True(built.Any(Function(m) m.Contains("Are you sure you want to delete") AndAlso m.Replace("\"c, Path.DirectorySeparatorChar).Contains(controls)) AndAlso Not File.Exists(controls), shown)
         For Each page As String In {Path.Combine("Products", "Copy-of-Show-Products-Table"), Path.Combine("Orders", "Orders-Summary"), Path.Combine("Customers", "Customer-Editor")}
             Dim name As String = Path.GetFileName(page)
             Assert.Equal(name, New Cdf.ComponentDefinition(Path.Combine(folder, page & ".xml")).GetSelfAttribute("Name", Nothing))

@@ -16,12 +16,15 @@ Public Class RunApplicationTests
         Assert.True(result(0) = "served", String.Join(Environment.NewLine, result))
     End Sub
 
-    ' D29: Tools > Launch Visual Studio starts the Visual Studio stand-in the registry records, on the application.
+    ' D29: Tools > Launch Visual Studio starts the Visual Studio stand-in the registry records, on the application, with
+    ' the built page chosen in Application Explorer: its code file and its controls file, where the build wrote it.
     <Fact>
     Public Sub LaunchVisualStudioStartsTheIdeOnTheApplication()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(Path.GetTempPath(), "i36run", DesignerFixture.AppName))
-        Dim result As String() = DesignerInstall.Run(Function(session As RunSession) session.LaunchVisualStudio(folder))
+        Assert.Equal("Finished.", DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False))(0))
+        Dim result As String() = DesignerInstall.Run(Function(session As RunSession) session.LaunchVisualStudio(folder, "Customers", "Show-Customers-Table"))
         Assert.True(result(0).Contains("devenv.exe") AndAlso result(0).Contains(folder), String.Join(Environment.NewLine, result))
+        Assert.True(result(0).Contains(" " & Path.Combine(folder, "App_Code", "Customers", "Show-Customers-Table.Controls.cs")), String.Join(Environment.NewLine, result))
     End Sub
 
     ' D32: Build > Run Application builds first (the run option "build before running"), which the edition's build
@@ -51,10 +54,11 @@ End Class
 Public Class RunSession
     Inherits DesignerSession
 
-    ''' <summary>The command line of the IDE started on the application (which is then closed), and the message boxes.</summary>
-    Public Function LaunchVisualStudio(folder As String) As String()
+    ''' <summary>The command line of the IDE started on the application with the page chosen (the IDE is then closed), and the message boxes.</summary>
+    Public Function LaunchVisualStudio(folder As String, pageFolder As String, page As String) As String()
         Start()
         OpenApplication(folder)
+        SelectPage(pageFolder, page)
         MainForm.Instance.miCustomize_LaunchVisualStudio.PerformClick()
         Dim ide As Process = Nothing
         Dim commandLine As String = ""
