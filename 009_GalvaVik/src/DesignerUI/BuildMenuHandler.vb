@@ -664,6 +664,9 @@ Namespace DesignerUI
                     CodeManager.FlushAll()
                     success = DeploymentTools.BuildApplication(_buildAll, False, _generateDeploymentInstaller, _usePreCompilation, _messageDelegate, _incrementDelegate, _enableCancelButtonDelegate, _buildCurrentPage)
                 End SyncLock
+            Catch ex As Exception
+                ' A page the build could not write ends the build with its message (BuildProcessor), reported as its error.
+                If Not _messageDelegate Is Nothing Then _messageDelegate.Invoke(Nothing, New GalvaVik.Designer.StatusMessageEventArgs(ex.Message, GalvaVik.Designer.StatusMessage.MessageLevel.InternalError, GalvaVik.Designer.StatusMessage.MessagePriority.Normal))
             Finally
                 CacheUtils.EnabledCachingForBuild = False
                 CancelableThread = Nothing

@@ -37,13 +37,18 @@ Public Class DesignerApplicationWizardTests
     ' table the application has (Products) checked too, finishes with no error (the pages of Products are made again in
     ' its folder under their names) and writes the menu anew on the item controls the application has (the menu's
     ' definition says it is horizontal, as the page style's is), and the application builds, with a RESTful controller
-    ' for each table (OrderNotes has no key); both tables' pages list their rows.
+    ' for each table (OrderNotes has no key); both tables' pages list their rows. Built before the wizard, with a line typed
+    ' into the menu's Section 1, the build merges the menu's controls file: the line kept, the new items' classes added to
+    ' Section 1.
     <Fact>
     Public Sub ApplicationWizardAddingATableKeepsTheMenuItemControls()
         Dim folder As String = Copy("designer-edit-table", DesignerFixture.WebApiApplicationFolder())
         BaseClassesDatabaseTests.ExecuteOn(DesignerFixture.Database(), "INSERT INTO OrderNotes (OrderID, Note) VALUES (1, 'Wizard note')")
         Dim result, built As String()
         Try
+            DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False))
+            Dim controls As String = Path.Combine(folder, "App_Code", "Menu Panels", "Menu.Controls.cs")
+            File.WriteAllText(controls, File.ReadAllText(controls).Replace(": BaseCustomersMenuItem" & vbLf & "    {", ": BaseCustomersMenuItem" & vbLf & "    {" & vbLf & "        // Typed before."))
             result = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.AddTableAndFinish(folder, DesignerFixture.Database(), {"Products", "OrderNotes"}))
             built = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Products/Show-Products-Table.aspx", "OrderNotes/Show-OrderNotes-Table.aspx"))
         Finally
@@ -57,6 +62,8 @@ Public Class DesignerApplicationWizardTests
         ' The wizard's table page pages its rows with the pager it binds (the one note: 1 item).
         Assert.True(built(built.Length - 1).Contains("Pagination_TotalItems"">1<"), report)
         Assert.True(File.Exists(Path.Combine(folder, "App_Code", "Controllers", "BaseOrderNotesController.cs")), String.Join(Environment.NewLine, built))
+        Dim merged As String = File.ReadAllText(Path.Combine(folder, "App_Code", "Menu Panels", "Menu.Controls.cs"))
+        Assert.True(merged.Contains("// Typed before.") AndAlso merged.Contains("class OrderNotesMenuItem : BaseOrderNotesMenuItem"), merged)
         Dim menu As New XmlDocument()
         menu.Load(Path.Combine(folder, "Menu Panels", "Menu.xml"))
         Dim items As String() = menu.SelectNodes("//*[local-name()='Layout']").Cast(Of XmlNode)().Select(Function(layout) layout.InnerText).ToArray()

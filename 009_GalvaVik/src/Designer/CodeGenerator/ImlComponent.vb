@@ -1105,7 +1105,7 @@ SkipLogic:
                         ' inserted.
                         If Not existingGeneratedClasses.Contains(typeInfo.Name) Then
                             bNeedToWrite = True
-                            existingCodeParser.InsertCodeAtCursor(insertPosition, newCodeParser.GetClassCode(typeInfo.Name))
+                            existingCodeParser.InsertCodeAtCursor(insertPosition, newCodeParser.GetClassCode(typeInfo.Name) & vbNewLine)
                         End If
                     End If
                 Next
