@@ -161,6 +161,10 @@ Namespace DesignerUI
             DirectCast(catTreeNode.Tag, Control).Dispose()
           End If
         Next
+        ' Mono's tree selects the next node as the selected one is removed (AfterSelect, which the
+        ' maps just cleared do not know): none is selected first.
+        treeViewForAlp.SelectedNode = Nothing
+        treeViewForCat.SelectedNode = Nothing
         treeViewForAlp.Nodes.Clear()
         treeViewForCat.Nodes.Clear()
         pnlContent.Controls.Clear()

@@ -254,29 +254,33 @@ Public Class PageDesignerTests
     ' D14 (#83): the sums wizard's sum of the loans' days on the Loans table page, and the charts wizard's chart of the loans
     ' by their days on the Loans record page, each chosen in the layout grid, show the block editor's Formulas tab (no
     ' CustomizationTabs.xml: none; the tabs of the control chosen first were kept): the sum its initialize formula as the
-    ' wizard wrote it, the chart its value and index label. The chart's value changed there to the days is kept by File >
-    ' Save in the page's file, and the rebuilt page's chart plots the days (the value had only renamed the count); the
-    ' total is as before.
+    ' wizard wrote it, the chart its value and index label. With the sum of the days and the loan's ID added to the chart's
+    ' query (its query wizard from the Data Sources tab), the chart's value changed there to the sum and its index label to
+    ' the ID are kept by File > Save in the page's file, and the rebuilt page's chart plots each loan's days by its ID (the
+    ' value had named a column the query lacked, the label only renamed the days); the total is as before (#90).
     <Fact>
     Public Sub FormulaTabShowsAndChangesTheChartsValue()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "FormulaTab", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
         Dim settings As String = Path.Combine(DesignerInstall.Root(), "Designer", "Designer.config")
         Dim kept As String = File.ReadAllText(settings)
-        Dim steps As String()
+        Dim steps, added As String()
         Try
             DesignerInstall.Run(Function(session As PageSession) session.DropSumAndSave(folder, "Loans", "Show-Loans-Table", "LoansTableControl", "Sum of", "Loans", "Sum of Days"))
             DesignerInstall.Run(Function(session As PageSession) session.DropChartAndSave(folder, "Loans", "Show-Loans", "LoansRecordControl", "Loans", "Loans", "Days"))
+            added = DesignerInstall.Run(Function(session As PageSession) session.QueryFieldsAdded(folder, "Loans", "Show-Loans", "LoansRecordControl", "LoansCountQuery", "Loans.LoanID", "Sum of ...\Loans.Days"))
             steps = DesignerInstall.Run(Function(session As PageSession) session.FormulasChosen(folder, "Loans", "Show-Loans-Table", "LoansTableControl", Nothing)).Concat(
-                    DesignerInstall.Run(Function(session As PageSession) session.FormulasChosen(folder, "Loans", "Show-Loans", "LoansRecordControl", "Days"))).ToArray()
+                    DesignerInstall.Run(Function(session As PageSession) session.FormulasChosen(folder, "Loans", "Show-Loans", "LoansRecordControl", "DaysSum", "LoanID"))).ToArray()
         Finally
             File.WriteAllText(settings, kept)
         End Try
+        Assert.Equal({"FieldStep", "Loans.Days|Loans.LoanID|Sum of Loans.Days (DaysSum)|Count of Records of Loans (LoansCount)", "ShowStep", "QueryStep", "OrderByStep", "QueryFinishStep"}, added)
         Dim sum As String = New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Loans", "Show-Loans-Table.xml")).GetCompositor("DaysSumControl", False).GetPropertyString("InternalUse:InitializeFormula")
         Assert.Equal({"DaysSumControl: Formulas, Initialize " & sum, "LoansCountChart: Formulas, Value Data LoansCount, Index Label Days"}, steps)
-        Assert.Equal("Days", New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Loans", "Show-Loans.xml")).GetCompositor("LoansCountChart", False).GetPropertyString("Formula:ValueData"))
+        Dim chart As GalvaVik.Designer.Cdf.ComponentAttributeGroup = New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Loans", "Show-Loans.xml")).GetCompositor("LoansCountChart", False)
+        Assert.Equal({"DaysSum", "LoanID"}, {chart.GetPropertyString("Formula:ValueData"), chart.GetPropertyString("Formula:IndexLabel")})
         Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Loans/Show-Loans-Table.aspx", "Loans/Show-Loans.aspx"))
         Dim points As String = String.Join(", ", Text.RegularExpressions.Regex.Matches(Text.RegularExpressions.Regex.Match(built.Last(), "LoansCountChart"">(.*?)</table>", Text.RegularExpressions.RegexOptions.Singleline).Groups(1).Value, "<td>([^<]*)</td><td>([^<]*)</td>").Cast(Of Text.RegularExpressions.Match)().Select(Function(m) m.Groups(1).Value & " " & m.Groups(2).Value).OrderBy(Function(t) t))
-        Assert.True(built(0) = "Finished." AndAlso points = "10 10, 20 20, 5 5" AndAlso Text.RegularExpressions.Regex.Match(built(built.Length - 2), "<tr><td>\s*(\d+)\s*</td></tr>").Groups(1).Value = "35", String.Join(Environment.NewLine, built))
+        Assert.True(built(0) = "Finished." AndAlso points = "1 10, 2 5, 3 20" AndAlso Text.RegularExpressions.Regex.Match(built(built.Length - 2), "<tr><td>\s*(\d+)\s*</td></tr>").Groups(1).Value = "35", String.Join(Environment.NewLine, built))
     End Sub
 
     ' The first cell of the panel's layout in the page's file.
@@ -599,9 +603,59 @@ Public Class PageSession
     End Function
 
     ''' <summary>The page's panel opened and the control in its first cell chosen there (a click on the cell): the block
-    ''' editor's first tab and, on its Formulas tab (chosen), each formula's node and text. With a value, the first formula
-    ''' typed as it, and File > Save.</summary>
-    Public Function FormulasChosen(folder As String, pageFolder As String, page As String, panel As String, value As String) As String()
+    ''' editor's first tab and, on its Formulas tab (chosen), each formula's node and text. With values, the formulas
+    ''' typed as them in turn, and File > Save.</summary>
+    Public Function FormulasChosen(folder As String, pageFolder As String, page As String, panel As String, ParamArray values As String()) As String()
+        Dim editor As BlockEditor = FirstCellChosen(folder, pageFolder, page, panel)
+        Dim first As Crownwood.DotNetMagic.Controls.TabPage = EditorTab(editor, Nothing)
+        first.Selected = True
+        DesignerWindow.Pump(1)
+        Dim shown As String = editor.DataGridEditor1.CurrentGrid.CurrentTagID & ": " & first.Title
+        Dim nodes As TreeNode() = If(editor.FormulaTab Is Nothing, {}, editor.FormulaTab.treeView.Nodes.Cast(Of TreeNode)().ToArray())
+        For Each node As TreeNode In nodes
+            editor.FormulaTab.treeView.SelectedNode = node
+            shown &= ", " & node.Text & " " & If(node.Checked, "", "(unchecked) ") & CType(node.Tag, GenericFormulaPanel).tbFormula.Document.Text
+        Next
+        If values IsNot Nothing AndAlso nodes.Length > 0 Then
+            For i As Integer = 0 To values.Length - 1
+                editor.FormulaTab.treeView.SelectedNode = nodes(i)
+                CType(nodes(i).Tag, GenericFormulaPanel).tbFormula.Document.Text = values(i)
+            Next
+            MainForm.Instance.miFile_Save.PerformClick()
+            DesignerWindow.Pump(1)
+        End If
+        Return {shown}.Concat(Boxes()).ToArray()
+    End Function
+
+    ''' <summary>The page's panel opened and the control in its first cell chosen there, its query chosen on the block
+    ''' editor's Data Sources tab and Edit pressed: the query wizard driven through its steps (DrivePageBuilderWizard), the
+    ''' fields named (nodes of its Available tree) added on its fields step; then File > Save. Returns the wizard's steps
+    ''' with the fields selected.</summary>
+    Public Function QueryFieldsAdded(folder As String, pageFolder As String, page As String, panel As String, query As String, ParamArray fields As String()) As String()
+        Dim sources As Crownwood.DotNetMagic.Controls.TabPage = EditorTab(FirstCellChosen(folder, pageFolder, page, panel), "Data Sources")
+        sources.Selected = True
+        DesignerWindow.Pump(1)
+        Dim tree As TreeView = DesignerWindow.AllControls(sources).OfType(Of TreeView)().First(Function(t) t.Visible)
+        tree.SelectedNode = AllNodes(tree.Nodes).First(Function(n) n.Text = query)
+        DesignerWindow.Pump(1)
+        Dim seen As String() = DrivePageBuilderWizard(AddressOf DesignerWindow.AllControls(sources).OfType(Of DataSourcePanel)().First(Function(p) p.Visible).btnEdit.PerformClick,
+            Function(wizard)
+                Dim fieldStep As QueryWizardFieldStep = TryCast(wizard.CurrentStep, QueryWizardFieldStep)
+                If fieldStep Is Nothing Then Return {}
+                For Each field As String In fields
+                    fieldStep.tvLeft.SelectedNode = AllNodes(fieldStep.tvLeft.Nodes).FirstOrDefault(Function(n) n.FullPath = field)
+                    If fieldStep.tvLeft.SelectedNode Is Nothing Then Return {"no " & field & " in " & String.Join("|", AllNodes(fieldStep.tvLeft.Nodes).Select(Function(n) n.FullPath))}
+                    fieldStep.btnAdd.PerformClick()
+                Next
+                Return {String.Join("|", fieldStep.lbRight.Items.Cast(Of Object)().Select(Function(i) i.ToString()))}
+            End Function)
+        MainForm.Instance.miFile_Save.PerformClick()
+        DesignerWindow.Pump(1)
+        Return seen.Concat(Boxes()).ToArray()
+    End Function
+
+    ' The page's panel opened and the control in its first cell chosen (a click on the cell).
+    Private Function FirstCellChosen(folder As String, pageFolder As String, page As String, panel As String) As BlockEditor
         OpenPanel(folder, pageFolder, page, panel)
         Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
         Dim grid As GalvaVik.Designer.CustomDataGrid.Grid = editor.DataGridEditor1.CurrentGrid
@@ -610,22 +664,12 @@ Public Class PageSession
             GetType(Control).GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New MouseEventArgs(MouseButtons.Left, 1, cell.X + 4, cell.Y + cell.Height \ 2, 0)})
         Next
         DesignerWindow.Pump(1)
-        Dim first As Crownwood.DotNetMagic.Controls.TabPage = DesignerWindow.AllControls(editor.DataGridEditor1).OfType(Of Crownwood.DotNetMagic.Controls.TabControl)().First().TabPages.Cast(Of Crownwood.DotNetMagic.Controls.TabPage)().First()
-        first.Selected = True
-        DesignerWindow.Pump(1)
-        Dim shown As String = grid.CurrentTagID & ": " & first.Title
-        Dim nodes As TreeNode() = If(editor.FormulaTab Is Nothing, {}, editor.FormulaTab.treeView.Nodes.Cast(Of TreeNode)().ToArray())
-        For Each node As TreeNode In nodes
-            editor.FormulaTab.treeView.SelectedNode = node
-            shown &= ", " & node.Text & " " & If(node.Checked, "", "(unchecked) ") & CType(node.Tag, GenericFormulaPanel).tbFormula.Document.Text
-        Next
-        If value IsNot Nothing AndAlso nodes.Length > 0 Then
-            editor.FormulaTab.treeView.SelectedNode = nodes(0)
-            CType(nodes(0).Tag, GenericFormulaPanel).tbFormula.Document.Text = value
-            MainForm.Instance.miFile_Save.PerformClick()
-            DesignerWindow.Pump(1)
-        End If
-        Return {shown}.Concat(Boxes()).ToArray()
+        Return editor
+    End Function
+
+    ' The block editor's tab of that title (the first with Nothing).
+    Private Shared Function EditorTab(editor As BlockEditor, title As String) As Crownwood.DotNetMagic.Controls.TabPage
+        Return DesignerWindow.AllControls(editor.DataGridEditor1).OfType(Of Crownwood.DotNetMagic.Controls.TabControl)().First().TabPages.Cast(Of Crownwood.DotNetMagic.Controls.TabPage)().First(Function(t) title Is Nothing OrElse t.Title.Trim() = title)
     End Function
 
     ''' <summary>The page's section (the search and filter section of a table panel) chosen in the navigation list, the filter

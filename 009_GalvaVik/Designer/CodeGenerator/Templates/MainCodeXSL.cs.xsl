@@ -352,9 +352,15 @@
         <xsl:for-each select="../*[*[local-name() = 'Name'] = $passthrough[*[local-name() = 'Name'] = 'DataSourceName']/*[local-name() = 'Value']]">
           <xsl:variable name="source" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']), '.Instance')" />
           <xsl:variable name="cluster" select="*[local-name() = 'Cluster']" />
-          <xsl:variable name="aggregate" select="*[local-name() = 'Selects']/*[*[local-name() = 'SQLOperation'] != 'None'][1]" />
+          <!-- The aggregate whose SelectAs the value formula names and the select whose Field the index label names, else the first of each (as QueryWizard keeps them). -->
+          <xsl:variable name="valued" select="*[local-name() = 'Selects']/*[*[local-name() = 'SQLOperation'] != 'None' and *[local-name() = 'SelectAs'] = $value]" />
+          <xsl:variable name="aggregate" select="$valued[1] | *[local-name() = 'Selects']/*[*[local-name() = 'SQLOperation'] != 'None' and not($valued)][1]" />
+          <xsl:variable name="labelled" select="*[local-name() = 'Selects']/*[*[local-name() = 'SQLOperation'] = 'None' and *[local-name() = 'Field'] = $label]" />
+          <xsl:variable name="index" select="$labelled[1] | *[local-name() = 'Selects']/*[*[local-name() = 'SQLOperation'] = 'None' and not($labelled)][1]" />
+          <xsl:variable name="field" select="concat($cluster/*[local-name() = 'Field'], substring($index/*[local-name() = 'Field'], 1, 1000 * not($cluster)))" />
+          <xsl:variable name="name" select="concat($index/*[local-name() = 'SelectAs'], substring($field, 1, 1000 * not(string($index/*[local-name() = 'SelectAs']))))" />
           <xsl:variable name="operation" select="substring-before(substring-after('CountOf:COUNT Sum:SUM Average:AVG Maximum:MAX Minimum:MIN ', concat($aggregate/*[local-name() = 'SQLOperation'], ':')), ' ')" />
-          <!-- The aggregate keeps its own name (the value formula's where it has none); the value formula names the column plotted. -->
+          <!-- Each column keeps its own name, the one read (the aggregate the value formula's where it has none). -->
           <xsl:variable name="as" select="concat($aggregate/*[local-name() = 'SelectAs'], substring($value, 1, 1000 * not(string($aggregate/*[local-name() = 'SelectAs']))))" />
           <xsl:variable name="item">
             <xsl:choose>
@@ -365,18 +371,18 @@
           <xsl:value-of select="concat('            System.Web.UI.DataVisualization.Charting.Chart ', $chart, ' = this.FindControl(&quot;', $chart, '&quot;) as System.Web.UI.DataVisualization.Charting.Chart;&#10;',
             '            if (', $chart, ' != null)&#10;            {&#10;',
             '                BaseClasses.Data.DataSource source = new BaseClasses.Data.DataSource(&quot;', *[local-name() = 'Name'], '&quot;, ', $source, ', ', number(concat('0', *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'Top']/*[local-name() = 'Value'])), ', 0);&#10;',
-            '                BaseClasses.Data.SelectItem index = new BaseClasses.Data.SelectItem(', $source, '.TableDefinition.ColumnList.GetByAnyName(@&quot;', $cluster/*[local-name() = 'Field'], substring(*[local-name() = 'Selects']/*[*[local-name() = 'SQLOperation'] = 'None']/*[local-name() = 'Field'], 1, 1000 * not($cluster)), '&quot;), ', $source, ', false, &quot;', $label, '&quot;);&#10;')" />
+            '                BaseClasses.Data.SelectItem index = new BaseClasses.Data.SelectItem(', $source, '.TableDefinition.ColumnList.GetByAnyName(@&quot;', $field, '&quot;), ', $source, ', false, &quot;', $name, '&quot;);&#10;')" />
           <xsl:choose>
             <xsl:when test="$cluster">
               <xsl:value-of select="concat('                source.SetClusters(index, ', number(concat('0', $cluster/*[local-name() = 'PeriodsShown'])), ', @&quot;', $cluster/*[local-name() = 'FirstStartDate'], '&quot;, @&quot;', $cluster/*[local-name() = 'Interval'], '&quot;);&#10;')" />
             </xsl:when>
             <xsl:otherwise>
-              <xsl:value-of select="concat('                source.AddSelectItem(index);&#10;                source.AddAggregateOrderBy(&quot;', $value, '&quot;, OrderByItem.OrderDir.Asc);&#10;')" />
+              <xsl:value-of select="concat('                source.AddSelectItem(index);&#10;                source.AddAggregateOrderBy(&quot;', $as, '&quot;, OrderByItem.OrderDir.Asc);&#10;')" />
             </xsl:otherwise>
           </xsl:choose>
           <xsl:value-of select="concat('                source.AddSelectItem(new BaseClasses.Data.SelectItem(BaseClasses.Data.SelectItem.Operation.', $operation, ', ', $item, ', &quot;', $as, '&quot;));&#10;',
-            '                string[] labels = ', substring('source.GetFormatedCluster()', 1, 27 * boolean($cluster)), substring(concat('source.GetStringColumn(&quot;', $label, '&quot;)'), 1, 1000 * not($cluster)), ';&#10;',
-            '                decimal[] values = source.GetDecimalColumn(&quot;', $value, '&quot;);&#10;')" />
+            '                string[] labels = ', substring('source.GetFormatedCluster()', 1, 27 * boolean($cluster)), substring(concat('source.GetStringColumn(&quot;', $name, '&quot;)'), 1, 1000 * not($cluster)), ';&#10;',
+            '                decimal[] values = source.GetDecimalColumn(&quot;', $as, '&quot;);&#10;')" />
           <xsl:if test="($cluster and $passthrough[*[local-name() = 'Name'] = 'ChartType']/*[local-name() = 'Value'] = 'Bar') or (not($cluster) and not($passthrough[*[local-name() = 'Name'] = 'LargestFirst']/*[local-name() = 'Value'] = 'True'))">
             <xsl:text>                if (labels != null &amp;&amp; values != null)&#10;                {&#10;                    System.Array.Reverse(labels);&#10;                    System.Array.Reverse(values);&#10;                }&#10;</xsl:text>
           </xsl:if>
