@@ -11,8 +11,8 @@ Public Class BlockEditorCodeTabTests
 
         ''' <summary>The page's layout in the layout editor with its property sheet (View > Properties); for each edit
         ''' ("control|after|line") the control (PAGE: the page) chosen in the sheet's list: the tabs under the grid and what
-        ''' the Code tab shows (its methods, its message or code) once it is chosen; then the line typed into its code after
-        ''' the first after (in the method named fourth, where one is), and File > Save.</summary>
+        ''' the Code tab shows (its methods, its message or code) once it is chosen, with the method named fourth chosen where
+        ''' one is (the tab opens on the method last shown); then the line typed into its code after the first after, and File > Save.</summary>
         Public Function TypeInCode(folder As String, pageFolder As String, page As String, ParamArray edits As String()) As String()
             OpenPanel(folder, pageFolder, page, page & ".aspx")
             MainForm.Instance.miView_Property.PerformClick()
@@ -58,8 +58,8 @@ Public Class BlockEditorCodeTabTests
         Const where As String = "this.Page.Response.Write(""Rows of Tromso"");"
         Const key As String = "if (this.Page.Request.QueryString.Count == 0) return ""2"";"
         Const pageLine As String = "this.Response.Write(""Record of Bodo"");"
-        Dim steps As String() = DesignerInstall.Run(Function(session As CodeTabSession) session.TypeInCode(folder, "Customers", "Show-Customers-Table", "CustomersTableControl|{|" & where, "PAGE|this.DataBind();|" & line))
-        Dim record As String() = DesignerInstall.Run(Function(session As CodeTabSession) session.TypeInCode(folder, "Customers", "Show-Customers", "CustomersRecordControl|{|" & key, "CustomersRecordControl|this.DataBind();|" & pageLine & "|OnPreRender"))
+        Dim steps As String() = DesignerInstall.Run(Function(session As CodeTabSession) session.TypeInCode(folder, "Customers", "Show-Customers-Table", "CustomersTableControl|{|" & where & "|CreateWhereClause", "PAGE|this.DataBind();|" & line & "|OnPreRender"))
+        Dim record As String() = DesignerInstall.Run(Function(session As CodeTabSession) session.TypeInCode(folder, "Customers", "Show-Customers", "CustomersRecordControl|{|" & key & "|RecordKey", "CustomersRecordControl|this.DataBind();|" & pageLine & "|OnPreRender"))
         Dim shown As String = String.Join(Environment.NewLine, steps.Concat(record))
         Assert.True(steps.Length = 2 AndAlso record.Length = 2, shown)
         Assert.True(steps(0).StartsWith("CustomersTableControl: Cell Editor|Data Sources|Code: CreateWhereClause,OnPreRender: protected override BaseClasses.Data.WhereClause CreateWhereClause()") AndAlso steps(0).Contains("return null;"), shown)

@@ -131,7 +131,7 @@ Public Class ExplorerTests
     Public Sub DuplicateAndRenameBuildUnderTheirOwnNames()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app-duplicate", DesignerFixture.AppName))
         Assert.Equal("Finished.", DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False))(0))
-        DesignerInstall.Run(Function(session As BlockEditorCodeTabTests.CodeTabSession) session.TypeInCode(folder, "Orders", "Show-Orders-Table", "OrdersTableControl|{|this.Page.Response.Write(""Rows of Tromso"");"))
+        DesignerInstall.Run(Function(session As BlockEditorCodeTabTests.CodeTabSession) session.TypeInCode(folder, "Orders", "Show-Orders-Table", "OrdersTableControl|{|this.Page.Response.Write(""Rows of Tromso"");|CreateWhereClause"))
         Dim built As String() = DesignerFixture.Run(Function(s As DuplicateRenameSession) s.DuplicateRenameAndBuild("Products\Show-Products-Table.aspx",
             {"Orders\Show-Orders-Table.aspx|Orders-Summary.aspx", "Customers\Edit-Customers.aspx|Customer-Editor.aspx"},
             {"Products/Copy-of-Show-Products-Table.aspx", "Orders/Orders-Summary.aspx"}, "Customers/Customer-Editor.aspx?Customers=2|Bob|Bergen", "Orders\Add-Orders.aspx"), folder)
