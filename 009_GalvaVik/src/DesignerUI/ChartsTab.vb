@@ -180,7 +180,7 @@ Partial Friend Class ChartsTab
         chart.CreateOrUpdatePassthroughAttribute("Formula:IndexLabel", indexLabel)
         chart.CreateOrUpdatePassthroughAttribute("Formula:ValueData", valueData)
         chart.CreateOrUpdatePassthroughAttribute("Formula:ApplyValueData", Boolean.TrueString)
-        If wizard.ShowTitle Then chart.CreateOrUpdatePassthroughAttribute("Formula:ChartTitle", """" & wizard.ChartProperty.ChartTitle & """")
+        chart.CreateOrUpdatePassthroughAttribute("Formula:ChartTitle", """" & If(wizard.ShowTitle, wizard.ChartProperty.ChartTitle, "") & """")
         chart.CreateOrUpdatePassthroughAttribute("Formula:IndexTitle", """" & wizard.IndexTitle & """")
         chart.CreateOrUpdatePassthroughAttribute("Formula:ApplyIndexTitle", wizard.ShowIndexTitle.ToString())
         chart.CreateOrUpdatePassthroughAttribute("Formula:ValueTitle", """" & wizard.ValueTitle & """")

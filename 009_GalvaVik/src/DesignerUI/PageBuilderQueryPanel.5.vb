@@ -268,17 +268,19 @@ Partial Friend Class PageBuilderQueryPanel
 
     ''' <summary>
     ''' The SQL a control's query stands for, as the query wizard and the data source panel preview
-    ''' it: the given columns (else the control's selects, else *), its table and joins, its where
-    ''' clauses and the queries on other controls, and its sort.
+    ''' it: the given columns (else the control's selects, each with its operation, else *), its table
+    ''' and joins, its where clauses and the queries on other controls, its plain selects grouped by
+    ''' where it has an operation, and its sort.
     ''' </summary>
     Friend Shared Function GetSQLString(ByVal controlCBF As Cdf.ComponentAttributeGroup, ByVal pageCBF As Cdf.ComponentDefinition, ByVal columns As ArrayList) As String
         Dim fields As New List(Of String)
+        Dim groups As New List(Of String)
         If columns IsNot Nothing Then
             For Each col As GalvaVik.Designer.SchemaManagement.ColumnDefinition In columns
                 If col Is Nothing Then Continue For
                 Dim tableName As String = col.TableAliasName
                 If tableName = "" Then tableName = col.TableDef.TableName
-                Dim field As String = "[" & tableName & "].[" & col.DisplayName & "]"
+                Dim field As String = SelectSql("[" & tableName & "].[" & col.DisplayName & "]", col.DisplayName, col.Calculation, groups)
                 If TypeOf col Is AliasColumnDefinition AndAlso CType(col, AliasColumnDefinition).AliasName <> "" Then
                     field &= " AS [" & CType(col, AliasColumnDefinition).AliasName & "]"
                 End If
@@ -286,7 +288,7 @@ Partial Friend Class PageBuilderQueryPanel
             Next
         ElseIf controlCBF.Selects IsNot Nothing Then
             For Each sel As Cdf.Generated.SelectType In controlCBF.Selects
-                Dim field As String = "[" & If(sel.TableAlias <> "", sel.TableAlias, sel.Table) & "].[" & sel.Field & "]"
+                Dim field As String = SelectSql("[" & If(sel.TableAlias <> "", sel.TableAlias, sel.Table) & "].[" & sel.Field & "]", sel.Field, sel.SQLOperation, groups)
                 If sel.SelectAs <> "" Then field &= " AS [" & sel.SelectAs & "]"
                 fields.Add(field)
             Next
@@ -324,6 +326,7 @@ Partial Friend Class PageBuilderQueryPanel
             nextOperator = vbCrLf & "  AND "
         Next
         If where.Length > 0 Then sql.Append(vbCrLf & "WHERE " & where.ToString())
+        If groups.Count > 0 AndAlso groups.Count < fields.Count Then sql.Append(vbCrLf & "GROUP BY " & String.Join(", ", groups.ToArray()))
 
         If controlCBF.OrderBys IsNot Nothing AndAlso controlCBF.OrderBys.Length > 0 Then
             Dim sorts As New List(Of String)
@@ -333,6 +336,18 @@ Partial Friend Class PageBuilderQueryPanel
             sql.Append(vbCrLf & "ORDER BY " & String.Join(", ", sorts.ToArray()))
         End If
         Return sql.ToString()
+    End Function
+
+    ''' <summary>
+    ''' A select's column as the SQL shows it: a plain one as it is, added to the groups the query is
+    ''' grouped by; else under its operation, a count with no field counting the records (COUNT(*)).
+    ''' </summary>
+    Private Shared Function SelectSql(ByVal column As String, ByVal field As String, ByVal operation As Cdf.Generated.SQLOperationType, ByVal groups As List(Of String)) As String
+        If operation = Cdf.Generated.SQLOperationType.None Then
+            groups.Add(column)
+            Return column
+        End If
+        Return If(field = "", "COUNT(*)", {"", "COUNT", "SUM", "AVG", "MAX", "MIN"}(operation) & "(" & column & ")")
     End Function
 
     Private Shared Function JoinSideSql(ByVal side As Cdf.Generated.JoinContentType) As String

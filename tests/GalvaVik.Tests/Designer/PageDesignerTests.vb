@@ -259,10 +259,13 @@ Public Class PageDesignerTests
     ' D14 (#83): the sums wizard's sum of the loans' days on the Loans table page, and the charts wizard's chart of the loans
     ' by their days on the Loans record page, each chosen in the layout grid, show the block editor's Formulas tab (no
     ' CustomizationTabs.xml: none; the tabs of the control chosen first were kept): the sum its initialize formula as the
-    ' wizard wrote it, the chart its value and index label. With the sum of the days and the loan's ID added to the chart's
-    ' query (its query wizard from the Data Sources tab), the chart's value changed there to the sum and its index label to
-    ' the ID are kept by File > Save in the page's file, and the rebuilt page's chart plots each loan's days by its ID (the
-    ' value had named a column the query lacked, the label only renamed the days); the total is as before (#90).
+    ' wizard wrote it, the chart its value and index label. The chart's value typed there as a name its query lacks and its
+    ' index label as the ID, then the sum of the days and the loan's ID added to the chart's query (its query wizard from
+    ' the Data Sources tab, finished once: the chart, made with its title not shown, had no title to rename, #94): the value
+    ' is moved to the query's first aggregate, the sum; the SQL the wizard's last step and the Data Sources tab show sums
+    ' and counts and groups by the plain selects (#94); the page's file keeps the sum and the ID, and the rebuilt page's
+    ' chart plots each loan's days by its ID (the value had named a column the query lacked, the label only renamed the
+    ' days); the total is as before (#90).
     <Fact>
     Public Sub FormulaTabShowsAndChangesTheChartsValue()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "FormulaTab", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
@@ -272,13 +275,14 @@ Public Class PageDesignerTests
         Try
             DesignerInstall.Run(Function(session As PageSession) session.DropSumAndSave(folder, "Loans", "Show-Loans-Table", "LoansTableControl", "Sum of", "Loans", "Sum of Days"))
             DesignerInstall.Run(Function(session As PageSession) session.DropChartAndSave(folder, "Loans", "Show-Loans", "LoansRecordControl", "Loans", "Loans", "Days"))
-            added = DesignerInstall.Run(Function(session As PageSession) session.QueryFieldsAdded(folder, "Loans", "Show-Loans", "LoansRecordControl", "LoansCountQuery", "Loans.LoanID", "Sum of ...\Loans.Days"))
             steps = DesignerInstall.Run(Function(session As PageSession) session.FormulasChosen(folder, "Loans", "Show-Loans-Table", "LoansTableControl", Nothing)).Concat(
-                    DesignerInstall.Run(Function(session As PageSession) session.FormulasChosen(folder, "Loans", "Show-Loans", "LoansRecordControl", "DaysSum", "LoanID"))).ToArray()
+                    DesignerInstall.Run(Function(session As PageSession) session.FormulasChosen(folder, "Loans", "Show-Loans", "LoansRecordControl", "NoSuchTotal", "LoanID"))).ToArray()
+            added = DesignerInstall.Run(Function(session As PageSession) session.QueryFieldsAdded(folder, "Loans", "Show-Loans", "LoansRecordControl", "LoansCountQuery", "Loans.LoanID", "Sum of ...\Loans.Days"))
         Finally
             File.WriteAllText(settings, kept)
         End Try
-        Assert.Equal({"FieldStep", "Loans.Days|Loans.LoanID|Sum of Loans.Days (DaysSum)|Count of Records of Loans (LoansCount)", "ShowStep", "QueryStep", "OrderByStep", "QueryFinishStep"}, added)
+        Dim sql As String = "SQL: SELECT [Loans].[Days], [Loans].[LoanID], SUM([Loans].[Days]) AS [DaysSum], COUNT(*) AS [LoansCount] FROM [Loans] GROUP BY [Loans].[Days], [Loans].[LoanID]"
+        Assert.Equal({"FieldStep", "Loans.Days|Loans.LoanID|Sum of Loans.Days (DaysSum)|Count of Records of Loans (LoansCount)", "ShowStep", "QueryStep", "OrderByStep", "QueryFinishStep", sql, sql}, added)
         Dim sum As String = New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Loans", "Show-Loans-Table.xml")).GetCompositor("DaysSumControl", False).GetPropertyString("InternalUse:InitializeFormula")
         Assert.Equal({"DaysSumControl: Formulas, Initialize " & sum, "LoansCountChart: Formulas, Value Data LoansCount, Index Label Days"}, steps)
         Dim chart As GalvaVik.Designer.Cdf.ComponentAttributeGroup = New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Loans", "Show-Loans.xml")).GetCompositor("LoansCountChart", False)
@@ -648,8 +652,9 @@ Public Class PageSession
 
     ''' <summary>The page's panel opened and the control in its first cell chosen there, its query chosen on the block
     ''' editor's Data Sources tab and Edit pressed: the query wizard driven through its steps (DrivePageBuilderWizard), the
-    ''' fields named (nodes of its Available tree) added on its fields step; then File > Save. Returns the wizard's steps
-    ''' with the fields selected.</summary>
+    ''' fields named (nodes of its Available tree) added on its fields step; then the query chosen again on the Data Sources
+    ''' tab, and File > Save. Returns the wizard's steps with the fields selected and the SQL its last step shows, then the
+    ''' SQL the Data Sources tab shows.</summary>
     Public Function QueryFieldsAdded(folder As String, pageFolder As String, page As String, panel As String, query As String, ParamArray fields As String()) As String()
         Dim sources As Crownwood.DotNetMagic.Controls.TabPage = EditorTab(FirstCellChosen(folder, pageFolder, page, panel), "Data Sources")
         sources.Selected = True
@@ -660,6 +665,7 @@ Public Class PageSession
         Dim seen As String() = DrivePageBuilderWizard(AddressOf DesignerWindow.AllControls(sources).OfType(Of DataSourcePanel)().First(Function(p) p.Visible).btnEdit.PerformClick,
             Function(wizard)
                 Dim fieldStep As QueryWizardFieldStep = TryCast(wizard.CurrentStep, QueryWizardFieldStep)
+                If TypeOf wizard.CurrentStep Is QueryFinishStep Then Return {"SQL: " & CType(wizard.CurrentStep, QueryFinishStep)._mvFinishStepSyntaxEditor.Document.Text.Replace(vbCrLf, " ")}
                 If fieldStep Is Nothing Then Return {}
                 For Each field As String In fields
                     fieldStep.tvLeft.SelectedNode = AllNodes(fieldStep.tvLeft.Nodes).FirstOrDefault(Function(n) n.FullPath = field)
@@ -668,6 +674,12 @@ Public Class PageSession
                 Next
                 Return {String.Join("|", fieldStep.lbRight.Items.Cast(Of Object)().Select(Function(i) i.ToString()))}
             End Function)
+        ' The query chosen again on the Data Sources tab: the SQL it shows.
+        sources.Selected = True
+        DesignerWindow.Pump(1)
+        tree.SelectedNode = AllNodes(tree.Nodes).First(Function(n) n.Text = query)
+        DesignerWindow.Pump(1)
+        seen = seen.Concat({"SQL: " & DesignerWindow.AllControls(sources).OfType(Of DataSourcePanel)().First(Function(p) p.Visible)._SQLPreview.Document.Text.Replace(vbCrLf, " ")}).ToArray()
         MainForm.Instance.miFile_Save.PerformClick()
         DesignerWindow.Pump(1)
         Return seen.Concat(Boxes()).ToArray()
