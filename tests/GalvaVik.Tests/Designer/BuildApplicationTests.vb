@@ -224,10 +224,13 @@ Public Class BuildSession
     Inherits DesignerSession
 
     ''' <summary>The dialog's last progress message, then its errors, the message boxes shown and its count of errors;
-    ''' with pages, last what the web server started after the build answers for each (or the error).</summary>
+    ''' with pages, last what the web server started after the build answers for each (or the error). With no folder, on
+    ''' the application the session has open.</summary>
     Public Function RebuildAll(folder As String, cancel As Boolean, ParamArray pages As String()) As String()
-        Start()
-        OpenApplication(folder)
+        If folder IsNot Nothing Then
+            Start()
+            OpenApplication(folder)
+        End If
         Dim dialog As GalvaVik.Designer.BuildStatusDialog = Build(New GalvaVik.Designer.BuildStatusDialog(False, True, False, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False), cancel)
         If pages.Length = 0 OrElse pages(0) Is Nothing Then Return Shown(dialog)
         Return Shown(dialog).Concat(Serve(pages)).ToArray()

@@ -36,8 +36,9 @@ Public Class DesignerApplicationWizardTests
     ' D4: on an application New Application made with the RESTful API, the wizard in edit mode adding a table, with a
     ' table the application has (Products) checked too, finishes with no error (the pages of Products are made again in
     ' its folder under their names) and writes the menu anew on the item controls the application has (the menu's
-    ' definition says it is horizontal, as the page style's is), and the application builds, with a RESTful controller
-    ' for each table (OrderNotes has no key); both tables' pages list their rows. Built before the wizard, with a line typed
+    ' definition says it is horizontal, as the page style's is), and Rebuild All in the same session (the application not
+    ' opened again) builds it, with a RESTful controller for each table (OrderNotes has no key), the new table's
+    ' definition under its own file name; both tables' pages list their rows. Built before the wizard, with a line typed
     ' into the menu's Section 1, the build merges the menu's controls file: the line kept, the new items' classes added to
     ' Section 1.
     <Fact>
@@ -49,8 +50,9 @@ Public Class DesignerApplicationWizardTests
             DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False))
             Dim controls As String = Path.Combine(folder, "App_Code", "Menu Panels", "Menu.Controls.cs")
             File.WriteAllText(controls, File.ReadAllText(controls).Replace(": BaseCustomersMenuItem" & vbLf & "    {", ": BaseCustomersMenuItem" & vbLf & "    {" & vbLf & "        // Typed before."))
-            result = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.AddTableAndFinish(folder, DesignerFixture.Database(), {"Products", "OrderNotes"}))
-            built = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Products/Show-Products-Table.aspx", "OrderNotes/Show-OrderNotes-Table.aspx"))
+            Dim both As String()() = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.AddTableAndRebuildAll(folder, DesignerFixture.Database(), {"Products", "OrderNotes"}, "Products/Show-Products-Table.aspx", "OrderNotes/Show-OrderNotes-Table.aspx"))
+            result = both(0)
+            built = both(1)
         Finally
             BaseClassesDatabaseTests.ExecuteOn(DesignerFixture.Database(), "DELETE FROM OrderNotes WHERE Note = 'Wizard note'")
         End Try
@@ -62,6 +64,7 @@ Public Class DesignerApplicationWizardTests
         ' The wizard's table page pages its rows with the pager it binds (the one note: 1 item).
         Assert.True(built(built.Length - 1).Contains("Pagination_TotalItems"">1<"), report)
         Assert.True(File.Exists(Path.Combine(folder, "App_Code", "Controllers", "BaseOrderNotesController.cs")), String.Join(Environment.NewLine, built))
+        Assert.False(File.Exists(Path.Combine(folder, "App_Code", "Data Access Layer", "OrderNotes1.xml")), report)
         Dim merged As String = File.ReadAllText(Path.Combine(folder, "App_Code", "Menu Panels", "Menu.Controls.cs"))
         Assert.True(merged.Contains("// Typed before.") AndAlso merged.Contains("class OrderNotesMenuItem : BaseOrderNotesMenuItem"), merged)
         Dim menu As New XmlDocument()
@@ -117,7 +120,7 @@ End Class
 
 ''' <summary>The Application Wizard driven on the open application.</summary>
 Public Class ApplicationWizardSession
-    Inherits DesignerSession
+    Inherits BuildSession
 
     ''' <summary>
     ''' Starts the main window and opens the folder. Finish of the tables step checks once per opened application
@@ -171,6 +174,14 @@ Public Class ApplicationWizardSession
         GalvaVik.DesignerUI.FileMenuHandler.CloseApplication(False)
         Log("reopen " & OpenApplication(folder))
         Return _log.Concat(Messages).Concat(ExplorerNodes()).ToArray()
+    End Function
+
+    ''' <summary>AddTableAndFinish's wizard, then Rebuild All in the same session (the application not closed and opened
+    ''' again): the log, the message boxes and Application Explorer's nodes after the build, then what RebuildAll gives.</summary>
+    Public Function AddTableAndRebuildAll(folder As String, database As String, tables As String(), ParamArray pages As String()) As String()()
+        FinishWizard(folder, database, tables)
+        Dim built As String() = RebuildAll(Nothing, False, pages)
+        Return {_log.Concat(Messages).Concat(ExplorerNodes()).ToArray(), built}
     End Function
 
     ''' <summary>Tools > Application Wizard: the tables of the database (if any) checked on the tables step, the RESTful API

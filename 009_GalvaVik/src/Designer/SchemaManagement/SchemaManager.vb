@@ -523,6 +523,7 @@ Namespace Designer.SchemaManagement
                             def.Definition.SetAppShortName(ApplicationName)
                             If mgr.CurrentlyLinkedTableDefintion IsNot Nothing Then KeepUserSettings(mgr.CurrentlyLinkedTableDefintion, def, mgr)
                             def.SaveXML(path)
+                            If mgr.CurrentlyLinkedTableDefintion Is Nothing Then TableNamingManager.Add(def, IO.Path.GetFileName(path))
                             mgr.CurrentlyLinkedTableDefintion = def
                             ReportStatus(New StatusMessage(action.ToString() & " table " & table.TableName & ".", StatusMessage.MessageType.Success))
                         Case TableSchemaManager.MigrationAction.UnLink
