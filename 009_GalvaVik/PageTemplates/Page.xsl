@@ -3,7 +3,8 @@
      Plainest form: of the designer's version (11.1.0, that of its libraries), the page (Self: its Type, Page when it names none, its Name, the folder its files are generated in and the master page it takes, if any) composed of its panels, each a component of its name bound to its table
      (Type Table for a panel of many records, Record for one), of its style (PanelStyle, the prototype in Designer/PanelStyles.xml the layout editor reads) when it names one,
      a table's with its Number of rows (PageSize) and its pagination, when it has one, a component of the pagination's name bound to it (InternalUse:TableControl, as BindPagination binds it),
-     and a component for each of its filters' controls (its name, or its from and to names for a range), of the filter's type on its field and table. -->
+     and a component for each of its filters' controls (its name, or its from and to names for a range), of the filter's type on its field and table,
+     and for each of its searches (a SearchFilter on its table). -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns="http://www.galvavik.com/designer">
   <xsl:output method="xml" indent="yes" omit-xml-declaration="yes" />
   <xsl:param name="gOutputType" select="'CBF'" />
@@ -42,6 +43,13 @@
             <Type><xsl:value-of select="../FilterType" /></Type>
             <Field><xsl:value-of select="../FieldName" /></Field>
             <Table><xsl:value-of select="../TableName" /></Table>
+          </ContainedComponent>
+        </xsl:for-each>
+        <xsl:for-each select="Panels/Panel/SearchControls/Search[normalize-space(Name)]">
+          <ContainedComponent>
+            <Name><xsl:value-of select="Name" /></Name>
+            <Type>SearchFilter</Type>
+            <Table><xsl:value-of select="TableName" /></Table>
           </ContainedComponent>
         </xsl:for-each>
       </ComposedOf>

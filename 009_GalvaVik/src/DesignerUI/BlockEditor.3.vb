@@ -133,7 +133,7 @@ Partial Friend Class BlockEditor
                 ' list sorts to 1, 3 and the new one gets 4; with none it gets 1.
                 Dim priorityNo As Integer = highest + 1
 
-                Dim maxSortsStr As String = AppInfoSettings.Current.GetOptionString("ModernMaxSorts", "NewPageOptions/PageCommonOptions", "", DeviceSizeEnum.Small)
+                Dim maxSortsStr As String = AppInfoSettings.Current.GetOptionString("ModernMaxSorts", "NewPageOptions/PageCommonOptions", "10", DeviceSizeEnum.Small)
 
                 Dim counter As Integer = 1
                 Dim tmpColumns() = tableDef.GetColumns

@@ -183,6 +183,23 @@ Public Class PageDesignerTests
         Assert.Equal({"3", "3", "0", "1"}, result.Skip(result.Length - 4).Select(Function(page) Text.RegularExpressions.Regex.Match(page, "Pagination_TotalItems"">(\d+)<").Groups(1).Value))
     End Sub
 
+    ' D17: Search Filter and Order Sort dropped from the Filters tab on the Loans table page's Filters section, saved,
+    ' built and served: the search box, its button and the Order Sort select of the table's columns are served; a text
+    ' posted with the search button lists the loans holding it, a text none holds none, and a column chosen orders them.
+    <Fact>
+    Public Sub BuiltSearchAndOrderSortNarrowAndOrderTheRows()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "SearchServed", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
+        Dim steps As String() = DesignerInstall.Run(Function(session As PageSession) session.DropFiltersTabAndSave(folder, "Loans", "Show-Loans-Table", "Filters", "Search Filter", "Order Sort"))
+        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndFilter(folder, "Loans/Show-Loans-Table.aspx",
+                                                                                                                 "SearchText=20", "SearchText=99", "OrderSort=Days Asc"))
+        Dim shown As String = String.Join(Environment.NewLine, steps.Concat(result))
+        Dim loans As String() = {"<td>1</td><td>1</td><td>2</td><td>10</td>", "<td>2</td><td>1</td><td>2</td><td>5</td>", "<td>3</td><td>1</td><td>2</td><td>20</td>"}
+        Dim pages As String() = result.Skip(result.Length - 4).ToArray()
+        Assert.True(result(0) = "Finished." AndAlso loans.All(Function(l) pages(0).Contains(l)) AndAlso pages(0).Contains("SearchText") AndAlso pages(0).Contains(">Days Asc</option>"), shown)
+        Assert.True(pages(1).Contains(loans(2)) AndAlso Not pages(1).Contains(loans(0)) AndAlso Not pages(1).Contains(loans(1)) AndAlso Not loans.Any(Function(l) pages(2).Contains(l)), shown)
+        Assert.True(pages(3).IndexOf(loans(1)) < pages(3).IndexOf(loans(0)) AndAlso pages(3).IndexOf(loans(0)) < pages(3).IndexOf(loans(2)) AndAlso pages(3).IndexOf(loans(1)) > 0, shown)
+    End Sub
+
     ' D18: the Charts tab's table dropped on the panel opens the charts wizard; its index step lists the linked tables by
     ' their display names and draws its preview chart (on the chart stand-in beside the program, not Mono's copy); a column
     ' of the table chosen, the preview shows the count of orders by it from the database; the wizard's Finish, refused by
@@ -472,6 +489,21 @@ Public Class PageSession
         steps.Add(Layout())
         MainForm.Instance.miFile_Save.PerformClick()
         DesignerWindow.Pump(1)
+        Return steps.Concat(Boxes()).ToArray()
+    End Function
+
+    ''' <summary>The page's section chosen in the navigation list, each item of its Filters tab named dropped on the first
+    ''' cell, and File > Save. Returns the layout after the drops and the components of the page's definition.</summary>
+    Public Function DropFiltersTabAndSave(folder As String, pageFolder As String, page As String, section As String, ParamArray items As String()) As String()
+        OpenPanel(folder, pageFolder, page, section)
+        Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
+        For Each item As String In items
+            DropOnFirstCell(editor.FilterTab.trFields, ToolboxNode(editor.FilterTab.trFields, "Filters", item))
+        Next
+        Dim steps As New List(Of String) From {Layout()}
+        MainForm.Instance.miFile_Save.PerformClick()
+        DesignerWindow.Pump(1)
+        steps.AddRange(MainForm.Instance.CurrentStateManager.CDF.GetCompositors("").Select(Function(g) g.Name & " " & g.Type))
         Return steps.Concat(Boxes()).ToArray()
     End Function
 

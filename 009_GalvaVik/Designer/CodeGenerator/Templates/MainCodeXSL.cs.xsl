@@ -88,6 +88,9 @@
             <xsl:if test="*[local-name() = 'Type'] = 'Table'">
               <xsl:variable name="table" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']))" />
               <xsl:variable name="filters" select="../*[(*[local-name() = 'Type'] = 'FieldFilter' or (*[local-name() = 'Type'] = 'FieldValue' and *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:TreatAs']/*[local-name() = 'Value'] = 'FieldFilter')) and (*[local-name() = 'Table'] | *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:Table']/*[local-name() = 'Value']) = current()/*[local-name() = 'Table']]" />
+              <xsl:variable name="searches" select="../*[*[local-name() = 'Type'] = 'SearchFilter' and *[local-name() = 'Table'] = current()/*[local-name() = 'Table']]" />
+              <xsl:variable name="sorts" select="../*[*[local-name() = 'Type'] = 'OrderSort' and *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:Table']/*[local-name() = 'Value'] = current()/*[local-name() = 'Table']]" />
+              <xsl:variable name="goes" select="../*[*[local-name() = 'Type'] = 'Button' and *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:TreatAs']/*[local-name() = 'Value'] = 'FieldFilter' and *[local-name() = 'Table'] = current()/*[local-name() = 'Table']]" />
               <xsl:variable name="where">
                 <xsl:choose>
                   <xsl:when test="*[local-name() = 'QueryDefinition']"><xsl:value-of select="cg:GetQueryDefinitionCode($definition, *[local-name() = 'Name'])" /></xsl:when>
@@ -145,7 +148,10 @@
                   '            button.CommandName = id == &quot;PageSizeButton&quot; ? &quot;PageSize&quot; : id;&#10;',
                   '            button.Command += (sender, e) =&gt; this.command = e.CommandName;&#10;        }&#10;&#10;')" />
               </xsl:if>
-              <xsl:if test="$filters">
+              <xsl:if test="$filters | $searches | $sorts | $goes">
+                <xsl:for-each select="$searches | $sorts">
+                  <xsl:value-of select="concat('        private System.Web.UI.WebControls.', substring('TextBox', 1, 7 * (*[local-name() = 'Type'] = 'SearchFilter')), substring('DropDownList', 1, 12 * (*[local-name() = 'Type'] = 'OrderSort')), ' ', *[local-name() = 'Name'], ' = new System.Web.UI.WebControls.', substring('TextBox', 1, 7 * (*[local-name() = 'Type'] = 'SearchFilter')), substring('DropDownList', 1, 12 * (*[local-name() = 'Type'] = 'OrderSort')), '();&#10;')" />
+                </xsl:for-each>
                 <xsl:for-each select="$filters">
                   <xsl:variable name="passthrough" select="*[local-name() = 'PassthroughAttributes']/*" />
                   <xsl:variable name="range" select="substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 9) = 'FromFilter' or substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 7) = 'ToFilter'" />
@@ -182,12 +188,32 @@
                   <xsl:value-of select="concat('            this.Controls.Add(new System.Web.UI.LiteralControl(System.Web.HttpUtility.HtmlEncode(', $joined, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', $field, '&quot;).Name) + &quot; &quot;));&#10;',
                     '            this.Controls.Add(this.', *[local-name() = 'Name'], ');&#10;')" />
                 </xsl:for-each>
+                <xsl:for-each select="$searches | $sorts">
+                  <xsl:value-of select="concat('            this.', *[local-name() = 'Name'], '.ID = &quot;', *[local-name() = 'Name'], '&quot;;&#10;            this.Controls.Add(this.', *[local-name() = 'Name'], ');&#10;')" />
+                  <xsl:for-each select="*[local-name() = 'SpecifiedItems']/*">
+                    <xsl:value-of select="concat('            this.', ../../*[local-name() = 'Name'], '.Items.Add(@&quot;', *[local-name() = 'Name'], '&quot;);&#10;')" />
+                  </xsl:for-each>
+                </xsl:for-each>
+                <xsl:for-each select="$goes">
+                  <xsl:value-of select="concat('            this.Controls.Add(new System.Web.UI.WebControls.Button { ID = &quot;', *[local-name() = 'Name'], '&quot;, Text = &quot;Go&quot; });&#10;')" />
+                </xsl:for-each>
                 <xsl:text>            System.Web.UI.WebControls.Button button = new System.Web.UI.WebControls.Button();&#10;            button.ID = "FilterButton";&#10;            button.Text = "Filter";&#10;            this.Controls.Add(button);&#10;        }&#10;&#10;</xsl:text>
               </xsl:if>
               <xsl:value-of select="concat('        protected override void RenderContents(System.Web.UI.HtmlTextWriter writer)&#10;        {&#10;',
                 '            BaseClasses.Data.WhereClause whereClause = this.CreateWhereClause();&#10;',
                 '            BaseClasses.Data.BaseFilter join = null;&#10;',
                 '            BaseClasses.Data.BaseFilter filter = whereClause == null ? null : whereClause.GetFilter();&#10;')" />
+              <xsl:if test="*[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'HideDataUntilSearched']/*[local-name() = 'Value'] = 'True'">
+                <xsl:text>            if (!this.Page.IsPostBack)&#10;                whereClause = new BaseClasses.Data.WhereClause { RunQuery = false };&#10;</xsl:text>
+              </xsl:if>
+              <xsl:for-each select="$searches">
+                <xsl:value-of select="concat('            if (this.', *[local-name() = 'Name'], '.Text != &quot;&quot;)&#10;            {&#10;',
+                  '                BaseClasses.Data.SearchFilter search = new BaseClasses.Data.SearchFilter();&#10;',
+                  '                foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;',
+                  '                    if (!(column is BaseClasses.Data.ClobColumn) &amp;&amp; !(column is BaseClasses.Data.DateColumn))&#10;                        search.AddColumn(column);&#10;',
+                  '                search.AddSearchStr(this.', *[local-name() = 'Name'], '.Text);&#10;',
+                  '                filter = BaseClasses.Data.BaseFilter.CombineFilters(BaseClasses.Data.CompoundFilter.CompoundingOperators.And_Operator, filter, search);&#10;            }&#10;')" />
+              </xsl:for-each>
               <xsl:for-each select="$filters">
                 <xsl:variable name="passthrough" select="*[local-name() = 'PassthroughAttributes']/*" />
                 <xsl:variable name="range" select="substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 9) = 'FromFilter' or substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 7) = 'ToFilter'" />
@@ -213,6 +239,10 @@
               </xsl:for-each>
               <xsl:value-of select="concat('',
                 '            BaseClasses.Data.OrderBy orderBy = new BaseClasses.Data.OrderBy(false, false);&#10;')" />
+              <xsl:for-each select="$sorts">
+                <xsl:value-of select="concat('            if (this.', *[local-name() = 'Name'], '.SelectedValue.EndsWith(&quot; Asc&quot;) || this.', *[local-name() = 'Name'], '.SelectedValue.EndsWith(&quot; Desc&quot;))&#10;',
+                  '                orderBy.Add(', $table, '.Instance.TableDefinition.ColumnList.GetByAnyName(this.', *[local-name() = 'Name'], '.SelectedValue.Substring(0, this.', *[local-name() = 'Name'], '.SelectedValue.LastIndexOf(&quot; &quot;))), this.', *[local-name() = 'Name'], '.SelectedValue.EndsWith(&quot; Asc&quot;) ? OrderByItem.OrderDir.Asc : OrderByItem.OrderDir.Desc);&#10;')" />
+              </xsl:for-each>
               <xsl:for-each select="*[local-name() = 'OrderBys']/*">
                 <xsl:value-of select="concat('            orderBy.Add(', $table, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'ColumnName'], '&quot;), OrderByItem.OrderDir.', *[local-name() = 'Direction'], ');&#10;')" />
               </xsl:for-each>
