@@ -99,6 +99,10 @@ Namespace Designer
                     attrGroup.CreateOrUpdatePassthroughAttribute("InternalUse:Field", column.UniqueName)
                     attrGroup.CreateOrUpdatePassthroughAttribute("Text", PanelBinder.GetDisplayName(column, Nothing))
                 End If
+                ' A column filter is shown in the style its tree object gives it (a range's From and To text boxes).
+                If componentType = Generated.ComponentType.FieldFilter AndAlso TypeOf _curTreeObject Is AboveColumnFiltersTreeObject Then
+                    attrGroup.CreateOrUpdateAttribute("FieldDisplayStyle", CType(_curTreeObject, AboveColumnFiltersTreeObject).FilterStyle)
+                End If
                 attrGroup.InsideItemTemplate = insideItemTemplate
                 Dim internalTreatAs As String = BlockEditor.GetInternalTreatAs(insideItemTemplate, tag.Name)
                 If internalTreatAs <> "" Then

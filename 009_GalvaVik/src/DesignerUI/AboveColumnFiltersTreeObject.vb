@@ -83,13 +83,13 @@ Partial Class AboveColumnFiltersTreeObject
         Select Case _filterStyle
 
             Case "DropDownList"
-                FilterName = BaseClasses.Data.BaseColumn.GetVbName(Name) & "Filter"
+                Me.FilterName = BaseClasses.Data.BaseColumn.GetVbName(Name) & "Filter"
                 ButtonName = "FilterButton"
             Case "ListBox"
-                FilterName = BaseClasses.Data.BaseColumn.GetVbName(Name) & "Filter"
+                Me.FilterName = BaseClasses.Data.BaseColumn.GetVbName(Name) & "Filter"
                 ButtonName = "FilterButton"
             Case "TextBox"
-                FilterName = BaseClasses.Data.BaseColumn.GetVbName(Name) & "FromFilter"
+                Me.FilterName = BaseClasses.Data.BaseColumn.GetVbName(Name) & "FromFilter"
                 FilterToName = BaseClasses.Data.BaseColumn.GetVbName(Name) & "ToFilter"
                 DateRangeLabelName = BaseClasses.Data.BaseColumn.GetVbName(Me.FieldName) & "RangeFilterText"
                 ButtonName = "FilterButton"

@@ -189,7 +189,7 @@ Public Class PageDesignerTests
     <Fact>
     Public Sub BuiltSearchAndOrderSortNarrowAndOrderTheRows()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "SearchServed", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
-        Dim steps As String() = DesignerInstall.Run(Function(session As PageSession) session.DropFiltersTabAndSave(folder, "Loans", "Show-Loans-Table", "Filters", "Search Filter", "Order Sort"))
+        Dim steps As String() = DesignerInstall.Run(Function(session As PageSession) session.DropFiltersTabAndSave(folder, "Loans", "Show-Loans-Table", "Filters", "Filters", "Search Filter", "Order Sort"))
         Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndFilter(folder, "Loans/Show-Loans-Table.aspx",
                                                                                                                  "SearchText=20", "SearchText=99", "OrderSort=Days Asc"))
         Dim shown As String = String.Join(Environment.NewLine, steps.Concat(result))
@@ -198,6 +198,22 @@ Public Class PageDesignerTests
         Assert.True(result(0) = "Finished." AndAlso loans.All(Function(l) pages(0).Contains(l)) AndAlso pages(0).Contains("SearchText") AndAlso pages(0).Contains(">Days Asc</option>"), shown)
         Assert.True(pages(1).Contains(loans(2)) AndAlso Not pages(1).Contains(loans(0)) AndAlso Not pages(1).Contains(loans(1)) AndAlso Not loans.Any(Function(l) pages(2).Contains(l)), shown)
         Assert.True(pages(3).IndexOf(loans(1)) < pages(3).IndexOf(loans(0)) AndAlso pages(3).IndexOf(loans(0)) < pages(3).IndexOf(loans(2)) AndAlso pages(3).IndexOf(loans(1)) > 0, shown)
+    End Sub
+
+    ' D17 column filters: a range filter on Days, a drop-down filter on GuarantorID and Sort by dropped from the Column Filters
+    ' tab on the Loans table panel, saved, built and served; posted, Days 7 to 14 with guarantor 2 lists the loan of 10 days
+    ' alone, and Days Asc chosen orders the loans by their days.
+    <Fact>
+    Public Sub BuiltColumnFiltersNarrowTheRows()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "ColumnFilters", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
+        Dim steps As String() = DesignerInstall.Run(Function(session As PageSession) session.DropFiltersTabAndSave(folder, "Loans", "Show-Loans-Table", "LoansTableControl", "Column Filters", "Filter by Loans|Days", "Filter by Loans|GuarantorID", "Sort by"))
+        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndFilter(folder, "Loans/Show-Loans-Table.aspx", "DaysFromFilter=7|DaysToFilter=14|GuarantorIDFilter=2", "OrderSort=Days Asc"))
+        Dim shown As String = String.Join(Environment.NewLine, steps.Concat(result))
+        Dim loans As String() = {"<td>1</td><td>1</td><td>2</td><td>10</td>", "<td>2</td><td>1</td><td>2</td><td>5</td>", "<td>3</td><td>1</td><td>2</td><td>20</td>"}
+        Assert.True(result(0) = "Finished." AndAlso loans.All(Function(l) result(result.Length - 3).Contains(l)), shown)
+        Assert.True(result(result.Length - 2).Contains(loans(0)) AndAlso Not result(result.Length - 2).Contains(loans(1)) AndAlso Not result(result.Length - 2).Contains(loans(2)), shown)
+        Dim sorted As String = result(result.Length - 1)
+        Assert.True(sorted.IndexOf(loans(1)) > 0 AndAlso sorted.IndexOf(loans(1)) < sorted.IndexOf(loans(0)) AndAlso sorted.IndexOf(loans(0)) < sorted.IndexOf(loans(2)), shown)
     End Sub
 
     ' D18: the Charts tab's table dropped on the panel opens the charts wizard; its index step lists the linked tables by
@@ -492,13 +508,15 @@ Public Class PageSession
         Return steps.Concat(Boxes()).ToArray()
     End Function
 
-    ''' <summary>The page's section chosen in the navigation list, each item of its Filters tab named dropped on the first
-    ''' cell, and File > Save. Returns the layout after the drops and the components of the page's definition.</summary>
-    Public Function DropFiltersTabAndSave(folder As String, pageFolder As String, page As String, section As String, ParamArray items As String()) As String()
+    ''' <summary>The page's section or panel chosen in the navigation list, each item (its path, "Filter by Loans|Days") of
+    ''' its Filters or Column Filters tab dropped on the first cell, and File > Save. Returns the layout after the drops and
+    ''' the components of the page's definition.</summary>
+    Public Function DropFiltersTabAndSave(folder As String, pageFolder As String, page As String, section As String, tab As String, ParamArray items As String()) As String()
         OpenPanel(folder, pageFolder, page, section)
         Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
+        Dim tree As TreeView = If(tab = "Filters", editor.FilterTab.trFields, editor.AboveFilterTab.trFields)
         For Each item As String In items
-            DropOnFirstCell(editor.FilterTab.trFields, ToolboxNode(editor.FilterTab.trFields, "Filters", item))
+            DropOnFirstCell(tree, ToolboxNode(tree, tab, item.Split("|"c)))
         Next
         Dim steps As New List(Of String) From {Layout()}
         MainForm.Instance.miFile_Save.PerformClick()

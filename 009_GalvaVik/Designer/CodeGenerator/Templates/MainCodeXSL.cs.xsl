@@ -90,7 +90,7 @@
               <xsl:variable name="filters" select="../*[(*[local-name() = 'Type'] = 'FieldFilter' or (*[local-name() = 'Type'] = 'FieldValue' and *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:TreatAs']/*[local-name() = 'Value'] = 'FieldFilter')) and (*[local-name() = 'Table'] | *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:Table']/*[local-name() = 'Value']) = current()/*[local-name() = 'Table']]" />
               <xsl:variable name="searches" select="../*[*[local-name() = 'Type'] = 'SearchFilter' and *[local-name() = 'Table'] = current()/*[local-name() = 'Table']]" />
               <xsl:variable name="sorts" select="../*[*[local-name() = 'Type'] = 'OrderSort' and *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:Table']/*[local-name() = 'Value'] = current()/*[local-name() = 'Table']]" />
-              <xsl:variable name="goes" select="../*[*[local-name() = 'Type'] = 'Button' and *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:TreatAs']/*[local-name() = 'Value'] = 'FieldFilter' and *[local-name() = 'Table'] = current()/*[local-name() = 'Table']]" />
+              <xsl:variable name="goes" select="../*[*[local-name() = 'Type'] = 'Button' and *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:TreatAs']/*[local-name() = 'Value'] = 'FieldFilter' and *[local-name() = 'Table'] = current()/*[local-name() = 'Table'] and *[local-name() = 'Name'] != 'FilterButton']" />
               <xsl:variable name="where">
                 <xsl:choose>
                   <xsl:when test="*[local-name() = 'QueryDefinition']"><xsl:value-of select="cg:GetQueryDefinitionCode($definition, *[local-name() = 'Name'])" /></xsl:when>
@@ -150,7 +150,7 @@
               </xsl:if>
               <xsl:if test="$filters | $searches | $sorts | $goes">
                 <xsl:for-each select="$searches | $sorts">
-                  <xsl:value-of select="concat('        private System.Web.UI.WebControls.', substring('TextBox', 1, 7 * (*[local-name() = 'Type'] = 'SearchFilter')), substring('DropDownList', 1, 12 * (*[local-name() = 'Type'] = 'OrderSort')), ' ', *[local-name() = 'Name'], ' = new System.Web.UI.WebControls.', substring('TextBox', 1, 7 * (*[local-name() = 'Type'] = 'SearchFilter')), substring('DropDownList', 1, 12 * (*[local-name() = 'Type'] = 'OrderSort')), '();&#10;')" />
+                  <xsl:value-of select="concat('        private System.Web.UI.WebControls.', substring('TextBox', 1, 7 * (*[local-name() = 'Type'] = 'SearchFilter')), substring('DropDownList', 1, 12 * (*[local-name() = 'Type'] = 'OrderSort')), ' ', *[local-name() = 'Name'], ';&#10;')" />
                 </xsl:for-each>
                 <xsl:for-each select="$filters">
                   <xsl:variable name="passthrough" select="*[local-name() = 'PassthroughAttributes']/*" />
@@ -165,19 +165,21 @@
                   </xsl:variable>
                   <xsl:choose>
                     <xsl:when test="$passthrough[*[local-name() = 'Name'] = 'InternalUse:TreatAs']/*[local-name() = 'Value'] = 'FieldFilter'">
-                      <xsl:value-of select="concat('        private System.Web.UI.ITextControl ', *[local-name() = 'Name'], '&#10;        {&#10;            get { return (System.Web.UI.ITextControl)this.FindControl(&quot;', *[local-name() = 'Name'], '&quot;); }&#10;        }&#10;')" />
+                      <xsl:variable name="kind" select="concat(substring('System.Web.UI.ITextControl', 1, 26 * (*[local-name() = 'Type'] = 'FieldValue')), substring($control, 1, 100 * (*[local-name() = 'Type'] = 'FieldFilter')))" />
+                      <xsl:value-of select="concat('        private ', $kind, ' ', *[local-name() = 'Name'], '&#10;        {&#10;            get { return (', $kind, ')this.FindControl(&quot;', *[local-name() = 'Name'], '&quot;); }&#10;        }&#10;')" />
                     </xsl:when>
                     <xsl:otherwise><xsl:value-of select="concat('        private ', $control, ' ', *[local-name() = 'Name'], ' = new ', $control, '();&#10;')" /></xsl:otherwise>
                   </xsl:choose>
                 </xsl:for-each>
                 <xsl:text>&#10;        protected override void OnInit(System.EventArgs e)&#10;        {&#10;            base.OnInit(e);&#10;</xsl:text>
-                <xsl:for-each select="$filters[not(*[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:TreatAs']/*[local-name() = 'Value'] = 'FieldFilter')]">
+                <xsl:for-each select="$filters[*[local-name() = 'Type'] = 'FieldFilter']">
+                  <xsl:variable name="own" select="not(*[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:TreatAs']/*[local-name() = 'Value'] = 'FieldFilter')" />
                   <xsl:variable name="passthrough" select="*[local-name() = 'PassthroughAttributes']/*" />
                   <xsl:variable name="range" select="substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 9) = 'FromFilter' or substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 7) = 'ToFilter'" />
                   <xsl:variable name="style" select="concat(string(*[local-name() = 'FieldDisplayStyle'] | $passthrough[*[local-name() = 'Name'] = 'FieldDisplayStyle']/*[local-name() = 'Value']), substring('TextBox', 1, 7 * $range))" />
                   <xsl:variable name="field" select="string(*[local-name() = 'Field'] | $passthrough[*[local-name() = 'Name'] = 'Field']/*[local-name() = 'Value'])" />
                   <xsl:variable name="joined" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'ControlsToFilter']/*/*[local-name() = 'JoinList']/*[local-name() = 'TableToJoin'] | *[local-name() = 'Table'][not(../*[local-name() = 'ControlsToFilter']/*/*[local-name() = 'JoinList']/*[local-name() = 'TableToJoin'])]))" />
-                  <xsl:value-of select="concat('            this.', *[local-name() = 'Name'], '.ID = &quot;', *[local-name() = 'Name'], '&quot;;&#10;')" />
+                  <xsl:if test="$own"><xsl:value-of select="concat('            this.', *[local-name() = 'Name'], '.ID = &quot;', *[local-name() = 'Name'], '&quot;;&#10;')" /></xsl:if>
                   <xsl:if test="not(starts-with($style, 'TextBox'))">
                   <xsl:value-of select="concat('            this.', *[local-name() = 'Name'], '.Items.Add(&quot;&quot;);&#10;',
                     '            foreach (BaseClasses.Data.BaseRecord record in ', $joined, '.Instance.GetRecordList(null, null, null, null, 0, 1000))&#10;            {&#10;',
@@ -185,11 +187,17 @@
                     '                if (this.', *[local-name() = 'Name'], '.Items.FindByValue(value) == null)&#10;',
                     '                    this.', *[local-name() = 'Name'], '.Items.Add(value);&#10;            }&#10;')" />
                   </xsl:if>
+                  <xsl:if test="$own">
                   <xsl:value-of select="concat('            this.Controls.Add(new System.Web.UI.LiteralControl(System.Web.HttpUtility.HtmlEncode(', $joined, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', $field, '&quot;).Name) + &quot; &quot;));&#10;',
                     '            this.Controls.Add(this.', *[local-name() = 'Name'], ');&#10;')" />
+                  </xsl:if>
                 </xsl:for-each>
                 <xsl:for-each select="$searches | $sorts">
-                  <xsl:value-of select="concat('            this.', *[local-name() = 'Name'], '.ID = &quot;', *[local-name() = 'Name'], '&quot;;&#10;            this.Controls.Add(this.', *[local-name() = 'Name'], ');&#10;')" />
+                  <xsl:variable name="kind" select="concat('System.Web.UI.WebControls.', substring('TextBox', 1, 7 * (*[local-name() = 'Type'] = 'SearchFilter')), substring('DropDownList', 1, 12 * (*[local-name() = 'Type'] = 'OrderSort')))" />
+                  <xsl:value-of select="concat('            this.', *[local-name() = 'Name'], ' = this.FindControl(&quot;', *[local-name() = 'Name'], '&quot;) as ', $kind, ';&#10;',
+                    '            if (this.', *[local-name() = 'Name'], ' == null)&#10;            {&#10;',
+                    '                this.', *[local-name() = 'Name'], ' = new ', $kind, '();&#10;',
+                    '                this.', *[local-name() = 'Name'], '.ID = &quot;', *[local-name() = 'Name'], '&quot;;&#10;                this.Controls.Add(this.', *[local-name() = 'Name'], ');&#10;            }&#10;')" />
                   <xsl:for-each select="*[local-name() = 'SpecifiedItems']/*">
                     <xsl:value-of select="concat('            this.', ../../*[local-name() = 'Name'], '.Items.Add(@&quot;', *[local-name() = 'Name'], '&quot;);&#10;')" />
                   </xsl:for-each>

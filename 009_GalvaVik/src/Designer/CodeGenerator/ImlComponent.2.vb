@@ -48,7 +48,7 @@ Class ImlFieldValueFilter
         Try
             ' If this lookup throws, the DropDownList default set in the constructor stays in
             ' effect.
-            BaseClassType = cdfAttributes.GetAttribute("FieldDisplayStyle", Nothing)
+            BaseClassType = cdfAttributes.GetAttribute("FieldDisplayStyle", BaseClassType)
         Catch ex As Exception
         End Try
 
