@@ -3,7 +3,7 @@
      and the menu code generator under urn:MenuTransformCodeGen). Plainest form: the menu's component definition (of the designer's version, 11.1.0; a Menu named as the menu
      file, generated in Menu Panels, as the build asks of a component; its type and orientation, as PanelTemplate reads a menu's back) with two buttons per menu item, the item on the page style's shared
      Menu_Item control and its highlighted form on Menu_Item_Highlighted (name, text, page and roles, as PredefinedMenuBuilder and the
-     menu editor read them back), and a layout of one row with a cell per item. -->
+     menu editor read them back), and a layout of one row with a cell per item, in a prolog and epilog (a control's markup, which a page holds: a page's layout that takes none is written as a whole document). -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns:cg="urn:MenuTransformCodeGen" exclude-result-prefixes="cg">
   <xsl:output method="xml" indent="yes" omit-xml-declaration="yes" />
   <xsl:param name="OutputType" select="'CBF'" />
@@ -14,6 +14,8 @@
       <xsl:when test="$OutputType = 'LAYOUTDEF'">
         <LayoutDefinition>
           <Layout Name="{cg:GetMenuName()}" Type="PageLayout" PanelControlName="{cg:GetMenuName()}">
+            <Prolog>&lt;div&gt;</Prolog>
+            <Epilog>&lt;/div&gt;</Epilog>
             <Row Type="None">
               <xsl:call-template name="MenuCells">
                 <xsl:with-param name="i" select="1" />

@@ -68,6 +68,17 @@ Public Class BuildApplicationTests
                      End Sub)
     End Sub
 
+    ' D3, D14, D32: the built pages are on the page style's master page, which holds the application's menu (Menu
+    ' Panels/Menu.ascx, a control the master places): the table page served links to each table's page, and its link
+    ' to Products opens Products' page with its rows (the master held only the content placeholder).
+    <Fact>
+    Public Sub RebuiltTablePageMenuOpensAnotherTable()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "build-apps", "menu", DesignerFixture.AppName))
+        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndPage(folder, "Customers/Show-Customers-Table.aspx", "@>Products<"))
+        Dim shown As String = String.Join(Environment.NewLine, result)
+        Assert.True(result(0) = "Finished." AndAlso result.Any(Function(p) p.Contains("<td>Pad</td>") AndAlso Not p.Contains("<td>Bergen</td>")), shown)
+    End Sub
+
     ' A built record page shows its record's fields: the page for the customer its address names (the key under the
     ' table's name, as the designer links a record page) shows that customer's name and city.
     <Fact>
