@@ -1,6 +1,6 @@
 <?xml version="1.0" encoding="utf-8"?>
 <!-- Page definition to component definition (PageCreator: compiled at start, run for each new page with gOutputType and gCheckSum).
-     Plainest form: of the designer's version (11.1.0, that of its libraries), the page (Self: its Type, Page when it names none, its Name, the folder its files are generated in and the master page it takes, if any) composed of its panels, each a component of its name bound to its table
+     Plainest form: of the designer's version (11.1.0, that of its libraries), the page (Self: its Type, Page when it names none, its Name, the folder its files are generated in, its definition's path (Layout, '/' its separator, as List Pages Using This Master Page lists it) and the master page it takes, if any) composed of its panels, each a component of its name bound to its table
      (Type Table for a panel of many records, Record for one), of its style (PanelStyle, the prototype in Designer/PanelStyles.xml the layout editor reads) when it names one,
      a table's with its Number of rows (PageSize) and its pagination, when it has one, a component of the pagination's name bound to it (InternalUse:TableControl, as BindPagination binds it),
      and a component for each of its filters' controls (its name, or its from and to names for a range), of the filter's type on its field and table. -->
@@ -16,6 +16,7 @@
         <Type><xsl:choose><xsl:when test="normalize-space(Self/Type)"><xsl:value-of select="Self/Type" /></xsl:when><xsl:otherwise>Page</xsl:otherwise></xsl:choose></Type>
         <Name><xsl:value-of select="Self/Name" /></Name>
         <GenerateDirectory><xsl:value-of select="Self/GenerateDirectory" /></GenerateDirectory>
+        <xsl:if test="normalize-space(Self/Layout)"><Layout><xsl:value-of select="translate(Self/Layout, '\', '/')" /></Layout></xsl:if>
         <xsl:if test="normalize-space(Self/MasterLayout)"><MasterLayout><xsl:value-of select="Self/MasterLayout" /></MasterLayout></xsl:if>
       </Self>
       <ComposedOf>

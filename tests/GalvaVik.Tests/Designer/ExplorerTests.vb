@@ -254,4 +254,25 @@ Public Class ExplorerTests
         Assert.Contains("<DeviceSize>Small</DeviceSize>", File.ReadAllText(Path.Combine(folder, "Master Pages", "MyPageMobile.xml")))
     End Sub
 
+    ' D10 on a copy of the application fixture: List Pages Using This Master Page on Master Pages > Blank.master, the
+    ' master of every page New Application made: the Output pane lists them, one a line (it said there were none).
+    Public Class MasterPagesSession
+        Inherits DesignerSession
+
+        Public Function ListPagesOfBlank() As String
+            Dim tree As DesignerTreeView = MainForm.Instance.objTreeView
+            tree.SelectedNode = tree.FindNodeByNodePath("Presentation Layer (Pages)\Master Pages\Blank.master")
+            tree.miShowContentPages.PerformClick()
+            Return MainForm.Instance.objOutputArea.Text
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub ListPagesUsingThisMasterPageListsThePagesOnIt()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app-master", DesignerFixture.AppName))
+        Dim listed As String() = DesignerFixture.Run(Function(s As MasterPagesSession) s.ListPagesOfBlank(), folder).Split({vbCrLf}, StringSplitOptions.None)
+        Assert.Contains("Customers/Show-Customers-Table.aspx", listed)
+        Assert.Contains("Orders/Edit-Orders.aspx", listed)
+    End Sub
+
 End Class
