@@ -239,6 +239,26 @@ Public Class PageDesignerTests
         Assert.True(result(0) = "Finished." AndAlso String.Join(", ", points(result(result.Length - 2)).OrderBy(Function(t) t)) = "10 1, 20 1, 5 1" AndAlso String.Join(", ", points(result(result.Length - 1))) = "10 2, 20 1", shown)
     End Sub
 
+    ' D14, D32 (#103): the Days value dropped from the Fields tab on the record panel of the Loans Add page, saved and
+    ' rebuilt, is the input the page's Save reads Days from (it was ignored, the panel's own box for Days read): the loan
+    ' posted with a number typed there has it in the database.
+    <Fact>
+    Public Sub DroppedFieldValueIsTheInputTheAddPageSaves()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "AddValue", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
+        DesignerInstall.Run(Function(session As PageSession) session.DropFieldAndSave(folder, "Loans", "Add-Loans", "LoansRecordControl", "Days"))
+        Dim database As New MySql.Data.MySqlClient.MySqlConnectionStringBuilder(DesignerFixture.Database())
+        database.Database &= "_loans"
+        Try
+            Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndPage(folder, "Loans/Add-Loans.aspx", "Value1=1|Value2=2|Days=77|Save"))
+            Using cn As New MySql.Data.MySqlClient.MySqlConnection(database.ConnectionString)
+                cn.Open()
+                Assert.True(result(0) = "Finished." AndAlso CLng(New MySql.Data.MySqlClient.MySqlCommand("SELECT COUNT(*) FROM Loans WHERE Days = 77", cn).ExecuteScalar()) = 1, String.Join(Environment.NewLine, result))
+            End Using
+        Finally
+            BaseClassesDatabaseTests.ExecuteOn(database.ConnectionString, "DELETE FROM Loans WHERE LoanID > 3")
+        End Try
+    End Sub
+
     ' D14: the navigation list above the layout of a Show Table and a Show record page, opened: each node hovered (the
     ' tree's NodeMouseHover) and Down and Up pressed on it leave the designer open (the preview images file,
     ' Designer/XML/LayoutTypeImagePath.xml, was not in the install: DirectoryNotFoundException; the page's node, whose

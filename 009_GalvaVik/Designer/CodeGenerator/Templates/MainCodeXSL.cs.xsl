@@ -273,6 +273,9 @@
                 <xsl:value-of select="concat('            if (column == ', $table, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', @Name, '&quot;))&#10;                return ', @Width, ';&#10;')" />
               </xsl:for-each>
               <xsl:text>            return 25;&#10;        }&#10;&#10;</xsl:text>
+              <xsl:call-template name="dropped">
+                <xsl:with-param name="table" select="$table" />
+              </xsl:call-template>
               <xsl:value-of select="concat('        private System.Collections.Generic.List&lt;System.Web.UI.WebControls.TextBox&gt; inputs = new System.Collections.Generic.List&lt;System.Web.UI.WebControls.TextBox&gt;();&#10;',
                 '        private System.Web.UI.WebControls.Label message = new System.Web.UI.WebControls.Label();&#10;&#10;',
                 '        private BaseClasses.IRecord Read(bool writable)&#10;        {&#10;',
@@ -284,6 +287,7 @@
                 '            this.Controls.Add(this.message);&#10;',
                 '            this.Controls.Add(new System.Web.UI.LiteralControl(&quot;&lt;table&gt;&quot;));&#10;',
                 '            foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;            {&#10;',
+                '                if (this.Dropped(column, record))&#10;                    continue;&#10;',
                 '                System.Web.UI.WebControls.TextBox input = new System.Web.UI.WebControls.TextBox();&#10;',
                 '                input.ID = &quot;Value&quot; + this.inputs.Count;&#10;',
                 '                input.Columns = this.Columns(column);&#10;',
@@ -314,6 +318,9 @@
                 '                this.message.Text = System.Web.HttpUtility.HtmlEncode(ex.Message);&#10;                return;&#10;            }&#10;',
                 '            finally&#10;            {&#10;                BaseClasses.Utils.DbUtils.EndTransaction();&#10;            }&#10;',
                 '            this.Page.Response.Redirect(&quot;', cg:GetTablePageURL(*[local-name() = 'Table'], 'Show{SEP}{TABLE_NAME}{SEP}Table'), '&quot;);&#10;        }&#10;')" />
+              <xsl:text>&#10;        protected override void RenderContents(System.Web.UI.HtmlTextWriter writer)&#10;        {&#10;</xsl:text>
+              <xsl:call-template name="charts" />
+              <xsl:text>            base.RenderContents(writer);&#10;        }&#10;</xsl:text>
             </xsl:if>
             <xsl:if test="*[local-name() = 'Type'] = 'Record' and not($edits)">
               <xsl:variable name="table" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']))" />
@@ -341,9 +348,9 @@
     </xsl:choose>
   </xsl:template>
 
-  <!-- Each chart of the page, filled by the first panel that renders (a table's or a shown record's). -->
+  <!-- Each chart of the page, filled by the first panel that renders (a table's or a shown record's); an Add or Edit record panel (a naming container) fills those on it. -->
   <xsl:template name="charts">
-    <xsl:if test="not(preceding-sibling::*[*[local-name() = 'Type'] = 'Table' or (*[local-name() = 'Type'] = 'Record' and not(*[local-name() = 'PanelStyle'] = 'AddRec_DTB_Parent' or *[local-name() = 'PanelStyle'] = 'EditRec_DTB_Parent'))])">
+    <xsl:if test="not(preceding-sibling::*[*[local-name() = 'Type'] = 'Table' or (*[local-name() = 'Type'] = 'Record' and not(*[local-name() = 'PanelStyle'] = 'AddRec_DTB_Parent' or *[local-name() = 'PanelStyle'] = 'EditRec_DTB_Parent'))]) or *[local-name() = 'PanelStyle'] = 'AddRec_DTB_Parent' or *[local-name() = 'PanelStyle'] = 'EditRec_DTB_Parent'">
       <xsl:for-each select="../*[*[local-name() = 'ControlClass'] = 'System.Web.UI.DataVisualization.Charting.Chart']">
         <xsl:variable name="chart" select="string(*[local-name() = 'Name'])" />
         <xsl:variable name="passthrough" select="*[local-name() = 'PassthroughAttributes']/*" />
@@ -390,6 +397,18 @@
         </xsl:for-each>
       </xsl:for-each>
     </xsl:if>
+  </xsl:template>
+
+  <!-- An Add or Edit record panel's field value of its table on it (a text box) shows the record's value and is the input
+       its column is read from on Save, in place of the column's own. -->
+  <xsl:template name="dropped">
+    <xsl:param name="table" />
+    <xsl:text>        private bool Dropped(BaseClasses.Data.BaseColumn column, BaseClasses.IRecord record)&#10;        {&#10;            System.Web.UI.WebControls.TextBox input = null;&#10;</xsl:text>
+    <xsl:for-each select="../*[*[local-name() = 'Type'] = 'FieldValue' and *[local-name() = 'Table'] = current()/*[local-name() = 'Table']]">
+      <xsl:value-of select="concat('            if (input == null &amp;&amp; column == ', $table, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'Field'], '&quot;))&#10;',
+        '                input = this.FindControl(&quot;', *[local-name() = 'Name'], '&quot;) as System.Web.UI.WebControls.TextBox;&#10;')" />
+    </xsl:for-each>
+    <xsl:text>            if (input == null)&#10;                return false;&#10;            if (record != null)&#10;                input.Text = record.GetString(column);&#10;            this.inputs.Add(input);&#10;            return true;&#10;        }&#10;&#10;</xsl:text>
   </xsl:template>
 
   <xsl:template name="class">
