@@ -363,15 +363,17 @@ Namespace Designer
                         aAlias = NamingPolicy.GetColumnName(aAlias)
                     End If
 
+                    ' BaseClasses names the operations Count, Avg, Max and Min.
+                    Dim aggOperation As String = selectItemAggregate.SQLOperation.ToString().Replace("CountOf", "Count").Replace("Average", "Avg").Replace("Maximum", "Max").Replace("Minimum", "Min")
                     ' For a custom query aggregate table, the query's internal joins are added to
                     ' the data source created above.
                     If aTableDefinition.Type = Definition.TABLETYPES.VIRTUAL Then
-                        aggSelectItem = New BaseClasses.Data.SelectItem(selectItemAggregate.SQLOperation.ToString(), New BaseClasses.Data.SelectItem(aggSelectItemColumn, aKeylessTable, False, aAlias, selectItemAggregate.TableAlias), aAlias)
+                        aggSelectItem = New BaseClasses.Data.SelectItem(aggOperation, New BaseClasses.Data.SelectItem(aggSelectItemColumn, aKeylessTable, False, aAlias, selectItemAggregate.TableAlias), aAlias)
                         'We need to let whereclause know of physical tables insode custom query tables
                         'So that newer join info can be applied
                         AddJoinFromCustomQueryToDataSource(aTableDefinition, aKeylessTable.TableDefinition, selIndexItemColumn, tables, ds)
                     Else
-                        aggSelectItem = New BaseClasses.Data.SelectItem(selectItemAggregate.SQLOperation.ToString(), New BaseClasses.Data.SelectItem(aggSelectItemColumn, aKeylessTable, False, aAlias, selectItemAggregate.TableAlias), aAlias)
+                        aggSelectItem = New BaseClasses.Data.SelectItem(aggOperation, New BaseClasses.Data.SelectItem(aggSelectItemColumn, aKeylessTable, False, aAlias, selectItemAggregate.TableAlias), aAlias)
                     End If
                 End If
 

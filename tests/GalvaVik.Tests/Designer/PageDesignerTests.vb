@@ -209,6 +209,15 @@ Public Class PageDesignerTests
         Assert.Equal({"Quantity None", " CountOf"}, query.Selects.Select(Function(s) s.Field & " " & s.SQLOperation.ToString()))
     End Sub
 
+    ' D18 (#97): the charts wizard with Average of the loans' days by their borrower previews the average of the days of
+    ' each borrower's loans (it previewed their sum, 35).
+    <Fact>
+    Public Sub ChartsWizardPreviewsTheAverageOfAColumnByAnother()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "ChartAverage", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
+        Dim steps As String() = DesignerInstall.Run(Function(session As PageSession) session.DropChartAndSave(folder, "Loans", "Show-Loans-Table", "LoansTableControl", "Loans", "Loans", "BorrowerID", "Days"))
+        Assert.True(steps(3) = "preview: 1 11.6667", String.Join(Environment.NewLine, steps))
+    End Sub
+
     ' D18 on the served page: the chart of the count of loans by their days, added by the charts wizard as above on the
     ' Loans table page or on its Show record page (no table panel), builds without errors, and the rebuilt page shows its
     ' points (label and value), those the wizard's preview showed, read from the database; a loan's days changed changes
@@ -574,8 +583,8 @@ Public Class PageSession
     ''' index step's table and column chosen, Next to the options step, Finish (refused by the edition), then Finish past
     ''' its Charting check, and File > Save. Returns the layout before and after, the tables and fields the index step
     ''' offered, its preview chart and the points it shows for the column chosen (label and value), the refusal and the
-    ''' table and column the wizard still holds after it.</summary>
-    Public Function DropChartAndSave(folder As String, pageFolder As String, page As String, panel As String, table As String, indexTable As String, indexField As String) As String()
+    ''' table and column the wizard still holds after it. With an average field, Average and that field chosen before the preview.</summary>
+    Public Function DropChartAndSave(folder As String, pageFolder As String, page As String, panel As String, table As String, indexTable As String, indexField As String, Optional averageField As String = Nothing) As String()
         OpenPanel(folder, pageFolder, page, panel)
         Dim steps As New List(Of String) From {Layout()}
         Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
@@ -597,6 +606,11 @@ Public Class PageSession
                 If index IsNot Nothing AndAlso index.cbxField.SelectedIndex < 1 Then
                     steps.Add("fields: " & String.Join("|", index.cbxField.Items.Cast(Of Object)().Select(Function(i) i.ToString())))
                     index.cbxField.SelectedItem = index.cbxField.Items.Cast(Of Object)().First(Function(i) i.ToString() = indexField)
+                    Return
+                End If
+                If index IsNot Nothing AndAlso averageField IsNot Nothing AndAlso index.cbxField2.Text <> averageField Then
+                    index.rbtnAvg.Checked = True
+                    index.cbxField2.SelectedItem = index.cbxField2.Items.Cast(Of Object)().First(Function(i) i.ToString() = averageField)
                     Return
                 End If
                 If index IsNot Nothing AndAlso Not steps.Last().StartsWith("preview:") Then
