@@ -159,7 +159,7 @@ Public Class PageDesignerTests
         Assert.Equal("FieldFilter MemberName, Loans.GuarantorID = Members.MemberID", saved.GetAttribute("Type") & " " & saved.GetAttribute("Field") & ", " & join.LeftJoinContent.Table & "." & join.LeftJoinContent.Field & " = " & join.RightJoinContent.Table & "." & join.RightJoinContent.Field)
     End Sub
 
-    ' D17 on the served page: the sum of the loans' days, the filter by the member's name across the guarantor's join and
+    ' D17 on the served page: the sum of the loans' days, their average and the count of loans (#98), the filter by the member's name across the guarantor's join and
     ' the From/To filter on the loan's days, added as above, are on the rebuilt Loans table page, the first listing the members' names; Bob chosen
     ' (the guarantor of the three loans) lists them, Ann (their borrower, not their guarantor) none, and Bob with days
     ' from 6 to 15 the loan of 10 days alone, each counted by the table's pager.
@@ -167,6 +167,8 @@ Public Class PageDesignerTests
     Public Sub BuiltFiltersNarrowTheRows()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "FilterServed", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
         DesignerInstall.Run(Function(session As PageSession) session.DropSumAndSave(folder, "Loans", "Show-Loans-Table", "LoansTableControl", "Sum of", "Loans", "Sum of Days"))
+        DesignerInstall.Run(Function(session As PageSession) session.DropSumAndSave(folder, "Loans", "Show-Loans-Table", "LoansTableControl", "Count of", "Loans"))
+        DesignerInstall.Run(Function(session As PageSession) session.DropSumAndSave(folder, "Loans", "Show-Loans-Table", "LoansTableControl", "Average of", "Loans", "Average of Days"))
         DesignerInstall.Run(Function(session As PageSession) session.DropFilters(folder, "Loans", "Show-Loans-Table", "Filters", "Filter|Filter by Members|MemberName", "Filter|Filter by Loans|Days"))
         Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndFilter(folder, "Loans/Show-Loans-Table.aspx",
                                                                                                                  "MemberNameFilter=Bob", "MemberNameFilter=Ann", "MemberNameFilter=Bob|DaysFromFilter=6|DaysToFilter=15"))
@@ -176,11 +178,22 @@ Public Class PageDesignerTests
         Assert.True(result(0) = "Finished." AndAlso loans.All(Function(l) read.Contains(l)) AndAlso read.Contains(">Ann</option>") AndAlso read.Contains(">Bob</option>"), shown)
         Assert.True(loans.All(Function(l) result(result.Length - 3).Contains(l)) AndAlso Not loans.Any(Function(l) result(result.Length - 2).Contains(l)), shown)
         Assert.True(result(result.Length - 1).Contains(loans(0)) AndAlso Not result(result.Length - 1).Contains(loans(1)) AndAlso Not result(result.Length - 1).Contains(loans(2)), shown)
-        ' The sum of the days (the sums wizard's, on the panel's first cell) is the total of the loans listed.
-        Dim total As Func(Of String, String) = Function(page) Text.RegularExpressions.Regex.Match(page, "<tr><td>\s*(\d+)\s*</td></tr>").Groups(1).Value
-        Assert.True(total(read) = "35" AndAlso total(result(result.Length - 3)) = "35" AndAlso total(result(result.Length - 2)) = "" AndAlso total(result(result.Length - 1)) = "10", shown)
+        ' The sum of the days, their average and the count of loans (the sums wizard's, on the panel's first cell) are those of
+        ' the loans listed (the average and the count were empty).
+        Dim totals As Func(Of String, String) = Function(page) String.Join(" ", Text.RegularExpressions.Regex.Matches(Text.RegularExpressions.Regex.Match(page, "<tr><td>([^<]*)</td></tr>").Groups(1).Value, "\S+").Cast(Of Text.RegularExpressions.Match)().Select(Function(m) m.Value))
+        Assert.Equal({"35 11.6667 3", "35 11.6667 3", "", "10 10 1"}, result.Skip(result.Length - 4).Select(totals))
         ' The table's pager counts the loans the posted filters let through.
         Assert.Equal({"3", "3", "0", "1"}, result.Skip(result.Length - 4).Select(Function(page) Text.RegularExpressions.Regex.Match(page, "Pagination_TotalItems"">(\d+)<").Groups(1).Value))
+    End Sub
+
+    ' D17 (#98) on a record page: the count of loans from the Fields tab, dropped on the Loans record panel, shows the count
+    ' of all loans on the rebuilt Show record page (it was empty).
+    <Fact>
+    Public Sub BuiltRecordPageShowsTheCountOfLoans()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "CountServed", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
+        DesignerInstall.Run(Function(session As PageSession) session.DropSumAndSave(folder, "Loans", "Show-Loans", "LoansRecordControl", "Count of", "Loans"))
+        Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Loans/Show-Loans.aspx?Loans=1"))
+        Assert.True(built(0) = "Finished." AndAlso Text.RegularExpressions.Regex.Match(built.Last(), "<tr><td>\s*(\d*)\s*</td></tr>").Groups(1).Value = "3", String.Join(Environment.NewLine, built))
     End Sub
 
     ' D18: the Charts tab's table dropped on the panel opens the charts wizard; its index step lists the linked tables by

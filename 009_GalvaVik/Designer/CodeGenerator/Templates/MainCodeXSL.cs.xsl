@@ -18,8 +18,9 @@
      rows, which the designer treats as a filter (InternalUse:TreatAs FieldFilter, as it does a field label there, which is
      no filter), the markup's own control, whose value adds a ColumnValueFilter on its field) before its contents (the
      filters and button),
-     and gives each Literal of the page that looks up a sum of its table (the sums wizard's LOOKUP of its data source)
-     the total of the rows listed, through BaseClasses' GetColumnStatistics with the same filters; a record's panel a
+     and gives each Literal of the page that looks up a query of its table (the sums and counts wizard's LOOKUP of its data
+     source) the query's operation over the rows listed, through BaseClasses' GetColumnStatistics with the same filters (a
+     query of a table no table panel lists: over all its rows, by the first panel, as the charts); a record's panel a
      table of its record's fields, each column's name and value, of the record whose key the page's address gives under
      the table's name (as the designer's links to a record page give it; no key, as on an add page, or a table without
      one: no values), and gives each field value of its table in the layout (Literal, Label, Text Box...) its record's
@@ -245,18 +246,7 @@
                 '                    writer.Write(&quot;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(record.GetValue(column).ToString()) + &quot;&lt;/td&gt;&quot;);&#10;',
                 '                writer.Write(this.Link(this.ResolveUrl(&quot;', cg:GetTablePageURL(*[local-name() = 'Table'], 'Show{SEP}{TABLE_NAME}'), '&quot;), &quot;Show&quot;, record) + this.Link(this.ResolveUrl(&quot;', cg:GetTablePageURL(*[local-name() = 'Table'], 'Edit{SEP}{TABLE_NAME}'), '&quot;), &quot;Edit&quot;, record) + &quot;&lt;/tr&gt;&quot;);&#10;            }&#10;',
                 '            writer.Write(&quot;&lt;/table&gt;&quot;);&#10;')" />
-              <xsl:variable name="panelTable" select="string(*[local-name() = 'Table'])" />
-              <xsl:for-each select="../*[*[local-name() = 'Type'] = 'Literal']">
-                <xsl:variable name="literal" select="string(*[local-name() = 'Name'])" />
-                <xsl:variable name="query" select="normalize-space(substring-before(substring-after(*[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:InitializeFormula']/*[local-name() = 'Value'], 'LOOKUP('), ','))" />
-                <xsl:for-each select="../*[*[local-name() = 'Name'] = $query]/*[local-name() = 'Selects']/*[*[local-name() = 'SQLOperation'] = 'Sum' and *[local-name() = 'Table'] = $panelTable]">
-                  <xsl:value-of select="concat('            System.Web.UI.ITextControl ', $literal, ' = this.FindControl(&quot;', $literal, '&quot;) as System.Web.UI.ITextControl;&#10;',
-                    '            if (', $literal, ' != null &amp;&amp; (whereClause == null || whereClause.RunQuery))&#10;            {&#10;',
-                    '                BaseClasses.Data.SqlBuilderColumnSelection sum = new BaseClasses.Data.SqlBuilderColumnSelection(false, false);&#10;',
-                    '                sum.AddColumn(', $table, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'Field'], '&quot;), BaseClasses.Data.SqlBuilderColumnOperation.OperationType.Sum);&#10;',
-                    '                ', $literal, '.Text = ', $table, '.Instance.GetColumnStatistics(sum, join, filter, null, null, 0, 100);&#10;            }&#10;')" />
-                </xsl:for-each>
-              </xsl:for-each>
+              <xsl:call-template name="totals" />
               <xsl:call-template name="charts" />
               <xsl:text>            base.RenderContents(writer);&#10;        }&#10;</xsl:text>
             </xsl:if>
@@ -330,6 +320,7 @@
                   '            if (', *[local-name() = 'Name'], ' != null &amp;&amp; record != null)&#10;',
                   '                ', *[local-name() = 'Name'], '.Text = record.GetString(', $table, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'Field'], '&quot;));&#10;')" />
               </xsl:for-each>
+              <xsl:call-template name="totals" />
               <xsl:call-template name="charts" />
               <xsl:text>            base.RenderContents(writer);&#10;        }&#10;</xsl:text>
             </xsl:if>
@@ -339,6 +330,37 @@
         </xsl:if>
       </xsl:when>
     </xsl:choose>
+  </xsl:template>
+
+  <!-- Each Literal of the page that looks up a query (the sums and counts wizard's LOOKUP of its data source) given the
+       operation of the query's aggregate over the query's table (a count of records counts its rows): by each table panel of
+       that table, with its filters, else over the whole table by the first panel that renders (a table's or a shown record's). -->
+  <xsl:template name="totals">
+    <xsl:variable name="panel" select="current()" />
+    <xsl:variable name="first" select="not(preceding-sibling::*[*[local-name() = 'Type'] = 'Table' or (*[local-name() = 'Type'] = 'Record' and not(*[local-name() = 'PanelStyle'] = 'AddRec_DTB_Parent' or *[local-name() = 'PanelStyle'] = 'EditRec_DTB_Parent'))])" />
+    <xsl:for-each select="../*[*[local-name() = 'Type'] = 'Literal']">
+      <xsl:variable name="literal" select="string(*[local-name() = 'Name'])" />
+      <xsl:variable name="query" select="normalize-space(substring-before(substring-after(*[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:InitializeFormula']/*[local-name() = 'Value'], 'LOOKUP('), ','))" />
+      <xsl:for-each select="../*[*[local-name() = 'Name'] = $query]">
+        <xsl:variable name="own" select="$panel/*[local-name() = 'Type'] = 'Table' and $panel/*[local-name() = 'Table'] = *[local-name() = 'Table']" />
+        <xsl:variable name="source" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName(*[local-name() = 'Table']), '.Instance')" />
+        <xsl:variable name="aggregate" select="*[local-name() = 'Selects']/*[*[local-name() = 'SQLOperation'] != 'None'][1]" />
+        <xsl:variable name="operation" select="substring-before(substring-after('CountOf:Count Sum:Sum Average:Average Maximum:Max Minimum:Min ', concat($aggregate/*[local-name() = 'SQLOperation'], ':')), ' ')" />
+        <xsl:variable name="column">
+          <xsl:choose>
+            <xsl:when test="string($aggregate/*[local-name() = 'Field']) = ''"><xsl:value-of select="concat('new BaseClasses.Data.StarColumn(1, &quot;', $literal, '&quot;, &quot;', $literal, '&quot;, ', $source, '.TableDefinition, &quot;', $literal, '&quot;)')" /></xsl:when>
+            <xsl:otherwise><xsl:value-of select="concat($source, '.TableDefinition.ColumnList.GetByAnyName(@&quot;', $aggregate/*[local-name() = 'Field'], '&quot;)')" /></xsl:otherwise>
+          </xsl:choose>
+        </xsl:variable>
+        <xsl:if test="$operation != '' and ($own or ($first and not(../*[*[local-name() = 'Type'] = 'Table' and *[local-name() = 'Table'] = current()/*[local-name() = 'Table']])))">
+          <xsl:value-of select="concat('            System.Web.UI.ITextControl ', $literal, ' = this.FindControl(&quot;', $literal, '&quot;) as System.Web.UI.ITextControl;&#10;',
+            '            if (', $literal, ' != null', substring(' &amp;&amp; (whereClause == null || whereClause.RunQuery)', 1, 1000 * $own), ')&#10;            {&#10;',
+            '                BaseClasses.Data.SqlBuilderColumnSelection sum = new BaseClasses.Data.SqlBuilderColumnSelection(false, false);&#10;',
+            '                sum.AddColumn(', $column, ', BaseClasses.Data.SqlBuilderColumnOperation.OperationType.', $operation, ');&#10;',
+            '                ', $literal, '.Text = ', $source, '.GetColumnStatistics(sum, ', substring('join, filter', 1, 1000 * $own), substring('null, null', 1, 1000 * not($own)), ', null, null, 0, 100);&#10;            }&#10;')" />
+        </xsl:if>
+      </xsl:for-each>
+    </xsl:for-each>
   </xsl:template>
 
   <!-- Each chart of the page, filled by the first panel that renders (a table's or a shown record's). -->
