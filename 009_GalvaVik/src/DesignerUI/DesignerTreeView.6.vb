@@ -404,7 +404,7 @@ Partial Class DesignerTreeView
                                 parentTableNode.IsDirty = True
                             End If
                         End If
-                        ' Base class files appear only in all-files mode. Derived code-behind
+                        ' Base class files appear only in all-files mode. Derived class
                         ' files always appear.
                         If isBaseFileAndIsRepository Then
                             If viewAllFilesMode Then
@@ -412,7 +412,7 @@ Partial Class DesignerTreeView
                                 classNode = Me.AddNodeToCodeTree(parentTableNode, fileName, 17, 17, DesignerTreeNode.TreeNodeType.VisualBasicClass, DesignerTreeNode.TreeNodeStatusType.Active, False)
                             End If
                         Else
-                            classNode = Me.AddNodeToCodeTree(parentTableNode, fileName, 17, 17, DesignerTreeNode.TreeNodeType.VisualBasicCodeBehind, DesignerTreeNode.TreeNodeStatusType.Active, False)
+                            classNode = Me.AddNodeToCodeTree(parentTableNode, fileName, 17, 17, DesignerTreeNode.TreeNodeType.VisualBasicClass, DesignerTreeNode.TreeNodeStatusType.Active, False)
                         End If
 
                     ElseIf extension.EndsWith(".cs") Then
@@ -445,7 +445,7 @@ Partial Class DesignerTreeView
                                 classNode = Me.AddNodeToCodeTree(parentTableNode, fileName, 18, 18, DesignerTreeNode.TreeNodeType.CSharpClass, DesignerTreeNode.TreeNodeStatusType.Active, False)
                             End If
                         Else
-                            classNode = Me.AddNodeToCodeTree(parentTableNode, fileName, 18, 18, DesignerTreeNode.TreeNodeType.CSharpCodeBehind, DesignerTreeNode.TreeNodeStatusType.Active, False)
+                            classNode = Me.AddNodeToCodeTree(parentTableNode, fileName, 18, 18, DesignerTreeNode.TreeNodeType.CSharpClass, DesignerTreeNode.TreeNodeStatusType.Active, False)
                         End If
                     End If
 

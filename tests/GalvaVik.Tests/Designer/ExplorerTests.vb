@@ -254,4 +254,42 @@ Public Class ExplorerTests
         Assert.Contains("<DeviceSize>Small</DeviceSize>", File.ReadAllText(Path.Combine(folder, "Master Pages", "MyPageMobile.xml")))
     End Sub
 
+    ' D10 on a copy of the application fixture, built (Rebuild All on the open application): Delete… on a Business Layer
+    ' class (Business Layer > Customers > CustomersRecord.cs) answered No, then Yes; returns the build's message, after
+    ' each answer whether the class file is there, then the message boxes shown.
+    Public Class DeleteClassSession
+        Inherits BuildSession
+
+        Public Function DeleteBusinessLayerClass(file As String) As String()
+            Dim log As New List(Of String) From {RebuildAll(Nothing, False)(0)}
+            Dim tree As DesignerTreeView = MainForm.Instance.objTreeView
+            Dim find As Func(Of TreeNode, TreeNode) = Nothing
+            find = Function(n)
+                       If n.Text = Path.GetFileName(file) Then Return n
+                       n.Expand()
+                       Return n.Nodes.Cast(Of TreeNode)().Select(find).FirstOrDefault(Function(f) f IsNot Nothing)
+                   End Function
+            For Each result As DialogResult In {DialogResult.No, DialogResult.Yes}
+                tree.SelectedNode = find(tree.FindNodeByNodePath("Business Layer\Customers"))
+                Answer("Are you sure you want to delete", result)
+                tree.miDelete.PerformClick()
+                DesignerWindow.Pump(1)
+                log.Add(result.ToString() & " " & IO.File.Exists(file))
+            Next
+            Return log.Concat(Messages).ToArray()
+        End Function
+    End Class
+
+    ' D10: the Business Layer's class nodes were made as code-behind nodes, so Delete… sent them to DeletePage, which looks
+    ' for the page of a code-behind (NullReferenceException before any question); as a Data Access Layer class, it asks.
+    <Fact>
+    Public Sub DeleteOfABusinessLayerClassAsksAndDeletes()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app-delete-class", DesignerFixture.AppName))
+        Dim file As String = Path.Combine(folder, "App_Code", "Business Layer", "CustomersRecord.cs")
+        Dim log As String() = DesignerFixture.Run(Function(s As DeleteClassSession) s.DeleteBusinessLayerClass(file), folder)
+        Dim shown As String = String.Join(Environment.NewLine, log)
+        Assert.True(log.Take(3).SequenceEqual({"Finished.", "No True", "Yes False"}), shown)
+        Assert.True(log.Skip(3).Count(Function(m) m.EndsWith("Are you sure you want to delete CustomersRecord.cs?")) = 2, shown)
+    End Sub
+
 End Class
