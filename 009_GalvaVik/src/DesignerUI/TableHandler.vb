@@ -760,9 +760,9 @@ Namespace DesignerUI
                     Dim tableConnection As String
                     Dim currentTable As String
                     ' Accepts only nodes whose full path starts with "Databases" in any case,
-                    ' splits into exactly five parts on the tree's path separator, and is not the
-                    ' Databases node itself.
-                    If String.Compare(frmMain.objTreeView.CurrentSelectedNode.FullPath.Substring(0, "Databases".Length), "Databases", StringComparison.InvariantCultureIgnoreCase) <> 0 OrElse frmMain.objTreeView.CurrentSelectedNode.FullPath.Split(CChar(frmMain.objTreeView.CurrentSelectedNode.TreeView.PathSeparator)).Length <> 5 OrElse frmMain.objTreeView.CurrentSelectedNode.Text.Equals("Databases") Then
+                    ' splits into at least four parts on the tree's path separator (a table, view or query, or
+                    ' a field under one), and is not the Databases node itself.
+                    If String.Compare(frmMain.objTreeView.CurrentSelectedNode.FullPath.Substring(0, "Databases".Length), "Databases", StringComparison.InvariantCultureIgnoreCase) <> 0 OrElse frmMain.objTreeView.CurrentSelectedNode.FullPath.Split(CChar(frmMain.objTreeView.CurrentSelectedNode.TreeView.PathSeparator)).Length < 4 OrElse frmMain.objTreeView.CurrentSelectedNode.Text.Equals("Databases") Then
                         MessageBox.Show("Please select a table or view in the Databases folder.", "Accept schema changes", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                         ' Relink False makes the Finally skip the dialog, messages and status
                         ' text, while the tree events are still raised.

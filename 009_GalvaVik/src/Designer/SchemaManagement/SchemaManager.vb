@@ -195,7 +195,7 @@ Namespace Designer.SchemaManagement
 #Region " Table schema managers "
 
         Friend Shared Function GetKey(ByVal databaseServer As String, ByVal databaseName As String, ByVal tableName As String) As String
-            Return (databaseServer & "<>" & databaseName & "<>" & tableName).ToUpperInvariant()
+            Return (databaseServer & "<>" & databaseName & "<>" & TableNamingManager.GetTableNameFromTableUniqueName(tableName)).ToUpperInvariant()
         End Function
 
         Private _ManagerKeys As New Dictionary(Of String, TableSchemaManager)
@@ -211,7 +211,7 @@ Namespace Designer.SchemaManagement
         Friend Function GetTableSchemaManager(ByVal databaseServer As String, ByVal databaseName As String, ByVal tableName As String, ByVal connection As BaseClasses.Configuration.DatabaseConnection) As TableSchemaManager
             Dim mgr As TableSchemaManager = GetCachedTableSchemaManager(databaseServer, databaseName, tableName)
             If mgr Is Nothing Then
-                mgr = New TableSchemaManager(tableName, connection, GetCurrentlyLinkedTableDefinition(tableName))
+                mgr = New TableSchemaManager(TableNamingManager.GetTableNameFromTableUniqueName(tableName), connection, GetCurrentlyLinkedTableDefinition(tableName))
                 _ManagerKeys.Add(GetKey(databaseServer, databaseName, tableName), mgr)
             End If
             Return mgr
@@ -247,10 +247,10 @@ Namespace Designer.SchemaManagement
             Return _ManagerKeys.Values.GetEnumerator()
         End Function
 
-        Friend Function GetTableSchemaManagersTableNames() As ArrayList
+        Friend Function GetTableSchemaManagersTableNames(ByVal action As TableSchemaManager.MigrationAction) As ArrayList
             Dim names As New ArrayList
             For Each mgr As TableSchemaManager In _ManagerKeys.Values
-                names.Add(mgr.TableName)
+                If mgr.TableMigrationAction = action Then names.Add(mgr.TableName)
             Next
             Return names
         End Function
