@@ -292,6 +292,18 @@ Public Class PageDesignerTests
         Assert.True(built(0) = "Finished." AndAlso points = "1 10, 2 5, 3 20" AndAlso Text.RegularExpressions.Regex.Match(built(built.Length - 2), "<tr><td>\s*(\d+)\s*</td></tr>").Groups(1).Value = "35", String.Join(Environment.NewLine, built))
     End Sub
 
+    ' D14 (#102): the block editor's ASPX & Other Controls tab lists the GEN tags and the ASPX controls' folders (its install
+    ' data, Design Themes/Common/Controls, was missing: one empty GEN node); a check box dropped on the empty row inserted
+    ' above the Loans table page's panel, File > Save and Rebuild All: the served page holds the check box.
+    <Fact>
+    Public Sub OtherControlsTabDropsAnAspxControlOnThePage()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "OtherControls", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
+        Dim steps As String() = DesignerInstall.Run(Function(session As PageSession) session.DropOtherControlsAndSave(folder, "Loans", "Show-Loans-Table", "ASPX|CheckBox"))
+        Assert.True(steps(0) = "ASPX: Button|CheckBox|CheckBoxList|DropDownList|LinkButton|ListBox|RadioButton|RadioButtonList; GEN: HTML|HyperLink|Image|ImageButton|Label|LinkButton|Literal|PushButton", String.Join(Environment.NewLine, steps))
+        Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Loans/Show-Loans-Table.aspx"))
+        Assert.True(built(0) = "Finished." AndAlso Text.RegularExpressions.Regex.IsMatch(built.Last(), "<span class=""field_input""><input id=""[^""]*CheckBox"" type=""checkbox"""), String.Join(Environment.NewLine, steps.Concat(built)))
+    End Sub
+
     ' The first cell of the panel's layout in the page's file.
     Private Shared Function PanelCell(saved As GalvaVik.Designer.Cdf.ComponentDefinition, panel As String) As String
         Return GalvaVik.Designer.LayoutDefinition.GetLayoutFromString(saved.GetLayoutDefinition()).GetDataLayout(panel, GalvaVik.Designer.LayoutType.PanelLayout).Row(0).Cell(0).Value
@@ -461,6 +473,27 @@ Public Class PageSession
         DesignerWindow.GiveInputFocus(MainForm.Instance)
         grid.Focus()
     End Sub
+
+    ''' <summary>The page open in the layout editor with the toolbox shown, its ASPX & Other Controls tab's nodes (each
+    ''' folder with its children), then a row inserted above the page's first row and each node at the end of a path
+    ''' ("ASPX|CheckBox") dropped on that row's first cell, and File > Save. Returns the nodes, the layout after and the
+    ''' message boxes.</summary>
+    Public Function DropOtherControlsAndSave(folder As String, pageFolder As String, page As String, ParamArray paths As String()) As String()
+        OpenInLayoutEditor(folder, pageFolder, page)
+        MainForm.Instance.miView_Toolbox.PerformClick()
+        DesignerWindow.Pump(1)
+        Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
+        ToolboxNode(editor.GTab.trFields, "ASPX")
+        Dim steps As New List(Of String) From {String.Join("; ", editor.GTab.trFields.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text & ": " & String.Join("|", n.Nodes.Cast(Of TreeNode)().Select(Function(c) c.Text))))}
+        InsertRowAbove()
+        For Each p As String In paths
+            DragToFirstCell(editor.GTab.trFields, ToolboxNode(editor.GTab.trFields, "ASPX", p.Split("|"c)))
+        Next
+        steps.Add(Layout())
+        MainForm.Instance.miFile_Save.PerformClick()
+        DesignerWindow.Pump(1)
+        Return steps.Concat(Boxes()).ToArray()
+    End Function
 
     ''' <summary>The page's panel opened in the layout editor, the field dragged from the Fields tab of the toolbox and dropped
     ''' on the panel's first cell, and File > Save.</summary>
@@ -838,6 +871,41 @@ Public Class PageSession
         GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New DragEventArgs(New DataObject(node), 0, screen.X, screen.Y, DragDropEffects.Copy, DragDropEffects.Copy)})
         DesignerWindow.Pump(1)
     End Sub
+
+    ''' <summary>The node dragged from its toolbox tree as a user drags it (the tree's ItemDrag, whose drag the mouse button,
+    ''' pressed and released through the X server's test extension, ends: Mono delivers no drop within the program on a
+    ''' screen with no window manager) and what the drag carried dropped on the grid's first cell.</summary>
+    Protected Sub DragToFirstCell(tree As TreeView, node As TreeNode)
+        Dim dnd As Object = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11").GetField("Dnd", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
+        Dim carried As Func(Of Object) = Function()
+                                             Dim drag As Object = dnd.GetType().GetField("drag_data", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(dnd)
+                                             Return drag.GetType().GetField("Data").GetValue(drag)
+                                         End Function
+        Dim payload As Object = Nothing
+        Dim mouse As New Threading.Thread(Sub()
+                                              Dim display As IntPtr = XOpenDisplay(IntPtr.Zero)
+                                              Dim until As Date = Date.Now.AddSeconds(30)
+                                              While payload Is Nothing AndAlso Date.Now < until
+                                                  Threading.Thread.Sleep(200)
+                                                  payload = carried()
+                                              End While
+                                              XTestFakeButtonEvent(display, 1, True, 0)
+                                              XFlush(display)
+                                              Threading.Thread.Sleep(200)
+                                              XTestFakeButtonEvent(display, 1, False, 0)
+                                              XFlush(display)
+                                              XCloseDisplay(display)
+                                          End Sub)
+        mouse.Start()
+        GetType(TreeView).GetMethod("OnItemDrag", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tree, {New ItemDragEventArgs(MouseButtons.Left, node)})
+        mouse.Join()
+        DropOnFirstCell(tree, CType(payload, TreeNode))
+    End Sub
+
+    Private Declare Function XOpenDisplay Lib "libX11.so.6" (name As IntPtr) As IntPtr
+    Private Declare Function XFlush Lib "libX11.so.6" (display As IntPtr) As Integer
+    Private Declare Function XCloseDisplay Lib "libX11.so.6" (display As IntPtr) As Integer
+    Private Declare Function XTestFakeButtonEvent Lib "libXtst.so.6" (display As IntPtr, button As UInteger, press As Boolean, delay As ULong) As Integer
 
     ''' <summary>The message boxes shown but the edition's build limit refusing the live preview's build.</summary>
     Private Function Boxes() As IEnumerable(Of String)
