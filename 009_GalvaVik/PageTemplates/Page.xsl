@@ -3,7 +3,8 @@
      Plainest form: of the designer's version (11.1.0, that of its libraries), the page (Self: its Type, Page when it names none, its Name, the folder its files are generated in and the master page it takes, if any) composed of its panels, each a component of its name bound to its table
      (Type Table for a panel of many records, Record for one), of its style (PanelStyle, the prototype in Designer/PanelStyles.xml the layout editor reads) when it names one,
      a table's with its Number of rows (PageSize) and its pagination, when it has one, a component of the pagination's name bound to it (InternalUse:TableControl, as BindPagination binds it),
-     and a component for each of its filters' controls (its name, or its from and to names for a range), of the filter's type on its field and table. -->
+     and a component for each of its filters' controls (its name, or its from and to names for a range), of the filter's type on its field and table;
+     a page has its title, a Literal named PageTitle whose Text is the page's Title (its Name when it has none). -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns="http://www.galvavik.com/designer">
   <xsl:output method="xml" indent="yes" omit-xml-declaration="yes" />
   <xsl:param name="gOutputType" select="'CBF'" />
@@ -28,6 +29,13 @@
             <xsl:if test="contains(PanelType, 'Multiple')"><PassthroughAttributes><Attribute><Name>PageSize</Name><Value><xsl:value-of select="PageSize" /></Value></Attribute></PassthroughAttributes></xsl:if>
           </ContainedComponent>
         </xsl:for-each>
+        <xsl:if test="not(normalize-space(Self/Type)) or Self/Type = 'Page'">
+          <ContainedComponent>
+            <Name>PageTitle</Name>
+            <Type>Literal</Type>
+            <PassthroughAttributes><Attribute><Name>Text</Name><Value><xsl:choose><xsl:when test="normalize-space(Self/Title)"><xsl:value-of select="Self/Title" /></xsl:when><xsl:otherwise><xsl:value-of select="Self/Name" /></xsl:otherwise></xsl:choose></Value></Attribute></PassthroughAttributes>
+          </ContainedComponent>
+        </xsl:if>
         <xsl:for-each select="Panels/Panel[contains(PanelType, 'Multiple') and normalize-space(Pagination)]">
           <ContainedComponent>
             <Name><xsl:value-of select="Pagination" /></Name>

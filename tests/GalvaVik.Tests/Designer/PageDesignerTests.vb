@@ -304,6 +304,18 @@ Public Class PageDesignerTests
         Assert.True(built(0) = "Finished." AndAlso Text.RegularExpressions.Regex.IsMatch(built.Last(), "<span class=""field_input""><input id=""[^""]*CheckBox"" type=""checkbox"""), String.Join(Environment.NewLine, steps.Concat(built)))
     End Sub
 
+    ' D14 (#107): on the Loans table page of a new application, the page chosen in the property sheet and its Display row's
+    ' "…" pressed: the dialog's Page Title is enabled and shows the page's title (the pages the page builder made had no
+    ' PageTitle literal: disabled); Loans List typed there, OK, File > Save and Rebuild All: the served page's title is it.
+    <Fact>
+    Public Sub DisplayDialogsPageTitleIsServed()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "PageTitle", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
+        Dim steps As String() = DesignerInstall.Run(Function(session As PageSession) session.PageTitleTypedAndSaved(folder, "Loans", "Show-Loans-Table", "Loans List"))
+        Assert.Equal({"Page Title enabled True: Show-Loans-Table"}, steps)
+        Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Loans/Show-Loans-Table.aspx"))
+        Assert.True(built(0) = "Finished." AndAlso Text.RegularExpressions.Regex.IsMatch(built.Last(), "<title>\s*Loans List\s*</title>"), String.Join(Environment.NewLine, built))
+    End Sub
+
     ' The first cell of the panel's layout in the page's file.
     Private Shared Function PanelCell(saved As GalvaVik.Designer.Cdf.ComponentDefinition, panel As String) As String
         Return GalvaVik.Designer.LayoutDefinition.GetLayoutFromString(saved.GetLayoutDefinition()).GetDataLayout(panel, GalvaVik.Designer.LayoutType.PanelLayout).Row(0).Cell(0).Value
@@ -490,6 +502,32 @@ Public Class PageSession
             DragToFirstCell(editor.GTab.trFields, ToolboxNode(editor.GTab.trFields, "ASPX", p.Split("|"c)))
         Next
         steps.Add(Layout())
+        MainForm.Instance.miFile_Save.PerformClick()
+        DesignerWindow.Pump(1)
+        Return steps.Concat(Boxes()).ToArray()
+    End Function
+
+    ''' <summary>The page open in the layout editor, the page chosen in the property sheet (View > Properties) and its Display
+    ''' row's "…" pressed: in the dialog, its Page Title's state and text, then the title typed there and OK; File > Save.</summary>
+    Public Function PageTitleTypedAndSaved(folder As String, pageFolder As String, page As String, title As String) As String()
+        OpenInLayoutEditor(folder, pageFolder, page)
+        MainForm.Instance.miView_Property.PerformClick()
+        DesignerWindow.Pump(1)
+        Dim sheet As PropertySheet = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.PropertySheet
+        sheet.SelectedControlName = "PAGE"
+        DesignerWindow.Pump(1)
+        Dim display As GridItem = DesignerWindow.GridProperty(sheet.propertyGridEx1, "Display")
+        Dim editor As Drawing.Design.UITypeEditor = CType(display.PropertyDescriptor.GetEditor(GetType(Drawing.Design.UITypeEditor)), Drawing.Design.UITypeEditor)
+        Dim steps As New List(Of String)
+        Drive(Of BindingWizard)(Sub() editor.EditValue(CType(display, System.ComponentModel.ITypeDescriptorContext), CType(display, IServiceProvider), display.Value),
+            Function() Application.OpenForms.OfType(Of BindingWizard)().FirstOrDefault(),
+            Sub(d)
+                Dim binder As SelfStyleBinder = DesignerWindow.AllControls(d).OfType(Of SelfStyleBinder)().First()
+                steps.Add("Page Title enabled " & binder.PnlPageTitle.Enabled & ": " & binder.txtTextBox.Text)
+                binder.txtTextBox.Text = title
+                d.btnOK.PerformClick()
+            End Sub,
+            Sub(d) d.Close())
         MainForm.Instance.miFile_Save.PerformClick()
         DesignerWindow.Pump(1)
         Return steps.Concat(Boxes()).ToArray()

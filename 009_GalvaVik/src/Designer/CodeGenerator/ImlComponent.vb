@@ -599,7 +599,7 @@ SkipLogic:
 
         Friend Overridable Function GetPageDirectiveTemplate() As String
             Const strPageDirectiveTemplate As String = _
-                "<%@ Page Language=""${CodeLanguage}"" EnableEventValidation=""false"" AutoEventWireup=""false"" ${CodeBehindName}=""${CodeBehindFile}"" Culture=""${CultureName}"" MasterPageFile=""${MasterPageFile}"" Inherits=""${AppNameSpace}.${SafeClassName}"" %>"
+                "<%@ Page Language=""${CodeLanguage}"" EnableEventValidation=""false"" AutoEventWireup=""false"" ${CodeBehindName}=""${CodeBehindFile}"" Culture=""${CultureName}"" MasterPageFile=""${MasterPageFile}"" Title=""${PageTitleTemplate}"" Inherits=""${AppNameSpace}.${SafeClassName}"" %>"
             Return strPageDirectiveTemplate
         End Function
 

@@ -54,7 +54,7 @@ Namespace Designer.CodeGenerator
             directive.Replace("${CultureName}", SessionState.ItemAsString("DesignerCulture"))
 
             ' These flags record whether the optional placeholders received a value. Any
-            ' placeholder still unfilled is replaced with an empty string after this block.
+            ' placeholder still unfilled is replaced with an empty string (the title with its attribute) after this block.
             Dim foundMasterPage As Boolean = False
             Dim foundPageTitle As Boolean = False
             If Not PanelDefinition Is Nothing Then
@@ -93,7 +93,7 @@ Namespace Designer.CodeGenerator
                 directive.Replace("${MasterPageFile}", "")
             End If
             If Not foundPageTitle Then
-                directive.Replace("${PageTitleTemplate}", "")
+                directive.Replace(" Title=""${PageTitleTemplate}""", "")
             End If
 
             ' If app type is framework 2 we add the asp script manager to all code-front pages.
