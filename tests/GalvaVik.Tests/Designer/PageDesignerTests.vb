@@ -488,7 +488,7 @@ Public Class PageSession
 
     ''' <summary>The page open in the layout editor with the toolbox shown, its ASPX & Other Controls tab's nodes (each
     ''' folder with its children), then a row inserted above the page's first row and each node at the end of a path
-    ''' ("ASPX|CheckBox") dropped on that row's first cell, and File > Save. Returns the nodes, the layout after and the
+    ''' ("ASPX|CheckBox") dragged onto that row's first cell (DragToFirstCell), and File > Save. Returns the nodes, the layout after and the
     ''' message boxes.</summary>
     Public Function DropOtherControlsAndSave(folder As String, pageFolder As String, page As String, ParamArray paths As String()) As String()
         OpenInLayoutEditor(folder, pageFolder, page)
