@@ -90,17 +90,19 @@ Public Class PageDesignerTests
     ' names) and the page's layout shows it in the cell it was dropped on; File > Save writes the panel to the page's
     ' file. A related table (Orders, by its key to Customers) dropped on the page's panel goes the same way; Rebuild All
     ' then builds the page with both (the one beside the page's panel in its cell had been left out of the markup, the
-    ' related one nested in itself: CS0102), and the served page lists the three tables' rows.
+    ' related one nested in itself: CS0102), and the served page lists the three tables' rows. A field's label dropped on
+    ' the Products panel's layout is built inside the panel's control and served.
     <Fact>
     Public Sub DroppedTablePanelIsAddedToThePage()
         Dim folder As String = Copy("TablePanel")
         ' The toolbox shown is kept in the designer's settings for its next start: they are put back after.
         Dim settings As String = Path.Combine(DesignerInstall.Root(), "Designer", "Designer.config")
         Dim kept As String = File.ReadAllText(settings)
-        Dim steps, related As String()
+        Dim steps, related, labelled As String()
         Try
             steps = DesignerInstall.Run(Function(session As PageSession) session.DropTablePanelAndSave(folder, "Customers", "Show-Customers-Table", Nothing, "Data Entry Form for", "Unrelated Tables", "Products"))
             related = DesignerInstall.Run(Function(session As PageSession) session.DropTablePanelAndSave(folder, "Customers", "Show-Customers-Table", "CustomersTableControl", "Data Entry Form for", "Orders"))
+            labelled = DesignerInstall.Run(Function(session As PageSession) session.DropFieldAndSave(folder, "Customers", "Show-Customers-Table", "ProductsTableControl", "Name", "Labels for"))
         Finally
             File.WriteAllText(settings, kept)
         End Try
@@ -110,9 +112,13 @@ Public Class PageDesignerTests
         Assert.Contains("<GEN:TABLE NAME=""ProductsTableControl""/>", GalvaVik.Designer.LayoutDefinition.GetLayoutFromString(saved.GetLayoutDefinition()).GetLayoutByType(GalvaVik.Designer.LayoutType.PageLayout).Row(0).Cell(0).Value)
         Assert.True(saved.IsCompositorExisting("ProductsTableControl"))
         Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Customers/Show-Customers-Table.aspx"))
-        Dim shown As String = String.Join(Environment.NewLine, related.Concat(built))
+        Dim shown As String = String.Join(Environment.NewLine, related.Concat(labelled).Concat(built))
         Assert.True(built(0) = "Finished." AndAlso built(built.Length - 1).Contains("<td>Ann</td><td>Oslo</td>") AndAlso built(built.Length - 1).Contains("<td>Pad</td><td>4.00</td>") AndAlso
                     built(built.Length - 1).Contains("<td>2</td><td>2</td><td>2</td><td>1</td>"), shown)
+        ' The Products panel's label is inside its control in the built page's markup (its layout had been left out), and served.
+        Dim markup As String = File.ReadAllText(Path.Combine(folder, "Customers", "Show-Customers-Table.aspx"))
+        Assert.True(Text.RegularExpressions.Regex.IsMatch(markup, "id=""ProductsTableControl"".*id=""NameLabel"" Text=""Name"".*</GalvaVikApp:ProductsTableControl>", Text.RegularExpressions.RegexOptions.Singleline) AndAlso
+                    Text.RegularExpressions.Regex.IsMatch(built(built.Length - 1), "id=""ctl00_PageSection_ProductsTableControl"".*<span id=""ctl00_PageSection_NameLabel"">Name</span>", Text.RegularExpressions.RegexOptions.Singleline), markup & shown)
     End Sub
 
     ' D17: the sum of a field dropped from the Fields tab opens the sums and counts wizard; its Finish, refused by the edition
@@ -462,13 +468,13 @@ Public Class PageSession
         grid.Focus()
     End Sub
 
-    ''' <summary>The page's panel opened in the layout editor, the field dragged from the Fields tab of the toolbox and dropped
-    ''' on the panel's first cell, and File > Save.</summary>
-    Public Function DropFieldAndSave(folder As String, pageFolder As String, page As String, panel As String, field As String) As String()
+    ''' <summary>The page's panel opened in the layout editor, the field (its value, or with group "Labels for" its label)
+    ''' dragged from the Fields tab of the toolbox and dropped on the panel's first cell, and File > Save.</summary>
+    Public Function DropFieldAndSave(folder As String, pageFolder As String, page As String, panel As String, field As String, Optional group As String = "Fields for") As String()
         OpenPanel(folder, pageFolder, page, panel)
         Dim steps As New List(Of String) From {Layout()}
         Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
-        DropOnFirstCell(editor.FTab.trFields, ToolboxNode(editor.FTab.trFields, "Fields", "Fields for", field))
+        DropOnFirstCell(editor.FTab.trFields, ToolboxNode(editor.FTab.trFields, "Fields", group, field))
         steps.Add(Layout())
         MainForm.Instance.miFile_Save.PerformClick()
         DesignerWindow.Pump(1)

@@ -5,7 +5,8 @@
      epilog (a master page's, or a page's that takes none, in a document whose head and form run at the server, as the
      theme and the controls need; a page on a master has its content in its prolog and epilog); where a cell places a
      panel (GEN:Panel NAME), the panel's control (GEN:Table of that name) is around the panel's layout, beside the rest of
-     the cell; the GEN tags of each cell and of the control are turned into ASP.NET markup by ProcessGenTags, once. -->
+     the cell, as a dropped panel control (GEN:TABLE, GEN:RECORD, GEN:PANEL) whose name a layout of the page has is around
+     that layout; the GEN tags of each cell and of the control are turned into ASP.NET markup by ProcessGenTags, once. -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns:gen="urn:ASPCodeGenFunctions">
   <xsl:output method="text" />
   <xsl:template match="/">
@@ -37,16 +38,28 @@
 
   <xsl:template name="cell">
     <xsl:param name="value" />
-    <xsl:variable name="panel" select="substring-before(substring-after($value, '&lt;GEN:Panel NAME=&quot;'), '&quot;')" />
+    <xsl:variable name="tag">
+      <xsl:choose>
+        <xsl:when test="contains($value, '&lt;GEN:Panel NAME=&quot;')">Panel</xsl:when>
+        <xsl:when test="//Layout[@Name = substring-before(substring-after($value, '&lt;GEN:TABLE NAME=&quot;'), '&quot;')]">TABLE</xsl:when>
+        <xsl:when test="//Layout[@Name = substring-before(substring-after($value, '&lt;GEN:RECORD NAME=&quot;'), '&quot;')]">RECORD</xsl:when>
+        <xsl:when test="//Layout[@Name = substring-before(substring-after($value, '&lt;GEN:PANEL NAME=&quot;'), '&quot;')]">PANEL</xsl:when>
+      </xsl:choose>
+    </xsl:variable>
+    <xsl:variable name="open" select="concat('&lt;GEN:', $tag, ' NAME=&quot;')" />
+    <xsl:variable name="control" select="concat(substring('Table', 1, 5 * ($tag = 'Panel')), substring($tag, 1, 6 * ($tag != 'Panel')))" />
+    <xsl:variable name="panel" select="substring-before(substring-after($value, $open), '&quot;')" />
     <xsl:choose>
       <xsl:when test="$panel != ''">
-        <xsl:value-of select="gen:ProcessGenTags(substring-before($value, '&lt;GEN:Panel NAME=&quot;'))" />
-        <xsl:variable name="tags" select="gen:ProcessGenTags(concat('&lt;GEN:Table NAME=&quot;', $panel, '&quot;&gt;{LAYOUT}&lt;/GEN:Table&gt;'))" />
+        <xsl:call-template name="cell">
+          <xsl:with-param name="value" select="substring-before($value, $open)" />
+        </xsl:call-template>
+        <xsl:variable name="tags" select="gen:ProcessGenTags(concat('&lt;GEN:', $control, ' NAME=&quot;', $panel, '&quot;&gt;{LAYOUT}&lt;/GEN:', $control, '&gt;'))" />
         <xsl:value-of select="substring-before($tags, '{LAYOUT}')" />
         <xsl:apply-templates select="//Layout[@Name = $panel]" />
         <xsl:value-of select="substring-after($tags, '{LAYOUT}')" />
         <xsl:call-template name="cell">
-          <xsl:with-param name="value" select="substring-after(substring-after($value, '&lt;GEN:Panel NAME=&quot;'), '&gt;')" />
+          <xsl:with-param name="value" select="substring-after(substring-after($value, $open), '&gt;')" />
         </xsl:call-template>
       </xsl:when>
       <xsl:otherwise>
