@@ -2,7 +2,7 @@
 <!-- Page definition to component definition (PageCreator: compiled at start, run for each new page with gOutputType and gCheckSum).
      Plainest form: of the designer's version (11.1.0, that of its libraries), the page (Self: its Type, Page when it names none, its Name, the folder its files are generated in and the master page it takes, if any) composed of its panels, each a component of its name bound to its table
      (Type Table for a panel of many records, Record for one), of its style (PanelStyle, the prototype in Designer/PanelStyles.xml the layout editor reads) when it names one,
-     a table's with its Number of rows (PageSize) and its pagination, when it has one, a component of the pagination's name bound to it (InternalUse:TableControl, as BindPagination binds it),
+     a table's with its Number of rows (PageSize), a related table's with its key to the panel it is on (Querys), and its pagination, when it has one, a component of the pagination's name bound to it (InternalUse:TableControl, as BindPagination binds it),
      and a component for each of its filters' controls (its name, or its from and to names for a range), of the filter's type on its field and table. -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns="http://www.galvavik.com/designer">
   <xsl:output method="xml" indent="yes" omit-xml-declaration="yes" />
@@ -26,6 +26,7 @@
             <xsl:if test="@StyleName"><PanelStyle><xsl:value-of select="@StyleName" /></PanelStyle></xsl:if>
             <Table><xsl:value-of select="TableName" /></Table>
             <xsl:if test="contains(PanelType, 'Multiple')"><PassthroughAttributes><Attribute><Name>PageSize</Name><Value><xsl:value-of select="PageSize" /></Value></Attribute></PassthroughAttributes></xsl:if>
+            <xsl:apply-templates select="*[local-name() = 'Querys'][*]" mode="component" />
           </ContainedComponent>
         </xsl:for-each>
         <xsl:for-each select="Panels/Panel[contains(PanelType, 'Multiple') and normalize-space(Pagination)]">
@@ -46,5 +47,10 @@
         </xsl:for-each>
       </ComposedOf>
     </ComponentDefinition>
+  </xsl:template>
+
+  <!-- A panel's key to the panel it is on (Querys), in the component definition's namespace. -->
+  <xsl:template match="*" mode="component">
+    <xsl:element name="{local-name()}"><xsl:apply-templates mode="component" /></xsl:element>
   </xsl:template>
 </xsl:stylesheet>

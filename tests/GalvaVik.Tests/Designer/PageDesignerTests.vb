@@ -121,6 +121,33 @@ Public Class PageDesignerTests
                     Text.RegularExpressions.Regex.IsMatch(built(built.Length - 1), "id=""ctl00_PageSection_ProductsTableControl"".*<span id=""ctl00_PageSection_NameLabel"">Name</span>", Text.RegularExpressions.RegexOptions.Singleline), markup & shown)
     End Sub
 
+    ' D14 on a record page: a related table (Members by the loan's guarantor, GuarantorID) dropped from the Reports and Forms
+    ' tab on the Loans record panel of Edit-Loans keeps its key to the record panel, and the rebuilt page lists for each loan
+    ' its guarantor alone (it listed every member), none without a loan.
+    <Fact>
+    Public Sub RelatedTablePanelListsTheRecordsRelatedRows()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "RelatedPanel", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
+        Dim settings As String = Path.Combine(DesignerInstall.Root(), "Designer", "Designer.config")
+        Dim kept As String = File.ReadAllText(settings)
+        Try
+            DesignerInstall.Run(Function(session As PageSession) session.DropTablePanelAndSave(folder, "Loans", "Edit-Loans", "LoansRecordControl", "Report for", "Members (GuarantorID"))
+        Finally
+            File.WriteAllText(settings, kept)
+        End Try
+        Dim database As New MySql.Data.MySqlClient.MySqlConnectionStringBuilder(DesignerFixture.Database())
+        database.Database &= "_loans"
+        Dim result As String()
+        BaseClassesDatabaseTests.ExecuteOn(database.ConnectionString, "UPDATE Loans SET GuarantorID = 1 WHERE LoanID = 2")
+        Try
+            result = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Loans/Edit-Loans.aspx?Loans=1", "Loans/Edit-Loans.aspx?Loans=2", "Loans/Edit-Loans.aspx"))
+        Finally
+            BaseClassesDatabaseTests.ExecuteOn(database.ConnectionString, "UPDATE Loans SET GuarantorID = 2 WHERE LoanID = 2")
+        End Try
+        Dim listed As Func(Of String, String) = Function(page) String.Join("|", {"<td>1</td><td>Ann</td>", "<td>2</td><td>Bob</td>"}.Where(Function(row) page.Contains(row)))
+        Assert.True(result(0) = "Finished." AndAlso listed(result(result.Length - 3)) = "<td>2</td><td>Bob</td>" AndAlso listed(result(result.Length - 2)) = "<td>1</td><td>Ann</td>" AndAlso
+                    listed(result(result.Length - 1)) = "" AndAlso result(result.Length - 1).Contains("MembersTableControl"), String.Join(Environment.NewLine, result))
+    End Sub
+
     ' D17: the sum of a field dropped from the Fields tab opens the sums and counts wizard; its Finish, refused by the edition
     ' (AggregateFunctions), leaves the wizard open with its name; begun past that check, Finish adds the sum and the query it reads to the page, the sum placed on the cell, and File > Save
     ' writes them.

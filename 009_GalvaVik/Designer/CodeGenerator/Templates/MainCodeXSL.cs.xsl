@@ -81,7 +81,7 @@
             <xsl:if test="$edits">, System.Web.UI.INamingContainer</xsl:if>
             <xsl:text>&#10;    {&#10;</xsl:text>
             <xsl:if test="*[local-name() = 'Type'] = 'Record'">
-              <xsl:value-of select="concat('        protected virtual string RecordKey()&#10;        {&#10;',
+              <xsl:value-of select="concat('        protected internal virtual string RecordKey()&#10;        {&#10;',
                 '            string id = this.Page.Request.Unvalidated.QueryString[&quot;', *[local-name() = 'Table'], '&quot;];&#10;',
                 '            return id != null &amp;&amp; BaseClasses.Configuration.ApplicationSettings.Current.URLParametersEncrypted ? new BaseClasses.Utils.Crypto().Decrypt(id, BaseClasses.Configuration.ApplicationSettings.Current.URLEncryptionKey, false) : id;&#10;        }&#10;&#10;')" />
             </xsl:if>
@@ -91,6 +91,7 @@
               <xsl:variable name="where">
                 <xsl:choose>
                   <xsl:when test="*[local-name() = 'QueryDefinition']"><xsl:value-of select="cg:GetQueryDefinitionCode($definition, *[local-name() = 'Name'])" /></xsl:when>
+                  <xsl:when test="../*[*[local-name() = 'Type'] = 'Record' and *[local-name() = 'Name'] = current()/*[local-name() = 'Querys']/*/*[local-name() = 'RightQueryContent']/*[local-name() = 'Prefix']]"><xsl:call-template name="related" /></xsl:when>
                   <xsl:otherwise>return null;&#10;</xsl:otherwise>
                 </xsl:choose>
               </xsl:variable>
@@ -390,6 +391,25 @@
         </xsl:for-each>
       </xsl:for-each>
     </xsl:if>
+  </xsl:template>
+
+  <!-- The WHERE of a related table's panel in a record panel (its Querys, as the page builder keeps a related panel's key):
+       the rows whose key is the shown record's, none without a record. -->
+  <xsl:template name="related">
+    <xsl:variable name="record" select="../*[*[local-name() = 'Name'] = current()/*[local-name() = 'Querys']/*/*[local-name() = 'RightQueryContent']/*[local-name() = 'Prefix']]" />
+    <xsl:variable name="parent" select="concat($gNamespace, '.Business.', cg:GetTableAccessClassName($record/*[local-name() = 'Table']))" />
+    <xsl:value-of select="concat('Base', $record/*[local-name() = 'Name'], ' panel = null;&#10;',
+      '            for (System.Web.UI.Control c = this.Parent; c != null &amp;&amp; panel == null; c = c.Parent)&#10;                panel = c as Base', $record/*[local-name() = 'Name'], ';&#10;',
+      '            string id = panel == null ? null : panel.RecordKey();&#10;',
+      '            BaseClasses.IPrimaryKeyTable keyed = ', $parent, '.Instance as BaseClasses.IPrimaryKeyTable;&#10;',
+      '            BaseClasses.IRecord record = id == null || keyed == null ? null : keyed.GetRecordData(id, false);&#10;',
+      '            BaseClasses.Data.WhereClause whereClause = new BaseClasses.Data.WhereClause();&#10;',
+      '            whereClause.RunQuery = record != null;&#10;')" />
+    <xsl:for-each select="*[local-name() = 'Querys']/*">
+      <xsl:value-of select="concat('            if (record != null)&#10;                whereClause.iAND(', $gNamespace, '.Business.', cg:GetTableAccessClassName(../../*[local-name() = 'Table']), '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'LeftQueryContent']/*[local-name() = 'Suffix'],
+        '&quot;), BaseClasses.Data.BaseFilter.ComparisonOperator.EqualsTo, record.GetString(', $parent, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'RightQueryContent']/*[local-name() = 'Suffix'], '&quot;)));&#10;')" />
+    </xsl:for-each>
+    <xsl:text>            return whereClause;&#10;</xsl:text>
   </xsl:template>
 
   <xsl:template name="class">
