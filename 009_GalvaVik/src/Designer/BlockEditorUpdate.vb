@@ -82,6 +82,11 @@ Namespace Designer
                 If Not [Enum].TryParse(tag.LocalName, True, componentType) Then Continue For
 
                 Dim attrGroup As New ComponentAttributeGroup(tag.Identifier, componentType.ToString())
+                ' A page or grand total takes its type and scope (the tag's) as PanelBinder.BindFieldStatistic writes them; it is no filter.
+                If componentType = Generated.ComponentType.FieldStatistic Then
+                    attrGroup.CreateOrUpdateAttribute("FieldStatisticType", "Sum")
+                    attrGroup.CreateOrUpdateAttribute("FieldStatisticScope", tag.GetAttribute("Scope"))
+                End If
                 If Not String.IsNullOrEmpty(insideControl) Then
                     attrGroup.CreateOrUpdateAttribute("InsideControl", insideControl)
                 End If
@@ -101,7 +106,7 @@ Namespace Designer
                 End If
                 attrGroup.InsideItemTemplate = insideItemTemplate
                 Dim internalTreatAs As String = BlockEditor.GetInternalTreatAs(insideItemTemplate, tag.Name)
-                If internalTreatAs <> "" Then
+                If internalTreatAs <> "" AndAlso componentType <> Generated.ComponentType.FieldStatistic Then
                     attrGroup.CreateOrUpdatePassthroughAttribute("InternalUse:TreatAs", internalTreatAs)
                 End If
                 cdf.AddCompositor(tag.Identifier, attrGroup)

@@ -183,6 +183,19 @@ Public Class PageDesignerTests
         Assert.Equal({"3", "3", "0", "1"}, result.Skip(result.Length - 4).Select(Function(page) Text.RegularExpressions.Regex.Match(page, "Pagination_TotalItems"">(\d+)<").Groups(1).Value))
     End Sub
 
+    ' D17: the Fields tab's Page Total and Grand Total of the loans' days dropped on the Loans table page and saved; on the
+    ' rebuilt page, at its page size of 10 and on both pages of a page size of 2 (Go, then Next), the page total sums the
+    ' days of the loans the page shows, the grand total those of every loan (they were empty labels).
+    <Fact>
+    Public Sub BuiltPageAndGrandTotalsSumTheDays()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "TotalsServed", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
+        DesignerInstall.Run(Function(session As PageSession) session.DropFieldsAndSave(folder, "Loans", "Show-Loans-Table", "LoansTableControl", "Page Total|Loans|Days", "Grand Total|Loans|Days"))
+        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndPage(folder, "Loans/Show-Loans-Table.aspx", "PageSize=2|PageSizeButton", "NextPage"))
+        Dim total As Func(Of String, String, String) = Function(page, name) Text.RegularExpressions.Regex.Match(page, name & """[^>]*>([^<]*)<").Groups(1).Value
+        Assert.True(result(0) = "Finished.", String.Join(Environment.NewLine, result))
+        Assert.Equal({"35 35", "15 35", "20 35"}, result.Skip(result.Length - 3).Select(Function(page) total(page, "DaysPageTotal") & " " & total(page, "DaysGrandTotal")))
+    End Sub
+
     ' D18: the Charts tab's table dropped on the panel opens the charts wizard; its index step lists the linked tables by
     ' their display names and draws its preview chart (on the chart stand-in beside the program, not Mono's copy); a column
     ' of the table chosen, the preview shows the count of orders by it from the database; the wizard's Finish, refused by
@@ -473,6 +486,19 @@ Public Class PageSession
         MainForm.Instance.miFile_Save.PerformClick()
         DesignerWindow.Pump(1)
         Return steps.Concat(Boxes()).ToArray()
+    End Function
+
+    ''' <summary>The toolbox paths under the Fields tab ("Page Total|Loans|Days") dropped in turn on the panel's first cell, and
+    ''' File > Save; returns the message boxes.</summary>
+    Public Function DropFieldsAndSave(folder As String, pageFolder As String, page As String, panel As String, ParamArray paths As String()) As String()
+        OpenPanel(folder, pageFolder, page, panel)
+        Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
+        For Each path As String In paths
+            DropOnFirstCell(editor.FTab.trFields, ToolboxNode(editor.FTab.trFields, "Fields", path.Split("|"c)))
+        Next
+        MainForm.Instance.miFile_Save.PerformClick()
+        DesignerWindow.Pump(1)
+        Return Boxes().ToArray()
     End Function
 
     ''' <summary>The field's label dropped from the Fields tab of the toolbox on the panel's first cell and View > Properties;

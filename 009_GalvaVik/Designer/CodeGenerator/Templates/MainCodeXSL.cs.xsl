@@ -257,6 +257,25 @@
                     '                ', $literal, '.Text = ', $table, '.Instance.GetColumnStatistics(sum, join, filter, null, null, 0, 100);&#10;            }&#10;')" />
                 </xsl:for-each>
               </xsl:for-each>
+              <!-- Each page total (FieldStatistic, Scope CurrentPage) of its table the sum of its field over the rows shown, a grand total (AllPages) over all the filters select. -->
+              <xsl:for-each select="../*[*[local-name() = 'Type'] = 'FieldStatistic' and *[local-name() = 'Table'] = $panelTable]">
+                <xsl:value-of select="concat('            System.Web.UI.ITextControl ', *[local-name() = 'Name'], ' = this.FindControl(&quot;', *[local-name() = 'Name'], '&quot;) as System.Web.UI.ITextControl;&#10;',
+                  '            if (', *[local-name() = 'Name'], ' != null &amp;&amp; (whereClause == null || whereClause.RunQuery))&#10;            {&#10;',
+                  '                BaseClasses.Data.BaseColumn column = ', $table, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'Field'], '&quot;);&#10;')" />
+                <xsl:choose>
+                  <xsl:when test="*[local-name() = 'FieldStatisticScope'] = 'CurrentPage'">
+                    <xsl:value-of select="concat('                decimal total = 0;&#10;',
+                      '                foreach (BaseClasses.Data.BaseRecord record in ', $table, '.Instance.GetRecordList(join, filter, null, orderBy, pageIndex, pageSize))&#10;',
+                      '                    total += record.GetValue(column).ToDecimal();&#10;',
+                      '                ', *[local-name() = 'Name'], '.Text = total.ToString();&#10;            }&#10;')" />
+                  </xsl:when>
+                  <xsl:otherwise>
+                    <xsl:value-of select="concat('                BaseClasses.Data.SqlBuilderColumnSelection sum = new BaseClasses.Data.SqlBuilderColumnSelection(false, false);&#10;',
+                      '                sum.AddColumn(column, BaseClasses.Data.SqlBuilderColumnOperation.OperationType.Sum);&#10;',
+                      '                ', *[local-name() = 'Name'], '.Text = ', $table, '.Instance.GetColumnStatistics(sum, join, filter, null, null, 0, 100);&#10;            }&#10;')" />
+                  </xsl:otherwise>
+                </xsl:choose>
+              </xsl:for-each>
               <xsl:call-template name="charts" />
               <xsl:text>            base.RenderContents(writer);&#10;        }&#10;</xsl:text>
             </xsl:if>
