@@ -158,7 +158,7 @@ Namespace Data
 
         ''' <summary>
         ''' The input is a quoted list, optionally N-prefixed. For "N'a', N'it''s'", the leading N
-        ''' and the outer quotes go, the text is split on "', N'" into "a" and "it''s", and doubled
+        ''' and the outer quotes go, the text is split on "', N'" (a blank before the comma too) into "a" and "it''s", and doubled
         ''' quotes are restored, giving "it's". An empty string returns Nothing, meaning any value
         ''' is allowed.
         ''' </summary>
@@ -171,7 +171,7 @@ Namespace Data
                     If constraintString.StartsWith("N'", System.StringComparison.InvariantCulture) Then
                         constraintString = constraintString.Substring(1)
                     End If
-                    Dim components As String() = System.Text.RegularExpressions.Regex.Split(constraintString.Substring(1, constraintString.Length - 2), "(?<=('')*)', ?N?'(?=('')*)")
+                    Dim components As String() = System.Text.RegularExpressions.Regex.Split(constraintString.Substring(1, constraintString.Length - 2), "(?<=('')*)' ?, ?N?'(?=('')*)")
                     Dim convertedComponents As New ArrayList(components.Length)
                     Dim component As String
                     For Each component In components

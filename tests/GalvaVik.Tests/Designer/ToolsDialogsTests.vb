@@ -442,6 +442,30 @@ Public Class ToolsDialogsTests
             End Sub)
     End Sub
 
+    ' D12: on the Databases view, Products.Price's Display format typed as #,##0.000, Customers.City's Exclude from page
+    ' as Yes and Products.Name's Permitted values as the designer's message asks for them ('a' , 'b'). Rebuild All: the
+    ' Products table and Show pages give the prices with three decimals; City is on none of the Customers pages and a
+    ' customer added without it is saved; the Add Products page takes "Good part" and refuses "Other part".
+    <Fact>
+    Public Sub FieldDisplayFormatExclusionAndPermittedValuesReachTheBuiltPages()
+        OnCopy("field-display",
+            Sub(tools, folder)
+                Try
+                    Assert.Null(tools.TypeFieldProperty("Products", "Price", "Display format", "#,##0.000"))
+                    Assert.Null(tools.TypeFieldProperty("Customers", "City", "Exclude from page", "Yes"))
+                    Assert.Null(tools.TypeFieldProperty("Products", "Name", "Permitted values", "'Pen' , 'Pad' , 'Good part'"))
+                    Dim served As String() = tools.RebuildAllAndServe({"Products/Show-Products-Table.aspx", "Products/Show-Products.aspx?Products=1", "Customers/Show-Customers-Table.aspx", "Customers/Show-Customers.aspx?Customers=1", "Customers/Edit-Customers.aspx?Customers=1"},
+                                                                      {"Customers/Add-Customers.aspx|Cyd", "Products/Add-Products.aspx|Good part|1", "Products/Add-Products.aspx|Other part|1"})
+                    Dim shown As String = String.Join(Environment.NewLine, served)
+                    Assert.True(served(0) = "Finished." AndAlso served(1).Contains("<td>2.500</td>") AndAlso served(1).Contains("<td>4.000</td>") AndAlso served(2).Contains("<td>2.500</td>"), shown)
+                    Assert.True(served(3).Contains("<td>Ann</td>") AndAlso served.Skip(3).Take(4).All(Function(page) Not page.Contains(">City<") AndAlso Not page.Contains("Oslo")) AndAlso served(7).Contains("Show-Customers-Table") AndAlso served(7).Contains("<td>Cyd</td>"), shown)
+                    Assert.True(served(9).Contains("Show-Products-Table") AndAlso served(9).Contains("<td>Good part</td>") AndAlso served(11).Contains("is not valid"), shown)
+                Finally
+                    BaseClassesDatabaseTests.ExecuteOn(DesignerFixture.Database(), "DELETE FROM Customers WHERE Name = 'Cyd'", "DELETE FROM Products WHERE Name IN ('Good part', 'Other part')")
+                End Try
+            End Sub)
+    End Sub
+
     <Fact>
     Public Sub StartPageIsSavedWithTheMobileTabHidden()
         OnCopy("start-page",

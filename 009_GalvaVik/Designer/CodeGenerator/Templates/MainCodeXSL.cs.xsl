@@ -241,8 +241,8 @@
                 '            if (whereClause == null || whereClause.RunQuery)&#10;',
                 '            foreach (BaseClasses.Data.BaseRecord record in ', $table, '.Instance.GetRecordList(join, filter, null, orderBy, pageIndex, pageSize))&#10;            {&#10;',
                 '                writer.Write(&quot;&lt;tr&gt;&quot;);&#10;',
-                '                foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;',
-                '                    writer.Write(&quot;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(record.GetValue(column).ToString()) + &quot;&lt;/td&gt;&quot;);&#10;',
+                '                foreach (BaseClasses.Data.BaseColumn column in ', cg:GetColumnsShown(*[local-name() = 'Table'], $table), ')&#10;',
+                '                    writer.Write(&quot;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(column.ToDisplayString(record.GetValue(column), column.ToDisplayStringFormat ?? &quot;&quot;)) + &quot;&lt;/td&gt;&quot;);&#10;',
                 '                writer.Write(this.Link(this.ResolveUrl(&quot;', cg:GetTablePageURL(*[local-name() = 'Table'], 'Show{SEP}{TABLE_NAME}'), '&quot;), &quot;Show&quot;, record) + this.Link(this.ResolveUrl(&quot;', cg:GetTablePageURL(*[local-name() = 'Table'], 'Edit{SEP}{TABLE_NAME}'), '&quot;), &quot;Edit&quot;, record) + &quot;&lt;/tr&gt;&quot;);&#10;            }&#10;',
                 '            writer.Write(&quot;&lt;/table&gt;&quot;);&#10;')" />
               <xsl:variable name="panelTable" select="string(*[local-name() = 'Table'])" />
@@ -302,7 +302,7 @@
                 '            BaseClasses.IRecord record = this.Read(false);&#10;',
                 '            this.Controls.Add(this.message);&#10;',
                 '            this.Controls.Add(new System.Web.UI.LiteralControl(&quot;&lt;table&gt;&quot;));&#10;',
-                '            foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;            {&#10;',
+                '            foreach (BaseClasses.Data.BaseColumn column in ', cg:GetColumnsShown(*[local-name() = 'Table'], $table), ')&#10;            {&#10;',
                 '                System.Web.UI.WebControls.TextBox input = new System.Web.UI.WebControls.TextBox();&#10;',
                 '                input.ID = &quot;Value&quot; + this.inputs.Count;&#10;',
                 '                input.Columns = this.Columns(column);&#10;',
@@ -321,7 +321,7 @@
                 '                BaseClasses.IRecord record = this.Read(true);&#10;',
                 '                if (record == null)&#10;                    record = ', $table, '.Instance.CreateRecord();&#10;',
                 '                int i = 0;&#10;',
-                '                foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;                {&#10;',
+                '                foreach (BaseClasses.Data.BaseColumn column in ', cg:GetColumnsShown(*[local-name() = 'Table'], $table), ')&#10;                {&#10;',
                 '                    if (!column.IsValuesReadOnly)&#10;                    {&#10;',
                 '                        record.SetString(this.inputs[i].Text, column);&#10;',
                 '                        if (!column.IsValidValue(record.GetValue(column)))&#10;',
@@ -341,8 +341,8 @@
                 '            BaseClasses.IPrimaryKeyTable keyed = ', $table, '.Instance as BaseClasses.IPrimaryKeyTable;&#10;',
                 '            BaseClasses.IRecord record = id == null || keyed == null ? null : keyed.GetRecordData(id, false);&#10;',
                 '            writer.Write(&quot;&lt;table&gt;&quot;);&#10;',
-                '            foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;',
-                '                writer.Write(&quot;&lt;tr&gt;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(column.Name) + &quot;&lt;/td&gt;&lt;td&gt;&quot; + (record == null ? &quot;&quot; : System.Web.HttpUtility.HtmlEncode(record.GetValue(column).ToString())) + &quot;&lt;/td&gt;&lt;/tr&gt;&quot;);&#10;',
+                '            foreach (BaseClasses.Data.BaseColumn column in ', cg:GetColumnsShown(*[local-name() = 'Table'], $table), ')&#10;',
+                '                writer.Write(&quot;&lt;tr&gt;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(column.Name) + &quot;&lt;/td&gt;&lt;td&gt;&quot; + (record == null ? &quot;&quot; : System.Web.HttpUtility.HtmlEncode(column.ToDisplayString(record.GetValue(column), column.ToDisplayStringFormat ?? &quot;&quot;))) + &quot;&lt;/td&gt;&lt;/tr&gt;&quot;);&#10;',
                 '            writer.Write(&quot;&lt;/table&gt;&quot;);&#10;')" />
               <xsl:for-each select="../*[*[local-name() = 'Type'] = 'FieldValue' and *[local-name() = 'Table'] = current()/*[local-name() = 'Table'] and not(*[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:TreatAs']/*[local-name() = 'Value'] = 'FieldFilter')]">
                 <xsl:value-of select="concat('            System.Web.UI.ITextControl ', *[local-name() = 'Name'], ' = this.FindControl(&quot;', *[local-name() = 'Name'], '&quot;) as System.Web.UI.ITextControl;&#10;',

@@ -121,6 +121,18 @@ Namespace Designer.CodeGenerator
         End Function
 
         ''' <summary>
+        ''' The columns of the table the built pages show (those AppWizardUtils.ShouldExcludeFromUI keeps, Exclude from page),
+        ''' in its order: C# for an array of them, each found in the table access class given.
+        ''' </summary>
+        Public Function GetColumnsShown(ByVal tableName As String, ByVal tableClass As String) As String
+            Dim shown As New List(Of String)
+            For Each col As ColumnDefinition In GalvaVik.Designer.SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(tableName).GetColumns()
+                If Not AppWizardUtils.ShouldExcludeFromUI(col) Then shown.Add(tableClass & ".Instance.TableDefinition.ColumnList.GetByAnyName(@""" & col.UniqueName & """)")
+            Next
+            Return "new BaseClasses.Data.BaseColumn[] { " & String.Join(", ", shown) & " }"
+        End Function
+
+        ''' <summary>
         ''' Returns the text of an enum member to be written into generated report code. Any other
         ''' justification value falls through to Left.
         ''' </summary>

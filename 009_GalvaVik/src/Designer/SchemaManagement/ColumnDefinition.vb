@@ -1380,9 +1380,9 @@ Namespace Designer.SchemaManagement
                 ' Only "Yes" and "No" write a flag. Any other value, including "", removes the tag
                 ' while the field still keeps the raw value.
                 If Value = "Yes" Then
-                    excludeFromPageYn = "Y"
+                    excludeFromPageYn = "Yes"
                 ElseIf Value = "No" Then
-                    excludeFromPageYn = "N"
+                    excludeFromPageYn = "No"
                 End If
 
                 If excludeFromPageYn = "" Then
