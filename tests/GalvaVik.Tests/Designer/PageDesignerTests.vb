@@ -262,6 +262,19 @@ Public Class PageDesignerTests
         Assert.True(built(0) = "Finished." AndAlso Text.RegularExpressions.Regex.Match(built.Last(), "<tr><td>\s*(\d*)\s*</td></tr>").Groups(1).Value = "3", String.Join(Environment.NewLine, built))
     End Sub
 
+    ' D17: the Fields tab's Page Total and Grand Total of the loans' days dropped on the Loans table page and saved; on the
+    ' rebuilt page, at its page size of 10 and on both pages of a page size of 2 (Go, then Next), the page total sums the
+    ' days of the loans the page shows, the grand total those of every loan (they were empty labels).
+    <Fact>
+    Public Sub BuiltPageAndGrandTotalsSumTheDays()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "TotalsServed", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
+        DesignerInstall.Run(Function(session As PageSession) session.DropFiltersTabAndSave(folder, "Loans", "Show-Loans-Table", "LoansTableControl", "Fields", "Page Total|Loans|Days", "Grand Total|Loans|Days"))
+        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndPage(folder, "Loans/Show-Loans-Table.aspx", "PageSize=2|PageSizeButton", "NextPage"))
+        Dim total As Func(Of String, String, String) = Function(page, name) Text.RegularExpressions.Regex.Match(page, name & """[^>]*>([^<]*)<").Groups(1).Value
+        Assert.True(result(0) = "Finished.", String.Join(Environment.NewLine, result))
+        Assert.Equal({"35 35", "15 35", "20 35"}, result.Skip(result.Length - 3).Select(Function(page) total(page, "DaysPageTotal") & " " & total(page, "DaysGrandTotal")))
+    End Sub
+
     ' D18: the Charts tab's table dropped on the panel opens the charts wizard; its index step lists the linked tables by
     ' their display names and draws its preview chart (on the chart stand-in beside the program, not Mono's copy); a column
     ' of the table chosen, the preview shows the count of orders by it from the database; the wizard's Finish, refused by
@@ -655,12 +668,12 @@ Public Class PageSession
     End Function
 
     ''' <summary>The page's section or panel chosen in the navigation list, each item (its path, "Filter by Loans|Days") of
-    ''' its Filters or Column Filters tab dropped on the first cell, and File > Save. Returns the layout after the drops and
+    ''' its Filters, Column Filters or Fields tab dropped on the first cell, and File > Save. Returns the layout after the drops and
     ''' the components of the page's definition.</summary>
     Public Function DropFiltersTabAndSave(folder As String, pageFolder As String, page As String, section As String, tab As String, ParamArray items As String()) As String()
         OpenPanel(folder, pageFolder, page, section)
         Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
-        Dim tree As TreeView = If(tab = "Filters", editor.FilterTab.trFields, editor.AboveFilterTab.trFields)
+        Dim tree As TreeView = If(tab = "Filters", editor.FilterTab.trFields, If(tab = "Fields", editor.FTab.trFields, editor.AboveFilterTab.trFields))
         For Each item As String In items
             DropOnFirstCell(tree, ToolboxNode(tree, tab, item.Split("|"c)))
         Next

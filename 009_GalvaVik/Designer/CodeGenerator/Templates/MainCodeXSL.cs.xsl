@@ -281,11 +281,31 @@
                 '            if (whereClause == null || whereClause.RunQuery)&#10;',
                 '            foreach (BaseClasses.Data.BaseRecord record in ', $table, '.Instance.GetRecordList(join, filter, null, orderBy, pageIndex, pageSize))&#10;            {&#10;',
                 '                writer.Write(&quot;&lt;tr&gt;&quot;);&#10;',
-                '                foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;',
-                '                    writer.Write(&quot;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(record.GetValue(column).ToString()) + &quot;&lt;/td&gt;&quot;);&#10;',
+                '                foreach (BaseClasses.Data.BaseColumn column in ', cg:GetColumnsShown(*[local-name() = 'Table'], $table), ')&#10;',
+                '                    writer.Write(&quot;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(column.ToDisplayString(record.GetValue(column), column.ToDisplayStringFormat ?? &quot;&quot;)) + &quot;&lt;/td&gt;&quot;);&#10;',
                 '                writer.Write(this.Link(this.ResolveUrl(&quot;', cg:GetTablePageURL(*[local-name() = 'Table'], 'Show{SEP}{TABLE_NAME}'), '&quot;), &quot;Show&quot;, record) + this.Link(this.ResolveUrl(&quot;', cg:GetTablePageURL(*[local-name() = 'Table'], 'Edit{SEP}{TABLE_NAME}'), '&quot;), &quot;Edit&quot;, record) + &quot;&lt;/tr&gt;&quot;);&#10;            }&#10;',
                 '            writer.Write(&quot;&lt;/table&gt;&quot;);&#10;')" />
+              <xsl:variable name="panelTable" select="string(*[local-name() = 'Table'])" />
               <xsl:call-template name="totals" />
+              <!-- Each page total (FieldStatistic, Scope CurrentPage) of its table the sum of its field over the rows shown, a grand total (AllPages) over all the filters select. -->
+              <xsl:for-each select="../*[*[local-name() = 'Type'] = 'FieldStatistic' and *[local-name() = 'Table'] = $panelTable]">
+                <xsl:value-of select="concat('            System.Web.UI.ITextControl ', *[local-name() = 'Name'], ' = this.FindControl(&quot;', *[local-name() = 'Name'], '&quot;) as System.Web.UI.ITextControl;&#10;',
+                  '            if (', *[local-name() = 'Name'], ' != null &amp;&amp; (whereClause == null || whereClause.RunQuery))&#10;            {&#10;',
+                  '                BaseClasses.Data.BaseColumn column = ', $table, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', *[local-name() = 'Field'], '&quot;);&#10;')" />
+                <xsl:choose>
+                  <xsl:when test="*[local-name() = 'FieldStatisticScope'] = 'CurrentPage'">
+                    <xsl:value-of select="concat('                decimal total = 0;&#10;',
+                      '                foreach (BaseClasses.Data.BaseRecord record in ', $table, '.Instance.GetRecordList(join, filter, null, orderBy, pageIndex, pageSize))&#10;',
+                      '                    total += record.GetValue(column).ToDecimal();&#10;',
+                      '                ', *[local-name() = 'Name'], '.Text = total.ToString();&#10;            }&#10;')" />
+                  </xsl:when>
+                  <xsl:otherwise>
+                    <xsl:value-of select="concat('                BaseClasses.Data.SqlBuilderColumnSelection sum = new BaseClasses.Data.SqlBuilderColumnSelection(false, false);&#10;',
+                      '                sum.AddColumn(column, BaseClasses.Data.SqlBuilderColumnOperation.OperationType.Sum);&#10;',
+                      '                ', *[local-name() = 'Name'], '.Text = ', $table, '.Instance.GetColumnStatistics(sum, join, filter, null, null, 0, 100);&#10;            }&#10;')" />
+                  </xsl:otherwise>
+                </xsl:choose>
+              </xsl:for-each>
               <xsl:call-template name="charts" />
               <xsl:text>            base.RenderContents(writer);&#10;        }&#10;</xsl:text>
             </xsl:if>
@@ -315,7 +335,7 @@
                 '            BaseClasses.IRecord record = this.Read(false);&#10;',
                 '            this.Controls.Add(this.message);&#10;',
                 '            this.Controls.Add(new System.Web.UI.LiteralControl(&quot;&lt;table&gt;&quot;));&#10;',
-                '            foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;            {&#10;',
+                '            foreach (BaseClasses.Data.BaseColumn column in ', cg:GetColumnsShown(*[local-name() = 'Table'], $table), ')&#10;            {&#10;',
                 '                if (this.Dropped(column, record))&#10;                    continue;&#10;',
                 '                System.Web.UI.WebControls.TextBox input = new System.Web.UI.WebControls.TextBox();&#10;',
                 '                input.ID = &quot;Value&quot; + this.inputs.Count;&#10;',
@@ -335,7 +355,7 @@
                 '                BaseClasses.IRecord record = this.Read(true);&#10;',
                 '                if (record == null)&#10;                    record = ', $table, '.Instance.CreateRecord();&#10;',
                 '                int i = 0;&#10;',
-                '                foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;                {&#10;',
+                '                foreach (BaseClasses.Data.BaseColumn column in ', cg:GetColumnsShown(*[local-name() = 'Table'], $table), ')&#10;                {&#10;',
                 '                    if (!column.IsValuesReadOnly)&#10;                    {&#10;',
                 '                        record.SetString(this.inputs[i].Text, column);&#10;',
                 '                        if (!column.IsValidValue(record.GetValue(column)))&#10;',
@@ -358,8 +378,8 @@
                 '            BaseClasses.IPrimaryKeyTable keyed = ', $table, '.Instance as BaseClasses.IPrimaryKeyTable;&#10;',
                 '            BaseClasses.IRecord record = id == null || keyed == null ? null : keyed.GetRecordData(id, false);&#10;',
                 '            writer.Write(&quot;&lt;table&gt;&quot;);&#10;',
-                '            foreach (BaseClasses.Data.BaseColumn column in ', $table, '.Instance.TableDefinition.ColumnList)&#10;',
-                '                writer.Write(&quot;&lt;tr&gt;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(column.Name) + &quot;&lt;/td&gt;&lt;td&gt;&quot; + (record == null ? &quot;&quot; : System.Web.HttpUtility.HtmlEncode(record.GetValue(column).ToString())) + &quot;&lt;/td&gt;&lt;/tr&gt;&quot;);&#10;',
+                '            foreach (BaseClasses.Data.BaseColumn column in ', cg:GetColumnsShown(*[local-name() = 'Table'], $table), ')&#10;',
+                '                writer.Write(&quot;&lt;tr&gt;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(column.Name) + &quot;&lt;/td&gt;&lt;td&gt;&quot; + (record == null ? &quot;&quot; : System.Web.HttpUtility.HtmlEncode(column.ToDisplayString(record.GetValue(column), column.ToDisplayStringFormat ?? &quot;&quot;))) + &quot;&lt;/td&gt;&lt;/tr&gt;&quot;);&#10;',
                 '            writer.Write(&quot;&lt;/table&gt;&quot;);&#10;')" />
               <xsl:for-each select="../*[*[local-name() = 'Type'] = 'FieldValue' and *[local-name() = 'Table'] = current()/*[local-name() = 'Table'] and not(*[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:TreatAs']/*[local-name() = 'Value'] = 'FieldFilter')]">
                 <xsl:value-of select="concat('            System.Web.UI.ITextControl ', *[local-name() = 'Name'], ' = this.FindControl(&quot;', *[local-name() = 'Name'], '&quot;) as System.Web.UI.ITextControl;&#10;',
