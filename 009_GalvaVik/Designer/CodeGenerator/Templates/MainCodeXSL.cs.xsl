@@ -33,7 +33,12 @@
      columns wide as the field's visible width, the Text box columns of the Databases view, or 25 without one) and a Save
      button: the new or read record takes the inputs through BaseClasses (SetString, IsValidValue) and is saved in a
      transaction, then the page goes on to the table's Show Table page (named so too); a value BaseClasses refuses shows its message
-     and nothing is saved. A page whose definition requires a sign-in (Self/LoginRequired, the roles the security wizard
+     and nothing is saved. A column Exclude from page leaves out (ShouldExcludeFromUI) is on none of these panels, and a value
+     shows in its column's display format. The Add or Edit panel takes a field value of its table placed on it (a text box) as its
+     column's input, and draws its charts. A table's panel also narrows its rows by each SearchFilter's text, orders them first
+     by an OrderSort's choice, lists none before a post when HideDataUntilSearched is True, gives each FieldStatistic of its table
+     the sum of its field (over the page shown, or every row selected), and, in a record panel it has a key to (its Querys),
+     lists only the rows related to that record. A page whose definition requires a sign-in (Self/LoginRequired, the roles the security wizard
      gives it) is authorized on load (BaseClasses' BasePage.Authorize sends a visitor not signed in to the sign-in page), and
      each page binds before it renders (DataBind: the markup's data-binding expressions, such as a number's increment and
      decrement buttons), in the Section 1 region, which a rebuild merges into an existing code-behind. A table's panel ends each row with links to
