@@ -322,6 +322,10 @@ Friend Class HeaderFooterMenuTab
         Dim myUpdate As BlockEditorUpdate = New BlockEditorUpdate(dragDropObject, BEditor.MasterDict, BEditor.PanelProtoType, BEditor.CurrentPanelName)
         myUpdate.AddCtrlToCBF(GalvaVik.DesignerUI.Main.MainForm.Instance.CurrentDesignAndPreviewPage.GetInsideitemTemplateOfCurrentLayout(e.SectionName), _
                               RowSectionType.Branch)
+        ' A header, footer or existing menu is generated of the control its entry names (its .ascx), as the Layout of the
+        ' master page's own header, menu and footer; a new menu's entry names none.
+        Dim layoutFile As String = If(TypeOf dragDropObject Is HeaderTreeObject, CType(dragDropObject, HeaderTreeObject).LayoutFile, If(TypeOf dragDropObject Is FooterTreeObject, CType(dragDropObject, FooterTreeObject).LayoutFile, CType(dragDropObject, MenuTreeObject).LayoutFile))
+        If layoutFile <> "" Then GalvaVik.DesignerUI.Main.MainForm.Instance.CurrentStateManager.CDF.CreateOrUpdateCompositorAttribute(dragDropObject.Names(0), "Layout", layoutFile)
 
         Dim u As UpdateForDrop = New UpdateForDrop()
         u.Html = dragDropObject.GetGenTagPrototype

@@ -412,6 +412,18 @@ Public Class PageDesignerTests
         Assert.True(built(0) = "Finished." AndAlso Text.RegularExpressions.Regex.IsMatch(built.Last(), "<span class=""field_input""><input id=""[^""]*CheckBox"" type=""checkbox"""), String.Join(Environment.NewLine, steps.Concat(built)))
     End Sub
 
+    ' D14 (#105): the master page, opened from a table page's navigation list (Master page), a row inserted above its
+    ' first and the Footer of the Header, Footer & Menu tab dragged onto that row's first cell, File > Save and Rebuild
+    ' All: the served table page holds the header, the dropped footer and the master's own (the drop wrote no Layout: an
+    ' empty row).
+    <Fact>
+    Public Sub FooterDroppedOnTheMasterPageIsServed()
+        Dim folder As String = Copy("MasterFooter")
+        Dim steps As String() = DesignerInstall.Run(Function(session As PageSession) session.DropOnMasterAndSave(folder, "Customers", "Show-Customers-Table", "Header", "Footers", "Footer"))
+        Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Customers/Show-Customers-Table.aspx"))
+        Assert.True(built(0) = "Finished." AndAlso Text.RegularExpressions.Regex.Matches(built.Last(), "<table>\s*<tr><td></td></tr>\s*</table>").Count = 3, String.Join(Environment.NewLine, steps.Concat(built)))
+    End Sub
+
     ' D14 (#107): on the Loans table page of a new application, the page chosen in the property sheet and its Display row's
     ' "…" pressed: the dialog's Page Title is enabled and shows the page's title (the pages the page builder made had no
     ' PageTitle literal: disabled); Loans List typed there, OK, File > Save and Rebuild All: the served page's title is it.
@@ -610,6 +622,26 @@ Public Class PageSession
             DragToFirstCell(editor.GTab.trFields, ToolboxNode(editor.GTab.trFields, "ASPX", p.Split("|"c)))
         Next
         steps.Add(Layout())
+        MainForm.Instance.miFile_Save.PerformClick()
+        DesignerWindow.Pump(1)
+        Return steps.Concat(Boxes()).ToArray()
+    End Function
+
+    ''' <summary>The page open in the layout editor, Master page chosen in its navigation list, the toolbox shown, a row
+    ''' inserted above the master's first row and the node at the end of the path in the toolbox tab (its title beginning
+    ''' with tab) dragged onto that row's first cell (DragToFirstCell), and File > Save. Returns the layout after the drop
+    ''' and the message boxes.</summary>
+    Public Function DropOnMasterAndSave(folder As String, pageFolder As String, page As String, tab As String, ParamArray path As String()) As String()
+        OpenInLayoutEditor(folder, pageFolder, page)
+        ClickNode(MainForm.Instance.CurrentDesignAndPreviewPage.DropDownNavigationList, Function(t) t.Nodes(0))
+        MainForm.Instance.miView_Toolbox.PerformClick()
+        DesignerWindow.Pump(1)
+        Dim editor As BlockEditor = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor
+        Dim tree As TreeView = If(tab = "ASPX", editor.GTab.trFields, editor.HeaderFooterMenuTab.trFields)
+        ToolboxNode(tree, tab)
+        InsertRowAbove()
+        DragToFirstCell(tree, ToolboxNode(tree, tab, path))
+        Dim steps As New List(Of String) From {Layout()}
         MainForm.Instance.miFile_Save.PerformClick()
         DesignerWindow.Pump(1)
         Return steps.Concat(Boxes()).ToArray()
