@@ -213,7 +213,7 @@ Public Class PageDesignerTests
         Assert.True(result(result.Length - 1).Contains(loans(0)) AndAlso Not result(result.Length - 1).Contains(loans(1)) AndAlso Not result(result.Length - 1).Contains(loans(2)), shown)
         ' The sum of the days, their average and the count of loans (the sums wizard's, on the panel's first cell) are those of
         ' the loans listed (the average and the count were empty).
-        Dim totals As Func(Of String, String) = Function(page) String.Join(" ", Text.RegularExpressions.Regex.Matches(Text.RegularExpressions.Regex.Match(page, "<tr><td>([^<]*)</td></tr>").Groups(1).Value, "\S+").Cast(Of Text.RegularExpressions.Match)().Select(Function(m) m.Value))
+        Dim totals As Func(Of String, String) = Function(page) String.Join(" ", Text.RegularExpressions.Regex.Matches(Text.RegularExpressions.Regex.Match(page.Substring(Math.Max(0, page.IndexOf("ctl00_PageSection"))), "<tr><td>([^<]*)</td></tr>").Groups(1).Value, "\S+").Cast(Of Text.RegularExpressions.Match)().Select(Function(m) m.Value))
         Assert.Equal({"35 11.6667 3", "35 11.6667 3", "", "10 10 1"}, result.Skip(result.Length - 4).Select(totals))
         ' The table's pager counts the loans the posted filters let through.
         Assert.Equal({"3", "3", "0", "1"}, result.Skip(result.Length - 4).Select(Function(page) Text.RegularExpressions.Regex.Match(page, "Pagination_TotalItems"">(\d+)<").Groups(1).Value))
@@ -259,7 +259,7 @@ Public Class PageDesignerTests
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "CountServed", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
         DesignerInstall.Run(Function(session As PageSession) session.DropSumAndSave(folder, "Loans", "Show-Loans", "LoansRecordControl", "Count of", "Loans"))
         Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Loans/Show-Loans.aspx?Loans=1"))
-        Assert.True(built(0) = "Finished." AndAlso Text.RegularExpressions.Regex.Match(built.Last(), "<tr><td>\s*(\d*)\s*</td></tr>").Groups(1).Value = "3", String.Join(Environment.NewLine, built))
+        Assert.True(built(0) = "Finished." AndAlso Text.RegularExpressions.Regex.Match(built.Last(), "<tr><td>\s*(\d+)\s*</td></tr>").Groups(1).Value = "3", String.Join(Environment.NewLine, built))
     End Sub
 
     ' D17: the Fields tab's Page Total and Grand Total of the loans' days dropped on the Loans table page and saved; on the
