@@ -64,7 +64,7 @@ Public Class BlockEditorCodeTabTests
         Assert.True(steps.Length = 2 AndAlso record.Length = 2, shown)
         Assert.True(steps(0).StartsWith("CustomersTableControl: Cell Editor|Data Sources|Code: CreateWhereClause,OnPreRender: protected override BaseClasses.Data.WhereClause CreateWhereClause()") AndAlso steps(0).Contains("return null;"), shown)
         Assert.True(steps(1).StartsWith("PAGE: Cell Editor|Code: OnPreRender: protected override void OnPreRender(System.EventArgs e)") AndAlso steps(1).Contains("this.DataBind();"), shown)
-        Assert.True(record(0).StartsWith("CustomersRecordControl: Cell Editor|Data Sources|Code: RecordKey,OnPreRender: protected override string RecordKey()"), shown)
+        Assert.True(record(0).StartsWith("CustomersRecordControl: Cell Editor|Data Sources|Code: RecordKey,OnPreRender: protected internal override string RecordKey()"), shown)
         Dim code As String = Path.Combine(folder, "Customers", "Show-Customers-Table.aspx.cs")
         Dim controls As String = Path.Combine(folder, "App_Code", "Customers", "Show-Customers-Table.Controls.cs")
         Dim recordControls As String = Path.Combine(folder, "App_Code", "Customers", "Show-Customers.Controls.cs")
