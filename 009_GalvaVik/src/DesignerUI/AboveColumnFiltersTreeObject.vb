@@ -53,7 +53,7 @@ Partial Class AboveColumnFiltersTreeObject
                 ButtonName = "FilterButton"
             ' ShowFilter keeps filterName unchanged and gets no button.
             Case "ShowFilter"
-                FilterName = filterName
+                Me.FilterName = filterName
         End Select
 
     End Sub

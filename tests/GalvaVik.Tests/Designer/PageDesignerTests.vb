@@ -236,18 +236,19 @@ Public Class PageDesignerTests
         Assert.True(pages(3).IndexOf(loans(1)) < pages(3).IndexOf(loans(0)) AndAlso pages(3).IndexOf(loans(0)) < pages(3).IndexOf(loans(2)) AndAlso pages(3).IndexOf(loans(1)) > 0, shown)
     End Sub
 
-    ' D17 column filters: a range filter on Days, a drop-down filter on GuarantorID and Sort by dropped from the Column Filters
-    ' tab on the Loans table panel, saved, built and served; posted, Days 7 to 14 with guarantor 2 lists the loan of 10 days
-    ' alone, and Days Asc chosen orders the loans by their days.
+    ' D17 column filters: a range filter on Days, a drop-down filter on GuarantorID, Sort by and Selected filters dropped from
+    ' the Column Filters tab on the Loans table panel, saved, built and served; posted, Days 7 to 14 with guarantor 2 lists the
+    ' loan of 10 days alone with Selected filters checked (Show Included), all three loans unchecked (Show All), and Days Asc
+    ' chosen orders the loans by their days.
     <Fact>
     Public Sub BuiltColumnFiltersNarrowTheRows()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "ColumnFilters", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
-        Dim steps As String() = DesignerInstall.Run(Function(session As PageSession) session.DropFiltersTabAndSave(folder, "Loans", "Show-Loans-Table", "LoansTableControl", "Column Filters", "Filter by Loans|Days", "Filter by Loans|GuarantorID", "Sort by"))
-        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndFilter(folder, "Loans/Show-Loans-Table.aspx", "DaysFromFilter=7|DaysToFilter=14|GuarantorIDFilter=2", "OrderSort=Days Asc"))
+        Dim steps As String() = DesignerInstall.Run(Function(session As PageSession) session.DropFiltersTabAndSave(folder, "Loans", "Show-Loans-Table", "LoansTableControl", "Column Filters", "Filter by Loans|Days", "Filter by Loans|GuarantorID", "Sort by", "Selected filters"))
+        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndFilter(folder, "Loans/Show-Loans-Table.aspx", "DaysFromFilter=7|DaysToFilter=14|GuarantorIDFilter=2|ShowSelectedFilter=on", "DaysFromFilter=7|DaysToFilter=14|GuarantorIDFilter=2", "OrderSort=Days Asc"))
         Dim shown As String = String.Join(Environment.NewLine, steps.Concat(result))
         Dim loans As String() = {"<td>1</td><td>1</td><td>2</td><td>10</td>", "<td>2</td><td>1</td><td>2</td><td>5</td>", "<td>3</td><td>1</td><td>2</td><td>20</td>"}
-        Assert.True(result(0) = "Finished." AndAlso loans.All(Function(l) result(result.Length - 3).Contains(l)), shown)
-        Assert.True(result(result.Length - 2).Contains(loans(0)) AndAlso Not result(result.Length - 2).Contains(loans(1)) AndAlso Not result(result.Length - 2).Contains(loans(2)), shown)
+        Assert.True(result(0) = "Finished." AndAlso {4, 2}.All(Function(i) loans.All(Function(l) result(result.Length - i).Contains(l))), shown)
+        Assert.True(result(result.Length - 3).Contains(loans(0)) AndAlso Not result(result.Length - 3).Contains(loans(1)) AndAlso Not result(result.Length - 3).Contains(loans(2)), shown)
         Dim sorted As String = result(result.Length - 1)
         Assert.True(sorted.IndexOf(loans(1)) > 0 AndAlso sorted.IndexOf(loans(1)) < sorted.IndexOf(loans(0)) AndAlso sorted.IndexOf(loans(0)) < sorted.IndexOf(loans(2)), shown)
     End Sub

@@ -229,6 +229,9 @@
                   '                search.AddSearchStr(this.', *[local-name() = 'Name'], '.Text);&#10;',
                   '                filter = BaseClasses.Data.BaseFilter.CombineFilters(BaseClasses.Data.CompoundFilter.CompoundingOperators.And_Operator, filter, search);&#10;            }&#10;')" />
               </xsl:for-each>
+              <!-- The Selected filters of the panel's table (a Selection as a filter): unchecked, or its Show All option chosen, lists the rows without the column filters posted. -->
+              <xsl:variable name="shows" select="../*[*[local-name() = 'Type'] = 'Selection' and *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:TreatAs']/*[local-name() = 'Value'] = 'FieldFilter' and *[local-name() = 'Table'] = current()/*[local-name() = 'Table']]" />
+              <xsl:if test="$shows"><xsl:text>            BaseClasses.Data.BaseFilter all = filter;&#10;</xsl:text></xsl:if>
               <xsl:for-each select="$filters">
                 <xsl:variable name="passthrough" select="*[local-name() = 'PassthroughAttributes']/*" />
                 <xsl:variable name="range" select="substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 9) = 'FromFilter' or substring(*[local-name() = 'Name'], string-length(*[local-name() = 'Name']) - 7) = 'ToFilter'" />
@@ -251,6 +254,11 @@
                 </xsl:for-each>
                 <xsl:value-of select="concat('                filter = BaseClasses.Data.BaseFilter.CombineFilters(BaseClasses.Data.CompoundFilter.CompoundingOperators.And_Operator, filter, new BaseClasses.Data.ColumnValueFilter(',
                   $joined, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', $field, '&quot;), this.', *[local-name() = 'Name'], '.Text, BaseClasses.Data.BaseFilter.ComparisonOperator.', $operator, ', false));&#10;            }&#10;')" />
+              </xsl:for-each>
+              <xsl:for-each select="$shows">
+                <xsl:value-of select="concat('            System.Web.UI.Control ', *[local-name() = 'Name'], ' = this.FindControl(&quot;', *[local-name() = 'Name'], '&quot;);&#10;',
+                  '            if (', *[local-name() = 'Name'], ' is System.Web.UI.WebControls.CheckBox ? !((System.Web.UI.WebControls.CheckBox)', *[local-name() = 'Name'], ').Checked : ', *[local-name() = 'Name'], ' is System.Web.UI.WebControls.ListControl &amp;&amp; ((System.Web.UI.WebControls.ListControl)', *[local-name() = 'Name'], ').SelectedValue == &quot;--ANY--&quot;)&#10;',
+                  '            {&#10;                filter = all;&#10;                join = null;&#10;            }&#10;')" />
               </xsl:for-each>
               <xsl:value-of select="concat('',
                 '            BaseClasses.Data.OrderBy orderBy = new BaseClasses.Data.OrderBy(false, false);&#10;')" />
