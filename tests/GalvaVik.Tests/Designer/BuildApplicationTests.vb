@@ -286,7 +286,7 @@ Public Class BuildSession
     End Function
 
     ''' <summary>Rebuild All, then on the web server the page read and posted back once for each choice ("control=value|..."),
-    ''' with each value in the list or text input whose name ends with its control's, and the Filter button: the build's
+    ''' with each value in the list or text input whose name ends with its control's, and the Filter button or the button it names: the build's
     ''' message and errors, the message boxes, the page read and the page each post gives.</summary>
     Public Function RebuildAllAndFilter(folder As String, page As String, ParamArray choices As String()) As String()
         Dim built As String() = RebuildAll(folder, False)
@@ -307,7 +307,7 @@ Public Class BuildSession
                 Dim names As String() = Text.RegularExpressions.Regex.Matches(pages(0), " name=""([^""]*)""").Cast(Of Text.RegularExpressions.Match)().Select(Function(m) m.Groups(1).Value).ToArray()
                 For Each choice As String In choices
                     Dim chosen As IEnumerable(Of String) = choice.Split("|"c).Select(Function(c) names.First(Function(n) n.EndsWith("$" & c.Split("="c)(0))) & "=" & Uri.EscapeDataString(c.Split("="c)(1)))
-                    Using posted As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address, cookies, String.Join("&", fields.Concat(chosen)))
+                    Using posted As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address, cookies, String.Join("&", fields.Where(Function(f) Not choice.Contains("Button=") OrElse Not f.Contains("$FilterButton=")).Concat(chosen)))
                         pages.Add(New StreamReader(posted.GetResponseStream()).ReadToEnd())
                     End Using
                 Next

@@ -220,18 +220,18 @@ Public Class PageDesignerTests
     End Sub
 
     ' D17: Search Filter and Order Sort dropped from the Filters tab on the Loans table page's Filters section, saved,
-    ' built and served: the search box, its button and the Order Sort select of the table's columns are served; a text
+    ' built and served: the Search label, the search box, its button and the Order Sort select of the table's columns are served in the section's cells; a text
     ' posted with the search button lists the loans holding it, a text none holds none, and a column chosen orders them.
     <Fact>
     Public Sub BuiltSearchAndOrderSortNarrowAndOrderTheRows()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "SearchServed", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
         Dim steps As String() = DesignerInstall.Run(Function(session As PageSession) session.DropFiltersTabAndSave(folder, "Loans", "Show-Loans-Table", "Filters", "Filters", "Search Filter", "Order Sort"))
         Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndFilter(folder, "Loans/Show-Loans-Table.aspx",
-                                                                                                                 "SearchText=20", "SearchText=99", "OrderSort=Days Asc"))
+                                                                                                                 "SearchText=20|SearchButton=Search", "SearchText=99|SearchButton=Search", "OrderSort=Days Asc"))
         Dim shown As String = String.Join(Environment.NewLine, steps.Concat(result))
         Dim loans As String() = {"<td>1</td><td>1</td><td>2</td><td>10</td>", "<td>2</td><td>1</td><td>2</td><td>5</td>", "<td>3</td><td>1</td><td>2</td><td>20</td>"}
         Dim pages As String() = result.Skip(result.Length - 4).ToArray()
-        Assert.True(result(0) = "Finished." AndAlso loans.All(Function(l) pages(0).Contains(l)) AndAlso pages(0).Contains("SearchText") AndAlso pages(0).Contains(">Days Asc</option>"), shown)
+        Assert.True(result(0) = "Finished." AndAlso loans.All(Function(l) pages(0).Contains(l)) AndAlso pages(0).Contains("SearchText") AndAlso pages(0).Contains(">Days Asc</option>") AndAlso pages(0).Contains("<td>Search "), shown)
         Assert.True(pages(1).Contains(loans(2)) AndAlso Not pages(1).Contains(loans(0)) AndAlso Not pages(1).Contains(loans(1)) AndAlso Not loans.Any(Function(l) pages(2).Contains(l)), shown)
         Assert.True(pages(3).IndexOf(loans(1)) < pages(3).IndexOf(loans(0)) AndAlso pages(3).IndexOf(loans(0)) < pages(3).IndexOf(loans(2)) AndAlso pages(3).IndexOf(loans(1)) > 0, shown)
     End Sub

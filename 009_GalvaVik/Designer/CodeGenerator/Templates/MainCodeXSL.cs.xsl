@@ -210,7 +210,7 @@
                   </xsl:for-each>
                 </xsl:for-each>
                 <xsl:for-each select="$goes">
-                  <xsl:value-of select="concat('            this.Controls.Add(new System.Web.UI.WebControls.Button { ID = &quot;', *[local-name() = 'Name'], '&quot;, Text = &quot;Go&quot; });&#10;')" />
+                  <xsl:value-of select="concat('            if (this.FindControl(&quot;', *[local-name() = 'Name'], '&quot;) == null)&#10;                this.Controls.Add(new System.Web.UI.WebControls.Button { ID = &quot;', *[local-name() = 'Name'], '&quot;, Text = &quot;Go&quot; });&#10;')" />
                 </xsl:for-each>
                 <xsl:text>            System.Web.UI.WebControls.Button button = new System.Web.UI.WebControls.Button();&#10;            button.ID = "FilterButton";&#10;            button.Text = "Filter";&#10;            this.Controls.Add(button);&#10;        }&#10;&#10;</xsl:text>
               </xsl:if>

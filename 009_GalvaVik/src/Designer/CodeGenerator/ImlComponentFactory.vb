@@ -23,6 +23,12 @@ Namespace Designer.CodeGenerator
         Friend Shared Function GetImlComponent(ByVal GenTag As Parser.Tag, ByVal compDefinition As GalvaVik.Designer.Cdf.ComponentDefinition) As ImlBaseComponent
             ' A missing tag yields Nothing rather than an exception.
             If IsNothing(GenTag) Then Return Nothing
+            ' A button of its own text and no layout (a search's button, as PageCreator writes it) is a push button.
+            If GenTag.LocalName.Equals("BUTTON", StringComparison.InvariantCultureIgnoreCase) AndAlso compDefinition.IsCompositorPassThroughAttributeExisting(GenTag.GetAttribute("NAME"), "Text") AndAlso Not compDefinition.IsCompositorAttributeExisting(GenTag.GetAttribute("NAME"), "Layout") Then
+                Dim pushButton As ImlBaseComponent = New ImlPushButton
+                pushButton.InitializeState(GenTag, compDefinition)
+                Return pushButton
+            End If
 
             ' The invariant culture keeps tag matching independent of the machine's culture, so
             ' "button" and "BUTTON" route the same way everywhere.
