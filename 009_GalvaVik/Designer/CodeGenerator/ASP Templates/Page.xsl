@@ -44,7 +44,7 @@
         <xsl:when test="//Layout[@Name = substring-before(substring-after($value, '&lt;GEN:TABLE NAME=&quot;'), '&quot;')]">TABLE</xsl:when>
         <xsl:when test="//Layout[@Name = substring-before(substring-after($value, '&lt;GEN:RECORD NAME=&quot;'), '&quot;')]">RECORD</xsl:when>
         <xsl:when test="//Layout[@Name = substring-before(substring-after($value, '&lt;GEN:PANEL NAME=&quot;'), '&quot;')]">PANEL</xsl:when>
-        <xsl:when test="//Layout[@Name = substring-before(substring-after($value, '&lt;GEN:Group NAME=&quot;'), '&quot;')][not(contains(., 'GEN:FIELDFILTER'))]">Group</xsl:when>
+        <xsl:when test="//Layout[@Name = substring-before(substring-after($value, '&lt;GEN:Group NAME=&quot;'), '&quot;')][contains(., 'GEN:') and not(contains(., 'GEN:FIELDFILTER'))]">Group</xsl:when>
       </xsl:choose>
     </xsl:variable>
     <xsl:variable name="open" select="concat('&lt;GEN:', $tag, ' NAME=&quot;')" />
