@@ -108,6 +108,8 @@ Namespace Designer
                 If componentType = Generated.ComponentType.FieldFilter AndAlso TypeOf _curTreeObject Is AboveColumnFiltersTreeObject Then
                     attrGroup.CreateOrUpdateAttribute("FieldDisplayStyle", CType(_curTreeObject, AboveColumnFiltersTreeObject).FilterStyle)
                 End If
+                ' Its Selected filters is the check box it is served as, whose property sheet offers the Selection binder (Control type).
+                If componentType = Generated.ComponentType.Selection AndAlso TypeOf _curTreeObject Is AboveColumnFiltersTreeObject Then attrGroup.CreateOrUpdateAttribute("FieldValueStyle", "CheckBox")
                 attrGroup.InsideItemTemplate = insideItemTemplate
                 Dim internalTreatAs As String = BlockEditor.GetInternalTreatAs(insideItemTemplate, tag.Name)
                 If internalTreatAs <> "" AndAlso componentType <> Generated.ComponentType.FieldStatistic Then

@@ -104,6 +104,32 @@ Public Class CodeCustomizationAndBindingTests
             Return steps.Concat(Messages).ToArray()
         End Function
 
+        ' The table page's panel opened, its control chosen in the property sheet's list (View > Properties) and its Control
+        ' type row's "..." pressed: in the binding wizard, its Bindings tab clicked, the Selection binder's Drop-down chosen,
+        ' then OK; File > Save. Returns the message boxes and the log.
+        Friend Function SelectionAsDropDownAndSave(folder As String, table As String, control As String) As String()
+            OpenPanel(folder, table, "Show-" & table & "-Table", table & "TableControl")
+            MainForm.Instance.miView_Property.PerformClick()
+            DesignerWindow.Pump(1)
+            Dim sheet As PropertySheet = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.PropertySheet
+            sheet.SelectedControlName = control
+            DesignerWindow.Pump(1)
+            Dim style As GridItem = DesignerWindow.GridProperty(sheet.propertyGridEx1, "Control type")
+            Dim editor As Drawing.Design.UITypeEditor = CType(style.PropertyDescriptor.GetEditor(GetType(Drawing.Design.UITypeEditor)), Drawing.Design.UITypeEditor)
+            Drive(Of BindingWizard)(Sub() editor.EditValue(CType(style, System.ComponentModel.ITypeDescriptorContext), CType(style, IServiceProvider), style.Value),
+                Function() Application.OpenForms.OfType(Of BindingWizard)().FirstOrDefault(),
+                Sub(d)
+                    d.tabctrlBinderMain.SelectedTab = d.tabpageBindings
+                    GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(d.tabctrlBinderMain, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+                    DesignerWindow.AllControls(d).OfType(Of SelectionBinder)().First().rbtnDropDownList.PerformClick()
+                    d.btnOK.PerformClick()
+                End Sub,
+                Sub(d) d.Close())
+            MainForm.Instance.miFile_Save.PerformClick()
+            DesignerWindow.Pump(1)
+            Return Messages.Concat(_log).ToArray()
+        End Function
+
         ' One drop (with a group) and Configure of ConfigureDropped (OK for the first control, Cancel for the next); whether
         ' the wizard opened.
         Private Function Configure(group As String, field As String, control As String, act As Func(Of BindingWizard, String), steps As List(Of String)) As Boolean
@@ -211,6 +237,23 @@ Public Class CodeCustomizationAndBindingTests
         ' The record's own table shows Pad too: the Literal is the second.
         Dim input As String = TextBoxWithButtons(page, "Price")
         Assert.True(input IsNot Nothing AndAlso input.Contains(" value=""4.00""") AndAlso Text.RegularExpressions.Regex.Matches(page, ">\s*Pad\s*<").Count = 2, page)
+    End Sub
+
+    ' D17 (#101): Selected filters and Days dropped from the Column Filters tab on the Loans table panel, the Selected filters
+    ' switched to a drop-down list in the binding wizard its Control type opens: the served list offers Show All and Show
+    ' Included, the latter chosen; Days 7 to 14 posted lists the loan of 10 days alone with it, all three loans with Show All
+    ' (the list had no options).
+    <Fact>
+    Public Sub SelectedFiltersAsADropDownListShowsAllOrIncluded()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", "selection-list", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
+        DesignerInstall.Run(Function(session As PageSession) session.DropFiltersTabAndSave(folder, "Loans", "Show-Loans-Table", "LoansTableControl", "Column Filters", "Filter by Loans|Days", "Selected filters"))
+        Dim steps As String() = DesignerInstall.Run(Function(session As BindingSession) session.SelectionAsDropDownAndSave(folder, "Loans", "ShowSelectedFilter"))
+        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndFilter(folder, "Loans/Show-Loans-Table.aspx", "DaysFromFilter=7|DaysToFilter=14|ShowSelectedFilter=--Included--", "DaysFromFilter=7|DaysToFilter=14|ShowSelectedFilter=--ANY--"))
+        Dim shown As String = String.Join(Environment.NewLine, steps.Concat(result))
+        Dim loans As String() = {"<td>1</td><td>1</td><td>2</td><td>10</td>", "<td>2</td><td>1</td><td>2</td><td>5</td>", "<td>3</td><td>1</td><td>2</td><td>20</td>"}
+        Assert.True(result(0) = "Finished." AndAlso result(result.Length - 3).Contains("<option selected=""selected"" value=""--Included--"">"), shown)
+        Assert.True(result(result.Length - 2).Contains(loans(0)) AndAlso Not result(result.Length - 2).Contains(loans(1)) AndAlso Not result(result.Length - 2).Contains(loans(2)), shown)
+        Assert.True(loans.All(Function(l) result(result.Length - 1).Contains(l)), shown)
     End Sub
 
     ''' <summary>The binding wizard's Literal or Text Box chosen on its Control Type tab; the table and field it shows.</summary>

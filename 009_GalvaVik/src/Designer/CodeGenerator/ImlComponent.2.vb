@@ -750,6 +750,14 @@ Class ImlSelection
         AddIdAndRunat(controlId)
         ProcessPrimaryTagPassthroughAttributes(Nothing, Nothing)
         uiWriter.RenderBeginTag("asp:" & BaseClassType, False)
+        ' A list's options are its enumerations (the binder's Show All and Show Included), their {Txt:...} texts translated
+        ' as the menu's are; the option its InitializeFormula names (quoted) is the one first chosen.
+        For Each enumListEntry As DictionaryEntry In If(cdfAttributes.GetFVEnumerations(), New ArrayList())
+            uiWriter.AddAttribute("Value", CStr(enumListEntry.Key))
+            uiWriter.AddAttribute("Text", GalvaVik.Designer.Globalization.G10NRoutines.GetLocalizedStringTranslation(CStr(enumListEntry.Value).Trim("{"c, "}"c)))
+            If Chr(34) & CStr(enumListEntry.Key) & Chr(34) = cdfAttributes.GetPropertyString("InternalUse:InitializeFormula", True) Then uiWriter.AddAttribute("Selected", "True")
+            uiWriter.RenderBeginAndEndTags("asp:ListItem", False)
+        Next
     End Sub
 #End Region
 
