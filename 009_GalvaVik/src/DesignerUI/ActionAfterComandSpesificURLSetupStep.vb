@@ -16,10 +16,12 @@ Namespace DesignerUI
 
         ''' <summary>
         ''' An edited URL action starts with its stored URL; the page actions Back and Close are no
-        ''' URL.
+        ''' URL. The page typed or chosen here lets the wizard finish: Next and Finish check it first.
         ''' </summary>
         Public Overrides Sub OnShowStep(ByVal e As TSWizards.ShowStepEventArgs)
             MyBase.OnShowStep(e)
+            Me.EnableFinishStep(True)
+            Me.EnableFinishButton(True)
             If Me.txtURL.Text <> "" Then Return
             Dim dlg As ActionAfterCommandWizardDialog = ActionAfterCommandWizardDialog.Instance
             If dlg.SelectedActionAfterCommand IsNot Nothing AndAlso dlg.SelectedActionAfterCommand.Value = ButtonPropertiesPanel.AFC_GOTO Then

@@ -109,24 +109,13 @@ Public Class CodeCustomizationAndBindingTests
         ' then OK; File > Save. Returns the message boxes and the log.
         Friend Function SelectionAsDropDownAndSave(folder As String, table As String, control As String) As String()
             OpenPanel(folder, table, "Show-" & table & "-Table", table & "TableControl")
-            MainForm.Instance.miView_Property.PerformClick()
-            DesignerWindow.Pump(1)
-            Dim sheet As PropertySheet = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.PropertySheet
-            sheet.SelectedControlName = control
-            DesignerWindow.Pump(1)
-            Dim style As GridItem = DesignerWindow.GridProperty(sheet.propertyGridEx1, "Control type")
-            Dim editor As Drawing.Design.UITypeEditor = CType(style.PropertyDescriptor.GetEditor(GetType(Drawing.Design.UITypeEditor)), Drawing.Design.UITypeEditor)
-            Drive(Of BindingWizard)(Sub() editor.EditValue(CType(style, System.ComponentModel.ITypeDescriptorContext), CType(style, IServiceProvider), style.Value),
-                Function() Application.OpenForms.OfType(Of BindingWizard)().FirstOrDefault(),
+            PropertyDialogAndSave(control, "Control type",
                 Sub(d)
                     d.tabctrlBinderMain.SelectedTab = d.tabpageBindings
                     GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(d.tabctrlBinderMain, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
                     DesignerWindow.AllControls(d).OfType(Of SelectionBinder)().First().rbtnDropDownList.PerformClick()
                     d.btnOK.PerformClick()
-                End Sub,
-                Sub(d) d.Close())
-            MainForm.Instance.miFile_Save.PerformClick()
-            DesignerWindow.Pump(1)
+                End Sub)
             Return Messages.Concat(_log).ToArray()
         End Function
 

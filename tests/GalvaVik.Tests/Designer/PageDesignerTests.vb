@@ -450,6 +450,19 @@ Public Class PageDesignerTests
         Assert.True(built(0) = "Finished." AndAlso Text.RegularExpressions.Regex.IsMatch(built.Last(), "<title>\s*Loans List\s*</title>"), String.Join(Environment.NewLine, built))
     End Sub
 
+    ' D14 (#121): on the menu panel (Menu Panels/Menu) of the Loans application, MembersMenuItem's Button actions "…" in the
+    ' property sheet, its Go to action edited (Edit…) in the Action After Command wizard: on its URL step, Next and Finish
+    ' are enabled (both stayed disabled), Finish refuses an empty page with the step's message and saves the page typed;
+    ' the dialog's OK, File > Save, Rebuild All: the served Members link opens the Loans rows.
+    <Fact>
+    Public Sub MenuItemPageSetInTheActionWizardIsServed()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "MenuItemPage", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
+        Dim steps As String() = DesignerInstall.Run(Function(session As PageSession) session.ButtonPageSetAndSaved(folder, "Menu Panels", "Menu", "MembersMenuItem", "../Loans/Show-Loans-Table.aspx"))
+        Assert.Equal({"URL '': next True, finish True", "URL '../Loans/Show-Loans-Table.aspx': next True, finish True", "URL is missing: Please enter the URL of the page."}, steps)
+        Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndPage(folder, "Shifts/Show-Shifts-Table.aspx", "@>Members</a>"))
+        Assert.True(built(0) = "Finished." AndAlso built.Last().Contains("<td>1</td><td>1</td><td>2</td><td>10</td>"), String.Join(Environment.NewLine, built))
+    End Sub
+
     ' The first cell of the panel's layout in the page's file.
     Private Shared Function PanelCell(saved As GalvaVik.Designer.Cdf.ComponentDefinition, panel As String) As String
         Return GalvaVik.Designer.LayoutDefinition.GetLayoutFromString(saved.GetLayoutDefinition()).GetDataLayout(panel, GalvaVik.Designer.LayoutType.PanelLayout).Row(0).Cell(0).Value
@@ -665,25 +678,43 @@ Public Class PageSession
     ''' row's "…" pressed: in the dialog, its Page Title's state and text, then the title typed there and OK; File > Save.</summary>
     Public Function PageTitleTypedAndSaved(folder As String, pageFolder As String, page As String, title As String) As String()
         OpenInLayoutEditor(folder, pageFolder, page)
-        MainForm.Instance.miView_Property.PerformClick()
-        DesignerWindow.Pump(1)
-        Dim sheet As PropertySheet = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.PropertySheet
-        sheet.SelectedControlName = "PAGE"
-        DesignerWindow.Pump(1)
-        Dim display As GridItem = DesignerWindow.GridProperty(sheet.propertyGridEx1, "Display")
-        Dim editor As Drawing.Design.UITypeEditor = CType(display.PropertyDescriptor.GetEditor(GetType(Drawing.Design.UITypeEditor)), Drawing.Design.UITypeEditor)
         Dim steps As New List(Of String)
-        Drive(Of BindingWizard)(Sub() editor.EditValue(CType(display, System.ComponentModel.ITypeDescriptorContext), CType(display, IServiceProvider), display.Value),
-            Function() Application.OpenForms.OfType(Of BindingWizard)().FirstOrDefault(),
+        PropertyDialogAndSave("PAGE", "Display",
             Sub(d)
                 Dim binder As SelfStyleBinder = DesignerWindow.AllControls(d).OfType(Of SelfStyleBinder)().First()
                 steps.Add("Page Title enabled " & binder.PnlPageTitle.Enabled & ": " & binder.txtTextBox.Text)
                 binder.txtTextBox.Text = title
                 d.btnOK.PerformClick()
-            End Sub,
-            Sub(d) d.Close())
-        MainForm.Instance.miFile_Save.PerformClick()
-        DesignerWindow.Pump(1)
+            End Sub)
+        Return steps.Concat(Boxes()).ToArray()
+    End Function
+
+    ''' <summary>The page open in the layout editor, the control chosen in the property sheet (View > Properties) and its
+    ''' Button actions row's "…" pressed: in the dialog its Go to action chosen and Edit…; in the Action After Command wizard
+    ''' Next, then on the URL step the URL emptied and Finish pressed (if enabled), then the url typed and Finish; the
+    ''' dialog's OK and File > Save. Returns the URL step's Next and Finish as each URL is pressed, then the message boxes.</summary>
+    Public Function ButtonPageSetAndSaved(folder As String, pageFolder As String, page As String, control As String, url As String) As String()
+        OpenInLayoutEditor(folder, pageFolder, page)
+        Dim steps As New List(Of String)
+        PropertyDialogAndSave(control, "Button actions",
+            Sub(d)
+                Dim panel As ButtonPropertiesPanel = DesignerWindow.AllControls(d).OfType(Of ButtonPropertiesPanel)().First(Function(p) p.Visible)
+                panel.lstbxActionAfterCommand.SelectedItem = panel.lstbxActionAfterCommand.Items.Cast(Of Web.UI.WebControls.ListItem)().First(Function(i) i.Value = ButtonPropertiesPanel.AFC_GOTO)
+                Drive(Of ActionAfterCommandWizardDialog)(AddressOf panel.btnEditActionAfterCommand.PerformClick,
+                    Function() Application.OpenForms.OfType(Of ActionAfterCommandWizardDialog)().FirstOrDefault(),
+                    Sub(w)
+                        Dim button As Func(Of String, Button) = Function(name) CType(w.CurrentWizard.Controls.Find(name, True)(0), Button)
+                        button("next").PerformClick()
+                        For Each typed As String In {"", url}
+                            w.CurrentWizard._spesificURLSetupStep.txtURL.Text = typed
+                            steps.Add("URL '" & typed & "': next " & button("next").Enabled & ", finish " & button("finish").Enabled)
+                            If button("finish").Enabled Then button("finish").PerformClick()
+                        Next
+                        If w.Visible Then w.Close()
+                    End Sub,
+                    Sub(w) w.Close())
+                d.btnOK.PerformClick()
+            End Sub)
         Return steps.Concat(Boxes()).ToArray()
     End Function
 
@@ -1132,6 +1163,23 @@ Public Class PageSession
         SelectPage(pageFolder, page)
         MainForm.Instance.miView_DesignMode.PerformClick()
         DesignerWindow.Pump(2)
+    End Sub
+
+    ''' <summary>On the page open in the layout editor, the control (PAGE: the page) chosen in the property sheet's list (View >
+    ''' Properties), its row's "…" pressed and act done in the binding wizard that opens (closed if it stays open); then File >
+    ''' Save.</summary>
+    Friend Sub PropertyDialogAndSave(control As String, row As String, act As Action(Of BindingWizard))
+        MainForm.Instance.miView_Property.PerformClick()
+        DesignerWindow.Pump(1)
+        Dim sheet As PropertySheet = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.PropertySheet
+        sheet.SelectedControlName = control
+        DesignerWindow.Pump(1)
+        Dim item As GridItem = DesignerWindow.GridProperty(sheet.propertyGridEx1, row)
+        Dim editor As Drawing.Design.UITypeEditor = CType(item.PropertyDescriptor.GetEditor(GetType(Drawing.Design.UITypeEditor)), Drawing.Design.UITypeEditor)
+        Drive(Of BindingWizard)(Sub() editor.EditValue(CType(item, System.ComponentModel.ITypeDescriptorContext), CType(item, IServiceProvider), item.Value),
+            Function() Application.OpenForms.OfType(Of BindingWizard)().FirstOrDefault(), act, Sub(d) d.Close())
+        MainForm.Instance.miFile_Save.PerformClick()
+        DesignerWindow.Pump(1)
     End Sub
 
     ''' <summary>The layout the block editor edits: its name, rows and the first row's cells.</summary>
