@@ -79,6 +79,17 @@ Public Class BuildApplicationTests
         Assert.True(result(0) = "Finished." AndAlso result.Any(Function(p) p.Contains("<td>Pad</td>") AndAlso Not p.Contains("<td>Bergen</td>")), shown)
     End Sub
 
+    ' D14 (#122): Menu Panels/Menu opened in the page designer, the Products menu item's Text and CssClass typed in its property
+    ' sheet's Button row, File > Save, Rebuild All: the served table page's link to Products shows the text and the class.
+    <Fact>
+    Public Sub MenuItemsButtonRowIsServedOnItsLink()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "build-apps", "menuitem", DesignerFixture.AppName))
+        Dim steps As String() = DesignerInstall.Run(Function(session As PageSession) session.ButtonRowTypedAndSaved(folder, "Menu Panels", "Menu", "ProductsMenuItem", "Text=Wares", "CssClass=wide"))
+        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Customers/Show-Customers-Table.aspx"))
+        Dim shown As String = String.Join(Environment.NewLine, steps.Concat(result))
+        Assert.True(steps.Length = 0 AndAlso result(0) = "Finished." AndAlso Text.RegularExpressions.Regex.IsMatch(result.Last(), "<a [^>]*class=""wide""[^>]*>Wares</a>"), shown)
+    End Sub
+
     ' A built record page shows its record's fields: the page for the customer its address names (the key under the
     ' table's name, as the designer links a record page) shows that customer's name and city.
     <Fact>

@@ -687,6 +687,22 @@ Public Class PageSession
         Return steps.Concat(Boxes()).ToArray()
     End Function
 
+    ''' <summary>The page open in the layout editor, the control chosen in the property sheet (View > Properties), its Button
+    ''' row expanded and each value ("Text=Lending") typed in the row's property; File > Save. Returns the grid's errors.</summary>
+    Public Function ButtonRowTypedAndSaved(folder As String, pageFolder As String, page As String, control As String, ParamArray values As String()) As String()
+        OpenInLayoutEditor(folder, pageFolder, page)
+        MainForm.Instance.miView_Property.PerformClick()
+        DesignerWindow.Pump(1)
+        Dim sheet As PropertySheet = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.PropertySheet
+        sheet.SelectedControlName = sheet.ControlDropdown.Items.Cast(Of Object)().First(Function(i) i.ToString().StartsWith(control)).ToString()
+        DesignerWindow.Pump(1)
+        DesignerWindow.GridProperty(sheet.propertyGridEx1, "Button").Expanded = True
+        Dim steps As String() = values.Select(Function(v) DesignerWindow.TypeInGrid(sheet.propertyGridEx1, v.Split("="c)(0), v.Split("="c)(1))).Where(Function(e) e IsNot Nothing).ToArray()
+        MainForm.Instance.miFile_Save.PerformClick()
+        DesignerWindow.Pump(1)
+        Return steps.Concat(Boxes()).ToArray()
+    End Function
+
     ''' <summary>The page's panel opened in the layout editor, the field (its value, or with group "Labels for" its label)
     ''' dragged from the Fields tab of the toolbox and dropped on the panel's first cell, and File > Save.</summary>
     Public Function DropFieldAndSave(folder As String, pageFolder As String, page As String, panel As String, field As String, Optional group As String = "Fields for") As String()

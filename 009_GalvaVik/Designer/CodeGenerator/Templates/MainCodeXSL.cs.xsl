@@ -536,10 +536,11 @@
     <xsl:if test="$gCodeType = 'Page'">
       <xsl:text>        protected override void OnPreRender(System.EventArgs e)&#10;        {&#10;            base.OnPreRender(e);&#10;            this.DataBind();&#10;        }&#10;</xsl:text>
     </xsl:if>
-    <!-- A button control (Self/Type Button: the style's menu item, Menu_Item) gives its link, Button, the text and page
-         the Button-Text and Button-RedirectURL of the place that holds it (a menu's item) give it. -->
+    <!-- A button control (Self/Type Button: the style's menu item, Menu_Item) gives its link, Button, the text, page, tool tip,
+         CSS class, width and enabled the Button-Text, Button-RedirectURL, Button-ToolTip, Button-CssClass, Button-Width and
+         Button-Enabled of the place that holds it (a menu's item) give it. -->
     <xsl:if test="$gCodeType = 'UserControl' and /*/*[local-name() = 'Self']/*[local-name() = 'Type'] = 'Button'">
-      <xsl:text>        protected override void OnPreRender(System.EventArgs e)&#10;        {&#10;            base.OnPreRender(e);&#10;            System.Web.UI.WebControls.HyperLink link = (System.Web.UI.WebControls.HyperLink)this.FindControl("_Button");&#10;            link.Text = this.Attributes["Button-Text"];&#10;            link.NavigateUrl = this.Attributes["Button-RedirectURL"];&#10;        }&#10;</xsl:text>
+      <xsl:text>        protected override void OnPreRender(System.EventArgs e)&#10;        {&#10;            base.OnPreRender(e);&#10;            System.Web.UI.WebControls.HyperLink link = (System.Web.UI.WebControls.HyperLink)this.FindControl("_Button");&#10;            link.Text = this.Attributes["Button-Text"];&#10;            link.NavigateUrl = this.Attributes["Button-RedirectURL"];&#10;            link.ToolTip = this.Attributes["Button-ToolTip"];&#10;            link.CssClass = this.Attributes["Button-CssClass"] ?? link.CssClass;&#10;            if (this.Attributes["Button-Width"] != null)&#10;                link.Width = System.Web.UI.WebControls.Unit.Parse(this.Attributes["Button-Width"]);&#10;            link.Enabled = this.Attributes["Button-Enabled"] != "False";&#10;        }&#10;</xsl:text>
     </xsl:if>
     <xsl:if test="$keyed">
       <xsl:value-of select="concat('        protected override System.Collections.Specialized.NameValueCollection DeterminePostBackMode()&#10;        {&#10;',

@@ -19,7 +19,7 @@ Public Class Button
     <System.ComponentModel.Category("[Application generation]"), _
     System.ComponentModel.Description("Button"), _
     System.ComponentModel.DisplayName("Button")> _
-    public ReadOnly Property ba() As ButtonOfThemeButton
+    public ReadOnly Property Button() As ButtonOfThemeButton
         Get
             Return _Button
         End Get
