@@ -90,8 +90,9 @@ Public Class PageDesignerTests
     ' names) and the page's layout shows it in the cell it was dropped on; File > Save writes the panel to the page's
     ' file. A related table (Orders, by its key to Customers) dropped on the page's panel goes the same way; Rebuild All
     ' then builds the page with both (the one beside the page's panel in its cell had been left out of the markup, the
-    ' related one nested in itself: CS0102), and the served page lists the three tables' rows. A field's label dropped on
-    ' the Products panel's layout is built inside the panel's control and served.
+    ' related one nested in itself: CS0102), and the served page lists the three tables' rows, of Products (no pager) the
+    ' first its Number of rows typed in the property sheet (1) lets through. A field's label dropped on the Products
+    ' panel's layout is built inside the panel's control and served.
     <Fact>
     Public Sub DroppedTablePanelIsAddedToThePage()
         Dim folder As String = Copy("TablePanel")
@@ -103,6 +104,7 @@ Public Class PageDesignerTests
             steps = DesignerInstall.Run(Function(session As PageSession) session.DropTablePanelAndSave(folder, "Customers", "Show-Customers-Table", Nothing, "Data Entry Form for", "Unrelated Tables", "Products"))
             related = DesignerInstall.Run(Function(session As PageSession) session.DropTablePanelAndSave(folder, "Customers", "Show-Customers-Table", "CustomersTableControl", "Data Entry Form for", "Orders"))
             labelled = DesignerInstall.Run(Function(session As PageSession) session.DropFieldAndSave(folder, "Customers", "Show-Customers-Table", "ProductsTableControl", "Name", "Labels for"))
+            labelled = labelled.Concat(DesignerInstall.Run(Function(session As PageSession) session.TypedInPropertySheetAndSaved(folder, "Customers", "Show-Customers-Table", "ProductsTableControl", "Number of rows", "1"))).ToArray()
         Finally
             File.WriteAllText(settings, kept)
         End Try
@@ -113,7 +115,7 @@ Public Class PageDesignerTests
         Assert.True(saved.IsCompositorExisting("ProductsTableControl"))
         Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Customers/Show-Customers-Table.aspx"))
         Dim shown As String = String.Join(Environment.NewLine, related.Concat(labelled).Concat(built))
-        Assert.True(built(0) = "Finished." AndAlso built(built.Length - 1).Contains("<td>Ann</td><td>Oslo</td>") AndAlso built(built.Length - 1).Contains("<td>Pad</td><td>4.00</td>") AndAlso
+        Assert.True(built(0) = "Finished." AndAlso built(built.Length - 1).Contains("<td>Ann</td><td>Oslo</td>") AndAlso built(built.Length - 1).Contains("<td>Pen</td><td>2.50</td>") AndAlso Not built(built.Length - 1).Contains("<td>Pad</td>") AndAlso
                     built(built.Length - 1).Contains("<td>2</td><td>2</td><td>2</td><td>1</td>"), shown)
         ' The Products panel's label is inside its control in the built page's markup (its layout had been left out), and served.
         Dim markup As String = File.ReadAllText(Path.Combine(folder, "Customers", "Show-Customers-Table.aspx"))
@@ -682,6 +684,21 @@ Public Class PageSession
                 d.btnOK.PerformClick()
             End Sub,
             Sub(d) d.Close())
+        MainForm.Instance.miFile_Save.PerformClick()
+        DesignerWindow.Pump(1)
+        Return steps.Concat(Boxes()).ToArray()
+    End Function
+
+    ''' <summary>The page open in the layout editor, View > Properties, the control chosen in the property sheet's list and
+    ''' the text typed (Enter) as the value of its property, and File > Save: the grid's error, then the message boxes.</summary>
+    Public Function TypedInPropertySheetAndSaved(folder As String, pageFolder As String, page As String, control As String, label As String, text As String) As String()
+        OpenInLayoutEditor(folder, pageFolder, page)
+        MainForm.Instance.miView_Property.PerformClick()
+        DesignerWindow.Pump(1)
+        Dim sheet As PropertySheet = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.PropertySheet
+        sheet.SelectedControlName = control
+        DesignerWindow.Pump(1)
+        Dim steps As New List(Of String) From {DesignerWindow.TypeInGrid(sheet.propertyGridEx1, label, text)}
         MainForm.Instance.miFile_Save.PerformClick()
         DesignerWindow.Pump(1)
         Return steps.Concat(Boxes()).ToArray()

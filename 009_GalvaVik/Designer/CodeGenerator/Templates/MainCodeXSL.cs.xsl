@@ -8,7 +8,7 @@
      rewrites, whose CreateWhereClause and RecordKey a customization overrides), a panel; a table's panel renders a table
      of the table's records (the table's class named by the naming policy the data access is built with; through BaseClasses' GetRecordList, a page of its Number of rows (PageSize, 10 when none is set) when the page binds a
      Pagination to it (InternalUse:TableControl), whose plain pager (the buttons, text boxes and labels CreatePaginationComponent names, in a user control of the
-     pagination's name) goes to the first, previous, next or last page, to a page size typed, and shows the page, pages and items counted; else the first 100; of those
+     pagination's name) goes to the first, previous, next or last page, to a page size typed, and shows the page, pages and items counted; else the first Number of rows (100 when none is set); of those
      the panel's query selects, in its order: its QueryDefinition as the designer writes it into a WhereClause, whose formulas
      are taken as constants, and its OrderBys, narrowed by the page's filters of its table: each FieldFilter a list of its
      field's values in the table its join reaches, which, chosen and posted with the Filter button, adds the join's
@@ -287,6 +287,7 @@
                     '            this.PageSize.Text = pageSize.ToString();&#10;',
                     '            this.TotalItems.Text = count.ToString();&#10;')" />
                 </xsl:when>
+                <xsl:when test="$typed &gt;= 1"><xsl:value-of select="concat('            int pageIndex = 0, pageSize = ', $typed, ';&#10;')" /></xsl:when>
                 <xsl:otherwise><xsl:text>            int pageIndex = 0, pageSize = 100;&#10;</xsl:text></xsl:otherwise>
               </xsl:choose>
               <xsl:value-of select="concat('',
