@@ -10,10 +10,10 @@ Public Class BuildApplicationTests
     ''' is shared by every test run on the machine).</summary>
     Private Shared ReadOnly BuiltCopy As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "build-apps", "fixture", DesignerFixture.AppName)
 
-    Private Shared Function Build(cancel As Boolean, Optional tableCode As String = Nothing, Optional served As String = Nothing) As String()
+    Private Shared Function Build(cancel As Boolean, Optional tableCode As String = Nothing, Optional served As String = Nothing, Optional script As String = Nothing) As String()
         Dim folder As String = DesignerFixture.CopyApplication(BuiltCopy)
         If tableCode IsNot Nothing Then File.WriteAllText(Path.Combine(folder, "Customers", "Show-Customers-Table.aspx.cs"), tableCode)
-        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, cancel, served))
+        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, cancel, served, script))
         If served IsNot Nothing Then Return result
         Dim written As IEnumerable(Of String) = Directory.GetFiles(folder, "*.*", SearchOption.AllDirectories).Where(Function(f) f.EndsWith(".cs") OrElse f.EndsWith(".aspx")).Select(AddressOf Path.GetFileName)
         Return result.Concat(written).ToArray()
@@ -77,6 +77,25 @@ Public Class BuildApplicationTests
         Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndPage(folder, "Customers/Show-Customers-Table.aspx", "@>Products<"))
         Dim shown As String = String.Join(Environment.NewLine, result)
         Assert.True(result(0) = "Finished." AndAlso result.Any(Function(p) p.Contains("<td>Pad</td>") AndAlso Not p.Contains("<td>Bergen</td>")), shown)
+    End Sub
+
+    ' D3, D32: the application's address goes on to its start page (Shared/Default.aspx while none is set), which is on
+    ' the master too: the application's name with the menu, whose link to Products opens Products' rows.
+    <Fact>
+    Public Sub RebuiltStartPageMenuOpensATable()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "build-apps", "start", DesignerFixture.AppName))
+        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndPage(folder, "", "@>Products<"))
+        Dim shown As String = String.Join(Environment.NewLine, result)
+        Assert.True(result(0) = "Finished." AndAlso result.Any(Function(p) p.Contains("<h1>" & DesignerFixture.AppName & "</h1>")) AndAlso result.Any(Function(p) p.Contains("<td>Pad</td>")), shown)
+    End Sub
+
+    ' D14, D32: the pages load the application's page script through the master, which defines the function a panel's
+    ' Enter key button ID has each key press in it call (BaseClasses' SystemUtils writes the call).
+    <Fact>
+    Public Sub RebuiltPageLoadsTheScriptDefiningTheEnterKeyFunction()
+        Dim result As String() = Build(False, Nothing, "Customers/Show-Customers-Table.aspx", "ApplicationWebForm.js")
+        Assert.True(result(0) = "Finished." AndAlso result(result.Length - 2).Contains("<script src=""../ApplicationWebForm.js""></script>") AndAlso
+                    result(result.Length - 1).Contains("function Fev_HandleFormSubmitKeyPress(buttonId, event)"), String.Join(Environment.NewLine, result))
     End Sub
 
     ' A built record page shows its record's fields: the page for the customer its address names (the key under the

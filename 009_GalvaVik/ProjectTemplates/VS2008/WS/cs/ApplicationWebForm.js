@@ -14,3 +14,12 @@ function applicationStep(step) {
     if (step == 8 && (justDoIt == true)) { return true; }
     return false;
 }
+
+// Enter key button ID: a panel that names one calls this on each key press in it (return !Fev_HandleFormSubmitKeyPress(name, event)).
+// Enter presses the button of that name and gives true, so the key press is cancelled; any other key gives false and goes on.
+function Fev_HandleFormSubmitKeyPress(buttonId, event) {
+    var button = document.getElementsByName(buttonId)[0];
+    if ((event.keyCode || event.which) != 13 || !button) { return false; }
+    button.click();
+    return true;
+}
