@@ -254,6 +254,8 @@ Friend Class FinishProcessor
                 End Try
                 ProcessAppInfoForEditMode()
             End If
+            ' The folder chosen in "Create pages in" (the application folder: none) places the pages made now.
+            AppInfoSettings.Current.SetOptionValue("LayoutFileLocation", If(_appWiz.Step6.cmbCreatePagesIn.SelectedIndex > 0, _appWiz.Step6.cmbCreatePagesIn.Text, ""), Nothing, Cdf.Constants.DeviceSizeEnum.Large)
             ProcessAddTables()
         End If
 

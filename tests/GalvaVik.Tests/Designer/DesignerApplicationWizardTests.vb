@@ -76,6 +76,25 @@ Public Class DesignerApplicationWizardTests
         Assert.All(items, Sub(item) Assert.True(File.Exists(Path.Combine(folder, "Menu Panels", item.Replace("\", "/"))), item))
     End Sub
 
+    ' D4: the application step's "Create pages in" places the pages of the table the wizard adds in the folder chosen
+    ' (Shared, not the table's own folder): written and served from there, its rows listed.
+    <Fact>
+    Public Sub ApplicationWizardCreatesThePagesInTheFolderChosen()
+        Dim folder As String = Copy("designer-pages-in")
+        BaseClassesDatabaseTests.ExecuteOn(DesignerFixture.Database(), "INSERT INTO OrderNotes (OrderID, Note) VALUES (2, 'Folder note')")
+        Dim both As String()()
+        Try
+            both = DesignerInstall.Run(Function(session As ApplicationWizardSession)
+                                           session.PagesIn = "Shared"
+                                           Return session.AddTableAndRebuildAll(folder, DesignerFixture.Database(), {"OrderNotes"}, "Shared/Show-OrderNotes-Table.aspx")
+                                       End Function)
+        Finally
+            BaseClassesDatabaseTests.ExecuteOn(DesignerFixture.Database(), "DELETE FROM OrderNotes WHERE Note = 'Folder note'")
+        End Try
+        Dim report As String = String.Join(Environment.NewLine, both(0).Concat(both(1)))
+        Assert.True(both(1)(0) = "Finished." AndAlso both(1).Last().Contains("<td>Folder note</td>") AndAlso Not Directory.Exists(Path.Combine(folder, "OrderNotes")), report)
+    End Sub
+
     <Fact>
     Public Sub NewPageAddsThePagesOfATable()
         ' D7/D8/D9: on an application New Application made with the RESTful API, whose application step New Page never
@@ -184,6 +203,9 @@ Public Class ApplicationWizardSession
         Return {_log.Concat(Messages).Concat(ExplorerNodes()).ToArray(), built}
     End Function
 
+    ''' <summary>The folder FinishWizard chooses in the application step's "Create pages in", if any.</summary>
+    Public Property PagesIn As String
+
     ''' <summary>Tools > Application Wizard: the tables of the database (if any) checked on the tables step, the RESTful API
     ''' (where restful is given) turned on or off as AddTableAndFinish does, the application step's box noted (enabled,
     ''' checked), Next through the steps, Finish, and its work waited for.</summary>
@@ -201,6 +223,8 @@ Public Class ApplicationWizardSession
                 ElseIf name = "Step6" AndAlso visit = 1 AndAlso restful.HasValue Then
                     Log("RESTful box " & wizard.Step6.cbxRESTful.Enabled & " " & wizard.Step6.cbxRESTful.Checked)
                     If Not restful.Value AndAlso wizard.Step6.cbxRESTful.Enabled Then wizard.Step6.cbxRESTful.Checked = False
+                ElseIf name = "Step6" AndAlso visit = 1 AndAlso PagesIn IsNot Nothing Then
+                    wizard.Step6.cmbCreatePagesIn.SelectedItem = PagesIn
                 ElseIf name = "Step7" Then
                     ChooseLanguage(wizard)
                     Return "finish"
