@@ -1,7 +1,7 @@
 <?xml version="1.0" encoding="utf-8"?>
 <!-- Menu transform (MenuTransform: compiled at start; run on Menu.xml with OutputType CBF or LAYOUTDEF, gCheckSum, gMenuType
      and the menu code generator under urn:MenuTransformCodeGen). Plainest form: the menu's component definition (of the designer's version, 11.1.0; a Menu named as the menu
-     file, generated in Menu Panels, as the build asks of a component; its type and orientation, as PanelTemplate reads a menu's back) with two buttons per menu item, the item on the page style's shared
+     file, generated in Menu Panels, as the build asks of a component; its type, orientation and device size, as PanelTemplate and the Header, Footer & Menu tab read a menu's back) with two buttons per menu item, the item on the page style's shared
      Menu_Item control and its highlighted form on Menu_Item_Highlighted (name, text, page and roles, as PredefinedMenuBuilder and the
      menu editor read them back), and a layout of one row with a cell per item, in a prolog and epilog (a control's markup, which a page holds: a page's layout that takes none is written as a whole document). -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns:cg="urn:MenuTransformCodeGen" exclude-result-prefixes="cg">
@@ -34,6 +34,7 @@
             <GenerateDirectory>Menu Panels</GenerateDirectory>
             <MenuType><xsl:value-of select="$gMenuType" /></MenuType>
             <MenuOrientation><xsl:choose><xsl:when test="cg:IsHorizontalMenu()">Horizontal</xsl:when><xsl:otherwise>Vertical</xsl:otherwise></xsl:choose></MenuOrientation>
+            <DeviceSize>Large</DeviceSize>
           </Self>
           <ComposedOf>
             <xsl:call-template name="MenuItems">

@@ -20,7 +20,7 @@ Public Class BlockEditorTabsTests
         Assert.DoesNotContain("RowButtons", Tabs(LayoutType.AboveRecordMasterPanel, False, BaseLayout.LayoutLocationType.SingleRecordPanel))
 
         Assert.Equal(New String() {"Filters", "FilterButtons", "ASPX && Other Controls"}, Tabs(LayoutType.SearchAndFilterSection, False, BaseLayout.LayoutLocationType.TablePanel))
-        Assert.Equal(New String() {"Reports && Forms", "ASPX && Other Controls"}, Tabs(LayoutType.PageLayout, False, BaseLayout.LayoutLocationType.None))
+        Assert.Equal(New String() {"Reports && Forms", "Header, Footer && Menu", "ASPX && Other Controls"}, Tabs(LayoutType.PageLayout, False, BaseLayout.LayoutLocationType.None))
         Assert.Equal(New String() {"Header, Footer && Menu", "ASPX && Other Controls"}, Tabs(LayoutType.MasterPageLayout, True, BaseLayout.LayoutLocationType.None))
     End Sub
 

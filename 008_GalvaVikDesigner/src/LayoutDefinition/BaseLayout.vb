@@ -71,9 +71,10 @@ Public Class BaseLayout
     ''' the block editor shows them, no two with the same text. A master page takes headers,
     ''' footers, menus and other controls. A panel's search and filter section takes filters and
     ''' filter buttons, its button section buttons, its page buttons section page buttons. A page
-    ''' outside any panel takes panels (reports and forms); a record or table panel takes its
-    ''' fields, panels and charts, a table panel also column filters and row buttons; a workflow's
-    ''' data panel fields and page buttons. Every layout but a master's ends with other controls.
+    ''' outside any panel takes panels (reports and forms), headers, footers and menus; a record or
+    ''' table panel takes its fields, panels and charts, a table panel also column filters and row
+    ''' buttons; a workflow's data panel fields and page buttons. Every layout but a master's ends
+    ''' with other controls.
     ''' </summary>
     Public Overridable ReadOnly Property TabsList() As ArrayList
         Get
@@ -95,7 +96,7 @@ Public Class BaseLayout
                 Case Else
                     Select Case _location
                         Case LayoutLocationType.None
-                            tabs.Add("Reports && Forms")
+                            tabs.AddRange(New String() {"Reports && Forms", "Header, Footer && Menu"})
                         Case LayoutLocationType.SingleRecordPanel
                             tabs.AddRange(New String() {"Fields, Labels, Sums && Counts", "Reports && Forms", "Charts"})
                         Case LayoutLocationType.TablePanel

@@ -40,8 +40,8 @@ Public Class PageDesignerTests
     <Fact>
     Public Sub InsertedRowIsSavedToThePageFile()
         Dim folder As String = Copy("Layout")
-        Assert.Equal({"Show-Customers-Table: 1 rows, first <GEN:Panel NAME=""CustomersTableControl""/>; grid, toolbox Reports && Forms|ASPX && Other Controls, property sheet",
-                      "Show-Customers-Table: 2 rows, first ; grid, toolbox Reports && Forms|ASPX && Other Controls, property sheet"},
+        Assert.Equal({"Show-Customers-Table: 1 rows, first <GEN:Panel NAME=""CustomersTableControl""/>; grid, toolbox Reports && Forms|Headers, Footers && Menus|ASPX && Other Controls, property sheet",
+                      "Show-Customers-Table: 2 rows, first ; grid, toolbox Reports && Forms|Headers, Footers && Menus|ASPX && Other Controls, property sheet"},
                      DesignerInstall.Run(Function(session As PageSession) session.InsertRowAndSave(folder, "Customers", "Show-Customers-Table")))
         Dim saved As New GalvaVik.Designer.Cdf.ComponentDefinition(Path.Combine(folder, "Customers", "Show-Customers-Table.xml"))
         Dim layout As GalvaVik.Designer.DataLayout = GalvaVik.Designer.LayoutDefinition.GetLayoutFromString(saved.GetLayoutDefinition()).GetLayoutByType(GalvaVik.Designer.LayoutType.PageLayout)
@@ -438,6 +438,20 @@ Public Class PageDesignerTests
         Assert.True(built(0) = "Finished." AndAlso Text.RegularExpressions.Regex.Matches(built.Last(), "<table>\s*<tr><td></td></tr>\s*</table>").Count = 3, String.Join(Environment.NewLine, steps.Concat(built)))
     End Sub
 
+    ' D14 (#118): on a Blank Page made in the Customers folder (New > Blank Page) the Header, Footer & Menu tab lists the
+    ' new menus and the application's Existing Menus > Menu (a page had no such tab, and the menu's definition named no
+    ' device size, which ended the listing of both menu groups); Menu dragged onto the page's first cell, File > Save and
+    ' Rebuild All: the served page holds the menu's links twice, the master's and the dropped one.
+    <Fact>
+    Public Sub MenuDroppedOnABlankPageIsServed()
+        Dim folder As String = Copy("BlankMenu")
+        Dim steps As String() = DesignerInstall.Run(Function(session As PageSession) session.DropOnBlankPageAndSave(folder, "Customers", "Existing Menus", "Menu"))
+        Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Customers/MyPage.aspx"))
+        Dim shown As String = String.Join(Environment.NewLine, steps.Concat(built))
+        Assert.True(steps(0) = "Headers: Header; Footers: Footer; New Menus: New Horizontal Menu; Existing Menus: Menu", shown)
+        Assert.True(built(0) = "Finished." AndAlso Text.RegularExpressions.Regex.Matches(built.Last(), "href=""[^""]*Show-Products-Table\.aspx""").Count = 2, shown)
+    End Sub
+
     ' D14 (#107): on the Loans table page of a new application, the page chosen in the property sheet and its Display row's
     ' "…" pressed: the dialog's Page Title is enabled and shows the page's title (the pages the page builder made had no
     ' PageTitle literal: disabled); Loans List typed there, OK, File > Save and Rebuild All: the served page's title is it.
@@ -656,6 +670,28 @@ Public Class PageSession
         InsertRowAbove()
         DragToFirstCell(tree, ToolboxNode(tree, tab, path))
         Dim steps As New List(Of String) From {Layout()}
+        MainForm.Instance.miFile_Save.PerformClick()
+        DesignerWindow.Pump(1)
+        Return steps.Concat(Boxes()).ToArray()
+    End Function
+
+    ''' <summary>New > Blank Page in the page folder (Application Explorer's context menu), the page made (MyPage) open in
+    ''' the layout editor with the toolbox shown: the Header, Footer & Menu tab's groups (each with its children), then the
+    ''' node at the end of the path dragged onto the page's first cell (DragToFirstCell), and File > Save.</summary>
+    Public Function DropOnBlankPageAndSave(folder As String, pageFolder As String, ParamArray path As String()) As String()
+        Start()
+        If Not OpenApplication(folder) Then Throw New InvalidOperationException("not open: " & String.Join(" | ", Messages))
+        MainForm.Instance.objTreeView.SelectedNode = MainForm.Instance.objTreeView.FindNodeByNodePath("Presentation Layer (Pages)\" & pageFolder)
+        MainForm.Instance.ContextMenuNew.Items.Cast(Of ToolStripItem)().First(Function(i) i.Text = "Blank Page").PerformClick()
+        SelectPage(pageFolder, "MyPage")
+        MainForm.Instance.miView_DesignMode.PerformClick()
+        MainForm.Instance.miView_Toolbox.PerformClick()
+        DesignerWindow.Pump(2)
+        Dim tree As TreeView = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.HeaderFooterMenuTab.trFields
+        ToolboxNode(tree, "Header")
+        Dim steps As New List(Of String) From {String.Join("; ", tree.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text & ": " & String.Join("|", n.Nodes.Cast(Of TreeNode)().Select(Function(c) c.Text))))}
+        DragToFirstCell(tree, ToolboxNode(tree, "Header", path))
+        steps.Add(Layout())
         MainForm.Instance.miFile_Save.PerformClick()
         DesignerWindow.Pump(1)
         Return steps.Concat(Boxes()).ToArray()
