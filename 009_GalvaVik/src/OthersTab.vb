@@ -1179,6 +1179,8 @@ Friend Class OthersTab
         Dim ts As New TreeNode(strFileName)
 
         Dim gto As New ASPXTreeObject(identifier, strHTML, True, "ASPX", "")
+        ' The entry names its control, as the GEN entries do, so a drop of the entry itself is placed in its cell.
+        gto.SetNames(New String() {identifier})
         ts.Tag = gto
         ' The node is added before the mobile rewrite. gto is the same object as the node's Tag,
         ' so the rewritten HTML is what gets dragged.

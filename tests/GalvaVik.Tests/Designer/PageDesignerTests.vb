@@ -414,16 +414,18 @@ Public Class PageDesignerTests
         Assert.True(built(0) = "Finished." AndAlso points = "1 10, 2 5, 3 20" AndAlso Text.RegularExpressions.Regex.Match(built(built.Length - 2), "<tr><td>\s*(\d+)\s*</td></tr>").Groups(1).Value = "35", String.Join(Environment.NewLine, built))
     End Sub
 
-    ' D14 (#102): the block editor's ASPX & Other Controls tab lists the GEN tags and the ASPX controls' folders (its install
-    ' data, Design Themes/Common/Controls, was missing: one empty GEN node); a check box dropped on the empty row inserted
-    ' above the Loans table page's panel, File > Save and Rebuild All: the served page holds the check box.
+    ' D14 (#102, #116): the block editor's ASPX & Other Controls tab lists the GEN tags and the ASPX controls' folders (its
+    ' install data, Design Themes/Common/Controls, was missing: one empty GEN node); a button dropped on the empty row inserted
+    ' above the Loans table page's panel and a check box on the panel's cell, File > Save and Rebuild All: the served page holds
+    ' each in its cell and no "junk" (the check box's entry had no names: its drop stopped, the first cell kept "junk" and it).
     <Fact>
     Public Sub OtherControlsTabDropsAnAspxControlOnThePage()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "OtherControls", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
-        Dim steps As String() = DesignerInstall.Run(Function(session As PageSession) session.DropOtherControlsAndSave(folder, "Loans", "Show-Loans-Table", "ASPX|CheckBox"))
+        Dim steps As String() = DesignerInstall.Run(Function(session As PageSession) session.DropOtherControlsAndSave(folder, "Loans", "Show-Loans-Table", "ASPX|Button", "ASPX|CheckBox"))
         Assert.True(steps(0) = "ASPX: Button|CheckBox|CheckBoxList|DropDownList|LinkButton|ListBox|RadioButton|RadioButtonList; GEN: HTML|HyperLink|Image|ImageButton|Label|LinkButton|Literal|PushButton", String.Join(Environment.NewLine, steps))
         Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Loans/Show-Loans-Table.aspx"))
-        Assert.True(built(0) = "Finished." AndAlso Text.RegularExpressions.Regex.IsMatch(built.Last(), "<span class=""field_input""><input id=""[^""]*CheckBox"" type=""checkbox"""), String.Join(Environment.NewLine, steps.Concat(built)))
+        Assert.True(built(0) = "Finished." AndAlso Not built.Last().Contains("junk") AndAlso Text.RegularExpressions.Regex.IsMatch(built.Last(), "<tr><td><input type=""submit""[^>]*id=""[^""]*Button""[^>]*/></td></tr>") AndAlso
+                    Text.RegularExpressions.Regex.IsMatch(built.Last(), "LoansTableControl"".*<span class=""field_input""><input id=""[^""]*CheckBox"" type=""checkbox""", Text.RegularExpressions.RegexOptions.Singleline), String.Join(Environment.NewLine, steps.Concat(built)))
     End Sub
 
     ' D14 (#105): the master page, opened from a table page's navigation list (Master page), a row inserted above its
@@ -622,8 +624,8 @@ Public Class PageSession
 
     ''' <summary>The page open in the layout editor with the toolbox shown, its ASPX & Other Controls tab's nodes (each
     ''' folder with its children), then a row inserted above the page's first row and each node at the end of a path
-    ''' ("ASPX|CheckBox") dragged onto that row's first cell (DragToFirstCell), and File > Save. Returns the nodes, the layout after and the
-    ''' message boxes.</summary>
+    ''' ("ASPX|CheckBox") dragged onto that row's first cell (DragToFirstCell), the next path's entry dropped as the tab lists it on the
+    ''' first cell of the row below (DropOnFirstCell), and File > Save. Returns the nodes, the layout after and the message boxes.</summary>
     Public Function DropOtherControlsAndSave(folder As String, pageFolder As String, page As String, ParamArray paths As String()) As String()
         OpenInLayoutEditor(folder, pageFolder, page)
         MainForm.Instance.miView_Toolbox.PerformClick()
@@ -632,8 +634,9 @@ Public Class PageSession
         ToolboxNode(editor.GTab.trFields, "ASPX")
         Dim steps As New List(Of String) From {String.Join("; ", editor.GTab.trFields.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text & ": " & String.Join("|", n.Nodes.Cast(Of TreeNode)().Select(Function(c) c.Text))))}
         InsertRowAbove()
-        For Each p As String In paths
-            DragToFirstCell(editor.GTab.trFields, ToolboxNode(editor.GTab.trFields, "ASPX", p.Split("|"c)))
+        For i As Integer = 0 To paths.Length - 1
+            Dim node As TreeNode = ToolboxNode(editor.GTab.trFields, "ASPX", paths(i).Split("|"c))
+            If i = 0 Then DragToFirstCell(editor.GTab.trFields, node) Else DropOnFirstCell(editor.GTab.trFields, node, i)
         Next
         steps.Add(Layout())
         MainForm.Instance.miFile_Save.PerformClick()
@@ -1075,12 +1078,12 @@ Public Class PageSession
     End Function
 
     ''' <summary>The node dragged from its toolbox tree (the tree focused in the main window) and dropped on the middle of
-    ''' the grid's first cell.</summary>
-    Protected Sub DropOnFirstCell(tree As TreeView, node As TreeNode)
+    ''' the grid's first cell (of the row given).</summary>
+    Protected Sub DropOnFirstCell(tree As TreeView, node As TreeNode, Optional row As Integer = 0)
         DesignerWindow.GiveInputFocus(MainForm.Instance)
         tree.Focus()
         Dim grid As GalvaVik.Designer.CustomDataGrid.Grid = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.DataGridEditor1.CurrentGrid
-        Dim cell As System.Drawing.Rectangle = grid.GetCellDisplayRectangle(0, 0, False)
+        Dim cell As System.Drawing.Rectangle = grid.GetCellDisplayRectangle(0, row, False)
         Dim screen As System.Drawing.Point = grid.PointToScreen(New System.Drawing.Point(cell.X + cell.Width \ 2, cell.Y + cell.Height \ 2))
         GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New DragEventArgs(New DataObject(node), 0, screen.X, screen.Y, DragDropEffects.Copy, DragDropEffects.Copy)})
         DesignerWindow.Pump(1)
