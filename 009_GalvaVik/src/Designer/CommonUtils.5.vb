@@ -521,14 +521,14 @@ Namespace Designer
         End Function
 
         ''' <summary>
-        ''' Only values whose Type equals the name of the resource enum member go through
-        ''' localization, and resolveResource chooses the translation lookup. Every other type
-        ''' returns Value unchanged.
+        ''' Only values whose Type equals the name of the resource enum member, or the
+        ''' ResourceReference the block editor saves, go through localization, and resolveResource
+        ''' chooses the translation lookup. Every other type returns Value unchanged.
         ''' </summary>
         Friend Shared Function GetResolvedValue(ByVal ptv As PassthroughValue, ByVal resolveResource As Boolean) As String
             Dim val As String = ptv.Value
 
-            If ptv.Type = System.Enum.GetName(GetType(GalvaVik.Designer.Cdf.Generated.PassThroughValueType), GalvaVik.Designer.Cdf.Generated.PassThroughValueType.resource) Then
+            If ptv.Type = System.Enum.GetName(GetType(GalvaVik.Designer.Cdf.Generated.PassThroughValueType), GalvaVik.Designer.Cdf.Generated.PassThroughValueType.resource) OrElse ptv.Type = "ResourceReference" Then
                 Dim result As String
 
                 If resolveResource Then

@@ -242,7 +242,7 @@ Public Class CodeCustomizationAndBindingTests
     ' D17 (#101): Selected filters and Days dropped from the Column Filters tab on the Loans table panel, the Selected filters
     ' switched to a drop-down list in the binding wizard its Control type opens: the served list offers Show All and Show
     ' Included, the latter chosen; Days 7 to 14 posted lists the loan of 10 days alone with it, all three loans with Show All
-    ' (the list had no options).
+    ' (the list had no options; #119: its options read Txt:ShowAll and Txt:ShowIncluded).
     <Fact>
     Public Sub SelectedFiltersAsADropDownListShowsAllOrIncluded()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", "selection-list", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
@@ -251,7 +251,7 @@ Public Class CodeCustomizationAndBindingTests
         Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndFilter(folder, "Loans/Show-Loans-Table.aspx", "DaysFromFilter=7|DaysToFilter=14|ShowSelectedFilter=--Included--", "DaysFromFilter=7|DaysToFilter=14|ShowSelectedFilter=--ANY--"))
         Dim shown As String = String.Join(Environment.NewLine, steps.Concat(result))
         Dim loans As String() = {"<td>1</td><td>1</td><td>2</td><td>10</td>", "<td>2</td><td>1</td><td>2</td><td>5</td>", "<td>3</td><td>1</td><td>2</td><td>20</td>"}
-        Assert.True(result(0) = "Finished." AndAlso result(result.Length - 3).Contains("<option selected=""selected"" value=""--Included--"">"), shown)
+        Assert.True(result(0) = "Finished." AndAlso result(result.Length - 3).Contains("<option selected=""selected"" value=""--Included--"">Show Included</option>") AndAlso result(result.Length - 3).Contains("<option value=""--ANY--"">Show All</option>"), shown)
         Assert.True(result(result.Length - 2).Contains(loans(0)) AndAlso Not result(result.Length - 2).Contains(loans(1)) AndAlso Not result(result.Length - 2).Contains(loans(2)), shown)
         Assert.True(loans.All(Function(l) result(result.Length - 1).Contains(l)), shown)
     End Sub

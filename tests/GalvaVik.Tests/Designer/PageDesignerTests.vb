@@ -239,7 +239,7 @@ Public Class PageDesignerTests
     ' D17 column filters: a range filter on Days, a drop-down filter on GuarantorID, Sort by and Selected filters dropped from
     ' the Column Filters tab on the Loans table panel, saved, built and served; posted, Days 7 to 14 with guarantor 2 lists the
     ' loan of 10 days alone with Selected filters checked (Show Included), all three loans unchecked (Show All), and Days Asc
-    ' chosen orders the loans by their days.
+    ' chosen orders the loans by their days; Sort by's label reads Sort By (#119: it read Txt:SortBy).
     <Fact>
     Public Sub BuiltColumnFiltersNarrowTheRows()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "ColumnFilters", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
@@ -251,6 +251,7 @@ Public Class PageDesignerTests
         Assert.True(result(result.Length - 3).Contains(loans(0)) AndAlso Not result(result.Length - 3).Contains(loans(1)) AndAlso Not result(result.Length - 3).Contains(loans(2)), shown)
         Dim sorted As String = result(result.Length - 1)
         Assert.True(sorted.IndexOf(loans(1)) > 0 AndAlso sorted.IndexOf(loans(1)) < sorted.IndexOf(loans(0)) AndAlso sorted.IndexOf(loans(0)) < sorted.IndexOf(loans(2)), shown)
+        Assert.True(Text.RegularExpressions.Regex.IsMatch(sorted, "SortByLabel""[^>]*>Sort By<"), shown)
     End Sub
 
     ' D17 (#98) on a record page: the count of loans from the Fields tab, dropped on the Loans record panel, shows the count
