@@ -147,6 +147,55 @@ Public Class BuildApplicationTests
         End Using
     End Sub
 
+    ' D3, D4, D32: Tools > Application Wizard with Products' page kind Edit Table checked on the tables step, Rebuild All:
+    ' Edit-Products-Table lists each row of its page as inputs; two rows' prices changed and saved are in the database and
+    ' the page after; "abc" in a price is refused with its message, and nothing of that post is saved (the other row's
+    ' price it changed too); after Next, a row of page 2 changed and saved.
+    <Fact>
+    Public Sub RebuiltEditTablePageSavesTheRowsChanged()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "build-apps", "edit-table", DesignerFixture.AppName))
+        Dim mark As String = "Et" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Using cn As New MySql.Data.MySqlClient.MySqlConnection(DesignerFixture.Database())
+            cn.Open()
+            Dim sql As Func(Of String, Object) = Function(text)
+                                                     Dim command As New MySql.Data.MySqlClient.MySqlCommand(text, cn)
+                                                     command.Parameters.AddWithValue("@mark", mark & "%")
+                                                     Return command.ExecuteScalar()
+                                                 End Function
+            sql("INSERT INTO Products (Name, Price) VALUES " & String.Join(", ", Enumerable.Range(0, 10).Select(Function(i) "(REPLACE(@mark, '%', '" & i & "'), 1.00)")))
+            Try
+                Dim result As String() = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.EditTableAndPage(folder, DesignerFixture.Database(), "Products",
+                    "Products/Edit-Products-Table.aspx", "Row2$Price=7.25|Row3$Price=8.50|Save", "Row2$Price=9.00|Row3$Price=abc|Save", "NextPage", "Row1$Price=6.75|Save"))
+                Dim shown As String = String.Join(Environment.NewLine, result)
+                Assert.True(result(result.Length - 4).Contains("value=""7.25""") AndAlso result(result.Length - 4).Contains("value=""8.50"""), shown)
+                Assert.True(result(result.Length - 3).Contains("The value of Price is not valid.") AndAlso result(result.Length - 3).Contains("value=""7.25"""), shown)
+                Assert.True(result(result.Length - 1).Contains("value=""6.75""") AndAlso
+                            CStr(sql("SELECT GROUP_CONCAT(Price ORDER BY Name) FROM Products WHERE Name LIKE @mark")) = "7.25,8.50,1.00,1.00,1.00,1.00,1.00,1.00,1.00,6.75", shown)
+            Finally
+                sql("DELETE FROM Products WHERE Name LIKE @mark")
+            End Try
+        End Using
+    End Sub
+
+    ' D3, D4: on the Loans application, Shifts (a key of two columns, which the row keeps in BaseClasses' key form) with
+    ' Edit Table checked: a row's hours changed and saved.
+    <Fact>
+    Public Sub RebuiltEditTablePageSavesARowOfATwoColumnKey()
+        Dim database As New MySql.Data.MySqlClient.MySqlConnectionStringBuilder(DesignerFixture.Database())
+        database.Database &= "_loans"
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "build-apps", "edit-shifts", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
+        Using cn As New MySql.Data.MySqlClient.MySqlConnection(database.ConnectionString)
+            cn.Open()
+            Try
+                Dim result As String() = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.EditTableAndPage(folder, database.ConnectionString, "Shifts", "Shifts/Edit-Shifts-Table.aspx", "Row1$Hours=9|Save"))
+                Dim hours As String = CStr(New MySql.Data.MySqlClient.MySqlCommand("SELECT GROUP_CONCAT(Hours ORDER BY MemberID, ShiftNo) FROM Shifts", cn).ExecuteScalar())
+                Assert.True(result(result.Length - 1).Contains("value=""9""") AndAlso hours = "8,9,7", String.Join(Environment.NewLine, result))
+            Finally
+                BaseClassesDatabaseTests.ExecuteOn(database.ConnectionString, "UPDATE Shifts SET Hours = 6 WHERE MemberID = 1 AND ShiftNo = 2")
+            End Try
+        End Using
+    End Sub
+
     ' D3, D30: an application made on tables with columns named class and return (C# keywords, which the designer's
     ' reserved words, Designer/ReservedWords.XML, were not in the install to rename: the data access did not compile,
     ' CS1519) is rebuilt with no error; "/" and each table page are served, and the Add page of Lessons saves a row.

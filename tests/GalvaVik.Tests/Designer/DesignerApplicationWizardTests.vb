@@ -184,6 +184,18 @@ Public Class ApplicationWizardSession
         Return {_log.Concat(Messages).Concat(ExplorerNodes()).ToArray(), built}
     End Function
 
+    ''' <summary>The table whose page kind Edit Table FinishWizard checks on the tables step, if any.</summary>
+    Private _editTable As String
+
+    ''' <summary>FinishWizard with the table checked and its page kind Edit Table checked too, then RebuildAllAndPage on the
+    ''' application open.</summary>
+    Public Function EditTableAndPage(folder As String, database As String, table As String, page As String, ParamArray steps As String()) As String()
+        _editTable = table
+        FinishWizard(folder, database, {table})
+        Dim built As String() = RebuildAllAndPage(Nothing, page, steps)
+        Return _log.Concat(built).ToArray()
+    End Function
+
     ''' <summary>Tools > Application Wizard: the tables of the database (if any) checked on the tables step, the RESTful API
     ''' (where restful is given) turned on or off as AddTableAndFinish does, the application step's box noted (enabled,
     ''' checked), Next through the steps, Finish, and its work waited for.</summary>
@@ -193,6 +205,12 @@ Public Class ApplicationWizardSession
             Function(wizard, name, visit)
                 If name = "Step3" AndAlso visit = 1 Then
                     If tables IsNot Nothing Then CheckTables(wizard, New MySqlConnectionStringBuilder(database).Database, tables)
+                    If _editTable IsNot Nothing Then
+                        ' The table's node selected, then the page kind's node checked, as a user clicks them.
+                        Dim selection As GalvaVik.DesignerUI.DatabaseTableSelectionAW = wizard.Step3.userDatabaseTableSelection
+                        selection.trvAvailableTables.SelectedNode = SecurityAndQueryTests.SecuritySession.Flat(selection.trvAvailableTables).First(Function(n) n.Checked AndAlso n.Nodes.Count = 0 AndAlso (n.Text = _editTable OrElse n.Text.StartsWith(_editTable & " (")))
+                        SecurityAndQueryTests.SecuritySession.Flat(selection.trPanelTypes).First(Function(n) n.Text = "Edit Table").Checked = True
+                    End If
                 ElseIf name = "Step3" Then
                     PastTableLimit(wizard)
                     Return Nothing

@@ -214,6 +214,39 @@
                 </xsl:for-each>
                 <xsl:text>            System.Web.UI.WebControls.Button button = new System.Web.UI.WebControls.Button();&#10;            button.ID = "FilterButton";&#10;            button.Text = "Filter";&#10;            this.Controls.Add(button);&#10;        }&#10;&#10;</xsl:text>
               </xsl:if>
+              <!-- An Edit Table panel (EditTable) lists each row as the Edit page's inputs, the row's key beside them; its Save
+                   writes the rows changed in a transaction before the page is listed (a value refused: its message, nothing saved). -->
+              <xsl:variable name="editing" select="*[local-name() = 'PanelStyle'] = 'EditTable'" />
+              <xsl:if test="$editing">
+                <xsl:call-template name="columns">
+                  <xsl:with-param name="table" select="$table" />
+                </xsl:call-template>
+                <xsl:value-of select="concat('        private int rows = -1;&#10;        private BaseClasses.Data.BaseRecord last;&#10;        private string message = &quot;&quot;;&#10;&#10;',
+                  '        private string Input(BaseClasses.Data.BaseColumn column, BaseClasses.Data.BaseRecord record)&#10;        {&#10;',
+                  '            string key = &quot;&quot;;&#10;            BaseClasses.IPrimaryKeyRecord keyed = record as BaseClasses.IPrimaryKeyRecord;&#10;',
+                  '            if (record != this.last)&#10;            {&#10;                this.last = record;&#10;                this.rows++;&#10;',
+                  '                if (keyed != null)&#10;',
+                  '                    key = &quot;&lt;input type=\&quot;hidden\&quot; name=\&quot;&quot; + this.UniqueID + &quot;$Key&quot; + this.rows + &quot;\&quot; value=\&quot;&quot; + System.Web.HttpUtility.UrlEncode(', $table, '.Instance.TableDefinition.PrimaryKey.FormatValue(keyed.GetID())) + &quot;\&quot; /&gt;&quot;;&#10;            }&#10;',
+                  '            return key + &quot;&lt;input type=\&quot;text\&quot; name=\&quot;&quot; + this.UniqueID + &quot;$Row&quot; + this.rows + &quot;$&quot; + column.InternalName + &quot;\&quot; size=\&quot;&quot; + this.Columns(column) + &quot;\&quot; value=\&quot;&quot; + System.Web.HttpUtility.HtmlAttributeEncode(record.GetString(column)) + &quot;\&quot;&quot; + (column.IsValuesReadOnly ? &quot; disabled=\&quot;disabled\&quot;&quot; : &quot;&quot;) + &quot; /&gt;&quot;;&#10;        }&#10;&#10;',
+                  '        protected override void OnPreRender(System.EventArgs e)&#10;        {&#10;            base.OnPreRender(e);&#10;',
+                  '            if (this.Page.Request.Form[this.UniqueID + &quot;$Save&quot;] == null)&#10;                return;&#10;',
+                  '            BaseClasses.Utils.DbUtils.StartTransaction();&#10;            try&#10;            {&#10;',
+                  '                for (int row = 0; this.Page.Request.Form[this.UniqueID + &quot;$Key&quot; + row] != null; row++)&#10;                {&#10;',
+                  '                    BaseClasses.IRecord record = ((BaseClasses.IPrimaryKeyTable)', $table, '.Instance).GetRecordData(System.Web.HttpUtility.UrlDecode(this.Page.Request.Form[this.UniqueID + &quot;$Key&quot; + row]), true);&#10;',
+                  '                    bool changed = false;&#10;',
+                  '                    foreach (BaseClasses.Data.BaseColumn column in ', cg:GetColumnsShown(*[local-name() = 'Table'], $table), ')&#10;                    {&#10;',
+                  '                        string value = this.Page.Request.Form[this.UniqueID + &quot;$Row&quot; + row + &quot;$&quot; + column.InternalName];&#10;',
+                  '                        if (column.IsValuesReadOnly || value == null || value == record.GetString(column))&#10;                            continue;&#10;',
+                  '                        record.SetString(value, column);&#10;',
+                  '                        if (!column.IsValidValue(record.GetValue(column)))&#10;',
+                  '                            throw new System.Exception(BaseClasses.Resources.RU.GetErrMsg_InvalidColumnValue(column));&#10;',
+                  '                        changed = true;&#10;                    }&#10;',
+                  '                    if (changed)&#10;                        record.Save();&#10;                }&#10;',
+                  '                BaseClasses.Utils.DbUtils.CommitTransaction();&#10;            }&#10;',
+                  '            catch (System.Exception ex)&#10;            {&#10;',
+                  '                BaseClasses.Utils.DbUtils.RollBackTransaction();&#10;                this.message = ex.Message;&#10;            }&#10;',
+                  '            finally&#10;            {&#10;                BaseClasses.Utils.DbUtils.EndTransaction();&#10;            }&#10;        }&#10;&#10;')" />
+              </xsl:if>
               <xsl:value-of select="concat('        protected override void RenderContents(System.Web.UI.HtmlTextWriter writer)&#10;        {&#10;',
                 '            BaseClasses.Data.WhereClause whereClause = this.CreateWhereClause();&#10;',
                 '            BaseClasses.Data.BaseFilter join = null;&#10;',
@@ -290,14 +323,14 @@
                 <xsl:otherwise><xsl:text>            int pageIndex = 0, pageSize = 100;&#10;</xsl:text></xsl:otherwise>
               </xsl:choose>
               <xsl:value-of select="concat('',
-                '            writer.Write(&quot;&lt;table&gt;&quot;);&#10;',
+                '            writer.Write(', substring('System.Web.HttpUtility.HtmlEncode(this.message) + ', 1, 1000 * $editing), '&quot;&lt;table&gt;&quot;);&#10;',
                 '            if (whereClause == null || whereClause.RunQuery)&#10;',
                 '            foreach (BaseClasses.Data.BaseRecord record in ', $table, '.Instance.GetRecordList(join, filter, null, orderBy, pageIndex, pageSize))&#10;            {&#10;',
                 '                writer.Write(&quot;&lt;tr&gt;&quot;);&#10;',
                 '                foreach (BaseClasses.Data.BaseColumn column in ', cg:GetColumnsShown(*[local-name() = 'Table'], $table), ')&#10;',
-                '                    writer.Write(&quot;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(column.ToDisplayString(record.GetValue(column), column.ToDisplayStringFormat ?? &quot;&quot;)) + &quot;&lt;/td&gt;&quot;);&#10;',
+                '                    writer.Write(&quot;&lt;td&gt;&quot; + ', substring('this.Input(column, record)', 1, 1000 * $editing), substring('System.Web.HttpUtility.HtmlEncode(column.ToDisplayString(record.GetValue(column), column.ToDisplayStringFormat ?? &quot;&quot;))', 1, 1000 * not($editing)), ' + &quot;&lt;/td&gt;&quot;);&#10;',
                 '                writer.Write(this.Link(this.ResolveUrl(&quot;', cg:GetTablePageURL(*[local-name() = 'Table'], 'Show{SEP}{TABLE_NAME}'), '&quot;), &quot;Show&quot;, record) + this.Link(this.ResolveUrl(&quot;', cg:GetTablePageURL(*[local-name() = 'Table'], 'Edit{SEP}{TABLE_NAME}'), '&quot;), &quot;Edit&quot;, record) + &quot;&lt;/tr&gt;&quot;);&#10;            }&#10;',
-                '            writer.Write(&quot;&lt;/table&gt;&quot;);&#10;')" />
+                '            writer.Write(&quot;&lt;/table&gt;&quot;', substring(' + &quot;&lt;input type=\&quot;submit\&quot; name=\&quot;&quot; + this.UniqueID + &quot;$Save\&quot; value=\&quot;Save\&quot; /&gt;&quot;', 1, 1000 * $editing), ');&#10;')" />
               <xsl:variable name="panelTable" select="string(*[local-name() = 'Table'])" />
               <xsl:call-template name="totals" />
               <!-- Each page total (FieldStatistic, Scope CurrentPage) of its table the sum of its field over the rows shown, a grand total (AllPages) over all the filters select. -->
@@ -330,11 +363,9 @@
                   <xsl:otherwise>null</xsl:otherwise>
                 </xsl:choose>
               </xsl:variable>
-              <xsl:text>        private int Columns(BaseClasses.Data.BaseColumn column)&#10;        {&#10;</xsl:text>
-              <xsl:for-each select="cg:GetColumnVisibleWidths(*[local-name() = 'Table'])">
-                <xsl:value-of select="concat('            if (column == ', $table, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', @Name, '&quot;))&#10;                return ', @Width, ';&#10;')" />
-              </xsl:for-each>
-              <xsl:text>            return 25;&#10;        }&#10;&#10;</xsl:text>
+              <xsl:call-template name="columns">
+                <xsl:with-param name="table" select="$table" />
+              </xsl:call-template>
               <xsl:call-template name="dropped">
                 <xsl:with-param name="table" select="$table" />
               </xsl:call-template>
@@ -491,6 +522,16 @@
         </xsl:for-each>
       </xsl:for-each>
     </xsl:if>
+  </xsl:template>
+
+  <!-- The columns an input of an Add, Edit or Edit Table panel is as wide as: its field's visible width. -->
+  <xsl:template name="columns">
+    <xsl:param name="table" />
+    <xsl:text>        private int Columns(BaseClasses.Data.BaseColumn column)&#10;        {&#10;</xsl:text>
+    <xsl:for-each select="cg:GetColumnVisibleWidths(*[local-name() = 'Table'])">
+      <xsl:value-of select="concat('            if (column == ', $table, '.Instance.TableDefinition.ColumnList.GetByAnyName(@&quot;', @Name, '&quot;))&#10;                return ', @Width, ';&#10;')" />
+    </xsl:for-each>
+    <xsl:text>            return 25;&#10;        }&#10;&#10;</xsl:text>
   </xsl:template>
 
   <!-- An Add or Edit record panel's field value of its table on it (a text box) shows the record's value and is the input
