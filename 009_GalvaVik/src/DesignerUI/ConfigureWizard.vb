@@ -137,11 +137,11 @@ Namespace DesignerUI
             panel.TableName = _tableName
             panel.InsideControl = _insideControl
             panel.InsideItemTemplate = _insideItemTemplate
-            ' A related table's panel keeps its key to the panel it is dropped on, as the page builder's related panels do.
-            If _isRelated AndAlso _foreignKey IsNot Nothing Then
+            ' A related (parent) or child table's panel keeps its key to the panel it is dropped on, as the page builder's related panels do.
+            If _foreignKey IsNot Nothing Then
                 panel.RemoveParent()
                 For Each col As ForeignKeyColumn In _foreignKey.Columns
-                    panel.SetQuery(QueryContentTypeType.TableField, _tableName, col.ParentName, QueryContentTypeType.Control, _parentPanelName, col.Name, _foreignKey.Name)
+                    panel.SetQuery(QueryContentTypeType.TableField, _tableName, If(_isRelated, col.ParentName, col.Name), QueryContentTypeType.Control, _parentPanelName, If(_isRelated, col.Name, col.ParentName), _foreignKey.Name)
                 Next
             End If
             _pageDef.Panels = New PanelControl() {panel}

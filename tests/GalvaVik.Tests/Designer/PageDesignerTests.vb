@@ -126,26 +126,23 @@ Public Class PageDesignerTests
     ' its guarantor alone (it listed every member), none without a loan.
     <Fact>
     Public Sub RelatedTablePanelListsTheRecordsRelatedRows()
-        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "RelatedPanel", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
-        Dim settings As String = Path.Combine(DesignerInstall.Root(), "Designer", "Designer.config")
-        Dim kept As String = File.ReadAllText(settings)
-        Try
-            DesignerInstall.Run(Function(session As PageSession) session.DropTablePanelAndSave(folder, "Loans", "Edit-Loans", "LoansRecordControl", "Report for", "Members (GuarantorID"))
-        Finally
-            File.WriteAllText(settings, kept)
-        End Try
-        Dim database As New MySql.Data.MySqlClient.MySqlConnectionStringBuilder(DesignerFixture.Database())
-        database.Database &= "_loans"
-        Dim result As String()
-        BaseClassesDatabaseTests.ExecuteOn(database.ConnectionString, "UPDATE Loans SET GuarantorID = 1 WHERE LoanID = 2")
-        Try
-            result = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Loans/Edit-Loans.aspx?Loans=1", "Loans/Edit-Loans.aspx?Loans=2", "Loans/Edit-Loans.aspx"))
-        Finally
-            BaseClassesDatabaseTests.ExecuteOn(database.ConnectionString, "UPDATE Loans SET GuarantorID = 2 WHERE LoanID = 2")
-        End Try
+        Dim result As String() = RelatedPanelServed("RelatedPanel", "Loans", "Edit-Loans", "LoansRecordControl", "Members (GuarantorID", "UPDATE Loans SET GuarantorID = 1 WHERE LoanID = 2", "UPDATE Loans SET GuarantorID = 2 WHERE LoanID = 2",
+                                                    "Loans/Edit-Loans.aspx?Loans=1", "Loans/Edit-Loans.aspx?Loans=2", "Loans/Edit-Loans.aspx")
         Dim listed As Func(Of String, String) = Function(page) String.Join("|", {"<td>1</td><td>Ann</td>", "<td>2</td><td>Bob</td>"}.Where(Function(row) page.Contains(row)))
         Assert.True(result(0) = "Finished." AndAlso listed(result(result.Length - 3)) = "<td>2</td><td>Bob</td>" AndAlso listed(result(result.Length - 2)) = "<td>1</td><td>Ann</td>" AndAlso
                     listed(result(result.Length - 1)) = "" AndAlso result(result.Length - 1).Contains("MembersTableControl"), String.Join(Environment.NewLine, result))
+    End Sub
+
+    ' D14, a child entry on a record page: Loans by its borrower (Loans (BorrowerID)) dropped from the Reports and Forms tab on
+    ' the Members record panel of Show-Members keeps its key to the record panel, and the rebuilt page lists for each member the
+    ' loans it borrows alone (it listed every loan), none without a member.
+    <Fact>
+    Public Sub ChildTablePanelListsTheRecordsOwnRows()
+        Dim result As String() = RelatedPanelServed("ChildPanel", "Members", "Show-Members", "MembersRecordControl", "Loans (BorrowerID", "UPDATE Loans SET BorrowerID = 2 WHERE LoanID = 2", "UPDATE Loans SET BorrowerID = 1 WHERE LoanID = 2",
+                                                    "Members/Show-Members.aspx?Members=1", "Members/Show-Members.aspx?Members=2", "Members/Show-Members.aspx")
+        Dim listed As Func(Of String, String) = Function(page) String.Join("|", {"<td>1</td><td>1</td><td>2</td><td>10</td>", "<td>2</td><td>2</td><td>2</td><td>5</td>", "<td>3</td><td>1</td><td>2</td><td>20</td>"}.Where(Function(row) page.Contains(row)))
+        Assert.True(result(0) = "Finished." AndAlso listed(result(result.Length - 3)) = "<td>1</td><td>1</td><td>2</td><td>10</td>|<td>3</td><td>1</td><td>2</td><td>20</td>" AndAlso
+                    listed(result(result.Length - 2)) = "<td>2</td><td>2</td><td>2</td><td>5</td>" AndAlso listed(result(result.Length - 1)) = "" AndAlso result(result.Length - 1).Contains("LoansTableControl"), String.Join(Environment.NewLine, result))
     End Sub
 
     ' D17: the sum of a field dropped from the Fields tab opens the sums and counts wizard; its Finish, refused by the edition
@@ -453,6 +450,27 @@ Public Class PageDesignerTests
     ' The first cell of the panel's layout in the page's file.
     Private Shared Function PanelCell(saved As GalvaVik.Designer.Cdf.ComponentDefinition, panel As String) As String
         Return GalvaVik.Designer.LayoutDefinition.GetLayoutFromString(saved.GetLayoutDefinition()).GetDataLayout(panel, GalvaVik.Designer.LayoutType.PanelLayout).Row(0).Cell(0).Value
+    End Function
+
+    ' In a copy of the loans application, the entry under the Reports and Forms tab's Report for dropped on the page's panel and
+    ' saved; then, with the update made in its database (the undo made after), Rebuild All and the pages served.
+    Private Shared Function RelatedPanelServed(name As String, pageFolder As String, page As String, panel As String, entry As String, update As String, undo As String, ParamArray pages As String()) As String()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", name, DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
+        Dim settings As String = Path.Combine(DesignerInstall.Root(), "Designer", "Designer.config")
+        Dim config As String = File.ReadAllText(settings)
+        Try
+            DesignerInstall.Run(Function(session As PageSession) session.DropTablePanelAndSave(folder, pageFolder, page, panel, "Report for", entry))
+        Finally
+            File.WriteAllText(settings, config)
+        End Try
+        Dim database As New MySql.Data.MySqlClient.MySqlConnectionStringBuilder(DesignerFixture.Database())
+        database.Database &= "_loans"
+        BaseClassesDatabaseTests.ExecuteOn(database.ConnectionString, update)
+        Try
+            Return DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, pages))
+        Finally
+            BaseClassesDatabaseTests.ExecuteOn(database.ConnectionString, undo)
+        End Try
     End Function
 
     ' A copy of the application fixture of the test's own.
