@@ -4,7 +4,8 @@
      (Type Table for a panel of many records, Record for one), of its style (PanelStyle, the prototype in Designer/PanelStyles.xml the layout editor reads) when it names one,
      a table's with its Number of rows (PageSize), a related table's with its key to the panel it is on (Querys), and its pagination, when it has one, a component of the pagination's name bound to it (InternalUse:TableControl, as BindPagination binds it),
      and a component for each of its filters' controls (its name, or its from and to names for a range), of the filter's type on its field and table,
-     and for each of its searches (a SearchFilter on its table, its label a Text 'Search', its button a Button of its table treated as a filter);
+     and for each of its searches (a SearchFilter on its table, its label a Text 'Search', its button a Button of its table treated as a filter),
+     and for each New and row Delete button its panel shows (a Button of its table bound to the panel, InternalUse:TableControl, its text its tool tip's, the Delete's ConfirmMessage DeleteConfirm, as the page builder binds it);
      a page has its title, a Literal named PageTitle whose Text is the page's Title (its Name when it has none). -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns="http://www.galvavik.com/designer">
   <xsl:output method="xml" indent="yes" omit-xml-declaration="yes" />
@@ -75,6 +76,14 @@
             <Type>Button</Type>
             <Table><xsl:value-of select="TableName" /></Table>
             <PassthroughAttributes><Attribute><Name>Text</Name><Value>Search</Value></Attribute><Attribute><Name>CommandName</Name><Value>Search</Value></Attribute><Attribute><Name>InternalUse:TreatAs</Name><Value>FieldFilter</Value></Attribute></PassthroughAttributes>
+          </ContainedComponent>
+        </xsl:for-each>
+        <xsl:for-each select="Panels/Panel/Buttons/Button[IsShown = 'true' and (ButtonActionType = 'NewButton' or ButtonActionType = 'RowDeleteButton')]">
+          <ContainedComponent>
+            <Name><xsl:value-of select="Name" /></Name>
+            <Type>Button</Type>
+            <Table><xsl:value-of select="TableName" /></Table>
+            <PassthroughAttributes><Attribute><Name>Text</Name><Value><xsl:value-of select="substring-after(ToolTip, ':')" /></Value></Attribute><Attribute><Name>InternalUse:TableControl</Name><Value><xsl:value-of select="../../Name" /></Value></Attribute><xsl:if test="ButtonActionType = 'RowDeleteButton'"><Attribute><Name>ConfirmMessage</Name><Value>DeleteConfirm</Value></Attribute></xsl:if></PassthroughAttributes>
           </ContainedComponent>
         </xsl:for-each>
       </ComposedOf>

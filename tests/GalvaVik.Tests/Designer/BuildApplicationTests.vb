@@ -147,6 +147,33 @@ Public Class BuildApplicationTests
         End Using
     End Sub
 
+    ' D3, D14, D32: the built table page's New opens the table's Add page, where a customer is saved and then listed; its
+    ' row's Delete, posted as the browser posts it once its confirmation is answered, deletes it from the database and the
+    ' page lists the others; Ann, whom an order's key points to, stays, with BaseClasses' message. The same on Shifts,
+    ' whose key has two columns.
+    <Fact>
+    Public Sub RebuiltTablePageNewAddsAndRowDeleteDeletes()
+        Dim name As String = "Nw" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "build-apps", "delete", DesignerFixture.AppName))
+        Try
+            Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndDelete(folder, "Customers/Show-Customers-Table.aspx", {name, "Narvik"}, "<td>" & name & "</td>", "<td>Ann</td>"))
+            Dim shown As String = String.Join(Environment.NewLine, result)
+            Dim pages As String() = result.Skip(result.Length - 4).ToArray()
+            Assert.True(result(0) = "Finished." AndAlso pages(0).Contains("value=""Save""") AndAlso pages(1).StartsWith("/Customers/Show-Customers-Table.aspx") AndAlso pages(1).Contains("<td>" & name & "</td><td>Narvik</td>"), shown)
+            Assert.True(Not pages(2).Contains(name) AndAlso pages(2).Contains("<td>Bob</td>") AndAlso pages(3).Contains("<td>Ann</td>") AndAlso pages(3).Contains("foreign key constraint fails"), shown)
+            Using cn As New MySql.Data.MySqlClient.MySqlConnection(DesignerFixture.Database())
+                cn.Open()
+                Assert.Equal(1L, CLng(New MySql.Data.MySqlClient.MySqlCommand("SELECT COUNT(*) FROM Customers WHERE Name IN ('Ann', '" & name & "')", cn).ExecuteScalar()))
+            End Using
+            ' Shifts, of a key of two columns: shift 9 of member 2 added, then deleted; shift 1 of member 2 stays.
+            Dim shifts As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndDelete(DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "build-apps", "delete-shifts", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder()),
+                                                                 "Shifts/Show-Shifts-Table.aspx", {"2", "9", "5"}, "<td>2</td><td>9</td>"))
+            Assert.True(shifts(shifts.Length - 2).Contains("<td>2</td><td>9</td><td>5</td>") AndAlso Not shifts(shifts.Length - 1).Contains("<td>2</td><td>9</td>") AndAlso shifts(shifts.Length - 1).Contains("<td>2</td><td>1</td><td>7</td>"), String.Join(Environment.NewLine, shifts))
+        Finally
+            BaseClassesDatabaseTests.ExecuteOn(DesignerFixture.Database(), "DELETE FROM Customers WHERE Name = '" & name & "'")
+        End Try
+    End Sub
+
     ' D3, D30: an application made on tables with columns named class and return (C# keywords, which the designer's
     ' reserved words, Designer/ReservedWords.XML, were not in the install to rename: the data access did not compile,
     ' CS1519) is rebuilt with no error; "/" and each table page are served, and the Add page of Lessons saves a row.
@@ -350,6 +377,31 @@ Public Class BuildSession
                 Next
             End Sub)
         Return built.Concat(pages).ToArray()
+    End Function
+
+    ''' <summary>Rebuild All, then on the web server the table page's New link followed and the Add page it opens saved
+    ''' with the values (Save), and for each text, the page read anew and its Delete in the row holding the text posted as
+    ''' the browser posts it (its post back, once the confirmation is answered): the build's message and errors, the message
+    ''' boxes, the Add page, the page the save ends on (after its address) and the page each Delete gives.</summary>
+    Public Function RebuildAllAndDelete(folder As String, page As String, values As String(), ParamArray rows As String()) As String()
+        Dim pages As New List(Of String)(RebuildAll(folder, False))
+        OnWebServer(
+            Sub()
+                Dim address As New Uri("http://localhost:" & MainForm.Instance.PortNumber & "/" & page)
+                Dim added As String = Text.RegularExpressions.Regex.Match(Served(address.AbsoluteUri), "<a href=""([^""]*)"">New</a>").Groups(1).Value
+                pages.AddRange(Save(New Uri(address, Net.WebUtility.HtmlDecode(added)).AbsoluteUri, values))
+                For Each row As String In rows
+                    Dim table As String = Served(address.AbsoluteUri)
+                    Dim line As String = Net.WebUtility.HtmlDecode(Text.RegularExpressions.Regex.Matches(table, "<tr>.*?</tr>").Cast(Of Text.RegularExpressions.Match)().First(Function(r) r.Value.Contains(row)).Value)
+                    Dim postBack As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(line, "if \(confirm\('[^']+'\)\) __doPostBack\('([^']*)','([^']*)'\)")
+                    Dim fields As IEnumerable(Of String) = Text.RegularExpressions.Regex.Matches(table, "<input type=""hidden"" [^>]*>").Cast(Of Text.RegularExpressions.Match)().Select(Function(i) Text.RegularExpressions.Regex.Match(i.Value, " name=""(?!__EVENT(TARGET|ARGUMENT))([^""]*)""").Groups(2).Value & "=" &
+                        Uri.EscapeDataString(Net.WebUtility.HtmlDecode(Text.RegularExpressions.Regex.Match(i.Value, " value=""([^""]*)""").Groups(1).Value))).Where(Function(f) Not f.StartsWith("="))
+                    Using posted As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address.AbsoluteUri, Nothing, String.Join("&", fields.Concat({"__EVENTTARGET=" & Uri.EscapeDataString(postBack.Groups(1).Value), "__EVENTARGUMENT=" & Uri.EscapeDataString(postBack.Groups(2).Value)})))
+                        pages.Add(New StreamReader(posted.GetResponseStream()).ReadToEnd())
+                    End Using
+                Next
+            End Sub)
+        Return pages.ToArray()
     End Function
 
     ''' <summary>The button a browser's Enter in the page's text input of the control presses (its name's end): the one the

@@ -47,7 +47,9 @@
      BaseClasses' key form (PrimaryKey.FormatValue; with the application's URLParametersEncrypted, encrypted by
      BaseClasses' Crypto with its URLEncryptionKey), which the record panels read back (the address not validated: a key
      of more than one column has the XML form, which ASP.NET's request validation refuses; the record page, in its
-     Section 1 region, reads the address for a post back only on a post). -->
+     Section 1 region, reads the address for a post back only on a post); the New button the page definition binds to it
+     (InternalUse:TableControl) is a link to the table's Add page, and its row Delete a button in each row that posts the
+     row's key back once the browser's confirmation (its ConfirmMessage) is answered: deleted through BaseClasses, or its message shown. -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns:cg="urn:XSLTCodeGenFunctions">
   <xsl:output method="text" />
   <xsl:param name="gNamespace" />
@@ -117,6 +119,34 @@
                 '            string id = ', $table, '.Instance.TableDefinition.PrimaryKey.FormatValue(keyed.GetID());&#10;',
                 '            id = BaseClasses.Configuration.ApplicationSettings.Current.URLParametersEncrypted ? new BaseClasses.Utils.Crypto().Encrypt(id, BaseClasses.Configuration.ApplicationSettings.Current.URLEncryptionKey, true) : System.Web.HttpUtility.UrlEncode(id);&#10;',
                 '            return &quot;&lt;td&gt;&lt;a href=\&quot;&quot; + page + &quot;?', *[local-name() = 'Table'], '=&quot; + id + &quot;\&quot;&gt;&quot; + text + &quot;&lt;/a&gt;&lt;/td&gt;&quot;;&#10;        }&#10;&#10;')" />
+              <!-- The panel's New (a link to its table's Add page) and its rows' Delete (a post back of the row's key, asked first in the browser with its ConfirmMessage; deleted through BaseClasses in a transaction, or BaseClasses' message shown). -->
+              <xsl:variable name="buttons" select="../*[*[local-name() = 'Type'] = 'Button' and *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:TableControl']/*[local-name() = 'Value'] = current()/*[local-name() = 'Name']]" />
+              <xsl:variable name="delete" select="$buttons/*[local-name() = 'PassthroughAttributes'][*[*[local-name() = 'Name'] = 'ConfirmMessage']]" />
+              <xsl:if test="$buttons">
+                <xsl:text>        protected override void OnPreRender(System.EventArgs e)&#10;        {&#10;            base.OnPreRender(e);&#10;</xsl:text>
+                <xsl:for-each select="$buttons/*[local-name() = 'PassthroughAttributes'][not(*[*[local-name() = 'Name'] = 'ConfirmMessage'])]">
+                  <xsl:value-of select="concat('            this.Controls.Add(new System.Web.UI.LiteralControl(&quot;&lt;a href=\&quot;&quot; + this.ResolveUrl(&quot;', cg:GetTablePageURL(../*[local-name() = 'Table'], 'Add{SEP}{TABLE_NAME}'), '&quot;) + &quot;\&quot;&gt;', *[*[local-name() = 'Name'] = 'Text']/*[local-name() = 'Value'], '&lt;/a&gt;&quot;));&#10;')" />
+                </xsl:for-each>
+                <xsl:for-each select="$delete">
+                  <xsl:value-of select="concat('            this.Page.ClientScript.GetPostBackEventReference(this, &quot;&quot;);&#10;',
+                    '            if (this.Page.Request.Form[&quot;__EVENTTARGET&quot;] != this.UniqueID)&#10;                return;&#10;',
+                    '            BaseClasses.Utils.DbUtils.StartTransaction();&#10;            try&#10;            {&#10;',
+                    '                (', $table, '.Instance as BaseClasses.IPrimaryKeyTable).DeleteRecordData(BaseClasses.Data.PrimaryKey.ToPrimaryKey(System.Web.HttpUtility.UrlDecode(this.Page.Request.Form[&quot;__EVENTARGUMENT&quot;]), ', $table, '.Instance.TableDefinition));&#10;',
+                    '                BaseClasses.Utils.DbUtils.CommitTransaction();&#10;            }&#10;',
+                    '            catch (System.Exception ex)&#10;            {&#10;',
+                    '                BaseClasses.Utils.DbUtils.RollBackTransaction();&#10;',
+                    '                this.Controls.Add(new System.Web.UI.LiteralControl(System.Web.HttpUtility.HtmlEncode(ex.Message)));&#10;            }&#10;',
+                    '            finally&#10;            {&#10;                BaseClasses.Utils.DbUtils.EndTransaction();&#10;            }&#10;')" />
+                </xsl:for-each>
+                <xsl:text>        }&#10;&#10;</xsl:text>
+              </xsl:if>
+              <xsl:for-each select="$delete">
+                <xsl:value-of select="concat('        private string Delete(BaseClasses.Data.BaseRecord record)&#10;        {&#10;',
+                  '            BaseClasses.IPrimaryKeyRecord keyed = record as BaseClasses.IPrimaryKeyRecord;&#10;',
+                  '            if (keyed == null)&#10;                return &quot;&quot;;&#10;',
+                  '            string script = &quot;if (confirm(\u0027', *[*[local-name() = 'Name'] = 'ConfirmMessage']/*[local-name() = 'Value'], '\u0027)) &quot; + this.Page.ClientScript.GetPostBackEventReference(this, System.Web.HttpUtility.UrlEncode(', $table, '.Instance.TableDefinition.PrimaryKey.FormatValue(keyed.GetID())));&#10;',
+                  '            return &quot;&lt;td&gt;&lt;button type=\&quot;button\&quot; onclick=\&quot;&quot; + System.Web.HttpUtility.HtmlAttributeEncode(script) + &quot;\&quot;&gt;', *[*[local-name() = 'Name'] = 'Text']/*[local-name() = 'Value'], '&lt;/button&gt;&lt;/td&gt;&quot;;&#10;        }&#10;&#10;')" />
+              </xsl:for-each>
               <xsl:variable name="pager" select="string(../*[*[local-name() = 'Type'] = 'Pagination' and *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:TableControl']/*[local-name() = 'Value'] = current()/*[local-name() = 'Name']]/*[local-name() = 'Name'])" />
               <xsl:variable name="typed" select="number(concat('0', *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'PageSize']/*[local-name() = 'Value']))" />
               <xsl:variable name="size">
@@ -296,7 +326,7 @@
                 '                writer.Write(&quot;&lt;tr&gt;&quot;);&#10;',
                 '                foreach (BaseClasses.Data.BaseColumn column in ', cg:GetColumnsShown(*[local-name() = 'Table'], $table), ')&#10;',
                 '                    writer.Write(&quot;&lt;td&gt;&quot; + System.Web.HttpUtility.HtmlEncode(column.ToDisplayString(record.GetValue(column), column.ToDisplayStringFormat ?? &quot;&quot;)) + &quot;&lt;/td&gt;&quot;);&#10;',
-                '                writer.Write(this.Link(this.ResolveUrl(&quot;', cg:GetTablePageURL(*[local-name() = 'Table'], 'Show{SEP}{TABLE_NAME}'), '&quot;), &quot;Show&quot;, record) + this.Link(this.ResolveUrl(&quot;', cg:GetTablePageURL(*[local-name() = 'Table'], 'Edit{SEP}{TABLE_NAME}'), '&quot;), &quot;Edit&quot;, record) + &quot;&lt;/tr&gt;&quot;);&#10;            }&#10;',
+                '                writer.Write(this.Link(this.ResolveUrl(&quot;', cg:GetTablePageURL(*[local-name() = 'Table'], 'Show{SEP}{TABLE_NAME}'), '&quot;), &quot;Show&quot;, record) + this.Link(this.ResolveUrl(&quot;', cg:GetTablePageURL(*[local-name() = 'Table'], 'Edit{SEP}{TABLE_NAME}'), '&quot;), &quot;Edit&quot;, record)', substring(' + this.Delete(record)', 1, 1000 * boolean($delete)), ' + &quot;&lt;/tr&gt;&quot;);&#10;            }&#10;',
                 '            writer.Write(&quot;&lt;/table&gt;&quot;);&#10;')" />
               <xsl:variable name="panelTable" select="string(*[local-name() = 'Table'])" />
               <xsl:call-template name="totals" />
