@@ -13,7 +13,7 @@ Public Class BuildApplicationTests
     Private Shared Function Build(cancel As Boolean, Optional tableCode As String = Nothing, Optional served As String = Nothing, Optional script As String = Nothing) As String()
         Dim folder As String = DesignerFixture.CopyApplication(BuiltCopy)
         If tableCode IsNot Nothing Then File.WriteAllText(Path.Combine(folder, "Customers", "Show-Customers-Table.aspx.cs"), tableCode)
-        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, cancel, served, script))
+        Dim result As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, cancel, {served, script}.Where(Function(p) p IsNot Nothing).ToArray()))
         If served IsNot Nothing Then Return result
         Dim written As IEnumerable(Of String) = Directory.GetFiles(folder, "*.*", SearchOption.AllDirectories).Where(Function(f) f.EndsWith(".cs") OrElse f.EndsWith(".aspx")).Select(AddressOf Path.GetFileName)
         Return result.Concat(written).ToArray()
