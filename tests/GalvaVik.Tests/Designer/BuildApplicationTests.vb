@@ -239,6 +239,8 @@ Public Class BuildApplicationTests
             Dim shown As String = String.Join(Environment.NewLine, result)
             Dim pages As String() = result.Skip(result.Length - 4).ToArray()
             Assert.True(result(0) = "Finished." AndAlso pages(0).Contains("value=""Save""") AndAlso pages(1).StartsWith("/Customers/Show-Customers-Table.aspx") AndAlso pages(1).Contains("<td>" & name & "</td><td>Narvik</td>"), shown)
+            ' The row Delete asks its ConfirmMessage in the application's words, not as its key.
+            Assert.True(pages(1).Contains("Are you sure you want to delete this record?") AndAlso Not pages(1).Contains("DeleteConfirm"), shown)
             Assert.True(Not pages(2).Contains(name) AndAlso pages(2).Contains("<td>Bob</td>") AndAlso pages(3).Contains("<td>Ann</td>") AndAlso pages(3).Contains("foreign key constraint fails"), shown)
             Using cn As New MySql.Data.MySqlClient.MySqlConnection(DesignerFixture.Database())
                 cn.Open()

@@ -49,9 +49,10 @@
      of more than one column has the XML form, which ASP.NET's request validation refuses; the record page, in its
      Section 1 region, reads the address for a post back only on a post); the New button the page definition binds to it
      (InternalUse:TableControl) is a link to the table's Add page, and its row Delete a button in each row that posts the
-     row's key back once the browser's confirmation (its ConfirmMessage) is answered: deleted through BaseClasses, or its message shown. -->
+     row's key back once the browser's confirmation (its ConfirmMessage, looked up in the application's resources) is answered: deleted through BaseClasses, or its message shown. -->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform" xmlns:cg="urn:XSLTCodeGenFunctions">
   <xsl:output method="text" />
+  <xsl:param name="gAppName" />
   <xsl:param name="gNamespace" />
   <xsl:param name="gCodeType" />
   <xsl:param name="gCommentPrefix" />
@@ -144,7 +145,7 @@
                 <xsl:value-of select="concat('        private string Delete(BaseClasses.Data.BaseRecord record)&#10;        {&#10;',
                   '            BaseClasses.IPrimaryKeyRecord keyed = record as BaseClasses.IPrimaryKeyRecord;&#10;',
                   '            if (keyed == null)&#10;                return &quot;&quot;;&#10;',
-                  '            string script = &quot;if (confirm(\u0027', *[*[local-name() = 'Name'] = 'ConfirmMessage']/*[local-name() = 'Value'], '\u0027)) &quot; + this.Page.ClientScript.GetPostBackEventReference(this, System.Web.HttpUtility.UrlEncode(', $table, '.Instance.TableDefinition.PrimaryKey.FormatValue(keyed.GetID())));&#10;',
+                  '            string script = &quot;if (confirm(\u0027&quot; + System.Web.HttpUtility.JavaScriptStringEncode(BaseClasses.Resources.AppResources.GetResourceValue(&quot;', *[*[local-name() = 'Name'] = 'ConfirmMessage']/*[local-name() = 'Value'], '&quot;, &quot;', $gAppName, '&quot;)) + &quot;\u0027)) &quot; + this.Page.ClientScript.GetPostBackEventReference(this, System.Web.HttpUtility.UrlEncode(', $table, '.Instance.TableDefinition.PrimaryKey.FormatValue(keyed.GetID())));&#10;',
                   '            return &quot;&lt;td&gt;&lt;button type=\&quot;button\&quot; onclick=\&quot;&quot; + System.Web.HttpUtility.HtmlAttributeEncode(script) + &quot;\&quot;&gt;', *[*[local-name() = 'Name'] = 'Text']/*[local-name() = 'Value'], '&lt;/button&gt;&lt;/td&gt;&quot;;&#10;        }&#10;&#10;')" />
               </xsl:for-each>
               <xsl:variable name="pager" select="string(../*[*[local-name() = 'Type'] = 'Pagination' and *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'InternalUse:TableControl']/*[local-name() = 'Value'] = current()/*[local-name() = 'Name']]/*[local-name() = 'Name'])" />
