@@ -77,7 +77,8 @@ Public Class DesignerApplicationWizardTests
     End Sub
 
     ' D4: the application step's "Create pages in" places the pages of the table the wizard adds in the folder chosen
-    ' (Shared, not the table's own folder): written and served from there, its rows listed.
+    ' (Shared, not the table's own folder): written and served from there, its rows listed. Customers, made before in
+    ' its own folder, keeps its New and its rows' Show links to its pages there (#129: they went to Shared), each followed.
     <Fact>
     Public Sub ApplicationWizardCreatesThePagesInTheFolderChosen()
         Dim folder As String = Copy("designer-pages-in")
@@ -86,13 +87,16 @@ Public Class DesignerApplicationWizardTests
         Try
             both = DesignerInstall.Run(Function(session As ApplicationWizardSession)
                                            session.PagesIn = "Shared"
-                                           Return session.AddTableAndRebuildAll(folder, DesignerFixture.Database(), {"OrderNotes"}, "Shared/Show-OrderNotes-Table.aspx")
+                                           Dim built As String()() = session.AddTableAndRebuildAll(folder, DesignerFixture.Database(), {"OrderNotes"}, "Customers/Show-Customers-Table.aspx", "Shared/Show-OrderNotes-Table.aspx")
+                                           Dim links As String() = {"New", "Show"}.Select(Function(link) Net.WebUtility.HtmlDecode(Text.RegularExpressions.Regex.Match(built(1)(built(1).Length - 2), "<a href=""/([^""]*)"">" & link & "</a>").Groups(1).Value)).ToArray()
+                                           Return {built(0), built(1), links.Concat(session.Serve(links)).ToArray()}
                                        End Function)
         Finally
             BaseClassesDatabaseTests.ExecuteOn(DesignerFixture.Database(), "DELETE FROM OrderNotes WHERE Note = 'Folder note'")
         End Try
-        Dim report As String = String.Join(Environment.NewLine, both(0).Concat(both(1)))
+        Dim report As String = String.Join(Environment.NewLine, both(0).Concat(both(1)).Concat(both(2)))
         Assert.True(both(1)(0) = "Finished." AndAlso both(1).Last().Contains("<td>Folder note</td>") AndAlso Not Directory.Exists(Path.Combine(folder, "OrderNotes")), report)
+        Assert.True(both(2)(0) = "Customers/Add-Customers.aspx" AndAlso both(2)(1).StartsWith("Customers/Show-Customers.aspx?Customers=") AndAlso both(2)(2).Contains("value=""Save""") AndAlso both(2)(3).Contains("<tr><td>Name</td><td>"), report)
     End Sub
 
     <Fact>

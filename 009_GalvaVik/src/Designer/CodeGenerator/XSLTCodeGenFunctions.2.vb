@@ -278,13 +278,17 @@ Namespace Designer.CodeGenerator
 
         ''' <summary>
         ''' The address, from a page in a table's folder, of the table's page of a page type (its layout name, such as
-        ''' "Show{SEP}{TABLE_NAME}{SEP}Table"): in the table's folder, named for the table, as the page types name the
-        ''' pages they make for a table (PredefinedPageManger.SetupDefaultLocation, SetupDefaultTableProperties).
+        ''' "Show{SEP}{TABLE_NAME}{SEP}Table"): named for the table, as the page types name the pages they make for a
+        ''' table (PredefinedPageManger.SetupDefaultLocation, SetupDefaultTableProperties), in the folder its page
+        ''' definition is in (whichever run of the Application Wizard put it there), else in the folder the wizard's
+        ''' option gives now (GetFinalDirectoryName).
         ''' </summary>
         Public Function GetTablePageURL(ByVal tableName As String, ByVal pageLayoutName As String) As String
             Dim tableDef As XmlTableDefinition = Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(tableName)
             Dim separator As String = If(AppInfoSettings.Current.GetOriginalVersionAsVersion() < New Version(10, 0, 0), "", "-")
-            Return "../" & PredefinedPageManger.GetFinalDirectoryName(tableDef) & "/" & AppWizardUtils.GetPageName(pageLayoutName.Replace("{SEP}", separator), tableDef.TableName) & ".aspx"
+            Dim pageName As String = AppWizardUtils.GetPageName(pageLayoutName.Replace("{SEP}", separator), tableDef.TableName)
+            Dim found As String() = Directory.GetFiles(SharedUtils.GetApplicationDirectory(), pageName & ".xml", SearchOption.AllDirectories)
+            Return "../" & If(found.Length > 0, Path.GetFileName(Path.GetDirectoryName(found(0))), PredefinedPageManger.GetFinalDirectoryName(tableDef)) & "/" & pageName & ".aspx"
         End Function
 
         ''' <summary>
