@@ -1229,9 +1229,9 @@ Namespace DesignerUI
 
         ''' <summary>
         ''' Edits _contents directly rather than through InsertCode. The marker goes at the class
-        ''' start rather than at the start of its line, every CRLF inside the class gets the marker,
-        ''' and a CRLF is added after the class. For example, "Class A\r\nEnd Class" becomes "'Class
-        ''' A\r\n'End Class\r\n".
+        ''' start rather than at the start of its line, every line feed inside the class (LF or CRLF)
+        ''' gets the marker, and a CRLF is added after the class. For example, "Class A\nEnd Class"
+        ''' becomes "'Class A\n'End Class\r\n".
         ''' </summary>
         Friend Function CommentOutClass( _
              ByVal className As String, _
@@ -1258,7 +1258,7 @@ Namespace DesignerUI
                 classEndPosition = oneClassInfo.EndPosition
                 classBody = Me.Contents.Substring(classStartPosition, _
                     classEndPosition - classStartPosition)
-                classBody = Regex.Replace(classBody, "\r\n", vbCrLf + Me.SingleLineCommentIndicator)
+                classBody = Regex.Replace(classBody, "\n", vbLf + Me.SingleLineCommentIndicator)
                 Me._contents = Me._contents.Substring(0, classStartPosition) + _
                     Me.SingleLineCommentIndicator + _
                     classBody + vbCrLf + _

@@ -76,6 +76,27 @@ Public Class CodeCustomizationAndBindingTests
                             End Function)
     End Sub
 
+    ' D14, D30 (#133): on a built copy of the loans application, a line typed into the table page's controls file's
+    ' Section 1, the table panel renamed in the property sheet ((ID) LoansTableControl to LoanRows), File > Save and
+    ' Rebuild All: "Finished.", the panel's old class in the controls file commented out line by line (the marker went
+    ' after each CRLF alone: the file's lines end with LF, only the class's first line was commented and the file no
+    ' longer parsed), the typed line kept, and the page served with the panel under its new name.
+    <Fact>
+    Public Sub RenamedPanelsOldClassIsCommentedOutByTheRebuild()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", "renamed-panel", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
+        Dim first As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False))
+        Assert.True(first(0) = "Finished.", String.Join(Environment.NewLine, first))
+        Dim controls As String = Path.Combine(folder, "App_Code", "Loans", "Show-Loans-Table.Controls.cs")
+        Dim region As String = "#region ""Section 1: Place your customizations here."""
+        File.WriteAllText(controls, File.ReadAllText(controls).Replace(region, region & vbLf & "    // Typed before."))
+        Dim typed As String() = DesignerInstall.Run(Function(session As PageSession) session.TypedInPropertySheetAndSaved(folder, "Loans", "Show-Loans-Table", "LoansTableControl", "(ID)", "LoanRows"))
+        Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAll(folder, False, "Loans/Show-Loans-Table.aspx"))
+        Dim merged As String = File.ReadAllText(controls)
+        Dim shown As String = String.Join(Environment.NewLine, typed.Concat(built)) & Environment.NewLine & merged
+        Assert.True(built(0) = "Finished." AndAlso built.Last().Contains("id=""ctl00_PageSection_LoanRows_"), shown)
+        Assert.True(merged.Contains("    // Typed before.") AndAlso merged.Contains("//public class LoansTableControl : BaseLoansTableControl" & vbLf & "//    {" & vbLf & "//    }"), shown)
+    End Sub
+
     Public Class BindingSession
         Inherits PageSession
 
