@@ -479,6 +479,24 @@ Public Class PageDesignerTests
         Assert.True(built(0) = "Finished." AndAlso built.Last().Contains("<td>1</td><td>1</td><td>2</td><td>10</td>"), String.Join(Environment.NewLine, built))
     End Sub
 
+    ' D14 (#132): on the Loans application, LoansMenuItem's Go to set in the Action After Command wizard with the pop-up
+    ' style, a PushButton dropped from the ASPX & Other Controls tab on Edit-Loans, its Text typed in the property sheet and
+    ' its Go to set in the same wizard, each saved; Rebuild All: the served Loans link opens its page in a pop-up window,
+    ' and the button, shown with its text and posted, sends the browser to its page.
+    <Fact>
+    Public Sub MenuItemPopupAndADroppedButtonsPageAreServed()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "ButtonStyle", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
+        Dim members As String = "../Members/Show-Members-Table.aspx"
+        Dim steps As String() = DesignerInstall.Run(Function(session As PageSession) session.ButtonPageSetAndSaved(folder, "Menu Panels", "Menu", "LoansMenuItem", members, "Popup")).Concat(
+            DesignerInstall.Run(Function(session As PageSession) session.DropOtherControlsAndSave(folder, "Loans", "Edit-Loans", "GEN|PushButton"))).Concat(
+            DesignerInstall.Run(Function(session As PageSession) session.TypedInPropertySheetAndSaved(folder, "Loans", "Edit-Loans", "MyPushButton", "Text", "Members"))).Concat(
+            DesignerInstall.Run(Function(session As PageSession) session.ButtonPageSetAndSaved(folder, "Loans", "Edit-Loans", "MyPushButton", members, "GoToURL"))).ToArray()
+        Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndPage(folder, "Loans/Edit-Loans.aspx", "MyPushButton"))
+        Dim shown As String = String.Join(Environment.NewLine, steps.Concat(built))
+        Assert.True(built(0) = "Finished." AndAlso Text.RegularExpressions.Regex.IsMatch(built(built.Length - 2), "<a [^>]*onclick=""window\.open\((&#39;|')\.\./Members/Show-Members-Table\.aspx[^>]*>Loans</a>") AndAlso
+                    Text.RegularExpressions.Regex.IsMatch(built(built.Length - 2), "<input type=""submit"" name=""[^""]*\$MyPushButton"" value=""Members""") AndAlso Text.RegularExpressions.Regex.IsMatch(built.Last(), "<title>\s*Show-Members-Table\s*</title>"), shown)
+    End Sub
+
     ' The first cell of the panel's layout in the page's file.
     Private Shared Function PanelCell(saved As GalvaVik.Designer.Cdf.ComponentDefinition, panel As String) As String
         Return GalvaVik.Designer.LayoutDefinition.GetLayoutFromString(saved.GetLayoutDefinition()).GetDataLayout(panel, GalvaVik.Designer.LayoutType.PanelLayout).Row(0).Cell(0).Value
@@ -750,20 +768,22 @@ Public Class PageSession
     End Function
 
     ''' <summary>The page open in the layout editor, the control chosen in the property sheet (View > Properties) and its
-    ''' Button actions row's "…" pressed: in the dialog its Go to action chosen and Edit…; in the Action After Command wizard
-    ''' Next, then on the URL step the URL emptied and Finish pressed (if enabled), then the url typed and Finish; the
+    ''' Button actions row's "…" pressed: in the dialog its Go to action (the list's first, Stay on a button given no page)
+    ''' chosen and Edit…; in the Action After Command wizard the style given checked ("Popup", "GoToURL"), Next, then on
+    ''' the URL step the URL emptied and Finish pressed (if enabled), then the url typed and Finish; the
     ''' dialog's OK and File > Save. Returns the URL step's Next and Finish as each URL is pressed, then the message boxes.</summary>
-    Public Function ButtonPageSetAndSaved(folder As String, pageFolder As String, page As String, control As String, url As String) As String()
+    Public Function ButtonPageSetAndSaved(folder As String, pageFolder As String, page As String, control As String, url As String, Optional style As String = Nothing) As String()
         OpenInLayoutEditor(folder, pageFolder, page)
         Dim steps As New List(Of String)
         PropertyDialogAndSave(control, "Button actions",
             Sub(d)
                 Dim panel As ButtonPropertiesPanel = DesignerWindow.AllControls(d).OfType(Of ButtonPropertiesPanel)().First(Function(p) p.Visible)
-                panel.lstbxActionAfterCommand.SelectedItem = panel.lstbxActionAfterCommand.Items.Cast(Of Web.UI.WebControls.ListItem)().First(Function(i) i.Value = ButtonPropertiesPanel.AFC_GOTO)
+                panel.lstbxActionAfterCommand.SelectedItem = panel.lstbxActionAfterCommand.Items(0)
                 Drive(Of ActionAfterCommandWizardDialog)(AddressOf panel.btnEditActionAfterCommand.PerformClick,
                     Function() Application.OpenForms.OfType(Of ActionAfterCommandWizardDialog)().FirstOrDefault(),
                     Sub(w)
                         Dim button As Func(Of String, Button) = Function(name) CType(w.CurrentWizard.Controls.Find(name, True)(0), Button)
+                        If style IsNot Nothing Then CType(w.CurrentWizard._actionTypeSelectionStep.Controls.Find("rbtn" & style, True)(0), RadioButton).Checked = True
                         button("next").PerformClick()
                         For Each typed As String In {"", url}
                             w.CurrentWizard._spesificURLSetupStep.txtURL.Text = typed

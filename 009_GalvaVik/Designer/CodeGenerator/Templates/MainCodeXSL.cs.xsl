@@ -610,14 +610,26 @@
     </xsl:if>
     <!-- A button control (Self/Type Button: the style's menu item, Menu_Item) gives its link, Button, the text, page, tool tip,
          CSS class, width and enabled the Button-Text, Button-RedirectURL, Button-ToolTip, Button-CssClass, Button-Width and
-         Button-Enabled of the place that holds it (a menu's item) give it. -->
+         Button-Enabled of the place that holds it (a menu's item) give it; with Button-RedirectStyle Popup the link opens its
+         page in a pop-up window (BaseClasses' window.open builder), with NewWindow in a new window. -->
     <xsl:if test="$gCodeType = 'UserControl' and /*/*[local-name() = 'Self']/*[local-name() = 'Type'] = 'Button'">
-      <xsl:text>        protected override void OnPreRender(System.EventArgs e)&#10;        {&#10;            base.OnPreRender(e);&#10;            System.Web.UI.WebControls.HyperLink link = (System.Web.UI.WebControls.HyperLink)this.FindControl("_Button");&#10;            link.Text = this.Attributes["Button-Text"];&#10;            link.NavigateUrl = this.Attributes["Button-RedirectURL"];&#10;            link.ToolTip = this.Attributes["Button-ToolTip"];&#10;            link.CssClass = this.Attributes["Button-CssClass"] ?? link.CssClass;&#10;            if (this.Attributes["Button-Width"] != null)&#10;                link.Width = System.Web.UI.WebControls.Unit.Parse(this.Attributes["Button-Width"]);&#10;            link.Enabled = this.Attributes["Button-Enabled"] != "False";&#10;        }&#10;</xsl:text>
+      <xsl:text>        protected override void OnPreRender(System.EventArgs e)&#10;        {&#10;            base.OnPreRender(e);&#10;            System.Web.UI.WebControls.HyperLink link = (System.Web.UI.WebControls.HyperLink)this.FindControl("_Button");&#10;            link.Text = this.Attributes["Button-Text"];&#10;            link.NavigateUrl = this.Attributes["Button-RedirectURL"];&#10;            link.ToolTip = this.Attributes["Button-ToolTip"];&#10;            link.CssClass = this.Attributes["Button-CssClass"] ?? link.CssClass;&#10;            if (this.Attributes["Button-Width"] != null)&#10;                link.Width = System.Web.UI.WebControls.Unit.Parse(this.Attributes["Button-Width"]);&#10;            link.Enabled = this.Attributes["Button-Enabled"] != "False";&#10;            if (this.Attributes["Button-RedirectStyle"] == "Popup")&#10;                link.Attributes["onclick"] = BaseClasses.Web.AspxTextWriter.CreateJScriptFunctionCall_WindowOpen(BaseClasses.Web.AspxTextWriter.CreateJScriptStringLiteral(link.ResolveClientUrl(link.NavigateUrl)), null, "'width=800,height=600,resizable=yes,scrollbars=yes'", false) + ".focus(); return false;";&#10;            if (this.Attributes["Button-RedirectStyle"] == "NewWindow")&#10;                link.Target = "_blank";&#10;        }&#10;</xsl:text>
     </xsl:if>
     <xsl:if test="$keyed">
       <xsl:value-of select="concat('        protected override System.Collections.Specialized.NameValueCollection DeterminePostBackMode()&#10;        {&#10;',
         '            return this.Request.HttpMethod == &quot;POST&quot; ? base.DeterminePostBackMode() : null;&#10;        }&#10;')" />
     </xsl:if>
-    <xsl:text>#endregion&#10;#region "Section 2: Do not modify this section."&#10;#endregion&#10;    }&#10;}&#10;</xsl:text>
+    <xsl:text>#endregion&#10;#region "Section 2: Do not modify this section."&#10;</xsl:text>
+    <!-- A push button given a page (RedirectURL, the Action After Command wizard's Go to) sends the browser there when
+         clicked: its Redirect command bubbles up to the page or user control holding it (Section 2, which a rebuild rewrites). -->
+    <xsl:variable name="redirects" select="/*/*[local-name() = 'ComposedOf']/*[*[local-name() = 'Type'] = 'PushButton' and *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'RedirectURL']]" />
+    <xsl:if test="$redirects">
+      <xsl:text>        protected override bool OnBubbleEvent(object source, System.EventArgs args)&#10;        {&#10;            string id = args is System.Web.UI.WebControls.CommandEventArgs &amp;&amp; ((System.Web.UI.WebControls.CommandEventArgs)args).CommandName == "Redirect" ? ((System.Web.UI.Control)source).ID : null;&#10;</xsl:text>
+      <xsl:for-each select="$redirects">
+        <xsl:value-of select="concat('            if (id == &quot;', *[local-name() = 'Name'], '&quot;)&#10;                this.Response.Redirect(@&quot;', *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'RedirectURL']/*[local-name() = 'Value'], '&quot;);&#10;')" />
+      </xsl:for-each>
+      <xsl:text>            return base.OnBubbleEvent(source, args);&#10;        }&#10;</xsl:text>
+    </xsl:if>
+    <xsl:text>#endregion&#10;    }&#10;}&#10;</xsl:text>
   </xsl:template>
 </xsl:stylesheet>
