@@ -62,6 +62,12 @@ Friend Class HeaderFooterMenuTab
             Dim newMenuTreeObject As MenuTreeObject = TryCast(treeNode.Tag, MenuTreeObject)
 
             Dim newName As String = BEditor.GetUniqueName(newMenuTreeObject.Name, False, True)
+            ' A new menu's file is named as it (Drop), so its name is none of the application's menu files.
+            Dim i As Integer = 0
+            While newMenuTreeObject.PanelTemp IsNot Nothing AndAlso File.Exists(Path.Combine(SharedUtils.GetApplicationDirectory(), "Menu Panels", newName & ".xml"))
+                i += 1
+                newName = BEditor.GetUniqueName(newMenuTreeObject.Name & i, False, True)
+            End While
             Dim newTreeNode As TreeNode = CType(treeNode.Clone, TreeNode)
             newTreeNode.Tag = CType(newMenuTreeObject.Clone, MenuTreeObject)
 
@@ -323,8 +329,17 @@ Friend Class HeaderFooterMenuTab
         myUpdate.AddCtrlToCBF(GalvaVik.DesignerUI.Main.MainForm.Instance.CurrentDesignAndPreviewPage.GetInsideitemTemplateOfCurrentLayout(e.SectionName), _
                               RowSectionType.Branch)
         ' A header, footer or existing menu is generated of the control its entry names (its .ascx), as the Layout of the
-        ' master page's own header, menu and footer; a new menu's entry names none.
+        ' master page's own header, menu and footer. A new menu's entry names none: its own menu file is made in Menu Panels,
+        ' named as the control, of its template's orientation with the application menu's items (as New Application makes
+        ' that one), and is its Layout; a multi-level template without its licence inserts nothing and makes none.
         Dim layoutFile As String = If(TypeOf dragDropObject Is HeaderTreeObject, CType(dragDropObject, HeaderTreeObject).LayoutFile, If(TypeOf dragDropObject Is FooterTreeObject, CType(dragDropObject, FooterTreeObject).LayoutFile, CType(dragDropObject, MenuTreeObject).LayoutFile))
+        Dim menuTemplate As PanelTemplate = If(TypeOf dragDropObject Is MenuTreeObject, CType(dragDropObject, MenuTreeObject).PanelTemp, Nothing)
+        If menuTemplate IsNot Nothing AndAlso dragDropObject.GetGenTagPrototype(0) <> "" Then
+            Dim builder As New PredefinedMenuBuilder(menuTemplate, Path.Combine(SharedUtils.GetApplicationDirectory(), "Menu Panels", dragDropObject.Names(0) & ".xml"), SharedUtils.GetApplicationDirectory(), Constants.DeviceSizeEnum.Large)
+            builder.MenuPropertiesList.AddRange(PredefinedMenuBuilder.CreateMenuBuilder(menuTemplate.Theme, SharedUtils.GetApplicationDirectory(), Constants.DeviceSizeEnum.Large).MenuPropertiesList)
+            MenuTransform.BuildMenu(builder, Nothing, Nothing, menuTemplate.IsHorizontalMenu, Nothing, menuTemplate.IsMultiLevelMenuPanel, True)
+            layoutFile = "..\Menu Panels\" & dragDropObject.Names(0) & ".ascx"
+        End If
         If layoutFile <> "" Then GalvaVik.DesignerUI.Main.MainForm.Instance.CurrentStateManager.CDF.CreateOrUpdateCompositorAttribute(dragDropObject.Names(0), "Layout", layoutFile)
 
         Dim u As UpdateForDrop = New UpdateForDrop()

@@ -454,6 +454,20 @@ Public Class PageDesignerTests
         Assert.True(built(0) = "Finished." AndAlso Text.RegularExpressions.Regex.Matches(built.Last(), "href=""[^""]*Show-Products-Table\.aspx""").Count = 2, shown)
     End Sub
 
+    ' D14 (#131): on a Blank Page made in the Customers folder, New Menus > New Horizontal Menu dragged onto the page's
+    ' first cell, File > Save and Rebuild All: the served page holds the new menu (Menu1, of its own file in Menu Panels
+    ' with the application menu's items; the drop made no file and the cell was served empty) and the master's, and the
+    ' new menu's Products link opens the Products rows.
+    <Fact>
+    Public Sub NewMenuDroppedOnABlankPageIsServed()
+        Dim folder As String = Copy("BlankNewMenu")
+        Dim steps As String() = DesignerInstall.Run(Function(session As PageSession) session.DropOnBlankPageAndSave(folder, "Customers", "New Menus", "New Horizontal Menu"))
+        Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndPage(folder, "Customers/MyPage.aspx", "@Menu1__ProductsMenuItem"))
+        Dim shown As String = String.Join(Environment.NewLine, steps.Concat(built))
+        Assert.True(steps(1) = "MyPage: 1 rows, first <GEN:MENU Name=""Menu1"" />" AndAlso built(0) = "Finished." AndAlso built.Last().Contains("<td>Pad</td>") AndAlso
+                    Text.RegularExpressions.Regex.Matches(built(built.Length - 2), "href=""[^""]*Show-Products-Table\.aspx""").Count = 2, shown)
+    End Sub
+
     ' D14 (#107): on the Loans table page of a new application, the page chosen in the property sheet and its Display row's
     ' "…" pressed: the dialog's Page Title is enabled and shows the page's title (the pages the page builder made had no
     ' PageTitle literal: disabled); Loans List typed there, OK, File > Save and Rebuild All: the served page's title is it.
