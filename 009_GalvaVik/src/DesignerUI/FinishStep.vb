@@ -164,7 +164,8 @@ Partial Friend Class FinishStep
     End Sub
 
     ''' <summary>
-    ''' Lists the application folder and its folders as the places new pages can go, the
+    ''' Lists the application folder and those of its folders the build reads pages from and
+    ''' ASP.NET serves them from (no App_ folder) as the places new pages can go, the
     ''' application folder first and chosen.
     ''' </summary>
     Friend Sub PopulatePageLocationList()
@@ -172,7 +173,8 @@ Partial Friend Class FinishStep
         If String.IsNullOrEmpty(appDir) OrElse Not Directory.Exists(appDir) Then Return
         cmbCreatePagesIn.Items.Add(Path.GetFileName(appDir.TrimEnd("\"c, "/"c)))
         For Each folder As String In Directory.GetDirectories(appDir)
-            cmbCreatePagesIn.Items.Add(Path.GetFileName(folder))
+            Dim name As String = Path.GetFileName(folder)
+            If Not ApplicationFunctions.IsReservedApplicationFolder(name, False) AndAlso CommonUtils.IsValidPageDirectory(name) AndAlso Not name.StartsWith("App_", StringComparison.OrdinalIgnoreCase) Then cmbCreatePagesIn.Items.Add(name)
         Next
         cmbCreatePagesIn.SelectedIndex = 0
     End Sub

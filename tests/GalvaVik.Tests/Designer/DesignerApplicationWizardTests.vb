@@ -95,6 +95,9 @@ Public Class DesignerApplicationWizardTests
             BaseClassesDatabaseTests.ExecuteOn(DesignerFixture.Database(), "DELETE FROM OrderNotes WHERE Note = 'Folder note'")
         End Try
         Dim report As String = String.Join(Environment.NewLine, both(0).Concat(both(1)).Concat(both(2)))
+        ' #137: the list Shared is picked from offers no folder the build skips or ASP.NET serves no page from.
+        Dim offered As String() = both(0).First(Function(line) line.StartsWith("pages in ")).Substring(9).Split("|"c)
+        Assert.True(offered.Contains("Shared") AndAlso Not offered.Any(Function(f) {"images", "app_code", "bin"}.Contains(f.ToLowerInvariant())), report)
         Assert.True(both(1)(0) = "Finished." AndAlso both(1).Last().Contains("<td>Folder note</td>") AndAlso Not Directory.Exists(Path.Combine(folder, "OrderNotes")), report)
         Assert.True(both(2)(0) = "Customers/Add-Customers.aspx" AndAlso both(2)(1).StartsWith("Customers/Show-Customers.aspx?Customers=") AndAlso both(2)(2).Contains("value=""Save""") AndAlso both(2)(3).Contains("<tr><td>Name</td><td>"), report)
     End Sub
@@ -246,6 +249,7 @@ Public Class ApplicationWizardSession
                     Log("RESTful box " & wizard.Step6.cbxRESTful.Enabled & " " & wizard.Step6.cbxRESTful.Checked)
                     If Not restful.Value AndAlso wizard.Step6.cbxRESTful.Enabled Then wizard.Step6.cbxRESTful.Checked = False
                 ElseIf name = "Step6" AndAlso visit = 1 AndAlso PagesIn IsNot Nothing Then
+                    Log("pages in " & String.Join("|", wizard.Step6.cmbCreatePagesIn.Items.Cast(Of String)()))
                     wizard.Step6.cmbCreatePagesIn.SelectedItem = PagesIn
                 ElseIf name = "Step7" Then
                     ChooseLanguage(wizard)
