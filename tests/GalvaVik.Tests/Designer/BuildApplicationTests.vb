@@ -426,7 +426,8 @@ Public Class BuildSession
     ''' <summary>Rebuild All, then on the web server the page read, and for each step posted back from the page before it,
     ''' its inputs as they are but for the step's ("control=value|control...": a text input given the value, a button
     ''' pressed; the other buttons are not; "|Enter" last: Enter in the first control's input presses the button a browser's
-    ''' does); a step "@text": the Show and Edit pages the links of the row holding the text open. Returns the build's
+    ''' does; an image button pressed posts its click's .x and .y, a link button its __doPostBack target); a step Nothing:
+    ''' the page read anew; a step "@text": the Show and Edit pages the links of the row holding the text open. Returns the build's
     ''' message and errors, the message boxes, then the pages.</summary>
     Public Function RebuildAllAndPage(folder As String, page As String, ParamArray steps As String()) As String()
         Dim built As String() = RebuildAll(folder, False)
@@ -444,11 +445,13 @@ Public Class BuildSession
                     End If
                     If [step] IsNot Nothing AndAlso [step].EndsWith("|Enter") Then [step] = [step].Replace("|Enter", "|" & Entered(table, [step].Split("="c)(0)))
                     Dim fields As New List(Of String)
+                    Dim target As String = Text.RegularExpressions.Regex.Match(table, "__doPostBack\((&#39;|')([^'&]*\$" & Text.RegularExpressions.Regex.Escape(If([step], "")) & ")(&#39;|')").Groups(2).Value
                     For Each input As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(table, "<input [^>]*>")
                         Dim name As String = Text.RegularExpressions.Regex.Match(input.Value, " name=""([^""]*)""").Groups(1).Value
-                        Dim value As String = Net.WebUtility.HtmlDecode(Text.RegularExpressions.Regex.Match(input.Value, " value=""([^""]*)""").Groups(1).Value)
-                        Dim given As String = [step].Split("|"c).FirstOrDefault(Function(c) name.EndsWith("$" & c.Split("="c)(0)))
+                        Dim value As String = If(name = "__EVENTTARGET", target, Net.WebUtility.HtmlDecode(Text.RegularExpressions.Regex.Match(input.Value, " value=""([^""]*)""").Groups(1).Value))
+                        Dim given As String = If([step], "").Split("|"c).FirstOrDefault(Function(c) name.EndsWith("$" & c.Split("="c)(0)))
                         If given IsNot Nothing AndAlso given.Contains("=") Then value = given.Split("="c)(1)
+                        If given IsNot Nothing AndAlso input.Value.Contains("type=""image""") Then fields.Add(name & ".x=1&" & name & ".y=1")
                         If given IsNot Nothing OrElse Not input.Value.Contains("type=""submit""") Then fields.Add(name & "=" & Uri.EscapeDataString(value))
                     Next
                     Using answer As Net.HttpWebResponse = SecurityAndQueryTests.SecuritySession.Served(address.AbsoluteUri, cookies, If([step] Is Nothing, Nothing, String.Join("&", fields)))

@@ -493,22 +493,26 @@ Public Class PageDesignerTests
         Assert.True(built(0) = "Finished." AndAlso built.Last().Contains("<td>1</td><td>1</td><td>2</td><td>10</td>"), String.Join(Environment.NewLine, built))
     End Sub
 
-    ' D14 (#132): on the Loans application, LoansMenuItem's Go to set in the Action After Command wizard with the pop-up
-    ' style, a PushButton dropped from the ASPX & Other Controls tab on Edit-Loans, its Text typed in the property sheet and
-    ' its Go to set in the same wizard, each saved; Rebuild All: the served Loans link opens its page in a pop-up window,
-    ' and the button, shown with its text and posted, sends the browser to its page.
+    ' D14 (#132, #136): on the Loans application, LoansMenuItem's Go to set in the Action After Command wizard with the
+    ' pop-up style, a PushButton, a LinkButton and an ImageButton dropped from the ASPX & Other Controls tab on Edit-Loans,
+    ' the PushButton's Text typed in the property sheet and each one's Go to set in the same wizard, each saved; Rebuild All:
+    ' the served Loans link opens its page in a pop-up window, and each button (the PushButton shown with its text),
+    ' posted, sends the browser to its page.
     <Fact>
     Public Sub MenuItemPopupAndADroppedButtonsPageAreServed()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "ButtonStyle", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
         Dim members As String = "../Members/Show-Members-Table.aspx"
         Dim steps As String() = DesignerInstall.Run(Function(session As PageSession) session.ButtonPageSetAndSaved(folder, "Menu Panels", "Menu", "LoansMenuItem", members, "Popup")).Concat(
-            DesignerInstall.Run(Function(session As PageSession) session.DropOtherControlsAndSave(folder, "Loans", "Edit-Loans", "GEN|PushButton"))).Concat(
+            DesignerInstall.Run(Function(session As PageSession) session.DropOtherControlsAndSave(folder, "Loans", "Edit-Loans", "GEN|PushButton", "GEN|LinkButton", "GEN|ImageButton"))).Concat(
             DesignerInstall.Run(Function(session As PageSession) session.TypedInPropertySheetAndSaved(folder, "Loans", "Edit-Loans", "MyPushButton", "Text", "Members"))).Concat(
-            DesignerInstall.Run(Function(session As PageSession) session.ButtonPageSetAndSaved(folder, "Loans", "Edit-Loans", "MyPushButton", members, "GoToURL"))).ToArray()
-        Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndPage(folder, "Loans/Edit-Loans.aspx", "MyPushButton"))
+            DesignerInstall.Run(Function(session As PageSession) session.ButtonPageSetAndSaved(folder, "Loans", "Edit-Loans", "MyPushButton", members, "GoToURL"))).Concat(
+            DesignerInstall.Run(Function(session As PageSession) session.ButtonPageSetAndSaved(folder, "Loans", "Edit-Loans", "MyLinkButton", members, "GoToURL"))).Concat(
+            DesignerInstall.Run(Function(session As PageSession) session.ButtonPageSetAndSaved(folder, "Loans", "Edit-Loans", "MyImageButton", "../Shifts/Show-Shifts-Table.aspx", "GoToURL"))).ToArray()
+        Dim built As String() = DesignerInstall.Run(Function(session As BuildSession) session.RebuildAllAndPage(folder, "Loans/Edit-Loans.aspx", "MyPushButton", Nothing, "MyLinkButton", Nothing, "MyImageButton"))
         Dim shown As String = String.Join(Environment.NewLine, steps.Concat(built))
-        Assert.True(built(0) = "Finished." AndAlso Text.RegularExpressions.Regex.IsMatch(built(built.Length - 2), "<a [^>]*onclick=""window\.open\((&#39;|')\.\./Members/Show-Members-Table\.aspx[^>]*>Loans</a>") AndAlso
-                    Text.RegularExpressions.Regex.IsMatch(built(built.Length - 2), "<input type=""submit"" name=""[^""]*\$MyPushButton"" value=""Members""") AndAlso Text.RegularExpressions.Regex.IsMatch(built.Last(), "<title>\s*Show-Members-Table\s*</title>"), shown)
+        Assert.True(built(0) = "Finished." AndAlso Text.RegularExpressions.Regex.IsMatch(built(built.Length - 6), "<a [^>]*onclick=""window\.open\((&#39;|')\.\./Members/Show-Members-Table\.aspx[^>]*>Loans</a>") AndAlso
+                    Text.RegularExpressions.Regex.IsMatch(built(built.Length - 6), "<input type=""submit"" name=""[^""]*\$MyPushButton"" value=""Members""") AndAlso Text.RegularExpressions.Regex.IsMatch(built(built.Length - 5), "<title>\s*Show-Members-Table\s*</title>") AndAlso
+                    Text.RegularExpressions.Regex.IsMatch(built(built.Length - 3), "<title>\s*Show-Members-Table\s*</title>") AndAlso Text.RegularExpressions.Regex.IsMatch(built.Last(), "<title>\s*Show-Shifts-Table\s*</title>"), shown)
     End Sub
 
     ' The first cell of the panel's layout in the page's file.

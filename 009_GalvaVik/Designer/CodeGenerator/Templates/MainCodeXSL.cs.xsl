@@ -621,9 +621,9 @@
         '            return this.Request.HttpMethod == &quot;POST&quot; ? base.DeterminePostBackMode() : null;&#10;        }&#10;')" />
     </xsl:if>
     <xsl:text>#endregion&#10;#region "Section 2: Do not modify this section."&#10;</xsl:text>
-    <!-- A push button given a page (RedirectURL, the Action After Command wizard's Go to) sends the browser there when
+    <!-- A push, link or image button given a page (RedirectURL, the Action After Command wizard's Go to) sends the browser there when
          clicked: its Redirect command bubbles up to the page or user control holding it (Section 2, which a rebuild rewrites). -->
-    <xsl:variable name="redirects" select="/*/*[local-name() = 'ComposedOf']/*[*[local-name() = 'Type'] = 'PushButton' and *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'RedirectURL']]" />
+    <xsl:variable name="redirects" select="/*/*[local-name() = 'ComposedOf']/*[contains('|PushButton|LinkButton|ImageButton|', concat('|', *[local-name() = 'Type'], '|')) and *[local-name() = 'PassthroughAttributes']/*[*[local-name() = 'Name'] = 'RedirectURL']]" />
     <xsl:if test="$redirects">
       <xsl:text>        protected override bool OnBubbleEvent(object source, System.EventArgs args)&#10;        {&#10;            string id = args is System.Web.UI.WebControls.CommandEventArgs &amp;&amp; ((System.Web.UI.WebControls.CommandEventArgs)args).CommandName == "Redirect" ? ((System.Web.UI.Control)source).ID : null;&#10;</xsl:text>
       <xsl:for-each select="$redirects">

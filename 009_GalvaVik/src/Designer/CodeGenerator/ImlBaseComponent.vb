@@ -367,6 +367,20 @@ Namespace Designer.CodeGenerator
         End Sub
 
         ''' <summary>
+        ''' A button (push, link or image) with the Popup or NewWindow RedirectStyle gets an OnClientClick opening its
+        ''' RedirectURL in the browser (BaseClasses' window.open builder); the caller keeps RedirectStyle off the tag.
+        ''' </summary>
+        Protected Sub RenderRedirectStyle()
+            Dim url As String = BaseClasses.Web.AspxTextWriter.CreateJScriptStringLiteral(Me.cdfAttributes.GetPropertyString("RedirectURL", True, ""))
+            Select Case Me.cdfAttributes.GetPropertyString("RedirectStyle", True, "")
+                Case "Popup"
+                    Me.uiWriter.AddAttribute("OnClientClick", BaseClasses.Web.AspxTextWriter.CreateJScriptFunctionCall_WindowOpen(url, Nothing, "'width=800,height=600,resizable=yes,scrollbars=yes'", False) & ".focus(); return false;", False)
+                Case "NewWindow"
+                    Me.uiWriter.AddAttribute("OnClientClick", BaseClasses.Web.AspxTextWriter.CreateJScriptFunctionCall_WindowOpen(url, "'_blank'", Nothing, False) & "; return false;", False)
+            End Select
+        End Sub
+
+        ''' <summary>
         ''' every component that has additional rendering brings its own ui pieces
         ''' Here you can have only a sibling no prefix no postfix
         ''' </summary>

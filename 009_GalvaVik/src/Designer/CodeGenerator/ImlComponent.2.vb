@@ -676,6 +676,7 @@ Class ImlImageButton
         If (Not cdfAttributes.IsPropertyExists("CommandName", True)) Then
             uiWriter.AddAttribute("CommandName", "Redirect", False)
         End If
+        RenderRedirectStyle()
         ' These property names are handed to the base renderer as exclusions. If building the
         ' array throws, Nothing is passed instead.
         Dim attributesToExclude() As String = Nothing
@@ -683,6 +684,7 @@ Class ImlImageButton
             Dim excAttrb As New ArrayList
             excAttrb.Add("Consumers")
             excAttrb.Add("RedirectURL")
+            excAttrb.Add("RedirectStyle")
             excAttrb.Add("ConfirmMessage")
             excAttrb.Add("PostBack")
             excAttrb.Add("ControlToUpdate")

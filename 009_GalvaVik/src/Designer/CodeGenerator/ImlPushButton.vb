@@ -17,19 +17,13 @@ Friend Class ImlPushButton
     ''' A button with no CommandName in the CDF gets CommandName="Redirect", added before the base
     ''' call so it lands on this tag. redirectURL and RedirectStyle are kept off the tag: the page's
     ''' code answers the Redirect command with the page, and the pop-up and new window styles open it
-    ''' in the browser instead (BaseClasses' window.open builder). The exclusions argument is ignored.
+    ''' in the browser instead (RenderRedirectStyle). The exclusions argument is ignored.
     ''' </summary>
     Friend Overrides Sub RenderPredecessor(Optional ByVal exlcusions() As String = Nothing, Optional ByVal generateRecordControl As Boolean = True)
         If Not (Me.cdfAttributes.IsPropertyExists("CommandName", True)) Then
             Me.uiWriter.AddAttribute("CommandName", "Redirect", False)
         End If
-        Dim url As String = BaseClasses.Web.AspxTextWriter.CreateJScriptStringLiteral(Me.cdfAttributes.GetPropertyString("RedirectURL", True, ""))
-        Select Case Me.cdfAttributes.GetPropertyString("RedirectStyle", True, "")
-            Case "Popup"
-                Me.uiWriter.AddAttribute("OnClientClick", BaseClasses.Web.AspxTextWriter.CreateJScriptFunctionCall_WindowOpen(url, Nothing, "'width=800,height=600,resizable=yes,scrollbars=yes'", False) & ".focus(); return false;", False)
-            Case "NewWindow"
-                Me.uiWriter.AddAttribute("OnClientClick", BaseClasses.Web.AspxTextWriter.CreateJScriptFunctionCall_WindowOpen(url, "'_blank'", Nothing, False) & "; return false;", False)
-        End Select
+        RenderRedirectStyle()
 
         Dim passThroughExclusions() As String = Nothing
         Try
