@@ -48,7 +48,7 @@ Module DevelopmentServer
         Dim request As New RequestData(context.Request)
         ' A folder's address ("/", "/Shared/") is served by the folder's default page, as the development server does; the
         ' request's address stays the one asked.
-        Dim folder As String = Path.Combine(physical, Uri.UnescapeDataString(request.Path.Substring(Math.Min(request.Path.Length, vpath.TrimEnd("/"c).Length))).TrimStart("/"c))
+        Dim folder As String = Path.Combine(physical, request.Path.Substring(Math.Min(request.Path.Length, vpath.TrimEnd("/"c).Length)).TrimStart("/"c))
         If request.Path.EndsWith("/") AndAlso Directory.Exists(folder) Then
             Dim files As IEnumerable(Of String) = Directory.GetFiles(folder).Select(AddressOf Path.GetFileName)
             Dim page As String = {"default.aspx", "default.htm", "default.html"}.SelectMany(Function(name) files.Where(Function(file) String.Equals(file, name, StringComparison.OrdinalIgnoreCase))).FirstOrDefault()
@@ -82,7 +82,7 @@ Public Class RequestData
     Public Sub New(ByVal request As HttpListenerRequest)
         Verb = request.HttpMethod
         RawUrl = request.RawUrl
-        Path = request.Url.AbsolutePath
+        Path = Uri.UnescapeDataString(request.Url.AbsolutePath)
         FilePath = Path
         Query = request.Url.Query.TrimStart("?"c)
         Protocol = "HTTP/" & request.ProtocolVersion.ToString()
