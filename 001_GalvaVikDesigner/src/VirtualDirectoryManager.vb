@@ -13,6 +13,10 @@ Public Class Impersonation
                                      ByRef phToken As IntPtr) As Integer
     End Function
 
+    <DllImport("kernel32.dll", SetLastError:=True)> _
+    Private Shared Function CloseHandle(ByVal handle As IntPtr) As Boolean
+    End Function
+
     <DllImport("advapi32.dll", CharSet:=CharSet.Auto, SetLastError:=True)> _
     Public Shared Function DuplicateToken(ByVal ExistingTokenHandle As IntPtr, _
                                           ByVal ImpersonationLevel As Integer, ByRef DuplicateTokenHandle As IntPtr) As Integer
@@ -41,12 +45,14 @@ Public Class Impersonation
                      LOGON32_PROVIDER_DEFAULT, tokenHandle) <> 0 Then
 
             ' The WindowsIdentity is built from the duplicated token, not from the logon token.
-            ' Both handles stay open after this method returns.
+            ' Both handles are closed before this method returns.
             If DuplicateToken(tokenHandle, 2, dupeTokenHandle) <> 0 Then
+                CloseHandle(tokenHandle)
 
                 Dim newId As WindowsIdentity
 
                 newId = New WindowsIdentity(dupeTokenHandle)
+                CloseHandle(dupeTokenHandle)
 
                 ' From here on, the calling thread runs as the new user until undoImpersonation is
                 ' called.
@@ -57,6 +63,7 @@ Public Class Impersonation
 
                 Return True
             Else
+                CloseHandle(tokenHandle)
                 Return False
             End If
         Else
@@ -143,13 +150,14 @@ Public Class VirtualDirectoryManager
         Try
             Dim sIISPath As String = GetIISPath(sHost, sServer, sVirDirName)
             If VirDirExists(sIISPath) Then
-                Dim de As New DirectoryEntry(sIISPath)
+                Using de As New DirectoryEntry(sIISPath)
                 If IsNothing(de) = False AndAlso IsNothing(de.Properties("Path")) = False Then
                     ' Only the first value of Path is read. sPhysicalPath is assigned only when
                     ' True is returned.
                     sPhysicalPath = CStr(de.Properties("Path").Item(0))
                     Return True
                 End If
+                End Using
             End If
         Catch ex As Exception
         End Try
@@ -284,6 +292,9 @@ Public Class VirtualDirectoryManager
             Return True
         Catch ex As Exception
             ' Exception thrown when trying to create a virtual directory
+        Finally
+            If childVdir IsNot Nothing Then childVdir.Close()
+            If rootVdir IsNot Nothing Then rootVdir.Close()
         End Try
         Return False
     End Function
@@ -326,7 +337,7 @@ Public Class VirtualDirectoryManager
             End If
 
             ' get the directory accessor
-            Dim childVdir As New DirectoryEntry(sIISPath)
+            Using childVdir As New DirectoryEntry(sIISPath)
 
             ' set the path as passed
             childVdir.Properties("Path").Item(0) = SharedUtils.GetLongFilename(sPhysicalPath)
@@ -371,6 +382,7 @@ Public Class VirtualDirectoryManager
             ' exception.
             childVdir.CommitChanges()
             childVdir.Close()
+            End Using
 
             Return True
         Catch ex As Exception
