@@ -314,6 +314,7 @@ Public MustInherit Class BaseMenu
         While (it.MoveNext())
             Dim parentMI As ToolStripMenuItem = DirectCast(it.Key, ToolStripMenuItem)
             Dim subMI As ToolStripItem() = DirectCast(it.Value, ToolStripItem())
+            parentMI.DropDownItems.Clear()
             parentMI.DropDownItems.AddRange(subMI)
         End While
 
@@ -479,8 +480,8 @@ Public MustInherit Class BaseMenu
 
     'If there's rows in the detail section of an open finish table, disable Row/RowAbove/RowBelow MI
     Public Sub EnableDisableInsertRow()
-        ' Only the open-finish layouts disable the items. A detail row in any other layout leaves
-        ' all three items as they were, and any other section enables all three.
+        ' Only the open-finish layouts disable the items. A detail row in any other layout enables
+        ' all three items, and any other section enables all three.
         Dim rowIndex As Integer = _grid.GetSelectedRowIndex()
         Dim row As GridRow = _grid.Rows(rowIndex)
         Dim rowSection As RowSectionType = _grid.GetRowSection(row)
@@ -495,6 +496,10 @@ Public MustInherit Class BaseMenu
                 insertRowAboveMI.Enabled = False
                 insertRowBelowMI.Enabled = False
                 insertRowMI.Enabled = False
+            Else
+                insertRowAboveMI.Enabled = True
+                insertRowBelowMI.Enabled = True
+                insertRowMI.Enabled = True
             End If
         Else
             insertRowAboveMI.Enabled = True
