@@ -49,12 +49,12 @@ Public Class CellMenu
             If cell.SpannedBy IsNot cell Then
                 unmergeMI.Enabled = True
             End If
-            If Not selectedSpannedCells.Contains(cell) Then
-                selectedSpannedCells.Add(cell)
+            If Not selectedSpannedCells.Contains(cell.SpannedBy) Then
+                selectedSpannedCells.Add(cell.SpannedBy)
             End If
         Next
         ' Duplicates are skipped, so merge needs at least two distinct cells. For example,
-        ' three selected cells give three entries and enable merge; one cell disables it.
+        ' three unmerged selected cells give three entries and enable merge; one cell disables it.
         mergeMI.Enabled = (selectedSpannedCells.Count > 1 AndAlso selectedCells.Count <> 0)
     End Sub
 
