@@ -70,6 +70,7 @@ Public Class ColumnHeaderCell
         If rightBorder Then
             graphics.DrawLine(pen, Convert.ToSingle(cellBounds.X + cellBounds.Width - 1), Convert.ToSingle(cellBounds.Y), Convert.ToSingle(cellBounds.X + cellBounds.Width - 1), Convert.ToSingle(cellBounds.Y + cellBounds.Height))
         End If
+        pen.Dispose()
     End Sub
 
 End Class
