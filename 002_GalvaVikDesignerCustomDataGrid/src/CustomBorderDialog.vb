@@ -241,7 +241,8 @@ Public Class CustomBorderDialog
             If (e.Shift = False) AndAlso (e.Control = False) AndAlso (e.Alt = False) Then
                 helpBtn.PerformClick()
             End If
-            If (e.Alt = False) AndAlso (e.Control = False) AndAlso (e.Shift = False) Then
+        End If
+        If (e.Alt = False) AndAlso (e.Control = False) AndAlso (e.Shift = False) Then
                 Select Case e.KeyCode
                     Case Keys.T
                         topCB.Focus()
@@ -252,7 +253,6 @@ Public Class CustomBorderDialog
                     Case Keys.R
                         rightCB.Focus()
                 End Select
-            End If
         End If
     End Sub
 
