@@ -264,6 +264,7 @@ Public Class RowHeaderCell
         If drawAbove Then
             graphics.DrawLine(linePen, Convert.ToSingle(cellBounds.X), Convert.ToSingle(cellBounds.Y + cellBounds.Height - 1), Convert.ToSingle(cellBounds.X + cellBounds.Width), Convert.ToSingle(cellBounds.Y + cellBounds.Height - 1))
         End If
+        linePen.Dispose()
     End Sub
 
 End Class
