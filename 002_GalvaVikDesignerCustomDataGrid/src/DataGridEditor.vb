@@ -128,7 +128,7 @@ Partial Public Class DataGridEditor
     End Function
 
     Public Function UpdateTagAttribute(ByVal tagIdentifier As String, ByVal attrname As String, ByVal attrval As String) As Boolean
-        dataGridView.UpdateTagAttribute(tagIdentifier, attrname, attrval)
+        Return dataGridView.UpdateTagAttribute(tagIdentifier, attrname, attrval)
     End Function
 
     Private Sub dataGridView_GenTagRemovingFromCell(ByVal e As RemoveFromGridEventArgs) Handles dataGridView.RemoveFromGrid
@@ -407,7 +407,7 @@ Partial Public Class DataGridEditor
         ' height minus 300 pixels. For example, 700 high gives a splitter distance of 400. That
         ' distance is what Load restores.
         If (DesignerSettings.Current.FormulaEditorHeight = 0) Then
-            SplitContainer1.SplitterDistance = Me.Size.Height - 300
+            SplitContainer1.SplitterDistance = Math.Max(0, Me.Size.Height - 300)
             ' Store the new value
             DesignerSettings.Current.FormulaEditorHeight = SplitContainer1.SplitterDistance
         End If
