@@ -272,7 +272,7 @@ Partial Public Class Grid
 
                 For Each modelTag As Tag In modelList
                     If modelTag.HasIdentifier Then
-                        Dim txtFont As New Font("Arial", 13, FontStyle.Regular, GraphicsUnit.Pixel, CType(0, Byte))
+                        Using txtFont As New Font("Arial", 13, FontStyle.Regular, GraphicsUnit.Pixel, CType(0, Byte))
                         Dim colWidthInPixels As Integer
                         colWidthInPixels = _
                             CInt(CDec(SharedUtils.MeasureDisplayStringWidth(Graphic, modelTag.Identifier, txtFont)))
@@ -280,6 +280,7 @@ Partial Public Class Grid
                         If colWidth < colWidthInPixels Then
                             colWidth = colWidthInPixels
                         End If
+                        End Using
                     End If
                 Next
             Next
