@@ -70,9 +70,9 @@ Partial Public Class Grid
 
         'Since their are open tags
         'Find the boundries of cell that have open tags
-        If openTag Then
+        If openTag AndAlso (bounds <> fromCol OrElse fromRow2 <> fromRow OrElse toCol - bounds <> numOfCol OrElse toRow - fromRow2 <> numOfRow) Then
             ' The recursive call runs the first pass again over the enlarged box. Cells are
-            ' only collected once every outer edge of the box has its border.
+            ' collected once every outer edge of the box has its border or the box stops growing.
             Return GetSpannedCells(bounds, fromRow2, toCol - bounds, toRow - fromRow2)
         End If
 
