@@ -61,13 +61,13 @@ Partial Public Class Grid
                 If GetSelectedColumns.Count = 0 Then
                     ' The top zone is the column header height from the top edge. Scrolling also
                     ' needs the pointer to be above the last non-scroll point.
-                    If e.Y <= PointToScreen(Me.Location).Y + Me.Columns(0).HeaderCell.Size.Height AndAlso FirstDisplayedScrollingRowIndex > 0 AndAlso gridPos.Y < Me._autoScrollPoint.Y Then
+                    If e.Y <= PointToScreen(Point.Empty).Y + Me.Columns(0).HeaderCell.Size.Height AndAlso FirstDisplayedScrollingRowIndex > 0 AndAlso gridPos.Y < Me._autoScrollPoint.Y Then
                         FirstDisplayedScrollingRowIndex = FirstDisplayedScrollingRowIndex - 1
                         doAutoScroll = True
                     End If
                     ' The bottom zone is the last 20 pixels. Scrolling also needs the pointer to
                     ' be below the last non-scroll point.
-                    If e.Y >= PointToScreen(New Point(Me.Location.X + Me.Width, Me.Location.Y + Me.Height)).Y - 20 AndAlso FirstDisplayedScrollingRowIndex < RowCount - 1 AndAlso gridPos.Y > Me._autoScrollPoint.Y Then
+                    If e.Y >= PointToScreen(New Point(Me.Width, Me.Height)).Y - 20 AndAlso FirstDisplayedScrollingRowIndex < RowCount - 1 AndAlso gridPos.Y > Me._autoScrollPoint.Y Then
                         FirstDisplayedScrollingRowIndex = FirstDisplayedScrollingRowIndex + 1
                         doAutoScroll = True
                     End If
@@ -76,18 +76,19 @@ Partial Public Class Grid
                 ' Horizontal scrolling is skipped while rows are selected, so a row drag never
                 ' moves the columns.
                 If GetSelectedRows.Count = 0 Then
-                    If e.X <= PointToScreen(Me.Location).X + Me.Rows(0).HeaderCell.Size.Width AndAlso FirstDisplayedScrollingColumnIndex >= 0 AndAlso gridPos.X < Me._autoScrollPoint.X Then
+                    If e.X <= PointToScreen(Point.Empty).X + Me.Rows(0).HeaderCell.Size.Width AndAlso FirstDisplayedScrollingColumnIndex >= 0 AndAlso gridPos.X < Me._autoScrollPoint.X Then
                         If FirstDisplayedScrollingColumnIndex = 0 AndAlso ColumnCount > 1 AndAlso ScrollPosition > 0 Then
                             ' Does not seem to scroll to 0 by setting FirstDisplayedScrollingColumnIndex to 0
                             ' This must be a bug in the Microsoft DataGrid
                             FirstDisplayedScrollingColumnIndex = 1
                             FirstDisplayedScrollingColumnIndex = 0
+                            doAutoScroll = True
                         ElseIf FirstDisplayedScrollingColumnIndex > 0 Then
                             FirstDisplayedScrollingColumnIndex = FirstDisplayedScrollingColumnIndex - 1
+                            doAutoScroll = True
                         End If
-                        doAutoScroll = True
                     End If
-                    If e.X >= PointToScreen(New Point(Me.Location.X + Me.Width, Me.Location.Y + Me.Height)).X - 20 AndAlso FirstDisplayedScrollingColumnIndex < ColumnCount - 1 AndAlso gridPos.X > Me._autoScrollPoint.X Then
+                    If e.X >= PointToScreen(New Point(Me.Width, Me.Height)).X - 20 AndAlso FirstDisplayedScrollingColumnIndex < ColumnCount - 1 AndAlso gridPos.X > Me._autoScrollPoint.X Then
                         FirstDisplayedScrollingColumnIndex = FirstDisplayedScrollingColumnIndex + 1
                         doAutoScroll = True
                     End If
@@ -98,19 +99,19 @@ Partial Public Class Grid
             ' while the pointer stays in a zone between the throttled scrolls.
             If Me._autoScrollPoint.X > 0 AndAlso Me._autoScrollPoint.Y > 0 Then
                 If GetSelectedColumns.Count = 0 Then
-                    If e.Y <= PointToScreen(Me.Location).Y + Me.Columns(0).HeaderCell.Size.Height AndAlso FirstDisplayedScrollingRowIndex > 0 AndAlso gridPos.Y < Me._autoScrollPoint.Y Then
+                    If e.Y <= PointToScreen(Point.Empty).Y + Me.Columns(0).HeaderCell.Size.Height AndAlso FirstDisplayedScrollingRowIndex > 0 AndAlso gridPos.Y < Me._autoScrollPoint.Y Then
                         doAutoScroll = True
                     End If
-                    If e.Y >= PointToScreen(New Point(Me.Location.X + Me.Width, Me.Location.Y + Me.Height)).Y - 20 AndAlso FirstDisplayedScrollingRowIndex < RowCount - 1 AndAlso gridPos.Y > Me._autoScrollPoint.Y Then
+                    If e.Y >= PointToScreen(New Point(Me.Width, Me.Height)).Y - 20 AndAlso FirstDisplayedScrollingRowIndex < RowCount - 1 AndAlso gridPos.Y > Me._autoScrollPoint.Y Then
                         doAutoScroll = True
                     End If
                 End If
 
                 If GetSelectedRows.Count = 0 Then
-                    If e.X <= PointToScreen(Me.Location).X + Me.Rows(0).HeaderCell.Size.Width AndAlso FirstDisplayedScrollingColumnIndex > 0 AndAlso gridPos.X < Me._autoScrollPoint.X Then
+                    If e.X <= PointToScreen(Point.Empty).X + Me.Rows(0).HeaderCell.Size.Width AndAlso FirstDisplayedScrollingColumnIndex > 0 AndAlso gridPos.X < Me._autoScrollPoint.X Then
                         doAutoScroll = True
                     End If
-                    If e.X >= PointToScreen(New Point(Me.Location.X + Me.Width, Me.Location.Y + Me.Height)).X - 20 AndAlso FirstDisplayedScrollingColumnIndex < ColumnCount - 1 AndAlso gridPos.X > Me._autoScrollPoint.X Then
+                    If e.X >= PointToScreen(New Point(Me.Width, Me.Height)).X - 20 AndAlso FirstDisplayedScrollingColumnIndex < ColumnCount - 1 AndAlso gridPos.X > Me._autoScrollPoint.X Then
                         doAutoScroll = True
                     End If
                 End If
@@ -187,6 +188,10 @@ Partial Public Class Grid
                         If Me._draggedGenTagName = "" Then
                             If Me._dragDropRowInfo Is Nothing Then
                                 If Me._dragDropColInfo Is Nothing Then
+                                    If Me._dragDropCellInfo Is Nothing Then
+                                        e.Effect = DragDropEffects.None
+                                        Exit Sub
+                                    End If
                                     ' The previous drop rectangle is kept so that Refresh runs
                                     ' only when the marker moves.
                                     Dim oldTopRowIndexToDrop As Integer = Me._dragDropCellInfo.TopRowIndexToDrop
@@ -350,7 +355,7 @@ Partial Public Class Grid
             End If
         Else
             ' Outside body cells, a column index means a column header hit, used for column moves.
-            If ht.ColumnIndex >= 0 Then
+            If ht.ColumnIndex >= 0 AndAlso Me._dragDropColInfo IsNot Nothing Then
                 ' Drag column drop hitting row header
                 Dim oldColumnIndexToDrop As Integer = Me._dragDropColInfo.ColumnIndexToDrop
                 Try
@@ -544,7 +549,7 @@ Partial Public Class Grid
                 RaiseEvent LayoutChanged(New LayoutChangedArgs(Me.GetDataLayout(False, False, False), Me.CurrentCell, Me.FirstDisplayedCell))
             End If
 
-            If success AndAlso Not IsNothing(ht) Then
+            If success AndAlso Not IsNothing(ht) AndAlso ht.RowIndex >= 0 AndAlso ht.ColumnIndex >= 0 Then
                 Dim theCell As GridCell = GetCell(ht)
                 Dim theSelectedTag As Parser.Tag
                 theSelectedTag = theCell.GetSelectedTag
