@@ -881,6 +881,7 @@ Public Class GridCell
                         labelPath.AddLine(New Point(cellBounds.X, cellBounds.Y + 6), New Point(cellBounds.X + 6, cellBounds.Y))
                         labelPath.AddLine(New Point(cellBounds.X + 6, cellBounds.Y), New Point(cellBounds.X, cellBounds.Y))
                         graphics.FillPath(Brushes.LawnGreen, labelPath)
+                        labelPath.Dispose()
                     End If
                 End If
             End If
@@ -991,6 +992,7 @@ Public Class GridCell
         '------------------------------------------------------------------
         ' Paint Pressed Border if cell is selected
         '------------------------------------------------------------------
+        borderPen.Dispose()
         borderPen = New Pen(Color.Black, 2)
         ' The 2-pixel lines are centred 1 pixel inside the edge, so their full width stays within
         ' cellBounds.
@@ -1009,6 +1011,7 @@ Public Class GridCell
         If rightLine Then
             graphics.DrawLine(borderPen, Convert.ToSingle(cellBounds.X + cellBounds.Width - 1), Convert.ToSingle(cellBounds.Y), Convert.ToSingle(cellBounds.X + cellBounds.Width - 1), Convert.ToSingle(cellBounds.Y + cellBounds.Height))
         End If
+        borderPen.Dispose()
     End Sub
 
     Protected Overrides Function SetValue(ByVal rowIndex As Integer, ByVal value As Object) As Boolean
