@@ -109,7 +109,7 @@ Public Class HTMLAttributeDialog
                     ' align blank.
                     For Each attributes In _attributesGroups
                         variantVal = False
-                        For Each attr As AttributeType In attributes
+                        For Each attr As AttributeType In If(attributes, New AttributeType() {})
                             If attr.Name.ToLower = name Then
                                 If attr.AttributeValue <> val Then
                                     foundInOtherGroup = True
@@ -271,10 +271,10 @@ Public Class HTMLAttributeDialog
             End If
 
             'Check duplicate attribute name 
-            If attributesNames.ContainsKey(name.ToLower) Then
+            If name <> "" AndAlso attributesNames.ContainsKey(name.ToLower) Then
                 MessageBox.Show("Each attribute must have a unique name.", "Invalid attribute name", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Return
-            Else
+            ElseIf name <> "" Then
                 attributesNames.Add(name, "")
             End If
 
@@ -305,7 +305,11 @@ Public Class HTMLAttributeDialog
 
     Private Sub deleteMI_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles deleteMI.Click
         ' This uses the hit info saved by the last right mouse down, which also enabled this item.
+        If _rightMouseDownHitInfo Is Nothing OrElse _rightMouseDownHitInfo.RowIndex < 0 OrElse _rightMouseDownHitInfo.RowIndex >= Me.DataGridView1.RowCount Then Return
+        If Me.DataGridView1.Rows(_rightMouseDownHitInfo.RowIndex).IsNewRow OrElse Me.DataGridView1.Rows(_rightMouseDownHitInfo.RowIndex).ReadOnly Then Return
         Me.DataGridView1.Rows.RemoveAt(_rightMouseDownHitInfo.RowIndex)
+        _rightMouseDownHitInfo = Nothing
+        Me.deleteMI.Enabled = False
     End Sub
 
     Private Sub HTMLAttributeDialog_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
@@ -372,9 +376,12 @@ Public Class HTMLAttributeDialog
 
           If Not IsNothing(h) Then
             k2 = CStr(h.GetValue("", "IExplore.exe"))
+            h.Close()
           End If
+          hta.Close()
         End If
 
+        htmm.Close()
       End If
 
       'Remove the surrounding quotes

@@ -255,6 +255,17 @@ Public Class LayoutGridTests
         dlg.Dispose()
     End Sub
 
+    <Fact>
+    Public Sub AttributeDialogLoadsCellWithoutAttributesBesideOneWithThem()
+        Dim dlg As New HTMLAttributeDialog()
+        dlg.Reset()
+        ' The first cell has no attributes; the second has align, which the first lacks.
+        dlg.LoadAttributes(Nothing, True)
+        dlg.LoadAttributes({New AttributeType("align", "left")}, True)
+        Assert.Equal("", dlg.GetRowWithAttributeName("align").Cells(1).Value)
+        dlg.Dispose()
+    End Sub
+
     ''' <summary>
     ''' The cell editor's Custom border entry: the dialog reads the cell's four widths, and its
     ''' widths go back into the cell's style with a solid border; the grid's align entries add
