@@ -145,15 +145,19 @@ Public Class IIS7ApplicationManager
     End Function
 
     Private Shared Sub init()
-        ' Set before the ServerManager is created. If construction throws, later calls do not
-        ' retry, and site lookups return Nothing.
-        _iis7Init = True
+        ' Set only after the ServerManager is created. If construction throws, the next call
+        ' retries it.
+        _iis7Init = False
+        If ServerManagerObj IsNot Nothing Then
+            ServerManagerObj.Dispose()
+        End If
         ServerManagerObj = Nothing
         siteCollectionObj = Nothing
 
         Try
             ServerManagerObj = New ServerManager()
             siteCollectionObj = ServerManagerObj.Sites
+            _iis7Init = True
         Catch ex As Exception
             Throw ex
         End Try
@@ -228,12 +232,16 @@ Public Class IIS7ApplicationManager
 
         ' Every listed component must have a value under the key. One missing value makes the
         ' result False.
-        For Each comp As String In IIS6CompatComponents
-            If rk.GetValue(comp) Is Nothing Then
-                Return False
-            End If
-        Next
+        Try
+            For Each comp As String In IIS6CompatComponents
+                If rk.GetValue(comp) Is Nothing Then
+                    Return False
+                End If
+            Next
 
-        Return True
+            Return True
+        Finally
+            rk.Close()
+        End Try
     End Function
 End Class

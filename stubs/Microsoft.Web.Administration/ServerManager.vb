@@ -7,6 +7,7 @@
 Namespace Microsoft.Web.Administration
 
     Public Class ServerManager
+        Implements IDisposable
         Private ReadOnly _configPath As String
         Private ReadOnly _sites As SiteCollection
 
@@ -28,6 +29,10 @@ Namespace Microsoft.Web.Administration
             End If
             Return path
         End Function
+
+        ''' <summary>Nothing is held open between calls: the file is read when made and written on CommitChanges.</summary>
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
 
         Public ReadOnly Property Sites() As SiteCollection
             Get
