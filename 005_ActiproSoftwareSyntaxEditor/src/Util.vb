@@ -28,9 +28,8 @@ Public Class SyntaxEditorUtils
     Public Shared Sub LoadLanguageDefinition(ByVal language As Language, ByVal languagePath As String, ByRef editor As SyntaxEditor)
         Dim customizationFile As String
 
-        ' This tests the language the document already holds, before the new definition
-        ' replaces it.
-        If TypeOf editor.Document.Language Is Addons.VB.VBSyntaxLanguage Then editor.Document.AutoCaseCorrectEnabled = True
+        ' This tests the language being loaded, not the one the document already holds.
+        editor.Document.AutoCaseCorrectEnabled = (language = SyntaxEditorUtils.Language.VBDotNet)
 
         Try
             ' The enum member name picks the file, so CSharp with languagePath "Lang" loads
