@@ -262,7 +262,7 @@ Public Class GoldAPI2
             Dim itemname As String = control.ItemName(tlist, content)
 
             Dim begin2 As Long = control.Begin2(tlist)
-            Dim paramname As String = ""
+            Dim paramname As String = control.ParamName(tlist, content)
             Dim end1 As Long = control.End1(tlist)
             Dim end2 As Long = control.End2(tlist)
             Dim newblock As SourceBlock = New SourceBlock(bnfname, itemname, paramname, begin1, begin2, end1, end2)
