@@ -394,8 +394,9 @@ Namespace Cdf
                         WCBItem = CType(blkDctEmrtr.Current, DictionaryEntry)
                         ' The literal 0 means positions reported through GrpPosition are not read
                         ' here. Collapsed blocks arrive through RmvWhereClauseGroupPosition
-                        ' instead.
-                        RemoveInnerWhereClauseList(sPosition, WCBItem, RemoveOperand, RmvWhereClauseGroupPosition, RmvWhereClauseParents, PresentInBlock, 0)
+                        ' instead. Blocks above the position cannot hold the clause and are
+                        ' renumbered with their contents below.
+                        If Convert.ToInt32(WCBItem.Key) <= position Then RemoveInnerWhereClauseList(sPosition, WCBItem, RemoveOperand, RmvWhereClauseGroupPosition, RmvWhereClauseParents, PresentInBlock, 0)
                     End While
                 End If
                 ' whereClauseBlocks is renumbered with recursion into each block.
@@ -410,13 +411,41 @@ Namespace Cdf
                 ' Blocks left with a single item are dropped here, after renumbering. Their
                 ' recorded keys are still valid: a block holding the removed clause sits at or
                 ' below its position, and only keys above it move.
+                ' The single item left in such a block moves up to the block's parent.
                 InnerItr = RmvWhereClauseGroupPosition.GetEnumerator
                 While InnerItr.MoveNext
                     InnerWCBItem = CType(InnerItr.Current, DictionaryEntry)
-                    RemovewhereClauseBlock(Convert.ToInt32(InnerWCBItem.Key), True, True)
+                    Dim LoneParent As WhereClauseBlock = Nothing
+                    Dim LoneBlock As WhereClauseBlock = GetwhereClauseBlock(Convert.ToInt32(InnerWCBItem.Key), LoneParent)
+                    RemovewhereClauseBlock(Convert.ToInt32(InnerWCBItem.Key), True, False)
+                    MoveLoneItem(LoneBlock, LoneParent)
                 End While
                 If ShouldupdateSrtList Then UpdateSortedList()
 
+            End Sub
+            ''' <summary>
+            ''' Places the items of a dropped block in its parent, or at the top level when it has
+            ''' no parent, under the same keys.
+            ''' </summary>
+            Private Sub MoveLoneItem(ByVal LoneBlock As WhereClauseBlock, ByVal Parent As WhereClauseBlock)
+                Dim LoneItem As DictionaryEntry
+                For Each LoneItem In LoneBlock.SetOfWhereClauses
+                    If Parent Is Nothing Then
+                        If TypeOf LoneItem.Value Is WhereClauseBlock Then
+                            whereClauseBlocks.Add(LoneItem.Key, LoneItem.Value)
+                        Else
+                            whereClausesList.Add(LoneItem.Key, LoneItem.Value)
+                        End If
+                        SetOfWhereClauses.Add(LoneItem.Key, LoneItem.Value)
+                    Else
+                        If TypeOf LoneItem.Value Is WhereClauseBlock Then
+                            Parent.WhereClauseBlocks.Add(LoneItem.Key, LoneItem.Value)
+                        Else
+                            Parent.WhereClauses.Add(LoneItem.Key, LoneItem.Value)
+                        End If
+                        Parent.SetOfWhereClauses.Add(LoneItem.Key, LoneItem.Value)
+                    End If
+                Next
             End Sub
             ''' <summary>
             ''' Closes the gap left by a removed position. Entries keyed above key move down by one
@@ -497,6 +526,21 @@ Namespace Cdf
                 Dim operand As String
                 Dim FinalWhereClauses As New SortedList
                 Dim WhereClause As IDictionary
+                Dim FormulaPositions As New ArrayList
+                Dim fmItr As IDictionaryEnumerator = whereClauses.GetEnumerator
+                While fmItr.MoveNext
+                    WhereClause = CType(fmItr.Value, IDictionary)
+                    If (WhereClause("Operand.Type") IsNot Nothing AndAlso WhereClause("Operand.Type").ToString = "Formula" AndAlso _
+                        WhereClause("Operand.Value") IsNot Nothing AndAlso WhereClause("Operand.Value").ToString.ToLower = formula.ToLower) Then
+                        FormulaPositions.Add(Convert.ToInt32(fmItr.Key))
+                    End If
+                End While
+                ' Matching clauses are removed from the highest position down, so lower
+                ' positions stay valid, and every list is updated.
+                FormulaPositions.Sort()
+                For idx As Integer = FormulaPositions.Count - 1 To 0 Step -1
+                    RemoveWhereClause(CInt(FormulaPositions(idx)))
+                Next
                 Dim wcItr As IDictionaryEnumerator = whereClauses.GetEnumerator
                 While wcItr.MoveNext
                     WCItem = CType(wcItr.Current, DictionaryEntry)
@@ -540,17 +584,17 @@ Namespace Cdf
                     While attItem.MoveNext
                         attrname = attItem.Key.ToString
                         attrvalue = attItem.Value.ToString
-                        If (whereClauses.ContainsKey(attrname) AndAlso _
-                            BaseClasses.Utils.StringUtils.InvariantEquals(whereClauses(attrname).ToString, attrvalue, False)) Then
+                        If (whereclause.Contains(attrname) AndAlso _
+                            BaseClasses.Utils.StringUtils.InvariantEquals(whereclause(attrname).ToString, attrvalue, False)) Then
                         Else
                             bNotfound = False
                         End If
                     End While
                     If (bNotfound) Then
-                        Return False
+                        Return True
                     End If
                 End While
-                Return True
+                Return False
             End Function
 
             'Properties of operators
@@ -866,9 +910,12 @@ Namespace Cdf
                             FinalWCB = CType(WCBItem.Value, WhereClauseBlock)
                             Return
                         End If
+                        Dim PrevBlock As WhereClauseBlock = PresentInBlock
                         PresentInBlock = CType(WCBItem.Value, WhereClauseBlock)
                         GetInnerwhereClauseBlock(key, CType(WCBItem.Value, WhereClauseBlock).SetOfWhereClauses,
                                                  FinalWCB, PresentInBlock)
+                        If FinalWCB IsNot Nothing Then Return
+                        PresentInBlock = PrevBlock
                     End If
                 End While
             End Sub
@@ -885,11 +932,11 @@ Namespace Cdf
                 Else
                     RemoveInnerwhereClauseBlock(sPosition, makeSuccess, SetOfWhereClauses, Check)
                 End If
-                If PermanentRmv = True Then
-                    UpdateSequence(Me, whereClauseBlocks, sPosition)
-                End If
                 If makeSuccess = False Then
                     Throw New ArgumentException("WhereClauseBlock at position " & sPosition & " is missing")
+                End If
+                If PermanentRmv = True Then
+                    UpdateSequence(Me, whereClauseBlocks, sPosition)
                 End If
 
                 'Update the SortedList
