@@ -162,7 +162,7 @@ Public Class AppSettingsEditor
     ''' <returns>AppSettingsItem</returns>
     Public Overloads ReadOnly Property Item(ByVal AppSettingsItem As AppSettingsItem) As AppSettingsItem
         Get
-            Return CType(Me.InnerList.Item(Me.InnerList.IndexOf(AppSettingsItem, 2)), AppSettingsItem)
+            Return CType(Me.InnerList.Item(Me.InnerList.IndexOf(AppSettingsItem)), AppSettingsItem)
         End Get
     End Property
 
@@ -281,9 +281,11 @@ Public Class AppSettingsEditor
             If Not TempXML.DocumentElement.NamespaceURI Is Nothing _
              AndAlso TempXML.DocumentElement.NamespaceURI.Trim <> "" Then
                 ' The manager is replaced only when the root has a non-empty namespace URI.
-                ' Otherwise it keeps its current value, Nothing for a new instance.
+                ' Otherwise it is set to Nothing so that unprefixed queries are used.
                 NamespaceManager = New System.Xml.XmlNamespaceManager(TempXML.NameTable)
                 NamespaceManager.AddNamespace(PREFIX, TempXML.DocumentElement.NamespaceURI)
+            Else
+                NamespaceManager = Nothing
             End If
 
             LoadCollection(TempXML)
