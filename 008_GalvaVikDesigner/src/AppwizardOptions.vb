@@ -159,7 +159,7 @@ Public Class AppwizardOptions
     Private Sub RemoveStylesFromOption(ByVal optGroups() As OptionGroup)
         If (optGroups Is Nothing) Then Return
         For Each grp As OptionGroup In optGroups
-            If (grp.panelstyle IsNot Nothing) Then
+            If (grp.panelstyle IsNot Nothing AndAlso grp.optiongroup IsNot Nothing) Then
                 Dim styGroup As New ArrayList(grp.optiongroup)
                 For Each sty As PanelStyle In grp.panelstyle
                     For Each og As OptionGroup In grp.optiongroup
@@ -184,13 +184,12 @@ Public Class AppwizardOptions
         End If
 
         Dim optList As ArrayList
+        optList = New ArrayList
         For Each currgroup As OptionGroup In currOptionGroups
-            optList = New ArrayList
             If path.Length = 1 Then
                 If currgroup.name <> path(0) Then
                     optList.Add(currgroup)
                 End If
-                currgroup.optiongroup = CType(optList.ToArray(GetType(OptionGroup)), OptionGroup())
             ElseIf currgroup.name = path(0) Then
                 'recursive descent
                 Dim newpath As New ArrayList(path)
@@ -201,6 +200,9 @@ Public Class AppwizardOptions
                 RemoveOptionGroup(CType(newpath.ToArray(GetType(String)), String()), currgroup.optiongroup)
             End If
         Next
+        If path.Length = 1 Then
+            currOptionGroups = CType(optList.ToArray(GetType(OptionGroup)), OptionGroup())
+        End If
 
 
     End Sub
@@ -472,13 +474,15 @@ Public Class AppwizardOptions
             If applyAsDefaultForNewApp Then
                 If ps.ValueList.Contains("FCKEditor") Then
                     Dim arr() As OptnListItem = CType(CType(ps.ValueDescriptor.Item, ValueList).optionitem, OptnListItem())
-                    Dim count As Integer = arr.Count - 1
-                    Dim newArr(count - 1) As OptnListItem
-                    For k As Integer = 0 To count - 1
+                    Dim count As Integer = 0
+                    Dim newArr(arr.Length - 1) As OptnListItem
+                    For k As Integer = 0 To arr.Length - 1
                         If Not arr(k).value.Equals("FCKEditor") Then
-                            newArr(k) = arr(k)
+                            newArr(count) = arr(k)
+                            count += 1
                         End If
                     Next
+                    ReDim Preserve newArr(count - 1)
                     CType(opt.valuedescriptor.Item, ValueList).optionitem = newArr
                     pnameSpace = True
                 End If
@@ -587,18 +591,22 @@ Public Class AppwizardOptions
 
         If (options.Count > 0) Then
             Dim itmArr(options.Count - 1) As [Option]
+            Dim n As Integer = 0
             For i As Integer = 0 To options.Count - 1
-                ' With the flag set, the RichTextMenuToolbar option is not copied. The array keeps
-                ' its full length and that slot stays Nothing.
+                ' With the flag set, the RichTextMenuToolbar option is not copied. The array is
+                ' shortened to the options that are kept.
                 If isFCKPresent Then
                     If Not CType(options(i), [Option]).name.Equals("RichTextMenuToolbar") Then
-                        itmArr(i) = CType(options(i), [Option])
+                        itmArr(n) = CType(options(i), [Option])
+                        n += 1
                     End If
                 Else
-                    itmArr(i) = CType(options(i), [Option])
+                    itmArr(n) = CType(options(i), [Option])
+                    n += 1
                 End If
 
             Next
+            ReDim Preserve itmArr(n - 1)
             optgrp.option = itmArr
         End If
         If (subgroups.Count > 0) Then
