@@ -169,13 +169,13 @@ Public Class OptionGroup
             fromParentOptionGroup.optiongroup = theDescriptorList.ToArray
         End If
 
-        ' Runs only when the target already has an optiongroup array. A target whose array is
-        ' Nothing receives nothing.
-        If toParentOptionGroup IsNot Nothing AndAlso toParentOptionGroup.optiongroup IsNot Nothing Then
+        ' A Nothing optiongroup array is treated as empty, so the group is appended to a target
+        ' that has no child groups yet.
+        If toParentOptionGroup IsNot Nothing Then
             theDescriptorList = New List(Of OptionGroup)
 
             Dim found As Boolean = False
-            For Each childGroup As OptionGroup In toParentOptionGroup.optiongroup
+            For Each childGroup As OptionGroup In If(toParentOptionGroup.optiongroup, New OptionGroup() {})
                 ' Each same-named child is replaced in place, so the position is kept. Two
                 ' duplicates would each be replaced by their own clone.
                 If childGroup.name = optionGroupToMove.name Then
@@ -375,7 +375,7 @@ Public Class [Option]
             theOptList = New List(Of [Option])
 
             Dim found As Boolean = False
-            ' Unlike MoveOptionGroup, a Nothing option array is treated as empty, so the option is
+            ' As in MoveOptionGroup, a Nothing option array is treated as empty, so the option is
             ' appended to a target that has no options yet.
             For Each opt As [Option] In If(toParentOptionGroup.option, New [Option]() {})
                 If opt.name = optToMove.name Then
