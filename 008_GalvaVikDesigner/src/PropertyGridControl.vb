@@ -70,6 +70,7 @@ Public Class PropertyGridControl
             Dim writer As New System.Xml.XmlTextWriter(sWriter)
             xmlserialize.Serialize(writer, Me.SelectedObject)
         Catch ex As Exception
+            Throw
         End Try
         Me.m_document = New System.Xml.XmlDocument()
         Me.m_document.LoadXml(sWriter.ToString())
@@ -94,7 +95,7 @@ Public Class PropertyGridControl
             Dim sReader As New System.IO.StringReader(Me.m_document.OuterXml)
             result = xmlserialize.Deserialize(sReader)
         Catch ex As Exception
-            MessageBox.Show(ex.InnerException.Message)
+            MessageBox.Show(If(ex.InnerException IsNot Nothing, ex.InnerException.Message, ex.Message))
             Return
         End Try
 
@@ -192,7 +193,9 @@ Public Class PropertyGridControl
             Dim xmlserialize As New System.Xml.Serialization.XmlSerializer(type)
             Dim writer As New System.Xml.XmlTextWriter(sWriter)
             xmlserialize.Serialize(writer, o)
+            System.IO.File.WriteAllText(path, sWriter.ToString(), System.Text.Encoding.Unicode)
         Catch ex As Exception
+            Throw
         End Try
 
     End Sub
