@@ -93,7 +93,9 @@ Public Class PropertyOptions
             reader = New StreamReader(path.FullName)
             rpageoption = CType(serializer.Deserialize(reader), PropertyOptions)
         Finally
-            reader.Close()
+            If Not IsNothing(reader) Then
+                reader.Close()
+            End If
             reader = Nothing
         End Try
         Return rpageoption
@@ -473,7 +475,7 @@ Public Class PropertyOptions
         If Not IsNothing(optgrp.optiongroup) Then
             For Each ogrp As OptionGroup In optgrp.optiongroup
                 If IsNothing(filterList) OrElse Not filterList.Contains(ogrp.name) Then
-                    AddGroupToTable(ogrp, pinnertable, optionPath)
+                    AddGroupToTable(ogrp, pinnertable, optionPath, filterList)
                 End If
             Next
         End If
