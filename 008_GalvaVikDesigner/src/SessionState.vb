@@ -108,7 +108,9 @@ Public Class SessionState
 			HttpContext.Current.Session.Add(name, value)
 		Else
 			' A key already in the table makes this throw.
-			_collection.Add(name, value)
+			SyncLock (_collection.GetType())
+				_collection.Add(name, value)
+			End SyncLock
 		End If
 	End Sub
 
@@ -119,7 +121,9 @@ Public Class SessionState
 		If (UseHttpContext()) Then
 			HttpContext.Current.Session.Remove(name)
 		Else
-			_collection.Remove(name)
+			SyncLock (_collection.GetType())
+				_collection.Remove(name)
+			End SyncLock
 		End If
 	End Sub
 
