@@ -394,9 +394,6 @@ Public Module SharedUtils
                 sw.Close()
                 bSaved = True
             Catch ex As Exception
-                If tryTime >= 10 Then
-                    Throw ex
-                End If
                 Try
                     ' The stream from a failed attempt is closed before the retry, so the next
                     ' attempt does not collide with this process's own handle.
@@ -405,6 +402,9 @@ Public Module SharedUtils
                     End If
                 Catch
                 End Try
+                If tryTime >= 10 Then
+                    Throw ex
+                End If
 
                 Threading.Thread.Sleep(1000)
                 tryTime += 1
@@ -866,6 +866,9 @@ Public Module SharedUtils
 
     Public Function DoFieldLabelsGoInRepeater() As Boolean
         If Not IsModernFamily() Then
+            Return False
+        End If
+        If IsNothing(AppInfoSettings.Current) Then
             Return False
         End If
 
@@ -1858,6 +1861,10 @@ Public Module SharedUtils
                 End If
             Next
         End If
+        If Not IsNothing(g) Then
+            g.Dispose()
+        End If
+        bmp.Dispose()
         ' Bold text gets 3 extra pixels, but only when the trimmed width is still positive. A
         ' zero or negative result is returned unchanged.
         If nWidth > 0 AndAlso font.Bold = True Then
