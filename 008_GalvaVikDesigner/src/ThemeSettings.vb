@@ -258,11 +258,12 @@ Public Class ThemeSettings
             theme = "Everest"
         End If
 
-        _filePath = SharedUtils.GetDesignThemesPath(theme, "Defaults.xml")
+        Dim filePath As String = SharedUtils.GetDesignThemesPath(theme, "Defaults.xml")
         ' A theme without Defaults.xml is rejected here, before any value is read.
-        If Not System.IO.File.Exists(_filePath) Then
-            Throw New System.ArgumentException("The file [" & _filePath & "] does not exist.")
+        If Not System.IO.File.Exists(filePath) Then
+            Throw New System.ArgumentException("The file [" & filePath & "] does not exist.")
         End If
+        _filePath = filePath
 
         _appSettingsEditor = Nothing
         _appSettingsEditor = New AppSettingsEditor(_filePath)
