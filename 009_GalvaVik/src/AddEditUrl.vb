@@ -60,7 +60,7 @@ Partial Friend Class AddEditUrl
             Dim i As Integer = 0
             For Each line As String In lines
                 ' Match the line with what we require.
-                If Not line.ToLowerInvariant.Replace("\", "/").Contains("http://") Then
+                If Not line.Trim().ToLowerInvariant.Replace("\", "/").StartsWith("http://", StringComparison.Ordinal) Then
                     errString = "An invalid URL was entered.  URLs must start with 'http://'."
                     Return errString
                 End If
