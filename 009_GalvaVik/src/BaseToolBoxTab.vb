@@ -183,12 +183,14 @@ Friend MustInherit Class BaseToolBoxTab
 
         Dim lfltEnabled As Boolean = True
         Dim lstrTreeViewNodeName As String
+        Dim lstrWhiteList As String = lstrMobileWhiteList
+        Dim lstrBlackList As String = lstrUnsupportedItemsForMobileForSecurity
 
         ' For a component of Type "Master", the accordion is added to both the whitelist and the
         ' blacklist.
         If Not GalvaVik.DesignerUI.Main.MainForm.Instance.CurrentDesignAndPreviewPage Is Nothing AndAlso Not GalvaVik.DesignerUI.Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor Is Nothing AndAlso Not GalvaVik.DesignerUI.Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.CompDef Is Nothing AndAlso Not GalvaVik.DesignerUI.Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.CompDef Is Nothing AndAlso GalvaVik.DesignerUI.Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.CompDef.GetSelfAttribute("Type", Nothing) = "Master" Then
-            lstrMobileWhiteList = lstrMobileWhiteList & "ajax:accordion;"
-            lstrUnsupportedItemsForMobileForSecurity = lstrUnsupportedItemsForMobileForSecurity & "ajax:accordion;"
+            lstrWhiteList = lstrWhiteList & "ajax:accordion;"
+            lstrBlackList = lstrBlackList & "ajax:accordion;"
         End If
 
 
@@ -200,7 +202,7 @@ Friend MustInherit Class BaseToolBoxTab
             ' whitelist items are.
             Case GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large 'Disable the Mobile items
                 If Me.GetDeviceSize = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large Then
-                    If lstrMobileWhiteList.IndexOf(lstrTreeViewNodeName) >= 0 Then
+                    If lstrWhiteList.IndexOf(lstrTreeViewNodeName) >= 0 Then
                         lfltEnabled = False
                     End If
                 Else
@@ -212,7 +214,7 @@ Friend MustInherit Class BaseToolBoxTab
                     lfltEnabled = False
                 Else
                     'Blacklisted mobile items
-                    If lstrUnsupportedItemsForMobileForSecurity.IndexOf(lstrTreeViewNodeName) >= 0 Then
+                    If lstrBlackList.IndexOf(lstrTreeViewNodeName) >= 0 Then
                         lfltEnabled = False
                     End If
                 End If
