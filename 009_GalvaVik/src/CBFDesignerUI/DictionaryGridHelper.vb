@@ -143,7 +143,7 @@ Public Class DictionaryPropertyDescriptor
     Get
       ' A pair entry holds a late-bound Key exposing PropertyType and Name, plus the object to
       ' edit in Value. Only KeyValuePair(Of Object, Object) survives the casts below.
-      If _dictionary.Item(_key).GetType().Name = "KeyValuePair`2" Then
+      If _dictionary.Item(_key) IsNot Nothing AndAlso _dictionary.Item(_key).GetType().Name = "KeyValuePair`2" Then
         If CType(_dictionary.Item(_key), System.Collections.Generic.KeyValuePair(Of Object, Object)).Key IsNot Nothing Then
           Return _dictionary.Item(_key).Key.PropertyType
         End If
