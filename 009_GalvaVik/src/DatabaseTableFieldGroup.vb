@@ -228,7 +228,7 @@ Friend Class DatabaseTableFieldGroup
     End Sub
 
     Private Sub EndEdit()
-        Me.Cursor = Cursors.Default
+        Me.Cursor = _currentCursor
         Me.ResumeLayout()
     End Sub
 
@@ -250,14 +250,14 @@ Friend Class DatabaseTableFieldGroup
                 fieldNames.Sort()
             End If
             For Each ov As OptionValuePair In fieldNames
-                If Not ExcludeInvalidDataTypes AndAlso TableSchemaManager.IsValidColumnName(ov.display) Then
+                If Not ExcludeInvalidDataTypes OrElse TableSchemaManager.IsValidColumnName(ov.display) Then
                     fieldListCtl.Items.Add(New RichListItem(ov.display, ov.display, Nothing))
                 End If
             Next
         End If
         ' With exactly one field given, index 1 is the slot right after the placeholder, so that
         ' field is chosen instead of the placeholder.
-        If (fieldNames.Count = 1) Then
+        If (fieldNames.Count = 1 AndAlso fieldListCtl.Items.Count > 1) Then
             selectedIndex = 1
         End If
         ' Setting SelectedIndex raises SelectedIndexChanged when the index changes, so filling the
