@@ -482,6 +482,7 @@ Partial Public Class AppInfoSettings
                 Debug.Assert(triggerChanged)
 
             End If
+            MyBase.Version = newVersion
             Exit Sub
 
         End If
@@ -689,6 +690,8 @@ Partial Public Class AppInfoSettings
 
         Next optionValueName
 
+        MyBase.Version = newVersion
+
         ' now that we are done with setting the OptionValue that has changed because of changes in AppInfoSettings version, remove default settings that we use the version number to group copmpatibility of the present set of values with particular versions.  
         RemoveCompatibilityOptions()
 
@@ -877,7 +880,7 @@ Partial Public Class AppInfoSettings
                     value = "0"
                 End If
             Case Cdf.Constants.CdfOptionType.Boolean
-                If value Is Nothing OrElse value.Length <> 1 OrElse value.ToLower = Boolean.FalseString OrElse value.ToLower = Boolean.TrueString Then
+                If value Is Nothing OrElse (value.Length <> 1 AndAlso Not String.Equals(value, Boolean.FalseString, StringComparison.OrdinalIgnoreCase) AndAlso Not String.Equals(value, Boolean.TrueString, StringComparison.OrdinalIgnoreCase)) Then
                     value = Boolean.FalseString
                 End If
         End Select
