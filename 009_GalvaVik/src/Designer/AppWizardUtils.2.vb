@@ -760,12 +760,12 @@ Namespace Designer
 
         ''' <summary>
         ''' A column is editable only on add, edit-one and edit-multiple panels, and only if it is
-        ''' shown at all. Every other panel type, including "View And Edit Multiple Records", gets
-        ''' False.
+        ''' shown at all and not an identity column, whose value the database generates. Every other
+        ''' panel type, including "View And Edit Multiple Records", gets False.
         ''' </summary>
         Friend Shared Function IsEditable(ByVal col As ColumnDefinition, ByVal panelType As String) As Boolean
             If (panelType.Equals("Add One Record") OrElse panelType.Equals("Edit One Record") OrElse panelType.Equals("Edit Multiple Records")) Then
-                If DisplayInUi(col) Then
+                If DisplayInUi(col) AndAlso Not col.Identity Then
                     Return True
                 End If
             End If
