@@ -58,7 +58,7 @@ Namespace Designer
             Dim linkedTableDef As SchemaManagement.XmlTableDefinition = schemaMgr.GetCurrentlyLinkedTableDefinition(tableDef.Connection.DatabaseServer, tableDef.Connection.DatabaseName, col.ForeignKeyTable)
             If Not IsNothing(linkedTableDef) Then
                 Dim pkCol As SchemaManagement.ColumnDefinition = linkedTableDef.GetColumnByAnyName(col.ForeignKeyColumn)
-                If pkCol.PrimaryKey Then
+                If (Not pkCol Is Nothing) AndAlso pkCol.PrimaryKey Then
                     ' True only for a single-column primary key on the parent. A composite key
                     ' returns False even when the referenced column is part of it.
                     If linkedTableDef.GetPrimaryColumns().Count <= 1 Then
@@ -96,7 +96,9 @@ Namespace Designer
             ' for a column without a display value.
             If Not IsNothing(linkedTableDef) Then
                 Dim displayCol As SchemaManagement.ColumnDefinition = linkedTableDef.GetColumnByAnyName(col.ForeignKeyColumnDisplay)
-                Return CType(SchemaManagement.ColumnDefinition.GetDefaultVisibleWidth(linkedTableDef.TableName, displayCol.UniqueName), Single)
+                If Not displayCol Is Nothing Then
+                    Return CType(SchemaManagement.ColumnDefinition.GetDefaultVisibleWidth(linkedTableDef.TableName, displayCol.UniqueName), Single)
+                End If
             End If
             Return CType(SchemaManagement.ColumnDefinition.GetDefaultVisibleWidth(tableDef.TableName, col.UniqueName), Single)
         End Function
