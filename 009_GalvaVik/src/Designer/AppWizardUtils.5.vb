@@ -529,10 +529,10 @@ afterSettingTheme:
 
             If Link IsNot Nothing Then
                 Dim cachedStore As String = "button_link"
-                ' Read from the container, not from Link. The attribute name takes the GEN prefix
+                ' Read from Link. The attribute name takes the GEN prefix
                 ' and upper case, as the serializer writes them. "button_link" is used when it is
                 ' absent.
-                Dim cssClass As XmlAttribute = buttonContainer.Attributes("GEN:" + StringUtils.InvariantUCase("CssClass"))
+                Dim cssClass As XmlAttribute = Link.Attributes("GEN:" + StringUtils.InvariantUCase("CssClass"))
                 If cssClass IsNot Nothing Then
                     cachedStore = cssClass.InnerText
                 End If
