@@ -309,6 +309,12 @@ Friend Partial Class AppWizardUtils
                 filesCanNotBeWritten.Add(targetFileName)
             End If
 
+            sourcePath = sourceDir & "\MobileButtonT.rtl.png"
+            targetFileName = sourceDir & "\MobileButtonT.png"
+            If Not SwitchThemeSpecificImages(sourcePath, targetFileName, testMode, showWarnings) Then
+                filesCanNotBeWritten.Add(targetFileName)
+            End If
+
             ' For Modern themes we have an additional Refine search button
             If SharedUtils.IsModernFamily() Then
                 sourcePath = sourceDir & "\panelSearchButton.rtl.png"
