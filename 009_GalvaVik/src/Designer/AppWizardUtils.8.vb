@@ -87,8 +87,8 @@ Namespace Designer
                         latitude = "35.9077570"
                         longitude = "127.7669220"
                     Case "MX"
-                        latitude = "39.1697626"
-                        longitude = "-91.8829484"
+                        latitude = "23.6345010"
+                        longitude = "-102.5527840"
                     Case "NL"
                         latitude = "52.1326330"
                         longitude = "5.2912660"
@@ -472,7 +472,7 @@ Namespace Designer
                     Select Case entryType
                         Case SearchColumnInfoType.Index
                             replaceIndex = 0
-                            If SearchType(1) < SearchColumnInfoType.Index Then
+                            If SearchType(1) <> SearchColumnInfoType.Index Then
                                 replaceIndex = 1
                             End If
                         Case Else
