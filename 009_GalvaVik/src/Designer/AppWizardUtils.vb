@@ -192,7 +192,9 @@ Namespace Designer
                     appInfo1 = Path.Combine(di.FullName, "AppInfo.xml")
                     globalAsax1 = Path.Combine(di.FullName, "Global.asax")
 
-                    If File.Exists(sourceAppInfo1) AndAlso (Not File.Exists(sourceGlobalAsax)) Then
+                    If allowOverwrite Then
+                        ' the folder itself may hold the application that is to be overwritten
+                    ElseIf File.Exists(sourceAppInfo1) AndAlso (Not File.Exists(sourceGlobalAsax)) Then
                         validationMessage = "There already appears to be an GalvaVik Designer application in " & _
                         "<dir>" & ". "
                     ElseIf File.Exists(appInfo1) AndAlso File.Exists(globalAsax1) Then
@@ -218,7 +220,7 @@ Namespace Designer
                 End Try
 
                 ' Validate subdirectories for applications only if call to GetDirectories did not fail.
-                If (validationMessage = "") Then
+                If (validationMessage = "") AndAlso Not allowOverwrite Then
                     For Each subDirectory As String In subDirectories
                         ' Recursing visits every folder under directoryName, and each visit walks
                         ' that folder's ancestors again, so the cost grows with both the size and
