@@ -68,7 +68,7 @@ Partial Friend Class ApplicationFunctions
             reservedFolders.Add(StringUtils.InvariantLCase(appDir & "Business Layer"))
             reservedFolders.Add(StringUtils.InvariantLCase(appDir & "DataAccess"))
             reservedFolders.Add(StringUtils.InvariantLCase(appDir & "Data Access Layer"))
-            reservedFolders.Add(StringUtils.InvariantLCase("Controllers"))
+            reservedFolders.Add(StringUtils.InvariantLCase(appDir & "Controllers"))
             reservedFolders.Add(StringUtils.InvariantLCase(appDir & "doc"))
             reservedFolders.Add(StringUtils.InvariantLCase(appDir & "StoredProcedures"))
             reservedFolders.Add(StringUtils.InvariantLCase(appDir & "_vti_cnf"))
@@ -78,8 +78,8 @@ Partial Friend Class ApplicationFunctions
             reservedFolders.Add(StringUtils.InvariantLCase(appDir & "App_GlobalResources"))
             reservedFolders.Add(StringUtils.InvariantLCase(appDir & "AzManDemoStore"))
             reservedFolders.Add(StringUtils.InvariantLCase(appDir & "FCKeditor"))
-            reservedFolders.Add(StringUtils.InvariantLCase("CKEditor"))
-            reservedFolders.Add(StringUtils.InvariantLCase("CuteSoft_Client"))
+            reservedFolders.Add(StringUtils.InvariantLCase(appDir & "CKEditor"))
+            reservedFolders.Add(StringUtils.InvariantLCase(appDir & "CuteSoft_Client"))
 			reservedFolders.Add(StringUtils.InvariantLCase(appDir & "Temp"))
             reservedFolders.Add(StringUtils.InvariantLCase(appDir & "Obj"))
 
@@ -149,9 +149,9 @@ Partial Friend Class ApplicationFunctions
 			reservedFolders.Add(appDir & "App_Data")
 			reservedFolders.Add(appDir & "My Project")
 			reservedFolders.Add(appDir & "App_Themes")
-			reservedFolders.Add("Temp")
-            reservedFolders.Add("App_Start")
-            reservedFolders.Add("Controllers")
+			reservedFolders.Add(appDir & "Temp")
+            reservedFolders.Add(appDir & "App_Start")
+            reservedFolders.Add(appDir & "Controllers")
         End If
 
 		Dim i As Integer
