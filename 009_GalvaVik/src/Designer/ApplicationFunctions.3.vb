@@ -324,19 +324,23 @@ Namespace Designer
             End If
 
             Dim webconfig As New WebConfigSettings
-            ' Any failure inside this block is swallowed, so the caller gets no error. Steps that
-            ' already ran stay applied.
+            ' A failure to write the session is ignored. Failures while updating cultures or
+            ' web.config reach the caller. Steps that already ran stay applied.
             Try
                 SessionState.Item("DesignerCulture") = rObjCulture.Culture.Name
                 SessionState.Item("DesignerUICulture") = rObjUICulture.Culture.Name
+            Catch ex As Exception
+                'An exception will get thrown if cookies have been blocked.
+            End Try
 
-                G10NRoutines.SetMultipleCutlures(rObjCulture, rObjUICulture, selectedLanguages, resourceManager)
+            G10NRoutines.SetMultipleCutlures(rObjCulture, rObjUICulture, selectedLanguages, resourceManager)
 
-                webconfig.SetSystemSetting("globalization", "culture", rObjCulture.Culture.Name)
-                webconfig.SetSystemSetting("globalization", "uiCulture", rObjUICulture.Culture.Name)
-                webconfig.Save()
-                ' The flag is set only after Save returns, so a failure in an earlier step leaves
-                ' it as it was.
+            webconfig.SetSystemSetting("globalization", "culture", rObjCulture.Culture.Name)
+            webconfig.SetSystemSetting("globalization", "uiCulture", rObjUICulture.Culture.Name)
+            webconfig.Save()
+            ' The flag is set only after Save returns, so a failure in an earlier step leaves
+            ' it as it was.
+            Try
                 SessionState.Item("CULTURE_SETTINGS_CHANGED") = True
             Catch ex As Exception
                 'An exception will get thrown if cookies have been blocked.
