@@ -73,13 +73,13 @@ Namespace Designer
                     End If
                 End If
 
-                ' The name check runs once for each linked table. When no tables are linked yet,
-                ' the method returns True without it.
-                If SchemaManagement.TableSchemaManager.IsValidTableName(tableName, errMsg) = False Then
-                    Return False
-                End If
-
             Next
+
+            ' The name check runs once, after the conflict check, whether or not any tables are
+            ' linked yet.
+            If SchemaManagement.TableSchemaManager.IsValidTableName(tableName, errMsg) = False Then
+                Return False
+            End If
 
             Return True
         End Function
@@ -118,7 +118,9 @@ Namespace Designer
                 ' symbol trails and is everything after the last "6": "1.234,56 €" gives " €",
                 ' keeping the space. Otherwise it leads and is everything before the first "1":
                 ' "$1,234.56" gives "$".
-                If StringUtils.InvariantUCase(sDisplayString.Substring(0, 1)).Equals(StringUtils.InvariantUCase(testAmt.ToString().Substring(0, 1))) Then
+                If sDisplayString = "" Then
+                    sAns = ""
+                ElseIf StringUtils.InvariantUCase(sDisplayString.Substring(0, 1)).Equals(StringUtils.InvariantUCase(testAmt.ToString().Substring(0, 1))) Then
                     sAns = sDisplayString.Substring(StringUtils.InvariantUCase(sDisplayString).LastIndexOf(StringUtils.InvariantUCase("6"), StringComparison.InvariantCulture) + 1)
                 Else
                     sAns = sDisplayString.Substring(0, StringUtils.InvariantUCase(sDisplayString).IndexOf(StringUtils.InvariantUCase("1"), StringComparison.InvariantCulture))
