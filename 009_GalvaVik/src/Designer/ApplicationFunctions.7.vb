@@ -287,10 +287,10 @@ Namespace Designer
             If (currentTableName Is Nothing) Or (currentTableName = "") Then
                 Return True
             End If
-            ' A definition file is expected for the table, because GetTableData returns Nothing
-            ' when it finds none.
+            ' GetTableData returns Nothing when the table has no definition file, and the view and
+            ' virtual check is then skipped.
             Dim tableData As XmlTableDefinition = GetTableData(currentTableName, False)
-            If tableData.Type.ToString() = "VIRTUAL" Or tableData.Type.ToString() = "VIEW" Then
+            If tableData IsNot Nothing AndAlso (tableData.Type.ToString() = "VIRTUAL" Or tableData.Type.ToString() = "VIEW") Then
                 Return False
             End If
             Dim linkedDef As XmlTableDefinition = Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(currentTableName)
