@@ -366,7 +366,7 @@ Partial Class ApplicationFunctions
         End If
 
         ' For example, "C:\Apps\Orders\" becomes "C:\Apps\Orders", and the default directory "C:\Apps".
-        appPath = appPath.Trim("\".ToCharArray())
+        appPath = appPath.TrimEnd("\".ToCharArray())
 
         ApplicationFunctions.ClearApplicationSessionState()
         SessionState.Item("AppDirectory") = appPath
