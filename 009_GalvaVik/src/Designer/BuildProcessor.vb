@@ -21,7 +21,8 @@ Namespace Designer
 
         ''' <summary>
         ''' Holds the last status text seen by any call. A message equal to the previous one is
-        ''' suppressed, even when it came from an earlier file or an earlier build.
+        ''' suppressed, even when it came from an earlier file or an earlier build, except the
+        ''' first error of a call.
         ''' </summary>
         Private Shared prevMsg As String
         ''' <summary>
@@ -197,7 +198,7 @@ Namespace Designer
                         While filesInDirectory.Count > 0
                             filesInFolder.Enqueue(filesInDirectory.Dequeue)
                         End While
-                    ElseIf fileOrFolder.Extension = ".xml" Then
+                    ElseIf fileOrFolder.Extension.ToLower(System.Globalization.CultureInfo.InvariantCulture) = ".xml" Then
                         filesInFolder.Enqueue(fileOrFolder)
                     End If
                 Next
@@ -301,7 +302,7 @@ Namespace Designer
                         singleMsg = CType(item, String)
                         ' prevMsg is updated after every item, so only a repeat of the immediately
                         ' preceding item is dropped.
-                        If prevMsg <> singleMsg Then
+                        If prevMsg <> singleMsg OrElse msg.Length = 0 Then
                             msg &= singleMsg & vbCrLf
                         End If
                     ElseIf TypeOf item Is Object() Then
