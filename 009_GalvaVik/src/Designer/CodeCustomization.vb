@@ -411,10 +411,10 @@ Class CodeCustomization
             Me.ParseXML()
 
             'Replace the old IDs with the new ones. Do this for customizations and bindings.
-            For Each cf As CodeFragment In Customizations
+            For Each cf As CodeFragment In If(Customizations, New System.Collections.ArrayList())
                 cf.ContentParam = CommonUtils.ReplaceStringsFromHashtable(cf.ContentParam, idmap, True)
             Next
-            For Each cf As CodeFragment In Bindings
+            For Each cf As CodeFragment In If(Bindings, New System.Collections.ArrayList())
                 cf.ContentParam = CommonUtils.ReplaceStringsFromHashtable(cf.ContentParam, idmap, True)
             Next
         End If
@@ -663,7 +663,7 @@ noval:
         If descText = "" Then
             Select Case defType
                 Case "ResourceValue"
-                    defType = "Select/Enter a message to use"
+                    descText = "Select/Enter a message to use"
             End Select
         End If
 
