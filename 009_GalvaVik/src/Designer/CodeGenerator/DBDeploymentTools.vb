@@ -18,7 +18,7 @@ Namespace Designer.CodeGenerator
         Friend Shared Function lpadZeros(ByVal appendTo As String, ByVal totalSize As Integer) As String
             Dim retStr As String = appendTo
             ' Input already longer than totalSize is returned unchanged and never truncated.
-            For i As Integer = appendTo.Length To totalSize
+            For i As Integer = appendTo.Length To totalSize - 1
                 retStr = "0" + retStr
             Next
             Return retStr
@@ -31,8 +31,8 @@ Namespace Designer.CodeGenerator
                 Return Nothing
             End If
 
-            Dim intermediateStr As String = original.Replace(charToBeReplacedString, "?")
-            Dim remainingQuouteIndex As Integer = intermediateStr.IndexOf("?")
+            Dim intermediateStr As String = original
+            Dim remainingQuouteIndex As Integer = intermediateStr.IndexOf(charToBeReplacedString)
             While (remainingQuouteIndex >= 0)
                 If remainingQuouteIndex = intermediateStr.Length - 1 Then
                     intermediateStr = intermediateStr.Substring(0, intermediateStr.Length - 1) + newString
@@ -41,7 +41,7 @@ Namespace Designer.CodeGenerator
                 Else
                     intermediateStr = intermediateStr.Substring(0, remainingQuouteIndex) + newString + intermediateStr.Substring(remainingQuouteIndex + 1)
                 End If
-                remainingQuouteIndex = intermediateStr.IndexOf("?")
+                remainingQuouteIndex = intermediateStr.IndexOf(charToBeReplacedString, remainingQuouteIndex + Len(newString))
             End While
 
             Return intermediateStr
