@@ -663,7 +663,7 @@ Namespace Designer.CodeGenerator
                                 ' inside a table control, in which case it gets the
                                 ' inside-repeater size. Small devices read the mobile page option;
                                 ' all others read the web page option.
-                                If cdfAttributes.GetAttribute("InsideControl", Nothing).Contains("Record") Then
+                                If cdfAttributes.IsAttributePresent("InsideControl") AndAlso cdfAttributes.GetAttribute("InsideControl", Nothing).Contains("Record") Then
                                     If (GetDeviceSize() = Cdf.Constants.DeviceSizeEnum.Small) Then
                                         maxImageWidth = AppInfoSettings.Current.GetOptionInteger("OutsideRepeater", "GeneralAppOptions/MobilePageOptions/PageControls/MaximumImageSize", 0, Cdf.Constants.DeviceSizeEnum.Large).ToString()
                                     Else
@@ -688,7 +688,7 @@ Namespace Designer.CodeGenerator
                                         End If
                                     End If
                                 Else
-                                    If cdfAttributes.GetAttribute("InsideControl", Nothing).Contains("Table") Then
+                                    If cdfAttributes.IsAttributePresent("InsideControl") AndAlso cdfAttributes.GetAttribute("InsideControl", Nothing).Contains("Table") Then
                                         ' As in the record branch, the gallery size is used only
                                         ' on large devices; a gallery on a small device gets the
                                         ' mobile inside-repeater size.
@@ -925,6 +925,7 @@ Namespace Designer.CodeGenerator
                             valueArray = Split(resolvedValue, ",")
                             resolvedValue = ""
                             For Each curValue In valueArray
+                                If resolvedValue <> "" Then resolvedValue += ","
                                 'Facade names are only valid in ascx, not in Page.
                                 If curValue.IndexOf("-") < 0 Then 'No split control name.
                                     resolvedValue = resolvedValue + NamingPolicy.GetAscxControlNamePrefix() + curValue
