@@ -57,8 +57,8 @@ Namespace Designer.CodeGenerator
         Private Shared Function GetImlPanelComponent(ByVal GenTag As Parser.Tag, ByVal compDefinition As GalvaVik.Designer.Cdf.ComponentDefinition) As ImlComponent
 
             ' Any exception, including the ArgumentException from GetImlPanelHelper for an
-            ' unsupported panel type, is swallowed here, so the caller receives Nothing and the
-            ' message about the CDF file is lost.
+            ' unsupported panel type, is passed on to the caller, so the message about the CDF
+            ' file is kept.
             Try
 
                 Dim panelName As String = GenTag.GetAttribute("NAME")
@@ -96,7 +96,7 @@ Namespace Designer.CodeGenerator
                 Return ImlPanel
             Catch ex As Exception
 
-                Return Nothing
+                Throw
 
             End Try
 
