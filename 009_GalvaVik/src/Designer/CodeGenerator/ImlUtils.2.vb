@@ -78,13 +78,16 @@ Public Class ImlUtils
 
         Dim maxLength As Long
 
-        ' Counts the characters of the text, not the numeric values: "3.1" gives 1 + 1 = 2, and
-        ' "12" gives 2 * 2 = 4. For most length sets the parsed width above is larger and is kept.
+        ' Uses the numeric values of the parts: "3.1" gives 3 + 1 = 4, and "12" gives
+        ' 12 * 2 = 24. A missing decimal part defaults to the integer places.
         Dim lengthSetParts() As String = lengthSet.Split(CType(".", Char))
-        If lengthSetParts.Length = 2 AndAlso lengthSetParts(1).Length > 0 Then
-            maxLength = lengthSetParts(0).Length + lengthSetParts(1).Length
+        Dim intPlaces As Long
+        Dim decPlaces As Long
+        Long.TryParse(lengthSetParts(0), intPlaces)
+        If lengthSetParts.Length = 2 AndAlso Long.TryParse(lengthSetParts(1), decPlaces) Then
+            maxLength = intPlaces + decPlaces
         Else
-            maxLength = lengthSetParts(0).Length * 2
+            maxLength = intPlaces * 2
         End If
 
         Return maxLength
