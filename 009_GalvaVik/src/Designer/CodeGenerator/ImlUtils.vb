@@ -429,7 +429,6 @@ Friend Class ImlUtils
 									AddFilter(finalFilterLines, _
 										"filter.AddFilter(" & String.Format("New BaseClasses.Data.ParameterValueFilter({0}, ""{1}"", BaseClasses.Data.BaseFilter.ComparisonOperator.{2}, False, New BaseClasses.Data.IdentifierAliasInfo(""{3}"", Nothing))", tableDefinitionCode, value2, filterComparisonType, "") & ")")
 								Case CodeLanguage.CSharp
-									value2 = value2.Replace("""", """""")
 									AddFilter(finalFilterLines, _
 										"filter.AddFilter(" & String.Format("new BaseClasses.Data.ParameterValueFilter({0}, @""{1}"", BaseClasses.Data.BaseFilter.ComparisonOperator.{2}, false, new BaseClasses.Data.IdentifierAliasInfo(@""{3}"", null))", tableDefinitionCode, value2, filterComparisonType, "") & ");")
 							End Select
