@@ -383,12 +383,18 @@ Friend Class OracleStoredProcedureGenerator
 
 		Dim queryFieldNames As System.Collections.ArrayList
 		Dim queryInnerFieldNames As System.Collections.ArrayList
+		Dim queryFieldContent As ArrayList
+		Dim queryInnerFieldContent As ArrayList
 		If hasPrimaryKeyColumns Then
 			queryFieldNames = pkAliasFieldNames
 			queryInnerFieldNames = pkInnerFieldNames
+			queryFieldContent = pkAliasFieldContent
+			queryInnerFieldContent = pkInnerFieldContent
 		Else
 			queryFieldNames = fieldNames
 			queryInnerFieldNames = innerFieldNames
+			queryFieldContent = fieldContent
+			queryInnerFieldContent = innerFieldContent
 		End If
 
 		Dim fieldContentString As String
@@ -489,13 +495,13 @@ Friend Class OracleStoredProcedureGenerator
 		Dim fieldContentPiece As String
 		For Each questionMarkStr In queryFieldNames
 			sb.Append(pFormat(1, questionMarkStr & " := ", 1))
-			fieldContentString = CStr(pkAliasFieldContent(queryFieldNames.IndexOf(questionMarkStr)))
+			fieldContentString = CStr(queryFieldContent(queryFieldNames.IndexOf(questionMarkStr)))
 			sb.Append(pFormat(2, "'" & fieldContentString.Replace("'", "''") & "';", 1))
 		Next
 
 		For Each innerFieldEntry In queryInnerFieldNames
 			sb.Append(pFormat(1, innerFieldEntry & " := ", 1))
-			fieldContentPiece = CStr(pkInnerFieldContent(queryInnerFieldNames.IndexOf(innerFieldEntry)))
+			fieldContentPiece = CStr(queryInnerFieldContent(queryInnerFieldNames.IndexOf(innerFieldEntry)))
 			sb.Append(pFormat(2, "'" & fieldContentPiece.Replace("'", "''") & "';", 1))
 		Next
 
@@ -691,7 +697,7 @@ Friend Class OracleStoredProcedureGenerator
 		sb.Append(pFormat(2, "THEN", 1))
 		sb.Append(pFormat(3, "l_count_query := ", 1))
 		sb.Append(pFormat(4, "'SELECT count(*) FROM ( SELECT ' || p_select_str || ", 1))
-		sb.Append(pFormat(4, "'FROM ' || l_from_str || ' ' || l_join_str + ' ' ||", 1))
+		sb.Append(pFormat(4, "'FROM ' || l_from_str || ' ' || l_join_str || ' ' ||", 1))
 		sb.Append(pFormat(4, "l_where_str || ' ) countAlias';", 1))
 		sb.Append(pFormat(2, "ELSE", 1))
 		sb.Append(pFormat(3, "l_count_query := ", 1))
@@ -699,12 +705,12 @@ Friend Class OracleStoredProcedureGenerator
 		sb.Append(pFormat(4, "'FROM ' || l_from_str || ' ' || l_join_str || ' ' ||", 1))
 		sb.Append(pFormat(4, "l_where_str || ' ) pass1 ';", 1))
 		sb.Append(pFormat(2, "END IF;", 1))
+		sb.Append(pFormat(2, "-- Run the count query", 1))
+		sb.Append(pFormat(2, "EXECUTE IMMEDIATE l_count_query", 1))
+		sb.Append(pFormat(2, "INTO p_total_size;", 1))
 		sb.Append(pFormat(1, "ELSE", 1))
 		sb.Append(pFormat(2, "l_count_query := ' ';", 1))
 		sb.Append(pFormat(1, "END IF;", 2))
-		sb.Append(pFormat(1, "-- Run the count query", 1))
-		sb.Append(pFormat(1, "EXECUTE IMMEDIATE l_count_query", 1))
-		sb.Append(pFormat(1, "INTO p_total_size;", 2))
 
 		sb.Append(pFormat(1, "-- Get the list.", 1))
 		sb.Append(pFormat(1, "IF p_page_number > 0 AND p_batch_size > 0", 1))
@@ -1047,13 +1053,13 @@ Friend Class OracleStoredProcedureGenerator
 
 		sb.Append(pFormat(1, "-- Then extract the column from the distinct clause.", 1))
 		sb.Append(pFormat(1, "l_stat_col := LTRIM(RTRIM(l_stat_col));", 1))
-		sb.Append(pFormat(1, "IF INSTR('DISTINCT ', UPPER(l_stat_col)) = 1", 1))
+		sb.Append(pFormat(1, "IF INSTR(UPPER(l_stat_col), 'DISTINCT ') = 1", 1))
 		sb.Append(pFormat(1, "THEN", 1))
 		sb.Append(pFormat(2, "l_stat_col := SUBSTR(l_stat_col, INSTR(l_stat_col, ' ') + 1, LENGTH(l_stat_col));", 1))
 		sb.Append(pFormat(1, "END IF;", 2))
 
 		sb.Append(pFormat(1, "-- Get the select column name without alias.", 1))
-		sb.Append(pFormat(1, "l_select_col := SUBSTR(l_stat_col, INSTR('%.%', l_stat_col) + 1, LENGTH(l_stat_col));", 2))
+		sb.Append(pFormat(1, "l_select_col := SUBSTR(l_stat_col, INSTR(l_stat_col, '.') + 1, LENGTH(l_stat_col));", 2))
 
 		sb.Append(pFormat(1, "-- Set up the from string as the base table.", 1))
 		sb.Append(pFormat(1, "l_query_select := p_select_str;", 1))
@@ -1192,13 +1198,13 @@ Friend Class OracleStoredProcedureGenerator
 			isExportColumn = BaseClasses.Data.BaseColumn.IsColumnValuesExportable(colType, daColumnDbType, AdapterMetaData.SQLAdapterType.Oracle)
 
 			If isExportColumn Then
+				If columnTitleList.Length = 0 AndAlso Not IsNothing(daColumnTitleString) AndAlso daColumnTitleString.Length > 1 AndAlso daColumnTitleString.Substring(0, 2).ToUpper(System.Globalization.CultureInfo.InvariantCulture).Equals("ID") Then
+					daColumnTitleString = "X" & daColumnTitleString
+				End If
+
 				If columnTitleList.Length > 0 Then
 					columnTitleList.Append(pFormat(0, "p_separator_str ||", 1))
 					colSelectList.Append(pFormat(0, "''' || p_separator_str || ''' ||' || ", 1))
-				End If
-
-				If fieldListIndex = 0 AndAlso Not IsNothing(daColumnTitleString) AndAlso daColumnTitleString.Length > 1 AndAlso daColumnTitleString.Substring(0, 2).ToUpper(System.Globalization.CultureInfo.InvariantCulture).Equals("ID") Then
-					daColumnTitleString = "X" & daColumnTitleString
 				End If
 				daColumnTitleString = daColumnTitleString.Replace("'", "''")
 				daColumnTitleString = daColumnTitleString.Replace("""", """""")
@@ -1252,7 +1258,7 @@ Friend Class OracleStoredProcedureGenerator
 						parentColDisplayCaption = daColumnTitleString & " " & parentCol.DisplayName
 						parentColSqlDbType = BaseClasses.Data.DataTypes.SqlDbTypeToSystemTypeCode(parentColDatabaseType)
 						parentColType = System.Enum.Parse(GetType(BaseClasses.Data.BaseColumn.ColumnTypes), parentColFieldType.Replace(" ", "_"), True)
-						isExportColumn = BaseClasses.Data.BaseColumn.IsColumnValuesExportable(colType, parentColDatabaseType, AdapterMetaData.SQLAdapterType.Oracle)
+						isExportColumn = BaseClasses.Data.BaseColumn.IsColumnValuesExportable(parentColType, parentColDatabaseType, AdapterMetaData.SQLAdapterType.Oracle)
 						If isExportColumn Then
 
 							Dim i As Integer
@@ -1368,7 +1374,7 @@ Friend Class OracleStoredProcedureGenerator
 				sb.Append(pFormat(1, titleColumnEntry & " := p_title_str || chr(13);", 1))
 				firstTitleColumn = False
 			Else
-				sb.Append(pFormat(1, titleColumnEntry & " := ''", 1))
+				sb.Append(pFormat(1, titleColumnEntry & " := '';", 1))
 			End If
 		Next
 		sb.Append(pFormat(1, "IF p_title_str IS NULL", 1))
