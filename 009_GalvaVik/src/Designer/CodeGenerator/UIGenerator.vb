@@ -118,7 +118,7 @@ Namespace Designer.CodeGenerator
 
             Try
                 Dim layoutComponent As ImlComponent = CType(ImlComponentCache.GetImlComponent(componentDefinition, False), ImlComponent)
-                layoutComponent.NumberOfPanelFilesToGenerate(regenerateFilesOlderThan)
+                Return layoutComponent.NumberOfPanelFilesToGenerate(regenerateFilesOlderThan)
             Catch ex As Exception
             End Try
             Return 0
