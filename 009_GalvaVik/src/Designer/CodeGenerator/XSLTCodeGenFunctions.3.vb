@@ -573,6 +573,9 @@ Namespace Designer.CodeGenerator
             Dim pos As Integer
             Dim lastPos As Integer = 0
             txt = txt.Trim()
+            If txt.Length = 0 Then
+                Return ""
+            End If
             Do
                 ' Searching from lastPos + 1 moves past the space already found. After the trim,
                 ' index 0 is never a space, so skipping it loses nothing.
