@@ -136,7 +136,7 @@ Namespace Designer.CodeGenerator
             Dim result As String = ""
             If Not IsNothing(fieldMaxLength) Then
                 If SameStrings(fieldMaxLength, "default") Then
-                    result = GetFieldMaxLengthForWebPage.ToString
+                    result = ", " & GetFieldMaxLengthForWebPage.ToString
                 ElseIf IsNumeric(fieldMaxLength) Then
                     ' Only a plain positive integer is passed on: "40" gives ", 40)", while "0",
                     ' "-5", "2.5" and "+4" give just ")". A number too large for Int32 makes
@@ -326,11 +326,13 @@ Namespace Designer.CodeGenerator
                             ' The designer's shared connection is switched to the linked table's
                             ' database only for the GetOrderBy call, so the default order is read
                             ' from the database that owns compo.TableName. The value saved just
-                            ' before is put back right after, so code added between these lines
-                            ' must not leave early or the designer stays on the other connection.
+                            ' before is put back in the Finally block, even when GetOrderBy throws.
                             MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.CurrentDBConnection = xmlTableDef.Connection
-                            orderBys = PageBuilderQueryPanel.GetOrderBy(compo, compo.TableName, "")
-                            MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.CurrentDBConnection = overrideDBConnection
+                            Try
+                                orderBys = PageBuilderQueryPanel.GetOrderBy(compo, compo.TableName, "")
+                            Finally
+                                MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.CurrentDBConnection = overrideDBConnection
+                            End Try
                         End If
 
                         Dim codeLang As CodeLanguage = AppInfoSettings.Current.GetCodeLanguageFromString
@@ -364,7 +366,7 @@ Namespace Designer.CodeGenerator
 
             If StringUtils.InvariantEquals(attval, "true", True) Then
                 Return True
-            ElseIf StringUtils.InvariantEquals(attval, "false", False) Then
+            ElseIf StringUtils.InvariantEquals(attval, "false", True) Then
                 Return False
             End If
 
