@@ -110,8 +110,8 @@ Namespace Designer.CodeGenerator
                 Dim varIdx As Integer = 1
                 ' Where clauses are read by 1-based index.
                 For iclause As Integer = 1 To whereClauses.Count
-                    ' A clause that throws is dropped and the loop moves on to the next one. Text
-                    ' already appended for that clause stays in the buffers.
+                    ' A clause that throws ends the generation, and the outer handler reports the
+                    ' failure.
                     Try
                         whereClause = querydef.GetWhereClause(iclause)
                         leftOp = whereClause("Field")
@@ -196,7 +196,12 @@ Namespace Designer.CodeGenerator
                                 filterValueAsVar = True
                             Case "QueryString"
                                 If Not filterValue.StartsWith("""") Then filterValue = """" + filterValue + """"
-                                filterValue = "this.Page.Request.QueryString[" & filterValue & "]"
+                                Select Case codeLang
+                                    Case CodeLanguage.VB
+                                        filterValue = "Me.Page.Request.QueryString(" & filterValue & ")"
+                                    Case CodeLanguage.CSharp
+                                        filterValue = "this.Page.Request.QueryString[" & filterValue & "]"
+                                End Select
                                 filterValueAsVar = True
                             Case "BuiltInFunction"
                                 ' Only LoggedInUserID is translated. Any other built-in function
@@ -255,7 +260,7 @@ Namespace Designer.CodeGenerator
                                     sbTop.Append(vbCrLf + sTab + sTab + sTab)
                                     ' Each filter reassigns its target queryable, so successive
                                     ' clauses on the same table combine as AND conditions.
-                                    sb.Append(String.Format("{0} = {1}.Where(r => {2}r.{3}{4}filterVal{5}{6})", filterValueTable, filterValueTable, lambdaPrefix, leftOpColumnName, lambda, varIdx.ToString(), lambdaPostfix))
+                                    sb.Append(String.Format("{0} = {1}.Where(Function(r) {2}r.{3}{4}filterVal{5}{6})", filterValueTable, filterValueTable, lambdaPrefix, leftOpColumnName, lambda, varIdx.ToString(), lambdaPostfix))
                                     sb.Append(vbCrLf + sTab + sTab + sTab)
                                 Case CodeLanguage.CSharp
                                     If leftOpColumnType = "String" Then
@@ -285,7 +290,7 @@ Namespace Designer.CodeGenerator
                             End Select
                         End If
                     Catch ex As Exception
-                        ' skip it
+                        Throw
                     End Try
                 Next
                 ' The output order is declarations, filters, joins, then the true-return, each
@@ -408,9 +413,9 @@ Namespace Designer.CodeGenerator
                 End If
                 Dim htmlfilefullpath = FileUtils.GetFullPathFromRelativePath(cbfFullFPath, _url)
                 If htmlfilefullpath.StartsWith(SharedUtils.GetApplicationDirectory() + "\") AndAlso htmlfilefullpath.Contains(".") Then
-                    ' Everything from the first dot in the full path is replaced by ".xml", e.g.
+                    ' The file extension of the full path is replaced by ".xml", e.g.
                     ' "...\Pages\Edit.aspx" becomes "...\Pages\Edit.xml".
-                    htmlfilefullpath = htmlfilefullpath.Substring(0, htmlfilefullpath.IndexOf("."c)) + ".xml"
+                    htmlfilefullpath = Path.ChangeExtension(htmlfilefullpath, ".xml")
                     If File.Exists(htmlfilefullpath) Then
                         Return True
                     End If
@@ -559,7 +564,7 @@ Namespace Designer.CodeGenerator
                                     Return requiredRoles
                                 Else
                                     If requiredRoles.Trim().IndexOf("<") > 1 Then
-                                        Return requiredRoles.Trim().Substring(0, requiredRoles.IndexOf("<"))
+                                        Return requiredRoles.Trim().Substring(0, requiredRoles.Trim().IndexOf("<"))
                                     Else
                                         Return ""
                                     End If
@@ -597,7 +602,7 @@ Namespace Designer.CodeGenerator
                                     Return requiredRoles
                                 Else
                                     If requiredRoles.Trim().IndexOf("<") > 1 Then
-                                        Return requiredRoles.Trim().Substring(0, requiredRoles.IndexOf("<"))
+                                        Return requiredRoles.Trim().Substring(0, requiredRoles.Trim().IndexOf("<"))
                                     Else
                                         Return ""
                                     End If
@@ -614,7 +619,7 @@ Namespace Designer.CodeGenerator
                                     Return requiredRoles
                                 Else
                                     If requiredRoles.Trim().IndexOf("<") > 1 Then
-                                        Return requiredRoles.Trim().Substring(0, requiredRoles.IndexOf("<"))
+                                        Return requiredRoles.Trim().Substring(0, requiredRoles.Trim().IndexOf("<"))
                                     Else
                                         Return ""
                                     End If
