@@ -484,9 +484,9 @@ Partial Public Class XSLTCodeGenFunctions
                  "NOT_STARTS_WITH", "NOT_CONTAINS", "NOT_ENDS_WITH"
                 ' the NOT part is handled in another function
                 If isCaseSensitive Then
-                    Return ", StringComparison.InvariantCultureIgnoreCase)"
-                Else
                     Return ")"
+                Else
+                    Return ", StringComparison.InvariantCultureIgnoreCase)"
                 End If
             Case Else
                 Return ""
