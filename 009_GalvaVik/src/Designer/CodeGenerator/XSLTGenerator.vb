@@ -258,7 +258,7 @@ Friend Class XSLTGenerator
     Private Shared _CSCodeXSLCT As XslCompiledTransform
     Private Shared _VBCodeXSLCT As XslCompiledTransform
 
-    Private _XslArguments As XsltArgumentList
+    Private _XslArguments As XsltArgumentList = New XsltArgumentList
 
 
     Private Property CodeLanguage() As System.Management.CodeLanguage
@@ -279,9 +279,9 @@ Friend Class XSLTGenerator
             ' the file changes.
             If value = _UIFile Then
             Else
-                ' The match is case-sensitive and must start after position 0. "Orders.ascx" gets
-                ' the prefix, but "Orders.ASCX" and a bare ".ascx" take the .aspx branch.
-                If value.IndexOf(".ascx") > 0 Then
+                ' The match ignores case and must start after position 0. "Orders.ascx" and
+                ' "Orders.ASCX" get the prefix, but a bare ".ascx" takes the .aspx branch.
+                If value.IndexOf(".ascx", StringComparison.OrdinalIgnoreCase) > 0 Then
                     _AscxPrefix = NamingPolicy.GetAscxControlNamePrefix()
                     'Changing _sharedASCXPrefix to public member
                     _sharedASCXPrefix = NamingPolicy.GetAscxControlNamePrefix()
@@ -338,9 +338,13 @@ Friend Class XSLTGenerator
         Dim retWriter As StringWriter = New StringWriter
         Try
 
-            ' Each call builds a new argument list, so anything set on the previous list before
-            ' this call (such as the gClassType values set by the Base and Safe methods) does not
-            ' reach the template. Every parameter the template needs must be added below.
+            ' Each call builds a new argument list. Only the gClassType value set on the previous
+            ' list by the Base and Safe methods is carried over; every other parameter the
+            ' template needs must be added below.
+            Dim classType As Object = _XslArguments.GetParam("gClassType", "")
+            If classType Is Nothing Then
+                classType = "both"
+            End If
             _XslArguments = New XsltArgumentList
 
             'Add params
@@ -423,10 +427,10 @@ Friend Class XSLTGenerator
             _XslArguments.AddParam("gAppName", "", Me.ApplicationName)
             _XslArguments.AddParam("gAppFolder", "", Me.ApplicationFolder)
             _XslArguments.AddParam("gNamespace", "", Me.ApplicationNameSpace)
-            ' These are the defaults for a full class. "both" is the only gClassType value that
-            ' reaches the template from this method.
+            ' These are the defaults for a full class. gClassType is "both" unless a Base or Safe
+            ' method requested another value for this call.
             _XslArguments.AddParam("gClassOnly", "", False)
-            _XslArguments.AddParam("gClassType", "", "both")
+            _XslArguments.AddParam("gClassType", "", classType)
             _XslArguments.AddParam("gImportDataAccess", "", XSLTCodeGenFunctions.ShouldImportDataAccess())
             _XslArguments.AddParam("gAscxNamePrefix", "", Me.AscxPrefix)
             _XslArguments.AddParam("gIsQuickButtonsEnabled", "", CommonUtils.IsFeatureEnabled("QuickButtons"))
@@ -483,6 +487,8 @@ Friend Class XSLTGenerator
         Catch ex As Exception
             Throw ex
         Finally
+            ' The class type applies to this call only; the next call defaults to "both".
+            _XslArguments.RemoveParam("gClassType", "")
             retWriter.Close()
         End Try
     End Function
@@ -516,8 +522,7 @@ Friend Class XSLTGenerator
 
     Friend Function GeneratePageBaseControls(ByVal cbf As Cdf.ComponentDefinition, _
                                     ByVal fileName As String) As String
-        ' _XslArguments is only created inside GenerateCodeFile, so on an instance that has not
-        ' generated a file yet it is Nothing and RemoveParam throws.
+        ' The class type set here is read by GenerateCodeFile for this call only.
         _XslArguments.RemoveParam("gClassType", "")
         _XslArguments.AddParam("gClassType", "", "base")
         If _CodeLanguage = System.Management.CodeLanguage.CSharp Then
