@@ -32,6 +32,7 @@ Partial Friend Class CodeTabs
     ''' </summary>
     Private _contentBeforeFromLastSaved_Table As New System.Collections.Hashtable(15, 0.5F)
     Private _gotoItem_Table As New System.Collections.Hashtable(15, 0.5F)
+    Private Declare Auto Function DestroyIcon Lib "user32.dll" (ByVal hIcon As IntPtr) As Boolean
 
     Public ReadOnly Property Document() As ActiproSoftware.SyntaxEditor.Document
         Get
@@ -364,8 +365,14 @@ Partial Friend Class CodeTabs
             If Not langFileName Is Nothing Then
                 Dim langFile As Image = Main.MainForm.LoadImageResource(langFileName)
                 langBmp = New Bitmap(langFile)
+                Dim hIcon As IntPtr = langBmp.GetHicon()
                 ' The tab icon shows the application's code language.
-                Me.tpgCodeEditorTab.Icon = Icon.FromHandle(langBmp.GetHicon)
+                Using tmpIcon As Icon = Icon.FromHandle(hIcon)
+                    Me.tpgCodeEditorTab.Icon = CType(tmpIcon.Clone(), Icon)
+                End Using
+                ' DestroyIcon is Windows' own; elsewhere the icon's handle is no system handle.
+                If Environment.OSVersion.Platform = PlatformID.Win32NT Then DestroyIcon(hIcon)
+                langBmp.Dispose()
             End If
 
             Me.cbf = thisCbf
@@ -594,12 +601,10 @@ Partial Friend Class CodeTabs
                                     End If
                                 End If
                             End If
+                            SetCode()
+                            ' record the content before any customization change
+                            ContentBeforeFromLastSaved = Document.Text
                         Next
-
-
-                        SetCode()
-                        ' record the content before any customization change
-                        ContentBeforeFromLastSaved = Document.Text
                     End If
                 End If
             End If
@@ -823,7 +828,7 @@ Partial Friend Class CodeTabs
             ' list and the document becomes read-only with ErrorLang. TextChanged and
             ' SaveUpdatedCode both skip ErrorLang documents, so this text is never written back
             ' into the class.
-            If ((Not parser.Contents Is Nothing) AndAlso (Not parser.Contents = "") AndAlso (Not parser.LogicalErrors Is Nothing) AndAlso (parser.LogicalErrors.Count > 0)) Then
+            If ((Not parser Is Nothing) AndAlso (Not parser.Contents Is Nothing) AndAlso (Not parser.Contents = "") AndAlso (Not parser.LogicalErrors Is Nothing) AndAlso (parser.LogicalErrors.Count > 0)) Then
 
                 Me.Document.Language = CustomizationTabs.ErrorLang
                 Dim errorText As String = ""
@@ -831,7 +836,7 @@ Partial Friend Class CodeTabs
                     errorText = errorText + line + vbCrLf
                 Next line
                 errorText = errorText + "Click Rebuild All to resolve the error" + vbCrLf + "If the error is not resolved, please fix it on Visual Studio"
-                Me.codeEditor.Text = errorText
+                Me.Document.Text = errorText
                 Me.Document.ReadOnly = True
                 btnReset.Enabled = False
             End If
@@ -1020,9 +1025,7 @@ Partial Friend Class CodeTabs
 
                 Dim fieldName As String = comp.FieldName
                 If (fieldName Is Nothing) OrElse (fieldName = "") Then
-                    messageToEdit = Regex.Replace(messageToEdit, "\${FieldName\}", "FieldName")
-                Else
-                    messageToEdit = Regex.Replace(messageToEdit, "\${FieldName\}", fieldName)
+                    fieldName = "FieldName"
                 End If
 
                 Dim tableDefinition As GalvaVik.Designer.SchemaManagement.XmlTableDefinition = Nothing
@@ -1071,12 +1074,12 @@ Partial Friend Class CodeTabs
 
                 If Not columnDef Is Nothing Then
                     If (columnDef.DisplayName Is Nothing) OrElse (columnDef.DisplayName = "") Then
-                        messageToEdit = Regex.Replace(messageToEdit, "\${FieldName\}", "FieldName")
+                        messageToEdit = Regex.Replace(messageToEdit, "\${FieldName\}", fieldName)
                     Else
                         messageToEdit = Regex.Replace(messageToEdit, "\${FieldName\}", columnDef.DisplayName)
                     End If
                 Else
-                    messageToEdit = Regex.Replace(messageToEdit, "\${FieldName\}", "FieldName")
+                    messageToEdit = Regex.Replace(messageToEdit, "\${FieldName\}", fieldName)
                 End If
 
                 messageToEdit = Regex.Replace(messageToEdit, "\${ControlName\}", ctrlName)
