@@ -19,7 +19,7 @@ Namespace Designer
 
             ' Source paths that don't exist are skipped. An empty list returns False.
             For Each dependsOnFilePath In dependsOnPathList
-                If File.Exists(dependsOnFilePath) Then
+                If File.Exists(dependsOnFilePath) OrElse Directory.Exists(dependsOnFilePath) Then
                     Dim dependsOnFileDate As DateTime = File.GetLastWriteTime(dependsOnFilePath)
                     ' Equal timestamps count as up to date; only a strictly newer source triggers
                     ' True.
