@@ -236,7 +236,7 @@ Namespace Designer
 
     ''' <summary>
     ''' Columns come back in the order of columnNameList, and names that match no column are skipped
-    ''' silently. An exception ends the loop and returns the columns gathered so far.
+    ''' silently. An exception ends the loop and is passed on to the caller.
     ''' </summary>
     Public Shared Function CreateColumnSelections(ByVal tableDef As TableDefinition, ByVal adapter As IRelationalDataAdapter, ByVal columnNameList As List(Of String), ByRef selectCols As SqlBuilderColumnSelection, ByRef workingCols As SqlBuilderColumnSelection, ByRef distinctCols As SqlBuilderColumnSelection) As List(Of BaseColumn)
         Dim toRet As New List(Of BaseColumn)
@@ -299,6 +299,7 @@ Namespace Designer
             Next
             Return toRet
         Catch e As Exception
+            Throw
         End Try
         Return toRet
     End Function
@@ -326,10 +327,14 @@ Namespace Designer
         Dim intermediateDir As String = SharedUtils.GetApplicationDirectory()
 
         Dim appName As String = ApplicationFunctions.GetApplicationName()
-        ' Replace removes every occurrence of the application name in the path, not only the last
-        ' folder. Example: "C:\Work\Shop" with name "Shop" gives base "C:\Work\" and client folder
+        ' Only the last occurrence of the application name in the path is removed.
+        ' Example: "C:\Work\Shop" with name "Shop" gives base "C:\Work\" and client folder
         ' "C:\Work\Shop_Client".
-        Dim appBaseName As String = intermediateDir.Replace(appName, "")
+        Dim appBaseName As String = intermediateDir
+        Dim appNameIndex As Integer = intermediateDir.LastIndexOf(appName, StringComparison.Ordinal)
+        If appNameIndex >= 0 Then
+            appBaseName = intermediateDir.Remove(appNameIndex, appName.Length)
+        End If
 
         Dim clientSubDirName As String = appName & "_Client"
         Dim serverSubDirName As String = appName & "_Server"
