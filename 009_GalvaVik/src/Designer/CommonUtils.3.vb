@@ -102,10 +102,10 @@ Namespace Designer
             strHTML &= "    if (document.all) {" & vbCrLf
             strHTML &= "      key = window.event.keyCode;" & vbCrLf
             strHTML &= "    } else {" & vbCrLf
-            strHTML &= "      key = window.which;" & vbCrLf
+            strHTML &= "      key = evt.which;" & vbCrLf
             strHTML &= "    }" & vbCrLf
             strHTML &= "    // If press enter" & vbCrLf
-            strHTML &= "    if ( window.event.keyCode == 13 ) {" & vbCrLf
+            strHTML &= "    if ( key == 13 ) {" & vbCrLf
             strHTML &= "      document." & formName & "." & submitButton & ".click();" & vbCrLf
             strHTML &= "      return false;" & vbCrLf
             strHTML &= "    }" & vbCrLf
@@ -142,8 +142,11 @@ Namespace Designer
 
             ' FileMode.Create replaces any existing file.
             Dim saveImage As System.IO.FileStream = New FileStream(filename, FileMode.Create)
-            saveImage.Write(bytes, 0, bytes.Length)
-            saveImage.Close()
+            Try
+                saveImage.Write(bytes, 0, bytes.Length)
+            Finally
+                saveImage.Close()
+            End Try
             GalvaVik.DesignerUI.CodeManager.FlushOne(filename)
             ' The cached copy is dropped so later ReadTextFile calls, which read through
             ' CacheUtils, see the new bytes. A failure here is ignored because the file is already
@@ -347,7 +350,7 @@ Namespace Designer
                 If ext.Equals("") Then
                     fileName = fileName + ".master"
                 Else
-                    fileName = fileName.Replace(ext, "master")
+                    fileName = fileName.Substring(0, fileName.Length - ext.Length) & "master"
                 End If
             End If
             ' This tests the original extension. A name given with ".master" is kept for every
@@ -640,8 +643,10 @@ Namespace Designer
         Friend Shared Function GetFrameworkDirectory(ByVal version As DesignerSettings.WhichFrameworkVersion, Optional ByVal use64Bit As Boolean = False) As String
             'try to read the registry to find the .NET framework installation directory
             Dim frameworkRegKey As String = "Software\Microsoft\.NetFramework"
-            Dim netFramework As RegistryKey = Registry.LocalMachine.OpenSubKey(frameworkRegKey, False)
-            Dim result As String = netFramework.GetValue("InstallRoot").ToString
+            Dim result As String = ""
+            Using netFramework As RegistryKey = Registry.LocalMachine.OpenSubKey(frameworkRegKey, False)
+                result = netFramework.GetValue("InstallRoot").ToString
+            End Using
             Dim confirm As String = ""
 
             'check for x64 architecture
