@@ -10,6 +10,12 @@ Partial Friend Class CommonUtils
 
 #Region "Check Prerequisites"
 
+    Private Shared Sub CloseRegKeyIfOpen(ByVal key As RegistryKey)
+        If key IsNot Nothing Then
+            key.Close()
+        End If
+    End Sub
+
     Private Shared Function GetFrameworkVersionFromRegistry() As List(Of String)
         Dim result As New List(Of String)
 
@@ -46,16 +52,17 @@ Partial Friend Class CommonUtils
                             ' the Release value under v4\Full further down, which would otherwise
                             ' list them twice.
                             If (version.StartsWith("4.5")) Then
+                                subVersionKey.Close()
                                 Continue For
                             End If
                             If (Not version = "") Then
-                                ' Sp is re-read only when this subkey has a Version. Otherwise the
-                                ' value left by the parent key or an earlier subkey is used for
-                                ' this entry.
+                                ' Sp is re-read only when this subkey has a Version. A subkey
+                                ' without a Version is not listed.
                                 Sp = subVersionKey.GetValue("SP", "").ToString()
                             End If
                             install = subVersionKey.GetValue("Install", "").ToString()
-                            If (Not install = "") Then
+                            subVersionKey.Close()
+                            If (Not install = "" AndAlso Not version = "") Then
                                 If Not Sp = "" Then
                                     If (install = "1") Then
                                         ' Subkey entries are written as version, two spaces, then
@@ -71,12 +78,14 @@ Partial Friend Class CommonUtils
                             End If
                         Next
                     End If
+                    versionKey.Close()
                 End If
             Next
 
             Dim fullKey As RegistryKey = Registry.LocalMachine.OpenSubKey(FRAMEWORK4FULLREGPATH)
             If Not IsNothing(fullKey) Then
                 Dim release As Integer = CInt(fullKey.GetValue("Release"))
+                fullKey.Close()
                 ' Release values above 378000 mean 4.5 or later. A missing Release becomes 0
                 ' through CInt and adds nothing. For example, 378758 gives "4.5.1.378758", and an
                 ' unlisted 378389 falls to "4.5.378389".
@@ -96,6 +105,8 @@ Partial Friend Class CommonUtils
                 End If
             End If
         Catch ex As Exception
+        Finally
+            CloseRegKeyIfOpen(ndpReg)
         End Try
         ' The sort uses the default string comparer, so entries are ordered as text, not by
         ' numeric version.
@@ -224,14 +235,17 @@ Partial Friend Class CommonUtils
         ' VS 2005 must be detected first, and then the 8.0 servicing key needs an SP value above
         ' 0.
         If (Not SharedUtils.IsVS2005Installed()) Then
+            CloseRegKeyIfOpen(KeyExists)
             Return False
         End If
         If (Not IsNothing(KeyExists) AndAlso Not IsNothing(KeyExists.GetValue("SP"))) Then
             Dim SP As Integer = CInt(KeyExists.GetValue("SP"))
+            CloseRegKeyIfOpen(KeyExists)
             If SP > 0 Then
                 Return True
             End If
         End If
+        CloseRegKeyIfOpen(KeyExists)
         Return False
     End Function
 
@@ -245,6 +259,7 @@ Partial Friend Class CommonUtils
         Dim KeyExists As RegistryKey = Registry.LocalMachine.OpenSubKey(KeyPath)
         Dim vsInstall As New List(Of String)
         If (Not SharedUtils.IsVS2005Installed()) Then
+            CloseRegKeyIfOpen(KeyExists)
             Return vsInstall.ToArray()
         End If
         If (Not IsNothing(KeyExists) AndAlso Not IsNothing(KeyExists.GetSubKeyNames)) Then
@@ -259,10 +274,13 @@ Partial Friend Class CommonUtils
                                 vsInstall.Add(keyName)
                             End If
                         End If
+                        CloseRegKeyIfOpen(Exists)
                     Next
                 End If
+                CloseRegKeyIfOpen(subkey)
             Next
         End If
+        CloseRegKeyIfOpen(KeyExists)
         Return vsInstall.ToArray()
     End Function
 
@@ -276,6 +294,7 @@ Partial Friend Class CommonUtils
         Dim KeyExists As RegistryKey = Registry.LocalMachine.OpenSubKey(KeyPath)
         Dim vsInstall As New List(Of String)
         If (Not SharedUtils.IsVS2005Installed()) Then
+            CloseRegKeyIfOpen(KeyExists)
             Return -1
         End If
         If (Not IsNothing(KeyExists) AndAlso Not IsNothing(KeyExists.GetSubKeyNames)) Then
@@ -285,12 +304,20 @@ Partial Friend Class CommonUtils
                     Dim Exists As RegistryKey = Registry.LocalMachine.OpenSubKey(KeyPath & "\" & edition & "\" & keyName)
                     If (Not IsNothing(Exists) AndAlso Not IsNothing(Exists.GetValue("SP"))) Then
                         Dim sp As Integer = CInt(Exists.GetValue("SP"))
+                        CloseRegKeyIfOpen(Exists)
+                        CloseRegKeyIfOpen(subkey)
+                        CloseRegKeyIfOpen(KeyExists)
                         Return sp
                     End If
+                    CloseRegKeyIfOpen(Exists)
                 Next
+                CloseRegKeyIfOpen(subkey)
+                CloseRegKeyIfOpen(KeyExists)
                 Return -1
             End If
+            CloseRegKeyIfOpen(subkey)
         End If
+        CloseRegKeyIfOpen(KeyExists)
         Return -1
     End Function
 
@@ -300,14 +327,17 @@ Partial Friend Class CommonUtils
         ' VS 2008 must be detected first, and then the 9.0 servicing key needs an SP value above
         ' 0.
         If (Not SharedUtils.IsVS2008Installed()) Then
+            CloseRegKeyIfOpen(KeyExists)
             Return False
         End If
         If (Not IsNothing(KeyExists) AndAlso Not IsNothing(KeyExists.GetValue("SP"))) Then
             Dim SP As Integer = CInt(KeyExists.GetValue("SP"))
+            CloseRegKeyIfOpen(KeyExists)
             If SP > 0 Then
                 Return True
             End If
         End If
+        CloseRegKeyIfOpen(KeyExists)
         Return False
     End Function
 
@@ -330,12 +360,15 @@ Partial Friend Class CommonUtils
         DataSource = fname
         connectingString = "Data Source=" & DataSource
 
+        Dim connection As IDbConnection = Nothing
         Try
-            Dim connection As IDbConnection
             connection = GalvaVik.CSharpUtilities.SqlServerCe.SqlServerCeProvider.GetConnection(GalvaVik.CSharpUtilities.SqlServerCe.SqlServerCeProvider.SqlServerCeVersion.SqlServerCe35, connectingString)
             connection.Open()
             connection.Close()
         Catch ex As Exception
+            If connection IsNot Nothing Then
+                connection.Dispose()
+            End If
             _IsSqlCe35Installed = False.ToString
             Return False
         End Try
@@ -395,10 +428,10 @@ Partial Friend Class CommonUtils
 
         Dim DBVersion As Integer = 0
         Try
-            ' This constructor opens for read and write. A read-only file, a file held open
-            ' elsewhere, or one too short to hold four bytes at offset 16 raises an error that is
+            ' The file is opened for reading only and shared with other readers and writers. A
+            ' file too short to hold four bytes at offset 16 raises an error that is
             ' passed on to the caller.
-            fs = New FileStream(filename, FileMode.Open)
+            fs = New FileStream(filename, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
             ' Only the file version number at offset 16 (0x10) is read. It is a little-endian
             ' Int32, and the format number at 0x04 is not consulted.
             fs.Seek(16, SeekOrigin.Begin)
@@ -430,6 +463,7 @@ Partial Friend Class CommonUtils
         Dim KeyExists As RegistryKey = Registry.LocalMachine.OpenSubKey(KeyVar)
         Dim vsInstall As New List(Of String)
         If (Not SharedUtils.IsVS2008Installed()) Then
+            CloseRegKeyIfOpen(KeyExists)
             Return vsInstall.ToArray()
         End If
         If (Not IsNothing(KeyExists) AndAlso Not IsNothing(KeyExists.GetSubKeyNames)) Then
@@ -444,10 +478,13 @@ Partial Friend Class CommonUtils
                                 vsInstall.Add(keyName)
                             End If
                         End If
+                        CloseRegKeyIfOpen(Exists)
                     Next
                 End If
+                CloseRegKeyIfOpen(subkey)
             Next
         End If
+        CloseRegKeyIfOpen(KeyExists)
         Return vsInstall.ToArray()
     End Function
 
@@ -460,6 +497,7 @@ Partial Friend Class CommonUtils
         Dim KeyExists As RegistryKey = Registry.LocalMachine.OpenSubKey(KeyPath)
         Dim vsInstall As New List(Of String)
         If (Not SharedUtils.IsVS2008Installed()) Then
+            CloseRegKeyIfOpen(KeyExists)
             Return -1
         End If
         If (Not IsNothing(KeyExists) AndAlso Not IsNothing(KeyExists.GetSubKeyNames)) Then
@@ -469,12 +507,20 @@ Partial Friend Class CommonUtils
                     Dim Exists As RegistryKey = Registry.LocalMachine.OpenSubKey(KeyPath & "\" & edition & "\" & keyName)
                     If (Not IsNothing(Exists) AndAlso Not IsNothing(Exists.GetValue("SP"))) Then
                         Dim sp As Integer = CInt(Exists.GetValue("SP"))
+                        CloseRegKeyIfOpen(Exists)
+                        CloseRegKeyIfOpen(subkey)
+                        CloseRegKeyIfOpen(KeyExists)
                         Return sp
                     End If
+                    CloseRegKeyIfOpen(Exists)
                 Next
+                CloseRegKeyIfOpen(subkey)
+                CloseRegKeyIfOpen(KeyExists)
                 Return -1
             End If
+            CloseRegKeyIfOpen(subkey)
         End If
+        CloseRegKeyIfOpen(KeyExists)
         Return -1
     End Function
 
@@ -489,6 +535,7 @@ Partial Friend Class CommonUtils
         Dim d As IDictionary = Environment.GetEnvironmentVariables
         Dim vsInstall As New List(Of String)
         If (Not SharedUtils.IsVS2010Installed(0)) Then
+            CloseRegKeyIfOpen(KeyExists)
             Return vsInstall.ToArray()
         End If
         If (Not IsNothing(KeyExists) AndAlso Not IsNothing(KeyExists.GetSubKeyNames)) Then
@@ -507,10 +554,13 @@ Partial Friend Class CommonUtils
                                 vsInstall.Add(keyName)
                             End If
                         End If
+                        CloseRegKeyIfOpen(Exists)
                     Next
                 End If
+                CloseRegKeyIfOpen(subkey)
             Next
         End If
+        CloseRegKeyIfOpen(KeyExists)
         Return vsInstall.ToArray()
     End Function
 
@@ -522,6 +572,7 @@ Partial Friend Class CommonUtils
         Dim KeyExists As RegistryKey = Registry.LocalMachine.OpenSubKey(KeyVar)
         Dim vsInstall As New List(Of String)
         If (Not SharedUtils.IsVS2012Installed()) Then
+            CloseRegKeyIfOpen(KeyExists)
             Return vsInstall.ToArray()
         End If
         If (Not IsNothing(KeyExists) AndAlso Not IsNothing(KeyExists.GetSubKeyNames)) Then
@@ -555,10 +606,13 @@ Partial Friend Class CommonUtils
                                 vsInstall.Add(keyName)
                             End If
                         End If
+                        CloseRegKeyIfOpen(Exists)
                     Next
                 End If
+                CloseRegKeyIfOpen(subkey)
             Next
         End If
+        CloseRegKeyIfOpen(KeyExists)
         Return vsInstall.ToArray()
     End Function
 
@@ -570,6 +624,7 @@ Partial Friend Class CommonUtils
         Dim KeyExists As RegistryKey = Registry.LocalMachine.OpenSubKey(KeyVar)
         Dim vsInstall As New List(Of String)
         If (Not SharedUtils.IsVS2013Installed()) Then
+            CloseRegKeyIfOpen(KeyExists)
             Return vsInstall.ToArray()
         End If
         If (Not IsNothing(KeyExists) AndAlso Not IsNothing(KeyExists.GetSubKeyNames)) Then
@@ -603,10 +658,13 @@ Partial Friend Class CommonUtils
                                 vsInstall.Add(keyName)
                             End If
                         End If
+                        CloseRegKeyIfOpen(Exists)
                     Next
                 End If
+                CloseRegKeyIfOpen(subkey)
             Next
         End If
+        CloseRegKeyIfOpen(KeyExists)
         Return vsInstall.ToArray()
     End Function
 
