@@ -632,8 +632,8 @@ Partial Class CommonUtils
     Public Shared Function ValidateChartsCustomProperty(ByVal cProperty As String) As String
         ' Returns "" when the chart accepts the properties, otherwise the exception message for
         ' display. The series must be attached to the area created above.
+        Dim tempCrtl As New DataVisualization.Charting.Chart
         Try
-            Dim tempCrtl As New DataVisualization.Charting.Chart
             Dim tempArea1 As DataVisualization.Charting.ChartArea = tempCrtl.ChartAreas.Add("ChartArea1")
             Dim tempSeries As DataVisualization.Charting.Series = tempCrtl.Series.Add("Series1")
             tempSeries.ChartArea = "ChartArea1"
@@ -641,10 +641,11 @@ Partial Class CommonUtils
             ' Charts will throw an exception if the input parameters are invalid so we call it here just to validate
             ' as it will be called later on from the Designer when it creates the controls.
             tempCrtl.Series("Series1").CustomProperties = cProperty
-            tempCrtl.Dispose()
             Return ""
         Catch ex As Exception
             Return ex.Message
+        Finally
+            tempCrtl.Dispose()
         End Try
     End Function
 #End If
