@@ -454,6 +454,7 @@ Partial Friend Class CommonUtils
                                          ByRef wait As System.Threading.AutoResetEvent, _
                                          ByRef resultList As List(Of String), _
                                          ByVal connection As BaseClasses.Configuration.DatabaseConnection)
+        Try
         Dim transaction As sqltransaction = sqltransaction.GetExistingTransaction
         If transaction Is Nothing Then
             transaction = sqltransaction.GetOrCreateTransaction
@@ -469,9 +470,13 @@ Partial Friend Class CommonUtils
                 resultList.Add(s)
             Next
         End If
-        ' Set is reached only when no call above throws. An exception on this worker leaves the
-        ' caller waiting the full five seconds and then raising the timeout error.
+        ' Set is reached only when no call above throws. An exception on this worker is caught
+        ' below, which leaves the caller waiting the full five seconds and then raising the
+        ' timeout error.
         wait.Set()
+        Catch ex As Exception
+            ' The caller reports this case as a timeout.
+        End Try
     End Sub
 
 
@@ -491,6 +496,7 @@ Partial Friend Class CommonUtils
                                        ByRef wait As System.Threading.AutoResetEvent, _
                                        ByRef resultList As List(Of String), _
                                        ByVal connection As BaseClasses.Configuration.DatabaseConnection)
+        Try
         Dim transaction As sqltransaction = sqltransaction.GetExistingTransaction
         If transaction Is Nothing Then
             transaction = sqltransaction.GetOrCreateTransaction
@@ -505,6 +511,9 @@ Partial Friend Class CommonUtils
             Next
         End If
         wait.Set()
+        Catch ex As Exception
+            ' The caller reports this case as a timeout.
+        End Try
     End Sub
 
     Private Shared Sub GVAS(ByVal args As Object)
@@ -525,6 +534,7 @@ Partial Friend Class CommonUtils
                                          ByRef wait As System.Threading.AutoResetEvent, _
                                          ByRef resultList As List(Of Decimal), _
                                          ByVal connection As BaseClasses.Configuration.DatabaseConnection)
+        Try
         Dim transaction As sqltransaction = sqltransaction.GetExistingTransaction
         If transaction Is Nothing Then
             transaction = sqltransaction.GetOrCreateTransaction
@@ -550,6 +560,9 @@ Partial Friend Class CommonUtils
             End If
         End If
         wait.Set()
+        Catch ex As Exception
+            ' The caller reports this case as a timeout.
+        End Try
 
     End Sub
 
@@ -607,7 +620,7 @@ Partial Friend Class CommonUtils
                     If String.Equals(tColumn.PhysicalTableDefinition.TableCodeName, indexColumn.PhysicalTableDefinition.TableCodeName, StringComparison.InvariantCultureIgnoreCase) Then
                         ' joinedTablesList is only read here, never updated, so joins added in
                         ' this loop do not change the checks for later clauses.
-                        If Not joinedTablesList.Contains(lColumn.PhysicalTableDefinition.TableCodeName) OrElse joinedTablesList.Contains(indexColumn.PhysicalTableDefinition.TableCodeName) Then
+                        If Not joinedTablesList.Contains(lColumn.PhysicalTableDefinition.TableCodeName) OrElse Not joinedTablesList.Contains(indexColumn.PhysicalTableDefinition.TableCodeName) Then
                             ds.AddJoin(tColumn, Nothing, lColumn, Nothing)
                         End If
                     ElseIf String.Equals(lColumn.PhysicalTableDefinition.TableCodeName, indexColumn.PhysicalTableDefinition.TableCodeName, StringComparison.InvariantCultureIgnoreCase) Then
