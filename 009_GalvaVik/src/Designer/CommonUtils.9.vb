@@ -233,7 +233,7 @@ Namespace Designer
                         If counter = 0 Then
                             tables.Add(rColumn.TableDefinition.TableCodeName)
                         End If
-                        counter = 0
+                        counter += 1
                         tables.Add(aRColumn.TableDefinition.TableCodeName)
 
                     Next
