@@ -214,7 +214,7 @@ Namespace Designer
 			' becomes "i" ("radius" to "radii"). singular must not be Nothing.
 			Dim buff As String = singular.ToLower(System.Globalization.CultureInfo.InvariantCulture)
 			If quantity <> 1 Then
-				If buff = "him" Or buff = "him" Or buff = "she" Or buff = "her" Then
+				If buff = "he" Or buff = "him" Or buff = "she" Or buff = "her" Then
 					buff = "them"
 				ElseIf buff = "it" Then
 					buff = "they"
@@ -231,8 +231,8 @@ Namespace Designer
 				End If
 			End If
 			' The possessive is applied after pluralizing, so "it" with quantity 2 becomes "they"
-			' and then "their". A word ending in "es" takes only an apostrophe ("boxes'"), and
-			' others take "'s".
+			' and then "their". A word ending in "es", or a plural ending in "s", takes only an
+			' apostrophe ("boxes'"), and others take "'s".
 			If possessive Then
 				If buff = "him" Then
 					buff = "his"
@@ -248,8 +248,8 @@ Namespace Designer
 					buff = "our"
 				ElseIf buff.EndsWith("es") Then
 					buff = buff & "'"
-				ElseIf buff.EndsWith("s") Then
-					buff = buff & "'s"
+				ElseIf quantity <> 1 AndAlso buff.EndsWith("s") Then
+					buff = buff & "'"
 				Else
 					buff = buff & "'s"
 				End If
@@ -625,22 +625,18 @@ Namespace Designer
 			source = " " & source & " "
 			dest = " " & dest & " "
 			If source <> dest Then
-				' Replace runs repeatedly because neighbouring matches share a blank. Example:
-				' source " a " in " a a " becomes " b a " after one pass and " b b " after the
-				' second.
-				While str.IndexOf(source, StringComparison.InvariantCulture) >= 0
-					str = str.Replace(source, dest)
-				End While
+				' The search resumes at the trailing blank of each replacement because neighbouring
+				' matches share a blank. Example: source " a " in " a a " becomes " b a " and then
+				' " b b ".
+				ReplaceAllOccurrences(str, source, dest)
 			End If
 			'
 			' Then convert all occurrences of the supplied term in
 			' all lower case to all lower case of the replacement term
 			'
 			source = source.ToLower()
-			If source <> dest Then
-				While str.IndexOf(source, StringComparison.InvariantCulture) >= 0
-					str = str.Replace(source, dest)
-				End While
+			If source <> dest.ToLower() Then
+				ReplaceAllOccurrences(str, source, dest.ToLower())
 			End If
 
 			'
@@ -648,12 +644,18 @@ Namespace Designer
 			' all upper case to all upper case of the replacement term
 			'
 			source = source.ToUpper()
-			If source <> dest Then
-				While str.IndexOf(source, StringComparison.InvariantCulture) >= 0
-					str = str.Replace(source, dest)
-				End While
+			If source <> dest.ToUpper() Then
+				ReplaceAllOccurrences(str, source, dest.ToUpper())
 			End If
 
+		End Sub
+
+		Private Shared Sub ReplaceAllOccurrences(ByRef str As String, ByVal source As String, ByVal dest As String)
+			Dim pos As Integer = str.IndexOf(source, StringComparison.InvariantCulture)
+			While pos >= 0
+				str = str.Substring(0, pos) & dest & str.Substring(pos + source.Length)
+				pos = str.IndexOf(source, pos + dest.Length - 1, StringComparison.InvariantCulture)
+			End While
 		End Sub
 
 		Public Shared Function ReplaceLastOccurrence(Source As String, Find As String, Replace As String) As String
@@ -694,7 +696,7 @@ Namespace Designer
 					prevLowerCaseLetterPos = i
 					returnString += chX
 				Else
-					If prevLowerCaseLetterPos < i Then returnString += " "
+					If System.Char.IsUpper(chX) AndAlso i > 0 AndAlso prevLowerCaseLetterPos = i - 1 Then returnString += " "
 					prevUpperCaseLetterPos = i
 					returnString += chX
 				End If
