@@ -935,6 +935,7 @@ Friend Class ConvertApplications
                             Dim DefaultTopLevelMobileMasterPage As String = AppInfoSettings.Current.GetOptionString("DefaultTopLevelMasterPageMobile", "NewPageOptions/MasterPages", "", Cdf.Constants.DeviceSizeEnum.Large)
                             If (Not cdefLocal.IsSelfAttributeExisting("TopMasterLayout")) AndAlso DefaultTopLevelMobileMasterPage <> "" Then
                                 cdefLocal.CreateOrUpdateSelfAttribute("TopMasterLayout", DefaultTopLevelMobileMasterPage)
+                                cdefLocal.PrintToFile(xmlPath)
                                 Exit Sub
                             End If
                         Else
@@ -2022,7 +2023,9 @@ Friend Class ConvertApplications
                             ' The prefix must match the provider names renamed in web.config by
                             ' UpdateWebConfigAndSPDefault; with application Sales, MenuProvider
                             ' becomes SalesMenuProvider in both places.
-                            tag.Attributes.Item("SiteMapProvider").Value = ApplicationFunctions.GetApplicationName() & tag.Attributes.Item("SiteMapProvider").Value
+                            If Not tag.Attributes.Item("SiteMapProvider").Value.ToLowerInvariant().StartsWith(ApplicationFunctions.GetApplicationName().ToLowerInvariant()) Then
+                                tag.Attributes.Item("SiteMapProvider").Value = ApplicationFunctions.GetApplicationName() & tag.Attributes.Item("SiteMapProvider").Value
+                            End If
                         End If
                     End If
                 End If
