@@ -69,10 +69,13 @@ Namespace Designer
             serializer = New XmlSerializer(t)
             Dim sr As New StreamReader(path)
 
-            Dim result As CopyTemplateRules = serializer.Deserialize(sr)
-
-            ' Closes the StreamReader.
-            sr.Close()
+            Dim result As CopyTemplateRules = Nothing
+            Try
+                result = serializer.Deserialize(sr)
+            Finally
+                ' Closes the StreamReader.
+                sr.Close()
+            End Try
 
             Return result
         End Function
