@@ -91,7 +91,7 @@ Namespace Designer
                         End If
 
                         'get then next instance in the string, advance the index so you dont keep finding this one
-                        classNameStartIndex = cssStrParam.IndexOf(classStarter, (classNameEndIndex + 1), StringComparison.InvariantCulture)
+                        classNameStartIndex = cssStrParam.IndexOf(classStarter, classNameEndIndex, StringComparison.InvariantCulture)
                         classNameEndIndex = findEndOfWord(cssStrParam, (classNameStartIndex + classStarter.Length))
                     End If
 
@@ -179,7 +179,7 @@ Namespace Designer
             Dim openingIndex As Integer = cssStrParam.IndexOf(openingStr, StringComparison.InvariantCulture)
             Dim closingIndex As Integer = cssStrParam.IndexOf(closingStr, StringComparison.InvariantCulture)
 
-            While closingIndex >= (openingIndex + openingStr.Length)
+            While openingIndex >= 0 AndAlso closingIndex >= (openingIndex + openingStr.Length)
                 ' The removed block becomes one space so the words on both sides stay apart. For
                 ' example, "a{x}b" becomes "a b".
                 Dim startPart As String = If(openingIndex > 0, cssStrParam.Substring(0, openingIndex), "")
