@@ -529,7 +529,7 @@ Namespace Designer
                                 sysFormula = instruction.Replace("""", """""")
                             Case Management.CodeLanguage.CSharp
                                 ' In C# the verbatim prefixes and all quotes are removed, because
-                                ' the message is itself a verbatim literal: f(@"a") becomes f(a).
+                                ' the statement sits in a verbatim literal of the message: f(@"a") becomes f(a).
                                 sysFormula = instruction.Replace("@""", "").Replace("""", "")
                         End Select
                         Dim msg, tryBlock As String
@@ -549,9 +549,9 @@ Namespace Designer
 
 
                             Case Management.CodeLanguage.CSharp
-                                msg = "@""No valid filter expression was created for:\n\n" & sysFormula
-                                msg &= "\n\nYou may be using a custom function that returns Nothing."
-                                msg &= "\n\n"" + ex.Message"
+                                msg = "@""No valid filter expression was created for:"" + ""\n\n"" + @""" & sysFormula & """"
+                                msg &= " + ""\n\nYou may be using a custom function that returns Nothing."""
+                                msg &= " + ""\n\n"" + ex.Message"
 
                                 tryBlock = "try {" & vbCrLf
                                 tryBlock &= vbTab & vbTab & vbTab & instruction & vbCrLf
@@ -982,12 +982,12 @@ Namespace Designer
 
             Dim tdfDoc As New Xml.XmlDocument
 
-            ' Any exception from loading the .tbf file is caught and discarded here.
+            ' Any exception from loading the .tbf file is passed on to the caller.
             Try
                 Dim tableName As String = TableNamingManager.GetTbfFileName(TableDef.TableName)
                 tdfDoc.Load(CommonUtils.GetDataAccessPath("", tableName))
             Catch ex As Exception
-
+                Throw
             End Try
 
             ' The root element must be XMLDefinition. Its Type attribute is passed to the
@@ -1025,7 +1025,9 @@ Namespace Designer
                 ' The UI name stored in the embedded definition is the converted display name. It
                 ' is built from the column name, the current UI name, the table alias name and the
                 ' definition type.
-                columnUINameNode.InnerText = CommonUtils.ConvertFieldNameToDisplayName(columnNameStr, columnUiNameStr, columnAliasNameStr, definitionType)
+                If columnUINameNode IsNot Nothing Then
+                    columnUINameNode.InnerText = CommonUtils.ConvertFieldNameToDisplayName(columnNameStr, columnUiNameStr, columnAliasNameStr, definitionType)
+                End If
 
             Next
             ' For queries, each column's columnTableClassName holds a .tbf file name. It is
@@ -1161,7 +1163,7 @@ Namespace Designer
                 ' Each attribute value is wrapped in doubled quotes so that it stays inside the
                 ' literal. For Type="Table" this emits  Type=""Table"", which the compiled code
                 ' reads back as  Type="Table".
-                sb.Append(" " & attr.Name & "=""""" & attr.Value & """""")
+                sb.Append(" " & attr.Name & "=""""" & HttpUtility.HtmlEncode(attr.Value) & """""")
             Next
 
             sb.Append(">")
@@ -1199,9 +1201,9 @@ Namespace Designer
                             str = If(fkDef Is Nothing, TableNamingManager.GetTableUniqueName(connectionName, fktable, myTextNode.Value), TableNamingManager.GetTableUniqueName(fkDef))
                         End If
 
-                        ' The unique name is HTML-encoded first, and only the encoded text is
-                        ' turned into a table access type name.
-                        sb.Append(encodeColumnFKValue(HttpUtility.HtmlEncode(str)))
+                        ' The unique name is turned into a table access type name first, and
+                        ' only then is that type name HTML-encoded.
+                        sb.Append(HttpUtility.HtmlEncode(encodeColumnFKValue(str)))
                     End If
                 ElseIf TypeOf (myNode) Is Xml.XmlElement Then
                     Dim childNode As Xml.XmlElement = CType(myNode, Xml.XmlElement)
@@ -1626,8 +1628,8 @@ Namespace Designer
 
         ''' <summary>
         ''' Builds an AddGlobalWhereClause override from the global where clauses in Web.config. It
-        ''' returns "" when there are no settings, when no clause matches a column, or when anything
-        ''' throws, so the template tag then disappears.
+        ''' returns "" when there are no settings or when no clause matches a column, so the
+        ''' template tag then disappears. An error is passed on to the caller.
         ''' </summary>
         Private Function constructDatabaseLayerFilters() As String
             Dim result As String
@@ -1818,7 +1820,7 @@ Namespace Designer
                 End If
             Catch
                 result = ""
-                Return result
+                Throw
             End Try
             If initializeFormulaFired Then
                 Return buf.ToString
