@@ -202,7 +202,7 @@ Namespace Designer
                 Dim embeddedDefinitionFilePathName As String = GetDataAccessDir() & tableName & ".xml"
                 Dim generateEmbeddedDefinitionFile As Object = False
                 embeddedSavedDate = GalvaVik.Designer.AppInfoSettings.Current.GetOptionDate("RegenerateFilesOlderThan", Nothing, Date.MinValue)
-                generateEmbeddedDefinitionFile = (regenerateFilesOlderThan < MiscUtils.Max(FileUtils.GetLastWriteTime(embeddedDefinitionFilePathName, Date.MinValue), savedDate))
+                generateEmbeddedDefinitionFile = (regenerateFilesOlderThan > MiscUtils.Max(FileUtils.GetLastWriteTime(embeddedDefinitionFilePathName, Date.MinValue), embeddedSavedDate))
 
 
                 If generateTableDefinitionFile Then
