@@ -46,6 +46,9 @@ Namespace Designer
                         StatusMessage.Show(StatusMessage.MessageLevel.Warning, ex.Message, StatusMessage.MessagePriority.High, False)
                         _SettingsEditor = New WebConfigSettings(False)
                     End If
+                    If (WebConfigSettings.ConnectionStrings Is Nothing) Then
+                        WebConfigSettings.ConnectionStrings = New ConnectionStringsSection
+                    End If
                 End Try
 			Else
 				_SettingsEditor = New WebConfigSettings(False)
@@ -164,6 +167,8 @@ Namespace Designer
             ' With no name given, the key comes from server, database and server type.
             If IsNothing(connName) OrElse connName = "" Then
                 connection.ConnectionName = ConnectionKeyName(connection)
+            Else
+                connection.ConnectionName = connName
             End If
 
             '' Check if the connection was already added to the configuration file
