@@ -31,7 +31,7 @@ Namespace Designer
 				' The file is read once and cached; if reading or deserializing fails, Nothing is
 				' returned and the next call tries again.
 				If _customTabs IsNot Nothing Then Return _customTabs
-				Dim sr As StreamReader
+				Dim sr As StreamReader = Nothing
 				Try
 					' Construct Serializer
 					Dim myType As Type = GetType(DatabaseFormulaTab)
@@ -40,9 +40,10 @@ Namespace Designer
 
 					' call deserialize method and cast to the object type
 					Dim tabs As DatabaseFormulaTab = CType(mySerializer.Deserialize(sr), DatabaseFormulaTab)
-					sr.Close()
 					_customTabs = tabs
 				Catch e As Exception
+				Finally
+					If sr IsNot Nothing Then sr.Close()
 				End Try
 				Return _customTabs
 			End Get
@@ -68,7 +69,9 @@ Namespace Designer
 		End Function
 
 		Friend Shared Function GetField(ByVal nodeType As String, ByVal validationType As String) As DatabaseNodeType
-			For Each db As DatabaseNodeType In CustomTabs.DatabaseNode
+			Dim tabs As DatabaseFormulaTab = CustomTabs
+			If tabs Is Nothing Then Return Nothing
+			For Each db As DatabaseNodeType In tabs.DatabaseNode
 				If db.DatabaseNodeCategory.Equals(nodeType, StringComparison.InvariantCultureIgnoreCase) AndAlso db.ValidationType.Equals(validationType, StringComparison.InvariantCultureIgnoreCase) Then
 					Return db
 				End If
