@@ -121,7 +121,7 @@ Namespace Designer
                                     If index < 0 Then
                                         index = Not (index)
                                     End If
-                                    VPKNode.Nodes.Insert(index, childNode)
+                                    DesignerUI.Main.MainForm.Instance.Invoke(New Insert(AddressOf InsertNode), New Object() {VPKNode.Nodes, index, childNode})
                                 End If
                             End If
                         End If
@@ -170,7 +170,7 @@ Namespace Designer
                                                 If index < 0 Then
                                                     index = Not (index)
                                                 End If
-                                                VFKNode.Nodes.Insert(index, fkcol)
+                                                DesignerUI.Main.MainForm.Instance.Invoke(New Insert(AddressOf InsertNode), New Object() {VFKNode.Nodes, index, fkcol})
                                             End If
                                             Dim VFK As New ArrayList
 
@@ -237,6 +237,10 @@ Namespace Designer
         Private Delegate Sub AddTableNodeToTreeViewDelegate(ByVal node As TreeNode, ByVal connection As BaseClasses.Configuration.DatabaseConnection, ByVal tree As TreeView)
         Private Sub AddTableNodeToTreeView(ByVal node As TreeNode, ByVal connection As BaseClasses.Configuration.DatabaseConnection, ByVal tree As TreeView)
             Dim connectionNode As TreeNode = DatabaseTuningStep.GetConnectionNode(tree, connection, node.Tag.ToString)
+            If node.TreeView IsNot Nothing Then
+                connectionNode.ExpandAll()
+                Return
+            End If
             Dim nodeList As New ArrayList()
             nodeList.AddRange(connectionNode.Nodes)
             Dim index As Integer = nodeList.BinarySearch(node, New NodeComparer)
