@@ -327,7 +327,7 @@ Namespace Designer
                 Select Case type
                     Case TABLETYPES.GENERIC, TABLETYPES.USER
                         Return TABLETYPES.USER
-                    Case TABLETYPES.VIEW
+                    Case TABLETYPES.VIEW, TABLETYPES.USERVIEW
                         Return TABLETYPES.USERVIEW
                     Case Else
                         Return TABLETYPES.USER
@@ -1315,7 +1315,7 @@ Namespace Designer
         Friend Sub SetQueryDefinition(ByVal queryDefinitionStr As String)
             ' Nothing or a blank string removes the stored definition.
             If queryDefinitionStr Is Nothing OrElse queryDefinitionStr.Trim = "" Then
-                Root.RemoveChild(QueryDefinition)
+                If Not QueryDefinition Is Nothing Then Root.RemoveChild(QueryDefinition)
                 QueryDefinition = Nothing
                 Return
             End If
