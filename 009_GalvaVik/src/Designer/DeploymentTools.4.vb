@@ -41,6 +41,17 @@ Partial Class DeploymentTools
         Return Nothing
     End Function
 
+    ' Reads a StreamReader to its end on a worker thread and appends the text to a StringBuilder.
+    ' state is an Object() holding the StreamReader and the StringBuilder.
+    Private Shared Sub DrainStream(ByVal state As Object)
+        Try
+            Dim pair As Object() = DirectCast(state, Object())
+            DirectCast(pair(1), StringBuilder).Append(DirectCast(pair(0), StreamReader).ReadToEnd())
+        Catch ex As Exception
+            ' Do nothing.
+        End Try
+    End Sub
+
     ''' <summary>
     ''' Matches on AssemblyName, so the names returned by GetProjectReferences must be assembly
     ''' names, not project names.
@@ -150,11 +161,13 @@ Partial Class DeploymentTools
 
             ' The redirected streams are drained before ExitCode is read. The reads after the loop
             ' pick up whatever remains once the process has exited.
+            Dim errThread As New System.Threading.Thread(AddressOf DrainStream)
+            errThread.Start(New Object() {sErr, sberr})
             Do While (Not prc.HasExited)
                 sbout.Append(sOut.ReadToEnd)
-                sberr.Append(sErr.ReadToEnd)
                 prc.WaitForExit(50)
             Loop
+            errThread.Join()
 
             sbout.Append(sOut.ReadToEnd)
             sberr.Append(sErr.ReadToEnd)
@@ -368,12 +381,16 @@ Partial Class DeploymentTools
 
                 prc.Start()
 
+                Dim firstErrThread As New System.Threading.Thread(AddressOf DrainStream)
+                firstErrThread.Start(New Object() {prc.StandardError, New StringBuilder()})
+                prc.StandardOutput.ReadToEnd()
                 Do While Not prc.HasExited
                     prc.WaitForExit(50)
                 Loop
+                firstErrThread.Join()
 
-                vsSolutionFile = SharedUtils.GetApplicationPath("", ApplicationFunctions.GetApplicationName() & " Deployment.sln", "")
-                vsProjectFile = SharedUtils.GetApplicationPath("", ApplicationFunctions.GetApplicationName() & " Deployment.vdproj", "")
+                vsSolutionFile = SharedUtils.GetApplicationPath("", ApplicationFunctions.GetApplicationName() & " Deployment.sln", appDirPath)
+                vsProjectFile = SharedUtils.GetApplicationPath("", ApplicationFunctions.GetApplicationName() & " Deployment.vdproj", appDirPath)
                 solutionExists = System.IO.File.Exists(vsSolutionFile)
             End If
 
@@ -399,11 +416,13 @@ Partial Class DeploymentTools
             Dim sbout As New StringBuilder(1024)
             Dim sberr As New StringBuilder(1024)
 
+            Dim errThread As New System.Threading.Thread(AddressOf DrainStream)
+            errThread.Start(New Object() {sErr, sberr})
             Do While (Not prc.HasExited)
                 sbout.Append(sOut.ReadToEnd)
-                sberr.Append(sErr.ReadToEnd)
                 prc.WaitForExit(50)
             Loop
+            errThread.Join()
 
             sbout.Append(sOut.ReadToEnd)
             sberr.Append(sErr.ReadToEnd)
@@ -653,11 +672,13 @@ Partial Class DeploymentTools
         Dim sbout As New StringBuilder(1024)
         Dim sberr As New StringBuilder(1024)
 
+        Dim errThread As New System.Threading.Thread(AddressOf DrainStream)
+        errThread.Start(New Object() {errorOut, sberr})
         Do While (Not prc.HasExited)
             sbout.Append(output.ReadToEnd)
-            sberr.Append(errorOut.ReadToEnd)
             prc.WaitForExit(50)
         Loop
+        errThread.Join()
 
         sbout.Append(output.ReadToEnd)
         sberr.Append(errorOut.ReadToEnd)
