@@ -97,17 +97,27 @@ Namespace Designer
             msg = "GalvaVik Designer CompileFrameworkDeploymentProject: " & CompileCommand.StartInfo.FileName & "  " & CompileCommand.StartInfo.Arguments & "  started."
             MiscUtils.LogApplicationEvent(msg, System.Diagnostics.EventLogEntryType.Information, True)
 
-            CompileCommand.Start()
+            Try
+                CompileCommand.Start()
+            Catch
+                RestoreSavedMasterPage(destDefaultFile, sourceDefaultFile)
+                RestoreSavedMasterPage(destBasicFile, sourceBasicFile)
+                RestoreSavedMasterPage(destFullFile, sourceFullFile)
+                RestoreSavedMasterPage(destBlankFile, sourceBlankFile)
+                Throw
+            End Try
             Dim CompileOutput As System.IO.StreamReader = CompileCommand.StandardOutput
             Dim CompileErrorOutput As System.IO.StreamReader = CompileCommand.StandardError
             Dim compileOutputSB As New System.Text.StringBuilder(1024)
             Dim compileErrorSB As New System.Text.StringBuilder(1024)
 
+            Dim errorReader As New System.Threading.Thread(Sub() compileErrorSB.Append(CompileErrorOutput.ReadToEnd))
+            errorReader.Start()
             While CompileCommand.HasExited = False
                 compileOutputSB.Append(CompileOutput.ReadToEnd)
-                compileErrorSB.Append(CompileErrorOutput.ReadToEnd)
                 CompileCommand.WaitForExit(50)
             End While
+            errorReader.Join()
 
             ' This final read collects whatever the process wrote after the last read inside the
             ' loop, so the tail of the output is not lost.
@@ -381,11 +391,13 @@ Namespace Designer
             Dim compileOutputSB As New System.Text.StringBuilder(1024)
             Dim compileErrorSB As New System.Text.StringBuilder(1024)
 
+            Dim errorReader As New System.Threading.Thread(Sub() compileErrorSB.Append(CompileErrorOutput.ReadToEnd))
+            errorReader.Start()
             While CompileCommand.HasExited = False
                 compileOutputSB.Append(CompileOutput.ReadToEnd)
-                compileErrorSB.Append(CompileErrorOutput.ReadToEnd)
                 CompileCommand.WaitForExit(50)
             End While
+            errorReader.Join()
 
             compileOutputSB.Append(CompileOutput.ReadToEnd)
             compileErrorSB.Append(CompileErrorOutput.ReadToEnd)
@@ -553,14 +565,16 @@ Namespace Designer
             Dim mainAppDir As String = String.Empty
             ' The shared folder is a sibling of the application folder. For example,
             ' "C:\Apps\Shop" with app name "Shop" and appExtendedName "ShopClient" becomes
-            ' "C:\Apps\ShopClient". Every occurrence of the app name in the path is removed by
-            ' Replace.
+            ' "C:\Apps\ShopClient". Only the last occurrence of the app name in the path is
+            ' removed.
             If Not String.IsNullOrEmpty(appExtendedName) Then
                 'Destroy the Singleton Instance, The SharedContent Properties already set.
                 VS2005SolutionFile.ResetInstance()
 
                 'Identify the application, project, or deployment project to build and optionally deploy.
-                mainAppDir = SharedUtils.GetApplicationDirectory().Replace(ApplicationFunctions.GetApplicationName(), "")
+                Dim appDirPath As String = SharedUtils.GetApplicationDirectory()
+                Dim appNameIndex As Integer = appDirPath.LastIndexOf(ApplicationFunctions.GetApplicationName())
+                mainAppDir = If(appNameIndex >= 0, appDirPath.Remove(appNameIndex, ApplicationFunctions.GetApplicationName().Length), appDirPath)
                 Dim sharedDirName As String = mainAppDir + appExtendedName
                 mainAppDir = sharedDirName
                 applicationFolder = sharedDirName
@@ -666,11 +680,13 @@ Namespace Designer
             Dim PublishErrorOutput As System.IO.StreamReader = PublishCommand.StandardError
             Dim PublishOutputSB As New System.Text.StringBuilder(1024)
             Dim PublishErrorSB As New System.Text.StringBuilder(1024)
+            Dim errorReader As New System.Threading.Thread(Sub() PublishErrorSB.Append(PublishErrorOutput.ReadToEnd))
+            errorReader.Start()
             While PublishCommand.HasExited = False
                 PublishOutputSB.Append(PublishOutput.ReadToEnd)
-                PublishErrorSB.Append(PublishErrorOutput.ReadToEnd)
                 PublishCommand.WaitForExit(50)
             End While
+            errorReader.Join()
             PublishOutputSB.Append(PublishOutput.ReadToEnd)
             PublishErrorSB.Append(PublishErrorOutput.ReadToEnd)
             Dim PublishOutputMsg As String = PublishOutputSB.ToString
@@ -699,11 +715,11 @@ Namespace Designer
             If PublishOutputMsg.Length > 0 AndAlso exitCode <> 0 Then
                 errMessage = "Compile error: " & PublishOutputMsg
                 TracingUtils.LogTracingMessage(errMessage, False, 1)
-                PublishOutputMsg.Replace(Chr(13) & Chr(10), "<br>      ")
+                Dim shownMsg As String = errMessage.Replace(Chr(13) & Chr(10), "<br>      ")
                 If MiscUtils.IsNull(messageDelegate) Then
                     PublishFrameworkErrorException(errMessage)
                 Else
-                    ShowMessage(messageDelegate, errMessage, StatusMessage.MessageLevel.Information, StatusMessage.MessagePriority.Normal)
+                    ShowMessage(messageDelegate, shownMsg, StatusMessage.MessageLevel.Information, StatusMessage.MessagePriority.Normal)
                     Return exitCode
                 End If
             End If
@@ -711,11 +727,11 @@ Namespace Designer
             If PublishErrorMsg.Length > 0 AndAlso exitCode <> 0 Then
                 errMessage = "Compiler error: " & PublishErrorMsg
                 TracingUtils.LogTracingMessage(errMessage, False, 1)
-                PublishOutputMsg.Replace(Chr(13) & Chr(10), "<br>      ")
+                Dim shownMsg As String = errMessage.Replace(Chr(13) & Chr(10), "<br>      ")
                 If MiscUtils.IsNull(messageDelegate) Then
                     PublishFrameworkErrorException(errMessage)
                 Else
-                    ShowMessage(messageDelegate, errMessage, StatusMessage.MessageLevel.Information, StatusMessage.MessagePriority.Normal)
+                    ShowMessage(messageDelegate, shownMsg, StatusMessage.MessageLevel.Information, StatusMessage.MessagePriority.Normal)
                     Return exitCode
                 End If
             End If
@@ -741,6 +757,13 @@ Namespace Designer
             End If
 
             Throw New System.Exception(msg)
+        End Sub
+
+        Private Shared Sub RestoreSavedMasterPage(ByVal savedFile As String, ByVal masterFile As String)
+            If File.Exists(savedFile) Then
+                If File.Exists(masterFile) Then File.Delete(masterFile)
+                File.Move(savedFile, masterFile)
+            End If
         End Sub
 
 #End Region
