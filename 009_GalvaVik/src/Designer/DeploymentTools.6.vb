@@ -112,7 +112,7 @@ Partial Friend Class DeploymentTools
         Dim sampleGMP As String = System.IO.Path.Combine(layoutsPath, ("Master Pages\SharePointMaster.master"))
         ' The chosen master page is copied over SharePointMaster.master. The old copy is deleted
         ' first because File.Copy does not overwrite here.
-        If File.Exists(appGMP) Then
+        If File.Exists(appGMP) AndAlso Not appGMP.Equals(sampleGMP) Then
             If (File.Exists(sampleGMP)) Then
                 File.Delete(sampleGMP)
             End If
@@ -551,7 +551,9 @@ Partial Friend Class DeploymentTools
                                 ' or hive is then looked at.
                                 found = True
                             End If
+                            subkey.Close()
                         Next
+                        installerRegKey.Close()
                     End If
                     If (Not found) Then
                         installerRegKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Installer\Products")
@@ -577,7 +579,9 @@ Partial Friend Class DeploymentTools
                                     End If
                                     found = True
                                 End If
+                                subkey.Close()
                             Next
+                            installerRegKey.Close()
                         End If
                     End If
 
@@ -613,7 +617,9 @@ Partial Friend Class DeploymentTools
                                                 End If
                                                 found = True
                                             End If
+                                            subkey.Close()
                                         Next
+                                        installerRegKey.Close()
                                     End If
 
                                 End If
@@ -713,14 +719,15 @@ Partial Friend Class DeploymentTools
         Dim outStr As StringBuilder = New StringBuilder(1024)
         ' Both streams are read while the builder runs. The reads after the loop pick up output
         ' written after the last pass, before ExitCode is taken.
+        Dim readErr As Func(Of String) = AddressOf stdError.ReadToEnd
+        Dim errResult As IAsyncResult = readErr.BeginInvoke(Nothing, Nothing)
         Do While p.HasExited = False
             outStr.Append(stdOutput.ReadToEnd())
-            err.Append(stdError.ReadToEnd)
             p.WaitForExit(50)
         Loop
 
         outStr.Append(stdOutput.ReadToEnd())
-        err.Append(stdError.ReadToEnd())
+        err.Append(readErr.EndInvoke(errResult))
 
         Dim build_out As String = outStr.ToString()
         Dim build_err As String = err.ToString()
