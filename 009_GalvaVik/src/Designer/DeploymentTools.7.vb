@@ -80,6 +80,9 @@ Namespace Designer
 
             Dim generator As New XSLTGenerator(SharedUtils.GetApplicationDirectory, ApplicationFunctions.GetApplicationName, ApplicationFunctions.GetApplicationNamespace, myCodeLanguage, frameworkVersion, lanrodexEdition, dataAccel, CommonUtils.GetCodeBehindTemplatePath())
 
+            Dim compTable As DataTable = Nothing
+            numPageFiles = NumberOfPagesToDeploy(compTable, regenerateFilesOlderThan)
+
             ' Timing starts here, so generator setup above is not counted in the reported
             ' duration.
             Dim uiGenStarted As DateTime = DateTime.Now
@@ -634,9 +637,9 @@ Namespace Designer
                         Connection.ChangeWorkingDirectory(dir)
                         currDir = currDir & dir & DirectorySeparator
                     Next
-                Catch ex As Exception
+                Finally
+                    Connection.ChangeWorkingDirectory(prevWorkDir)
                 End Try
-                Connection.ChangeWorkingDirectory(prevWorkDir)
             End If
 
         End Sub
