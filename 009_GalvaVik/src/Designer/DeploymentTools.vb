@@ -89,6 +89,7 @@ Namespace Designer
             Dim message As String = ""
             Dim errorMsg As String = ""
             Dim codeFilePath As String = ""
+            Dim readOnlyStart As Integer = ReadOnlyFiles.Count
 
             Dim appType As SharedUtils.ApplicationProjectType = AppInfoSettings.Current.GetAppType()
             Dim solutionFile As VS2005SolutionFile = Nothing
@@ -391,10 +392,15 @@ Namespace Designer
                 message = "Cleaned up excluded " + tableName + " table." + message
                 ShowMessage(messageDelegate, message, StatusMessage.MessageLevel.Information, StatusMessage.MessagePriority.Normal)
             Else
-                ' ReadOnlyFiles is Shared and is not cleared here. The warning can therefore also
-                ' list paths added by earlier calls.
-                Dim sError As String = PageUtils.GetTextForReadOnlyWarningMultipleFiles(ReadOnlyFiles, "Rebuild your application (Build, Rebuild All)", "overwrite", -1)
-                ShowMessage(messageDelegate, sError, StatusMessage.MessageLevel.InternalError, StatusMessage.MessagePriority.Normal)
+                ' ReadOnlyFiles is Shared and is not cleared here. The warning lists only the
+                ' paths added during this call.
+                message = "Unable to clean up excluded " + tableName + " table" + errorMsg + "."
+                ShowMessage(messageDelegate, message, StatusMessage.MessageLevel.InternalError, StatusMessage.MessagePriority.Normal)
+                Dim newReadOnlyFiles As List(Of String) = ReadOnlyFiles.GetRange(Math.Min(readOnlyStart, ReadOnlyFiles.Count), Math.Max(0, ReadOnlyFiles.Count - readOnlyStart))
+                If newReadOnlyFiles.Count > 0 Then
+                    Dim sError As String = PageUtils.GetTextForReadOnlyWarningMultipleFiles(newReadOnlyFiles, "Rebuild your application (Build, Rebuild All)", "overwrite", -1)
+                    ShowMessage(messageDelegate, sError, StatusMessage.MessageLevel.InternalError, StatusMessage.MessagePriority.Normal)
+                End If
             End If
 
             Return (result)
