@@ -573,10 +573,11 @@ Namespace Designer
                     AddValidationType(result, _CCREDITCARDDATE, currentValidationType)
                     AddValidationType(result, _CDATE, currentValidationType)
                     AddValidationType(result, _CSTRING, currentValidationType)
-                ' DBTimeStamp is offered Binary and String only, not Date. This differs from the
-                ' other date kinds in the case above.
+                ' DBTimeStamp is offered Binary, Date and String. This differs from the other
+                ' date kinds in the case above.
                 Case OleDbType.DBTimeStamp
                     AddValidationType(result, _CBINARY, currentValidationType)
+                    AddValidationType(result, _CDATE, currentValidationType)
                     AddValidationType(result, _CSTRING, currentValidationType)
                 Case OleDbType.Decimal
                     AddValidationType(result, _CBOOLEAN, currentValidationType)
@@ -961,8 +962,9 @@ Namespace Designer
                 funcText = _CLOWERFUNC
             ElseIf funcText.ToUpper(CultureInfo.InvariantCulture).IndexOf("UPPER", StringComparison.InvariantCulture) >= 0 Then
                 funcText = _CUPPERFUNC
-            ElseIf funcText.ToUpper(CultureInfo.InvariantCulture).IndexOf("CAPITALIZE_ALL", StringComparison.InvariantCulture) >= 0 Then
-                funcText = "capitalize_all"
+            ElseIf funcText.ToUpper(CultureInfo.InvariantCulture).IndexOf("CAPITALIZE_ALL", StringComparison.InvariantCulture) >= 0 OrElse _
+                    funcText.ToUpper(CultureInfo.InvariantCulture).IndexOf(_CCAPITALIZEALLFUNC.ToUpper(CultureInfo.InvariantCulture), StringComparison.InvariantCulture) >= 0 Then
+                funcText = _CCAPITALIZEALLFUNC
             ElseIf funcText.ToUpper(CultureInfo.InvariantCulture).IndexOf("CAPITALIZE_SENTENCE", StringComparison.InvariantCulture) >= 0 Then
                 funcText = _CCAPITALIZESENTENCEFUNC
             ElseIf funcText.ToUpper(CultureInfo.InvariantCulture).IndexOf("NONE", StringComparison.InvariantCulture) >= 0 Then
