@@ -29,8 +29,8 @@ Public Module DesignerPropertiesFile
             ' break apart the value list to see if the 
             Dim strArraySet As String() = value.Split(strOption)
 
-            Select Case value
-                Case strArraySet(0).ToLower
+            Select Case True
+                Case strArraySet.Length > 1
                     Dim strOpValue As String = strArraySet(1)
 
                     ' Is This the Value we are looking for....
