@@ -13,8 +13,8 @@ Namespace Designer
 Friend Class EdmCodeGenerator
 
     ''' <summary>
-    ''' Every failure inside the Try is swallowed, so a caller never learns that no code file was
-    ''' written.
+    ''' Every failure inside the Try is reported through the delegate instead of being thrown, and
+    ''' the temporary .csdl file is removed.
     ''' </summary>
     Public Shared Sub CodeGen(ByVal edmxFile As IO.FileInfo, ByVal language As System.Management.CodeLanguage, ByVal messageDelegate As StatusMessageEventHandler)
 
@@ -30,14 +30,15 @@ Friend Class EdmCodeGenerator
         Dim errors As IList(Of EdmSchemaError)
 
         Try
-            Dim xmlTextWriter As New XmlTextWriter(oldFile, Nothing)
-            xmlElement.WriteContentTo(xmlTextWriter)
-            xmlTextWriter.Flush()
-            xmlTextWriter.Close()
+            Using xmlTextWriter As New XmlTextWriter(oldFile, Nothing)
+                xmlElement.WriteContentTo(xmlTextWriter)
+                xmlTextWriter.Flush()
+                xmlTextWriter.Close()
+            End Using
             Dim oldFileInfo As New IO.FileInfo(oldFile)
 
-            ' If this assembly can't be loaded, the exception is swallowed and the .csdl file is
-            ' left on disk, because the delete comes after this point.
+            ' If this assembly can't be loaded, the exception is reported and the .csdl file is
+            ' removed in the Catch below.
             Dim an As New AssemblyName("System.Data.Entity.Design, Version=3.5.0.0, Culture=neutral, PublicKeyToken=b77a5c561934e089")
             Dim asm As Assembly
             asm = Assembly.Load(an)
@@ -84,7 +85,11 @@ Friend Class EdmCodeGenerator
             oldFileInfo.Delete()
 
         Catch ex As Exception
-            'Don't bubble up the exception
+            'Don't bubble up the exception; report it and remove the temporary CSDL file.
+            messageDelegate(Nothing, New StatusMessageEventArgs(ex.Message, StatusMessage.MessageLevel.InternalError, StatusMessage.MessagePriority.Normal))
+            If IO.File.Exists(oldFile) Then
+                IO.File.Delete(oldFile)
+            End If
         End Try
     End Sub
 
@@ -150,7 +155,7 @@ Friend Class EdmCodeGenerator
         ' The model name runs up to the first dot, so "Model.edmx" gives "Model".
         Dim entityModelName As String = edmxFile.Name.Substring(0, edmxFile.Name.IndexOf("."))
         ' For "Model.edmx" in C# this yields "ModelExtended.cs" in the same folder.
-        Dim extendedFileName As String = edmxFile.FullName.Replace(entityModelName, entityModelName + "Extended").Replace(".edmx", GetFileExtensionForLanguageOption(language))
+        Dim extendedFileName As String = System.IO.Path.Combine(edmxFile.DirectoryName, edmxFile.Name.Replace(entityModelName, entityModelName + "Extended").Replace(".edmx", GetFileExtensionForLanguageOption(language)))
         Dim templatePath As String = DataAccessGenerator.GetTempalteDir() & "EntityObjectExtended" & GetFileExtensionForLanguageOption(language) & ".txt"
         Dim templateContents As String = CommonUtils.ReadTextFile(templatePath)
         Dim sb As New StringBuilder(templateContents)
