@@ -117,9 +117,10 @@ Namespace Designer.EdmxDom
             Try
                 Dim content As String = Serialize()
                 Dim xmlfile As New FileInfo(fileName)
-                Dim fileWriter As StreamWriter = xmlfile.CreateText
-                fileWriter.WriteLine(content)
-                fileWriter.Close()
+                Using fileWriter As StreamWriter = xmlfile.CreateText
+                    fileWriter.WriteLine(content)
+                    fileWriter.Close()
+                End Using
                 Return True
             Catch ex As Exception
                 exception = ex
@@ -135,11 +136,14 @@ Namespace Designer.EdmxDom
             exception = Nothing
             obj = Nothing
             Try
-                Dim fs As New FileStream(fileName, FileMode.Open, FileAccess.Read)
-                Dim sr As New StreamReader(fs)
-                Dim content As String = sr.ReadToEnd
-                sr.Close()
-                fs.Close()
+                Dim content As String = Nothing
+                Using fs As New FileStream(fileName, FileMode.Open, FileAccess.Read)
+                    Using sr As New StreamReader(fs)
+                        content = sr.ReadToEnd
+                        sr.Close()
+                        fs.Close()
+                    End Using
+                End Using
                 Return Deserialize(content, obj, exception)
             Catch ex As Exception
                 exception = ex
