@@ -987,7 +987,11 @@ Namespace Designer
 				association.ReferentialConstraint.Dependent = New TReferentialConstraintRoleElement1
 
 				association.ReferentialConstraint.Principal.Role = parentEntityName
-				association.ReferentialConstraint.Dependent.Role = childEntityName
+				If fk.ChildTableName = fk.ParentTable Then
+					association.ReferentialConstraint.Dependent.Role = childEntityName & "1"
+				Else
+					association.ReferentialConstraint.Dependent.Role = childEntityName
+				End If
 
 				' Add the PropertyRef element into ReferentialConstraint block
 				'
@@ -1652,9 +1656,9 @@ Namespace Designer
 							defaultValue = result.ToString()
 						Case "decimal", "numeric", "money", "smallmoney"
 							Dim result As Decimal = NumberParser.ParseDecimal(col.DefaultValue, col.Format)
-							' Decimal.ToString uses the current culture, so the decimal separator
-							' follows the machine's settings.
-							defaultValue = result.ToString()
+							' The invariant culture is used, so the decimal separator does not
+							' follow the machine's settings.
+							defaultValue = result.ToString(System.Globalization.CultureInfo.InvariantCulture)
 						Case "float"
 							' The Double is held in a Decimal, so a value outside the Decimal
 							' range throws, and the Catch below drops the default.
