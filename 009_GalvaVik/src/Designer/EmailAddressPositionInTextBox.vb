@@ -26,8 +26,8 @@ Namespace Designer
 
 
         ''' <summary>
-        ''' With StartIndex 5 and Length 4, indexes 5 to 7 return True and 4 or 8 return False, so
-        ''' the last counted character falls outside the range.
+        ''' With StartIndex 5 and Length 4, indexes 5 to 8 return True and 4 or 9 return False, so
+        ''' the last counted character falls inside the range.
         ''' </summary>
         Friend Function isInCurrentPositionRange(ByVal index As Integer) As Boolean
             Dim returnValue As Boolean = True
@@ -36,7 +36,7 @@ Namespace Designer
             End If
             If Length = 1 And index >= StartIndex + Length Then
                 returnValue = False
-            ElseIf (index > StartIndex + Length - 1 - 1) Then
+            ElseIf (index > StartIndex + Length - 1) Then
                 returnValue = False
             End If
             Return returnValue
