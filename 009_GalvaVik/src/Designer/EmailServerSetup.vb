@@ -197,7 +197,7 @@ Partial Friend Class EmailServerSetup
         Try
             ' A blank or non-numeric port throws here and is reported through the catch below,
             ' under the same "Outgoing mail server response" heading as a server error.
-            Dim smtp As New System.Net.Mail.SmtpClient(txtHost.Text, Int32.Parse(txtPortNumber.Text))
+            Using smtp As New System.Net.Mail.SmtpClient(txtHost.Text, Int32.Parse(txtPortNumber.Text))
             If (chbxSSL.Checked) Then
                 smtp.EnableSsl = True
             End If
@@ -207,16 +207,18 @@ Partial Friend Class EmailServerSetup
             If txtUserName.Enabled Then
                 credentials = New System.Net.NetworkCredential(txtUserName.Text, txtPassword.Text)
             Else
-                credentials = New System.Net.NetworkCredential(CType(Nothing, String), CType(Nothing, String))
+                credentials = System.Net.CredentialCache.DefaultNetworkCredentials
             End If
             smtp.Credentials = credentials
 
-            Dim message As New System.Net.Mail.MailMessage
+            Using message As New System.Net.Mail.MailMessage
             message.From = New System.Net.Mail.MailAddress(txtEmailAddress.Text)
             message.To.Add(New System.Net.Mail.MailAddress(txtEmailAddress.Text))
             message.Subject = "Test"
             message.Body = "Test"
             smtp.Send(message)
+            End Using
+            End Using
             msg = "Test email sent successfully"
         Catch ex As Exception
             msg = "Outgoing mail server response: " + ex.Message.Trim
