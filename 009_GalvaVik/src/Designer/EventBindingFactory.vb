@@ -7,8 +7,10 @@ Namespace Designer
     ''' </summary>
     Friend Class EventBindingFactory
         Friend Shared Function EventReferencesThisPanel(ByVal panelName As String, ByVal evt As ProducerConsumerPair) As Boolean
-            ' A prefix test on either side of the pair. Or evaluates both sides.
-            If (evt.Producer.StartsWith(panelName) Or evt.Consumer.StartsWith(panelName)) Then Return True
+            ' The panel itself or one of its members ("Panel.") on either side of the pair. Or
+            ' evaluates both sides.
+            If (evt.Producer = panelName Or evt.Consumer = panelName) Then Return True
+            If (evt.Producer.StartsWith(panelName & ".") Or evt.Consumer.StartsWith(panelName & ".")) Then Return True
             Return False
         End Function
 
