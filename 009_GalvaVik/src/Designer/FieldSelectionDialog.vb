@@ -250,12 +250,13 @@ Friend Class FieldSelectionDialog
             tableDefinition = ApplicationFunctions.GetTableDefinition(selectedTableName, dbcon, False)
         End If
 
-        ' The message is shown without resetting DialogResult, so the dialog still closes with OK.
+        ' The message is shown and DialogResult is reset to None, so the dialog stays open.
         If Not tableDefinition Is Nothing Then
         Else
             Dim message As String = "Unable to retrieve database table information."
             Tracking.SaveTrack(myLocation, TrackItem.UserAction.Error, message)
             MessageBox.Show(message, "Field Selection", MessageBoxButtons.OK)
+            Me.DialogResult = DialogResult.None
         End If
     End Sub
 
@@ -269,10 +270,10 @@ Friend Class FieldSelectionDialog
     End Sub
 
     Private Sub Dlg_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
-        ' Every key reaching the form is marked handled. Only F1 with no Shift, Ctrl or Alt clicks
+        ' Only F1 with no Shift, Ctrl or Alt is marked handled and clicks
         ' Help.
-        e.Handled = True
         If e.KeyData = Keys.F1 AndAlso Not e.Shift AndAlso Not e.Control AndAlso Not e.Alt Then
+            e.Handled = True
             Me.BtnHelp.PerformClick()
         End If
     End Sub
