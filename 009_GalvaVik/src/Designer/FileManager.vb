@@ -776,7 +776,7 @@ EndOfCBF:
                     ' convert full path to relative
                     Dim relativePath As String = reportFile.Substring(srcFullPath.Length + 1)
 
-                    If relativePath.StartsWith(pageName) And relativePath.EndsWith(".report") Then
+                    If relativePath.StartsWith(pageName & ".") And relativePath.EndsWith(".report") Then
                         Dim suffixOfFile As String = relativePath.Substring(pageName.Length)
                         Dim newReportFile As String = appPath & "\" & generateDirectory & "\" & destPageName & suffixOfFile
                         Select Case MoveFileConditionallyWithCancel(reportFile, newReportFile, False, True)
@@ -796,7 +796,7 @@ EndOfCBF:
                     ' convert full path to relative
                     Dim relativePath As String = reportFile.Substring(srcFullPath.Length + 1)
 
-                    If relativePath.StartsWith(pageName) And relativePath.EndsWith(".word") Then
+                    If relativePath.StartsWith(pageName & ".") And relativePath.EndsWith(".word") Then
                         Dim suffixOfFile As String = relativePath.Substring(pageName.Length)
                         Dim newWordFile As String = appPath & "\" & generateDirectory & "\" & destPageName & suffixOfFile
                         Select Case MoveFileConditionallyWithCancel(reportFile, newWordFile, False, True)
