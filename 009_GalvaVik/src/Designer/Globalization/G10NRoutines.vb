@@ -568,9 +568,9 @@ Friend Class G10NRoutines
             End If
         End If
 
-        ' Report defaults are copied for the designer UI culture held in session.
-        AppWizardUtils.CopyCulturalReportDefaultsFiles(currentcultureStr, False, True)
-        AppWizardUtils.CopyCulturalWordReportDefaultsFiles(currentcultureStr, False, True)
+        ' Report defaults are copied for newCulture.
+        AppWizardUtils.CopyCulturalReportDefaultsFiles(newCulture.Culture.Name, False, True)
+        AppWizardUtils.CopyCulturalWordReportDefaultsFiles(newCulture.Culture.Name, False, True)
 
         Dim objTreeView As DesignerTreeView = MainForm.Instance.objTreeView
 
@@ -861,10 +861,9 @@ Friend Class G10NRoutines
         ' An empty author falls back to AuthorId, so the author steps are skipped only when both
         ' are empty.
         If cultureAuthor = "" Then cultureAuthor = newCulture.AuthorId
-        ' Takes the first two characters of the culture name. "pt-BR" gives "pt", but a
-        ' three-letter language such as "haw-US" gives "ha". A name shorter than two characters
-        ' throws.
-        twoletterIsoLanguageName = newCulture.Culture.Name.Substring(0, 2)
+        ' Takes the ISO language code of the culture. "pt-BR" gives "pt", and a three-letter
+        ' language such as "haw-US" gives "haw".
+        twoletterIsoLanguageName = newCulture.Culture.TwoLetterISOLanguageName
 
         resxSource = SharedUtils.GetCodePath() & sourcefolders
         resxFilename = "\" & sourcename & "."
