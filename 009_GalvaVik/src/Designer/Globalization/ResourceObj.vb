@@ -141,6 +141,7 @@ Namespace Designer.Globalization
                     _xmlDocument = CacheUtils.GetXmlDocument(CacheUtils.GetFile(resFileName), False)
                 Catch ex As Exception
                     Dim msg = ex.Message
+                    Return ""
                 End Try
             End If
             ' The name is matched after trimming surrounding whitespace. It goes inside an
