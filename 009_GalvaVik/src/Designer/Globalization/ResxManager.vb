@@ -212,12 +212,15 @@ Namespace Designer.Globalization
                 cultureKey = resourceFile.Culture.Name & "." & resourceFile.AuthorId
                 cultureDisplayName = resourceFile.Culture.DisplayName
                 ' The translator name is added only when a language has more than one library
-                ' file. SortedList.Add throws on a repeated key, which happens when two files for
-                ' one language share a translator name or both lack one.
+                ' file. When two files for one language share a translator name or both lack one,
+                ' the later display name gets its value appended in brackets.
                 If Instance.ResourceCount.Item(cultureName) > 1 AndAlso resourceFile.GetAuthor.Trim <> "" Then
                     cultureDisplayName = cultureDisplayName & " by " & resourceFile.GetAuthor.Trim
                 End If
-                sortedResLibrary.Add(cultureDisplayName, cultureKey)
+                If sortedResLibrary.Contains(cultureDisplayName) Then
+                    cultureDisplayName = cultureDisplayName & " (" & cultureKey & ")"
+                End If
+                sortedResLibrary.Item(cultureDisplayName) = cultureKey
             Next
             Return sortedResLibrary
 
