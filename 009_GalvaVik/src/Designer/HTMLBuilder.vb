@@ -115,7 +115,7 @@ Class HTMLBuilder
     ''' 'False', so the server always receives one of those two strings, even when the box is
     ''' disabled.
     ''' </summary>
-    Friend Const REALCHECKBOX = "<INPUT TYPE=""CHECKBOX"" ONCLICK=""if (this.checked) {3} this.form.{0}.value = 'True'; {4} else {3} this.form.{0}.value = 'False'; {4}"" {1}{5}>" + _
+    Friend Const REALCHECKBOX = "<INPUT TYPE=""CHECKBOX"" ONCLICK=""if (this.checked) {3} this.form.{0}.value = 'True'; {4} else {3} this.form.{0}.value = 'False'; {4}"" {1} {5}>" + _
                                 "<INPUT TYPE=""HIDDEN"" NAME=""{0}"" VALUE=""{2}"">"
     Friend Const YES = "True"
     Friend Const NO = "False"
@@ -274,7 +274,7 @@ Class HTMLBuilder
         If (index = -1) Then
             retval &= HTMLEncode((name))
         Else
-            retval &= HTMLEncode((name.Substring(0, index))) & "<u>" & HTMLAttributeEncode((name.Substring(index, 1))) & "</u>" & HTMLAttributeEncode((name.Substring(index + 1)))
+            retval &= HTMLEncode((name.Substring(0, index))) & "<u>" & HTMLAttributeEncode((name.Substring(index, 1))) & "</u>" & HTMLEncode((name.Substring(index + 1)))
         End If
         Return retval
     End Function
@@ -668,6 +668,7 @@ Class HTMLBuilder
         If Not value = BTN_CANCEL And
            Not value = BTN_HELP_DIALOG And
            numberOfNonCancelButtons = 0 And
+           Not state = HTMLBuilder.controlState.HIDDEN And
            Not state = HTMLBuilder.controlState.DISPLAY_ONLY And
            Not state = HTMLBuilder.controlState.DISABLED Then
             ' For this button to be marked as the default control, it must be ENABLED,
@@ -1106,6 +1107,7 @@ Class HTMLBuilder
         Dim retval As String = ""
 
         html = html.Replace("""", "\""")
+        html = html.Replace(vbCr, "\r").Replace(vbLf, "\n").Replace("</", "<\/")
 
         retval &= "<SCRIPT LANGUAGE=""JavaScript"">" & vbCrLf
         retval &= "<!--" & vbCrLf
