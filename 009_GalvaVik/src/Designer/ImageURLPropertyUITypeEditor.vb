@@ -34,7 +34,7 @@ Namespace Designer
         Public Overrides Function EditValue(context As ITypeDescriptorContext, provider As IServiceProvider, value As Object) As Object
             Dim message As String = ""
 
-            Dim fileDialog As New OpenFileDialog()
+            Using fileDialog As New OpenFileDialog()
 
             fileDialog.InitialDirectory = SharedUtils.GetApplicationPath("", "", "") + "\Images"
             fileDialog.Filter = ImageURLPropertyUITypeEditor.IMAGE_FILTER
@@ -70,6 +70,7 @@ Namespace Designer
                     End If
                 End If
             End While
+            End Using
 
             Return value
         End Function
