@@ -207,8 +207,7 @@ Namespace Designer.Logging
                     Cookie = ""
                     CultureInfoName = System.Globalization.CultureInfo.CurrentCulture.ToString
                     UserName = ""
-                    TracingSequenceNumber += 1
-                    DesignerSequenceNum = TracingSequenceNumber.ToString()
+                    DesignerSequenceNum = Interlocked.Increment(TracingSequenceNumber).ToString()
                     SerialNumber = Tools.LicenseManager.GetSerialNumber(Nothing)
                     CustomerNotes = ""
 
@@ -264,6 +263,7 @@ Namespace Designer.Logging
                 createThread.Name = "TracingService" & CommonUtils.LogID(False)
                 ' Lowest priority so tracing does not compete with the UI thread.
                 createThread.Priority = ThreadPriority.Lowest
+                createThread.IsBackground = True
             End Function
 
         End Class
