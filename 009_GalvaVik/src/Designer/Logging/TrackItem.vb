@@ -23,6 +23,7 @@ Namespace Designer.Logging
         Private _location As String
         Private _action As String
         Private _detail As String
+        Private Shared ReadOnly _seqLock As New Object()
 
 #Region "Properties"
         ''' <summary>
@@ -30,8 +31,10 @@ Namespace Designer.Logging
         ''' creation order, starting at 1 from a zero counter.
         ''' </summary>
         Friend Sub New()
-            Tracking.SeqNo += 1
-            _itemNo = Tracking.SeqNo
+            SyncLock _seqLock
+                Tracking.SeqNo += 1
+                _itemNo = Tracking.SeqNo
+            End SyncLock
         End Sub
 
         ''' <summary>
