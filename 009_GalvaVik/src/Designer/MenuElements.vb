@@ -171,7 +171,7 @@ Class MenuElements
                                 ' vertical menus. With the default of 0 the count test always
                                 ' passes, so even the first top-level vertical item goes under a
                                 ' new More.
-                                If moreVertMaxForLayout >= 0 AndAlso Not IsNothing(Doc) Then
+                                If moreVerti AndAlso moreVertMaxForLayout >= 0 AndAlso Not IsNothing(Doc) Then
                                     Dim topLevelMenuNodeCount As Integer = 0
                                     For Each menuNode As XmlNode In menuNodes
                                         ' A node counts as top level only when its
@@ -536,8 +536,8 @@ Class MenuElements
         End If
 
         Dim menuNodes As XmlNodeList = Doc.SelectNodes("//siteMapNode[@title]")
-        ' imageUrl must not be Nothing, and every titled node checked before a match must carry an
-        ' imageUrl attribute. Otherwise a NullReferenceException escapes, since this method has no
+        ' imageUrl must not be Nothing, and titled nodes without an imageUrl attribute are skipped.
+        ' Otherwise a NullReferenceException escapes, since this method has no
         ' catch. A leading "~" becomes ".." to match the form AddElement stores for non-SharePoint
         ' apps.
         If imageUrl.StartsWith("~") Then
@@ -546,6 +546,7 @@ Class MenuElements
 
         For Each menuNode As XmlNode In menuNodes
             If BaseClasses.Utils.StringUtils.InvariantUCase(menuNode.Attributes(MenuElements.ATTRIBUTE_TITLE).Value).Equals(BaseClasses.Utils.StringUtils.InvariantUCase(title)) AndAlso
+                Not menuNode.Attributes(MenuElements.ATTRIBUTE_IMAGE_URL) Is Nothing AndAlso
                 BaseClasses.Utils.StringUtils.InvariantUCase(menuNode.Attributes(MenuElements.ATTRIBUTE_IMAGE_URL).Value).Equals(BaseClasses.Utils.StringUtils.InvariantUCase(imageUrl)) Then
                 Return CType(menuNode, XmlElement)
             End If
@@ -568,11 +569,11 @@ Class MenuElements
     End Sub
 
     Private Sub DeleteParent(ByVal element As XmlElement)
-        If Not element.HasChildNodes Then
+        If Not element.HasChildNodes AndAlso Not element.ParentNode Is DocRoot Then
             Dim parent As XmlElement = CType(element.ParentNode, XmlElement)
             parent.RemoveChild(element)
             If Not parent.ParentNode Is Nothing Then
-                DeleteParent(CType(parent.ParentNode, XmlElement))
+                DeleteParent(parent)
             End If
         End If
     End Sub
