@@ -151,18 +151,18 @@ Friend Class MenuTransform
 	''' </summary>
 	Friend Shared Sub Initialize()
 		Dim OverwriteCache As Boolean = False
-		_XSLTransformLarge = New XslCompiledTransform(OverwriteCache)
-		_XSLTransformSmall = New XslCompiledTransform(OverwriteCache)
 
 		Dim t As System.TimeSpan
 
 		Dim start_time As DateTime = DateTime.Now
 
 		If Not _XSLLoadedLarge Then
+			_XSLTransformLarge = New XslCompiledTransform(OverwriteCache)
 			_XSLTransformLarge.Load(SharedUtils.GetCombinedPath("PageTemplates", "", "Menu.xsl"), _XSLSettingsLarge, _XSLResolverLarge)
 			_XSLLoadedLarge = True
 		End If
 		If Not _XSLLoadedSmall Then
+			_XSLTransformSmall = New XslCompiledTransform(OverwriteCache)
 			_XSLTransformSmall.Load(SharedUtils.GetCombinedPath("PageTemplates", "", "MenuMobile.xsl"), _XSLSettingsSmall, _XSLResolverSmall)
 			_XSLLoadedSmall = True
 		End If
@@ -237,7 +237,8 @@ Friend Class MenuTransform
 				' configured default file for its device size is missing. Both options are stored
 				' under the Large device size.
 				Dim mynewpath As String = SharedUtils.GetApplicationDirectory() & "\" & AppInfoSettings.Current.GetOptionString("DefaultMenuLocation", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
-				Select preDefinedMenu.DeviceSize
+				Dim menuDeviceSize As Cdf.Constants.DeviceSizeEnum = If(preDefinedMenu IsNot Nothing, preDefinedMenu.DeviceSize, Cdf.Constants.DeviceSizeEnum.Large)
+				Select menuDeviceSize
 					Case Cdf.Constants.DeviceSizeEnum.Large
 					Case Cdf.Constants.DeviceSizeEnum.Small
 						mynewpath = SharedUtils.GetApplicationDirectory() & "\" & AppInfoSettings.Current.GetOptionString("DefaultMobileMenuLocation", Nothing, "", Cdf.Constants.DeviceSizeEnum.Large)
@@ -248,7 +249,7 @@ Friend Class MenuTransform
 					' changed to ".xml".
 					menuRelPath = BaseClasses.Utils.FileUtils.GetRelativePathFromFullPath(
 							SharedUtils.GetApplicationDirectory(), CBFDestFile).Replace(".ascx", ".xml")
-					Select preDefinedMenu.DeviceSize
+					Select menuDeviceSize
 						Case Cdf.Constants.DeviceSizeEnum.Large
 							AppInfoSettings.Current.SetOptionValue("DefaultMenuLocation", menuRelPath, Nothing, Cdf.Constants.DeviceSizeEnum.Large)
 						Case Cdf.Constants.DeviceSizeEnum.Small
