@@ -587,11 +587,11 @@ Friend Class ImlBasePanelComponent
             codeBehindPath = codeBehindGenerator.UIFile & ".vb"
         End If
 
-        ' Both paths cut UIFile at its first dot anywhere in the path. Example:
+        ' Both paths cut UIFile at its last dot, the extension dot. Example:
         ' C:\App\Panels\Menu.ascx gives C:\App\Panels\Menu.xml and C:\App\Panels\Menu.html.
-        Dim xmlPath As String = codeBehindGenerator.UIFile.Substring(0, codeBehindGenerator.UIFile.IndexOf(".")) & ".xml"
+        Dim xmlPath As String = codeBehindGenerator.UIFile.Substring(0, codeBehindGenerator.UIFile.LastIndexOf(".")) & ".xml"
 
-        Dim layoutPath As String = codeBehindGenerator.UIFile.Substring(0, codeBehindGenerator.UIFile.IndexOf(".")) & ".html"
+        Dim layoutPath As String = codeBehindGenerator.UIFile.Substring(0, codeBehindGenerator.UIFile.LastIndexOf(".")) & ".html"
 
         CacheUtils.RemoveComponentDefinition(xmlPath)
         CacheUtils.RemoveFile(xmlPath)
@@ -999,7 +999,7 @@ Friend Class ImlBasePanelComponent
         If IsNothing(Me.PanelDefinition) Then
             Return ""
         Else
-            Dim sPath As String = SharedUtils.GetApplicationPath(Me.PanelDefinition.GetSelfAttribute("GenerateDirectory", Nothing), GetGenCodeBehindFileName())
+            Dim sPath As String = SharedUtils.GetApplicationPath(Me.PanelDefinition.GetSelfAttribute("GenerateDirectory", Nothing), GetFramework20CodeBehindFileName())
             Return sPath
         End If
     End Function
