@@ -710,7 +710,9 @@ Namespace Designer.MigrationCodeGenerator
                                     Else
                                         val &= consumerId
                                     End If
+                                    val &= ","
                                 Next
+                                If val.Length > 0 Then val = val.Substring(0, val.Length - 1)
                                 val = val.Replace("-", CommonUtils.GetControlNameSeparator() & NamingPolicy.GetAscxControlNamePrefix())
                             End If
                         End If
