@@ -115,7 +115,7 @@ Namespace Designer.MigrationCodeGenerator
                         ' Type must match a member name exactly, including case.
                         Select Case compType
                             Case [Enum].GetName(GetType(Cdf.Generated.ComponentType), Cdf.Generated.ComponentType.SINGLECOLUMNoptionlist)
-
+                                imlComponent = New ImlCategoryFilter
                             Case [Enum].GetName(GetType(Cdf.Generated.ComponentType), Cdf.Generated.ComponentType.Listbox)
                                 imlComponent = New ImlCategoryFilter
                             Case Else
