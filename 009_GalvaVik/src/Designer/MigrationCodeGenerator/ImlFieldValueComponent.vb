@@ -931,8 +931,7 @@ datatypeSet:
             uiWriter.AddAttribute("Columns", vw, False)
         End If
 
-        ' MaxLength uses the same rule and the same visible-width value as Columns, not the
-        ' column's storage length.
+        ' MaxLength uses the same rule as Columns, with the column's default maximum length.
         If Not cdfAttributes.IsPropertyExists("MaxLength", True) AndAlso _
             Not cdfAttributes.IsPropertyExists(Me.controlId + ":" + "MaxLength", True) Then
             Dim vw As String = "25"
@@ -943,7 +942,7 @@ datatypeSet:
                     tablename = cdfAttributes.GetAttribute("Table", Nothing)
                 End If
                 If Len(tablename) > 0 Then
-                    vw = ColumnDefinition.GetDefaultVisibleWidth(tablename, col)
+                    vw = ColumnDefinition.GetDefaultMaxLength(tablename, col)
                     If IsNothing(vw) Then
                         vw = "25"
                     End If
