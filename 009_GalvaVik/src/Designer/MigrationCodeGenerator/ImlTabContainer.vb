@@ -41,6 +41,7 @@ Namespace Designer.MigrationCodeGenerator
         AddIdAndRunat(Me.controlId)
         Me.uiWriter.RenderBeginTag("asp:" + Me.BaseClassType, True)
       End If
+      Me.uiWriter.Indent += 1
       Me.RenderChildTags()
       Me.uiWriter.Indent -= 1
       If BaseClasses.Utils.StringUtils.InvariantUCase(panelLayout).Equals("TABBED") Then
