@@ -62,7 +62,7 @@ Namespace Designer.MigrationCodeGenerator
         If BaseClasses.Utils.StringUtils.InvariantUCase(parentLayout).Equals("TABBED") Then
           Me.uiWriter.Indent -= 1
           Me.uiWriter.WriteLine()
-          Me.uiWriter.Indent += 3
+          Me.uiWriter.Indent -= 3
           Me.uiWriter.WriteEndTag("ContentTemplate")
           Me.uiWriter.WriteEndTag("asp:TabPanel")
           Me.uiWriter.Indent -= 1
