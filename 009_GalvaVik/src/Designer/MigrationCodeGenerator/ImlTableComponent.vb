@@ -247,7 +247,7 @@ Namespace Designer.MigrationCodeGenerator
 					operandValueString = CStr(clause("Operand.Value"))
 
 					uniqueTableName = CStr(queryTableAliasToTableName(tableAlias))
-					fieldTableAlias = TableNamingManager.GetTableNameFromTableUniqueName(ImlTableComponent.ExtractTableAliasFromOperandValue(columnValue))
+					fieldTableAlias = TableNamingManager.GetTableNameFromTableUniqueName(ImlTableComponent.ExtractFieldTableAliasFromOperandValue(columnValue))
 					fieldOperandValue = BaseClasses.Data.BaseTableNamingManager.GetTableAndFieldNameFromTableUniqueName(ImlTableComponent.ConvertClauseFieldToUniqueFieldName(columnValue))
 					tableName = TableNamingManager.GetTableNameFromTableUniqueName(CStr(tableNameToTableAccessTypeName(tableAlias)))
 
@@ -299,6 +299,8 @@ Namespace Designer.MigrationCodeGenerator
 							operatorType = "Starts_With"
 						Case "like end_with"
 							operatorType = "Ends_With"
+						Case Else
+							operatorType = operatorValue
 					End Select
 
 					' Any name ToComparisonOperator rejects falls back to EqualsTo, so the
@@ -390,10 +392,9 @@ Namespace Designer.MigrationCodeGenerator
 								End Select
 							End If
 						Else
-							operandValueString = operandValueString.Replace("""", """""") 'VB closing text delim
-
 							Select Case codeLang
 								Case CodeLanguage.VB
+									operandValueString = operandValueString.Replace("""", """""") 'VB closing text delim
 									filterConstructors.Add("filter.AddFilter(" + String.Format("New BaseClasses.Data.ParameterValueFilter({0}, ""{1}"", BaseClasses.Data.BaseFilter.ComparisonOperator.{2}, False, New BaseClasses.Data.IdentifierAliasInfo(""{3}"", Nothing))", code_GetColumnFromUniqueX, operandValueString, operatorType, "") + ")")
 								Case CodeLanguage.CSharp
 									operandValueString = operandValueString.Replace("""", """""") 'CS text delims
