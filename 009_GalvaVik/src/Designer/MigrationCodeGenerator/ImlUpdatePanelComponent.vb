@@ -64,7 +64,7 @@ Namespace Designer.MigrationCodeGenerator
         Me.uiWriter.WriteAttribute("id", controlId + "_UpdateProgress1")
         Me.uiWriter.WriteAttribute("AssociatedUpdatePanelID", controlId)
         Me.uiWriter.WriteLine(">"C)
-        Me.uiWriter.Indent += 3
+        Me.uiWriter.Indent += 1
         Me.uiWriter.WriteBeginTag("ProgressTemplate")
         Me.uiWriter.WriteLine(">"C)
         Me.uiWriter.Indent += 1
