@@ -1772,7 +1772,7 @@ Namespace Designer.CodeGenerator
                         titles.Append(DBDeploymentTools.pFormat(0, "@p_separator_str +", 1))
                         columns.Append(DBDeploymentTools.pFormat(0, "''' + @p_separator_str + ''' +' +", 1))
                     End If
-                    If joinIndex = 0 AndAlso Not IsNothing(title) AndAlso title.Length > 1 AndAlso _
+                    If titles.Length = 0 AndAlso Not IsNothing(title) AndAlso title.Length > 1 AndAlso _
                             title.Substring(0, 2).ToUpper(System.Globalization.CultureInfo.InvariantCulture).Equals("ID") Then
                         title = "X" & title
                     End If
@@ -1816,7 +1816,7 @@ Namespace Designer.CodeGenerator
                             linkedTitle = title & " " & linkedColumn.DisplayName
                             linkedTypeCode = BaseClasses.Data.DataTypes.SqlDbTypeToSystemTypeCode(linkedDbType)
                             linkedColumnType = CType([Enum].Parse(GetType(BaseClasses.Data.BaseColumn.ColumnTypes), linkedTypeName.Replace(" ", "_"), True), BaseClasses.Data.BaseColumn.ColumnTypes)
-                            isExportable = BaseClasses.Data.BaseColumn.IsColumnValuesExportable(columnDbType, linkedDbType, AdapterMetaData.SQLAdapterType.SQLServer)
+                            isExportable = BaseClasses.Data.BaseColumn.IsColumnValuesExportable(linkedColumnType, linkedDbType, AdapterMetaData.SQLAdapterType.SQLServer)
                             If isExportable Then
                                 For displayIndex = 0 To UBound(displayColumns)
                                     If linkedName.Equals(displayColumns(displayIndex)) Then
