@@ -1992,7 +1992,7 @@ Namespace Designer.MigrationCodeGenerator
             Dim reportDataLineEnd As String = ""
             If Not IsNothing(fieldMaxLength) Then
                 If SameStrings(fieldMaxLength, "default") Then
-                    reportDataLineEnd = GetFieldMaxLength().ToString()
+                    reportDataLineEnd = ", " & GetFieldMaxLength().ToString()
                 Else
                     ' AndAlso short-circuits, so Convert.ToInt32 runs only on text that IsNumeric
                     ' accepted and that contains no decimal point or plus sign.
@@ -2144,13 +2144,16 @@ Namespace Designer.MigrationCodeGenerator
                         Else
                             ' The block editor's current connection is switched to the table's
                             ' connection for the GetOrderBy call and put back once that call
-                            ' returns.
+                            ' returns or throws.
                             Dim originalConn As DatabaseConnection = DesignerUI.Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.CurrentDBConnection
                             Dim xmlTableDef As XmlTableDefinition = SchemaMgr.GetCurrentlyLinkedTableDefinition(attGrp.TableName)
                             DesignerUI.Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.CurrentDBConnection = xmlTableDef.Connection
                             Dim tbFilePath As String = ""
-                            orderBy = DesignerUI.PageBuilderQueryPanel.GetOrderBy(attGrp, attGrp.TableName, tbFilePath)
-                            DesignerUI.Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.CurrentDBConnection = originalConn
+                            Try
+                                orderBy = DesignerUI.PageBuilderQueryPanel.GetOrderBy(attGrp, attGrp.TableName, tbFilePath)
+                            Finally
+                                DesignerUI.Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.CurrentDBConnection = originalConn
+                            End Try
                         End If
                         Dim lang As CodeLanguage = AppInfoSettings.Current.GetCodeLanguageFromString()
 
