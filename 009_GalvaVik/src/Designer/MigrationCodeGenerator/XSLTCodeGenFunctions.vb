@@ -2528,7 +2528,7 @@ Namespace Designer.MigrationCodeGenerator
                                     Return requiredRoles
                                 Else
                                     If requiredRoles.Trim.IndexOf("<") > 1 Then
-                                        Return requiredRoles.Trim.Substring(0, requiredRoles.IndexOf("<"))
+                                        Return requiredRoles.Trim.Substring(0, requiredRoles.Trim.IndexOf("<"))
                                     Else
                                         Return ""
                                     End If
@@ -2586,7 +2586,7 @@ Namespace Designer.MigrationCodeGenerator
                                     Return requiredRoles
                                 Else
                                     If requiredRoles.Trim.IndexOf("<") > 1 Then
-                                        Return requiredRoles.Trim.Substring(0, requiredRoles.IndexOf("<"))
+                                        Return requiredRoles.Trim.Substring(0, requiredRoles.Trim.IndexOf("<"))
                                     Else
                                         Return ""
                                     End If
@@ -2608,7 +2608,7 @@ Namespace Designer.MigrationCodeGenerator
                                     Return requiredRoles
                                 Else
                                     If requiredRoles.Trim.IndexOf("<") > 1 Then
-                                        Return requiredRoles.Trim.Substring(0, requiredRoles.IndexOf("<"))
+                                        Return requiredRoles.Trim.Substring(0, requiredRoles.Trim.IndexOf("<"))
                                     Else
                                         Return ""
                                     End If
