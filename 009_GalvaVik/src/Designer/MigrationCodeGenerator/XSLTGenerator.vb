@@ -146,10 +146,9 @@ Friend Class XSLTGenerator
             ' so switching between them leaves the prefix alone. Value must not be Nothing once a
             ' file has been set, since it reaches IndexOf.
             If (Value <> Me._UIFile) Then
-                ' IndexOf > 0 needs ".ascx" after the first character, and the match is
-                ' case-sensitive. A value starting with ".ascx", or one containing ".ASCX", gets
-                ' no prefix.
-                If (Value.IndexOf(".ascx") > 0) Then
+                ' IndexOf > 0 needs ".ascx" after the first character, and the match ignores
+                ' case. A value starting with ".ascx" gets no prefix.
+                If (Value.IndexOf(".ascx", StringComparison.OrdinalIgnoreCase) > 0) Then
                     Me._AscxPrefix = NamingPolicy.GetAscxControlNamePrefix()
                     ' The shared copy is kept in step with the instance field on every change. The
                     ' constructor resets only the shared copy.
