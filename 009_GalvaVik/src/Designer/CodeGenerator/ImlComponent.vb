@@ -333,10 +333,10 @@ Namespace Designer.CodeGenerator
                 codeInFrontFile = codeBehindGenerator.UIFile + ".vb"
             End If
 
-            ' Cuts at the first "." in the full path, so a dot in any folder name cuts there.
+            ' Cuts at the last "." in the full path, the extension dot.
             ' "C:\App\Panels\Orders.ascx" gives "C:\App\Panels\Orders.xml".
-            Dim xmlFile As String = codeBehindGenerator.UIFile.Substring(0, codeBehindGenerator.UIFile.IndexOf(".")) + ".xml"
-            Dim htmlFile As String = codeBehindGenerator.UIFile.Substring(0, codeBehindGenerator.UIFile.IndexOf(".")) + ".html"
+            Dim xmlFile As String = codeBehindGenerator.UIFile.Substring(0, codeBehindGenerator.UIFile.LastIndexOf(".")) + ".xml"
+            Dim htmlFile As String = codeBehindGenerator.UIFile.Substring(0, codeBehindGenerator.UIFile.LastIndexOf(".")) + ".html"
 
             ' These cache entries are dropped only after all files are written, so later lookups
             ' in this build reread the new files.
