@@ -207,7 +207,7 @@ Partial Friend Class PanelBuilder
                             linkButton = Me.FindElement(buttonRoot, "LinkButton", "Button")
                             If linkButton IsNot Nothing Then
                                 If cssClass Is Nothing OrElse cssClass.Trim() = "" Then
-                                    Dim cssAttr As XmlAttribute = buttonRoot.Attributes("GEN:" & StringUtils.InvariantUCase(ComponentAttributeCssClass))
+                                    Dim cssAttr As XmlAttribute = linkButton.Attributes("GEN:" & StringUtils.InvariantUCase(ComponentAttributeCssClass))
                                     If cssAttr IsNot Nothing Then
                                         cssClass = cssAttr.InnerText
                                     End If
