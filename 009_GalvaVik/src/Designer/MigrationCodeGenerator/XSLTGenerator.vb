@@ -60,6 +60,7 @@ Friend Class XSLTGenerator
     Private Shared _XSLForVBLoaded As Boolean = False
 
     Private _XslArguments As XsltArgumentList
+    Private _ClassType As String = "both"
 
 #End Region
 
@@ -369,13 +370,15 @@ Friend Class XSLTGenerator
     Friend Function GenerateCodeFile(ByVal template As System.Xml.Xsl.XslCompiledTransform, ByVal CodeType As String, ByVal cbf As GalvaVik.Designer.Cdf.ComponentDefinition) As String
         Dim lReturnCode As String = ""
         Dim lSwResult As StringWriter = New StringWriter
+        Dim lClassType As String = Me._ClassType
+        Me._ClassType = "both"
         Try
             _XslArguments = New XsltArgumentList
-            ' This uses the shared _AppDir, not this instance's ApplicationFolder, so a later
-            ' constructor or initalizedInformation call changes the folder seen here. Example:
-            ' _AppDir "C:\App" and Layout "Pages\Orders\Edit.aspx" give gCbfFolder
+            ' This uses this instance's ApplicationFolder, the same folder passed as gAppFolder.
+            ' Example:
+            ' ApplicationFolder "C:\App" and Layout "Pages\Orders\Edit.aspx" give gCbfFolder
             ' "C:\App\Pages\Orders".
-            Dim lUIFilePath As String = _AppDir + "\" + cbf.GetSelfAttribute("Layout", Nothing)
+            Dim lUIFilePath As String = ApplicationFolder + "\" + cbf.GetSelfAttribute("Layout", Nothing)
             Dim lcbfFolder As String = Path.GetDirectoryName(lUIFilePath)
             Select Case CodeLanguage
                 Case System.Management.CodeLanguage.CSharp
@@ -444,7 +447,7 @@ Friend Class XSLTGenerator
             _XslArguments.AddParam("gAppFolder", "", ApplicationFolder)
             _XslArguments.AddParam("gNamespace", "", ApplicationNameSpace)
             _XslArguments.AddParam("gClassOnly", "", False)
-            _XslArguments.AddParam("gClassType", "", "both")
+            _XslArguments.AddParam("gClassType", "", lClassType)
             _XslArguments.AddParam("gImportDataAccess", "", XSLTCodeGenFunctions.ShouldImportDataAccess())
             _XslArguments.AddParam("gAscxNamePrefix", "", Me.AscxPrefix)
             _XslArguments.AddParam("gIsQuickButtonsEnabled", "", CommonUtils.IsFeatureEnabled("QuickButtons"))
@@ -506,8 +509,7 @@ Friend Class XSLTGenerator
     End Function
 
     Friend Function GeneratePageBaseControls(ByVal cbf As Cdf.ComponentDefinition) As String
-        Me._XslArguments.RemoveParam("gClassType", "")
-        Me._XslArguments.AddParam("gClassType", "", "base")
+        Me._ClassType = "base"
         If (Me._CodeLanguage = System.Management.CodeLanguage.CSharp) Then
             Return Me.GenerateCodeFile(XSLTGenerator._CSCodeXSLCT, PAGECONTROLS, cbf)
         ElseIf (Me._CodeLanguage = System.Management.CodeLanguage.VB) Then
@@ -517,8 +519,7 @@ Friend Class XSLTGenerator
     End Function
 
     Friend Function GeneratePageSafeControls(ByVal cbf As Cdf.ComponentDefinition) As String
-        Me._XslArguments.RemoveParam("gClassType", "")
-        Me._XslArguments.AddParam("gClassType", "", "safe")
+        Me._ClassType = "safe"
         If (Me._CodeLanguage = System.Management.CodeLanguage.CSharp) Then
             Return Me.GenerateCodeFile(XSLTGenerator._CSCodeXSLCT, PAGECONTROLS, cbf)
         ElseIf (Me._CodeLanguage = System.Management.CodeLanguage.VB) Then
@@ -546,8 +547,7 @@ Friend Class XSLTGenerator
     End Function
 
     Friend Function GenerateUserControlBaseControls(ByVal cbf As Cdf.ComponentDefinition) As String
-        Me._XslArguments.RemoveParam("gClassType", "")
-        Me._XslArguments.AddParam("gClassType", "", "base")
+        Me._ClassType = "base"
         If (Me._CodeLanguage = System.Management.CodeLanguage.CSharp) Then
             Return Me.GenerateCodeFile(XSLTGenerator._CSCodeXSLCT, USERCTRLCONTROLS, cbf)
         ElseIf (Me._CodeLanguage = System.Management.CodeLanguage.VB) Then
@@ -557,8 +557,7 @@ Friend Class XSLTGenerator
     End Function
 
     Friend Function GenerateUserControlSafeControls(ByVal cbf As Cdf.ComponentDefinition) As String
-        Me._XslArguments.RemoveParam("gClassType", "")
-        Me._XslArguments.AddParam("gClassType", "", "safe")
+        Me._ClassType = "safe"
         If (Me._CodeLanguage = System.Management.CodeLanguage.CSharp) Then
             Return Me.GenerateCodeFile(XSLTGenerator._CSCodeXSLCT, USERCTRLCONTROLS, cbf)
         ElseIf (Me._CodeLanguage = System.Management.CodeLanguage.VB) Then
