@@ -433,13 +433,13 @@ Namespace Designer
                     Else 'Csharp' code
 
                         'Get "#region "Using statements statement...
-                        importsStartTag = GetIndex(strFileContents, "\s*#region\s++""\s*+[uU]sing[^""]*+"".*+", 0, False)
+                        importsStartTag = GetIndex(strFileContents, "\s*#region\s+""\s*[uU]sing[^""]*"".*", 0, False)
                         If importsStartTag = -1 Then
                             'no imports standalone-region in the file
                             importsStartTag = 0
                         Else
                             'Now importsStartTag holds the start index of the begin Tag for theImports Standalone region
-                            importsTagLength = GetLength(strFileContents, "\s*#region\s++""\s*+[uU]sing[^""]*+"".*+", 0, False)
+                            importsTagLength = GetLength(strFileContents, "\s*#region\s+""\s*[uU]sing[^""]*"".*", 0, False)
                             importsStartTag += importsTagLength
                         End If
 
@@ -603,7 +603,7 @@ Namespace Designer
                                 strContents = strContents.Remove(endIndex, genTableText.Length)
 
                                 Dim genTempIndex As Integer = GetIndex(genTableText, "\s*<\s*GEN:TEMPLATE\s*", 0, False)
-                                Dim templateType As String
+                                Dim templateType As String = Nothing
                                 If genTempIndex > -1 Then
                                     Dim tempTypeIndex As Integer = GetIndex(genTableText, "\s*TYPE\s*=\s*""", genTempIndex, False)
                                     Dim tempTypeLength As Integer = GetLength(genTableText, "\s*TYPE\s*=\s*""", genTempIndex, False)
