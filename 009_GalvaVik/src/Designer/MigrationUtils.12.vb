@@ -71,6 +71,7 @@ Namespace Designer
                 ' its own output.
                 isMatchFound = True
                 'have to continue searching through the string.
+                len = GetLength(layoutFileContent, tdTagExpression, i + newTDTag.Length)
                 i = GetIndex(layoutFileContent, tdTagExpression, i + newTDTag.Length)
                 If (i >= 0) Then
                     isFound = True
@@ -105,7 +106,7 @@ Namespace Designer
                 'find the occurences of tempAltIndex
                 tempAltIndex = GetIndex(layoutFileContent, altTDTagExpression, tempAltIndex + newTDTag.Length)
                 If tempAltIndex >= 0 Then
-                    tempAltLen = GetLength(layoutFileContent, altTDTagExpression, tempAltIndex + newTDTag.Length)
+                    tempAltLen = GetLength(layoutFileContent, altTDTagExpression, tempAltIndex)
                     isFound = True
                 Else
                     isFound = False
@@ -306,6 +307,7 @@ Namespace Designer
                                 ' with isFullText True.
                                 rowButtonsList.Add(tableContents.Substring(tdTagContinued, tdImageButtonEndIndex + tdImageButtonEndLength - tdTagContinued))
                                 tableContents = tableContents.Remove(tdTagContinued, tdImageButtonEndIndex + tdImageButtonEndLength - tdTagContinued)
+                                endItemTemplateIndex -= tdImageButtonEndIndex + tdImageButtonEndLength - tdTagContinued
                                 isMigrateSuccess = True
                                 ' After the removal, the text that followed the cell starts at
                                 ' tdTagContinued, so the search resumes there.
@@ -471,6 +473,9 @@ Namespace Designer
 
                     'find the end tag of the button tag - </GEN:BUTTON>
                     endOfButtonTagIndex = GetIndex(tableContents, "</\s*GEN:BUTTON\s*", i)
+                    If (GetIndex(tableContents, "<\s*GEN:BUTTON[^>]*/>", i) = i) Then
+                        endOfButtonTagIndex = -1
+                    End If
 
                     'If the end gen button end tag is found to be less than zero then we search for /> pattern which suggests it does not
                     'end in the former pattern of </gen:button> tag. 
@@ -568,6 +573,7 @@ Namespace Designer
                 Return returnIndex
             Catch ex As Exception
                 'Do nothing
+                Return -1
             End Try
 
         End Function
