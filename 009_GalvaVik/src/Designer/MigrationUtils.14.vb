@@ -96,8 +96,8 @@ Namespace Designer
             Dim widtAttributeLength As Integer
             ' All .html files under Menu Panels are searched, including subfolders.
             layoutfiles = FileUtils.FindFiles(New DirectoryInfo(_appPath + "\Menu Panels"), "*.html", True)
-            Try
-                For Each layoutFile In layoutfiles
+            For Each layoutFile In layoutfiles
+                Try
                     content = CommonUtils.ReadTextFile(layoutFile.FullName)
                     ' Only the first cell with class "menus" in each file is handled.
                     menuTdIndex = GetIndex(content, "<td\s*class\s*=\s*""menus""\s*", 0, False)
@@ -131,11 +131,11 @@ Namespace Designer
                     ' The checksum is refreshed for every layout file, edited or not, from the
                     ' content as it now stands.
                     UpdateCheckSum(layoutFile.FullName, content)
-                Next
 
-            Catch ex As Exception
-
-            End Try
+                Catch ex As Exception
+                    updated = False
+                End Try
+            Next
 
         End Function
         Private Sub UpdateCheckSum(ByVal filePath As String, ByRef layoutFileContent As String)
@@ -490,6 +490,7 @@ Namespace Designer
                                     ' Only fields whose column type is a date are changed here.
                                     If AppWizardUtils.isDate(objCol.Type) Then
                                         ' FieldValueStyle takes precedence over FieldDisplayStyle.
+                                        attributevalue = ""
                                         If attrGroup.IsAttributePresent("FieldValueStyle") Then
                                             attributevalue = attrGroup.GetAttribute("FieldValueStyle", Nothing)
                                         ElseIf attrGroup.IsAttributePresent("FieldDisplayStyle") Then
