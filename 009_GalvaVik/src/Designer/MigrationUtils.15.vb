@@ -75,10 +75,9 @@ Partial Class MigrationUtils
             Dim signInPageHasBeenCustomized As Boolean = File.Exists(signInXmlName)
 
             If (File.Exists(signInHtmlName)) Then DeleteFile(signInHtmlName, True)
-            ' Each remaining delete is tested against the html path, which the line above has just
-            ' removed.
-            If (File.Exists(signInHtmlName)) Then DeleteFile(signInPageName, True)
-            If (File.Exists(signInHtmlName)) Then DeleteFile(signInXmlName, True)
+            ' Each remaining delete is tested against its own path.
+            If (File.Exists(signInPageName)) Then DeleteFile(signInPageName, True)
+            If (File.Exists(signInXmlName)) Then DeleteFile(signInXmlName, True)
             If (File.Exists(signInVbFileName)) Then DeleteFile(signInVbFileName, True)
             If (File.Exists(signInCsFileName)) Then DeleteFile(signInCsFileName, True)
 
@@ -99,8 +98,8 @@ Partial Class MigrationUtils
             Dim signedOutPageHasBeenCustomized As Boolean = File.Exists(signedOutXmlName)
 
             If (File.Exists(signedOutHtmlName)) Then DeleteFile(signedOutHtmlName, True)
-            If (File.Exists(signedOutHtmlName)) Then DeleteFile(signedOutPageName, True)
-            If (File.Exists(signedOutHtmlName)) Then DeleteFile(signedOutXmlName, True)
+            If (File.Exists(signedOutPageName)) Then DeleteFile(signedOutPageName, True)
+            If (File.Exists(signedOutXmlName)) Then DeleteFile(signedOutXmlName, True)
             If (File.Exists(signedOutVbFileName)) Then DeleteFile(signedOutVbFileName, True)
             If (File.Exists(signedOutCsFileName)) Then DeleteFile(signedOutCsFileName, True)
 
