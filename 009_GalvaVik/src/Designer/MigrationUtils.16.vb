@@ -38,7 +38,7 @@ Partial Friend Class MigrationUtils
                 End If
             End If
 
-            If (colSpan > 0) Then
+            If (colSpan > 0) AndAlso k <= 2 Then
                 If k = 0 Then
                     If pnl.HasPageTotals Then
                         cell = LayoutDefinition.CreateCell("<GEN:Text Name=""" & pnl.PageTotalLabel & """ />")
