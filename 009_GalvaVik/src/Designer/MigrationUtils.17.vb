@@ -319,17 +319,18 @@ Partial Friend Class MigrationUtils
                                 Continue For
                             End If
                             For Each Cell As ColumnControl In row.Cell
-                                ' inRecordGrid and insideItemTemplate are only ever raised to True
-                                ' here and never reset, so the raised value carries into later
-                                ' cells of this call and into deeper recursion.
+                                ' inRecordGrid and insideItemTemplate are raised to True only for
+                                ' this cell and its deeper recursion, not for later cells or tags.
+                                Dim cellInRecordGrid As String = inRecordGrid
+                                Dim cellInsideItemTemplate As Boolean = insideItemTemplate
                                 If panel.Type = LayoutType.TableGrid Then
-                                    inRecordGrid = "True"
+                                    cellInRecordGrid = "True"
                                 End If
                                 If row.Type = RowSectionType.RepeatingControls Then
-                                    insideItemTemplate = True
+                                    cellInsideItemTemplate = True
                                 End If
-                                treatAs = GetInternalTreatAs_7_0_0(insideItemTemplate, panelComp, inRecordGrid)
-                                InsertComponentForControlInPanel_7_0_0(Cell.Value, compDef, panelComp, layoutDef, insideItemTemplate, panel.PanelControlName, treatAs, inRecordGrid)
+                                Dim cellTreatAs As String = GetInternalTreatAs_7_0_0(cellInsideItemTemplate, panelComp, cellInRecordGrid)
+                                InsertComponentForControlInPanel_7_0_0(Cell.Value, compDef, panelComp, layoutDef, cellInsideItemTemplate, panel.PanelControlName, cellTreatAs, cellInRecordGrid)
                             Next
                         Next
                     End If
