@@ -118,7 +118,8 @@ Partial Friend Class MigrationUtils
                 Dim isUpgrade As Boolean = False
                 Dim currentCBF As ComponentDefinition
                 ' A failure while loading, converting or saving one definition is caught and
-                ' dropped. The loop then moves on to the next file with no report.
+                ' dropped, as is the failure for each other .xml file GetCbfFileNames lists. The
+                ' loop then moves on to the next file.
                 Try
                     currentCBF = New ComponentDefinition(cbfPath)
                     If currentCBF IsNot Nothing Then
@@ -457,7 +458,7 @@ Partial Friend Class MigrationUtils
             ' There are two places it could be - in the save and new
             If savedOptionGroupPathTable.ContainsKey("NewPageOptions") AndAlso savedOptionGroupPathTable.ContainsKey("NewPageOptions\Workflow\SelectandShowRecord") AndAlso savedOptionGroupPathTable.ContainsKey("NewPageOptions\WebPageOptions\Workflow\SelectandShowRecord") Then
                 Dim dummyOptionGroup As OptionGroup = savedOptionGroupPathTable("NewPageOptions\Workflow\SelectandShowRecord")
-                OptionGroup.MoveOptionGroup(savedOptionGroupPathTable("NewPageOptions\Workflow"), savedOptionGroupPathTable("NewPageOptions\WebPageOptions\Workflow"), savedOptionGroupPathTable("NewPageOptions\WebPageOptions\Workflow\SelectandShowRecord"))
+                OptionGroup.MoveOptionGroup(savedOptionGroupPathTable("NewPageOptions\Workflow"), savedOptionGroupPathTable("NewPageOptions\WebPageOptions\Workflow"), dummyOptionGroup)
             End If
 
             ' Get the complete table below, before any moves. We need the OLD table so we can get the correct options into the correct groups.
