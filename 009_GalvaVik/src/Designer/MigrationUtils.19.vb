@@ -420,7 +420,7 @@ Partial Class MigrationUtils
                         End If
                     End If
                 Catch ex As Exception
-                    'do nothing
+                    Trace.TraceError("Migration 10.0.0 failed for " & cbfLoc & ": " & ex.ToString())
                 End Try
             End If
         Next
