@@ -138,7 +138,7 @@ Partial Friend Class MigrationUtils
         End If
 
 
-        If optionGroupTable.ContainsKey("NewPageOptions\PageCommonOptions\ModernLabelsInRepeaters") Then
+        If curOptionTable.ContainsKey("NewPageOptions\PageCommonOptions\ModernLabelsInRepeaters") Then
             [Option].MoveOption(optionGroupTable("NewPageOptions\PageCommonOptions"), optionGroupTable("NewPageOptions\WebPageOptions\Reports\EnhancedwithDetailbelow\ShowManyToMany_EnhancedWithDetailBelow"), curOptionTable("NewPageOptions\PageCommonOptions\ModernLabelsInRepeaters"))
             [Option].MoveOption(optionGroupTable("NewPageOptions\PageCommonOptions"), optionGroupTable("NewPageOptions\WebPageOptions\Reports\EnhancedwithDetailbelow\ShowTable_DTB_Parent"), curOptionTable("NewPageOptions\PageCommonOptions\ModernLabelsInRepeaters"))
             [Option].MoveOption(optionGroupTable("NewPageOptions\PageCommonOptions"), optionGroupTable("NewPageOptions\WebPageOptions\Reports\EnhancedwithDetailbelow\ShowTable_DTB_Child"), curOptionTable("NewPageOptions\PageCommonOptions\ModernLabelsInRepeaters"))
