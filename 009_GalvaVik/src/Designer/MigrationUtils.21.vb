@@ -607,6 +607,7 @@ Partial Class MigrationUtils
 
                     If foundMatch Then
                         AddMissingChildNodesToRight(leftNode, rightNode, configTags, index + 1)
+                        Exit For
                     End If
                 End If
             Next
