@@ -766,7 +766,7 @@ Partial Friend Class MigrationUtils
             projFile = solFile.SelectProjectForFile(fileName)
             If Not IsNothing(projFile) Then
                 If TestMode Then
-                    If Not PageUtils.IsWriteAllowed(fileName, False, False, "saved", False) Then ReadOnlyFiles.Add(projFile.ProjectFileName)
+                    If Not PageUtils.IsWriteAllowed(projFile.ProjectFileName, False, False, "saved", False) Then ReadOnlyFiles.Add(projFile.ProjectFileName)
                 Else
                     result = projFile.CreateAndAddNode(tag, projFile.BuildReferenceNode, "")
                     ' And does not short-circuit, so Save runs even when adding the node failed.
@@ -795,7 +795,7 @@ Partial Friend Class MigrationUtils
             projFile = solFile.SelectProjectForFile(projFilePath)
             If Not IsNothing(projFile) Then
                 If TestMode Then
-                    If Not PageUtils.IsWriteAllowed(fileName, False, False, "saved", False) Then ReadOnlyFiles.Add(projFile.ProjectFileName)
+                    If Not PageUtils.IsWriteAllowed(projFile.ProjectFileName, False, False, "saved", False) Then ReadOnlyFiles.Add(projFile.ProjectFileName)
                 Else
                     ' The old reference is removed first, so the project keeps one reference,
                     ' carrying the new hint path.
