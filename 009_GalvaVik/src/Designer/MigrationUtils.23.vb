@@ -75,7 +75,7 @@ Namespace Designer
                 ' even when the designer no longer defines it.
                 If _appSettings.GetOriginalVersionAsVersion < New Version(6, 2, 0) Then
                     For Each appSubGrp As OptionGroup In appOptionGroup.optiongroup
-                        If appSubGrp.name = "LargeListSelectorControls" Then
+                        If appSubGrp.name = "LargeListSelectorControls" AndAlso Not newGroups.Contains(appSubGrp) Then
                             newGroups.Add(appSubGrp)
                         End If
                     Next
