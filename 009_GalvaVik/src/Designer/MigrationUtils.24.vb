@@ -367,8 +367,10 @@ Partial Class MigrationUtils
                     End If
                 End If
             Catch ex As Exception
+                ShowMigrationMessage("Unable to update resource file " & appResx & ": " & ex.Message)
             End Try
         Catch ex As Exception
+            ShowMigrationMessage("Unable to read resource template " & templateResx & ": " & ex.Message)
         End Try
     End Sub
 
