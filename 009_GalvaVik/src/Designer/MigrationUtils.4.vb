@@ -406,7 +406,7 @@ Namespace Designer
                                 ReadOnlyFiles.Add(bindingFilepath)
 
                             End If
-                            Return
+                            Continue For
                         End If
 
 
