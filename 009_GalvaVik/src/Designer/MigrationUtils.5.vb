@@ -326,11 +326,11 @@ Partial Class MigrationUtils
 
                             sb.Replace("Producer>" + oldName + "<", "Producer>" + newName + "<")
                             sb.Replace("Producer>" + oldName + ".", "Producer>" + newName + ".")
-                            sb.Replace("." + oldName + "<Producer", "." + newName + "<Producer")
+                            sb.Replace("." + oldName + "</Producer", "." + newName + "</Producer")
 
                             sb.Replace("Consumer>" + oldName + "<", "Consumer>" + newName + "<")
                             sb.Replace("Consumer>" + oldName + ".", "Consumer>" + newName + ".")
-                            sb.Replace("." + oldName + "<Consumer", "." + newName + "<Consumer")
+                            sb.Replace("." + oldName + "</Consumer", "." + newName + "</Consumer")
 
                             ' DropDownList
                             sb.Replace("Name>" + oldName + "FilterDropDownList", "Name>" + newName + "FilterDropDownList")
