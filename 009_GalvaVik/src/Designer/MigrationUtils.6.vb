@@ -309,6 +309,7 @@ Partial Friend Class MigrationUtils
                     WriteFile(footerXMLPath, footerXmlText, False)
                     ShowChangedMessage(footerXMLPath)
                 Catch ex As Exception
+                    ShowMigrationMessage("Failed to migrate " + footerXMLPath + ". Reason: " + ex.Message)
                 End Try
             End If
 
@@ -485,7 +486,7 @@ Partial Friend Class MigrationUtils
             End If
 
             'Then add closing tags to img, meta, link, br tags.
-            If CloseTag("img", fileContentBldr) OrElse CloseTag("meta", fileContentBldr) OrElse CloseTag("link", fileContentBldr) OrElse CloseTag("br", fileContentBldr) Then
+            If CloseTag("img", fileContentBldr) Or CloseTag("meta", fileContentBldr) Or CloseTag("link", fileContentBldr) Or CloseTag("br", fileContentBldr) Then
                 layoutModified = True
             End If
 
