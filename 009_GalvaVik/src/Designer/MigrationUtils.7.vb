@@ -91,6 +91,7 @@ Namespace Designer
                     End If
                 Catch ex As Exception
                     'Bad xml files, don't need to migrate these files.
+                    migrated = False
                 End Try
 
             End If
@@ -145,6 +146,8 @@ Namespace Designer
                     ' "</td>" and "</th>" have the same length, so positions in the unrefreshed
                     ' matchStr stay valid after each replace.
                     fileContentBldr.Replace("</td>", "</th>", closeIndex, "</td>".Length)
+                Else
+                    Exit While
                 End If
                 index = matchStr.IndexOf("<th class=""header_cell""", closeIndex, System.StringComparison.InvariantCulture)
             End While
@@ -207,9 +210,9 @@ Namespace Designer
                 ' The attribute is acted on only when it appears before the first ">" after the
                 ' match, that is, inside the matched tag itself.
                 If (attIndex > -1 AndAlso attIndex < endIndex) Then
-                    attEndIndex = fileContent.IndexOf("""", attIndex + attribute.Length + 1, System.StringComparison.InvariantCulture)
+                    attEndIndex = fileContent.IndexOf("""", attIndex + attribute.Length + 2, System.StringComparison.InvariantCulture)
                     If (attEndIndex > -1 AndAlso attEndIndex < endIndex) Then
-                        fileContentBldr.Remove(attIndex, attEndIndex - attEndIndex + 1)
+                        fileContentBldr.Remove(attIndex, attEndIndex - attIndex + 1)
                         fileContent = fileContentBldr.ToString()
                         modified = True
                     End If
