@@ -72,6 +72,8 @@ Namespace Designer
                             ' characters 100 to 399 are searched, and the closing table tag is
                             ' excluded.
                             htmlContent.Replace(s1, s2, tblIndex, tblLength)
+                            contentLower = StringUtils.InvariantLCase(htmlContent.ToString())
+                            tblEndIndex = contentLower.IndexOf(tbEnd, tblIndex, StringComparison.InvariantCulture)
 
                             ' Create new checkbox compositor
                             Dim comp1 As New ComponentAttributeGroup(toggleName, "Selection")
