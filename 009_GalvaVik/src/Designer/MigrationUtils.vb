@@ -315,7 +315,7 @@ Namespace Designer
                     End If
                 Next
                 If ReadOnlyFiles.Count > 0 Then
-                    Return False
+                    Return True
                 End If
             End If
         End Function
@@ -374,7 +374,7 @@ Namespace Designer
 
                 Return False
             Catch ex As Exception
-                Return False
+                Throw
             End Try
         End Function
 
