@@ -659,6 +659,7 @@ Friend Class NewPageTransform
                 If IsNothing(pnl.LayoutDef) OrElse (Not IsNothing(pnlListForLayoutDef) AndAlso pnlListForLayoutDef.ContainsKey(pnl.Name)) Then
                     Dim layoutDef As LayoutDefinition = GetLyoutDefForPanel(pnl, pageDef, schema)
                     If Not IsNothing(layoutDef) AndAlso Not IsNothing(pnl) Then
+                        pnl.LayoutDef = layoutDef
                         pnl.IsLayoutProforma = False
                     End If
                 Else
