@@ -199,8 +199,9 @@ Namespace Designer
             Me.PageDefSerInst = PageDefInst
             Me.ProcessedPanelList = New Collections.Hashtable
             Me.TabContainerHashTab = New Collections.Hashtable
-            ' This constructor leaves LayoutChildPanelList as Nothing. GetChildPanelNameFromList
-            ' checks for that and returns an empty string.
+            Me.LayoutChildPanelList = New Collections.Hashtable
+            ' GetChildPanelNameFromList also checks for a missing list and returns an empty
+            ' string.
             _instance = Me
         End Sub
 
@@ -321,7 +322,7 @@ Namespace Designer
             Dim pnl As PanelControl = Me.GetCurrentPanel(panelName)
 
             For Each panel As PanelControl In PageDef.Panels
-                If panel.InsideControl = panel.Name OrElse pnl.InsideControl = "" Then
+                If panel.InsideControl = pnl.Name Then
                     If GalvaVik.Designer.PanelTemplateManager.GetChildDefaultLocation(pnl) = PanelsLocationType.AltRow Then
                         count = count + 1
                     End If
@@ -632,7 +633,7 @@ Namespace Designer
                 End If
                 Return ""
             Catch ex As Exception
-                Throw New Exception(ex.InnerException.ToString())
+                Throw New Exception(If(ex.InnerException IsNot Nothing, ex.InnerException.ToString(), ex.Message), ex)
             End Try
         End Function
 
