@@ -474,7 +474,7 @@ Namespace Designer
             End Get
             Set(ByVal Value As String)
                 _rolesTable = Value
-                UpdateSetting(DesignerSettings.ConfigurationKey.RolesTable, Value.ToString)
+                UpdateSetting(DesignerSettings.ConfigurationKey.RolesTable, Value)
             End Set
         End Property
         Private _rolesTable As String
