@@ -32,6 +32,7 @@ Namespace Designer
             ' Waits with no timeout. Process signals in Finally, so this also returns when opening
             ' throws.
             _Done.WaitOne()
+            _Done.Close()
 
             ' raise done event on UI thread.
             EndOpenApplication.Invoke()
