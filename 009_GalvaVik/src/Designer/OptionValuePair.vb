@@ -61,7 +61,7 @@ Namespace Designer
 			End If
 			Dim lUpperValue As String = CType(value.ToUpper(System.Globalization.CultureInfo.InvariantCulture), String)
 			If multiSelect Then
-				If selectedList.IndexOf(lUpperValue & ",", StringComparison.InvariantCulture) >= 0 OrElse selectedList.IndexOf("," & lUpperValue, StringComparison.InvariantCulture) >= 0 OrElse selectedList = lUpperValue Then
+				If ("," & selectedList & ",").IndexOf("," & lUpperValue & ",", StringComparison.InvariantCulture) >= 0 OrElse selectedList = lUpperValue Then
 					strSelected = "SELECTED"
 				End If
 			Else
