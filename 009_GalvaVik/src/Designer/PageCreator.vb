@@ -271,8 +271,11 @@ Namespace Designer
                 ' GetLayoutDefinition transforms with it cleared, and it has to be cleared again
                 ' before another page is built.
                 LayoutTransformCodeGen.EnableNonScrollingTitle = True
-                layoutDefStr = BuildLayoutDef(pgDefPath)
-                LayoutTransformCodeGen.EnableNonScrollingTitle = False
+                Try
+                    layoutDefStr = BuildLayoutDef(pgDefPath)
+                Finally
+                    LayoutTransformCodeGen.EnableNonScrollingTitle = False
+                End Try
 
                 Dim layoutReader As New StringReader(layoutDefStr)
                 Dim layoutDefXmlReader As New XmlTextReader(layoutReader)
@@ -684,8 +687,9 @@ Namespace Designer
                             tagPlaceHolderScriptManager = "{PlaceHolderScriptManager}"
                             If DesignerSettings.Current.ApplicationType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet Then
                                 tagPlaceHolderScriptMobile = "&amp;lt;asp:ScriptManager ID=""scriptManager1"" runat=""server"" EnablePartialRendering=""True"" EnablePageMethods=""True"" EnableScriptGlobalization=""True"" EnableScriptLocalization=""True"" /&amp;gt;"
+                            Else
+                                tagPlaceHolderScriptMobile = "&amp;lt;asp:ToolkitScriptManager ID=""scriptManager1"" runat=""server"" EnablePartialRendering=""True"" EnablePageMethods=""True"" EnableScriptGlobalization=""True"" EnableScriptLocalization=""True"" /&amp;gt;"
                             End If
-                            tagPlaceHolderScriptMobile = "&amp;lt;asp:ToolkitScriptManager ID=""scriptManager1"" runat=""server"" EnablePartialRendering=""True"" EnablePageMethods=""True"" EnableScriptGlobalization=""True"" EnableScriptLocalization=""True"" /&amp;gt;"
                             Dim addScriptManager As Boolean = AppInfoSettings.Current.GetOptionBoolean("AddScriptManager", "NewPageOptions/MasterPages", True)
                             ' The script manager token is emptied only when AddScriptManager is
                             ' off and the SharePoint type is Full; otherwise it receives the tag
