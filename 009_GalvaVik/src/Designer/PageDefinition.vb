@@ -488,6 +488,7 @@ Namespace Designer
         End Function
 
         Public Function GetPanelByID(ByVal id As Integer) As PanelControl
+            If IsNothing(Me.Panels) Then Return Nothing
             For Each p As PanelControl In Me.Panels
                 If p.ID = id Then
                     Return p
