@@ -75,6 +75,19 @@ Public Class DesignerLibraryCdfEditTests
     End Sub
 
     <Fact>
+    Public Sub RenamingAPaginationLeavesTheOtherPaginationsLabelsAlone()
+        Dim definition As ComponentDefinition = ComponentDefinition.GetCompDefFromXMLStr(Page)
+        For Each name As String In {"Pagination", "Pagination1"}
+            definition.AddCompositor(name, New ComponentAttributeGroup(name, "Pagination"))
+        Next
+        definition.GetCompositor("OrdersTableControl").CreateOrUpdatePassthroughAttribute("PaginationCurrentPage", "Pagination-CurrentPage,Pagination1-CurrentPage")
+
+        PanelBinder.RenameCompositor("Pagination", "OrdersPagination", definition)
+
+        Assert.Equal("OrdersPagination-CurrentPage,Pagination1-CurrentPage", definition.GetCompositor("OrdersTableControl").GetPropertyString("PaginationCurrentPage", False, Nothing))
+    End Sub
+
+    <Fact>
     Public Sub ListFieldsOfAPanelAndGalleryPanelsAreFoundByStyle()
         Dim definition As ComponentDefinition = ComponentDefinition.GetCompDefFromXMLStr(Page)
         For Each field As String() In {({"StatusList", "DropDownList", "OrdersTableControl"}), ({"CityText", "TextBox", "OrdersTableControl"}), ({"CountryList", "ListBox", "CustomersRecord"})}

@@ -590,7 +590,7 @@ Friend Class PanelBinder
     ''' <param name="htmlText">HTML text.</param>
     ''' <remarks></remarks>
     Friend Sub BindHTML(ByVal name As String, ByVal htmlText As String, ByVal isResourceReference As Boolean, ByVal insideControlName As String, ByVal isInsideItemTemplate As Boolean)
-        BindText(name, htmlText, isResourceReference, insideControlName, isInsideItemTemplate, CdfComponent)
+        BindHTML(name, htmlText, isResourceReference, insideControlName, isInsideItemTemplate, CdfComponent)
     End Sub
 
     ''' <summary>
@@ -1899,7 +1899,7 @@ Friend Class PanelBinder
 
         End If
 
-        If isPlaceHolder Then
+        If isPlaceHolder AndAlso textType = Cdf.Generated.PassThroughValueType.Literal Then
             Dim componentType As String = "Table"
             If (PanelTemplateManager.IsRecordPanel(panelType)) Then
                 componentType = "Record"
@@ -3313,8 +3313,8 @@ Friend Class PanelBinder
                         Dim label_cc As String = ""
                         ' Takes the text between the first '{' and the ':' after it.
                         ' '{Record1ItemTemplate:ControlName}' gives 'Record1ItemTemplate'. If that
-                        ' text contains oldName, it is replaced by the item template record
-                        ' control ID for newName.
+                        ' text is the item template record control ID for oldName, it is replaced
+                        ' by the item template record control ID for newName.
                         If Not String.IsNullOrEmpty(button_value) Then
                             ' check for {Record1ItemTemplate:ControlName} format
                             Dim array1 As String() = Split(button_value, "{")
@@ -3328,31 +3328,31 @@ Friend Class PanelBinder
                             End If
                         End If
 
-                        If label_cc.Length > 0 AndAlso label_cc.Contains(oldName) Then
+                        If label_cc.Length > 0 AndAlso label_cc = NamingPolicy.GetItemTemplateRecordControlId(oldName) Then
                             button_value = button_value.Replace(label_cc, NamingPolicy.GetItemTemplateRecordControlId(newName))
                             compositorAttribGroup.CreateOrUpdatePassthroughAttribute(pkey, button_value)
                         End If
                     End If
 
                     ' Values like 'Pagination1-CurrentPage' come from HookupPaginationLabels. The
-                    ' 'oldName-' test ignores case. Replace then changes every case-sensitive
-                    ' occurrence of oldName in the list, so 'Pagination1-CurrentPage' becomes
+                    ' 'oldName-' test ignores case. Each list entry starting with 'oldName-' then
+                    ' gets newName in place of oldName, so 'Pagination1-CurrentPage' becomes
                     ' 'Pagination2-CurrentPage'.
                     If StringUtils.InvariantUCase(pkey).Equals(StringUtils.InvariantUCase(PaginationCurrentPage)) AndAlso StringUtils.InvariantUCase(compositorAttribGroup.GetPropertyString(pkey, False, Nothing)).Contains(StringUtils.InvariantUCase(oldName + "-")) Then
                         Dim value As String = compositorAttribGroup.GetPropertyString(pkey, False, Nothing)
-                        value = value.Replace(oldName, newName)
+                        value = RenamePaginationIds(value, oldName, newName)
                         compositorAttribGroup.CreateOrUpdatePassthroughAttribute(pkey, value)
                     End If
 
                     If StringUtils.InvariantUCase(pkey).Equals(StringUtils.InvariantUCase(PaginationTotalItems)) AndAlso StringUtils.InvariantUCase(compositorAttribGroup.GetPropertyString(pkey, False, Nothing)).Contains(StringUtils.InvariantUCase(oldName + "-")) Then
                         Dim value As String = compositorAttribGroup.GetPropertyString(pkey, False, Nothing)
-                        value = value.Replace(oldName, newName)
+                        value = RenamePaginationIds(value, oldName, newName)
                         compositorAttribGroup.CreateOrUpdatePassthroughAttribute(pkey, value)
                     End If
 
                     If StringUtils.InvariantUCase(pkey).Equals(StringUtils.InvariantUCase(PaginationTotalPages)) AndAlso StringUtils.InvariantUCase(compositorAttribGroup.GetPropertyString(pkey, False, Nothing)).Contains(StringUtils.InvariantUCase(oldName + "-")) Then
                         Dim value As String = compositorAttribGroup.GetPropertyString(pkey, False, Nothing)
-                        value = value.Replace(oldName, newName)
+                        value = RenamePaginationIds(value, oldName, newName)
                         compositorAttribGroup.CreateOrUpdatePassthroughAttribute(pkey, value)
                     End If
 
@@ -3366,7 +3366,7 @@ Friend Class PanelBinder
 
                     If StringUtils.InvariantUCase(pkey).Equals(StringUtils.InvariantUCase(PaginationPageSize)) AndAlso StringUtils.InvariantUCase(compositorAttribGroup.GetPropertyString(pkey, False, Nothing)).Contains(StringUtils.InvariantUCase(oldName + "-")) Then
                         Dim value As String = compositorAttribGroup.GetPropertyString(pkey, False, Nothing)
-                        value = value.Replace(oldName, newName)
+                        value = RenamePaginationIds(value, oldName, newName)
                         compositorAttribGroup.CreateOrUpdatePassthroughAttribute(pkey, value)
                     End If
                 Next
@@ -3385,6 +3385,21 @@ Friend Class PanelBinder
         Next
 
     End Sub
+
+    ''' <summary>
+    ''' Replaces oldName with newName at the start of each comma-separated entry that begins with
+    ''' 'oldName-', ignoring case. Other entries are kept as they are.
+    ''' </summary>
+    Private Shared Function RenamePaginationIds(ByVal value As String, ByVal oldName As String, ByVal newName As String) As String
+        Dim entries As String() = value.Split(New Char() {","c})
+        For i As Integer = 0 To entries.Length - 1
+            Dim entry As String = entries(i).Trim()
+            If StringUtils.InvariantUCase(entry).StartsWith(StringUtils.InvariantUCase(oldName + "-")) Then
+                entries(i) = newName + entry.Substring(oldName.Length)
+            End If
+        Next
+        Return String.Join(",", entries)
+    End Function
 
     ''' <summary>
     ''' Wrapper for compositor creation.
