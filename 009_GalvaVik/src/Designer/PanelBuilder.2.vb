@@ -41,7 +41,7 @@ Namespace Designer
 
 				ExpandTableTemplate()
 
-				BindTableTemplate(PanelProps.PanelTemplateObj.DeviceSize)
+				BindTableTemplate(deviceSize)
 
 			ElseIf PanelProps.PanelTemplateObj.PanelType = "Sign In" Then
 				BindSignInTemplate()
