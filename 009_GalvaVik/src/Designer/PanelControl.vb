@@ -1212,16 +1212,18 @@ Namespace Designer
                     Me.PageTotalLabel = recInfo.PageTotalControlName
                 End If
                 ' Replaces the GrandTotalLabel set above. The generated fallback uses the
-                ' "PageTotalLabel" base, the same base as the page total label.
+                ' "GrandTotalLabel" base.
                 If recInfo.GrandTotalControlName Is Nothing Then
-                    Me.GrandTotalLabel = pgDef.GetUniqueName("PageTotalLabel", True)
+                    Me.GrandTotalLabel = pgDef.GetUniqueName("GrandTotalLabel", True)
                 Else
                     Me.GrandTotalLabel = recInfo.GrandTotalControlName
                 End If
 
-                ' Overwrites the PanelStyle that GetPanelPathFromRecordinfo set from the panel
-                ' path, so the prototype's style wins.
-                Me.PanelStyle = panelPrototype.PanelStyle
+                ' Keeps the PanelStyle that GetPanelPathFromRecordinfo set from the panel path;
+                ' the prototype's style is used only when none was set.
+                If Me.PanelStyle Is Nothing OrElse Me.PanelStyle.Trim() = "" Then
+                    Me.PanelStyle = panelPrototype.PanelStyle
+                End If
                 Me.Pagination = recInfo.Pagination
                 ' Resets the layout to the constructor default even when a different value was
                 ' stored.
@@ -1403,7 +1405,7 @@ Namespace Designer
                         ' that it is a button that we should show as some dotnetproperties
                         ' entries will be cleared.
                         '--------------------------------------------------------------- 
-                        Dim buttonCompositor As ComponentAttributeGroup
+                        Dim buttonCompositor As ComponentAttributeGroup = Nothing
                         If compDefinition.IsCompositorExisting(btnInfo.Name) Then
                             buttonCompositor = compDefinition.GetCompositor(btnInfo.Name, False)
                         End If
@@ -1535,13 +1537,13 @@ Namespace Designer
         Private Sub InitialiseGrandTotals(ByVal recInfo As DesignerUI.PageBuilder.RecordInfo)
             ' Emits one grand total per FieldValue in the same order, so totals line up with the
             ' value columns. A field without a configured total gets a "&nbsp;" placeholder.
-            ' FieldValues must not be Nothing here, since Length is read directly. When the record
+            ' With FieldValues Nothing or empty, nothing is built. When the record
             ' has no grand totals at all, GrandTotals and HasGrandTotals are left unchanged.
             If recInfo Is Nothing Then
                 Return
             End If
 
-            If Me.FieldValues.Length = 0 Then
+            If Me.FieldValues Is Nothing OrElse Me.FieldValues.Length = 0 Then
                 Return
             End If
 
@@ -1592,7 +1594,7 @@ Namespace Designer
                 Return
             End If
 
-            If Me.FieldValues.Length = 0 Then
+            If Me.FieldValues Is Nothing OrElse Me.FieldValues.Length = 0 Then
                 Return
             End If
 
@@ -1914,10 +1916,10 @@ Namespace Designer
                         flInfo.AboveColumnFilterButtonName = fltrInfo.AboveColumnFilterButtonName
                         flInfo.SortByName = fltrInfo.SortByName
                         flInfo.FieldName = fltrInfo.FieldName
-                        ' The filter's field must resolve to a column, since DisplayName is read
-                        ' here before any Nothing check. Example: a column shown as "Order Date"
+                        ' The column's DisplayName is used when the field resolves to a column,
+                        ' otherwise the field name. Example: a column shown as "Order Date"
                         ' gives the base "Order DateLabel" before GetVbName and GetUniqueName.
-                        flInfo.FilterLabel = pageDef.GetUniqueName(BaseClasses.Data.BaseColumn.GetVbName(ColDef.DisplayName + "Label"), True)
+                        flInfo.FilterLabel = pageDef.GetUniqueName(BaseClasses.Data.BaseColumn.GetVbName(If(ColDef IsNot Nothing, ColDef.DisplayName, fltrInfo.FieldName) + "Label"), True)
                         flInfo.FilterStyle = "DropDownList"
                         flInfo.FilterType = "FieldFilter"
                         If Not ColDef Is Nothing AndAlso AppWizardUtils.isDate(ColDef.Type) Then
@@ -2310,12 +2312,12 @@ Namespace Designer
 
             Dim newQuery As New QueryType
             Dim leftQueryContent As New QueryContentType
-            leftQueryContent.Type = QueryContentTypeType.TableField
+            leftQueryContent.Type = leftType
             leftQueryContent.Prefix = leftPrefix
             leftQueryContent.Suffix = leftSuffix
 
             Dim rightQueryContent As New QueryContentType
-            rightQueryContent.Type = QueryContentTypeType.Control
+            rightQueryContent.Type = rightType
             rightQueryContent.Prefix = rightPrefix
             rightQueryContent.Suffix = rightSuffix
 
