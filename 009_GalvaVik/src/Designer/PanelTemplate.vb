@@ -440,9 +440,8 @@ Namespace Designer
 		'Returns true if the button is supported, false if not.
 		Default Friend ReadOnly Property IsButtonSupported(ByVal buttonAction As ButtonActionTypes) As Boolean
 			Get
-				' Only table panels can answer True. A record panel always gets False here, even
-				' when its _ButtonsSupported holds Cancel, Save or OK.
-				If Me.IsTablePanel Then
+				' Only table and record panels can answer True.
+				If Me.IsTablePanel OrElse Me.IsRecordPanel Then
 					'Make sure that the Template Properties are Initialized
 					InitializeTemplateProperties()
 
@@ -466,7 +465,7 @@ Namespace Designer
 				End If
 
 				' Every check below goes through IsButtonSupported, so this branch returns True
-				' only when the template is also a table panel.
+				' only when the template is also a table or record panel.
 				If recordPanel Then
 					If IsButtonSupported(ButtonActionTypes.CancelButton) OrElse _
 						IsButtonSupported(ButtonActionTypes.OKButton) OrElse _
