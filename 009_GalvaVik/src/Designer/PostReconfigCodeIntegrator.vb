@@ -69,11 +69,11 @@ Namespace Designer
                         ' Panels whose flags are all False are skipped. A missing key reads as
                         ' Nothing, which CBool turns into False.
                         If changedRegion.ContainsValue(True) Then
-                            ' EntirePage takes priority: NewContent is returned at once, and any
+                            ' EntirePage takes priority: the patched new content is returned at once, and any
                             ' remaining panels are not processed.
                             If CBool(changedRegion(RegionChangeObject.ChangableRegions.EntirePage)) Then
                                 ReplaceFileWithNewContent()
-                                Return NewContent
+                                Return NewContentParser.ConvertToString()
                             End If
                             ' A whole-panel replacement already covers the finer regions, so their
                             ' flags are ignored for this panel.
@@ -107,6 +107,7 @@ Namespace Designer
                     Return CurrentParser.ConvertToString()
                 End If
             Catch ex As Exception
+                Throw
             Finally
                 ' Both parsers are disposed on every path, including the early returns.
                 CurrentParser.Dispose()
@@ -147,7 +148,7 @@ Namespace Designer
             For Each newTag In newContentTagList
                 matchingNmidAttr = newTag.Attributes.Item("NAME").Value
                 patchTag = CurrentParser.GetTagById(matchingNmidAttr)
-                If matchingNmidAttr.Equals(ControlName) Then
+                If matchingNmidAttr.Equals(ControlName) OrElse patchTag Is Nothing Then
                 Else
                     newTag.Replace(patchTag)
                 End If
