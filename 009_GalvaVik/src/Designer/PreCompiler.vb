@@ -130,7 +130,7 @@ Namespace Designer
             Dim fsInfo As IO.FileSystemInfo
             For Each fsInfo In dirInfo.GetFileSystemInfos
                 If TypeOf fsInfo Is IO.DirectoryInfo Then
-                    FindAppPages(homeURL, fsInfo, pages, level + 1)
+                    FindAppPages(homeURL & "/" & fsInfo.Name, fsInfo, pages, level + 1)
                 Else
                     Dim fInfo As New IO.FileInfo(fsInfo.FullName)
                     ' The comparison is case-sensitive, so files ending in ".ASPX" are not
@@ -139,7 +139,7 @@ Namespace Designer
                         If level = 0 Then
                             pages.Add(homeURL & "/" & fsInfo.Name)
                         Else
-                            pages.Add(homeURL & "/" & dirInfo.Name & "/" & fsInfo.Name)
+                            pages.Add(homeURL & "/" & fsInfo.Name)
                         End If
                     End If
                 End If
