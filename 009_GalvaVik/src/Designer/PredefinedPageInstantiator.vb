@@ -229,7 +229,7 @@ Friend Class PredefinedPageInstantiator
 				End If
 			Catch ex As Exception
 				' if there is any problem processing layout file, 
-				PreDefinedPageProps.ErrorMessage = errMsg
+				PreDefinedPageProps.ErrorMessage = ex.Message
 				' Only exceptions that Process does not catch itself arrive here, for example from
 				' the template scan. The page is then downgraded to a custom page.
 				PreDefinedPageProps.FileType = AlreadyUsedFile.FileType.Other
@@ -321,8 +321,8 @@ Friend Class PredefinedPageInstantiator
 							PreDefinedPageProps.PanelProps.PanelTemplateObj.Theme = theme
 							PreDefinedPageProps.PanelProps.PanelTemplateObj.Description = templateDescription
 
-							If Not System.IO.File.Exists(PreDefinedPageProps.PagePanelProps.PanelTemplateObj.FilePath) AndAlso Not PreDefinedPageProps.PagePanelProps.PanelTemplateObj.FilePath.EndsWith("Master Page.html") Then
-								errStr = "The page template file used to create the layout file does not exist. [" & PreDefinedPageProps.PagePanelProps.PanelTemplateObj.FilePath & "]"
+							If Not System.IO.File.Exists(PreDefinedPageProps.PanelProps.PanelTemplateObj.FilePath) AndAlso Not PreDefinedPageProps.PanelProps.PanelTemplateObj.FilePath.EndsWith("Master Page.html") Then
+								errStr = "The page template file used to create the layout file does not exist. [" & PreDefinedPageProps.PanelProps.PanelTemplateObj.FilePath & "]"
 								returnVal = False
 								Exit For
 							End If
