@@ -41,6 +41,7 @@ Namespace Designer
             If oldCurrentDirectory <> binPath Then
                 System.Environment.CurrentDirectory = binPath
             End If
+            Try
             'load copy rules from file
             Dim copyRules As CopyTemplateRules = CopyTemplateRules.GetFromXML(copyRulesPath)
             'loops information
@@ -69,6 +70,9 @@ Namespace Designer
                     Extract("vs2013", "WAP", lang, copyRules, codePath, folderExt)
                 Next
             Next
+            Finally
+                System.Environment.CurrentDirectory = oldCurrentDirectory
+            End Try
         End Sub
 
         ''' <summary>
