@@ -1949,7 +1949,7 @@ Namespace Designer
                 Dim packageLocation As String
                 packageLocation = packagePath + "\" + applicationName + ".zip"
 
-                fileContentBuilder = GetFileContentReplacement(Nothing, filePath, fileContents, fileContentBuilder, PUBLISH_PACKAGE_LOCATION, packagePath, addFileReferenceForFileNeeded)
+                fileContentBuilder = GetFileContentReplacement(Nothing, filePath, fileContents, fileContentBuilder, PUBLISH_PACKAGE_LOCATION, packageLocation, addFileReferenceForFileNeeded)
 
                 fileContentBuilder = GetFileContentReplacement(Nothing, filePath, fileContents, fileContentBuilder, TEMPLATE_DEFAULT_PROJECT_VAR, applicationName, addFileReferenceForFileNeeded)
 
