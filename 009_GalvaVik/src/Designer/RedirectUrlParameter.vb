@@ -183,6 +183,7 @@ Namespace Designer
             paramName = paramArr(0)
             paramvalue = paramArr(1)
             rup = New RedirectUrlParameter(paramName, paramvalue)
+            rup.Key = KeyType.CONSTANT
 
             ' No braces, or '}' before '{', leaves the value as plain text.
             If paramvalue.IndexOf("{"c) < 0 Or paramvalue.IndexOf("}"c) < 0 _
@@ -237,7 +238,7 @@ Namespace Designer
 
                 ' Aliases ID, CV, CVS and CDV map to PK, FV, FVS and FDV, and ToString writes the
                 ' canonical names. Any other key throws, and CONSTANT and TableName are never
-                ' produced here.
+                ' produced by this Select.
                 Select Case BaseClasses.Utils.StringUtils.InvariantUCase(expressions)
                     Case "ID", "PK"
                         rup.Key = KeyType.PK
