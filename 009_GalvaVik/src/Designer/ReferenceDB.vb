@@ -76,7 +76,7 @@ Friend Class ReferenceDB
         For Each t As ReferenceTable In DBTables
             str = str + t.ToCode()
         Next
-        str = str + "End Database """ + DBName + """" + vbCrLf
+        str = str + "' End Database """ + DBName + """" + vbCrLf
         Return str
     End Function
 
