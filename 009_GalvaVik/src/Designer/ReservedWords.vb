@@ -36,8 +36,14 @@ Class ReservedWords
             ' Creation and loading happen together, so a new instance is always parsed before it
             ' is returned.
             If _instance Is Nothing Then
-                _instance = New ReservedWords()
-                _instance.ParseXML()
+                SyncLock GetType(ReservedWords)
+                    If _instance Is Nothing Then
+                        Dim inst As New ReservedWords()
+                        inst.ParseXML()
+                        Threading.Thread.MemoryBarrier()
+                        _instance = inst
+                    End If
+                End SyncLock
             End If
 
             Return _instance
