@@ -61,9 +61,10 @@ Class RestfulServerPart
 #Region "public methods"
     Private Sub ParseXML()
         Dim serializer As New XmlSerializer(GetType(ServerPart))
-        Dim stream As New FileStream(SharedUtils.GetDesignerPath("", "ReservedNameRestful.xml"), FileMode.Open)
         Dim instance As ServerPart
-        instance = CType(serializer.Deserialize(stream), ServerPart)
+        Using stream As New FileStream(SharedUtils.GetDesignerPath("", "ReservedNameRestful.xml"), FileMode.Open)
+            instance = CType(serializer.Deserialize(stream), ServerPart)
+        End Using
         ' Each section replaces its list. A repeated section keeps only its last occurrence, and a
         ' missing one leaves its list Nothing.
         For Each item In instance.Items
