@@ -231,7 +231,7 @@ Namespace Designer
                 Dim dbc As BaseClasses.Configuration.DatabaseConnection
                 For Each spconn As SPConnection In _SPConnectionsList
                     dbc = spconn.GetDatabaseConnection()
-                    If dbc.DatabaseServer.ToLowerInvariant() = serverName.ToLowerInvariant() Then
+                    If Not dbc Is Nothing AndAlso Not dbc.DatabaseServer Is Nothing AndAlso dbc.DatabaseServer.ToLowerInvariant() = serverName.ToLowerInvariant() Then
                         retList.Add(dbc)
                     End If
                 Next
@@ -418,7 +418,7 @@ Namespace Designer
             Dim dbc As BaseClasses.Configuration.DatabaseConnection
             For Each spconn As SPConnection In _SPConnectionsList
                 dbc = spconn.GetDatabaseConnection()
-                If dbc.DatabaseServer.ToLowerInvariant() = serverName.ToLowerInvariant() AndAlso dbc.DatabaseName.ToLowerInvariant() = dbName.ToLowerInvariant() Then
+                If Not dbc Is Nothing AndAlso Not dbc.DatabaseServer Is Nothing AndAlso Not dbc.DatabaseName Is Nothing AndAlso dbc.DatabaseServer.ToLowerInvariant() = serverName.ToLowerInvariant() AndAlso dbc.DatabaseName.ToLowerInvariant() = dbName.ToLowerInvariant() Then
                     spconn.Selected = True
                     ret = True
                 Else
