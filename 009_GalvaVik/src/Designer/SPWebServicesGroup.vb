@@ -249,11 +249,12 @@ Class SPWebServicesGroup
     End Sub
     Private Function GetSiteDataWebServicesUrlFromurl(ByVal url As String) As String
         Try
-            url.Replace("\", "/")
+            url = url.Replace("\", "/")
             If url Is Nothing OrElse url.Trim = "" Then
                 Return ""
             End If
             Dim protocol As String = "http://"
+            If url.IndexOf("https://", StringComparison.InvariantCultureIgnoreCase) >= 0 Then protocol = "https://"
 
             Dim posProtocol As Integer = url.IndexOf(protocol, StringComparison.InvariantCultureIgnoreCase)
             If posProtocol < 0 Then
@@ -375,11 +376,12 @@ Class SPWebServicesGroup
 
     Private Function GetServerUrlFromUrl(ByVal url As String) As String
         Try
-            url.Replace("\", "/")
+            url = url.Replace("\", "/")
             If url Is Nothing OrElse url.Trim = "" Then
                 Return ""
             End If
             Dim protocol As String = "http://"
+            If url.IndexOf("https://", StringComparison.InvariantCultureIgnoreCase) >= 0 Then protocol = "https://"
             Dim posProtocol As Integer = url.IndexOf(protocol, StringComparison.InvariantCultureIgnoreCase)
             If posProtocol < 0 Then
                 Return ""
@@ -396,7 +398,7 @@ Class SPWebServicesGroup
     End Function
     Private Function GetSiteNameFromUrl(ByVal url As String) As String
         Try
-            url.Replace("\", "/")
+            url = url.Replace("\", "/")
             If url Is Nothing OrElse url.Trim = "" Then
                 Return ""
             End If
