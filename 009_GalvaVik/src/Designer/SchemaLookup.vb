@@ -179,7 +179,9 @@ Namespace Designer
 				' Readers are flushed but stay in the cache.
 				For Each item As DictionaryEntry In _schemaReaders
 					Dim reader As ISchemaReader = CType(item.Value, ISchemaReader)
-					reader.Flush()
+					If reader IsNot Nothing Then
+						reader.Flush()
+					End If
 				Next
 			End If
 			If resetReportsTab Then
@@ -515,6 +517,9 @@ Namespace Designer
 									dbConnection = GalvaVik.CSharpUtilities.SqlServerCe.SqlServerCeProvider.GetConnection(GalvaVik.CSharpUtilities.SqlServerCe.SqlServerCeProvider.SqlServerCeVersion.SqlServerCe40, dbConnectionString)
 									dbConnection.Open()
 									dbConnection.Close()
+								Else
+									errorMessage = ex2.Message
+									Return False
 								End If
 							Catch ex3 As Exception
 								errorMessage = ex3.Message
@@ -583,7 +588,7 @@ Namespace Designer
 			' An unknown name passes Nothing to VerifyConnection, which throws.
 			dbConnection = connections.Item(connectionName)
 
-			Return VerifyConnection(dbConnection, errorMessage)
+			Return VerifyConnection(dbConnection, errorMessage) AndAlso VerifyUserPermission(dbConnection, errorMessage)
 
 		End Function
 
