@@ -213,7 +213,7 @@ Namespace Designer.SchemaManagement
                                     ":  removed " & compositortype & _
                                     " control " & cdfChange.CompositorName)
                                 Continue For
-                            ElseIf compositortype = "Record" Then
+                            ElseIf layouts IsNot Nothing AndAlso compositortype = "Record" Then
                                 RemoveCompositorAndLayoutDefinition(cdfChange.CompositorName, CompDef, layouts)
                                 ' RemoveCompositorAndLayoutDefinition() calls RemoveCompositor() so that is why we are not calling 
                                 ' pb.RemoveCompositor() below.
@@ -747,6 +747,7 @@ Namespace Designer.SchemaManagement
                     If Not comp.ControlsToFilter Is Nothing Then
                         Dim controlTofilter As Generated.ControlToFilterType
                         For Each controlTofilter In comp.ControlsToFilter
+                            ControlToFilterListCorrect = True
 
                             If Not controlTofilter Is Nothing AndAlso StringUtils.InvariantEquals(controlTofilter.ControlName, dataSourceName, True) Then
                                 ControlToFilterListCorrect = False
@@ -906,26 +907,30 @@ Namespace Designer.SchemaManagement
                     If Not comp.ControlsToFilter Is Nothing Then
                         For Each ControlToFilterEntry As Generated.ControlToFilterType In comp.ControlsToFilter
                             Dim joinsListTypes As New List(Of Generated.JoinsListType)
+                            Dim entryUsesTable As Boolean = False
                             If Not ControlToFilterEntry.JoinList Is Nothing Then
                                 For Each joinEntry As Generated.JoinsListType In ControlToFilterEntry.JoinList
                                     ' A join list whose TableToJoin is the unlinked table is
-                                    ' skipped without setting the update flag.
+                                    ' skipped without setting the update flag; its entry is not kept.
                                     If StringUtils.InvariantEquals(joinEntry.TableToJoin, tableMgr.TableName, True) Then
+                                        entryUsesTable = True
                                         Continue For
                                     End If
 
                                     If Not joinEntry.Join Is Nothing Then
                                         For Each joinType As Generated.JoinType In joinEntry.Join
-                                            If Not StringUtils.InvariantEquals(joinType.LeftJoinContent.Table, tableMgr.TableName, True) AndAlso _
-                                             Not StringUtils.InvariantEquals(joinType.RightJoinContent.Table, tableMgr.TableName, True) Then
-                                                ControlToFilterListCorrect.Add(ControlToFilterEntry)
-                                            Else
+                                            If StringUtils.InvariantEquals(joinType.LeftJoinContent.Table, tableMgr.TableName, True) OrElse _
+                                             StringUtils.InvariantEquals(joinType.RightJoinContent.Table, tableMgr.TableName, True) Then
                                                 flagUpdateControlsToFilter = True
+                                                entryUsesTable = True
                                             End If
                                         Next
                                     End If
                                 Next
 
+                            End If
+                            If Not entryUsesTable Then
+                                ControlToFilterListCorrect.Add(ControlToFilterEntry)
                             End If
                         Next
                         Dim cdfChangeUniversal As CDFChangeUniversal
@@ -975,7 +980,7 @@ Namespace Designer.SchemaManagement
                         If Not comp.ControlsToFilter Is Nothing Then
                             For Each ControlToFilterEntry As Generated.ControlToFilterType In comp.ControlsToFilter
                                 Dim joinsListTypes As New List(Of Generated.JoinsListType)
-                                ControlToFilterListAfterJoinDeleted.Clear()
+                                Dim entryJoinDeleted As Boolean = False
                                 If Not ControlToFilterEntry.JoinList Is Nothing Then
 
                                     For Each joinEntry As Generated.JoinsListType In ControlToFilterEntry.JoinList
@@ -986,14 +991,15 @@ Namespace Designer.SchemaManagement
                                                 If (StringUtils.InvariantEquals(joinType.LeftJoinContent.Table, tableMgr.TableName, True) And StringUtils.InvariantEquals(joinType.LeftJoinContent.Field, columnChange.ColumnName, True)) Or _
                                                     (StringUtils.InvariantEquals(joinType.RightJoinContent.Table, tableMgr.TableName, True) And StringUtils.InvariantEquals(joinType.RightJoinContent.Field, columnChange.ColumnName, True)) Then
                                                     joinDeleted = True
+                                                    entryJoinDeleted = True
 
                                                 End If
                                             Next
                                         End If
                                     Next
-                                    If joinDeleted = False Then
-                                        ControlToFilterListAfterJoinDeleted.Add(ControlToFilterEntry)
-                                    End If
+                                End If
+                                If entryJoinDeleted = False Then
+                                    ControlToFilterListAfterJoinDeleted.Add(ControlToFilterEntry)
                                 End If
                             Next
 
@@ -1108,7 +1114,7 @@ Namespace Designer.SchemaManagement
                     'check if table is being used as a foreignkey table for that datasource. if so delete that datasource
                     flag = False
 
-                    For Each select1 In compositor.Selects
+                    For Each select1 In If(compositor.Selects, New Generated.SelectType() {})
                         If select1.Table.Equals(tableMgr.TableName) Then
                             'delete the datasource
                             arrList = New ArrayList(2)
@@ -2110,7 +2116,7 @@ Namespace Designer.SchemaManagement
                 PageUtils.IsWriteAllowed(FilePath, True, False, "saved", False)
                 Me.CompDef.PrintToFile(FilePath)
                 mesg = "The file " + FilePath + " was rolled back successfully."
-                SchemaMgr.ReportStatus(New StatusMessage(mesg, StatusMessage.MessageType.InternalError))
+                SchemaMgr.ReportStatus(New StatusMessage(mesg, StatusMessage.MessageType.Information))
                 retVal = True
             Catch ex As Exception
                 retVal = False
@@ -2124,7 +2130,8 @@ Namespace Designer.SchemaManagement
         '  This function returns true if cdf file needs to be  changed.
         '-------------------------------------------------------------------------------
         Friend Function MigrationNeeded() As Boolean
-            Return CDFChangesCache.Values().Count > 0 Or CDFChangesUniversalCache.Values.Count > 0
+            Return CDFChangesCache.Values().Count > 0 Or CDFChangesUniversalCache.Values.Count > 0 Or _
+                CDFFormulaChangeCache.Values().Count > 0 Or ControlsWithPopulateAttributes.Values().Count > 0
         End Function
 
         ''' <summary>
