@@ -768,7 +768,8 @@ Namespace Designer.SchemaManagement
             Dim colList As New Generic.SortedList(Of Integer, String)
 
             ' The formula is compared in lower case.
-            Dim dfka As String = col.ForeignKeyColumnDisplay.ToLower
+            Dim dfka As String = col.ForeignKeyColumnDisplay
+            If dfka IsNot Nothing Then dfka = dfka.ToLower
             ' Returns Nothing, not an empty list, when the display formula is switched off.
             If Not col.ApplyDFKA Then Return Nothing
 
@@ -787,12 +788,12 @@ Namespace Designer.SchemaManagement
                     For Each foreignTableCol In foriengTable.GetColumns
                         foreignColumnName = ApplicationFunctions.GetColumnCodeName(foreignTableDef, foreignTableCol.DisplayName)
 
-                        ' A column counts as used when its code name occurs in the formula, but it
-                        ' is keyed by the position where its display name first occurs, so the
+                        ' A column counts as used when its code name occurs in the formula, and it
+                        ' is keyed by the position where its code name first occurs, so the
                         ' list comes out in formula order. SortedList.Add throws ArgumentException
                         ' if two columns get the same key.
                         If dfka.Contains(foreignColumnName.ToLower) Then
-                            colList.Add(dfka.IndexOf(foreignTableCol.DisplayName.ToLower), foreignTableCol.DisplayName)
+                            colList.Add(dfka.IndexOf(foreignColumnName.ToLower), foreignTableCol.DisplayName)
                         End If
                     Next
                 ElseIf (col.ForeignKeyColumnDisplay <> "") Then
@@ -914,9 +915,9 @@ Namespace Designer.SchemaManagement
                         Dim foreignTableCol As ColumnDefinition
                         For Each foreignTableCol In foriengTable.GetColumns
                             ' A column counts when its lower-cased display name occurs in the
-                            ' formula. The formula itself is not lower-cased here. The name is cut
+                            ' lower-cased formula. The name is cut
                             ' out so that it adds no literal characters later.
-                            If dfkaType.Contains(foreignTableCol.DisplayName.ToLower) Then
+                            If dfkaType.ToLower.Contains(foreignTableCol.DisplayName.ToLower) Then
                                 dfkaType = dfkaType.Replace(foreignTableCol.DisplayName, "")
                                 width = CInt(width + CDbl(GetDefaultVisibleWidth(foriengTable.TableName, foreignTableCol.UniqueName)))
                             End If
