@@ -579,6 +579,7 @@ Namespace Designer.SchemaManagement
                 Me.Unique Is Nothing AndAlso _
                 Me.NotNull Is Nothing AndAlso _
                 Me.Format Is Nothing AndAlso _
+                Me.DatabaseFormat Is Nothing AndAlso _
                 Me.DefaultValue Is Nothing AndAlso _
                 Me.DatabaseDefaultValue Is Nothing AndAlso _
                 Me.Constraint Is Nothing AndAlso _
@@ -588,6 +589,7 @@ Namespace Designer.SchemaManagement
                 Me.Collation Is Nothing AndAlso _
                 Me.FullText Is Nothing AndAlso _
                 Me.DisplayForeignKeyAs Is Nothing AndAlso _
+                Me.ForeignKeyTableOwner Is Nothing AndAlso _
                 Me.ForeignKeyTable Is Nothing AndAlso _
                 Me.ForeignKeyColumn Is Nothing AndAlso _
                 Me.ForeignKeyName Is Nothing AndAlso _
