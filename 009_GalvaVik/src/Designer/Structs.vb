@@ -573,6 +573,7 @@ Namespace Designer
 			Me.Searchable = searchable
 			Me.Filter = filter
 			Me.Justification = justification
+			Me.DisplayForeignKeyAsValueListVisible = True
 			Me.PageTotal = pageTotal
 			Me.GrandTotal = grandTotal
 
@@ -588,6 +589,7 @@ Namespace Designer
 			Me.SearchableVisible = True
 			Me.FilterVisible = True
 			Me.JustificationVisible = True
+			Me.DisplayForeignKeyAsVisible = True
 			Me.PageTotalVisible = True
 			Me.GrandTotalVisible = True
 
@@ -603,6 +605,7 @@ Namespace Designer
 			Me.SearchableEnabled = True
 			Me.FilterEnabled = True
 			Me.JustificationEnabled = True
+			Me.DisplayForeignKeyAsEnabled = True
 			Me.PageTotalEnabled = True
 			Me.GrandTotalEnabled = True
 
@@ -737,15 +740,17 @@ Namespace Designer
 					If ViewPageURL.IndexOf("{0}", StringComparison.InvariantCulture) >= 0 Then
 						Return ViewPageURL
 					End If
-					Dim viewPageRequiredString As String = NamingPolicy.GetClassName(TableDef.TableName) + "={PK}"
-					If ViewPageURL.IndexOf(viewPageRequiredString, StringComparison.InvariantCulture) >= 0 Then
-						Return ViewPageURL
-					End If
-					If ViewPageURL.IndexOf("?", StringComparison.InvariantCulture) >= 0 Then
-						Return ViewPageURL + "&" + viewPageRequiredString
-					End If
+					If Not TableDef Is Nothing Then
+						Dim viewPageRequiredString As String = NamingPolicy.GetClassName(TableDef.TableName) + "={PK}"
+						If ViewPageURL.IndexOf(viewPageRequiredString, StringComparison.InvariantCulture) >= 0 Then
+							Return ViewPageURL
+						End If
+						If ViewPageURL.IndexOf("?", StringComparison.InvariantCulture) >= 0 Then
+							Return ViewPageURL + "&" + viewPageRequiredString
+						End If
 
-					Return ViewPageURL + "?" + viewPageRequiredString
+						Return ViewPageURL + "?" + viewPageRequiredString
+					End If
 				End If
 
 				Return ViewPageURL
