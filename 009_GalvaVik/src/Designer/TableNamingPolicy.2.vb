@@ -717,7 +717,7 @@ Namespace Designer
             End If
 
             Dim connName As String = TableNamingManager.GetConnectionNameFromTableUniqueName(tableUniqueName)
-            Return GetSchemaAndTablesDisplayText(connName, New String() {tableUniqueName}, False)(0).DisplayText
+            Return GetSchemaAndTablesDisplayText(connName, New String() {tableUniqueName}, omitSchemaNameIfPossible)(0).DisplayText
         End Function
 
         Function GetSchemaAndTableDisplayText1(ByVal tableUniqueName As String, Optional ByVal omitSchemaNameIfPossible As Boolean = False) As String Implements BaseClasses.Data.ITableNamingPolicy.GetSchemaAndTableDisplayText
@@ -1248,7 +1248,7 @@ Namespace Designer
                 _ConnectionNameDT.Rows.Add(dr)
                 Dim hashKey As String = GetHashKey(server, database)
 
-                If hashKey <> "" Then
+                If hashKey <> "" AndAlso Not _ConnectionNameHT.ContainsKey(hashKey) Then
                     _ConnectionNameHT.Add(hashKey, connectionName)
                 End If
 
