@@ -172,7 +172,9 @@ Partial Friend Class TableNamingPolicy
         ' last "/" is at 9 and the length is 35, so Substring(10, 20) gives
         ' "orders-quickselector". A last segment shorter than five characters makes Substring
         ' throw.
-        dr(_QSLowerCaseFileNameColumn) = qsPath.ToLowerInvariant().Substring(qsPath.LastIndexOf("/"c) + 1, qsPath.Length - qsPath.LastIndexOf("/"c) - 6)
+        If Not String.IsNullOrEmpty(qsPath) Then
+            dr(_QSLowerCaseFileNameColumn) = qsPath.ToLowerInvariant().Substring(qsPath.LastIndexOf("/"c) + 1, qsPath.Length - qsPath.LastIndexOf("/"c) - 6)
+        End If
         dr(_TableCodeNameColumn) = tdf.TableCodeName
         dr(_TableUniqueNameColumn) = tableUniqueName
 
@@ -215,6 +217,9 @@ Partial Friend Class TableNamingPolicy
         For Each dr2 In drs
             _Naming2DT.Rows.Remove(dr2)
         Next
+
+        ' reset MultiDBInfoMgr so it will be refreshed next time.
+        _MultiDBInfoMgr.Reset()
     End Sub
 
     Private Function GetTbfFileNameByNamingPolicy(ByVal tableName As String) As String
