@@ -375,7 +375,7 @@ Friend Class TableDefinitionRoutines
         ' Add all aliases
         Dim aliases As IDictionary = queryDef.GetAllTableAliases()
         Dim xmlTableAlias As Generated.AliasType
-        ReDim xmlQueryDef.TableAliases(aliases.Count)
+        ReDim xmlQueryDef.TableAliases(aliases.Count - 1)
         count = 0
         For Each entry In aliases
             xmlTableAlias = New Generated.AliasType()
