@@ -32,10 +32,13 @@ Namespace Designer
 			If value IsNot Nothing Then
 				Dim currentAction() As String = value.ToString().Replace("/", "\").Split(directory, StringSplitOptions.RemoveEmptyEntries)
 
-				' Starts the dialog one folder below the application path. For example,
+				' Starts the dialog in the folder of the current page below the application path. For example,
 				' "~/Reports/Show.aspx" splits into "~", "Reports" and "Show.aspx", so the dialog
 				' starts in the Reports folder.
-				If currentAction.Length > 1 Then openDialog.InitialDirectory &= currentAction(currentAction.Length - 2)
+				If currentAction.Length > 1 Then
+					Dim firstFolder As Integer = If(currentAction(0) = "~", 1, 0)
+					openDialog.InitialDirectory &= String.Join("\", currentAction, firstFolder, currentAction.Length - 1 - firstFolder)
+				End If
 
 			End If
             openDialog.Filter = ASPX_FILTER
@@ -85,6 +88,8 @@ Namespace Designer
 
                 End If
             Loop Until result = DialogResult.Cancel OrElse validFile = True
+
+            openDialog.Dispose()
 
 
             Return value
