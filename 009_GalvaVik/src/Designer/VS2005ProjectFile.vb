@@ -1226,6 +1226,7 @@ Namespace Designer
                 ' ======================================================================
 
             Catch ex As Exception
+                StatusMessage.Show(StatusMessage.MessageLevel.Warning, "Image references in the project file could not be fully updated: " & ex.Message, StatusMessage.MessagePriority.Normal, False)
             End Try
 
         End Sub
@@ -1238,7 +1239,7 @@ Namespace Designer
             'this function always rewrites the file
 
             If DataChanged = True Then
-                If IO.File.GetAttributes(ProjectFileName) = IO.FileAttributes.ReadOnly Then
+                If (IO.File.GetAttributes(ProjectFileName) And IO.FileAttributes.ReadOnly) = IO.FileAttributes.ReadOnly Then
                     ' If writing is refused, nothing is written and DataChanged stays set.
                     If Not GalvaVik.DesignerUI.PageBuilder.PageUtils.IsWriteAllowed(ProjectFileName, force, prompt, "saved", False) Then
                         Return False
