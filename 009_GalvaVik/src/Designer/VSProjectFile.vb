@@ -158,10 +158,10 @@ Namespace Designer
         ' them makes LoadXml throw.
         newRefNodeXml = "<" & "Reference Name = " & """" & refName & """"
         If Not IsNothing(assemblyName) AndAlso assemblyName <> "" Then
-          newRefNodeXml = newRefNodeXml & " " & "Assembly = " & """" & assemblyName & """"
+          newRefNodeXml = newRefNodeXml & " " & "AssemblyName = " & """" & assemblyName & """"
         End If
         If Not IsNothing(hintPath) AndAlso hintPath <> "" Then
-          newRefNodeXml = newRefNodeXml & " " & "Hintpath = " & """" & hintPath & """"
+          newRefNodeXml = newRefNodeXml & " " & "HintPath = " & """" & hintPath & """"
         End If
         If Not IsNothing(isPrivate) Then
           newRefNodeXml = newRefNodeXml & " " & "Private = " & """" & isPrivate.ToString() & """"
@@ -181,6 +181,7 @@ Namespace Designer
           importedRefNode = XMLDef.ImportNode(newRefNode, False)
           _BuildReferencesNode.AppendChild(importedRefNode)
           DataChanged = True
+          ret = True
         Else
           Throw New Exception("No <References> element found in the project file.")
         End If
@@ -335,11 +336,17 @@ Namespace Designer
         Return fileName.Substring(0, fileName.IndexOf("."))
       End Function
 
+      Private Function XPathLiteral(ByVal value As String) As String
+        If value.IndexOf("'") < 0 Then Return "'" & value & "'"
+        If value.IndexOf("""") < 0 Then Return """" & value & """"
+        Return "concat('" & value.Replace("'", "',""'"",'") & "')"
+      End Function
+
       Friend Function FileReferenceExists(ByVal fileName As String) As Boolean
         Dim node As XmlNode
         ' Expects a path under the application folder; a path elsewhere is searched as given.
         Dim relPath As String = fileName.Replace(_AppPath & "\", "")
-        node = _FilesIncludeNode.SelectSingleNode("//*[@RelPath='" & relPath & "']")
+        node = _FilesIncludeNode.SelectSingleNode("//*[@RelPath=" & XPathLiteral(relPath) & "]")
         If node Is Nothing Then
           Return False
         Else
@@ -361,7 +368,7 @@ Namespace Designer
         If relPath.StartsWith("\") Then
           relPath = relPath.Substring(1)
         End If
-        node = XMLDef.SelectSingleNode("//*[@RelPath='" & relPath & "']")
+        node = XMLDef.SelectSingleNode("//*[@RelPath=" & XPathLiteral(relPath) & "]")
         If Not node Is Nothing Then
           Dim parentNode As XmlNode = node.ParentNode
           parentNode.RemoveChild(node)
