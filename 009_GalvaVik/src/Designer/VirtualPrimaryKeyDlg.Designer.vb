@@ -75,7 +75,7 @@ Partial Class VirtualPrimaryKeyDlg
         Me.Label1.Location = New System.Drawing.Point(8, 3)
         Me.Label1.Name = "Label1"
         Me.Label1.Size = New System.Drawing.Size(321, 13)
-        Me.Label1.TabIndex = 3
+        Me.Label1.TabIndex = 2
         Me.Label1.Text = "(OPTIONAL) Select additional fields for composite virtual primary keys:"
         '
         'Panel1
@@ -101,7 +101,7 @@ Partial Class VirtualPrimaryKeyDlg
         Me.LblField4.Location = New System.Drawing.Point(8, 75)
         Me.LblField4.Name = "LblField4"
         Me.LblField4.Size = New System.Drawing.Size(41, 13)
-        Me.LblField4.TabIndex = 9
+        Me.LblField4.TabIndex = 7
         Me.LblField4.Text = "Field &4:"
         '
         'LblField3
@@ -110,7 +110,7 @@ Partial Class VirtualPrimaryKeyDlg
         Me.LblField3.Location = New System.Drawing.Point(8, 50)
         Me.LblField3.Name = "LblField3"
         Me.LblField3.Size = New System.Drawing.Size(41, 13)
-        Me.LblField3.TabIndex = 7
+        Me.LblField3.TabIndex = 5
         Me.LblField3.Text = "Field &3:"
         '
         'LblField2
@@ -119,7 +119,7 @@ Partial Class VirtualPrimaryKeyDlg
         Me.LblField2.Location = New System.Drawing.Point(8, 25)
         Me.LblField2.Name = "LblField2"
         Me.LblField2.Size = New System.Drawing.Size(41, 13)
-        Me.LblField2.TabIndex = 5
+        Me.LblField2.TabIndex = 3
         Me.LblField2.Text = "Field &2:"
         '
         'Label2
