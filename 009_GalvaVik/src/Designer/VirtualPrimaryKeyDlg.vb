@@ -465,7 +465,6 @@ Friend Class VirtualPrimaryKeyDlg
     End Sub
 
     Private Sub VirtualPrimaryKeyDlg_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
-        e.Handled = True
 
         ' KeyData includes modifiers, so only a plain F1 matches. It opens the same help topic as
         ' the Help button.
@@ -473,6 +472,7 @@ Friend Class VirtualPrimaryKeyDlg
             If e.Shift = False AndAlso _
                e.Control = False AndAlso _
                e.Alt = False Then
+                e.Handled = True
                 BtnHelp.PerformClick()
             End If
         End If
