@@ -519,8 +519,8 @@ Namespace Designer
 				DesignerSettings.Current.AspnetRegistrationChecked = True
 			End If
 
-			' isRoot is always False on return, whatever the checks above set.
-			isRoot = False
+			' isRoot stays True on return only when the result is True as well.
+			isRoot = isRoot AndAlso res
 			Return res
 
 		End Function
@@ -538,7 +538,7 @@ Namespace Designer
 				aspnetvers = StringUtils.InvariantUCase(aspnetvers.Replace(" ", "").Replace(vbTab, ""))
 				' The output is stripped and upper-cased, so "Valid (Root)" on any version
 				' matches.
-				If aspnetvers.IndexOf("VALID(ROOT)") >= 0 Then
+				If aspnetvers.Replace("INVALID(ROOT)", "").IndexOf("VALID(ROOT)") >= 0 Then
 					ret = True
 				End If
 			End If
@@ -693,7 +693,7 @@ Namespace Designer
 
             Try
                 Dim subKeyName As String = "SOFTWARE\Microsoft\IISExpress"
-                Dim iisExpressKey As RegistryKey = Registry.LocalMachine.OpenSubKey(subKeyName, True)
+                Dim iisExpressKey As RegistryKey = Registry.LocalMachine.OpenSubKey(subKeyName, False)
                 If IsNothing(iisExpressKey) Then
                     Return False
                 Else
@@ -971,7 +971,7 @@ Namespace Designer
         End Function
 
 		Friend Shared Function GetFreePort(Optional ByVal forDevServer As Boolean = False) As String
-            Return GetWebServerPortNumber(False)
+            Return GetWebServerPortNumber(forDevServer)
         End Function
 
         Friend Shared Sub WebServerExited(ByVal sender As Object, ByVal e As EventArgs) Handles webServerProc.Exited
@@ -1009,7 +1009,7 @@ Namespace Designer
                 If IsNothing(port) OrElse _
                 port = "" OrElse _
                 port = "-1" Then
-                    port = WebServerUtils.GetFreePort()
+                    port = WebServerUtils.GetFreePort(True)
                 End If
             End If
             Dim p As Integer
@@ -1033,10 +1033,12 @@ Namespace Designer
                     Dim prt As Integer = 0
                     Dim ipEndPoint As EndPoint = New IPEndPoint(ipAdr, 0)
                     Dim sok As New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
+                    sok.Close()
                     sok = New Socket(ipEndPoint.AddressFamily, SocketType.Stream, ProtocolType.Tcp)
                     sok.Bind(ipEndPoint)
                     prt = CType(sok.LocalEndPoint, IPEndPoint).Port
                     port = prt.ToString()
+                    sok.Close()
 
                 Else
 
@@ -1246,8 +1248,8 @@ Namespace Designer
 
 			Try
                 If IIS7ApplicationManager.ShouldUseIIS7() Then
-                    ' Only the IIS 7 branch can return True. The metabase branch returns retVal,
-                    ' which stays False here. The metabase branch always uses "localhost", not
+                    ' The metabase branch returns retVal, which is True only after its delete
+                    ' completes. The metabase branch always uses "localhost", not
                     ' GetWebServerName.
                     Return IIS7ApplicationManager.RemoveVirtualDir(virtualDirectory, dirPath)
                 End If
@@ -1257,6 +1259,7 @@ Namespace Designer
                     Dim rootIISPath As String = VirtualDirectoryManager.GetIISPath("localhost", "1", "")
 
                     virtualDirectoryManager.Delete(rootIISPath, virtualDirectory)
+                    retVal = True
                 End If
 
                 Return retVal
@@ -1580,13 +1583,13 @@ Namespace Designer
 
         Friend Shared Function GetWebServerPortNumber(Optional ByVal forDevServer As Boolean = False) As String
             ' In IIS mode this returns the URL's port or "80" without binding anything.
-            ' GetFreePort also goes through this path, because it always passes False.
+            ' GetFreePort also goes through this path unless it asks for a development server port.
             If UseIIS() AndAlso Not forDevServer Then
                 Dim url As String = ApplicationFunctions.GetUrlPrefix()
                 If Not IsNothing(url) Then
                     url = url.Substring(url.IndexOf("://") + 3)
                     If url.IndexOf(":") >= 0 Then
-                        Return url.Substring(url.IndexOf(":"))
+                        Return url.Substring(url.IndexOf(":") + 1)
                     End If
                 End If
                 Return "80"
