@@ -90,6 +90,7 @@ Namespace Designer
 
             If templateListCtl.Items.Count = 1 Then
                 templateListCtl.Items(0).Selected = True
+                templateListCtl.SelectedIndex = 0
             End If
 
         End Sub
