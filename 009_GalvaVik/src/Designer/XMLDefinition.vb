@@ -428,7 +428,7 @@ Namespace Designer
             ' not numeric either.
             If tag = _DATA_PRIORITY Then
                 If IsNumeric(value) Then
-                    value2 = Integer.Parse(value)
+                    value2 = CInt(value)
                 Else
                     If IsNumeric(GetDataValue(rootNode, _DATA_PRIORITY, internalName)) Then
                         value2 = Integer.Parse(GetDataValue(rootNode, _DATA_PRIORITY, internalName))
@@ -597,7 +597,7 @@ Namespace Designer
         Friend Function FindColumnByValue(ByVal rootNode As XmlElement, ByVal tag As String, ByVal value As String) As XmlElement
             If Not IsNothing(rootNode) Then
                 If value IsNot Nothing Then
-                    Return rootNode.SelectSingleNode("./*[" & tag & "='" & value.Replace("'", "&Quot;") & "']")
+                    Return rootNode.SelectSingleNode("./*[" & tag & "=" & XPathLiteral(value) & "]")
                 Else
                     ' With a null value the concatenation yields '', so this matches columns whose
                     ' tag text is empty.
@@ -610,12 +610,18 @@ Namespace Designer
         Friend Function FindColumnsByValue(ByVal rootNode As XmlElement, ByVal tag As String, ByVal value As String) As XmlNodeList
             If Not IsNothing(rootNode) Then
                 If value IsNot Nothing Then
-                    Return rootNode.SelectNodes("./*[" & tag & "='" & value.Replace("'", "&Quot;") & "']")
+                    Return rootNode.SelectNodes("./*[" & tag & "=" & XPathLiteral(value) & "]")
                 Else
                     Return rootNode.SelectNodes("./*[" & tag & "='" & value & "']")
                 End If
             End If
             Return Nothing
+        End Function
+
+        Friend Shared Function XPathLiteral(ByVal text As String) As String
+            If Not text.Contains("'") Then Return "'" & text & "'"
+            If Not text.Contains("""") Then Return """" & text & """"
+            Return "concat('" & text.Replace("'", "', ""'"", '") & "')"
         End Function
 
         Friend Function FindColumnByName(ByVal rootNode As XmlElement, ByVal tag As String) As XmlElement
@@ -674,7 +680,7 @@ Namespace Designer
                 Next
                 For Each internalName As String In nonEmptyNodesIndex
                     node = FindColumnByAttribute(rootNode, _DATA_INTERNAL_NAME, internalName)
-                    tempRoot.AppendChild(node)
+                    tempRoot.AppendChild(node.CloneNode(True))
                 Next
                 Return tempRoot.ChildNodes
             End If
@@ -758,8 +764,8 @@ Namespace Designer
         End Sub
 
         Friend Sub [Sort](ByVal rootNode As XmlElement, ByVal sortByAttribute As String, ByVal isAsc As Boolean)
-            ReNumberPriorities(ColumnDefinition)
-            Dim allNames As ArrayList = GetInternalNameByPriority(ColumnDefinition)
+            ReNumberPriorities(rootNode)
+            Dim allNames As ArrayList = GetInternalNameByPriority(rootNode)
             Dim columnNode As XmlElement
             Dim value As String
             Dim ii As Integer
@@ -768,18 +774,18 @@ Namespace Designer
                 ' Each column in turn is put at priority 0 and renumbered, which makes it 1 and
                 ' shifts the rest up by one; the inner loop then swaps it past each following
                 ' column it sorts after.
-                columnNode = FindColumnByAttribute(ColumnDefinition, _DATA_INTERNAL_NAME, internalName)
+                columnNode = FindColumnByAttribute(rootNode, _DATA_INTERNAL_NAME, internalName)
                 columnNode.SetAttribute(_DATA_PRIORITY, 0.ToString)
-                ReNumberPriorities(ColumnDefinition)
+                ReNumberPriorities(rootNode)
                 ' Values are lower-cased with the invariant culture before comparing, and a
                 ' missing value compares as an empty string.
-                value = GetDataValue(ColumnDefinition, sortByAttribute, internalName).ToLower(System.Globalization.CultureInfo.InvariantCulture)
+                value = GetDataValue(rootNode, sortByAttribute, internalName).ToLower(System.Globalization.CultureInfo.InvariantCulture)
                 For ii = 1 To allNames.Count
-                    Dim nextNode As XmlElement = FindColumnByAttribute(ColumnDefinition, _DATA_PRIORITY, (ii + 1).ToString)
+                    Dim nextNode As XmlElement = FindColumnByAttribute(rootNode, _DATA_PRIORITY, (ii + 1).ToString)
                     If Not IsNothing(nextNode) Then
                         Dim nextInternalName As String = nextNode.GetAttribute(_DATA_INTERNAL_NAME)
                         If nextInternalName.Trim().Length > 0 Then
-                            Dim nextValue As String = GetDataValue(ColumnDefinition, sortByAttribute, nextInternalName).ToLower(System.Globalization.CultureInfo.InvariantCulture)
+                            Dim nextValue As String = GetDataValue(rootNode, sortByAttribute, nextInternalName).ToLower(System.Globalization.CultureInfo.InvariantCulture)
                             If isAsc Then
                                 If value > nextValue Then
                                     columnNode.SetAttribute(_DATA_PRIORITY, (ii + 1).ToString)
