@@ -114,6 +114,8 @@ Friend Class TransparentDropPanel
 
 
     Private Sub TransparentDropPanel_DragDrop(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop
+        Dim pt As Point = Me.PointToClient(New Point(e.X, e.Y))
+        OnNodeDropped(pt.X, pt.Y, CStr(e.Data.GetData(DataFormats.Text)))
         ' After a drop, the browser is moved back on top so it receives mouse input again.
         Me.SendToBack()
     End Sub
