@@ -37,7 +37,7 @@ Namespace DesignerUI
 		Friend Const WBEM_S_NO_MORE_DATA As Integer = -2146697195
 		Friend Const WBEM_S_OPERATION_CANCELLED As Integer = -2146697194
 		Friend Const WBEM_S_TIMEDOUT As Integer = -2146697193
-		Friend Const WBEM_S_NO_ERROR As Integer = 2146697192
+		Friend Const WBEM_S_NO_ERROR As Integer = -2146697192
 		Friend Const WBEM_E_FAILED As Integer = -2146697960
 		Friend Const WBEM_E_ACCESS_DENIED As Integer = -2146696704
 		Friend Const WBEM_E_PROVIDER_FAILURE As Integer = -2146696448
