@@ -43,7 +43,7 @@ Namespace DesignerUI
 		Friend Shared ReadOnly GridIcon As String = "Grid.ico"
 		Friend Shared ReadOnly LabelIcon As String = "Label.ico"
 		Friend Shared ReadOnly TextBoxIcon As String = "TextBox.ico"
-		Friend Shared ReadOnly UserControlIcon As String = "UserControl.ica"
+		Friend Shared ReadOnly UserControlIcon As String = "UserControl.ico"
 		''' <summary>
 		''' Shared, so the last selection carries over to new instances.
 		''' </summary>
