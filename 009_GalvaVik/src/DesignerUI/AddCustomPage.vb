@@ -534,7 +534,7 @@ Namespace DesignerUI
                     X += control.Size.Width + 4
                     i += 1
                 Else
-                    X = 4
+                    X = 8
                     Y += control.Size.Height + 4
                     i = 1
                 End If
