@@ -154,7 +154,7 @@ Namespace DesignerUI
                 menuItem = New ConfigureMenuItem(Nothing, Nothing, className, "")
             End If
             menuItem.PageName = Me.txtMenuName.Text.Trim()
-            If Not StringUtils.InvariantUCase(menuItem.PageRedirectURL).Equals(Me.txtRedirectURL.Text) Then
+            If Not String.Equals(menuItem.PageRedirectURL, Me.txtRedirectURL.Text) Then
                 menuItem.PageRedirectURL = Me.txtRedirectURL.Text
             End If
 
