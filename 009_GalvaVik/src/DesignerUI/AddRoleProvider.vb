@@ -23,7 +23,7 @@ Friend Class AddRoleProvider
     Friend Sub New()
 
         Me.isChanged = False
-        Me.isLocked = False
+        Me.isLocked = True
         ' Handlers fire while controls are being built, so isLocked stays set until setup ends.
         ' Otherwise those handlers would overwrite roleProvider with partly filled control values.
         Me.InitializeComponent()
