@@ -616,7 +616,8 @@ Partial Class AddRolesConnectionStrings
         Dim oldCursor As System.Windows.Forms.Cursor = Me.Cursor
         Me.Cursor = Windows.Forms.Cursors.WaitCursor
         For Each forestName As String In ADSISetupStep.connectionStrings()
-            Dim Searcher As DirectorySearcher
+            Dim Searcher As DirectorySearcher = Nothing
+            resultSet = Nothing
 
             Try
                 entry = New DirectoryEntry(forestName)
@@ -650,6 +651,13 @@ Partial Class AddRolesConnectionStrings
                 ' tried.
                 Continue For
             Finally
+                If Not resultSet Is Nothing Then
+                    resultSet.Dispose()
+                    resultSet = Nothing
+                End If
+                If Not Searcher Is Nothing Then
+                    Searcher.Dispose()
+                End If
                 'close the entry
                 If Not entry Is Nothing Then
                     Try
