@@ -251,6 +251,9 @@ Friend Class AppWizardDlg
             Me.CreateNewConnection = False
         Catch ex As System.Exception
             ' no need to rethrow
+            CommonUtils.LogEvent("Error while selecting the Application Wizard step", "Step: " & Me.InitialVisibleStep, "AppWizardDlg.AppWizardDlg_VisibleChanged", ex, EventLogEntryType.Error)
+            Me.InitialVisibleStep = ""
+            Me.CreateNewConnection = False
         Finally
             ' Runs on every path, including hidden, new-application and failed ones, so the
             ' progress dialog never stays open.
