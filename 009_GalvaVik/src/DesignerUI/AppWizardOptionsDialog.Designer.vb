@@ -136,6 +136,7 @@ Partial Class AppWizardOptionsDialog
         '
         Me.AutoScaleBaseSize = New System.Drawing.Size(5, 13)
         Me.ClientSize = New System.Drawing.Size(627, 598)
+        Me.Controls.Add(Me.lblInstructions)
         Me.Controls.Add(Me.btnReset)
         Me.Controls.Add(Me.btnHelp)
         Me.Controls.Add(Me.btnCancel)
