@@ -127,7 +127,7 @@ Friend Class AppWizardOptionsDialog
             isNewApp = isNewApp
         End If
 
-        obj.UpdateAppwizardOptions(AppInfoSettings.Current.PropertyTable, False)
+        obj.UpdateAppwizardOptions(aiS.PropertyTable, False)
         TopOptions = obj.option
         obj.option = Nothing
         ' Reset passes True: the grid is collapsed and reloaded with "Default" values instead of
@@ -165,7 +165,7 @@ Friend Class AppWizardOptionsDialog
             isNewApp = isNewApp
         End If
 
-        obj.UpdateAppwizardOptions(AppInfoSettings.Current.PropertyTable, False)
+        obj.UpdateAppwizardOptions(aiS.PropertyTable, False)
         Dim opg As OptionGroup
         Dim optGrp As OptionGroup
         ' Only a "**" pair triggers trimming. For example, "**Android Application Properties **"
