@@ -320,9 +320,10 @@ Namespace DesignerUI
                 If mainFrm IsNot Nothing Then
                     ' WaitOne has no timeout, so this call blocks until some handler calls Set on
                     ' done.
-                    Dim done As New Threading.AutoResetEvent(False)
-                    EntityChangeEventHandler.ExecuteEntityChangeEventDelegate(Me, e, done)
-                    done.WaitOne()
+                    Using done As New Threading.AutoResetEvent(False)
+                        EntityChangeEventHandler.ExecuteEntityChangeEventDelegate(Me, e, done)
+                        done.WaitOne()
+                    End Using
                 End If
             End If
         End Sub
