@@ -123,14 +123,18 @@ Namespace DesignerUI
             If TreeView IsNot Nothing Then
                 ' The font is built from the tree's own font, so only the style changes and family
                 ' and size follow the TreeView.
+                Dim oldFont As System.Drawing.Font = NodeFont
                 NodeFont = New System.Drawing.Font(TreeView.Font, FontStyle.Bold)
+                If oldFont IsNot Nothing AndAlso oldFont IsNot TreeView.Font Then oldFont.Dispose()
             End If
         End Sub
 
         Friend Sub UnBold()
             'condition fixes crash if node has been removed from tree
             If TreeView IsNot Nothing Then
+                Dim oldFont As System.Drawing.Font = NodeFont
                 NodeFont = New System.Drawing.Font(TreeView.Font, FontStyle.Regular)
+                If oldFont IsNot Nothing AndAlso oldFont IsNot TreeView.Font Then oldFont.Dispose()
             End If
         End Sub
     End Class
