@@ -33,9 +33,14 @@ Namespace DesignerUI
 			Me.userPressKeyBefore = True
 		End Sub
 
+		Protected Overrides Sub OnKeyUp(e As KeyEventArgs)
+			MyBase.OnKeyUp(e)
+			Me.userPressKeyBefore = False
+		End Sub
+
 		Protected Overrides Sub OnBeforeSelect(e As TreeViewCancelEventArgs)
 			MyBase.OnBeforeSelect(e)
-			' After any key press, selection changes are cancelled, so keyboard input does not
+			' While a key is being pressed, selection changes are cancelled, so keyboard input does not
 			' move the selection.
 			If Me.userPressKeyBefore Then
 				e.Cancel = True
