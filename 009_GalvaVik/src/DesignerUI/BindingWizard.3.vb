@@ -120,6 +120,7 @@ Partial Friend Class BindingWizard
           ' A definition file that is present but cannot be read stops the build; no tree is built
           ' from it.
           Me.OutputLayoutOrCBFError(_cbfPath, ex.Message.ToString, 1, BindingWizard.FileType.ComponentBindingFile)
+          Me.treeBinderMain.EndUpdate()
           Return False
         End Try
       Else
