@@ -170,6 +170,7 @@ Partial Friend Class BindingWizard
     ''' </summary>
     Private Function GetHelpTopicMapSetting() As String
         Dim node As BinderTreeNode = treeBinderMain.SelectedNode
+        If node Is Nothing Then Return "Binder"
         ' Side effect: a Nothing TagType is stored back on the node as "", so it matches the page
         ' cases below.
         If IsNothing(node.TagType) Then node.TagType = ""
