@@ -65,8 +65,11 @@ Partial Friend Class BindingWizard
 			If shortFileName.IndexOf(" ") > 0 Then
 				Return False
 			End If
-			' The stem runs up to the first dot, so "a.b.aspx" gives "a". With no dot, IndexOf
-			' returns -1 and Substring throws.
+			' The stem runs up to the first dot, so "a.b.aspx" gives "a". A name with no dot is
+			' rejected.
+			If shortFileName.IndexOf(".") < 0 Then
+				Return False
+			End If
 			layoutFileNameNoExt = shortFileName.Substring(0, shortFileName.IndexOf("."))
 		End With
 
