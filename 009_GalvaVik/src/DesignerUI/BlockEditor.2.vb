@@ -176,7 +176,7 @@ Partial Class BlockEditor
         If Not VPKColumnExists(curTableName, fieldname) Then
             Dim vpkTableDef As Designer.SchemaManagement.XmlTableDefinition = PageBuilderBaseWizardStep.GetLinkedOrUnlinkedTableDef(tablename, Me.CurrentDBConnection)
 
-            If Not vpkTableDef Is Nothing Then
+            If Not vpkTableDef Is Nothing AndAlso Not vpkTableDef.GetColumnByAnyName(fieldname) Is Nothing Then
                 Dim aliasColumnDef As AliasColumnDefinition = New AliasColumnDefinition(vpkTableDef.GetColumnByAnyName(fieldname))
                 ' In Visual Basic a Nothing string equals "", so a missing alias is treated as
                 ' blank here.
