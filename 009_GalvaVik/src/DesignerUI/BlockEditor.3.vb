@@ -82,7 +82,8 @@ Partial Friend Class BlockEditor
 
                     End If
                 End If
-            ElseIf tag.Name.StartsWith("GEN:TEXT", StringComparison.InvariantCultureIgnoreCase) Then
+            ElseIf tag.Name.StartsWith("GEN:TEXT", StringComparison.InvariantCultureIgnoreCase) _
+                AndAlso Not tag.Name.StartsWith("gen:textbox", StringComparison.InvariantCultureIgnoreCase) Then
                 Dim attrGroup As New ComponentAttributeGroup(tag.Identifier, "Text")
 
 
