@@ -295,7 +295,7 @@ Partial Friend Class BlockEditor
     End Sub
 
     Private Sub DataGridEditor1_CurrentTagChanged() Handles DataGridEditor1.CellSelectionChanged
-        MainForm.Instance.CurrentStateManager.Position = (Me.DataGridEditor.CurrentGrid.Position)
+        If Me.DataGridEditor.CurrentGrid IsNot Nothing Then MainForm.Instance.CurrentStateManager.Position = (Me.DataGridEditor.CurrentGrid.Position)
 
         ' Make sure only one tag/span is selected at a time.
         ' This code here checks for multiple tags in a span, or multiple spans
