@@ -133,7 +133,7 @@ Partial Friend Class BlockEditor
 
             Case CommandType.IsCurrentPageMaster
                 ' The comparison ignores case, so "master" also counts as a Master page.
-                command.ReturnObj = Me.CompDef.GetSelfAttribute("Type", Nothing).Equals("Master", StringComparison.InvariantCultureIgnoreCase)
+                command.ReturnObj = String.Equals(Me.CompDef.GetSelfAttribute("Type", Nothing), "Master", StringComparison.InvariantCultureIgnoreCase)
             Case CommandType.IsCurrentPageProforma
                 command.ReturnObj = MainForm.Instance.CurrentDesignAndPreviewPage.IsCurrentPageProforma
             Case CommandType.PageDirectiveEdit
@@ -377,8 +377,10 @@ Partial Friend Class BlockEditor
             Dim tag As Parser.Tag = CType(menuItem.Tag, Parser.Tag)
             Dim compositorName As String = tag.GetAttribute("name")
             Dim ca As ComponentAttributeGroup = MainForm.Instance.CurrentStateManager.CDF.GetCompositor(compositorName, False)
-            Dim name As String = ca.GetAttribute("Layout", Nothing).Replace(".html", ".xml").Replace("..", "")
-            menuLayoutFileName = FileManager.GetCBFFilePath(SharedUtils.GetApplicationDirectory() + name, False)
+            If ca IsNot Nothing AndAlso ca.IsAttributePresent("Layout") Then
+                Dim name As String = ca.GetAttribute("Layout", Nothing).Replace(".html", ".xml").Replace("..", "")
+                menuLayoutFileName = FileManager.GetCBFFilePath(SharedUtils.GetApplicationDirectory() + name, False)
+            End If
         End If
 
         ' The existence check comes before Save, so a missing menu file never triggers a save.
@@ -395,22 +397,24 @@ Partial Friend Class BlockEditor
         ' Multi-level menus open the site map editor instead of the menu editor dialog.
         If cdfCurrent.GetSelfAttribute("MenuType", Nothing) = "MultiLevelMenu" Then
             Dim mlIndex As String = cdfCurrent.GetLayoutDefinition()
-            Dim siteMapFile As New frmSiteMap(menuLayoutFileName, mlIndex)
-            ' No dialog is shown when the site map form has no node tree.
-            If siteMapFile.tvSiteMapNodes Is Nothing Then Return
-            Dim menuEditorResult As Integer = siteMapFile.ShowDialog()
-            If menuEditorResult = DialogResult.OK Then
-                DesignAndPreviewPage.IsDirty = True
-            End If
+            Using siteMapFile As New frmSiteMap(menuLayoutFileName, mlIndex)
+                ' No dialog is shown when the site map form has no node tree.
+                If siteMapFile.tvSiteMapNodes Is Nothing Then Return
+                Dim menuEditorResult As Integer = siteMapFile.ShowDialog()
+                If menuEditorResult = DialogResult.OK Then
+                    DesignAndPreviewPage.IsDirty = True
+                End If
+            End Using
 
             Return
         End If
 
-        Dim menuEditor As New Dialogs.MenuEditorDialog(menuLayoutFileName, "", designPage.LayoutFileURL)
-        Dim menuEditorResult1 As Integer = menuEditor.ShowDialog()
-        If menuEditorResult1 = DialogResult.OK Then
-            DesignAndPreviewPage.IsDirty = True
-        End If
+        Using menuEditor As New Dialogs.MenuEditorDialog(menuLayoutFileName, "", designPage.LayoutFileURL)
+            Dim menuEditorResult1 As Integer = menuEditor.ShowDialog()
+            If menuEditorResult1 = DialogResult.OK Then
+                DesignAndPreviewPage.IsDirty = True
+            End If
+        End Using
     End Sub
 
     Private Sub editMI_Click(ByVal sender As Object, ByVal e As EventArgs)
