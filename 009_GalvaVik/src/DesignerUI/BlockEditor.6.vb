@@ -382,7 +382,7 @@ Partial Friend Class BlockEditor
             If BaseClasses.Utils.StringUtils.InvariantEquals(currentTag.Name, "header", True) Then
                 If currentTag.TagType = Parser.TagType.Open Then
                     For Each innerTag As Parser.Tag In currentTag.GetAllTagsRecursively
-                        cd.RemoveCompositor(tagIdentifier, True)
+                        cd.RemoveCompositor(innerTag.Identifier, True)
                     Next
                     RemoveTag(CType(currentTag.GetAllTagsRecursively.ToArray(GetType(Parser.Tag)), Parser.Tag()))
                     aspxp.Remove(currentTag, True)
@@ -401,7 +401,7 @@ Partial Friend Class BlockEditor
     Private Function RemoveTabContainer(ByVal cellvalue As String) As String
         Dim aspxp As New Parser.ASPXParser()
         aspxp.Parse(cellvalue)
-        Dim allTabTags As ArrayList = aspxp.GenAndAspInCurrentDomLevel
+        Dim allTabTags As ArrayList = aspxp.GetAllTagsByTypeFromRoot(Parser.TagType.Open)
         Dim compDefinition As Designer.Cdf.ComponentDefinition = Main.MainForm.Instance.CurrentStateManager.CDF
         Dim forceCDFSave As Boolean = False
         For Each currentTabTag As Parser.Tag In allTabTags
