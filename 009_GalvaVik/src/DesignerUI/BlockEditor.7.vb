@@ -97,6 +97,7 @@ Namespace DesignerUI
             If Not MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.CompDef.IsCompositorExisting(panelname) Then
                 Dim dlg1 As New PageBuilderWizardDialog(stepname, panelname, MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.CompDef, pageName, repeatedPanelInsideItemTemplate)
                 dlg1.ShowDialog()
+                dlg1.Dispose()
             Else
                 Dim datacontrol As Cdf.ComponentAttributeGroup = MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.CompDef.GetCompositor(panelname, False)
                 Dim tableDef As SchemaManagement.XmlTableDefinition = SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(datacontrol.TableName)
@@ -114,10 +115,12 @@ Namespace DesignerUI
                     Else
                         Dim dlg1 As New PageBuilderWizardDialog(stepname, panelname, MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.CompDef, pageName, repeatedPanelInsideItemTemplate)
                         dlg1.ShowDialog()
+                        dlg1.Dispose()
                     End If
                 Else
                     Dim dlg1 As New PageBuilderWizardDialog(stepname, panelname, MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.CompDef, pageName, repeatedPanelInsideItemTemplate)
                     dlg1.ShowDialog()
+                    dlg1.Dispose()
                 End If
             End If
         End Sub
@@ -453,8 +456,8 @@ Namespace DesignerUI
                     Dim l As New List(Of Join)
                     l.Add(j)
                     _Joins.Add(l)
+                    _TargetTable = j.ToTable
                 End If
-                _TargetTable = j.ToTable
                 _TargetField = tField
                 _Action = action
             End Sub
@@ -476,7 +479,7 @@ Namespace DesignerUI
                     ' A stored index at or past the path count is reset to 0 and written back.
                     ' With no paths it is stored as -1. A negative index with paths present is
                     ' returned unchanged, while GetSelectedPath treats it as path 0.
-                    If _Joins.Count > 0 Then
+                    If _Joins IsNot Nothing AndAlso _Joins.Count > 0 Then
                         If _SelectedPathIndex < _Joins.Count Then
                             Return _SelectedPathIndex
                         Else
@@ -529,7 +532,7 @@ Namespace DesignerUI
 
             Friend Property TargetTable() As SchemaManagement.XmlTableDefinition
                 Get
-                    If _TargetTable Is Nothing AndAlso _Joins.Count > 0 Then
+                    If _TargetTable Is Nothing AndAlso _Joins IsNot Nothing AndAlso _Joins.Count > 0 Then
                         ' Filled lazily from the last join of the selected path. For a path A→B,
                         ' B→C the target is C. The value is then cached and not recomputed when
                         ' the selected path changes.
@@ -613,8 +616,8 @@ Namespace DesignerUI
                     Dim l As New List(Of Join)
                     l.Add(j)
                     _Joins.Add(l)
+                    _TargetTable = j.ToTable
                 End If
-                _TargetTable = j.ToTable
                 _TargetField = toField
                 _FromTable = fromTable
                 _FromField = fromField
@@ -746,6 +749,8 @@ Namespace DesignerUI
                 clonedPayload.FromField = Me._FromField
                 clonedPayload.FromTable = Me._FromTable
                 clonedPayload.Action = Me._Action
+                clonedPayload.ChartProperties = Me._chartProperties
+                clonedPayload.SelectedPathIndex = Me._SelectedPathIndex
                 Return clonedPayload
             End Function
             Friend _Joins As List(Of List(Of Join))
@@ -883,12 +888,14 @@ Namespace DesignerUI
             End Function
             ''' <summary>
             ''' Table definitions are shared by reference and the field names are copied. The
-            ''' aliases keep their "" defaults.
+            ''' aliases are copied as well.
             ''' </summary>
             Friend Function Clone() As Join
                 Dim clonedJoin As New Join
                 clonedJoin.FromTable = Me._FromTable
                 clonedJoin.ToTable = Me._ToTable
+                clonedJoin._FromTableAlias = Me._FromTableAlias
+                clonedJoin._ToTableAlias = Me._ToTableAlias
                 clonedJoin._ToField = Me._ToField
                 clonedJoin._FromField = Me._FromField
                 Return clonedJoin
