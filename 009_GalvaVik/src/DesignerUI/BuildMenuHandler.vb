@@ -204,7 +204,7 @@ Namespace DesignerUI
                     ' Newer than the threshold always counts. Under CurrentPageChanges the file is
                     ' also queued in FilesToBuildList.
                     If fileDate > reBuildThreshold Then
-                        If buildStatus = StateManager.BuildStatus.CurrentPageChanges Then
+                        If buildStatus = StateManager.BuildStatus.CurrentPageChanges AndAlso MainForm.Instance.CurrentStateManager IsNot Nothing Then
                             MainForm.Instance.CurrentStateManager.FilesToBuildList.Add(filename)
                         End If
                         numFilesToBuild += 1
@@ -289,6 +289,7 @@ Namespace DesignerUI
                 If showBuildDialog Then
                     _BuildStatusDlg.ShowDialog(Owner)
                 End If
+                Return True
 
             Catch ex As Exception
             End Try
@@ -560,7 +561,12 @@ Namespace DesignerUI
                     success = DeploymentTools.RegenerateStoredProcedures(_messageDelegate, _incrementDelegate)
                 End SyncLock
             Catch ex As Exception
-                'nothing for now
+                ' Reported through the message delegate, or kept in Errors for the status window.
+                If Not _messageDelegate Is Nothing Then
+                    _messageDelegate.Invoke(Nothing, New GalvaVik.Designer.StatusMessageEventArgs(ex.Message, GalvaVik.Designer.StatusMessage.MessageLevel.InternalError, GalvaVik.Designer.StatusMessage.MessagePriority.Normal))
+                Else
+                    Errors.Add(ex.Message)
+                End If
             Finally
                 CacheUtils.EnabledCachingForBuild = False
                 CancelableThread = Nothing
@@ -639,11 +645,10 @@ Namespace DesignerUI
         End Sub
 
         Private Shared Sub StartBuild()
+            ' Reset before the sleep, so a cancel issued during the one-second sleep is kept.
+            StopBuild = False
             System.Threading.Thread.Sleep(1000)
             Dim mainWindow As GalvaVik.DesignerUI.Main.MainForm = Main.MainForm.Instance
-            ' Reset before the lock is taken, so a cancel issued during the one-second sleep is
-            ' lost.
-            StopBuild = False
             Dim success As Boolean = False
             Try
                 SyncLock GetType(BuildMenuHandler)
@@ -1209,6 +1214,7 @@ Namespace DesignerUI
                     StatusMessage.Show(StatusMessage.MessageLevel.Warning, errorstring, StatusMessage.MessagePriority.High, False)
                     If locked Then
                         ContextManager.UnLockDesignerUI()
+                        locked = False
                     End If
                 End If
             End If
