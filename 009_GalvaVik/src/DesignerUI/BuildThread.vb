@@ -35,9 +35,11 @@ Namespace DesignerUI
                 ' Blocks until the handle passed in args(2) is signaled. If nothing sets it, this
                 ' thread never continues.
                 handle.WaitOne()
+                handle.Close()
 
             Catch ex As Exception
                 res = False
+                System.Diagnostics.Trace.TraceError(ex.ToString())
             Finally
                 ' ProcessingDone runs whether the build call returned or threw.
                 Dim args1(0) As Object
