@@ -215,9 +215,9 @@ Namespace DesignerUI
                             parentNode.Nodes.Add(tableNode)
                             tableNode.Collapse()
                             If isQueryHasPrimaryKey Then
-                                isAllClassBuilt = isAllClassBuilt Or isBusinessLayerBuilt(TelescopeShared.NodeTypes.DAQueryTableClassWithPK, tableName)
+                                isAllClassBuilt = isAllClassBuilt AndAlso isBusinessLayerBuilt(TelescopeShared.NodeTypes.DAQueryTableClassWithPK, viewName)
                             Else
-                                isAllClassBuilt = isAllClassBuilt Or isBusinessLayerBuilt(TelescopeShared.NodeTypes.DAQueryTableClassWithoutPK, tableName)
+                                isAllClassBuilt = isAllClassBuilt AndAlso isBusinessLayerBuilt(TelescopeShared.NodeTypes.DAQueryTableClassWithoutPK, viewName)
                             End If
                             If isAllClassBuilt Then
                                 Me.PopulateClassHierarchy(tableNode, TelescopeShared.NodeTypes.Queries, isQueryHasPrimaryKey, nodeTextToSelect, nodeTypeToSelect)
@@ -355,6 +355,7 @@ Namespace DesignerUI
                                         ' method runs.
                                         node.TreeView.SelectedNode = node
                                         Settings.SetTreeSelection(node)
+                                        foundMatch = True
 
                                         node.Expand()
                                         parentNode.Expand()
