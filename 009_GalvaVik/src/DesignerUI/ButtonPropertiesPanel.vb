@@ -607,7 +607,7 @@ Friend Class ButtonPropertiesPanel
             rbtnUpdatePanels.Checked = False
 
             rbtnExpandCollapseRow.Enabled = False
-            rbtnExpandCollapseRow.Enabled = False
+            rbtnExpandCollapseRow.Checked = False
 
         End If
 
