@@ -368,7 +368,7 @@ Friend Class ButtonStylesPanel
       
         ' Only the three button control styles change ButtonType here. Any other style leaves both
         ' the type and the field states as they were, and stored values are not reloaded.
-        If TypeOf (_currentBindingControl) Is FieldValueBinder Then
+        If TypeOf (_currentBindingControl) Is FieldValueStyleBinder Then
             Dim fv As FieldValueStyleBinder = CType(_currentBindingControl, FieldValueStyleBinder)
             Select Case True
                 Case CBool(fv.ControlStyle = FieldValueStyleBinder.controlStyles.DSImageButton)
