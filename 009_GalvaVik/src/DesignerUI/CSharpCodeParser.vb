@@ -18,7 +18,7 @@ Namespace DesignerUI
         End Property
 
         Protected Overrides Sub FindMultiLineCommentBoundaries(ByVal contents As String)
-            Dim regExPattern As String = "/\*[^\*]*\*/"
+            Dim regExPattern As String = "/\*[^\*]*\*+(?:[^/\*][^\*]*\*+)*/"
             FindCommentBoundariesForRegExp(regExPattern)
         End Sub
 
@@ -64,8 +64,8 @@ Namespace DesignerUI
                                             Dim b As BlockBoundary
                                             Dim ns As String = contents.Substring(start, ending - start).Trim()
                                             ns = ns.Trim()
-                                            b = Me.BlockTokens.BoundaryFromPosition(fromLocation, True)
-                                            Dim bend As BlockBoundary = Me.BlockTokens.BoundaryFromPosition(fromLocation)
+                                            b = Me.BlockTokens.BoundaryFromPosition(start, True)
+                                            Dim bend As BlockBoundary = Me.BlockTokens.BoundaryFromPosition(start)
                                             ' Moves the end boundary's start back to the keyword
                                             ' match, leading blanks included, so the recorded
                                             ' range covers the declaration line.
@@ -108,10 +108,11 @@ Namespace DesignerUI
                                 If (classMatch.Index >= 0) Then
 
                                     Dim extendsClassMatch As System.Text.RegularExpressions.Match
-                                    ' Finds the first character followed by ':' after the class
-                                    ' keyword. Example: "Foo : Bar {" matches " : " at index 3, so
+                                    ' Takes the text after the class keyword up to the first ':' or
+                                    ' '{', plus the ':' and its trailing blanks when present.
+                                    ' Example: "Foo : Bar {" matches "Foo : " at index 0, so
                                     ' start..ending covers "Foo : ".
-                                    extendsClassMatch = System.Text.RegularExpressions.Regex.Match(contents.Substring(fromLocation + matchObject.Index + classMatch.Index + classMatch.Length), "([^\{]\:)+\s*", DefaultRegExOptions)
+                                    extendsClassMatch = System.Text.RegularExpressions.Regex.Match(contents.Substring(fromLocation + matchObject.Index + classMatch.Index + classMatch.Length), "\A[^\{\:]*(\:\s*)?", DefaultRegExOptions)
                                     If (extendsClassMatch.Success) Then
                                         If (extendsClassMatch.Index >= 0) Then
                                             Dim start As Integer = fromLocation + matchObject.Index + classMatch.Index + classMatch.Length
@@ -261,7 +262,7 @@ Namespace DesignerUI
 
             ' One pass per modifier. Members declared without public, protected or private are not
             ' found.
-            FindSubOrFunctionBoundaries(contents, "[ \t]*public\s[^\(]+\(")
+            FindSubOrFunctionBoundaries(contents, "[ \t]*public\s[^\(\{\};]+\(")
             FindSubOrFunctionBoundaries(contents, "[ \t]*protected\s[^\(]+\(")
             FindSubOrFunctionBoundaries(contents, "[ \t]*private\s[^\(]+\(")
 
