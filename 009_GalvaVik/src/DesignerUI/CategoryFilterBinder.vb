@@ -79,10 +79,10 @@ Namespace DesignerUI
                       ComponentDef.GetCompositor(parentTableOrViewName, False).IsAttributePresent(ComponentAttributes.Table) Then
                         Dim parentTableOrView As String = ComponentDef.GetCompositor(parentTableOrViewName, False).GetAttribute(ComponentAttributes.Table, Nothing)
                         Dim index As Integer = -1
-                        ' FindString picks the first item whose text starts with the name,
-                        ' ignoring case, so "Order" can select "OrderDetails" if that is listed
-                        ' first. Without a match, neither the combo nor InternalUse:Table changes.
-                        index = OrderedFieldSelector1.cmbTableViewQuery.FindString(parentTableOrView)
+                        ' FindStringExact picks the first item whose whole text matches the name,
+                        ' ignoring case, so "Order" does not select "OrderDetails".
+                        ' Without a match, neither the combo nor InternalUse:Table changes.
+                        index = OrderedFieldSelector1.cmbTableViewQuery.FindStringExact(parentTableOrView)
                         If index >= 0 Then
                             OrderedFieldSelector1.cmbTableViewQuery.SelectedIndex = index
                             CurrentCompositor.CreateOrUpdatePassthroughAttribute("InternalUse:Table", parentTableOrView)
