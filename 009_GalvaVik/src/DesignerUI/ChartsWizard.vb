@@ -374,7 +374,7 @@ Namespace DesignerUI
             Get
                 ' The value title follows the same axis swap as SetChartProperties, which puts the
                 ' value name on the horizontal axis for Bar.
-                If Me.ChartType = "Bar" OrElse Me.ChartType = "Pie" Then
+                If Me.ChartType = "Bar" Then
                     Return ChartProperty.HorizontalAxisName
                 Else
                     Return ChartProperty.VerticalAxisName
@@ -1238,17 +1238,17 @@ Namespace DesignerUI
 
                         If pl4.Name = "UsePalette" Then
                             If Me._Step06.rbtnUsePalette.Checked Then
-                                pl4.Value = "Yes"
+                                pl4.Value = Boolean.TrueString
                             Else
-                                pl4.Value = "No"
+                                pl4.Value = Boolean.FalseString
                             End If
                         End If
 
                         If pl4.Name = "ShowTitle" Then
                             If Me._Step06.cbxShowChartTitle.Checked Then
-                                pl4.Value = "Yes"
+                                pl4.Value = Boolean.TrueString
                             Else
-                                pl4.Value = "No"
+                                pl4.Value = Boolean.FalseString
                             End If
                         End If
 
@@ -1271,9 +1271,9 @@ Namespace DesignerUI
 
                         If pl4.Name = "IncludeRemainder" Then
                             If Me._Step06.cbxReminder.Checked Then
-                                pl4.Value = "Yes"
+                                pl4.Value = Boolean.TrueString
                             Else
-                                pl4.Value = "No"
+                                pl4.Value = Boolean.FalseString
                             End If
                         End If
 
