@@ -149,6 +149,7 @@ Namespace DesignerUI
                                                                         MigrationUtils.ReadOnlyFiles, "Overwrite?", btnsForOverwrite)
 
                             res = overwriteDlg.ShowDialog()
+                            overwriteDlg.Dispose()
                             ' Only Cancel and Yes are handled. Any other result skips the second
                             ' migration and continues to the sitemap update without throwing.
                             Select Case res
@@ -220,6 +221,7 @@ Namespace DesignerUI
                                                                             MigrationUtils.ReadOnlyFiles, "Overwrite?", btnsForOverwrite)
 
                                 res = overwriteDlg.ShowDialog()
+                                overwriteDlg.Dispose()
                                 ' Only Cancel and Yes are handled here as well. Other results
                                 ' leave the solution file unmigrated without an error.
                                 Select Case res
