@@ -24,14 +24,14 @@ Friend MustInherit Class CodeManager
                                   Optional ByVal verifyExtension As Boolean = True) _
                                   As CodeParser
 
-        ' The key is formed from this trimmed path before the language extension is appended, so
-        ' "Page" and "Page.cs" map to different keys.
+        ' The key is formed from this trimmed path with any language extension removed, so
+        ' "Page" and "Page.cs" map to the same key.
         filePath = filePath.Trim().Replace(".html", "").Replace(".xml", "")
 
         Dim parser As CodeParser
         ' Invariant upper-casing makes lookups ignore case without depending on the current
         ' culture.
-        Dim key As String = filePath.ToUpper(CultureInfo.InvariantCulture)
+        Dim key As String = filePath.ToUpper(CultureInfo.InvariantCulture).Replace(".VB", "").Replace(".CS", "")
         parser = CType(parserList(key), CodeParser)
 
         If IsNothing(parser) Then
@@ -136,7 +136,7 @@ Friend MustInherit Class CodeManager
 
         ' No trimming or .html/.xml stripping is done here, so the path must already be in the
         ' form used as the cache key.
-        Dim key As String = filePath.ToUpper(CultureInfo.InvariantCulture)
+        Dim key As String = filePath.ToUpper(CultureInfo.InvariantCulture).Replace(".VB", "").Replace(".CS", "")
         parserList.Remove(key)
 
     End Sub
