@@ -547,7 +547,7 @@ Namespace DesignerUI
                         End If
                     Next
                 Else
-                    InsertCodeAtMethodBeginning(className, methodName, code)
+                    Return InsertCodeAtMethodBeginning(className, methodName, code)
                 End If
             End If
             Return False
@@ -664,7 +664,7 @@ Namespace DesignerUI
                 Dim region As RegionInfo
                 For Each region In Regions
                     If region.Name.StartsWith("Section 1") Then
-                        cursorForCC = region.innerBlock.StartPosition
+                        cursorForCC = region.innerBlock.EndPosition
                         success = InsertCodeAtCursor(cursorForCC, code)
                         Return success
                     End If
@@ -1271,6 +1271,8 @@ Namespace DesignerUI
                             SharedUtils.WriteTextFile(FilePath, Me._contents, False, True, "UTF8")
                         Else
                             DeploymentTools.ReadOnlyFiles.Add(FilePath)
+                            _contents = contentsSnapshot
+                            ParseString()
                             Return False
                         End If
                     End If
