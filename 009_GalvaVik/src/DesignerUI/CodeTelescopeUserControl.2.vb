@@ -384,7 +384,7 @@ Namespace DesignerUI
                     currentMainForm.objMainTabControl.tabctrlTabs.SelectedTab = currentMainForm.objMainTabControl.tabPageCodeTelescope
                 End If
             Catch ex As Exception
-
+                MessageBox.Show("The Code Telescope could not be refreshed: " & ex.Message, "Code Telescope", MessageBoxButtons.OK)
             End Try
 
             ' The failure notice comes after the panel has been reinitialized and the tab
@@ -492,7 +492,7 @@ Namespace DesignerUI
                     Dim index As Integer 'index of the method Name
                     Dim count As Integer
                     count = 0
-                    index = 0
+                    index = -1
 
                     ' Finds the last space before the first "(", so the name is the word just
                     ' ahead of the parameter list. For "Public Function Foo(ByVal x)", "(" is at
@@ -554,7 +554,7 @@ Namespace DesignerUI
                             Dim index As Integer 'index of the method Name
                             Dim count As Integer
                             count = 0
-                            index = 0
+                            index = -1
 
                             For Each item As Char In method
                                 temp = method.Substring(i, 1)
