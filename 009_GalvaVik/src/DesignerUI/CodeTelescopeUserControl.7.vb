@@ -546,8 +546,11 @@ Partial Friend Class codeTelescopeUserControl
                 ' This flag makes the AfterSelect handlers ignore selections raised while
                 ' PopulateTree fills the tree.
                 _treeUpdateInProgress = True
-                Telescope.PopulateTree(TreeView1, Nothing, NodeTypes.Invalid)
-                _treeUpdateInProgress = False
+                Try
+                    Telescope.PopulateTree(TreeView1, Nothing, NodeTypes.Invalid)
+                Finally
+                    _treeUpdateInProgress = False
+                End Try
             End If
 
             UpdateAll()
