@@ -378,7 +378,7 @@ Friend Class ValidateUpdatingRecordFormulaPanel
 
     Public Overrides ReadOnly Property DefaultFormulaValue() As String
         Get
-            Return ""
+            Return getDefaultValueFormula()
         End Get
     End Property
 
@@ -409,7 +409,7 @@ Friend Class ValidateUpdatingRecordFormulaPanel
             Dim showColumns As Boolean = True
             Dim showOperators As Boolean = True
 
-            Dim tableName As String = TableNamingManager.GetTableUniqueName(mwa.Parent.Tag.ToString(), "", TableNamingManager.GetSchemaAndTableName(mwa))
+            Dim tableName As String = TableNamingManager.GetTableUniqueName(mwa.Parent.Tag.ToString(), "", TableNamingManager.GetSchemaAndTableName(mwa.Parent))
 
             FormulaTabInDatabasesTab.SetDatabaseContextMenu(Me._colDefinition, _
                 Me.tbFormula, tableName, isCurrent, forAutoComplete, showColumns, showOperators, False)
