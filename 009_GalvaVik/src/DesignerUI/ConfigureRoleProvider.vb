@@ -105,7 +105,6 @@ Friend Class ConfigureRoleProvider
 
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
         ' Don't bother to validate anything not on screen.
-        RoleManagerConfigStep.roleManager.cacheRolesInCookie = Me.cbxCacheRolesInCookie.SelectedItem.ToString()
 
 
         ' No need to validate the cookie portion unless cacheRolesInCookie was set to true
@@ -156,6 +155,7 @@ Friend Class ConfigureRoleProvider
             RoleManagerConfigStep.roleManager.maxCachedResults = tbxMaxCachedResults.Text()
             RoleManagerConfigStep.roleManager.domain = tbxDomain.Text()
         End If
+        RoleManagerConfigStep.roleManager.cacheRolesInCookie = Me.cbxCacheRolesInCookie.SelectedItem.ToString()
         ' btnOK sets no DialogResult, so ShowDialog still returns Cancel after this Close, even
         ' though roleManager has already been updated above.
         Me.Close()
