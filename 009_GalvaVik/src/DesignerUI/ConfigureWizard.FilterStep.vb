@@ -44,6 +44,9 @@ Friend Class ConfigureWizardFilterStep
     ''' at y = 60.
     ''' </summary>
     Friend Overrides Sub PopulateFieldPanel()
+        Do While pnlFieldRows.Controls.Count > 0
+            pnlFieldRows.Controls(0).Dispose()
+        Loop
         pnlFieldRows.Controls.Clear()
         _currentY = 10
 
@@ -490,9 +493,10 @@ Friend Class ConfigureWizardFilterStep
                     ' Bug 21602, the FieldLabel for gallery is always empty. However this is a right choice here.
                     If panel.PanelType <> "Show Gallery" Then
                         ' Outside the modern family every label is kept; in it, hyperlink labels
-                        ' are dropped here and sort links are set again below. Gallery labels are
-                        ' never kept.
-                        If (Not Designer.SharedUtils.IsModernFamily() OrElse (fieldLabelCtrl.Hyperlink = False)) Then
+                        ' are dropped here when header labels are rebuilt in the repeater, and sort
+                        ' links are set again below. Gallery labels are never kept.
+                        If (Not Designer.SharedUtils.IsModernFamily() OrElse (fieldLabelCtrl.Hyperlink = False) OrElse
+                            Not (panel.DeviceSizeEnum <> Designer.Cdf.Constants.DeviceSizeEnum.Small AndAlso DoFieldLabelsGoInRepeater())) Then
                             fieldLabelControls.Add(fieldLabelCtrl)
                         End If
                     End If
