@@ -88,6 +88,8 @@ Namespace DesignerUI
                 End If
 
             Catch ex As Exception
+                System.Windows.Forms.MessageBox.Show(ex.Message)
+                e.Cancel = True
             End Try
 
         End Sub
