@@ -568,7 +568,7 @@ Inherits StyleStep
         ' and shown in the prototype; other ticked types are created from the prototype.
         ' buttonList replaces the whole array, so any existing button whose type is not both shown
         ' in the prototype and ticked is dropped.
-        If Not curPanel.Buttons Is Nothing AndAlso (curPanel.Buttons.Length <> 0) Then
+        If Not curPanel.Buttons Is Nothing AndAlso (curPanel.Buttons.Length <> 0) AndAlso Not protoPanel.Buttons Is Nothing Then
             For Each dbbutton As ButtonControl In protoPanel.Buttons
                 ' A button type missing from buttonValueTable yields Nothing, and
                 ' Convert.ToBoolean(Nothing) is False, so such buttons are left out.
