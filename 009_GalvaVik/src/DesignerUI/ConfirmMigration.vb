@@ -215,8 +215,9 @@ Friend Class ConfirmMigration
                         MessageBox.Show(msg, "Folder Deletion Failed", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Warning)
                         Me.DialogResult = System.Windows.Forms.DialogResult.None
                     End Try
+                Else
+                    Me.DialogResult = System.Windows.Forms.DialogResult.None
                 End If
-                Me.DialogResult = System.Windows.Forms.DialogResult.None
             End If
 
             Me._backupDirectory = fullBackupDirectory
