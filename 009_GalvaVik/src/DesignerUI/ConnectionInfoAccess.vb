@@ -25,6 +25,10 @@ Partial Class ConnectionInfoAccess
     ''' validation.
     ''' </summary>
     Private _warnReadOnly As Boolean = True
+    ''' <summary>
+    ''' True only while Browse selects a file whose switch the user has already confirmed.
+    ''' </summary>
+    Private _browseChangeConfirmed As Boolean = False
 
     '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
     ' End of Declarations of fields and properties
@@ -159,7 +163,7 @@ Partial Class ConnectionInfoAccess
 			Return False
 		End If
 
-		If (StringUtils.InvariantUCase(dbName).Equals("<New Server>")) Then
+		If (StringUtils.InvariantUCase(dbName).Equals(StringUtils.InvariantUCase("<New Server>"))) Then
 			Return True
 		End If
 
@@ -421,7 +425,7 @@ Partial Class ConnectionInfoAccess
 		End If
 		' The switch confirmation is only offered when the path passed the special-character
 		' check, so the user never gets two dialogs for one selection.
-		If Not revert AndAlso Not VerifyDatabaseChange(newDbFileName) Then
+		If Not revert AndAlso Not Me._browseChangeConfirmed AndAlso Not VerifyDatabaseChange(newDbFileName) Then
 			revert = True
 		End If
 
@@ -605,16 +609,16 @@ Partial Class ConnectionInfoAccess
 	'''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''        
 	'''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
 	Private Sub btnBrowse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBrowse.Click
-		Dim dlgAddNewServer As New OpenFileDialog
+		Using dlgAddNewServer As New OpenFileDialog
 		Dim fileSelected As String
 		dlgAddNewServer.Title = "Select Microsoft Access Database File"
 
-		' With a file already chosen, the dialog starts from that file's path. Otherwise it starts
+		' With a file already chosen, the dialog starts from that file's folder. Otherwise it starts
 		' at the root of drive C.
 		If (Me.cbxDbFileList.Text = "") Then
 			dlgAddNewServer.InitialDirectory = "c:\"
 		Else
-			dlgAddNewServer.InitialDirectory = Me.cbxDbFileList.Text
+			dlgAddNewServer.InitialDirectory = Path.GetDirectoryName(Me.cbxDbFileList.Text)
 		End If
 
 		dlgAddNewServer.Filter = "Microsoft Access Databases (*.mdb;*.accdb)|*.mdb;*.accdb"
@@ -665,6 +669,7 @@ Partial Class ConnectionInfoAccess
 				' An existing entry is reused rather than added twice. Either way, the selection
 				' change runs cbxDbFileList_SelectedIndexChanged.
 				indexSelected = Me.cbxDbFileList.FindStringExact(fileSelected)
+				Me._browseChangeConfirmed = True
 				If (indexSelected >= 0) Then
 					' maybe shouldn't do this by default.  But selects it so that user knows what the "target" 
 					' db is in the case of multiple instances, perhaps.
@@ -673,6 +678,7 @@ Partial Class ConnectionInfoAccess
 					Me.cbxDbFileList.Items.Add(fileNameStatement)
 					Me.cbxDbFileList.SelectedItem = fileNameStatement
 				End If
+				Me._browseChangeConfirmed = False
 				' Moving focus to Next is best effort. A failed cast is ignored.
 				Try
 					CType(CType(Me.DatabaseCtl.Parent, DatabaseServerStep).Wizard, AppWizard).NextButton.Focus()
@@ -680,6 +686,7 @@ Partial Class ConnectionInfoAccess
 				End Try
 			End If
 		End If
+		End Using
 	End Sub
 
 	'BrowseClick
