@@ -112,7 +112,7 @@ Friend Class ConnectionInfoMySQL
         End If
 
         'User want to create a new server
-        If StringUtils.InvariantUCase(ServerName).Equals("<New Server>") Then
+        If StringUtils.InvariantUCase(ServerName).Equals(StringUtils.InvariantUCase("<New Server>")) Then
             Return True
         End If
 
@@ -301,6 +301,9 @@ Friend Class ConnectionInfoMySQL
                 WizardUtils.ShowInfo(Me.Parent, "Test Results", "The database connection was verified successfully.")
             End If
         Catch ex As Exception
+            MainForm.Instance.objMainStatusBar.Text = ""
+            Tracking.SaveTrack(myLocation, TrackItem.UserAction.Error, ex.Message)
+            WizardUtils.ShowError(Me.Parent, "Error Connecting To Database", ex.Message)
         Finally
             ' Pairs with RaiseStartProcessing above on every path, including the early returns.
             DatabaseCtl.RaiseEndProcessing(Me, New EventArgs)
