@@ -117,7 +117,7 @@ Partial Friend Class ConnectionInfoOracle
 			End Try
 		End If
 
-		If StringUtils.InvariantUCase(serverName).Equals("<New Server>") Then
+		If StringUtils.InvariantUCase(serverName).Equals(StringUtils.InvariantUCase("<New Server>")) Then
 			'We don't need to verify the Connection
 			Return True
 		End If
@@ -127,6 +127,7 @@ Partial Friend Class ConnectionInfoOracle
 		Dim conn As BaseClasses.Configuration.DatabaseConnection = New BaseClasses.Configuration.DatabaseConnection
 		conn.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.Oracle
 		conn.DatabaseServer = serverName
+		conn.IntegratedSecurity = Me.btnUseWinAuthentication.Checked
 		conn.UserName = Me.tbxUserName.Text
 		conn.Password = Me.txtPassword.Text
 		' FindStringExact ignores case. A match at CurrentListIndex is the entry being edited, so
