@@ -298,6 +298,9 @@ Partial Friend Class ConnectionInfoSqlAzure
             WizardUtils.ShowInfo(Parent, "Test Results", _
                               "The database connection was verified successfully.")
         Catch ex As Exception
+            Main.MainForm.Instance.objMainStatusBar.Text = ""
+            Tracking.SaveTrack(myLocation, TrackItem.UserAction.Error, ex.Message)
+            WizardUtils.ShowError(Parent, "Error Connecting To Database", ex.Message)
         Finally
             ' This is paired with RaiseStartProcessing and runs on every path, including the early
             ' returns.
