@@ -549,6 +549,9 @@ Namespace DesignerUI
                 End If
 
             Catch ex As Exception
+                GalvaVik.DesignerUI.Main.MainForm.Instance.objMainStatusBar.Text = ""
+                Tracking.SaveTrack(myLocation, TrackItem.UserAction.Error, ex.Message)
+                WizardUtils.ShowError(Me.Parent, "Error Connecting To Database", ex.Message)
 
             Finally
                 ' End processing is raised on every exit path, so it always pairs with the start
@@ -594,6 +597,11 @@ Namespace DesignerUI
                 Dim count As String = cbxServerList.Items.Count.ToString
                 Tracking.SaveTrack(myLocation, "Find", count)
             Catch ex As Exception
+                GalvaVik.DesignerUI.Main.MainForm.Instance.objMainStatusBar.Text = ""
+                Me.btnFind.Enabled = True
+                Me.cbxServerList.Enabled = True
+                Tracking.SaveTrack(myLocation, TrackItem.UserAction.Error, ex.Message)
+                WizardUtils.ShowError(Me.Parent, "Error Refreshing Server List", ex.Message)
 
             Finally
                 Me.DatabaseCtl.RaiseEndProcessing(Me, New EventArgs)
