@@ -360,6 +360,7 @@ Partial Friend Class ConnectionInfoSqlServerCE
     End Sub
 
     Private _revertingServerBack As Boolean = False
+    Private _changeConfirmed As Boolean = False
 
     ' user selected something else from the combo box.  Notify the DatabaseCtl that it changed.
     Private Sub cbxDbFileList_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbxDbFileList.SelectedIndexChanged
@@ -382,7 +383,7 @@ Partial Friend Class ConnectionInfoSqlServerCE
             cancelled = True
         End If
 
-        If Not cancelled Then
+        If Not cancelled AndAlso Not _changeConfirmed Then
             cancelled = Not VerifyDatabaseChange(serverName)
         End If
 
@@ -498,6 +499,9 @@ Partial Friend Class ConnectionInfoSqlServerCE
          Tracking.SaveTrack(myLocation, "TestConnection", "OK")
          WizardUtils.ShowInfo(Me.Parent, "Test Results", "The database connection was verified successfully.")
       Catch ex As System.Exception
+         MainForm.Instance.objMainStatusBar.Text = ""
+         Tracking.SaveTrack(myLocation, TrackItem.UserAction.Error, ex.Message)
+         WizardUtils.ShowError(Me.Parent, "Error Connecting To Database", ex.Message)
       Finally
          DatabaseCtl.RaiseEndProcessing(Me, New System.EventArgs())
       End Try
@@ -532,8 +536,8 @@ Partial Friend Class ConnectionInfoSqlServerCE
                 Dim dbFile As String
                 dbFile = filePicker.FileName
             If Not IsNothing(dbFile) Then
-                    ' EndsWith here is case-sensitive, so a name ending in ".SDF" is rejected.
-                    If dbFile.Length > 0 AndAlso Not dbFile.EndsWith(".sdf") Then
+                    ' EndsWith here ignores case, so a name ending in ".SDF" is accepted.
+                    If dbFile.Length > 0 AndAlso Not dbFile.EndsWith(".sdf", StringComparison.InvariantCultureIgnoreCase) Then
                         Dim message As String = dbFile & " is not a valid SQL Server CE database file."
                         Tracking.SaveTrack(myLocation, TrackItem.UserAction.Error, "SQL Server CE DB Invalid: " & message)
                         MessageBox.Show(message, "Unsupported Database", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -570,12 +574,17 @@ Partial Friend Class ConnectionInfoSqlServerCE
                     ' Re-picking a file already in the list selects the existing entry instead of
                     ' adding a duplicate.
                     Dim index As Integer = cbxDbFileList.FindStringExact(dbFile)
-                    If index >= 0 Then
-                        cbxDbFileList.SelectedIndex = index
-                    Else
-                        cbxDbFileList.Items.Add(dpServer)
-                        cbxDbFileList.SelectedItem = dpServer
-                    End If
+                    _changeConfirmed = True
+                    Try
+                        If index >= 0 Then
+                            cbxDbFileList.SelectedIndex = index
+                        Else
+                            cbxDbFileList.Items.Add(dpServer)
+                            cbxDbFileList.SelectedItem = dpServer
+                        End If
+                    Finally
+                        _changeConfirmed = False
+                    End Try
 
                     Try
                         ' Any exception here is ignored, for example when Parent is not a
