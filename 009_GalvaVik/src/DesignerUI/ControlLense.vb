@@ -135,7 +135,7 @@ Namespace DesignerUI
             ' must be read from the layout and ${ControlName} replaced before the method can be
             ' looked up.
             Dim result As Boolean = False
-            If (type = TelescopeShared.NodeTypes.OverridesPage) Or (type = TelescopeShared.NodeTypes.OverridesRC) Or (type = TelescopeShared.NodeTypes.OverridesTC) Or (type = TelescopeShared.NodeTypes.EventsRecordControl) Or (type = TelescopeShared.NodeTypes.EventsTableControl) Or (type = TelescopeShared.NodeTypes.EventsPage) Or (type = TelescopeShared.NodeTypes.EventsRC) Or (type = TelescopeShared.NodeTypes.EventsTC) Then
+            If (type = TelescopeShared.NodeTypes.OverridesPage) Or (type = TelescopeShared.NodeTypes.OverridesRC) Or (type = TelescopeShared.NodeTypes.OverridesTC) Or (type = TelescopeShared.NodeTypes.OverridesRecordControl) Or (type = TelescopeShared.NodeTypes.OverridesTableControl) Or (type = TelescopeShared.NodeTypes.EventsRecordControl) Or (type = TelescopeShared.NodeTypes.EventsTableControl) Or (type = TelescopeShared.NodeTypes.EventsPage) Or (type = TelescopeShared.NodeTypes.EventsRC) Or (type = TelescopeShared.NodeTypes.EventsTC) Then
                 result = False
             Else
                 result = True
@@ -1563,7 +1563,7 @@ Namespace DesignerUI
             For count = 0 To IconNames.Length - 1
                 If StringUtils.InvariantUCase(IconNames(count)).Equals(StringUtils.InvariantUCase(imageIcon)) Then
                     Dim toReturn As Integer
-                    toReturn = CType(System.Enum.Parse(GetType(Lense.IconIndices), imageIcon), Integer)
+                    toReturn = CType(System.Enum.Parse(GetType(Lense.IconIndices), IconNames(count)), Integer)
                     Return toReturn
                 End If
             Next
