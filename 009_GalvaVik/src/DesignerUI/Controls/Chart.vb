@@ -491,7 +491,7 @@ Public Class ChartTypeConverter
    Public Overrides Function GetStandardValues(ByVal context As System.ComponentModel.ITypeDescriptorContext) As StandardValuesCollection
       ' A stored type beginning with "Multi" keeps the choice among multi-series types. Any other
       ' type gets the four single types. Switching between the two groups is not offered.
-      If originalChartType.StartsWith("Multi") Then
+      If originalChartType IsNot Nothing AndAlso originalChartType.StartsWith("Multi") Then
          Return New StandardValuesCollection(New String() {"Multi-Bar", "Multi-Column", "Multi-Line"})
       Else
          Return New StandardValuesCollection(New String() {"Bar", "Column", "Line", "Pie"})
