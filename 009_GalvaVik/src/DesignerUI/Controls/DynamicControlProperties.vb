@@ -30,7 +30,7 @@ Namespace DesignerUI.Controls
         <CategoryAttribute("[Application generation]"), _
                 Description("The type of control to display."), _
                 DisplayName("Control type"), _
-                DefaultValue("LinkButton")> _
+                DefaultValue("HyperLink")> _
         Public ReadOnly Property ControlType() As Object
             Get
                 ' This value is fixed, and the property is read-only, so the grid shows the type
