@@ -153,7 +153,7 @@ Namespace DesignerUI.Controls
             End Set
         End Property
 
-        Dim _FilterOperator As String = ""
+        Dim _FilterOperator As String = "="
         <DisplayName("Filter operator"), DefaultValue("="), _
           TypeConverter(GetType(FilterOperatorConverter)), _
           Category("[Application generation]"), _
