@@ -174,11 +174,11 @@ Public Class FieldValue_ImageButton : Inherits System.Web.UI.WebControls.ImageBu
     <CategoryAttribute("[Application generation]"), _
     Description("Specifies whether certain controls inside an Ajax-enabled update panel trigger a traditional post back."), _
     DisplayNameAttribute("Postback"), _
-    DefaultValueAttribute("True"), _
+    DefaultValueAttribute("False"), _
     TypeConverterAttribute(GetType(BooleanConverter))> _
     Public Property PostBack() As Object
         Get
-            ' An unset (empty) value reads back as "False".
+            ' An unset (empty) value reads back as "False", the declared default.
             If _PostBack.ToString = "" Then Return "False"
             Return _PostBack
         End Get
