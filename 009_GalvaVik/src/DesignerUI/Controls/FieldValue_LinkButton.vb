@@ -114,11 +114,11 @@ Public Class FieldValue_LinkButton : Inherits System.Web.UI.WebControls.LinkButt
     <CategoryAttribute("[Application generation]"), _
     Description("Specifies whether certain controls inside an Ajax-enabled update panel trigger a traditional post back."), _
     DisplayNameAttribute("Postback"), _
-    DefaultValueAttribute("True"), _
+    DefaultValueAttribute("False"), _
     TypeConverterAttribute(GetType(BooleanConverter))> _
     Public Property PostBack() As Object
         Get
-            ' An unset (empty) value reads back as "False".
+            ' An unset (empty) value reads back as "False", the declared default.
             If _PostBack.ToString = "" Then Return "False"
             Return _PostBack
         End Get
