@@ -126,7 +126,7 @@ Namespace DesignerUI.Controls
                             If col.GetInUsedFKs(SchemaManagement.Common.SchemaMgr, False, ForeignKey.ForeignKeyType.Explicit).Count > 0 Then
                                 tdef = SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(col.ForeignKeyTable)
                             End If
-                            Return tdef.QSPath
+                            If tdef IsNot Nothing Then Return tdef.QSPath
                         End If
                     End If
                 End If
