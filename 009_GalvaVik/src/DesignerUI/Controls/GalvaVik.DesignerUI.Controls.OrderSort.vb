@@ -75,12 +75,13 @@ Namespace DesignerUI.Controls
        System.ComponentModel.Description(PropertyGridConstant.PriorityNoDesc)> Public Property PriorityNumber() As Integer
             Get
                 Dim de As DictionaryEntry
+                Dim priority As Integer = 0
                 For Each de In Me.comp.PassthroughList
                     If de.Key = "PriorityNo" Then
-                        PriorityCounter = CInt(DirectCast(de.Value, PassthroughValue).Value)
+                        priority = CInt(DirectCast(de.Value, PassthroughValue).Value)
                     End If
                 Next
-                Return PriorityCounter
+                Return priority
             End Get
             Set(ByVal value As Integer)
                 Dim checkallorder As New System.Collections.ArrayList
