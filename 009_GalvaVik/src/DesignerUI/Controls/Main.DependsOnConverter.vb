@@ -200,7 +200,7 @@ CheckDataSource:
                             ' The foreign-key parent column is added before the control's own
                             ' column, so a match on the parent wins.
                             Dim cd2 = SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedColumnDefinition(fk.ParentTable, CType(fk.Columns(0), ForeignKeyColumn).ParentName)
-                            possibleItems.Add(cd2)
+                            If Not cd2 Is Nothing Then possibleItems.Add(cd2)
                         End If
                     End If
                     possibleItems.Add(cd)
