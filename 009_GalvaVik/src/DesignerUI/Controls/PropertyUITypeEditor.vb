@@ -70,7 +70,7 @@ Namespace DesignerUI.Controls
                 ' backslashes become "/". For example, <appdir>\Orders\QS.aspx becomes
                 ' ../Orders/QS.aspx. The "Quick Selector file name" case in EditValue reads this
                 ' same "RedirectURL" key back.
-                comp.CreateOrUpdatePassthroughAttribute("RedirectURL", qsDialog.FileName.Replace(SharedUtils.GetApplicationDirectory(), "..").Replace("\", "/"))
+                comp.CreateOrUpdatePassthroughAttribute("RedirectURL", System.Text.RegularExpressions.Regex.Replace(qsDialog.FileName, System.Text.RegularExpressions.Regex.Escape(SharedUtils.GetApplicationDirectory()), "..", System.Text.RegularExpressions.RegexOptions.IgnoreCase).Replace("\", "/"))
                 ' Redraws the grid so the new RedirectURL is shown straight away.
                 editor.PropertySheet.RefreshPropertyGrid(editor.PropertySheet.SelectedTag, editor.CompDef)
             Else
@@ -158,7 +158,7 @@ Namespace DesignerUI.Controls
                     ' index 2, as in the "../" prefix written in ValidateQuickSelectorPath. For
                     ' example, "../Orders/QS.aspx" gives start 3 and length 9 - 3 = 6, so the
                     ' folder is "Orders".
-                    Dim qsPath As String = SharedUtils.GetApplicationDirectory() + "\" + redirectURL.Substring(redirectURL.IndexOf("/") + 1, redirectURL.LastIndexOf("/") - 3)
+                    Dim qsPath As String = SharedUtils.GetApplicationDirectory() + "\" + redirectURL.Substring(redirectURL.IndexOf("/") + 1, Math.Max(0, redirectURL.LastIndexOf("/") - 3))
                     OpenQuickSelectorDialog(qsPath)
                 Case "Control type"
                     ' These label, filter and date-filter types open on the Styles tab with 300 as
