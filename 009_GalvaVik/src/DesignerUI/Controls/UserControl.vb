@@ -66,8 +66,8 @@ Public ReadOnly Property ControlType() As Object
     End Property
 
     ''' <summary>
-    ''' Shows the "Layout" attribute, with "" as its default. Unlike ControlType, av is read without
-    ''' a Nothing check.
+    ''' Shows the "Layout" attribute, with "" as its default. Like ControlType, it falls back to ""
+    ''' when there is no attribute group.
     ''' </summary>
     <System.ComponentModel.DisplayName("ASCX file path"), _
 System.ComponentModel.Description("Specifies the location of the associated ASCX control to include."), _
@@ -75,7 +75,10 @@ System.ComponentModel.Category("[Application generation]"), _
     System.ComponentModel.Editor(GetType(GalvaVik.DesignerUI.Controls.PropertyUITypeEditor), GetType(System.Drawing.Design.UITypeEditor))> _
 Public Property ASCXControlFile() As Object
         Get
-            Return av.GetAttribute("Layout", "")
+            If Not av Is Nothing Then
+                Return av.GetAttribute("Layout", "")
+            End If
+            Return ""
         End Get
         Set(ByVal Value As Object)
             'No real get since that happens in vb in control builder.
