@@ -164,7 +164,7 @@ Namespace DesignerUI.Controls
         Dim comp As ComponentAttributeGroup
 
         Public Sub New(ByVal Comp As ComponentAttributeGroup)
-            comp = Comp
+            Me.comp = Comp
         End Sub
 
         <Category("[Application generation]"), _
