@@ -80,7 +80,9 @@ Friend Class CustomConfigFinishStep
             ' earlier value.
             IsInitialized = True
         Catch ex As Exception
-            ' Ignore errors while preparing the step.
+            ' Report errors while preparing the step.
+            System.Windows.Forms.MessageBox.Show(ex.Message, "Configuration", _
+                System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
         Finally
             configWizard.EndEdit()
         End Try
