@@ -278,7 +278,7 @@ Friend Class CustomConfigWizard
             curFile = CType(transEnum.Value, FileInfo)
 
             Dim extension As String
-            extension = curFile.Extension.Substring(1)
+            extension = curFile.Extension.TrimStart("."c)
             ' Only DLLs are handled, compared case-insensitively; other selected files are skipped
             ' here.
             If StringUtils.InvariantUCase(extension).Equals("DLL") Then
@@ -539,8 +539,8 @@ Friend Class CustomConfigWizard
     End Sub
 
     ''' <summary>
-    ''' Order matters. A step that fails validation keeps the dialog open. Exceptions after that are
-    ''' swallowed, so the dialog also stays open without a message.
+    ''' Order matters. A step that fails validation keeps the dialog open. Exceptions after that
+    ''' show a message, and the dialog also stays open.
     ''' </summary>
     Protected Overrides Sub OnFinishClicked(ByVal e As EventArgs)
         Try
@@ -683,6 +683,7 @@ Friend Class CustomConfigWizard
                 If mf.objMainTabControl IsNot Nothing _
                     AndAlso mf.objMainTabControl.Contains(mf.objMainTabControl.tabPageDesignAndPreview) _
                     AndAlso mf.objMainTabControl.GetSelectedTab() IsNot mf.objMainTabControl.tabPageDesignAndPreview Then
+                    mf.CurrentStateManager.CDF = Me.CBF.Clone()
                     mf.objMainTabControl.tabPageDesignAndPreview.Selected = True
                 Else
                     mf.CurrentStateManager.CDF = Me.CBF.Clone()
@@ -691,6 +692,7 @@ Friend Class CustomConfigWizard
                 CustomConfigWizardDialog.Instance.Close()
             End If
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, "CodeCustomization Not Inserted")
         Finally
             EndEdit()
         End Try
@@ -729,7 +731,7 @@ Friend Class CustomConfigWizard
     ''' <param name="cf">The code fragment to be inserted into the layout or HTML.</param>
     ''' <remarks>PanelIDmap is a mapping of control supt name to unique control ID</remarks>
     Friend Function InsertHTMLDeclare(ByVal cf As CodeFragment, ByVal mygroup As String, ByVal flname As String, ByVal PanelIDmap As Hashtable, Optional ByVal visible As Boolean = True) As Boolean
-        If cf.TypeParam <> "HTMLDeclare" Then
+        If Not StringUtils.InvariantUCase(cf.TypeParam).Equals(StringUtils.InvariantUCase("HTMLDeclare")) Then
             Return False
         End If
         ' The name reserved here lives only in this clone.
@@ -766,11 +768,11 @@ Friend Class CustomConfigWizard
         For Each typeNameHash As TypeNameHashkey In bindings.Keys
             If StringUtils.InvariantUCase(typeNameHash.Type).Equals(StringUtils.InvariantUCase(classType)) Then
                 Dim tm As Object = bindings.Item(typeNameHash)
-                If TypeOf tm() Is SubstitutionVariableInformation Then
+                If TypeOf tm Is SubstitutionVariableInformation Then
                     Dim subvariable As SubstitutionVariableInformation = CType(bindings.Item(typeNameHash), SubstitutionVariableInformation)
                     propName = subvariable.SubstitutionValue
                 Else
-                    propName = CStr(tm())
+                    propName = CStr(tm)
                 End If
                 Exit For
             End If
@@ -961,10 +963,10 @@ Friend Class CustomConfigWizard
                         substitution = ApplicationFunctions.GetColumnCodeName(tabledef, substitutionVariable.SubstitutionValue)
 
                     ElseIf StringUtils.InvariantUCase(hashkey.Name).IndexOf(StringUtils.InvariantUCase("TABLE")) >= 0 Then
-                        substitution = BaseClasses.Data.TableDefinition.GetVbName(substitution)
+                        substitution = BaseClasses.Data.TableDefinition.GetVbName(CStr(substitutions(hashkey)))
 
                     ElseIf StringUtils.InvariantUCase(hashkey.Name).IndexOf(StringUtils.InvariantUCase("FIELD")) >= 0 Then
-                        substitution = BaseClasses.Data.BaseColumn.GetVbName(substitution)
+                        substitution = BaseClasses.Data.BaseColumn.GetVbName(CStr(substitutions(hashkey)))
 
                     ElseIf hashkey.Type = "ResourceValue" Then 'Resource Value
                         substitution = CStr(substitutions(hashkey))
