@@ -299,12 +299,13 @@ Namespace DesignerUI.CustomConfig
             Dim fi As System.IO.FileInfo = New System.IO.FileInfo(FullFile)
             If Not fi.Exists Then
                MsgBox("The Code Customization file " & FullFile & " could not be found", MsgBoxStyle.OkOnly, "Cannot apply Code Customization")
+               DesignerUI.Dispose()
                Exit Sub
             Else
                DesignerUI.CustomConfig = New Designer.CodeCustomization(fi, idmap, groupName, insideControl, insideItemTemplate)
                DesignerUI.CustomConfig.FinishDescription = "The code wlll be placed in the file."
-               If cbf.IsCompositorExisting(groupName) Then
-                  Dim group As Designer.Cdf.ComponentAttributeGroup = cbf.GetCompositor(groupName, False)
+               If DesignerUI.ComponentDefinition IsNot Nothing AndAlso DesignerUI.ComponentDefinition.IsCompositorExisting(groupName) Then
+                  Dim group As Designer.Cdf.ComponentAttributeGroup = DesignerUI.ComponentDefinition.GetCompositor(groupName, False)
                   Dim bindings As Hashtable = Designer.Cdf.SubstitutionBinding.GetSubstitutionBindings(group)
                   If Not IsNothing(bindings) Then
                      ' Instance is DesignerUI here, because its constructor just set it. The
@@ -334,6 +335,7 @@ Namespace DesignerUI.CustomConfig
             DesignerUI.ControlName = controlName
             DesignerUI.ShowDialog()
          End If
+         DesignerUI.Dispose()
       End Sub
 
       Private Sub CustomConfigWizardDialog_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.VisibleChanged
