@@ -162,8 +162,8 @@ Partial Class CustomQueryWizard
         ' Finish.
         If Not IsNothing(prevStep) Then
             prevStep.NextStep = ""
+            prevStep.IsFinish = True
         End If
-        prevStep.IsFinish = True
 
         ' In edit mode every step is enabled, so the user can jump straight to any of them.
         If Me.IsEditMode Then
