@@ -142,7 +142,7 @@ Namespace DesignerUI
             Dim currentSubst As CodeSubstitution = GetCurrentSubstitution()
             If currentSubst.TypeParam = "FieldName" Then
                 Dim selectedItem As RichListItem = DatabaseTableFieldGroup1.cmbField.SelectedItem
-                If Not IsNothing(selectedItem) AndAlso Not StringUtils.InvariantUCase(selectedItem.Value).Equals("<Please select a field>") Then
+                If Not IsNothing(selectedItem) AndAlso Not StringUtils.InvariantUCase(selectedItem.Value).Equals(StringUtils.InvariantUCase("<Please select a field>")) Then
                     Me.UpdateSubsitutionBindings(DatabaseTableFieldGroup1.cmbField, GetCurrentSubstitution())
                 Else
                     EnableFinishStep(False)
@@ -438,7 +438,7 @@ Namespace DesignerUI
             ' Editor text is reloaded unless a value was preselected (_codeUpdated) and the same
             ' customization file is still open. This keeps the substituted preview when the step
             ' is shown again for the same customization.
-            If Not (_codeUpdated AndAlso _customizationName <> "" AndAlso CustomizationWizardDialog.Instance.Customization.FilePath = _customizationName) Then
+            If Not CustomizationWizardDialog.Instance.Customization Is Nothing AndAlso Not (_codeUpdated AndAlso _customizationName <> "" AndAlso CustomizationWizardDialog.Instance.Customization.FilePath = _customizationName) Then
                 ' False gives the code before substitution. UpdateSubsitutionBindings later shows
                 ' the substituted text.
                 Dim content As String = CustomizationWizardDialog.CollectCodeFragments(CustomizationWizardDialog.Instance.Customization, False)
@@ -1177,11 +1177,11 @@ Namespace DesignerUI
                 ' Fields of a linked table come from the generated TableDefinition, shown by
                 ' column name and valued by column identifier. Other tables use the schema display
                 ' name for both text and value.
-                If (Not SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(schemaTableDef.TableName) Is Nothing) Then
+                If (Not schemaTableDef Is Nothing AndAlso Not SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(schemaTableDef.TableName) Is Nothing) Then
                     isFieldName = True
                 End If
 
-                If Not isFieldName Then
+                If Not isFieldName AndAlso Not schemaTableDef Is Nothing Then
                     For Each schemaCol As SchemaManagement.ColumnDefinition In schemaTableDef.GetColumns
                         Dim item As New WebControls.ListItem(schemaCol.DisplayName, schemaCol.DisplayName)
                         cmbField.Items.Add(item)
