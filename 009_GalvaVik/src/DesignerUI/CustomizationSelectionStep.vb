@@ -316,7 +316,7 @@ Friend Class CustomizationSelectionStep
             tvCustomizationTree.SelectedNode = tvCustomizationTree.Nodes(0).Nodes(0)
             custSelectionStepSyntaxEditor.Visible = True
             CustomizationWizardDialog.Instance.CurrentWizard.NextEnabled = True
-        Else
+        ElseIf Not hasNodes Then
             ' The message node is added only when no folder made it into the tree.
             If tvCustomizationTree.Nodes.Count = 0 Then
                 'there are customizations but not for the specific control type
@@ -485,14 +485,20 @@ Friend Class CustomizationSelectionStep
                 custSelectionStepSyntaxEditor.Document.Text = CustomizationWizardDialog.CollectCodeFragments(cc, False)
                 custSelectionStepSyntaxEditor.Visible = True
                 custSelectionStepSyntaxEditor.SelectedView.GoToLine(0)
+                If Not _noCodeLabel Is Nothing Then
+                    _noCodeLabel.Visible = False
+                End If
             Else
                 custSelectionStepSyntaxEditor.Document.Text = ""
                 custSelectionStepSyntaxEditor.Visible = False
-                _noCodeLabel = New System.Windows.Forms.Label
-                _noCodeLabel.Size = New System.Drawing.Size(500, 200)
-                _noCodeLabel.Text = "(This customization contains a description of how to " & vbCrLf & "effect the desired behavior, but no actual code.)"
-                _noCodeLabel.Location = New System.Drawing.Point(40, 40)
-                Me.tabpagePreview.Controls.Add(_noCodeLabel)
+                If _noCodeLabel Is Nothing Then
+                    _noCodeLabel = New System.Windows.Forms.Label
+                    _noCodeLabel.Size = New System.Drawing.Size(500, 200)
+                    _noCodeLabel.Text = "(This customization contains a description of how to " & vbCrLf & "effect the desired behavior, but no actual code.)"
+                    _noCodeLabel.Location = New System.Drawing.Point(40, 40)
+                    Me.tabpagePreview.Controls.Add(_noCodeLabel)
+                End If
+                _noCodeLabel.Visible = True
             End If
 
             ' This must be set before leaving the step, because OnValidateStep and
