@@ -316,9 +316,6 @@ Partial Friend Class CustomizationWizard
             Return
         End If
 
-        Me.ParentForm.DialogResult = DialogResult.Cancel
-        Me.ParentForm.Close()
-
         Try
             BeginEdit()
 
@@ -407,6 +404,8 @@ Partial Friend Class CustomizationWizard
                 End If
 
                 SaveSizeAndLocation()
+                Me.ParentForm.DialogResult = DialogResult.Cancel
+                Me.ParentForm.Close()
                 CustomizationWizardDialog.Instance.Close()
 
             End If
@@ -887,7 +886,7 @@ Partial Friend Class CustomizationWizard
         End Select
 
         If parsedFile.IsMethodDefined(insertionClassName, constructorMethodName) Then
-            methodAlreadyExists = InsertCodeAtMethodEnd(parsedFile, insertionClassName, insertionClassName, customization, insertingIntoPageClass)
+            methodAlreadyExists = InsertCodeAtMethodEnd(parsedFile, insertionClassName, constructorMethodName, customization, insertingIntoPageClass)
         Else
             methodAlreadyExists = InsertCodeAtClassBeginning(parsedFile, insertionClassName, GetConstructorCode(insertionClassName, customization), insertingIntoPageClass)
         End If
@@ -910,7 +909,7 @@ Partial Friend Class CustomizationWizard
                 ' EncloseRegionString, which starts and ends with one.
                 constructCode.Append(ControlChars.NewLine & OPEN_CURLY_BRACKET & customization & CLOSE_CURLY_BRACKET)
             Case Management.CodeLanguage.VB
-                constructCode.Append(ControlChars.NewLine & "Public Sub " & className & OPEN_CLOSE_PAREN)
+                constructCode.Append(ControlChars.NewLine & "Public Sub New" & OPEN_CLOSE_PAREN)
                 constructCode.Append(ControlChars.NewLine & customization & "End Sub")
         End Select
 
@@ -990,7 +989,7 @@ Partial Friend Class CustomizationWizard
         End Select
 
         If parsedFile.IsMethodDefined(insertionClassName, constructorMethodName) Then
-            insertCodeAtMethodEndSuccessFull = InsertCodeAtMethodEnd(parsedFile, insertionClassName, insertionClassName, customization, isPageClassCustomization)
+            insertCodeAtMethodEndSuccessFull = InsertCodeAtMethodEnd(parsedFile, insertionClassName, constructorMethodName, customization, isPageClassCustomization)
         Else
             insertCodeAtMethodEndSuccessFull = InsertCodeAtClassBeginning(parsedFile, insertionClassName, GetConstructorCode(insertionClassName, customization), isPageClassCustomization)
         End If
@@ -1229,7 +1228,7 @@ Partial Friend Class CustomizationWizard
         End Select
 
         If parsedFile.IsMethodDefined(recordInsertionClassName, constructorMethodName) Then
-            methodAlreadyExists = InsertCodeAtMethodEnd(parsedFile, recordInsertionClassName, recordInsertionClassName, customization, False, False)
+            methodAlreadyExists = InsertCodeAtMethodEnd(parsedFile, recordInsertionClassName, constructorMethodName, customization, False, False)
         Else
             methodAlreadyExists = InsertCodeAtClassBeginning(parsedFile, recordInsertionClassName, GetConstructorCode(recordInsertionClassName, customization), False)
         End If
