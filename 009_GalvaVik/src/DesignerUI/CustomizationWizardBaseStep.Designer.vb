@@ -50,6 +50,7 @@ Partial Class CustomizationWizardBaseStep
         '
         'CustomizationWizardBaseStep
         '
+        Me.Controls.Add(Me.pbxBulb)
         Me.Name = "CustomizationWizardBaseStep"
         Me.Controls.SetChildIndex(Me.pnlStepDescription, 0)
         Me.ResumeLayout(False)
