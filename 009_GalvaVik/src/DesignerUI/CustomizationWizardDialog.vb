@@ -339,6 +339,7 @@ Friend Class CustomizationWizardDialog
                 dialog.ControlName = controlName
                 dialog.ShowDialog()
             End If
+            dialog.Dispose()
         Else
             ' The build offer is made only when a component definition was passed. Tree-view
             ' invocations without one get the error instead.
