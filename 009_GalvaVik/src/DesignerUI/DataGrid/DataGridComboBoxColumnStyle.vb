@@ -127,7 +127,7 @@ Friend Class DataGridComboBoxColumnStyle
 
         Dim originalBounds As Rectangle = Bounds
         ' Copy the Text value from the grid cell.
-        OldVal = GetText(Combo.CurrentValue)
+        OldVal = GetText(Me.GetColumnValueAtRow(Source, Rownum))
         '
         ' Hide the ComboBox if this is a null column.
         '
@@ -202,11 +202,12 @@ Friend Class DataGridComboBoxColumnStyle
         Dim height As Integer = 0
         Dim testval As String = GetText(Value)
         While idx <> -1
-            idx = testval.IndexOf("r\n", idx + 1)
+            idx = testval.IndexOf(vbLf, idx)
+            If idx <> -1 Then idx = idx + 1
             height = height + 1
         End While
 
-        Return height
+        Return height * DataGridTableStyle.DataGrid.Font.Height + yMargin
     End Function
 
     ''' <summary>
@@ -339,6 +340,8 @@ Friend Class DataGridComboBoxColumnStyle
             ' normal colors.
             hti = grid.HitTest(Bounds.Location)
             If grid.IsSelected(hti.Row) Then
+                BackBrush.Dispose()
+                ForeBrush.Dispose()
                 BackBrush = New SolidBrush(DataGridTableStyle.SelectionBackColor)
                 ForeBrush = New SolidBrush(DataGridTableStyle.SelectionForeColor)
             End If
@@ -347,6 +350,8 @@ Friend Class DataGridComboBoxColumnStyle
         End Try
 
         PaintText(g, Bounds, Text, BackBrush, ForeBrush, AlignToRight)
+        BackBrush.Dispose()
+        ForeBrush.Dispose()
     End Sub
 
     Private Sub PaintText(ByVal g As Graphics, ByVal TextBounds As Rectangle, ByVal Text As String, ByVal BackBrush As Brush, ByVal ForeBrush As Brush, ByVal AlignToRight As Boolean)
@@ -375,6 +380,7 @@ Friend Class DataGridComboBoxColumnStyle
         g.FillRectangle(BackBrush, r)
         r.Offset(0, yMargin)
         r.Height = r.Height - yMargin
+        rf = r
         g.DrawString(Text, DataGridTableStyle.DataGrid.Font, ForeBrush, rf, Format)
         Format.Dispose()
 
