@@ -68,24 +68,23 @@ Friend Class FormattableDataGrid : Inherits System.Windows.Forms.DataGrid
     Private Function SortColumn(ByVal dt As DataTable, ByVal colName As String, _
     ByVal direction As String) As DataTable
         Dim dataRow As DataRow
-        ' Keys are the sort value followed by the folder name, so "Home" plus "Admin" gives
-        ' "HomeAdmin" and equal sort values are ordered by folder. SortedList uses the default
-        ' culture-aware comparer.
-        Dim SortedPermissions As SortedList = New SortedList()
+        ' Keys pair the sort value with the folder name, so rows order by the sort value and
+        ' equal sort values are ordered by folder. Both parts use culture-aware comparison.
+        Dim SortedPermissions As SortedList = New SortedList(New SortKeyComparer())
         Dim SortedPageNav As DataTable = PageSecurityUtils.GetInitializedPageSecurityDataTable()
         For Each dataRow In dt.Rows
             Dim FolderName As String
             Dim PageName As String
-            Dim FolderNamePageName As String
+            Dim FolderNamePageName As String()
             FolderName = CType(dataRow("FolderName"), String)
             ' A null in FolderName or in the sort column makes this cast fail.
             PageName = CType(dataRow(colName), String)
-            FolderNamePageName = PageName + FolderName
+            FolderNamePageName = New String() {PageName, FolderName}
             SortedPermissions.Add(FolderNamePageName, FolderName)
         Next
         If direction = ASC_STRING Then
             'sort in ascending order
-            Dim key As String
+            Dim key As String()
             For Each key In SortedPermissions.Keys
                 Dim FolderNameKey As String
                 FolderNameKey = CType(SortedPermissions.Item(key), String)
@@ -116,6 +115,17 @@ Friend Class FormattableDataGrid : Inherits System.Windows.Forms.DataGrid
         ' Every row in the returned table is in the Added state.
         Return SortedPageNav
     End Function
+
+    Private Class SortKeyComparer : Implements IComparer
+        Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
+            Dim a As String() = CType(x, String())
+            Dim b As String() = CType(y, String())
+            Dim result As Integer = String.Compare(a(0), b(0))
+            If result = 0 Then result = String.Compare(a(1), b(1))
+            If result = 0 Then result = String.CompareOrdinal(a(1), b(1))
+            Return result
+        End Function
+    End Class
 End Class ' FormattableDataGrid
 
 End Namespace
