@@ -82,6 +82,7 @@ Partial Friend Class DataSourcePanel
         ' A DataSource is used by every compositor that references it by name, listed one per
         ' line.
         tablesOrDataSources = DataSourceTab.GetCompositorUseDataSource(_comp.Name, MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.CompDef.GetCompositors(""))
+        tbUsedBy.Text = ""
         For Each tableOrDataSource As Designer.Cdf.ComponentAttributeGroup In tablesOrDataSources
           tbUsedBy.Text &= tableOrDataSource.Name & vbCrLf
         Next
@@ -103,9 +104,8 @@ Partial Friend Class DataSourcePanel
 
       ' Delete depends on this label text, so the "Not used" wording above must stay in step with
       ' this check.
-      If Not btnUsedBy.Text.Contains("Not used") Then
-        btnDelete.Enabled = False
-      End If
+      btnDelete.Enabled = btnUsedBy.Text.Contains("Not used")
+      btnEdit.Enabled = True
 
       'External References DataSource can't be edited
       If _comp.Type = "Table" AndAlso _comp.IsAttributePresent("PanelStyle") AndAlso Not IsNothing(_comp.GetAttribute("PanelStyle", Nothing)) Then
@@ -124,12 +124,11 @@ Partial Friend Class DataSourcePanel
         End If
       End If
 
-      Me.ResumeLayout()
-
     Catch ex As System.Exception
-
+      System.Diagnostics.Trace.WriteLine(ex.ToString())
     Finally
       initializing = False
+      Me.ResumeLayout()
     End Try
 
   End Sub
