@@ -13,6 +13,8 @@ Namespace DesignerUI
 
     Protected Shared _prevSelectedNodePath As String = ""
 
+    Private Declare Function DestroyIcon Lib "user32.dll" (ByVal hIcon As IntPtr) As Boolean
+
     Protected WithEvents _TabPage As Crownwood.DotNetMagic.Controls.TabPage
 
     Public ReadOnly Property TabPage() As Crownwood.DotNetMagic.Controls.TabPage
@@ -47,8 +49,14 @@ Namespace DesignerUI
       Me.Dock = System.Windows.Forms.DockStyle.Fill
       treeViewForAlp.ShowLines = False
       Dim img As System.Drawing.Image = MainForm.LoadImageResource("DataSource.png")
-      Dim bmp As New Bitmap(img)
-      _TabPage.Icon = Icon.FromHandle(bmp.GetHicon())
+      Using bmp As New Bitmap(img)
+        Dim hIcon As IntPtr = bmp.GetHicon()
+        Using tmpIcon As Icon = Icon.FromHandle(hIcon)
+          _TabPage.Icon = CType(tmpIcon.Clone(), Icon)
+        End Using
+        ' DestroyIcon is Windows' own; elsewhere the icon's handle is no system handle.
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then DestroyIcon(hIcon)
+      End Using
 
       proformaLbl.Text = "This page was created by an earlier version of GalvaVik Designer.  Data source configuration are not available until the page is recreated in the current version of GalvaVik Designer.  " + vbCrLf + _
                          "Click here to recreate the page."
@@ -150,17 +158,7 @@ Namespace DesignerUI
             DirectCast(treeNode.Tag, Control).Dispose()
           End If
         Next
-        For Each catTreeNode As TreeNode In treeViewForCat.Nodes
-          For Each treeNode As TreeNode In catTreeNode.Nodes
-            If treeNode.Tag IsNot Nothing Then
-              DirectCast(treeNode.Tag, Control).Dispose()
-            End If
-
-          Next
-          If catTreeNode.Tag IsNot Nothing Then
-            DirectCast(catTreeNode.Tag, Control).Dispose()
-          End If
-        Next
+        DisposeCatTreePanels()
         ' Mono's tree selects the next node as the selected one is removed (AfterSelect, which the
         ' maps just cleared do not know): none is selected first.
         treeViewForAlp.SelectedNode = Nothing
@@ -218,6 +216,23 @@ Namespace DesignerUI
     End Sub
 
     ''' <summary>
+    ''' Disposes the panels held by the categorized tree's node tags, which clearing the tree does
+    ''' not dispose.
+    ''' </summary>
+    Private Sub DisposeCatTreePanels()
+      For Each catTreeNode As TreeNode In treeViewForCat.Nodes
+        For Each treeNode As TreeNode In catTreeNode.Nodes
+          If treeNode.Tag IsNot Nothing Then
+            DirectCast(treeNode.Tag, Control).Dispose()
+          End If
+        Next
+        If catTreeNode.Tag IsNot Nothing Then
+          DirectCast(catTreeNode.Tag, Control).Dispose()
+        End If
+      Next
+    End Sub
+
+    ''' <summary>
     ''' Removes the node only from the alphabetical tree. The categorized tree is rebuilt from the
     ''' current compositors, keeping its expansion state by FullPath.
     ''' </summary>
@@ -226,15 +241,26 @@ Namespace DesignerUI
         Me.SuspendLayout()
         RememberNodeExpansion()
 
+        DisposeCatTreePanels()
         treeViewForCat.Nodes.Clear()
         pnlContent.Controls.Clear()
         If treeViewForAlp.SelectedNode IsNot Nothing Then
-          treeViewForAlp.Nodes.Remove(treeViewForAlp.SelectedNode)
+          Dim removedNode As TreeNode = treeViewForAlp.SelectedNode
+          treeViewForAlp.Nodes.Remove(removedNode)
+          If removedNode.Tag IsNot Nothing Then
+            DirectCast(removedNode.Tag, Control).Dispose()
+          End If
         End If
+        _shouldCatPanelRefresh.Clear()
         For Each treeNode As TreeNode In GetDataSourceNodesInCat()
           treeViewForCat.Nodes.Add(treeNode)
+          _shouldCatPanelRefresh(treeNode.FullPath) = True
+          For Each subTreeNode As TreeNode In treeNode.Nodes
+            _shouldCatPanelRefresh(subTreeNode.FullPath) = True
+          Next
         Next
       Catch ex As Exception
+        System.Diagnostics.Trace.TraceError(ex.ToString())
       Finally
         RestoreNodeExpansion()
         Me.ResumeLayout(True)
@@ -272,11 +298,10 @@ Namespace DesignerUI
         For Each treeNode As TreeNode In treeViewForAlp.Nodes
           RestoreNodeExpansion(treeNode)
         Next
-      Else
-        For Each treeNode As TreeNode In treeViewForCat.Nodes
-          RestoreNodeExpansion(treeNode)
-        Next
       End If
+      For Each treeNode As TreeNode In treeViewForCat.Nodes
+        RestoreNodeExpansion(treeNode)
+      Next
     End Sub
     Private Sub RestoreNodeExpansion(ByVal treeNode As TreeNode)
       If treeNode Is Nothing Then
@@ -368,7 +393,8 @@ Namespace DesignerUI
           ' data source share a name.
           Dim sortingList As New SortedList(Of String, TreeNode)
           If comp.GetAttribute("FieldDisplayStyle", "") = "DropDownList" _
-            OrElse comp.GetAttribute("FieldDisplayStyle", "") = "ListBox" Then
+            OrElse comp.GetAttribute("FieldDisplayStyle", "") = "ListBox" _
+            OrElse comp.GetAttribute("FieldDisplayStyle", "") = "RadioButtonList" Then
             Dim dataSourcePanel As New DataSourcePanel()
             dataSourcePanel.LoadComp(comp)
             Dim subTreeNode As New TreeNode(comp.Name + "Query")
@@ -376,8 +402,9 @@ Namespace DesignerUI
             sortingList.Add(subTreeNode.Text, subTreeNode)
           Else
             If comp.GetAttribute("ControlClass", "") = "System.Web.UI.WebControls.DropDownList" _
+              OrElse comp.GetAttribute("ControlClass", "") = "System.Web.UI.WebControls.RadioButtonList" _
               OrElse comp.GetAttribute("ControlClass", "") = "System.Web.UI.WebControls.ListBox" Then
-              If comp.GetPropertyString("InternalUse:TreatAs", True, "") = "FieldValue" OrElse comp.GetPropertyString("InternalUse:TreatAs", True, "") = "FieldLabel" Then
+              If comp.GetPropertyString("InternalUse:TreatAs", True, "") = "FieldValue" OrElse comp.GetPropertyString("InternalUse:TreatAs", True, "") = "FieldFilter" Then
                 Dim dataSourcePanel As New DataSourcePanel()
                 dataSourcePanel.LoadComp(comp)
                 Dim subTreeNode As New TreeNode(comp.Name + "Query")
