@@ -303,6 +303,8 @@ Namespace DesignerUI
                     ' class. Keep this order.
                     Me.Settings.TableName = parentNode.Value
                     Me.SharedLenses.Control.FillFunctions(childNode)
+                Else
+                    Continue For
                 End If
 
                 ' A class node is selected when its text equals nodeTextToSelect ignoring case, or
