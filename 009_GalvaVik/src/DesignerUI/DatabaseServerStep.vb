@@ -146,6 +146,8 @@ Friend Class DatabaseServerStep
         ShouldValidate = True
       End If
     Catch ex As Exception
+      Tracking.SaveTrack(myLocation, TrackItem.UserAction.[Error], ex.Message)
+      WizardUtils.ShowError(Wizard.Parent, "Application Wizard", ex.Message)
     Finally
       Wizard.Cursor = Cursors.Default
       ' Runs even when an earlier step in the Try threw, because it sits in Finally.
@@ -494,8 +496,8 @@ Friend Class DatabaseServerStep
   End Sub
 
     ''' <summary>
-    ''' Ends with the Access connection control selected: a non-sample control is switched to
-    ''' Access, and a SQL CE control is switched to Access as well.
+    ''' Ends with a sample connection control selected: a non-sample control is switched to
+    ''' Access, and a SQL CE control is kept.
     ''' </summary>
     Private Sub rbtnSample_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbtnSample.Click
         Me.pnlSampleDB.Enabled = True
@@ -517,8 +519,7 @@ Friend Class DatabaseServerStep
             Dim ci As ConnectionInfoAccess = Me.userDatabaseServerSelection1.ConnectionInfoControl
             cn = ci.cbxDbFileList.Text
         ElseIf TypeOf (Me.userDatabaseServerSelection1.ConnectionInfoControl) Is ConnectionInfoSqlServerCE Then
-            Me.userDatabaseServerSelection1.rbtnMicrosoftAccess.Checked = True
-            Dim ci As ConnectionInfoAccess = Me.userDatabaseServerSelection1.ConnectionInfoControl
+            Dim ci As ConnectionInfoSqlServerCE = Me.userDatabaseServerSelection1.ConnectionInfoControl
             cn = ci.cbxDbFileList.Text
         End If
         ' Lowercased substring match, so any path ending in one of these names selects its button.
