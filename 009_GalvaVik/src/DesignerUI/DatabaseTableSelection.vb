@@ -234,9 +234,8 @@ Friend Class DatabaseTableSelection
                     selectedTableNodeToFind = databaseSelectedConn.DatabaseName + "." + targetTableKey
                     If Connections.Length > 1 AndAlso databaseSelectedConn.TypeOfServer <> DatabaseConnection.ServerType.Generic_Provider_Connection AndAlso databaseSelectedConn.TypeOfServer <> DatabaseConnection.ServerType.ODBC_Provider_Connection Then
                         ' With several connections and a server type other than generic or ODBC
-                        ' provider, the key starts with the server display name instead of the
-                        ' database name.
-                        selectedTableNodeToFind = databaseSelectedConn.DatabaseServerDisplayName + "." + targetTableKey
+                        ' provider, the server display name is put in front of the key as well.
+                        selectedTableNodeToFind = databaseSelectedConn.DatabaseServerDisplayName + "." + selectedTableNodeToFind
                     End If
 
                     selectedTableKey = StringUtils.InvariantUCase(selectedTableNodeToFind)
@@ -1279,7 +1278,7 @@ Friend Class DatabaseTableSelection
     End Function
 
     ''' <summary>
-    ''' Reloads the available tables and remembers the choice. Errors are swallowed, and the cursor
+    ''' Reloads the available tables and remembers the choice. Errors are shown, and the cursor
     ''' is always restored.
     ''' </summary>
     Private Sub treeServers_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles treeServers.AfterSelect
@@ -1297,7 +1296,8 @@ Friend Class DatabaseTableSelection
                     GalvaVik.Designer.SessionState.Item(SelectedDatabaseKey) = Me.SelectedDatabaseConnection.DatabaseName
                 End If
 
-            Catch
+            Catch ex As Exception
+                WizardUtils.ShowError(Me.Parent, "Application Wizard", ex.Message)
             Finally
                 Me.Cursor = Cursors.Default
             End Try
