@@ -558,12 +558,12 @@ Friend Class DatabaseTableSelectionAW
         ' Only two levels are read: a top-level leaf or the direct children of a group.
         For Each groupNode As TreeNode In trPanelTypes.Nodes
             If groupNode.Nodes.Count = 0 Then
-                If groupNode.Checked OrElse getAllNodes Then
+                If (groupNode.Checked OrElse getAllNodes) AndAlso groupNode.Tag IsNot Nothing Then
                     checkedList.Add(CType(groupNode.Tag, PanelTemplate))
                 End If
             Else
                 For Each pageNode As TreeNode In groupNode.Nodes
-                    If pageNode.Checked OrElse getAllNodes Then
+                    If (pageNode.Checked OrElse getAllNodes) AndAlso pageNode.Tag IsNot Nothing Then
                         checkedList.Add(CType(pageNode.Tag, PanelTemplate))
                     End If
                 Next
@@ -1719,7 +1719,7 @@ ContOl1:
                             Continue For
                         End If
                         Dim currTable As DatabaseTable = CType(tnode.Tag, DatabaseTable)
-                        If tnode.Checked AndAlso (CType(Me.TablePageSelections(CType(tnode.Tag, DatabaseTable).TableName), PanelTemplate())).Length > 0 Then
+                        If tnode.Checked AndAlso Not IsNothing(Me.TablePageSelections(CType(tnode.Tag, DatabaseTable).TableName)) AndAlso (CType(Me.TablePageSelections(CType(tnode.Tag, DatabaseTable).TableName), PanelTemplate())).Length > 0 Then
                             hasSelectedTables = True
                         End If
                         tableList.Add(currTable)
@@ -2043,13 +2043,15 @@ ContOl1:
         If e.Node.Parent.Parent Is Nothing AndAlso TypeOf e.Node.Tag Is DatabaseConnection AndAlso e.Node.Nodes(0).Nodes.Count = 0 Then
             Me.Cursor = Cursors.WaitCursor
             Try
-                e.Node.Nodes.Clear()
                 Dim dbConn As DatabaseConnection = CType(e.Node.Tag, DatabaseConnection)
                 Dim errMessage As String = ""
                 If Not SchemaLookup.VerifyConnection(dbConn, errMessage, False, False) Then
+                    Tracking.SaveTrack(myLocation, TrackItem.UserAction.Error, errMessage)
+                    WizardUtils.ShowError(Me.Parent, "Application Wizard", errMessage)
                     e.Cancel = True
                     Return
                 End If
+                e.Node.Nodes.Clear()
                 If Not InitializeTablesForNode(e.Node, dbConn, _WhatExpand.Tables) Then
                     e.Cancel = True
                     Return
