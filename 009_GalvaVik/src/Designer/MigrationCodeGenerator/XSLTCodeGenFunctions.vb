@@ -1320,7 +1320,7 @@ Namespace Designer.MigrationCodeGenerator
                                     ' The Entity Framework form uses the column display name as
                                     ' the header and the column Name inside the ${...}
                                     ' placeholder.
-                                    output += "                 report.AddColumn(""" + displayName + """, " + columnAlign + ", ""${" + col.Name + "}"", " + columnAlign + ", " & fWidth & ")"
+                                    output += "                 report.AddColumn(""" + EscapeQuotes(displayName) + """, " + columnAlign + ", ""${" + col.Name + "}"", " + columnAlign + ", " & fWidth & ")"
 
                                 Else
                                     ' Example: with OrdersTable and identifier OrderDate this
@@ -2227,7 +2227,7 @@ Namespace Designer.MigrationCodeGenerator
                     End If
                 End If
             Catch ex As Exception
-                If tc.GetSelfAttribute("Type", Nothing).Equals("Pagination", StringComparison.InvariantCulture) Then
+                If String.Equals(tc.GetSelfAttribute("Type", Nothing), "Pagination", StringComparison.InvariantCulture) Then
                     If (controlName.Equals("PageSize", StringComparison.InvariantCulture) OrElse controlName.Equals("TotalItems", StringComparison.InvariantCulture)) Then
                         result = ""
                     End If
@@ -3059,7 +3059,7 @@ Namespace Designer.MigrationCodeGenerator
         End Function
 
         Public Function CheckFormat(ByVal AutoTypeAheadWordSeparators As String) As Boolean
-            If StringUtils.InvariantLCase(AutoTypeAheadWordSeparators).StartsWith("|") And StringUtils.InvariantLCase(AutoTypeAheadWordSeparators).StartsWith("|") Then
+            If StringUtils.InvariantLCase(AutoTypeAheadWordSeparators).StartsWith("|") And StringUtils.InvariantLCase(AutoTypeAheadWordSeparators).EndsWith("|") Then
                 Return True
             End If
             Return False
