@@ -509,7 +509,7 @@ Partial Friend Class PanelBuilder
     Private Function GetCopyPageRedirectURL(ByVal tablePropsList As TablePropertiesList) As String
         Dim url As String = Nothing
         If url Is Nothing OrElse url.Trim() = "" Then
-            url = GetEditPageRedirectURL(tablePropsList.TableDef.TableName, ComponentNameCopyButton, "Page")
+            url = GetCopyPageRedirectURL(tablePropsList.TableDef.TableName, ComponentNameCopyButton, "Page")
         End If
         Return url
     End Function
