@@ -354,7 +354,7 @@ Friend Class XSLTGenerator
 
             ' The layout attribute is resolved against the application folder. For example
             ' "C:\App" and "Pages\Orders.html" give a gCbfFolder of "C:\App\Pages".
-            Dim layoutPath As String = _AppDir & "\" & cbf.GetSelfAttribute("Layout", Nothing)
+            Dim layoutPath As String = Me.ApplicationFolder & "\" & cbf.GetSelfAttribute("Layout", Nothing)
             Dim folderPath As String = Path.GetDirectoryName(layoutPath)
 
             Select Case Me.CodeLanguage
