@@ -217,7 +217,7 @@ Namespace Designer
                         modified = True
                     End If
                 End If
-                If (endIndex < -1) Then
+                If (endIndex < 0) Then
                     Exit While
                 End If
                 index = fileContent.IndexOf(matchStr, endIndex, System.StringComparison.InvariantCulture)
