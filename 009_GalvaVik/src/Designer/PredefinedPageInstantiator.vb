@@ -225,6 +225,7 @@ Friend Class PredefinedPageInstantiator
 				' The template information must be read before the table step, because the table
 				' step branches on the record/table PanelType found there.
 				If Not Process(partialInitialization, errMsg) Then
+					PreDefinedPageProps.ErrorMessage = errMsg
 					Return False
 				End If
 			Catch ex As Exception
