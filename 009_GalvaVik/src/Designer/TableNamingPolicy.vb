@@ -1293,9 +1293,9 @@ Partial Friend Class TableNamingPolicy
         End Sub
 
         ''' <summary>
-        ''' Dictionary.Add throws if the server and database pair, or the connection name, is
-        ''' already mapped. A pair with an empty part, and an empty connection name, are stored as
-        ''' rows only, so GetServerType returns InvalidValue for "".
+        ''' Dictionary.Add throws if the connection name is already mapped; a server and database
+        ''' pair already mapped keeps its first name. A pair with an empty part, and an empty
+        ''' connection name, are stored as rows only, so GetServerType returns InvalidValue for "".
         ''' </summary>
         Public Sub Add(ByVal connectionName As String, ByVal server As String, ByVal database As String, ByVal type As DatabaseConnection.ServerType)
 
@@ -1312,7 +1312,7 @@ Partial Friend Class TableNamingPolicy
             _ConnectionNameDT.Rows.Add(dr)
 
             hashKey = GetHashKey(server, database)
-            If hashKey <> "" Then
+            If hashKey <> "" AndAlso Not _ConnectionNameHT.ContainsKey(hashKey) Then
                 _ConnectionNameHT.Add(hashKey, connectionName)
             End If
 
