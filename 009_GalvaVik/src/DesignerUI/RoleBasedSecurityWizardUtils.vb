@@ -449,6 +449,7 @@ Namespace DesignerUI
             Next
             If templateListCtl.Items.Count = 1 Then
                 CType(templateListCtl.Items(0), System.Web.UI.WebControls.ListItem).Selected = True
+                templateListCtl.SelectedIndex = 0
             End If
         End Sub
 
