@@ -826,7 +826,7 @@ Namespace Designer
 				relativeFileName = fileName.Replace(dir & "\", "")
 			End If
 
-			Dim parmXpath As String = "//*[@Include='" & relativeFileName & "']"
+			Dim parmXpath As String = "//*[@Include=" & XmlDefinition.XPathLiteral(relativeFileName) & "]"
 			' look in the document element
 			elt = XMLDef.SelectSingleNode(parmXpath)
 
@@ -900,7 +900,7 @@ Namespace Designer
 			End If
 
 			'the "//" prefix looks for the node anywhere -  Also, you need to do the @ for attribute values
-			xpath = "//*[@" & VS2005ProjectFile.PROJ_INCLUDE_PATH & "='" & relativeFileName & "']"
+			xpath = "//*[@" & VS2005ProjectFile.PROJ_INCLUDE_PATH & "=" & XmlDefinition.XPathLiteral(relativeFileName) & "]"
 			' Every element with this Include is removed, whatever its kind or group.
 			fileList = XMLDef.SelectNodes(xpath)
 
@@ -1007,7 +1007,7 @@ Namespace Designer
 			' The my: prefix only matches elements in the project namespace, which means those
 			' read from disk. Items added since the last load have no namespace until Save reloads
 			' the file.
-			Dim xpath As String = "//my:" & VS2005ProjectFile.PROJ_COMPILE & "[my:" & VS2005ProjectFile.PROJ_DEPENDENT_UPON & " = '" & fileName & "']"
+			Dim xpath As String = "//my:" & VS2005ProjectFile.PROJ_COMPILE & "[my:" & VS2005ProjectFile.PROJ_DEPENDENT_UPON & " = " & XmlDefinition.XPathLiteral(fileName) & "]"
 			fileList = XMLDef.SelectNodes(xpath, mgr)
 
 			For Each fileNode As XmlNode In fileList
