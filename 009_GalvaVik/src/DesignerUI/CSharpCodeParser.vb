@@ -263,8 +263,8 @@ Namespace DesignerUI
             ' One pass per modifier. Members declared without public, protected or private are not
             ' found.
             FindSubOrFunctionBoundaries(contents, "[ \t]*public\s[^\(\{\};]+\(")
-            FindSubOrFunctionBoundaries(contents, "[ \t]*protected\s[^\(]+\(")
-            FindSubOrFunctionBoundaries(contents, "[ \t]*private\s[^\(]+\(")
+            FindSubOrFunctionBoundaries(contents, "[ \t]*protected\s[^\(\{\};]+\(")
+            FindSubOrFunctionBoundaries(contents, "[ \t]*private\s[^\(\{\};]+\(")
 
         End Sub
 
