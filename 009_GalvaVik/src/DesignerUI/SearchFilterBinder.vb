@@ -85,9 +85,9 @@ Partial Friend Class SearchFilterBinder
 
                 Dim index As Integer = -1
 
-                ' FindString does a case-insensitive prefix match and returns the first hit, or -1
-                ' when nothing matches.
-                index = CInt(Me.OrderedFieldSelector1.cmbTableViewQuery.FindString(tableName))
+                ' FindStringExact does a case-insensitive whole-text match and returns the first
+                ' hit, or -1 when nothing matches.
+                index = CInt(Me.OrderedFieldSelector1.cmbTableViewQuery.FindStringExact(tableName))
                 If (index >= 0) Then
                     Me.OrderedFieldSelector1.cmbTableViewQuery.SelectedIndex = index
                     ' InternalUse:Table is recorded only on a match. PopulateConsumerTable uses it
