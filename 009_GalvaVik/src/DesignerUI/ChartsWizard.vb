@@ -392,7 +392,7 @@ Namespace DesignerUI
         ''' <remarks></remarks>
         Friend ReadOnly Property IndexTitle() As String
             Get
-                If Me.ChartType = "Bar" OrElse Me.ChartType = "Pie" Then
+                If Me.ChartType = "Bar" Then
                     Return ChartProperty.VerticalAxisName
                 Else
                     Return ChartProperty.HorizontalAxisName
