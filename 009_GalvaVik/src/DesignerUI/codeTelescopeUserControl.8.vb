@@ -133,6 +133,7 @@ Partial Friend Class codeTelescopeUserControl
                 End If
                 UpdateAll()
             Catch ex As Exception
+                _treeUpdateInProgress = False
                 Return False
             End Try
         Else
@@ -179,6 +180,7 @@ Partial Friend Class codeTelescopeUserControl
                 _treeUpdateInProgress = False
             End If
         Catch ex As Exception
+            _treeUpdateInProgress = False
         End Try
     End Sub
 
@@ -210,6 +212,7 @@ Partial Friend Class codeTelescopeUserControl
             End If
             UpdateAll()
         Catch ex As Exception
+            _treeUpdateInProgress = False
             Return False
         Finally
             ' Restores browser updates on every exit path, including the early Return False and
@@ -249,6 +252,7 @@ Partial Friend Class codeTelescopeUserControl
             End If
             UpdateAll()
         Catch ex As Exception
+            _treeUpdateInProgress = False
             Return False
         End Try
         Return True
@@ -291,6 +295,7 @@ Partial Friend Class codeTelescopeUserControl
 
             UpdateAll()
         Catch ex As Exception
+            _treeUpdateInProgress = False
             Return False
         End Try
         Return True
@@ -350,6 +355,7 @@ Partial Friend Class codeTelescopeUserControl
 
             UpdateAll()
         Catch ex As Exception
+            _treeUpdateInProgress = False
             Return False
         Finally
             Telescope.Settings.UpdateWebBrowser = True
