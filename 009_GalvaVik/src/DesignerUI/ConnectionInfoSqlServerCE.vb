@@ -126,7 +126,7 @@ Partial Friend Class ConnectionInfoSqlServerCE
          Return (False)
       End If
 
-      If StringUtils.InvariantUCase(dbFile).Equals("<New Server>") Then
+      If StringUtils.InvariantUCase(dbFile).Equals(StringUtils.InvariantUCase("<New Server>")) Then
          Return True
       End If
 
