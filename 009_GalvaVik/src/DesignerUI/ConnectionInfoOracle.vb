@@ -338,7 +338,7 @@ Partial Friend Class ConnectionInfoOracle
 
 		' Validation runs first and may show its own dialogs. The test then uses a copy, so
 		' unsaved edits reach only the copy and never the stored connection. End processing is
-		' always raised, even when an exception is swallowed.
+		' always raised, even when an exception is shown.
 		Try
 			DatabaseCtl.RaiseStartProcessing(Me, New System.EventArgs)
 			If Not DatabaseCtl.ValidateCurrentServer() Then Exit Sub
@@ -377,6 +377,9 @@ Partial Friend Class ConnectionInfoOracle
 			End If
 
 		Catch ex As Exception
+			Main.MainForm.Instance.objMainStatusBar.Text = ""
+			Tracking.SaveTrack(myLocation, TrackItem.UserAction.Error, ex.Message)
+			WizardUtils.ShowError(Me.Parent, "Error Connecting To Database", ex.Message)
 		Finally
 			DatabaseCtl.RaiseEndProcessing(Me, New System.EventArgs)
 		End Try
@@ -412,6 +415,11 @@ Partial Friend Class ConnectionInfoOracle
 			'Some error occurred getting a list of servers - don't let the exception
 			'go up the stack (or else we may prevent the user from ever moving on).
 			'This may occur for example for a non-supported database version
+			Main.MainForm.Instance.objMainStatusBar.Text = ""
+			btnFind.Enabled = True
+			cbxServerList.Enabled = True
+			Tracking.SaveTrack(myLocation, TrackItem.UserAction.Error, ex.Message)
+			WizardUtils.ShowError(Me.Parent, "Error Refreshing Server List", ex.Message)
 		Finally
 			DatabaseCtl.RaiseEndProcessing(Me, New System.EventArgs)
 			DatabaseCtl.ResumeChangeNotification()
