@@ -220,7 +220,7 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
       Dim field As RichListItem
       field = CType(DatabaseTableFieldGroup1.cmbField.SelectedItem, RichListItem)
       ' Update the substitution only if a valid field is selected.
-      If Not (IsNothing(field) OrElse InvariantUCase(field.Value).Equals("<Please select a field>")) Then
+      If Not (IsNothing(field) OrElse InvariantUCase(field.Value).Equals(InvariantUCase("<Please select a field>"))) Then
         UpdateSubsitutionBindings(DatabaseTableFieldGroup1.cmbField, GetCurrentSubstitution())
       End If
     End If
