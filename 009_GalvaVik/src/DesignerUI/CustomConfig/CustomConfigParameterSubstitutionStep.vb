@@ -630,7 +630,7 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
         selectedFileFullPath = fileInfoObj.FullName
         ' Only a DLL gets a destination, the application's bin folder. Other files show just their
         ' selected path.
-        If InvariantUCase(fileInfoObj.Extension.Substring(1)) = "DLL" Then
+        If InvariantUCase(fileInfoObj.Extension.TrimStart("."c)) = "DLL" Then
           destinationFileFullPath = SharedUtils.GetApplicationDirectory() & "\bin\" & fileInfoObj.Name
         End If
       End If
@@ -1591,7 +1591,7 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
       Me.lblSelectedFile.Visible = True
       Me.lblSelectedFile.Text = fi.FullName
       _currentCustomConfig.SelectedFiles2(cs.NameParam) = fi
-      Dim extension As String = InvariantUCase(fi.Extension.Substring(1))
+      Dim extension As String = InvariantUCase(fi.Extension.TrimStart("."c))
       If extension = "DLL" Then
         ' The extension is known to be DLL here, so the last four characters are ".dll". For
         ' example, "Foo.dll" becomes "Foo".
@@ -1608,7 +1608,7 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
 
       End If
 
-      If InvariantUCase(fi.Extension.Substring(1)) = "DLL" Then
+      If InvariantUCase(fi.Extension.TrimStart("."c)) = "DLL" Then
         Dim appDirectoryBinnedPath As String = applicationPath & "\bin\" & fi.Name
         Me.Label3.Visible = True
         Me.lblDestinationFile.Visible = True
