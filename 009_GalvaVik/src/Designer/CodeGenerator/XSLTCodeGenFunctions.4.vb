@@ -177,7 +177,7 @@ Namespace Designer.CodeGenerator
                                 ' J, 100).
                                 If CBool(AppInfoSettings.Current.GetOptionValue("GenerateEntityFramework", Nothing, Cdf.Constants.DeviceSizeEnum.Large)) Then
                                     Dim colDisplayName As String = GetColumnDisplayName(sGridTable, field)
-                                    sb.Append("                 report.AddColumn(""" + colDisplayName + """, " + colJustification + ", ""$" + "{" + baseCol.Name + "}" + """, " + colJustification + ", " + colWidth.ToString + ")")
+                                    sb.Append("                 report.AddColumn(""" + EscapeQuotes(colDisplayName) + """, " + colJustification + ", ""$" + "{" + baseCol.Name + "}" + """, " + colJustification + ", " + colWidth.ToString + ")")
                                 Else
                                     sb.Append("                 report.AddColumn(" + tableSafeClassName + "." + colCodeName + ".Name, " + colJustification + ", ""$" + "{" + colCodeName + "}" + """, " + colJustification + ", " + colWidth.ToString + ")")
                                 End If
