@@ -131,7 +131,7 @@ Partial Friend Class BlockEditor
 
             layoutManager = Nothing
 
-            If (Me.CompDef.GetSelfAttribute("Type", Nothing).Equals("Master", StringComparison.InvariantCultureIgnoreCase)) Then
+            If (String.Equals(Me.CompDef.GetSelfAttribute("Type", Nothing), "Master", StringComparison.InvariantCultureIgnoreCase)) Then
                 layoutManager = Me.CurrentDataLayout.LayoutManager(True, layoutLocation, DeviceSize())
             Else
                 layoutManager = Me.CurrentDataLayout.LayoutManager(False, layoutLocation, DeviceSize())
@@ -470,7 +470,7 @@ Partial Friend Class BlockEditor
             End If
 
 
-            If (Me.CompDef.GetSelfAttribute("Type", Nothing).Equals("Master", StringComparison.InvariantCultureIgnoreCase)) Then
+            If (String.Equals(Me.CompDef.GetSelfAttribute("Type", Nothing), "Master", StringComparison.InvariantCultureIgnoreCase)) Then
                 layManager = Me.CurrentDataLayout.LayoutManager(True, layoutLocation, DeviceSize())
             Else
                 layManager = Me.CurrentDataLayout.LayoutManager(False, layoutLocation, DeviceSize())
