@@ -172,7 +172,9 @@ Partial Friend Class TableNamingPolicy
         ' last "/" is at 9 and the length is 35, so Substring(10, 20) gives
         ' "orders-quickselector". A last segment shorter than five characters makes Substring
         ' throw.
-        dr(_QSLowerCaseFileNameColumn) = qsPath.ToLowerInvariant().Substring(qsPath.LastIndexOf("/"c) + 1, qsPath.Length - qsPath.LastIndexOf("/"c) - 6)
+        If Not String.IsNullOrEmpty(qsPath) Then
+            dr(_QSLowerCaseFileNameColumn) = qsPath.ToLowerInvariant().Substring(qsPath.LastIndexOf("/"c) + 1, qsPath.Length - qsPath.LastIndexOf("/"c) - 6)
+        End If
         dr(_TableCodeNameColumn) = tdf.TableCodeName
         dr(_TableUniqueNameColumn) = tableUniqueName
 
@@ -215,6 +217,9 @@ Partial Friend Class TableNamingPolicy
         For Each dr2 In drs
             _Naming2DT.Rows.Remove(dr2)
         Next
+
+        ' reset MultiDBInfoMgr so it will be refreshed next time.
+        _MultiDBInfoMgr.Reset()
     End Sub
 
     Private Function GetTbfFileNameByNamingPolicy(ByVal tableName As String) As String
@@ -1288,9 +1293,9 @@ Partial Friend Class TableNamingPolicy
         End Sub
 
         ''' <summary>
-        ''' Dictionary.Add throws if the server and database pair, or the connection name, is
-        ''' already mapped. A pair with an empty part, and an empty connection name, are stored as
-        ''' rows only, so GetServerType returns InvalidValue for "".
+        ''' Dictionary.Add throws if the connection name is already mapped; a server and database
+        ''' pair already mapped keeps its first name. A pair with an empty part, and an empty
+        ''' connection name, are stored as rows only, so GetServerType returns InvalidValue for "".
         ''' </summary>
         Public Sub Add(ByVal connectionName As String, ByVal server As String, ByVal database As String, ByVal type As DatabaseConnection.ServerType)
 
@@ -1307,7 +1312,7 @@ Partial Friend Class TableNamingPolicy
             _ConnectionNameDT.Rows.Add(dr)
 
             hashKey = GetHashKey(server, database)
-            If hashKey <> "" Then
+            If hashKey <> "" AndAlso Not _ConnectionNameHT.ContainsKey(hashKey) Then
                 _ConnectionNameHT.Add(hashKey, connectionName)
             End If
 

@@ -826,7 +826,7 @@ Namespace Designer
 				relativeFileName = fileName.Replace(dir & "\", "")
 			End If
 
-			Dim parmXpath As String = "//*[@Include='" & relativeFileName & "']"
+			Dim parmXpath As String = "//*[@Include=" & XmlDefinition.XPathLiteral(relativeFileName) & "]"
 			' look in the document element
 			elt = XMLDef.SelectSingleNode(parmXpath)
 
@@ -900,7 +900,7 @@ Namespace Designer
 			End If
 
 			'the "//" prefix looks for the node anywhere -  Also, you need to do the @ for attribute values
-			xpath = "//*[@" & VS2005ProjectFile.PROJ_INCLUDE_PATH & "='" & relativeFileName & "']"
+			xpath = "//*[@" & VS2005ProjectFile.PROJ_INCLUDE_PATH & "=" & XmlDefinition.XPathLiteral(relativeFileName) & "]"
 			' Every element with this Include is removed, whatever its kind or group.
 			fileList = XMLDef.SelectNodes(xpath)
 
@@ -1007,7 +1007,7 @@ Namespace Designer
 			' The my: prefix only matches elements in the project namespace, which means those
 			' read from disk. Items added since the last load have no namespace until Save reloads
 			' the file.
-			Dim xpath As String = "//my:" & VS2005ProjectFile.PROJ_COMPILE & "[my:" & VS2005ProjectFile.PROJ_DEPENDENT_UPON & " = '" & fileName & "']"
+			Dim xpath As String = "//my:" & VS2005ProjectFile.PROJ_COMPILE & "[my:" & VS2005ProjectFile.PROJ_DEPENDENT_UPON & " = " & XmlDefinition.XPathLiteral(fileName) & "]"
 			fileList = XMLDef.SelectNodes(xpath, mgr)
 
 			For Each fileNode As XmlNode In fileList
@@ -1226,6 +1226,7 @@ Namespace Designer
                 ' ======================================================================
 
             Catch ex As Exception
+                StatusMessage.Show(StatusMessage.MessageLevel.Warning, "Image references in the project file could not be fully updated: " & ex.Message, StatusMessage.MessagePriority.Normal, False)
             End Try
 
         End Sub
@@ -1238,7 +1239,7 @@ Namespace Designer
             'this function always rewrites the file
 
             If DataChanged = True Then
-                If IO.File.GetAttributes(ProjectFileName) = IO.FileAttributes.ReadOnly Then
+                If (IO.File.GetAttributes(ProjectFileName) And IO.FileAttributes.ReadOnly) = IO.FileAttributes.ReadOnly Then
                     ' If writing is refused, nothing is written and DataChanged stays set.
                     If Not GalvaVik.DesignerUI.PageBuilder.PageUtils.IsWriteAllowed(ProjectFileName, force, prompt, "saved", False) Then
                         Return False

@@ -117,7 +117,7 @@ Partial Friend Class ConnectionInfoOracle
 			End Try
 		End If
 
-		If StringUtils.InvariantUCase(serverName).Equals("<New Server>") Then
+		If StringUtils.InvariantUCase(serverName).Equals(StringUtils.InvariantUCase("<New Server>")) Then
 			'We don't need to verify the Connection
 			Return True
 		End If
@@ -127,6 +127,7 @@ Partial Friend Class ConnectionInfoOracle
 		Dim conn As BaseClasses.Configuration.DatabaseConnection = New BaseClasses.Configuration.DatabaseConnection
 		conn.TypeOfServer = BaseClasses.Configuration.DatabaseConnection.ServerType.Oracle
 		conn.DatabaseServer = serverName
+		conn.IntegratedSecurity = Me.btnUseWinAuthentication.Checked
 		conn.UserName = Me.tbxUserName.Text
 		conn.Password = Me.txtPassword.Text
 		' FindStringExact ignores case. A match at CurrentListIndex is the entry being edited, so
@@ -337,7 +338,7 @@ Partial Friend Class ConnectionInfoOracle
 
 		' Validation runs first and may show its own dialogs. The test then uses a copy, so
 		' unsaved edits reach only the copy and never the stored connection. End processing is
-		' always raised, even when an exception is swallowed.
+		' always raised, even when an exception is shown.
 		Try
 			DatabaseCtl.RaiseStartProcessing(Me, New System.EventArgs)
 			If Not DatabaseCtl.ValidateCurrentServer() Then Exit Sub
@@ -376,6 +377,9 @@ Partial Friend Class ConnectionInfoOracle
 			End If
 
 		Catch ex As Exception
+			Main.MainForm.Instance.objMainStatusBar.Text = ""
+			Tracking.SaveTrack(myLocation, TrackItem.UserAction.Error, ex.Message)
+			WizardUtils.ShowError(Me.Parent, "Error Connecting To Database", ex.Message)
 		Finally
 			DatabaseCtl.RaiseEndProcessing(Me, New System.EventArgs)
 		End Try
@@ -411,6 +415,11 @@ Partial Friend Class ConnectionInfoOracle
 			'Some error occurred getting a list of servers - don't let the exception
 			'go up the stack (or else we may prevent the user from ever moving on).
 			'This may occur for example for a non-supported database version
+			Main.MainForm.Instance.objMainStatusBar.Text = ""
+			btnFind.Enabled = True
+			cbxServerList.Enabled = True
+			Tracking.SaveTrack(myLocation, TrackItem.UserAction.Error, ex.Message)
+			WizardUtils.ShowError(Me.Parent, "Error Refreshing Server List", ex.Message)
 		Finally
 			DatabaseCtl.RaiseEndProcessing(Me, New System.EventArgs)
 			DatabaseCtl.ResumeChangeNotification()
