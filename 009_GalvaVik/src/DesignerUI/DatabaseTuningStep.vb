@@ -1106,10 +1106,10 @@ Namespace DesignerUI
                             Dim vpkKey As DictionaryEntry
                             For Each vpkKey In _selectedVPKeys
                                 Dim vpkString As String = CStr(vpkKey.Key)
-                                ' Keys are dropped when they contain the table's hash key
-                                ' anywhere. VFK keys hold both table names, so such a key goes
+                                ' Keys are dropped when they begin with the table's hash key
+                                ' and the separator. VFK keys hold both table names, so such a key goes
                                 ' when either side's table is removed.
-                                If vpkString.IndexOf(hashKey) >= 0 Then
+                                If vpkString.StartsWith(hashKey & SEPERATOR, StringComparison.InvariantCultureIgnoreCase) Then
                                     keysToRemove.Add(vpkString)
                                 End If
                             Next
@@ -1135,7 +1135,7 @@ Namespace DesignerUI
                             Dim vfkKey As DictionaryEntry
                             For Each vfkKey In _selectedVFKeys
                                 Dim vfkString As String = CStr(vfkKey.Key)
-                                If vfkString.IndexOf(hashKey) >= 0 Then
+                                If vfkString.StartsWith(hashKey & SEPERATOR, StringComparison.InvariantCultureIgnoreCase) OrElse vfkString.IndexOf("->" & hashKey & SEPERATOR, StringComparison.InvariantCultureIgnoreCase) >= 0 Then
                                     keysToRemove.Add(vfkString)
                                 End If
                             Next
@@ -1466,6 +1466,7 @@ Namespace DesignerUI
             Dim lPtr As IntPtr = Marshal.AllocHGlobal(Marshal.SizeOf(item))
             Marshal.StructureToPtr(item, lPtr, False)
             SendMessage(treeview.Handle, TVM_SETITEM, IntPtr.Zero.ToInt32, lPtr)
+            Marshal.FreeHGlobal(lPtr)
         End Sub
 
         ' This fix AA00055539
