@@ -39,8 +39,17 @@ Partial Public Class DeploymentPrerequisiteStep
         End If
         ' This drops the rows and help link from the previous show so the list is rebuilt fresh;
         ' only the head panel at index 0 is kept.
+        Dim oldRows As New List(Of Control)
+        For Each ctl As Control In Me.Controls
+            If ctl IsNot headControl AndAlso ctl IsNot lbHelpLink AndAlso (TypeOf ctl Is Label OrElse TypeOf ctl Is PictureBox) Then
+                oldRows.Add(ctl)
+            End If
+        Next
         Me.Controls.Clear()
         Me.Controls.Add(headControl)
+        For Each ctl As Control In oldRows
+            ctl.Dispose()
+        Next
         InitializeUI()
     End Sub
 
