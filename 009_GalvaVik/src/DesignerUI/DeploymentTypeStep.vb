@@ -505,11 +505,13 @@ Public Class DeploymentTypeStep
                     Dim msg As String = ""
                     Dim result As MsgBoxResult
                     Dim vsVersion As String = VS2005SolutionFile.GetVSVersion
-                    ' Only VS2012 and VS2013 produce a message text.
+                    ' VS2012 and VS2013 get a version-specific message text.
                     If "VS2012" = vsVersion Then
                         msg = "Use Visual Studio 2012 for this method of deployment."
                     ElseIf "VS2013" = vsVersion Then
                         msg = "Use Visual Studio 2013 for this method of deployment."
+                    Else
+                        msg = "This method of deployment is not available for this application. Deployment folder will be selected instead."
                     End If
                     result = MsgBox(msg, MsgBoxStyle.OkOnly, "Deployment Wizard")
                     ' Setting this raises CheckedChanged again for rbtnDeploymentFolder. That
