@@ -673,7 +673,11 @@ Namespace DesignerUI
       Else
         step2bc.SetEnabled(True)
       End If
-      SetStepsSequence_01234()
+      If Me.BreadCrumbs(_step2.Name) Is Nothing Then
+        SetStepsSequence_012settings34()
+      Else
+        SetStepsSequence_01234()
+      End If
     End Sub
 
     Private Sub SetupSteps_2cloud34()
@@ -700,6 +704,7 @@ Namespace DesignerUI
       Else
         step2settingsbc.SetEnabled(True)
       End If
+      step3bc = CType(Me.BreadCrumbs(_step3.Name), TSWizards.BreadCrumb)
       step3bc.SetEnabled(True)
 
       SetStepsSequence_012settings34()
@@ -865,7 +870,7 @@ Namespace DesignerUI
       Try
         myprocess = New Process()
         myprocess.StartInfo.FileName = filename
-        ' The fixed argument "10" is always passed. Output is read only after the process exits.
+        ' The fixed argument "10" is always passed. Both streams are read before waiting for exit.
         ' Exceptions are written to the console and reported as False.
         myprocess.StartInfo.Arguments = String.Format("10")
         myprocess.StartInfo.UseShellExecute = False
@@ -873,12 +878,19 @@ Namespace DesignerUI
         myprocess.StartInfo.RedirectStandardError = True
         myprocess.StartInfo.CreateNoWindow = True
         myprocess.Start()
-        myprocess.WaitForExit()
+        Dim stdErr As StreamReader = myprocess.StandardError
+        Dim errorReader As Func(Of String) = AddressOf stdErr.ReadToEnd
+        Dim errorResult As IAsyncResult = errorReader.BeginInvoke(Nothing, Nothing)
         output = myprocess.StandardOutput.ReadToEnd()
-        errorMessage = myprocess.StandardError.ReadToEnd()
+        errorMessage = errorReader.EndInvoke(errorResult)
+        myprocess.WaitForExit()
       Catch ex As Exception
         Console.WriteLine("Exception Occurred :{0},{1}", ex.Message, ex.StackTrace.ToString())
         Return False
+      Finally
+        If myprocess IsNot Nothing Then
+          myprocess.Close()
+        End If
       End Try
       Return True
     End Function
@@ -942,6 +954,9 @@ Namespace DesignerUI
         ' releases the Process object but does not end the child.
         Return "ok"
       Catch ex As Exception
+        If writer IsNot Nothing Then
+          writer.Close()
+        End If
         Return "Error"
       Finally
         cmdProcess.Close()
@@ -1252,7 +1267,7 @@ Namespace DesignerUI
           If updateApInfo Then
             ' For example, "C:\sdk\tools\android.bat" becomes "C:\sdk". Replace is case-sensitive,
             ' unlike the lowercase Contains check above.
-            Dim loc As String = output.Replace("\tools\android.bat", "")
+            Dim loc As String = output.Trim().Replace("\tools\android.bat", "")
             AppInfoSettings.Current.SetOptionValue("AndroidSDK", loc, "", DeviceSizeEnum.Large)
             AppInfoSettings.Current.SaveAppSettings()
           End If
