@@ -86,7 +86,7 @@ Partial Friend Class DeploymentWizardDialog
             Dim manager As SchemaManager
             ' Check if the close button is being clicked
             Dim WParam As IntPtr = m.WParam
-            Select Case WParam.ToInt32()
+            Select Case WParam.ToInt32() And &HFFF0
                 Case SC_CLOSE
                     manager = Common.SchemaMgr
                     'Always clear the scanned tables from here
