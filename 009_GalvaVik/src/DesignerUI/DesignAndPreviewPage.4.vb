@@ -93,9 +93,9 @@ Namespace DesignerUI
 				End If
 			End If
 
-			If c.FullTitle = "Toolbox" Then
+			If c IsNot Nothing AndAlso c.FullTitle = "Toolbox" Then
 				Main.MainForm.Instance.miView_Toolbox.Checked = True
-			ElseIf c.FullTitle = "Properties" Then
+			ElseIf c IsNot Nothing AndAlso c.FullTitle = "Properties" Then
 				Main.MainForm.Instance.miView_Property.Checked = True
 			End If
 
@@ -565,7 +565,7 @@ Namespace DesignerUI
 
 		Private Sub RestoreZoomLevel(Optional ByVal makeMinimalChanges As Boolean = False)
 			Try
-				Dim webViewZoomFactor As Double = VBrowser.AxWebBrowser2.WebView.ZoomFactor
+				Dim webViewZoomFactor As Double = 1.0
 				If Not IsNothing(VBrowser) AndAlso Not IsNothing(VBrowser.AxWebBrowser2) Then
 					webViewZoomFactor = VBrowser.AxWebBrowser2.WebView.ZoomFactor
 					If GetDeviceSize() = DeviceSizeEnum.Large Then
@@ -618,12 +618,8 @@ Namespace DesignerUI
 			url = url.Replace(".aspx", ".xml")
 			url = url.Replace("/", "\")
 
-			' Keep the file name only, then strip the query string
+			' Strip the query string, then keep the file name only
 			Dim indexOf As Integer
-			indexOf = url.LastIndexOf("\")
-			If indexOf >= 0 Then
-				url = url.Substring(indexOf + 1)
-			End If
 			indexOf = url.IndexOf("?")
 			If indexOf >= 0 Then
 				url = url.Substring(0, indexOf)
@@ -631,6 +627,10 @@ Namespace DesignerUI
 			indexOf = url.IndexOf("&")
 			If indexOf >= 0 Then
 				url = url.Substring(0, indexOf)
+			End If
+			indexOf = url.LastIndexOf("\")
+			If indexOf >= 0 Then
+				url = url.Substring(indexOf + 1)
 			End If
 		End Sub
 
