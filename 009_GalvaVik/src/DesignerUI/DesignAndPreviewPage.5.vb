@@ -331,10 +331,12 @@ Namespace DesignerUI
                     absURL = InvariantLCase(absURL)
                     Dim vdirIndex As Integer = absURL.IndexOf(virtualDirectory)
 
+                    If vdirIndex >= 0 Then
                     Dim leftStart As String = absURL.Substring(0, vdirIndex)
                     Dim rightStart As String = absURL.Substring(vdirIndex + virtualDirectory.Length)
 
                     absURL = leftStart + appDirectory + rightStart
+                    End If
 
                 End If
             End If
@@ -599,7 +601,7 @@ Namespace DesignerUI
             If Not drilldown Then
                 MobilePreviewImage.BringToFront()
             End If
-            If Not (oldDeviceSize = lastDeviceSize) Then
+            If Not (oldDeviceSize = GetDeviceSize()) Then
                 PreviewPanel.Visible = False
                 MobilePreviewImage.Visible = False
             End If
