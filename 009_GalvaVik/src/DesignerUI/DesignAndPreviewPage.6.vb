@@ -457,7 +457,7 @@ Partial Friend Class DesignAndPreviewPage
     Private Function SelectDefaultLayoutNode(ByVal arrOfTypes() As LayoutType) As System.Windows.Forms.TreeNode
         If pageObjectTree Is Nothing OrElse pageObjectTree.Nodes Is Nothing OrElse pageObjectTree.Nodes.Count = 0 Then
             'no nodes there yet. do nothing, just leave selectedNode to Nothing
-            pageObjectTree.SelectedNode = Nothing
+            If Not pageObjectTree Is Nothing Then pageObjectTree.SelectedNode = Nothing
             Return Nothing
         End If
 
