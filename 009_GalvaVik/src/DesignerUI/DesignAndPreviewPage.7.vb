@@ -68,6 +68,7 @@ Partial Class DesignAndPreviewPage
         If newTreeNode Is Nothing Then Return False
 
         parentNode.Nodes.Add(newTreeNode)
+        Return True
 
     End Function
 
