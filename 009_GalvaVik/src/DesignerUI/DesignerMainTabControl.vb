@@ -364,6 +364,8 @@ Friend Class DesignerMainTabControl
 
 #Region " Add Icon to TabPage"
 
+    Private Declare Function DestroyIcon Lib "user32.dll" (ByVal hIcon As IntPtr) As Boolean
+
     ''' <summary>
     ''' The bitmap is disposed once the icon has been built from its handle. A Nothing icon name
     ''' clears the icon, and any exception clears it and sets image index 1.
@@ -379,7 +381,15 @@ Friend Class DesignerMainTabControl
                 Dim img As Image = MainForm.LoadImageResource(iconName)
                 bm = New Bitmap(img)
 
-                tabPage.Icon = System.Drawing.Icon.FromHandle(bm.GetHicon())
+                Dim hIcon As IntPtr = bm.GetHicon()
+                Try
+                    Using tmpIcon As System.Drawing.Icon = System.Drawing.Icon.FromHandle(hIcon)
+                        tabPage.Icon = CType(tmpIcon.Clone(), System.Drawing.Icon)
+                    End Using
+                Finally
+                    ' DestroyIcon is Windows' own; elsewhere the icon's handle is no system handle.
+                    If Environment.OSVersion.Platform = PlatformID.Win32NT Then DestroyIcon(hIcon)
+                End Try
             End If
 
         Catch ex As Exception
@@ -816,8 +826,8 @@ Friend Class DesignerMainTabControl
             _dialog = New StatusDialog("Application Wizard", 1, 1, 1, Nothing)
             Dim mf As GalvaVik.DesignerUI.Main.MainForm = GalvaVik.DesignerUI.Main.MainForm.Instance
 
-            Dim x As Integer = ((mf.Location.X + mf.Size.Width) / 2 + mf.Location.X - _dialog.Size.Width / 2)
-            Dim y As Integer = (((mf.Location.Y + mf.Size.Height) / 2 + mf.Location.Y) - _dialog.Size.Height / 2)
+            Dim x As Integer = (mf.Size.Width / 2 + mf.Location.X - _dialog.Size.Width / 2)
+            Dim y As Integer = ((mf.Size.Height / 2 + mf.Location.Y) - _dialog.Size.Height / 2)
             ' Negative positions are clamped, x to 2 and y to 0, so the dialog does not open above
             ' or left of the screen origin.
             If x < 0 Then
