@@ -72,7 +72,7 @@ Namespace DesignerUI
             Dim XMLPath As String = ApplicationDirectory
             Dim LinkedDataBaseNodeNode As DesignerTreeNode = DatabaseNode
             Dim unLinkedDataBaseNode As DesignerTreeNode = Nothing
-            Dim connList As DatabaseConnectionList = New DatabaseConnectionList
+            Dim connList As DatabaseConnectionList = Nothing
 
             ' If the directory list fails, an empty list is tried. If that also fails, the method
             ' returns before the wait cursor is set, so there is no cursor to restore.
@@ -160,7 +160,7 @@ Namespace DesignerUI
                                     Dim prevTableMarkedUnLinked As Boolean = False
                                     'Lets add the tables to the infoArray
                                     isLinked = False
-                                    Dim info As XmlTableDefinition
+                                    Dim info As XmlTableDefinition = Nothing
                                     Dim flName As String = ""
                                     Dim flConnection As String = ""
                                     Dim myCnt As Integer = 0
@@ -186,7 +186,7 @@ Namespace DesignerUI
                                         End If
                                         myCnt += 1
                                     End While
-                                    tableHash(prevTableName) = New TableInfo(prevConnName, prevTableName, "", prevTableType, isLinked, info.InUse, False)
+                                    tableHash(prevTableName) = New TableInfo(prevConnName, prevTableName, "", prevTableType, isLinked, If(isLinked OrElse prevTableMarkedUnLinked, info.InUse, False), False)
                                     infoArray.Add(tableHash(prevTableName))
                                 End If
                             End If
