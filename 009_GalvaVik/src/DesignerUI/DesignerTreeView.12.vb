@@ -213,8 +213,8 @@ Namespace DesignerUI
                 Return False
             End If
 
-            Dim aspxFullPath As String = pageName.Replace(".xml", ".aspx")
-            Dim ascxFullPath As String = pageName.Replace(".xml", ".ascx")
+            Dim aspxFullPath As String = pageName.Replace(".html", ".aspx")
+            Dim ascxFullPath As String = pageName.Replace(".html", ".ascx")
             Dim htmlFullPath As String = pageName.Replace(".html", ".xml")
 
 
@@ -433,7 +433,7 @@ Namespace DesignerUI
                                                     Path.GetFileNameWithoutExtension(TagOriginalValueBeforeEdit) & ".xml"
 
                         'now the new page needs to be added with the actual extension from the old page
-                        Dim newActualPagePath As String = newHtmlPath.Replace(".html", tagOriginalText.Substring(tagOriginalText.LastIndexOf(".")))
+                        Dim newActualPagePath As String = newHtmlPath.Replace(".xml", tagOriginalText.Substring(tagOriginalText.LastIndexOf(".")))
                         MainForm.Instance.CurrentStateManager.RenameFramesID(newActualPagePath)
 
                         Dim defaultMenuLocationPath As String
