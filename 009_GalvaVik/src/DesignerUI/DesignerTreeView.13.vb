@@ -411,7 +411,7 @@ Partial Friend Class DesignerTreeView
         ' The dialog is placed after Show, at an offset from the current page. For example, a page
         ' height of 600 puts Top at 100.
         CodeDoc.Top = instance.CurrentDesignAndPreviewPage.Height \ 6
-        CodeDoc.Left = instance.CurrentDesignAndPreviewPage.Height \ 4
+        CodeDoc.Left = instance.CurrentDesignAndPreviewPage.Width \ 4
         Me.Text = savedTitle
     End Sub
 
