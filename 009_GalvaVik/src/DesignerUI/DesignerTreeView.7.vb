@@ -401,7 +401,7 @@ Partial Friend Class DesignerTreeView
             RefreshBusinessLayerNode(BusinessLayerNode, True)
         ElseIf nodePath.StartsWith(Me.DatabaseLayerNode.Text) AndAlso Me.DatabaseLayerNode.Nodes.Count = 1 AndAlso Me.DatabaseLayerNode.Nodes(0).Text = "Refreshing Stored Procedures" Then
             'Refresh database layer node.
-            RefreshDatabaseLayerNode(Me.DatabaseLayerNode)
+            RefreshDatabaseLayerNode(Me.DatabaseLayerNode, False)
         ElseIf (Not IsNothing(ControllersNode)) AndAlso (nodePath.StartsWith(ControllersNode.Text) AndAlso ControllersNode.Nodes.Count = 1 AndAlso ControllersNode.Nodes(0).Text = "Refreshing Controllers") Then
             ' Refresh controllers node.
             RefreshControllersNode(ControllersNode, True)
