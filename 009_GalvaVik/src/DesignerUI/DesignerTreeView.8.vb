@@ -383,9 +383,9 @@ Namespace DesignerUI
 
             Dim startNode As DesignerTreeNode = Nothing
             For Each child As DesignerTreeNode In root.Nodes
-                ' The recursive call uses the default includeMasterPages of False. Master pages
-                ' are therefore returned only when they are the root passed in.
-                startNode = GetFirstApplicationAspxAscxNode(child)
+                ' The recursive call passes includeMasterPages on, so master pages are found at
+                ' any depth when it is True.
+                startNode = GetFirstApplicationAspxAscxNode(child, includeMasterPages)
                 If Not IsNothing(startNode) Then Return startNode
             Next
 
@@ -402,8 +402,8 @@ Namespace DesignerUI
             ' Look in node's children
             For Each child As DesignerTreeNode In startFrom.Nodes
                 ' Search order is the children, then the following siblings with master pages
-                ' included, then a recursive search starting from the parent's next sibling. A
-                ' Nothing at any step ends with Nothing.
+                ' included, then the following siblings of each ancestor in turn. Nothing is
+                ' returned when no node is found.
                 candidate = GetFirstApplicationAspxAscxNode(child, True)
                 If Not IsNothing(candidate) Then
                     returnValue = candidate
@@ -422,10 +422,16 @@ Namespace DesignerUI
             End While
 
             ' Look in parent's siblings
-            If Not startFrom.Parent Is Nothing Then
-                sibling = startFrom.Parent.NextNode
-                candidate = GetNextApplicationAspxAscxNode(sibling)
-            End If
+            Dim ancestor As DesignerTreeNode = startFrom.Parent
+            While Not IsNothing(ancestor)
+                sibling = ancestor.NextNode
+                While Not IsNothing(sibling)
+                    candidate = GetFirstApplicationAspxAscxNode(sibling, True)
+                    If Not IsNothing(candidate) Then Return candidate
+                    sibling = sibling.NextNode
+                End While
+                ancestor = ancestor.Parent
+            End While
 
             Return candidate
         End Function
