@@ -276,7 +276,7 @@ Namespace DesignerUI
 
             Dim newNode As DesignerTreeNode = Nothing
 
-            Dim dbconnList As New DatabaseConnectionList
+            Dim dbconnList As DatabaseConnectionList = Nothing
             Try
                 ' If loading by directory fails, the default connection list is used. If that
                 ' fails too, the tree is left untouched. This return comes before the wait cursor
