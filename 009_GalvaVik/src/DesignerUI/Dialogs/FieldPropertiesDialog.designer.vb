@@ -26,6 +26,7 @@ Partial Class FieldPropertiesDialog
 
         components = New System.ComponentModel.Container()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FieldPropertiesDialog))
+        Me.pnlVirtualForeignKeys = New System.Windows.Forms.Panel()
         Me.SuspendLayout()
         '
         'pnlVirtualForeignKeys
