@@ -1957,11 +1957,12 @@ Partial Friend Class FieldPropertiesDialog
                 MessageBox.Show("The existing pages created based on this table or view have not been changed to reflect the Virtual Primary Key you just defined. You can either make those changes by yourself or re-create those pages to reflect the newly defined primary key.", "Additional Pages Available", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
 
-            ' Exceptions while applying the screen values are swallowed. The XML is still written
-            ' with whatever was applied before the failure.
+            ' Exceptions while applying the screen values go to the outer handler, so the XML is
+            ' not written after a failure.
             Try
                 SaveDataFromScreen(myColumn, myColumn, fieldProperties, myKeysInfo, mySchema)
             Catch ex As Exception
+                Throw
             End Try
 
             If Not Designer.ApplicationFunctions.SaveSourceXML(schema) Then
@@ -2361,7 +2362,7 @@ Partial Friend Class FieldPropertiesDialog
                 resultColumn = imageColumn
 
             Case "Boolean"
-                Dim booleanColumn As New ImageColumn(columnIndex, internalName, displayName, tableDefinition, uiName)
+                Dim booleanColumn As New BooleanColumn(columnIndex, internalName, displayName, tableDefinition, CInt(maxLength), defaultValue, CType(stringOperators, StringColumn.StringOperators), uiName)
                 booleanColumn.DbDataType = tbfColumn.DatabaseType
                 booleanColumn.DbFormat = tbfColumn.DBFormat
                 defaultFormat = ""
