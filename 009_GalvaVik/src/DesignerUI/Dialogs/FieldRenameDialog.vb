@@ -74,7 +74,7 @@ Partial Friend Class FieldRenameDialog
                 ' If the column said it would be deleted, make sure it wasn't already renamed to something else
                 Dim changes As ColumnSchemaChanges = _tableInfo.GetColumnSchemaChanges(currentColumn)
                 If IsNothing(changes.DisplayName) OrElse _
-                    changes.DisplayName.CurrentValue <> changes.DisplayName.NewValue Then
+                    changes.DisplayName.CurrentValue = changes.DisplayName.NewValue Then
                     ' Found a column marked for deletion (so not linked to an odl column) that hasn't
                     ' been renamed.  See if there's already a column that renames to this column.
                     Dim alreadyRenameTo As Boolean = True
