@@ -631,7 +631,7 @@ Namespace DesignerUI.Dialogs
                     Exit For
                 End If
             Next
-            If Not rowItem Is Nothing Then
+            If Not rowItem Is Nothing AndAlso rowItem.Selected Then
                 Dim dialog As New AddEditMenuItem(rowItem.menuItem, Me.GetPages())
 
                 If dialog.ShowDialog(CType(Me, IWin32Window)) = Windows.Forms.DialogResult.OK Then
@@ -1124,12 +1124,13 @@ Namespace DesignerUI.Dialogs
                     End If
                 End If
 
-                ' The .html form is searched only for the vertical layout.
+                ' The .html form is searched next, the horizontal layout first, then the vertical one.
                 If xmlnode.Count = 0 Then
                     layoutnode = "/cbf:ComponentDefinition/cbf:ComposedOf/cbf:ContainedComponent[cbf:Layout='..\Shared\Menu_Item.html']"
                     layoutnodeVertical = "/cbf:ComponentDefinition/cbf:ComposedOf/cbf:ContainedComponent[cbf:Layout='..\Shared\Menu_ItemVertical.html']"
-                    xmlnode = rootNode.SelectNodes(layoutnodeVertical, nsmgr)
-                    IsHorizontal = False
+                    xmlnode = rootNode.SelectNodes(layoutnode, nsmgr)
+                    IsHorizontal = xmlnode.Count > 0
+                    If xmlnode.Count = 0 Then xmlnode = rootNode.SelectNodes(layoutnodeVertical, nsmgr)
                     Dim menuStyle As String = AppInfoSettings.Current.GetOptionString("MenuStyle", "NewAppOptions/WebPageControls", "", GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
                     If xmlnode.Count = 0 Then
                         If String.Equals(BaseClasses.Utils.StringUtils.InvariantUCase(menuStyle), BaseClasses.Utils.StringUtils.InvariantUCase("DefaultToTheme")) Then
@@ -1159,9 +1160,10 @@ Namespace DesignerUI.Dialogs
                 Return Me.menuArrayList
 
             Catch ex As Exception
-                ' After an error the function returns Nothing, and the constructor stores that in
-                ' menuArrayList.
+                ' After an error the function returns the items read so far, and the constructor
+                ' stores that in menuArrayList.
                 WizardUtils.ShowError(Me, "Application Wizard", ex.Message)
+                Return Me.menuArrayList
             End Try
         End Function
 
