@@ -13,6 +13,7 @@ Public Class ProgressDialog
 
     Private doSomeWork As IWorkProgress = Nothing
     Private canceledConfirmed As Boolean = False
+    Private workFailed As Boolean = False
 
     Public Sub New(ByVal caption As String, _
                 ByVal processTitle As String, _
@@ -42,13 +43,7 @@ Public Class ProgressDialog
             Handles BackgroundWorker1.DoWork
         Dim worker As System.ComponentModel.BackgroundWorker = CType(sender, System.ComponentModel.BackgroundWorker)
         If Not doSomeWork.DoWork(worker, e) Then
-            Dim msg As String = doSomeWork.GetLastError()
-            If msg <> "" Then
-                MessageBox.Show(msg, _
-                    "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, _
-                    MessageBoxDefaultButton.Button1)
-            End If
-            Me.DialogResult = Windows.Forms.DialogResult.Cancel
+            workFailed = True
         End If
         Return
     End Sub
@@ -57,6 +52,15 @@ Public Class ProgressDialog
           ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) _
           Handles BackgroundWorker1.RunWorkerCompleted
         Me.btnCancel.Text = "&Close"
+        If workFailed Then
+            Dim msg As String = doSomeWork.GetLastError()
+            If msg <> "" Then
+                MessageBox.Show(msg, _
+                    "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, _
+                    MessageBoxDefaultButton.Button1)
+            End If
+            Me.DialogResult = Windows.Forms.DialogResult.Cancel
+        End If
         ' The form closes when auto-close is checked or the run ended with Cancel. Otherwise it
         ' stays open with the button reading Close.
         If Me.cbAutoClose.Checked = True Then
@@ -77,6 +81,7 @@ Public Class ProgressDialog
     End Sub
 
     Public Sub Run()
+        workFailed = False
         BackgroundWorker1.RunWorkerAsync()
         Return
     End Sub
@@ -89,13 +94,17 @@ Public Class ProgressDialog
     End Sub
 
     ''' <summary>
-    ''' When idle, this closes with OK. A repeated cancel while one is pending is ignored. Declining
+    ''' When idle, this closes with OK, or with Cancel if the work failed. A repeated cancel while one is pending is ignored. Declining
     ''' the confirmation sets DialogResult to None so the Cancel button does not end the dialog.
     ''' </summary>
     Private Sub TryToClose()
         If IsNothing(doSomeWork) OrElse (BackgroundWorker1.IsBusy = False) Then
             ' no work being done.
-            Me.DialogResult = Windows.Forms.DialogResult.OK
+            If workFailed Then
+                Me.DialogResult = Windows.Forms.DialogResult.Cancel
+            Else
+                Me.DialogResult = Windows.Forms.DialogResult.OK
+            End If
             Return
         End If
         If BackgroundWorker1.CancellationPending = True Then
