@@ -165,6 +165,8 @@ Friend Class QuerySelectFieldsDialog
             tt.SetToolTip(btnRemove, "Removes the fields selected from your query.")
 
         Catch excp As Exception
+            _initFailure = True
+            btnOk.Enabled = False
         Finally
             EndEdit()
         End Try
@@ -428,11 +430,12 @@ Friend Class QuerySelectFieldsDialog
         Try
             lbAvailableFields.SuspendLayout()
 
+            Dim currentFieldname As String = lbAvailableFields.Text
+
             ' remove existing fields from _lbAvailableFields list
             lbAvailableFields.Items.Clear()
 
             Dim currentTable As String = GetCurrentTableName()
-            Dim currentFieldname As String = lbAvailableFields.Text
             Dim errString As String = ""
             ' Roots have no Tag, so selecting one gives an empty table name and leaves Available
             ' Fields empty.
@@ -914,7 +917,7 @@ Friend Class QuerySelectFieldsDialog
 
             Dim errString As String = ""
             If Not TableSchemaManager.IsValidTableName(tableName, errString) Then
-                MessageBox.Show("Unable to include " & _tableInfo.TableName & " in this custom query " & errString, _
+                MessageBox.Show("Unable to include " & tableName & " in this custom query " & errString, _
                 "Error Including Table", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Exit Sub
             End If
@@ -1459,7 +1462,7 @@ Friend Class QuerySelectFieldsDialog
             If IsNothing(targetNode) Then
                 allNodes = _selectedViews.Nodes
                 For Each node In allNodes
-                    If node.Tag = CurrentTableName And node.Text = currentAliasName Then
+                    If node.Text = currentAliasName Then
                         targetNode = node
                         Exit For
                     End If
@@ -1467,6 +1470,9 @@ Friend Class QuerySelectFieldsDialog
             End If
 
             If Not IsNothing(targetNode) Then
+                For Each fieldNode As TreeNode In targetNode.Nodes
+                    RemoveNodeFromWHEREClause(fieldNode)
+                Next
                 targetNode.Remove()
             End If
         End If
