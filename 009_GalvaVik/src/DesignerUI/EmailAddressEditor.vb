@@ -420,10 +420,10 @@ Friend Class EmailAddressEditor
 
             End If
         End If
-        ' Runs in every mode, after the edit-mode restore. It selects the entry equal to the
+        ' Runs after the edit-mode restore when no entry is selected yet. It selects the entry equal to the
         ' binding's enclosing Table/Record (or its item template ID), else the first entry. A
         ' change of index raises SelectedIndexChanged again.
-        If (cmbBoxEmailAddressRecordControl.Items.Count > 0) Then
+        If (cmbBoxEmailAddressRecordControl.Items.Count > 0 AndAlso cmbBoxEmailAddressRecordControl.SelectedIndex < 0) Then
             Dim k As Integer = 0
             Dim matchFound As Boolean = False
             For k = 0 To cmbBoxEmailAddressRecordControl.Items.Count - 1
@@ -682,7 +682,7 @@ Friend Class EmailAddressEditor
 
             'Skipping item template ID in case it is not associated with Repeater in the correct manner or is not a table.
 
-            If (hashValue = "" OrElse CInt(StringUtils.InvariantUCase(hashValue).StartsWith(StringUtils.InvariantUCase("TableTable"))) > 0) Then
+            If (hashValue = "" OrElse CInt(StringUtils.InvariantUCase(hashValue).StartsWith(StringUtils.InvariantUCase("TableTable"))) <> 0) Then
                 'Do Nothing
             Else
 
@@ -847,7 +847,7 @@ Friend Class EmailAddressEditor
             hashValue = CStr(HashItemTemplateTableName.Item(HashItemTemplateID.IndexOf(recordControlPropVal)))
             'Skipping item template ID in case it is not associated with Repeater in the correct manner or is not a table
 
-            If (hashValue = "" OrElse CInt(StringUtils.InvariantUCase(hashValue).StartsWith(StringUtils.InvariantUCase("TableTable"))) > 0) Then
+            If (hashValue = "" OrElse CInt(StringUtils.InvariantUCase(hashValue).StartsWith(StringUtils.InvariantUCase("TableTable"))) <> 0) Then
                 'Do Nothing
             Else
 
