@@ -91,13 +91,14 @@ Partial Friend Class FieldFilterBinder
                     PopulateFieldList("", cmbTableViewQuery.SelectedItem.Value, cmbField, "FieldFilter", True, True)
                 End If
             Else
-                ' The parent has an empty Table attribute. The combo stays enabled and only the
-                ' table list is filled in this branch.
+                ' The parent has an empty Table attribute. The combo stays enabled and the
+                ' table and field lists are filled in this branch.
                 If Me.GetPassthrough("InternalUse:Table") <> "" Then
                     PopulateTableList(Me.GetPassthrough("InternalUse:Table"), cmbTableViewQuery, True, True, True)
                 Else
                     PopulateTableList("", cmbTableViewQuery, True, True, True)
                 End If
+                PopulateFieldList(Me.GetPassthrough("Field"), BinderUtils.GetSelectedItemValue(cmbTableViewQuery), cmbField, "FieldFilter", True, True)
             End If
         Else
             tableViewQuery = Me.GetPassthrough("InternalUse:Table")
@@ -342,9 +343,9 @@ Partial Friend Class FieldFilterBinder
         ' The field list is rebuilt with no preselected field, so a field chosen for the previous
         ' table is not kept. With no selection the table name passed is "".
         If (Not cmbTableViewQuery.SelectedItem Is Nothing) Then
-            PopulateFieldList("", BinderUtils.GetSelectedItemValue(cmbTableViewQuery), cmbField, "FieldLabel", True, True)
+            PopulateFieldList("", BinderUtils.GetSelectedItemValue(cmbTableViewQuery), cmbField, "FieldFilter", True, True)
         Else
-            PopulateFieldList("", "", cmbField, "FieldLabel", True, True)
+            PopulateFieldList("", "", cmbField, "FieldFilter", True, True)
         End If
     End Sub       'cmbTableViewQuery_SelectedValueChanged
 #End Region
