@@ -168,7 +168,7 @@ Partial Class FieldFilterStyleBinder
         '
         'rbtnTextBox
         '
-        Me.rbtnTextBox.Location = New System.Drawing.Point(0, 60)
+        Me.rbtnTextBox.Location = New System.Drawing.Point(0, 110)
         Me.rbtnTextBox.Name = "rbtnTextBox"
         Me.rbtnTextBox.Size = New System.Drawing.Size(104, 24)
         Me.rbtnTextBox.TabIndex = 3
