@@ -164,13 +164,13 @@ Friend Class FieldFilterStyleBinder
 
     End Sub
     Private Sub rbtnSelector_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbtnSelector.CheckedChanged
-        If rbtnDropDownList.Checked Then
+        If rbtnSelector.Checked Then
             lblTextBoxWidth.Enabled = False
             txtTextBoxColumns.Enabled = False
             lblListBoxRows.Enabled = False
             txtRowsColumns.Enabled = False
             chbMultipleSelection.Enabled = False
-            pnlPopulateFilter.Enabled = True
+            pnlPopulateFilter.Enabled = False
             If rbtnAllPossibleValues.Checked = False AndAlso rbtnCurrentlyUsedValues.Checked = False Then
                 rbtnAllPossibleValues.Checked = True
             End If
@@ -278,16 +278,21 @@ Friend Class FieldFilterStyleBinder
 			SetAttribute("FieldDisplayStyle", "QuickSelector")
 			
 			RemovePassthrough(POPULATE_FILTER_PASSTHROUGH_NAME)
-			RemovePassthrough(POPULATE_FILTER_PASSTHROUGH_NAME)
+			RemovePassthrough(_textBoxWidthParamName)
+			RemovePassthrough("Columns")
 			RemovePassthrough(CSS_CLASS)
 			
 		Else
 			
 			SetAttribute("FieldDisplayStyle", "TextBox")
 
-			' The width is saved under the generic "Columns" name, while loading reads the
-			' compositor-specific name first if it exists.
-			SetPassthrough("Columns", txtTextBoxColumns.Text, True)
+			' The width is saved under the compositor-specific name if it exists, otherwise under
+			' the generic "Columns" name, matching the order used when loading.
+			If CurrentCompositor.IsPropertyExists(_textBoxWidthParamName, False) Then
+				SetPassthrough(_textBoxWidthParamName, txtTextBoxColumns.Text, True)
+			Else
+				SetPassthrough("Columns", txtTextBoxColumns.Text, True)
+			End If
 			SetPassthrough(CSS_CLASS, "Filter_Input", True)
 			RemovePassthrough(POPULATE_FILTER_PASSTHROUGH_NAME)
 			
