@@ -246,7 +246,11 @@ Namespace DesignerUI
 
                 ' Set the Field binding
                 '
-                PopulateFieldList(FieldName, cmbTableViewQuery.SelectedItem.Value, cmbField, "FieldLabel", True, True)
+                If Not cmbTableViewQuery.SelectedItem Is Nothing Then
+                    PopulateFieldList(FieldName, cmbTableViewQuery.SelectedItem.Value, cmbField, "FieldLabel", True, True)
+                Else
+                    PopulateFieldList(FieldName, "", cmbField, "FieldLabel", True, True)
+                End If
             End If
         End Function
 
