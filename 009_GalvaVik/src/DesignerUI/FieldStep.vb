@@ -921,7 +921,7 @@ Namespace DesignerUI
                     ElseIf ret = 2 AndAlso Image_Arr.Count > 0 Then
                         ret = 1
                     ElseIf ret > CurrentWizardDialog.ColumnDefs.Count - Image_Arr.Count - width_Arr.Count Then
-                        ret = CurrentWizardDialog.ColumnDefs.Count - width_Arr.Count
+                        ret = CurrentWizardDialog.ColumnDefs.Count - Image_Arr.Count - width_Arr.Count
 					End If
 				Else
 					ret = 1
@@ -1175,7 +1175,7 @@ Namespace DesignerUI
                 Dim iElement As Integer
 
                 'hack for IE/EO differences in SelectedIndex
-                liMove = CType(Me.lbRight.Items(Me.lbRight.Items.Count - 1), ListItem)
+                liMove = CType(Me.lbRight.Items(0), ListItem)
                 bHasFirstItemSelected = False
 
                 ' Dividers must be gone before IndexOf and the index arithmetic, or a field could
@@ -1331,7 +1331,7 @@ Namespace DesignerUI
                 Dim bHasFirstItemSelected As Boolean
 
                 'hack for IE/EO differences in SelectedIndex
-                liMove = CType(Me.lbRight.Items(Me.lbRight.Items.Count - 1), ListItem)
+                liMove = CType(Me.lbRight.Items(0), ListItem)
                 bHasFirstItemSelected = False
 
                 If Not liMove.Selected Then
@@ -1999,9 +1999,10 @@ skip_tree_populate_label:
 					Next
 				End If
 
-				Dim tablename_array As String = wz.FromTable()
+				Dim tablename_array As String = tableName
+				If Not IsNothing(wz) Then tablename_array = wz.FromTable()
 
-				Dim tdef As SchemaManagement.XmlTableDefinition = GetLinkedOrUnlinkedTableDef(wz.FromTable(), CurrentWizardDialog.CurrentDBConnection)
+				Dim tdef As SchemaManagement.XmlTableDefinition = GetLinkedOrUnlinkedTableDef(tablename_array, CurrentWizardDialog.CurrentDBConnection)
 
 				' getDBTableFromTableName
 				Dim DBTable As DatabaseTable = CType(Me.CurrentWizardDialog.DBTables(tablename_array), DatabaseTable)
@@ -2019,7 +2020,7 @@ skip_tree_populate_label:
 					tdfntype = p.Type
 				End If
 
-				Dim copyDBTable As New DatabaseTable(DBTable.DatabaseServer, DBTable.DatabaseServerDisplayName, DBTable.DatabaseName, tableName, tableName, DBTable.Type)
+				Dim copyDBTable As New DatabaseTable(DBTable.DatabaseServer, DBTable.DatabaseServerDisplayName, DBTable.DatabaseName, tableName, tableName, tdfntype)
 
 				' Filters get no Count of Records node and no calculation groups.
 				If Not Me.IsFilter Then
@@ -2526,6 +2527,7 @@ skip_tree_populate_label:
 				Me.RemoveDividers()
 				Dim clearAndAdd As Boolean = True
 				Dim aryRemoveNodes As New ArrayList(20)
+				Dim addedColumnDefs As New ArrayList
 				Dim selectedIndex As Integer = Me.lbRight.SelectedIndex
 				Dim insertIndex As Integer = selectedIndex
 				Dim tn As TreeNode = Nothing
@@ -2575,6 +2577,7 @@ skip_tree_populate_label:
 								If calcType <> SQLOperationType.None AndAlso _
 								   tableName <> dbt.TableName Then
 									WizardUtils.ShowError(Me, "Calculation Not Allowed", "Data Sources cannot perform calculations on more than one table. You have attempted to add one or more calculations for an additional table." & vbCrLf & vbCrLf & "Please select different items and try again.")
+									Me.RemoveAddedColumnDefs(addedColumnDefs)
 									Return
 								End If
 							Next
@@ -2588,6 +2591,7 @@ skip_tree_populate_label:
 									fromTableDef.Type = Definition.TABLETYPES.VIRTUAL Then
 									WizardUtils.ShowError(Me, "Calculation Not Allowed", "Custom Queries cannot perform the Count calculation. " _
 															   & vbCrLf & vbCrLf & "Please select different items and try again.")
+									Me.RemoveAddedColumnDefs(addedColumnDefs)
 									Return
 								End If
 							End If
@@ -2606,9 +2610,11 @@ skip_tree_populate_label:
 								fname = dbt.FieldName.Substring(dbt.TableName.Length + 1)
 							End If
 
+							Dim defCount As Integer = CurrentWizardDialog.ColumnDefs.Count
 							Dim cdef As AliasColumnDefinition = CurrentWizardDialog.InsertColumnDef(dbt.TableName, fname, dbt.FieldAlias, insertIndex, dbt.Calculation, dbt.TableAlias)
 
 							If Not IsNothing(cdef) Then
+								If CurrentWizardDialog.ColumnDefs.Count > defCount Then addedColumnDefs.Add(cdef)
 								If fname <> dbt.FieldName Then
 									'this change is intended to help with custom query aliasing across tables
 									cdef.TableAliasName = dbt.TableAlias
@@ -3130,6 +3136,12 @@ skip_tree_populate_label:
 			If cd IsNot Nothing Then
 				Dim dlg As PageBuilderWizardDialog = PageBuilderWizardDialog.Instance
 			End If
+		End Sub
+
+		Private Sub RemoveAddedColumnDefs(ByVal added As ArrayList)
+			For Each cdef As AliasColumnDefinition In added
+				PageBuilderWizardDialog.Instance.ColumnDefs.Remove(cdef)
+			Next
 		End Sub
 
         ''' <summary>
