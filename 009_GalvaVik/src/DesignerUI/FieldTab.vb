@@ -310,6 +310,7 @@ Namespace DesignerUI
                 initializing = False
                 SetExpandedNodes()
             Catch ex As Exception
+                MessageBox.Show(ex.Message)
             Finally
                 initializing = False
                 trFields.EndUpdate()
@@ -475,8 +476,8 @@ Namespace DesignerUI
                         tableAlias = aliasMap.Item(de.Key).ToString
                     End If
                     AddFields(tableDef, tableAlias, tableFieldNode, panelType)
+                    CommonUtils.SubNodesSort(tableFieldNode, 0, 1)
                 End While
-                CommonUtils.SubNodesSort(tableFieldNode, 0, 1)
             Catch ex As Exception
             End Try
         End Sub
@@ -503,8 +504,8 @@ Namespace DesignerUI
                         tableAlias = aliasMap.Item(de.Key).ToString
                     End If
                     AddLabels(tableDef, tableAlias, tableFieldNode)
+                    CommonUtils.SubNodesSort(tableFieldNode, 0, 1)
                 End While
-                CommonUtils.SubNodesSort(tableFieldNode, 0, 1)
             Catch ex As Exception
             End Try
         End Sub
@@ -795,6 +796,7 @@ Namespace DesignerUI
                 ' On Cancel or Abort nothing is registered and no HTML is inserted. Every other
                 ' result proceeds.
                 If res = DialogResult.Cancel OrElse res = DialogResult.Abort Then
+                    dropWizard.Dispose()
                     Return Nothing
                 End If
                 dataSourceName = dropWizard.CurrentWizard.DataSourceName
@@ -805,6 +807,7 @@ Namespace DesignerUI
                     selectedModifiedJoinList = Nothing
                 End If
                 joinedTableAlias = dropWizard.CurrentWizard.JoinedtableAlias
+                dropWizard.Dispose()
                 Dim updateFromDropForSums As New UpdateForDrop
                 ' The "Control" suffix and the uniqueness check are applied before
                 ' AddControlToCBF, so the compositor is keyed by the final name.
