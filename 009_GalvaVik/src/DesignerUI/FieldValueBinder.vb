@@ -23,9 +23,8 @@ Friend Class FieldValueBinder
 
         InitializeBindableControls(node)
 
-        ' The parent-table branch in InitializeBindableControls does not fill the field list, so
-        ' it is filled here when no Field is stored. When a Table is stored, this repeats the fill
-        ' already done there.
+        ' The field list is filled again here when no Field is stored, repeating the fill
+        ' already done in InitializeBindableControls.
         If GetAttribute("Field") = "" Then
             PopulateFieldList("", GalvaVik.Designer.BinderUtils.GetSelectedItemValue(cmbTableViewQuery), cmbField, "FieldLabel", True, True)
         End If
@@ -66,6 +65,8 @@ Friend Class FieldValueBinder
             ' The parent's table is used only when the parent's definition declares a Table
             ' attribute and it holds a value.
             PopulateTableList(ParentCompositor.GetAttribute("Table", Nothing), cmbTableViewQuery, True, True, True)
+            PopulateFieldList("", GalvaVik.Designer.BinderUtils.GetSelectedItemValue(cmbTableViewQuery), cmbField, "FieldLabel", True, True)
+            cmbField.SelectedIndex = cmbField.FindStringExact(GetAttribute("Field"))
         Else
             PopulateTableList("", cmbTableViewQuery, True, True, True)
             PopulateFieldList("", "", cmbField, "FieldLabel", True, True)
