@@ -179,6 +179,11 @@ Namespace DesignerUI
                                 etype = Cdf.ComponentDefinitionRoutines.getDefaultRTEValue("RichTextEditorType", size)
                             ElseIf "CKEditor" = Cdf.ComponentDefinitionRoutines.getDefaultRTEValue("RichTextEditorType", size) Then
                                 etype = Cdf.ComponentDefinitionRoutines.getDefaultRTEValue("RichTextEditorType", size)
+                            ElseIf size = (Cdf.Constants.DeviceSizeEnum.Large) Then
+                                etype = "ASP Multi-line"
+                            Else
+                                'Default for mobile.
+                                etype = "HTML Editor"
                             End If
                         Else
                             SetPassthrough("RichTextEditorType", "ASP Multi-line", True)
