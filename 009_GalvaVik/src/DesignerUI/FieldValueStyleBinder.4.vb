@@ -548,6 +548,8 @@ Namespace DesignerUI
                         Else
                             MessageBox.Show(("""" + Me.cmbDisplayFormat.Text) & """ is not a valid display format for columns of type " & CurrentColumnDef.Type & " and will be ignored.", "Invalid Display Format", MessageBoxButtons.OK)
                         End If
+                    Else
+                        RemovePassthrough(DATAFORMAT_PARAM_NAME)
                     End If
                 End If
             End If
@@ -581,7 +583,7 @@ Namespace DesignerUI
                     ' Blank lines are skipped. This lets text from RestoreSpecifiedItems, which
                     ' ends in a newline and so splits into a trailing empty entry, be saved again
                     ' without change.
-                    If item <> "" And Not savedEnums.Contains(item) Then
+                    If item <> "" And Not savedEnums.Contains(New DictionaryEntry(item, item)) Then
                         ' check for conflict with Constraint
                         If constraintList <> "" AndAlso constraintList.IndexOf("'" & item & "'") = -1 Then
                             invalidItems &= IIf(invalidItems = "", bulletChar & item, vbNewLine & bulletChar & item)
