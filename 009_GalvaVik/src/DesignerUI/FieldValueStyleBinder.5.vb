@@ -238,14 +238,14 @@ Namespace DesignerUI
       End If
     End Sub
 
-    Private Sub rbtnTMPassword_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbtnTMMultiLine.CheckedChanged
+    Private Sub rbtnTMPassword_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbtnTMPassword.CheckedChanged
 
       If (rbtnTMPassword.Checked = True) Then
         donotuse_Editor()
       End If
     End Sub
 
-    Private Sub rbtnTMsinglelineCheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbtnTMMultiLine.CheckedChanged
+    Private Sub rbtnTMsinglelineCheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbtnTMSingleLine.CheckedChanged
 
       If (rbtnTMSingleLine.Checked = True) Then
         donotuse_Editor()
@@ -309,6 +309,7 @@ Namespace DesignerUI
       Try
         dlg = New FieldPropertiesDialog(connection, table, field, False)
         dr = dlg.ShowDialog(Me)
+        dlg.Dispose()
         If dr = Windows.Forms.DialogResult.OK Then
           'put deferred refresh request into binder
           BindingWizard.Instance.RaiseDeferredRefreshEvent = True
@@ -407,6 +408,7 @@ Namespace DesignerUI
           messageBox.TopMost = True
 
           result = messageBox.ShowDialog()
+          messageBox.Dispose()
 
           If result = Windows.Forms.DialogResult.OK Then
             cmbEditorType.SelectedItem = GetPassthrough("RichTextEditorType")
