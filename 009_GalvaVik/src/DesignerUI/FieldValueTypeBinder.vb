@@ -282,6 +282,7 @@ Namespace DesignerUI
                 If (StringUtils.InvariantUCase(_cssClass) <> "") Then
                     If (StringUtils.InvariantUCase(_cssClass).Equals(StringUtils.InvariantUCase("mobileCheckbox")) OrElse _
                         StringUtils.InvariantUCase(_cssClass).Equals(StringUtils.InvariantUCase("mobileRadioButton")) OrElse _
+                        StringUtils.InvariantUCase(_cssClass).Equals(StringUtils.InvariantUCase("mobileSelector")) OrElse _
                         StringUtils.InvariantUCase(_cssClass).Equals(StringUtils.InvariantUCase("mobileLink")) OrElse _
                         StringUtils.InvariantUCase(_cssClass).Equals(StringUtils.InvariantUCase("mobileFilterInput")) OrElse _
                         StringUtils.InvariantUCase(_cssClass).Equals(StringUtils.InvariantUCase("mobileFieldInput"))) Then
