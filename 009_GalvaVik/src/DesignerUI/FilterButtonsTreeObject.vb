@@ -19,7 +19,7 @@ Namespace DesignerUI
             Else
                 _name = "GoButton"
             End If
-            _objType = ObjType
+            _objType = Me.ObjectType
         End Sub
 #End Region
 
