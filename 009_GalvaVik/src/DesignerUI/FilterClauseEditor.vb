@@ -352,7 +352,7 @@ SkipDefaultContext:
         For Each actualTable In qdef.tableAliases.Keys
             If (StringUtils.InvariantLCase(actualTable) = StringUtils.InvariantLCase(aliasName)) Then
                 Dim thisAlias As String = CType(qdef.tableAliases( _
-                    CType(aliasName, Object)), String)
+                    CType(actualTable, Object)), String)
                 Return thisAlias
             End If
         Next
@@ -918,7 +918,8 @@ SkipDefaultContext:
 
                         ' we will allow an IS NULL comparison to be on the same field
                         ' but don't allow "foo = foo"
-                        If cmbOperator.Text <> Me._listItemIsNull.Text AndAlso _
+                        If rbtnTableField.Checked AndAlso _
+                            cmbOperator.Text <> Me._listItemIsNull.Text AndAlso _
                             cmbOperator.Text <> Me._listItemIsNotNull.Text AndAlso _
                         Me.dbTblFieldGrpLHS.cmbField.Text = Me.dbTblFieldGrpRHS.cmbField.Text AndAlso _
                         Me.dbTblFieldGrpLHS.tblDBGroup.cmbTable.Text _
@@ -2035,7 +2036,7 @@ SkipDefaultContext:
                 Else
                     ' _dataSource.ToUpper() is evaluated only when IsTableValid rejects the table.
                     If Not Designer.ApplicationFunctions.IsTableValid(selectedOption, _
-                        dbConn, err) AndAlso selectedOption <> _dataSource.ToUpper() Then
+                        dbConn, err) AndAlso (IsNothing(_dataSource) OrElse selectedOption <> _dataSource.ToUpper()) Then
                         Return False
                     End If
                 End If
