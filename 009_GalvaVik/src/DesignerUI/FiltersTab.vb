@@ -641,6 +641,7 @@ Partial Friend Class FiltersTab
             End Select
         Catch ex As System.Exception
             ' Show nothing, we can do nothing now.
+            Return Nothing
         Finally
         End Try
 
@@ -785,7 +786,7 @@ Partial Friend Class FiltersTab
                                 ' control.
                                 Dim insidContrl As String = MainForm.Instance.CurrentDesignAndPreviewPage.GetInsideControlFromParent(MainForm.Instance.CurrentDesignAndPreviewPage.pageObjectTree.SelectedNode.Text)
                                 If insidContrl = "" Then
-                                    If cgs.IsAttributePresent(insidContrl) Then
+                                    If cgs.IsAttributePresent("InsideControl") Then
                                         cgs.RemoveAttribute("InsideControl", False)
                                     End If
                                 Else
