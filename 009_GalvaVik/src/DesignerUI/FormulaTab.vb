@@ -44,12 +44,21 @@ Partial Public Class FormulaTab
         Dim bitMap As System.Drawing.Bitmap = New System.Drawing.Bitmap(img)
         ' A tab icon must be an Icon, so the PNG is turned into a bitmap and then into an icon
         ' handle.
-        _TabPage.Icon = System.Drawing.Icon.FromHandle(bitMap.GetHicon)
+        Dim hIcon As IntPtr = bitMap.GetHicon
+        Using tmpIcon As System.Drawing.Icon = System.Drawing.Icon.FromHandle(hIcon)
+            _TabPage.Icon = CType(tmpIcon.Clone(), System.Drawing.Icon)
+        End Using
+        ' DestroyIcon is Windows' own; elsewhere the icon's handle is no system handle.
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then DestroyIcon(hIcon)
+        bitMap.Dispose()
+        img.Dispose()
 
         _TabPage.Controls.Add(Me)
 
 
     End Sub
+
+    Private Declare Function DestroyIcon Lib "user32.dll" (ByVal hIcon As IntPtr) As Boolean
 
 #End Region
 
