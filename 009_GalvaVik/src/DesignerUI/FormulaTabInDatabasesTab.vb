@@ -285,6 +285,8 @@ Namespace DesignerUI
                     RestoreTreeNodeColorRecursively(tn)
                 Next
             Catch ex As Exception
+                Me.treeView.Nodes.Clear()
+                MessageBox.Show(ex.Message)
                 Exit Sub
             Finally
                 Me.RestoreNodeExpansion()
@@ -481,7 +483,7 @@ Namespace DesignerUI
 
             ' This is a pre-order search: the parent is tested before its children. With
             ' requiredTagObj True, only nodes that carry an enabled panel qualify.
-            If (requiredTagObj = True) AndAlso (parentNode.Tag IsNot Nothing) AndAlso (_isNodeEnabled.Item(parentNode.FullPath)) Then
+            If (parentNode.Tag IsNot Nothing) AndAlso ((requiredTagObj = False) OrElse _isNodeEnabled.Item(parentNode.FullPath)) Then
                 Return parentNode
             End If
 
@@ -575,6 +577,7 @@ Namespace DesignerUI
                 If Main.MainForm.Instance.objTreeView.ApplicationName Is Nothing Then Exit Sub
                 Save()
             Catch ex As Exception
+                MessageBox.Show(ex.Message)
                 Exit Sub
             End Try
         End Sub
