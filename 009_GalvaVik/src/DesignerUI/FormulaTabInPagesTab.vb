@@ -109,7 +109,7 @@ Partial Public Class FormulaTabInPagesTab
         Try
             ' Both maps are rebuilt on every pass and filled with Add. Two nodes with the same
             ' FullPath, such as two formulas with the same text under one parent, throw here. The
-            ' empty Catch then leaves the tree holding only the nodes added so far.
+            ' Catch then disposes the panels and clears the tree, so no partial tree is left.
             _isNodeEnabled = New Dictionary(Of String, Boolean)
             _shouldPanelRefresh = New Dictionary(Of String, Boolean)
             Me.SuspendLayout()
@@ -121,16 +121,7 @@ Partial Public Class FormulaTabInPagesTab
             ' The tree holds the only references kept here to the formula panels in node Tags, so
             ' they are disposed before the nodes are dropped. Only two levels are walked, matching
             ' the category-then-formula shape built below.
-            For Each rootTreeNode As System.Windows.Forms.TreeNode In Me.treeView.Nodes
-                For Each subNode As System.Windows.Forms.TreeNode In rootTreeNode.Nodes
-                    If subNode.Tag IsNot Nothing Then
-                        DirectCast(subNode.Tag, System.Windows.Forms.Control).Dispose()
-                    End If
-                Next
-                If rootTreeNode.Tag IsNot Nothing Then
-                    DirectCast(rootTreeNode.Tag, System.Windows.Forms.Control).Dispose()
-                End If
-            Next
+            DisposeFormulaPanels()
             ' Mono's tree selects the next node as the selected one is removed (AfterSelect, which
             ' the maps just rebuilt do not know): none is selected first.
             Me.treeView.SelectedNode = Nothing
@@ -231,6 +222,9 @@ Partial Public Class FormulaTabInPagesTab
                 Next
             End If
         Catch ex As Exception
+            DisposeFormulaPanels()
+            Me.treeView.Nodes.Clear()
+            prevSelectedNode = Nothing
         Finally
             ' Runs after the new nodes exist. Paths not seen before are expanded by default.
             RestoreNodeExpansion()
@@ -272,6 +266,19 @@ Partial Public Class FormulaTabInPagesTab
         If Me.Visible Then
             Call Reset()
         End If
+    End Sub
+
+    Private Sub DisposeFormulaPanels()
+        For Each rootTreeNode As System.Windows.Forms.TreeNode In Me.treeView.Nodes
+            For Each subNode As System.Windows.Forms.TreeNode In rootTreeNode.Nodes
+                If subNode.Tag IsNot Nothing Then
+                    DirectCast(subNode.Tag, System.Windows.Forms.Control).Dispose()
+                End If
+            Next
+            If rootTreeNode.Tag IsNot Nothing Then
+                DirectCast(rootTreeNode.Tag, System.Windows.Forms.Control).Dispose()
+            End If
+        Next
     End Sub
 
     Private Sub RememberNodeExpansion()
@@ -637,7 +644,7 @@ Partial Public Class FormulaTabInPagesTab
         If parentNode Is Nothing Then
             Return Nothing
         End If
-        If requiredTagObj AndAlso parentNode.Tag IsNot Nothing AndAlso _isNodeEnabled(parentNode.FullPath) Then
+        If (Not requiredTagObj OrElse parentNode.Tag IsNot Nothing) AndAlso _isNodeEnabled(parentNode.FullPath) Then
             Return parentNode
         End If
         If Not parentNode.Nodes Is Nothing Then
