@@ -46,11 +46,13 @@ StopLoggingException:
             ' The dialog is shown only when ExceptionDialogNeeded agrees. Pressing OK then opens
             ' the support form.
             If GlobalErrorDialog.ExceptionDialogNeeded(currentException) Then
-                Dim dlg As GlobalErrorDialog = New GlobalErrorDialog(currentException)
-                If dlg.ShowDialog = Windows.Forms.DialogResult.OK Then
-                    Dim frm As New ContactTechnicalSupport()
-                    frm.ShowDialog()
-                End If
+                Using dlg As GlobalErrorDialog = New GlobalErrorDialog(currentException)
+                    If dlg.ShowDialog = Windows.Forms.DialogResult.OK Then
+                        Using frm As New ContactTechnicalSupport()
+                            frm.ShowDialog()
+                        End Using
+                    End If
+                End Using
             End If
 
         End Sub
