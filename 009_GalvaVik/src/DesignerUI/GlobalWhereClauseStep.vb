@@ -129,7 +129,7 @@ Namespace DesignerUI
 
             ' Bug 24239 fix: set IsUpdated property to True if Apply checkstate has changed
             If t.Apply <> check Then
-                BatchMeisterWizard.AuditTrailFormulaCache.IsUpdated = True
+                BatchMeisterWizard.GlobalWhereClauseCache.IsUpdated = True
             End If
 
             If e.NewValue = System.Windows.Forms.CheckState.Checked Then
