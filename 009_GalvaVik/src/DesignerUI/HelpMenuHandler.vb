@@ -557,7 +557,7 @@ Namespace DesignerUI
           If Designer.SharedUtils.GetAppTypeNum(appType) = Designer.SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
             spType = Designer.SharedUtils.GetSPTypeString(Designer.DesignerSettings.Current.SharePointType)
             If Not (AppInfoSettings.Current Is Nothing) Then
-              spType = Designer.SharedUtils.GetAppTypeString(AppInfoSettings.Current.GetSPType)
+              spType = Designer.SharedUtils.GetSPTypeString(AppInfoSettings.Current.GetSPType)
             End If
           End If
         End If
