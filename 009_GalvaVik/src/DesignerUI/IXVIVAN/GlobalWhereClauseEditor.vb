@@ -298,7 +298,7 @@ Namespace DesignerUI.IXVIVAN
             End If
             For Each s As String In qdef.tableAliases.Keys
                 If StringUtils.InvariantLCase(s) = StringUtils.InvariantLCase(aliasName) Then
-                    Dim tableName As String = CType(qdef.tableAliases(aliasName), String)
+                    Dim tableName As String = CType(qdef.tableAliases(s), String)
                     Return tableName
                 End If
             Next
@@ -604,7 +604,7 @@ Namespace DesignerUI.IXVIVAN
             ' The null tests take no right-hand value, so the formula and both checkboxes are
             ' disabled for them. The comparison is against the display text and ignores case, so
             ' it matches "is NULL" and "is not NULL".
-            If StringUtils.InvariantEquals(cmbOperator.SelectedItem.ToString, "is Null", True) Or StringUtils.InvariantEquals(cmbOperator.SelectedItem.ToString, "is not Null", True) Then
+            If cmbOperator.SelectedItem IsNot Nothing AndAlso (StringUtils.InvariantEquals(cmbOperator.SelectedItem.ToString, "is Null", True) Or StringUtils.InvariantEquals(cmbOperator.SelectedItem.ToString, "is not Null", True)) Then
                 txtFormula.Enabled = False
                 cbCmpDFKA.Enabled = False
                 cbIgnoreBlankStr.Enabled = False
