@@ -30,10 +30,10 @@ Public Class GlobalWhereClauseStep
         Dim wcList As WebConfigDataAccessLayerWhereClauseSection.WhereClause() = WebConfigSettings.GetWebConfigGlobalSettingsSection().WhereClauses
         For Each wc As WebConfigDataAccessLayerWhereClauseSection.WhereClause In wcList
 
-            ' convert the string to operators to be used by the code
-            wc.Operand = GlobalWhereClauseStep.ConvertStringToOperator(wc.Operand)
-
             If wc IsNot Nothing Then
+                ' convert the string to operators to be used by the code
+                wc.Operand = GlobalWhereClauseStep.ConvertStringToOperator(wc.Operand)
+
                 GlobalWhereClauseCache.Add(wc)
             End If
 
@@ -125,6 +125,7 @@ Public Class GlobalWhereClauseStep
         gwhereclauseeditor.Text = "Add Global WHERE Clause"
 
         gwhereclauseeditor.ShowDialog()
+        gwhereclauseeditor.Dispose()
 
         initWhereClauses()
 
@@ -137,6 +138,7 @@ Public Class GlobalWhereClauseStep
                 Dim gwhereclauseeditor As New GlobalWhereClauseEditor("WHERE", GlobalWhereClauseCache, True, cbxStrings.SelectedItem)
                 gwhereclauseeditor.Text = "Edit Global WHERE Clause"
                 gwhereclauseeditor.ShowDialog()
+                gwhereclauseeditor.Dispose()
                 initWhereClauses()
             End If
         Else
