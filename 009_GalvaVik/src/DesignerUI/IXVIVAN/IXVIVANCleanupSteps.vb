@@ -298,6 +298,7 @@ Partial Public Class ValidateFormulaStep
         Dim AddFormulasEditor As GlobalWhereClauseEditor = New GlobalWhereClauseEditor("Validate", ValidateFormulaCache, False, Nothing)
         AddFormulasEditor.Text = "Add Validation Formula"
         AddFormulasEditor.ShowDialog()
+        AddFormulasEditor.Dispose()
         ' The list is rebuilt however the dialog closes, so it always mirrors the cache.
         initAuditTrailValidationFormulas()
     End Sub
@@ -308,6 +309,7 @@ Partial Public Class ValidateFormulaStep
                 Dim AddFormulasEditor As GlobalWhereClauseEditor = New GlobalWhereClauseEditor("Validate", ValidateFormulaCache, True, cbxStrings.SelectedItem)
                 AddFormulasEditor.Text = "Edit Validation Formula"
                 AddFormulasEditor.ShowDialog()
+                AddFormulasEditor.Dispose()
                 initAuditTrailValidationFormulas()
             End If
         End If
@@ -368,12 +370,14 @@ Partial Public Class ValidateFormulaStep
             validateFormulas = New List(Of WebConfigDataAccessLayerWhereClauseSection.Formula)
             ' Every "Validate when" formula is dropped and the cached ones are appended. Other
             ' formulas keep their order and come before the validation formulas.
-            For Each formula As WebConfigDataAccessLayerWhereClauseSection.Formula In globalValidationCache.Formulas
-                If formula.Event.StartsWith("Validate when") Then
-                    Continue For
-                End If
-                validateFormulas.Add(formula)
-            Next
+            If globalValidationCache.Formulas IsNot Nothing Then
+                For Each formula As WebConfigDataAccessLayerWhereClauseSection.Formula In globalValidationCache.Formulas
+                    If formula Is Nothing OrElse (formula.Event IsNot Nothing AndAlso formula.Event.StartsWith("Validate when")) Then
+                        Continue For
+                    End If
+                    validateFormulas.Add(formula)
+                Next
+            End If
             For Each formula As WebConfigDataAccessLayerWhereClauseSection.Formula In ValidateFormulaCache.Values
                 validateFormulas.Add(formula)
             Next
