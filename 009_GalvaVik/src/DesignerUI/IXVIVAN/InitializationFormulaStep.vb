@@ -78,6 +78,7 @@ Namespace DesignerUI.IXVIVAN
         Dim selectFormulaEditor As New GlobalWhereClauseEditor("Initialize", InitializeFormulaCache, False, Nothing)
         selectFormulaEditor.Text = "Add Initialization Formula"
         selectFormulaEditor.ShowDialog()
+        selectFormulaEditor.Dispose()
         ' The list is rebuilt after the dialog closes, since the editor works directly on the
         ' cache.
         initAuditTrailInitFormulas()
@@ -91,6 +92,7 @@ Namespace DesignerUI.IXVIVAN
                 Dim selectFormulaEditor As New GlobalWhereClauseEditor("Initialize", InitializeFormulaCache, True, cbxStrings.SelectedItem)
                 selectFormulaEditor.Text = "Edit Initialization Formula"
                 selectFormulaEditor.ShowDialog()
+                selectFormulaEditor.Dispose()
                 initAuditTrailInitFormulas()
             End If
         End If
@@ -111,13 +113,16 @@ Namespace DesignerUI.IXVIVAN
             Dim globalSection As Designer.WebConfigDataAccessLayerWhereClauseSection.DataAccessLayerWhereClause = Designer.WebConfigSettings.GetWebConfigGlobalSettingsSection()
             Dim aryFormulas As New List(Of Designer.WebConfigDataAccessLayerWhereClauseSection.Formula)
             Dim formulaItem As Designer.WebConfigDataAccessLayerWhereClauseSection.Formula
+            If (globalSection.Formulas IsNot Nothing) Then
             For Each formulaItem In globalSection.Formulas
                 ' Non-initialization formulas are kept in their original order and the cached
                 ' initialization formulas are appended after them, so this step replaces only its
                 ' own formulas and leaves the others unchanged.
-                If (formulaItem.Event.StartsWith("Initialize when")) Then Continue For
+                If (formulaItem Is Nothing) Then Continue For
+                If ((formulaItem.Event IsNot Nothing) AndAlso formulaItem.Event.StartsWith("Initialize when")) Then Continue For
                 aryFormulas.Add(formulaItem)
             Next
+            End If
             ' Unchecked formulas are saved as well, with Apply False, so they remain in the list
             ' on the next load.
             For Each formulaItem In InitializeFormulaCache.Values()
