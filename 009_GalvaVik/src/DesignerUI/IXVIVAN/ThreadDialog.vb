@@ -99,6 +99,7 @@ Public Class ThreadDialog
         'repackage parameters into a single variable and pass in the new thread
         thread.Start(New Object() {selectStep, dialog, result})
         dialog.ShowDialog()
+        dialog.Dispose()
     End Sub
 
     Private Shared Sub ProcessSearchInThread(ByVal args As Object)
@@ -127,7 +128,7 @@ Public Class ThreadDialog
                 Dim cbf As Cdf.ComponentDefinition = Cdf.ComponentDefinition.FromFile(file.FullName)
                 ' For example, "Orders.xml" of Type Page gives "Orders" and "Orders.aspx". Types
                 ' not listed get no extension.
-                Dim finalFileName As String = file.Name.Replace(".xml", "")
+                Dim finalFileName As String = IO.Path.GetFileNameWithoutExtension(file.Name)
                 Dim testFileName As String = finalFileName
                 Select Case cbf.GetSelfAttribute("Type", Nothing)
                     Case "Page"
@@ -191,6 +192,7 @@ Public Class ThreadDialog
         'repackage parameters into a single variable and pass in the new thread
         thread.Start(New Object() {selectStep, dialog, cbfMap})
         dialog.ShowDialog()
+        dialog.Dispose()
     End Sub
 
     Private Shared Sub ProcessUpdateInThread(ByVal args As Object)
