@@ -83,6 +83,9 @@ Friend Class ImageBinder
             ' The prefix match ignores case. For example, C:\App\img\a.gif passes when the
             ' directory is C:\App.
             Dim appDir As String = SharedUtils.GetApplicationDirectory()
+            If Not appDir.EndsWith(System.IO.Path.DirectorySeparatorChar.ToString()) Then
+                appDir = appDir & System.IO.Path.DirectorySeparatorChar.ToString()
+            End If
 
             ' Main source files are always located under the application directory.
             If Not StringUtils.InvariantLCase(fi.FullName). _
@@ -109,6 +112,9 @@ Friend Class ImageBinder
         ' directory tree.
         '
         If Not ImageURLIsValid(txtImageUrl.Text, errorText) Then
+            If errorText <> "" Then
+                MessageBox.Show(errorText, "Invalid Image URL", MessageBoxButtons.OK)
+            End If
         Else
             SetPassthroughIgnoreCase("ImageUrl", txtImageUrl.Text, True)
             MyBase.SaveBindings(deviceSize)
