@@ -138,9 +138,9 @@ Partial Class InitialValueBinder
                     Exit Select
                 End If
                 Dim svdbText As String = UnwrapSVDB(txtSVDBText, CurrentCompositorName)
-                ' Checks run in this order, so a formula whose text contains a query-string marker
-                ' reloads as a URL parameter rather than as a formula.
-                If svdbText.IndexOf(PARAM_REQUEST_QUERYSTRING_START_VB) > -1 Then
+                ' Checks run in this order, but a formula whose text contains a query-string marker
+                ' still reloads as a formula rather than as a URL parameter.
+                If svdbText.IndexOf(PARAM_REQUEST_QUERYSTRING_START_VB) > -1 AndAlso Not svdbText.StartsWith("EvaluateForumla(""") Then
                     rbtnURLParam.Checked = True
                     rbtnURLParam_Click(Nothing, Nothing)
                     ' UnwrapSVDB returns its input, so offsets taken on txtSVDBText line up with
@@ -149,7 +149,7 @@ Partial Class InitialValueBinder
                     Dim index As Integer = (txtSVDBText.IndexOf("(""") + 2)
                     Dim lastIndex As Integer = txtSVDBText.LastIndexOf(PARAM_REQUEST_QUERYSTRING_END_VB)
                     txtURLParam.Text = txtSVDBText.Substring(index, lastIndex - index)
-                ElseIf svdbText.IndexOf(PARAM_REQUEST_QUERYSTRING_START_CS) > -1 Then
+                ElseIf svdbText.IndexOf(PARAM_REQUEST_QUERYSTRING_START_CS) > -1 AndAlso Not svdbText.StartsWith("EvaluateForumla(""") Then
                     rbtnURLParam.Checked = True
                     rbtnURLParam_Click(Nothing, Nothing)
                     Dim index As Integer = (txtSVDBText.IndexOf("[""") + 2)
