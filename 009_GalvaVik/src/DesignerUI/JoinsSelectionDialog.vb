@@ -356,7 +356,9 @@ Partial Friend Class JoinsSelectionDialog
                 Dim imagePath As String
                 buttonPK.Text = pk
                 imagePath = GalvaVik.Designer.SharedUtils.GetDesignerImages(GalvaVik.Designer.DesignerSettings.Current.Theme, "Key.png")
-                buttonPK.Image = Image.FromFile(imagePath)
+                Using fileImage As Image = Image.FromFile(imagePath)
+                    buttonPK.Image = New Bitmap(fileImage)
+                End Using
                 buttonPK.ImageAlign = ContentAlignment.TopLeft
                 buttonPK.TextImageRelation = TextImageRelation.ImageBeforeText
                 buttonPK.TextAlign = ContentAlignment.MiddleLeft
@@ -810,12 +812,16 @@ Partial Friend Class JoinsSelectionDialog
         'Initial set up 
         EnablePanels()
         ' Controls.Clear also removes the column labels, so they are put back.
+        DisposeDiagrams(pnl1Table)
         pnl1Table.Controls.Clear()
         pnl1Table.Controls.Add(lblPnl1)
+        DisposeDiagrams(pnl2Table)
         pnl2Table.Controls.Clear()
         pnl2Table.Controls.Add(lblPnl2)
+        DisposeDiagrams(pnl3Table)
         pnl3Table.Controls.Clear()
         pnl3Table.Controls.Add(lblPnl3)
+        DisposeDiagrams(pnl4Table)
         pnl4Table.Controls.Clear()
         pnl4Table.Controls.Add(lblPnl4)
         _SelectedJoin = 0
@@ -912,6 +918,26 @@ Partial Friend Class JoinsSelectionDialog
                 b.PerformClick()
             End If
         End If
+    End Sub
+
+    Private Sub DisposeDiagrams(ByVal panel As Panel)
+        Dim diagrams As New List(Of TableDiagram)
+        For Each c As Control In panel.Controls
+            If TypeOf c Is TableDiagram Then
+                diagrams.Add(CType(c, TableDiagram))
+            End If
+        Next
+        For Each d As TableDiagram In diagrams
+            panel.Controls.Remove(d)
+            For Each b As Button In d.GetButtons
+                Dim img As Image = b.Image
+                If img IsNot Nothing Then
+                    b.Image = Nothing
+                    img.Dispose()
+                End If
+            Next
+            d.Dispose()
+        Next
     End Sub
 
     Private Sub CreateAllDiagramControls(ByVal panel As Panel)
@@ -1279,14 +1305,14 @@ Partial Friend Class JoinsSelectionDialog
                     Exit For
                 End If
                 ' Turns a join that is stored the other way round, so its FromTable is the table
-                ' the path has reached. Only the tables are swapped; FromField and ToField keep
-                ' their values.
+                ' the path has reached. The tables are swapped, and FromField and ToField are
+                ' swapped with them.
                 If Not fromTable.Equals(j.FromTable.TableName, StringComparison.InvariantCultureIgnoreCase) Then
                     Dim j2 As BlockEditor.Join = j.Clone
                     j.FromTable = j2.ToTable
                     j.ToTable = j2.FromTable
-                    j.FromField = j2.FromField
-                    j.ToField = j2.ToField
+                    j.FromField = j2.ToField
+                    j.ToField = j2.FromField
                 End If
                 'Check if fromField and previous ToField don't match
                 If index > 0 Then
