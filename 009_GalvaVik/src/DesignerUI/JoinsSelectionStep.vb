@@ -270,7 +270,11 @@ Partial Class JoinsSelectionStep
         ' The saved list may duplicate a path that was found. EliminateDuplicateJoinLists drops
         ' the copy.
         If selectedList IsNot Nothing Then
-            fList.Add(selectedList)
+            If _ReverseJoinBeforeReturn Then
+                fList.Add(ChartsTab.ReverseJoinList(selectedList))
+            Else
+                fList.Add(selectedList)
+            End If
         End If
         _Payload.Joins = fList
         Dim comparer As New JoinListComparer()
@@ -432,6 +436,16 @@ Partial Class JoinsSelectionStep
             i += 1
         Next
 
+        For Each pnl As Panel In New Panel() {Me.pnl1Table, Me.pnl2Table, Me.pnl3Table, Me.pnl4Table, Me.pnl5Table}
+            For Each d As TableDiagram In pnl.Controls.OfType(Of TableDiagram)().ToList()
+                For Each b As Button In d.GetButtons()
+                    Dim img As Image = b.Image
+                    b.Image = Nothing
+                    If img IsNot Nothing Then img.Dispose()
+                Next
+                d.Dispose()
+            Next
+        Next
         Me.pnl1Table.Controls.Clear()
         Me.pnl2Table.Controls.Clear()
         Me.pnl3Table.Controls.Clear()
@@ -1172,7 +1186,7 @@ Partial Class JoinsSelectionStep
                     If _SelectedModifiedJoinList Is Nothing Then
                         _SelectedModifiedJoinList = New List(Of Join)
                     End If
-                    _SelectedModifiedJoinList.Clear()
+                    _SelectedModifiedJoinList = New List(Of Join)
 
                     For Each j As Join In CType(de.Value, List(Of Join))
                         _SelectedModifiedJoinList.Add(j.Clone)
@@ -2648,7 +2662,6 @@ Partial Class JoinsSelectionStep
 
         SelectPanel(0, 0, _SelectSource, _panelSelectedColor)
         InitializeDiagrams()
-        Me.Preselect()
     End Sub
 
     ''' <summary>
