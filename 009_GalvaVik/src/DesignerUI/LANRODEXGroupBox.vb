@@ -86,13 +86,13 @@ Friend Class LANRODEXGroupBox
 
         End Get
         Set(ByVal value As BaseToolBoxTab)
-            ' This checks the current selection, not value. With nothing selected the setter
-            ' throws even for a known page, and a page never added throws from _HT.
-            If Me.SelectedItem < 0 Or Me.SelectedItem >= Me.GroupBarItems.Count Then
+            ' This checks the index of value. A page never added throws from _HT.
+            Dim index As Integer = Me.GroupBarItems.IndexOf(_HT.Item(value))
+            If index < 0 Or index >= Me.GroupBarItems.Count Then
                 Throw New Exception("Invalid index")
             Else
-				If Me.SelectedItem <> Me.GroupBarItems.IndexOf(_HT.Item(value)) Then
-					Me.SelectedItem = Me.GroupBarItems.IndexOf(_HT.Item(value))
+				If Me.SelectedItem <> index Then
+					Me.SelectedItem = index
 				End If
 
             End If
