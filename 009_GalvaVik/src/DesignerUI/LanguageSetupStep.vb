@@ -445,10 +445,10 @@ Partial Friend Class LanguageSetupStep
         End If
 
         If needsTranslationExact Then
-            If ourCuiture3Letter <> "" OrElse Not uiCulture.ToUpper.StartsWith("en") Then
+            If ourCuiture3Letter <> "" OrElse Not uiCulture.ToUpper.StartsWith("EN") Then
                 results = "Requires translation from English."
             Else
-                If uiCulture.ToUpper = "en" OrElse uiCulture.ToUpper = "en-us" Then
+                If uiCulture.ToUpper = "EN" OrElse uiCulture.ToUpper = "EN-US" Then
                     needsTranslationTryAndMatch = False
                 Else
                     needsTranslationTryAndMatch = True
@@ -487,19 +487,20 @@ Partial Friend Class LanguageSetupStep
         ' en-US resources shown for en-US clear the label.
         If author <> "" Then
             ' Authors (or Authors with authorCultureDislayLanguage that match uiCulture) authorCodes that are allowed default translations.
-            If ("af.Pieter Voorbeeld" & _
-                "Juan Ejemplo, Ana Muestra, Lucia Prueba, Carmen Modelo" & _
-                "Ahmet Ornek" & _
-                "Jens Eksempel" & _
-                "Matti Esimerkki" & _
-                "Dan Dugma" & _
-                "Ivan Primjer" & _
-                "John Sample" & _
-                "Ola Nordmann" & _
-                "Joao Exemplo" & _
-                "Somchai Tuayang" & _
-                "Wei Shili" & _
-                "John Sample").Contains(author) Then
+            Dim authorList As String = "|af.Pieter Voorbeeld|" & _
+                "Juan Ejemplo, Ana Muestra, Lucia Prueba, Carmen Modelo|" & _
+                "Ahmet Ornek|" & _
+                "Jens Eksempel|" & _
+                "Matti Esimerkki|" & _
+                "Dan Dugma|" & _
+                "Ivan Primjer|" & _
+                "John Sample|" & _
+                "Ola Nordmann|" & _
+                "Joao Exemplo|" & _
+                "Somchai Tuayang|" & _
+                "Wei Shili|" & _
+                "John Sample|"
+            If authorList.Contains("|" & author & "|") OrElse authorList.Contains("|" & authorCultureDisplayLanguage & "." & author & "|") Then
                 If authorCulture = "en-US" AndAlso uiCulture = "en-US" Then
                     results = ""
                 ElseIf needsTranslationExact Then
@@ -1194,7 +1195,7 @@ Partial Friend Class LanguageSetupStep
             SelectedLanguages.RemoveAt(index + 1)
         Else
             ' If system default language is in the list, then move it to the top
-            index = FindValue(lbxSelectedLanguages, System.Globalization.CultureInfo.CurrentCulture.Name)
+            index = FindValue(lbxSelectedLanguages, System.Globalization.CultureInfo.CurrentCulture.Name, True)
             If index > -1 Then
                 Dim Temp As Object = lbxSelectedLanguages.Items.Item(index)
                 lbxSelectedLanguages.Items.Insert(0, Temp)
