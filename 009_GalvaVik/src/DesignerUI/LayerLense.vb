@@ -217,7 +217,7 @@ Namespace DesignerUI
                                                         tn2_0.SelectedImageIndex = 25
                                                         tn0.Nodes.Add(tn2_0)
                                                     End If
-                                                    If content.IndexOf("PROCEDURE DeleteRecord") >= 0 Then
+                                                    If content.Replace("PROCEDURE DeleteRecords", "").IndexOf("PROCEDURE DeleteRecord") >= 0 Then
                                                         Dim tn2_1 As TelescopeShared.TelescopeTreeNode = New _
                                                             TelescopeShared.TelescopeTreeNode("DeleteRecord", _
                                                             TelescopeShared.NodeTypes.StoredProcedures, _
