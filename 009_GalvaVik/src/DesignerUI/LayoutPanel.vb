@@ -179,8 +179,12 @@ Namespace DesignerUI
       ' by checking that the fully qualified path names matches the start of the current app's base directory
 
       strApplicationPath = SharedUtils.GetApplicationDirectory()
-      ' The lowercased full path must begin with the lowercased application directory.
-      If StringUtils.InvariantLCase(fiLayoutFile.FullName).StartsWith(StringUtils.InvariantLCase(strApplicationPath)) = False Then
+      Dim strApplicationPathWithSeparator As String = strApplicationPath
+      If Not strApplicationPathWithSeparator.EndsWith(System.IO.Path.DirectorySeparatorChar.ToString()) Then
+        strApplicationPathWithSeparator = strApplicationPathWithSeparator & System.IO.Path.DirectorySeparatorChar.ToString()
+      End If
+      ' The lowercased full path must begin with the lowercased application directory and its separator.
+      If StringUtils.InvariantLCase(fiLayoutFile.FullName).StartsWith(StringUtils.InvariantLCase(strApplicationPathWithSeparator)) = False Then
         strErrors = strErrors + FormatErrorMessage("The selected control file, " + fiLayoutFile.FullName + ", is not usable because it resides outside of the current application's directory,""" + strApplicationPath + "\""")
         _validationMessageList = ERRMSG_HEADER + strErrors
         Return False
