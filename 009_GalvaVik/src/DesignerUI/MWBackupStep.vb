@@ -173,14 +173,14 @@ Namespace DesignerUI
                 Return False
             End If
 
-            If backupDir = _appPath Then
+            If String.Equals(backupDir, _appPath, StringComparison.OrdinalIgnoreCase) Then
                 MessageBox.Show("Please select a backup folder that is different from your application folder.", "Select Folder", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Return False
             End If
 
             ' The trailing backslash keeps a sibling such as C:\Sites\Shop Backup from matching
             ' C:\Sites\Shop.
-            If backupDir.StartsWith(_appPath & "\") Then
+            If backupDir.StartsWith(_appPath & "\", StringComparison.OrdinalIgnoreCase) Then
                 MessageBox.Show("Please select a backup folder that is not below your application folder.", "Select Folder", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Return False
             End If
@@ -188,7 +188,7 @@ Namespace DesignerUI
             ' Rejects the parent of the application folder. For example, with _appPath
             ' C:\Sites\Shop and _appName Shop, choosing C:\Sites gives C:\Sites\Shop, which is the
             ' application itself.
-            If System.IO.Path.Combine(backupDir, _appName) = _appPath Then
+            If String.Equals(System.IO.Path.Combine(backupDir, _appName), _appPath, StringComparison.OrdinalIgnoreCase) Then
                 MessageBox.Show("Your application already exists under " & backupDir & " . Please select another folder.", "Select Folder", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Return False
             End If
@@ -216,10 +216,13 @@ Namespace DesignerUI
 			_doBackup = cbxCreateBackup.Checked
 
 			If _doBackup Then
-				' Failures set bRet instead of returning, so every later check still runs and may
-				' show its own message before the step is cancelled.
+				' Failures after the folder check set bRet instead of returning, so every later check
+				' still runs and may show its own message before the step is cancelled.
 				If Not ValidateBackupDirectory(tbxBackupDirectory.Text) Then
-					bRet = False
+					e.Cancel = True
+					_ShouldBackup = True
+					ValidatedOnce = False
+					Exit Sub
 				End If
 
 				_backupDirectory = tbxBackupDirectory.Text
@@ -262,11 +265,17 @@ Namespace DesignerUI
 			If Not bRet Then
 				e.Cancel = True
 				_ShouldBackup = True
+				ValidatedOnce = False
 				Exit Sub
 			End If
 
 			If _doBackup Then
 				PerformBackup()
+				If _ShouldBackup Then
+					e.Cancel = True
+					ValidatedOnce = False
+					Exit Sub
+				End If
 			End If
 			pCompletedCheck.Visible = True
 			lblCompleted.Visible = True
@@ -284,6 +293,7 @@ Namespace DesignerUI
                         FileUtils.CopyDirectory(_appPath, _backupDirectory, False, False, Nothing)
                     Else
                         WizardUtils.ShowError(Wizard, "Backup Failed", "Failed to backup directory " & _backupDirectory)
+                        _ShouldBackup = True
                         Return
                     End If
                     ' rename the backed-up file
@@ -298,6 +308,7 @@ Namespace DesignerUI
                 End If
             Catch ex As System.Exception
 					WizardUtils.ShowError(Wizard, "Backup Failed", "Failed to backup directory (" & _backupDirectory & vbCrLf & vbCrLf & "Exception: " & ex.Message & vbCrLf & vbCrLf & "Please fix the errors and retry backup.")
+					_ShouldBackup = True
 			Finally
                 ' Also runs on the early Return, so the wait cursor is always cleared.
                 Wizard.Cursor = Cursors.Default
