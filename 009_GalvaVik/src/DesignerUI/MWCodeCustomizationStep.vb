@@ -86,7 +86,7 @@ Friend Class MWCodeCustomizationStep
         If Not _ShouldMigrateCodeCustomizations Then
             Return
         End If
-        ' Only one migration attempt per step instance, even when it throws.
+        ' Only one successful migration per step instance; a failed attempt can be retried.
         _ShouldMigrateCodeCustomizations = False
 
         Try
@@ -96,6 +96,9 @@ Friend Class MWCodeCustomizationStep
             WizardUtils.ShowError(Wizard, "Code Customization Migration Failed", "Failed to migrate code customizations for the application." + ControlChars.NewLine + ControlChars.NewLine + _
                     "Exception: " + ex.Message + ControlChars.NewLine + ControlChars.NewLine + _
                     "Please fix the errors and retry migrating code customizations.")
+            _ShouldMigrateCodeCustomizations = True
+            e.Cancel = True
+            Return
         Finally
             Me.Wizard.Cursor = Cursors.Default
         End Try
