@@ -22,6 +22,8 @@ Friend Class MWInfoStep
                 CType(Me.Wizard, MigrationWizard).FinishEnabled = False
             End If
         Catch ex As Exception
+            e.Cancel = True
+            System.Windows.Forms.MessageBox.Show(Me, ex.Message)
         End Try
     End Sub
 
