@@ -42,7 +42,7 @@ Friend Class MWMigrateStep
 
     ''' <summary>
     ''' Runs once per wizard instance. The flag is cleared before any work, so going Back and then
-    ''' Next does not migrate again, even after a failure.
+    ''' Next does not migrate again after a successful run; a failure sets it again for a retry.
     ''' </summary>
     Private Sub MWMigrateStep_ValidateStep(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.ValidateStep
 
@@ -88,6 +88,7 @@ Friend Class MWMigrateStep
                 Dim dlgTaskStatus As New StatusDialog("Migrate Application", numFiles, 1, 1, migThread)
                 ' ShowDialog blocks this handler until the status dialog closes.
                 dlgTaskStatus.ShowDialog(MainForm.Instance)
+                dlgTaskStatus.Dispose()
 
                 MainForm.Instance.SetTabAndViewMenuState(MainForm.ViewMenuStateEnum.MWRefreshState)
             End If
@@ -103,9 +104,12 @@ Friend Class MWMigrateStep
             WizardUtils.ShowError(Wizard, "Migration Failed", "Failed to migrate application." + ControlChars.NewLine + ControlChars.NewLine + _
                     "Exception: " + ex.Message + ControlChars.NewLine + ControlChars.NewLine + _
                     "Please fix the errors and retry migration.")
+            _ShouldMigrate = True
+            e.Cancel = True
+            Return
         End Try
 
-        ' Shown whether or not the catch block ran.
+        ' Shown only when migration did not throw.
         Me.pCompletedCheck.Visible = True
         Me.lblCompleted.Visible = True
         Me.lblNextMessage.Text = "Press Next to continue."
