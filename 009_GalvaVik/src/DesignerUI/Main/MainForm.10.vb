@@ -196,8 +196,9 @@ Partial Friend Class MainForm
   End Sub
 
   Private Sub miHelp_SystemInfo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miHelp_SystemInfo.Click
-    Dim dialog As New SystemInfoDialog()
-    dialog.ShowDialog()
+    Using dialog As New SystemInfoDialog()
+      dialog.ShowDialog()
+    End Using
   End Sub
 
 #End Region
