@@ -360,8 +360,8 @@ Namespace DesignerUI.Main
 				statusDlg = New StatusDialog("Application Wizard", 1, 1, 1, Nothing)
 				With MainForm.Instance
 					' Adjust the startup position of the Wizard if needed 
-					Dim mdiClientAreaCenterX As Double = (.Location.X + .Size.Width) / 2
-					Dim mdiClientAreaCenterY As Double = (.Location.Y + .Size.Height) / 2
+					Dim mdiClientAreaCenterX As Double = .Size.Width / 2
+					Dim mdiClientAreaCenterY As Double = .Size.Height / 2
 
 					Dim i As Integer = mdiClientAreaCenterX + .Location.X - (statusDlg.Size.Width / 2)
 					Dim j As Integer = mdiClientAreaCenterY + .Location.Y - (statusDlg.Size.Height / 2)
@@ -461,7 +461,7 @@ Namespace DesignerUI.Main
 			' Intercept System Close Command
 			If (m.Msg = WM_SYSCOMMAND) Then
 				Dim cmd1 As IntPtr = m.WParam
-				Dim cmd As Int32 = cmd1.ToInt32()
+				Dim cmd As Int32 = cmd1.ToInt32() And &HFFF0
 				If (cmd = SC_CLOSE) Then ' a close window command... 
 					' Ignore if Exit is disabled
 					If (Not Me.miFile_Exit.Enabled) Then
@@ -583,6 +583,7 @@ Namespace DesignerUI.Main
 			bDomainForProxyServerExists = False
 			nodeList = AppSettingNode.ChildNodes
 			For Each node In nodeList
+				If node.Attributes Is Nothing Then Continue For
 				Dim innerAttribute As System.Xml.XmlAttribute
 				For Each innerAttribute In node.Attributes
 					If (BaseClasses.Utils.StringUtils.InvariantUCase(innerAttribute.Name).Equals(BaseClasses.Utils.StringUtils.InvariantUCase(sKey))) Then
@@ -739,6 +740,7 @@ Namespace DesignerUI.Main
 				Dim node As System.Xml.XmlNode
 				Dim toolNodeRequired As System.Xml.XmlNode = Nothing
 				For Each node In nodeList
+					If node.Attributes Is Nothing Then Continue For
 					Dim innerAttribute As System.Xml.XmlAttribute
 					For Each innerAttribute In node.Attributes
 						If (BaseClasses.Utils.StringUtils.InvariantUCase(innerAttribute.Name).Equals(BaseClasses.Utils.StringUtils.InvariantUCase(sKey))) Then
