@@ -128,6 +128,7 @@ Namespace DesignerUI.Main
             ' are used out of order.
             Me.imageOverride = Me.GetSubImage(imageBuiltInToolbarImages, 59, New Size(16, 16))
             Me.imageStoredProcedures = Me.GetSubImage(imageBuiltInToolbarImages, 58, New Size(16, 16))
+            imageBuiltInToolbarImages.Dispose()
         End Sub
 
         Public Shared Function LoadImageResource(ByVal imageName As String) As System.Drawing.Image
@@ -170,7 +171,9 @@ Namespace DesignerUI.Main
             Dim xmlDoc As New XmlDocument
             ' Malformed XML in the resource raises an exception here, and no partial document is
             ' returned.
-            xmlDoc.Load(xStream)
+            Using xStream
+                xmlDoc.Load(xStream)
+            End Using
 
             Return xmlDoc
 
