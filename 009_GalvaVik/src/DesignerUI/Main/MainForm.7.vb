@@ -295,8 +295,12 @@ Namespace DesignerUI.Main
 
             Dim docDialog As CodeDocDialog
             docDialog = New CodeDocDialog(helpUserControl)
-            ' Needs a selected node in objTreeView. If SelectedNode is Nothing, this line throws.
-            docDialog.Text = Me.objTreeView.SelectedNode.Text & " - Code Documentation Viewer"
+            ' Uses the selected node's text in the caption when objTreeView has a selected node.
+            If Me.objTreeView.SelectedNode IsNot Nothing Then
+                docDialog.Text = Me.objTreeView.SelectedNode.Text & " - Code Documentation Viewer"
+            Else
+                docDialog.Text = "Code Documentation Viewer"
+            End If
             Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(MainForm))
 
             docDialog.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
@@ -483,7 +487,7 @@ Namespace DesignerUI.Main
             Me.miView_TablesAndFields.Checked = False
             Me.miView_TablesAndFields.Enabled = True
             DesignerSettings.Current.ViewTablesAndFields = False
-            DesignerSettings.Current.ViewLivePreview = True
+            DesignerSettings.Current.ViewLivePreview = False
 
         End Sub
 
