@@ -186,13 +186,17 @@ Partial Friend Class MainForm
             Dim objRegistryKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(strKeyPath, True)
 
             If IsNothing(objRegistryKey) Then
-                Microsoft.Win32.Registry.CurrentUser.CreateSubKey(strKeyPath)
+                Microsoft.Win32.Registry.CurrentUser.CreateSubKey(strKeyPath).Close()
                 objRegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(strKeyPath, True)
             End If
 
 
             If Not IsNothing(objRegistryKey) Then
-                objRegistryKey.SetValue(Key, Value)
+                Try
+                    objRegistryKey.SetValue(Key, Value)
+                Finally
+                    objRegistryKey.Close()
+                End Try
             End If
         Catch ex As Exception
         End Try
