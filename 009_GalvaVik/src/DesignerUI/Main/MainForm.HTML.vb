@@ -65,6 +65,7 @@ Namespace DesignerUI.Main
                 For Each i In lists
 
                     Dim att As XmlAttribute
+                    If i.Attributes Is Nothing Then Continue For
                     For Each att In i.Attributes
                         ' Attribute names and keys compare case-insensitively. The loop does not
                         ' stop at a match, so when the key appears more than once the last entry
@@ -139,6 +140,7 @@ Namespace DesignerUI.Main
                 For Each i In lists
 
                     Dim att As XmlAttribute
+                    If i.Attributes Is Nothing Then Continue For
                     For Each att In i.Attributes
                         If (StringUtils.InvariantUCase(att.Name).Equals(StringUtils.InvariantUCase(keyName)) AndAlso StringUtils.InvariantUCase(att.InnerText).Equals(StringUtils.InvariantUCase(passwordForProxyServerKey))) Then
                             foundNode = i
@@ -208,6 +210,7 @@ Namespace DesignerUI.Main
                 For Each i In lists
 
                     Dim att As XmlAttribute
+                    If i.Attributes Is Nothing Then Continue For
                     For Each att In i.Attributes
                         If (StringUtils.InvariantUCase(att.Name).Equals(StringUtils.InvariantUCase(keyName)) AndAlso StringUtils.InvariantUCase(att.InnerText).Equals(StringUtils.InvariantUCase(domainForProxyServerKey))) Then
                             foundNode = i
@@ -282,6 +285,7 @@ Namespace DesignerUI.Main
                 For Each i In lists
 
                     Dim att As XmlAttribute
+                    If i.Attributes Is Nothing Then Continue For
                     For Each att In i.Attributes
                         If (StringUtils.InvariantUCase(att.Name).Equals(StringUtils.InvariantUCase(keyName)) AndAlso StringUtils.InvariantUCase(att.InnerText).Equals(StringUtils.InvariantUCase(requestTimeOutKey))) Then
                             foundNode = i
@@ -319,7 +323,7 @@ Namespace DesignerUI.Main
         End Property
 
         ''' <summary>
-        ''' Set to True after the first probe through the system proxy. From then on
+        ''' Set to True after the first successful probe through the system proxy. From then on
         ''' FindOutIfDefaultCredentialNeeded reuses the recorded choice instead of probing twice.
         ''' Both flags are Shared, so the choice lasts for the whole process.
         ''' </summary>
@@ -347,13 +351,13 @@ Namespace DesignerUI.Main
                 If Not isOnline Then
                     webProxyObj.Credentials = Nothing
                     isOnline = NetUtils.TestUrl(URL, redirect, requestTimeOut, userAgent, webProxyObj)
-                    ' The choice is recorded even when the retry also fails. After an offline
-                    ' start, later checks in this process therefore skip the credentialed attempt.
+                    ' The choice is recorded only when a probe succeeds. After an offline start,
+                    ' the next check probes again with the credentials first.
                     UseDefaultCredentialsForProxy = False
                 Else
                     UseDefaultCredentialsForProxy = True
                 End If
-                IsCredentialCheckFlagInitialized = True
+                IsCredentialCheckFlagInitialized = isOnline
             Else
                 ' Cleared again on each call because CheckForInternetAvailability assigns
                 ' DefaultCredentials to the system proxy on every run.
@@ -412,6 +416,7 @@ Namespace DesignerUI.Main
                 For Each i In lists
 
                     Dim att As XmlAttribute
+                    If i.Attributes Is Nothing Then Continue For
                     For Each att In i.Attributes
                         If (StringUtils.InvariantUCase(att.Name).Equals(StringUtils.InvariantUCase(keyName)) AndAlso StringUtils.InvariantUCase(att.InnerText).Equals(StringUtils.InvariantUCase(isEnabledKey))) Then
                             foundNode = i
@@ -485,6 +490,7 @@ Namespace DesignerUI.Main
                 For Each i In lists
 
                     Dim att As XmlAttribute
+                    If i.Attributes Is Nothing Then Continue For
                     For Each att In i.Attributes
                         If (StringUtils.InvariantUCase(att.Name).Equals(StringUtils.InvariantUCase(keyName)) AndAlso StringUtils.InvariantUCase(att.InnerText).Equals(StringUtils.InvariantUCase(useCustomProxyCredentialsKey))) Then
                             foundNode = i
@@ -696,7 +702,17 @@ Namespace DesignerUI.Main
                 URL = URL.Replace("default.asp?url=/library/", "")
                 ' The page that is returned should be IE6 compatible.
                 If StringUtils.InvariantUCase(URL).IndexOf(StringUtils.InvariantUCase("?frame=false")) < 0 Then
-                    URL += "?frame=false"
+                    Dim hashPos As Integer = URL.IndexOf("#")
+                    Dim fragment As String = ""
+                    If hashPos >= 0 Then
+                        fragment = URL.Substring(hashPos)
+                        URL = URL.Substring(0, hashPos)
+                    End If
+                    If URL.IndexOf("?") >= 0 Then
+                        URL += "&frame=false" + fragment
+                    Else
+                        URL += "?frame=false" + fragment
+                    End If
                 End If
             End If
 
@@ -747,11 +763,15 @@ Namespace DesignerUI.Main
                     Dim webroot As String
                     Dim href As String
                     webroot = URL
+                    Dim hashIndex As Integer = webroot.IndexOf("#")
+                    If hashIndex >= 0 Then
+                        webroot = webroot.Substring(0, hashIndex)
+                    End If
                     Dim index As Integer = webroot.LastIndexOf("/")
                     href = ""
                     If index >= 0 Then
                         webroot = webroot.Substring(0, index + 1)
-                        Dim ind As Integer = URL.LastIndexOf("#")
+                        Dim ind As Integer = URL.IndexOf("#")
 
                         If ind > 0 Then
                             href = URL.Substring(index + 1, ind - index - 1)
@@ -779,10 +799,10 @@ Namespace DesignerUI.Main
 
                     'now that the base path is defined, configure the other html links in the HTML 
                     'page to open in a new window when clicked
-                    html = html.Replace("<a", "<a target=_blank")
-                    ' Lower and upper case are handled separately because Replace is
+                    html = Regex.Replace(html, "<a(?=\s)(?![^>]*\b(?i:target)\s*=)", "<a target=_blank")
+                    ' Lower and upper case are handled separately because the match is
                     ' case-sensitive, so mixed-case tags are left unchanged.
-                    html = html.Replace("<A", "<A target=_blank")
+                    html = Regex.Replace(html, "<A(?=\s)(?![^>]*\b(?i:target)\s*=)", "<A target=_blank")
                     ' Must run after the target insertion because it searches for the already
                     ' rewritten prefix. With the base tag in place, a bare "#anchor" would resolve
                     ' against webroot instead of the page. The page name is therefore put in
