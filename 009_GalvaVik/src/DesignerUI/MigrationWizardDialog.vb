@@ -74,7 +74,7 @@ Namespace DesignerUI
         Protected Overloads Overrides Sub WndProc(ByRef m As Message)
             If m.Msg = WM_SYSCOMMAND Then
                 Dim command As Integer = m.WParam.ToInt32
-                If command = SC_CLOSE Then
+                If (command And &HFFF0) = SC_CLOSE AndAlso wizardControl IsNot Nothing Then
                     wizardControl.CancelClicked()
                     Exit Sub
                 End If
