@@ -4,7 +4,7 @@ Option Strict On
 Namespace DesignerUI
 ''' <summary>
 ''' Signed Integer codes to compare against navigation error statuses. Most run consecutively:
-''' -2146697214 through -2146697200, then -2146697196 through -2146697193. The last three stand
+''' -2146697214 through -2146697200, then -2146697196 through -2146697192. The last three stand
 ''' apart.
 ''' </summary>
 Friend Class NavigationErrorCodes
@@ -28,7 +28,7 @@ Friend Class NavigationErrorCodes
     Friend Const NS_ERROR_UCONV_NOCHAR As Integer = -2146697195
     Friend Const NS_ERROR_UCONV_BUFFTOOSMALL As Integer = -2146697194
     Friend Const NS_ERROR_UCONV_OUTPUTFULL As Integer = -2146697193
-    Friend Const NS_ERROR_UCONV_BADINPUT As Integer = 2146697192
+    Friend Const NS_ERROR_UCONV_BADINPUT As Integer = -2146697192
     Friend Const NS_ERROR_INVALID_COMMAND As Integer = -2146697960
     Friend Const NS_ERROR_FAILURE As Integer = -2146696704
     Friend Const NS_ERROR_ABORT As Integer = -2146696448
