@@ -229,13 +229,30 @@ Partial Class OrderByStep
                     tableDefsToPopulate.Add(key, CurrentWizardDialog.DBTables(key))
                 End If
             Next
+            For Each key As String In CurrentWizardDialog.AdditionalDBTables.Keys
+                If populateFromTableName = "" OrElse key = populateFromTableName Then
+                    If IsNothing(tableDefsToPopulate(key)) Then
+                        tableDefsToPopulate.Add(key, CurrentWizardDialog.AdditionalDBTables(key))
+                    End If
+                End If
+            Next
+            If populateFromTableName = "" AndAlso CurrentWizardDialog.CBF.IsCompositorExisting(CurrentWizardDialog.CurrentPanelName) Then
+                Dim compositorType As String = CurrentWizardDialog.CBF.GetCompositor(CurrentWizardDialog.CurrentPanelName, False).Type
+                If compositorType <> "DataSource" AndAlso compositorType <> "Record" AndAlso compositorType <> "Table" Then
+                    For Each fkCol As AliasColumnDefinition In PageBuilderWizardDialog.Instance.ColumnDefs
+                        If fkCol.ForeignKeyTable <> "" AndAlso IsNothing(tableDefsToPopulate(fkCol.ForeignKeyTable)) Then
+                            tableDefsToPopulate.Add(fkCol.ForeignKeyTable, New DatabaseTable("", "", "", fkCol.ForeignKeyTable, fkCol.ForeignKeyTable, fkCol.TableDef.Type))
+                        End If
+                    Next
+                End If
+            End If
 
             ' A PopulateFrom table that is not among DBTables gets a generic placeholder, so its
             ' columns can still be matched.
             If CurrentWizardDialog.DBTables.Count > 0 Then
                 If populateFromTableName <> "" Then
                     If IsNothing(tableDefsToPopulate(populateFromTableName)) Then
-                        Dim dbTable As New DatabaseTable("", "", "", "", populateFromTableName, Definition.TABLETYPES.GENERIC)
+                        Dim dbTable As New DatabaseTable("", "", "", populateFromTableName, populateFromTableName, Definition.TABLETYPES.GENERIC)
                         tableDefsToPopulate.Add(populateFromTableName, dbTable)
                     End If
                 End If
@@ -656,7 +673,7 @@ Partial Class OrderByStep
             For Each key As String In CurrentWizardDialog.AdditionalDBTables.Keys
                 If (populateFromTableName = "" OrElse key = populateFromTableName) Then
                     If IsNothing(tableDefsToPopulate(key)) Then
-                        tableDefsToPopulate.Add(key, CurrentWizardDialog.DBTables(key))
+                        tableDefsToPopulate.Add(key, CurrentWizardDialog.AdditionalDBTables(key))
                     End If
                 End If
             Next
