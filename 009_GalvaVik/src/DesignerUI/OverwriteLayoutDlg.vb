@@ -11,7 +11,7 @@ Friend Class OverwriteLayoutDlg
         InitializeComponent()
 
         'Add any initialization after the InitializeComponent() call
-        btnYes.Focus()
+        Me.ActiveControl = btnYes
         ' Hides the title-bar buttons. The dialog closes through Yes, No or Esc.
         ControlBox = False
     End Sub
