@@ -49,7 +49,7 @@ Namespace DesignerUI.PageBuilder
             Dim initializingOnEntry As Boolean = _initializing
             Try
                 _initializing = True
-                Me.WasOriginallyShown = Not IsNothing(item)
+                Me.WasOriginallyShown = shown
                 _buttonActionType = buttonActionType
             Finally
                 _initializing = initializingOnEntry
