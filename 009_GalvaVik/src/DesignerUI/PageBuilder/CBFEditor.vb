@@ -520,7 +520,7 @@ Namespace DesignerUI.PageBuilder
                     buttonType = "ImageButton"
                     redirectUrl = GalvaVik.Designer.PanelBuilder.GetCopyPageRedirectURL(button.TableAlias, "Copy", "Page")
                     imgsrc = "../Images/icon_copy.gif"
-                    postAction = "ExpandCollapseRow"
+                    postAction = "Redirect"
                     includeInImportExportDialog = "Txt:CopyRecord"
                     allowRowLevelUsage = True
                     executeEvenOnErrors = True
@@ -535,7 +535,7 @@ Namespace DesignerUI.PageBuilder
                 Case GalvaVik.Designer.PanelTemplate.ButtonActionTypes.RowUpdatePanelsButton
                     buttonType = "ImageButton"
                     imgsrc = "../Images/icon_updatepanels.gif"
-                    includeInImportExportDialog = "../Images/icon_updatepanels.gif"
+                    includeInImportExportDialog = "Txt:UpdatePanels"
                     allowRowLevelUsage = True
                     executeEvenOnErrors = True
 
