@@ -59,13 +59,17 @@ Namespace DesignerUI.PageBuilder
                     Dim foundItem As BaseItem = Nothing
                     'Find next row
                     If parent.FindRowByIndex(nextRowIndex, foundItem, False) = False Then
+                        If doIt = False Then
+                            'Just checking if this is allowed or not.
+                            Return True
+                        End If
                         'Did not find - insert row
                         parent.InsertRow(thisRowIndex, True, True)
-                        If (FindRowByIndex(nextRowIndex, foundItem, False) = False) Then
+                        If (parent.FindRowByIndex(nextRowIndex, foundItem, False) = False) Then
                             Return False
                         End If
 
-                        Return False
+                        thisItemIndex = thisObj.ItemIndex()
                     End If
 
                     'Get the found row:
@@ -423,9 +427,12 @@ Namespace DesignerUI.PageBuilder
                     If StringUtils.InvariantUCase(child.TagName).Equals(StringUtils.InvariantUCase("FORM")) Then
                         Return child
                     ElseIf TypeOf child Is NestedHTMLItem Then
-                        ' Returns the first nested child's result even when it is Nothing. Later
-                        ' siblings are not searched.
-                        Return CType(child, NestedHTMLItem).GetFormItem()
+                        ' Returns the first nested child's result that is not Nothing. Later
+                        ' siblings are searched otherwise.
+                        Dim found As BaseItem = CType(child, NestedHTMLItem).GetFormItem()
+                        If Not IsNothing(found) Then
+                            Return found
+                        End If
                     End If
                 Next
 
