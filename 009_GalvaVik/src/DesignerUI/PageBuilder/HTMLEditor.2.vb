@@ -811,10 +811,10 @@ Namespace DesignerUI.PageBuilder
                 End If
                 isDataSaved = True
             Catch e As System.Exception
-                Return
+                Throw
             Finally
-                ' This runs on success, on failure and on the early Return, so it always pairs
-                ' with the BeginEdit above the Try.
+                ' This runs on success and on failure, before the exception passes on, so it
+                ' always pairs with the BeginEdit above the Try.
                 EndEdit(True, True)
             End Try
         End Sub
