@@ -265,6 +265,7 @@ Namespace DesignerUI.PageBuilder
                 Else
 
                     targetCell.InsertItem(index, targetItem)
+                    returnFlag = True
                 End If
 
                 ' The scroll flags are captured before selecting and restored afterwards, so
@@ -309,7 +310,7 @@ Namespace DesignerUI.PageBuilder
 
                 End If
 
-                returnFlag = True
+                InsertFieldValueHTML = returnFlag
 
             Catch ex As Exception
 
