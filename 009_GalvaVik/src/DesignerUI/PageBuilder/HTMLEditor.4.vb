@@ -571,7 +571,7 @@ Namespace DesignerUI.PageBuilder
                                             defaultToPage = True
                                         ElseIf compositor.IsPropertyExists("P_Button-Consumers") Then
                                             Dim ComboValue As String = (compositor.GetPropertyString("P_Button-Consumers", False, "").ToUpper(CultureInfo.InvariantCulture))
-                                            defaultToPage = Not (ComboValue = "page")
+                                            defaultToPage = (ComboValue = "PAGE")
                                         End If
 
                                         ' Button types are found by substring, so the order of
