@@ -321,8 +321,8 @@ Namespace DesignerUI.PageBuilder
                 ' it's opening screen when it loads a <body> tag that has an event. We can't prevent this in code,
                 ' so we replace the text after loading and before navigating.
                 If upperBuffer.IndexOf("ONLOAD=", StringComparison.InvariantCulture) >= 0 Then
-                    ' Replace is case-sensitive, so only the three spellings listed are renamed.
-                    _fileBuffer = _fileBuffer.Replace("ONLOAD=", "ignoreevent=")
+                    ' Every spelling is renamed, whatever its letter case.
+                    _fileBuffer = Regex.Replace(_fileBuffer, "ONLOAD=", "ignoreevent=", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
                     _fileBuffer = _fileBuffer.Replace("onload=", "ignoreevent=")
                     _fileBuffer = _fileBuffer.Replace("Onload=", "ignoreevent=")
                 End If
@@ -645,7 +645,7 @@ Namespace DesignerUI.PageBuilder
 
 
                     ' Close the currrent parent tags
-                    While Not IsNothing(parentItem)
+                    While Not IsNothing(parentItem) AndAlso Not parentItem Is _HTML
                         If Not (closeTD OrElse closeTH OrElse closeTR OrElse closeTABLE) Then
                             Exit While
                         End If
