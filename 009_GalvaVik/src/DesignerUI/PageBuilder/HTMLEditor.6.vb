@@ -186,6 +186,7 @@ Namespace DesignerUI.PageBuilder
                 Dim upperHTML As String = tagHTML.ToUpper(System.Globalization.CultureInfo.InvariantCulture)
 
                 RemoveServerSideTags(tagHTML)
+                upperHTML = tagHTML.ToUpper(System.Globalization.CultureInfo.InvariantCulture)
 
                 If upperHTML.IndexOf("GEN:") >= 0 Then
                     RemoveTag(tagHTML, upperHTML, "<GEN:FIELDVALUE")
@@ -443,14 +444,14 @@ Namespace DesignerUI.PageBuilder
                                                 ' The search starts one past "SRC=" to skip the
                                                 ' opening quote, so it finds the closing quote of a
                                                 ' double-quoted value. The rewritten tag keeps
-                                                ' everything from that quote on. If no closing quote
+                                                ' everything after that quote. If no closing quote
                                                 ' is found, the tag falls back to the ordinary
                                                 ' preprocessing below.
                                                 iQuote2 = upperHTML.IndexOf("""", iName + "SRC=".Length + 1)
                                                 If iQuote2 >= 0 Then
                                                     Dim newTagHTML As String
 
-                                                    newTagHTML = _tagHTML.Substring(0, iName) & "src=""" & src & """" & _tagHTML.Substring(iQuote2)
+                                                    newTagHTML = _tagHTML.Substring(0, iName) & "src=""" & src & """" & _tagHTML.Substring(iQuote2 + 1)
                                                     _tagPreviewHTML = PreprocessHTMLTag(newTagHTML)
                                                     skipPreprocess = True
                                                 End If
