@@ -102,7 +102,7 @@ Namespace DesignerUI.PageBuilder
         ' <img SRC="a.png" alt="x"> with "src" becomes <img  alt="x">.
         _tagHTML = _tagHTML.Substring(0, startIndex) + _tagHTML.Substring(endIndex + 1)
 
-        _attributes.Remove(name)
+        _attributes.Remove(name.ToUpper(CultureInfo.InvariantCulture))
 
       End Sub
 
