@@ -298,7 +298,7 @@ Namespace DesignerUI.PageBuilder
                 childItem = newNestedRow
                 If insertBelow Then
                     Dim nextIndex As Integer = itemIndex + 1
-                    If nextIndex >= _itemList.Count Then
+                    If nextIndex > _itemList.Count Then
                         nextIndex = nextIndex - 1
                     End If
                     InsertItem(nextIndex, childItem)
@@ -331,6 +331,7 @@ Namespace DesignerUI.PageBuilder
                 Dim nextRow As BaseItem
                 Dim modelCell As BaseItem
                 nextRow = Nothing
+                Dim lastRow As NestedHTMLItem = Nothing
                 Do While Me.FindRowByIndex(currentRowIndex, nextRow)
                     currentRow = CType(nextRow, NestedHTMLItem)
                     modelCell = Nothing
@@ -338,7 +339,7 @@ Namespace DesignerUI.PageBuilder
                     Dim newItem As NestedHTMLItem
                     modelItem = Nothing
                     newItem = Nothing
-                    If currentRow.FindColumnByIndex(currentColumn, modelCell) Then
+                    If currentRow IsNot lastRow AndAlso currentRow.FindColumnByIndex(currentColumn, modelCell) Then
                         'we use the item that is directly before where
                         'we want to insert
                         modelItem = CType(modelCell, NestedHTMLItem)
@@ -364,6 +365,7 @@ Namespace DesignerUI.PageBuilder
                             newItem = CType(modelHTMLItem, NestedHTMLItem)
                         End If
                     End If
+                    lastRow = currentRow
                     currentRowIndex = currentRowIndex + 1
                 Loop
 
@@ -838,6 +840,7 @@ Namespace DesignerUI.PageBuilder
                     previousRowIndex = thisRowIndex - 1
                     itemToSwapWithIndex = 0
                     rowToMoveTo = Nothing
+                    If previousRowIndex < 0 Then Return False
                     If Not parentNestedItem.FindRowByIndex(previousRowIndex, rowToMoveTo) Then
                         parentNestedItem.InsertRow(thisRowIndex, False, True)
                         If Not FindRowByIndex(previousRowIndex, rowToMoveTo) Then
