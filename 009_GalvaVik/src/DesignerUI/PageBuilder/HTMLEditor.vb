@@ -361,6 +361,22 @@ Namespace DesignerUI.PageBuilder
 #Region "Methods to handle the context menus"
 
         ''' <summary>
+        ''' True when enclosingPanelIndex encloses panelIndex at any nesting depth.
+        ''' </summary>
+        Private Function IsPanelEnclosedBy(ByVal panelIndex As Integer, ByVal enclosingPanelIndex As Integer) As Boolean
+            Dim parentIndex As Integer = GetParentPanelIndex(panelIndex)
+
+            While parentIndex <> -1
+                If parentIndex = enclosingPanelIndex Then
+                    Return True
+                End If
+                parentIndex = GetParentPanelIndex(parentIndex)
+            End While
+
+            Return False
+        End Function
+
+        ''' <summary>
         ''' Moves the panel with sourcePanelIndex into destCell by serializing it, deleting its
         ''' items and reinserting the markup. Moving a panel onto itself returns False with no
         ''' message. Moving it into one of its own children shows a warning.
@@ -390,7 +406,7 @@ Namespace DesignerUI.PageBuilder
 
                 ' Gee, if something is getting moved into something it encloses, don't let it.
                 ' This can lead to an infinite loop.
-            ElseIf destParentPanelIndex = sourcePanelIndex Then
+            ElseIf destParentPanelIndex = sourcePanelIndex OrElse IsPanelEnclosedBy(destPanelIndex, sourcePanelIndex) Then
                 MessageBox.Show("This panel cannot be moved into one of its children.", "Unable to Move Panel", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Return False
 
@@ -1076,7 +1092,7 @@ Namespace DesignerUI.PageBuilder
         Private Function MatchupFieldValuesWithFieldLabels(ByRef record As RecordInfo) As Boolean
             Dim index As Integer
             Dim fieldValue As FieldValueInfo
-            Dim fieldLabel As FieldValueInfo
+            Dim fieldLabel As FieldLabelInfo
 
             For index = 0 To 999999
                 fieldValue = record.GetFieldValue(index)
@@ -1085,7 +1101,7 @@ Namespace DesignerUI.PageBuilder
                 End If
 
                 ' Find something that looks like a label with the same field name.
-                fieldLabel = record.GetFieldValue(fieldValue.TableAlias, fieldValue.FieldName)
+                fieldLabel = record.GetFieldLabel(fieldValue.TableAlias, fieldValue.FieldName)
 
                 If IsNothing(fieldLabel) Then
                     ' This is perfectly OK, everything doesn't have a label.
