@@ -623,7 +623,7 @@ Partial Friend Class HTMLEditor
     Private Sub DetectOutOfDateChecksum(ByVal HTML As String)
         If Not IsEditable Then Return
         '-- We should only do this to a Predefined page.
-        If _fullFilePath.IndexOf("\Shared\", StringComparison.InvariantCulture) >= 0 AndAlso _
+        If _fullFilePath.IndexOf("\Shared\", StringComparison.InvariantCulture) >= 0 OrElse _
            _fullFilePath.IndexOf("\Menu Panels\", StringComparison.InvariantCulture) >= 0 Then
             Return
         End If
