@@ -980,7 +980,7 @@ Namespace DesignerUI.PageBuilder
                                         Else
                                             Dim newFilter As FilterControl = New FilterControl
 
-                                            newFilter.Name = newGroup.GetPropertyString("Name", False, Nothing)
+                                            newFilter.Name = newGroup.GetAttribute("Name", Nothing)
                                             newFilter.FieldName = newGroup.GetPropertyString("Field", False, Nothing)
                                             newFilter.Format = FilterFormatType.AboveTable
 
@@ -1000,7 +1000,7 @@ Namespace DesignerUI.PageBuilder
                                 If newGroup.GetAttribute("InsideControl", Nothing).Equals(panel.Name) AndAlso newGroup.GetAttribute("Type", Nothing).Equals("FieldStatistic") _
                                 AndAlso newGroup.GetAttribute("FieldStatisticScope", Nothing).Equals("CurrentPage") Then
                                     If Not panel.PageTotals Is Nothing Then
-                                        PageTotalFound = True
+                                        PageTotalFound = False
 
                                         For Each pageTotal As PageTotalControl In panel.PageTotals
                                             If pageTotal.FieldName.Equals(newGroup.GetPropertyString("Field", False, Nothing)) Then
@@ -1045,7 +1045,7 @@ Namespace DesignerUI.PageBuilder
                                 If newGroup.GetAttribute("InsideControl", Nothing).Equals(panel.Name) AndAlso newGroup.GetAttribute("Type", Nothing).Equals("FieldStatistic") _
                                 AndAlso newGroup.GetAttribute("FieldStatisticScope", Nothing).Equals("AllPages") Then
                                     If Not panel.GrandTotals Is Nothing Then
-                                        GrandTotalFound = True
+                                        GrandTotalFound = False
 
                                         For Each grandTotal As GrandTotalControl In panel.GrandTotals
                                             If grandTotal.FieldName.Equals(newGroup.GetPropertyString("Field", False, Nothing)) Then
@@ -1403,7 +1403,7 @@ Namespace DesignerUI.PageBuilder
                 End If
 
                 If compType = "" _
-                OrElse (compType.Equals("FieldStatistic", StringComparison.InvariantCultureIgnoreCase) AndAlso currPanel.PageTotalLabel IsNot Nothing) Then
+                OrElse (compType.Equals("FieldStatistic", StringComparison.InvariantCultureIgnoreCase) AndAlso currPanel.PageTotals IsNot Nothing) Then
 
                     For Each pagTotal As PageTotalControl In currPanel.PageTotals
                         If pagTotal.Name.Equals(oldName, StringComparison.InvariantCultureIgnoreCase) Then
@@ -1415,7 +1415,7 @@ Namespace DesignerUI.PageBuilder
                 End If
 
                 If compType = "" _
-                OrElse (compType.Equals("TabContainer", StringComparison.InvariantCultureIgnoreCase) AndAlso currPanel.PageTotalLabel IsNot Nothing) Then
+                OrElse (compType.Equals("TabContainer", StringComparison.InvariantCultureIgnoreCase) AndAlso currPanel.TabContainersList IsNot Nothing) Then
                     For Each tabCont As TabContainer In currPanel.TabContainersList
                         If tabCont.Name.Equals(oldName, StringComparison.InvariantCultureIgnoreCase) Then
                             tabCont.Name = newName
@@ -2208,6 +2208,7 @@ Namespace DesignerUI.PageBuilder
             If File.Exists(pagedefinitionPath) Then
                 Dim sr As StreamReader = New StreamReader(pagedefinitionPath)
                 Dim pagedefinitionString As String = sr.ReadToEnd()
+                sr.Close()
 
                 Dim serializer As XmlSerializer = New XmlSerializer(GetType(PageDefinition))
                 ' The text is encoded again as UTF-8 bytes so the serializer reads it from a
@@ -2238,6 +2239,7 @@ Namespace DesignerUI.PageBuilder
             If System.IO.File.Exists(pagedefinitionPath) Then
                 Dim sr As StreamReader = New StreamReader(pagedefinitionPath)
                 Dim pagedefinitionString As String = sr.ReadToEnd()
+                sr.Close()
 
                 Dim serializer As XmlSerializer = New XmlSerializer(GetType(PageDefinition))
                 Dim stream As MemoryStream = New MemoryStream(StringToUTF8ByteArray(pagedefinitionString))
@@ -2738,7 +2740,7 @@ Namespace DesignerUI.PageBuilder
                 Dim _message As String = GetTextForReadOnlyWarning(filename, action, True)
                 Dim _builderMessage As New ButtonsForOverwriteMessageBox(New String() {"Overwrite", "No", ""})
 
-                Dim form As New OverwriteMessageBox(_message, "Save Changes?", _builderMessage)
+                Using form As New OverwriteMessageBox(_message, "Save Changes?", _builderMessage)
 
                 If (stayOnTop) Then
                     form.TopMost = True
@@ -2754,6 +2756,7 @@ Namespace DesignerUI.PageBuilder
                     Case Else
                         Return False
                 End Select
+                End Using
             End If
 
             ' An existing file that is not read-only needs no question.
@@ -2836,7 +2839,7 @@ Namespace DesignerUI.PageBuilder
         End Function
 
         ''' <summary>
-        ''' Returns True for empty or nonexistent folders, so callers skip them. A folder under a
+        ''' Returns True for empty or nonexistent folders, so callers skip them. A folder with a
         ''' listed folder name has all its files made writable as a side effect.
         ''' </summary>
         Private Shared Function IgnoreFolder(ByVal folderPath As String) As Boolean
@@ -2848,10 +2851,10 @@ Namespace DesignerUI.PageBuilder
                 Return True
             End If
 
-            Dim directoryName As String = Path.GetDirectoryName(folderPath)
+            Dim directoryName As String = Path.GetFileName(folderPath)
             For Each dirName As String In IgnoreReadOnlyFolders
                 If String.Compare(dirName, directoryName, True, System.Globalization.CultureInfo.InvariantCulture) = 0 Then
-                    IsDirectoryWritable(folderPath, True, True, False, "save", False)
+                    BaseClasses.Utils.FileUtils.SetDirectoryReadOnly(folderPath, False)
                     Return True
                 End If
             Next
@@ -3116,6 +3119,7 @@ Namespace DesignerUI.PageBuilder
                     End If
                 ElseIf IsWriteAllowed(destFile, force, prompt, "saved", False) AndAlso IsWriteAllowed(sourceFile, force, prompt, "deleted", False) Then
                     'move file to destination
+                    If File.Exists(destFile) Then File.Delete(destFile)
                     File.Move(sourceFile, destFile)
                     Return True
                 Else
@@ -3148,7 +3152,7 @@ Namespace DesignerUI.PageBuilder
                     End If
 
                     If (copyFile) Then
-                        File.Copy(sourceFile, destFile)
+                        File.Copy(sourceFile, destFile, True)
                     End If
                     File.Delete(sourceFile)
                     Return DialogResult.Yes
