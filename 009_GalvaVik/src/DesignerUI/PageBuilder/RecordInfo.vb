@@ -1115,7 +1115,7 @@ Namespace DesignerUI.PageBuilder
             _panelPath = panelPath
             _isNewPanel = isNewPanel
             _isFirstPanelOnPage = isFirstPanelOnPage
-            _originalPanelType = CStr(isFirstPanelOnPage)
+            _originalPanelType = panelType
             _queryDef = QueryDef
             _dataSource = ""
             _dataSourceArg = ""
@@ -1981,7 +1981,7 @@ Namespace DesignerUI.PageBuilder
                     Throw New Exception("Missing Item")
                 End If
 
-                Dim current As GrandTotalInfo = Me.GetGrandTotal(fieldName)
+                Dim current As GrandTotalInfo = Me.GetGrandTotal(name)
                 If IsNothing(current) Then
                     current = New GrandTotalInfo(name, item, _lastGrandTotalsIndex)
                     current._parentRecord = Me
