@@ -323,8 +323,6 @@ Namespace DesignerUI
                     Else
                         dm.AddSort(New SortObject(tableDef.TableName, acd.DisplayName, True, False))
                     End If
-
-                    dm.AddSort(New SortObject(tableDef.TableName, acd.DisplayName, True, False))
                 Next
             Next
         End Sub
@@ -586,7 +584,7 @@ Namespace DesignerUI
 
                         If childTable.Type = TABLETYPES.VIRTUAL AndAlso dm.QueryName <> OPTIONAL_STRING Then
                             'Query panel cannot be a related panel
-                            Exit For
+                            Continue For
                         End If
 
                         Dim childTableDef As XmlTableDefinition = PageBuilderBaseWizardStep.GetLinkedOrUnlinkedTableDef(tableName, PageBuilderWizardDialog.Instance.CurrentDBConnection)
