@@ -134,16 +134,22 @@ Namespace DesignerUI
 				    ' transient states. Suspending keeps those from raising change notifications.
 				    ' Every Suspend must be paired with a Resume or the counter stays above zero.
 				    SuspendChangeNotification()
-				    DatabaseServerSelection1.Initialize(True)
-				    DatabaseServerSelection1.SelectSpecifiedServer(PageBuilderWizardDialog.Instance.CurrentDBConnection)
-				    ResumeChangeNotification()
+				    Try
+				        DatabaseServerSelection1.Initialize(True)
+				        DatabaseServerSelection1.SelectSpecifiedServer(PageBuilderWizardDialog.Instance.CurrentDBConnection)
+				    Finally
+				        ResumeChangeNotification()
+				    End Try
 					' Forces the next move off this step to validate the server that was just
 					' reselected.
 					ShouldValidate = True
 				Else
 					SuspendChangeNotification()
-					DatabaseServerSelection1.Initialize(False)
-					ResumeChangeNotification()
+					Try
+						DatabaseServerSelection1.Initialize(False)
+					Finally
+						ResumeChangeNotification()
+					End Try
 				End If
 
 				' Once any table has been picked, the server can no longer be changed here. With
@@ -226,13 +232,18 @@ Namespace DesignerUI
 
 			Try ' Set the wait cursor
 				Wizard.Cursor = Cursors.WaitCursor
-                ' Cancelling does not stop this method. The credentials below are still copied
+                ' Cancelling stops this method. The credentials below are not copied
                 ' into the stored connection.
                 If Not DatabaseServerSelection1.ValidateCurrentServer() Then
                     e.Cancel = True
+                    Exit Sub
                 End If
 
                 Dim db As BaseClasses.Configuration.DatabaseConnection = DatabaseServerSelection1.GetCurrentConnectionWithCredentials()
+                If db Is Nothing Then
+                    e.Cancel = True
+                    Exit Sub
+                End If
                 If Not PageBuilderWizardDialog.Instance.CurrentDBConnection Is Nothing Then
                     ' A different server replaces the stored connection object. The same server
                     ' keeps the existing object and only its credentials are refreshed below.
