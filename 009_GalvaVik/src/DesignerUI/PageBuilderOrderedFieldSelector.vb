@@ -297,16 +297,29 @@ Friend Class PageBuilderOrderedFieldSelector
     ''' Skips values already present, so re-adding stored fields creates no duplicates.
     ''' </summary>
     Private Sub AddToSearchList(ByVal fieldName As String)
-        If PageBuilderWizardDialog.Instance.SearchList.IndexOf(fieldName) = -1 Then
+        If IndexInSearchList(fieldName) = -1 Then
             PageBuilderWizardDialog.Instance.SearchList.Add(fieldName)
         End If
     End Sub
 
     Private Sub RemoveFromSearchList(ByVal fieldName As String)
-        If PageBuilderWizardDialog.Instance.SearchList.IndexOf(fieldName) > -1 Then
-            PageBuilderWizardDialog.Instance.SearchList.Remove(fieldName)
-        End If
+        Dim index As Integer = IndexInSearchList(fieldName)
+        Do While index > -1
+            PageBuilderWizardDialog.Instance.SearchList.RemoveAt(index)
+            index = IndexInSearchList(fieldName)
+        Loop
     End Sub
+
+    Private Function IndexInSearchList(ByVal fieldName As String) As Integer
+        Dim i As Integer = 0
+        For Each search As String In PageBuilderWizardDialog.Instance.SearchList
+            If BaseClasses.Utils.StringUtils.InvariantUCase(search) = BaseClasses.Utils.StringUtils.InvariantUCase(fieldName) Then
+                Return i
+            End If
+            i += 1
+        Next
+        Return -1
+    End Function
 
     Private Sub btnRemoveFields_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRemoveFields.Click
         If Me.lbxSelectedFields.SelectedItems.Count = 0 Then
