@@ -8,7 +8,7 @@ Partial Class PageBuilderPanel
 	    Dim mainForm As Main.MainForm = Main.MainForm.Instance
 	    If disposing Then
 	        If Not IsNothing(pnlWebBrowserPanel) Then
-	            pnlWebBrowserPanel.Controls.Clear()
+	            pnlWebBrowserPanel.Dispose()
             End If
         End If
         pnlWebBrowserPanel = Nothing
@@ -16,7 +16,7 @@ Partial Class PageBuilderPanel
         htmlSyntaxEditor = Nothing
 
 
-        If Not IsNothing(pnlSourcePanel) Then
+        If disposing AndAlso Not IsNothing(pnlSourcePanel) Then
             Try
                 pnlSourcePanel.Dispose()
             Catch
@@ -27,6 +27,9 @@ Partial Class PageBuilderPanel
 	    _editor = Nothing
 
         If disposing Then
+            If Not IsNothing(Splitter1) Then
+                Splitter1.Dispose()
+            End If
             Me.Controls.Clear()
         End If
         _parentControl = Nothing
