@@ -234,7 +234,7 @@ Partial Friend Class PageBuilderQueryPanel
                             Dim childTableDef As GalvaVik.Designer.SchemaManagement.XmlTableDefinition = PageBuilderBaseWizardStep.GetLinkedOrUnlinkedTableDef(fkDef.ChildTable.TableName, PageBuilderWizardDialog.Instance.CurrentDBConnection)
                             ' Skips duplicate clauses, joins of an alias to itself, and child
                             ' tables that are unresolved or virtual.
-                            If Not FKClauseExists(childTable, columnDef.DisplayName, parentTableNameOrAlias, parentColumn.DisplayName) AndAlso _
+                            If Not IsNothing(parentColumn) AndAlso Not FKClauseExists(childTable, columnDef.DisplayName, parentTableNameOrAlias, parentColumn.DisplayName) AndAlso _
                                childTable <> parentTableNameOrAlias AndAlso Not IsNothing(childTableDef) AndAlso childTableDef.Type <> GalvaVik.Designer.Definition.TABLETYPES.VIRTUAL Then
                                 AddFKClauseToQueryDef(childTable, fkDef.ChildTable.TableName, columnDef.DisplayName, parentTableNameOrAlias, parentColumn.DisplayName)
                             End If
@@ -281,7 +281,7 @@ Partial Friend Class PageBuilderQueryPanel
                             Else
                                 childTableNameOrAlias = GalvaVik.Designer.NamingPolicy.GetTableAliasName(fkDef.ChildTable.TableName)
                             End If
-                            If Not FKClauseExists(childTableNameOrAlias, columnDef.DisplayName, parentTableNameOrAlias, parentColumn.DisplayName) Then
+                            If Not IsNothing(parentColumn) AndAlso Not FKClauseExists(childTableNameOrAlias, columnDef.DisplayName, parentTableNameOrAlias, parentColumn.DisplayName) Then
                                 AddFKClauseToQueryDef(childTableNameOrAlias, fkDef.ChildTable.TableName, columnDef.DisplayName, parentTableNameOrAlias, parentColumn.DisplayName)
                             End If
                         End If
