@@ -49,7 +49,8 @@ Partial Friend Class PageBuilderQueryPanel
 
             ' The placeholder texts are compared in invariant upper case, so any casing of them
             ' counts as no selection.
-            If Not StringUtils.InvariantUCase(currentDBServer.Text).Equals(
+            If Not IsNothing(currentDBServer) AndAlso Not IsNothing(currentDB) AndAlso
+            Not StringUtils.InvariantUCase(currentDBServer.Text).Equals(
 StringUtils.InvariantUCase("<Please select a server>")) AndAlso
             Not StringUtils.InvariantUCase(currentDB.Text).Equals(
 StringUtils.InvariantUCase("<Please select a database>")) Then
@@ -70,6 +71,7 @@ StringUtils.InvariantUCase("<Please select a database>")) Then
             End If
 
         Catch ex As Exception
+            MessageBox.Show(ex.Message, "Add Filter", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
         Finally
             EndEdit()
@@ -108,7 +110,8 @@ StringUtils.InvariantUCase("<Please select a database>")) Then
                 currentDB = New RichListItem(dbValue, dbValue, tblEntry.Info)
             End If
 
-            If Not StringUtils.InvariantUCase(currentDBServer.Text).Equals( _
+            If Not IsNothing(currentDBServer) AndAlso Not IsNothing(currentDB) AndAlso _
+            Not StringUtils.InvariantUCase(currentDBServer.Text).Equals( _
 StringUtils.InvariantUCase("<Please select a server>")) AndAlso _
             Not StringUtils.InvariantUCase(currentDB.Text).Equals( _
 StringUtils.InvariantUCase("<Please select a database>")) Then
@@ -210,6 +213,7 @@ StringUtils.InvariantUCase("<Please select a database>")) Then
                 MessageBox.Show("Please select a server and database.", "Missing server or database", MessageBoxButtons.OK)
             End If
         Catch ex As Exception
+            MessageBox.Show(ex.Message, "Geo-Proximity Sorting", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
         Finally
             EndEdit()
