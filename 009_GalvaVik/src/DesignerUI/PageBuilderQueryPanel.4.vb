@@ -255,7 +255,7 @@ Partial Friend Class PageBuilderQueryPanel
 
             ' The placeholder texts are compared in invariant upper case, so any letter casing of
             ' the placeholder counts as nothing selected.
-            If Not Utils.StringUtils.InvariantUCase(servernew.Text).Equals(Utils.StringUtils.InvariantUCase("<Please select a server>")) AndAlso _
+            If Not IsNothing(servernew) AndAlso Not Utils.StringUtils.InvariantUCase(servernew.Text).Equals(Utils.StringUtils.InvariantUCase("<Please select a server>")) AndAlso _
                     Not Utils.StringUtils.InvariantUCase(databasenew.Text).Equals(Utils.StringUtils.InvariantUCase("<Please select a database>")) Then
                 ' A clause that has an "Origin" entry is a proximity clause and opens the
                 ' proximity editor. Any other clause opens the filter clause editor.
@@ -303,6 +303,7 @@ Partial Friend Class PageBuilderQueryPanel
             End If
 
         Catch ex As Exception
+            MessageBox.Show(ex.Message, "Edit Failed", MessageBoxButtons.OK)
         Finally
             EndEdit()
         End Try
