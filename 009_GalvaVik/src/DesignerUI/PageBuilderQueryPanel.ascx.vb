@@ -227,9 +227,8 @@ Partial Friend Class PageBuilderQueryPanel
         End If
 
         Dim pureqf As String
-        ' The field text must contain a "." here. Otherwise LastIndexOf returns -1 and Substring
-        ' throws.
-        pureqf = queryClauseField.Substring(0, queryClauseField.LastIndexOf("."))
+        ' The part before the last "." is kept. Without a ".", this is empty.
+        pureqf = queryClauseField.Substring(0, Math.Max(0, queryClauseField.LastIndexOf(".")))
 
         s &= queryClauseField
 
@@ -270,8 +269,8 @@ Partial Friend Class PageBuilderQueryPanel
                     str1 = str1.Replace("]", "")
                 End If
 
-                ' The same "." requirement applies to the field selector value.
-                pureqf = str1.Substring(0, str1.LastIndexOf("."))
+                ' The same "." handling applies to the field selector value.
+                pureqf = str1.Substring(0, Math.Max(0, str1.LastIndexOf(".")))
 
                 If queryname <> "" Then
                     If str1.StartsWith(queryname) Then
@@ -602,8 +601,10 @@ Partial Friend Class PageBuilderQueryPanel
             End If
             newOrderBy.Direction = "Asc"
             newOrderBy.Position = "0"
-            orderByItems.Add(newOrderBy)
-            orderBys = DirectCast(orderByItems.ToArray(GetType(Cdf.Generated.OrderByType)), Cdf.Generated.OrderByType())
+            If Not String.IsNullOrEmpty(newOrderBy.ColumnName) Then
+                orderByItems.Add(newOrderBy)
+                orderBys = DirectCast(orderByItems.ToArray(GetType(Cdf.Generated.OrderByType)), Cdf.Generated.OrderByType())
+            End If
 
         End If
         Return orderBys
