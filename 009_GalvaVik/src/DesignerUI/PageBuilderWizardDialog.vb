@@ -672,7 +672,7 @@ Namespace DesignerUI
 				Dim subTags As Parser.Tag() = MainForm.Instance.CurrentDesignAndPreviewPage.GetSubNodeParserTagByName(panelTag.Identifier, False, False, "")
 				For Each subTag As Parser.Tag In subTags
 					If subTag.Name <> "" Then
-						If subTag.Name.ToUpper() = "GEN:PAGINATION" OrElse subTag.Name.ToUpper() = "GEN:SEARCHFILTER" AndAlso subTag.Name.ToUpper() = "GEN:FIELDFILTER" Then
+						If subTag.Name.ToUpper() = "GEN:PAGINATION" OrElse subTag.Name.ToUpper() = "GEN:SEARCHFILTER" OrElse subTag.Name.ToUpper() = "GEN:FIELDFILTER" Then
 							isWorkflowPanel = True
 							Exit For
 						End If
@@ -1264,7 +1264,7 @@ nextcol:
 			If parentTableNames <> "" Then
 				Dim i As Integer = parentTableNames.LastIndexOf(",")
 				If i >= 0 Then
-					parentTableNames = parentTableNames.Substring(0, i + 1) & " and " & parentTableNames.Substring(i + 2)
+					parentTableNames = parentTableNames.Substring(0, i) & " and " & parentTableNames.Substring(i + 2)
 				End If
 				UpdateStatusBar("Adding " & parentTableNames & " to this application...")
 			End If
