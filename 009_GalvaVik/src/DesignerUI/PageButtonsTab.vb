@@ -103,7 +103,7 @@ Class PageButtonsTab
                                 End If
                                 Dim nodetext As String = ""
                                 If IsNothing(BEditor.PanelProtoType) Then
-                                    nodetext = Main.MainForm.Instance.objTreeView.SelectedNode.FullPath
+                                    If Main.MainForm.Instance.objTreeView.SelectedNode IsNot Nothing Then nodetext = Main.MainForm.Instance.objTreeView.SelectedNode.FullPath
                                 Else
                                     nodetext = BEditor.PanelProtoType.PanelType
                                 End If
