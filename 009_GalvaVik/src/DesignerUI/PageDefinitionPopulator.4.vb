@@ -454,6 +454,9 @@ ContinueWithNextLabelAndFieldValue:
                     imageLabels = imageLabels & ", """", """""
                 Else
                     If (fldValCtrl.FieldColumnType <> "Image" AndAlso fldValCtrl.FieldColumnType <> "Binary") AndAlso (count = 1) Then
+                        If imageLabels = "" Then
+                            imageLabels = """"""
+                        End If
                         galleryFieldVal.FieldName = fldValCtrl.FieldName
                         If fldValCtrl.FieldValueStyle = "LinkButton" Then
                             If fldValCtrl.RedirectURL.Contains("Configure") Then
