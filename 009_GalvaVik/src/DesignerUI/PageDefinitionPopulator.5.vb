@@ -338,7 +338,8 @@ Namespace DesignerUI
             Dim d As New DirectoryInfo(SharedUtils.GetApplicationDirectory & "\" & folderName)
             ' Searches the layout folder for page definitions. The path relative to the
             ' application directory, minus ".xml" and trailing digits, must equal /<table
-            ' folder>/<page name>, case-sensitive. The first matching file in GetFiles order wins.
+            ' folder>/<page name>, case-sensitive, where the folder is the one searched. The first
+            ' matching file in GetFiles order wins.
             If d.Exists Then
                 Dim fil() As FileInfo = d.GetFiles("*.xml")
                 Dim fullpath As String
@@ -347,7 +348,7 @@ Namespace DesignerUI
                     fullpath = fi.FullName.Substring(SharedUtils.GetApplicationDirectory().Length).Replace("\", "/").Replace(".xml", "")
                     checkFullPageName = fullpath.TrimEnd("1"c, "2"c, "3"c, "4"c, "5"c, "6"c, "7"c, "8"c, "9"c, "0"c)
 
-                    If checkFullPageName = "/" & TableNamingManager.GetFolderNameFromTableUniqueName(tableName) & "/" & redirectUrl Then
+                    If checkFullPageName = "/" & folderName.Replace("\", "/") & "/" & redirectUrl Then
                         Return ".." & fi.FullName.Substring(SharedUtils.GetApplicationDirectory().Length).Replace("\", "/").Replace(".xml", ".aspx") & queryString
                     End If
                 Next
@@ -464,7 +465,7 @@ Namespace DesignerUI
         Friend Shared Sub AddColumntForSameRowChildPnl(ByVal ParentPanel As PanelControl)
             Dim fvCtrl As FieldValueControl
             If ParentPanel IsNot Nothing Then
-                For Each fv As FieldValueControl In ParentPanel.FieldValues
+                For Each fv As FieldValueControl In If(ParentPanel.FieldValues, New FieldValueControl() {})
                     If fv.FieldName = "" AndAlso fv.FieldValueStyle = "Panel" Then
                         Return
                     End If
@@ -505,7 +506,7 @@ Namespace DesignerUI
                     newArray(ParentPanel.FieldValues.Length) = fvCtrl
                     ParentPanel.FieldValues = newArray
                 Else
-                    Dim newArray(1) As FieldValueControl
+                    Dim newArray(0) As FieldValueControl
                     newArray(0) = fvCtrl
                     ParentPanel.FieldValues = newArray
                 End If
