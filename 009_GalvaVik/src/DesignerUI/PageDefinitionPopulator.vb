@@ -126,7 +126,7 @@ Namespace DesignerUI
                     TabName = CurrentPanel.Querys(0).RightQueryContent.Suffix
                 End If
             End If
-            If Not IsNothing(CurrentPanel.Joins) AndAlso Enumerable.Count(Of JoinsListType)(CurrentPanel.Joins) > 0 Then
+            If Not IsNothing(CurrentPanel.Joins) AndAlso Enumerable.Count(Of JoinsListType)(CurrentPanel.Joins) > 1 Then
                 If CurrentPanel.StyleName = StyleNameEnum.ShowManyToMany_Child OrElse CurrentPanel.StyleName = StyleNameEnum.ShowManyToMany_EditRecord OrElse CurrentPanel.StyleName = StyleNameEnum.ShowManyToMany_GroupBy OrElse CurrentPanel.StyleName = StyleNameEnum.ShowManyToMany_EnhancedWithDetailBelow OrElse CurrentPanel.StyleName = StyleNameEnum.ShowManyToMany_Record Then
                     If Not IsNothing(CurrentPanel.Joins(1).Join) AndAlso Enumerable.Count(Of JoinType)(CurrentPanel.Joins(1).Join) > 0 Then
                         TabName = CommonUtils.ConvertDBNameToUIName(CurrentPanel.Joins(1).Join(0).RightJoinContent.Table, True) & " " & CommonUtils.ConvertDBNameToUIName(CurrentPanel.TableName, True)
@@ -598,8 +598,9 @@ Namespace DesignerUI
                 Return PageDef
 
             Catch e As Exception
-                ' Only the inner exception is passed to the caller.
-                Throw e.InnerException
+                ' The inner exception is passed to the caller when there is one.
+                If e.InnerException IsNot Nothing Then Throw e.InnerException
+                Throw
             End Try
 
         End Function
@@ -612,6 +613,7 @@ Namespace DesignerUI
 
             For i As Integer = 0 To PreDefPageProps.PanelProps.ManyToManyTablePropertiesLists.Count - 1
                 Dim manyToManyTable As XmlTableDefinition = CType(PreDefPageProps.PanelProps.ManyToManyTablePropertiesLists.Item(i), TablePropertiesList).TableDef
+                If manyToManyTable Is Nothing Then Continue For
                 Dim FKReferences As SchemaManagement.ForeignKey() = schemaMgr.GetInUseTableLinkedForeignKeyReferences(manyToManyTable.Connection.DatabaseServer, manyToManyTable.Connection.DatabaseName, manyToManyTable.TableName)
 
                 For Each fk As SchemaManagement.ForeignKey In FKReferences
