@@ -74,9 +74,9 @@ Friend Class PagePropertiesGeneralLayoutFileGeneratedFilesPage
 
         safeCodeFileName = directoryName & "\"
         ' For .aspx or .ascx pages the safe file keeps the page extension, e.g. "Home.aspx.vb".
-        If Not notGenerated AndAlso pagePath.EndsWith(".aspx") Then
+        If pagePath.EndsWith(".aspx") Then
             safeCodeFileName += fileName & ".aspx." & CommonUtils.GetCodeFileExtension(ApplicationFunctions.GetApplicationCodeLanguage())
-        ElseIf Not notGenerated AndAlso pagePath.EndsWith(".ascx") Then
+        ElseIf pagePath.EndsWith(".ascx") Then
             safeCodeFileName += fileName & ".ascx." & CommonUtils.GetCodeFileExtension(ApplicationFunctions.GetApplicationCodeLanguage())
         End If
         If File.Exists(pagePath) AndAlso _
