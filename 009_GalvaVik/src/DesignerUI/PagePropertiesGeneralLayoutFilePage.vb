@@ -97,13 +97,15 @@ Namespace DesignerUI
             usrFilePageProperties.RefreshContents()
 
             Dim componentBindingFilePath As String = Designer.FileManager.GetCBFFilePath(filePageID, False)
-            ' FileInfo is built even when the properties file does not exist; its page gets the
-            ' FileInfo either way.
-            Dim fileInfoCBF As New FileInfo(componentBindingFilePath)
+            ' FileInfo is built even when the properties file does not exist; without a path its
+            ' page gets Nothing.
+            Dim fileInfoCBF As FileInfo = Nothing
+            If Not IsNothing(componentBindingFilePath) Then fileInfoCBF = New FileInfo(componentBindingFilePath)
             usrPagePropertiesGeneralLayoutFileComponentBindingFilePage.ComponentBindingFileInfo = fileInfoCBF
             usrPagePropertiesGeneralLayoutFileComponentBindingFilePage.RefreshContents()
 
-            Dim fileInfoLayoutPage As New FileInfo(layoutFilePath)
+            Dim fileInfoLayoutPage As FileInfo = Nothing
+            If Not IsNothing(layoutFilePath) Then fileInfoLayoutPage = New FileInfo(layoutFilePath)
             usrPagePropertiesGeneralLayoutFileGeneratedFilesPage.LayoutPageFileInfo = fileInfoLayoutPage
             usrPagePropertiesGeneralLayoutFileGeneratedFilesPage.RefreshContents()
 
