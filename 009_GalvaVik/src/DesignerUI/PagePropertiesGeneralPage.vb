@@ -55,9 +55,9 @@ Namespace DesignerUI
                     folderPage = New PagePropertiesGeneralFolderPage()
                     folderPage.Dock = System.Windows.Forms.DockStyle.Fill
                     ' Focus moves to the panel before Clear, so it is not left inside the page
-                    ' being removed. Controls.Clear removes the old page but does not dispose it.
+                    ' being removed. ClearGeneralArea removes the old page and disposes it.
                     pnlPagePropertiesGeneralArea.Focus()
-                    pnlPagePropertiesGeneralArea.Controls.Clear()
+                    ClearGeneralArea()
                     pnlPagePropertiesGeneralArea.Controls.Add(folderPage)
                 Else
                     folderPage = CType(pnlPagePropertiesGeneralArea.Controls(0), PagePropertiesGeneralFolderPage)
@@ -77,7 +77,7 @@ Namespace DesignerUI
                         layoutFilePage = New PagePropertiesGeneralLayoutFilePage()
                         layoutFilePage.Dock = System.Windows.Forms.DockStyle.Fill
                         pnlPagePropertiesGeneralArea.Focus()
-                        pnlPagePropertiesGeneralArea.Controls.Clear()
+                        ClearGeneralArea()
                         pnlPagePropertiesGeneralArea.Controls.Add(layoutFilePage)
                     Else
                         layoutFilePage = CType(pnlPagePropertiesGeneralArea.Controls(0), PagePropertiesGeneralLayoutFilePage)
@@ -93,7 +93,7 @@ Namespace DesignerUI
                         htmlFilePage = New PagePropertiesGeneralFilePage()
                         htmlFilePage.Dock = System.Windows.Forms.DockStyle.Fill
                         pnlPagePropertiesGeneralArea.Focus()
-                        pnlPagePropertiesGeneralArea.Controls.Clear()
+                        ClearGeneralArea()
                         pnlPagePropertiesGeneralArea.Controls.Add(htmlFilePage)
                     Else
                         htmlFilePage = CType(pnlPagePropertiesGeneralArea.Controls(0), PagePropertiesGeneralFilePage)
@@ -111,7 +111,7 @@ Namespace DesignerUI
                     htmlFilePage = New PagePropertiesGeneralFilePage()
                     htmlFilePage.Dock = System.Windows.Forms.DockStyle.Fill
                     pnlPagePropertiesGeneralArea.Focus()
-                    pnlPagePropertiesGeneralArea.Controls.Clear()
+                    ClearGeneralArea()
                     pnlPagePropertiesGeneralArea.Controls.Add(htmlFilePage)
                 Else
                     htmlFilePage = CType(pnlPagePropertiesGeneralArea.Controls(0), PagePropertiesGeneralFilePage)
@@ -122,6 +122,16 @@ Namespace DesignerUI
 
             'Refresh the shortcut panel
             pnlShortcutToWebPage.RefreshContents()
+        End Sub
+
+        'Removes and disposes the child page held in the general area
+        Private Sub ClearGeneralArea()
+            Dim oldPages(pnlPagePropertiesGeneralArea.Controls.Count - 1) As System.Windows.Forms.Control
+            pnlPagePropertiesGeneralArea.Controls.CopyTo(oldPages, 0)
+            pnlPagePropertiesGeneralArea.Controls.Clear()
+            For Each oldPage As System.Windows.Forms.Control In oldPages
+                oldPage.Dispose()
+            Next
         End Sub
 
     End Class
