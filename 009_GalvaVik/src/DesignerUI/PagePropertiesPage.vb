@@ -435,11 +435,10 @@ Namespace DesignerUI
                     ' title.
                     If (TabInterface.GetSelectedNodeText.EndsWith(".aspx")) OrElse (TabInterface.GetSelectedNodeText.EndsWith(".ascx")) OrElse (TabInterface.GetSelectedNodeText.EndsWith(".master")) Then
                         tab.Title = TabInterface.GetSelectedNodeText
-                        ' The tooltip takes the tab's old Tag before the next line replaces it
-                        ' with the tree node's Tag. Swapping the two lines would give the tooltip
-                        ' the new value.
-                        tab.ToolTip = CType(mfTemp.objMainTabControl.tabctrlTabs.SelectedTab.Tag, String)
+                        ' The tab's Tag is set to the tree node's Tag first, so the tooltip
+                        ' takes the new value.
                         tab.Tag = alterednode.Tag
+                        tab.ToolTip = CType(mfTemp.objMainTabControl.tabctrlTabs.SelectedTab.Tag, String)
                     End If
                 End If
 
@@ -546,7 +545,9 @@ Namespace DesignerUI
         Friend Sub DoNotReloadCodeEditor()
             Try
                 If Designer.SharedUtils.IsParentAndChild(Instance, Me) Then
-                    _currFileWriteTime = Designer.SharedUtils.UpdateDateIfInFuture(_selectedTreeNode.LayoutFile)
+                    Dim newTag As String = CType(_selectedTreeNode.Tag, String)
+                    If Not IsNothing(_selectedTreeNode.LayoutFile) Then newTag = _selectedTreeNode.LayoutFile.Substring(0, _selectedTreeNode.LayoutFile.Length - 4) + "aspx"
+                    _currFileWriteTime = Designer.SharedUtils.UpdateDateIfInFuture(newTag)
                 End If
             Catch ex As Exception
             End Try
@@ -589,7 +590,7 @@ Namespace DesignerUI
             End If
 
             Dim mfTemp As MainForm = Instance
-            Dim codeEditor As PagePropertiesSourcePage
+            Dim codeEditor As PagePropertiesSourcePage = CType(WorkAreaManager.GetWorkAreaControl(DesignerMainTabControl.PagePropertiesSourcePageName), PagePropertiesSourcePage)
             If mfTemp Is Nothing OrElse mfTemp.objMainTabControl Is Nothing Then Exit Sub
 
             If (_selectedTreeNode.NodeType = DesignerTreeNode.TreeNodeType.Ascx _
@@ -610,6 +611,7 @@ Namespace DesignerUI
                 ' Set for the reload so a nested call during it returns at the top check instead
                 ' of reloading a second time.
                 Me._reloadingCodeEditor = True
+                Try
                 'If the layoutfile does not exist, then the primary file is the aspx file.
                 If Not IsNothing(_selectedTreeNode.LayoutFile) Then
                     ' The layout file's four-letter extension is swapped for aspx, e.g.
@@ -638,7 +640,9 @@ Namespace DesignerUI
                 ' Stored after both branches, so the next reload prompt compares against the time
                 ' seen now, whether or not the editor was reloaded.
                 _currFileWriteTime = Designer.SharedUtils.UpdateDateIfInFuture(newTag)
-                Me._reloadingCodeEditor = False
+                Finally
+                    Me._reloadingCodeEditor = False
+                End Try
             End If
 
         End Sub
@@ -732,7 +736,7 @@ Namespace DesignerUI
                 lbl.Location = New Point(20, 40)
                 lbl.Name = "lblNoSourceView"
                 lbl.Size = New Size(400, 86)
-                lbl.Text = "No code customizations may be done yet for " & _selectedTreeNode.Text & ".  You must first build your application."
+                lbl.Text = "No code customizations may be done yet for " & If(IsNothing(_selectedTreeNode), "this file", _selectedTreeNode.Text) & ".  You must first build your application."
                 mfTemp.objMainTabControl.tabPageClassPage.Controls.Add(lbl)
             End If
 
@@ -759,6 +763,7 @@ Namespace DesignerUI
 
             Dim mfTemp As MainForm = Instance
             If mfTemp Is Nothing OrElse mfTemp.objMainTabControl Is Nothing Then Return
+            Dim refreshFailed As Boolean = False
             Try
                 Cursor.Current = Cursors.WaitCursor
                 If _selectedTreeNode.NodeType = DesignerTreeNode.TreeNodeType.Html _
@@ -836,12 +841,14 @@ Namespace DesignerUI
                 End If
 
             Catch ex As Exception
-                'do nothing
+                refreshFailed = True
+                NeedToRefresh = True
+                CommonUtils.LogEvent("Error while refreshing design and preview tab", "", "PagePropertiesPage.RefreshDesignAndPreviewTab", ex, EventLogEntryType.Error)
             Finally
                 ' NeedToRefresh is Shared, so this clears the pending refresh for every instance.
-                ' It runs on every exit through the Try, including the non-web Exit Sub and
-                ' swallowed errors, but not on the Exit Sub and Return above the Try.
-                NeedToRefresh = False
+                ' It runs on every exit through the Try, including the non-web Exit Sub, but not
+                ' after an error, nor on the Exit Sub and Return above the Try.
+                If Not refreshFailed Then NeedToRefresh = False
             End Try
         End Sub
 
