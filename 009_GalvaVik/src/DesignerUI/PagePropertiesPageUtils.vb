@@ -142,9 +142,9 @@ Namespace DesignerUI
                                 End If
 
                                 ' A quick-selector field with no resolvable target cannot match,
-                                ' and it ends the whole search with False.
+                                ' and the search moves on to the next compositor.
                                 If String.IsNullOrEmpty(redirectURL) Then
-                                    Return False
+                                    Continue For
                                 End If
 
                                 redirectURL = redirectURL.ToLower(System.Globalization.CultureInfo.InvariantCulture)
@@ -358,8 +358,9 @@ Namespace DesignerUI
             End If
 
             If GlobalErrorDialog.ExceptionDialogNeeded(ex) Then
-                Dim dlg As New GlobalErrorDialog(ex)
-                dlg.ShowDialog()
+                Using dlg As New GlobalErrorDialog(ex)
+                    dlg.ShowDialog()
+                End Using
             End If
 
             Return "<font color=""red"">Exception occurred during preview: " + ex.Message + "</font>"
@@ -641,11 +642,14 @@ Namespace DesignerUI
                     End Try
 
                     Try
-                        ' Cache load failures are swallowed, so this path can return Nothing.
+                        ' Cache load failures are swallowed, and an empty definition is returned instead.
                         componentDef = CacheUtils.GetComponentDefinition(cdfName)
                     Catch ex As Exception
 
                     End Try
+                    If componentDef Is Nothing Then
+                        Return New GalvaVik.Designer.Cdf.ComponentDefinition()
+                    End If
                     Return componentDef
 
                 End If
@@ -906,7 +910,6 @@ Namespace DesignerUI
 
                                 '' image file not found;  display a default "no image" file
                                 imagePath = SharedUtils.GetNoImageThumbnailPath()
-                                imagePath = """" + imagePath + """"
                             End If
 
                         End If
@@ -937,8 +940,8 @@ Namespace DesignerUI
             ReplaceASPString(stringToReplace, "<asp:listitem", "<option><!")
             ReplaceASPString(stringToReplace, "<asp:listitem", "<option><!")
             ReplaceASPString(stringToReplace, "<asp:listitem", "<option><!")
-            ReplaceASPString(stringToReplace, "<asp:Image", "<img")
             ReplaceASPString(stringToReplace, "<asp:ImageButton", "<img")
+            ReplaceASPString(stringToReplace, "<asp:Image", "<img")
             ReplaceASPString(stringToReplace, "</asp:listitem", "</option><!")
             ReplaceASPString(stringToReplace, "</asp:listitem", "</option><!")
             ReplaceASPString(stringToReplace, "</asp:listitem", "</option><!")
@@ -1008,7 +1011,7 @@ Namespace DesignerUI
                 If (startIndex >= compareString.Length) Then
                     Exit While
                 End If
-                lastIndexOf = compareString.IndexOf(startTag.ToUpper(), startIndex + 1)
+                lastIndexOf = compareString.IndexOf(startTag.ToUpper(), startIndex)
             End While
         End Sub
 
