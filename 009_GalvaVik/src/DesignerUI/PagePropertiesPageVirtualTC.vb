@@ -207,9 +207,9 @@ Namespace DesignerUI
                 If Not MainForm.Instance Is Nothing Then
                     If Not MainForm.Instance.objMainTabControl Is Nothing Then
                         If Not MainForm.Instance.objMainTabControl.tabctrlTabs Is Nothing Then
-                            If MainForm.Instance.objMainTabControl.tabctrlTabs.SelectedTab.Name = "tabpageDesignAndPreview" Then
+                            If Not MainForm.Instance.objMainTabControl.tabctrlTabs.SelectedTab Is Nothing AndAlso MainForm.Instance.objMainTabControl.tabctrlTabs.SelectedTab.Name = "tabpageDesignAndPreview" Then
                                 Return 0
-                            ElseIf MainForm.Instance.objMainTabControl.tabctrlTabs.SelectedTab.Name = "tabpageLayoutSource" Then
+                            ElseIf Not MainForm.Instance.objMainTabControl.tabctrlTabs.SelectedTab Is Nothing AndAlso MainForm.Instance.objMainTabControl.tabctrlTabs.SelectedTab.Name = "tabpageLayoutSource" Then
                                 Return 1
                             End If
                         End If
