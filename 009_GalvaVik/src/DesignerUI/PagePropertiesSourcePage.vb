@@ -20,10 +20,10 @@ Partial Friend Class PagePropertiesSourcePage
 
 #Region "Global Variables"
     ''' <summary>
-    ''' Shared by every instance. The last RefreshContents on any panel sets it, and
-    ''' HasFileBeenModified on all panels reads that value.
+    ''' Held per panel. RefreshContents on this panel sets it, and
+    ''' HasFileBeenModified on this panel reads that value.
     ''' </summary>
-    Private Shared _isReadOnly As Boolean
+    Private _isReadOnly As Boolean
     Private _originalSourceCode As String
     'When the document is first loaded (not refreshed) make sure the tooltip
     'doesn't flash when the mouse enters or the tooltip tries to pop up
@@ -215,6 +215,7 @@ Partial Friend Class PagePropertiesSourcePage
             codeBehindSyntaxEditorInstances.Remove(codeBehindSyntaxEditor)
             ' The old editor's text is cleared before its replacement is created.
             codeBehindSyntaxEditor.Document.Text = ""
+            codeBehindSyntaxEditor.Dispose()
         End If
 
         codeBehindSyntaxEditor = New ActiproSoftware.SyntaxEditor.SyntaxEditor
