@@ -365,20 +365,23 @@ Friend Class PageStyleStep
         contentLength = 0
         Try
             Using client As New CustomWebClient()
-                client.OpenRead(webaddr)
-                ' TryParse leaves contentLength at 0 when the header is missing or not a number,
-                ' and then any existing file passes the length check below.
-                Integer.TryParse(client.ResponseHeaders("Content-Length"), contentLength)
-                Dim contentType As String = client.ResponseHeaders("Content-Type")
-                ' Only responses whose Content-Type starts with "image" are saved, so an HTML
-                ' error page is not written as a thumbnail. A missing Content-Type header throws
-                ' here and ends in the catch.
-                If contentType.StartsWith("image", StringComparison.OrdinalIgnoreCase) Then
-                    client.DownloadFile(webaddr, fileName)
-                    success = True
-                Else
-                    contentLength = 0
-                End If
+                Using responseStream As Stream = client.OpenRead(webaddr)
+                    ' TryParse leaves contentLength at 0 when the header is missing or not a number,
+                    ' and then any existing file passes the length check below.
+                    Integer.TryParse(client.ResponseHeaders("Content-Length"), contentLength)
+                    Dim contentType As String = client.ResponseHeaders("Content-Type")
+                    ' Only responses whose Content-Type starts with "image" are saved, so an HTML
+                    ' error page is not written as a thumbnail. A missing Content-Type header throws
+                    ' here and ends in the catch.
+                    If contentType.StartsWith("image", StringComparison.OrdinalIgnoreCase) Then
+                        Using fileStream As FileStream = File.Create(fileName)
+                            responseStream.CopyTo(fileStream)
+                        End Using
+                        success = True
+                    Else
+                        contentLength = 0
+                    End If
+                End Using
             End Using
         Catch ex As WebException
             success = False
@@ -748,7 +751,11 @@ Friend Class PageStyleStep
                 ' Image.FromFile keeps the file open until the image is disposed, and throws if
                 ' the path is not a readable image.
                 Dim largeImage = Drawing.Image.FromFile(imageUrl)
+                Dim oldImage As Drawing.Image = imgPage.Image
                 imgPage.Image = largeImage
+                If oldImage IsNot Nothing Then
+                    oldImage.Dispose()
+                End If
                 Exit For
             End If
         Next
@@ -1026,14 +1033,16 @@ Friend Class PageStyleStep
                 AppWizardUtils.SetupAppThemeDirection(appDir, newTheme, appWiz.IsRightToLeftLanguage, False, False)
 
                 'Now we can delete the current style directories for the page style that we are about to use.
-                For Each directoryToDelete As String In stlXSubDirs
-                    If System.IO.Directory.Exists(directoryToDelete) Then
-                        'Make sure this directory is writable
-                        PageUtils.IsDirectoryWritable(directoryToDelete, True, True, False, "save", False)
-                        ' Remove the old Source files for the current style.
-                        System.IO.Directory.Delete(directoryToDelete, True)
-                    End If
-                Next
+                If oldTheme <> newTheme Then
+                    For Each directoryToDelete As String In stlXSubDirs
+                        If System.IO.Directory.Exists(directoryToDelete) Then
+                            'Make sure this directory is writable
+                            PageUtils.IsDirectoryWritable(directoryToDelete, True, True, False, "save", False)
+                            ' Remove the old Source files for the current style.
+                            System.IO.Directory.Delete(directoryToDelete, True)
+                        End If
+                    Next
+                End If
                 Dim writeSucceeded As Boolean
                 writeSucceeded = PageUtils.IsWriteAllowed(webConfigSettings.FilePath, True, False, "saved", False)
                 If SharedUtils.IsCameleonTheme(newTheme) Then
