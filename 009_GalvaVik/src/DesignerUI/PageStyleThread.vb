@@ -36,6 +36,7 @@ Namespace DesignerUI
 
             Catch ex As Exception
                 errors.Add(ex.Message)
+                WizardUtils.ShowErrors(_AppWizard.Parent, "Application Wizard", errors)
                 bSuccess = False
 
                 Exit Sub
