@@ -575,6 +575,7 @@ Namespace DesignerUI
                     End Try
                 End If
             Next
+            g.Dispose()
 
             ' For example, a longest name of 120 px gives a 135 px Page column.
             _pagesColWidth = Math.Min(maxNameWidth + SPACE_AFTER, PAGE_WIDTH_MAX)
@@ -898,6 +899,7 @@ Namespace DesignerUI
                 End If
 
             Next row
+            g.Dispose()
 
             ' Same sizing rule as dgPages_Resize, applied to the new widest text.
             _permissionsColWidth = CInt(maxPermsWidth)
@@ -986,12 +988,14 @@ Namespace DesignerUI
             If tbxQty.Text.Trim() = "" Then
                 _pageSize = ROLES_QTY_NON_SPECIFIED
             Else
-                If Not Integer.TryParse(tbxQty.Text.Trim(), _pageSize) OrElse _pageSize < 0 Then
+                Dim parsedQty As Integer
+                If Not Integer.TryParse(tbxQty.Text.Trim(), parsedQty) OrElse parsedQty < 0 Then
                     'Bug 34315
                     MessageBox.Show("Please enter a number between 0 and " + Integer.MaxValue.ToString() + ".", "Invalid Maximum Roles", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     'End Bug 34315
                     Return
                 End If
+                _pageSize = parsedQty
             End If
             If _pageSize = 0 Then _pageSize = ROLES_QTY_NON_SPECIFIED
 
