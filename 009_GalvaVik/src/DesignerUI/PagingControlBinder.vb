@@ -92,10 +92,12 @@ Namespace DesignerUI
         Private Sub CreatePaginationButtonList(ByVal initialButtonValue As String, ByVal initialTypeValue As String)
             Me.PopulateButtonList(initialButtonValue, Binder.FullLayoutPath, cmbPaginationButton)
 
-            ' This is decided once, at load, from the stored type. The type combo's change handler
-            ' only toggles the instructions label.
+            ' This is decided at load from the stored type, and again by the type combo's change
+            ' handler whenever the selected type changes.
             If cmbPaginationButton.Items.Count = 0 OrElse Not PaginationTypeRequireButton(initialTypeValue) Then
                 cmbPaginationButton.Enabled = False
+            Else
+                cmbPaginationButton.Enabled = True
             End If
 
         End Sub
@@ -127,6 +129,11 @@ Namespace DesignerUI
             Else
                 lblPageSizeInstuctions.Visible = False
             End If
+            Dim selectedTypeValue As String = ""
+            If Not cmbPaginationType.SelectedItem Is Nothing Then
+                selectedTypeValue = cmbPaginationType.SelectedItem.value
+            End If
+            cmbPaginationButton.Enabled = cmbPaginationButton.Items.Count > 0 AndAlso PaginationTypeRequireButton(selectedTypeValue)
         End Sub
     End Class
 
