@@ -33,7 +33,10 @@ Class PanelTypeStep
     Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
         ' An empty path leaves the thumbnail blank.
         If PageBuilderWizardDialog.Instance.ThumbnailPath <> "" Then
-            Dim thumbnailImag As New Bitmap(PageBuilderWizardDialog.Instance.ThumbnailPath)
+            Dim thumbnailImag As Bitmap
+            Using fileImag As New Bitmap(PageBuilderWizardDialog.Instance.ThumbnailPath)
+                thumbnailImag = New Bitmap(fileImag)
+            End Using
             pbxThumbnail.Image = thumbnailImag
         End If
 
