@@ -237,6 +237,7 @@ Partial Friend Class PropertiesBinder
             pb = AddPropertiesBinderRow(parentControl, "usrPropertiesBinderRow" & nameCount, name, value, dropDownType, top)
             ' Rows are stacked with no gap; each row starts at the previous row's bottom.
             top = pb.Bounds.Bottom
+            nameCount += 1
         Next
 
         ' add one blank property for obvious user entry point
@@ -305,6 +306,7 @@ Partial Friend Class PropertiesBinder
 
                 If TypeOf c Is PropertiesBinderRow AndAlso .Count > index Then
                     .RemoveAt(index)
+                    c.Dispose()
                 End If
             Next
         End With
@@ -326,6 +328,7 @@ Partial Friend Class PropertiesBinder
 
             .Remove(c)
         End With
+        c.Dispose()
     End Sub
 
     ''' <summary>
