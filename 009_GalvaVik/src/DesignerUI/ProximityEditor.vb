@@ -200,7 +200,7 @@ SetupContextMenu:
             ' Aliases are compared without regard to case. When qdef is Nothing or nothing
             ' matches, the alias is returned as given.
             If BaseClasses.Utils.StringUtils.InvariantLCase(tableAliasName) = BaseClasses.Utils.StringUtils.InvariantLCase(aliasName) Then
-                Dim theTableName As String = CStr(qdef.tableAliases.Item(aliasName))
+                Dim theTableName As String = CStr(qdef.tableAliases.Item(tableAliasName))
                 Return theTableName
             End If
         Next
