@@ -98,11 +98,14 @@ Namespace DesignerUI
 				End If
 
 			End If
-			' Runs even when the node was already in Nodes; Add throws on a duplicate lower-cased
-			' text.
-			_children.Add(StringUtils.InvariantLCase(node.Text), node)
+			' Indexed also when the caller has already put the node in Nodes (DesignerTreeNode
+			' inserts it at its place first); a node indexed before keeps its entry.
+			If Not _children.ContainsKey(StringUtils.InvariantLCase(node.Text)) Then
+				_children.Add(StringUtils.InvariantLCase(node.Text), node)
+			End If
 			' A node added again during a refresh survives the next Prune.
 			node.IsDirty = False
+			Return node
 
 		End Function
 
