@@ -41,7 +41,7 @@ Namespace DesignerUI
 
 				parentNode.Nodes.GetEnumerator().Reset()
 
-				If pruneParentNode AndAlso IsNothing(parentNode.Nodes.GetEnumerator().Current) AndAlso parentNode.IsDirty Then
+				If pruneParentNode AndAlso parentNode.Nodes.Count = 0 AndAlso parentNode.IsDirty Then
 					parentNode.Prune()
 				Else
 					parentNode.IsDirty = False
