@@ -657,7 +657,7 @@ Partial Class QueryPanel
         ' The clause or button number is read from the end of the control name, so every generated
         ' name must end in its number. A name with no trailing digit gives an empty group, and the
         ' callers' Integer.Parse then throws.
-        Dim regClauseID As New Regex("^.*(\d+)$")
+        Dim regClauseID As New Regex("^.*?(\d+)$")
         Dim name As String
         Dim match As Match
         Dim grp As Group
@@ -750,6 +750,8 @@ Partial Class QueryPanel
         If Not queryDef Is Nothing Then
             whereClauses = queryDef.whereClauses.Count
             PopulateWhereClauseTables(queryDef)
+        Else
+            Me.WhereClauseTables.Clear()
         End If
 
         If Not queryDef Is Nothing Then
@@ -1380,6 +1382,7 @@ Partial Class QueryPanel
                     If hasWhereClause Then
 
                         tbf = Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(rc.GetAttribute("Table", Nothing))
+                        If tbf Is Nothing Then Continue For
                         Dim fks As ArrayList = tbf.GetForeignKeys(False, ForeignKey.ForeignKeyType.Explicit)
                         For Each fk As ForeignKey In fks
                             If Me._currentBindingControl.GetAttribute("Table") = fk.ParentTable Then
