@@ -276,8 +276,15 @@ Partial Friend Class QueryWizard
                 joinsListTypes(0) = New Cdf.Generated.JoinsListType
                 joinsListTypes(0).Join = joinList.ToArray()
                 ' Added to handle IS-1124
-                joinsListTypes(0).TableToJoin = Me.CurrentControlCBF.Joins(0).TableToJoin
-                joinsListTypes(0).TableToJoinAlias = Me.CurrentControlCBF.Joins(0).TableToJoinAlias
+                If Me.CurrentControlCBF.Joins Is Nothing Then
+                    If _joinStep.SelectedModifiedJoinList.Count > 0 Then
+                        joinsListTypes(0).TableToJoin = _joinStep.SelectedModifiedJoinList.Item(_joinStep.SelectedModifiedJoinList.Count - 1).ToTable.TableName
+                        joinsListTypes(0).TableToJoinAlias = _joinStep.SelectedModifiedJoinList.Item(_joinStep.SelectedModifiedJoinList.Count - 1).ToTableAlias
+                    End If
+                Else
+                    joinsListTypes(0).TableToJoin = Me.CurrentControlCBF.Joins(0).TableToJoin
+                    joinsListTypes(0).TableToJoinAlias = Me.CurrentControlCBF.Joins(0).TableToJoinAlias
+                End If
             End If
 
             'save second Join step
@@ -473,7 +480,9 @@ Partial Friend Class QueryWizard
                     ' The old field's quoted UI name inside the title is swapped for the new one.
                     ' A title holding "Amount" becomes one holding "Total" when ValueData moves
                     ' from Amount to Total; titles without the quoted name keep their text.
-                    chartcbf.CreateOrUpdatePassthroughAttribute("Formula:ChartTitle", chartTitle.Replace("""" & uiChartValueField & """", """" & uiFirstValueField & """"))
+                    If chartTitle IsNot Nothing Then
+                        chartcbf.CreateOrUpdatePassthroughAttribute("Formula:ChartTitle", chartTitle.Replace("""" & uiChartValueField & """", """" & uiFirstValueField & """"))
+                    End If
                 End If
 
                 ' The label field is matched on the plain Field name, not the alias, and the
@@ -495,7 +504,9 @@ Partial Friend Class QueryWizard
                     Dim chartTitle As String = chartcbf.GetPropertyString("Formula:ChartTitle", False, Nothing)
                     chartcbf.CreateOrUpdatePassthroughAttribute("Formula:IndexLabel", firstDataField)
                     chartcbf.CreateOrUpdatePassthroughAttribute("Formula:IndexTitle", """" & uiFirstDataField & """")
-                    chartcbf.CreateOrUpdatePassthroughAttribute("Formula:ChartTitle", chartTitle.Replace("""" & uiChartDataField & """", """" & uiFirstDataField & """"))
+                    If chartTitle IsNot Nothing Then
+                        chartcbf.CreateOrUpdatePassthroughAttribute("Formula:ChartTitle", chartTitle.Replace("""" & uiChartDataField & """", """" & uiFirstDataField & """"))
+                    End If
                 End If
 
             End If
@@ -1825,7 +1836,7 @@ Partial Friend Class QueryWizard
                 Return column.UniqueName
             End If
         Catch ex As Exception
-            Throw New Exception(ex.InnerException.ToString())
+            Throw New Exception(If(ex.InnerException Is Nothing, ex.ToString(), ex.InnerException.ToString()), ex)
         End Try
     End Function
 
