@@ -212,6 +212,8 @@ Friend Class QuickNavigationTree
                 Me.Close()
                 If imageToolTip.Visible Then imageToolTip.Hide()
             Catch ex As Exception
+                If imageToolTip.Visible Then imageToolTip.Hide()
+                Throw
             End Try
         Finally
             isClosing = False
