@@ -97,7 +97,7 @@ Namespace DesignerUI
                     End If
                 Next
                 If Not tabledef Is Nothing Then
-                    tabledef.TableAlias = oldQueryName
+                    tabledef.TableAlias = txtNewQueryName.Text
                     PageBuilderWizardDialog.Instance.DBTables.Remove(oldKey)
                     PageBuilderWizardDialog.Instance.DBTables.Add(txtNewQueryName.Text, tabledef)
                 End If
