@@ -287,10 +287,16 @@ Namespace DesignerUI
         ''' Resets per-component state so the next Refresh starts with an empty _checkBoxControls.
         ''' </summary>
         Public Sub Initialize() Implements IFormulaPanel.Initialize
+            For Each cb1 As CheckBox In _checkBoxControls.Values
+                RemoveHandler cb1.CheckedChanged, AddressOf CheckedChanged
+                Me.Controls.Remove(cb1)
+                cb1.Dispose()
+            Next
             _Comp = Nothing
             _prevResetControlsInStr = ""
             _checkBoxControls = New Dictionary(Of String, CheckBox)
-            _prevAutoPostBackVal = ""
+            _prevAutoPostBackVal = Nothing
+            _haveSetAutoPostBack = False
         End Sub
 
         ''' <summary>
@@ -323,6 +329,7 @@ Namespace DesignerUI
 
             If _haveSetAutoPostBack Then
                 isDirty = True
+                _haveSetAutoPostBack = False
             End If
 
             Dim ResetControlsValue As String = GetCurrentResetControlInString()
