@@ -94,8 +94,8 @@ Partial Friend Class ResourcePickerDropDownList
             ' method's own Catch and is only logged.
             Dim currentDesignerUICulture As String = CStr(SessionState.Item("DesignerUICulture"))
             If currentDesignerUICulture Is Nothing Then
-                Throw New ArgumentNullException("Cannot determine current culture:" & _
-                                                "SessionState.Item:DesignerUICulture", _
+                Throw New ArgumentNullException("SessionState.Item:DesignerUICulture", _
+                                                "Cannot determine current culture: " & _
                                                 "Designer internal error")
             End If
             culture = New System.Globalization.CultureInfo(currentDesignerUICulture)
@@ -187,8 +187,9 @@ Partial Friend Class ResourcePickerDropDownList
         Dim dictionaryEntry As DictionaryEntry = Nothing
 
         If Not IsNothing(cmbResourceList.SelectedItem) Then
-            If cmbResourceList.SelectedItem.GetType Is GetType(DictionaryEntry) Then
-                dictionaryEntry = CType(cmbResourceList.SelectedItem, DictionaryEntry)
+            If TypeOf cmbResourceList.SelectedItem Is System.Web.UI.WebControls.ListItem Then
+                Dim selectedKey As String = CType(cmbResourceList.SelectedItem, System.Web.UI.WebControls.ListItem).Value
+                dictionaryEntry = New DictionaryEntry(selectedKey, selectedKey)
             End If
         End If
 
