@@ -90,15 +90,19 @@ Partial Class RoleManagerConfigStep
 
         ''' <summary>
         ''' Cookie attributes are written only when cacheRolesInCookie is exactly "true"; otherwise
-        ''' the element carries just enabled and defaultProvider. Values are inserted without XML
+        ''' the element carries just enabled and defaultProvider, each only when not empty. Values are inserted without XML
         ''' escaping, so a quote or ampersand in a value makes the LoadXml in UpdateConnection fail.
         ''' Providers are written in list order.
         ''' </summary>
         Friend Function GetCompoundString() As String
             Dim roleString As String
             roleString = "<roleManager " & Environment.NewLine
-            roleString = roleString & "enabled=""" & enabled & """ " & Environment.NewLine
-            roleString = roleString & "defaultProvider=""" & defaultProvider & """"
+            If enabled <> "" Then
+                roleString = roleString & "enabled=""" & enabled & """ " & Environment.NewLine
+            End If
+            If defaultProvider <> "" Then
+                roleString = roleString & "defaultProvider=""" & defaultProvider & """"
+            End If
             If cacheRolesInCookie = trueValue Then
                 roleString = roleString & " cacheRolesInCookie=""" & cacheRolesInCookie & """ " & Environment.NewLine
                 roleString = roleString & "cookieName=""" & cookieName & """ " & Environment.NewLine
@@ -237,11 +241,12 @@ Partial Class RoleManagerConfigStep
         End Function
 
         ''' <summary>
-        ''' Copies only these six fields. scopeName and cacheRefreshInterval keep the values already
-        ''' in the target.
+        ''' Copies these eight fields, scopeName and cacheRefreshInterval included.
         ''' </summary>
         Friend Sub Equal(ByVal pr As MyRoleProvider)
             Me.applicationName = pr.applicationName
+            Me.scopeName = pr.scopeName
+            Me.cacheRefreshInterval = pr.cacheRefreshInterval
             Me.connectionStringName = pr.connectionStringName
             Me.name = pr.name
             Me.type = pr.type
@@ -840,7 +845,7 @@ CheckedDuplicateName:
 
         'If Default Role Provider name doesn't match any Provider, throw an error for the user
         'to Set any role provider as default.
-        If roleManager.defaultProvider <> roleManager.providers(0).name Then
+        If roleManager.providers.Count = 0 OrElse roleManager.defaultProvider <> roleManager.providers(0).name Then
             ' Relies on the default sitting at providers(0), as SetDefaultProvider arranges.
             If MessageBox.Show("The default role provider name does not match any role provider. The Authorization Manager cannot be used without a default role provider." & Environment.NewLine & Environment.NewLine & _
                     " Please set any role provider as Default before proceeding. Do you wish to proceed?", "Configuration Error", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.No Then
@@ -880,9 +885,9 @@ CheckedDuplicateName:
         _isListUpdating = True
         Dim x As New System.Xml.XmlDocument
         Try
-            ' An empty default writes a bare <roleManager />, which drops all providers and cookie
-            ' settings.
-            If roleManager.defaultProvider = "" Or roleManager.defaultProvider.Length = 0 Then
+            ' An empty default with an empty enabled value writes a bare <roleManager />, which drops
+            ' all providers and cookie settings.
+            If roleManager.defaultProvider = "" And roleManager.enabled = "" Then
                 x.LoadXml("<roleManager />")
             Else
                 x.LoadXml(roleManager.GetCompoundString())
@@ -1004,7 +1009,7 @@ CheckedDuplicateName:
         End If
         For i As Integer = 0 To rolesConnectionStrings.Count - 1
             ' The first entry whose rebuilt text equals the displayed text is the one edited.
-            If lbxRoleProviderConnectionStrings.SelectedItem.ToString = rolesConnectionStrings(i).GetCompoundString Then
+            If lbxRoleProviderConnectionStrings.SelectedItem.ToString = rolesConnectionStrings(i).GetCompoundString OrElse lbxRoleProviderConnectionStrings.SelectedItem.ToString = rolesConnectionStrings(i).GetCompoundString & providerToEdit Then
                 selItemIndex = i
                 Exit For
             End If
@@ -1037,7 +1042,7 @@ CheckedDuplicateName:
         If Me.lbxRoleProviderConnectionStrings.SelectedIndices.Count = 1 Then
             Dim selItemIndex As Integer = lbxRoleProviderConnectionStrings.SelectedIndex
             For Each cString As RoleConnString In rolesConnectionStrings
-                If lbxRoleProviderConnectionStrings.SelectedItem = cString.GetCompoundString Then
+                If lbxRoleProviderConnectionStrings.SelectedItem.ToString = cString.GetCompoundString OrElse lbxRoleProviderConnectionStrings.SelectedItem.ToString = cString.GetCompoundString & providerToEdit Then
                     ' Removing inside For Each works only because the loop exits at once;
                     ' continuing the loop would throw.
                     rolesConnectionStrings.Remove(cString)
@@ -1201,6 +1206,7 @@ CheckedDuplicateName:
                 If Not prsdString = notFound Then
                     rcString.name = prsdString
                 Else
+                    rcString.name = ""
                     rcString.doNotReconstruct = True
                     rcString.compoundString = cString
                 End If
@@ -1215,6 +1221,9 @@ CheckedDuplicateName:
                     ' This clears doNotReconstruct even when the name was missing above, so such
                     ' an entry is rebuilt under the default name.
                     rcString.doNotReconstruct = False
+                    If GetValue("name", cString) = notFound Then
+                        rcString.name = New RoleConnString().name
+                    End If
                 ElseIf prsdString = notFound Then
                     rcString.doNotReconstruct = True
                     rcString.compoundString = cString
