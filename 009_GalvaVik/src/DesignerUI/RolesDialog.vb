@@ -423,6 +423,7 @@ Friend Class RolesDialog
     End Property
 
     Private Sub SaveBindings()
+        Value = OriginalValue
         RequiredRoles = SecuritySettings1.GetRequiredRolesFromUI()
 
         If _Changed OrElse SecuritySettings1.Changed OrElse (_OriginalRoles <> RequiredRoles) Then
@@ -467,13 +468,13 @@ Friend Class RolesDialog
         If tbxQty.Text.Trim() = "" Then
             _pageSize = 1000
         Else
-            ' On failure, TryParse stores 0 in _pageSize, so after the error message the field no
-            ' longer holds the previous limit.
-            Dim parse As Boolean = Integer.TryParse(tbxQty.Text.Trim(), _pageSize)
-            If Not parse OrElse _pageSize < 0 Then
+            Dim parsedQty As Integer
+            Dim parse As Boolean = Integer.TryParse(tbxQty.Text.Trim(), parsedQty)
+            If Not parse OrElse parsedQty < 0 Then
                 System.Windows.Forms.MessageBox.Show("Please enter a number between 0 and " + System.Int32.MaxValue.ToString + ".", "Invalid Maximum Roles", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
+            _pageSize = parsedQty
         End If
         ' A blank or zero Max means 1000 roles.
         If _pageSize = 0 Then _pageSize = 1000
@@ -484,7 +485,7 @@ Friend Class RolesDialog
             _searchString = tbxPattern.Text.Trim()
         End If
 
-        ' Value is updated here with semicolons, before OK. Cancel restores OriginalValue.
+        ' Value is updated here with semicolons, before OK. Cancel and OK restore OriginalValue first.
         RequiredRoles = removeTags(_requiredRoles)
         RequiredRoles = RequiredRoles.Replace(",", ";")
         Value = RequiredRoles
