@@ -496,7 +496,8 @@ Partial Friend Class RolesTableStep
         hasMissingFields = True
         MessageBox.Show("Please select a table in Roles step.", "Missing Fields", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         e.Cancel = True
-      ElseIf Not IsNothing(tblDBGroup.cmbTable.SelectedItem) Then
+      End If
+      If Not e.Cancel AndAlso _configuredRolesTable <> "" AndAlso Not IsNothing(tblDBGroup.cmbTable.SelectedItem) AndAlso Not InvariantUCase(DirectCast(tblDBGroup.cmbTable.SelectedItem, RichListItem).Value).Equals(InvariantUCase(_configuredRolesTable)) Then
         If _configuredRolesTable <> "" AndAlso Not IgnoreWarningMessage Then
           Dim warningMessage As String = "Do you wish to reset the Roles table?" & vbCrLf & vbCrLf & "Note: Some controls may have security set at the individual control level and resetting the Roles table will cause them to work improperly.  Please use the Properties dialog to reset security for these controls individually."
           If MessageBox.Show(warningMessage, "Warning", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) <> DialogResult.Yes Then
