@@ -414,6 +414,7 @@ Partial Friend Class SPSecuritySettings
             'we fake requredRoles here
             Me._requredRolesList.Add("All Sites | Everyone")
             Dim cnode As TreeNode = AddNode(bnode.Nodes, "Everyone")
+            Me.mstvRoles.ResumeLayout()
             If Not cnode Is Nothing Then
                 cnode.EnsureVisible()
                 cnode.Checked = True
@@ -527,6 +528,7 @@ Partial Friend Class SPSecuritySettings
                 End If
             Next
             Me.mstvRoles.ExpandAll()
+            Me.mstvRoles.ResumeLayout()
             If LicenseFeatures.IsFeatureEnabled(Features.SharePoint) = False AndAlso Not SecurityWizard.isInWizard Then
                 Me.mstvRoles.Enabled = False 'this is a short cut to prevent the user from 
             Else
@@ -761,8 +763,9 @@ Partial Friend Class SPSecuritySettings
         If _ignoreEvents = True Then 'nodeClicked event is raising in this case, but e.Node = null
             'and we should ignore it and return
             _ignoreEvents = False
-            ' Root nodes stop here, while deeper nodes still go on to update their check state.
-            If e.Node.Parent Is Nothing Then
+            ' Root nodes and expand/collapse glyph clicks stop here, while other clicks on deeper
+            ' nodes still go on to update their check state.
+            If e.Node.Parent Is Nothing OrElse Me.mstvRoles.HitTest(e.X, e.Y).Location = TreeViewHitTestLocations.PlusMinus Then
                 Return
             End If
         End If
