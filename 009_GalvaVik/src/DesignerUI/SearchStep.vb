@@ -54,7 +54,9 @@ Namespace DesignerUI
                     cbxCaseSensitive.Checked = PageBuilderWizardDialog.Instance.SearchIsCaseSensitive
                 End If
 
-                CurrentWizard.FinishEnabled = True
+                If IsNothing(CurrentWizard) = False Then
+                    CurrentWizard.FinishEnabled = True
+                End If
                 ResumeLayout(True)
             Catch ex As Exception
                 ' Errors are shown to the user and not rethrown, so the step stays open after a
