@@ -310,6 +310,7 @@ Friend Class SecurityBinder
 			End If
 		Finally
 			_ignoreEvents = False
+			BindingWizard.Instance.Cursor = Cursors.Default
 		End Try
 	End Sub
 
@@ -545,7 +546,7 @@ Friend Class SecurityBinder
 			Return newString
 		ElseIf originalString.IndexOf("</") = -1 And originalString.Length > 0 Then
 			originalString = "<PRoles>" + originalString + "</PRoles>"
-		ElseIf originalString.Trim.IndexOf("<") > 1 Then
+		ElseIf originalString.Trim.IndexOf("<") > 0 Then
 			If originalString.IndexOf("<PRoles>") = -1 Then
 				originalString = "<PRoles>" + _
 								 originalString.Substring(0, originalString.IndexOf("<")) + "</PRoles>" + _
@@ -971,14 +972,17 @@ Friend Class SecurityBinder
 	Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
 		' An empty or zero Max means 1000 roles. A negative or non-numeric value is rejected and
 		' leaves the list as it is.
+		Dim qty As Integer
 		If tbxQty.Text.Trim = "" Then
 			_pageSize = 1000
-		ElseIf Not Integer.TryParse(tbxQty.Text.Trim, _pageSize) OrElse (_pageSize < 0) Then
+		ElseIf Not Integer.TryParse(tbxQty.Text.Trim, qty) OrElse (qty < 0) Then
 			MessageBox.Show("Please enter a number between 0 and " + Integer.MaxValue.ToString() + ".", _
 							"Invalid Maximum Roles", _
 							MessageBoxButtons.OK, _
 							MessageBoxIcon.Error)
 			Return
+		Else
+			_pageSize = qty
 		End If
 		If _pageSize = 0 Then
 			_pageSize = 1000
@@ -1004,7 +1008,7 @@ Friend Class SecurityBinder
 		Dim previousSize As Integer = _pageSize
 		' Text that does not parse keeps the previous page size, so SecurityRolesQty is always
 		' stored as an integer.
-		If Not Integer.TryParse(tbxQty.Text, _pageSize) Then
+		If Not Integer.TryParse(tbxQty.Text, _pageSize) OrElse (_pageSize < 0) Then
 			_pageSize = previousSize
 		End If
 
