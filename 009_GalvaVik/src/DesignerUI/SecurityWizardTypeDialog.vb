@@ -81,7 +81,7 @@ Partial Class SecurityWizardTypeDialog
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
         If m.Msg = WM_SYSCOMMAND Then
             Dim command As Integer
-            command = m.WParam.ToInt32()
+            command = m.WParam.ToInt32() And &HFFF0
             ' Only closes from the title-bar box, the system menu or Alt+F4 arrive here. A Close()
             ' call in code skips this clearing. It runs before the base handler, so before
             ' FormClosing.
