@@ -129,8 +129,9 @@ Friend Class SeeAlso
             Return
         End If
 
-        Dim dialog As SecurityWizardTypeDialog = New SecurityWizardTypeDialog
-        dialog.ShowDialog(Me)
+        Using dialog As SecurityWizardTypeDialog = New SecurityWizardTypeDialog
+            dialog.ShowDialog(Me)
+        End Using
     End Sub
 
     ''' <summary>
