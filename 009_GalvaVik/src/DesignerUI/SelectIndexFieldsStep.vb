@@ -97,10 +97,10 @@ Partial Public Class SelectIndexFieldsStep
 
     Friend Property NumberOfBar() As Integer
         Get
-            ' Priority is the cluster's periods shown when the wizard has a cluster, then the
+            ' Priority is the cluster's periods shown when the wizard and this step both have a cluster, then the
             ' wizard's Top when 0 or more, then the value stored through the setter. TryParse
             ' yields 0 for text that is not an integer.
-            If _CurrentWizard IsNot Nothing AndAlso _CurrentWizard.Cluster IsNot Nothing Then
+            If _CurrentWizard IsNot Nothing AndAlso _CurrentWizard.Cluster IsNot Nothing AndAlso _Cluster IsNot Nothing Then
                 Dim value As Integer
                 Integer.TryParse(_Cluster.PeriodsShown, value)
                 Return value
@@ -1372,7 +1372,7 @@ Partial Public Class SelectIndexFieldsStep
     Private Sub AdjustWidthComboBox_DropDown(sender As Object, ByVal e As EventArgs) Handles cbxTable.DropDown, cbxField2.DropDown, cbxField.DropDown, cbxTable2.DropDown
         Dim senderComboBox As Windows.Forms.ComboBox = CType(sender, Windows.Forms.ComboBox)
         Dim width As Integer = senderComboBox.DropDownWidth
-        Dim g As Graphics = senderComboBox.CreateGraphics()
+        Using g As Graphics = senderComboBox.CreateGraphics()
         Dim font As Font = senderComboBox.Font
         Dim vertScrollBarWidth As Integer =
             If(senderComboBox.Items.Count > senderComboBox.MaxDropDownItems,
@@ -1385,6 +1385,7 @@ Partial Public Class SelectIndexFieldsStep
                 width = newWidth
             End If
         Next
+        End Using
         senderComboBox.DropDownWidth = width
     End Sub
 
