@@ -192,7 +192,7 @@ Friend Class SelfBinder
         lblGenFilePath.Text = appPath & gennedNamespace & gennedAspxAscxExtension
 
         '' Safe file path
-        If Not _currentType.Equals("Master") Then
+        If Not String.Equals(_currentType, "Master") Then
             ' With a code language other than VB or C#, both labels keep their previous text.
             If ApplicationFunctions.GetApplicationCodeLanguage() = CodeLanguage.VB Then
                 lblSafePath.Text = appPath + ComponentDef.GetSelfAttribute("Name", Nothing) + gennedAspxAscxExtension + FILE_EXTENSION_VB
@@ -406,7 +406,7 @@ Friend Class SelfBinder
                             Next
                     End Select
                 End If
-                ' The labels are refreshed for the new type only once the deletion has been
+                ' When files exist, the labels are refreshed for the new type only once the deletion has been
                 ' accepted.
                 SetGennedFileLabels()
                 Binder.RaiseComponentChangedEvent = True
@@ -430,6 +430,7 @@ Friend Class SelfBinder
             End If
         Else
             ' Files not generated yet; change type and regenerate.
+            SetGennedFileLabels()
             Binder.AppExplorerTreeNeedsRefresh = True
         End If
     End Function
@@ -516,10 +517,9 @@ Friend Class SelfBinder
                     ' strip all subdirs from the file name
                     Dim lastSlashIdx As Integer = fileName.LastIndexOf("\")
                     ' Keeps everything before the last backslash, e.g. "Pages\Orders\Orders.html"
-                    ' gives "Pages\Orders". A layout at the application root has no backslash, so
-                    ' Substring throws, the empty Catch swallows it, and Layout stays updated
-                    ' while GenerateDirectory keeps its old value.
-                    genDirTemp = fileName.Substring(lastIndexStartIndex, lastSlashIdx - lastIndexStartIndex)
+                    ' gives "Pages\Orders". A layout at the application root has no backslash and
+                    ' gives an empty directory.
+                    genDirTemp = fileName.Substring(lastIndexStartIndex, Math.Max(lastSlashIdx, 0) - lastIndexStartIndex)
                     compDef.UpdateSelfAttribute("GenerateDirectory", genDirTemp)
                 Catch ex As Exception
                 End Try
