@@ -36,7 +36,7 @@ Partial Class SendEmailBinder
         'SendEmailBinder
         '
         Me.Controls.Add(Me.ButtonPropertiesPanel1)
-        Me.Name = "RedirectURLBinder"
+        Me.Name = "SendEmailBinder"
         Me.Size = New System.Drawing.Size(636, 536)
         Me.ResumeLayout(False)
         Me.ButtonPropertiesPanel1.SendEmailActionClick()
