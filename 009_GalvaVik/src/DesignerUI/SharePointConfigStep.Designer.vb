@@ -45,7 +45,7 @@ Partial Class SharePointConfigStep
         '
         Me.wsSPGroup.Cursor = System.Windows.Forms.Cursors.Default
         Me.wsSPGroup.Location = New System.Drawing.Point(10, 55)
-        Me.wsSPGroup.Name = "tblDBGroup"
+        Me.wsSPGroup.Name = "wsSPGroup"
         Me.wsSPGroup.Size = New System.Drawing.Size(780, 224)
         Me.wsSPGroup.TabIndex = 3
         Me.wsSPGroup.Anchor = System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right
