@@ -349,11 +349,13 @@ check_db_selection:
         End If
         ' This cast requires the step to be hosted in a SecurityWizard that has a step named
         ' "Step3".
-        Dim secWizard As SecurityWizard = CType(Wizard, SecurityWizard)
-        Dim pgSecStep As DesignerUI.PagesSecurityStep = CType(secWizard.GetStep("Step3"), PagesSecurityStep)
-        ' The flag is inverted on every change of this button, and one switch between sources
-        ' fires this handler once.
-        pgSecStep.ForceInitializeOfRolesTree = Not pgSecStep.ForceInitializeOfRolesTree
+        If SecurityWizard.isInWizard Then
+            Dim secWizard As SecurityWizard = CType(Wizard, SecurityWizard)
+            Dim pgSecStep As DesignerUI.PagesSecurityStep = CType(secWizard.GetStep("Step3"), PagesSecurityStep)
+            ' The flag is inverted on every change of this button, and one switch between sources
+            ' fires this handler once.
+            pgSecStep.ForceInitializeOfRolesTree = Not pgSecStep.ForceInitializeOfRolesTree
+        End If
         If rbtnWebServices.Checked Then
             _webServicesSelected = True
             PopulateWebServicesGroup()
