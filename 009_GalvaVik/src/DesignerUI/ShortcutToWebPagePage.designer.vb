@@ -48,6 +48,8 @@ Namespace DesignerUI
 			'pnlMain
 			'
 			Me.pnlMain.Controls.Add(Me.imgLock)
+			Me.pnlMain.Controls.Add(Me.btnCCW)
+			Me.pnlMain.Controls.Add(Me.btnDocumentation)
 			Me.pnlMain.Controls.Add(Me.btnTutorial)
 			Me.pnlMain.Dock = System.Windows.Forms.DockStyle.Fill
 			Me.pnlMain.Location = New System.Drawing.Point(0, 0)
@@ -116,6 +118,7 @@ Namespace DesignerUI
 			'
 			'ShortcutToWebPagePage
 			'
+			Me.Controls.Add(Me.pnlMain)
 			Me.Name = "ShortcutToWebPagePage"
 			Me.Size = New System.Drawing.Size(544, 28)
 			Me.pnlMain.ResumeLayout(False)
