@@ -222,6 +222,7 @@ Namespace DesignerUI
 
 				objMainForm.objTreeView.miCodeCustomizations_Click(Nothing, Nothing)
 			Catch ex As Exception
+				MessageBox.Show(ex.Message)
 			Finally
 				CursorNotBusy()
 			End Try
@@ -232,6 +233,7 @@ Namespace DesignerUI
 				CursorBusy()
 				HelpMenuHandler.OnlineCodeCustomizationTutorial()
 			Catch ex As Exception
+				MessageBox.Show(ex.Message)
 			Finally
 				CursorNotBusy()
 			End Try
