@@ -112,7 +112,8 @@ Namespace DesignerUI
                         If Not (IsNumeric(filtering.ToString())) Then
                             GoTo SetDefault
                         End If
-                        If Integer.Parse(filtering.ToString()) <= 0 Then
+                        Dim topValue As Integer
+                        If Not Integer.TryParse(filtering.ToString(), topValue) OrElse topValue <= 0 Then
                             GoTo SetDefault
                         End If
 
