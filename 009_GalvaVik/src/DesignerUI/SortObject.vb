@@ -44,7 +44,7 @@ Friend Class SortObject
         TableName = tName
         FieldName = fName
         IsHyperlink = isHlink
-        IsOrderSort = isOrderSort
+        Me.IsOrderSort = isOrderSort
     End Sub
 End Class
 End Namespace
