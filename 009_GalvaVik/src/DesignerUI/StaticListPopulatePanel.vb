@@ -537,7 +537,7 @@ Friend Class StaticListPopulatePanel
                             ' Strip the trailing direction word to recover the column name, e.g.
                             ' "Unit Price Asc" gives "Unit Price". The display cell then becomes
                             ' the column's UI name plus " {Txt:Ascending}".
-                            rowValue = rowValue.Replace(_splitValue(_splitValue.Length - 1), "").TrimEnd
+                            rowValue = rowValue.Substring(0, rowValue.Length - _splitValue(_splitValue.Length - 1).Length).TrimEnd
                             For Each column As ColumnDefinition In tabDef.GetColumns
                                 If column.DisplayName = rowValue Then
                                     vaildColmn = True
