@@ -22,6 +22,10 @@ Friend Class StatusDialog
         ' No close box: the dialog closes only through Done or the owner's Close call.
         Me.ControlBox = False
 
+        ' Reading Handle creates the window handle, which Invoke requires before the form has been
+        ' shown.
+        Dim formHandle As IntPtr = Me.Handle
+
         ' Attach a done handler to the thread if it is applicable.
         _callThread = callThread
         If Not IsNothing(_callThread) Then
@@ -31,10 +35,6 @@ Friend Class StatusDialog
             ' lost.
             _callThread.Start()
         End If
-
-        ' Reading Handle creates the window handle, which Invoke requires before the form has been
-        ' shown.
-        Dim formHandle As IntPtr = Me.Handle
     End Sub
 
     Friend Property Message() As String
