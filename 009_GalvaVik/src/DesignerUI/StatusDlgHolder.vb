@@ -17,12 +17,12 @@ Namespace DesignerUI
                     Control.CheckForIllegalCrossThreadCalls = False
                     'Positions the dialog relative to the MainForm and makes the App Wiz its owner
                     Dim frmMain As Main.MainForm = Main.MainForm.Instance
-                    Dim mainFormMiddleX As Double = (frmMain.Location.X + frmMain.Size.Width) / 2
+                    Dim mainFormMiddleX As Double = frmMain.Size.Width / 2
                     Dim mainFormLoc As Point = frmMain.Location
-                    ' For example, a main form at X=100 and width 800 gives a middle of 450. With
-                    ' a dialog 300 wide the result is 450+100-150 = 400.
+                    ' For example, a main form at X=100 and width 800 gives a half width of 400. With
+                    ' a dialog 300 wide the result is 400+100-150 = 350.
                     Dim appWizMiddleX As Integer = CInt(((mainFormMiddleX + mainFormLoc.X) - _StatusDlg.Size.Width / 2))
-                    Dim appWizMiddleY As Integer = (CInt((mainFormLoc.Y + frmMain.Size.Height) / 2 + frmMain.Location.Y - _
+                    Dim appWizMiddleY As Integer = (CInt(frmMain.Size.Height / 2 + frmMain.Location.Y - _
                                                     _StatusDlg.Size.Height / 2))
                     ' Negative positions are clamped so the dialog stays on screen.
                     If appWizMiddleX < 0 Then appWizMiddleX = 2
