@@ -122,7 +122,7 @@ Friend Class AppWizardDlg
 
     Protected Overrides Sub WndProc(ByRef m As Message)
         If m.Msg = WM_SYSCOMMAND Then
-            Select Case m.WParam.ToInt32()
+            Select Case m.WParam.ToInt32() And &HFFF0
                 Case SC_CLOSE
                     ' AndAlso binds tighter than OrElse. This holds when editing, or when a new
                     ' application is being built in edit mode.
