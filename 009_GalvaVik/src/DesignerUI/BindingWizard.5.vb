@@ -62,7 +62,7 @@ Partial Friend Class BindingWizard
     ''' </summary>
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
         If m.Msg = WM_SYSCOMMAND Then
-            Dim that As Integer = m.WParam.ToInt32
+            Dim that As Integer = m.WParam.ToInt32 And &HFFF0
             If that = SC_CLOSE Then
                 Me.btnCancel_Click(Nothing, Nothing)
             End If
