@@ -142,7 +142,7 @@ Friend Class FiltersWizardDialog
     ''' </summary>
     Protected Overrides Sub WndProc(ByRef m As Message)
         If m.Msg = WM_SYSCOMMAND Then
-            If m.WParam.ToInt32 = SC_CLOSE Then
+            If (m.WParam.ToInt32 And &HFFF0) = SC_CLOSE Then
                 Dim schemamgr As SchemaManager = Common.SchemaMgr
                 schemamgr.ClearScannedTables()
             End If
