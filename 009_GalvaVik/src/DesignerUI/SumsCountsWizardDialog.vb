@@ -101,7 +101,7 @@ Partial Friend Class SumsCountsWizardDialog
     If m.Msg = WM_SYSCOMMAND Then
       ' Only the title bar close and the system menu send this; closing through the wizard's own
       ' buttons does not clear the scanned tables here.
-      If m.WParam.ToInt32 = SC_CLOSE Then
+      If (m.WParam.ToInt32 And &HFFF0) = SC_CLOSE Then
         Dim sch As Designer.SchemaManagement.SchemaManager = SchemaManagement.Common.SchemaMgr
         sch.ClearScannedTables()
       End If
