@@ -116,7 +116,7 @@ Namespace DesignerUI
         Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
             If m.Msg = WM_SYSCOMMAND Then
                 Dim id As IntPtr = m.WParam
-                Select Case id.ToInt32
+                Select Case id.ToInt32 And &HFFF0
                     Case SC_CLOSE
                         btnCancel.PerformClick()
                 End Select
