@@ -134,7 +134,7 @@ Class TitleComboBox
             ' which only logs.
             Dim designerUICulture As String = CType(SessionState.Item("DesignerUICulture"), String)
             If designerUICulture Is Nothing Then
-                Throw New ArgumentNullException("Cannot determine current culture:SessionState.Item:DesignerUICulture", "Designer internal error")
+                Throw New ArgumentNullException("SessionState.Item:DesignerUICulture", "Cannot determine current culture: Designer internal error")
             End If
             Dim uiCultureInfo As New CultureInfo(designerUICulture)
 
