@@ -427,7 +427,7 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
       ' be chosen.
       Dim culture As String = CType(Designer.SessionState.Item("DesignerUICulture"), String)
       If culture Is Nothing Then
-        Throw New ArgumentNullException("Cannot determine current culture:SessionState.Item:DesignerUICulture", "Designer internal error")
+        Throw New ArgumentNullException("SessionState.Item:DesignerUICulture", "Cannot determine current culture: Designer internal error")
       End If
       Dim res As ResXResourceSet = Designer.CacheUtils.GetResxResourceManagerForCurrentApp.GetResourceSet(New System.Globalization.CultureInfo(culture), False, False)
       Dim dict As System.Collections.IDictionaryEnumerator = res.GetEnumerator()
@@ -1757,7 +1757,7 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
       _valueList = New SortedList
       Dim culture As String = CType(Designer.SessionState.Item("DesignerUICulture"), String)
       If culture Is Nothing Then
-        Throw New ArgumentNullException("Cannot determine current culture:SessionState.Item:DesignerUICulture", "Designer internal error")
+        Throw New ArgumentNullException("SessionState.Item:DesignerUICulture", "Cannot determine current culture: Designer internal error")
       End If
       Dim res As ResXResourceSet = DirectCast(Designer.CacheUtils.GetResxResourceManagerForCurrentApp.GetResourceSet(New System.Globalization.CultureInfo(culture), False, False), ResXResourceSet)
       Dim dict As System.Collections.IDictionaryEnumerator = res.GetEnumerator()
