@@ -155,17 +155,17 @@ Friend Class ConfirmMigration
             MessageBox.Show("Please select a backup folder.", "Select Folder", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Warning)
             Return (False)
         End If
-        If (backupDir = Me._appPath) Then
+        If (String.Equals(backupDir, Me._appPath, StringComparison.OrdinalIgnoreCase)) Then
             MessageBox.Show("Please select a backup folder that is different from your application folder.", "Select Folder", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Warning)
             Return (False)
         End If
-        If (backupDir.StartsWith(Me._appPath + "\")) Then
+        If (backupDir.StartsWith(Me._appPath + "\", StringComparison.OrdinalIgnoreCase)) Then
             MessageBox.Show("Please select a backup folder that is not below your application folder.", "Select Folder", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Warning)
             Return (False)
         End If
         ' With app "C:\Apps\Shop" and backupDir "C:\Apps", the backup target would be the
         ' application folder itself.
-        If (System.IO.Path.Combine(backupDir, Me._appName) = Me._appPath) Then
+        If (String.Equals(System.IO.Path.Combine(backupDir, Me._appName), Me._appPath, StringComparison.OrdinalIgnoreCase)) Then
             MessageBox.Show("Your application already exists under " + backupDir + " . Please select another folder.", "Select Folder", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Warning)
             Return (False)
         End If
