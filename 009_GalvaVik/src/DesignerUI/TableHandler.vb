@@ -75,9 +75,9 @@ Namespace DesignerUI
                 Dim frmMain As MainForm = MainForm.Instance
                 ' "/" yields a Double, and assigning it to Integer rounds to the nearest whole
                 ' number, with halves going to even. Example: form at X=100, width 800, dialog
-                ' width 300 gives (100+800)/2 + 100 - 150 = 400.
-                Dim x As Integer = (frmMain.Location.X + frmMain.Size.Width) / 2 + frmMain.Location.X - dialog.Size.Width / 2
-                Dim y As Integer = (frmMain.Location.Y + frmMain.Size.Height) / 2 + frmMain.Location.Y - dialog.Size.Height / 2
+                ' width 300 gives 800/2 + 100 - 150 = 350.
+                Dim x As Integer = frmMain.Size.Width / 2 + frmMain.Location.X - dialog.Size.Width / 2
+                Dim y As Integer = frmMain.Size.Height / 2 + frmMain.Location.Y - dialog.Size.Height / 2
                 ' Negative positions are clamped so the dialog never opens past the left or top
                 ' screen edge.
                 If x < 0 Then
