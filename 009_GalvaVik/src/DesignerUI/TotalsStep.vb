@@ -78,7 +78,9 @@ Friend Class TotalsStep
                 _grandTotalsChecked = New Hashtable
             End If
             PopulateFieldPanel()
-            CurrentWizard.FinishEnabled = True
+            If Not IsNothing(CurrentWizard) Then
+                CurrentWizard.FinishEnabled = True
+            End If
             Me.ResumeLayout(True)
         Catch ex As Exception
             WizardUtils.ShowError(Me, CurrentWizardDialog.Text, ex.Message)
