@@ -983,7 +983,7 @@ Friend Class URLParameterEditor
             If tableName <> "" Then
                 Dim currentTable As Designer.SchemaManagement.XmlTableDefinition
 
-                If CInt(BaseClasses.Utils.StringUtils.InvariantUCase(tableName).StartsWith(BaseClasses.Utils.StringUtils.InvariantUCase("TableTable"))) <= 0 Then
+                If CInt(BaseClasses.Utils.StringUtils.InvariantUCase(tableName).StartsWith(BaseClasses.Utils.StringUtils.InvariantUCase("TableTable"))) = 0 Then
                     Dim tableCompAttrGrp As Designer.Cdf.ComponentAttributeGroup
                     ' A failed compositor lookup is treated as no table, leaving both flags False.
                     Try
