@@ -141,6 +141,26 @@ Public Class FileMenuTests
             Return result.Concat(_log).ToArray()
         End Function
 
+        ' The backup step (with a backup, given the folder that holds the application, where the backup would be the
+        ' application itself), Next: whether it is refused and the application is kept, then the messages it shows.
+        Public Function BackupIntoTheFolderAbove(folder As String) As String()
+            Start()
+            Dim result As New List(Of String)
+            OpenInWizard(folder,
+                Sub(dlg, wizard)
+                    Dim backup As MWBackupStep = CType(GetType(MigrationWizard).GetField("_step2", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(wizard), MWBackupStep)
+                    backup.OnShowStep(Nothing)
+                    backup.cbxCreateBackup.Checked = True
+                    backup.tbxBackupDirectory.Text = Path.GetDirectoryName(folder)
+                    Dim shown As Integer = Messages.Length
+                    Dim e As New System.ComponentModel.CancelEventArgs()
+                    GetType(MWBackupStep).GetMethod("MWBackupStep_ValidateStep", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(backup, {backup, e})
+                    result.Add("refused:" & e.Cancel & ", kept:" & File.Exists(Path.Combine(folder, "AppInfo.xml")))
+                    result.AddRange(Messages.Skip(shown))
+                End Sub)
+            Return result.ToArray()
+        End Function
+
         Private Shared Function AppInfoVersion(file As String) As String
             Dim doc As New Xml.XmlDocument()
             doc.Load(file)
@@ -155,6 +175,16 @@ Public Class FileMenuTests
             File.WriteAllText(f, Text.RegularExpressions.Regex.Replace(File.ReadAllText(f), "(<option name=""Version"">\s*<value>|<Version>)11\.1\.0<", "${1}10.2.1<"))
         Next
         Assert.Equal({"wizard:True", "refused:True, open:False, 10.2.1", "wizard:True", "open:True, 11.1.0, page 11.1.0", "migrated:True"}, DesignerInstall.Run(Function(s As MigrationSession) s.OpenOlder(folder)))
+    End Sub
+
+    ' D5: in the migration wizard, the backup step given the folder that holds the application is refused with its own
+    ' message alone; the application is not offered for overwriting.
+    <Fact>
+    Public Sub TheBackupStepRefusesTheFolderHoldingTheApplication()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app-backup", DesignerFixture.AppName))
+        File.WriteAllText(Path.Combine(folder, "AppInfo.xml"), Text.RegularExpressions.Regex.Replace(File.ReadAllText(Path.Combine(folder, "AppInfo.xml")), "(<option name=""Version"">\s*<value>)11\.1\.0<", "${1}10.2.1<"))
+        Assert.Equal({"refused:True, kept:True", "Select Folder: Your application already exists under " & Path.GetDirectoryName(folder) & " . Please select another folder."},
+                     DesignerInstall.Run(Function(s As MigrationSession) s.BackupIntoTheFolderAbove(folder)))
     End Sub
 
 End Class
