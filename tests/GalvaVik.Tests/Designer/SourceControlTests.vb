@@ -45,6 +45,16 @@ Public Class SourceControlTests
             End Try
             Return parts.ToArray()
         End Function
+
+        ' The folders named read-only in a folder whose .svn folder holds a read-only file, then that file's flag.
+        Public Function CheckFolder(folder As String, file As String) As String()
+            Dim form As MainForm = DesignerWindow.Show()
+            Try
+                Return {String.Join(",", PageUtils.IsDirectoryWritable(folder)), "readOnly:" & New FileInfo(file).IsReadOnly}
+            Finally
+                form.Dispose()
+            End Try
+        End Function
     End Class
 
     <Fact>
@@ -57,6 +67,24 @@ Public Class SourceControlTests
         Try
             Assert.Equal({"before:False", "asked:Save Changes?", "readOnly:True", "shown:alert", "saved:True", "reopened:overwrite",
                           "after:True", "readOnly:False"}, menu.ChooseOverwrite(file))
+        Finally
+            AppDomain.Unload(domain)
+            info.IsReadOnly = False
+        End Try
+    End Sub
+
+    ' The .svn folder Subversion keeps read-only is passed over (its files made writable) when a folder is checked.
+    <Fact>
+    Public Sub SubversionFolderIsNotNamedReadOnly()
+        Dim folder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "source-control-svn")
+        Dim file As String = Path.Combine(folder, ".svn", "entries")
+        Directory.CreateDirectory(Path.GetDirectoryName(file))
+        IO.File.WriteAllText(file, "12")
+        Dim info As New FileInfo(file) With {.IsReadOnly = True}
+        Dim domain As AppDomain = Nothing
+        Dim menu As SourceControlMenu = DesignerInstall.Create(Of SourceControlMenu)(domain)
+        Try
+            Assert.Equal({"", "readOnly:False"}, menu.CheckFolder(folder, file))
         Finally
             AppDomain.Unload(domain)
             info.IsReadOnly = False
