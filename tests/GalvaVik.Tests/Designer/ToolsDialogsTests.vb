@@ -290,6 +290,17 @@ Public Class ToolsDialogsTests
                 Return page.ToString()
             End Using
         End Function
+
+        ' The toolbar's Code Docs with no node of Application Explorer selected: the caption of the viewer it opens.
+        Public Function ToolbarCodeDocsCaption() As String
+            MainForm.Instance.objTreeView.SelectedNode = Nothing
+            MainForm.Instance.tbbDocumentation.PerformClick()
+            DesignerWindow.Pump(2)
+            Dim viewer As Form = Application.OpenForms.OfType(Of CodeDocDialog)().First()
+            Dim caption As String = viewer.Text
+            viewer.Close()
+            Return caption
+        End Function
     End Class
 
     ' Runs the check on a session open on a copy of the fixture's application, in a folder of the job's own.
@@ -530,6 +541,14 @@ Public Class ToolsDialogsTests
                 ' A table's node shows the table's fields (D22).
                 Dim fields As String = tools.TableCodeDocs("Customers")
                 Assert.True({"<td>CustomerID</td>", "<td>Name</td>", "<td>City</td>"}.All(Function(f) fields.Contains(f)), fields)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ToolbarCodeDocsOpensWithNoNodeSelected()
+        OnCopy("code-docs-toolbar",
+            Sub(tools, folder)
+                Assert.Equal("Code Documentation Viewer", tools.ToolbarCodeDocsCaption())
             End Sub)
     End Sub
 
