@@ -920,7 +920,7 @@ Partial Friend Class JoinsSelectionDialog
         End If
     End Sub
 
-    Private Sub DisposeDiagrams(ByVal panel As Panel)
+    Friend Shared Sub DisposeDiagrams(ByVal panel As Panel)
         Dim diagrams As New List(Of TableDiagram)
         For Each c As Control In panel.Controls
             If TypeOf c Is TableDiagram Then

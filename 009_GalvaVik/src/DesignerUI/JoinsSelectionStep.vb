@@ -437,14 +437,7 @@ Partial Class JoinsSelectionStep
         Next
 
         For Each pnl As Panel In New Panel() {Me.pnl1Table, Me.pnl2Table, Me.pnl3Table, Me.pnl4Table, Me.pnl5Table}
-            For Each d As TableDiagram In pnl.Controls.OfType(Of TableDiagram)().ToList()
-                For Each b As Button In d.GetButtons()
-                    Dim img As Image = b.Image
-                    b.Image = Nothing
-                    If img IsNot Nothing Then img.Dispose()
-                Next
-                d.Dispose()
-            Next
+            JoinsSelectionDialog.DisposeDiagrams(pnl)
         Next
         Me.pnl1Table.Controls.Clear()
         Me.pnl2Table.Controls.Clear()
