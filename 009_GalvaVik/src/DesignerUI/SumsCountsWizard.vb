@@ -225,7 +225,7 @@ Partial Public Class SumsCountsWizard
             Me.currentCursor = Me.Cursor
             Try
                 Me.Cursor = Cursors.WaitCursor
-                ' Resumed by the ResumeLayout in the Step1 branch.
+                ' Resumed in the Total branch, on an error, or by the ResumeLayout in the Step1 branch.
                 Me.SuspendLayout()
 
                 ' Context keeps the joins from the original clone. Total switches to the skinny
@@ -264,11 +264,17 @@ Partial Public Class SumsCountsWizard
 
                     Me.Cursor = Me.currentCursor
                     Me.finish.Enabled = True
+                    Me.ResumeLayout()
                 End If
             Catch ex As Exception
-                ' Any exception is swallowed here. Only the cursor is restored, and Finish keeps
-                ' its current state.
+                ' On an exception the cursor and layout are restored, Finish is disabled and the
+                ' error is reported.
                 Me.Cursor = Me.currentCursor
+                Me.ResumeLayout()
+                Me.finish.Enabled = False
+                MessageBox.Show(ex.Message, _
+                    "Name Step", _
+                    MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1)
             End Try
         ElseIf senderName = Me._step1.Name Then
             'This code has been added, because the join diagram sorts everything back when an edit is canceled 
@@ -369,8 +375,8 @@ Partial Public Class SumsCountsWizard
             Return False
         End If
 
-        ' This checks the untrimmed text, while OnFinishClicked stores the trimmed name.
-        If String.IsNullOrEmpty(Me._step0.tbxDSName.Text) Then
+        ' This checks the trimmed text, the same name that OnFinishClicked stores.
+        If String.IsNullOrEmpty(Me._step0.tbxDSName.Text.Trim()) Then
             valid = False
 
             MessageBox.Show("Select valid name for your function", _
