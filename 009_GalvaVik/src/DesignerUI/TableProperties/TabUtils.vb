@@ -223,6 +223,7 @@ Namespace DesignerUI.TableProperties
 			Dim container As System.ComponentModel.Container = New System.ComponentModel.Container
 			Dim theToolTip As New ToolTip(container)
 			theToolTip.SetToolTip(picture, "Field was deleted in the database.  To remove this field to your application, select Databases, Accept Changes for Selected Table")
+			AddHandler picture.Disposed, Sub(sender As Object, e As System.EventArgs) container.Dispose()
 
 		End Sub
 
@@ -231,6 +232,7 @@ Namespace DesignerUI.TableProperties
 			Dim container As System.ComponentModel.Container = New System.ComponentModel.Container
 			Dim theToolTip As New ToolTip(container)
 			theToolTip.SetToolTip(picture, "Field was inserted in the database.  To add this field to your application, select Databases, Accept Changes for Selected Table")
+			AddHandler picture.Disposed, Sub(sender As Object, e As System.EventArgs) container.Dispose()
 
 		End Sub
 
@@ -240,6 +242,7 @@ Namespace DesignerUI.TableProperties
 			Dim container As System.ComponentModel.Container = New System.ComponentModel.Container
 			Dim theToolTip As New ToolTip(container)
 			theToolTip.SetToolTip(picture, "Field's schema was changed in the database.  To add this field to your application, select Databases, Accept Changes for Selected Table")
+			AddHandler picture.Disposed, Sub(sender As Object, e As System.EventArgs) container.Dispose()
 
 		End Sub
 
@@ -565,6 +568,7 @@ Namespace DesignerUI.TableProperties
 		''' </summary>
 		Friend Shared Function IsTableLinkable(tableName As String, connection As BaseClasses.Configuration.DatabaseConnection, Optional ByRef errorMessage As String = "") As Boolean
 			_isLinkable = True
+			_errorMessage = ""
 
 			tableName = GalvaVik.Designer.TableNamingManager.GetTableUniqueName(tableName)
 			If GalvaVik.Designer.TableNamingManager.IsTableUniqueName(tableName) = False Then
@@ -620,6 +624,7 @@ Namespace DesignerUI.TableProperties
 		''' </summary>
 		Friend Shared Function IsTableLinkable(tableName As String, connectionName As String, Optional ByRef errorMessage As String = "") As Boolean
 			_isLinkable = True
+			_errorMessage = ""
 			Dim schemaManager As Tabl.SchemaManager = Tabl.Common.SchemaMgr
 			Dim tableToManages As ArrayList
 			Dim schemaInfo As Tabl.XmlTableDefinition
