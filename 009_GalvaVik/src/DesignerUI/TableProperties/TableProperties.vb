@@ -136,7 +136,7 @@ Namespace DesignerUI.TableProperties
                 readOnlyAttrib = CType(propertyReadOnlyAttrib.Attributes(GetType(ReadOnlyAttribute)), ReadOnlyAttribute)
 
                 Dim field As System.Reflection.FieldInfo = readOnlyAttrib.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic)(0)
-                field.SetValue(readOnlyAttrib, TableProperties.Default_Folder_Readonly)
+                field.SetValue(readOnlyAttrib, TableProperties.Default_QSPath_Readonly)
                 _qsPath = value
             End Set
         End Property
