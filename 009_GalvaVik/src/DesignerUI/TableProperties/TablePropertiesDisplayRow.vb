@@ -11,6 +11,7 @@ Friend Class TablePropertiesDisplayRow
 
     Private _columnAction As ColumnSchemaChanges.MigrationAction
     Private _validationType As String
+    Private _toolTipContainer As System.ComponentModel.Container
 
     ''' <summary>
     ''' InitializeComponent must run first because MyInitialize writes to the controls it creates.
@@ -89,6 +90,8 @@ Friend Class TablePropertiesDisplayRow
         End If
 
         Dim compMgr As New System.ComponentModel.Container
+        If Not _toolTipContainer Is Nothing Then _toolTipContainer.Dispose()
+        _toolTipContainer = compMgr
         TabUtils.MarkColumn(columnAction, picRelink)
         ' Only changed columns are compared with the database. Each difference gets a tooltip with
         ' both values and a border around its panel.
@@ -224,7 +227,7 @@ Friend Class TablePropertiesDisplayRow
                   ByRef columnInDatabase As ColumnDefinition, _
                   ByVal columnAction As ColumnSchemaChanges.MigrationAction) As Boolean
         Dim displayName As String = ""
-        Dim maximumWidthValue As String = tbxMaximumWidth.Text.Replace(",", "").Trim
+        Dim maximumWidthValue As String = tbxMaximumWidth.Text.Replace(",", "").Replace(" ", "").Replace("+", "").Trim
 
         ' If this is the default visible width (i.e. without decimals), set field to default.
         Dim lengthSetWithoutDecimals As String = column.LengthSet
@@ -318,6 +321,12 @@ Friend Class TablePropertiesDisplayRow
     Private Sub tbxDefaultValue_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) _
         Handles tbxDefaultValue.TextChanged
         TabUtils.DataWasChanged()
+    End Sub
+
+    Private Sub TablePropertiesDisplayRow_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) _
+        Handles MyBase.Disposed
+        If Not _toolTipContainer Is Nothing Then _toolTipContainer.Dispose()
+        _toolTipContainer = Nothing
     End Sub
 #End Region
 End Class
