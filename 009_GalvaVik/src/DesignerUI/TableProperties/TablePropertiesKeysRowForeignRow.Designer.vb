@@ -46,7 +46,8 @@ Partial Class TablePropertiesKeysRowForeignRow
         Me.lnkKey = New System.Windows.Forms.LinkLabel
         Me.tipNew = New GalvaVik.DesignerUI.InfoTip
         Me.lblCompositeKey = New System.Windows.Forms.Label
-        Me.ttButtons = New System.Windows.Forms.ToolTip
+        Me.components = New System.ComponentModel.Container
+        Me.ttButtons = New System.Windows.Forms.ToolTip(Me.components)
         Me.PropertiesPageTabPanel.SuspendLayout()
         Me.SuspendLayout()
         '
