@@ -27,6 +27,7 @@ Friend Class TablePropertiesKeysRowForeignRow
 
     Private _selectedTreeNode As DesignerTreeNode
     Friend Shared DefaultTabIndex As Integer = 0
+    Private _tipComponents As System.ComponentModel.Container = Nothing
 
     Friend Sub New(ByRef keysInfo As ArrayList, ByVal displayName As String, ByRef fk As TabUtils.FKInfo, ByRef fki As TabUtils.FKFieldInfo, ByVal connectionName As String, _
         ByVal tableName As String, ByVal tableOwner As String, ByVal uniqueFieldName As String, ByVal editable As Boolean, ByRef windowToNotify As GalvaVik.DesignerUI.Dialogs.FieldPropertiesDialog)
@@ -103,7 +104,11 @@ Friend Class TablePropertiesKeysRowForeignRow
     End Sub
 
     Friend Sub ForeignKeysChanged(ByVal key As TabUtils.FKInfo)
-        Dim components As New System.ComponentModel.Container
+        If _tipComponents IsNot Nothing Then
+            _tipComponents.Dispose()
+        End If
+        _tipComponents = New System.ComponentModel.Container
+        Dim components As System.ComponentModel.Container = _tipComponents
         ' The row has three states: no key, where only New is offered and only when editable; a
         ' key marked for deletion, where everything is hidden; and a live key, shown as text.
         If IsNothing(_fki) Then
@@ -149,13 +154,20 @@ Friend Class TablePropertiesKeysRowForeignRow
             If _fk.Virtual Then
                 ttAction.SetToolTip(Me.btnDelete, "Delete this virtual foreign key")
             Else
-                ttAction.SetToolTip(Me.btnEdit, "This is a physical foreign key, which can only be modified using your database administration tools.")
+                ttAction.SetToolTip(Me.btnDelete, "This is a physical foreign key, which can only be modified using your database administration tools.")
             End If
         End If
 
     End Sub
 
     Private Sub UpdateFKDisplay(ByVal key As TabUtils.FKInfo)
+    End Sub
+
+    Private Sub TablePropertiesKeysRowForeignRow_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
+        If _tipComponents IsNot Nothing Then
+            _tipComponents.Dispose()
+            _tipComponents = Nothing
+        End If
     End Sub
 
     Private Sub lnkKey_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lnkKey.LinkClicked
@@ -207,6 +219,10 @@ Friend Class TablePropertiesKeysRowForeignRow
 
     Private Sub btnEdit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEdit.Click
         If Not Me.btnEdit.Enabled Then
+            Return
+        End If
+
+        If Not _fk.Virtual Then
             Return
         End If
 
