@@ -345,7 +345,6 @@ Friend Class TablePropertiesPage
     ''' by the last statement of the method.
     ''' </summary>
     Friend Sub RefreshContents()
-        SendMessage(tabctrlPageProperties.Handle, WM_SETREDRAW, 0, 0)
         If (Me.Enabled = False) Then
             Exit Sub
         End If
@@ -372,6 +371,7 @@ Friend Class TablePropertiesPage
             Exit Sub
         End If
 
+        SendMessage(tabctrlPageProperties.Handle, WM_SETREDRAW, 0, 0)
         Dim selectedNode As DesignerTreeNode
         selectedNode = myMainForm.objTreeView.CurrentSelectedNode
 
@@ -682,7 +682,7 @@ Friend Class TablePropertiesPage
         Dim selectedNode As DesignerTreeNode = Nothing
         selectedNode = myMainForm.objTreeView.CurrentSelectedNode
 
-        If selectedNode.NodeType = DesignerTreeNode.TreeNodeType.DatabaseField Then
+        If Not IsNothing(selectedNode) AndAlso selectedNode.NodeType = DesignerTreeNode.TreeNodeType.DatabaseField Then
             fieldName = selectedNode.Text.Replace("(added)", "").Replace("(deleted)", "").Replace("(renamed)", "").Replace("(changed)", "").Trim
 
             ' Moved to common routine
@@ -703,6 +703,7 @@ Friend Class TablePropertiesPage
 
         displayPropertiesPage = New DisplayProperties(fieldProperties, tableProperties, databaseProperties)
 
+        If Not IsNothing(selectedNode) Then
         Select Case selectedNode.NodeType
             Case DesignerTreeNode.TreeNodeType.DatabaseField
                 If FieldProperties.MappedField_ReadOnly Then
@@ -758,6 +759,7 @@ Friend Class TablePropertiesPage
             Case Else
                 hide = True
         End Select
+        End If
 
         Me.SuspendLayout()
         ' On each load, the page is added to the panel and the panel to this control, both
@@ -917,7 +919,7 @@ Friend Class TablePropertiesPage
                 EntityChangeEventArgs.EntityAction.Added, "", False)
             End If
             TabUtils.RaiseEntityChangeEvent(EntityChangeEventArgs.EntityType.Table, _
-              EntityChangeEventArgs.EntityAction.Changed, AppWizardUtils.JoinConnectionTable(_tableInfo.ConnectionName, _tableInfo.TableName), False)
+              EntityChangeEventArgs.EntityAction.Changed, AppWizardUtils.JoinConnectionTable(currentConnectionName, pSchema.TableName), False)
 
             ' update database treeview
             myMainForm = MainForm.Instance
@@ -1051,11 +1053,11 @@ Friend Class TablePropertiesPage
             End If
 
         Catch ex As Exception
-            'Dont need to do anything here.
+            MessageBox.Show("Unable to save table settings due to exception: " & ex.Message)
         End Try
 
         ' This line is reached after a successful save, and also after an exception in the save
-        ' block, which is ignored.
+        ' block, which is reported.
         scmgr.IsNeedsRefresh = True
 
 
@@ -1705,7 +1707,7 @@ Friend Class TablePropertiesPage
     ''' <summary>
     ''' Checks a default value against the column's type. On success it rewrites defaultValue
     ''' (ByRef) into the column's display format. Any exception that reaches the outer Catch makes
-    ''' the function return False without a message.
+    ''' the function return False, with a message unless silent is set.
     ''' </summary>
     Public Shared Function ValidateDefaultValue(ByRef defaultValue As String, ByVal validationType As String, _
                                                 ByVal silent As Boolean, ByVal fieldProperties As FieldProperties) _
@@ -1940,6 +1942,9 @@ Friend Class TablePropertiesPage
 
             Return validInput
         Catch
+            If Not silent Then
+                MessageBox.Show("Invalid default value entered.  Please enter a constant that is a valid " & message & ".", "Invalid Default Value", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            End If
         End Try
     End Function
 
