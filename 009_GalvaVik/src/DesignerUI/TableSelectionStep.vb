@@ -309,7 +309,7 @@ Friend Class TableSelectionStep
                 Dim pages As PanelTemplate() = DirectCast(DatabaseTableSelection.TablePageSelections(tableName), PanelTemplate())
 
                 ' 3/23/07: During the application wizard, the options listed in the page type menu were not being respected, so force an update here.
-                If (Not SharedUtils.IsModernFamily(ourWizard.SelectedTheme)) Then
+                If (Not SharedUtils.IsModernFamily(ourWizard.SelectedTheme)) AndAlso (pages IsNot Nothing) Then
                     Dim temp As ArrayList = New ArrayList
                     For Each pt As PanelTemplate In pages
                         If (ourWizard.IsPageTypeEnabledForTheme(pt.DisplayName)) Then
@@ -760,7 +760,7 @@ TableLoopEnd:
     Private Function GetTableDefinition(ByVal tablesToMan As TableToManage()) As List(Of XmlTableDefinition)
         Dim schemaList As New List(Of XmlTableDefinition)
         For Each tableToMan As TableToManage In tablesToMan
-            Dim schema As XmlTableDefinition
+            Dim schema As XmlTableDefinition = Nothing
             If (SchemaManagement.Common.SchemaMgr IsNot Nothing) Then
                 schema = SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(tableToMan.TableName)
             End If
