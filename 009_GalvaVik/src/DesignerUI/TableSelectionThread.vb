@@ -632,6 +632,7 @@ Namespace DesignerUI
                 ' must match FinalWorkDelegate.
                 Main.MainForm.Instance.Invoke(Me.finalWork, args)
                 mre.WaitOne()
+                mre.Close()
 
                 'Perform cleanup in case of error in new applications
                 If (creatingNewApp) Then
@@ -658,6 +659,7 @@ Namespace DesignerUI
                 args(7) = mre
                 Main.MainForm.Instance.Invoke(Me.finalWork, args)
                 mre.WaitOne()
+                mre.Close()
 
                 If (creatingNewApp) Then
                     Designer.ApplicationFunctions.UpdateMenuForSetLanguagePage(Designer.SharedUtils.GetApplicationDirectory)
