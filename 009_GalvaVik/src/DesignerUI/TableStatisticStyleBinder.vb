@@ -59,6 +59,7 @@ Namespace DesignerUI
 			If GalvaVik.Designer.ApplicationFunctions.GetLinkedTables(True, True).Count < 1 Then
 				lblNoLinkedTables.Text = "This application currently has no linked database tables." & vbCrLf & "Binding of FieldValue tags requires at least one linked table."
 				gbxDisplay.Visible = False
+				tblDBGrp.Visible = False
 				pnlRBs.Visible = False
 				lblField.Visible = False
 				cmbField.Visible = False
