@@ -158,7 +158,7 @@ Friend Class TableStyleBinder
                 End If
 
             Else
-                SetSelectedItemValue(cmbSecondarySortOrder, sortField, False)
+                SetSelectedItemValue(cmbSecondarySortOrder, alwaysSortBy, False)
                 rbtnAlwaysSortByAscending.Checked = True
             End If
 
