@@ -187,7 +187,7 @@ Namespace DesignerUI
 
             Dim databaseName As String = PageBuilderWizardDialog.Instance.CurrentDBConnection.DatabaseName
             Dim connName As String = PageBuilderWizardDialog.Instance.CurrentDBConnection.ConnectionName
-            Dim panelType As String
+            Dim panelType As String = CurrentWizardDialog.CurrentWizard.CurrentPanelType
 
             _ApplyDefaultColumn = True
             If Not CurrentWizardDialog.IsDataSource AndAlso GetSelectedTableCount() > 0 _
@@ -239,6 +239,8 @@ Namespace DesignerUI
                     If Not IsNothing(CurrentWizard.CurrentControlCBF) AndAlso CurrentWizard.CurrentControlCBF.Type = "Aspx" AndAlso table.Type = GalvaVik.Designer.Definition.TABLETYPES.VIRTUAL Then
                         args.Cancel = True
                         GalvaVik.Designer.WizardUtils.ShowError(Me.Parent, "Application Wizard", "Custom queries are not allowed for ASP drop down lists, etc.")
+                        PageBuilderWizardDialog.Instance.CurrentDBConnection.DatabaseName = databaseName
+                        PageBuilderWizardDialog.Instance.CurrentDBConnection.ConnectionName = connName
                         Exit Sub
                     End If
 
@@ -520,7 +522,7 @@ Namespace DesignerUI
             ' Enable next step but the finish button only if all required columns are present.
             If CurrentWizardDialog.DBTables.Count > 0 Then
                 CurrentWizard.NextEnabled = True
-                CurrentWizard.FinishEnabled = True
+                CurrentWizard.FinishEnabled = Not (CurrentWizardDialog.CurrentWizardType = PageBuilderWizardDialog.WizardType.CustomQueryWizard AndAlso CurrentWizardDialog.ColumnDefs.Count = 0)
                 EnableOptionalBreadcrumbs(True)
             End If
 
@@ -852,6 +854,7 @@ Namespace DesignerUI
                 PageBuilderWizardDialog.Instance.AddTableName(newTable.TableAlias, newTable)
                 CurrentWizardDialog.TablesRemovedOrAdded = True
             End If
+            dialog.Dispose()
 
         End Sub
 
