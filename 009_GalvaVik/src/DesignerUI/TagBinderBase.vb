@@ -342,6 +342,7 @@ Namespace DesignerUI
             Dim sm As SchemaManager = Common.SchemaMgr
             Dim childXmlTableDef As XmlTableDefinition = sm.GetCurrentlyLinkedTableDefinition(strParentTableName)
             Dim parentXmlTableDef As XmlTableDefinition = sm.GetCurrentlyLinkedTableDefinition(strParentTableName)
+            If IsNothing(parentXmlTableDef) Then Return ""
             Dim fkChildKeys As ForeignKey = parentXmlTableDef.GetForeignKey(Me.GetQueryForeignKey())
             If IsNothing(fkChildKeys) Then Return ""
 
@@ -392,7 +393,7 @@ Namespace DesignerUI
                 Dim strParentTableName As String = Me.CurrentCompositor.GetAttribute("Table", Nothing)
                 Dim parentXmlTableDef As XmlTableDefinition = sm.GetCurrentlyLinkedTableDefinition(strParentTableName)
                 ' Virtual tables never take the child role.
-                If parentXmlTableDef.Type = TABLETYPES.VIRTUAL Then Return ""
+                If parentXmlTableDef Is Nothing OrElse parentXmlTableDef.Type = TABLETYPES.VIRTUAL Then Return ""
                 Return Me.GetQueryForeignKey()
             Else
                 Return ""
@@ -1057,6 +1058,7 @@ Namespace DesignerUI
             If initialTableValue <> PleaseSelectValue Then
                 Dim xmlCurrentTableDef As XmlTableDefinition = Designer.SchemaManagement.Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(initialTableValue)
 
+                If xmlCurrentTableDef IsNot Nothing Then
                 If xmlCurrentTableDef.GetTableType = Definition.TABLETYPES.VIRTUAL.ToString() Then
                     isVirtualTable = True
                 Else
@@ -1084,6 +1086,7 @@ Namespace DesignerUI
                         fieldItems.Add(columnItem)
                     End If
                 Next
+                End If
             End If
 
             fieldItems.Sort()
