@@ -204,7 +204,7 @@ Namespace DesignerUI
                     ' Only a bare lowercase "<head>" tag gets it.
                     dynamicContext = dynamicContext.Replace("<head>", "<head><base href=""" + (_designerFolder + codeTelescopeHTMLfolder).Replace("\", "/") + """>")
 
-                    If dynamicContext.IndexOf("${page}") > 0 Then
+                    If dynamicContext.IndexOf("${page}") >= 0 Then
                         dynamicContext = System.Text.RegularExpressions.Regex.Replace(dynamicContext, "\${page\}", Me.Settings.TreeSelectionValue)
                     End If
                 End If
