@@ -201,8 +201,8 @@ Namespace DesignerUI
 		End Property
 
 		''' <summary>
-		''' Matching ignores case, but Enum.Parse is given the caller's spelling and matches case.
-		''' Callers should pass the exact enum name. Anything unmatched gives NodeTypes.Invalid.
+		''' Matching ignores case, and Enum.Parse is given the matched enum name.
+		''' Callers may pass the name in any case. Anything unmatched gives NodeTypes.Invalid.
 		''' </summary>
 		Friend Shared Function GetNodeType(ByVal typeInString As String) As NodeTypes
 			Dim typeNames As String() = System.Enum.GetNames(GetType(NodeTypes))
@@ -211,7 +211,7 @@ Namespace DesignerUI
 				If StringUtils.InvariantUCase(typeNames(i)).Equals( _
 				   StringUtils.InvariantUCase(typeInString)) Then
 					Dim nodeType As NodeTypes = CType( _
-						  System.Enum.Parse(GetType(NodeTypes), typeInString), _
+						  System.Enum.Parse(GetType(NodeTypes), typeNames(i)), _
 														  NodeTypes)
 					Return nodeType
 				End If
