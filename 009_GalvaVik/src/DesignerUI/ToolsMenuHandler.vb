@@ -16,7 +16,7 @@ Friend Class ToolsMenuHandler
         Dim result As Boolean = False
 
         If Not FileMenuHandler.Save() Then
-            result = False
+            Return False
         End If
 
         ' Pending edits on the page property page are saved before the current state is stored.
@@ -37,6 +37,8 @@ Friend Class ToolsMenuHandler
             ' saved!
         Else
             ' abort
+            BindingWiz.Dispose()
+            Cursor.Current = MainFormOriginalCursor
             Return False
         End If
 
@@ -158,11 +160,12 @@ Friend Class ToolsMenuHandler
                     ConvertApplications.ConvertWStoWAP()
                 Catch ex As Exception
                     ' Only the known conversion error is shown. The stored text is then cleared so
-                    ' a later failure is not matched against it. Any other exception is swallowed.
+                    ' a later failure is not matched against it. Any other exception is shown too.
                     If ex.Message.Equals(ConvertApplications.WebSiteConversionErrorMsg) Then
                         MessageBox.Show(ex.Message, "Web site conversion failed")
                         ConvertApplications.WebSiteConversionErrorMsg = ""
-
+                    Else
+                        MessageBox.Show(ex.Message, "Web site conversion failed")
                     End If
 
                 End Try
@@ -184,7 +187,8 @@ Friend Class ToolsMenuHandler
                     If ex.Message.Equals(ConvertApplications.WebSiteConversionErrorMsg) Then
                         MessageBox.Show(ex.Message, "Web site conversion failed")
                         ConvertApplications.WebSiteConversionErrorMsg = ""
-
+                    Else
+                        MessageBox.Show(ex.Message, "Web site conversion failed")
                     End If
 
                 End Try
