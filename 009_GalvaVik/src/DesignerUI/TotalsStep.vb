@@ -81,10 +81,10 @@ Friend Class TotalsStep
             If Not IsNothing(CurrentWizard) Then
                 CurrentWizard.FinishEnabled = True
             End If
-            Me.ResumeLayout(True)
         Catch ex As Exception
-            WizardUtils.ShowError(Me, CurrentWizardDialog.Text, ex.Message)
+            WizardUtils.ShowError(Me, If(IsNothing(CurrentWizardDialog), "", CurrentWizardDialog.Text), ex.Message)
         Finally
+            Me.ResumeLayout(True)
             If Not IsNothing(CurrentWizard) Then
                 CurrentWizard.Cursor = Cursors.Default
             End If
@@ -351,6 +351,9 @@ Friend Class TotalsStep
 
         Dim grandTotal As Boolean
         ' Rows are rebuilt from scratch on each call, starting at y = 10.
+        For i As Integer = pnlFieldRows.Controls.Count - 1 To 0 Step -1
+            pnlFieldRows.Controls(i).Dispose()
+        Next
         pnlFieldRows.Controls.Clear()
         _currentY = 10
         Dim colDef As AliasColumnDefinition
