@@ -185,6 +185,7 @@ Namespace DesignerUI
         Friend Function Clone() As TotalsTreeObject
             Dim tto As New TotalsTreeObject(Me.UniqueName, Me.FieldName, Me.TotalType, _canDrop)
             tto._databaseTable = Me._databaseTable
+            tto._tableName = Me._tableName
             tto._name = Me._name
 
             Return tto
