@@ -117,7 +117,9 @@ Friend Class TuningDialog
                 btnPage.Checked = True
         End Select
 
-        btnFile.Focus()
+        If btnFile.Enabled AndAlso btnFile.Checked Then
+            Me.ActiveControl = btnFile
+        End If
 
     End Sub
 
