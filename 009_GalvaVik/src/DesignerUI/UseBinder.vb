@@ -50,6 +50,8 @@ Partial Friend Class UseBinder
 
     Private Const CURRENT_PAGE As String = "CurrentPage"
 
+    Private _nopropsLabel As System.Windows.Forms.Label
+
     Friend Sub New()
         MyBase.New()
 
@@ -215,6 +217,9 @@ Partial Friend Class UseBinder
 
     Private Sub cmbType_SelectedValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cmbType.SelectedValueChanged
         Me._type = BinderUtils.GetSelectedItemValue(cmbType)
+        If _type = "Menu" AndAlso Me.Created AndAlso cmbMenuHighlightSetting.Items.Count = 0 Then
+            PopulateMenuItemList()
+        End If
         ShowPropertyPanelForCurrentType()
     End Sub
 
@@ -266,6 +271,7 @@ Partial Friend Class UseBinder
                 nopropsLabel.Location = New System.Drawing.Point(16, PANEL_TYPESHOWING_Y)
                 nopropsLabel.Text = "There are no options for " + Node.Text + "."
                 pnlUseContent.Controls.Add(nopropsLabel)
+                _nopropsLabel = nopropsLabel
                 pnlUseContent.Height = nopropsLabel.Top + nopropsLabel.Height + BOTTOM_PADDING
                 Me.Height = pnlUseContent.Top + pnlUseContent.Height + BOTTOM_PADDING
         End Select
@@ -275,6 +281,11 @@ Partial Friend Class UseBinder
         ButtonPropertiesPanel1.Visible = False
         pnlMenuHighlightSettings.Visible = False
         pnlTable.Visible = False
+        If Not _nopropsLabel Is Nothing Then
+            pnlUseContent.Controls.Remove(_nopropsLabel)
+            _nopropsLabel.Dispose()
+            _nopropsLabel = Nothing
+        End If
     End Sub
 
     Friend Overrides Sub SaveBindings(ByVal deviceSize As DeviceSizeEnum)
