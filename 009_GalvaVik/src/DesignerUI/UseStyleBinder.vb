@@ -22,6 +22,11 @@ Namespace DesignerUI
         ''' </summary>
         Private _type As String
 
+        ''' <summary>
+        ''' Note label for shared-control types, created once and reused on later type changes.
+        ''' </summary>
+        Private _noteLabel As System.Windows.Forms.Label
+
         'Arrange all the items below the type combo box
         Private Const PANEL_X As Integer = 0 'Panels left position in pixels
         ''' <summary>
@@ -195,9 +200,12 @@ Namespace DesignerUI
 
                     Me.Width = LayoutPanel1.Left + LayoutPanel1.Width + padding
                     Me.Height = LayoutPanel1.Top + LayoutPanel1.Height + padding + requestedPropertiesWhenNone
-                    pnlUseContent.Height += requestedPropertiesWhenNone
+                    If _noteLabel Is Nothing Then
+                        pnlUseContent.Height += requestedPropertiesWhenNone
+                        _noteLabel = New System.Windows.Forms.Label()
+                    End If
 
-                    Dim lbl As New System.Windows.Forms.Label()
+                    Dim lbl As System.Windows.Forms.Label = _noteLabel
                     If _type = Constants.UseStyleType.Header Then
                         Dim layout As String = "Header and Footer / Header.ascx"
                         If Not CurrentCompositor Is Nothing AndAlso CurrentCompositor.IsAttributePresent(ComponentAttributes.Layout) Then
@@ -253,10 +261,10 @@ Namespace DesignerUI
 
 
                     ' The note sits 25 px right of and 25 px below the layout panel, inside the
-                    ' 150 px just added.
+                    ' 150 px added for it.
                     lbl.Location = New Point(LayoutPanel1.Left + 25, LayoutPanel1.Top + LayoutPanel1.Height + 25)
 
-                    pnlUseContent.Controls.Add(lbl)
+                    If lbl.Parent Is Nothing Then pnlUseContent.Controls.Add(lbl)
                 ' Covers Any, an unset type and types without special handling: only the layout
                 ' panel is shown, at the top.
                 Case Else
