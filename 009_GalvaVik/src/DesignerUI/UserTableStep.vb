@@ -147,7 +147,7 @@ Friend Class UserTableStep
         usrInfoTipEmail.InfoText = "This is the field that has the email address of a user."
         usrInfoTipEmail.InitialDelay = CType(500, Short)
         usrInfoTipEmail.Location = New System.Drawing.Point(340, 221)
-        usrInfoTipEmail.Name = "usrInfoTipUserID"
+        usrInfoTipEmail.Name = "usrInfoTipEmail"
         usrInfoTipEmail.Size = New System.Drawing.Size(16, 16)
         usrInfoTipEmail.TabIndex = 13
         usrInfoTipEmail.TabStop = False
