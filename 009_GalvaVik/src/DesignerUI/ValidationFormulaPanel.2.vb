@@ -130,6 +130,7 @@ Friend Class ValidationFormulaPanel
                     value = """Some Value"""
                 End If
             Case Else
+                Return ""
         End Select
         ' Quotes are stripped from the value for the message, so "Some Value" becomes "Error: Must
         ' not be Some Value".
