@@ -30,34 +30,34 @@ Friend Class VisualBasicCodeParser
     Protected Overrides Sub FindBlockTokens(ByVal contents As String, ByRef blockTokens As StackedTokens)
         ' The end pattern starts with an optional line break, so the end token also takes in the
         ' newline before "End Class".
-        blockTokens = New StackedTokens("[ \t]*Private\s+Class[^\r]*\r?\n?", "\r?\n?[ \t]*End\s+Class[ \t]*[^\r]*", Me)
+        blockTokens = New StackedTokens("[ \t]*Private\s+Class[^\r\n]*\r?\n?", "\r?\n?[ \t]*End\s+Class[ \t]*[^\r\n]*", Me)
         ' The start token may run across Inherits and Implements lines, so the whole class header
         ' counts as the start token.
         blockTokens.ParseAdditionalTokens( _
                 "[ \t]*Public\s+Class\s+[^\s]+(\s+Inherits\s+[\w.]+\s?\r?\n?)?(\s+Implements\s+[\s\w,.]*)?\r?\n?", _
-                "\r?\n?[ \t]*End\s+Class[ \t]*[^\r]*", Me)
+                "\r?\n?[ \t]*End\s+Class[ \t]*[^\r\n]*", Me)
 
 
         blockTokens.ParseAdditionalTokens( _
-                "[ \t]*Public\s+(Overrides\s+)?(Overridable\s+)?(Shared\s+)?Sub[^\r]*\r?\n?", _
-                "[ \t]*End\s+Sub[ \t]*[^\r]*", Me)
+                "[ \t]*Public\s+(Overrides\s+)?(Overridable\s+)?(Shared\s+)?Sub[^\r\n]*\r?\n?", _
+                "[ \t]*End\s+Sub[ \t]*[^\r\n]*", Me)
         blockTokens.ParseAdditionalTokens( _
-                "[ \t]*Protected\s+(Overrides\s+)?(Overridable\s+)?(Shared\s+)?Sub[^\r]*\r?\n?", _
-                "[ \t]*End\s+Sub[ \t]*[^\r]*", Me)
+                "[ \t]*Protected\s+(Overrides\s+)?(Overridable\s+)?(Shared\s+)?Sub[^\r\n]*\r?\n?", _
+                "[ \t]*End\s+Sub[ \t]*[^\r\n]*", Me)
         blockTokens.ParseAdditionalTokens( _
-                "[ \t]*Private\s+(Overrides\s+)?(Overridable\s+)?(Shared\s+)?Sub[^\r]*\r?\n?", _
-                "[ \t]*End\s+Sub[ \t]*[^\r]*", Me)
+                "[ \t]*Private\s+(Overrides\s+)?(Overridable\s+)?(Shared\s+)?Sub[^\r\n]*\r?\n?", _
+                "[ \t]*End\s+Sub[ \t]*[^\r\n]*", Me)
         blockTokens.ParseAdditionalTokens( _
-                "[ \t]*Public\s+(Overrides\s+)?(Overridable\s+)?(Shared\s+)?Function[^\r]*\r?\n?", _
-                "[ \t]*End\s+Function[ \t]*[^\r]*", Me)
+                "[ \t]*Public\s+(Overrides\s+)?(Overridable\s+)?(Shared\s+)?Function[^\r\n]*\r?\n?", _
+                "[ \t]*End\s+Function[ \t]*[^\r\n]*", Me)
         blockTokens.ParseAdditionalTokens( _
-                "[ \t]*Protected\s+(Overrides\s+)?(Overridable\s+)?(Shared\s+)?Function[^\r]*\r?\n?", _
-                "[ \t]*End\s+Function[ \t]*[^\r]*", Me)
+                "[ \t]*Protected\s+(Overrides\s+)?(Overridable\s+)?(Shared\s+)?Function[^\r\n]*\r?\n?", _
+                "[ \t]*End\s+Function[ \t]*[^\r\n]*", Me)
         blockTokens.ParseAdditionalTokens( _
-                "[ \t]*Private\s+(Overrides\s+)?(Overridable\s+)?(Shared\s+)?Function[^\r]*\r?\n?", _
-                "[ \t]*End\s+Function[ \t]*[^\r]*", Me)
+                "[ \t]*Private\s+(Overrides\s+)?(Overridable\s+)?(Shared\s+)?Function[^\r\n]*\r?\n?", _
+                "[ \t]*End\s+Function[ \t]*[^\r\n]*", Me)
 
-        blockTokens.ParseAdditionalTokens("[ \t]*Namespace\s+[^\s]+[^\r]*\r?\n?", "\r?\n?[ \t]*End\s+Namespace[ \t]*[^\r]*", Me)
+        blockTokens.ParseAdditionalTokens("[ \t]*Namespace\s+[^\s]+[^\r\n]*\r?\n?", "\r?\n?[ \t]*End\s+Namespace[ \t]*[^\r\n]*", Me)
 
     End Sub
 
@@ -81,8 +81,8 @@ Friend Class VisualBasicCodeParser
                 Dim keywordNamespace As Match = Regex.Match(contents.Substring(startPosition + keyNamespace.Index), "Namespace\s+", DefaultRegExOptions)
                 If keywordNamespace.Success AndAlso keywordNamespace.Index >= 0 Then
                     Dim namespaceMatch As Match
-                    ' The name is everything up to the next carriage return, trimmed.
-                    namespaceMatch = Regex.Match(contents.Substring(startPosition + keyNamespace.Index + keywordNamespace.Index + keywordNamespace.Length), "[^\r]+", DefaultRegExOptions)
+                    ' The name is everything up to the end of the line, trimmed.
+                    namespaceMatch = Regex.Match(contents.Substring(startPosition + keyNamespace.Index + keywordNamespace.Index + keywordNamespace.Length), "[^\r\n]+", DefaultRegExOptions)
                     If namespaceMatch.Success AndAlso namespaceMatch.Index >= 0 Then
                         Dim startIndex As Integer
                         Dim endIndex As Integer
@@ -127,7 +127,7 @@ Friend Class VisualBasicCodeParser
         Dim startPosition As Integer = 0
         Dim className As String
         Dim namespaceName As String
-        Const keywordInherits As String = "\s+Inherits\s+"
+        Const keywordInherits As String = "\A\s+Inherits\s+"
         Dim startClassBoundary As BlockBoundary
         Dim endClassBoundary As BlockBoundary
 
@@ -265,9 +265,9 @@ Friend Class VisualBasicCodeParser
     ''' </summary>
     Private Function GetFunctionRegExpression(ByVal type As String, ByVal subtype As String) As String
         If subtype.Equals("Sub") Then
-            Return type & "\s+[^\(]+\(([\s\w,.]*(\(\))*)*\)([\s_]+Handles[\s_]+[\w.]+)?"
+            Return type & "\s+[^\(]+\(([\s\w,.]|\(\))*\)([\s_]+Handles[\s_]+[\w.]+)?"
         Else
-            Return type & "\s+[^\(]+\(([\s\w,.]*(\(\))*)*\)([\s_]+As[\s_]+[\w.]+(\(\))*)?"
+            Return type & "\s+[^\(]+\(([\s\w,.]|\(\))*\)([\s_]+As[\s_]+[\w.]+(\(\))*)?"
         End If
     End Function
 
