@@ -98,6 +98,7 @@ Friend Class VisualStudioIntegration
             ' Waits at most 10000 ms for the new IDE to reach an idle message loop.
             result = CurrentProcess.WaitForInputIdle(10000)
         Catch exc As Exception
+            Main.MainForm.Instance.Invoke(ShowWarningProp, "Cannot start Microsoft Visual Studio", exc.Message)
         End Try
     End Sub
     
@@ -230,7 +231,7 @@ Friend Class VisualStudioIntegration
     Private Function GetVisualStudioPath(ByVal framework As DesignerSettings.WhichFrameworkVersion, _
                                          ByVal vsVersion As String) As String
         Dim vsTrimmedRegKey As String
-        Dim key As RegistryKey
+        Dim key As RegistryKey = Nothing
         Dim vsPath As String
         Try
             vsTrimmedRegKey = "SOFTWARE\Microsoft\VisualStudio\8.0\Setup\VS"
@@ -278,6 +279,8 @@ Friend Class VisualStudioIntegration
                 Return vsPath
             End If
         Catch exc As Exception
+        Finally
+            If Not IsNothing(key) Then key.Close()
         End Try
         Return Nothing
     End Function
