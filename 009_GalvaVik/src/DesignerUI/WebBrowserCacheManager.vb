@@ -42,8 +42,7 @@ Namespace DesignerUI
                 entryHandle = WebBrowserCacheUtils.FindFirstUrlCacheEntry(1,
                                                                           lpCacheEntry,
                                                                           lpdwCacheEntryInfoBufferSize)
-                If (Not entryHandle.Equals(IntPtr.Zero) And
-                    (ERROR_NO_MORE_ITEMS.Equals(Marshal.GetLastWin32Error()))) Then
+                If (entryHandle.Equals(IntPtr.Zero)) Then
                     Return False
                 End If
 
@@ -78,9 +77,10 @@ Namespace DesignerUI
                     ' The size is passed ByRef and overwritten by each call, so it is reset to the
                     ' real buffer size first.
                     lpdwCacheEntryInfoBufferSize = lpdwCacheEntryInfoBufferSizeInitial
-                    Dim cacheUrl As String = Marshal.PtrToStringAnsi((lpCacheEntryInfo.lpszSourceUrlName)).ToLower(System.Globalization.CultureInfo.InvariantCulture)
+                    Dim sourceUrlName As IntPtr = Marshal.ReadIntPtr(lpCacheEntry, IntPtr.Size)
+                    Dim cacheUrl As String = Marshal.PtrToStringAnsi((sourceUrlName)).ToLower(System.Globalization.CultureInfo.InvariantCulture)
                     If cacheUrl.Contains(searchUrl) Then
-                        returnValue = WebBrowserCacheUtils.DeleteUrlCacheEntry(lpCacheEntryInfo.lpszSourceUrlName)
+                        returnValue = WebBrowserCacheUtils.DeleteUrlCacheEntry(sourceUrlName)
                         If (cacheUrl = searchUrl) Then
                             Exit Do
                         End If
@@ -105,8 +105,12 @@ Namespace DesignerUI
                     End If
                 Loop
                 Marshal.FreeHGlobal(lpCacheEntry)
+                lpCacheEntry = IntPtr.Zero
             Catch ex As Exception
                 Return False
+            Finally
+                If Not lpCacheEntry.Equals(IntPtr.Zero) Then Marshal.FreeHGlobal(lpCacheEntry)
+                If Not entryHandle.Equals(IntPtr.Zero) Then WebBrowserCacheUtils.FindCloseUrlCache(entryHandle)
             End Try
 
             Return True
@@ -161,6 +165,12 @@ Namespace DesignerUI
                 CharSet:=CharSet.Auto, SetLastError:=True, _
             CallingConvention:=CallingConvention.StdCall)> Public Shared Function DeleteUrlCacheEntry _
                 (ByVal lpszUrlName As IntPtr) As Boolean
+            End Function
+
+            <DllImport("wininet.dll", EntryPoint:="FindCloseUrlCache", _
+                SetLastError:=True, _
+            CallingConvention:=CallingConvention.StdCall)> Public Shared Function FindCloseUrlCache _
+                (ByVal hEnumHandle As IntPtr) As Boolean
             End Function
 
         End Class
