@@ -186,6 +186,9 @@ Partial Friend Class WebBrowserControl
             Navigate("file:///" & fileName.Replace("\", "/"))
             updatedContents = True
         Catch tempEx As Exception
+            LogException(tempEx, "", _
+                       "HTMLEditor.UpdateWithTempFile", _
+                       EventLogEntryType.Error)
         End Try
         Return updatedContents
 
@@ -883,7 +886,7 @@ Partial Friend Class WebBrowserControl
                 Try
                     _webBrowser.Navigate(url)
                 Catch navigateEx2 As Exception
-                    LogException(navigateEx, "", _
+                    LogException(navigateEx2, "", _
                                "HTMLEditor.Navigate", _
                                EventLogEntryType.Error)
 
