@@ -25,18 +25,21 @@ Friend Class WebBrowserUtils
 
         Try
             fileName = "IExplore.exe"
-            Dim rootKey As RegistryKey = myLocalMachine.OpenSubKey("Software\Classes\.htm")
+            Using rootKey As RegistryKey = myLocalMachine.OpenSubKey("Software\Classes\.htm")
             If Not IsNothing(rootKey) Then
                 Dim regString As String = CStr(rootKey.GetValue("", "htmlfile"))
 
-                Dim browserKey As RegistryKey = myLocalMachine.OpenSubKey("Software\Classes\" & regString)
+                Using browserKey As RegistryKey = myLocalMachine.OpenSubKey("Software\Classes\" & regString)
                 If Not IsNothing(browserKey) Then
-                    Dim commandKey As RegistryKey = browserKey.OpenSubKey("shell\open\command")
+                    Using commandKey As RegistryKey = browserKey.OpenSubKey("shell\open\command")
                     If Not IsNothing(commandKey) Then
                         fileName = CStr(commandKey.GetValue("", "IExplore.exe"))
                     End If
+                    End Using
                 End If
+                End Using
             End If
+            End Using
         Catch exc As Exception
             fileName = "IExplore.exe"
         End Try
