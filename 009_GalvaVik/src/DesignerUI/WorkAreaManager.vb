@@ -242,7 +242,7 @@ Namespace DesignerUI
 			Dim index As Integer = StringUtils.InvariantUCase(url).IndexOf(StringUtils.InvariantUCase(_versionNumberString))
 			If index >= 0 Then
 				Dim version As String = Designer.SharedUtils.GetVersionMajorMinorBuild
-				url = url.Replace(_versionNumberString, version)
+				url = Strings.Replace(url, _versionNumberString, version, 1, -1, CompareMethod.Text)
 			End If
 			Return url
 		End Function
@@ -609,9 +609,9 @@ Namespace DesignerUI
 
 		Friend Shared Sub ShowHtmlContent(ByVal url As String)
 			Dim mainFrm As MainForm = MainForm.Instance
-			' Controls.Contains also looks through nested children, so a browser sitting inside
+			' Contains also looks through nested children, so a browser sitting inside
 			' the work area panel still counts as present.
-			If mainFrm.objWebBrowserControl Is Nothing OrElse Not mainFrm.Controls.Contains(mainFrm.objWebBrowserControl) Then
+			If mainFrm.objWebBrowserControl Is Nothing OrElse Not mainFrm.Contains(mainFrm.objWebBrowserControl) Then
 				mainFrm.InitializeWebBrowserControl()
 			End If
 
