@@ -160,6 +160,9 @@ Namespace DesignerUI
 			End If
 
 			pathParts = path.Substring(index + 7).Split(pathSeparators, StringSplitOptions.RemoveEmptyEntries)
+			If pathParts.Length = 0 Then
+				Return result
+			End If
 
 			' A first segment made of dc= parts: "dc=a,dc=b,dc=c" gives a and b. A single dc= part
 			' gives nothing.
@@ -277,6 +280,9 @@ Namespace DesignerUI
 			End If
 			Dim startIndex As Integer = taggedRoles.IndexOf("<WUG>") + "<WUG>".Length
 			Dim endIndex As Integer = taggedRoles.IndexOf("</WUG>")
+			If endIndex < startIndex Then
+				Return ""
+			End If
 			Return taggedRoles.Substring(startIndex, endIndex - startIndex)
 		End Function
 
