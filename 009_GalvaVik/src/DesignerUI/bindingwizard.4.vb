@@ -152,18 +152,19 @@ Namespace DesignerUI
                             End If
                         Else
                             ' Verify if write access before attempting file-write
-                            If Not PageUtils.AreFileAndStringIdentical(_cbfPath, ComponentBinding.ToStrXml()) AndAlso _
-                            PageUtils.IsWriteAllowed(_cbfPath, _
+                            If Not PageUtils.AreFileAndStringIdentical(_cbfPath, ComponentBinding.ToStrXml()) Then
+                            If PageUtils.IsWriteAllowed(_cbfPath, _
                             False, True, "saved", False) Then
 
                                 ' Write *only* if there are changes
                                 ComponentBinding.PrintToFile(_cbfPath)
                             Else
-                                ' Both an unchanged file and a refused write end here. The dialog
+                                ' A refused write ends here. The dialog
                                 ' closes as Cancel and skips the dirty reset, the explorer refresh
                                 ' and the change event below.
                                 DialogResult = System.Windows.Forms.DialogResult.Cancel
                                 Exit Sub
+                            End If
                             End If
 
                             ' Need to update the cached CDF as well
