@@ -256,11 +256,10 @@ Partial Friend Class codeTelescopeUserControl
 
 				Me.miDeleteCode.Text = "&Delete" & deleteText
 				Me.miCommentOutCode.Text = "Di&sable" & commentText
-				' These two assignments replace the values computed from
-				' ShouldPagePropertiesBeVisible and ShouldAddCodeCustomizationBeVisible, so both
-				' items show whenever this point is reached.
-				Me.miCodeCustomization.Visible = True
-				Me.miPageProperties.Visible = True
+				' These two assignments restate the values computed from
+				' ShouldPagePropertiesBeVisible and ShouldAddCodeCustomizationBeVisible.
+				Me.miCodeCustomization.Visible = ShouldAddCodeCustomizationBeVisible(filepath)
+				Me.miPageProperties.Visible = ShouldPagePropertiesBeVisible(filepath)
 			End If
 			' Runs on every path past the null checks, so separators are always tidied after the
 			' items change.
@@ -465,7 +464,7 @@ Partial Friend Class codeTelescopeUserControl
 				selectedClassControl = Me.GetClassName(selectedBindingNode.Text, newPathNonCodeCustomized)
 
 				' Same fallback as in UpdateMenus: the code-behind file name up to its first dot.
-				If selectedClassControl = "" Then
+				If selectedClassControl = "" AndAlso codeBehindFileName <> "" AndAlso codeBehindFileName.IndexOf(".") >= 0 Then
 					selectedClassControl = codeBehindFileName.Substring(0, codeBehindFileName.IndexOf("."))
 				End If
 
