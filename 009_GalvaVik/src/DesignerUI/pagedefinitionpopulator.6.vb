@@ -163,7 +163,7 @@ Partial Friend Class PageDefinitionPopulator
                             ' "/Orders/Edit-Orders".
                             Dim currentPageName As String = currentFilePath.TrimEnd("1234567890".ToCharArray)
 
-                            If (currentPageName = "/" & TableNamingManager.GetFolderNameFromTableUniqueName(parentTable.TableName) & "/" & pageFileName) Then
+                            If (currentPageName = ("/" & TableNamingManager.GetFolderNameFromTableUniqueName(parentTable.TableName) & "/" & pageFileName).TrimEnd("1234567890".ToCharArray)) Then
                                 ' The URL is rebuilt from the full file name, so any trailing
                                 ' digits are kept. For example, "<app
                                 ' dir>\Orders\Edit-Orders2.xml" becomes
@@ -448,7 +448,7 @@ Partial Friend Class PageDefinitionPopulator
     ''' </summary>
     Private Shared Function GetUniqueMenuHilteName(ByVal TableCodeName As String, ByVal index As Integer, ByVal HashTab As Hashtable) As String
         Dim menuHiliteName As String = TableCodeName & index & "MenuItem"
-        If HashTab.ContainsKey(StringUtils.InvariantUCase(menuHiliteName)) Then
+        If HashTab.ContainsKey(menuHiliteName) Then
             index += 1
             Return GetUniqueMenuHilteName(TableCodeName, index, HashTab)
         Else
