@@ -71,7 +71,7 @@ Friend Class FileWriter
   ''' False when the text matches the file, writing is not allowed, or an exception is thrown; True
   ''' only after a write.
   ''' </summary>
-  Friend Function SaveTextToFile(ByVal strData As String, ByVal FullPath As String, Optional ByVal ErrInfo As String = "") As Boolean
+  Friend Function SaveTextToFile(ByVal strData As String, ByVal FullPath As String, Optional ByRef ErrInfo As String = "") As Boolean
     Try
 
 
