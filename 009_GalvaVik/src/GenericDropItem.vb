@@ -42,7 +42,7 @@ Partial Friend Class GenericDropItem
 		''' <summary>
 		''' Returns the stored array itself, not a copy.
 		''' </summary>
-		Friend ReadOnly Property Names() As String()
+		Friend ReadOnly Property Names() As String() Implements IDragNDropObject.Names
 			Get
 				Return Me._options
 			End Get
@@ -55,7 +55,7 @@ Partial Friend Class GenericDropItem
 			Return Me._canDrop
 		End Function
 
-		Friend ReadOnly Property ObjectType() As String
+		Friend ReadOnly Property ObjectType() As String Implements IDragNDropObject.ObjectType
 			Get
 				Return "GEN"
 			End Get
@@ -63,12 +63,12 @@ Partial Friend Class GenericDropItem
 		''' <summary>
 		''' Generic items have no field or table binding, so these return Nothing.
 		''' </summary>
-		Friend ReadOnly Property FieldName() As String
+		Friend ReadOnly Property FieldName() As String Implements IDragNDropObject.FieldName
 			Get
 				Return Nothing
 			End Get
 		End Property
-		Friend ReadOnly Property TableName() As String
+		Friend ReadOnly Property TableName() As String Implements IDragNDropObject.TableName
 			Get
 				Return Nothing
 			End Get
