@@ -118,7 +118,7 @@ Friend Class HeaderFooterMenuTab
                         Dim treenode As New TreeNode(fi.Name.Substring(0, fi.Name.IndexOf(fi.Extension)))
                         ' The entry points at the .ascx named like the .xml. Its path is relative
                         ' to the application directory, with "..\" in front.
-                        Dim relPath As String = "..\" + FileUtils.GetRelativePathFromFullPath(SharedUtils.GetApplicationDirectory(), fi.FullName).Replace(".xml", ".ascx")
+                        Dim relPath As String = "..\" + IO.Path.ChangeExtension(FileUtils.GetRelativePathFromFullPath(SharedUtils.GetApplicationDirectory(), fi.FullName), ".ascx")
                         Dim Header As New HeaderTreeObject(relPath, True)
                         treenode.Tag = Header
                         Dim te As Constants.DeviceSizeEnum
@@ -156,7 +156,7 @@ Friend Class HeaderFooterMenuTab
                                                             .Equals("Footer", System.StringComparison.CurrentCultureIgnoreCase) Then
 
                         Dim treenode As New TreeNode(fi.Name.Substring(0, fi.Name.IndexOf(fi.Extension)))
-                        Dim relPath As String = "..\" + FileUtils.GetRelativePathFromFullPath(SharedUtils.GetApplicationDirectory(), fi.FullName).Replace(".xml", ".ascx")
+                        Dim relPath As String = "..\" + IO.Path.ChangeExtension(FileUtils.GetRelativePathFromFullPath(SharedUtils.GetApplicationDirectory(), fi.FullName), ".ascx")
                         Dim Footer As New FooterTreeObject(relPath, True)
                         treenode.Tag = Footer
                         Dim te As Constants.DeviceSizeEnum
@@ -291,7 +291,7 @@ Friend Class HeaderFooterMenuTab
                     If component.GetSelfAttribute("Type", "") <> "Menu" Then
                         deleteNodes.Add(treenode)
                     Else
-                        If Not IsNothing(component.IsSelfAttributeExisting("DeviceSize")) AndAlso component.GetSelfAttribute("DeviceSize", Nothing).Equals("Small", System.StringComparison.CurrentCultureIgnoreCase) Then
+                        If component.IsSelfAttributeExisting("DeviceSize") AndAlso component.GetSelfAttribute("DeviceSize", Nothing).Equals("Small", System.StringComparison.CurrentCultureIgnoreCase) Then
                             te = Constants.DeviceSizeEnum.Small
                         End If
 
