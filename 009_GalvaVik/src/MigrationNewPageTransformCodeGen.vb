@@ -186,6 +186,7 @@ Public Class MigrationNewPageTransformCodeGen
         Me.PageDefSerInst = PageDefInst
         Me.ProcessedPanelList = New Hashtable
         Me.TabContainerHashTab = New Hashtable
+        Me.LayoutChildPanelList = New Hashtable
         _instance = Me
     End Sub
 
@@ -324,7 +325,7 @@ Public Class MigrationNewPageTransformCodeGen
         ' format string gives 0.
         If (filterformat = FilterFormatType.AboveTable.ToString()) Then
             Return Me.AboveTableFilterCount(pnl)
-        ElseIf (filterformat.ToString() = FilterFormatType.None.ToString() AndAlso Not pnl.Filters Is Nothing) Then
+        ElseIf (filterformat.ToString() = FilterFormatType.None.ToString() AndAlso Not pnl Is Nothing AndAlso Not pnl.Filters Is Nothing) Then
             Return pnl.Filters.Length
         End If
 
@@ -360,8 +361,9 @@ Public Class MigrationNewPageTransformCodeGen
     ''' <param name="pageTitle">The complete string from the pagedef basic tab which can have multiple resource values</param>
     ''' <returns></returns>
     Public Function GetPageTitle(ByVal pageTitle As String) As String
-        ' Only the first "{" and the first "}" split the title into two pieces. A brace after
-        ' position 0 splits before it; one at position 0 splits after the first "}". Braced pieces
+        ' Only the first "{" and the first "}" split the title into pieces. A brace after
+        ' position 0 splits before it and after the first "}" that follows it, when any text
+        ' remains; one at position 0 splits after the first "}". Braced pieces
         ' become GetResourceValue calls and the others become quoted literals, joined with commas.
         ' "Welcome {Title}" gives "Welcome ",GetResourceValue("Title", "<app name>"). "{Title}"
         ' gives GetResourceValue("Title", "<app name>"),"" because the empty tail is still
@@ -374,7 +376,12 @@ Public Class MigrationNewPageTransformCodeGen
                 Dim findIndexTow As Integer = pageTitle.IndexOf("}"c)
                 If findIndenxOne > 0 Then
                     arrStrings.Add(pageTitle.Substring(0, findIndenxOne))
-                    arrStrings.Add(pageTitle.Substring(findIndenxOne, pageTitle.Length - findIndenxOne))
+                    If findIndexTow > findIndenxOne Then
+                        arrStrings.Add(pageTitle.Substring(findIndenxOne, findIndexTow - findIndenxOne + 1))
+                        If findIndexTow + 1 < pageTitle.Length Then arrStrings.Add(pageTitle.Substring(findIndexTow + 1))
+                    Else
+                        arrStrings.Add(pageTitle.Substring(findIndenxOne, pageTitle.Length - findIndenxOne))
+                    End If
                 Else
                     arrStrings.Add(pageTitle.Substring(0, findIndexTow + 1))
                     arrStrings.Add(pageTitle.Substring(findIndexTow + 1, pageTitle.Length - (findIndexTow + 1)))
@@ -455,7 +462,7 @@ Public Class MigrationNewPageTransformCodeGen
                 Return ""
             End If
         Catch ex As Exception
-            Throw New Exception(ex.InnerException.ToString)
+            Throw New Exception(If(ex.InnerException, ex).ToString)
         End Try
     End Function
 
@@ -469,7 +476,7 @@ Public Class MigrationNewPageTransformCodeGen
                 Return ""
             End If
         Catch ex As Exception
-            Throw New Exception("Failed to get the TableDirectory Name. " & ex.InnerException.ToString)
+            Throw New Exception("Failed to get the TableDirectory Name. " & If(ex.InnerException, ex).ToString)
         End Try
     End Function
 
@@ -483,7 +490,7 @@ Public Class MigrationNewPageTransformCodeGen
                 Return ""
             End If
         Catch ex As Exception
-            Throw New Exception(ex.InnerException.ToString)
+            Throw New Exception(If(ex.InnerException, ex).ToString)
         End Try
     End Function
 
@@ -840,7 +847,7 @@ Public Class MigrationNewPageTransformCodeGen
                 Return ColumnName
             End If
         Catch ex As Exception
-            Throw New Exception(ex.InnerException.ToString)
+            Throw New Exception(If(ex.InnerException, ex).ToString)
         End Try
     End Function
 
@@ -1029,9 +1036,9 @@ Public Class MigrationNewPageTransformCodeGen
             pageParser.Parse(fieldVal)
             Dim tagList As ArrayList = pageParser.GetTagByName("FieldValue")
             For Each fieldTag As Parser.Tag In tagList
-                name = fieldTag.GetAttribute("Name")
-                If Not IsNothing(name) Then
-                    Return name
+                Dim tagName As String = fieldTag.GetAttribute("Name")
+                If Not IsNothing(tagName) Then
+                    Return tagName
                 End If
             Next
 
