@@ -323,7 +323,7 @@ Public Class OkCancelCommonDialog
 			Me.Controls.Add(Me.pnlCommon)
 			Me.Controls.Add(Me.TableLayoutPanel1)
 
-			TableLayoutPanel1.Location = New System.Drawing.Point(230, 278)
+			TableLayoutPanel1.Location = New System.Drawing.Point(194, 278)
 			Me.Text = "Search Roles"
 			Me.btnOk.Text = "Search"
 			Me.txtPattern.Text = Me.Pattern
