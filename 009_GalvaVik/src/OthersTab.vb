@@ -205,6 +205,7 @@ Friend Class OthersTab
                     While idReplacement.MoveNext()
                       If StringUtils.InvariantEquals(idReplacement.Key.ToString(), lAttribute.Value, True) Then
                         lAttribute.Value = idReplacement.Value.ToString()
+                        Exit While
                       End If
                     End While
                   End If
