@@ -378,6 +378,7 @@ Partial Friend Class OverwriteMessageBox
         End Set
     End Property
     Private _URL As String = ""
+    Private _yesResult As DialogResult = DialogResult.Yes
 
     Private Sub lnkURL_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lnkURL.LinkClicked
         ' With no URL, clicking the link does nothing.
@@ -393,9 +394,9 @@ Partial Friend Class OverwriteMessageBox
         ' Ignore changes made during construction so the designer's Yes result is not overwritten.
         If initializing Then Return
         If btnOverwrite_Yes.Visible Then
-            ' While the box is checked, the Yes button returns Abort instead of Yes. Unchecking
-            ' sets Yes again. This runs only when Yes is visible.
-            If cbxDoNotAsk.Checked Then btnOverwrite_Yes.DialogResult = DialogResult.Abort Else btnOverwrite_Yes.DialogResult = DialogResult.Yes
+            ' While the box is checked, the Yes button returns Abort instead of its own result. Unchecking
+            ' restores the earlier result. This runs only when Yes is visible.
+            If cbxDoNotAsk.Checked Then _yesResult = btnOverwrite_Yes.DialogResult : btnOverwrite_Yes.DialogResult = DialogResult.Abort Else btnOverwrite_Yes.DialogResult = _yesResult
         End If
     End Sub
 
