@@ -42,6 +42,8 @@ Partial Friend Class PageStyleItem
     Private _selected As Boolean = False
     ' if there is no image, then this value stays empty
     Private _imageLocation As String = ""
+    ' tooltip that shows the color scheme description, created on first use
+    Private _descriptionTip As ToolTip
 
     Friend Sub New()
         MyBase.New()
@@ -90,7 +92,11 @@ Partial Friend Class PageStyleItem
             ' If the path does not exist, nothing changes: the old image, the old location and any
             ' tooltip all stay as they were.
             If File.Exists(Value) Then
-                pbxThemeImage.Image = Bitmap.FromFile(Value)
+                Dim oldImage As Image = pbxThemeImage.Image
+                Using loadedImage As Image = Bitmap.FromFile(Value)
+                    pbxThemeImage.Image = New Bitmap(loadedImage)
+                End Using
+                If oldImage IsNot Nothing Then oldImage.Dispose()
                 _imageLocation = Value
 
                 'When a color scheme is selected, show its description as a tooltip
@@ -104,8 +110,8 @@ Partial Friend Class PageStyleItem
                     description = description.Substring(0, indexOfThumbnails) + "\Description.txt"
                     If File.Exists(description) Then
                         Dim descriptionText As String = CommonUtils.ReadTextFile(description)
-                        Dim descriptionTip As New ToolTip()
-                        descriptionTip.SetToolTip(pbxThemeImage, descriptionText) 'Tooltips give more info for the selected color scheme
+                        If _descriptionTip Is Nothing Then _descriptionTip = New ToolTip()
+                        _descriptionTip.SetToolTip(pbxThemeImage, descriptionText) 'Tooltips give more info for the selected color scheme
                     End If
                 End If
             End If
