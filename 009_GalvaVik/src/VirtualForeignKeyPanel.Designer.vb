@@ -50,7 +50,7 @@ Partial Class VirtualForeignKeyPanel
         'btnHelp
         '
         Me.btnHelp.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.btnHelp.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.btnHelp.DialogResult = System.Windows.Forms.DialogResult.None
         Me.btnHelp.Location = New System.Drawing.Point(420, 204)
         Me.btnHelp.Name = "btnHelp"
         Me.btnHelp.Size = New System.Drawing.Size(71, 23)
