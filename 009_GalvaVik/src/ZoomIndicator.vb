@@ -53,6 +53,7 @@ Friend Class ZoomIndicator
         myPen = New Pen(SystemColors.Highlight, 2)
         Dim toPoint As New Point(fromPoint.X + Length, fromPoint.Y)
         pea.Graphics.DrawLine(myPen, fromPoint, toPoint)
+        myPen.Dispose()
     End Sub
 
     Private Sub DrawIndicator(ByVal position As Point, ByVal pea As PaintEventArgs)
