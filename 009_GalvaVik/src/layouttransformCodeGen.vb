@@ -39,8 +39,8 @@ Public Class LayoutTransformCodeGen
     End Property
 
     ''' <summary>
-    ''' Keys are panel names in invariant upper case, so lookups ignore case. Only the page-level
-    ''' constructor creates this table.
+    ''' Keys are panel names in invariant upper case, so lookups ignore case. Both constructors
+    ''' create this table.
     ''' </summary>
     Public Property ProcessedPanelList() As Hashtable
 
@@ -57,11 +57,13 @@ Public Class LayoutTransformCodeGen
     End Sub
 
     ''' <summary>
-    ''' Unlike the page constructor, this one leaves ProcessedPanelList and CurrentPanel unassigned.
+    ''' Like the page constructor, this one creates ProcessedPanelList; it also makes the given panel current.
     ''' </summary>
     Friend Sub New(ByRef panel As PanelControl, ByRef pageDef As PageDefinition, ByVal SchemaManager As SchemaManagement.SchemaManager)
         Me.pageDef = pageDef
         Me.SchemaMgr = SchemaManager
+        ProcessedPanelList = New Hashtable()
+        CurrentPanel = panel
         '_instance is to make this now singleton during page generation.
         ' Does not affect panel level generation.
         _instance = Me
@@ -938,7 +940,7 @@ Public Class LayoutTransformCodeGen
         If Not panel.FieldValues Is Nothing Then
             Dim fieldValCtrl As FieldValueControl
             For Each fieldValCtrl In panel.FieldValues
-                If fieldValCtrl.Name = fieldValName Then
+                If fieldValCtrl.Name = fieldValName AndAlso Not panel.FieldLabels Is Nothing Then
                     Dim fieldLabelCtrl As FieldLabelControl
                     For Each fieldLabelCtrl In panel.FieldLabels
                         If fieldLabelCtrl.TableName = fieldValCtrl.TableName _
@@ -1065,7 +1067,7 @@ Public Class LayoutTransformCodeGen
         End If
 
 
-        If foundTheFieldValName Then
+        If foundTheFieldValName OrElse fieldValName = "" Then
             Dim fieldsPerRow As Integer = GetFieldsPerRow()
             Dim currentRow As Integer = Math.Floor(cellNumber / fieldsPerRow)
             nextRowCellNumber = (currentRow + 1) * fieldsPerRow
@@ -1196,7 +1198,7 @@ Public Class LayoutTransformCodeGen
         startIndex = 0
         endIndex = -1
 
-        If Not labelsInRepeater Then
+        If Not labelsInRepeater AndAlso Not currPanel.FieldValues Is Nothing Then
             startIndex = 0
             endIndex = currPanel.FieldValues.Count - 1
             Exit Sub
@@ -1349,13 +1351,13 @@ Public Class LayoutTransformCodeGen
     End Function
 
     ''' <summary>
-    ''' Ceiling is used here: with 4 fields per row, cell 0 gives 0, cells 1 to 4 give 1 and cells 5
-    ''' to 8 give 2.
+    ''' Floor is used here: with 4 fields per row, cells 0 to 3 give 0, cells 4 to 7 give 1 and cells 8
+    ''' to 11 give 2.
     ''' </summary>
     Public Function GetRowNumber(ByVal fieldValName As String) As Integer
         Dim cellPerRow As Integer = GetFieldsPerRow()
         Dim cellNumber As Integer = GetCellNumberOfFieldValue(fieldValName)
-        Dim rowNumber As Integer = Math.Ceiling(cellNumber / cellPerRow)
+        Dim rowNumber As Integer = Math.Floor(cellNumber / cellPerRow)
         Return rowNumber
     End Function
 
@@ -1567,7 +1569,7 @@ Public Class LayoutTransformCodeGen
         Dim sortsPerRow As Integer = 2
         Dim currPanel As PanelControl = CurrentPanel
         Dim currentIndex As Integer = 0
-        If Not currPanel.FieldValues Is Nothing Then
+        If Not currPanel.FieldLabels Is Nothing Then
             For Each fieldLabelCtrl As FieldLabelControl In currPanel.FieldLabels
                 If fieldLabelCtrl.Hyperlink Or fieldLabelCtrl.OrderSort Then
                     If fieldLabelCtrl.Name = sortName Then
