@@ -408,6 +408,7 @@ Friend Class tableDatabaseGroup
             databaseList.SelectedIndex = selectDBIndex
 
         Catch ex As System.Exception
+            MessageBox.Show(ex.Message, "Unable to access database server", MessageBoxButtons.OK, MessageBoxIcon.Stop)
         Finally
             databaseList.EndUpdate()
             EndEdit()
@@ -588,7 +589,7 @@ Friend Class tableDatabaseGroup
             ' Alias entries keep their own Text and Value but take con as Info.
             For Each aliasEntry As RichListItem In _AliasList
                 ' only want to add a tablet once, so look for dups
-                Dim existingIndex As Integer = Me.FindItemByTableUniqueName(aliasEntry.Text, tableList)
+                Dim existingIndex As Integer = Me.FindItemByTableUniqueName(aliasEntry.Text, tableList, -1)
                 If existingIndex < 0 Then
                     ' Not found, so don't have one. Now create one and add
                     Dim newItem As New RichListItem(aliasEntry.Text, aliasEntry.Value, con)
@@ -626,6 +627,8 @@ Friend Class tableDatabaseGroup
 
         ' Setting Sorted to True sorts the items added so far. Switching it back to False keeps
         ' later inserts where they are put, including the placeholder added by PopulateTables.
+        Dim tableItem2Select As Object = Nothing
+        If tableIndex2Select >= 0 Then tableItem2Select = tableList.Items(tableIndex2Select)
         tableList.Sorted = True
 
         ' The fixed data source is added whether or not it is a table of this database, so it can
@@ -640,7 +643,8 @@ Friend Class tableDatabaseGroup
 
             selectIndex = FindItemByTableUniqueName(_tableToPreSelect, tableList)
         ElseIf (tableCount = 1) Then
-            selectIndex = tableIndex2Select
+            ' Looked up after sorting; the placeholder inserted by PopulateTables moves it down by one.
+            selectIndex = tableList.Items.IndexOf(tableItem2Select) + 1
         ElseIf (tableList.Items.Count = 2) Then
             selectIndex = 1
         End If
@@ -730,6 +734,7 @@ Friend Class tableDatabaseGroup
             End If
 
         Catch ex As System.Exception
+            MessageBox.Show(ex.Message, "Unable to access database tables", MessageBoxButtons.OK, MessageBoxIcon.Stop)
         Finally
             tableList.EndUpdate()
             EndEdit()
@@ -844,13 +849,13 @@ Friend Class tableDatabaseGroup
     End Property
 
     Private Function UpdateFields() As Boolean
-        _fieldsArrayList.Clear()
+        _fieldsArrayList = New ArrayList
         Dim selectedTable As String = (CType(cmbTable.SelectedItem, RichListItem)).Value
 
         Dim selectedConn As DatabaseConnection = _
              CType(CType(cmbDatabase.SelectedItem, RichListItem).Info, DatabaseConnection)
         If Not IsNothing(_dataSource) AndAlso selectedTable = _dataSource Then
-            _fieldsArrayList = _dataSourceFields
+            If Not IsNothing(_dataSourceFields) Then _fieldsArrayList.AddRange(_dataSourceFields)
         ElseIf Me.IsSelectedTableLinked Then
             _fieldsArrayList = WizardUtils.GetFieldNamesAndTypes(selectedTable)
         Else
@@ -1270,8 +1275,8 @@ Friend Class tableDatabaseGroup
             ' database must not be Nothing.
             Me._preSelectGivenDB = True
             Me._databaseToPreSelect = database
-            Me._dataSource = Nothing
-            Me._dataSourceFields = Nothing
+            Me._dataSource = dataSource
+            Me._dataSourceFields = dataSourceFields
 
             Me._tableToPreSelect = tableToPreSelect
             Me._validTablesForLeft = validTablesForLeft
