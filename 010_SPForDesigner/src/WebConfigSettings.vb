@@ -220,8 +220,11 @@ Friend Class WebConfigSettings
 	''' <param name="element">XML element that contains the key/value pair needed</param>
 	''' <param name="key">XML attribute name to get</param>
 	Friend Function GetPagesSetting(ByVal element As String, ByVal key As String) As String
-		' system.web must exist here; this getter does not check for it.
+		' A missing system.web gives Nothing, as in the other getters.
 		Dim systemWeb As XmlNode = Me._configXML.DocumentElement.Item(WebConfigurationSystemWeb)
+		If IsNothing(systemWeb) Then
+			Return Nothing
+		End If
 		Dim pagesNode As XmlNode = systemWeb.Item("pages")
 
 		If IsNothing(pagesNode) Then
@@ -360,10 +363,10 @@ Friend Class WebConfigSettings
 				If node.Name.ToLowerInvariant() = "assemblies" Then
 					hasAssembliesNode = True
 
-					' The duplicate check is a substring test on the lowercased XML, so
-					' assemblyName must be lower case to ever match. A name contained in a longer
+					' The duplicate check is a case-insensitive substring test on the XML.
+					' A name contained in a longer
 					' assembly name also counts as present.
-					If node.InnerXml IsNot Nothing AndAlso (Not node.InnerXml.ToLowerInvariant().Contains(assemblyName)) Then
+					If node.InnerXml IsNot Nothing AndAlso (Not node.InnerXml.ToLowerInvariant().Contains(assemblyName.ToLowerInvariant())) Then
 						Dim xmlDoc As New XmlDocument()
 						' reference must be a single well-formed element. A parse error ends up in
 						' the Catch below.
