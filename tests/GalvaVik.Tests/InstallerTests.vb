@@ -108,7 +108,7 @@ Public Class InstallerTests
 
             Dim doc As New Xml.XmlDocument()
             doc.Load(Path.Combine(_app, "Web.config"))
-            Assert.Equal("newPath", doc.SelectSingleNode("configuration/appSettings/add[@key='WebServer']/@value").Value)
+            Assert.Equal("http://localhost/Shop", doc.SelectSingleNode("configuration/appSettings/add[@key='WebServer']/@value").Value)
             Assert.Equal("true", doc.SelectSingleNode("configuration/system.web/pages/@enableViewState").Value)
             Assert.Equal(_db("pwd").ToString(), SavedPassword(doc))
             For Each removed As String In {"siteMap", "roleManager", "authentication", "customErrors"}

@@ -77,12 +77,15 @@ Public Class ApplicationInstaller
     End Sub 'Install
 
     Public Sub Testing(ByVal installDirectory As String, ByVal virtualDirectory As String, ByVal frameworkVersion As String)
+        Me.installDirectory = installDirectory
+        Me.virtualDirectory = virtualDirectory
         WebConfigSettings.InstalledPath = installDirectory
         WebConfigSettings.VirtualPath = virtualDirectory
 
         If (frameworkVersion = "") Then
             frameworkVersion = "20"
         End If
+        Me.frameworkVersion = frameworkVersion
 
         webConfigPath = IO.Path.Combine(installDirectory, "Web.config")
         webConfigContent = FileManager.ReadTextFile(webConfigPath)
@@ -296,7 +299,7 @@ Public Class ApplicationInstaller
         Dim setting As AppSettingsItem = configSettings.GetAppSetting("WebServer")
         ' The WebServer appSetting must exist, or setting is Nothing.
         Dim webserver As String = setting.Value
-        configSettings.SetAppSetting("WebServer", "newPath")
+        configSettings.SetAppSetting("WebServer", webserver)
 
         configSettings.SetSystemSetting("pages", "enableSessionState", "true")
         configSettings.SetSystemSetting("pages", "enableViewState", "true")
