@@ -38,17 +38,19 @@ Class AspNet
 			Dim sOutput As New Text.StringBuilder(1024)
 			Dim sError As New Text.StringBuilder(1024)
 
+			Dim readErr As Func(Of String) = AddressOf errStream.ReadToEnd
+			Dim errResult As IAsyncResult = readErr.BeginInvoke(Nothing, Nothing)
+
 			While Not proc.HasExited
 				sOutput.Append(outStream.ReadToEnd())
-				sError.Append(errStream.ReadToEnd())
 
 				proc.WaitForExit(50)
 			End While
 
-			' The streams are read once more after exit to pick up anything written after the last
-			' pass of the loop.
+			' Standard output is read once more after exit to pick up anything written after the last
+			' pass of the loop; standard error is read in the background and collected here.
 			sOutput.Append(outStream.ReadToEnd())
-			sError.Append(errStream.ReadToEnd())
+			sError.Append(readErr.EndInvoke(errResult))
 
 			Dim output As String = sOutput.ToString()
 			Dim err As String = sError.ToString()
@@ -135,6 +137,7 @@ Class AspNet
 
 		Dim key As RegistryKey = Registry.LocalMachine.OpenSubKey(regLoc, False)
 		netRoot = key.GetValue("InstallRoot").ToString()
+		key.Close()
 		Dim searchString As String = ""
 		foundMatch = False
 
