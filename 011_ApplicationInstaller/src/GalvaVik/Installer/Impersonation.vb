@@ -6,6 +6,7 @@ Public Class Impersonation
 	' Declare external routines
 	Public Declare Auto Function LogonUser Lib "advapi32.dll" (ByVal lpszUsername As String, ByVal lpszDomain As String, ByVal lpszPassword As String, ByVal dwLogonType As Integer, ByVal dwLogonProvider As Integer, ByRef phToken As IntPtr) As Integer
 	Public Declare Auto Function DuplicateToken Lib "advapi32.dll" (ByVal ExistingTokenHandle As IntPtr, ByVal ImpersonationLevel As Integer, ByRef DuplicateTokenHandle As IntPtr) As Integer
+	Private Declare Auto Function CloseHandle Lib "kernel32.dll" (ByVal handle As IntPtr) As Boolean
 	Private impersonationContext As WindowsImpersonationContext
 	' External constants
 	Const LOGON32_LOGON_INTERACTIVE As Integer = 2
@@ -19,9 +20,10 @@ Public Class Impersonation
 		' initialize tokens
 		Dim tokenHandle As New IntPtr(0)
 		Dim dupeTokenHandle As New IntPtr(0)
-		Dim newId As WindowsIdentity
+		Dim newId As WindowsIdentity = Nothing
 
 		' Call LogonUser to obtain a handle to an access token
+		Try
 		If LogonUser(userName, domain, password, LOGON32_LOGON_INTERACTIVE, LOGON32_PROVIDER_DEFAULT, tokenHandle) Then
 
 			' Call DuplicateToken to create a primary token from the users token above
@@ -44,6 +46,11 @@ Public Class Impersonation
 		Else
 			Return False
 		End If
+		Finally
+			If Not newId Is Nothing Then newId.Dispose()
+			If Not tokenHandle.Equals(IntPtr.Zero) AndAlso Environment.OSVersion.Platform = PlatformID.Win32NT Then CloseHandle(tokenHandle)
+			If Not dupeTokenHandle.Equals(IntPtr.Zero) AndAlso Environment.OSVersion.Platform = PlatformID.Win32NT Then CloseHandle(dupeTokenHandle)
+		End Try
 	End Function
 
 	''' <summary>
