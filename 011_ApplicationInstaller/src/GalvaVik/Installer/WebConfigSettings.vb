@@ -304,7 +304,7 @@ Friend Class WebConfigSettings
     ''' </summary>
     Friend Function GetPagesSetting(ByVal element As String, ByVal key As String) As String
         Dim sysWeb As XmlNode = Me._configXML.DocumentElement.Item(WebConfigurationSystemWeb)
-        Dim pages As XmlNode = sysWeb.Item("pages")
+        Dim pages As XmlNode = If(IsNothing(sysWeb), Nothing, sysWeb.Item("pages"))
         If (IsNothing(pages)) Then
             Return Nothing
         End If
@@ -319,7 +319,7 @@ Friend Class WebConfigSettings
     
     Friend Function GetPagesElement(ByVal element As String) As XmlNode
         Dim sysWeb As XmlNode = Me._configXML.DocumentElement.Item(WebConfigurationSystemWeb)
-        Dim pages As XmlNode = sysWeb.Item("pages")
+        Dim pages As XmlNode = If(IsNothing(sysWeb), Nothing, sysWeb.Item("pages"))
         If (IsNothing(pages)) Then
             Return Nothing
         End If
@@ -369,7 +369,7 @@ Friend Class WebConfigSettings
     
     Friend Function SetPagesSetting(ByVal element As String, ByVal key As String, ByVal value As String) As Boolean
         Dim sysWeb As XmlNode = Me._configXML.DocumentElement.Item(WebConfigurationSystemWeb)
-        Dim pages As XmlNode = sysWeb.Item("pages")
+        Dim pages As XmlNode = If(IsNothing(sysWeb), Nothing, sysWeb.Item("pages"))
         If (IsNothing(pages)) Then
             Return False
         End If
@@ -408,7 +408,7 @@ Friend Class WebConfigSettings
     
     Friend Function SetPagesElement(ByVal element As String, ByVal value As XmlNode) As Boolean
         Dim sysWeb As XmlNode = Me._configXML.DocumentElement.Item(WebConfigurationSystemWeb)
-        Dim pages As XmlNode = sysWeb.Item("pages")
+        Dim pages As XmlNode = If(IsNothing(sysWeb), Nothing, sysWeb.Item("pages"))
         If IsNothing(pages) Then
             Return False
         End If
