@@ -281,7 +281,9 @@ Public Class ApplicationSettings
 
         'Forcibly re-initialize the application settings instance 
         _Current = New ApplicationSettings()
-        HttpContext.Current.Session.Clear()
+        If HttpContext.Current IsNot Nothing AndAlso HttpContext.Current.Session IsNot Nothing Then
+            HttpContext.Current.Session.Clear()
+        End If
     End Sub
 
     Private Sub UpdateSecuritySettings(ByVal AuthType As String, ByVal RoleMan As String)
@@ -315,7 +317,7 @@ Public Class ApplicationSettings
     End Sub
 
     Private Function AppendRootPathIfNecessary(ByVal url As String) As String
-        If Not IsNothing(url) AndAlso url.Length > 0 AndAlso Not url.StartsWith("http:", StringComparison.InvariantCultureIgnoreCase) AndAlso Not url.StartsWith("/", StringComparison.InvariantCulture) Then
+        If Not IsNothing(url) AndAlso url.Length > 0 AndAlso Not url.StartsWith("http:", StringComparison.InvariantCultureIgnoreCase) AndAlso Not url.StartsWith("https:", StringComparison.InvariantCultureIgnoreCase) AndAlso Not url.StartsWith("/", StringComparison.InvariantCulture) Then
             Return AppRootPath + url
         Else
             Return url
@@ -703,7 +705,7 @@ Public Class ApplicationSettings
     Public ReadOnly Property SendUserInfoEmailUrl() As String
         Get
             Dim url As String = SendUserInfoPageUrl
-            Dim index As Integer = url.IndexOf(AppRootPath)
+            Dim index As Integer = If(AppRootPath Is Nothing, -1, url.IndexOf(AppRootPath))
             If index >= 0 Then
                 Return url.Substring(index + AppRootPath.Length)
             Else
@@ -769,7 +771,7 @@ Public Class ApplicationSettings
     Public Property MobileDefaultPageUrl() As String
         Get
             If IsNothing(_MobileDefaultPageUrl) Then
-                _MobileDefaultPageUrl = _DefaultPageUrl
+                _MobileDefaultPageUrl = DefaultPageUrl
             ElseIf Not AppRootPath Is Nothing AndAlso Not _MobileDefaultPageUrl.ToLowerInvariant().Contains(AppRootPath.ToLowerInvariant()) Then
                 _MobileDefaultPageUrl = AppendRootPathIfNecessary(GetAppSetting(ConfigurationKey.MobileDefaultPageUrl))
                 If IsNothing(_MobileDefaultPageUrl) Then
