@@ -292,7 +292,7 @@ Namespace Configuration
                             ' We're doing a SQL Server Compact Edition Connection
                             Return ConnectionType.SQLCECLIENT
 
-                        Case "System.Data.MySqlClient"
+                        Case "System.Data.MySqlClient", "MySql.Data.MySqlClient"
                             ' We're doing a MySQL Connection
                             Return ConnectionType.MYSQLCLIENT
 
@@ -919,19 +919,19 @@ Namespace Configuration
             ' Ordered by name, then database name, server, integrated security and user name;
             ' passwords are not compared.
             If Me.ConnectionName <> obj.ConnectionName Then
-                Return Me.ConnectionName.CompareTo(obj.ConnectionName)
+                Return String.Compare(Me.ConnectionName, obj.ConnectionName)
             End If
             If Me.DatabaseName <> obj.DatabaseName Then
-                Return Me.DatabaseName.CompareTo(obj.DatabaseName)
+                Return String.Compare(Me.DatabaseName, obj.DatabaseName)
             End If
             If Me.DatabaseServer <> obj.DatabaseServer Then
-                Return Me.DatabaseServer.CompareTo(obj.DatabaseServer)
+                Return String.Compare(Me.DatabaseServer, obj.DatabaseServer)
             End If
             If Me.IntegratedSecurity <> obj.IntegratedSecurity Then
                 Return Me.IntegratedSecurity.CompareTo(obj.IntegratedSecurity)
             End If
             If Me.UserName <> obj.UserName Then
-                Return Me.UserName.CompareTo(obj.UserName)
+                Return String.Compare(Me.UserName, obj.UserName)
             End If
             Return 0
         End Function
@@ -1042,7 +1042,7 @@ Namespace Configuration
                     End If
 
                 Case ConnectionType.SQLCLIENT, ConnectionType.ORACLECLIENT, ConnectionType.MYSQLCLIENT, ConnectionType.SQLCECLIENT
-                    If useEntityFramework AndAlso Not IsNothing(Provider) Then
+                    If useEntityFramework AndAlso Not IsNothing(Provider) AndAlso Not retVal.Contains("Provider=") Then
                         retVal &= "Provider=" & Provider & ";"
                     End If
                     ' Native clients take neither Provider nor Driver keys, so both are dropped.
@@ -1180,6 +1180,7 @@ Namespace Configuration
                 End If
             End If
             tmpElements.Remove(_elementJetDatabasePassword.ToLower(CultureInfo.InvariantCulture))
+            tmpElements.Remove(_elementSSCEDatabasePassword.ToLower(CultureInfo.InvariantCulture))
 
             ' System database, locking mode and mode are written only for Access and dropped
             ' otherwise.
@@ -1280,11 +1281,11 @@ Namespace Configuration
                     token = token.Trim
                     key = Nothing
                     value = ""
-                    ' Only the text between the first and second "=" is kept, so a value
-                    ' containing "=" is cut short: "Password=a=b" stores "a". A value containing
+                    ' Only the first "=" separates key from value, so a value may contain "=":
+                    ' "Password=a=b" stores "a=b". A value containing
                     ' ";" has already been split into separate tokens. The key is trimmed but the
                     ' value is not, so "User Id = sa" stores " sa".
-                    values = token.Split(New Char() {"="c})
+                    values = token.Split(New Char() {"="c}, 2)
 
                     If values.Length > 0 Then
                         key = values(0)
