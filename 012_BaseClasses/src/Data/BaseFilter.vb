@@ -349,7 +349,7 @@ Namespace Data
                     ' Empty or blank search text yields an empty expression, which adds no
                     ' condition.
                     If bIsSearchOperator Then
-                        If String.IsNullOrEmpty(rightOperand) Or String.IsNullOrEmpty(rightOperand.Trim()) Then
+                        If String.IsNullOrEmpty(rightOperand) OrElse String.IsNullOrEmpty(rightOperand.Trim()) Then
                             Return New FilterExpression()
                         End If
 
