@@ -455,9 +455,9 @@ Namespace Data
 				' On this path join and groupBy are not consulted.
 				If (pageIndex = 0 AndAlso pageSize = 1 AndAlso IsNothing(filter) AndAlso IsNothing(orderBy)) Then
 					If (Me.TableDefinition.IsHasPrimaryKey AndAlso Me.TableDefinition.PrimaryKey.IsValidValue(id)) Then
-                        ' For primary-key tables the fast path is final. If the lookup throws or
-                        ' finds nothing, the result is an empty list with totalItems set to 0, and
-                        ' no query is run.
+                        ' For primary-key tables a found record is final. GetRecordData throws
+                        ' both when nothing is found and on an error, so either falls through to
+                        ' the query below, which gives an empty list or passes the error on.
                         If TypeOf Me Is IPrimaryKeyTable Then
                             Try
 								Dim rec As IRecord = CType(Me, IPrimaryKeyTable).GetRecordData(id, False)
@@ -467,11 +467,10 @@ Namespace Data
 									list1.Add(rec)
 									Return list1
 								End If
+                                totalItems = 0
+                                Return New ArrayList(0)
                             Catch ex As Exception
                             End Try
-							
-                            totalItems = 0
-                            Return New ArrayList(0)
                         End If
     				ElseIf (Me.TableDefinition.IsHasDefaultKey AndAlso Me.TableDefinition.DefaultKey.IsValidValue(id)) Then
     					Try
