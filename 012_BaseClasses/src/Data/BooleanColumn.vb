@@ -46,8 +46,8 @@ Namespace Data
     ''' <summary>
     ''' Input is upper-cased with the invariant culture before it is looked up in these lists.
     ''' </summary>
-    Private Shared TrueValues() As String = New String() {"1", "TRUE", "T", "YES", "Y", "On"}
-    Private Shared FalseValues() As String = New String() {"0", "FALSE", "F", "NO", "N", "Off"}
+    Private Shared TrueValues() As String = New String() {"1", "TRUE", "T", "YES", "Y", "ON"}
+    Private Shared FalseValues() As String = New String() {"0", "FALSE", "F", "NO", "N", "OFF"}
     Private Function TrueValueOfFormat(ByVal formatString As String) As String
         ' For example, "Yes,No" gives "Yes".
         Dim a() As String = Split(formatString, ",")
