@@ -229,7 +229,7 @@ Namespace Data
 						End Try
 					End If
 				Case BaseClasses.Data.CheckSum.CheckSumMethods.Timestamp
-					If Not IsDate(val.Value) Then
+					If IsDate(val.Value) Then
 						Try
 							ParseDatabaseTimestamp(val.Value)
 						Catch
