@@ -170,8 +170,9 @@ Namespace Data
             End If
             ' The column number is the last resort: a column whose name is "3" is returned ahead
             ' of the column numbered 3. Negative numbers are never looked up.
-            If IsNothing(var) AndAlso IsNumeric(name) AndAlso Convert.ToInt16(name) >= 0 Then
-                var = GetByNumber(Convert.ToInt16(name))
+            Dim number As Short
+            If IsNothing(var) AndAlso IsNumeric(name) AndAlso Short.TryParse(name, number) AndAlso number >= 0 Then
+                var = GetByNumber(number)
             End If
             Return var
         End Function
