@@ -151,7 +151,7 @@ End Function
     Public Sub AddJoin(ByVal column1 As BaseColumn, aliasInfo1 As IdentifierAliasInfo, ByVal column2 As BaseColumn, aliasInfo2 As IdentifierAliasInfo, ByVal bIsCaseSensitive As Boolean, ByVal op As BaseFilter.ComparisonOperator, ByVal joinType As BaseFilter.JoinType)
 
       Dim ajoin As New TableJoin()
-      ajoin.JoinType = BaseFilter.JoinType.Inner
+      ajoin.JoinType = joinType
 
       ajoin.LeftColumn = column1
       If aliasInfo1 IsNot nothing then
