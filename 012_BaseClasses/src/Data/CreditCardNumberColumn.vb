@@ -482,12 +482,11 @@ Namespace Data
 
             End If
 
-            ' The value is passed on without stripping separators, so it must already be 13 to 16
-            ' digits.
+            ' Separators are stripped before the value is passed on.
             If (TypeOf value Is String) Then
-                Return FormatCreditCardNumber(CType(value, String), bIncludeDashes, bShowLastFourDigitsOnly)
+                Return FormatCreditCardNumber(StringUtils.RemoveInvalidCharsFromString("0123456789".ToCharArray, CType(value, String)), bIncludeDashes, bShowLastFourDigitsOnly)
             Else
-                Return FormatCreditCardNumber(value.ToString(), bIncludeDashes, bShowLastFourDigitsOnly)
+                Return FormatCreditCardNumber(StringUtils.RemoveInvalidCharsFromString("0123456789".ToCharArray, value.ToString()), bIncludeDashes, bShowLastFourDigitsOnly)
             End If
         End Function
 
@@ -549,6 +548,14 @@ Namespace Data
                     Case Else
                         format = Nothing
                 End Select
+            End If
+
+            If (format Is Nothing) Then
+                ' no grouping is known for this length
+                If (bShowLastFourDigitsOnly) Then
+                    Return New String("X"c, Math.Max(0, value.Length - 4)) & Microsoft.VisualBasic.Right(value, 4)
+                End If
+                Return value
             End If
 
             If (Not bIncludeDashes) Then
