@@ -315,7 +315,7 @@ Public Class OrderBy
 
   Public Sub New(ByVal bExpandForeignKeyColums As Boolean, bIsCaseInSensitive As Boolean)
     Me.ExpandForeignKeyColums = bExpandForeignKeyColums
-    Me.IsCaseInSensitive = False
+    Me.IsCaseInSensitive = bIsCaseInSensitive
   End Sub
 
 #End Region
@@ -636,6 +636,7 @@ Public Class OrderBy
         ' here.
         joinFilter.ToSql(generationArgs, joinList)
 
+        Dim countBefore As Integer = result.Items.Length
         For Each c As BaseColumn In fk.GetPrimaryKeyDisplayColumns()
           ' Display columns the adapter cannot sort on are left out of the result.
           If (c.IsValuesSortable(generationArgs.Adapter.AdapterMetaData)) Then
@@ -645,7 +646,7 @@ Public Class OrderBy
           End If
         Next
 
-        If result.Items.Length = 0 Then
+        If result.Items.Length = countBefore Then
           result.AddColumn(obiItem.Column, obiItem.AliasInfo, obiItem.OrderDirection)
         End If
       Else
