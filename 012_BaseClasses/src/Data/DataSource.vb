@@ -1193,6 +1193,7 @@ Namespace Data
                 ' Errors are kept in ErrorMessage and not passed on. The Lookup overloads throw it
                 ' when they find no rows.
                 Me.ErrorMessage = e.Message
+                Me._DataSource = Nothing
             End Try
         End Sub
 
@@ -1400,6 +1401,7 @@ Namespace Data
 
             Catch e As Exception
                 Me.ErrorMessage = e.Message
+                Me._DataSource = Nothing
             End Try
         End Sub
 
@@ -1667,6 +1669,9 @@ _Exit:
                 ' source has only aggregates.
                 If id Is Nothing OrElse (String.IsNullOrEmpty(id.ToString()) AndAlso Not IsOnlyAggregtates()) Then
                     returnTargetArray = Me.TotalRecordArray
+                    If returnTargetArray Is Nothing Then
+                        Return emptyValue
+                    End If
                 Else
                     returnTargetArray = Me._DataSource
                 End If
