@@ -239,6 +239,8 @@ Public Class DataTypes
             Case "VARBINARY" : Return TypeCode.Object
             Case "VARCHAR" : Return TypeCode.String
             Case "YEAR" : Return TypeCode.String
+
+            Case Else : Return TypeCode.String
         End Select
     End Function
 
@@ -271,7 +273,7 @@ Public Class DataTypes
     End Function
 
     Public Shared Function MySqlDbTypeToSystemTypeString(ByVal dbType As String) As String
-        Return SqlDbTypeToSystemTypeCode(dbType).ToString()
+        Return MySqlDbTypeToSystemTypeCode(dbType).ToString()
     End Function
 
 
