@@ -84,8 +84,7 @@ Namespace Data
 					Return dt
 
 				Catch e As FormatException
-					' In other cultures the FormatException is swallowed and the function ends
-					' without a Return, so the caller gets the default Date, 1 January 0001. An
+					' In other cultures the FormatException is rethrown to the caller. An
 					' ArgumentOutOfRangeException from Date.Parse is not caught here and reaches
 					' the caller.
 					If System.Globalization.CultureInfo.CurrentCulture.Name.StartsWith("es") Then
@@ -97,6 +96,7 @@ Namespace Data
 						dt = dt.AddMonths(2)
 						Return dt
 					End If
+					Throw
 				End Try
 			End If
 		End Function
