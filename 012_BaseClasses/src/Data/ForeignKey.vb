@@ -277,12 +277,13 @@ Namespace Data
 					End If
 					' The sort key is the earliest position of either name in the full formula, so
 					' results come back in order of appearance.
+					Dim codeName As String = If(String.IsNullOrEmpty(bc.CodeName), bc.InternalName, bc.CodeName).ToLowerInvariant
 					indexSave = originalformula.IndexOf(bc.InternalName.ToLowerInvariant)
 					If indexSave < 0 Then
-						indexSave = originalformula.IndexOf(bc.CodeName.ToLowerInvariant)
+						indexSave = originalformula.IndexOf(codeName)
 					Else
-						If originalformula.IndexOf(bc.CodeName.ToLowerInvariant) >= 0 Then
-							indexSave = Math.Min(indexSave, originalformula.IndexOf(bc.CodeName.ToLowerInvariant))
+						If originalformula.IndexOf(codeName) >= 0 Then
+							indexSave = Math.Min(indexSave, originalformula.IndexOf(codeName))
 						End If
 					End If
 
@@ -295,10 +296,10 @@ Namespace Data
 							tempLocation = indexSave
 							tempLocation = originalformula.IndexOf(bc.InternalName.ToLowerInvariant, indexSave + 1)
 							If tempLocation < 0 Then
-								tempLocation = originalformula.IndexOf(bc.CodeName.ToLowerInvariant, indexSave + 1)
+								tempLocation = originalformula.IndexOf(codeName, indexSave + 1)
 							Else
-								If originalformula.IndexOf(bc.CodeName.ToLowerInvariant, indexSave + 1) >= 0 Then
-									tempLocation = Math.Min(tempLocation, originalformula.IndexOf(bc.CodeName.ToLowerInvariant, indexSave + 1))
+								If originalformula.IndexOf(codeName, indexSave + 1) >= 0 Then
+									tempLocation = Math.Min(tempLocation, originalformula.IndexOf(codeName, indexSave + 1))
 								End If
 							End If
 
