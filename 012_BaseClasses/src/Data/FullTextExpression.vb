@@ -93,6 +93,7 @@ Namespace Data
 			Dim node As FullTextExpression.NodeBase = Me.ParseNode(query, TermForms.Inflectional, ConjunctionTypes.And)
 			If node IsNot Nothing Then
 				If node.IsTerminal Then
+					If CType(node, TerminalNode).Exclude Then Return String.Empty
 					Return CType(node, TerminalNode).Term
 				Else
 					Return CType(node, InternalNode).ToFirstNoNExclusionString()
@@ -110,6 +111,7 @@ Namespace Data
 			Dim term As String
 			Dim conjunction As ConjunctionTypes
 			Dim termExclude As Boolean = False
+			Dim defaultTermForm As TermForms = termForm
 			conjunction = defaultConjunction
 
 			Dim termComplete As Boolean = True
@@ -123,6 +125,7 @@ Namespace Data
 				If termComplete Then
 					termExclude = False
 					conjunction = defaultConjunction
+					termForm = defaultTermForm
 					termComplete = False
 				End If
 
@@ -543,7 +546,15 @@ Namespace Data
 						Return terminal.Term
 					End If
 				Else
-					Return CType(Me.Child1, InternalNode).ToFirstNoNExclusionString()
+					Dim first As String = CType(Me.Child1, InternalNode).ToFirstNoNExclusionString()
+					If String.IsNullOrEmpty(first) Then
+						If Me.Child2.IsTerminal Then
+							If Not CType(Me.Child2, TerminalNode).Exclude Then Return CType(Me.Child2, TerminalNode).Term
+						Else
+							Return CType(Me.Child2, InternalNode).ToFirstNoNExclusionString()
+						End If
+					End If
+					Return first
 				End If
 
 			End Function
