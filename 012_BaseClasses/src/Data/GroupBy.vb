@@ -195,7 +195,7 @@ Public Class GroupBy
                         If (col.IsValuesSortable(generationArgs.Adapter.AdapterMetaData)) Then
                             aliasInfo = New IdentifierAliasInfo()
                             aliasInfo.CurrentTableAlias = uniqueTableAlias
-                            resolvedGroupBy.AddColumn(col)
+                            resolvedGroupBy.AddColumn(col, aliasInfo)
                         End If
                     Next
                 Else
@@ -220,11 +220,13 @@ Public Class GroupBy
         Dim col As BaseColumn
         For Each groupItem In columns
             col = groupItem.Column
-            ' Check for duplicate columns.
-            Dim result As Boolean = distinctCols.Contains(col)
+            ' Check for duplicate columns under the same table alias.
+            Dim tableAlias As String = If(groupItem.AliasInfo Is Nothing, "", If(groupItem.AliasInfo.CurrentTableAlias, ""))
+            Dim colKey As Tuple(Of BaseColumn, String) = Tuple.Create(col, tableAlias)
+            Dim result As Boolean = distinctCols.Contains(colKey)
             If Not result Then
 
-                distinctCols.Add(col)
+                distinctCols.Add(colKey)
                 If (sqlCols.Length > 0) Then
                     sqlCols.Append(", ")
                 End If
