@@ -365,7 +365,9 @@ Namespace Data
                     writer.WriteStartElement(ColumnValueElementName)
 
                     writer.WriteElementString(ColumnElementName, _columnNames(i).ToString)
-                    writer.WriteElementString(ValueElementName, CType(_columnValues(i), String))
+                    If Not IsNothing(_columnValues(i)) Then
+                        writer.WriteElementString(ValueElementName, CType(_columnValues(i), String))
+                    End If
 
                     writer.WriteEndElement() 'ColumnValueElementName
                 Next
@@ -398,14 +400,18 @@ Namespace Data
                 result = New KeyValue
                 Dim columnName, columnValue As String
                 Dim ce, ve As XmlElement
-                ' Each child of the root is read as a cv element holding a c and a v element, the
-                ' layout that ToXmlString produces.
+                ' Each child of the root is read as a cv element holding a c element and, unless the
+                ' value is null, a v element, the layout that ToXmlString produces.
                 For Each importNode In d.FirstChild.ChildNodes
                     ce = CType(importNode.Item(ColumnElementName), XmlElement)
                     ve = CType(importNode.Item(ValueElementName), XmlElement)
 
                     columnName = ce.InnerText
-                    columnValue = ve.InnerText
+                    If IsNothing(ve) Then
+                        columnValue = Nothing
+                    Else
+                        columnValue = ve.InnerText
+                    End If
 
                     result.AddElement(columnName, columnValue)
                 Next
