@@ -56,14 +56,15 @@ Namespace Data
         ''' public argument checks.
         ''' </summary>
         Private Shared Function ParseIntegerHelper(ByVal formattedNumber As String, ByVal formatString As String) As Long
-            ' Only a literal period is looked for, and only when every digit after it is zero:
+            ' Only the culture's decimal separator is looked for, and only when every digit after it is zero:
             ' "1,234.00" becomes "1,234", while "12.50" is left whole. This runs before every
             ' branch below. That is what lets the Integer-style parse in the custom branch accept
             ' text such as "123,456.00".
-            Dim index As Integer = formattedNumber.IndexOf(".")
+            Dim decimalSeparator As String = Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator
+            Dim index As Integer = formattedNumber.IndexOf(decimalSeparator)
             ' CommonStringFormattingXXX methods adds an unnecessary .00 at the end,
             ' so, strip it off.
-            If index >= 0 AndAlso (formattedNumber.Substring(index + 1).Replace("0", "") = "") Then
+            If index >= 0 AndAlso (formattedNumber.Substring(index + decimalSeparator.Length).Replace("0", "") = "") Then
                 formattedNumber = formattedNumber.Substring(0, index)
                 ' Text such as ".00" or "-.00" leaves nothing or a lone minus sign, which no
                 ' parser accepts, so it becomes zero.
@@ -120,15 +121,14 @@ Namespace Data
                     End If
                     ' CommonStringFormattingXXX methods adds an unnecessary .00 at the end,
                     ' so, strip it off.
-                    index = formattedNumber.IndexOf(".")
-                    If index >= 0 AndAlso (formattedNumber.Substring(index + 1).Replace("0", "") = "") Then
+                    index = formattedNumber.IndexOf(decimalSeparator)
+                    If index >= 0 AndAlso (formattedNumber.Substring(index + decimalSeparator.Length).Replace("0", "") = "") Then
                         formattedNumber = formattedNumber.Substring(0, index)
                     End If
 
-                    ' This is parsed as Int32, so a percent figure outside the Int32 range throws
-                    ' OverflowException even though the method returns Long.
-                    Dim n As Int32
-                    n = Int32.Parse(formattedNumber, Globalization.NumberStyles.Number)
+                    ' This is parsed as Int64, matching the Long the method returns.
+                    Dim n As Int64
+                    n = Int64.Parse(formattedNumber, Globalization.NumberStyles.Number)
                     ' See if we lose precision in the division below. 
                     If CDec(0.01 * n) = CLng(0.01 * n) Then
                         ' Only a whole result is returned. For example, "12,300 %" gives 123 and
@@ -163,9 +163,9 @@ Namespace Data
                 If formattedNumber.IndexOfAny("eE".ToCharArray) >= 0 Then
                     n = Int64.Parse(formattedNumber, Globalization.NumberStyles.AllowExponent Or Globalization.NumberStyles.AllowLeadingSign Or Globalization.NumberStyles.AllowLeadingWhite Or Globalization.NumberStyles.AllowTrailingWhite)
                 Else
-                    ' Integer style accepts no decimal separator, so a nonzero fraction kept by
-                    ' the filter throws FormatException.
-                    n = Int64.Parse(formattedNumber, Globalization.NumberStyles.Integer)
+                    ' A decimal separator is allowed, so a zero fraction kept by the filter, as in
+                    ' "1200.00%", parses, while a nonzero fraction throws OverflowException.
+                    n = Int64.Parse(formattedNumber, Globalization.NumberStyles.Integer Or Globalization.NumberStyles.AllowDecimalPoint)
                 End If
 
                 ' The displayed figure is 100 times the value, so it is scaled back.
@@ -319,9 +319,9 @@ Namespace Data
             If IsNothing(formattedNumber) Then
                 Throw New ArgumentNullException("formattedNumber")
             End If
-            ' This validates against Decimal samples, not Double ones, so only specifiers that
-            ' Decimal can format are accepted.
-            If Not IsValidDecimalFormat(formatString) Then
+            ' This validates against Double samples, so specifiers that Double can format are
+            ' accepted.
+            If Not IsValidDoubleFormat(formatString) Then
                 Throw New ArgumentOutOfRangeException("formatString", formatString, Nothing)
             End If
 
@@ -466,8 +466,8 @@ Namespace Data
         ''' -----------------------------------------------------------------------------
         Public Shared Function IsValidDecimalFormat(ByVal formatString As String) As Boolean
             ' Integral-only specifiers such as "D" and "X" make Decimal.ToString throw
-            ' FormatException, so they fail here. ParseDecimal and ParseDouble validate with this
-            ' method and therefore never accept them.
+            ' FormatException, so they fail here. ParseDecimal validates with this method and
+            ' therefore never accepts them.
             If Not IsValidFormat(formatString, 123.456D) Then Return False
             If Not IsValidFormat(formatString, -123.456D) Then Return False
             If Not IsValidFormat(formatString, 0.0D) Then Return False
@@ -766,7 +766,7 @@ Namespace Data
 
                 If Not testValue.Equals(testResult) Then Return False
             Catch e As SqlTypes.SqlTruncateException
-                Return True 'SqlDecimal does not like too many leading zeroes.
+                Return False 'The integer digits exceed maxPrecision - maxScale.
             Catch e As OverflowException
                 Return False
             Catch e As Exception
@@ -824,6 +824,7 @@ Namespace Data
 
             ' Get exponents (also accounts for number groupings).
             Dim integerDigits As Integer = CType(integerPart.ToString("0.0E0").Substring(4), Integer)
+            If integerPart >= 1 Then integerDigits = integerPart.ToString("0").Length
             ' The exponent of the "0.0E0" text starts after the four characters "d.dE". For
             ' example, 123456789 formats as "1.2E8", giving 8, and a fraction of 0.000012 formats
             ' as "1.2E-5", giving 5, the position of its first nonzero digit.
