@@ -178,7 +178,7 @@ Namespace Data
             If IsReadOnly = False Then
                 Return Me
             ElseIf IsCreated = False Then
-                Throw New InvalidOperationException(RU.GetErrMsg(RU.ErrRes.GetRecord).Replace("{ID}", GetID.ToString))
+                Throw New InvalidOperationException(RU.GetErrMsg(RU.ErrRes.GetRecord).Replace("{ID}", Convert.ToString(GetID())))
             Else
                 Return GetRecordWithOppositeWritability(False)
             End If
@@ -201,7 +201,7 @@ Namespace Data
             End If
 
             If IsCreated = False Then
-                Throw New InvalidOperationException(RU.GetErrMsg(RU.ErrRes.GetRecord).Replace(PK_CONST, GetID.ToString))
+                Throw New InvalidOperationException(RU.GetErrMsg(RU.ErrRes.GetRecord).Replace(PK_CONST, Convert.ToString(GetID())))
             End If
 
             Dim pk As KeyValue
