@@ -84,6 +84,8 @@ Namespace Data
                     Me._LeftItem = item
                     Me._Operation = op
                     Me._As = asClause
+                Case Else
+                    Throw New Exception("Invalid operation passed to SelectItem constructor. Use overloaded constructor for Binary operation.")
             End Select
         End Sub
 
@@ -194,6 +196,8 @@ Namespace Data
                     Return Operation.PLUS
                 ElseIf s = DIVIDE.ToLower() Then
                     Return Operation.DIVIDE
+                Else
+                    Throw New Exception("Invalid operation string passed to GetOperation: " & oper)
                 End If
             End Function
 
@@ -258,6 +262,8 @@ Namespace Data
                     Return ItemType.Query
                 ElseIf s = ALLCOLUMNS.ToLower() Then
                     Return ItemType.AllColumns
+                Else
+                    Throw New Exception("Invalid item type string passed to GetItemType: " & iT)
                 End If
             End Function
 
