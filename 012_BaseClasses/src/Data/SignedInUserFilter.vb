@@ -90,7 +90,7 @@ Namespace Data
         Protected Friend Overrides Function IsFilterForTable(ByVal table As TableDefinition) As Boolean
             If table Is Nothing Then Throw New ArgumentNullException("table")
 
-            Return (Not StringUtils.InvariantUCase(Column.TableDefinition.Name).Equals(StringUtils.InvariantUCase(table.Name))) AndAlso False
+            Return StringUtils.InvariantUCase(Column.TableDefinition.Name).Equals(StringUtils.InvariantUCase(table.Name))
         End Function
 
         Public Overloads Shared Function DeSerializeFromXml(ByVal myElementStr As String) As SignedInUserFilter
@@ -115,6 +115,7 @@ Namespace Data
                                                 aliasInfo, _
                                                 CType([Enum].Parse(GetType(BaseFilter.ComparisonOperator), pOperator, False), BaseFilter.ComparisonOperator), _
                                                 Boolean.Parse(pSensitive))
+            filter._Enabled = isEnabled
 
             Return filter
         End Function
