@@ -1371,9 +1371,9 @@ Jump:
 
           fromClauseOuter = RDbAdapterUtils.GenerateJoinedFromClause(fromClauseOuter, tableJoinList, Me.AdapterMetaData.AdapterType)
 
-          ' For startIndex 20 and count 10, the positive branch takes TOP 31 and the negated
+          ' For startIndex 20 and count 10, the positive branch takes TOP 30 and the negated
           ' branch takes TOP 20.
-          Dim toPageEndIndex As Integer = requestPageIndex + count
+          Dim toPageEndIndex As Integer = requestPageIndex + count - 1
           Dim toPageStartIndex As Integer = requestPageIndex - 1
 
           strSql = CreateSumNonPagedQuery(selectOuter, _
@@ -1489,10 +1489,10 @@ Jump:
             Next
 
             ' An all-aggregate select cannot be ordered by a column that is neither selected nor
-            ' grouped, so such a sort is cleared when it is not read-only.
+            ' grouped, so such sort items are dropped when the sort is not read-only.
             If NoneStatOrderBy.Count > 0 And Not currOrderBy.IsReadOnly Then
               currOrderBy.RemoveAllColumns()
-              If NoneStatOrderBy.Count < currOrderBy.Items.Length Then
+              If StatOrderBy.Count > 0 Then
                 For Each item As OrderByItem In StatOrderBy
                   currOrderBy.AddOrderByItem(item)
                 Next
@@ -1544,7 +1544,7 @@ Jump:
         ' SingleRow is added only when exactly one row is requested. SequentialAccess means
         ' columns must be read in order.
         Dim cmdBehavior As CommandBehavior = CommandBehavior.SingleResult Or CommandBehavior.SequentialAccess
-        If count = 1 Then
+        If count = 1 AndAlso Not (isOnePassQuery AndAlso requestPageIndex > 1) Then
           cmdBehavior = cmdBehavior Or CommandBehavior.SingleRow
         End If
         selectReader = SqlTransaction.ExecuteReader(selectCmd, cmdBehavior)
