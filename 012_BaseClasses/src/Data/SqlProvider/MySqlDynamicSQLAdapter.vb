@@ -1196,10 +1196,10 @@ Namespace Data.SqlProvider
 
 					' Sort and Groupby items completed with Contonation and now ready for printing
 					fromClause = RDbAdapterUtils.GenerateJoinedFromClause(fromClause, tbls, Me.AdapterMetaData.AdapterType)
-					' Example: startIndex 20 and count 10 give c = 21, start = 31 and noQueryCount
-					' = 20. The statistics are taken over the first 31 rows, and a negated set
+					' Example: startIndex 20 and count 10 give c = 21, start = 30 and noQueryCount
+					' = 20. The statistics are taken over the first 30 rows, and a negated set
 					' over the first 20 rows is joined to them.
-					start = c + count
+					start = c + count - 1
 					noQueryCount = c - 1
 					query = Me.CreateSumNonPagedQuery(selectClause, commandText, selectClauseCols, orderByClauseCols, fromClause, whereClause1, groupByClause, orderByClause, tableAlias, start, noQueryCount)
 				Else
@@ -1322,7 +1322,7 @@ Namespace Data.SqlProvider
 							newSortOrdr.RemoveAllColumns()
 							' Only the removal above is certain here. The caller's sort columns
 							' are added back only if this count test holds.
-							If newSortOrdrCols.Count < newSortOrdr.Items.Length() Then
+							If newDfltSrtordrObjs.Count > 0 Then
 								For Each sorter As OrderByItem In newDfltSrtordrObjs
 									newSortOrdr.AddOrderByItem(sorter)
 								Next sorter
@@ -1374,8 +1374,9 @@ Namespace Data.SqlProvider
 				Dim ndx As Integer = 0
 
 				Dim behavior As CommandBehavior = CommandBehavior.SingleResult Or CommandBehavior.SequentialAccess
-				' A page size of 1 tells the provider to expect a single row.
-				If count = 1 Then
+				' A page size of 1 tells the provider to expect a single row, unless earlier rows
+				' are skipped in the reader.
+				If count = 1 AndAlso Not (hasSubsetColumns AndAlso c > 1) Then
 					behavior = behavior Or CommandBehavior.SingleRow
 				End If
 				reader = SqlTransaction.ExecuteReader(cmd, behavior)
@@ -1593,8 +1594,8 @@ Namespace Data.SqlProvider
 				End If
 
 				Dim behavior As CommandBehavior = CommandBehavior.SingleResult Or CommandBehavior.SequentialAccess
-				' A count below 2 tells the provider to expect a single row.
-				If count < 2 Then
+				' A count of 1 tells the provider to expect a single row.
+				If count = 1 Then
 					behavior = behavior Or CommandBehavior.SingleRow
 				End If
 
