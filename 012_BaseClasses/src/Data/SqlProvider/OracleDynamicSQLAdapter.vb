@@ -630,12 +630,12 @@ Namespace Data.SqlProvider
                         End If
                         If statTable.IsHasPrimaryKey Then
                             For Each keyCol As BaseColumn In statTable.PrimaryKey.Columns
-                                keyColumns.Add(keyCol, keyAliasInfo)
+                                If Not keyColumns.ContainsKey(keyCol) Then keyColumns.Add(keyCol, keyAliasInfo)
                             Next
                         Else
                             For Each col As BaseColumn In statTable.Columns
                                 If col.IsValuesSortable(_AdapterMetaData) Then
-                                    keyColumns.Add(col, keyAliasInfo)
+                                    If Not keyColumns.ContainsKey(col) Then keyColumns.Add(col, keyAliasInfo)
                                 End If
                             Next
                         End If
@@ -1030,9 +1030,9 @@ Namespace Data.SqlProvider
                 End If
                 SqlProvider.SubstituteParameterNames(tmpCmd)
                 Dim behavior As CommandBehavior = CommandBehavior.SingleResult Or CommandBehavior.SequentialAccess
-                ' A count below 2 asks the provider for a single row, so at most one line is
+                ' A count of 1 asks the provider for a single row, so at most one line is
                 ' expected.
-                If (count < 2) Then
+                If (count = 1) Then
                     behavior = behavior Or CommandBehavior.SingleRow
                 End If
                 cmdReader = SqlTransaction.ExecuteReader(tmpCmd, behavior)
