@@ -1673,7 +1673,7 @@ Namespace Data.SqlProvider
 				newEx = New Exception(msgError, e)
 			Else
 				'+ Expression from GetUserMessage deal with System.Exception 
-				newEx = New Exception(msg & e.Message, e.InnerException)
+				newEx = New Exception(msg & e.Message, e)
 			End If
 
 			'+ If the logging of database exceptions is enabled
