@@ -382,7 +382,9 @@ Namespace Data.SqlProvider
                         returnValue = guid.Value
 
                     Case System.Data.SqlDbType.Timestamp
-                        returnValue = System.Data.SqlTypes.SqlByte.Parse(value.ToString())
+                        Dim stamp As Byte() = System.BitConverter.GetBytes(System.Int64.Parse(value.ToString()))
+                        If System.BitConverter.IsLittleEndian Then System.Array.Reverse(stamp)
+                        returnValue = stamp
 
                     Case Else
                         returnValue = value
@@ -793,19 +795,19 @@ Namespace Data.SqlProvider
 
                         Case System.Data.OleDb.OleDbType.TinyInt.ToString().ToUpper(System.Globalization.CultureInfo.InvariantCulture), _
                              "DBTYPE_I1"
-                            value = oleDbDataReader.GetByte(col)
+                            value = oleDbDataReader.GetValue(col)
 
                         Case System.Data.OleDb.OleDbType.UnsignedBigInt.ToString().ToUpper(System.Globalization.CultureInfo.InvariantCulture), _
                              "DBTYPE_UI8"
-                            value = oleDbDataReader.GetInt64(col)
+                            value = oleDbDataReader.GetValue(col)
 
                         Case System.Data.OleDb.OleDbType.UnsignedInt.ToString().ToUpper(System.Globalization.CultureInfo.InvariantCulture), _
                              "DBTYPE_UI4"
-                            value = oleDbDataReader.GetInt32(col)
+                            value = oleDbDataReader.GetValue(col)
 
                         Case System.Data.OleDb.OleDbType.UnsignedSmallInt.ToString().ToUpper(System.Globalization.CultureInfo.InvariantCulture), _
                              "DBTYPE_UI2"
-                            value = oleDbDataReader.GetInt16(col)
+                            value = oleDbDataReader.GetValue(col)
 
                         Case System.Data.OleDb.OleDbType.UnsignedTinyInt.ToString().ToUpper(System.Globalization.CultureInfo.InvariantCulture), _
                              "DBTYPE_UI1"
@@ -839,8 +841,8 @@ Namespace Data.SqlProvider
                                 value = oleDbDataReader.GetString(col)
 
                             Catch
-                                ' This is an error, a null String was returned.
-                                value = Nothing
+                                ' A failed read is passed on to the outer handler.
+                                Throw
 
                             End Try
 
