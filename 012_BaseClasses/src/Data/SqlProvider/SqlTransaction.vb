@@ -477,7 +477,7 @@ Public Class SqlTransaction
         Dim connectionString As String = SqlProvider.GetConnectionString(connectionName)
         If String.IsNullOrEmpty(connectionString) Then
             defaultConnection = False
-            If _NameStringTable.ContainsKey(connectionName) Then
+            If NameStringTable.ContainsKey(connectionName) Then
                 connectionString = DirectCast(_NameStringTable.Item(connectionName), DatabaseConnection).ConnectionString
             End If
         End If
@@ -686,6 +686,9 @@ Public Class SqlTransaction
             _RecordDependencyManager.RemoveAllDependencies()
         End If
 
+        For Each cachedRec As Object In Me.RecordCache.Values
+            Me.OnRecordUnCached(DirectCast(cachedRec, ICacheableRecord))
+        Next
         Me.RecordCache.Clear()
 
         Me.ListCache.Clear()
@@ -1016,6 +1019,7 @@ Public Class SqlTransaction
             If (bTraceDbCommand = True) OrElse (bLogDbCommand = True) Then
                 LogDbCommandExecution(command, Nothing, ex1, Ludt.GetStartTime(), Ludt.GetTimeSpan())
             End If
+            Throw
         Finally
             If (bTraceDbCommand = True) OrElse (bLogDbCommand = True) Then
                 If bSuccess Then
@@ -1052,7 +1056,7 @@ Public Class SqlTransaction
             If (bTraceDbCommand = True) OrElse (bLogDbCommand = True) Then
                 LogDbCommandExecution(command, behavior, ex1, Ludt.GetStartTime(), Ludt.GetTimeSpan())
             End If
-            Return Nothing
+            Throw
         Finally
             If (bTraceDbCommand = True) OrElse (bLogDbCommand = True) Then
                 If bSuccess Then
