@@ -59,6 +59,7 @@ Namespace Data.SqlProvider
 		Private _AdapterMetaData As AdapterMetaData
 		Public Overrides ReadOnly Property AdapterMetaData() As AdapterMetaData
 			Get
+				If DisableStoredProcedures Then Return MyBase.AdapterMetaData
 				Return _AdapterMetaData
 			End Get
 		End Property
@@ -66,6 +67,7 @@ Namespace Data.SqlProvider
 		Private _GenArgs As SqlGenerationArgs
 		Protected Overrides ReadOnly Property GenArgs() As SqlGenerationArgs
 			Get
+				If DisableStoredProcedures Then Return MyBase.GenArgs
 				Return _GenArgs
 			End Get
 		End Property
@@ -79,7 +81,8 @@ Namespace Data.SqlProvider
 		''' </summary>
 		Public Sub New()
 			MyBase.New()
-			' When DisableStoredProcedures is true, AdapterMetaData and GenArgs stay Nothing.
+			' When DisableStoredProcedures is true, _AdapterMetaData and _GenArgs stay Nothing and
+			' the properties return the base adapter's values.
 			' Every override below checks the flag first and hands the call to the base adapter
 			' before touching either.
 			If Not DisableStoredProcedures Then
@@ -102,16 +105,14 @@ Namespace Data.SqlProvider
 		''' <param name="applicationName">A <see cref="String"/> value containing the application name</param>
 		Public Sub New(ByVal connectionName As String, ByVal applicationName As String)
 			' MyClass.New runs this class's parameterless constructor, so metadata and GenArgs
-			' exist before the names are stored. When stored procedures are disabled, the names
-			' are not stored at all.
+			' exist before the names are stored. The names are stored whether or not stored
+			' procedures are disabled.
 			MyClass.New()
-			If Not DisableStoredProcedures Then
-				' We allow the user to specify the connection in two different ways, either
-				' explicitly with a connectionstring name or whether they want to use the
-				' first connection string that corresponds to the application
-				Me.ConnectionName = connectionName
-				Me.ApplicationName = applicationName
-			End If
+			' We allow the user to specify the connection in two different ways, either
+			' explicitly with a connectionstring name or whether they want to use the
+			' first connection string that corresponds to the application
+			Me.ConnectionName = connectionName
+			Me.ApplicationName = applicationName
 		End Sub
 
 #End Region
@@ -410,8 +411,8 @@ Namespace Data.SqlProvider
 
 				totalCount = CInt(totalSizeParam.Value)
 				' There is no +1 here, unlike GetRecordValues. A batch size of 0 gives capacity 0,
-				' and a negative count makes the ArrayList constructor throw.
-				Dim resultList As New ArrayList(Math.Min(batchsize, totalCount))
+				' and a negative count is held at capacity 0.
+				Dim resultList As New ArrayList(Math.Max(0, Math.Min(batchsize, totalCount)))
 				If batchsize >= 0 Then
 					RDbAdapterUtils.MakeObjects(requestedSelection, tRecords, resultList, totalCount)
 				End If
@@ -1180,9 +1181,9 @@ Namespace Data.SqlProvider
 			ByVal requestedSelection As SqlBuilderColumnSelection, _
 			ByVal sortOrder As OrderBy) As OrderBy
 
-			' Nothing and read-only orders are returned as given. Neither the default sort nor the
+			' Read-only orders are returned as given. Neither the default sort nor the
 			' fallback column is applied to them.
-			If sortOrder Is Nothing OrElse sortOrder.IsReadOnly Then
+			If sortOrder IsNot Nothing AndAlso sortOrder.IsReadOnly Then
 				Return sortOrder
 			End If
 
