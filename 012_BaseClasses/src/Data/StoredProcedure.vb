@@ -236,6 +236,7 @@ Namespace Data
             ' These are reset at the start of every run, so they never carry over from an earlier
             ' call.
             _OutputParameters = Nothing
+            _RecordResultSet = Nothing
             ErrorMessage = Nothing
             Dim conn As IDbConnection = Nothing
             Dim trans As SqlTransaction = Nothing
