@@ -362,6 +362,7 @@ Namespace Data
             ' carrying the bad value.
             If Len(value) < 1 Then
                 _ConstraintString = Nothing
+                _ConstraintValues = Nothing
             Else
                 Try
                     _ConstraintValues = ParseConstraintString(value)
