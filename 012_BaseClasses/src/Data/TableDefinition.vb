@@ -804,8 +804,10 @@ Namespace Data
 			Me.PrimaryKey = table.PrimaryKey
 			' CheckSum, PrimaryKey and the ForeignKeys list are shared by reference with the
 			' source, so adding a foreign key to either table shows in both. Owner,
-			' ConnectionName, TableClassName, TableStoredProcPrefix, DefaultKey, DefaultSort, the
+			' TableStoredProcPrefix, DefaultKey, DefaultSort, the
 			' virtual FROM settings and AdapterMetaData are not copied and stay Nothing.
+			Me.TableClassName = table.TableClassName
+			Me.ConnectionName = table.ConnectionName
 			Me._CheckSum = table.CheckSum
 			Me._ForeignKeys = table.ForeignKeys
 			Me.IsAllowsRecordCreation = table.IsAllowsRecordCreation
@@ -1148,7 +1150,7 @@ Namespace Data
 						For Each column In parentTable
 							' The virtual column is matched through InnerColumn because the parent
 							' key holds the parent table's own column objects.
-							If pk.Columns.Contains(column.InnerColumn) Then
+							If Not IsNothing(pk) AndAlso pk.Columns.Contains(column.InnerColumn) Then
 								scratch.Add(column)
 							End If
 						Next column
@@ -1156,7 +1158,7 @@ Namespace Data
 						' Equal counts mean the full parent key is present. For example, with a
 						' parent key (A, B) and only A in this chunk, the counts are 1 and 2, so
 						' the fallback below is used for this chunk.
-						If scratch.Count = pk.Columns.Count Then
+						If Not IsNothing(pk) AndAlso scratch.Count = pk.Columns.Count Then
 							'The whole key was found in this table.  Good.
 							For Each column In scratch
 								defaultKey.AddColumn(column)
@@ -1216,10 +1218,10 @@ Namespace Data
 			Dim fieldName_Normalized As String = fieldName.ToUpperInvariant().Replace("_", "").Replace(" ", "")
 			Dim column As BaseColumn
 			For Each column In Me.ColumnList
-				' IsUnique must equal mustBeUnique exactly, so when mustBeUnique is False, unique
-				' columns are skipped rather than merely allowed. The column must also be sortable
+				' When mustBeUnique is True the column must be unique; when it is False, unique
+				' columns are allowed as well. The column must also be sortable
 				' for the current AdapterMetaData, indexed and string-valued.
-				If column.IsValuesSortable(Me.AdapterMetaData) AndAlso column.IsUnique = mustBeUnique AndAlso column.IsIndexed AndAlso column.IsColumnValueTypeString() Then
+				If column.IsValuesSortable(Me.AdapterMetaData) AndAlso (column.IsUnique OrElse Not mustBeUnique) AndAlso column.IsIndexed AndAlso column.IsColumnValueTypeString() Then
 					' An empty pattern matches any column that passed the test above, so the first
 					' such column in column order is taken.
 					If fieldName_Normalized = "" OrElse column.Name.ToUpperInvariant().Replace("_", "").Replace(" ", "").Contains(fieldName_Normalized) Then
@@ -1267,8 +1269,8 @@ Namespace Data
 
 			' The name search is one chain. If a surname-like column is found, a given-name-like
 			' column is tried next, and finding both ends the search with two columns. If a
-			' surname column is found but no given-name column, the search continues to the
-			' name/description step and appends its result after the surname column. AndAlso and
+			' surname column is found but no given-name column, the search ends with the surname
+			' column alone. AndAlso and
 			' OrElse stop at the first successful FindSortCol, so each step adds at most one
 			' column.
 			If Not FindSortCol(orderBy, "SURNAME", mustBeUnique) AndAlso
@@ -1281,6 +1283,7 @@ Namespace Data
 						FindSortCol(orderBy, "FNAME", mustBeUnique) Then
 					GoTo DefaultSortOrder_Found
 				End If
+				GoTo DefaultSortOrder_Found
 			End If
 
 			If Not FindSortCol(orderBy, "NAME", mustBeUnique) AndAlso
