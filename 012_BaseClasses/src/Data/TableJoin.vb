@@ -162,7 +162,7 @@ Public Class TableJoin
     Public Function Compare(ByVal j As TableJoin, Optional ByVal ignoreCase As Boolean = True) As Integer
         Dim compResult As Integer = 0
 
-        If Equal(j) Then
+        If Equal(j, ignoreCase) Then
             Return 0
         End If
 
@@ -279,9 +279,8 @@ Public Class TableJoin
                                                               jList(i + 1).LeftColumn.InnerColumn.TableDefinition.TableCodeName, jList(i + 1).LeftTableInstance, jTables)
                             If Not jListCustom Is Nothing AndAlso jListCustom.Count > 0 Then
                                 Dim leftColumnName As String = jList(i + 1).LeftColumn.CodeName
-                                ' The next join now points at the underlying column itself, not a
-                                ' copy.
-                                jList(i + 1).LeftColumn = jList(i + 1).LeftColumn.InnerColumn
+                                ' The next join now points at a copy of the underlying column.
+                                jList(i + 1).LeftColumn = CType(jList(i + 1).LeftColumn.InnerColumn.Clone(), BaseColumn)
                                 jList(i + 1).LeftColumn.CodeName = leftColumnName
                                 ' If the query's joins bring the next join's table in under an
                                 ' alias, the next join must use that alias. Stop at the first join
@@ -442,13 +441,15 @@ Public Class TableJoin
             If joinList.Count > 0 Then
                 Dim orderedDataTables As New List(Of String)
                 Dim counter As Integer = 0
+                Dim lastCounter As Integer = -1
 
                 orderedDataTables.Add(leftTable)
 
-                ' Each pass places one join that touches a table already placed, so every join
-                ' must connect to leftTable through the others. Table names are matched
+                ' Each pass places one join that touches a table already placed. Joins that do
+                ' not connect to leftTable through the others are left out. Table names are matched
                 ' case-sensitively here.
-                While joinList.Count > 0
+                While joinList.Count > 0 AndAlso counter <> lastCounter
+                    lastCounter = counter
                     For i As Integer = 0 To joinList.Count - 1
                         If orderedDataTables.Contains(joinList(i).LeftColumn.TableDefinition.TableCodeName) Then
                             jListCustom.Insert(counter, joinList(i))
