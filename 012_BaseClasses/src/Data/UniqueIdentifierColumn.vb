@@ -92,10 +92,10 @@ Namespace Data
                 Return value
             End If
             Try
-                ' An empty string becomes Nothing, not a null value, so IsValidValue rejects it
-                ' even on optional columns.
+                ' An empty string becomes a null value, so IsValidValue accepts it only on
+                ' optional columns.
                 If (value.IsNull OrElse value.IsEmptyString) Then
-                    Return Nothing
+                    Return New ColumnValue(Nothing, TypeCode.Object)
                 End If
                 Dim newGuid As Guid
                 If TypeOf value.Value Is SqlGuid Then
