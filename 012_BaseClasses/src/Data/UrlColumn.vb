@@ -66,7 +66,7 @@ Namespace Data
                 If (IsNothing(s) OrElse s = "") Then
                     Return New ColumnValue(s)
                 Else
-                    If (Not s.ToLower(System.Globalization.CultureInfo.InvariantCulture).StartsWith("http://", System.StringComparison.InvariantCulture)) AndAlso (Not s.ToLower(System.Globalization.CultureInfo.InvariantCulture).StartsWith("https://", System.StringComparison.InvariantCulture)) AndAlso (Not s.ToLower(System.Globalization.CultureInfo.InvariantCulture).StartsWith("ftp://", System.StringComparison.InvariantCulture)) Then
+                    If (Not s.ToLower(System.Globalization.CultureInfo.InvariantCulture).StartsWith("http://", System.StringComparison.InvariantCulture)) AndAlso (Not s.ToLower(System.Globalization.CultureInfo.InvariantCulture).StartsWith("https://", System.StringComparison.InvariantCulture)) AndAlso (Not s.ToLower(System.Globalization.CultureInfo.InvariantCulture).StartsWith("ftp://", System.StringComparison.InvariantCulture)) AndAlso (Not s.ToLower(System.Globalization.CultureInfo.InvariantCulture).StartsWith("mailto:", System.StringComparison.InvariantCulture)) AndAlso (Not s.ToLower(System.Globalization.CultureInfo.InvariantCulture).StartsWith("news:", System.StringComparison.InvariantCulture)) Then
                         s = MyBase.ParseValue("http://", format).ToString & s
                     End If
                     Return New ColumnValue(s)
