@@ -71,6 +71,10 @@ Namespace Data
         Public Overrides Function ConvertToNativeFormat(ByVal value As ColumnValue) As ColumnValue
             ' If the value is Nothing then provide an empty value.
             If IsNothing(value) Then Return New ColumnValue(Nothing)
+            If value.IsNull Then Return value
+            ' A nine digit zip code in its display form loses the divider after the first five digits.
+            Dim valueStr As String = CStr(value.ToString())
+            If Len(valueStr) = 10 AndAlso valueStr.Substring(5, 1) = "-" Then Return New ColumnValue(valueStr.Remove(5, 1))
             ' Otherwise nothing to change.
             Return value
         End Function ' ConvertToNativeFormat(ByVal value As ColumnValue) As ColumnValue
@@ -142,8 +146,8 @@ Namespace Data
             Dim retVal As ColumnValue
             Try
                 Dim temp As ColumnValue = New ColumnValue(s)
-                ' No cleanup is done on input, so a value typed as "12345-6789" is kept as typed.
-                ' IsValidValue later rejects it.
+                ' Only the display divider is removed, so a value typed as "12345-6789" becomes "123456789".
+                ' IsValidValue later checks the result.
                 Dim convertedVal As ColumnValue = Me.ConvertToNativeFormat(temp)
                 retVal = convertedVal
 
