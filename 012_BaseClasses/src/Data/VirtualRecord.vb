@@ -107,8 +107,8 @@ Namespace Data
         End Property
 
         Public Overrides Function GetValue(ByVal column As BaseColumn) As ColumnValue
-            ' Values come from the inner record only on a writable record whose inner records were
-            ' built from existing ids. Otherwise the base value is used, and so is a column with
+            ' Values come from the inner record only on a writable record whose inner records have
+            ' been loaded. Otherwise the base value is used, and so is a column with
             ' no matching inner record.
             If (Not Me.IsReadOnly) AndAlso Me.InnerRecordCollectionLoaded Then
                 Dim innerRecord As IRecord = Me.GetInnerRecord(column, True)
@@ -382,7 +382,7 @@ Namespace Data
                         dependentRecordsMap.Add(newInnerRecord2.GetCacheHashKey(), newInnerRecord2)
 
                         If addToDependencyMgr Then
-                            recDependencyMgr.CreateSaveOtherRecordFirstDependency(newInnerRecord1, newInnerRecord2, True)
+                            recDependencyMgr.CreateSaveOtherRecordFirstDependency(newInnerRecord2, newInnerRecord1, True)
                         End If
                     End If
 
@@ -466,6 +466,8 @@ Namespace Data
                 Me.InnerRecordsCollection.Add(keyToInnerTable, innerRecord)
             Next
 
+            Me._InnerRecordCollectionLoaded = True
+
             Me.CreateInnerRecordDependencies()
         End Sub
 
@@ -541,8 +543,8 @@ Namespace Data
 
                 DirectCast(innerRecord, ICacheableRecord).IsValid = False
 
-                ' The loaded flag is only set here, so it stays False until at least one inner
-                ' record is built from an existing id.
+                ' The loaded flag is set here and again by LoadInnerRecords once every inner
+                ' record has been built.
                 Me._InnerRecordCollectionLoaded = True
             End If
 
