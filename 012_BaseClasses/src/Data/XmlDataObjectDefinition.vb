@@ -98,11 +98,11 @@ Namespace Data
 #End Region
 
         ''' <summary>
-        ''' All elements built by this class are created by this one shared document but are never
+        ''' All elements built by this class are created by the calling thread's own document but are never
         ''' attached to it. A caller inserting them into another XmlDocument must import them first,
         ''' or AppendChild throws.
         ''' </summary>
-        Protected Shared doc As New System.Xml.XmlDocument
+        <System.ThreadStatic()> Protected Shared doc As New System.Xml.XmlDocument
         Shared Sub New()
             doc.PreserveWhitespace = True
         End Sub
@@ -135,6 +135,10 @@ Namespace Data
         ''' </summary>
         Public Shared Function MakeXmlElementNode(ByVal tag As String, ByVal innerText As String) As Xml.XmlElement
             Dim columnElement As System.Xml.XmlElement
+            If IsNothing(doc) Then
+                doc = New System.Xml.XmlDocument
+                doc.PreserveWhitespace = True
+            End If
             columnElement = doc.CreateElement(tag)
             ' A Nothing text leaves the element empty, and it reads back as "", not Nothing.
             If Not IsNothing(innerText) Then
