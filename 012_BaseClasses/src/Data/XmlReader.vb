@@ -51,9 +51,8 @@ Public Class XmlReader
         doc = New XmlDocument
         If (Not IsNothing(fileName)) AndAlso Not (fileName = "") Then
             doc.LoadXml(fileName)
-            ' The document's first child must be the root element, because CType to XmlElement
-            ' fails on a leading declaration or comment.
-            root = CType(doc.FirstChild, XmlElement)
+            ' The root is the document element, so a leading declaration or comment is skipped.
+            root = doc.DocumentElement
         End If
 
         If Not IsNothing(root) Then
@@ -149,14 +148,14 @@ Public Class XmlReader
     ''' </summary>
     Public Function FindColumnByAttribute(ByVal rootNode As XmlElement, ByVal attribute As String, ByVal value As String) As XmlElement
         If Not (IsNothing(rootNode)) Then
-            Return CType(rootNode.SelectSingleNode("./*[@" & attribute & "='" & value & "']"), XmlElement)
+            Return CType(rootNode.SelectSingleNode("./*[@" & attribute & "=" & ToXPathLiteral(value) & "]"), XmlElement)
         End If
         Return Nothing
     End Function
 
     Public Function FindColumnsByAttribute(ByVal rootNode As XmlElement, ByVal attribute As String, ByVal value As String) As XmlNodeList
         If Not (IsNothing(rootNode)) Then
-            Return rootNode.SelectNodes("./*[@" & attribute & "='" & value & "']")
+            Return rootNode.SelectNodes("./*[@" & attribute & "=" & ToXPathLiteral(value) & "]")
         End If
         Return Nothing
     End Function
@@ -166,16 +165,23 @@ Public Class XmlReader
     ''' </summary>
     Public Function FindColumnByValue(ByVal rootNode As XmlElement, ByVal tag As String, ByVal value As String) As XmlElement
         If Not (IsNothing(rootNode)) Then
-            Return CType(rootNode.SelectSingleNode("./*[" & tag & "='" & value & "']"), XmlElement)
+            Return CType(rootNode.SelectSingleNode("./*[" & tag & "=" & ToXPathLiteral(value) & "]"), XmlElement)
         End If
         Return Nothing
     End Function
 
     Public Function FindColumnsByValue(ByVal rootNode As XmlElement, ByVal tag As String, ByVal value As String) As XmlNodeList
         If Not (IsNothing(rootNode)) Then
-            Return rootNode.SelectNodes("./*[" & tag & "='" & value & "']")
+            Return rootNode.SelectNodes("./*[" & tag & "=" & ToXPathLiteral(value) & "]")
         End If
         Return Nothing
+    End Function
+
+    Private Function ToXPathLiteral(ByVal value As String) As String
+        If IsNothing(value) Then value = ""
+        If value.IndexOf("'"c) < 0 Then Return "'" & value & "'"
+        If value.IndexOf(""""c) < 0 Then Return """" & value & """"
+        Return "concat('" & value.Replace("'", "',""'"",'") & "')"
     End Function
 
     Protected Function GetAllPriorities(ByVal rootNode As XmlElement) As ArrayList
@@ -205,11 +211,18 @@ Public Class XmlReader
         Dim priority As Integer
         Dim node As XmlElement
         Dim internalName As String
+        Dim occurrence As Integer = 0
+        Dim lastPriority As Integer = 0
 
         For Each priority In priorities
-            ' With a duplicate priority, both entries select the first element with that value, so
-            ' its internal name is listed twice.
-            node = CType(rootNode.SelectSingleNode("./*[@" & _DATA_PRIORITY & "='" & priority & "']"), XmlElement)
+            ' With a duplicate priority, each entry selects the next element with that value.
+            If occurrence > 0 AndAlso priority = lastPriority Then
+                occurrence += 1
+            Else
+                occurrence = 1
+            End If
+            lastPriority = priority
+            node = CType(rootNode.SelectSingleNode("./*[@" & _DATA_PRIORITY & "='" & priority & "'][" & occurrence & "]"), XmlElement)
             internalName = node.GetAttribute(_DATA_INTERNAL_NAME)
             internalNames.Add(internalName)
         Next priority
