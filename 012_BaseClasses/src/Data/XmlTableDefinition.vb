@@ -52,6 +52,9 @@ Public Class XmlTableDefinition
         End If
 
         root = CType(doc.SelectSingleNode("./XMLDefinition"), XmlElement)
+        If IsNothing(root) Then
+            root = CType(doc.SelectSingleNode("./" & _TABLE_DEFINITION), XmlElement)
+        End If
 
         If IsNothing(root) Then
             root = doc.CreateElement(_TABLE_DEFINITION)
@@ -309,6 +312,9 @@ Public Class XmlTableDefinition
 
 
     Public Function GetConnectionName() As String
+        If IsNothing(root(_CONNECTION_NAME)) Then
+            Return Nothing
+        End If
         Return root(_CONNECTION_NAME).InnerText
     End Function
 
