@@ -84,6 +84,8 @@ Public Class [Global]
 		Dim sKey As String = ""
 
 		' Item names match without regard to case. A name not listed adds an empty string.
+		' Before session state is acquired (the output cache's lookup) Session is Nothing; a session
+		' item then adds a value no other request shares, so no user is served another's page.
 		Select Case UCase(custom)
 			Case "BROWSER"
 				sKey += context.Request.ServerVariables("HTTP_USER_AGENT")
@@ -91,17 +93,17 @@ Public Class [Global]
 			Case "LOGGEDIN"
 				' CLng of a missing USER_ID is 0, so anonymous sessions give "False" and logged-in
 				' users give "True".
-				sKey += CStr(CLng(context.Session("USER_ID")) > 0)
+				If Not context.Session Is Nothing Then sKey += CStr(CLng(context.Session("USER_ID")) > 0) Else sKey += Guid.NewGuid().ToString()
 
 			Case "SESSIONID"
 				' This is the most sure solution. unfortunately it means ANOTHER session object that can EASILY take up a LOT of Server Memory.
-				sKey += context.Session.SessionID
+				If Not context.Session Is Nothing Then sKey += context.Session.SessionID Else sKey += Guid.NewGuid().ToString()
 
 			Case "APPLICATIONID"
-				sKey += CStr(context.Session("APPLICATION_ID"))
+				If Not context.Session Is Nothing Then sKey += CStr(context.Session("APPLICATION_ID")) Else sKey += Guid.NewGuid().ToString()
 
 			Case "USERID"
-				sKey += CStr(context.Session("USER_ID"))
+				If Not context.Session Is Nothing Then sKey += CStr(context.Session("USER_ID")) Else sKey += Guid.NewGuid().ToString()
 
 			Case "URLPATH"
 				sKey += context.Request.Url.AbsolutePath
