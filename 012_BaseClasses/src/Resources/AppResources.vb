@@ -51,8 +51,8 @@ Public Class AppResources
 		Dim mc As System.Text.RegularExpressions.MatchCollection
 
 		Dim newVal As String = keyval
-		' The lazy match runs from "{" to the nearest "}", so tokens do not nest.
-		reg = New System.Text.RegularExpressions.Regex("\{(\s*?.*?)*?\}")
+		' The match runs from "{" to the nearest "}", so tokens do not nest.
+		reg = New System.Text.RegularExpressions.Regex("\{([^}]*)\}")
 
 		mc = reg.Matches(keyval)
 		Dim m As System.Text.RegularExpressions.Match
