@@ -487,7 +487,7 @@ Public NotInheritable Class RU
             Return Nothing
         End If
 
-        Dim format As String = GetInternalResourceValue(name, ui)
+        Dim format As String = GetString(name, culture)
 
         ' With no args the resource text is returned as is, so literal braces in it are never
         ' parsed.
@@ -511,7 +511,20 @@ Public NotInheritable Class RU
             Return Nothing
         End If
 
-        Dim retValue As String = GetInternalResourceValue(name, ui)
+        Dim retValue As String = Nothing
+        If IsNothing(culture) Then
+            retValue = GetInternalResourceValue(name, ui)
+        Else
+            ' The lookup reads the current UI culture, so it is set to the requested one for the
+            ' duration of the call and then put back.
+            Dim previousCulture As CultureInfo = System.Threading.Thread.CurrentThread.CurrentUICulture
+            Try
+                System.Threading.Thread.CurrentThread.CurrentUICulture = culture
+                retValue = GetInternalResourceValue(name, ui)
+            Finally
+                System.Threading.Thread.CurrentThread.CurrentUICulture = previousCulture
+            End Try
+        End If
 
         Return retValue
     End Function
@@ -522,7 +535,7 @@ Public NotInheritable Class RU
             Return Nothing
         End If
 
-        Dim format As String = GetInternalResourceValue(name, ui)
+        Dim format As String = GetString(name, culture)
 
         If Not IsNothing(args) AndAlso args.Length > 0 Then
             ' Reorders RESX format strings which contain named parameters
