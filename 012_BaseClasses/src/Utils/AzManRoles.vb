@@ -246,7 +246,7 @@ Public Class AzManRoles
         If Not Configuration.ApplicationSettings.Current.IsPermissionsEnoughForAzMan Then
             ' The identity name is lowercased and then compared with the domain-qualified name
             ' built from the arguments.
-            If (HttpContext.Current IsNot Nothing AndAlso HttpContext.Current.User IsNot Nothing AndAlso HttpContext.Current.User.Identity IsNot Nothing AndAlso HttpContext.Current.User.Identity.Name IsNot Nothing AndAlso (HttpContext.Current.User.Identity.Name.Trim() <> "" AndAlso HttpContext.Current.User.Identity.Name.ToLower() = userDomain & "\" & userNameWithoutDomain)) Then
+            If (HttpContext.Current IsNot Nothing AndAlso HttpContext.Current.User IsNot Nothing AndAlso HttpContext.Current.User.Identity IsNot Nothing AndAlso HttpContext.Current.User.Identity.Name IsNot Nothing AndAlso (HttpContext.Current.User.Identity.Name.Trim() <> "" AndAlso HttpContext.Current.User.Identity.Name.ToLower() = (userDomain & "\" & userNameWithoutDomain).ToLower())) Then
                 ' current user is identical to that requested, so can safely call GetRolesForUser in context of current user...
                 Try
                     result = provider.GetRolesForUser(HttpContext.Current.User.Identity.Name)
@@ -294,6 +294,9 @@ Public Class AzManRoles
                         ' are restored before result is returned.
                         System.Web.HttpContext.Current = savedContext
                         System.Web.HttpContext.Current.User = oldIdentity
+
+                        wi.Dispose()
+                        If Environment.OSVersion.Platform = PlatformID.Win32NT Then CloseHandle(tokenHandle)
 
                     End If
 
@@ -350,5 +353,8 @@ validResult:
         ByVal dwLogonType As Integer, _
         ByVal dwLogonProvider As Integer, _
         ByRef phToken As IntPtr) As Boolean
+
+    Private Declare Auto Function CloseHandle Lib "kernel32.dll" ( _
+        ByVal hObject As IntPtr) As Boolean
 End Class
 End Namespace
