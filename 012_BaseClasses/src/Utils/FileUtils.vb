@@ -1113,7 +1113,7 @@ Namespace Utils
                 Else
                     ' A start count above the stop count means the counter wrapped between Start
                     ' and Stop.
-                    measuredTimeMs = Int32.MaxValue
+                    measuredTimeMs = CLng(UInt32.MaxValue) + 1L
                     measuredTimeMs += _StopTickCount
                     measuredTimeMs -= _StartTickCount
                 End If
