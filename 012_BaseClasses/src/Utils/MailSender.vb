@@ -321,7 +321,7 @@ Namespace Utils
             Dim linkedResourceIds As New ArrayList
             UpdateSrcTag("<img[^>]*", content, linkedResourceIds)
             'Match the <input ... type=image ...>
-            UpdateSrcTag("<input.*type[ \t\r]*=[ \t\r]*['""]image['""][^>]*", content, linkedResourceIds)
+            UpdateSrcTag("<input[^>]*type[ \t\r]*=[ \t\r]*['""]image['""][^>]*", content, linkedResourceIds)
             'Match the <a ...> tags
             UpdateSrcTag("<a[^>]*", content, linkedResourceIds)
 
@@ -346,6 +346,8 @@ Namespace Utils
                     ListOfEmbededImages.Add(lr)
                 Catch ex As Exception
                     Dim err = ex.Message
+                    content = content.Replace("cid:" & imagePath, imagePath)
+                    MiscUtils.LogApplicationEvent(err + vbCrLf + "for url: " & imagePath, EventLogEntryType.Error, False)
                 End Try
             Next
 
@@ -451,7 +453,13 @@ Namespace Utils
                 'Create a new Binary Reader from the stream
                 Dim reader As New System.IO.BinaryReader(stream)
                 Dim bytes() As Byte
-                bytes = reader.ReadBytes(fileSize)
+                If fileSize >= 0 Then
+                    bytes = reader.ReadBytes(fileSize)
+                Else
+                    Dim buffer As New MemoryStream()
+                    stream.CopyTo(buffer)
+                    bytes = buffer.ToArray()
+                End If
 
                 strm = New MemoryStream(bytes)
 
@@ -595,7 +603,7 @@ Namespace Utils
                 End While
 
                 ' next url(xxxx)
-                matches = System.Text.RegularExpressions.Regex.Match(content, "(url\()([^\)]*)(\))", RegexOptions.IgnoreCase)
+                matches = System.Text.RegularExpressions.Regex.Match(content, "(url\(['""]?)([^\)'""]*)(['""]?\))", RegexOptions.IgnoreCase)
                 additionalCharsAddedToCurrent = 0
                 While (matches.Success)
                     Dim oldUrl As String = matches.Groups(2).ToString()
@@ -675,16 +683,16 @@ Namespace Utils
         Public Sub SetContentURL(ByVal contentUrl As String, ByVal page As System.Web.UI.Page)
             Me.page = page
             Dim siteRoot As String
-            Dim localPath As String = page.Request.Url.LocalPath
+            Dim localPath As String = page.Request.Url.AbsolutePath
             Dim pathParts() As String = localPath.Split("/"c)
             If pathParts.Length >= 2 Then
                 localPath = pathParts(pathParts.Length - 2) & "/" & pathParts(pathParts.Length - 1)
             End If
             siteRoot = ""
             If pathParts.Length >= 1 Then
-                ' The search runs on the lowercased, URL-decoded URI, but the cut is applied to
+                ' The search runs on the lowercased escaped URI, and the cut is applied to
                 ' the original URI.
-                siteRoot = page.Request.Url.AbsoluteUri.ToString().Substring(0, InStr(StringUtils.InvariantLCase(System.Web.HttpUtility.UrlDecode(page.Request.Url.AbsoluteUri.ToString())), StringUtils.InvariantLCase(localPath)) - 1)
+                siteRoot = page.Request.Url.AbsoluteUri.ToString().Substring(0, InStr(StringUtils.InvariantLCase(page.Request.Url.AbsoluteUri.ToString()), StringUtils.InvariantLCase(localPath)) - 1)
             Else
                 siteRoot = page.Request.Url.AbsoluteUri.ToString()
             End If
