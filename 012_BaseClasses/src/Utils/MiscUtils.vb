@@ -420,7 +420,7 @@ Namespace Utils
 					list.Add(c)
 
 					If (Not (c.Controls Is Nothing)) Then
-						If (c.Controls.Count > 0) Then
+						If (c.Controls.Count > 0 AndAlso Not TypeOf c Is INamingContainer) Then
 							list.AddRange(FindControlsRecursively(c))
 						End If
 					End If
@@ -868,7 +868,7 @@ Namespace Utils
 		Public Function GetSelectedValue(ByVal list As BaseClasses.Web.UI.WebControls.QuickSelector, ByVal defaultValue As String) As String
 			Dim outVal As String = Nothing
 
-			If (IsValueSelected(list)) Then
+			If (IsValueSelected(list) AndAlso list.SelectedItem IsNot Nothing) Then
 				Return list.SelectedItem.Value
 			End If
 
@@ -1098,6 +1098,7 @@ Namespace Utils
 
 			Dim item As ListItem = list.Items.FindByValue(value)
 			If item IsNot Nothing Then
+				list.ClearSelection()
 				item.Selected = True
 				Return True
 			End If
@@ -1120,6 +1121,7 @@ Namespace Utils
 
 			Dim item As ListItem = list.Items.FindByValue(value)
 			If item IsNot Nothing Then
+				If list.SelectionMode = ListSelectionMode.Single Then list.ClearSelection()
 				item.Selected = True
 				Return True
 			End If
@@ -1543,7 +1545,7 @@ Namespace Utils
 			Dim myValues() As String = Split(permittedValues, ",")
 			Dim s As String
 			For Each s In myValues
-				returnValues.Add(s.Replace("'", ""))
+				returnValues.Add(s.Trim().Replace("'", ""))
 			Next
 
 			Return returnValues
@@ -2577,8 +2579,9 @@ Namespace Utils
 				Return New ListItemCollection
 			End If
 			If (serializer Is Nothing) Then
-				serializer = New System.Web.Script.Serialization.JavaScriptSerializer
-				serializer.RegisterConverters(New System.Web.Script.Serialization.JavaScriptConverter() {New System.Web.Script.Serialization.ListItemCollectionConverter})
+				Dim s As New System.Web.Script.Serialization.JavaScriptSerializer
+				s.RegisterConverters(New System.Web.Script.Serialization.JavaScriptConverter() {New System.Web.Script.Serialization.ListItemCollectionConverter})
+				serializer = s
 			End If
 			Return serializer.Deserialize(Of ListItemCollection)(str)
 		End Function
@@ -2591,8 +2594,9 @@ Namespace Utils
 		''' <remarks></remarks>
 		Public Function SerializeJSON(ByVal items As ListItemCollection) As String
 			If (serializer Is Nothing) Then
-				serializer = New System.Web.Script.Serialization.JavaScriptSerializer
-				serializer.RegisterConverters(New System.Web.Script.Serialization.JavaScriptConverter() {New System.Web.Script.Serialization.ListItemCollectionConverter})
+				Dim s As New System.Web.Script.Serialization.JavaScriptSerializer
+				s.RegisterConverters(New System.Web.Script.Serialization.JavaScriptConverter() {New System.Web.Script.Serialization.ListItemCollectionConverter})
+				serializer = s
 			End If
 			If (items Is Nothing) Then
 				Return serializer.Serialize(New ListItemCollection)
@@ -2746,12 +2750,13 @@ Namespace Utils
 				Dim applicationVersion As String = System.Reflection.Assembly.GetExecutingAssembly.GetName.Version.ToString
 
 				Dim text As String = message & vbCrLf & applicationName & ", version " & applicationVersion
-				Dim el As EventLog = GetApplicationEventLog()
+				Using el As EventLog = GetApplicationEventLog()
 
 				If (_eventLogSource = "Application") Then
 					text = vbCrLf & vbCrLf & text
 				End If
 				el.WriteEntry(text, type)
+				End Using
 
 			Catch ex As Exception
 
@@ -2868,6 +2873,9 @@ Namespace Utils
                     newImage.Save(ms, System.Drawing.Imaging.ImageFormat.Jpeg)
 	                Dim returnBytes(ms.Length) As Byte
                 	returnBytes = ms.ToArray
+					newImage.Dispose()
+					ms1.Dispose()
+					ms.Dispose()
 					Return returnBytes
 				End If
 				Dim imgSize As double  = imgPercent
@@ -2885,6 +2893,10 @@ Namespace Utils
 				Dim returnByte(ms.Length) As Byte
 				returnByte = ms.ToArray
 				thumbNailData = returnByte
+				thumbHeightImage.Dispose()
+				newImage.Dispose()
+				ms1.Dispose()
+				ms.Dispose()
 			Catch ex As Exception
 			End Try
 
@@ -2928,7 +2940,7 @@ Namespace Utils
 						extn = FileUtils.GetFileExtension(binaryData)
 					End If
 
-					If (IsNothing(extn)) Then
+					If (String.IsNullOrEmpty(extn)) Then
 						' Couldn't determine extension,use a single known extension.
 						If (TypeOf f Is BinaryColumn) Then
 							extn = CType(f, BinaryColumn).GetDefaultFileExtension()
@@ -2937,7 +2949,7 @@ Namespace Utils
 						End If
 					End If
 
-					If (IsNothing(extn)) Then
+					If (String.IsNullOrEmpty(extn)) Then
 						extn = IIff(bIsBinary, ".bin", ".txt")
 					End If
 					
@@ -3497,7 +3509,7 @@ Namespace Utils
 
 			For Each col As BaseColumn In orderList
 				Dim n As Integer = formula.IndexOf(col.CodeName)
-                If formula.IndexOf(col.CodeName) >= 0 Then
+                If formula.IndexOf(col.CodeName) >= 0 AndAlso Not positionList.ContainsKey(n) Then
                 	positionList.Add(n, col)
                 End If
 			Next
