@@ -115,7 +115,7 @@ Namespace Utils
                     neededRoles = requiredRoles
                 ElseIf requiredRoles.Trim().IndexOf("<", StringComparison.InvariantCulture) > 1 Then
                     ' just grab the roles outside the <somethingis>subject roles</somethingis> block
-                    neededRoles = requiredRoles.Trim().Substring(0, requiredRoles.IndexOf("<", StringComparison.InvariantCulture))
+                    neededRoles = requiredRoles.Trim().Substring(0, requiredRoles.Trim().IndexOf("<", StringComparison.InvariantCulture))
                 End If
             Else
                 ' look for the managed user roles list
