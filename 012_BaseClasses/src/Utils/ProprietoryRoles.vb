@@ -144,7 +144,7 @@ Namespace Utils
                     Return requiredRoles
                 ElseIf requiredRoles.Trim().IndexOf("<", StringComparison.InvariantCulture) > 1 Then
                     ' just grab the roles outside the <somethingis>subject roles</somethingis> block
-                    Return requiredRoles.Trim().Substring(0, requiredRoles.IndexOf("<", StringComparison.InvariantCulture))
+                    Return requiredRoles.Trim().Substring(0, requiredRoles.Trim().IndexOf("<", StringComparison.InvariantCulture))
                 End If
 
                 ' Markup with a closing tag whose trimmed text starts "<" at index 0 or 1 yields
