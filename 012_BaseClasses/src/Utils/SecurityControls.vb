@@ -493,6 +493,7 @@ Namespace Utils
 						Return rec
 					End If
 				Catch ex As Exception
+					Throw
 				End Try
 			ElseIf (BaseClasses.Configuration.ApplicationSettings.Current.AuthenticationType = "WindowsSecurity") Then
 				If (BaseClasses.Configuration.ApplicationSettings.Current.RoleManagement <> "ProprietoryRoles") Then
@@ -523,6 +524,7 @@ Namespace Utils
 						Return rec
 					End If
 				Catch ex As Exception
+					Throw
 				End Try
 			End If
 
