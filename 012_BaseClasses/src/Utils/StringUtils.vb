@@ -212,6 +212,7 @@ Namespace Utils
 
                     End If
                 Next
+                If lastIndx <> endIndex AndAlso divRegEx.IsMatch(original(lastIndx)) Then lastIndx = lastIndx + 1
 
             End If
 
@@ -271,6 +272,7 @@ Namespace Utils
 
                     End If
                 Next
+                If prev <> sizeW AndAlso divRegEx.IsMatch(original(prev)) Then prev = prev + 1
             End If
 
             If prev = sizeW Then Return "" 'no whole word found
@@ -427,6 +429,7 @@ Namespace Utils
         ' Now find all the matches
         Dim m As Match = Regex.Match(formattedString, sb.ToString(), _
             RegexOptions.ExplicitCapture Or RegexOptions.Singleline)
+        If Not m.Success Then Return New Object() {}
 
         ' Now, simply extract the values in order.
         Dim results As New ArrayList(highestMatch)
@@ -498,9 +501,9 @@ Namespace Utils
         ' An empty or Nothing oldValue returns the input unchanged. IndexOf of "" would match at
         ' every index and the loop would never end.
         If InvariantUCase(oldValue).Equals(InvariantUCase("")) Then Return stringToModify
-        ' When old and new differ only in case, nothing is replaced. Replacing "abc" with "ABC"
-        ' leaves "abc" as it is.
-        If InvariantUCase(oldValue).Equals(InvariantUCase(newValue)) Then Return stringToModify
+        ' When old and new are identical, nothing is replaced. Replacing "abc" with "ABC"
+        ' still applies the new casing.
+        If String.Equals(oldValue, newValue, StringComparison.Ordinal) Then Return stringToModify
 
         index = InvariantUCase(stringToModify).IndexOf(InvariantUCase(oldValue), StringComparison.InvariantCulture)
         Do While index >= 0
@@ -1143,9 +1146,9 @@ Namespace Utils
         If value.GetType Is GetType(String) Then
             Return ParseInteger(CType(value, String), format)
         Else
-            ' A non-string value is converted through Integer. It must fit the Int32 range, and
-            ' fractional values round to even before being widened to Long.
-            Return CType(value, Integer)
+            ' A non-string value is converted to Long. It must fit the Int64 range, and
+            ' fractional values round to even.
+            Return CType(value, Long)
         End If
     End Function
 
@@ -1323,9 +1326,9 @@ Namespace Utils
     ''' <returns>The parsed Double value in Double type</returns>
     ''' <remarks></remarks>
     Public Function ParseDouble(ByVal value As Object) As Double
-        ' This goes through ParseDecimal, so the value must fit the Decimal range before it is
-        ' widened to Double.
-        Return CType(ParseDecimal(value, Nothing), Double)
+        ' Strings are parsed as Double; other values go through Decimal as in the two-argument
+        ' overload.
+        Return ParseDouble(value, Nothing)
     End Function
 
     ''' <summary>
