@@ -300,9 +300,9 @@ Namespace Utils
 		End Sub
 
 		Public Sub RedirectToErrorPage(ByVal errorMsg As String)
-			MiscUtils.RegisterJScriptAlert(SysPage, "UnableToEndTransactionAlert", transactionErrorMsg)
+			MiscUtils.RegisterJScriptAlert(SysPage, "UnableToEndTransactionAlert", errorMsg)
 			' Response.End stops the request, so nothing after this call runs. The alert shows
-			' transactionErrorMsg.
+			' errorMsg.
 			SysPageResponse.End()
 		End Sub
 
@@ -480,13 +480,14 @@ Namespace Utils
 				joinFilter = Nothing
 				emailFilter = New ColumnValueFilter(userTable.UserEmailColumn, uemail, BaseFilter.ComparisonOperator.EqualsTo, False)
 				recList = CType(userTable, ITable).GetRecordList(joinFilter, emailFilter, Nothing, sortOrder, 0, 1, totalRecords)
-				' Any exception is swallowed and Nothing is returned, so callers cannot tell a
-				' failed lookup from no match.
+				' Any exception is passed on to the caller, so a failed lookup is distinct from
+				' no match.
 				If totalRecords > 0 Then
 					Dim user As IUserIdentityRecord = CType(recList(0), IUserIdentityRecord)
 					Return user
 				End If
 			Catch ex As Exception
+				Throw
 			End Try
 			Return Nothing
 		End Function
