@@ -134,7 +134,7 @@ Namespace Utils
             Dim SubKey As String
             Dim FrameworkVersionListArray As List(Of String) = New List(Of String)()
             Dim InstallStr As String
-            Dim SPKey As Microsoft.Win32.RegistryKey
+            Dim SPKey As Microsoft.Win32.RegistryKey = Nothing
             Dim CompVersionSubKey As String
 
             framestr = ""
@@ -165,10 +165,11 @@ Namespace Utils
                                 framestr &= Sep & RegVersion & "  with  SP" & RegSP
                                 FrameFound = True
                             End If
+                            SPKey.Close()
                             Continue For
                         Else
                             For Each CompVersionSubKey In SPKey.GetSubKeyNames()
-                                Dim CVK As Microsoft.Win32.RegistryKey = SPKey.OpenSubKey(CompVersionSubKey)
+                                Using CVK As Microsoft.Win32.RegistryKey = SPKey.OpenSubKey(CompVersionSubKey)
                                 RegVersion = DirectCast(CVK.GetValue("Version", ""), String)
                                 ' Ignore version 4.5 due to 4.5.2 registry changes. See https://msdn.microsoft.com/en-us/library/hh925568(v=vs.110).aspx#Net_r
                                 If RegVersion.StartsWith("4.5") Then
@@ -198,7 +199,9 @@ Namespace Utils
                                         End If
                                     End If
                                 End If
+                                End Using
                             Next
+                            SPKey.Close()
                         End If
                     End If
                     ' If one found then add seperator for the next one
@@ -214,7 +217,7 @@ Namespace Utils
                 ' Must be 4.0 or higher
 
                 ' Open the ".NET Framework\NDP\v4\Full subkey in the HKLM registry view.
-                Dim NetFrameVersionKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(
+                Using NetFrameVersionKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(
                                                                       FRAMEWORK4FULLREGPATH)
                 ' Make sure that there's actually something in the registry
                 ' under the Full key. If there is, check the Release DWORD value.
@@ -252,8 +255,12 @@ Namespace Utils
                         End Select
                     End If
                 End If
+                End Using
             Catch ex As Exception
 
+            Finally
+                If SPKey IsNot Nothing Then SPKey.Close()
+                If FrameworkKey IsNot Nothing Then FrameworkKey.Close()
             End Try
 
             Return framestr
