@@ -247,7 +247,7 @@ Public Class WindowsSecurity
             user = MakeUser(winident.Name)
         Else
             ' This is never a good thing, DatabaseLogin uses more secure factories
-            If password.Trim() = "" Or userName.Trim() = "" Then
+            If password Is Nothing OrElse password.Trim() = "" OrElse userName Is Nothing OrElse userName.Trim() = "" Then
                 Return False
             Else
                 ' Only proprietary role management allows a name and password login here. Any
