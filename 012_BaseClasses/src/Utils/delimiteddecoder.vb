@@ -68,7 +68,7 @@ Namespace Utils
 					' Rows end only on CR and LF is skipped, so a last row without CR is kept only
 					' when no earlier row ended.
 					Case ControlChars.Cr
-                        If data.Chars(nextStart - 1) = separatorChar Then
+                        If nextStart > 0 AndAlso data.Chars(nextStart - 1) = separatorChar Then
                             list.Add("")
                         End If
                         firstRow = False
@@ -127,6 +127,9 @@ Namespace Utils
 			Dim eol As Boolean = False
 			Dim start As Integer = index
 			end2 = data.IndexOf(vbCr, start)
+			If end2 < 0 Then
+				end2 = data.Length
+			End If
 			sum = data.IndexOf(Me.separatorChar, start)
 			If (((end2 > 0) And (end2 <= sum))) Then
 				sum = end2
@@ -159,9 +162,9 @@ Namespace Utils
 				pointer = data.IndexOf("""", start)
                 If pointer < 0 Or pointer >= data.Length - 1 Then
                     If pointer < 0 Then
-                        str = data.Substring(start)
+                        str = (str & data.Substring(start))
                     Else
-                        str = data.Substring(start, ((data.Length - 1 - start)))
+                        str = (str & data.Substring(start, ((data.Length - 1 - start))))
                     End If
                     ' With no closing quote, the index stops three short of the end, so the
                     ' caller's step lands on the CR of a trailing CRLF and closes the row.
