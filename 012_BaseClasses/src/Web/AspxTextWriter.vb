@@ -154,10 +154,12 @@ Public Class AspxTextWriter
 
 		End If
 
-		' Only CR LF pairs become \n; a lone CR or a lone LF is left unchanged.
+		' CR LF pairs and lone LFs become \n; a lone CR becomes \r.
 		If bConvertNewLines Then
 			' Add embedded new link escape sequence if necessary
 			s = Replace(s, ControlChars.CrLf, "\n")
+			s = Replace(s, ControlChars.Lf, "\n")
+			s = Replace(s, ControlChars.Cr, "\r")
 		End If
 
 		If bConvertTabs Then
