@@ -134,7 +134,7 @@ Public Class SessionNavigationHistory
                 If (IsNothing(Me._UrlReferrer) AndAlso Not IsNothing(r._UrlReferrer)) Then
                     Return False
                 End If
-                If (Not Me._UrlReferrer.Equals(r._UrlReferrer)) Then
+                If (Not Object.Equals(Me._UrlReferrer, r._UrlReferrer)) Then
                     Return False
                 End If
                 If (Me._CurrentExecutionFilePath <> r._CurrentExecutionFilePath) Then
