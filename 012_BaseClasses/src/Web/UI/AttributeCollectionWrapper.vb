@@ -28,10 +28,10 @@ Public Class AttributeCollectionWrapper
 
     ''' <summary>
     ''' Placeholders: {0} is a newline, {1} a tab, {2} the enum member name. For "Alt" this yields a
-    ''' "Public Property Alt() As String" block whose Get returns Me.GetValue(HtmlAttribute.Alt) and
+    ''' "Public Property [Alt]() As String" block whose Get returns Me.GetValue(HtmlAttribute.Alt) and
     ''' whose Set calls Me.SetValue(HtmlAttribute.Alt, Value), with one tab per nesting level.
     ''' </summary>
-    Private Shared ReadOnly HtmlAttributeWrapperPropertyFormat As String = "Public Property {2}() As String{0}{1}Get{0}{1}{1}Return Me.GetValue(HtmlAttribute.{2}){0}{1}End Get{0}{1}Set(ByVal Value As String){0}{1}{1}Me.SetValue(HtmlAttribute.{2}, Value){0}{1}End Set{0}End Property{0}"
+    Private Shared ReadOnly HtmlAttributeWrapperPropertyFormat As String = "Public Property [{2}]() As String{0}{1}Get{0}{1}{1}Return Me.GetValue(HtmlAttribute.{2}){0}{1}End Get{0}{1}Set(ByVal Value As String){0}{1}{1}Me.SetValue(HtmlAttribute.{2}, Value){0}{1}End Set{0}End Property{0}"
 
     ''' <summary>
     ''' Every getter and setter reaches the attribute collection through this property.
