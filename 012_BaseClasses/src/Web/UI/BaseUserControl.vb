@@ -32,7 +32,7 @@ Public Class BaseUserControl
 
 	Public Overridable Sub RollBackTransaction(ByVal sender As Object)
 
-		DbUtils.StartTransaction()
+		DbUtils.RollBackTransaction()
 
 	End Sub 
 
