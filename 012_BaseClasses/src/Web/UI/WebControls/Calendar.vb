@@ -54,7 +54,7 @@ Namespace Web.UI.WebControls
     Private Const DEFAULT_NextPrevYearIncrement As Integer = 1
     Private _NextPrevYearIncrement As Integer = DEFAULT_NextPrevYearIncrement
 
-    Private Shared _BaseDate As DateTime
+    Private Shared _BaseDate As DateTime = New DateTime(2000, 1, 1)
 
 #End Region
 
