@@ -118,7 +118,9 @@ Namespace Web.UI.WebControls
 	  Protected Overridable Function LoadPostData(ByVal postDataKey As String, ByVal postCollection As System.Collections.Specialized.NameValueCollection) As Boolean Implements System.Web.UI.IPostBackDataHandler.LoadPostData
 
 		 ' If the key was posted more than once, only the first value is used.
-		 Dim currentValue As String = postCollection.GetValues(postDataKey)(0)
+		 Dim postedValues As String() = postCollection.GetValues(postDataKey)
+		 Dim currentValue As String = Nothing
+		 If postedValues IsNot Nothing Then currentValue = postedValues(0)
 		 ' We need to control the Value attribute sent back to the client 
 		 ' because for security reasons files can only be uploaded to the 
 		 ' server if the user selects them in the browser.
