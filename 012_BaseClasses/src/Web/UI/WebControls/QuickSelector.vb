@@ -123,7 +123,7 @@ Namespace Web.UI.WebControls
 
       _Link.Text = ToolTip
 
-      _Link.Attributes("onclick") = MyBase.Attributes("onclick")
+      _Link.Attributes.Remove("onclick")
 
       _Link.Font.Bold = Font.Bold
       _Link.Font.Italic = Font.Italic
@@ -158,7 +158,7 @@ Namespace Web.UI.WebControls
         _Link.Text = "&nbsp;&nbsp;&nbsp;&nbsp;"
       End If
 
-      ' The control's own onclick is cleared too, so the wrapper div in RenderChildren gets none.
+      ' The control's own onclick is cleared too, so its tag gets none.
       If Not Enabled Then
         _Link.Enabled = False
         _Link.OnClientClick = ""
@@ -184,8 +184,9 @@ Namespace Web.UI.WebControls
 
     Protected Overrides Sub RenderChildren(ByVal writer As System.Web.UI.HtmlTextWriter)
       If Me.Enabled Then
-        ' The click handler sits on the wrapper div, so the whole button area responds.
-        writer.WriteLine("<div class=""themeButtonMini"" onclick=""" + MyBase.Attributes("onclick") + """>")
+        ' The click handler sits on the control's own tag (RenderBeginTag), which wraps this div,
+        ' so the whole button area responds once.
+        writer.WriteLine("<div class=""themeButtonMini"">")
       Else
         writer.WriteLine("<div class=""themeButtonMini themeButtonMiniDisabled"">")
       End If
@@ -194,8 +195,8 @@ Namespace Web.UI.WebControls
     End Sub
 
     Public Overrides Sub RenderBeginTag(ByVal writer As System.Web.UI.HtmlTextWriter)
-      MyBase.RenderBeginTag(writer)
       writer.AddAttribute("name", Me.UniqueID)
+      MyBase.RenderBeginTag(writer)
     End Sub
 
     <Browsable(False)> _
@@ -299,7 +300,7 @@ Namespace Web.UI.WebControls
     End Property
 
     Public Sub ClearSelection()
-      _Items.Clear()
+      Items.Clear()
     End Sub
 
     Public Sub SetFieldMaxLength(ByVal fieldMaxLength As Integer)
