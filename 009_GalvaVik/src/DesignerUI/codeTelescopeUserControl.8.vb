@@ -254,6 +254,8 @@ Partial Friend Class codeTelescopeUserControl
         Catch ex As Exception
             _treeUpdateInProgress = False
             Return False
+        Finally
+            Telescope.Settings.UpdateWebBrowser = True
         End Try
         Return True
     End Function
@@ -371,6 +373,7 @@ Partial Friend Class codeTelescopeUserControl
     Private Sub btnExpand_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnExpand.Click
         ' IsTreeExpanded is read through the type, so the state is shared rather than held per
         ' control.
+        Dim oldImage As Image = btnExpand.Image
         If (Not TelescopeSettings.IsTreeExpanded) Then
             TelescopeSettings.IsTreeExpanded = Not TelescopeSettings.IsTreeExpanded
             TreeView1.ExpandAll()
@@ -384,10 +387,12 @@ Partial Friend Class codeTelescopeUserControl
             btnExpand.Text = "Expand Tree "
             btnExpand.Image = Image.FromFile(Me.Telescope.ImageFilepathFromFilename("CodeTelescopeButtonIconExpandTree.gif"))
         End If
+        If (Not oldImage Is Nothing) Then oldImage.Dispose()
         TreeView1.Focus()
     End Sub
 
     Private Sub btnAdvanced_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnAdvanced.Click
+        Dim oldImage As Image = btnAdvanced.Image
         If (Not TelescopeSettings.ShowAll) Then
             Me.Telescope.Settings.ToggleShowAll()
             ' The tree is refreshed with the toggled setting before the button text and icon are
@@ -401,6 +406,7 @@ Partial Friend Class codeTelescopeUserControl
             btnAdvanced.Text = "Show Advanced"
             btnAdvanced.Image = Image.FromFile(Me.Telescope.ImageFilepathFromFilename("CodeTelescopeButtonIconShowAdvanced.gif"))
         End If
+        If (Not oldImage Is Nothing) Then oldImage.Dispose()
         TreeView1.Focus()
     End Sub
 
