@@ -172,6 +172,8 @@ Namespace DesignerUI
                     Else
                         value = """Some Value"""
                     End If
+                Case Else
+                    Return ""
             End Select
 
             Dim Error_ As String = ""
