@@ -344,7 +344,7 @@ Namespace Designer
             If filterformat = FilterFormatType.AboveTable.ToString Then
                 Return Me.AboveTableFilterCount(pnl)
             ElseIf filterformat.ToString = FilterFormatType.None.ToString Then
-                If Not pnl.Filters Is Nothing Then
+                If Not pnl Is Nothing AndAlso Not pnl.Filters Is Nothing Then
                     Return pnl.Filters.Length
                 End If
 
@@ -646,7 +646,7 @@ Namespace Designer
                 End If
                 Return ""
             Catch ex As Exception
-                Throw New Exception("Failed to get the TableDirectory Name. " & ex.InnerException.ToString())
+                Throw New Exception("Failed to get the TableDirectory Name. " & If(ex.InnerException, ex).ToString())
             End Try
         End Function
 
@@ -658,7 +658,7 @@ Namespace Designer
                 End If
                 Return ""
             Catch ex As Exception
-                Throw New Exception(ex.InnerException.ToString())
+                Throw New Exception(If(ex.InnerException, ex).ToString())
             End Try
         End Function
 
@@ -1125,7 +1125,7 @@ Namespace Designer
 
                 Return PriorityNo
             Catch ex As Exception
-                Throw New Exception(ex.InnerException.ToString())
+                Throw New Exception(If(ex.InnerException, ex).ToString())
             End Try
 
         End Function
@@ -1144,7 +1144,7 @@ Namespace Designer
                 Return LabelText
 
             Catch ex As Exception
-                Throw New Exception(ex.InnerException.ToString())
+                Throw New Exception(If(ex.InnerException, ex).ToString())
             End Try
 
         End Function
@@ -1173,7 +1173,7 @@ Namespace Designer
                 End If
                 Return ColumnName
             Catch ex As Exception
-                Throw New Exception(ex.InnerException.ToString())
+                Throw New Exception(If(ex.InnerException, ex).ToString())
             End Try
 
         End Function
