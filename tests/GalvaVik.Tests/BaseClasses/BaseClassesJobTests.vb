@@ -133,6 +133,17 @@ Public Class BaseClassesJobTests
     End Sub
 
     ''' <summary>
+    ''' With no mobile default page in the settings, the mobile default page is the default page.
+    ''' </summary>
+    <Fact>
+    Public Sub MobileDefaultPageFallsBackToTheDefaultPage()
+        UseProgramSettings()
+        Dim settings As ApplicationSettings = ApplicationSettings.Current
+        Assert.NotNull(settings.MobileDefaultPageUrl)
+        Assert.Equal(settings.DefaultPageUrl, settings.MobileDefaultPageUrl)
+    End Sub
+
+    ''' <summary>
     ''' Encrypted text reads back with the same key and provider; another key does not give it.
     ''' </summary>
     <Theory>
