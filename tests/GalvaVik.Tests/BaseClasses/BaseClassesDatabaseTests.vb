@@ -272,6 +272,24 @@ Public Class BaseClassesDatabaseTests
     End Sub
 
     ''' <summary>
+    ''' A one-row read by key fails when the server does not answer; it gives the order, and an
+    ''' empty list for a key that is not there.
+    ''' </summary>
+    <Fact>
+    Public Sub OneRowByKeyAndUnreachableServer()
+        Dim table As Business.OrdersTable = Business.OrdersTable.Instance
+        Dim saved As Object = _Transaction.NameStringTable("TestDb")
+        _Transaction.NameStringTable("TestDb") = DatabaseConnection.Parse("TestDb", ConnectionString.Replace("Port=3306", "Port=1"), "MySql.Data.MySqlClient")
+        Try
+            Assert.StartsWith("Unable to connect to database.", Assert.ThrowsAny(Of Exception)(Function() table.GetRecordList(Key(2), Nothing, Nothing, CType(Nothing, GroupBy), CType(Nothing, OrderBy), 0, 1)).Message)
+        Finally
+            _Transaction.NameStringTable("TestDb") = saved
+        End Try
+        Assert.Equal(1, table.GetRecordList(Key(2), Nothing, Nothing, CType(Nothing, GroupBy), CType(Nothing, OrderBy), 0, 1).Count)
+        Assert.Equal(0, table.GetRecordList(Key(99), Nothing, Nothing, CType(Nothing, GroupBy), CType(Nothing, OrderBy), 0, 1).Count)
+    End Sub
+
+    ''' <summary>
     ''' A server that does not answer fails the read; a second customer with a key already
     ''' taken is refused.
     ''' </summary>
