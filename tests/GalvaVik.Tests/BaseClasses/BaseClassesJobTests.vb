@@ -144,6 +144,15 @@ Public Class BaseClassesJobTests
     End Sub
 
     ''' <summary>
+    ''' A password that holds "=" is read whole.
+    ''' </summary>
+    <Fact>
+    Public Sub ConnectionStringPasswordWithEquals()
+        Dim conn As DatabaseConnection = DatabaseConnection.Parse("e", "Server=127.0.0.1;Database=shop;Uid=u;Pwd=a=b;", "MySql.Data.MySqlClient")
+        Assert.Equal("a=b", conn.Password)
+    End Sub
+
+    ''' <summary>
     ''' Encrypted text reads back with the same key and provider; another key does not give it.
     ''' </summary>
     <Theory>
