@@ -1996,7 +1996,7 @@ Jump:
         End If
 
         cmdBehavior = CommandBehavior.SingleResult Or CommandBehavior.SequentialAccess
-        If count < 2 Then
+        If count = 1 Then
           cmdBehavior = cmdBehavior Or CommandBehavior.SingleRow
         End If
         selectReader = SqlTransaction.ExecuteReader(selectCmd, cmdBehavior)
