@@ -150,10 +150,10 @@ Namespace Data.SqlProvider
                 command.CommandText = SqlStr
 
                 ' With SequentialAccess, columns must be read in ordinal order. SingleRow is added
-                ' when count is 0 or 1.
+                ' when count is 1.
                 Dim cb As CommandBehavior = CommandBehavior.SingleResult Or _
                                             CommandBehavior.SequentialAccess
-                If count < 2 Then
+                If count = 1 Then
                     cb = cb Or CommandBehavior.SingleRow
                 End If
 
