@@ -104,6 +104,17 @@ Public Class BaseClassesJobTests
     End Sub
 
     ''' <summary>
+    ''' A nine-digit zip code typed as it is shown (12345-6789) is read as a valid zip code.
+    ''' </summary>
+    <Fact>
+    Public Sub ZipCodeInItsShownForm()
+        Dim zip As New UsaZipCodeColumn(1, "Zip", "Zip", Orders, 10, Nothing, StringColumn.StringOperators.None, "Zip")
+        Dim value As ColumnValue = zip.ParseValue("12345-6789", Nothing)
+        Assert.True(zip.IsValidValue(value))
+        Assert.Equal("12345-6789", zip.FormatValue(value, Nothing))
+    End Sub
+
+    ''' <summary>
     ''' Connection strings of each provider are read into server type, server, database and user.
     ''' </summary>
     <Fact>
