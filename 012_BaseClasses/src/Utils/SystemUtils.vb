@@ -553,11 +553,11 @@ Namespace Utils
         End Sub
 
         ''' <summary>
-        ''' Shows transactionErrorMsg as a script alert, then ends the response. Response.End stops
+        ''' Shows errorMsg as a script alert, then ends the response. Response.End stops
         ''' the request by throwing ThreadAbortException, so nothing after this call runs.
         ''' </summary>
         Public Sub RedirectToErrorPage(ByVal errorMsg As String)
-            MiscUtils.RegisterJScriptAlert(Me.SysPage, "UnableToEndTransactionAlert", transactionErrorMsg)
+            MiscUtils.RegisterJScriptAlert(Me.SysPage, "UnableToEndTransactionAlert", errorMsg)
             Me.SysPageResponse.End()
         End Sub
 
