@@ -155,6 +155,21 @@ Public Class BaseClassesDatabaseTests
     End Sub
 
     ''' <summary>
+    ''' A user control's RollBackTransaction undoes the pending change, so a later commit leaves
+    ''' the row as it was.
+    ''' </summary>
+    <Fact>
+    Public Sub UserControlRollBack()
+        Dim changed As Business.OrdersRecord = CType(Business.OrdersTable.Instance.GetRecordData(Key(3), True), Business.OrdersRecord)
+        changed.SetString("changed", Col(Orders, "Note"))
+        changed.Save()
+        Call New BaseClasses.Web.UI.BaseUserControl().RollBackTransaction(Nothing)
+        _Transaction.Commit()
+
+        Assert.Equal("slow", CStr(Scalar("SELECT Note FROM Orders WHERE OrderID = 3")))
+    End Sub
+
+    ''' <summary>
     ''' A dependent save (B11): a new order of a new customer takes the customer's key and is
     ''' saved when the customer is.
     ''' </summary>
