@@ -155,6 +155,21 @@ Public Class BaseClassesDatabaseTests
     End Sub
 
     ''' <summary>
+    ''' A user control's RollBackTransaction undoes the pending change, so a later commit leaves
+    ''' the row as it was.
+    ''' </summary>
+    <Fact>
+    Public Sub UserControlRollBack()
+        Dim changed As Business.OrdersRecord = CType(Business.OrdersTable.Instance.GetRecordData(Key(3), True), Business.OrdersRecord)
+        changed.SetString("changed", Col(Orders, "Note"))
+        changed.Save()
+        Call New BaseClasses.Web.UI.BaseUserControl().RollBackTransaction(Nothing)
+        _Transaction.Commit()
+
+        Assert.Equal("slow", CStr(Scalar("SELECT Note FROM Orders WHERE OrderID = 3")))
+    End Sub
+
+    ''' <summary>
     ''' A dependent save (B11): a new order of a new customer takes the customer's key and is
     ''' saved when the customer is.
     ''' </summary>
@@ -269,6 +284,24 @@ Public Class BaseClassesDatabaseTests
         Dim farthestFirst As New GeoOrderBy(Col(customers, "Latitude"), Col(customers, "Longitude"), 60, 10, OrderByItem.OrderDir.Desc)
         Dim found As System.Collections.ArrayList = Business.CustomersTable.Instance.GetRecordList(near, farthestFirst, 0, 10)
         Assert.Equal({"Bob", "Ann"}, found.Cast(Of Business.CustomersRecord)().Select(Function(r) CStr(r.GetValue(Col(customers, "Name")).Value)).ToArray())
+    End Sub
+
+    ''' <summary>
+    ''' A one-row read by key fails when the server does not answer; it gives the order, and an
+    ''' empty list for a key that is not there.
+    ''' </summary>
+    <Fact>
+    Public Sub OneRowByKeyAndUnreachableServer()
+        Dim table As Business.OrdersTable = Business.OrdersTable.Instance
+        Dim saved As Object = _Transaction.NameStringTable("TestDb")
+        _Transaction.NameStringTable("TestDb") = DatabaseConnection.Parse("TestDb", ConnectionString.Replace("Port=3306", "Port=1"), "MySql.Data.MySqlClient")
+        Try
+            Assert.StartsWith("Unable to connect to database.", Assert.ThrowsAny(Of Exception)(Function() table.GetRecordList(Key(2), Nothing, Nothing, CType(Nothing, GroupBy), CType(Nothing, OrderBy), 0, 1)).Message)
+        Finally
+            _Transaction.NameStringTable("TestDb") = saved
+        End Try
+        Assert.Equal(1, table.GetRecordList(Key(2), Nothing, Nothing, CType(Nothing, GroupBy), CType(Nothing, OrderBy), 0, 1).Count)
+        Assert.Equal(0, table.GetRecordList(Key(99), Nothing, Nothing, CType(Nothing, GroupBy), CType(Nothing, OrderBy), 0, 1).Count)
     End Sub
 
     ''' <summary>

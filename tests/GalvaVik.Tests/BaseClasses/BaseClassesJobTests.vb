@@ -104,6 +104,17 @@ Public Class BaseClassesJobTests
     End Sub
 
     ''' <summary>
+    ''' A nine-digit zip code typed as it is shown (12345-6789) is read as a valid zip code.
+    ''' </summary>
+    <Fact>
+    Public Sub ZipCodeInItsShownForm()
+        Dim zip As New UsaZipCodeColumn(1, "Zip", "Zip", Orders, 10, Nothing, StringColumn.StringOperators.None, "Zip")
+        Dim value As ColumnValue = zip.ParseValue("12345-6789", Nothing)
+        Assert.True(zip.IsValidValue(value))
+        Assert.Equal("12345-6789", zip.FormatValue(value, Nothing))
+    End Sub
+
+    ''' <summary>
     ''' Connection strings of each provider are read into server type, server, database and user.
     ''' </summary>
     <Fact>
@@ -130,6 +141,26 @@ Public Class BaseClassesJobTests
         Dim oracle As DatabaseConnection = DatabaseConnection.Parse("d", "Data Source=ORCL;User Id=scott;Password=tiger;", "System.Data.OracleClient")
         Assert.Equal(DatabaseConnection.ServerType.ORACLE, oracle.TypeOfServer)
         Assert.Equal("scott", oracle.UserName)
+    End Sub
+
+    ''' <summary>
+    ''' With no mobile default page in the settings, the mobile default page is the default page.
+    ''' </summary>
+    <Fact>
+    Public Sub MobileDefaultPageFallsBackToTheDefaultPage()
+        UseProgramSettings()
+        Dim settings As ApplicationSettings = ApplicationSettings.Current
+        Assert.NotNull(settings.MobileDefaultPageUrl)
+        Assert.Equal(settings.DefaultPageUrl, settings.MobileDefaultPageUrl)
+    End Sub
+
+    ''' <summary>
+    ''' A password that holds "=" is read whole.
+    ''' </summary>
+    <Fact>
+    Public Sub ConnectionStringPasswordWithEquals()
+        Dim conn As DatabaseConnection = DatabaseConnection.Parse("e", "Server=127.0.0.1;Database=shop;Uid=u;Pwd=a=b;", "MySql.Data.MySqlClient")
+        Assert.Equal("a=b", conn.Password)
     End Sub
 
     ''' <summary>
