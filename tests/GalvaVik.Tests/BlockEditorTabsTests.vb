@@ -1,7 +1,7 @@
 Imports GalvaVik.Designer
 
 ''' <summary>
-''' The toolbox tabs the block editor (D14) offers for a layout, as its layout manager lists them.
+''' The toolbox tabs the block editor offers for a layout, as its layout manager lists them.
 ''' </summary>
 Public Class BlockEditorTabsTests
 

@@ -2,7 +2,7 @@ Imports System.Collections
 Imports GalvaVik.Designer
 Imports GalvaVik.Designer.Cdf
 
-' L6: component definition files (007): read through the component definition cache, and the query
+' Component definition files (007): read through the component definition cache, and the query
 ' definition of a contained component.
 Public Class DesignerLibraryCdfTests
 

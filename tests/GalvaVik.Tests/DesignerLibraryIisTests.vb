@@ -1,6 +1,6 @@
 Imports GalvaVik.Designer
 
-' L5: virtual directories through VirtualDirectoryManager and IIS7ApplicationManager (001, 004), on the
+' Virtual directories through VirtualDirectoryManager and IIS7ApplicationManager (001, 004), on the
 ' IIS stand-in's local sites file (GALVAVIK_IIS_CONFIG). The IIS 6 metabase is not there, so
 ' VirtualDirectoryManager falls back to IIS 7 as it does on a machine without the metabase.
 Public Class DesignerLibraryIisTests

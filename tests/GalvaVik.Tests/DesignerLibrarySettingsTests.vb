@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 Imports System.Xml
 Imports GalvaVik.Designer
 
-' L7: common support (008): an application's settings (AppInfo.xml) read, changed in the property
+' Common support (008): an application's settings (AppInfo.xml) read, changed in the property
 ' grid and saved; the web.config appSettings editor. Needs DISPLAY and MONO_IOMAP=all (.ci/run):
 ' the library writes Windows paths.
 <Collection("WinForms")>
@@ -159,7 +159,7 @@ Public Class DesignerLibrarySettingsTests
 
 End Class
 
-' L7: the designer's own settings (Designer.config) and install paths, in an install folder laid out as
+' The designer's own settings (Designer.config) and install paths, in an install folder laid out as
 ' SharedUtils.GetCodePath expects it (<install>\<studio>\Bin), loaded into an AppDomain of its own.
 Public Class DesignerLibraryInstallTests
 

@@ -3,7 +3,7 @@ Imports System.Threading
 Imports System.Windows.Forms
 
 ''' <summary>
-''' Job H2: the application installer (011) run as its user runs it, through ApplicationInstallerHost with
+''' The application installer (011) run as its user runs it, through ApplicationInstallerHost with
 ''' /Dir /Vdir /Framework (or /SP), for an application folder with a Web.config. The test plays the user in
 ''' the installer's dialogs (needs DISPLAY, and the MariaDB of GALVAVIK_TEST_MYSQL).
 ''' </summary>

@@ -3,7 +3,7 @@ Imports System.Xml.XPath
 Imports GalvaVik.Designer.Cdf
 Imports GalvaVik.Parser
 
-' The rules page regeneration rests on (D30, D14, D15, D18, D19): regions of a page merged from newly
+' The rules page regeneration rests on: regions of a page merged from newly
 ' generated markup, the names a page uses, GEN tags inside attributes, and the kinds, search buttons
 ' and formula order of the components of a definition.
 Public Class PageMergeParserCdfTests

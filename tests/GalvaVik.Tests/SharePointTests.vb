@@ -1,7 +1,7 @@
 Imports System.Xml
 
 ''' <summary>
-''' Job H1: the SharePoint feature (010) activated on a web application, with SPForDesignerHost doing
+''' The SharePoint feature (010) activated on a web application, with SPForDesignerHost doing
 ''' SharePoint's part.
 ''' </summary>
 Public Class SharePointTests

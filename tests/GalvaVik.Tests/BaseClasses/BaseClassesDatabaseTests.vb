@@ -4,7 +4,7 @@ Imports BaseClasses.Data.SqlProvider
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' BaseClasses jobs against the MariaDB that .ci/run starts (connection string in
+''' BaseClasses tests against the MariaDB that .ci/run starts (connection string in
 ''' GALVAVIK_TEST_MYSQL): the tables of BaseClassesTables, made and filled here.
 ''' </summary>
 <Collection("BaseClasses")>
@@ -170,7 +170,7 @@ Public Class BaseClassesDatabaseTests
     End Sub
 
     ''' <summary>
-    ''' A dependent save (B11): a new order of a new customer takes the customer's key and is
+    ''' A dependent save: a new order of a new customer takes the customer's key and is
     ''' saved when the customer is.
     ''' </summary>
     <Fact>
@@ -215,7 +215,7 @@ Public Class BaseClassesDatabaseTests
     End Sub
 
     ''' <summary>
-    ''' The aggregate data source a chart reads (B6): the amounts summed per customer, as the
+    ''' The aggregate data source a chart reads: the amounts summed per customer, as the
     ''' customer's name (joined) and the total column.
     ''' </summary>
     <Fact>
@@ -261,8 +261,8 @@ Public Class BaseClassesDatabaseTests
     End Function
 
     ''' <summary>
-    ''' Free-text search over the note and the customer shown for the foreign key, in any case
-    ''' (B4); with a comparison in a where clause that is saved as XML and read back (B3).
+    ''' Free-text search over the note and the customer shown for the foreign key, in any case;
+    ''' with a comparison in a where clause that is saved as XML and read back.
     ''' </summary>
     <Fact>
     Public Sub SearchAndFilterFromXml()
@@ -275,7 +275,7 @@ Public Class BaseClassesDatabaseTests
     End Sub
 
     ''' <summary>
-    ''' The customers within 10 km of a point, the farthest first (B8).
+    ''' The customers within 10 km of a point, the farthest first.
     ''' </summary>
     <Fact>
     Public Sub GeoFilterAndOrder()
@@ -341,7 +341,7 @@ Public Class BaseClassesDatabaseTests
     End Sub
 
     ''' <summary>
-    ''' Sign-in against the users table (B15, B16) in a request with a session: a wrong password
+    ''' Sign-in against the users table in a request with a session: a wrong password
     ''' fails and signs out, the right one signs in with the user's roles, a role check passes for
     ''' a role the user has and fails for another, sign-out leaves nobody signed in; each step is
     ''' reported to the handler.

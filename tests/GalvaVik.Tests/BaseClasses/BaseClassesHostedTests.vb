@@ -5,11 +5,11 @@ Imports BaseClasses.Data
 Imports BaseClasses.Utils
 
 ''' <summary>
-''' The library's messages in a web application hosted by Mono's ASP.NET (B21), whose BaseClasses.dll
+''' The library's messages in a web application hosted by Mono's ASP.NET, whose BaseClasses.dll
 ''' and App_GlobalResources/BaseClasses.resx come from the designer's install (BaseClasses/Bin), as
 ''' a generated application's do: a handler of the application asks RU for an error message, which
 ''' comes with its named placeholder filled in, and every message RU names is there; a record read
-''' by a key that is not there (B2) fails with the library's message. A REST client (B20) reads
+''' by a key that is not there fails with the library's message. A REST client reads
 ''' records from the Web API of a hosted application.
 ''' </summary>
 Partial Public Class BaseClassesDatabaseTests

@@ -5,9 +5,9 @@ Imports BaseClasses.Data
 Imports BaseClasses.Utils
 
 ''' <summary>
-''' BaseClasses jobs that need no database or web request: a filter's and a selection's XML form
-''' (B3, B5), free-text search (B4), table metadata (B12), typed parse and format (B13), connection strings (B10, B14),
-''' the Crypto round trip (B20).
+''' BaseClasses tests that need no database or web request: a filter's and a selection's XML form,
+''' free-text search, table metadata, typed parse and format, connection strings,
+''' the Crypto round trip.
 ''' </summary>
 <Collection("BaseClasses")>
 Public Class BaseClassesJobTests
@@ -64,7 +64,7 @@ Public Class BaseClassesJobTests
     End Sub
 
     ''' <summary>
-    ''' Table metadata as the definition gives it (B12): the key, the foreign key with the table
+    ''' Table metadata as the definition gives it: the key, the foreign key with the table
     ''' and column it shows, the column rules, the rights, the table's SQL name and its class.
     ''' </summary>
     <Fact>

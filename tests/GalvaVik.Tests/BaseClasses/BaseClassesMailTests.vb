@@ -4,7 +4,7 @@ Imports System.Threading.Tasks
 Imports BaseClasses.Utils
 
 ''' <summary>
-''' MailSender sends a message (B17) to a small SMTP listener on 127.0.0.1 that the test runs.
+''' MailSender sends a message to a small SMTP listener on 127.0.0.1 that the test runs.
 ''' </summary>
 <Collection("BaseClasses")>
 Public Class BaseClassesMailTests

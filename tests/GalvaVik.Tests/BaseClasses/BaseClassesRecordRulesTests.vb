@@ -3,7 +3,7 @@ Imports BaseClasses.Utils
 
 ''' <summary>
 ''' The record rules of the request transaction against the MariaDB tables: the record cache
-''' (B11) and the validation a save runs (B13); and the remember-me cookies of a page (B18).
+''' and the validation a save runs; and the remember-me cookies of a page.
 ''' </summary>
 Partial Public Class BaseClassesDatabaseTests
 

@@ -5,7 +5,7 @@ Imports BaseClasses.Data
 Imports BaseClasses.Utils
 
 ''' <summary>
-''' REST mode (B20): a request to the Web API is signed with the keys and its body encrypted, as
+''' REST mode: a request to the Web API is signed with the keys and its body encrypted, as
 ''' a small listener on 127.0.0.1 checks; BaseClassesHostedTests reads records from a hosted Web API.
 ''' </summary>
 <Collection("BaseClasses")>

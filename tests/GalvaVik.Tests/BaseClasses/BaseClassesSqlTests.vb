@@ -4,7 +4,7 @@ Imports BaseClasses.Data
 Imports BaseClasses.Data.SqlProvider
 
 ''' <summary>
-''' The SQL each dialect builds (B1, B2, B3, B5, B6, B10), through the library's own builders
+''' The SQL each dialect builds, through the library's own builders
 ''' with each adapter's generation arguments; no database is reached.
 ''' </summary>
 <Collection("BaseClasses")>

@@ -20,8 +20,8 @@ Partial Public Class BaseClassesDatabaseTests
         Inherits MarshalByRefObject
 
         ''' <summary>
-        ''' The TestDb connection as the settings give it (B14), and a table that reads through it;
-        ''' the SQL CE connection TestCe (B10) typed by the settings and by its open connection, whose
+        ''' The TestDb connection as the settings give it, and a table that reads through it;
+        ''' the SQL CE connection TestCe typed by the settings and by its open connection, whose
         ''' commands and data adapter write and read its rows.
         ''' </summary>
         Public Function Connection() As String()
@@ -38,7 +38,7 @@ Partial Public Class BaseClassesDatabaseTests
         End Function
 
         ''' <summary>
-        ''' A stored procedure's rows and its output parameter (B9).
+        ''' A stored procedure's rows and its output parameter.
         ''' </summary>
         Public Function CustomerOrders(ByVal customerId As Integer) As String()
             Dim total As New StoredProcedureParameter("total", Nothing, MySqlDbType.Decimal, ParameterDirection.Output, True)
@@ -49,7 +49,7 @@ Partial Public Class BaseClassesDatabaseTests
         End Function
 
         ''' <summary>
-        ''' Two requests of one session through the page plumbing (B18): the first page keeps its
+        ''' Two requests of one session through the page plumbing: the first page keeps its
         ''' view state in the session and in the cache and links to the second with a parameter
         ''' encrypted for the session; the second reads it back, and the history holds both pages
         ''' once however often a page logs itself.

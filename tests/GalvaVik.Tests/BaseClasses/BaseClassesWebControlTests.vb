@@ -2,7 +2,7 @@ Imports System.Web.UI
 Imports System.Web.UI.WebControls
 
 ''' <summary>
-''' A web control of the library rendering its HTML (B19): the tab container lays its panels out
+''' A web control of the library rendering its HTML: the tab container lays its panels out
 ''' as tabs only in the Tabbed layout, otherwise one after another with no tab markup.
 ''' </summary>
 <Collection("BaseClasses")>

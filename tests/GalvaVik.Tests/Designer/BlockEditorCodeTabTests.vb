@@ -2,7 +2,7 @@ Imports System.Windows.Forms
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.Main
 
-' D14: the block editor's Code tab (Designer/CustomizationTabs.xml) on a copy of the fixture's application.
+' The block editor's Code tab (Designer/CustomizationTabs.xml) on a copy of the fixture's application.
 <Collection("WinForms")>
 Public Class BlockEditorCodeTabTests
 
@@ -43,7 +43,7 @@ Public Class BlockEditorCodeTabTests
         End Function
     End Class
 
-    ' D14 (#83): the table panel chosen in the property sheet's list, its Code tab lists its CreateWhereClause, with the code
+    ' The table panel chosen in the property sheet's list, its Code tab lists its CreateWhereClause, with the code
     ' of the panel's generated base class, and the page's OnPreRender; a line typed into it is saved (File > Save) into the
     ' panel's class in the page's controls file. The page chosen lists OnPreRender with its code as the build wrote it, a
     ' line typed there is saved into the page's code file. The record panel of the Show record page lists its RecordKey;

@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 Imports GalvaVik.DesignerUI.Main
 
-' D30: Build > Rebuild All of a copy of the fixture's application, begun just past BuildMenuHandler.BuildApplication's
+' Build > Rebuild All of a copy of the fixture's application, begun just past BuildMenuHandler.BuildApplication's
 ' build limit (the status dialog made with the arguments Rebuild All gives it).
 <Collection("WinForms")>
 Public Class BuildApplicationTests
@@ -68,7 +68,7 @@ Public Class BuildApplicationTests
                      End Sub)
     End Sub
 
-    ' D3, D14, D32: the built pages are on the page style's master page, which holds the application's menu (Menu
+    ' The built pages are on the page style's master page, which holds the application's menu (Menu
     ' Panels/Menu.ascx, a control the master places): the table page served links to each table's page, and its link
     ' to Products opens Products' page with its rows (the master held only the content placeholder).
     <Fact>
@@ -79,7 +79,7 @@ Public Class BuildApplicationTests
         Assert.True(result(0) = "Finished." AndAlso result.Any(Function(p) p.Contains("<td>Pad</td>") AndAlso Not p.Contains("<td>Bergen</td>")), shown)
     End Sub
 
-    ' D14 (#122): Menu Panels/Menu opened in the page designer, the Products menu item's Text and CssClass typed in its property
+    ' Menu Panels/Menu opened in the page designer, the Products menu item's Text and CssClass typed in its property
     ' sheet's Button row, File > Save, Rebuild All: the served table page's link to Products shows the text and the class.
     <Fact>
     Public Sub MenuItemsButtonRowIsServedOnItsLink()
@@ -90,7 +90,7 @@ Public Class BuildApplicationTests
         Assert.True(steps.Length = 0 AndAlso result(0) = "Finished." AndAlso Text.RegularExpressions.Regex.IsMatch(result.Last(), "<a [^>]*class=""wide""[^>]*>Wares</a>"), shown)
     End Sub
 
-    ' D3, D32: the application's address goes on to its start page (Shared/Default.aspx while none is set), which is on
+    ' The application's address goes on to its start page (Shared/Default.aspx while none is set), which is on
     ' the master too: the application's name with the menu, whose link to Products opens Products' rows.
     <Fact>
     Public Sub RebuiltStartPageMenuOpensATable()
@@ -100,7 +100,7 @@ Public Class BuildApplicationTests
         Assert.True(result(0) = "Finished." AndAlso result.Any(Function(p) p.Contains("<h1>" & DesignerFixture.AppName & "</h1>")) AndAlso result.Any(Function(p) p.Contains("<td>Pad</td>")), shown)
     End Sub
 
-    ' D14, D32: the pages load the application's page script through the master, which defines the function a panel's
+    ' The pages load the application's page script through the master, which defines the function a panel's
     ' Enter key button ID has each key press in it call (BaseClasses' SystemUtils writes the call).
     <Fact>
     Public Sub RebuiltPageLoadsTheScriptDefiningTheEnterKeyFunction()
@@ -118,7 +118,7 @@ Public Class BuildApplicationTests
         Assert.True(result(0) = "Finished." AndAlso page.Contains("<tr><td>Name</td><td>Bob</td></tr><tr><td>City</td><td>Bergen</td></tr>") AndAlso Not page.Contains("Oslo"), String.Join(Environment.NewLine, result))
     End Sub
 
-    ' D14, D16, D32: the built table page of a table of 25 rows pages them with the pager its definition binds to its
+    ' The built table page of a table of 25 rows pages them with the pager its definition binds to its
     ' panel (New Application's page: Number of rows 10): rows 1-10 on page 1 of 3, Next 11-20 (whose Show and Edit links
     ' open their records), Last 21-25, First 1-10 again; a page size of 5 typed in the pager gives 1-5 on page 1 of 5;
     ' page 3 typed with Go gives 11-15, page 4 typed with Enter in the page box 16-20, size 10 typed with Go on page 2 11-20.
@@ -143,7 +143,7 @@ Public Class BuildApplicationTests
         End Try
     End Sub
 
-    ' D30, D32: the built Add and Edit pages of Orders (foreign keys to Customers and Products) save their inputs. The
+    ' The built Add and Edit pages of Orders (foreign keys to Customers and Products) save their inputs. The
     ' Add page inserts an order and goes on to the table page, which lists it; the Edit page of an order shows its values
     ' and saves the changed ones; a text in the number column Quantity is refused with BaseClasses' message and nothing
     ' is written.
@@ -177,7 +177,7 @@ Public Class BuildApplicationTests
         End Using
     End Sub
 
-    ' D3, D4, D32: Tools > Application Wizard with Products' page kind Edit Table checked on the tables step, Rebuild All:
+    ' Tools > Application Wizard with Products' page kind Edit Table checked on the tables step, Rebuild All:
     ' Edit-Products-Table lists each row of its page as inputs; two rows' prices changed and saved are in the database and
     ' the page after; "abc" in a price is refused with its message, and nothing of that post is saved (the other row's
     ' price it changed too); after Next, a row of page 2 changed and saved.
@@ -207,7 +207,7 @@ Public Class BuildApplicationTests
         End Using
     End Sub
 
-    ' D3, D4: on the Loans application, Shifts (a key of two columns, which the row keeps in BaseClasses' key form) with
+    ' On the Loans application, Shifts (a key of two columns, which the row keeps in BaseClasses' key form) with
     ' Edit Table checked: a row's hours changed and saved.
     <Fact>
     Public Sub RebuiltEditTablePageSavesARowOfATwoColumnKey()
@@ -226,7 +226,7 @@ Public Class BuildApplicationTests
         End Using
     End Sub
 
-    ' D3, D14, D32: the built table page's New opens the table's Add page, where a customer is saved and then listed; its
+    ' The built table page's New opens the table's Add page, where a customer is saved and then listed; its
     ' row's Delete, posted as the browser posts it once its confirmation is answered, deletes it from the database and the
     ' page lists the others; Ann, whom an order's key points to, stays, with BaseClasses' message. The same on Shifts,
     ' whose key has two columns.
@@ -255,7 +255,7 @@ Public Class BuildApplicationTests
         End Try
     End Sub
 
-    ' D3, D30: an application made on tables with columns named class and return (C# keywords, which the designer's
+    ' An application made on tables with columns named class and return (C# keywords, which the designer's
     ' reserved words, Designer/ReservedWords.XML, were not in the install to rename: the data access did not compile,
     ' CS1519) is rebuilt with no error; "/" and each table page are served, and the Add page of Lessons saves a row.
     <Fact>
@@ -297,7 +297,7 @@ Public Class BuildApplicationTests
         End Using
     End Sub
 
-    ' D30: a compile error in a page's code file (its customization section, which the build keeps) is reported with its
+    ' A compile error in a page's code file (its customization section, which the build keeps) is reported with its
     ' page, as one error, and the build finishes with errors.
     <Fact>
     Public Sub RebuildAllReportsTheCompileErrors()
@@ -328,7 +328,7 @@ Public Class BuildApplicationTests
         Assert.True(result(0) = "Canceled." AndAlso Not result.Any(Function(r) r.EndsWith(".aspx") AndAlso Not template.Contains(r)), String.Join(Environment.NewLine, result))
     End Sub
 
-    ' D31: Build > Regenerate Stored Procedures runs in the status dialog up to the edition's build limit, which refuses
+    ' Build > Regenerate Stored Procedures runs in the status dialog up to the edition's build limit, which refuses
     ' it (the regeneration checks the limit itself, first thing, so no test goes past it).
     <Fact>
     Public Sub RegenerateStoredProceduresStopsAtTheBuildLimit()

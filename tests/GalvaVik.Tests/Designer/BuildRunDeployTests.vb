@@ -5,7 +5,7 @@ Imports System.Windows.Forms
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.Main
 
-' Build, run and deploy from the Build and Tools menus (D35, D36), in the install domain behind the licence.
+' Build, run and deploy from the Build and Tools menus, in the install domain behind the licence.
 <Collection("WinForms")>
 Public Class BuildRunDeployTests
 
@@ -70,19 +70,19 @@ Public Class BuildRunDeployTests
         Return DesignerInstall.Run(work)
     End Function
 
-    ' D35: with no IIS here the designer says so and opens no registration dialog.
+    ' With no IIS here the designer says so and opens no registration dialog.
     <Fact>
     Public Sub ReRegisterAspNetSaysIisIsNotInstalled()
         Assert.Equal("Registration not available: IIS is not installed on this machine.", InDesigner(Function(d) d.ReRegisterAspNet()))
     End Sub
 
-    ' D36: the type step's preselected Deployment folder sets up the wizard's next steps.
+    ' The type step's preselected Deployment folder sets up the wizard's next steps.
     <Fact>
     Public Sub DeploymentWizardTypeStepGoesOnWithTheDeploymentFolder()
         Assert.Equal("Step0 CreateDeploymentFolder next:True", InDesigner(Function(d) d.DeploymentTypeStep()))
     End Sub
 
-    ' D36: Tools > Deployment Wizard to a deployment folder on a copy of the fixture, through its steps (the
+    ' Tools > Deployment Wizard to a deployment folder on a copy of the fixture, through its steps (the
     ' prerequisites, Visual Studio 2008 and its Web Deployment Projects add-in, found): Finish is refused without the
     ' deployment features and nothing is deployed; past that check Finish closes the wizard with OK and the deployment
     ' runs (DeploymentFolder.CreateDeploymentFolder): AddWebDeploymentProject writes the web deployment project from
@@ -128,7 +128,7 @@ Public Class BuildRunDeployTests
         Return folder
     End Function
 
-    ' D36: the wizard's Windows Installer choice, past Finish's licence check and the build limit as above: the
+    ' The wizard's Windows Installer choice, past Finish's licence check and the build limit as above: the
     ' deployment folder gets the solution and the setup project of the install's templates, and the build with the
     ' deployment installer builds the setup project (the Visual Studio stand-in, in Windows Installer's place) into the
     ' installer file the wizard names (CommonUtils.GetMSIFileName), which carries the deployed site (App_Code with it).
@@ -144,7 +144,7 @@ Public Class BuildRunDeployTests
         End Using
     End Sub
 
-    ' D36: the wizard's FTP choice, to an FTP server on this machine (Debian's python3-pyftpdlib, run for this test):
+    ' The wizard's FTP choice, to an FTP server on this machine (Debian's python3-pyftpdlib, run for this test):
     ' past Finish's licence check and the build limit, the publishing connects and uploads the deployment folder into
     ' the server's folder the address names.
     <Fact>
@@ -174,7 +174,7 @@ Public Class BuildRunDeployTests
         End Try
     End Sub
 
-    ' D31: Build > Regenerate Stored Procedures on a copy of the fixture whose connection entry is SQL Server's (no server
+    ' Build > Regenerate Stored Procedures on a copy of the fixture whose connection entry is SQL Server's (no server
     ' here): past the build limit and the stored-procedure feature, which this edition refuses, the SQL Server branch
     ' names each table's procedures after the table, and the connection check reports the server unreachable, which
     ' ends the regeneration.

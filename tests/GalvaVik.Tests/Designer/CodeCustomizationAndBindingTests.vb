@@ -2,7 +2,7 @@ Imports System.Windows.Forms
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.Main
 
-' D21 on a copy of the fixture's application (DesignerFixture): Tools > Code Customization on a built page; D15: the
+' On a copy of the fixture's application (DesignerFixture): Tools > Code Customization on a built page; the
 ' binding wizard on a page's component, opened from the layout editor's property sheet.
 <Collection("WinForms")>
 Public Class CodeCustomizationAndBindingTests
@@ -76,7 +76,7 @@ Public Class CodeCustomizationAndBindingTests
                             End Function)
     End Sub
 
-    ' D14, D30 (#133): on a built copy of the loans application, a line typed into the table page's controls file's
+    ' On a built copy of the loans application, a line typed into the table page's controls file's
     ' Section 1, the table panel renamed in the property sheet ((ID) LoansTableControl to LoanRows), File > Save and
     ' Rebuild All: "Finished.", the panel's old class in the controls file commented out line by line (the marker went
     ' after each CRLF alone: the file's lines end with LF, only the class's first line was commented and the file no
@@ -175,7 +175,7 @@ Public Class CodeCustomizationAndBindingTests
         Return result
     End Function
 
-    ' D15: the binding wizard opened by the Configure button of the property sheet on a field's label dropped on a page's
+    ' The binding wizard opened by the Configure button of the property sheet on a field's label dropped on a page's
     ' panel in the layout editor shows the label's text on its Display tab; the display style changed there, the label
     ' keeps its table, field and text in the page's file after OK and File > Save.
     <Fact>
@@ -192,7 +192,7 @@ Public Class CodeCustomizationAndBindingTests
                      {label.Type, label.GetPropertyString("InternalUse:Table"), label.GetPropertyString("InternalUse:Field"), label.GetPropertyString("Text")})
     End Sub
 
-    ' D15: after the binding wizard opened from the property sheet has closed, another control of the panel (a field's
+    ' After the binding wizard opened from the property sheet has closed, another control of the panel (a field's
     ' value) chosen in the property sheet's list has its Configure button, which opens the wizard on it.
     <Fact>
     Public Sub ConfigureOpensTheWizardOnASecondControl()
@@ -201,9 +201,9 @@ Public Class CodeCustomizationAndBindingTests
         Assert.True(result.Skip(3).Take(3).SequenceEqual({"list City|CityLabel|Filters|PAGE", "selected City, configure True", "Control Type"}), String.Join(Environment.NewLine, result))
     End Sub
 
-    ' D15 on a field's value (the page names its table by the table's own name, the naming policy by its unique name):
+    ' On a field's value (the page names its table by the table's own name, the naming policy by its unique name):
     ' the binding wizard opens on its Control Type tab with the field, and the display style chosen there is in the page;
-    ' Rebuild All writes the value's text box into the page (its passthrough properties read the install's exclusions, D30),
+    ' Rebuild All writes the value's text box into the page (its passthrough properties read the install's exclusions),
     ' a number's with its increment and decrement buttons, and the page is served. On the table panel the value is a
     ' filter: 4.00 posted with the Filter button lists Pad alone, nothing posted both products. The field's label dropped
     ' beside it as it is (the designer treats it as a filter too) shows its text on the served page, and is no filter.
@@ -232,7 +232,7 @@ Public Class CodeCustomizationAndBindingTests
         Assert.True(built(built.Length - 1).Contains("<td>Pad</td><td>4.00</td>") AndAlso built(built.Length - 1).Contains("<td>Pen</td><td>2.50</td>"), built(built.Length - 1))
     End Sub
 
-    ' D15 on a record panel: its property sheet's Data source table names its table (Products); Products' Name as a
+    ' On a record panel: its property sheet's Data source table names its table (Products); Products' Name as a
     ' Literal and Price as a Text Box, each dropped on the Show record page's panel and configured, show record 2's values
     ' on the served page: Pad, and 4.00 in the text box with its buttons.
     <Fact>
@@ -249,10 +249,10 @@ Public Class CodeCustomizationAndBindingTests
         Assert.True(input IsNot Nothing AndAlso input.Contains(" value=""4.00""") AndAlso Text.RegularExpressions.Regex.Matches(page, ">\s*Pad\s*<").Count = 2, page)
     End Sub
 
-    ' D17 (#101): Selected filters and Days dropped from the Column Filters tab on the Loans table panel, the Selected filters
+    ' Selected filters and Days dropped from the Column Filters tab on the Loans table panel, the Selected filters
     ' switched to a drop-down list in the binding wizard its Control type opens: the served list offers Show All and Show
     ' Included, the latter chosen; Days 7 to 14 posted lists the loan of 10 days alone with it, all three loans with Show All
-    ' (the list had no options; #119: its options read Txt:ShowAll and Txt:ShowIncluded).
+    ' (the list had no options; its options read Txt:ShowAll and Txt:ShowIncluded).
     <Fact>
     Public Sub SelectedFiltersAsADropDownListShowsAllOrIncluded()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", "selection-list", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())

@@ -2,7 +2,7 @@ Imports System.Xml
 Imports GalvaVik.DesignerUI.Main
 Imports MySql.Data.MySqlClient
 
-' D4, D7, D8: the Application Wizard and the Database menu on an open application (a copy of the fixture's), from the
+' The Application Wizard and the Database menu on an open application (a copy of the fixture's), from the
 ' main window's menus.
 <Collection("WinForms")>
 Public Class DesignerApplicationWizardTests
@@ -33,7 +33,7 @@ Public Class DesignerApplicationWizardTests
         Assert.Contains("direction: rtl;", File.ReadAllText(Path.Combine(folder, "App_Themes", "Riesling", "BaseStyles.css")))
     End Sub
 
-    ' D4: on an application New Application made with the RESTful API, the wizard in edit mode adding a table, with a
+    ' On an application New Application made with the RESTful API, the wizard in edit mode adding a table, with a
     ' table the application has (Products) checked too, finishes with no error (the pages of Products are made again in
     ' its folder under their names) and writes the menu anew on the item controls the application has (the menu's
     ' definition says it is horizontal, as the page style's is), and Rebuild All in the same session (the application not
@@ -76,9 +76,9 @@ Public Class DesignerApplicationWizardTests
         Assert.All(items, Sub(item) Assert.True(File.Exists(Path.Combine(folder, "Menu Panels", item.Replace("\", "/"))), item))
     End Sub
 
-    ' D4: the application step's "Create pages in" places the pages of the table the wizard adds in the folder chosen
+    ' The application step's "Create pages in" places the pages of the table the wizard adds in the folder chosen
     ' (Shared, not the table's own folder): written and served from there, its rows listed. Customers, made before in
-    ' its own folder, keeps its New and its rows' Show links to its pages there (#129: they went to Shared), each followed.
+    ' its own folder, keeps its New and its rows' Show links to its pages there (they went to Shared), each followed.
     <Fact>
     Public Sub ApplicationWizardCreatesThePagesInTheFolderChosen()
         Dim folder As String = Copy("designer-pages-in")
@@ -95,7 +95,7 @@ Public Class DesignerApplicationWizardTests
             BaseClassesDatabaseTests.ExecuteOn(DesignerFixture.Database(), "DELETE FROM OrderNotes WHERE Note = 'Folder note'")
         End Try
         Dim report As String = String.Join(Environment.NewLine, both(0).Concat(both(1)).Concat(both(2)))
-        ' #137: the list Shared is picked from offers no folder the build skips or ASP.NET serves no page from.
+        ' The list Shared is picked from offers no folder the build skips or ASP.NET serves no page from.
         Dim offered As String() = both(0).First(Function(line) line.StartsWith("pages in ")).Substring(9).Split("|"c)
         Assert.True(offered.Contains("Shared") AndAlso Not offered.Any(Function(f) {"images", "app_code", "bin"}.Contains(f.ToLowerInvariant())), report)
         Assert.True(both(1)(0) = "Finished." AndAlso both(1).Last().Contains("<td>Folder note</td>") AndAlso Not Directory.Exists(Path.Combine(folder, "OrderNotes")), report)
@@ -104,7 +104,7 @@ Public Class DesignerApplicationWizardTests
 
     <Fact>
     Public Sub NewPageAddsThePagesOfATable()
-        ' D7/D8/D9: on an application New Application made with the RESTful API, whose application step New Page never
+        ' On an application New Application made with the RESTful API, whose application step New Page never
         ' shows; Orders, which has its pages, checked too: made again under their names, with no error.
         Dim folder As String = Copy("designer-page", DesignerFixture.WebApiApplicationFolder())
         Assert.Equal("True " & DesignerFixture.AppName, ApplicationStepValues(folder))

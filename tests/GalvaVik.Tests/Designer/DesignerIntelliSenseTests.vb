@@ -1,6 +1,6 @@
 Imports GalvaVik.DesignerUI.Main
 
-' L3: opening an application starts IntelliSense on it: the assemblies of its Bin folder become known (its code files'
+' Opening an application starts IntelliSense on it: the assemblies of its Bin folder become known (its code files'
 ' types are loaded by the same thread once the folders it reads are passed; the fixture's application has no business
 ' or data access code yet, as the edition's build limit refuses its build).
 <Collection("WinForms")>

@@ -1,4 +1,4 @@
-' D3: File > New > Application through the wizard's steps to Finish writes the application (DesignerFixture makes it),
+' File > New > Application through the wizard's steps to Finish writes the application (DesignerFixture makes it),
 ' and File > Open of its folder opens it, again after File > Close.
 <Collection("WinForms")>
 Public Class DesignerNewApplicationTests

@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.Main
 
-' D1: the designer's main window, started in its install folder (DesignerInstall) past the licence gates: DoMain's body
+' The designer's main window, started in its install folder (DesignerInstall) past the licence gates: DoMain's body
 ' is a call into the licence runtime, and InitializeMainForm's licence loop runs on the first activation.
 <Collection("WinForms")>
 Public Class DesignerStartTests

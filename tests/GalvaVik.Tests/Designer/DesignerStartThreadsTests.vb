@@ -3,7 +3,7 @@ Imports System.Xml.Xsl
 Imports GalvaVik.Designer
 Imports GalvaVik.Designer.CodeGenerator
 
-' D1: the three threads the main window's constructor starts compile the page, layout, menu and ASP stylesheets of the
+' The three threads the main window's constructor starts compile the page, layout, menu and ASP stylesheets of the
 ' install folder (DesignerInstall); each must finish without error, leaving its compiled transforms loaded.
 Public Class DesignerStartThreadsTests
 

@@ -2,7 +2,7 @@ Imports System.Windows.Forms
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.Main
 
-' D11: the Edit menu in a code file of the application fixture (a copy, with a class of the user's own in its Business
+' The Edit menu in a code file of the application fixture (a copy, with a class of the user's own in its Business
 ' Layer, as the edition's build limit leaves it no generated code): cut, paste, undo, find and replace.
 <Collection("WinForms")>
 Public Class EditMenuTests

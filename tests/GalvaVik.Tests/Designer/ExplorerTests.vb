@@ -4,7 +4,7 @@ Imports GalvaVik.Designer
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.Main
 
-' D10: Application Explorer's context menu and the rules its handlers rest on, from the main window behind the licence
+' Application Explorer's context menu and the rules its handlers rest on, from the main window behind the licence
 ' in the install domain.
 <Collection("WinForms")>
 Public Class ExplorerTests
@@ -37,7 +37,7 @@ Public Class ExplorerTests
         End Try
     End Sub
 
-    ' D10 on a copy of the application fixture, as the user goes: Set as Start Page, Copy (the copy's label opens for
+    ' On a copy of the application fixture, as the user goes: Set as Start Page, Copy (the copy's label opens for
     ' its name), the new name typed, Delete of it.
     Public Class PagesSession
         Inherits DesignerSession
@@ -78,7 +78,7 @@ Public Class ExplorerTests
                      DesignerFixture.Run(Function(s As PagesSession) s.StartCopyRenameDelete(folder), folder))
     End Sub
 
-    ' D10 on a copy of the application fixture: Copy (Create a Duplicate) of one page, Rename of others ("page|new name",
+    ' On a copy of the application fixture: Copy (Create a Duplicate) of one page, Rename of others ("page|new name",
     ' the name typed into its label), then Rebuild All, begun past its build limit, and Delete of a page, confirmed;
     ' returns the build's message and errors, the messages shown, then from the web server each page served with, after
     ' each, the pages of its rows' Show and Edit links (their address, then the page), and last the form saved
@@ -119,13 +119,13 @@ Public Class ExplorerTests
         End Function
     End Class
 
-    ' D10, D32: the copy of a page and the renamed pages each have their own name in their definition's Name (the name had
+    ' The copy of a page and the renamed pages each have their own name in their definition's Name (the name had
     ' been taken after the last backslash of the definition's path: the copy got its whole path, the renamed page kept
     ' the old name), and Rebuild All generates each as a class of that name beside the page it came from. Served, the
     ' copied and the renamed table page link each row to its table's record pages (the names had been made of the
     ' holding page's name: Show-of-Show-Products.aspx), which open that row's record, and the renamed Edit page's Save
     ' goes on to its table's page. The built table page renamed takes its controls file along, with the line typed into
-    ' its table panel's Code tab (#88), which the renamed page then serves; a built page deleted (Add-Orders), its
+    ' its table panel's Code tab, which the renamed page then serves; a built page deleted (Add-Orders), its
     ' controls file is listed and removed.
     <Fact>
     Public Sub DuplicateAndRenameBuildUnderTheirOwnNames()
@@ -155,7 +155,7 @@ Public Class ExplorerTests
         Assert.True(built(built.Length - 1).StartsWith("/Customers/Show-Customers-Table.aspx") AndAlso built(built.Length - 1).Contains("<td>Bob</td><td>Bergen</td>"), shown)
     End Sub
 
-    ' D10 on a copy of the application fixture: Include in Application on a table node of Application Explorer's
+    ' On a copy of the application fixture: Include in Application on a table node of Application Explorer's
     ' database tree (its properties shown when it is selected), confirmed; returns the table's Include in application
     ' value and the messages shown (without include, the value as the selection shows it).
     Public Class IncludeSession
@@ -218,7 +218,7 @@ Public Class ExplorerTests
         End Try
     End Sub
 
-    ' D9 on a copy of the application fixture: New > Blank Page from the toolbar and the context menu's New Control
+    ' On a copy of the application fixture: New > Blank Page from the toolbar and the context menu's New Control
     ' (ASCX) with the Customers folder selected, New Master Page and New Master Mobile Page with Master Pages selected;
     ' each definition written (the mobile master's from the page style's Mobile Master Pages, as the application's
     ' BlankMobile master is for small screens).
@@ -254,7 +254,7 @@ Public Class ExplorerTests
         Assert.Contains("<DeviceSize>Small</DeviceSize>", File.ReadAllText(Path.Combine(folder, "Master Pages", "MyPageMobile.xml")))
     End Sub
 
-    ' D10 on a copy of the application fixture: List Pages Using This Master Page on Master Pages > Blank.master, the
+    ' On a copy of the application fixture: List Pages Using This Master Page on Master Pages > Blank.master, the
     ' master of every page New Application made: the Output pane lists them, one a line (it said there were none).
     Public Class MasterPagesSession
         Inherits DesignerSession
@@ -275,7 +275,7 @@ Public Class ExplorerTests
         Assert.Contains("Orders/Edit-Orders.aspx", listed)
     End Sub
 
-    ' D10 on a copy of the application fixture, built (Rebuild All on the open application): Delete… on a Business Layer
+    ' On a copy of the application fixture, built (Rebuild All on the open application): Delete… on a Business Layer
     ' class (Business Layer > Customers > CustomersRecord.cs) answered No, then Yes; returns the build's message, after
     ' each answer whether the class file is there, then the message boxes shown.
     Public Class DeleteClassSession
@@ -301,7 +301,7 @@ Public Class ExplorerTests
         End Function
     End Class
 
-    ' D10: the Business Layer's class nodes were made as code-behind nodes, so Delete… sent them to DeletePage, which looks
+    ' The Business Layer's class nodes were made as code-behind nodes, so Delete… sent them to DeletePage, which looks
     ' for the page of a code-behind (NullReferenceException before any question); as a Data Access Layer class, it asks.
     <Fact>
     Public Sub DeleteOfABusinessLayerClassAsksAndDeletes()

@@ -4,7 +4,7 @@ Imports GalvaVik.Designer
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.Main
 
-' D5, D6: the File menu's open, save, close and exit, from the main window behind the licence (as DesignerStartTests
+' The File menu's open, save, close and exit, from the main window behind the licence (as DesignerStartTests
 ' starts it) in the install domain.
 <Collection("WinForms")>
 Public Class FileMenuTests
@@ -43,7 +43,7 @@ Public Class FileMenuTests
         End Try
     End Sub
 
-    ' D5: File > Open Recent Applications lists the application opened last; its item opens it again after File > Close.
+    ' File > Open Recent Applications lists the application opened last; its item opens it again after File > Close.
     Public Class RecentSession
         Inherits DesignerSession
 
@@ -65,7 +65,7 @@ Public Class FileMenuTests
         Assert.Equal({"&1 " & folder, "closed:True", "open:True"}, DesignerInstall.Run(Function(s As RecentSession) s.ReopenFromRecent(folder)))
     End Sub
 
-    ' D6: a change typed into a code file, File > Save, then File > Close, then File > Exit: the window closes, and the
+    ' A change typed into a code file, File > Save, then File > Close, then File > Exit: the window closes, and the
     ' designer settings and both docking layouts are written.
     Public Class SaveSession
         Inherits EditMenuTests.CodeFileSession
@@ -98,7 +98,7 @@ Public Class FileMenuTests
         Assert.Equal({"saved:True", "closed:True", "exited:True", "settings:True", "docking:True"}, DesignerFixture.Run(Function(s As SaveSession) s.TypeSaveCloseAndExit(file), folder))
     End Sub
 
-    ' D5: an application last saved by an older designer (a copy of the fixture whose AppInfo.xml and one page name
+    ' An application last saved by an older designer (a copy of the fixture whose AppInfo.xml and one page name
     ' 10.2.1): File > Open leads to the migration wizard.
     Public Class MigrationSession
         Inherits DesignerSession
@@ -177,7 +177,7 @@ Public Class FileMenuTests
         Assert.Equal({"wizard:True", "refused:True, open:False, 10.2.1", "wizard:True", "open:True, 11.1.0, page 11.1.0", "migrated:True"}, DesignerInstall.Run(Function(s As MigrationSession) s.OpenOlder(folder)))
     End Sub
 
-    ' D5: in the migration wizard, the backup step given the folder that holds the application is refused with its own
+    ' In the migration wizard, the backup step given the folder that holds the application is refused with its own
     ' message alone; the application is not offered for overwriting.
     <Fact>
     Public Sub TheBackupStepRefusesTheFolderHoldingTheApplication()

@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.Main
 
-' D2, D37 and the Tools menu: Help ▸ Activate, System Information, Online Help and the tutorial, and Tools opened, from
+' The Help and Tools menus: Help ▸ Activate, System Information, Online Help and the tutorial, and Tools opened, from
 ' the main window behind the licence (DesignerWindow) in the install domain.
 <Collection("WinForms")>
 Public Class HelpMenuTests
@@ -161,7 +161,7 @@ Public Class HelpMenuTests
         Assert.Matches("^http://[^ ]+/WebHelp/OnlineHelp_Part_4_Formula\.htm$", addresses(3))
     End Sub
 
-    ' D2: the version the designer states.
+    ' The version the designer states.
     <Fact>
     Public Sub AboutShowsTheDesignersVersion()
         Assert.Equal("Version 11.1.0.0", Run(Function(m) m.AboutVersion()))

@@ -6,7 +6,7 @@ Imports GalvaVik.DesignerUI.Main
 <Collection("WinForms")>
 Public Class PageDesignerTests
 
-    ' D12: View > Databases, Live Preview and Layout Editor switch the view of the selected page.
+    ' View > Databases, Live Preview and Layout Editor switch the view of the selected page.
     <Fact>
     Public Sub ViewMenuSwitchesTheViewOfTheSelectedPage()
         Dim folder As String = Copy("Views")
@@ -24,7 +24,7 @@ Public Class PageDesignerTests
                       "Layout E&ditor: checked, explorer Pages, editor shown"}, views)
     End Sub
 
-    ' D12: View > Live Preview of a page not yet built asks for a build (refused at the edition's build limit); the build
+    ' View > Live Preview of a page not yet built asks for a build (refused at the edition's build limit); the build
     ' begun past the limit ends successfully, and its end loads the page's address on the web server into the browser.
     <Fact>
     Public Sub LivePreviewLoadsThePageAfterItsBuild()
@@ -35,7 +35,7 @@ Public Class PageDesignerTests
         Assert.True(result(1).StartsWith("http://localhost:") AndAlso result(1).EndsWith("/Customers/Show-Customers-Table.aspx"), shown)
     End Sub
 
-    ' D14: the page opens in the layout editor with its grid, toolbox tabs and property sheet (View > Toolbox and Properties);
+    ' The page opens in the layout editor with its grid, toolbox tabs and property sheet (View > Toolbox and Properties);
     ' a row inserted above the page's panel changes the page's layout, and File > Save writes it to the page's file.
     <Fact>
     Public Sub InsertedRowIsSavedToThePageFile()
@@ -49,7 +49,7 @@ Public Class PageDesignerTests
         Assert.Contains("CustomersTableControl", layout.Row(1).Cell(0).Value)
     End Sub
 
-    ' D11 on a layout: Edit > Undo takes back the inserted row, Edit > Redo puts it in again; the cell holding the panel,
+    ' On a layout: Edit > Undo takes back the inserted row, Edit > Redo puts it in again; the cell holding the panel,
     ' selected (a right click), Edit > Copy, and pasted on the empty cell beside it (Edit > Paste) lands there, the rest of
     ' the page's layout as it was.
     <Fact>
@@ -60,7 +60,7 @@ Public Class PageDesignerTests
                      DesignerInstall.Run(Function(session As PageSession) session.InsertRowUndoRedo(folder, "Customers", "Show-Customers-Table")))
     End Sub
 
-    ' D14: a field dropped from the toolbox's Fields tab onto the panel's cell changes the panel's layout, and File > Save
+    ' A field dropped from the toolbox's Fields tab onto the panel's cell changes the panel's layout, and File > Save
     ' writes it to the page's file.
     <Fact>
     Public Sub DroppedFieldIsSavedToThePageFile()
@@ -72,7 +72,7 @@ Public Class PageDesignerTests
         Assert.True(saved.IsCompositorExisting("City"))
     End Sub
 
-    ' D12: in the property sheet, a field's label dropped on the panel chosen in the list shows its Configure button, and
+    ' In the property sheet, a field's label dropped on the panel chosen in the list shows its Configure button, and
     ' the page chosen after it shows the page's properties again (the grid stayed hidden); a Pop-up CSS class typed there
     ' is in the page, and Edit > Undo takes it back out of the page's file.
     <Fact>
@@ -83,7 +83,7 @@ Public Class PageDesignerTests
         Assert.DoesNotContain("TypedPopup", File.ReadAllText(Path.Combine(folder, "Customers", "Show-Customers-Table.xml")))
     End Sub
 
-    ' D14: a table under Unrelated Tables of the toolbox's Reports and Forms tab (tagged with its panel style from the
+    ' A table under Unrelated Tables of the toolbox's Reports and Forms tab (tagged with its panel style from the
     ' page style's toolbox styles, which the style lacked) dropped on the page's layout opens the Configuration Wizard on
     ' the table (the dialog now given its panel types and templates, the steps' lists made), which goes through its type,
     ' style and fields steps; Finish adds the table's panel to the page (its name had been added twice to the page's
@@ -123,7 +123,7 @@ Public Class PageDesignerTests
                     Text.RegularExpressions.Regex.IsMatch(built(built.Length - 1), "id=""ctl00_PageSection_ProductsTableControl"".*<span id=""ctl00_PageSection_NameLabel"">Name</span>", Text.RegularExpressions.RegexOptions.Singleline), markup & shown)
     End Sub
 
-    ' D14 on a record page: a related table (Members by the loan's guarantor, GuarantorID) dropped from the Reports and Forms
+    ' On a record page: a related table (Members by the loan's guarantor, GuarantorID) dropped from the Reports and Forms
     ' tab on the Loans record panel of Edit-Loans keeps its key to the record panel, and the rebuilt page lists for each loan
     ' its guarantor alone (it listed every member), none without a loan.
     <Fact>
@@ -135,7 +135,7 @@ Public Class PageDesignerTests
                     listed(result(result.Length - 1)) = "" AndAlso result(result.Length - 1).Contains("MembersTableControl"), String.Join(Environment.NewLine, result))
     End Sub
 
-    ' D14, a child entry on a record page: Loans by its borrower (Loans (BorrowerID)) dropped from the Reports and Forms tab on
+    ' A child entry on a record page: Loans by its borrower (Loans (BorrowerID)) dropped from the Reports and Forms tab on
     ' the Members record panel of Show-Members keeps its key to the record panel, and the rebuilt page lists for each member the
     ' loans it borrows alone (it listed every loan), none without a member.
     <Fact>
@@ -147,7 +147,7 @@ Public Class PageDesignerTests
                     listed(result(result.Length - 2)) = "<td>2</td><td>2</td><td>2</td><td>5</td>" AndAlso listed(result(result.Length - 1)) = "" AndAlso result(result.Length - 1).Contains("LoansTableControl"), String.Join(Environment.NewLine, result))
     End Sub
 
-    ' D17: the sum of a field dropped from the Fields tab opens the sums and counts wizard; its Finish, refused by the edition
+    ' The sum of a field dropped from the Fields tab opens the sums and counts wizard; its Finish, refused by the edition
     ' (AggregateFunctions), leaves the wizard open with its name; begun past that check, Finish adds the sum and the query it reads to the page, the sum placed on the cell, and File > Save
     ' writes them.
     <Fact>
@@ -164,7 +164,7 @@ Public Class PageDesignerTests
         Assert.True(saved.IsCompositorExisting("QuantitySumControl"))
     End Sub
 
-    ' D17: the search and filter section of the Orders panel, chosen in the navigation list, shows the Filters tab; a filter by
+    ' The search and filter section of the Orders panel, chosen in the navigation list, shows the Filters tab; a filter by
     ' the parent table's City dropped on the section's cell is refused by the edition (AdvanceFiltering). Past that check the
     ' drop builds the filters wizard, which takes the one join path from Orders to Customers, and adds the filter with that
     ' join to the page the designer holds.
@@ -177,7 +177,7 @@ Public Class PageDesignerTests
                      DesignerInstall.Run(Function(session As PageSession) session.DropFilter(Copy("Filter"), "Orders", "Show-Orders-Table", "Filters", "Filter", "Filter by Customers", "City")))
     End Sub
 
-    ' D17 across a join: on the Loans table page of an application whose Loans has two keys to Members, a filter by the
+    ' Across a join: on the Loans table page of an application whose Loans has two keys to Members, a filter by the
     ' member's name dropped past the AdvanceFiltering check opens the filters wizard, whose diagram shows the join from
     ' Loans to Members with the first path selected (Finish enabled); the other path chosen there (Change Path, the
     ' guarantor's key), Finish adds the filter with that join, and File > Save writes it.
@@ -191,7 +191,7 @@ Public Class PageDesignerTests
         Assert.Equal("FieldFilter MemberName, Loans.GuarantorID = Members.MemberID", saved.GetAttribute("Type") & " " & saved.GetAttribute("Field") & ", " & join.LeftJoinContent.Table & "." & join.LeftJoinContent.Field & " = " & join.RightJoinContent.Table & "." & join.RightJoinContent.Field)
     End Sub
 
-    ' D17 on the served page: the sum of the loans' days, their average and the count of loans (#98), the filter by the member's name across the guarantor's join and
+    ' On the served page: the sum of the loans' days, their average and the count of loans, the filter by the member's name across the guarantor's join and
     ' the From/To filter on the loan's days, added as above, are on the rebuilt Loans table page, the first listing the members' names; Bob chosen
     ' (the guarantor of the three loans) lists them, Ann (their borrower, not their guarantor) none, and Bob with days
     ' from 6 to 15 the loan of 10 days alone, each counted by the table's pager.
@@ -218,7 +218,7 @@ Public Class PageDesignerTests
         Assert.Equal({"3", "3", "0", "1"}, result.Skip(result.Length - 4).Select(Function(page) Text.RegularExpressions.Regex.Match(page, "Pagination_TotalItems"">(\d+)<").Groups(1).Value))
     End Sub
 
-    ' D17: Search Filter and Order Sort dropped from the Filters tab on the Loans table page's Filters section, saved,
+    ' Search Filter and Order Sort dropped from the Filters tab on the Loans table page's Filters section, saved,
     ' built and served: the Search label, the search box, its button and the Order Sort select of the table's columns are served in the section's cells; a text
     ' posted with the search button lists the loans holding it, a text none holds none, and a column chosen orders them.
     <Fact>
@@ -235,10 +235,10 @@ Public Class PageDesignerTests
         Assert.True(pages(3).IndexOf(loans(1)) < pages(3).IndexOf(loans(0)) AndAlso pages(3).IndexOf(loans(0)) < pages(3).IndexOf(loans(2)) AndAlso pages(3).IndexOf(loans(1)) > 0, shown)
     End Sub
 
-    ' D17 column filters: a range filter on Days, a drop-down filter on GuarantorID, Sort by and Selected filters dropped from
+    ' Column filters: a range filter on Days, a drop-down filter on GuarantorID, Sort by and Selected filters dropped from
     ' the Column Filters tab on the Loans table panel, saved, built and served; posted, Days 7 to 14 with guarantor 2 lists the
     ' loan of 10 days alone with Selected filters checked (Show Included), all three loans unchecked (Show All), and Days Asc
-    ' chosen orders the loans by their days; Sort by's label reads Sort By (#119: it read Txt:SortBy).
+    ' chosen orders the loans by their days; Sort by's label reads Sort By (it read Txt:SortBy).
     <Fact>
     Public Sub BuiltColumnFiltersNarrowTheRows()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "ColumnFilters", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
@@ -253,7 +253,7 @@ Public Class PageDesignerTests
         Assert.True(Text.RegularExpressions.Regex.IsMatch(sorted, "SortByLabel""[^>]*>Sort By<"), shown)
     End Sub
 
-    ' D17 (#98) on a record page: the count of loans from the Fields tab, dropped on the Loans record panel, shows the count
+    ' On a record page: the count of loans from the Fields tab, dropped on the Loans record panel, shows the count
     ' of all loans on the rebuilt Show record page (it was empty).
     <Fact>
     Public Sub BuiltRecordPageShowsTheCountOfLoans()
@@ -263,7 +263,7 @@ Public Class PageDesignerTests
         Assert.True(built(0) = "Finished." AndAlso Text.RegularExpressions.Regex.Match(built.Last(), "<tr><td>\s*(\d+)\s*</td></tr>").Groups(1).Value = "3", String.Join(Environment.NewLine, built))
     End Sub
 
-    ' D17: the Fields tab's Page Total and Grand Total of the loans' days dropped on the Loans table page and saved; on the
+    ' The Fields tab's Page Total and Grand Total of the loans' days dropped on the Loans table page and saved; on the
     ' rebuilt page, at its page size of 10 and on both pages of a page size of 2 (Go, then Next), the page total sums the
     ' days of the loans the page shows, the grand total those of every loan (they were empty labels).
     <Fact>
@@ -276,7 +276,7 @@ Public Class PageDesignerTests
         Assert.Equal({"35 35", "15 35", "20 35"}, result.Skip(result.Length - 3).Select(Function(page) total(page, "DaysPageTotal") & " " & total(page, "DaysGrandTotal")))
     End Sub
 
-    ' D18: the Charts tab's table dropped on the panel opens the charts wizard; its index step lists the linked tables by
+    ' The Charts tab's table dropped on the panel opens the charts wizard; its index step lists the linked tables by
     ' their display names and draws its preview chart (on the chart stand-in beside the program, not Mono's copy); a column
     ' of the table chosen, the preview shows the count of orders by it from the database; the wizard's Finish, refused by
     ' the edition (Charting), leaves it open with the column chosen, and begun past that check, Finish adds that chart and the query it reads to the page, the chart placed on the cell, and
@@ -302,7 +302,7 @@ Public Class PageDesignerTests
         Assert.Equal({"Quantity None", " CountOf"}, query.Selects.Select(Function(s) s.Field & " " & s.SQLOperation.ToString()))
     End Sub
 
-    ' D18 (#97): the charts wizard with Average of the loans' days by their borrower previews the average of the days of
+    ' The charts wizard with Average of the loans' days by their borrower previews the average of the days of
     ' each borrower's loans (it previewed their sum, 35).
     <Fact>
     Public Sub ChartsWizardPreviewsTheAverageOfAColumnByAnother()
@@ -311,7 +311,7 @@ Public Class PageDesignerTests
         Assert.True(steps(3) = "preview: 1 11.6667", String.Join(Environment.NewLine, steps))
     End Sub
 
-    ' D18 on the served page: the chart of the count of loans by their days, added by the charts wizard as above on the
+    ' On the served page: the chart of the count of loans by their days, added by the charts wizard as above on the
     ' Loans table page or on its Show record page (no table panel), builds without errors, and the rebuilt page shows its
     ' points (label and value), those the wizard's preview showed, read from the database; a loan's days changed changes
     ' them, in the preview's order (by count, the largest first, as the wizard's default Smallest first reverses the
@@ -341,7 +341,7 @@ Public Class PageDesignerTests
         Assert.True(result(0) = "Finished." AndAlso String.Join(", ", points(result(result.Length - 2)).OrderBy(Function(t) t)) = "10 1, 20 1, 5 1" AndAlso String.Join(", ", points(result(result.Length - 1))) = "10 2, 20 1", shown)
     End Sub
 
-    ' D14, D32 (#103): the Days value dropped from the Fields tab on the record panel of the Loans Add page, saved and
+    ' The Days value dropped from the Fields tab on the record panel of the Loans Add page, saved and
     ' rebuilt, is the input the page's Save reads Days from (it was ignored, the panel's own box for Days read): the loan
     ' posted with a number typed there has it in the database.
     <Fact>
@@ -361,7 +361,7 @@ Public Class PageDesignerTests
         End Try
     End Sub
 
-    ' D14: the navigation list above the layout of a Show Table and a Show record page, opened: each node hovered (the
+    ' The navigation list above the layout of a Show Table and a Show record page, opened: each node hovered (the
     ' tree's NodeMouseHover) and Down and Up pressed on it leave the designer open (the preview images file,
     ' Designer/XML/LayoutTypeImagePath.xml, was not in the install: DirectoryNotFoundException; the page's node, whose
     ' layout names the page, then NullReferenceException); Escape then closes the list and leaves the page's layout shown
@@ -378,16 +378,16 @@ Public Class PageDesignerTests
                      DesignerInstall.Run(Function(session As PageSession) session.HoverNavigationList(Copy("Hover"), "Customers", "Show-Customers-Table", "Show-Customers")))
     End Sub
 
-    ' D14 (#83): the sums wizard's sum of the loans' days on the Loans table page, and the charts wizard's chart of the loans
+    ' The sums wizard's sum of the loans' days on the Loans table page, and the charts wizard's chart of the loans
     ' by their days on the Loans record page, each chosen in the layout grid, show the block editor's Formulas tab (no
     ' CustomizationTabs.xml: none; the tabs of the control chosen first were kept): the sum its initialize formula as the
     ' wizard wrote it, the chart its value and index label. The chart's value typed there as a name its query lacks and its
     ' index label as the ID, then the sum of the days and the loan's ID added to the chart's query (its query wizard from
-    ' the Data Sources tab, finished once: the chart, made with its title not shown, had no title to rename, #94): the value
+    ' the Data Sources tab, finished once: the chart, made with its title not shown, had no title to rename): the value
     ' is moved to the query's first aggregate, the sum; the SQL the wizard's last step and the Data Sources tab show sums
-    ' and counts and groups by the plain selects (#94); the page's file keeps the sum and the ID, and the rebuilt page's
+    ' and counts and groups by the plain selects; the page's file keeps the sum and the ID, and the rebuilt page's
     ' chart plots each loan's days by its ID (the value had named a column the query lacked, the label only renamed the
-    ' days); the total is as before (#90).
+    ' days); the total is as before.
     <Fact>
     Public Sub FormulaTabShowsAndChangesTheChartsValue()
         Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", "FormulaTab", DesignerFixture.AppName), DesignerFixture.LoansApplicationFolder())
@@ -414,7 +414,7 @@ Public Class PageDesignerTests
         Assert.True(built(0) = "Finished." AndAlso points = "1 10, 2 5, 3 20" AndAlso Text.RegularExpressions.Regex.Match(built(built.Length - 2), "<tr><td>\s*(\d+)\s*</td></tr>").Groups(1).Value = "35", String.Join(Environment.NewLine, built))
     End Sub
 
-    ' D14 (#102, #116): the block editor's ASPX & Other Controls tab lists the GEN tags and the ASPX controls' folders (its
+    ' The block editor's ASPX & Other Controls tab lists the GEN tags and the ASPX controls' folders (its
     ' install data, Design Themes/Common/Controls, was missing: one empty GEN node); a button dropped on the empty row inserted
     ' above the Loans table page's panel and a check box on the panel's cell, File > Save and Rebuild All: the served page holds
     ' each in its cell and no "junk" (the check box's entry had no names: its drop stopped, the first cell kept "junk" and it).
@@ -428,7 +428,7 @@ Public Class PageDesignerTests
                     Text.RegularExpressions.Regex.IsMatch(built.Last(), "LoansTableControl"".*<span class=""field_input""><input id=""[^""]*CheckBox"" type=""checkbox""", Text.RegularExpressions.RegexOptions.Singleline), String.Join(Environment.NewLine, steps.Concat(built)))
     End Sub
 
-    ' D14 (#105): the master page, opened from a table page's navigation list (Master page), a row inserted above its
+    ' The master page, opened from a table page's navigation list (Master page), a row inserted above its
     ' first and the Footer of the Header, Footer & Menu tab dragged onto that row's first cell, File > Save and Rebuild
     ' All: the served table page holds the header, the dropped footer and the master's own (the drop wrote no Layout: an
     ' empty row).
@@ -440,7 +440,7 @@ Public Class PageDesignerTests
         Assert.True(built(0) = "Finished." AndAlso Text.RegularExpressions.Regex.Matches(built.Last(), "<table>\s*<tr><td></td></tr>\s*</table>").Count = 3, String.Join(Environment.NewLine, steps.Concat(built)))
     End Sub
 
-    ' D14 (#118): on a Blank Page made in the Customers folder (New > Blank Page) the Header, Footer & Menu tab lists the
+    ' On a Blank Page made in the Customers folder (New > Blank Page) the Header, Footer & Menu tab lists the
     ' new menus and the application's Existing Menus > Menu (a page had no such tab, and the menu's definition named no
     ' device size, which ended the listing of both menu groups); Menu dragged onto the page's first cell, File > Save and
     ' Rebuild All: the served page holds the menu's links twice, the master's and the dropped one.
@@ -454,7 +454,7 @@ Public Class PageDesignerTests
         Assert.True(built(0) = "Finished." AndAlso Text.RegularExpressions.Regex.Matches(built.Last(), "href=""[^""]*Show-Products-Table\.aspx""").Count = 2, shown)
     End Sub
 
-    ' D14 (#131): on a Blank Page made in the Customers folder, New Menus > New Horizontal Menu dragged onto the page's
+    ' On a Blank Page made in the Customers folder, New Menus > New Horizontal Menu dragged onto the page's
     ' first cell, File > Save and Rebuild All: the served page holds the new menu (Menu1, of its own file in Menu Panels
     ' with the application menu's items; the drop made no file and the cell was served empty) and the master's, and the
     ' new menu's Products link opens the Products rows.
@@ -468,7 +468,7 @@ Public Class PageDesignerTests
                     Text.RegularExpressions.Regex.Matches(built(built.Length - 2), "href=""[^""]*Show-Products-Table\.aspx""").Count = 2, shown)
     End Sub
 
-    ' D14 (#107): on the Loans table page of a new application, the page chosen in the property sheet and its Display row's
+    ' On the Loans table page of a new application, the page chosen in the property sheet and its Display row's
     ' "…" pressed: the dialog's Page Title is enabled and shows the page's title (the pages the page builder made had no
     ' PageTitle literal: disabled); Loans List typed there, OK, File > Save and Rebuild All: the served page's title is it.
     <Fact>
@@ -480,7 +480,7 @@ Public Class PageDesignerTests
         Assert.True(built(0) = "Finished." AndAlso Text.RegularExpressions.Regex.IsMatch(built.Last(), "<title>\s*Loans List\s*</title>"), String.Join(Environment.NewLine, built))
     End Sub
 
-    ' D14 (#121): on the menu panel (Menu Panels/Menu) of the Loans application, MembersMenuItem's Button actions "…" in the
+    ' On the menu panel (Menu Panels/Menu) of the Loans application, MembersMenuItem's Button actions "…" in the
     ' property sheet, its Go to action edited (Edit…) in the Action After Command wizard: on its URL step, Next and Finish
     ' are enabled (both stayed disabled), Finish refuses an empty page with the step's message and saves the page typed;
     ' the dialog's OK, File > Save, Rebuild All: the served Members link opens the Loans rows.
@@ -493,7 +493,7 @@ Public Class PageDesignerTests
         Assert.True(built(0) = "Finished." AndAlso built.Last().Contains("<td>1</td><td>1</td><td>2</td><td>10</td>"), String.Join(Environment.NewLine, built))
     End Sub
 
-    ' D14 (#132, #136): on the Loans application, LoansMenuItem's Go to set in the Action After Command wizard with the
+    ' On the Loans application, LoansMenuItem's Go to set in the Action After Command wizard with the
     ' pop-up style, a PushButton, a LinkButton and an ImageButton dropped from the ASPX & Other Controls tab on Edit-Loans,
     ' the PushButton's Text typed in the property sheet and each one's Go to set in the same wizard, each saved; Rebuild All:
     ' the served Loans link opens its page in a pop-up window, and each button (the PushButton shown with its text),

@@ -1,6 +1,6 @@
 Imports MySql.Data.MySqlClient
 
-' D3, D4: an application New Application made with the type step's RESTful API (.NET 4.5) is written, builds, and its
+' An application New Application made with the type step's RESTful API (.NET 4.5) is written, builds, and its
 ' pages read and save their records through the application's own controllers.
 <Collection("WinForms")>
 Public Class RestfulApiTests
@@ -79,7 +79,7 @@ Public Class RestfulApiTests
         End Using
     End Sub
 
-    ' D3: on New Application the application step's RESTful box can be checked only with the type step's RESTful API
+    ' On New Application the application step's RESTful box can be checked only with the type step's RESTful API
     ' node: disabled and unchecked without it, checked with it, and disabled and unchecked again once it is unchecked.
     <Fact>
     Public Sub ApplicationStepRestfulBoxFollowsTheTypeStep()
@@ -96,7 +96,7 @@ Public Class RestfulApiTests
         Assert.True(log.Where(Function(line) line.StartsWith("RESTful box ")).SequenceEqual({"RESTful box False False", "RESTful box True True", "RESTful box False False"}), String.Join(Environment.NewLine, log))
     End Sub
 
-    ' D4: Tools > Application Wizard on that application with the application step's RESTful box unchecked, OrderNotes
+    ' Tools > Application Wizard on that application with the application step's RESTful box unchecked, OrderNotes
     ' added in the same run, finishes with no error and leaves it without its RESTful API: no controllers, WebApiConfig,
     ' module or Web API assemblies, RestfulEnabled False. Rebuild All finishes; its pages list, add and edit the rows
     ' through BaseClasses directly, and OrderNotes' page lists its rows. The type step's node checked in the wizard again
@@ -132,7 +132,7 @@ Public Class RestfulApiTests
             End Sub)
     End Sub
 
-    ' D4: Tools > Application Wizard on that application, Next through its steps and Finish, keeps its RESTful API
+    ' Tools > Application Wizard on that application, Next through its steps and Finish, keeps its RESTful API
     ' (on .NET 4.5, with its files), and it still builds.
     <Fact>
     Public Sub ApplicationWizardKeepsTheApplicationRestful()

@@ -1,7 +1,7 @@
 Imports System.Diagnostics
 Imports GalvaVik.DesignerUI.Main
 
-' D34: the application's pages through the web-server stand-in, from the Build menu, on a copy of the fixture's
+' The application's pages through the web-server stand-in, from the Build menu, on a copy of the fixture's
 ' application (the open copies the page style's Troubleshooting folder into it).
 <Collection("WinForms")>
 Public Class RunApplicationTests
@@ -16,7 +16,7 @@ Public Class RunApplicationTests
         Assert.True(result(0) = "served", String.Join(Environment.NewLine, result))
     End Sub
 
-    ' D29: Tools > Launch Visual Studio starts the Visual Studio stand-in the registry records, on the application, with
+    ' Tools > Launch Visual Studio starts the Visual Studio stand-in the registry records, on the application, with
     ' the built page chosen in Application Explorer: its code file and its controls file, where the build wrote it.
     <Fact>
     Public Sub LaunchVisualStudioStartsTheIdeOnTheApplication()
@@ -27,7 +27,7 @@ Public Class RunApplicationTests
         Assert.True(result(0).Contains(" " & Path.Combine(folder, "App_Code", "Customers", "Show-Customers-Table.Controls.cs")), String.Join(Environment.NewLine, result))
     End Sub
 
-    ' D32: Build > Run Application builds first (the run option "build before running"), which the edition's build
+    ' Build > Run Application builds first (the run option "build before running"), which the edition's build
     ' limit refuses; past it, the build Run starts writes the pages and data-access classes of the application's tables
     ' and then runs the application on the web-server stand-in: the designer sees the server running, the address it
     ' browses (the application's default.aspx) is on that server, the application's root (its default.aspx) serves the

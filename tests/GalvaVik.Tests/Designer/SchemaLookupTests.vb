@@ -5,7 +5,7 @@ Imports GalvaVik.Designer.SchemaManagement
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.Main
 
-' D3, D7: the designer reads each table of a database connection through SchemaLookup.GetTableSchema into a table
+' The designer reads each table of a database connection through SchemaLookup.GetTableSchema into a table
 ' definition (a Definition document with its columns and keys), here from the MariaDB in GALVAVIK_TEST_MYSQL, in the
 ' install folder (DesignerInstall) with no application open.
 <Collection("WinForms")>
@@ -42,7 +42,7 @@ Public Class SchemaLookupTests
         End Try
     End Sub
 
-    ' D12 on a copy of the application fixture whose tables have a column added in the database: in the Databases view
+    ' On a copy of the application fixture whose tables have a column added in the database: in the Databases view
     ' the table's Scan for Schema Changes and Accept Schema Changes, then the other table's Accept Changes for Selected
     ' Table (the connection's Synchronize Database Schema), then Rebuild All and the table's Add page from the web
     ' server; returns the build's message and errors, the message boxes, and last the page.
@@ -65,7 +65,7 @@ Public Class SchemaLookupTests
         End Function
     End Class
 
-    ' D12, D13: the table's unique name (connection%table), by which the Databases view scans and accepts it, became the
+    ' The table's unique name (connection%table), by which the Databases view scans and accepts it, became the
     ' table name of its definition (Rebuild All then ended "Finished with errors."), and Accept Changes for Selected Table
     ' refused a table's node ("Please select a table or view in the Databases folder.").
     <Fact>

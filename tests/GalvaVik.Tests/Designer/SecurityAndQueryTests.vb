@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.Main
 
-' D13, D16, D19: application security, the Security Wizard and the query dialogs on a copy of the fixture's application
+' Application security, the Security Wizard and the query dialogs on a copy of the fixture's application
 ' (ToolsDialogsTests.OnCopy), each through its menu item or handler; the results are read in the application's files
 ' and in the dialogs the job shows.
 <Collection("WinForms")>
@@ -423,7 +423,7 @@ Public Class SecurityAndQueryTests
         End Function
     End Class
 
-    ' D19: Next goes on once role-based security is chosen (the path SetPath sets), the type is in the web.config at
+    ' Next goes on once role-based security is chosen (the path SetPath sets), the type is in the web.config at
     ' once, and the users step lists the application's tables (RichListItem shows them through the naming policy) by
     ' the unique names its check asks for; the pages step lists the application's pages; Finish writes the role management to the web.config, marks the users and
     ' roles tables with their fields in their definitions, names the users table's class for BaseClasses' sign-in and
@@ -460,7 +460,7 @@ Public Class SecurityAndQueryTests
             End Sub)
     End Sub
 
-    ' D19, D13 on the second application, whose users table Users has the columns UserID, UserName, UserPassword and
+    ' On the second application, whose users table Users has the columns UserID, UserName, UserPassword and
     ' RoleID, built once before the wizard: the wizard makes Users the users and roles table and gives role 1 to
     ' the Users and Roles table pages on its pages step. Rebuild All compiles (the user members the data access adds do
     ' not take the names of the column accessors) and merges each page's authorization into its existing code-behind
@@ -504,7 +504,6 @@ Public Class SecurityAndQueryTests
                             End Function)
     End Sub
 
-    ' D13
     <Fact>
     Public Sub SecuritySwitchesBothWaysFromMenuAndToolbar()
         ToolsDialogsTests.OnCopy(Of SecuritySession)("security",
@@ -513,7 +512,7 @@ Public Class SecurityAndQueryTests
             End Sub)
     End Sub
 
-    ' D16: NewQueryDialog refuses a table's name with its message and stays open; the query builder's WHERE step renames
+    ' NewQueryDialog refuses a table's name with its message and stays open; the query builder's WHERE step renames
     ' the query and its virtual primary key prompt lists the chosen table's fields; Finish writes the query's definition
     ' into the application's Data Access Layer: every chosen column, the key with its implicit key to the table.
     <Fact>
@@ -531,7 +530,7 @@ Public Class SecurityAndQueryTests
             End Sub)
     End Sub
 
-    ' D16: a table panel's query wizard (the FROM item on the Customers table page's panel) opens at its FROM step with
+    ' A table panel's query wizard (the FROM item on the Customers table page's panel) opens at its FROM step with
     ' the panel's table selected (each of its steps was added as Nothing, the program's error dialog shown for each),
     ' goes on through its steps, its WHERE step adding a where clause on the panel's table (the clause editor listed no
     ' table: the page names it by its own name), and Finish (its validation read a list of the panel's steps that was
@@ -553,11 +552,11 @@ Public Class SecurityAndQueryTests
             End Sub)
     End Sub
 
-    ' D16, D15: with an empty cell of the Customers table page's layout current, the panel chosen in the property sheet's
+    ' With an empty cell of the Customers table page's layout current, the panel chosen in the property sheet's
     ' list is selected and stays in the list (the grid's tag change went to the handler that opens a panel's own layout,
     ' which listed the panel's controls in its place); its Data source table property names its table (it read the
     ' page's table name as a unique name: "Unknown server type!"), and the panel query wizard opened from its SQL query
-    ' property saves CustomerID greater than 1 and City equal to "Oslo" with ORDER BY Name descending. D12, D14: values
+    ' property saves CustomerID greater than 1 and City equal to "Oslo" with ORDER BY Name descending. Values
     ' typed in the sheet reach the page (the grid gave the handler the new value as the old one, and it did nothing;
     ' Number of rows then threw InvalidCastException): the panel's (ID) typed as a name the page uses (Filters) is
     ' refused with the handler's message, its Number of rows typed as abc is refused with the grid's message (Mono's grid
@@ -606,7 +605,7 @@ Public Class SecurityAndQueryTests
         End Using
     End Sub
 
-    ' D32: the rebuilt table pages link each row to its Show and Edit record pages, under the table's name with
+    ' The rebuilt table pages link each row to its Show and Edit record pages, under the table's name with
     ' BaseClasses' key: the Members page (a key of one column) by the plain key, Bob's Show page showing him; the Shifts
     ' page (a key of two columns) by the key's XML form, which the record pages read past ASP.NET's request validation:
     ' shift 2 of member 1 opens on the Show page, and its Edit page saves the changed hours into that row alone. With
@@ -648,7 +647,7 @@ Public Class SecurityAndQueryTests
         End Try
     End Sub
 
-    ' D16: the Data Sources tab of the Customers table page's panel (its cell chosen in the page's layout) shows the
+    ' The Data Sources tab of the Customers table page's panel (its cell chosen in the page's layout) shows the
     ' panel's query (each control chosen had made a new tab and disposed the one the editor kept showing); its Edit opens
     ' the panel's query wizard, whose Finish (it reads the block editor's tab) ends with no error, and the tab shows the
     ' query with the WHERE clause added on the way.
@@ -670,7 +669,7 @@ Public Class SecurityAndQueryTests
         End Try
     End Sub
 
-    ' D16, D5, D30: a new query on two columns of Customers with a filter on a field of the table (CustomerID greater
+    ' A new query on two columns of Customers with a filter on a field of the table (CustomerID greater
     ' than 1) is saved with both; the application opens again, and Rebuild All writes the query's data access (its
     ' table class filtering its rows by the query's filter) and compiles it with the tables'.
     <Fact>

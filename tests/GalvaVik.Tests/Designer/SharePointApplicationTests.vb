@@ -1,6 +1,6 @@
 Imports System.IO.Compression
 Imports System.Xml.Linq
-' D3, D36: File > New > Application with a SharePoint version checked on the type step, on the fixture's database.
+' File > New > Application with a SharePoint version checked on the type step, on the fixture's database.
 <Collection("WinForms")>
 Public Class SharePointApplicationTests
 

@@ -3,7 +3,7 @@ Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.PageBuilder
 Imports GalvaVik.DesignerUI.Main
 
-' D33: Build ▸ Source Control, the read-only file policy, from the main window behind the licence (DesignerWindow) in
+' Build ▸ Source Control, the read-only file policy, from the main window behind the licence (DesignerWindow) in
 ' the install domain.
 <Collection("WinForms")>
 Public Class SourceControlTests

@@ -3,7 +3,7 @@ Imports System.Xml
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.Main
 
-' D20, D22-D27: the Help, Tools and Build dialogs on a copy of the fixture's application (DesignerFixture),
+' The Help, Tools and Build dialogs on a copy of the fixture's application (DesignerFixture),
 ' each through its menu item; the results are read in the application's files.
 <Collection("WinForms")>
 Public Class ToolsDialogsTests
@@ -373,7 +373,7 @@ Public Class ToolsDialogsTests
             End Sub)
     End Sub
 
-    ' D20: the Batch Wizard's global WHERE clauses (Price > 3, Quantity > 1) and its formulas (= 8 for Quantity when
+    ' The Batch Wizard's global WHERE clauses (Price > 3, Quantity > 1) and its formulas (= 8 for Quantity when
     ' inserting, quoted texts for City when reading and when updating) are saved in Web.config and reach the rebuilt data access: the table
     ' pages list only the rows the clauses pass, the customers with the City the formula gives, and an order added with
     ' Quantity left empty is saved with 8, the customer's Edit page shows the City the formula when reading gives; Price's own
@@ -426,7 +426,7 @@ Public Class ToolsDialogsTests
             End Sub)
     End Sub
 
-    ' D12: on the Databases view, a field's Text box columns typed as 5000 is refused with its message (the designer sets
+    ' On the Databases view, a field's Text box columns typed as 5000 is refused with its message (the designer sets
     ' its largest, 1024); typed as 30, and Required as Yes, both are saved in the table's definition and shown again after
     ' File > Close and Open. Rebuild All gives the field's input on the served Add and Edit pages 30 columns, and another
     ' field's the Text box columns its grid shows.
@@ -453,7 +453,7 @@ Public Class ToolsDialogsTests
             End Sub)
     End Sub
 
-    ' D12: on the Databases view, Products.Price's Display format typed as #,##0.000, Customers.City's Exclude from page
+    ' On the Databases view, Products.Price's Display format typed as #,##0.000, Customers.City's Exclude from page
     ' as Yes and Products.Name's Permitted values as the designer's message asks for them ('a' , 'b'). Rebuild All: the
     ' Products table and Show pages give the prices with three decimals; City is on none of the Customers pages and a
     ' customer added without it is saved; the Add Products page takes "Good part" and refuses "Other part".
@@ -538,7 +538,7 @@ Public Class ToolsDialogsTests
                 Assert.Contains(layers, Function(n) n.StartsWith("Data Access Layer.../...Data Access Layer/") AndAlso n.EndsWith("/Tables/Customers/CustomersSqlTable"))
                 ' With a page selected, the viewer opens on its classes.
                 Assert.Contains("Customers\Show-Customers.aspx/...Classes/Show_Customers (Page Class)", layers)
-                ' A table's node shows the table's fields (D22).
+                ' A table's node shows the table's fields.
                 Dim fields As String = tools.TableCodeDocs("Customers")
                 Assert.True({"<td>CustomerID</td>", "<td>Name</td>", "<td>City</td>"}.All(Function(f) fields.Contains(f)), fields)
             End Sub)

@@ -1,7 +1,7 @@
 Imports System.Collections
 Imports GalvaVik.Designer.GoldParser
 
-' L4: the code-block parser control (006) on the GOLD engine replacement.
+' The code-block parser control (006) on the GOLD engine replacement.
 Public Class ParsersGoldTests
 
     Private Shared Function GrammarFolder() As String

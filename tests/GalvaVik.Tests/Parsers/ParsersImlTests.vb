@@ -2,7 +2,7 @@ Imports System.Collections
 Imports System.Xml
 Imports GalvaVik.Designer.ImlParser
 
-' L2: the IML parser (003), fed through TokenManager as 009's scanner feeds it.
+' The IML parser (003), fed through TokenManager as 009's scanner feeds it.
 Public Class ParsersImlTests
 
     Private Shared Function ShippedXml(name As String) As String

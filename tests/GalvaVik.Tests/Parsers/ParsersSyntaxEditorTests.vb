@@ -2,7 +2,7 @@ Imports System.Threading
 Imports System.Windows.Forms
 Imports ActiproSoftware.SyntaxEditor
 
-' L3: the syntax-editor add-on (005) on the editor stand-in. Needs DISPLAY and MONO_IOMAP=all (.ci/run).
+' The syntax-editor add-on (005) on the editor stand-in. Needs DISPLAY and MONO_IOMAP=all (.ci/run).
 <Collection("WinForms")>
 Public Class ParsersSyntaxEditorTests
 
