@@ -10,7 +10,7 @@ Imports BaseClasses.Utils
 ''' the Crypto round trip.
 ''' </summary>
 <Collection("BaseClasses")>
-Public Class BaseClassesJobTests
+Public Class BaseClassesStandaloneTests
 
     ''' <summary>
     ''' A where clause saved as XML and read back builds the same SQL and the same XML.
