@@ -68,8 +68,7 @@ namespace GalvaVik.Designer.ImlParser
 							{
 								// Copy index 0 takes the first new name, copy 1 the second, and so
 								// on.
-								string newName = (string)newNames[baseCopyIndex];
-								cloneNameAttribute.Value = newName;
+								cloneNameAttribute.Value = (string)newNames[baseCopyIndex];
 							}
 							else
 							{
@@ -163,8 +162,7 @@ namespace GalvaVik.Designer.ImlParser
 
                 // A newline goes before each group, with one more at the end, so the copies print
                 // on separate lines.
-                XmlText cr = forEachNode.OwnerDocument.CreateTextNode("\n");
-                forEachX.AppendChild(cr);
+                forEachX.AppendChild(forEachNode.OwnerDocument.CreateTextNode("\n"));
 
                 IEnumerator enumChildren = forEachNode.ChildNodes.GetEnumerator();
                 while (enumChildren.MoveNext())
@@ -193,8 +191,7 @@ namespace GalvaVik.Designer.ImlParser
                 forEachX.AppendChild(groupNode);
             }
 
-            XmlText cr2 = forEachNode.OwnerDocument.CreateTextNode("\n");
-            forEachX.AppendChild(cr2);
+            forEachX.AppendChild(forEachNode.OwnerDocument.CreateTextNode("\n"));
 
             return forEachX;
         }

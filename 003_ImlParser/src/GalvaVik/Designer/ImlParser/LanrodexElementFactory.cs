@@ -39,10 +39,9 @@ namespace GalvaVik.Designer.ImlParser
 					}
 					else if (curTok.type == ImlToken.ImlTokenTypes.StartFullTag)
 					{
-						var newMarkupElement = new LanrodexMarkupElement(curTok);
 						// Shares the same enumerator, so the tokens the subtree consumes are
 						// skipped here.
-						domList.Add(BuildMarkupRecursive(newMarkupElement, iter));
+						domList.Add(BuildMarkupRecursive(new LanrodexMarkupElement(curTok), iter));
 					}
 					else if (curTok.type == ImlToken.ImlTokenTypes.EmptyTag)
 					{
