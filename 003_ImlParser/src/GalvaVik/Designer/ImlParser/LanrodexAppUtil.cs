@@ -23,7 +23,7 @@ namespace GalvaVik.Designer.ImlParser
 			if (newNamesMap.Count == 0) return null;
 			// Holds upper-cased fallback names across all copies, so the same base name gets 1, 2,
 			// 3 across copies rather than colliding.
-			Hashtable htNames = new Hashtable();  // store all unique names added
+			Hashtable usedNames = new Hashtable();  // store all unique names added
 
 			// find out the baseCopyCount
 			int baseCopyCount = 0;
@@ -54,10 +54,10 @@ namespace GalvaVik.Designer.ImlParser
 				IEnumerator enumChildren = forEachNode.ChildNodes.GetEnumerator();
 				while(enumChildren.MoveNext())
 				{
-					XmlNode aNode = (XmlNode)enumChildren.Current;
-					if (aNode is XmlElement)
+					XmlNode child = (XmlNode)enumChildren.Current;
+					if (child is XmlElement)
 					{
-						XmlElement cloned = (XmlElement)aNode.CloneNode(true);
+						XmlElement cloned = (XmlElement)child.CloneNode(true);
 						// get NAME attribute from the cloned element
 						// get new names from 'newNames' array
 						XmlAttribute cloneNameAttribute = cloned.Attributes["NAME", LanrodexXmlSerializer.NameSpaceUri];
@@ -81,14 +81,14 @@ namespace GalvaVik.Designer.ImlParser
 									// original case, e.g. "Field" becomes "Field1", then "Field2"
 									// for the next copy.
 									string suffixedName = cloneNameAttribute.Value.ToUpper(System.Globalization.CultureInfo.InvariantCulture)+suffix;
-									if (htNames.Contains(suffixedName))
+									if (usedNames.Contains(suffixedName))
 									{
 										continue;
 									}
 									else
 									{
 										cloneNameAttribute.Value = cloneNameAttribute.Value + suffix;
-										htNames.Add(suffixedName, "1");
+										usedNames.Add(suffixedName, "1");
 										break;
 									}
 								}
@@ -105,9 +105,9 @@ namespace GalvaVik.Designer.ImlParser
 							result.Add(cloned);
 						}
 					}
-					else if (aNode is XmlText)
+					else if (child is XmlText)
 					{
-						XmlText cloned = (XmlText)aNode.CloneNode(true);
+						XmlText cloned = (XmlText)child.CloneNode(true);
 						if (groupNode != null)
 						{
 							groupNode.AppendChild(cloned);
@@ -143,15 +143,15 @@ namespace GalvaVik.Designer.ImlParser
             forEachXTypeAttribute.Value = "ForEach";
             forEachX.Attributes.Append(forEachXTypeAttribute);
 
-            IEnumerator enumPS = prefixSuffixArrayList.GetEnumerator();
-            while (enumPS.MoveNext())
+            IEnumerator pairs = prefixSuffixArrayList.GetEnumerator();
+            while (pairs.MoveNext())
             {
-                string[] strArray = (string[])enumPS.Current;
+                string[] pair = (string[])pairs.Current;
                 // One malformed pair rejects the whole call and returns null, and all work done so
                 // far is dropped.
-                if (strArray.Length != 2) return null;
-                prefix = strArray[0];
-                suffix = strArray[1];
+                if (pair.Length != 2) return null;
+                prefix = pair[0];
+                suffix = pair[1];
                 XmlElement groupNode = forEachNode.OwnerDocument.CreateElement(
                     forEachNode.Prefix, "GROUP", forEachNode.NamespaceURI);
                 XmlAttribute nameAttribute = forEachNode.OwnerDocument.CreateAttribute(
@@ -167,10 +167,10 @@ namespace GalvaVik.Designer.ImlParser
                 IEnumerator enumChildren = forEachNode.ChildNodes.GetEnumerator();
                 while (enumChildren.MoveNext())
                 {
-                    XmlNode aNode = (XmlNode)enumChildren.Current;
-                    if (aNode is XmlElement)
+                    XmlNode child = (XmlNode)enumChildren.Current;
+                    if (child is XmlElement)
                     {
-                        XmlElement cloned = (XmlElement)aNode.CloneNode(true);
+                        XmlElement cloned = (XmlElement)child.CloneNode(true);
                         // get NAME attribute from the cloned element
                         // get new names from 'suffix' and 'prefix'
                         XmlAttribute cloneNameAttribute = cloned.Attributes["NAME", LanrodexXmlSerializer.NameSpaceUri];
@@ -182,9 +182,9 @@ namespace GalvaVik.Designer.ImlParser
                         }
                         groupNode.AppendChild(cloned);
                     }
-                    else if (aNode is XmlText)
+                    else if (child is XmlText)
                     {
-                        groupNode.AppendChild(aNode.CloneNode(true));
+                        groupNode.AppendChild(child.CloneNode(true));
                     }
                 }
 

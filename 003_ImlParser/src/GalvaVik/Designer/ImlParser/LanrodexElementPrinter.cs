@@ -55,11 +55,11 @@ namespace GalvaVik.Designer.ImlParser
 		{
 			// Handle simple or complex. Simple elements have no trailer; complex elements do
 			// (including the trailer is redundant for simple elements).
-			System.String strSimple = "Simple";
+			System.String kind = "Simple";
 			// Simple elements print no closing "End" line.
 			if (!toVisit.IsSimple())
-				strSimple = "Begin complex";
-			System.Console.Out.Write(strSimple + " markup element " + toVisit.GetPrefixedName());
+				kind = "Begin complex";
+			System.Console.Out.Write(kind + " markup element " + toVisit.GetPrefixedName());
 			// If the markup element has no contents, say so. Otherwise, loop over contents.
 			if (toVisit.GetImmediateChildren().Count != 0)
 			{
