@@ -240,7 +240,7 @@ Friend Class SPWebConfig
 		webMod.Type = typ               ' Add or remove child node with value
 
 		webMod.Value = val              ' Set the value of the modification
-		CreateModification = CType(webMod, SP.SPWebConfigModification)
+		CreateModification = webMod
 
 	End Function
 

@@ -276,7 +276,7 @@ Friend Class WebConfigSettings
 
 		' A missing element is created and appended at the end of system.web.
 		If IsNothing(ele) Then
-			ele = DirectCast((Me._configXML.CreateElement(element)), XmlElement)
+			ele = Me._configXML.CreateElement(element)
 			systemWeb.AppendChild(ele)
 		End If
 
