@@ -204,8 +204,7 @@ Public Class SPUpdateLib
                     ' RunWithElevatedPrivileges takes a delegate with no parameters, so input
                     ' goes in through MYwebApp and MYAppModFile and errors come back through
                     ' DebugLogText. These shared fields must be set before this call.
-                    Dim elevatedDelegate As New SPSecurity.CodeToRunElevated(AddressOf UpdateWebConfigUsingSP)
-                    SPSecurity.RunWithElevatedPrivileges(elevatedDelegate)
+                    SPSecurity.RunWithElevatedPrivileges(New SPSecurity.CodeToRunElevated(AddressOf UpdateWebConfigUsingSP))
 
                     ' UpdateWebConfigUsingSP catches its own exceptions and only appends to
                     ' DebugLogText, so non-empty text is the only sign that the config update
@@ -416,9 +415,8 @@ Public Class SPUpdateLib
 
             ' The config file is always read as UTF-8.
             xmlFile = New StreamReader(filePath, System.Text.Encoding.UTF8)
-            Dim str As String = xmlFile.ReadToEnd()
 
-            Return WebConfigSettings.CreateXmlDocument(str)
+            Return WebConfigSettings.CreateXmlDocument(xmlFile.ReadToEnd())
 
         Finally
 
@@ -467,8 +465,7 @@ Public Class SPUpdateLib
         sTime = sTime & "_" & MyDate.ToString("dd")
         sTime = sTime & "_" & MyDate.ToString("HH")
         sTime = sTime & "_" & MyDate.ToString("mm")
-        filename = Path.Combine(tmpPath & "\", sTime & ".log")
-        Return filename
+        Return Path.Combine(tmpPath & "\", sTime & ".log")
     End Function
 
     ''' <summary>

@@ -166,8 +166,7 @@ Friend Class WebConfigSettings
 		If IsNothing(systemWeb) Then
 			Return Nothing
 		End If
-		Dim ele As XmlNode = systemWeb.Item(element)
-		Return ele
+		Return systemWeb.Item(element)
 	End Function
 	''' <summary>
 	''' Remove a system setting (considering 3 hierarchy of elements 
@@ -256,8 +255,7 @@ Friend Class WebConfigSettings
 	''' </summary>
 	''' <param name="element">Name of element to return</param>
 	Friend Function GetConfigurationElement(ByVal element As String) As XmlNode
-		Dim xnode As XmlNode = Me._configXML.DocumentElement.Item(element)
-		Return xnode
+		Return Me._configXML.DocumentElement.Item(element)
 	End Function
 
 	''' <summary>
