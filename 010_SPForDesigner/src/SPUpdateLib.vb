@@ -285,12 +285,12 @@ Public Class SPUpdateLib
             Dim cssFileName As String
             Dim siteCSSFile As String
             Dim files() As String
-            Dim siteDir As String
+            Dim themeName As String
             For Each sourceTheme In themes
                 ' Removing the root plus a backslash leaves the theme folder name, e.g.
                 ' "...\App_Themes\Blue" gives "Blue".
-                siteDir = sourceTheme.Replace(sourceThemesRoot & Path.DirectorySeparatorChar, "")
-                siteTheme = Path.Combine(siteThemesRoot, siteDir)
+                themeName = sourceTheme.Replace(sourceThemesRoot & Path.DirectorySeparatorChar, "")
+                siteTheme = Path.Combine(siteThemesRoot, themeName)
                 ' Files are copied only into theme folders created in this run. A theme folder
                 ' that already exists on the site is skipped completely, even if it lacks some
                 ' files.
@@ -460,12 +460,12 @@ Public Class SPUpdateLib
         Dim MyDate As Date = Now
         ' The name follows the pattern appName_yyyy_MM_dd_HH_mm.log. Runs in the same minute
         ' append to the same file.
-        Dim sTime As String = filename & "_" & MyDate.ToString("yyyy")
-        sTime = sTime & "_" & MyDate.ToString("MM")
-        sTime = sTime & "_" & MyDate.ToString("dd")
-        sTime = sTime & "_" & MyDate.ToString("HH")
-        sTime = sTime & "_" & MyDate.ToString("mm")
-        Return Path.Combine(tmpPath & "\", sTime & ".log")
+        Dim logName As String = filename & "_" & MyDate.ToString("yyyy")
+        logName = logName & "_" & MyDate.ToString("MM")
+        logName = logName & "_" & MyDate.ToString("dd")
+        logName = logName & "_" & MyDate.ToString("HH")
+        logName = logName & "_" & MyDate.ToString("mm")
+        Return Path.Combine(tmpPath & "\", logName & ".log")
     End Function
 
     ''' <summary>

@@ -67,27 +67,27 @@ Friend Class SPWebConfig
 		' become child-node entries.
 		If nd.HasChildNodes Then
 
-			Dim zName As String
+			Dim sectionName As String
 
 			' Parent node is a configuration section.
 			'	Add it to the webmodification list
-			zName = nd.Name
+			sectionName = nd.Name
 
 			' The section name and value are both the node name. For example, <system.web> under
 			' "configuration" gives name and value "system.web".
-			AddSection(zName, xp, zName)
+			AddSection(sectionName, xp, sectionName)
 
 			' Add its attributes
 			For Each xatt As XmlAttribute In nd.Attributes
 				' Attributes belong to the section itself, so their path includes the section
 				' name, for example "configuration/system.web".
-				AddAttribute(xatt.Name, xp & "/" & zName, xatt.Value)
+				AddAttribute(xatt.Name, xp & "/" & sectionName, xatt.Value)
 			Next
 
 			' Add its children
 			For Each xnd As XmlNode In nd.ChildNodes
 				If xnd.NodeType = XmlNodeType.Element Then
-					AddModEntry(xnd, xp & "/" & zName)    ' <modulename.Add for each node and its attributes
+					AddModEntry(xnd, xp & "/" & sectionName)    ' <modulename.Add for each node and its attributes
 				End If
 			Next
 		Else
