@@ -112,7 +112,6 @@ Friend Class WebConfigSettings
         End Set
     End Property
     
-    ' LLPROD-3854
     ' IMPORTANT: If populated, this property may contain entries for
     ' connections to remove from the generated web.config.
     ' It is reset after we update the web.config.
@@ -630,7 +629,7 @@ Friend Class WebConfigSettings
                         entry.SetAttribute("providerName", cs.ProviderName)
                     Next
                     
-                    ' LLPROD-3854: Remove obsolete connections from generated web.config file.
+                    ' Remove obsolete connections from generated web.config file.
                     For Each cs In ConnectionStringsToRemove.ConnectionStrings
                         Dim entry As XmlNode = section.SelectSingleNode("add[@name='" & cs.Name & "']")
                         If entry IsNot Nothing Then section.RemoveChild(entry)
