@@ -681,7 +681,6 @@ Namespace GalvaVik.Installer
 		Private Sub btnReset_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
 			Handles btnReset.Click
 			Dim strConnection As String
-			Dim conn As BaseClasses.Configuration.DatabaseConnection
 
 			' Only the record of edited connections is cleared. Fields are then reloaded from
 			' DatabaseConnections. Since OK saves the shown connection first, after a Reset only
@@ -689,8 +688,7 @@ Namespace GalvaVik.Installer
 			Me._updatedConnections.Clear()
 
 			strConnection = CStr(lbxConnections.SelectedItem)
-			conn = Me.DatabaseConnections.Item(strConnection)
-			Me._currentConnection = conn
+			Me._currentConnection = Me.DatabaseConnections.Item(strConnection)
 			UpdateUI()
 		End Sub
 
@@ -760,13 +758,11 @@ Namespace GalvaVik.Installer
 				If connection.TypeOfServer = DatabaseConnection.ServerType.MySQL Then
 					' MySQL goes through Connector/NET with ToConnectionString. Every other type,
 					' SQL Server included, is tested through OLE DB.
-					Dim myConnectionString As String = connection.ToConnectionString()
-					Dim myConn As New MySqlConnection(myConnectionString)
+					Dim myConn As New MySqlConnection(connection.ToConnectionString())
 					myConn.Open()
 					myConn.Close()
 				Else
-					Dim dbConnString As String = connection.ToOleDBConnectionString()
-					Dim dbConn As New OleDbConnection(dbConnString)
+					Dim dbConn As New OleDbConnection(connection.ToOleDBConnectionString())
 					dbConn.Open()
 					dbConn.Close()
 				End If

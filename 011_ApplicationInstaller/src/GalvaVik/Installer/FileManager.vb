@@ -11,8 +11,7 @@ Public Class FileManager
 			' Encoding.Default is only a fallback: a byte order mark still wins, so UTF-8 files
 			' written with a BOM read back correctly.
 			reader = New System.IO.StreamReader(path, System.Text.Encoding.Default)
-			Dim text As String = reader.ReadToEnd()
-			Return text
+			Return reader.ReadToEnd()
 		Finally
 			If Not IsNothing(reader) Then
 				Try

@@ -342,8 +342,7 @@ Friend Class WebConfigSettings
     End Function
     
     Friend Function GetConfigurationElement(ByVal element As String) As XmlNode
-        Dim settingNode As XmlNode = Me._configXML.DocumentElement.Item(element)
-        Return settingNode
+        Return Me._configXML.DocumentElement.Item(element)
     End Function
     
     ''' <summary>
