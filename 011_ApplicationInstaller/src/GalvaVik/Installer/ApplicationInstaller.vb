@@ -285,10 +285,10 @@ Public Class ApplicationInstaller
 
         '----------------------------------------------------------------------------------------
         ' Removing unused sections of web.config before commiting the file
-        Dim roleManager As Xml.XmlNode = configSettings.GetSystemElement("siteMap")
+        Dim siteMapNode As Xml.XmlNode = configSettings.GetSystemElement("siteMap")
         ' The siteMap providers are captured before that section is removed. Web.config must
-        ' contain a siteMap element, otherwise roleManager is Nothing and this call fails.
-        Dim SiteMapProviderList As Xml.XmlNodeList = roleManager.SelectNodes("providers/add")
+        ' contain a siteMap element, otherwise siteMapNode is Nothing and this call fails.
+        Dim SiteMapProviderList As Xml.XmlNodeList = siteMapNode.SelectNodes("providers/add")
 
         configSettings.RemoveSystemSetting("roleManager")
         configSettings.RemoveSystemSetting("siteMap")
@@ -324,16 +324,16 @@ Public Class ApplicationInstaller
         Dim files As String() = IO.Directory.GetFiles(localPath)
         Dim SecureDllFiles As New Generic.List(Of String)
 
-        Dim file As String, ext As String, bin As String, secureBin As String
+        Dim file As String, ext As String, dllName As String, secureBin As String
         For Each file In files
             ext = IO.Path.GetExtension(file)
 
             If (ext.Equals(".dll", StringComparison.InvariantCultureIgnoreCase)) Then
-                bin = IO.Path.GetFileName(file)
+                dllName = IO.Path.GetFileName(file)
 
                 ' SharePoint's own assemblies are never copied.
-                If Not (bin.Equals("Microsoft.SharePoint.Security.dll", System.StringComparison.InvariantCultureIgnoreCase) OrElse
-                        bin.Equals("Microsoft.SharePoint.dll", System.StringComparison.InvariantCultureIgnoreCase)) Then
+                If Not (dllName.Equals("Microsoft.SharePoint.Security.dll", System.StringComparison.InvariantCultureIgnoreCase) OrElse
+                        dllName.Equals("Microsoft.SharePoint.dll", System.StringComparison.InvariantCultureIgnoreCase)) Then
                     secureBin = IO.Path.Combine(virtualPath, IO.Path.GetFileName(file))
 
                     ' Existing target files are not overwritten and are not added to

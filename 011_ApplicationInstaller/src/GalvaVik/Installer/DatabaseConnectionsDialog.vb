@@ -802,10 +802,10 @@ Namespace GalvaVik.Installer
 		''' </summary>
 		Private Function LoadStoredProceduresInDB(ByVal dbCon As BaseClasses.Configuration.DatabaseConnection) As Boolean
 			Dim args As String = ""
-			Dim sp As String
+			Dim scriptPath As String
 
-			sp = System.IO.Path.Combine(Me.AppDirectory, "StoredProcedures\LoadStoredProcedures.bat")
-			If System.IO.File.Exists(sp) Then
+			scriptPath = System.IO.Path.Combine(Me.AppDirectory, "StoredProcedures\LoadStoredProcedures.bat")
+			If System.IO.File.Exists(scriptPath) Then
 				' For example, with AppName MyApp, directory C:\Apps\MyApp, server srv and
 				' database Sales, the arguments are: MyApp "C:\Apps\MyApp" "srv" "Sales". AppName,
 				' and the user name and password added below, are not quoted. Each must be a
@@ -821,7 +821,7 @@ Namespace GalvaVik.Installer
 					' restored here.
 					System.IO.Directory.SetCurrentDirectory(Me.AppDirectory & "\StoredProcedures")
 					Dim p As System.Diagnostics.Process
-					Dim psiNew As System.Diagnostics.ProcessStartInfo = New System.Diagnostics.ProcessStartInfo(sp, args)
+					Dim psiNew As System.Diagnostics.ProcessStartInfo = New System.Diagnostics.ProcessStartInfo(scriptPath, args)
 					psiNew.RedirectStandardOutput = False
 					psiNew.ErrorDialog = True
 					psiNew.CreateNoWindow = True

@@ -566,11 +566,11 @@ Friend Class WebConfigSettings
     ''' </summary>
     Public Shared Function CreateFileMap() As System.Web.Configuration.WebConfigurationFileMap
         Dim Config As System.Web.Configuration.WebConfigurationFileMap = New System.Web.Configuration.WebConfigurationFileMap()
-        Dim tmp As String = InstalledPath
-        Dim m_vdm As System.Web.Configuration.VirtualDirectoryMapping = New System.Web.Configuration.VirtualDirectoryMapping(tmp, true)
+        Dim appFolder As String = InstalledPath
+        Dim m_vdm As System.Web.Configuration.VirtualDirectoryMapping = New System.Web.Configuration.VirtualDirectoryMapping(appFolder, true)
         Config.VirtualDirectories.Add(VIRTUAL_DIRECTORY_NAME, m_vdm)
         ' Mono's configuration host maps every parent of the virtual path, "/" too: the folder above the application.
-        Config.VirtualDirectories.Add("/", New System.Web.Configuration.VirtualDirectoryMapping(Path.GetDirectoryName(tmp.TrimEnd("/"c, "\"c)), False))
+        Config.VirtualDirectories.Add("/", New System.Web.Configuration.VirtualDirectoryMapping(Path.GetDirectoryName(appFolder.TrimEnd("/"c, "\"c)), False))
         Return Config
     End Function
     
