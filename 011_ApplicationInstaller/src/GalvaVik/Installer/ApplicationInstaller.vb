@@ -295,7 +295,7 @@ Public Class ApplicationInstaller
         configSettings.RemoveSystemSetting("authentication")
         configSettings.RemoveSystemSetting("sessionState")
 
-        ' 10.8.8  Page Processing, add viewstate
+        ' Page Processing, add viewstate
         Dim setting As AppSettingsItem = configSettings.GetAppSetting("WebServer")
         ' The WebServer appSetting must exist, or setting is Nothing.
         Dim webserver As String = setting.Value
