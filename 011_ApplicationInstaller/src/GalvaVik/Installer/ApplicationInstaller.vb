@@ -298,8 +298,7 @@ Public Class ApplicationInstaller
         ' Page Processing, add viewstate
         Dim setting As AppSettingsItem = configSettings.GetAppSetting("WebServer")
         ' The WebServer appSetting must exist, or setting is Nothing.
-        Dim webserver As String = setting.Value
-        configSettings.SetAppSetting("WebServer", webserver)
+        configSettings.SetAppSetting("WebServer", setting.Value)
 
         configSettings.SetSystemSetting("pages", "enableSessionState", "true")
         configSettings.SetSystemSetting("pages", "enableViewState", "true")
