@@ -13,10 +13,10 @@ Public Class SharePointDeploy
     ''' the current text.
     ''' </summary>
     Private Sub btnBrowseInstall_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBrowseInstall.Click
-        Dim folderPath As New FolderBrowserDialog
-        folderPath.Description = "Select the installation folder"
-        If folderPath.ShowDialog() = Windows.Forms.DialogResult.OK Then
-            Dim sPath As String = folderPath.SelectedPath
+        Dim folderDialog As New FolderBrowserDialog
+        folderDialog.Description = "Select the installation folder"
+        If folderDialog.ShowDialog() = Windows.Forms.DialogResult.OK Then
+            Dim sPath As String = folderDialog.SelectedPath
             If Not sPath Is Nothing Then
                 Me.tbxInstallPath.Text = sPath
             End If
@@ -27,10 +27,10 @@ Public Class SharePointDeploy
     ''' Also hidden by default. Cancelling keeps the current SharePoint path.
     ''' </summary>
     Private Sub btnBrowseSP_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBrowseSP.Click
-        Dim folderPath As New FolderBrowserDialog
-        folderPath.Description = "Select the SharePoint root folder"
-        If folderPath.ShowDialog() = Windows.Forms.DialogResult.OK Then
-            Dim sPath As String = folderPath.SelectedPath
+        Dim folderDialog As New FolderBrowserDialog
+        folderDialog.Description = "Select the SharePoint root folder"
+        If folderDialog.ShowDialog() = Windows.Forms.DialogResult.OK Then
+            Dim sPath As String = folderDialog.SelectedPath
             If Not sPath Is Nothing Then
                 Me.tbxSharepointPath.Text = sPath
             End If
