@@ -558,13 +558,13 @@ Namespace Data
 			' column turns DISTINCT off for the whole select.
 			For Each col As BaseColumn in SelectedColumns
 				query.AddColumn (col, SqlBuilderColumnOperation.OperationType.None)
-                If canAddDistinct Then canAddDistinct = col.IsValuesSortable( Me.DataAdapter.AdapterMetaData ) ' #14088
+                If canAddDistinct Then canAddDistinct = col.IsValuesSortable( Me.DataAdapter.AdapterMetaData )
 			Next col
 			' Each selection is a separate clone, so setting IsDistinct on distinctSelect leaves
 			' query and requestedColumns unchanged.
 			Dim requestedColumns As SqlBuilderColumnSelection = CType(query.Clone(), SqlBuilderColumnSelection)
 			Dim distinctSelect As SqlBuilderColumnSelection = CType(query.Clone(), SqlBuilderColumnSelection)
-			distinctSelect.IsDistinct = canAddDistinct '#13100
+			distinctSelect.IsDistinct = canAddDistinct
 			Return GetRecordList(query, requestedColumns, distinctSelect, join, filter, groupBy, orderBy, pageIndex, pageSize, totalRows, False, "")
 		
 		End Function
@@ -710,7 +710,7 @@ Namespace Data
                                         If Not adoTran.CacheRecord(r, False, True, Me) Then
                                             Dim inCache As ICacheableRecord = CType(adoTran.GetCachedRecord(r.GetCacheHashKey), ICacheableRecord)
                                             ' reset r to an invalid value.
-                                            r.RecordValue = Nothing ' fixed #725
+                                            r.RecordValue = Nothing
                                             r.IsSaved = False
                                             r.IsExistsInDatabase = False
                                             r.IsWritable = False
@@ -799,12 +799,12 @@ Namespace Data
                 If (Not IsNothing (Me.SelectedColumns)) AndAlso Me.SelectedColumns.Count > 0 Then
                     For Each col As BaseColumn in Me.SelectedColumns
                         query.AddColumn (col, SqlBuilderColumnOperation.OperationType.None)
-                        If canAddDistinct Then canAddDistinct = col.IsValuesSortable( Me.DataAdapter.AdapterMetaData ) ' #14088
+                        If canAddDistinct Then canAddDistinct = col.IsValuesSortable( Me.DataAdapter.AdapterMetaData )
                     Next col
                 Else
                     For Each col As BaseColumn in Me.TableDefinition.ColumnList
                         query.AddColumn (col, SqlBuilderColumnOperation.OperationType.None)
-                        If canAddDistinct Then canAddDistinct = col.IsValuesSortable( Me.DataAdapter.AdapterMetaData ) ' #14088
+                        If canAddDistinct Then canAddDistinct = col.IsValuesSortable( Me.DataAdapter.AdapterMetaData )
                     Next col
                 End If
 				query.IsDistinct = canAddDistinct        
@@ -1348,11 +1348,9 @@ Namespace Data
 		End Function
 		
 		Public Overridable Function GetRecordList( ByVal filter As BaseFilter, ByVal groupBy As GroupBy, ByVal orderBy As OrderBy, ByVal pageIndex As Integer, ByVal pageSize As Integer, ByRef totalRows As Integer) As ArrayList Implements ITable.GetRecordList
-			''#13100
 			Return GetRecordList( CType(Nothing, BaseFilter), filter, groupBy, orderBy, pageIndex, pageSize, totalRows)			
 		End Function
 		Public Overridable Function GetRecordList( ByVal filter As BaseFilter, ByVal groupBy As GroupBy, ByVal orderBy As OrderBy, ByVal pageIndex As Integer, ByVal pageSize As Integer) As ArrayList Implements ITable.GetRecordList
-			''#13100
 			Return GetRecordList( CType(Nothing, BaseFilter), filter, groupBy, orderBy, pageIndex, pageSize)			
 		End Function
 		

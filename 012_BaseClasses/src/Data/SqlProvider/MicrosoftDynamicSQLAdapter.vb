@@ -630,7 +630,6 @@ Namespace Data.SqlProvider
         End Select
       Next
 
-      'bug 4576
       ' check if it is a view that added (added join , join status is greater than 0) and 
       ' the working selection has stats, we always need a subquery (outer sql sum/count/avg/min/max)
       If fromDataSource = True And tableJoinList.Count > 0 And hasStatisticsOperations = True Then

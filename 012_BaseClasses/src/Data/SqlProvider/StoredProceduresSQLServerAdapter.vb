@@ -691,7 +691,6 @@ Public Class StoredProceduresSQLServerAdapter
             cn = SqlTransaction.GetExistingTransaction().GetADOConnectionByName(ConnectionName)
             Dim trans As IDbTransaction = SqlTransaction.GetExistingTransaction().GetADOTransaction(cn, True)
 
-            ' Compensate for Issue 31689
             For Each column In table.ColumnList          'Possibly expensive. We should take the first computed column that Is Not an identity only If holds true for all computed columns - that Is, a computed column In the PK Is enough.
                 If column.IsValuesComputed And Not column.IsIdentity Then
                     Dim cmd0 As IDbCommand = GetCommand(Nothing, cn)
@@ -865,7 +864,6 @@ Public Class StoredProceduresSQLServerAdapter
             cn = SqlTransaction.GetExistingTransaction().GetADOConnectionByName(ConnectionName)
             Dim trans As IDbTransaction = SqlTransaction.GetExistingTransaction().GetADOTransaction(cn, True)
 
-            'Compensate for Issue 31689
             For Each column In table.ColumnList           'Possibly expensive. We should take the first computed column that Is Not an identity only If holds true for all computed columns - that Is, a computed column In the PK Is enough.
                 If column.IsValuesComputed And Not column.IsIdentity Then
                     Dim cmd0 As IDbCommand = GetCommand(Nothing, cn)
