@@ -205,7 +205,6 @@ Namespace Data
             If resolvedFilter IsNot Me Then
                 Return resolvedFilter.ToSql(generationArgs, joinList)
             Else
-                ' JIRA Bug-518
                 ' If the column is search able through Full Text Indexing,
                 ' Then replace the parameterized clause with 
                 ' value specified by the user so that the Full Text string
