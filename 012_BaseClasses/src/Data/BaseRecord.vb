@@ -1452,10 +1452,7 @@ Namespace Data
 
             ' This is an exact match against the upper-cased prefix, so "fv" is known but "FV:" is
             ' not.
-            Dim inArray As Boolean =
-                (Array.IndexOf(KnownPrefixes, StringUtils.InvariantUCase(prefix)) >= 0)
-
-            Return inArray
+            Return (Array.IndexOf(KnownPrefixes, StringUtils.InvariantUCase(prefix)) >= 0)
         End Function
 
         Private Shared KnownPrefixes() As String _
@@ -1517,15 +1514,11 @@ Namespace Data
                     If TypeOf r Is IPrimaryKeyRecord Then
 
                         ' The record has an ID 
-                        Dim pk As IPrimaryKeyRecord =
-                            CType(r, IPrimaryKeyRecord)
-                        Return pk.GetID()
+                        Return CType(r, IPrimaryKeyRecord).GetID()
                     Else
 
                         ' The record is missing an ID 
-                        Dim errMsg1 As String =
-                            Resources.RU.GetErrMsg(Resources.RU.ErrRes.RecordMissingPK)
-                        Throw New InvalidOperationException(errMsg1)
+                        Throw New InvalidOperationException(Resources.RU.GetErrMsg(Resources.RU.ErrRes.RecordMissingPK))
                     End If
 
                 Case Else
@@ -1556,9 +1549,7 @@ Namespace Data
 
                     If IsNothing(fk) Then
 
-                        Dim errMsg2 As String =
-                            Resources.RU.GetErrMsg_RecordMissingFK(keyName)
-                        Throw New InvalidOperationException(errMsg2)
+                        Throw New InvalidOperationException(Resources.RU.GetErrMsg_RecordMissingFK(keyName))
                     Else
 
                         Return r.GetValue(fk)
@@ -1580,9 +1571,7 @@ Namespace Data
 
                     If IsNothing(col) Then
 
-                        Dim errMsg3 As String =
-                            Resources.RU.GetErrMsg_RecordMissingColumn(colName)
-                        Throw New InvalidOperationException(errMsg3)
+                        Throw New InvalidOperationException(Resources.RU.GetErrMsg_RecordMissingColumn(colName))
                     End If
 
                     Select Case prefix
@@ -1592,25 +1581,17 @@ Namespace Data
 
                             ' FVS and CVS return the formatted string, FDV and CDV return the
                             ' display string, and FV and CV return the ColumnValue itself.
-                            Dim FVSstr As String =
-                                r.GetString(col)
-                            Return FVSstr
+                            Return r.GetString(col)
 
                         Case PREFIX_FDV,
                              PREFIX_FDV2
 
                             ' Warning: This loses access_mode and raw-string information...
-                            Dim cvFDV As ColumnValue =
-                                r.GetValue(col)
-                            Dim str1 As String =
-                                col.ToDisplayString(cvFDV)
-                            Return str1
+                            Return col.ToDisplayString(r.GetValue(col))
 
                         Case Else
 
-                            Dim cv1 As ColumnValue =
-                                r.GetValue(col)
-                            Return cv1
+                            Return r.GetValue(col)
 
                     End Select
 
