@@ -311,7 +311,7 @@ Namespace Data
                             If Not bCaseSensitive Then
                                 ' The literal is upper-cased here so it matches the
                                 ' case-insensitive form applied to the left operand at 273.
-                                rightOperand = CType(rightOperand, String).ToUpper(System.Globalization.CultureInfo.InvariantCulture)
+                                rightOperand = rightOperand.ToUpper(System.Globalization.CultureInfo.InvariantCulture)
                             End If
                             adjustedRightExpression = encode.EscapeLikeExpression(rightOperand, True, baseDataTable)
 
@@ -447,7 +447,7 @@ Namespace Data
                 Case Else
                     If bSqlEncodeLeftOperand Then
                         If Not bCaseSensitive Then
-                            leftOperand = CType(leftOperand, String).ToUpper(System.Globalization.CultureInfo.InvariantCulture)
+                            leftOperand = leftOperand.ToUpper(System.Globalization.CultureInfo.InvariantCulture)
                         End If
 
                         leftOperand = encode.Encode(leftOperand, encodeAsUnicode, baseDataTable)
@@ -459,7 +459,7 @@ Namespace Data
 
                     If bSqlEncodeRightOperand Then
                         If Not bCaseSensitive Then
-                            rightOperand = CType(rightOperand, String).ToUpper(System.Globalization.CultureInfo.InvariantCulture)
+                            rightOperand = rightOperand.ToUpper(System.Globalization.CultureInfo.InvariantCulture)
                         End If
 
                         rightOperand = encode.Encode(rightOperand, encodeAsUnicode, baseDataTable)

@@ -90,7 +90,7 @@ Namespace Data
             Dim theValueStr As String
             Dim exp As Regex
 
-            theValueStr = CStr(theValue.ToString())
+            theValueStr = theValue.ToString()
             ' The stored form is an optional "(AAA) " area code followed by "EEE-NNNN", and
             ' letters are allowed in the number. The match is anchored only at the start, so
             ' trailing text such as an extension still passes.

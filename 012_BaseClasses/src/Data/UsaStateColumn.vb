@@ -309,7 +309,7 @@ Namespace Data
 
                 ' Stored text is parsed like user input, so either a stored abbreviation or a full
                 ' name reads back as the abbreviation.
-                Return Me.ParseValue(CType(rawValue.ToString(), String))
+                Return Me.ParseValue(rawValue.ToString())
 
             End If
             ' Otherwise return null value.

@@ -73,7 +73,7 @@ Namespace Data
             If IsNothing(value) Then Return New ColumnValue(Nothing)
             If value.IsNull Then Return value
             ' A nine digit zip code in its display form loses the divider after the first five digits.
-            Dim valueStr As String = CStr(value.ToString())
+            Dim valueStr As String = value.ToString()
             If Len(valueStr) = 10 AndAlso valueStr.Substring(5, 1) = "-" Then Return New ColumnValue(valueStr.Remove(5, 1))
             ' Otherwise nothing to change.
             Return value
@@ -96,7 +96,7 @@ Namespace Data
                 Return True
             End If
 
-            Dim valueStr As String = CStr(value.ToString())
+            Dim valueStr As String = value.ToString()
             ' The native form is 5 or 9 digits with no divider, for example "123456789".
             Select Case Len(valueStr)
                 Case 5, 9
@@ -126,7 +126,7 @@ Namespace Data
             If theValue.IsNull() Then Return True
 
             Dim theValueStr As String
-            theValueStr = CStr(theValue.ToString())
+            theValueStr = theValue.ToString()
             ' Test for length and contents
             If Not UsaZipCodeColumn.IsValidZipValue(theValueStr) Then Return False
             Return True
@@ -174,7 +174,7 @@ Namespace Data
             ' empty string.
             If IsNothing(theValue) OrElse theValue.IsNull Then Return Nothing
 
-            Dim result As String = CStr(theValue.ToString())
+            Dim result As String = theValue.ToString()
 
             ' A nine digit zip code gets a divider after the first five digits.
             If Len(result) = 9 Then result = result.Substring(0, 5) & "-" & result.Substring(5)

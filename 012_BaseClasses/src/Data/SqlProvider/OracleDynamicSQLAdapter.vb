@@ -291,7 +291,7 @@ Namespace Data.SqlProvider
             ' Compute the maximum rows to be returned by the outer query
             ' The maximum number of rows that may be returned by the query
             ' can not be more than totalCount returned by the total query
-            Dim maxRows As Integer = CType(totalCount, Integer)
+            Dim maxRows As Integer = totalCount
 
             Dim subAlias As String = ""
             ' One alias names every derived table in the generated SQL. Each layer reads only the

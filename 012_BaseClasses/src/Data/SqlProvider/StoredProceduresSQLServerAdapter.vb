@@ -376,7 +376,7 @@ Public Class StoredProceduresSQLServerAdapter
             Dim isDistinctParam As IDataParameter
             isDistinctParam = GetParameter("@p_is_distinct", SqlDbType.Int, cn)
             ' The procedure expects the distinct flag as an integer, 1 or 0.
-            isDistinctParam.Value = IIf(selectDistinct, CType(1, Integer), CType(0, Integer))
+            isDistinctParam.Value = IIf(selectDistinct, 1, 0)
             cmd.Parameters.Add(isDistinctParam)
 
             Dim selectStringBParam As IDataParameter
