@@ -1712,18 +1712,18 @@ _GetValue:
                             Return Nothing
                         End If
 
-                        Dim value2 As ColumnValue = rec.GetValue(col)
+                        Dim foundValue As ColumnValue = rec.GetValue(col)
 
-                        If value2 Is Nothing Then
+                        If foundValue Is Nothing Then
                             Return emptyValue
                         End If
 
                         ' A value whose text is empty returns Nothing, not the empty value.
-                        If (String.IsNullOrEmpty(value2.ToString())) Then
+                        If (String.IsNullOrEmpty(foundValue.ToString())) Then
                             Return Nothing
                         End If
 
-                        Return value2.Value
+                        Return foundValue.Value
                     End If
                 Next
                 Return emptyValue
@@ -1876,29 +1876,29 @@ _Num:
                     m = m - 1
                 End If
                 For i As Integer = 0 To m
-                    Dim col1 As BaseColumn
+                    Dim rowColumn As BaseColumn
                     If TypeOf column Is Integer Then
-                        col1 = CType(CType(Me._DataSource(i), BaseRecord).TableAccess.TableDefinition.ColumnList(CType(column, Integer)), BaseColumn)
+                        rowColumn = CType(CType(Me._DataSource(i), BaseRecord).TableAccess.TableDefinition.ColumnList(CType(column, Integer)), BaseColumn)
                     Else
-                        col1 = CType(Me._DataSource(i), BaseRecord).TableAccess.TableDefinition.ColumnList.GetByCodeName(column.ToString())
+                        rowColumn = CType(Me._DataSource(i), BaseRecord).TableAccess.TableDefinition.ColumnList.GetByCodeName(column.ToString())
                     End If
 
-                    If col1 Is Nothing Then
+                    If rowColumn Is Nothing Then
                         Return Nothing
                     End If
 
-                    Dim value1 As ColumnValue = (CType(Me._DataSource(i), BaseRecord).GetValue(col1))
+                    Dim rowValue As ColumnValue = (CType(Me._DataSource(i), BaseRecord).GetValue(rowColumn))
                     ' An empty string in an Int16, Int32, Int64 or Decimal column becomes 0. The
                     ' type is taken from the column found on row 0.
-                    If (Not value1 Is Nothing AndAlso Not value1.Value Is Nothing AndAlso value1.Value.ToString() = "") Then
+                    If (Not rowValue Is Nothing AndAlso Not rowValue.Value Is Nothing AndAlso rowValue.Value.ToString() = "") Then
                         If (col.ColumnValueType = TypeCode.Int16 OrElse col.ColumnValueType = TypeCode.Int32 OrElse col.ColumnValueType = TypeCode.Int64 OrElse col.ColumnValueType = TypeCode.Decimal) Then
-                            value1.Value = 0
+                            rowValue.Value = 0
                         End If
                     End If
-                    If (value1 Is Nothing) Then
+                    If (rowValue Is Nothing) Then
                         resultList.Add(emptyValue)
                     Else
-                        resultList.Add(value1.Value)
+                        resultList.Add(rowValue.Value)
                     End If
                 Next
 
@@ -1924,20 +1924,20 @@ _Num:
                     Return GetDecimalColumn(column, False, dimention)
                 End If
                 Dim col As BaseColumn
-                Dim col2 As BaseColumn
+                Dim totalColumn As BaseColumn
                 Try
-                    Dim record1 As BaseRecord = CType(Me._DataSource(0), BaseRecord)
-                    Dim record2 As BaseRecord = CType(Me.TotalRecordArray(0), BaseRecord)
+                    Dim firstRecord As BaseRecord = CType(Me._DataSource(0), BaseRecord)
+                    Dim totalRecord As BaseRecord = CType(Me.TotalRecordArray(0), BaseRecord)
                     If TypeOf column Is Integer Then
-                        col = CType(record1.TableAccess.TableDefinition.ColumnList(CType(column, Integer)), BaseColumn)
+                        col = CType(firstRecord.TableAccess.TableDefinition.ColumnList(CType(column, Integer)), BaseColumn)
                     Else
-                        col = record1.TableAccess.TableDefinition.ColumnList.GetByAnyName(column.ToString())
+                        col = firstRecord.TableAccess.TableDefinition.ColumnList.GetByAnyName(column.ToString())
                     End If
                     ' The total row has its own column set, so the column is looked up there by
                     ' the data column's CodeName.
-                    col2 = record2.TableAccess.TableDefinition.ColumnList.GetByAnyName(col.CodeName)
+                    totalColumn = totalRecord.TableAccess.TableDefinition.ColumnList.GetByAnyName(col.CodeName)
 
-                    If col Is Nothing OrElse col2 Is Nothing Then
+                    If col Is Nothing OrElse totalColumn Is Nothing Then
                         Return Nothing
                     End If
                 Catch
@@ -1945,10 +1945,10 @@ _Num:
                 End Try
 
                 Dim resultList As New List(Of Decimal)()
-                Dim value0 As ColumnValue = CType(Me.TotalRecordArray(0), BaseRecord).GetValue(col2)
+                Dim totalValue As ColumnValue = CType(Me.TotalRecordArray(0), BaseRecord).GetValue(totalColumn)
                 Dim total As Decimal = New Decimal(0)
-                If (Not value0 Is Nothing AndAlso Not IsNothing(value0.ToDecimal())) Then
-                    total = value0.ToDecimal()
+                If (Not totalValue Is Nothing AndAlso Not IsNothing(totalValue.ToDecimal())) Then
+                    total = totalValue.ToDecimal()
                 End If
 
                 Dim m As Integer = Me._DataSource.Count - 1
@@ -1960,21 +1960,21 @@ _Num:
                 End If
 
                 For i As Integer = 0 To m
-                    Dim col1 As BaseColumn
+                    Dim rowColumn As BaseColumn
                     If TypeOf column Is Integer Then
-                        col1 = CType(CType(Me._DataSource(i), BaseRecord).TableAccess.TableDefinition.ColumnList(CType(column, Integer)), BaseColumn)
+                        rowColumn = CType(CType(Me._DataSource(i), BaseRecord).TableAccess.TableDefinition.ColumnList(CType(column, Integer)), BaseColumn)
                     Else
-                        col1 = CType(Me._DataSource(i), BaseRecord).TableAccess.TableDefinition.ColumnList.GetByAnyName(column.ToString())
+                        rowColumn = CType(Me._DataSource(i), BaseRecord).TableAccess.TableDefinition.ColumnList.GetByAnyName(column.ToString())
                     End If
-                    If col1 Is Nothing OrElse col2 Is Nothing Then
+                    If rowColumn Is Nothing OrElse totalColumn Is Nothing Then
                         Return Nothing
                     End If
 
-                    Dim value1 As ColumnValue = CType(Me._DataSource(i), BaseRecord).GetValue(col1)
+                    Dim rowValue As ColumnValue = CType(Me._DataSource(i), BaseRecord).GetValue(rowColumn)
                     Dim subvalue As Decimal = New Decimal(0)
 
-                    If (Not value1 Is Nothing AndAlso Not IsNothing(value1.ToDecimal)) Then
-                        subvalue = value1.ToDecimal
+                    If (Not rowValue Is Nothing AndAlso Not IsNothing(rowValue.ToDecimal)) Then
+                        subvalue = rowValue.ToDecimal
                     End If
 
                     'subvalue, total: decimal
@@ -2042,21 +2042,21 @@ _Num:
                 End If
 
                 For i As Integer = 0 To m
-                    Dim col1 As BaseColumn
+                    Dim rowColumn As BaseColumn
                     If TypeOf column Is Integer Then
-                        col1 = CType(CType(Me._DataSource(i), BaseRecord).TableAccess.TableDefinition.ColumnList(CType(column, Integer)), BaseColumn)
+                        rowColumn = CType(CType(Me._DataSource(i), BaseRecord).TableAccess.TableDefinition.ColumnList(CType(column, Integer)), BaseColumn)
                     Else
-                        col1 = CType(Me._DataSource(i), BaseRecord).TableAccess.TableDefinition.ColumnList.GetByCodeName(column.ToString())
+                        rowColumn = CType(Me._DataSource(i), BaseRecord).TableAccess.TableDefinition.ColumnList.GetByCodeName(column.ToString())
                     End If
-                    If col1 Is Nothing Then
+                    If rowColumn Is Nothing Then
                         Return Nothing
                     End If
 
-                    Dim value1 As ColumnValue = CType(Me._DataSource(i), BaseRecord).GetValue(col1)
-                    If (value1 Is Nothing OrElse IsNothing(value1.ToDecimal)) Then
+                    Dim rowValue As ColumnValue = CType(Me._DataSource(i), BaseRecord).GetValue(rowColumn)
+                    If (rowValue Is Nothing OrElse IsNothing(rowValue.ToDecimal)) Then
                         resultList.Add(0)
                     Else
-                        resultList.Add(value1.ToDecimal())
+                        resultList.Add(rowValue.ToDecimal())
                     End If
                 Next
 
@@ -2132,21 +2132,21 @@ _Num:
                 End If
 
                 For i As Integer = 0 To m
-                    Dim col1 As BaseColumn
+                    Dim rowColumn As BaseColumn
                     If TypeOf column Is Integer Then
-                        col1 = CType(CType(Me._DataSource(i), BaseRecord).TableAccess.TableDefinition.ColumnList(CType(column, Integer)), BaseColumn)
+                        rowColumn = CType(CType(Me._DataSource(i), BaseRecord).TableAccess.TableDefinition.ColumnList(CType(column, Integer)), BaseColumn)
                     Else
-                        col1 = CType(Me._DataSource(i), BaseRecord).TableAccess.TableDefinition.ColumnList.GetByAnyName(column.ToString())
+                        rowColumn = CType(Me._DataSource(i), BaseRecord).TableAccess.TableDefinition.ColumnList.GetByAnyName(column.ToString())
                     End If
-                    If col1 Is Nothing Then
+                    If rowColumn Is Nothing Then
                         Return Nothing
                     End If
-                    Dim value1 As ColumnValue = CType(Me._DataSource(i), BaseRecord).GetValue(col1)
+                    Dim rowValue As ColumnValue = CType(Me._DataSource(i), BaseRecord).GetValue(rowColumn)
 
-                    If (value1 Is Nothing OrElse IsNothing(value1.ToString)) Then
+                    If (rowValue Is Nothing OrElse IsNothing(rowValue.ToString)) Then
                         resultList.Add("")
                     Else
-                        resultList.Add(value1.ToString)
+                        resultList.Add(rowValue.ToString)
                     End If
                 Next
                 If (dimention > 0 AndAlso resultList.Count < dimention) Then
@@ -2221,14 +2221,14 @@ _Num:
                 End If
                 Dim resultList As New List(Of Decimal)()
                 Dim total As Decimal
-                Dim value0 As String = ""
-                Dim record2 As BaseRecord
+                Dim totalText As String = ""
+                Dim totalRecord As BaseRecord
                 Try
-                    record2 = CType(Me.TotalRecordArray(0), BaseRecord)
-                    Dim value00 As String = evaluateFormula(composedString, CType(Me._DataSource(0), BaseRecord), format, variables)
-                    value0 = evaluateFormula(composedString, record2, format, variables)
+                    totalRecord = CType(Me.TotalRecordArray(0), BaseRecord)
+                    Dim firstText As String = evaluateFormula(composedString, CType(Me._DataSource(0), BaseRecord), format, variables)
+                    totalText = evaluateFormula(composedString, totalRecord, format, variables)
 
-                    If (String.IsNullOrEmpty(value00) OrElse String.IsNullOrEmpty(value0)) Then
+                    If (String.IsNullOrEmpty(firstText) OrElse String.IsNullOrEmpty(totalText)) Then
                         Return Nothing
                     End If
                 Catch
@@ -2236,7 +2236,7 @@ _Num:
                 End Try
 
                 total = New Decimal()
-                If (Not Decimal.TryParse(value0, total) = True) Then Return Nothing
+                If (Not Decimal.TryParse(totalText, total) = True) Then Return Nothing
                 Dim m As Integer = Me._DataSource.Count - 1
                 If (Me.GenerateTotal AndAlso Not includeReminder) Then
                     m = m - 1
@@ -2244,9 +2244,9 @@ _Num:
 
                 For i As Integer = 0 To m
                     Dim dblvalue As New Decimal(0)
-                    Dim value1 As String = ""
-                    value1 = evaluateFormula(composedString, CType(Me._DataSource(i), BaseRecord), format, variables)
-                    If (Decimal.TryParse(value1, dblvalue)) Then
+                    Dim rowText As String = ""
+                    rowText = evaluateFormula(composedString, CType(Me._DataSource(i), BaseRecord), format, variables)
+                    If (Decimal.TryParse(rowText, dblvalue)) Then
                         If (total > 0 And dblvalue > 0) Then
                             resultList.Add(dblvalue / total)
                         Else
@@ -2278,12 +2278,12 @@ _Num:
             If Not Me._DataSource Is Nothing AndAlso Me._DataSource.Count > 0 Then
                 Dim resultList As New List(Of Decimal)()
 
-                Dim value0 As String = ""
+                Dim firstText As String = ""
                 ' Zero-filled with one entry per loaded row; returned as it is when the formula
                 ' fails on row 0.
                 Dim resultarray(Me._DataSource.Count - 1) As Decimal
                 Try
-                    value0 = evaluateFormula(composedString, CType(Me._DataSource(0), BaseRecord), format, variables)
+                    firstText = evaluateFormula(composedString, CType(Me._DataSource(0), BaseRecord), format, variables)
                 Catch
                     Return resultarray
                 End Try
@@ -2296,9 +2296,9 @@ _Num:
 
                 For i As Integer = 0 To m
                     Dim dblvalue As New Decimal(0)
-                    Dim value1 As String = ""
-                    value1 = evaluateFormula(composedString, CType(Me._DataSource(i), BaseRecord), format, variables)
-                    If (Decimal.TryParse(value1, dblvalue)) Then
+                    Dim rowText As String = ""
+                    rowText = evaluateFormula(composedString, CType(Me._DataSource(i), BaseRecord), format, variables)
+                    If (Decimal.TryParse(rowText, dblvalue)) Then
                         resultList.Add(dblvalue)
                     Else
                         resultList.Add(0)
@@ -2688,25 +2688,25 @@ _Num:
                                 End If
                                 For i As Integer = 0 To unprocessedFilters.Count - 1
                                     Dim tJoin As TableJoin = unprocessedFilters(i)
-                                    Dim col1 As BaseColumn = tJoin.LeftColumn
-                                    Dim col2 As BaseColumn = tJoin.RightColumn
+                                    Dim leftJoinColumn As BaseColumn = tJoin.LeftColumn
+                                    Dim rightJoinColumn As BaseColumn = tJoin.RightColumn
 
                                     ' First check if both tables exist in the join; if they do, remove the filter join.
                                     '
-                                    If (allTable.Contains(col1.TableDefinition.TableCodeName.ToLower(Globalization.CultureInfo.InvariantCulture)) AndAlso col2.TableDefinition.TableCodeName = selectedFromClause) _
-                                        OrElse (allTable.Contains(col2.TableDefinition.TableCodeName.ToLower(Globalization.CultureInfo.InvariantCulture)) AndAlso col1.TableDefinition.TableCodeName = selectedFromClause) _
-                                        OrElse (allTable.Contains(col1.TableDefinition.TableCodeName.ToLower(Globalization.CultureInfo.InvariantCulture)) AndAlso
-                                                allTable.Contains(col2.TableDefinition.TableCodeName.ToLower(Globalization.CultureInfo.InvariantCulture))) Then
+                                    If (allTable.Contains(leftJoinColumn.TableDefinition.TableCodeName.ToLower(Globalization.CultureInfo.InvariantCulture)) AndAlso rightJoinColumn.TableDefinition.TableCodeName = selectedFromClause) _
+                                        OrElse (allTable.Contains(rightJoinColumn.TableDefinition.TableCodeName.ToLower(Globalization.CultureInfo.InvariantCulture)) AndAlso leftJoinColumn.TableDefinition.TableCodeName = selectedFromClause) _
+                                        OrElse (allTable.Contains(leftJoinColumn.TableDefinition.TableCodeName.ToLower(Globalization.CultureInfo.InvariantCulture)) AndAlso
+                                                allTable.Contains(rightJoinColumn.TableDefinition.TableCodeName.ToLower(Globalization.CultureInfo.InvariantCulture))) Then
                                         unprocessedFilters.Remove(tJoin)
                                         Exit For
                                     End If
 
-                                    If allTable.Contains(col1.TableDefinition.TableCodeName.ToLower(Globalization.CultureInfo.InvariantCulture)) Then
-                                        Me.AddJoin(col1, Nothing, col2, Nothing)
+                                    If allTable.Contains(leftJoinColumn.TableDefinition.TableCodeName.ToLower(Globalization.CultureInfo.InvariantCulture)) Then
+                                        Me.AddJoin(leftJoinColumn, Nothing, rightJoinColumn, Nothing)
                                         unprocessedFilters.Remove(tJoin)
                                         Exit For
-                                    ElseIf allTable.Contains(col2.TableDefinition.TableCodeName.ToLower(Globalization.CultureInfo.InvariantCulture)) Then
-                                        Me.AddJoin(col2, Nothing, col1, Nothing)
+                                    ElseIf allTable.Contains(rightJoinColumn.TableDefinition.TableCodeName.ToLower(Globalization.CultureInfo.InvariantCulture)) Then
+                                        Me.AddJoin(rightJoinColumn, Nothing, leftJoinColumn, Nothing)
                                         unprocessedFilters.Remove(tJoin)
                                         Exit For
                                     End If
@@ -2767,21 +2767,21 @@ _Exit:
 
                                     If TypeOf bFilter Is ColumnJoinFilter Then
                                         Dim cjFilter As ColumnJoinFilter = CType(bFilter, ColumnJoinFilter)
-                                        Dim col1 As BaseColumn = cjFilter.Column.InnerColumn
-                                        Dim col2 As BaseColumn = cjFilter.Column2.InnerColumn
+                                        Dim leftJoinColumn As BaseColumn = cjFilter.Column.InnerColumn
+                                        Dim rightJoinColumn As BaseColumn = cjFilter.Column2.InnerColumn
 
                                         ' First add the join clauses for any custom query columns that are selected indirectly,
                                         ' but exist in the query's present join list.
-                                        If allTable.Contains(col1.TableDefinition.TableCodeName.ToLower(Globalization.CultureInfo.InvariantCulture)) AndAlso allTable.Contains(col2.TableDefinition.TableCodeName.ToLower(Globalization.CultureInfo.InvariantCulture)) Then
+                                        If allTable.Contains(leftJoinColumn.TableDefinition.TableCodeName.ToLower(Globalization.CultureInfo.InvariantCulture)) AndAlso allTable.Contains(rightJoinColumn.TableDefinition.TableCodeName.ToLower(Globalization.CultureInfo.InvariantCulture)) Then
                                             Continue For
                                         End If
 
-                                        If allTable.Contains(col1.TableDefinition.TableCodeName.ToLower(Globalization.CultureInfo.InvariantCulture)) Then
-                                            Me.AddJoin(col1, Nothing, col2, Nothing)
-                                            allTable.Add(col2.TableDefinition.TableCodeName.ToLower(Globalization.CultureInfo.InvariantCulture))
-                                        ElseIf allTable.Contains(col2.TableDefinition.TableCodeName.ToLower(Globalization.CultureInfo.InvariantCulture)) Then
-                                            Me.AddJoin(col2, Nothing, col1, Nothing)
-                                            allTable.Add(col1.TableDefinition.TableCodeName.ToLower(Globalization.CultureInfo.InvariantCulture))
+                                        If allTable.Contains(leftJoinColumn.TableDefinition.TableCodeName.ToLower(Globalization.CultureInfo.InvariantCulture)) Then
+                                            Me.AddJoin(leftJoinColumn, Nothing, rightJoinColumn, Nothing)
+                                            allTable.Add(rightJoinColumn.TableDefinition.TableCodeName.ToLower(Globalization.CultureInfo.InvariantCulture))
+                                        ElseIf allTable.Contains(rightJoinColumn.TableDefinition.TableCodeName.ToLower(Globalization.CultureInfo.InvariantCulture)) Then
+                                            Me.AddJoin(rightJoinColumn, Nothing, leftJoinColumn, Nothing)
+                                            allTable.Add(leftJoinColumn.TableDefinition.TableCodeName.ToLower(Globalization.CultureInfo.InvariantCulture))
                                         End If
                                     End If
                                 Next
@@ -3389,14 +3389,14 @@ _Exit:
         Protected Function CompareObjects(ByVal obj1 As Object, ByVal obj2 As Object) As Boolean
             Dim tryNumber As Boolean = False
             Try
-                Dim num1 As Decimal = Convert.ToDecimal(obj1)
-                Dim num2 As Decimal
+                Dim firstNumber As Decimal = Convert.ToDecimal(obj1)
+                Dim secondNumber As Decimal
 
                 tryNumber = True
 
-                num2 = Convert.ToDecimal(obj2)
+                secondNumber = Convert.ToDecimal(obj2)
 
-                If 0 = Decimal.Compare(num1, num2) Then
+                If 0 = Decimal.Compare(firstNumber, secondNumber) Then
                     Return True
                 Else
                     Return False
