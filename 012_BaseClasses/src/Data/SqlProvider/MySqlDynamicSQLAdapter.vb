@@ -408,10 +408,10 @@ Namespace Data.SqlProvider
 			' Set when the rows before the requested page are read and skipped.
 			Dim hasSubsetColumns As Boolean = False
 
-			Dim newDtwowksltn As SqlBuilderColumnSelection
-			Dim newWrkngselctn As SqlBuilderColumnSelection
-			Dim newrqstdselctn As SqlBuilderColumnSelection
-			Dim newDstnctslctn As SqlBuilderColumnSelection
+			Dim newInnerSelection As SqlBuilderColumnSelection
+			Dim newWorkingSelection As SqlBuilderColumnSelection
+			Dim newRequestedSelection As SqlBuilderColumnSelection
+			Dim newDistinctSelection As SqlBuilderColumnSelection
 			Dim hasStats, distinct, useSubQuery As Boolean
 			Dim query As String
 			Dim result As ArrayList
@@ -421,11 +421,11 @@ Namespace Data.SqlProvider
 			' Every selection is cloned before any alias or operation is changed, because the
 			' steps below rewrite aliases in place several times. The caller's objects must stay
 			' as they were passed.
-			newrqstdselctn = requestedSelection.Clone()
-			newWrkngselctn = workingSelection.Clone()
-			newDtwowksltn = workingSelection.Clone()
-			newDstnctslctn = distinctSelection.Clone()
-			Dim newDfltSrtordr As BaseClasses.Data.OrderBy
+			newRequestedSelection = requestedSelection.Clone()
+			newWorkingSelection = workingSelection.Clone()
+			newInnerSelection = workingSelection.Clone()
+			newDistinctSelection = distinctSelection.Clone()
+			Dim newDefaultSortOrder As BaseClasses.Data.OrderBy
 
 			' If the final selection does not need to be distinct but does not allow null entries
 			' then clear the working selection distinct flag.
@@ -436,7 +436,7 @@ Namespace Data.SqlProvider
 			' remove rows. It is cleared on the copy only, and the caller's distinctSelection is
 			' untouched.
 			If uniqueColumn AndAlso distinctSelection.IsDistinct Then
-				newDstnctslctn.IsDistinct = False
+				newDistinctSelection.IsDistinct = False
 			End If
 
 			Dim totCnt As Integer = totalCount
@@ -458,8 +458,8 @@ Namespace Data.SqlProvider
 			End If
 			' Applies to a single aggregated column sorted by a GeoOrderBy, even when the page
 			' would fit.
-			If newrqstdselctn.Items IsNot Nothing AndAlso newrqstdselctn.Items.Length = 1 _
-			 AndAlso newrqstdselctn.Items(0).Operation <> SqlBuilderColumnOperation.OperationType.None _
+			If newRequestedSelection.Items IsNot Nothing AndAlso newRequestedSelection.Items.Length = 1 _
+			 AndAlso newRequestedSelection.Items(0).Operation <> SqlBuilderColumnOperation.OperationType.None _
 			 AndAlso TypeOf sortOrder Is GeoOrderBy Then
 				' This results in an incorrect calculation of the total. So force it to always use the subselect.
 				useSubQuery = True
@@ -484,7 +484,7 @@ Namespace Data.SqlProvider
 
 			hasStats = False
 			' Check the statistics flags and potentially enforce use of the subquery
-			For Each op As SqlBuilderColumnOperation In newWrkngselctn.Items
+			For Each op As SqlBuilderColumnOperation In newWorkingSelection.Items
 				If op.Operation = SqlBuilderColumnOperation.OperationType.Sum _
 				 OrElse op.Operation = SqlBuilderColumnOperation.OperationType.Count _
 				 OrElse op.Operation = SqlBuilderColumnOperation.OperationType.Average _
@@ -532,7 +532,7 @@ Namespace Data.SqlProvider
 
 				fromClause = RDbAdapterUtils.EncodeFromClause(Me.GenArgs, table)
 				Dim newAnotherAlias As Integer = 1
-				For Each col As SqlBuilderColumnOperation In newWrkngselctn.Items
+				For Each col As SqlBuilderColumnOperation In newWorkingSelection.Items
 					' Create a column list consisting only of columns of the inner query.
 					Dim newAlias As New IdentifierAliasInfo()
 					newAlias.ColumnOutputAlias = RDbAdapterUtils.GetColumnAlias(newAnotherAlias)
@@ -543,8 +543,8 @@ Namespace Data.SqlProvider
 				' Each requested column is pointed at its working column's output alias inside the
 				' subquery. A data-source call keeps the caller's alias object, so that object is
 				' changed in place.
-				For Each col As SqlBuilderColumnOperation In newrqstdselctn.Items
-					newcolmn = newWrkngselctn.GetColumn(col.Column)
+				For Each col As SqlBuilderColumnOperation In newRequestedSelection.Items
+					newcolmn = newWorkingSelection.GetColumn(col.Column)
 					Dim als As IdentifierAliasInfo
 					If fromDataSource Then
 						als = col.AliasInfo
@@ -560,7 +560,7 @@ Namespace Data.SqlProvider
 						col.Operation = SqlBuilderColumnOperation.OperationType.None
 					End If
 				Next
-				Dim pgngQry As Boolean = False
+				Dim finalSelectDistinct As Boolean = False
 
 				' .....ToSql should return with errorDetected = True
 				' when applied to a sort column that can not be determined unique.
@@ -570,30 +570,30 @@ Namespace Data.SqlProvider
 					' The outer list is rendered while the columns still carry their operations.
 					' The same columns are then rendered again without them for the step that only
 					' cuts the page.
-					selectClauseOuter = newrqstdselctn.ToSql(Me.GenArgsCheckSumExternal, tbls)
+					selectClauseOuter = newRequestedSelection.ToSql(Me.GenArgsCheckSumExternal, tbls)
 				Else
-					selectClauseOuter = newrqstdselctn.ToSql(Me.GenArgs, tbls)
+					selectClauseOuter = newRequestedSelection.ToSql(Me.GenArgs, tbls)
 				End If
 
 				' Erase any references of the given columns to a selectview for a table
 				' It must be a base select query.
-				For Each col As SqlBuilderColumnOperation In newrqstdselctn.Items
+				For Each col As SqlBuilderColumnOperation In newRequestedSelection.Items
 					col.Operation = SqlBuilderColumnOperation.OperationType.None
 				Next
 
-				Dim noAliasinWhere As Boolean = False
+				Dim outerSelectDistinct As Boolean = False
 
 				' Next produce the requested select list without its operations
 				If needExpandedKey Then
-					selectClauseTmp = newrqstdselctn.ToSql(Me.GenArgsCheckSumExternal, tbls)
+					selectClauseTmp = newRequestedSelection.ToSql(Me.GenArgsCheckSumExternal, tbls)
 				Else
-					selectClauseTmp = newrqstdselctn.ToSql(Me.GenArgs, tbls)
+					selectClauseTmp = newRequestedSelection.ToSql(Me.GenArgs, tbls)
 				End If
 
 
 				' Erase any references of the given columns to a selectview for a table
 				' It must be a base select query.
-				For Each col As SqlBuilderColumnOperation In newrqstdselctn.Items
+				For Each col As SqlBuilderColumnOperation In newRequestedSelection.Items
 					' The table alias is cleared after both lists are rendered, so later lookups
 					' on these columns are not tied to the subquery alias.
 					col.AliasInfo.CurrentTableAlias = Nothing
@@ -608,7 +608,7 @@ Namespace Data.SqlProvider
 						' Default sort keys are used only when every one of them is in the
 						' requested selection. A caller sort on a data-source call also turns them
 						' off.
-						If (newrqstdselctn.GetColumn(cs.Column) Is Nothing _
+						If (newRequestedSelection.GetColumn(cs.Column) Is Nothing _
 						 OrElse (fromDataSource AndAlso sortOrder IsNot Nothing AndAlso sortOrder.Items.Length > 0)) Then
 							defaultSortKeysRequired = False
 							Exit For
@@ -637,50 +637,50 @@ Namespace Data.SqlProvider
 					passThreeGroupBy = CType(passThreeGroupBy.Resolve(GenArgs, tbls), GroupBy)
 				End If
 
-				' subQuery Pass 4 creates newDfltSrtordr, or requires that defaultsort be referenced.
-				newDfltSrtordr = Nothing
+				' subQuery Pass 4 creates newDefaultSortOrder, or requires that defaultsort be referenced.
+				newDefaultSortOrder = Nothing
 				' A read-only caller sort is copied as it is. Otherwise default sort columns not
 				' already present are appended as tie-breakers after the caller's columns.
 				If sortOrder IsNot Nothing AndAlso sortOrder.Items.Length > 0 Then
 					If sortOrder.IsReadOnly Then
-						newDfltSrtordr = CType(sortOrder.Clone(), OrderBy)
+						newDefaultSortOrder = CType(sortOrder.Clone(), OrderBy)
 					Else
-						newDfltSrtordr = CType(sortOrder.Clone(), OrderBy)
+						newDefaultSortOrder = CType(sortOrder.Clone(), OrderBy)
 						If defaultSortKeysRequired Then
 							For Each defaultOrderByItem As OrderByItem In CType(table.DefaultSort.Clone(), OrderBy).Items
-								If newDfltSrtordr.GetColumn(defaultOrderByItem.Column) Is Nothing Then
-									newDfltSrtordr.AddColumn(defaultOrderByItem.Column, defaultOrderByItem.AliasInfo, defaultOrderByItem.OrderDirection)
+								If newDefaultSortOrder.GetColumn(defaultOrderByItem.Column) Is Nothing Then
+									newDefaultSortOrder.AddColumn(defaultOrderByItem.Column, defaultOrderByItem.AliasInfo, defaultOrderByItem.OrderDirection)
 								End If
 							Next defaultOrderByItem
 						End If
 					End If
 				ElseIf defaultSortKeysRequired Then
-					newDfltSrtordr = CType(table.DefaultSort.Clone(), OrderBy)
+					newDefaultSortOrder = CType(table.DefaultSort.Clone(), OrderBy)
 				End If
 
 				' An empty order object is used when no sort applies, so ToSql below always has an
 				' object to render.
-				If newDfltSrtordr Is Nothing Then
-					newDfltSrtordr = New OrderBy(True, False)
+				If newDefaultSortOrder Is Nothing Then
+					newDefaultSortOrder = New OrderBy(True, False)
 				Else
-					newDfltSrtordr = CType(newDfltSrtordr.Resolve(GenArgs, tbls), OrderBy)
+					newDefaultSortOrder = CType(newDefaultSortOrder.Resolve(GenArgs, tbls), OrderBy)
 				End If
 
 				' For a distinct result, up to three sortable working columns not yet sorted on
 				' are appended in ascending order. This keeps paging stable without adding every
 				' column.
-				If newDstnctslctn.IsDistinct Then
-					newWrkngselctn = newWrkngselctn.Resolve(GenArgs, tbls)
-					If Not newDfltSrtordr.IsReadOnly Then
+				If newDistinctSelection.IsDistinct Then
+					newWorkingSelection = newWorkingSelection.Resolve(GenArgs, tbls)
+					If Not newDefaultSortOrder.IsReadOnly Then
 						Dim cntColKey As Integer = 0
-						For Each [column] As SqlBuilderColumnOperation In newWrkngselctn.Items
-							If [column].Column.IsValuesSortable(AdapterMetaData) AndAlso newDfltSrtordr.GetColumn([column].Column) Is Nothing Then
+						For Each [column] As SqlBuilderColumnOperation In newWorkingSelection.Items
+							If [column].Column.IsValuesSortable(AdapterMetaData) AndAlso newDefaultSortOrder.GetColumn([column].Column) Is Nothing Then
 								Dim newColumn As IdentifierAliasInfo = Nothing
 								If [column].AliasInfo IsNot Nothing Then
 									newColumn = New IdentifierAliasInfo()
 									newColumn.CurrentTableAlias = [column].AliasInfo.CurrentTableAlias
 								End If
-								newDfltSrtordr.AddColumn([column].Column, newColumn, OrderByItem.OrderDir.Asc)
+								newDefaultSortOrder.AddColumn([column].Column, newColumn, OrderByItem.OrderDir.Asc)
 								cntColKey = cntColKey + 1
 								If cntColKey >= 3 Then
 									Exit For
@@ -691,9 +691,9 @@ Namespace Data.SqlProvider
 					' We add the sort columns to the selection list if it is distinct
 					' Make sure the the order by keys --- these are sortable is the
 					' Select statements
-					For Each defaultOrderByItem As OrderByItem In newDfltSrtordr.Items
-						If newWrkngselctn.GetColumn(defaultOrderByItem.Column) Is Nothing Then
-							newWrkngselctn.AddColumn(defaultOrderByItem.Column, defaultOrderByItem.AliasInfo, SqlBuilderColumnOperation.OperationType.None)
+					For Each defaultOrderByItem As OrderByItem In newDefaultSortOrder.Items
+						If newWorkingSelection.GetColumn(defaultOrderByItem.Column) Is Nothing Then
+							newWorkingSelection.AddColumn(defaultOrderByItem.Column, defaultOrderByItem.AliasInfo, SqlBuilderColumnOperation.OperationType.None)
 						End If
 					Next
 				Else
@@ -701,28 +701,28 @@ Namespace Data.SqlProvider
 					' are appended ascending, whatever their direction in the table's default
 					' sort, and they are also made part of the working selection.
 					If Not fromDataSource Then
-						If Not newDfltSrtordr.IsReadOnly Then
+						If Not newDefaultSortOrder.IsReadOnly Then
 							Dim sortDefaultOrderBy As BaseClasses.Data.OrderBy = table.DefaultSort
 							For Each defaultOrderByItem As OrderByItem In sortDefaultOrderBy.Items
-								If newDfltSrtordr.GetColumn(defaultOrderByItem.Column) Is Nothing Then
-									newDfltSrtordr.AddColumn(defaultOrderByItem.Column, CType(Nothing, IdentifierAliasInfo), OrderByItem.OrderDir.Asc)
+								If newDefaultSortOrder.GetColumn(defaultOrderByItem.Column) Is Nothing Then
+									newDefaultSortOrder.AddColumn(defaultOrderByItem.Column, CType(Nothing, IdentifierAliasInfo), OrderByItem.OrderDir.Asc)
 								End If
 							Next
 
-							For Each defaultOrderByItem As OrderByItem In newDfltSrtordr.Items
-								If newWrkngselctn.GetColumn(defaultOrderByItem.Column) Is Nothing Then
-									newWrkngselctn.AddColumn(defaultOrderByItem.Column, defaultOrderByItem.AliasInfo, SqlBuilderColumnOperation.OperationType.None)
+							For Each defaultOrderByItem As OrderByItem In newDefaultSortOrder.Items
+								If newWorkingSelection.GetColumn(defaultOrderByItem.Column) Is Nothing Then
+									newWorkingSelection.AddColumn(defaultOrderByItem.Column, defaultOrderByItem.AliasInfo, SqlBuilderColumnOperation.OperationType.None)
 								End If
 							Next
 						End If
 					End If
 				End If
 
-				distinct = newDstnctslctn.IsDistinct
+				distinct = newDistinctSelection.IsDistinct
 
 				' If the results in is not in sorted order then we will have a second working query, called
-				' newDtwowksltn (is this used only when we need to reset the value.
-				Dim newTmpitem4 As Boolean = False
+				' newInnerSelection (is this used only when we need to reset the value.
+				Dim middleSelectDistinct As Boolean = False
 				' On a data-source call the middle select regroups the inner rows. The caller's
 				' grouping is copied so that the original GroupBy object is not changed.
 				If fromDataSource Then
@@ -730,25 +730,25 @@ Namespace Data.SqlProvider
 					Dim gby As New GroupBy(passThreeGroupBy.ExpandForeignKeyColums, passThreeGroupBy.IsCaseInSensitive)
 					gby.AddColumns(CType(passThreeGroupBy.Clone(), GroupBy))
 
-					Dim col2 As SqlBuilderColumnOperation
-					For Each col As SqlBuilderColumnOperation In newWrkngselctn.Items
+					Dim matchingColumn As SqlBuilderColumnOperation
+					For Each col As SqlBuilderColumnOperation In newWorkingSelection.Items
 						If col.AliasInfo Is Nothing Then
 							col.AliasInfo = New IdentifierAliasInfo()
 						End If
-						col2 = newrqstdselctn.GetColumn(col.Column)
-						If col2 IsNot Nothing AndAlso col2.AliasInfo IsNot Nothing _
-						 AndAlso Not String.IsNullOrEmpty(col2.AliasInfo.CurrentColumnAlias) Then
+						matchingColumn = newRequestedSelection.GetColumn(col.Column)
+						If matchingColumn IsNot Nothing AndAlso matchingColumn.AliasInfo IsNot Nothing _
+						 AndAlso Not String.IsNullOrEmpty(matchingColumn.AliasInfo.CurrentColumnAlias) Then
 							' A working column reuses the requested column's alias as its output
 							' name, so the record reader finds the values under the names it
 							' expects.
-							col.AliasInfo.ColumnOutputAlias = col2.AliasInfo.CurrentColumnAlias
+							col.AliasInfo.ColumnOutputAlias = matchingColumn.AliasInfo.CurrentColumnAlias
 						End If
 						col.AliasInfo.CurrentColumnAlias = RDbAdapterUtils.GetColumnAlias(newAnotherAlias)
 						col.AliasInfo.CurrentTableAlias = subQueryAlias
 					Next
 
 					' Assign aliases to the middle list select
-					selectClauseMiddle = newWrkngselctn.ToSql(Me.GenArgs, tbls)
+					selectClauseMiddle = newWorkingSelection.ToSql(Me.GenArgs, tbls)
 
 					' it turns out we should ask the tables for a group by clause
 					' instead of asking out statistics selection with nothing to group by.
@@ -756,29 +756,29 @@ Namespace Data.SqlProvider
 					' when applied to a group By column that can not be determined unique.
 
 					For Each col As GroupByItem In gby.Items
-						col2 = newWrkngselctn.GetColumn(col.Column)
+						matchingColumn = newWorkingSelection.GetColumn(col.Column)
 						col.AliasInfo = New IdentifierAliasInfo()
-						If col2 IsNot Nothing AndAlso col2.AliasInfo IsNot Nothing Then
-							col.AliasInfo.CurrentTableAlias = col2.AliasInfo.CurrentTableAlias
-							col.AliasInfo.CurrentColumnAlias = col2.AliasInfo.CurrentColumnAlias
+						If matchingColumn IsNot Nothing AndAlso matchingColumn.AliasInfo IsNot Nothing Then
+							col.AliasInfo.CurrentTableAlias = matchingColumn.AliasInfo.CurrentTableAlias
+							col.AliasInfo.CurrentColumnAlias = matchingColumn.AliasInfo.CurrentColumnAlias
 						End If
 					Next
 					groupByTmp = gby.ToSql(Me.GenArgs, tbls)
 
 					' Now set the selectClauseOuter columns
 					If count > 0 Then
-						For Each defaultOrderByItem As OrderByItem In newDfltSrtordr.Items
-							col2 = newWrkngselctn.GetColumn(defaultOrderByItem.Column)
-							If col2 IsNot Nothing AndAlso col2.AliasInfo IsNot Nothing Then
+						For Each defaultOrderByItem As OrderByItem In newDefaultSortOrder.Items
+							matchingColumn = newWorkingSelection.GetColumn(defaultOrderByItem.Column)
+							If matchingColumn IsNot Nothing AndAlso matchingColumn.AliasInfo IsNot Nothing Then
 								defaultOrderByItem.AliasInfo = New IdentifierAliasInfo()
-								defaultOrderByItem.AliasInfo.CurrentColumnAlias = col2.AliasInfo.CurrentColumnAlias
+								defaultOrderByItem.AliasInfo.CurrentColumnAlias = matchingColumn.AliasInfo.CurrentColumnAlias
 								defaultOrderByItem.AliasInfo.CurrentTableAlias = subQueryAlias
-								defaultOrderByItem.OperationType = col2.Operation
+								defaultOrderByItem.OperationType = matchingColumn.Operation
 							End If
 						Next
 					Else
-						For Each defaultOrderByItem As OrderByItem In newDfltSrtordr.Items
-							Dim col As SqlBuilderColumnOperation = newrqstdselctn.GetColumn(defaultOrderByItem.Column)
+						For Each defaultOrderByItem As OrderByItem In newDefaultSortOrder.Items
+							Dim col As SqlBuilderColumnOperation = newRequestedSelection.GetColumn(defaultOrderByItem.Column)
 							If col IsNot Nothing AndAlso col.AliasInfo IsNot Nothing Then
 								defaultOrderByItem.AliasInfo = New IdentifierAliasInfo()
 								defaultOrderByItem.AliasInfo.CurrentColumnAlias = col.AliasInfo.CurrentColumnAlias
@@ -815,7 +815,7 @@ Namespace Data.SqlProvider
 					' columns, or all sortable columns if it has none, to the inner select.
 					' Hashtable.Add throws on a key already present, so each key column can be
 					' added only once.
-					For Each col As SqlBuilderColumnOperation In newDtwowksltn.Items
+					For Each col As SqlBuilderColumnOperation In newInnerSelection.Items
 						If col.Operation = SqlBuilderColumnOperation.OperationType.Average _
 						   OrElse col.Operation = SqlBuilderColumnOperation.OperationType.Count _
 						   OrElse col.Operation = SqlBuilderColumnOperation.OperationType.Max _
@@ -823,22 +823,22 @@ Namespace Data.SqlProvider
 						   OrElse col.Operation = SqlBuilderColumnOperation.OperationType.Sum Then
 
 							Dim w As TableDefinition = col.Column.TableDefinition
-							Dim wkncalcltn As IdentifierAliasInfo
+							Dim innerAliasInfo As IdentifierAliasInfo
 							If col.AliasInfo IsNot Nothing Then
-								wkncalcltn = CType(col.AliasInfo.Clone(), IdentifierAliasInfo)
-								wkncalcltn.CurrentColumnAlias = ""
-								wkncalcltn.ColumnOutputAlias = ""
+								innerAliasInfo = CType(col.AliasInfo.Clone(), IdentifierAliasInfo)
+								innerAliasInfo.CurrentColumnAlias = ""
+								innerAliasInfo.ColumnOutputAlias = ""
 							Else
-								wkncalcltn = New IdentifierAliasInfo(subQueryAlias, "")
+								innerAliasInfo = New IdentifierAliasInfo(subQueryAlias, "")
 							End If
 							If w.IsHasPrimaryKey Then
 								For Each pk As BaseColumn In w.PrimaryKey.Columns
-									hash.Add(pk, wkncalcltn)
+									hash.Add(pk, innerAliasInfo)
 								Next
 							Else
 								For Each tbl As BaseColumn In w.Columns
 									If tbl.IsValuesSortable(Me._AdapterMetaData) Then
-										hash.Add(tbl, wkncalcltn)
+										hash.Add(tbl, innerAliasInfo)
 									End If
 								Next
 							End If
@@ -855,17 +855,17 @@ Namespace Data.SqlProvider
 					' Now physically remove any columns tagged as having a stats function called with
 					' a ColumnType of Star
 					If computeOtherSumColumns.Count > 0 Then
-						For Each opclmn As SqlBuilderColumnOperation In computeOtherSumColumns
-							newDtwowksltn.RemoveColumn(opclmn.Column)
+						For Each starColumn As SqlBuilderColumnOperation In computeOtherSumColumns
+							newInnerSelection.RemoveColumn(starColumn.Column)
 						Next
 					End If
 
 					' Clear the operation type of the working list, and put the correct column name into
 					' the output column
-					For Each col As SqlBuilderColumnOperation In newDtwowksltn.Items
-						Dim opltn As SqlBuilderColumnOperation = newWrkngselctn.GetColumn(col.Column)
-						If opltn IsNot Nothing Then
-							col.AliasInfo.ColumnOutputAlias = opltn.AliasInfo.CurrentColumnAlias
+					For Each col As SqlBuilderColumnOperation In newInnerSelection.Items
+						Dim workingColumn As SqlBuilderColumnOperation = newWorkingSelection.GetColumn(col.Column)
+						If workingColumn IsNot Nothing Then
+							col.AliasInfo.ColumnOutputAlias = workingColumn.AliasInfo.CurrentColumnAlias
 						End If
 						col.Operation = SqlBuilderColumnOperation.OperationType.None
 					Next
@@ -873,37 +873,37 @@ Namespace Data.SqlProvider
 					' For Concommintant Columns for a distinct function we add the statistical columns to
 					' Also add them
 
-					For Each col As SqlBuilderColumnOperation In newDstnctslctn.Items
-						Dim fnd As Boolean = False
-						For Each wrkCol As SqlBuilderColumnOperation In newWrkngselctn.Items
+					For Each col As SqlBuilderColumnOperation In newDistinctSelection.Items
+						Dim found As Boolean = False
+						For Each wrkCol As SqlBuilderColumnOperation In newWorkingSelection.Items
 							If col.Column.ColumnType = wrkCol.Column.ColumnType AndAlso col.Column.InternalName = wrkCol.Column.InternalName AndAlso col.Column.PhysicalTableAlias = wrkCol.Column.PhysicalTableAlias Then
-								fnd = True
+								found = True
 								Exit For
 							End If
 						Next
-						If Not fnd Then
-							Dim wkncalcltn As IdentifierAliasInfo
+						If Not found Then
+							Dim innerAliasInfo As IdentifierAliasInfo
 
 							If col.AliasInfo Is Nothing Then
-								wkncalcltn = New IdentifierAliasInfo(col.Column.PhysicalTableAlias, "")
+								innerAliasInfo = New IdentifierAliasInfo(col.Column.PhysicalTableAlias, "")
 							Else
-								wkncalcltn = col.AliasInfo
-								wkncalcltn.CurrentColumnAlias = ""
-								wkncalcltn.ColumnOutputAlias = ""
+								innerAliasInfo = col.AliasInfo
+								innerAliasInfo.CurrentColumnAlias = ""
+								innerAliasInfo.ColumnOutputAlias = ""
 							End If
-							newDtwowksltn.AddColumn(col.Column, wkncalcltn, SqlBuilderColumnOperation.OperationType.None)
+							newInnerSelection.AddColumn(col.Column, innerAliasInfo, SqlBuilderColumnOperation.OperationType.None)
 						End If
 					Next
 
-					Dim nme As IDictionaryEnumerator = hash.GetEnumerator
-					Do While nme.MoveNext
+					Dim hashEnumerator As IDictionaryEnumerator = hash.GetEnumerator
+					Do While hashEnumerator.MoveNext
 						' Exclude any columns that the table column is already present.
-						Dim originalColumn As BaseColumn = CType(CType(nme.Key, BaseColumn).Clone(), BaseColumn)
+						Dim originalColumn As BaseColumn = CType(CType(hashEnumerator.Key, BaseColumn).Clone(), BaseColumn)
 						originalColumn.Number = originalColumn.Number + Short.Parse("1")
 						Dim match As Boolean = False
-						For Each col As SqlBuilderColumnOperation In newDtwowksltn.Items
+						For Each col As SqlBuilderColumnOperation In newInnerSelection.Items
 							If originalColumn.ColumnType = col.Column.ColumnType AndAlso originalColumn.InternalName = col.Column.InternalName Then
-								If nme.Value Is Nothing AndAlso col.AliasInfo Is Nothing Then
+								If hashEnumerator.Value Is Nothing AndAlso col.AliasInfo Is Nothing Then
 									' Matching when a primary key column and the table is present with no alias with matches that column
 									If originalColumn.PhysicalTableAlias = col.Column.PhysicalTableAlias Then
 										match = True
@@ -911,17 +911,17 @@ Namespace Data.SqlProvider
 									Else
 										Continue For
 									End If
-								ElseIf Not (Not nme.Value Is Nothing And col.AliasInfo Is Nothing) Then
+								ElseIf Not (Not hashEnumerator.Value Is Nothing And col.AliasInfo Is Nothing) Then
 									' to match it, both must be null or neither
-									If nme.Value Is Nothing _
+									If hashEnumerator.Value Is Nothing _
 									 AndAlso Not col.AliasInfo Is Nothing Then
 										Continue For
 									End If
-									If (CType(nme.Value, IdentifierAliasInfo).CurrentTableAlias = col.AliasInfo.CurrentTableAlias _
+									If (CType(hashEnumerator.Value, IdentifierAliasInfo).CurrentTableAlias = col.AliasInfo.CurrentTableAlias _
 									AndAlso Not String.IsNullOrEmpty(col.AliasInfo.CurrentTableAlias)) Then
 										match = True
 										Exit For
-									ElseIf CType(nme.Value, IdentifierAliasInfo).CurrentTableAlias _
+									ElseIf CType(hashEnumerator.Value, IdentifierAliasInfo).CurrentTableAlias _
 									 = col.AliasInfo.CurrentTableAlias _
 									 AndAlso String.IsNullOrEmpty(col.AliasInfo.CurrentTableAlias) _
 									 AndAlso originalColumn.PhysicalTableAlias = col.Column.PhysicalTableAlias Then
@@ -936,33 +936,33 @@ Namespace Data.SqlProvider
 						If Not match Then
 							' Add in any other columns needed to compute sums in the multiquery methods.
 							'
-							Dim wkncalcltn As IdentifierAliasInfo
-							If nme.Value IsNot Nothing Then
-								wkncalcltn = CType(nme.Value, IdentifierAliasInfo)
-								wkncalcltn.ColumnOutputAlias = ""
-								wkncalcltn.CurrentColumnAlias = ""
+							Dim innerAliasInfo As IdentifierAliasInfo
+							If hashEnumerator.Value IsNot Nothing Then
+								innerAliasInfo = CType(hashEnumerator.Value, IdentifierAliasInfo)
+								innerAliasInfo.ColumnOutputAlias = ""
+								innerAliasInfo.CurrentColumnAlias = ""
 							Else
-								wkncalcltn = New IdentifierAliasInfo()
-								wkncalcltn.CurrentTableAlias = originalColumn.PhysicalTableAlias
+								innerAliasInfo = New IdentifierAliasInfo()
+								innerAliasInfo.CurrentTableAlias = originalColumn.PhysicalTableAlias
 							End If
-							newDtwowksltn.AddColumn(originalColumn, wkncalcltn, SqlBuilderColumnOperation.OperationType.None)
+							newInnerSelection.AddColumn(originalColumn, innerAliasInfo, SqlBuilderColumnOperation.OperationType.None)
 						End If
-					Loop ' (Dim nme As IDictionaryEnumerator )
+					Loop ' (Dim hashEnumerator As IDictionaryEnumerator )
 
 					' Now assure that the sort criteria are represented in a group by clause
-					For Each bldrClmn As SqlBuilderColumnOperation In newDtwowksltn.Items
-						Dim grByCncltn As String = ""
+					For Each innerColumn As SqlBuilderColumnOperation In newInnerSelection.Items
+						Dim groupByTableAlias As String = ""
 
-						If bldrClmn.AliasInfo IsNot Nothing AndAlso Not String.IsNullOrEmpty(bldrClmn.AliasInfo.CurrentTableAlias) Then
-							grByCncltn = bldrClmn.AliasInfo.CurrentTableAlias
+						If innerColumn.AliasInfo IsNot Nothing AndAlso Not String.IsNullOrEmpty(innerColumn.AliasInfo.CurrentTableAlias) Then
+							groupByTableAlias = innerColumn.AliasInfo.CurrentTableAlias
 						End If
 
-						If passThreeGroupBy.GetColumn(bldrClmn.Column, grByCncltn) Is Nothing Then
-							passThreeGroupBy.AddColumn(bldrClmn.Column, bldrClmn.AliasInfo)
+						If passThreeGroupBy.GetColumn(innerColumn.Column, groupByTableAlias) Is Nothing Then
+							passThreeGroupBy.AddColumn(innerColumn.Column, innerColumn.AliasInfo)
 						End If
 					Next
 
-					selectClauseInner = newDtwowksltn.ToSql(Me.GenArgs, tbls)
+					selectClauseInner = newInnerSelection.ToSql(Me.GenArgs, tbls)
 
 					' Duplicate the columns with the correct aliases.
 					' Zero out the output alias, becuase it is used as a flag later.
@@ -979,11 +979,11 @@ Namespace Data.SqlProvider
 					Next
 				Else
 					' Set the output columns numbers
-					For Each [column] As SqlBuilderColumnOperation In newWrkngselctn.Items
+					For Each [column] As SqlBuilderColumnOperation In newWorkingSelection.Items
 						If [column].AliasInfo Is Nothing Then
-							Dim newcalctn As IdentifierAliasInfo = New IdentifierAliasInfo()
-							newcalctn.ColumnOutputAlias = RDbAdapterUtils.GetColumnAlias(newAnotherAlias)
-							[column].AliasInfo = newcalctn
+							Dim newAliasInfo As IdentifierAliasInfo = New IdentifierAliasInfo()
+							newAliasInfo.ColumnOutputAlias = RDbAdapterUtils.GetColumnAlias(newAnotherAlias)
+							[column].AliasInfo = newAliasInfo
 						Else
 							If [column].AliasInfo.ColumnOutputAlias Is Nothing OrElse [column].AliasInfo.ColumnOutputAlias.Trim() = "" Then
 								[column].AliasInfo.ColumnOutputAlias = RDbAdapterUtils.GetColumnAlias(newAnotherAlias)
@@ -991,24 +991,24 @@ Namespace Data.SqlProvider
 						End If
 					Next
 					If needExpandedKey Then
-						selectClauseInner = newWrkngselctn.ToSql(Me.GenArgsCheckSumInternal, tbls)
+						selectClauseInner = newWorkingSelection.ToSql(Me.GenArgsCheckSumInternal, tbls)
 					Else
-						selectClauseInner = newWrkngselctn.ToSql(Me.GenArgs, tbls)
+						selectClauseInner = newWorkingSelection.ToSql(Me.GenArgs, tbls)
 					End If
 
 					' Now erase any references of the given columns to the select columns
 					' but  substituting the subquery for the view selector from the table.
 					' It must be a base select query.
-					For Each [column] As SqlBuilderColumnOperation In newWrkngselctn.Items
+					For Each [column] As SqlBuilderColumnOperation In newWorkingSelection.Items
 						[column].AliasInfo.CurrentColumnAlias = [column].AliasInfo.ColumnOutputAlias
 						[column].AliasInfo.ColumnOutputAlias = ""
 						[column].AliasInfo.CurrentTableAlias = subQueryAlias
 						[column].Operation = SqlBuilderColumnOperation.OperationType.None
 					Next
 					If needExpandedKey Then
-						selectClauseMiddle = newWrkngselctn.ToSql(Me.GenArgsCheckSumExternal, tbls)
+						selectClauseMiddle = newWorkingSelection.ToSql(Me.GenArgsCheckSumExternal, tbls)
 					Else
-						selectClauseMiddle = newWrkngselctn.ToSql(Me.GenArgs, tbls)
+						selectClauseMiddle = newWorkingSelection.ToSql(Me.GenArgs, tbls)
 					End If
 
 					' Now ask the tables for any group by clause columns
@@ -1016,13 +1016,13 @@ Namespace Data.SqlProvider
 					For Each col As GroupByItem In passThreeGroupBy.Items
 						' Group columns from this table take the working column's table alias, so
 						' the working selection must contain every such group column.
-						Dim col2 As SqlBuilderColumnOperation = newWrkngselctn.GetColumn(col.Column)
+						Dim matchingColumn As SqlBuilderColumnOperation = newWorkingSelection.GetColumn(col.Column)
 						col.AliasInfo = New IdentifierAliasInfo()
 						If Not (String.Equals(col.Column.TableDefinition.TableCodeName, table.TableCodeName, StringComparison.InvariantCultureIgnoreCase)) Then
 							col.AliasInfo.CurrentTableAlias = col.Column.PhysicalTableAlias
 
 						Else
-							col.AliasInfo.CurrentTableAlias = col2.AliasInfo.CurrentTableAlias
+							col.AliasInfo.CurrentTableAlias = matchingColumn.AliasInfo.CurrentTableAlias
 						End If
 
 					Next
@@ -1034,16 +1034,16 @@ Namespace Data.SqlProvider
 				' aliases. This needs every sort column to be in the working selection, which was
 				' ensured above.
 				If Not fromDataSource Then
-					' This selects the actual sort order clause from newWrkngselctn
-					For Each defaultOrderByItem As OrderByItem In newDfltSrtordr.Items
-						Dim col As SqlBuilderColumnOperation = newWrkngselctn.GetColumn(defaultOrderByItem.Column)
+					' This selects the actual sort order clause from newWorkingSelection
+					For Each defaultOrderByItem As OrderByItem In newDefaultSortOrder.Items
+						Dim col As SqlBuilderColumnOperation = newWorkingSelection.GetColumn(defaultOrderByItem.Column)
 						defaultOrderByItem.AliasInfo = New IdentifierAliasInfo()
 						defaultOrderByItem.AliasInfo.CurrentColumnAlias = col.AliasInfo.CurrentColumnAlias
 						defaultOrderByItem.AliasInfo.CurrentTableAlias = col.AliasInfo.CurrentTableAlias
 					Next
 				End If
 
-				fromClauseTmp = newDfltSrtordr.ToSql(Me.GenArgs, tbls)
+				fromClauseTmp = newDefaultSortOrder.ToSql(Me.GenArgs, tbls)
 
 				' If this is not the first record, the sort order is reversed so that the
 				' records before the requested page can be cut off; the rows are turned
@@ -1054,8 +1054,8 @@ Namespace Data.SqlProvider
 					' this reversed order, and the list is reversed back after reading.
 					' fromClauseTmp was rendered before this call, so it keeps the forward order
 					' and whereClauseTmp gets the reversed one.
-					newDfltSrtordr.Reverse()
-					whereClauseTmp = newDfltSrtordr.ToSql(Me.GenArgs, tbls)
+					newDefaultSortOrder.Reverse()
+					whereClauseTmp = newDefaultSortOrder.ToSql(Me.GenArgs, tbls)
 					useReverseSearch = True
 				End If
 
@@ -1072,10 +1072,10 @@ Namespace Data.SqlProvider
 
 				totCnt = pageSize
 				' fromClauseTmp carries the forward ORDER BY and whereClauseTmp the reversed one.
-				' They land in the orderByClause and reversedOrderByClause parameters. pgngQry,
-				' noAliasinWhere and newTmpitem4 are always False here, so the final and middle
+				' They land in the orderByClause and reversedOrderByClause parameters. finalSelectDistinct,
+				' outerSelectDistinct and middleSelectDistinct are always False here, so the final and middle
 				' selects are never marked DISTINCT. Only the inner one follows distinct.
-				query = Me.GeneratePageingQuery(selectClauseOuter, pgngQry, selectClauseInner, distinct, selectClauseMiddle, newTmpitem4, selectClauseTmp, noAliasinWhere, fromClause, whereClause1, groupBySelectClause, fromClauseTmp, whereClauseTmp, tableAlias, totalItems, totCnt, groupByTmp)
+				query = Me.GeneratePageingQuery(selectClauseOuter, finalSelectDistinct, selectClauseInner, distinct, selectClauseMiddle, middleSelectDistinct, selectClauseTmp, outerSelectDistinct, fromClause, whereClause1, groupBySelectClause, fromClauseTmp, whereClauseTmp, tableAlias, totalItems, totCnt, groupByTmp)
 			Else '// subQueryNotNeeded
 
 
@@ -1085,33 +1085,33 @@ Namespace Data.SqlProvider
 				If fromDataSource Then
 					' A data-source call reads back the working selection, which includes the key
 					' columns added for it.
-					newrqstdselctn = newWrkngselctn
+					newRequestedSelection = newWorkingSelection
 				End If
 
 				Dim newGroupBy1 As GroupBy = groupBy
-				Dim newSortOrdr As OrderBy = Nothing
+				Dim newSortOrder As OrderBy = Nothing
 				If sortOrder IsNot Nothing AndAlso sortOrder.Items.Length > 0 Then
-					newSortOrdr = CType(sortOrder.Clone(), OrderBy)
+					newSortOrder = CType(sortOrder.Clone(), OrderBy)
 				End If
 
 				' The single query is distinct if either the requested selection or the distinct
 				' selection asks for it.
-				distinct = newrqstdselctn.IsDistinct Or newDstnctslctn.IsDistinct
+				distinct = newRequestedSelection.IsDistinct Or newDistinctSelection.IsDistinct
 
 				' We need to generate a default sortOrdr for the selection.
 				If Not fromDataSource Then
 					' A default sort is built only from default sort columns that are in the
 					' requested selection. For a distinct query the new order object gets Not
 					' distinct, so it is not locked as read-only.
-					If newSortOrdr Is Nothing OrElse (newSortOrdr.Items.Length = 0 And Not newSortOrdr.IsReadOnly) Then
+					If newSortOrder Is Nothing OrElse (newSortOrder.Items.Length = 0 And Not newSortOrder.IsReadOnly) Then
 						If table.DefaultSort IsNot Nothing AndAlso table.DefaultSort.Items.Length > 0 Then
 							For Each defaultOrderByItem As OrderByItem In table.DefaultSort.Items
-								Dim col As SqlBuilderColumnOperation = newrqstdselctn.GetColumn(defaultOrderByItem.Column)
+								Dim col As SqlBuilderColumnOperation = newRequestedSelection.GetColumn(defaultOrderByItem.Column)
 								If col IsNot Nothing Then
-									If newSortOrdr Is Nothing Then
-										newSortOrdr = New OrderBy(Not distinct, False)
+									If newSortOrder Is Nothing Then
+										newSortOrder = New OrderBy(Not distinct, False)
 									End If
-									newSortOrdr.AddColumn(col.Column, defaultOrderByItem.OrderDirection)
+									newSortOrder.AddColumn(col.Column, defaultOrderByItem.OrderDirection)
 								End If
 							Next
 						End If
@@ -1120,7 +1120,7 @@ Namespace Data.SqlProvider
 				' A page after the first that asks for statistics without a GROUP BY cannot take
 				' its totals from LIMIT on the aggregate itself. So the totals are built from row
 				' ranges in CreateSumNonPagedQuery instead.
-				If c > 1 AndAlso newrqstdselctn.IsHasStatisticsOperations() AndAlso groupBy Is Nothing Then
+				If c > 1 AndAlso newRequestedSelection.IsHasStatisticsOperations() AndAlso groupBy Is Nothing Then
 
 					' We need to perform a two level sub-select to properly handle the operation.
 					Dim selectClause As String = ""
@@ -1136,26 +1136,26 @@ Namespace Data.SqlProvider
 
 					' STEP (1) Create line for Step 1)
 
-					For Each col3 As SqlBuilderColumnOperation In newrqstdselctn.Items
-						Dim tblsCtlLst As New IdentifierAliasInfo
-						tblsCtlLst.CurrentColumnAlias = BaseTable.GetUniqueTableAlias(col3.Column)
-						tblsCtlLst.CurrentTableAlias = subQueryAlias
-						col3.AliasInfo = tblsCtlLst
+					For Each selectedColumn As SqlBuilderColumnOperation In newRequestedSelection.Items
+						Dim columnAliasInfo As New IdentifierAliasInfo
+						columnAliasInfo.CurrentColumnAlias = BaseTable.GetUniqueTableAlias(selectedColumn.Column)
+						columnAliasInfo.CurrentTableAlias = subQueryAlias
+						selectedColumn.AliasInfo = columnAliasInfo
 					Next
 
 					' Project.ToSql cols but with CurrentColumnAlias, and FromTableAlias alternate for aliases are the long
 					' unique table alias
-					selectClause = newrqstdselctn.ToSql(Me.GenArgs, tbls)
+					selectClause = newRequestedSelection.ToSql(Me.GenArgs, tbls)
 
 					' STEP (2)Create line for step 2) (commandText1)
 					' Generates
 					' SELECT max([familyName]) as [xzf_Vendor_Core], max([vendorNumber]) as [xzi_Vendor_Core], [primaryKey]
-					For Each col3 As SqlBuilderColumnOperation In newWrkngselctn.Items
-						Dim numAdAvAl As New IdentifierAliasInfo
-						numAdAvAl.ColumnOutputAlias = BaseTable.GetUniqueTableAlias(col3.Column)
-						col3.AliasInfo = numAdAvAl
+					For Each selectedColumn As SqlBuilderColumnOperation In newWorkingSelection.Items
+						Dim columnAliasInfo As New IdentifierAliasInfo
+						columnAliasInfo.ColumnOutputAlias = BaseTable.GetUniqueTableAlias(selectedColumn.Column)
+						selectedColumn.AliasInfo = columnAliasInfo
 					Next
-					selectClauseCols = newWrkngselctn.ToSql(Me.GenArgs, tbls)
+					selectClauseCols = newWorkingSelection.ToSql(Me.GenArgs, tbls)
 
 					' STEP (3)  Create line for step3)
 					' Generates
@@ -1163,25 +1163,25 @@ Namespace Data.SqlProvider
 					' Notice that the alias info table name here is the outer most alias since we do not refer to the innermost alias
 					' for naming the columns from this selection command.  The alias info column name is the long unique table alias
 					' established above.
-					For Each col4 As SqlBuilderColumnOperation In newWrkngselctn.Items
+					For Each selectedColumn As SqlBuilderColumnOperation In newWorkingSelection.Items
 						' Only numeric columns get Negate. Other types keep their value in the
 						' negated list, so their position in both halves of the UNION stays the
 						' same.
-						If DataTypes.IsTypeCodeNumeric(col4.Column.DbDataSystemType) Then
-							col4.Operation = SqlBuilderColumnOperation.OperationType.Negate
+						If DataTypes.IsTypeCodeNumeric(selectedColumn.Column.DbDataSystemType) Then
+							selectedColumn.Operation = SqlBuilderColumnOperation.OperationType.Negate
 						End If
 					Next
-					orderByClauseCols = newWrkngselctn.ToSql(Me.GenArgs, tbls)
+					orderByClauseCols = newWorkingSelection.ToSql(Me.GenArgs, tbls)
 
 					' STEP (4)  Create line for Step 4)
 					' Generates
 					' SELECT -[familyName], -[vendorNumber], [primaryKey] YES do not show the Count or Max increments here
-					For Each col5 As SqlBuilderColumnOperation In newWrkngselctn.Items
-						col5.AliasInfo.CurrentColumnAlias = Nothing
-						col5.AliasInfo.CurrentTableAlias = Nothing
-						col5.Operation = SqlBuilderColumnOperation.OperationType.None
+					For Each selectedColumn As SqlBuilderColumnOperation In newWorkingSelection.Items
+						selectedColumn.AliasInfo.CurrentColumnAlias = Nothing
+						selectedColumn.AliasInfo.CurrentTableAlias = Nothing
+						selectedColumn.Operation = SqlBuilderColumnOperation.OperationType.None
 					Next
-					commandText = newWrkngselctn.ToSql(Me.GenArgs, tbls)
+					commandText = newWorkingSelection.ToSql(Me.GenArgs, tbls)
 
 					' STEP (5)  create line line for Step 5)
 					fromClause = RDbAdapterUtils.EncodeFromClause(Me.GenArgs, table)
@@ -1205,10 +1205,10 @@ Namespace Data.SqlProvider
 				Else
 					Dim generatedSql As String = ""
 
-					Dim selectClauseOuter_Renamed As String = ""
-					Dim fromClause_Renamed As String = ""
-					Dim groupBySelectClause_Renamed As String = ""
-					Dim orderBySelectClause_Renamed As String = ""
+					Dim onePassSelectClause As String = ""
+					Dim onePassFromClause As String = ""
+					Dim onePassGroupByClause As String = ""
+					Dim onePassOrderByClause As String = ""
 
 					' Turns on row skipping in the reader. This single query always starts at the
 					' first matching row.
@@ -1217,48 +1217,48 @@ Namespace Data.SqlProvider
 					' Need to add aliases so that row data can be retrieved
 					Dim newAnotherAlias As Integer = 1
 
-					For Each col2 As SqlBuilderColumnOperation In newrqstdselctn.Items
-						col2.AliasInfo = New IdentifierAliasInfo()
-						col2.AliasInfo.ColumnOutputAlias = RDbAdapterUtils.GetColumnAlias(newAnotherAlias)
+					For Each requestedColumn As SqlBuilderColumnOperation In newRequestedSelection.Items
+						requestedColumn.AliasInfo = New IdentifierAliasInfo()
+						requestedColumn.AliasInfo.ColumnOutputAlias = RDbAdapterUtils.GetColumnAlias(newAnotherAlias)
 
 						If fromDataSource Then
 							' On a data-source call the alias of the working column is kept, so
 							' the values are returned under the names the data source uses. A
 							' column without an alias is output under its CodeName.
-							Dim orignalSelectItem As SqlBuilderColumnOperation = workingSelection.GetColumn(col2.Column)
+							Dim orignalSelectItem As SqlBuilderColumnOperation = workingSelection.GetColumn(requestedColumn.Column)
 							' Do not set the output aliases if the column is not in the working select selection.
 							' The columns in the order by clause need only be present in the working select list.
 							If orignalSelectItem IsNot Nothing Then
 								If orignalSelectItem.AliasInfo IsNot Nothing Then
-									col2.AliasInfo = CType(orignalSelectItem.AliasInfo.Clone(), IdentifierAliasInfo)
+									requestedColumn.AliasInfo = CType(orignalSelectItem.AliasInfo.Clone(), IdentifierAliasInfo)
 								Else
-									col2.AliasInfo.ColumnOutputAlias = orignalSelectItem.Column.CodeName
+									requestedColumn.AliasInfo.ColumnOutputAlias = orignalSelectItem.Column.CodeName
 								End If
 							End If
 						End If
-					Next ' col2
+					Next ' requestedColumn
 
 					If needExpandedKey Then
-						selectClauseOuter_Renamed = newrqstdselctn.ToSql(Me.GenArgsCheckSumInternal, tbls)
+						onePassSelectClause = newRequestedSelection.ToSql(Me.GenArgsCheckSumInternal, tbls)
 					Else
-						selectClauseOuter_Renamed = newrqstdselctn.ToSql(Me.GenArgs, tbls)
+						onePassSelectClause = newRequestedSelection.ToSql(Me.GenArgs, tbls)
 					End If
 
-					fromClause_Renamed = RDbAdapterUtils.EncodeFromClause(Me.GenArgs, table)
+					onePassFromClause = RDbAdapterUtils.EncodeFromClause(Me.GenArgs, table)
 
 					' The caller's GroupBy is resolved into a new object and is not changed in
 					' place.
 					If newGroupBy1 IsNot Nothing Then
 						newGroupBy1 = CType(newGroupBy1.Resolve(Me.GenArgs, tbls), GroupBy)
-						groupBySelectClause_Renamed = newGroupBy1.ToSql(Me.GenArgs, tbls)
+						onePassGroupByClause = newGroupBy1.ToSql(Me.GenArgs, tbls)
 					End If
 
 					' The new order object gets Not distinct, so a distinct query is not given a
 					' read-only empty sort.
-					If newSortOrdr Is Nothing Then
-						newSortOrdr = New OrderBy(Not distinct, False)
+					If newSortOrder Is Nothing Then
+						newSortOrder = New OrderBy(Not distinct, False)
 					Else
-						newSortOrdr = CType(newSortOrdr.Resolve(Me.GenArgs, tbls), OrderBy)
+						newSortOrder = CType(newSortOrder.Resolve(Me.GenArgs, tbls), OrderBy)
 					End If
 
 					' On a data-source call, sort items that match working columns drop their
@@ -1266,7 +1266,7 @@ Namespace Data.SqlProvider
 					' the select uses.
 					If fromDataSource Then
 						Dim orignalSelectItem As SqlBuilderColumnOperation
-						For Each defaultSortTypeOrderByItem As OrderByItem In newSortOrdr.Items
+						For Each defaultSortTypeOrderByItem As OrderByItem In newSortOrder.Items
 							orignalSelectItem = workingSelection.GetColumn(defaultSortTypeOrderByItem.Column)
 							' Prepare the columns in the order by clause to be present in the working select list.
 							If orignalSelectItem IsNot Nothing Then
@@ -1274,16 +1274,16 @@ Namespace Data.SqlProvider
 								defaultSortTypeOrderByItem.OperationType = orignalSelectItem.Operation
 							End If
 						Next defaultSortTypeOrderByItem
-					ElseIf newrqstdselctn.IsHasStatisticsOperations() Then
+					ElseIf newRequestedSelection.IsHasStatisticsOperations() Then
 
-						Dim newSortOrdrCols As ArrayList = New ArrayList()
+						Dim newSortOrderColumns As ArrayList = New ArrayList()
 						Dim newDfltSrtordrObjs As ArrayList = New ArrayList()
 
 						Dim allColumnsAreStats As Boolean = True
 
 						' allColumnsAreStats stays True only when every requested column carries
 						' an aggregate.
-						For Each requestedSelectItem As SqlBuilderColumnOperation In newrqstdselctn.Items
+						For Each requestedSelectItem As SqlBuilderColumnOperation In newRequestedSelection.Items
 							Select Case requestedSelectItem.Operation
 								Case SqlBuilderColumnOperation.OperationType.Sum, SqlBuilderColumnOperation.OperationType.Count, SqlBuilderColumnOperation.OperationType.Average, SqlBuilderColumnOperation.OperationType.Min, SqlBuilderColumnOperation.OperationType.Max
 									' No action, do not turn off the next flag
@@ -1296,9 +1296,9 @@ Namespace Data.SqlProvider
 						' A sort column in the requested list sorts by that column's aggregate. A
 						' sort column outside it is kept aside only when every requested column is
 						' aggregated.
-						For Each sortOrderItem As OrderByItem In newSortOrdr.Items
+						For Each sortOrderItem As OrderByItem In newSortOrder.Items
 							' get the coressponding column and see if it is inverted.
-							Dim temWorkingSelectionItem As SqlBuilderColumnOperation = newrqstdselctn.GetColumn(sortOrderItem.Column)
+							Dim temWorkingSelectionItem As SqlBuilderColumnOperation = newRequestedSelection.GetColumn(sortOrderItem.Column)
 							' If for some reason the sort column is not in the requested list, then it can not be used.
 							'  In this condition do not update the logic and assume it is a bad sort order to be ignored
 							If Not IsNothing(temWorkingSelectionItem) AndAlso Not IsNothing(temWorkingSelectionItem.AliasInfo) Then
@@ -1306,7 +1306,7 @@ Namespace Data.SqlProvider
 								newDfltSrtordrObjs.Add(sortOrderItem)
 							Else
 								If allColumnsAreStats Then
-									newSortOrdrCols.Add(sortOrderItem)
+									newSortOrderColumns.Add(sortOrderItem)
 								End If
 							End If
 						Next sortOrderItem
@@ -1314,28 +1314,28 @@ Namespace Data.SqlProvider
 
 						' Now take the default order by fields and create a new order by structure
 						' All the columns in this object should already exist in the working columns select list.
-						If newSortOrdrCols.Count > 0 And Not newSortOrdr.IsReadOnly Then
+						If newSortOrderColumns.Count > 0 And Not newSortOrder.IsReadOnly Then
 
 							' we must sort by the statistical function results, since every group by with sort not in the stats descriptiion
 							' can be said to be trivially there between max and min of the group.
 
-							newSortOrdr.RemoveAllColumns()
+							newSortOrder.RemoveAllColumns()
 							' Only the removal above is certain here. The caller's sort columns
 							' are added back only if this count test holds.
 							If newDfltSrtordrObjs.Count > 0 Then
 								For Each sorter As OrderByItem In newDfltSrtordrObjs
-									newSortOrdr.AddOrderByItem(sorter)
+									newSortOrder.AddOrderByItem(sorter)
 								Next sorter
 							End If
 
-						End If ' newDfltSrtordrObjs.Count > 0 And Not newDfltSrtordr.IsReadOnly
+						End If ' newDfltSrtordrObjs.Count > 0 And Not newDefaultSortOrder.IsReadOnly
 					End If ' fromDataSource
 
 					' The order is rendered after all changes to the items above, so the SQL shows
 					' their final operations.
-					orderBySelectClause_Renamed = newSortOrdr.ToSql(Me.GenArgs, tbls)
+					onePassOrderByClause = newSortOrder.ToSql(Me.GenArgs, tbls)
 
-					fromClause_Renamed = RDbAdapterUtils.GenerateJoinedFromClause(fromClause_Renamed, tbls, Me.AdapterMetaData.AdapterType)
+					onePassFromClause = RDbAdapterUtils.GenerateJoinedFromClause(onePassFromClause, tbls, Me.AdapterMetaData.AdapterType)
 
 					Dim pageSize As Integer = Math.Min(totalCount - c + 1, count)
 					totCnt = pageSize
@@ -1345,12 +1345,12 @@ Namespace Data.SqlProvider
 					' 0 the limit is 0, and the query then gets no LIMIT.
 					Dim rowLimit As Integer = c + totCnt - 1
 
-					query = Me.GenerateOnePassRecordValuesQuery(selectClauseOuter_Renamed, _
+					query = Me.GenerateOnePassRecordValuesQuery(onePassSelectClause, _
 					 distinct, _
-					 fromClause_Renamed, _
+					 onePassFromClause, _
 					 whereClause1, _
-					 groupBySelectClause_Renamed, _
-					 orderBySelectClause_Renamed, _
+					 onePassGroupByClause, _
+					 onePassOrderByClause, _
 					 rowLimit)
 				End If
 			End If
@@ -1718,18 +1718,18 @@ Namespace Data.SqlProvider
 				' those changes in the RecordValue. We should use these values in the primary key to
 				' load the newly created row in the controls.
 				If table.IsHasPrimaryKey Then
-					Dim col2 As BaseColumn
+					Dim keyColumn As BaseColumn
 					' Primary key values present in the record are added after the identity
 					' values. A key set by the caller is therefore part of the returned key too.
-					For Each col2 In table.PrimaryKey.Columns
-						Dim colIndex As Integer = table.ColumnList.IndexOf(col2)
+					For Each keyColumn In table.PrimaryKey.Columns
+						Dim colIndex As Integer = table.ColumnList.IndexOf(keyColumn)
 						' The record's values are indexed by the column's position in ColumnList,
 						' so recVal must follow that column order.
 						If Not IsNothing(recVal.ColumnValues(colIndex)) Then
 							If key Is Nothing Then
 								key = New KeyValue()
 							End If
-							key.AddElement(col2, recVal.ColumnValues(colIndex))
+							key.AddElement(keyColumn, recVal.ColumnValues(colIndex))
 						End If
 					Next
 				End If
