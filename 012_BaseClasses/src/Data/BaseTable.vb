@@ -463,9 +463,9 @@ Namespace Data
 								Dim rec As IRecord = CType(Me, IPrimaryKeyTable).GetRecordData(id, False)
 								If Not IsNothing(rec) Then
 									totalItems = 1
-									Dim list1 As ArrayList = New ArrayList(1) 
-									list1.Add(rec)
-									Return list1
+									Dim records As ArrayList = New ArrayList(1) 
+									records.Add(rec)
+									Return records
 								End If
                                 totalItems = 0
                                 Return New ArrayList(0)
@@ -481,9 +481,9 @@ Namespace Data
                                 If Not IsNothing(data) Then
                                     If TraceUtils.IsTraceEnabled() Then TraceUtils.Trace_TransactionCacheAccess(True, "BaseTable.GetRecordList(KeyValue, ...) on " & Me.TableDefinition.Name)
                                     totalItems = 1
-                                    Dim list2 As ArrayList = New ArrayList(1)
-									list2.Add(data)
-									Return list2
+                                    Dim records As ArrayList = New ArrayList(1)
+									records.Add(data)
+									Return records
                                 Else
                                     If TraceUtils.IsTraceEnabled() Then TraceUtils.Trace_TransactionCacheAccess(False, "BaseTable.GetRecordList(KeyValue, ...) on " & Me.TableDefinition.Name)
                                 End If
@@ -516,14 +516,13 @@ Namespace Data
 				Throw New ArgumentNullException("id")
 			End If
 			If id.Count = 1 Then
-				Dim col1 As BaseColumn = Me.TableDefinition.ColumnList.GetByAnyName(id.ColumnName(0))
-				Dim val1 As String = id.ColumnValue(0)
+				Dim col As BaseColumn = Me.TableDefinition.ColumnList.GetByAnyName(id.ColumnName(0))
+				Dim val As String = id.ColumnValue(0)
 				
-				If IsNothing(col1) Then
+				If IsNothing(col) Then
 					Throw New ArgumentOutOfRangeException("id", id, Nothing)
 				End If
-				Dim critPk1 As ColumnValueFilter =  new ColumnValueFilter(col1, val1, BaseFilter.ComparisonOperator.EqualsTo, False)
-				Return critPk1
+				Return new ColumnValueFilter(col, val, BaseFilter.ComparisonOperator.EqualsTo, False)
 			Else 
 				Dim critPK As CompoundFilter = new CompoundFilter(CompoundFilter.CompoundingOperators.And_Operator)
 
@@ -1000,9 +999,9 @@ Namespace Data
 				
                 Dim filter1 As BaseFilter = PrepareFinalFilter(filter)
                
-				Dim tran1 As SqlTransaction = Nothing
+				Dim localTran As SqlTransaction = Nothing
 				Try
-					tran1 = SqlTransaction.GetOrCreateTransaction("BaseTable.GetColumnValues")
+					localTran = SqlTransaction.GetOrCreateTransaction("BaseTable.GetColumnValues")
 					Dim list As ArrayList 
 					If BaseClasses.Configuration.ApplicationSettings.Current.RestfulEnabled Then
 						' Here the offset is pageIndex * pageSize with no clamp. Example: page 2
@@ -1023,7 +1022,7 @@ Namespace Data
 					Next i
 					
 					' The drill-down result is cached only when a transaction existed before the
-					' call. tran1, created here, is not used for caching.
+					' call. localTran, created here, is not used for caching.
 					If Not IsNothing(tran) Then
 						Dim cacheValue As Pair = New Pair(vals, totalItems)
 						tran.CacheDrillDown(cacheKey, cacheValue, False, False)
@@ -1034,8 +1033,8 @@ Namespace Data
 				Catch ex As Exception
 					Throw ex
 				Finally    
-					If Not tran1 Is Nothing Then
-						tran1.Release()
+					If Not localTran Is Nothing Then
+						localTran.Release()
 					End If
 				End Try
 			Finally
@@ -1204,9 +1203,9 @@ Namespace Data
 				' Within a transaction, calling again with the same tempId returns the record
 				' already cached under it instead of creating a new one.
 				key = new RecordCacheHashKey(True, not TypeOf Me is IPrimaryKeyTable, Type.GetType(Me.RecordClassName, False, True), Nothing, tempId)
-				Dim r1 As IRecord = tran.GetCachedRecord( key )
-				If Not IsNothing(r1) Then
-                    Return r1
+				Dim cachedRecord As IRecord = tran.GetCachedRecord( key )
+				If Not IsNothing(cachedRecord) Then
+                    Return cachedRecord
 				End If
 			End If
 
