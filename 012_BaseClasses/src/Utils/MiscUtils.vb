@@ -219,11 +219,11 @@ Namespace Utils
 			End If
 
 			Dim frm As Control
-			Dim frms As New ArrayList
+			Dim containers As New ArrayList
 
-			FindContainedNamingContainers(container, True, frms)
+			FindContainedNamingContainers(container, True, containers)
 
-			For Each frm In frms
+			For Each frm In containers
 				c = frm.FindControl(id)
 				If Not IsNothing(c) Then
 					list.Add(c)
@@ -312,11 +312,11 @@ Namespace Utils
 			End If
 
 			Dim foundControl, c As Control
-			Dim frms As New ArrayList
+			Dim containers As New ArrayList
 
-			FindContainedNamingContainers(parent, True, frms)
+			FindContainedNamingContainers(parent, True, containers)
 
-			For Each c In frms
+			For Each c In containers
 				control = c.FindControl(id)
 				If Not IsNothing(control) AndAlso StringUtils.InvariantEquals(control.ID, id, True) Then
 					foundControl = control
@@ -348,11 +348,11 @@ Namespace Utils
 			Dim list As New System.Collections.Generic.List(Of Control)
 
 			' Declare ArrayList for frm controls
-			Dim frms As New ArrayList
+			Dim containers As New ArrayList
 			' Find all frm controls in the container
-			FindContainedNamingContainers(parent, False, frms)
+			FindContainedNamingContainers(parent, False, containers)
 
-			For Each obj As System.Object In frms
+			For Each obj As System.Object In containers
 				' Meaning that it is frm Type
 				If (obj.GetType.IsSubclassOf(GetType(System.Web.UI.Control))) Then
 					' Find recursively an add controls
@@ -395,14 +395,14 @@ Namespace Utils
 		Public Function FindControlsRecursively(ByVal parent As System.Web.UI.Control) As Control()
 			If (parent Is Nothing) Then Throw New System.ArgumentNullException
 			Dim container As ControlCollection = parent.Controls
-			Dim frms As ArrayList
+			Dim containers As ArrayList
 
 			Dim list As New System.Collections.Generic.List(Of Control)
 
-			frms = New ArrayList
-			FindContainedNamingContainers(parent, False, frms)
+			containers = New ArrayList
+			FindContainedNamingContainers(parent, False, containers)
 
-			For Each obj As System.Object In frms
+			For Each obj As System.Object In containers
 
 				' Meaning that it is frm Type
 				If (obj.GetType.IsSubclassOf(GetType(System.Web.UI.Control))) Then
@@ -1259,17 +1259,17 @@ Namespace Utils
 				End If
 				itms.Add(itm)
 			Next
-			Dim Items1 As System.Collections.Generic.List(Of ListItem) = New System.Collections.Generic.List(Of ListItem)
+			Dim sortedItems As System.Collections.Generic.List(Of ListItem) = New System.Collections.Generic.List(Of ListItem)
 			Dim entry As System.Collections.Generic.KeyValuePair(Of String, System.Collections.Generic.List(Of ListItem))
-			Dim entry1 As ListItem
+			Dim sortedItem As ListItem
 			' Put all sorted value in items 1 array and retuns it
 			For Each entry In list
-				For Each entry1 In entry.Value
-					Items1.Add(entry1)
+				For Each sortedItem In entry.Value
+					sortedItems.Add(sortedItem)
 				Next
 			Next
 
-			Return Items1.ToArray
+			Return sortedItems.ToArray
 
 		End Function
 
@@ -1473,8 +1473,8 @@ Namespace Utils
 			ByVal list As RadioButtonList, ByVal permittedValues As String)
 
 			Dim val As String
-			Dim list1 As ArrayList = ParsePermittedValues(permittedValues)
-			For Each val In list1
+			Dim permittedList As ArrayList = ParsePermittedValues(permittedValues)
+			For Each val In permittedList
 				Dim item As New ListItem(val, val)
 				list.Items.Add(item)
 			Next
@@ -1494,8 +1494,8 @@ Namespace Utils
 			ByVal list As ListBox, ByVal permittedValues As String)
 
 			Dim val As String
-			Dim list1 As ArrayList = ParsePermittedValues(permittedValues)
-			For Each val In list1
+			Dim permittedList As ArrayList = ParsePermittedValues(permittedValues)
+			For Each val In permittedList
 				Dim item As New ListItem(val, val)
 				list.Items.Add(item)
 			Next
@@ -1515,8 +1515,8 @@ Namespace Utils
 			ByVal list As DropDownList, ByVal permittedValues As String)
 
 			Dim val As String
-			Dim list1 As ArrayList = ParsePermittedValues(permittedValues)
-			For Each val In list1
+			Dim permittedList As ArrayList = ParsePermittedValues(permittedValues)
+			For Each val In permittedList
 				Dim item As New ListItem(val, val)
 				list.Items.Add(item)
 			Next
@@ -1619,9 +1619,9 @@ Namespace Utils
 			If IsNothing(cache) Then Throw New System.ArgumentNullException("cache")
 
 			Dim c As New ArrayList
-			Dim enum1 As IDictionaryEnumerator = cache.GetEnumerator()
-			While (enum1.MoveNext)
-				Dim cacheKey As String = CStr(enum1.Key)
+			Dim cacheEnumerator As IDictionaryEnumerator = cache.GetEnumerator()
+			While (cacheEnumerator.MoveNext)
+				Dim cacheKey As String = CStr(cacheEnumerator.Key)
 
 				If StringUtils.InvariantStartsWith(cacheKey, keyPrefix, bIgnoreCase) Then c.Add(cacheKey)
 			End While
@@ -2401,18 +2401,18 @@ Namespace Utils
 
 			Dim b As Boolean = False
 			Dim sd As SqlTypes.SqlDecimal
-			Dim sd1 As SqlTypes.SqlDecimal
+			Dim scaledValue As SqlTypes.SqlDecimal
 			Try
 				sd = New SqlTypes.SqlDecimal(Decimal.Round(o, scale))
-				sd1 = SqlTypes.SqlDecimal.ConvertToPrecScale(sd, precision, scale)
+				scaledValue = SqlTypes.SqlDecimal.ConvertToPrecScale(sd, precision, scale)
 			Catch ex As SqlTypes.SqlTruncateException
 				b = True
 			End Try
-			If (b OrElse SqlTypes.SqlDecimal.Equals(sd, sd1).IsFalse) Then
+			If (b OrElse SqlTypes.SqlDecimal.Equals(sd, scaledValue).IsFalse) Then
 				Throw New System.ArgumentOutOfRangeException("o", o, "value cannot be converted without loss of data")
 			End If
 
-			Return sd1
+			Return scaledValue
 
 		End Function
 
@@ -2863,8 +2863,8 @@ Namespace Utils
 			Try
 			  	Dim ms As MemoryStream
 
-				Dim ms1 As New MemoryStream(binaryData)
-			    Dim newImage As System.Drawing.Image = System.Drawing.Image.FromStream(ms1)
+				Dim inputStream As New MemoryStream(binaryData)
+			    Dim newImage As System.Drawing.Image = System.Drawing.Image.FromStream(inputStream)
 		        Dim height As Integer = newImage.Height
 		        Dim width As Integer = newImage.Width
 				ms = New MemoryStream()
@@ -2874,7 +2874,7 @@ Namespace Utils
 	                Dim returnBytes(ms.Length) As Byte
                 	returnBytes = ms.ToArray
 					newImage.Dispose()
-					ms1.Dispose()
+					inputStream.Dispose()
 					ms.Dispose()
 					Return returnBytes
 				End If
@@ -2895,7 +2895,7 @@ Namespace Utils
 				thumbNailData = returnByte
 				thumbHeightImage.Dispose()
 				newImage.Dispose()
-				ms1.Dispose()
+				inputStream.Dispose()
 				ms.Dispose()
 			Catch ex As Exception
 			End Try
@@ -3099,9 +3099,9 @@ Namespace Utils
 				End If
 			Next
 			listItems.Clear()
-			Dim enum1 As IDictionaryEnumerator = CType(itemsByDisplayText.GetEnumerator(), IDictionaryEnumerator)
-			While (enum1.MoveNext())
-				listItems.Add(DirectCast(enum1.Value, ListItem))
+			Dim itemEnumerator As IDictionaryEnumerator = CType(itemsByDisplayText.GetEnumerator(), IDictionaryEnumerator)
+			While (itemEnumerator.MoveNext())
+				listItems.Add(DirectCast(itemEnumerator.Value, ListItem))
 			End While
 		End Sub
 		#End Region
@@ -3120,9 +3120,9 @@ Namespace Utils
 				sortedList.Add(key, item)
 			Next
 			listItems.Clear()
-			Dim enum1 As IEnumerator = sortedList.GetEnumerator
-			While (enum1.MoveNext())
-				listItems.Add(CType(enum1.Current, KeyValuePair(Of String, ListItem)).Value)
+			Dim itemEnumerator As IEnumerator = sortedList.GetEnumerator
+			While (itemEnumerator.MoveNext())
+				listItems.Add(CType(itemEnumerator.Current, KeyValuePair(Of String, ListItem)).Value)
 			End While
 		End Sub
 		#End Region
