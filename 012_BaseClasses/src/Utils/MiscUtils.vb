@@ -2693,9 +2693,7 @@ Namespace Utils
 			Try
 
 				Dim _eventLogSource As String = "ASP.NET 1.0.3705.288"
-				Dim el1 As New EventLog(EventLog.LogNameFromSourceName(_eventLogSource, ""), ".", _eventLogSource)
-
-				Return el1
+				Return New EventLog(EventLog.LogNameFromSourceName(_eventLogSource, ""), ".", _eventLogSource)
 
 			Catch ex As Exception
 				Try
