@@ -348,37 +348,37 @@ Public Class SearchFilter
 		Dim qa As String = XmlDataObjectDefinition.DeserializeElementNode(myDocElement, IML_TAG_COLUMN_TABLE_ALIAS)
 		Dim isEnabled As Boolean = CBool(myDocElement.GetAttribute("enabled"))
 
-		Dim newsrchfilt As New SearchFilter()
+		Dim newSearchFilter As New SearchFilter()
 
 		Dim aliasInfo As IdentifierAliasInfo = New IdentifierAliasInfo()
 		aliasInfo.CurrentColumnAlias = al
 		aliasInfo.CurrentTableAlias = qa
 
-		newsrchfilt.AliasInfo = aliasInfo
+		newSearchFilter.AliasInfo = aliasInfo
 
 		' Flags are stored in the fields directly, so loading raises no FilterChanged for them.
 		' CBool reads the "True" and "False" text written by SerializeToXml.
-		newsrchfilt._IsCaseSensitive = CBool(XmlDataObjectDefinition.DeserializeElementNode(myDocElement, IML_IS_CASE_SENSITIVE))
-		newsrchfilt._IsMustStartWith = CBool(XmlDataObjectDefinition.DeserializeElementNode(myDocElement, IML_IS_MUST_START_WITH))
-		newsrchfilt._IsMustEndWith = CBool(XmlDataObjectDefinition.DeserializeElementNode(myDocElement, IML_IS_MUST_END_WITH))
-		newsrchfilt._Enabled = isEnabled
+		newSearchFilter._IsCaseSensitive = CBool(XmlDataObjectDefinition.DeserializeElementNode(myDocElement, IML_IS_CASE_SENSITIVE))
+		newSearchFilter._IsMustStartWith = CBool(XmlDataObjectDefinition.DeserializeElementNode(myDocElement, IML_IS_MUST_START_WITH))
+		newSearchFilter._IsMustEndWith = CBool(XmlDataObjectDefinition.DeserializeElementNode(myDocElement, IML_IS_MUST_END_WITH))
+		newSearchFilter._Enabled = isEnabled
 
 		Dim cols() As BaseColumn = XmlDataObjectDefinition.DeserializeColumnsFromXmlElement(myDocElement.Item("Cols"))
 
 		' Nothing entries are skipped. AddColumn still refuses Clob and Date columns.
-		For Each lst_f As BaseColumn In cols
-			If Not IsNothing(lst_f) Then
-				newsrchfilt.AddColumn(lst_f)
+		For Each searchColumn As BaseColumn In cols
+			If Not IsNothing(searchColumn) Then
+				newSearchFilter.AddColumn(searchColumn)
 			End If
 		Next
 
 		Dim searchstrings() As String = XmlDataObjectDefinition.DeserializeStringsFromXmlElement(myDocElement, IML_TAG_SEARCH_STRINGS, IML_TAG_SEARCH_STRING)
 
-		For Each srchstr As String In searchstrings
-			newsrchfilt.AddSearchStr(srchstr)
+		For Each searchString As String In searchstrings
+			newSearchFilter.AddSearchStr(searchString)
 		Next
 
-		Return newsrchfilt
+		Return newSearchFilter
 
 	End Function
 

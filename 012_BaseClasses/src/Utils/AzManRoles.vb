@@ -70,16 +70,16 @@ Public Class AzManRoles
                 Dim domSeparatorChars() As Char = {"."c}
 
                 If userName.Contains("@") Then
-                    Dim arr1() As String = userName.Split(nameSeparatorChars, StringSplitOptions.RemoveEmptyEntries)
-                    Dim arr2() As String = arr1(1).ToLower().Split(domSeparatorChars, StringSplitOptions.RemoveEmptyEntries)
+                    Dim nameParts() As String = userName.Split(nameSeparatorChars, StringSplitOptions.RemoveEmptyEntries)
+                    Dim domainParts() As String = nameParts(1).ToLower().Split(domSeparatorChars, StringSplitOptions.RemoveEmptyEntries)
 
-                    Select Case arr2.Length - 2
+                    Select Case domainParts.Length - 2
                         Case -2
                         Case -1
-                            specifiedUserRoles.Add(arr2(0))
+                            specifiedUserRoles.Add(domainParts(0))
                         Case Else
-                            For i As Integer = 0 To arr2.Length - 2
-                                specifiedUserRoles.Add(arr2(i))
+                            For i As Integer = 0 To domainParts.Length - 2
+                                specifiedUserRoles.Add(domainParts(i))
                             Next
                     End Select
                 ElseIf userName.Contains("/") Or userName.Contains("\") Then
@@ -92,9 +92,9 @@ Public Class AzManRoles
             Dim userRoles As String = SecurityControls.GetCurrentUserRoles()
             If (userRoles Is Nothing OrElse userRoles.Trim() = "") Then
                 Dim x = ""
-                For Each str1 As String In specifiedUserRoles
+                For Each domainRole As String In specifiedUserRoles
                     ' Each entry gets a leading ";". Domains {"corp"} give ";corp\NOT_ANONYMOUS".
-                    x = x & ";" & str1 & "\NOT_ANONYMOUS"
+                    x = x & ";" & domainRole & "\NOT_ANONYMOUS"
                 Next
                 userRoles = x
             End If
@@ -137,17 +137,17 @@ Public Class AzManRoles
             ' if you need to specify any roles for not_anonymous, 
             ' use: <domain>\NOT_ANONYMOUS (exactly in this format, with the '\NOT_ANONYMOUS' part at the end)
             ' if the domain is unknown, set the domain to "*" (in this case any domain will match, prepend "*\NOT_ANONYMOUS")
-            Dim idx2 As Integer = matchingRoles.IndexOf("ANONYMOUS", StringComparison.InvariantCulture)
+            Dim anonymousIndex As Integer = matchingRoles.IndexOf("ANONYMOUS", StringComparison.InvariantCulture)
             ' every ANONYMOUS that is not part of a NOT_ANONYMOUS grants access
-            While idx2 <> -1
-                ' idx2 < 4 keeps the start index from going negative. Otherwise the four
+            While anonymousIndex <> -1
+                ' anonymousIndex < 4 keeps the start index from going negative. Otherwise the four
                 ' characters before the match are compared with "NOT_". In
                 ' "*\NOT_ANONYMOUS;ANONYMOUS" the first hit is skipped and the second grants
                 ' access.
-                If (idx2 < 4 OrElse String.CompareOrdinal(matchingRoles, idx2 - 4, "NOT_", 0, 4) <> 0) Then
+                If (anonymousIndex < 4 OrElse String.CompareOrdinal(matchingRoles, anonymousIndex - 4, "NOT_", 0, 4) <> 0) Then
                     Return SecurityControls.ValidationResults.Validated_inRole
                 End If
-                idx2 = matchingRoles.IndexOf("ANONYMOUS", idx2 + 1, StringComparison.InvariantCulture)
+                anonymousIndex = matchingRoles.IndexOf("ANONYMOUS", anonymousIndex + 1, StringComparison.InvariantCulture)
             End While
         ElseIf matchingRoles.Contains("ANONYMOUS") Then
             Return SecurityControls.ValidationResults.Validated_inRole

@@ -1277,7 +1277,7 @@ Namespace Data.SqlProvider
 					ElseIf newRequestedSelection.IsHasStatisticsOperations() Then
 
 						Dim newSortOrderColumns As ArrayList = New ArrayList()
-						Dim newDfltSrtordrObjs As ArrayList = New ArrayList()
+						Dim newDefaultSortOrderItems As ArrayList = New ArrayList()
 
 						Dim allColumnsAreStats As Boolean = True
 
@@ -1303,7 +1303,7 @@ Namespace Data.SqlProvider
 							'  In this condition do not update the logic and assume it is a bad sort order to be ignored
 							If Not IsNothing(temWorkingSelectionItem) AndAlso Not IsNothing(temWorkingSelectionItem.AliasInfo) Then
 								sortOrderItem.OperationType = temWorkingSelectionItem.Operation
-								newDfltSrtordrObjs.Add(sortOrderItem)
+								newDefaultSortOrderItems.Add(sortOrderItem)
 							Else
 								If allColumnsAreStats Then
 									newSortOrderColumns.Add(sortOrderItem)
@@ -1322,13 +1322,13 @@ Namespace Data.SqlProvider
 							newSortOrder.RemoveAllColumns()
 							' Only the removal above is certain here. The caller's sort columns
 							' are added back only if this count test holds.
-							If newDfltSrtordrObjs.Count > 0 Then
-								For Each sorter As OrderByItem In newDfltSrtordrObjs
+							If newDefaultSortOrderItems.Count > 0 Then
+								For Each sorter As OrderByItem In newDefaultSortOrderItems
 									newSortOrder.AddOrderByItem(sorter)
 								Next sorter
 							End If
 
-						End If ' newDfltSrtordrObjs.Count > 0 And Not newDefaultSortOrder.IsReadOnly
+						End If ' newDefaultSortOrderItems.Count > 0 And Not newDefaultSortOrder.IsReadOnly
 					End If ' fromDataSource
 
 					' The order is rendered after all changes to the items above, so the SQL shows
