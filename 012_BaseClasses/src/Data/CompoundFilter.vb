@@ -228,45 +228,45 @@ End Function
 
       End If
 
-      Dim t1 As TableJoin
-      For Each t1 In _Joins
+      Dim tJoin As TableJoin
+      For Each tJoin In _Joins
 
-        Dim lid As String = t1.LeftColumn.TableDefinition.TableCodeName
-        If t1.LeftAlias IsNot nothing AndAlso Not String.IsNullOrEmpty(t1.LeftAlias.CurrentTableAlias)
-            lid = t1.LeftAlias.CurrentTableAlias
+        Dim lid As String = tJoin.LeftColumn.TableDefinition.TableCodeName
+        If tJoin.LeftAlias IsNot nothing AndAlso Not String.IsNullOrEmpty(tJoin.LeftAlias.CurrentTableAlias)
+            lid = tJoin.LeftAlias.CurrentTableAlias
         End If
-        Dim rid As String = t1.RightColumn.TableDefinition.TableCodeName
-        If t1.RightAlias IsNot nothing AndAlso Not String.IsNullOrEmpty(t1.RightAlias.CurrentTableAlias)
-            rid = t1.RightAlias.CurrentTableAlias
+        Dim rid As String = tJoin.RightColumn.TableDefinition.TableCodeName
+        If tJoin.RightAlias IsNot nothing AndAlso Not String.IsNullOrEmpty(tJoin.RightAlias.CurrentTableAlias)
+            rid = tJoin.RightAlias.CurrentTableAlias
         End If
         ' The id joins, for each side, the table code name, then the alias or the table code name
         ' again, then the column name, and ends with "_Join_". Orders.CustomerID to Customers.ID
         ' without aliases gives "OrdersOrdersCustomerIDCustomersCustomersID_Join_". If that id is
         ' taken, 1, 2 and so on are appended.
-        Dim cjname As String =  t1.LeftColumn.TableDefinition.TableCodeName + lid + t1.LeftColumn.Name + t1.RightColumn.TableDefinition.TableCodeName + rid + t1.RightColumn.Name + "_Join_"
+        Dim cjname As String =  tJoin.LeftColumn.TableDefinition.TableCodeName + lid + tJoin.LeftColumn.Name + tJoin.RightColumn.TableDefinition.TableCodeName + rid + tJoin.RightColumn.Name + "_Join_"
 
-        Dim cjn1 As String = cjname
+        Dim uniqueName As String = cjname
         Dim i As Integer = 1
-        While GetFilter(cjn1) IsNot Nothing AndAlso i < Int32.MaxValue
-        cjn1 = cjname + i.ToString()
+        While GetFilter(uniqueName) IsNot Nothing AndAlso i < Int32.MaxValue
+        uniqueName = cjname + i.ToString()
         i+=1
         End While
 
         If i = Int32.MaxValue - 1 then
-            Throw New InvalidOperationException("This compound filter already contains a filter with" & " the id '" & cjn1 & "'.")
+            Throw New InvalidOperationException("This compound filter already contains a filter with" & " the id '" & uniqueName & "'.")
         End If
 
-        Dim cjf As New ColumnJoinFilter(t1.LeftColumn, t1.RightColumn, t1.JoinOperation, t1.bIsCaseSensitive, t1.JoinType)
+        Dim cjf As New ColumnJoinFilter(tJoin.LeftColumn, tJoin.RightColumn, tJoin.JoinOperation, tJoin.bIsCaseSensitive, tJoin.JoinType)
         ' An alias is passed on only when it has a non-empty current alias.
-        if t1.LeftAlias IsNot nothing AndAlso not string.IsNullOrEmpty(t1.LeftAlias.CurrentTableAlias)
-            cjf.AliasInfo = t1.LeftAlias
+        if tJoin.LeftAlias IsNot nothing AndAlso not string.IsNullOrEmpty(tJoin.LeftAlias.CurrentTableAlias)
+            cjf.AliasInfo = tJoin.LeftAlias
         End If
-        if t1.RightAlias IsNot nothing AndAlso not string.IsNullOrEmpty(t1.RightAlias.CurrentTableAlias)
-            cjf.AliasInfo2 = t1.RightAlias
+        if tJoin.RightAlias IsNot nothing AndAlso not string.IsNullOrEmpty(tJoin.RightAlias.CurrentTableAlias)
+            cjf.AliasInfo2 = tJoin.RightAlias
         End If
 
-        AddFilter(cjn1, cjf)
-        _ColumnJoinFiltersNames.Add(cjn1)
+        AddFilter(uniqueName, cjf)
+        _ColumnJoinFiltersNames.Add(uniqueName)
       Next
 
     End Sub
@@ -352,13 +352,13 @@ End Function
 
         ' Only add those subexpressions that actually have content.
         Dim finalSubexpressions As New ArrayList(subexpressions.Count)
-        Dim thisFilterExpression2 As FilterExpression
-        For Each thisFilterExpression2 In subexpressions
+        Dim subexpression As FilterExpression
+        For Each subexpression In subexpressions
           ' Blank or whitespace-only expressions are dropped, and so are repeats already in the
           ' list.
-          If (Len(Trim(thisFilterExpression2.Expression)) > 0) _
-              AndAlso (Not finalSubexpressions.Contains(thisFilterExpression2)) Then
-            finalSubexpressions.Add(thisFilterExpression2)
+          If (Len(Trim(subexpression.Expression)) > 0) _
+              AndAlso (Not finalSubexpressions.Contains(subexpression)) Then
+            finalSubexpressions.Add(subexpression)
           End If
         Next
 
