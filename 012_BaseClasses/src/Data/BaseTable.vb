@@ -1239,8 +1239,7 @@ Namespace Data
 						' We still run into a caching conflict, because a write/writable
 						' record with identical data values.
 						Try
-							Dim inCache As ICacheableRecord = CType(tran.GetCachedRecord(key), ICacheableRecord)
-							Return inCache
+							Return CType(tran.GetCachedRecord(key), ICacheableRecord)
 						Finally
 							' reset TempRecord r to an invalid record.
 							r.RecordValue = Nothing
@@ -1296,8 +1295,7 @@ Namespace Data
 		Public Function PrepareFinalFilter( ByVal filter As BaseFilter) As BaseFilter
 			Dim combinedFilter As BaseFilter = BaseFilter.CombineFilters(CompoundFilter.CompoundingOperators.And_Operator ,Me.InnerFilter ,filter )
 			If Not IsNothing(combinedFilter) Then
-				Dim resolvedFilter As BaseFilter = combinedFilter.Resolve()
-				Return resolvedFilter
+				Return combinedFilter.Resolve()
 			End If
 			Return Nothing
 		End Function

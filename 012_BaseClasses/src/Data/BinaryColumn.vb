@@ -43,8 +43,7 @@ Namespace Data
     End Function
 
 	Public Overridable Function GetDefaultFileExtension() As String
-		Dim ext As String = "bin"
-		Return ext
+		Return "bin"
 	End Function
 	
 	'

@@ -61,8 +61,7 @@ Namespace Data
 				' Parsing ignores case and also accepts the numeric form, so "timestamp" and "1"
 				' both give Timestamp. Renumbering the enum therefore changes how numeric strings
 				' are read.
-				Dim q As CheckSumMethods = CType(System.Enum.Parse(GetType(CheckSumMethods), s, True), CheckSumMethods)
-				Return q
+				Return CType(System.Enum.Parse(GetType(CheckSumMethods), s, True), CheckSumMethods)
 			Catch ex As System.Exception
 				' Any parse failure is rethrown as ArgumentException, with the original exception
 				' kept as InnerException.
@@ -261,8 +260,7 @@ Namespace Data
 
 			' The input must be the XML form produced by FormatValue. Any other text throws
 			' ArgumentOutOfRangeException.
-			Dim result As CheckSumValue = CheckSumValue.ParseXMLString(s)
-			Return result
+			Return CheckSumValue.ParseXMLString(s)
 
 		End Function
 
@@ -278,8 +276,7 @@ Namespace Data
 			End If
 
 			' The result is the XML form, not the raw Value, so ParseValue can read it back.
-			Dim result As String = val.ToString()
-			Return result
+			Return val.ToString()
 
 		End Function
 

@@ -45,8 +45,7 @@ Namespace Data
     End Function
 
 	Public Overridable Function GetDefaultFileExtension() As String
-		Dim ext As String = "txt"
-		Return ext
+		Return "txt"
 	End Function
 	
     ''
@@ -67,8 +66,7 @@ Namespace Data
         Try
             ' Any other value is stored as its string form.
             Dim sValue As String = value.ToString()
-            Dim returnVal As New ColumnValue(sValue)
-            Return returnVal
+            Return New ColumnValue(sValue)
         Catch
             Return Nothing
         End Try

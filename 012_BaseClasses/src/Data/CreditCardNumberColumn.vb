@@ -156,8 +156,7 @@ Namespace Data
 			Try
 				' Any conversion failure is rethrown with the column's invalid-value message. The
 				' format argument is not consulted.
-				Dim cv As ColumnValue = Me.ConvertToNativeFormat(New ColumnValue(s))
-				Return cv
+				Return Me.ConvertToNativeFormat(New ColumnValue(s))
 			Catch
 				Throw New Exception(RU.GetErrMsg_InvalidColumnValue(Me))
 			End Try

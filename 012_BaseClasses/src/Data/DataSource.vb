@@ -3482,8 +3482,7 @@ _Exit:
             ' quarter's first month is 3 * 2 - 2 = 4.
             Dim quarterNumber As Integer = (d.Month - 1) \ 3 + 1
 
-            Dim result As DateTime = New DateTime(d.Year, 3 * quarterNumber - 2, 1)
-            Return result
+            Return New DateTime(d.Year, 3 * quarterNumber - 2, 1)
         End Function
 
         Private Shared Function StartOfMonth(ByVal valDate As Object) As DateTime

@@ -572,8 +572,7 @@ Namespace Data
 		End Function
 
 		Public Overrides Function GetDefaultFileExtension() As String
-			Dim defaultExtension As String = "jpg"
-			Return defaultExtension
+			Return "jpg"
 		End Function
 
 		' The value is saved in the database as a .NET image with a header (and in ASP.NET we set

@@ -105,8 +105,7 @@ Public Class GeoOrderBy
     Public Overrides Function Clone() As System.Object
         Dim order0 As OrderByItem = CType(Me.orderColumns(0), OrderByItem)
         Dim order1 As OrderByItem = CType(Me.orderColumns(1), OrderByItem)
-        Dim ret As GeoOrderBy = New GeoOrderBy(order0.Column, order1.Column, Me.destLatitude, Me.destLongitude, Me.orderDirection)
-        Return ret
+        Return New GeoOrderBy(order0.Column, order1.Column, Me.destLatitude, Me.destLongitude, Me.orderDirection)
     End Function
 
     Public Overrides Function SerializeToXml(name As String) As XmlElement
@@ -190,8 +189,7 @@ Public Class GeoOrderBy
             Catch ex As Exception
 
             End Try
-            Dim ret As GeoOrderBy = New GeoOrderBy(firstColumn, secondColumn, latitude, longitude, orderDir)
-            Return ret
+            Return New GeoOrderBy(firstColumn, secondColumn, latitude, longitude, orderDir)
         End If
     End Function
 #End Region

@@ -420,9 +420,7 @@ Public Class GroupByItem
         myElement = XmlDataObjectDefinition.MakeXmlElementFromString(myElementStr)
         col = XmlDataObjectDefinition.DeserializeColumnFromXmlElement(myElement("Col"))
 
-        Dim agColumn As New GroupByItem(col)
-
-        Return agColumn
+        Return New GroupByItem(col)
     End Function
 
     Public Function SerializeToXml(name As String) As XmlElement

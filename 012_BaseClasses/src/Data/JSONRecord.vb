@@ -25,8 +25,7 @@ Public Class JSONRecord
 
     Public Function PostRequest(methodName As String, tablename As String) As String
         Try
-            Dim result As String = BaseClasses.Utils.NetUtils.PostRequestForJSONDataSource(Me, methodName, tablename)
-            Return result
+            Return BaseClasses.Utils.NetUtils.PostRequestForJSONDataSource(Me, methodName, tablename)
         Catch ex As Exception
             ' As in JSONTable.PostRequest, only the message of a failure survives.
             Throw New Exception(ex.Message)

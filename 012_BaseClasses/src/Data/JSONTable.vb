@@ -75,8 +75,7 @@ Public Class JSONTable
 
 
         Try
-            Dim result As String = BaseClasses.Utils.NetUtils.PostRequestForJSONDataSource(Me, methodName, tablename)
-            Return result
+            Return BaseClasses.Utils.NetUtils.PostRequestForJSONDataSource(Me, methodName, tablename)
 
         Catch ex As Exception
             ' Any failure is re-thrown as a plain Exception carrying only the message. The

@@ -283,8 +283,7 @@ Namespace Data
             If IsNothing(newValue) Then
                 Return Nothing
             End If
-            Dim result As String = PerformStringOperations(newValue.ToString())
-            Return result
+            Return PerformStringOperations(newValue.ToString())
         End Function
 
         Public Overrides Function ToDatabaseValue(ByVal value As ColumnValue) As Object

@@ -185,8 +185,7 @@ Namespace Data
             End If
 
             gvalue = CType(newValue.Value, Guid)
-            Dim result As String = gvalue.ToString(format)
-            Return result
+            Return gvalue.ToString(format)
         End Function
 
         ''' <summary>

@@ -565,8 +565,7 @@ Namespace Data
             ' The collection is only created by LoadInnerRecords. Before that, any non-null key
             ' fails here.
             If IsNothing(keyToInnerTable) Then Return Nothing
-            Dim innerRecord As IRecord = DirectCast(Me.InnerRecordsCollection.Item(keyToInnerTable), IRecord)
-            Return innerRecord
+            Return DirectCast(Me.InnerRecordsCollection.Item(keyToInnerTable), IRecord)
         End Function
 
         Protected Overridable Function GetInnerRecords(ByVal bReadOnly As Boolean) As IRecord()

@@ -59,9 +59,7 @@ Namespace Data
                 End If
             Next
 
-            Dim keysArray As ForeignKey() = DirectCast(keys.ToArray(GetType(ForeignKey)), ForeignKey())
-
-            Return keysArray
+            Return DirectCast(keys.ToArray(GetType(ForeignKey)), ForeignKey())
         End Function
 
 #End Region

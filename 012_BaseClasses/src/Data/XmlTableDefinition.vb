@@ -213,8 +213,7 @@ Public Class XmlTableDefinition
 
     Public Overridable Function GetTableName() As String
 
-        Dim tableName As String = root(_TABLE_NAME).InnerText
-        Return tableName
+        Return root(_TABLE_NAME).InnerText
     End Function
 
 

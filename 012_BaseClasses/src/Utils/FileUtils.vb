@@ -500,8 +500,7 @@ Namespace Utils
                 Dim sr As StreamReader = Nothing
                 Try
                     sr = File.OpenText(fileName)
-                    Dim result As String = sr.ReadToEnd()
-                    Return result
+                    Return sr.ReadToEnd()
                 Catch ex As Exception
                     ' retry
                     Thread.Sleep(500)

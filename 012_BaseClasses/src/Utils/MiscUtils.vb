@@ -1603,9 +1603,7 @@ Namespace Utils
 			Dim bytes(f.ContentLength) As Byte
 			Dim strm As Stream = f.InputStream
 			Dim streamReader As New StreamReader(strm)
-			Dim textString As String = streamReader.ReadToEnd
-
-			Return textString
+			Return streamReader.ReadToEnd
 		End Function
 
 		''' <summary>
@@ -2446,8 +2444,7 @@ Namespace Utils
 				Return SqlTypes.SqlDouble.Null
 			End If
 			Try
-				Dim sd As SqlTypes.SqlDouble = SqlTypes.SqlDouble.Parse(o)
-				Return sd
+				Return SqlTypes.SqlDouble.Parse(o)
 			Catch ex As System.Exception
 				Throw New System.ArgumentOutOfRangeException("o", o, Nothing)
 			End Try
@@ -2723,8 +2720,7 @@ Namespace Utils
 
 		Private Function GetApplicationEventLog() As EventLog
 
-			Dim el As EventLog = New EventLog("", ".", _eventLogSource)
-			Return el
+			Return New EventLog("", ".", _eventLogSource)
 
 		End Function
 		''' <summary>
@@ -2768,9 +2764,7 @@ Namespace Utils
 		''' </summary>
 		Public Function GetControlNameSeparator() As String
 			
-			Dim value As String = "$"
-			
-			return value
+			Return "$"
 		End Function			
 		#End Region
 		
@@ -2779,9 +2773,7 @@ Namespace Utils
 		#Region "Control Prefix"
 		
 		Public Function GetControlPrefixInUserControl() As String
-			Dim value As String = "_"
-						
-			Return value
+			Return "_"
 		End Function
 		#End Region
 		
@@ -2907,8 +2899,7 @@ Namespace Utils
 			''' </summary>
 			Public Function GetData(ByVal r as IRecord, ByVal f As BaseColumn) As ColumnValue
 				If Not f.IsColumnValueTypeBinary() Then Return Nothing
-				Dim fieldData As ColumnValue = r.GetValue(f)
-				Return fieldData
+				Return r.GetValue(f)
 			End Function
 
 			''' <summary>

@@ -1629,8 +1629,7 @@ Namespace Utils
 				' Json.NET writes each KeyValuePair as {"Key":...,"Value":...}, so the body is an
 				' array of such objects, e.g. [{"Key":"join","Value":""}].
 				Dim rawvalues As String = Newtonsoft.Json.JsonConvert.SerializeObject(values)
-				Dim result As String = PostFinalRequest(rawvalues, methodName, tablename)
-				Return result
+				Return PostFinalRequest(rawvalues, methodName, tablename)
 			Catch ex As Exception
 				Throw New Exception(ex.Message)
 			End Try
@@ -1641,8 +1640,7 @@ Namespace Utils
 				' The string is serialized again as a JSON string literal, so abc goes out as
 				' "abc" with quotes and escapes added.
 				Dim rawvalues As String = Newtonsoft.Json.JsonConvert.SerializeObject(values)
-				Dim result As String = PostFinalRequest(rawvalues, methodName, tablename)
-				Return result
+				Return PostFinalRequest(rawvalues, methodName, tablename)
 			Catch ex As Exception
 				Throw New Exception(ex.Message)
 			End Try

@@ -162,8 +162,7 @@ Namespace Utils
                 Return ""
             End If
 
-            Dim neededRoles As String = requiredRoles.Substring(location1, location2 - location1)
-            Return neededRoles
+            Return requiredRoles.Substring(location1, location2 - location1)
         End Function
 
         ''' <summary>

@@ -489,8 +489,7 @@ Namespace Utils
 					Dim lst As ArrayList = table.GetRecordList(kv, filter, BaseFilter.CreateUserIdFilter(table, userID), Nothing, sortOrder, 0, 1, recCount)
 
 					If recCount > 0 Then
-						Dim rec As IUserIdentityRecord = CType(lst(0), IUserIdentityRecord)
-						Return rec
+						Return CType(lst(0), IUserIdentityRecord)
 					End If
 				Catch ex As Exception
 					Throw
@@ -520,8 +519,7 @@ Namespace Utils
 					Dim lst As ArrayList = table.GetRecordList(kv, filter, BaseFilter.CreateUserNameFilter(table, userName), Nothing, sortOrder, 0, 1, recCount)
 
 					If recCount > 0 Then
-						Dim rec As IUserIdentityRecord = CType(lst(0), IUserIdentityRecord)
-						Return rec
+						Return CType(lst(0), IUserIdentityRecord)
 					End If
 				Catch ex As Exception
 					Throw

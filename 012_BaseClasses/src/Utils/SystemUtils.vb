@@ -825,8 +825,7 @@ Namespace Utils
 
                 arrReturn = uTable.GetRecordList(filter, TheuFilter, Nothing, OrderBy, 0, 1, TotalRecordCount)
                 If TotalRecordCount > 0 Then                                                    ' Return from list if found
-                    Dim uTmpRecord As IUserIdentityRecord = CType(arrReturn(0), IUserIdentityRecord)
-                    Return uTmpRecord
+                    Return CType(arrReturn(0), IUserIdentityRecord)
                 End If
             Catch ex As Exception
                 ' Status of User already set to false
@@ -865,8 +864,7 @@ Namespace Utils
                 End If
 
                 If TotalRecordCount > 0 Then                                                    ' Return from list if found
-                    Dim uTmpRecord As IUserIdentityRecord = CType(arrReturn(0), IUserIdentityRecord)
-                    Return uTmpRecord
+                    Return CType(arrReturn(0), IUserIdentityRecord)
                 End If
 
             Catch ex As Exception
@@ -915,8 +913,7 @@ Namespace Utils
 
                 arrReturn = uTable.GetRecordList(filter, BaseFilter.CreateUserAuthenticationFilter(uTable, userName, userPassword), Nothing, OrderBy, 0, 1, TotalRecordCount)
                 If TotalRecordCount > 0 Then
-                    Dim uTmpRecord As IUserIdentityRecord = CType(arrReturn(0), IUserIdentityRecord)
-                    Return uTmpRecord
+                    Return CType(arrReturn(0), IUserIdentityRecord)
                 End If
 
             Catch ex As Exception

@@ -348,8 +348,7 @@ Public Class AspxTextWriter
 	''' </summary>
 	Public Overridable Function GetDirectives() As String()
 		Dim rcol As New ArrayList(Me.Directives.Keys)
-		Dim rv As String() = CType(rcol.ToArray(GetType(String)), String())
-		Return rv
+		Return CType(rcol.ToArray(GetType(String)), String())
 	End Function
 End Class
 End Namespace

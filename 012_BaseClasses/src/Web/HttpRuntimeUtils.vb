@@ -37,8 +37,7 @@ Friend NotInheritable Class HttpRuntimeUtils
 	''' This overload returns the text unformatted, so any braces in it are left as they are.
 	''' </summary>
 	Friend Shared Function FormatResourceString(key As String) As String
-		Dim sRv As String = HttpRuntimeUtils.GetResourceString(key)
-		Return sRv
+		Return HttpRuntimeUtils.GetResourceString(key)
 	End Function
 
 	Friend Shared Function FormatResourceString(key As String, arg0 As String) As String
@@ -77,9 +76,7 @@ Friend NotInheritable Class HttpRuntimeUtils
 
 	Private Shared Function GetResourceString(key As String) As String
 
-		Dim sRv As String = Instance.GetResourceStringFromResourceManager(key)
-
-		Return sRv
+		Return Instance.GetResourceStringFromResourceManager(key)
 	End Function
 
 End Class

@@ -1869,9 +1869,7 @@ Jump:
       ByRef totalCount As Integer) As ArrayList _
       Implements BaseClasses.IRelationalDataAdapter.GetColumnValues
 
-      Dim result As ArrayList = Me.GetRecordValues(table, requestedSelection, workingSelection, distinctSelection, join, filter, groupBy, sortOrder, startIndex, count, totalCount, False)
-
-      Return result
+      Return Me.GetRecordValues(table, requestedSelection, workingSelection, distinctSelection, join, filter, groupBy, sortOrder, startIndex, count, totalCount, False)
     End Function
 
     ''' <summary>

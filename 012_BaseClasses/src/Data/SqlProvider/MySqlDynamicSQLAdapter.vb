@@ -1454,9 +1454,7 @@ Namespace Data.SqlProvider
 
 			' Column values are always read with fromDataSource False, so the default table sort
 			' is used when the caller gives none.
-			Dim Values As ArrayList = GetRecordValues(table, requestedSelection, workingSelection, distinctSelection, join, filter, groupBy, sortOrder, startIndex, count, totalCount, False)
-
-			Return Values
+			Return GetRecordValues(table, requestedSelection, workingSelection, distinctSelection, join, filter, groupBy, sortOrder, startIndex, count, totalCount, False)
 		End Function
 
 

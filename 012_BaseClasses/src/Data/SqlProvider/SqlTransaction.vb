@@ -878,9 +878,7 @@ Public Class SqlTransaction
         sb.Append(Environment.NewLine)
         sb.Append(pageSize)
 
-        Dim hashkey As String = sb.ToString()
-
-        Return hashkey
+        Return sb.ToString()
     End Function
 
     ''' <summary>

@@ -170,9 +170,7 @@ Public NotInheritable Class ViewStateUtils
 			Throw New ArgumentNullException("key")
 		End If
 
-		Dim viewState As Object = c.Get(key)
-
-		Return viewState
+		Return c.Get(key)
 	End Function
 
 	''' <summary>
@@ -224,8 +222,7 @@ Public NotInheritable Class ViewStateUtils
 	''' <param name="p"></param>
 	''' <param name="key"></param>
 	Public Shared Function LoadViewStateFromSession(ByVal p As Page, ByVal key As String) As Object
-		Dim viewState As Object = LoadViewStateFromSession(key, p.Session)
-		Return viewState
+		Return LoadViewStateFromSession(key, p.Session)
 	End Function
 
 

@@ -41,8 +41,7 @@ Namespace Web.UI.WebControls
           ' numeric string parses even if it names no member. Any parse failure becomes an
           ' ArgumentException for "s".
           Dim s1 As String = s.Replace(" ", "_")
-          Dim temp As PopupMode = CType([Enum].Parse(GetType(PopupMode), s1, True), PopupMode)
-          Return temp
+          Return CType([Enum].Parse(GetType(PopupMode), s1, True), PopupMode)
         Catch ex As Exception
           Throw New ArgumentException(Resources.RU.GetErrMsg_InvalidEnumValueString(GetType(PopupMode)), "s", ex)
         End Try
