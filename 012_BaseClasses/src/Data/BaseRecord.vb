@@ -726,11 +726,11 @@ Namespace Data
 
             ' We do not simply use _GetInternalValue(key.Element) because unless we iterate
             ' over the columns, we do not know whether we have a null key.
-            Dim kv1 As New KeyValue
+            Dim recordKey As New KeyValue
             Try
                 ' An ArgumentException here and an all-null key both return Nothing, so callers
                 ' cannot tell the two apart.
-                kv1.AddElements(key, Me, True)
+                recordKey.AddElements(key, Me, True)
             Catch ex As ArgumentException
 
                 ' This exception was thrown because we are trying to add an element that has
@@ -738,12 +738,12 @@ Namespace Data
                 Return Nothing
             End Try
 
-            If kv1.IsNull Then
+            If recordKey.IsNull Then
 
                 Return Nothing
             Else
 
-                Return kv1
+                Return recordKey
             End If
         End Function
 
@@ -786,11 +786,11 @@ Namespace Data
 
             ' We do not simply use _GetInternalValue(key.Element) because unless we iterate
             ' over the columns, we do not know whether we have a null key.
-            Dim kv1 As New KeyValue
+            Dim recordKey As New KeyValue
             Try
                 ' As in the foreign key overload, a duplicate element and an all-null key both
                 ' give Nothing.
-                kv1.AddElements(key, Me, True)
+                recordKey.AddElements(key, Me, True)
             Catch ex As ArgumentException
 
                 ' This exception was thrown because we are trying to add an element that has
@@ -798,12 +798,12 @@ Namespace Data
                 Return Nothing
             End Try
 
-            If kv1.IsNull Then
+            If recordKey.IsNull Then
 
                 Return Nothing
             Else
 
-                Return kv1
+                Return recordKey
             End If
         End Function
 
@@ -996,9 +996,9 @@ Namespace Data
 
             ' We do not simply use _GetInternalValue(key.Element) because unless we iterate
             ' over the columns, we do not know whether we have a null key.
-            Dim kv1 As New KeyValue
+            Dim recordKey As New KeyValue
             Try
-                kv1.AddElements(key, Me)
+                recordKey.AddElements(key, Me)
             Catch ex As ArgumentException
 
                 ' This exception was thrown because we are trying to add an element that has
@@ -1006,12 +1006,12 @@ Namespace Data
                 Return Nothing
             End Try
 
-            If kv1.IsNull Then
+            If recordKey.IsNull Then
 
                 Return Nothing
             Else
 
-                Return kv1
+                Return recordKey
             End If
         End Function
 
@@ -1191,11 +1191,11 @@ Namespace Data
                 End If
             Catch ex As Exception
 
-                Dim message1 As String =
+                Dim messageFormat As String =
                     "Error in {0}.GetDefaultID()."
-                Dim message2 As String =
-                    String.Format(message1, Me.GetType().ToString())
-                MiscUtils.LogApplicationEvent(message2 & vbCrLf & ex.ToString(), System.Diagnostics.EventLogEntryType.Error, False)
+                Dim message As String =
+                    String.Format(messageFormat, Me.GetType().ToString())
+                MiscUtils.LogApplicationEvent(message & vbCrLf & ex.ToString(), System.Diagnostics.EventLogEntryType.Error, False)
 
                 Return Nothing
             End Try

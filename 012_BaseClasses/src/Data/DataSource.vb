@@ -2173,12 +2173,12 @@ _Num:
             End If
             Me.LoadData(False, _PageSize, _PageIndex)
             If Not Me._DataSource Is Nothing AndAlso Me._DataSource.Count > 0 Then
-                Dim res0 As String
+                Dim firstText As String
                 Dim resultList As New List(Of String)()
                 Try
                     ' Evaluating row 0 first means a formula that fails there gives a Nothing
                     ' result. A failure on a later row still throws.
-                    res0 = evaluateFormula(composedString, CType(Me._DataSource(0), BaseRecord), format, variables)
+                    firstText = evaluateFormula(composedString, CType(Me._DataSource(0), BaseRecord), format, variables)
                 Catch
                     Return Nothing
                 End Try
@@ -3668,29 +3668,29 @@ _Exit:
 
         'Director on choosing the right format
         Public Function FormatByPagination(ByVal yearFormat As String, ByVal quarterFormat As String, ByVal monthFormat As String, ByVal weekFormat As String, ByVal dayFormat As String) As String
-            Dim _Date1 As Date
+            Dim clusterDate As Date
 
-            _Date1 = DateTime.Now
+            clusterDate = DateTime.Now
             ' Rows past the recorded cluster dates use the current time.
             If _ClusterDate.Length > _EvaluatingDataSourceIndex Then
-                _Date1 = _ClusterDate(_EvaluatingDataSourceIndex)
+                clusterDate = _ClusterDate(_EvaluatingDataSourceIndex)
             End If
 
 
             ' Intervals are matched case-sensitively, and any other value gives the short date.
             Select Case _clusterInterval
                 Case "Year"
-                    Return FormatDate(_Date1, yearFormat)
+                    Return FormatDate(clusterDate, yearFormat)
                 Case "Quarter"
-                    Return FormatDate(_Date1, quarterFormat)
+                    Return FormatDate(clusterDate, quarterFormat)
                 Case "Month"
-                    Return FormatDate(_Date1, monthFormat)
+                    Return FormatDate(clusterDate, monthFormat)
                 Case "Week"
-                    Return FormatDate(_Date1, weekFormat)
+                    Return FormatDate(clusterDate, weekFormat)
                 Case "Day"
-                    Return FormatDate(_Date1, dayFormat)
+                    Return FormatDate(clusterDate, dayFormat)
                 Case Else
-                    Return _Date1.ToShortDateString()
+                    Return clusterDate.ToShortDateString()
             End Select
         End Function
 

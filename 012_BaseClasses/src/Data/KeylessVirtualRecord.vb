@@ -89,20 +89,20 @@ Namespace Data
 				End If
 
 				Dim bc As BaseColumn
-				Dim ov1 As Object
-				Dim ov2 As Object
+				Dim thisValue As Object
+				Dim thatValue As Object
 
 				' Both sides share one definition at this point, so either side's columns will do.
 				For Each bc In that.BaseTable.TableDefinition.Columns
-					ov1 = Me.GetValue(bc).Value
-					ov2 = that.GetValue(bc).Value
+					thisValue = Me.GetValue(bc).Value
+					thatValue = that.GetValue(bc).Value
 					' Two Nothing values match; Nothing against a value does not.
-					If Information.IsNothing(ov1) AndAlso Information.IsNothing(ov2) Then
+					If Information.IsNothing(thisValue) AndAlso Information.IsNothing(thatValue) Then
 						Continue For
 					End If
 					' Uses the value's own Equals, so values of different types, such as Integer 5
 					' and Long 5, do not match.
-					If Not Information.IsNothing(ov1) AndAlso ov1.Equals(ov2) Then
+					If Not Information.IsNothing(thisValue) AndAlso thisValue.Equals(thatValue) Then
 						Continue For
 					End If
 
