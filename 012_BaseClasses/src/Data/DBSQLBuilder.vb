@@ -749,12 +749,12 @@ Public Class OrderBy
     ' The flags are written as "True" or "False", which is what DeSerializeFromXml reads back.
     Dim fk As System.Xml.XmlElement = XmlDataObjectDefinition.MakeXmlElementNode(OrderBy.IML_TAG_EXPAND_FOREIGN_KEY_COLUMNS, CStr(Me.bExpandForeignKeyColums))
     Dim ic As System.Xml.XmlElement = XmlDataObjectDefinition.MakeXmlElementNode(OrderBy.IML_TAG_IS_CASE_SENSITIVE, CStr(Me.bIsCaseInSensitive))
-    Dim scolord As System.Xml.XmlElement = XmlDataObjectDefinition.SerializeOrderColumnsToXmlElement(CType(Me.orderColumns.ToArray(GetType(OrderByItem)), OrderByItem()))
+    Dim orderColumnsElement As System.Xml.XmlElement = XmlDataObjectDefinition.SerializeOrderColumnsToXmlElement(CType(Me.orderColumns.ToArray(GetType(OrderByItem)), OrderByItem()))
 
     myElement.AppendChild(fk)
     myElement.AppendChild(ic)
 
-    myElement.AppendChild(scolord)
+    myElement.AppendChild(orderColumnsElement)
 
     Return myElement
   End Function

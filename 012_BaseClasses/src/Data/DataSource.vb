@@ -794,15 +794,15 @@ Namespace Data
             If (Not IsNothing(OrderByCandidates)) Then
 
                 Dim OBLists As List(Of JOrderBy) = New List(Of JOrderBy)
-                Dim oenume As IDictionaryEnumerator = OrderByCandidates.GetEnumerator()
+                Dim candidateEnumerator As IDictionaryEnumerator = OrderByCandidates.GetEnumerator()
 
-                While oenume.MoveNext
+                While candidateEnumerator.MoveNext
                     Dim oBy As New JOrderBy
-                    oBy.ColumnName = oenume.Key.ToString()
+                    oBy.ColumnName = candidateEnumerator.Key.ToString()
                     ' Directions are sent as enum names through ToString. Hashtable order is
                     ' unspecified, so this list need not follow the order of the
                     ' AddAggregateOrderBy calls.
-                    oBy.OrderDirection = oenume.Value.ToString()
+                    oBy.OrderDirection = candidateEnumerator.Value.ToString()
                     OBLists.Add(oBy)
                 End While
 

@@ -343,7 +343,7 @@ Public Class ParameterValueFilter
 
 		' The remaining values are stored in the fields directly, so they are applied without
 		' raising FilterChanged.
-		Dim newpnvf As New ParameterValueFilter(col, param)
+		Dim newFilter As New ParameterValueFilter(col, param)
 
 		' After reading, AliasInfo is never Nothing, even when both aliases were saved as empty
 		' strings.
@@ -351,20 +351,20 @@ Public Class ParameterValueFilter
 		aliasInfo.CurrentColumnAlias = al
 		aliasInfo.CurrentTableAlias = qa
 
-		newpnvf.AliasInfo = aliasInfo
-		newpnvf._ExpandForeignKey = expFk
-		newpnvf._Enabled = isEnabled
+		newFilter.AliasInfo = aliasInfo
+		newFilter._ExpandForeignKey = expFk
+		newFilter._Enabled = isEnabled
 
 		'' change string to Enum
-		newpnvf._ComparisonOperator = (CType(System.Enum.Parse(GetType(ComparisonOperator), op, False), ComparisonOperator))
+		newFilter._ComparisonOperator = (CType(System.Enum.Parse(GetType(ComparisonOperator), op, False), ComparisonOperator))
 
 		' A missing or blank case-sensitivity element leaves the default False, so XML without
 		' that element still loads.
 		If (Not (caseSens Is Nothing)) AndAlso (caseSens.Trim <> "") Then
-			newpnvf.IsCaseSensitive = Boolean.Parse(caseSens)   ' str rep of bool should be either "true" or "false"
+			newFilter.IsCaseSensitive = Boolean.Parse(caseSens)   ' str rep of bool should be either "true" or "false"
 		End If
 
-		Return newpnvf
+		Return newFilter
 
 	End Function
 

@@ -539,19 +539,19 @@ Namespace Data.SqlProvider
 					col.AliasInfo = newAlias
 				Next
 
-				Dim newcolmn As SqlBuilderColumnOperation
+				Dim workingSelColumn As SqlBuilderColumnOperation
 				' Each requested column is pointed at its working column's output alias inside the
 				' subquery. A data-source call keeps the caller's alias object, so that object is
 				' changed in place.
 				For Each col As SqlBuilderColumnOperation In newRequestedSelection.Items
-					newcolmn = newWorkingSelection.GetColumn(col.Column)
+					workingSelColumn = newWorkingSelection.GetColumn(col.Column)
 					Dim als As IdentifierAliasInfo
 					If fromDataSource Then
 						als = col.AliasInfo
 					Else
 						als = New IdentifierAliasInfo()
 					End If
-					als.CurrentColumnAlias = newcolmn.AliasInfo.ColumnOutputAlias
+					als.CurrentColumnAlias = workingSelColumn.AliasInfo.ColumnOutputAlias
 					als.CurrentTableAlias = subQueryAlias
 					col.AliasInfo = als
 					' With an explicit GROUP BY the requested columns lose their own aggregate,

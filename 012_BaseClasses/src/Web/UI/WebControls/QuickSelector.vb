@@ -92,7 +92,7 @@ Namespace Web.UI.WebControls
     Private Sub ReIniitalize()
 
       Dim maxLength As Integer
-      Dim postbck As String
+      Dim postBackLink As String
 
       'Recreate the list of items and values from the hidden field
       _Text.Value = ""
@@ -116,7 +116,7 @@ Namespace Web.UI.WebControls
 
       'Create Link and text from web control properties
 
-      postbck = Page.ClientScript.GetPostBackClientHyperlink(Me, String.Empty)
+      postBackLink = Page.ClientScript.GetPostBackClientHyperlink(Me, String.Empty)
 
       ' The tooltip keeps the full text, because the link text may be truncated below.
       ToolTip = _Text.Value
