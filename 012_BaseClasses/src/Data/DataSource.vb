@@ -900,13 +900,13 @@ Namespace Data
                 ' Create the column lists that will be used to generate the column selection lists
                 ' used in the SqlBuilder to construct the SQL SELECT command and to build the view table.
                 Dim paginationRequested As Boolean = False
-                If pageIndex > 0 OrElse pageSize < 1073741824 Then
+                If pageIndex > 0 OrElse pageSize < BaseTable.MAX_BATCH_SIZE Then
                     paginationRequested = True
                 End If
 
                 ' maxRecordCount 1073741824= 0x40000000
-                If (pageSize > 1073741824) Then
-                    pageSize = 1073741824
+                If (pageSize > BaseTable.MAX_BATCH_SIZE) Then
+                    pageSize = BaseTable.MAX_BATCH_SIZE
                 End If
                 ' With pageSize 0 this stays pageIndex + 1, which is 1 for index 0. Otherwise it
                 ' is the larger of one page and pageIndex pages: size 20 and index 3 give max(20,
@@ -1250,13 +1250,13 @@ Namespace Data
                 ' Create the column lists that will be used to generate the column selection lists
                 ' used in the SqlBuilder to construct the SQL SELECT command and to build the view table.
                 Dim paginationRequested As Boolean = False
-                If pageIndex > 0 OrElse pageSize < 1073741824 Then
+                If pageIndex > 0 OrElse pageSize < BaseTable.MAX_BATCH_SIZE Then
                     paginationRequested = True
                 End If
 
                 ' maxRecordCount 1073741824= 0x40000000
-                If (pageSize > 1073741824) Then
-                    pageSize = 1073741824
+                If (pageSize > BaseTable.MAX_BATCH_SIZE) Then
+                    pageSize = BaseTable.MAX_BATCH_SIZE
                 End If
                 Dim maxRecordCount As Integer = pageIndex + 1
 

@@ -77,7 +77,7 @@ Namespace Data.SqlProvider
             ' Only start index 0 is allowed, unless count is at least 1073741824, the same row cap
             ' passed to MakeObjects. For example, startIndex 2 with count 10 gives iEndIndex 3 and
             ' throws.
-            If iEndIndex > 1 And count < 1073741824 Then
+            If iEndIndex > 1 And count < BaseTable.MAX_BATCH_SIZE Then
                 Throw New Exception("Export does not support paging.")
             End If
 
@@ -161,7 +161,7 @@ Namespace Data.SqlProvider
 
                 Dim valueList As New ArrayList
                 ' Up to 1073741824 rows are read into memory before any text is produced.
-                RDbAdapterUtils.MakeObjects(finalSelection, rdr, valueList, 1073741824)
+                RDbAdapterUtils.MakeObjects(finalSelection, rdr, valueList, BaseTable.MAX_BATCH_SIZE)
 
                 Dim strSB As New System.Text.StringBuilder
                 Dim rv As RecordValue

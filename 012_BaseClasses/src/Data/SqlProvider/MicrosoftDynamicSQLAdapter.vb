@@ -1933,7 +1933,7 @@ Jump:
       ' A later start is accepted only together with a count of at least 1073741824, and the query
       ' still starts from the first row.
       If requestPageIndex > 1 Then
-        If count < 1073741824 Then
+        If count < BaseTable.MAX_BATCH_SIZE Then
           Throw New NotImplementedException("Export does not currently support paging.")
         End If
       End If
@@ -2290,7 +2290,7 @@ Jump:
 
       ' Only startIndex 0 with a count of at least 1073741824 passes; any smaller count throws,
       ' even on the first page.
-      If requestPageIndex > 1 OrElse count < 1073741824 Then Throw New NotImplementedException("Paging is not supported in DeleteRecords")
+      If requestPageIndex > 1 OrElse count < BaseTable.MAX_BATCH_SIZE Then Throw New NotImplementedException("Paging is not supported in DeleteRecords")
       If sortOrder IsNot Nothing Then Throw New NotImplementedException("Sorting is not supported in DeleteRecords")
 
       ' executing query

@@ -1533,7 +1533,7 @@ Namespace Data.SqlProvider
 
 			' Export accepts paging arguments only when they mean everything: a start of 0, or a
 			' count of at least 1073741824 (2^30).
-			If c > 1 AndAlso count < 1073741824 Then
+			If c > 1 AndAlso count < BaseTable.MAX_BATCH_SIZE Then
 				Throw New NotImplementedException("Export does not currently support paging.")
 			End If
 
@@ -1842,7 +1842,7 @@ Namespace Data.SqlProvider
 			' the subquery, then this should be checked for and handled, somehow gracefully.
 
 			' Paging is not supported if a delete is a query joined though a join with multiplicity.
-			If c > 1 OrElse count < 1073741824 Then
+			If c > 1 OrElse count < BaseTable.MAX_BATCH_SIZE Then
 				' Together with the checks above, this means a delete always needs startIndex 0
 				' and a count of at least 1073741824 (2^30). Any real page is refused before SQL
 				' is built.

@@ -966,7 +966,7 @@ Namespace Data.SqlProvider
             ' An offset is accepted only together with a count of at least 1073741824 (2^30), and
             ' even then it is ignored, because the query has no row range. For example, startIndex
             ' 5 with count 100 throws, while startIndex 0 passes with any count.
-            If pageIndex > 1 And count < 1073741824 Then
+            If pageIndex > 1 And count < BaseTable.MAX_BATCH_SIZE Then
                 Throw New Exception("Export does not support paging.")
             End If
 
@@ -1197,7 +1197,7 @@ Namespace Data.SqlProvider
             ' Only a whole delete is allowed: startIndex must be 0 and count at least 1073741824
             ' (2^30). Together with the checks above, a count of 10 or a startIndex of 1 both
             ' throw before any SQL is built.
-            If (pageIndex > 1 OrElse count < 1073741824) Then
+            If (pageIndex > 1 OrElse count < BaseTable.MAX_BATCH_SIZE) Then
                 Throw New InvalidOperationException("Paging is not supported in DeleteRecords")
             End If
 

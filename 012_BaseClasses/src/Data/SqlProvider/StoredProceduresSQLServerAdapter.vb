@@ -575,7 +575,7 @@ Public Class StoredProceduresSQLServerAdapter
         Dim startRowNumber As Integer = startIndex + 1
         ' An export may start past the first row only when count is at least 1073741824, which is
         ' treated as unlimited. startIndex 0 is always accepted.
-        If startRowNumber > 1 AndAlso count < 1073741824 Then
+        If startRowNumber > 1 AndAlso count < BaseTable.MAX_BATCH_SIZE Then
             Throw New NotImplementedException("Export does not currently support paging.")
         End If
 
