@@ -726,11 +726,11 @@ Namespace Data
 
             ' We do not simply use _GetInternalValue(key.Element) because unless we iterate
             ' over the columns, we do not know whether we have a null key.
-            Dim kv1 As New KeyValue
+            Dim recordKey As New KeyValue
             Try
                 ' An ArgumentException here and an all-null key both return Nothing, so callers
                 ' cannot tell the two apart.
-                kv1.AddElements(key, Me, True)
+                recordKey.AddElements(key, Me, True)
             Catch ex As ArgumentException
 
                 ' This exception was thrown because we are trying to add an element that has
@@ -738,12 +738,12 @@ Namespace Data
                 Return Nothing
             End Try
 
-            If kv1.IsNull Then
+            If recordKey.IsNull Then
 
                 Return Nothing
             Else
 
-                Return kv1
+                Return recordKey
             End If
         End Function
 
@@ -786,11 +786,11 @@ Namespace Data
 
             ' We do not simply use _GetInternalValue(key.Element) because unless we iterate
             ' over the columns, we do not know whether we have a null key.
-            Dim kv1 As New KeyValue
+            Dim recordKey As New KeyValue
             Try
                 ' As in the foreign key overload, a duplicate element and an all-null key both
                 ' give Nothing.
-                kv1.AddElements(key, Me, True)
+                recordKey.AddElements(key, Me, True)
             Catch ex As ArgumentException
 
                 ' This exception was thrown because we are trying to add an element that has
@@ -798,12 +798,12 @@ Namespace Data
                 Return Nothing
             End Try
 
-            If kv1.IsNull Then
+            If recordKey.IsNull Then
 
                 Return Nothing
             Else
 
-                Return kv1
+                Return recordKey
             End If
         End Function
 
@@ -996,9 +996,9 @@ Namespace Data
 
             ' We do not simply use _GetInternalValue(key.Element) because unless we iterate
             ' over the columns, we do not know whether we have a null key.
-            Dim kv1 As New KeyValue
+            Dim recordKey As New KeyValue
             Try
-                kv1.AddElements(key, Me)
+                recordKey.AddElements(key, Me)
             Catch ex As ArgumentException
 
                 ' This exception was thrown because we are trying to add an element that has
@@ -1006,12 +1006,12 @@ Namespace Data
                 Return Nothing
             End Try
 
-            If kv1.IsNull Then
+            If recordKey.IsNull Then
 
                 Return Nothing
             Else
 
-                Return kv1
+                Return recordKey
             End If
         End Function
 
@@ -1191,11 +1191,11 @@ Namespace Data
                 End If
             Catch ex As Exception
 
-                Dim message1 As String =
+                Dim messageFormat As String =
                     "Error in {0}.GetDefaultID()."
-                Dim message2 As String =
-                    String.Format(message1, Me.GetType().ToString())
-                MiscUtils.LogApplicationEvent(message2 & vbCrLf & ex.ToString(), System.Diagnostics.EventLogEntryType.Error, False)
+                Dim message As String =
+                    String.Format(messageFormat, Me.GetType().ToString())
+                MiscUtils.LogApplicationEvent(message & vbCrLf & ex.ToString(), System.Diagnostics.EventLogEntryType.Error, False)
 
                 Return Nothing
             End Try
@@ -1452,10 +1452,7 @@ Namespace Data
 
             ' This is an exact match against the upper-cased prefix, so "fv" is known but "FV:" is
             ' not.
-            Dim inArray As Boolean =
-                (Array.IndexOf(KnownPrefixes, StringUtils.InvariantUCase(prefix)) >= 0)
-
-            Return inArray
+            Return (Array.IndexOf(KnownPrefixes, StringUtils.InvariantUCase(prefix)) >= 0)
         End Function
 
         Private Shared KnownPrefixes() As String _
@@ -1517,15 +1514,11 @@ Namespace Data
                     If TypeOf r Is IPrimaryKeyRecord Then
 
                         ' The record has an ID 
-                        Dim pk As IPrimaryKeyRecord =
-                            CType(r, IPrimaryKeyRecord)
-                        Return pk.GetID()
+                        Return CType(r, IPrimaryKeyRecord).GetID()
                     Else
 
                         ' The record is missing an ID 
-                        Dim errMsg1 As String =
-                            Resources.RU.GetErrMsg(Resources.RU.ErrRes.RecordMissingPK)
-                        Throw New InvalidOperationException(errMsg1)
+                        Throw New InvalidOperationException(Resources.RU.GetErrMsg(Resources.RU.ErrRes.RecordMissingPK))
                     End If
 
                 Case Else
@@ -1556,9 +1549,7 @@ Namespace Data
 
                     If IsNothing(fk) Then
 
-                        Dim errMsg2 As String =
-                            Resources.RU.GetErrMsg_RecordMissingFK(keyName)
-                        Throw New InvalidOperationException(errMsg2)
+                        Throw New InvalidOperationException(Resources.RU.GetErrMsg_RecordMissingFK(keyName))
                     Else
 
                         Return r.GetValue(fk)
@@ -1580,9 +1571,7 @@ Namespace Data
 
                     If IsNothing(col) Then
 
-                        Dim errMsg3 As String =
-                            Resources.RU.GetErrMsg_RecordMissingColumn(colName)
-                        Throw New InvalidOperationException(errMsg3)
+                        Throw New InvalidOperationException(Resources.RU.GetErrMsg_RecordMissingColumn(colName))
                     End If
 
                     Select Case prefix
@@ -1592,25 +1581,17 @@ Namespace Data
 
                             ' FVS and CVS return the formatted string, FDV and CDV return the
                             ' display string, and FV and CV return the ColumnValue itself.
-                            Dim FVSstr As String =
-                                r.GetString(col)
-                            Return FVSstr
+                            Return r.GetString(col)
 
                         Case PREFIX_FDV,
                              PREFIX_FDV2
 
                             ' Warning: This loses access_mode and raw-string information...
-                            Dim cvFDV As ColumnValue =
-                                r.GetValue(col)
-                            Dim str1 As String =
-                                col.ToDisplayString(cvFDV)
-                            Return str1
+                            Return col.ToDisplayString(r.GetValue(col))
 
                         Case Else
 
-                            Dim cv1 As ColumnValue =
-                                r.GetValue(col)
-                            Return cv1
+                            Return r.GetValue(col)
 
                     End Select
 

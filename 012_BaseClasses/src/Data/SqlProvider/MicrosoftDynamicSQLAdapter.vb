@@ -630,7 +630,6 @@ Namespace Data.SqlProvider
         End Select
       Next
 
-      'bug 4576
       ' check if it is a view that added (added join , join status is greater than 0) and 
       ' the working selection has stats, we always need a subquery (outer sql sum/count/avg/min/max)
       If fromDataSource = True And tableJoinList.Count > 0 And hasStatisticsOperations = True Then
@@ -1870,9 +1869,7 @@ Jump:
       ByRef totalCount As Integer) As ArrayList _
       Implements BaseClasses.IRelationalDataAdapter.GetColumnValues
 
-      Dim result As ArrayList = Me.GetRecordValues(table, requestedSelection, workingSelection, distinctSelection, join, filter, groupBy, sortOrder, startIndex, count, totalCount, False)
-
-      Return result
+      Return Me.GetRecordValues(table, requestedSelection, workingSelection, distinctSelection, join, filter, groupBy, sortOrder, startIndex, count, totalCount, False)
     End Function
 
     ''' <summary>
@@ -1936,7 +1933,7 @@ Jump:
       ' A later start is accepted only together with a count of at least 1073741824, and the query
       ' still starts from the first row.
       If requestPageIndex > 1 Then
-        If count < 1073741824 Then
+        If count < BaseTable.MAX_BATCH_SIZE Then
           Throw New NotImplementedException("Export does not currently support paging.")
         End If
       End If
@@ -2293,7 +2290,7 @@ Jump:
 
       ' Only startIndex 0 with a count of at least 1073741824 passes; any smaller count throws,
       ' even on the first page.
-      If requestPageIndex > 1 OrElse count < 1073741824 Then Throw New NotImplementedException("Paging is not supported in DeleteRecords")
+      If requestPageIndex > 1 OrElse count < BaseTable.MAX_BATCH_SIZE Then Throw New NotImplementedException("Paging is not supported in DeleteRecords")
       If sortOrder IsNot Nothing Then Throw New NotImplementedException("Sorting is not supported in DeleteRecords")
 
       ' executing query
