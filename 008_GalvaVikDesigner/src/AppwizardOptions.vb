@@ -573,7 +573,7 @@ Public Class AppwizardOptions
         End If
 
         Dim pt As PropertyTable = CType(prop.Value, PropertyTable)
-        'To fix the bug - 214. apply default settings.
+        'Apply default settings.
         Dim ps As PropertySpec
         For Each ps In pt.Properties
             If (TypeOf ps.Value Is PropertyTable) Then

@@ -1203,7 +1203,6 @@ Public Module SharedUtils
             Dim InstallDir As String = VSKey.GetValue("InstallDir").ToString()
 
             If System.IO.Directory.Exists(InstallDir) Then
-                'Hotfix 77266, a failing case
                 Dim files As String() = New String() {}
                 ' The file count is taken only when a minimum is given. With the default of 0,
                 ' the check always passes once the folder exists. For example, a minimum of 50
