@@ -43,11 +43,11 @@ Public Class ColumnHeaderCell
         cellState = DataGridViewElementStates.Visible
         Dim column As GridColumn = DirectCast(Me.DataGridView, Grid).GetColumn(Me.ColumnIndex)
         If column.Selected Then
-            cellStyle.BackColor = Color.FromArgb(CInt(248), CInt(214), CInt(152))
+            cellStyle.BackColor = Color.FromArgb(248, 214, 152)
         End If
         ' Any selected cell in the column gives its header the same highlight as full selection.
         If column.GetSelectedCell.Count > 0 Then
-            cellStyle.BackColor = Color.FromArgb(CInt(248), CInt(214), CInt(152))
+            cellStyle.BackColor = Color.FromArgb(248, 214, 152)
         End If
         MyBase.Paint(graphics, clipBounds, cellBounds, colIndex, cellState, value, formattedValue, errorText, cellStyle, advancedBorderStyle, paintParts)
 

@@ -213,11 +213,11 @@ Public Class RowHeaderCell
         ' A row is highlighted if it is selected or if any of its cells is selected. Both
         ' cases use the same colour, and the second check overrides nothing.
         If gridRow.Selected Then
-            cellStyle.BackColor = Color.FromArgb(CType(248, Integer), CType(214, Integer), CType(152, Integer))
+            cellStyle.BackColor = Color.FromArgb(248, 214, 152)
         End If
 
         If gridRow.GetSelectedCell().Count > 0 Then
-            cellStyle.BackColor = Color.FromArgb(CType(248, Integer), CType(214, Integer), CType(152, Integer))
+            cellStyle.BackColor = Color.FromArgb(248, 214, 152)
         End If
 
         ' Only the background is painted here and the border after the text. The base class

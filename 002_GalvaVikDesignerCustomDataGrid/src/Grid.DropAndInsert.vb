@@ -132,7 +132,7 @@ Partial Public Class Grid
 
 
                             'setting of drop in extended area
-                            Dim row_ As GridRow = CType(cell.Row, GridRow)
+                            Dim row_ As GridRow = cell.Row
                             'INSERT FOR 'display:none' COLUMN THING.....
                             'explicit 'display:none'
                             'This next part of code is for attaching the existing 'Note: Cell Is Hidden' tag...
@@ -280,7 +280,7 @@ Partial Public Class Grid
 
 
                             'Check for "Hidden" Notes....
-                            Dim row_ As GridRow = CType(cell.Row, GridRow)
+                            Dim row_ As GridRow = cell.Row
                             'INSERT FOR 'display:none' COLUMN THING.....
                             'explicit 'display:none'
                             'This next part of code is for attaching the existing 'Note: Cell Is Hidden' tag...

@@ -208,7 +208,7 @@ Partial Public Class Grid
                 End If
                 SetColumnSelected(selCol.Index, 1)
             ElseIf e.KeyCode = Keys.Down Then
-                Dim c1 As GridColumn = CType(GetSelectedLeftColumn(), GridColumn)
+                Dim c1 As GridColumn = GetSelectedLeftColumn()
                 ' Down leaves column mode: it walks down from row 0 past header cells to the first
                 ' non-header owner. It selects nothing if the column holds only headers.
                 Dim selCell As GridCell = CType(c1.GetCells()(0), GridCell).SpannedBy

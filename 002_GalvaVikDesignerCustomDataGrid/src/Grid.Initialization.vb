@@ -138,7 +138,7 @@ Partial Public Class Grid
                 ' Section header rows are never left selected; the cell one row below in the same
                 ' column is used.
                 If selectedCell.IsSectionHeader Then
-                    selectedCell = CType(Me.GetCell(selectedCell.RowIndex + 1, selectedCell.ColumnIndex), GridCell)
+                    selectedCell = Me.GetCell(selectedCell.RowIndex + 1, selectedCell.ColumnIndex)
                 End If
 
                 Me.SetSpannedCellSelected(selectedCell.ColumnIndex, selectedCell.RowIndex, selectedCell.CellSpan, selectedCell.RowSpan)

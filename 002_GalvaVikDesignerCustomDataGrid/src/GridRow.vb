@@ -75,7 +75,7 @@ Public Class GridRow
         Dim tempRowCtrl As New RowControl
         tempRowCtrl.RowAttributes = attributes
         ' The row keeps the array returned by ClonnedAttributes, not the one passed in.
-        attributes = CType(tempRowCtrl.ClonnedAttributes(), AttributeType())
+        attributes = tempRowCtrl.ClonnedAttributes()
 
         ' With ignoreId the row keeps its current id value, or drops an incoming id if it has
         ' none. This reads the old attributes, so it must run before they are replaced below.
@@ -86,7 +86,7 @@ Public Class GridRow
                 AttributeType.RemoveAttribute(attributes, "id")
             End If
         End If
-        _attributes = CType(attributes, AttributeType())
+        _attributes = attributes
     End Sub
 
     ReadOnly Property Attributes() As AttributeType()
@@ -148,7 +148,7 @@ Public Class GridRow
     Public ReadOnly Property AboveRow() As GridRow
         Get
             If Me.Index > 0 Then
-                Return CType(Me.Grid.GetRow(Me.Index - 1), GridRow)
+                Return Me.Grid.GetRow(Me.Index - 1)
             End If
             Return Nothing
         End Get
@@ -156,7 +156,7 @@ Public Class GridRow
     Public ReadOnly Property BelowRow() As GridRow
         Get
             If Me.Index + 1 < Me.DataGridView.RowCount Then
-                Return CType(Me.Grid.GetRow(Me.Index + 1), GridRow)
+                Return Me.Grid.GetRow(Me.Index + 1)
             End If
             Return Nothing
         End Get

@@ -20,7 +20,7 @@ Public Class CellStyleForm
         Get
             ' Surrounding spaces are dropped, so whitespace-only input comes back as an empty
             ' name.
-            Return CStr(Me.styleTb.Text.Trim())
+            Return Me.styleTb.Text.Trim()
         End Get
     End Property
 

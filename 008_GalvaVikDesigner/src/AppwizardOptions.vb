@@ -473,7 +473,7 @@ Public Class AppwizardOptions
         If ps.Name = "RichTextEditor" Then
             If applyAsDefaultForNewApp Then
                 If ps.ValueList.Contains("FCKEditor") Then
-                    Dim arr() As OptnListItem = CType(CType(ps.ValueDescriptor.Item, ValueList).optionitem, OptnListItem())
+                    Dim arr() As OptnListItem = CType(ps.ValueDescriptor.Item, ValueList).optionitem
                     Dim count As Integer = 0
                     Dim newArr(arr.Length - 1) As OptnListItem
                     For k As Integer = 0 To arr.Length - 1
@@ -502,13 +502,13 @@ Public Class AppwizardOptions
         End If
 
         If (TypeOf (ps.TypeName) Is String) Then
-            opt.datatype = CType(ps.TypeName, String)
+            opt.datatype = ps.TypeName
         Else
             opt.datatype = ps.TypeName.ToString()
         End If
         ' An empty or missing type is stored as System.String, matching the default
         ' AddOptionToTable uses when reading it back.
-        If IsNothing(opt.datatype) OrElse CType(opt.datatype, String) = "" Then
+        If IsNothing(opt.datatype) OrElse opt.datatype = "" Then
             opt.datatype = "System.String"
         End If
         opt.description = ps.Description
@@ -765,7 +765,7 @@ Public Class AppwizardOptions
 
         Dim converterName As String = opt.converter
         Dim typeName As String = opt.datatype
-        If IsNothing(typeName) OrElse CType(typeName, String) = "" Then
+        If IsNothing(typeName) OrElse typeName = "" Then
             typeName = "System.String"
         End If
         Dim defValue As Object = opt.defaultvalue

@@ -221,7 +221,7 @@ Public Class PropertyOptions
         ' A non-string TypeName is stored through ToString. For example, a Type gives its full
         ' name, such as "System.Int32".
         If TypeOf ps.TypeName Is String Then
-            opt.datatype = CType(ps.TypeName, String)
+            opt.datatype = ps.TypeName
         Else
             opt.datatype = ps.TypeName.ToString()
         End If

@@ -38,7 +38,7 @@ Public Class SessionState
 			If (UseHttpContext()) Then
 				Return HttpContext.Current.Session(key)
 			End If
-			Return CType(_collection.Item(key), Object)
+			Return _collection.Item(key)
 		End Get
 		Set(ByVal Value As Object)
 			If (UseHttpContext()) Then
@@ -67,7 +67,7 @@ Public Class SessionState
 				Return HttpContext.Current.Session(nIndex)
 			End If
 			' Here the integer is used as a hashtable key, not as a position.
-			Return CType(_collection.Item(nIndex), Object)
+			Return _collection.Item(nIndex)
 		End Get
 	End Property
 
@@ -87,7 +87,7 @@ Public Class SessionState
 	''' </summary>
 	Public Shared ReadOnly Property ItemAsBoolean(ByVal key As String) As Boolean
 		Get
-			Dim obj As Object = CType(Item(key), Object)
+			Dim obj As Object = Item(key)
 			If IsNothing(obj) Then
 				' A missing key reads as False.
 				Return False
