@@ -458,8 +458,7 @@ Public MustInherit Class BaseMenu
 
         ' Image.FromStream needs its stream to stay open for the lifetime of the image, so the
         ' stream is not closed here.
-        Dim resourceImage As Image = Image.FromStream(inputStream)
-        Return resourceImage
+        Return Image.FromStream(inputStream)
     End Function
 
     ''' <summary>

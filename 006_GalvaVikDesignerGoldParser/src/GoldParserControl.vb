@@ -62,8 +62,7 @@ Public Class GoldAPI2
     Dim SR As StreamReader = Nothing
     Try
       SR = New StreamReader(path, System.Text.Encoding.Default)
-      Dim txt As String = SR.ReadToEnd()
-      Return txt
+      Return SR.ReadToEnd()
     Finally
       If Not IsNothing(SR) Then
         Try

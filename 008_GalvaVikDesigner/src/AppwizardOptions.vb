@@ -99,8 +99,7 @@ Public Class AppwizardOptions
         ' Deep copy by an XML round trip. GetFromString does not run the style merge, but the
         ' merged groups are serialized as children and come back as separate objects in the copy,
         ' so the copy no longer shares them between panels.
-        Dim cloneOptions As AppwizardOptions = AppwizardOptions.GetFromString(AppwizardOptions.SaveToXMLstring(Me))
-        Return cloneOptions
+        Return AppwizardOptions.GetFromString(AppwizardOptions.SaveToXMLstring(Me))
     End Function
 
     ''' <summary>

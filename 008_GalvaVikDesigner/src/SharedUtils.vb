@@ -247,8 +247,7 @@ Public Module SharedUtils
 
             ' Create an instance of StreamReader to read from a file
             sr = New StreamReader(path, System.Text.Encoding.UTF8)
-            Dim content As String = sr.ReadToEnd()
-            Return content
+            Return sr.ReadToEnd()
         Finally
             If Not IsNothing(sr) Then
                 Try
