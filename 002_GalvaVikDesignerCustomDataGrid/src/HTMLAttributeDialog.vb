@@ -358,44 +358,44 @@ Public Class HTMLAttributeDialog
 
     ' HKEY_LOCAL_MACHINE\SOFTWARE\Classes\.htm
     ' HKEY_LOCAL_MACHINE\SOFTWARE\Classes\htmlfile\shell\open\command
-    Dim m As Win32.RegistryKey = Win32.Registry.LocalMachine
+    Dim localMachine As Win32.RegistryKey = Win32.Registry.LocalMachine
 
 
     Try
-      Dim k2 As String = "IExplore.exe"
+      Dim browserCommand As String = "IExplore.exe"
 
-      Dim htmm As Win32.RegistryKey = m.OpenSubKey("Software\Classes\.htm")
-      If Not IsNothing(htmm) Then
+      Dim htmKey As Win32.RegistryKey = localMachine.OpenSubKey("Software\Classes\.htm")
+      If Not IsNothing(htmKey) Then
         ' The key's default value names the file type. "htmlfile" is used when that value is
         ' missing.
-        Dim ht As System.String = CStr(htmm.GetValue("", "htmlfile"))
+        Dim htmlFileType As System.String = CStr(htmKey.GetValue("", "htmlfile"))
 
-        Dim hta As Win32.RegistryKey = m.OpenSubKey("Software\Classes\" & ht)
-        If Not IsNothing(hta) Then
-          Dim h As Win32.RegistryKey = hta.OpenSubKey("shell\open\command")
+        Dim fileTypeKey As Win32.RegistryKey = localMachine.OpenSubKey("Software\Classes\" & htmlFileType)
+        If Not IsNothing(fileTypeKey) Then
+          Dim commandKey As Win32.RegistryKey = fileTypeKey.OpenSubKey("shell\open\command")
 
-          If Not IsNothing(h) Then
-            k2 = CStr(h.GetValue("", "IExplore.exe"))
-            h.Close()
+          If Not IsNothing(commandKey) Then
+            browserCommand = CStr(commandKey.GetValue("", "IExplore.exe"))
+            commandKey.Close()
           End If
-          hta.Close()
+          fileTypeKey.Close()
         End If
 
-        htmm.Close()
+        htmKey.Close()
       End If
 
       'Remove the surrounding quotes
-      k2 = k2.Replace("""", "")
+      browserCommand = browserCommand.Replace("""", "")
       ' Every quote character is stripped, not only outer ones. For example, "C:\B\b.exe" %1
       ' becomes C:\B\b.exe %1.
-      _defaultBrowserCommand = k2
+      _defaultBrowserCommand = browserCommand
 
     Catch ex As System.Exception
       'In case any error occurs, set the default browser to IE
-      Dim k2 As String = "IExplore.exe"
+      Dim browserCommand As String = "IExplore.exe"
       'Remove the surrounding quotes
-      k2 = k2.Replace("""", "")
-      _defaultBrowserCommand = k2
+      browserCommand = browserCommand.Replace("""", "")
+      _defaultBrowserCommand = browserCommand
     End Try
 
     Return _defaultBrowserCommand
@@ -411,23 +411,23 @@ Public Class HTMLAttributeDialog
     Catch ex As Exception
       Try
 
-        Dim k2 As String = GetDefaultBrowserCommand()
+        Dim browserCommand As String = GetDefaultBrowserCommand()
         ' The command is split after ".exe ". For example, C:\B\b.exe -x %1 gives file C:\B\b.exe
         ' and parameter " -x %1". Without a match, the whole string is the file and the parameter
         ' starts empty.
-        Dim i As Integer = k2.ToLower.IndexOf(".exe ")
+        Dim i As Integer = browserCommand.ToLower.IndexOf(".exe ")
         Dim parameter As String = ""
         If i <> -1 Then
-          parameter = k2.Substring(i + 4)
-          k2 = k2.Substring(0, i + 4)
+          parameter = browserCommand.Substring(i + 4)
+          browserCommand = browserCommand.Substring(0, i + 4)
         End If
 
         Dim workingDirectory As String = ""
         Dim fileInfo As System.IO.FileInfo
         ' The working directory is set only when the executable path exists as a file. Otherwise
         ' it stays empty.
-        If System.IO.File.Exists(k2) Then
-          fileInfo = New System.IO.FileInfo(k2)
+        If System.IO.File.Exists(browserCommand) Then
+          fileInfo = New System.IO.FileInfo(browserCommand)
           workingDirectory = fileInfo.DirectoryName
         End If
 
@@ -445,7 +445,7 @@ Public Class HTMLAttributeDialog
         p.StartInfo.UseShellExecute = False
         p.StartInfo.WindowStyle = ProcessWindowStyle.Normal
         p.StartInfo.WorkingDirectory = workingDirectory
-        p.StartInfo.FileName = k2
+        p.StartInfo.FileName = browserCommand
         p.StartInfo.Arguments = parameter
         p.Start()
         ' Dispose frees only this Process object. The started browser keeps running.
