@@ -494,7 +494,7 @@ Partial Public Class Grid
         Dim arrInserted As ArrayList = New ArrayList
         For i As Integer = 0 To numOfRow - 1
             Dim cellsProcessed As Hashtable = New Hashtable
-            Dim x As AttributeType()
+            Dim rowAttributes As AttributeType()
 
             Dim topRow As New GridRow
             ' The flag is only raised when there is no current cell, and it is cleared right
@@ -538,9 +538,9 @@ Partial Public Class Grid
             Dim newRow As GridRow = GetRow(insertIndex)
             ' The new row takes the row control of the row below, with its "id" removed.
             Dim belowRowControl As RowControl = newRow.BelowRow.GetRowControl
-            x = belowRowControl.RowAttributes
-            If AttributeType.HasAttribute(x, "id") Then x = AttributeType.RemoveAttribute(x, "id")
-            belowRowControl.RowAttributes = x
+            rowAttributes = belowRowControl.RowAttributes
+            If AttributeType.HasAttribute(rowAttributes, "id") Then rowAttributes = AttributeType.RemoveAttribute(rowAttributes, "id")
+            belowRowControl.RowAttributes = rowAttributes
             newRow.SetRowControl(belowRowControl)
         Next
         UpdateRowHeaderText()
@@ -597,19 +597,19 @@ Partial Public Class Grid
             Next
 
             Dim newRow As GridRow = GetRow(insertIndex)
-            Dim x As AttributeType()
+            Dim rowAttributes As AttributeType()
             Dim aboveRowControl As RowControl
             ' A section header above gives the default row control with its attributes kept as
             ' they are. Otherwise the control of the row above is used with "id" removed.
             If newRow.AboveRow.IsSectionHeader Then
                 aboveRowControl = newRow.AboveRow.GetDefaultRowControl
-                x = aboveRowControl.RowAttributes
+                rowAttributes = aboveRowControl.RowAttributes
             Else
                 aboveRowControl = newRow.AboveRow.GetRowControl
-                x = aboveRowControl.RowAttributes
-                If AttributeType.HasAttribute(x, "id") Then x = AttributeType.RemoveAttribute(x, "id")
+                rowAttributes = aboveRowControl.RowAttributes
+                If AttributeType.HasAttribute(rowAttributes, "id") Then rowAttributes = AttributeType.RemoveAttribute(rowAttributes, "id")
             End If
-            aboveRowControl.RowAttributes = x
+            aboveRowControl.RowAttributes = rowAttributes
             newRow.SetRowControl(aboveRowControl)
             UpdateRowHeaderText()
         Next
