@@ -88,20 +88,20 @@ Public Class AdvanceDotNetProjectResolver
         End Try
         SyncLock _fileRemoveList
             Dim toBeRemove As Hashtable = New Hashtable
-            Dim enumurator As IDictionaryEnumerator = _fileRemoveList.GetEnumerator
-            While enumurator.MoveNext
+            Dim fileEnumerator As IDictionaryEnumerator = _fileRemoveList.GetEnumerator
+            While fileEnumerator.MoveNext
                 If _stopIntellisenseLoading = True Then
                     Exit While
                 End If
                 Try
-                    Me.SourceProjectContent.Clear(CStr(enumurator.Key))
-                    toBeRemove.Add(enumurator.Key, enumurator.Value)
+                    Me.SourceProjectContent.Clear(CStr(fileEnumerator.Key))
+                    toBeRemove.Add(fileEnumerator.Key, fileEnumerator.Value)
                 Catch
                 End Try
             End While
-            Dim enumurator2 As IDictionaryEnumerator = toBeRemove.GetEnumerator
-            While enumurator2.MoveNext
-                _fileRemoveList.Remove(enumurator2.Key)
+            Dim removedEnumerator As IDictionaryEnumerator = toBeRemove.GetEnumerator
+            While removedEnumerator.MoveNext
+                _fileRemoveList.Remove(removedEnumerator.Key)
             End While
         End SyncLock
         statusbarText(0) = ""
@@ -313,23 +313,23 @@ Public Class AdvanceDotNetProjectResolver
 
     Public Sub LoadSourceFile(ByRef filePaths As Hashtable)
         SyncLock (filePaths)
-            Dim enumurator As IDictionaryEnumerator = filePaths.GetEnumerator
+            Dim fileEnumerator As IDictionaryEnumerator = filePaths.GetEnumerator
             Dim toBeRemove As Hashtable = New Hashtable
-            While enumurator.MoveNext
+            While fileEnumerator.MoveNext
                 If _stopIntellisenseLoading = True Then
                     Exit While
                 End If
-                Me.LoadSourceFile(enumurator.Key)
+                Me.LoadSourceFile(fileEnumerator.Key)
                 Try
-                    If Not toBeRemove.ContainsKey(enumurator.Key) Then
-                        toBeRemove.Add(enumurator.Key, enumurator.Value)
+                    If Not toBeRemove.ContainsKey(fileEnumerator.Key) Then
+                        toBeRemove.Add(fileEnumerator.Key, fileEnumerator.Value)
                     End If
                 Catch
                 End Try
             End While
-            Dim enumurator2 As IDictionaryEnumerator = toBeRemove.GetEnumerator
-            While enumurator2.MoveNext
-                filePaths.Remove(enumurator2.Key)
+            Dim removedEnumerator As IDictionaryEnumerator = toBeRemove.GetEnumerator
+            While removedEnumerator.MoveNext
+                filePaths.Remove(removedEnumerator.Key)
             End While
         End SyncLock
     End Sub
@@ -417,12 +417,12 @@ Public Class AdvanceDotNetProjectResolver
             If e.FullPath.EndsWith(".cs", StringComparison.InvariantCultureIgnoreCase) OrElse e.FullPath.EndsWith(".vb", StringComparison.InvariantCultureIgnoreCase) Then
                 If e.FullPath.StartsWith(_appDir + "\App_Code\Business Layer", StringComparison.InvariantCultureIgnoreCase) OrElse e.FullPath.StartsWith(_appDir + "\App_Code\Data Access Layer", StringComparison.InvariantCultureIgnoreCase) Then
                     Dim add As New AddFileClass(_fileInDataAccessOrBusiness, e.FullPath)
-                    Dim thread2 As New Thread(AddressOf add.Start)
-                    thread2.Start()
+                    Dim addThread As New Thread(AddressOf add.Start)
+                    addThread.Start()
                 ElseIf _tableSize <= 20 Then
                     Dim add As New AddFileClass(_fileNotDataAccessOrBusiness, e.FullPath)
-                    Dim thread2 As New Thread(AddressOf add.Start)
-                    thread2.Start()
+                    Dim addThread As New Thread(AddressOf add.Start)
+                    addThread.Start()
                 End If
             End If
         End If
@@ -513,8 +513,8 @@ Public Class AdvanceDotNetProjectResolver
             If _stopIntellisenseLoading Then
                 If Not _fileRemoveList.ContainsKey(e.FullPath) Then
                     Dim add As New AddFileClass(_fileRemoveList, e.FullPath)
-                    Dim thread2 As New Thread(AddressOf add.Start)
-                    thread2.Start()
+                    Dim addThread As New Thread(AddressOf add.Start)
+                    addThread.Start()
                 End If
             Else
                 Try
