@@ -700,10 +700,10 @@ Public Class ParseControl
     ' Scans forward from the given position and returns the first token yielding a terminal. It
     ' returns Nothing when the position is past the list.
     For myidx = idx - 1 To mycount - 1
-      Dim m As XToken = CType(tokenlist.Item(CInt(myidx)), XToken)
-      Dim m1 As XToken = m.GetTerminal
-      If Not IsNothing(m1) Then
-        Return m1
+      Dim token As XToken = CType(tokenlist.Item(CInt(myidx)), XToken)
+      Dim terminal As XToken = token.GetTerminal
+      If Not IsNothing(terminal) Then
+        Return terminal
       End If
     Next
 
@@ -722,10 +722,10 @@ Public Class ParseControl
     ' Scans backward from the given position using GetTrailer. A position beyond the list returns
     ' Nothing.
     For myidx = idx - 1 To 0 Step -1
-      Dim m As XToken = CType(tokenlist.Item(CInt(myidx)), XToken)
-      Dim m1 As XToken = m.GetTrailer
-      If Not IsNothing(m1) Then
-        Return m1
+      Dim token As XToken = CType(tokenlist.Item(CInt(myidx)), XToken)
+      Dim trailer As XToken = token.GetTrailer
+      If Not IsNothing(trailer) Then
+        Return trailer
       End If
     Next
     Return Nothing
