@@ -360,7 +360,7 @@ Public Class CellEditor
         If Not _replacingCellContent Then UpdateToolbarState()
     End Sub
 
-    Public _invalidStrings() As String = {";", ":", "=", Chr(34), "'", ">", "<"}
+    Public _invalidStrings() As String = {";", ":", "=", ControlChars.Quote, "'", ">", "<"}
     ''' <summary>
     ''' Rejects the input if any listed character appears anywhere in it; empty input passes.
     ''' </summary>
@@ -373,7 +373,7 @@ Public Class CellEditor
         Return True
     End Function
 
-    Private tagRegex As String = "<\w+(\s+\w+\s*=\s*[\w|" + Chr(34) + "|']+)*\s*>"
+    Private tagRegex As String = "<\w+(\s+\w+\s*=\s*[\w|" + ControlChars.Quote + "|']+)*\s*>"
     ''' <summary>
     ''' Returns the tag named tagName only if it wraps the whole html, peeling one outer wrapper per
     ''' recursion. Example: for "span" and &lt;b&gt;&lt;span
@@ -456,7 +456,7 @@ Public Class CellEditor
         Dim styleAttr As String = AttributeType.GetAttributeValue(_attributes, "style")
         ' The cell's style is wrapped in a temporary span so the html path can read it. Returns ""
         ' when there is no cell or no such property.
-        Dim html As String = "<span style=" + Chr(34) + styleAttr + Chr(34) + "></span>"
+        Dim html As String = "<span style=" + ControlChars.Quote + styleAttr + ControlChars.Quote + "></span>"
         Return GetStyleSubAttributeFromHTML("span", subAttrName, html)
     End Function
 
@@ -464,7 +464,7 @@ Public Class CellEditor
     Private Function GetBorderWidthFromCell() As String
         If _cell Is Nothing Then Return ""
         Dim styleAttr As String = AttributeType.GetAttributeValue(_attributes, "style")
-        Dim html As String = "<span style=" + Chr(34) + styleAttr + Chr(34) + "></span>"
+        Dim html As String = "<span style=" + ControlChars.Quote + styleAttr + ControlChars.Quote + "></span>"
         Dim borderWidth As String = GetStyleSubAttributeFromHTML("span", "border-top-width", html)
 
         Dim borderWidthB As String = GetStyleSubAttributeFromHTML("span", "border-bottom-width", html)
@@ -560,10 +560,10 @@ Public Class CellEditor
         Dim html As String = ""
         ' An empty style gives empty html, so a new span is built instead of one with style="".
         If styleAttr <> "" Then
-            html = "<span style=" + Chr(34) + styleAttr + Chr(34) + "></span>"
+            html = "<span style=" + ControlChars.Quote + styleAttr + ControlChars.Quote + "></span>"
         End If
         Dim newHtml As String = UpdateSpanStyleAttribute(prefix, postfix, html)
-        Dim newStyle As String = newHtml.Replace("<span style=" + Chr(34), "").Replace(Chr(34) + "></span>", "")
+        Dim newStyle As String = newHtml.Replace("<span style=" + ControlChars.Quote, "").Replace(ControlChars.Quote + "></span>", "")
         Dim retVal As Boolean = UpdateStyleAttributeOnCell(newStyle)
         If retVal Then
             If updateUndoRedoBuffer Then
@@ -624,7 +624,7 @@ Public Class CellEditor
 
         'If there is no such tag in the current html string, then simply append
         If GetTag("span", html) Is Nothing AndAlso Not postfix = "" Then
-            html = "<span style=" & Chr(34) & prefix & ":" & postfix & Chr(34) & ">" & html & "</span>"
+            html = "<span style=" & ControlChars.Quote & prefix & ":" & postfix & ControlChars.Quote & ">" & html & "</span>"
         Else
 
             'Find the first tag
@@ -810,7 +810,7 @@ Public Class CellEditor
             End If
 
             For Each att As AttributeType In _attributes
-                tooltip += att.Name + "=" + Chr(34) + att.AttributeValue.Replace(":", ": ").Replace(";", ";  ") + Chr(34) + " "
+                tooltip += att.Name + "=" + ControlChars.Quote + att.AttributeValue.Replace(":", ": ").Replace(";", ";  ") + ControlChars.Quote + " "
             Next
             tooltip += ">"
             cellAttributesTextLb.Text = tooltip

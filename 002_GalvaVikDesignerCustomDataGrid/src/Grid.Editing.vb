@@ -545,7 +545,7 @@ Partial Public Class Grid
             Dim bdr As Border = New Border(False)
             ' Values are joined with a space and CRLF, and TrimEnd stops empty values from adding
             ' blank lines. "A", "" and "B" give "A \r\nB".
-            mergedValue += " " & Chr(13) & Chr(10) & cell.StringValue
+            mergedValue += " " & ControlChars.Cr & ControlChars.Lf & cell.StringValue
             mergedValue = mergedValue.TrimEnd()
             cell.Value = ""
             ' The owner also gets SpannedBy = itself, which is what the SpannedBy Is cell checks

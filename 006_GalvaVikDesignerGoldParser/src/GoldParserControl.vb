@@ -28,7 +28,7 @@ Public Class GoldAPI2
   ''' Only spaces and tabs count as blanks. A blank line therefore ends a comment run and splits
   ''' consecutive comments into separate blocks.
   ''' </summary>
-  Private Shared _whiteSpace As Char() = {ChrW(32), ChrW(9)}
+  Private Shared _whiteSpace As Char() = {ChrW(32), ControlChars.Tab}
 
   Public Shared Property GrammarFile() As String
     Get
