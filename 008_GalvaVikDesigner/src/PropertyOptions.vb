@@ -43,8 +43,7 @@ Public Class PropertyOptions
     ''' original.
     ''' </summary>
     Public Function Clone() As PropertyOptions
-        Dim xmlstr As String = PropertyOptions.SaveToXMLstring(Me)
-        Return PropertyOptions.GetFromString(xmlstr)
+        Return PropertyOptions.GetFromString(PropertyOptions.SaveToXMLstring(Me))
     End Function
 
     ''' <summary>
@@ -85,8 +84,7 @@ Public Class PropertyOptions
     ''' Throws if the file cannot be opened or its XML does not fit PropertyOptions.
     ''' </summary>
     Public Shared Function GetFromXML(ByVal path As System.IO.FileInfo) As PropertyOptions
-        Dim _pagetype As Type = GetType(PropertyOptions)
-        Dim serializer As New XmlSerializer(_pagetype)
+        Dim serializer As New XmlSerializer(GetType(PropertyOptions))
         Dim rpageoption As PropertyOptions = Nothing
         Dim reader As System.IO.StreamReader = Nothing
         Try
@@ -102,8 +100,7 @@ Public Class PropertyOptions
     End Function
 
     Public Shared Function GetFromString(ByVal str As String) As PropertyOptions
-        Dim _pagetype As Type = GetType(PropertyOptions)
-        Dim serializer As New XmlSerializer(_pagetype)
+        Dim serializer As New XmlSerializer(GetType(PropertyOptions))
         Dim reader As StringReader = New StringReader(str)
         Dim thisPageOption As PropertyOptions = CType(serializer.Deserialize(reader), PropertyOptions)
         reader.Close()

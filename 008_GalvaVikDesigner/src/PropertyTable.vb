@@ -543,8 +543,7 @@ Public Class PropertyTable
         For Each propnode As XmlNode In xnode
 
             If propnode.Name = piNode.ToString Then
-                Dim retval As String = propnode.InnerText
-                Return (retval)
+                Return propnode.InnerText
             End If
 
         Next

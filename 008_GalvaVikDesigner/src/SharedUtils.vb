@@ -1875,8 +1875,7 @@ Public Module SharedUtils
         If IsNothing(parent) OrElse IsNothing(child) Then
             Return False
         ElseIf Not IsNothing(child.Parent) Then
-            Dim tmp As Windows.Forms.Control = child.Parent
-            If tmp.Equals(parent) Then
+            If child.Parent.Equals(parent) Then
                 Return True
             Else
                 Return IsParentAndChild(parent, child.Parent)
