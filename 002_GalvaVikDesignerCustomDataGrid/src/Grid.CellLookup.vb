@@ -349,30 +349,22 @@ Partial Public Class Grid
 
     ' Returns Cell in the Upper Left Corner of the Selcted Cells
     Public Function GetUpperLeftSelectedCell() As GridCell
-        Dim selectedCells As ArrayList = Me.GetSelectedCells
-
-        Return Me.GetUpperLeftCell(selectedCells)
+        Return Me.GetUpperLeftCell(Me.GetSelectedCells)
     End Function
 
     'Returns Cell in the Upper Right Corner of Selected Cells
     Public Function GetUpperRightSelectedCell() As GridCell
-        Dim selectedCells As ArrayList = Me.GetSelectedCells
-
-        Return Me.GetUpperRightCell(selectedCells)
+        Return Me.GetUpperRightCell(Me.GetSelectedCells)
     End Function
 
     'Returns Cell in the Lower Left Corner of Selected Cells
     Public Function GetLowerLeftSelectedCell() As GridCell
-        Dim selectedCells As ArrayList = Me.GetSelectedCells
-
-        Return Me.GetLowerLeftCell(selectedCells)
+        Return Me.GetLowerLeftCell(Me.GetSelectedCells)
     End Function
 
     'Returns Cell in the Lower Right Corner of Selected Cells
     Public Function GetLowerRightSelectedCell() As GridCell
-        Dim selectedCells As ArrayList = Me.GetSelectedCells
-
-        Return Me.GetLowerRightCell(selectedCells)
+        Return Me.GetLowerRightCell(Me.GetSelectedCells)
     End Function
 
 

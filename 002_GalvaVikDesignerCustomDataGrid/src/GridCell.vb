@@ -657,8 +657,7 @@ Public Class GridCell
 
     Public Function IsSelectedCtrl(ByVal index As Integer) As Boolean
         ' The index must be within the displayed tags.
-        Dim currTag As Parser.Tag = _displayedTags(index)
-        Return _selectedTags.Contains(currTag)
+        Return _selectedTags.Contains(_displayedTags(index))
     End Function
 
     Protected Overrides Sub PaintBorder(ByVal graphics As System.Drawing.Graphics, ByVal clipBounds As System.Drawing.Rectangle, ByVal bounds As System.Drawing.Rectangle, ByVal cellStyle As System.Windows.Forms.DataGridViewCellStyle, ByVal advancedBorderStyle As System.Windows.Forms.DataGridViewAdvancedBorderStyle)
