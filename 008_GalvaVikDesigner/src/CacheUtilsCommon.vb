@@ -12,18 +12,18 @@ Public NotInheritable Class CacheUtilsCommon
     Private Shared ReadOnly Lock As New Object
 
     Public Class CacheManager
-        Private Shared _CM2 As Microsoft.Practices.EnterpriseLibrary.Caching.CacheManager
+        Private Shared _defaultFileCache As Microsoft.Practices.EnterpriseLibrary.Caching.CacheManager
 
         ''' <summary>
         ''' Created on first use from the "Default File" cache configuration, which must exist in
         ''' the application configuration.
         ''' </summary>
         Friend Shared Function GetCacheManager() As Microsoft.Practices.EnterpriseLibrary.Caching.CacheManager
-            If IsNothing(_CM2) Then
-                _CM2 = CacheFactory.GetCacheManager("Default File")
+            If IsNothing(_defaultFileCache) Then
+                _defaultFileCache = CacheFactory.GetCacheManager("Default File")
             End If
 
-            Return _CM2
+            Return _defaultFileCache
         End Function
 
         ''' <summary>
@@ -31,8 +31,8 @@ Public NotInheritable Class CacheUtilsCommon
         ''' </summary>
         Friend Shared Sub Flush()
 #If Not ISEXTBUILD Then
-            If Not (_CM2 Is Nothing) Then
-                _CM2.Flush()
+            If Not (_defaultFileCache Is Nothing) Then
+                _defaultFileCache.Flush()
             End If
 #End If
         End Sub
