@@ -366,37 +366,37 @@ Public Class DesignerSettings
                 _MenuItems = GetSetting(ConfigurationKey.MenuItems)
 
                 _EncryptURL = GetBooleanSetting(ConfigurationKey.EncryptURL, _EncryptURL)
-                Dim i2 As Integer
+                Dim parsedValue As Integer
 
                 ' The value is parsed into a temporary, but the Else branch still replaces the
                 ' declared default. An absent or unparsable value gives 0 for the first two
                 ' splitters and 500 for the third. So 230 and 756 only apply when no config file
                 ' exists at all.
-                If Int32.TryParse(GetSetting(ConfigurationKey.SplitterDistance1), i2) Then
-                    _SplitterDistance1 = i2
+                If Int32.TryParse(GetSetting(ConfigurationKey.SplitterDistance1), parsedValue) Then
+                    _SplitterDistance1 = parsedValue
                 Else
                     _SplitterDistance1 = 0
                 End If
-                If Int32.TryParse(GetSetting(ConfigurationKey.SplitterDistance2), i2) Then
-                    _SplitterDistance2 = i2
+                If Int32.TryParse(GetSetting(ConfigurationKey.SplitterDistance2), parsedValue) Then
+                    _SplitterDistance2 = parsedValue
                 Else
                     _SplitterDistance2 = 0
                 End If
-                If Int32.TryParse(GetSetting(ConfigurationKey.SplitterDistance3), i2) Then
-                    _SplitterDistance3 = i2
+                If Int32.TryParse(GetSetting(ConfigurationKey.SplitterDistance3), parsedValue) Then
+                    _SplitterDistance3 = parsedValue
                 Else
                     _SplitterDistance3 = 500
                 End If
                 ' These three have no Else branch, so an absent or unparsable value keeps the
                 ' declared default, for example 632 for the panel height.
-                If Int32.TryParse(GetSetting(ConfigurationKey.DirectivesEditorPanelHeight), i2) Then
-                    _DirectivesEditorPanelHeight = i2
+                If Int32.TryParse(GetSetting(ConfigurationKey.DirectivesEditorPanelHeight), parsedValue) Then
+                    _DirectivesEditorPanelHeight = parsedValue
                 End If
-                If Int32.TryParse(GetSetting(ConfigurationKey.DirectivesEditorPanelWidth), i2) Then
-                    _DirectivesEditorPanelWidth = i2
+                If Int32.TryParse(GetSetting(ConfigurationKey.DirectivesEditorPanelWidth), parsedValue) Then
+                    _DirectivesEditorPanelWidth = parsedValue
                 End If
-                If Int32.TryParse(GetSetting(ConfigurationKey.DirectivesEditorSplitterDistance), i2) Then
-                    _DirectivesEditorSplitterDistance = i2
+                If Int32.TryParse(GetSetting(ConfigurationKey.DirectivesEditorSplitterDistance), parsedValue) Then
+                    _DirectivesEditorSplitterDistance = parsedValue
                 End If
 
                 _AddRecordDropDown = GetBooleanSetting(ConfigurationKey.AddRecordDropDown, _AddRecordDropDown)
