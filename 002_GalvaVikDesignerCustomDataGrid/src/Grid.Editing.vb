@@ -36,13 +36,13 @@ Partial Public Class Grid
             Dim selCell As GridCell = Nothing
             If e.KeyCode = Keys.Up OrElse (e.KeyCode = Keys.Enter AndAlso IsShiftKeyDown) Then
                 Dim cellIdx As Integer = 1
-                Dim c1 As GridCell = GetUpperLeftSelectedCell()
+                Dim edgeCell As GridCell = GetUpperLeftSelectedCell()
                 Dim cell As GridCell = Nothing
                 ' Header rows are skipped; GetCell returning Nothing means the top was reached,
                 ' and the selection then stays put. Selecting SpannedBy means landing inside a
                 ' merged block selects its owner.
                 Do
-                    cell = GetCell(c1.RowIndex - cellIdx, c1.ColumnIndex)
+                    cell = GetCell(edgeCell.RowIndex - cellIdx, edgeCell.ColumnIndex)
                     If cell Is Nothing Then
                         Exit Do
                     ElseIf cell.IsSectionHeader Then
@@ -55,15 +55,15 @@ Partial Public Class Grid
                 Loop
             ElseIf e.KeyCode = Keys.Down OrElse e.KeyCode = Keys.Enter Then
                 Dim cellIdx As Integer = 1
-                Dim c1 As GridCell = GetLowerLeftSelectedCell()
+                Dim edgeCell As GridCell = GetLowerLeftSelectedCell()
                 ' Down or Enter on the last row appends a row first. With RowCount 5 and the cell
                 ' on row 4, row 5 exists before GetCell(5, col).
-                If c1.RowIndex = RowCount - 1 Then
+                If edgeCell.RowIndex = RowCount - 1 Then
                     InsertRowBelow(RowCount, 1)
                 End If
                 Dim cell As GridCell = Nothing
                 Do
-                    cell = GetCell(c1.RowIndex + cellIdx, c1.ColumnIndex)
+                    cell = GetCell(edgeCell.RowIndex + cellIdx, edgeCell.ColumnIndex)
                     If cell Is Nothing Then
                         Exit Do
                     ElseIf cell.IsSectionHeader Then
@@ -75,25 +75,25 @@ Partial Public Class Grid
                     End If
                 Loop
             ElseIf e.KeyCode = Keys.Left OrElse (e.KeyCode = Keys.Tab AndAlso IsShiftKeyDown) Then
-                Dim c1 As GridCell = GetUpperLeftSelectedCell()
-                Dim c2 As GridCell = GetCell(c1.RowIndex, c1.ColumnIndex - 1)
-                If c2 IsNot Nothing AndAlso Not c2.IsSectionHeader Then
-                    selCell = c2.SpannedBy
+                Dim edgeCell As GridCell = GetUpperLeftSelectedCell()
+                Dim targetCell As GridCell = GetCell(edgeCell.RowIndex, edgeCell.ColumnIndex - 1)
+                If targetCell IsNot Nothing AndAlso Not targetCell.IsSectionHeader Then
+                    selCell = targetCell.SpannedBy
                 End If
             ElseIf e.KeyCode = Keys.Right OrElse e.KeyCode = Keys.Tab Then
-                Dim c1 As GridCell = GetUpperRightSelectedCell()
+                Dim edgeCell As GridCell = GetUpperRightSelectedCell()
                 Dim addedAColumn As Boolean = False
 
                 ' Right or Tab on the last column appends a column, so the move always has a
                 ' target.
-                If c1.ColumnIndex = ColumnCount - 1 Then
+                If edgeCell.ColumnIndex = ColumnCount - 1 Then
                     InsertColRight(ColumnCount, 1)
                     addedAColumn = True
                 End If
 
-                Dim c2 As GridCell = GetCell(c1.RowIndex, c1.ColumnIndex + 1)
-                If c2 IsNot Nothing AndAlso Not c2.IsSectionHeader Then
-                    selCell = c2.SpannedBy
+                Dim targetCell As GridCell = GetCell(edgeCell.RowIndex, edgeCell.ColumnIndex + 1)
+                If targetCell IsNot Nothing AndAlso Not targetCell.IsSectionHeader Then
+                    selCell = targetCell.SpannedBy
                 End If
 
                 ' The FirstDisplayedScrollingColumnIndex setter can throw, for example on a frozen
@@ -146,8 +146,8 @@ Partial Public Class Grid
         ElseIf rowList.Count > 0 Then
             Dim selRow As GridRow = Nothing
             If e.KeyCode = Keys.Up OrElse (e.KeyCode = Keys.Enter AndAlso IsShiftKeyDown) Then
-                Dim r1 As GridRow = GetSelectedTopRow()
-                selRow = r1.AboveRow
+                Dim edgeRow As GridRow = GetSelectedTopRow()
+                selRow = edgeRow.AboveRow
                 While selRow IsNot Nothing AndAlso selRow.IsSectionHeader
                     selRow = selRow.AboveRow
                 End While
@@ -155,8 +155,8 @@ Partial Public Class Grid
                     SetRowSelected(selRow.Index, 1)
                 End If
             ElseIf e.KeyCode = Keys.Down OrElse e.KeyCode = Keys.Enter Then
-                Dim r1 As GridRow = GetSelectedBottomRow()
-                selRow = r1.BelowRow
+                Dim edgeRow As GridRow = GetSelectedBottomRow()
+                selRow = edgeRow.BelowRow
                 While selRow IsNot Nothing AndAlso selRow.IsSectionHeader
                     selRow = selRow.BelowRow
                 End While
@@ -167,10 +167,10 @@ Partial Public Class Grid
                 End If
                 SetRowSelected(selRow.Index, 1)
             ElseIf e.KeyCode = Keys.Right Then
-                Dim r1 As GridRow = GetSelectedTopRow()
+                Dim edgeRow As GridRow = GetSelectedTopRow()
                 ' Right leaves row mode and selects the owner of column 0 in the top selected row,
                 ' with its full span.
-                Dim selCell As GridCell = CType(r1.GetCells()(0), GridCell).SpannedBy
+                Dim selCell As GridCell = CType(edgeRow.GetCells()(0), GridCell).SpannedBy
                 SetSpannedCellSelected(selCell.ColumnIndex, selCell.RowIndex, selCell.CellSpan, selCell.RowSpan)
                 CurrentCell = selCell
                 Me._selectStartInfo = Me.HitTest(GetCellDisplayRectangle(selCell.ColumnIndex, selCell.RowIndex, True).X, GetCellDisplayRectangle(selCell.ColumnIndex, selCell.RowIndex, True).Y)
@@ -194,24 +194,24 @@ Partial Public Class Grid
         ElseIf colTags.Count > 0 Then
             Dim selCol As GridColumn = Nothing
             If e.KeyCode = Keys.Left OrElse (e.KeyCode = Keys.Tab AndAlso IsShiftKeyDown()) Then
-                Dim c1 As GridColumn = GetSelectedLeftColumn()
-                selCol = c1.LeftColumn
+                Dim edgeColumn As GridColumn = GetSelectedLeftColumn()
+                selCol = edgeColumn.LeftColumn
                 If selCol IsNot Nothing Then
                     SetColumnSelected(selCol.Index(), 1)
                 End If
             ElseIf e.KeyCode = Keys.Right OrElse e.KeyCode = Keys.Tab Then
-                Dim c1 As GridColumn = GetSelectedRightColumn()
-                selCol = c1.RightColumn
+                Dim edgeColumn As GridColumn = GetSelectedRightColumn()
+                selCol = edgeColumn.RightColumn
                 If selCol Is Nothing Then
                     InsertColRight(ColumnCount, 1)
                     selCol = GetColumn(ColumnCount - 1)
                 End If
                 SetColumnSelected(selCol.Index, 1)
             ElseIf e.KeyCode = Keys.Down Then
-                Dim c1 As GridColumn = GetSelectedLeftColumn()
+                Dim edgeColumn As GridColumn = GetSelectedLeftColumn()
                 ' Down leaves column mode: it walks down from row 0 past header cells to the first
                 ' non-header owner. It selects nothing if the column holds only headers.
-                Dim selCell As GridCell = CType(c1.GetCells()(0), GridCell).SpannedBy
+                Dim selCell As GridCell = CType(edgeColumn.GetCells()(0), GridCell).SpannedBy
                 While selCell IsNot Nothing AndAlso selCell.IsSectionHeader
                     If selCell.BelowCell Is Nothing Then
                         Exit While
