@@ -33,15 +33,15 @@ Public Class SourceBlock
     Public Function CompareTo(ByVal obj As Object) As Integer _
       Implements IComparable.CompareTo
 
-        Dim p1 As Long = Me.Begin1
+        Dim thisBegin As Long = Me.Begin1
         ' Throws if obj is not a SourceBlock; Nothing throws when Begin1 is read.
-        Dim p2 As Long = DirectCast(obj, SourceBlock).Begin1
+        Dim otherBegin As Long = DirectCast(obj, SourceBlock).Begin1
 
         ' Only Begin1 is compared, so blocks starting at the same position compare as equal
         ' and sorting leaves their relative order unspecified.
-        If p1 < p2 Then
+        If thisBegin < otherBegin Then
             Return -1
-        ElseIf p1 > p2 Then
+        ElseIf thisBegin > otherBegin Then
             Return 1
         Else
             Return 0
