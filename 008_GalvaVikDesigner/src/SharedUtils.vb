@@ -247,8 +247,7 @@ Public Module SharedUtils
 
             ' Create an instance of StreamReader to read from a file
             sr = New StreamReader(path, System.Text.Encoding.UTF8)
-            Dim content As String = sr.ReadToEnd()
-            Return content
+            Return sr.ReadToEnd()
         Finally
             If Not IsNothing(sr) Then
                 Try
@@ -1203,7 +1202,6 @@ Public Module SharedUtils
             Dim InstallDir As String = VSKey.GetValue("InstallDir").ToString()
 
             If System.IO.Directory.Exists(InstallDir) Then
-                'Hotfix 77266, a failing case
                 Dim files As String() = New String() {}
                 ' The file count is taken only when a minimum is given. With the default of 0,
                 ' the check always passes once the folder exists. For example, a minimum of 50
@@ -1877,8 +1875,7 @@ Public Module SharedUtils
         If IsNothing(parent) OrElse IsNothing(child) Then
             Return False
         ElseIf Not IsNothing(child.Parent) Then
-            Dim tmp As Windows.Forms.Control = child.Parent
-            If tmp.Equals(parent) Then
+            If child.Parent.Equals(parent) Then
                 Return True
             Else
                 Return IsParentAndChild(parent, child.Parent)
