@@ -1387,7 +1387,7 @@ Namespace Designer.SchemaManagement
                 End If
 
                 If excludeFromPageYn = "" Then
-                    'BUGCHECK DevTrack 4600.  In D3 code, the new table being imported into D3 has all columns
+                    'In D3 code, the new table being imported into D3 has all columns
                     ' checked to be excluded from the BizMock page.  The design is such that only columns in
                     ' the Xml definition file but not in the Mock page file are added.  This bug check was needed
                     ' to put the yes/no into the Mock definition file.
@@ -1428,7 +1428,7 @@ Namespace Designer.SchemaManagement
         ''' <param name="FKType"></param>
         ''' <returns></returns>
         ''' <remarks>
-        ''' Implements GalvaVik Issue #715 - Get ForeignKey objects in use
+        ''' Get ForeignKey objects in use
         ''' </remarks>
         Friend Function GetInUsedFKs(ByVal schemaMgr As SchemaManager, Optional ByVal getByType As Boolean = False, Optional ByVal FKType As ForeignKey.ForeignKeyType = ForeignKey.ForeignKeyType.Explicit) As ArrayList
             If TableDefinition Is Nothing Then
@@ -1488,9 +1488,9 @@ Namespace Designer.SchemaManagement
 		''' <param name="parentColumnName">parent column name</param>
 		''' <param name="displayAs">display column name</param>
 		''' <remarks>
-		''' Implements GalvaVik D3 Issue #246 - Foreign key UI 
-		''' Implements GalvaVik Issue #584 - foreign key revison
-		''' Implements GalvaVik Issue #680 - imlementing foreign key notification mechanism
+		''' Foreign key UI 
+		''' foreign key revison
+		''' imlementing foreign key notification mechanism
 		''' </remarks>
         Friend Sub SetForeignKey(ByVal fkName As String, ByVal parentTable As String, ByVal parentTableOwner As String, ByVal fkType As ForeignKey.ForeignKeyType, ByVal parentColumnName As String, ByVal displayAs As String)
             ' Builds a single-column key from this column's internal and unique names.
@@ -1509,8 +1509,8 @@ Namespace Designer.SchemaManagement
 		''' </summary>
 		''' <param name="fkName">foreign key name</param>
 		''' <remarks>
-		''' Implements GalvaVik D3 Issue #246 - Foreign key UI 
-		''' Implements GalvaVik Issue #584 - foreign key revison
+		''' Foreign key UI 
+		''' foreign key revison
 		''' </remarks>
 		Friend Sub RemoveForeignKey(ByVal fkName As String)
 			' Updates definition file by removing Fk tag 
