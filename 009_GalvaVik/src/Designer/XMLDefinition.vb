@@ -379,7 +379,7 @@ Namespace Designer
             Return node
         End Function
 
-        ' Added For the Grand Totals values Enhancement  request id 1026 and issue 1633
+        ' Added For the Grand Totals values Enhancement
         ' This Method is used to update the value of the attributes in existing tags
 
         Friend Sub UpdateMiscAttribute(ByRef rootNode As XmlElement, ByVal tag As String, ByVal attribute As String, ByVal value As String)
