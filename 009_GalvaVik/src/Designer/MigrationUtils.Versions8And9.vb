@@ -339,7 +339,7 @@ Partial Friend Class MigrationUtils
         fileList.Add(sharedFolder & "Default.aspx") 'add appTitle in web page title
         fileList.Add(sharedFolder & "Forbidden.aspx") ' add smallPopupMode
         fileList.Add(sharedFolder & "ImportData.aspx") ' remove smallPopupMode
-        fileList.Add(sharedFolder & "ImportData.aspx" & codeLang) ' add support for ImportCSV and ImportXML support - CR 23279, 20840
+        fileList.Add(sharedFolder & "ImportData.aspx" & codeLang) ' add support for ImportCSV and ImportXML support
         fileList.Add(sharedFolder & "LargeListSelector.aspx") 'LLS page clones
         fileList.Add(sharedFolder & "SelectFileToImport.aspx") ' remove smallPopupMode
         fileList.Add(sharedFolder & "Show_Error.aspx") 'updated error page
@@ -366,7 +366,7 @@ Partial Friend Class MigrationUtils
         fileList.Add(appCodeSharedFolder & "BaseApplicationPage" & codeLang)
         fileList.Add(appCodeSharedFolder & "BaseApplicationRecordControl" & codeLang)
         fileList.Add(appCodeSharedFolder & "LargeListSelector.Controls" & codeLang)
-        fileList.Add(appCodeSharedFolder & "ImportDataItems" & codeLang) ' add support for ImportCSV and ImportXML support - CR 23279, 20840
+        fileList.Add(appCodeSharedFolder & "ImportDataItems" & codeLang) ' add support for ImportCSV and ImportXML support
 
         For Each filePath As String In fileList
             If File.Exists(filePath) Then
@@ -571,7 +571,7 @@ Partial Friend Class MigrationUtils
 
                 ' RichTextEditorControls to GeneralAppOptions/WebPageOptions
 
-                ' CR 21706 - Rich Text Editor - Deprecate beta passthrough attributes and replace with some new ones
+                ' Rich Text Editor - Deprecate beta passthrough attributes and replace with some new ones
 
                 If savedOptionGroupPathTable.ContainsKey("GeneralAppOptions\RichTextEditorControls") Then
 
