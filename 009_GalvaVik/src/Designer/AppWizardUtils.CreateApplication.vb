@@ -392,7 +392,6 @@ afterSettingTheme:
                                     WebServerUtils.FrameworkWebserverStop(MainForm.Instance.WebServerProcessId)
                                 Catch ex As Exception
                                 End Try
-                                'CR 19388
                                 'If the process is already closed from end task and you also close the studio subsequently
                                 'it overwrites the portnumber with Webserver process id and when webserver processid is used
                                 'while stopping the process,none of the Iis process will be stopped because it uses Port 0 to stop
