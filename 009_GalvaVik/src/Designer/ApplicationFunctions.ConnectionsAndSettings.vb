@@ -241,7 +241,7 @@ Namespace Designer
             Return ""
         End Function
         ''' <summary>
-        ''' Bug 27547: Unable to apply ISX settings to adjust page properties in Foreach tables.
+        ''' Unable to apply ISX settings to adjust page properties in Foreach tables.
         '''  Considering the Global Default , if the control level setting differs then
         '''  value passed through IswDesign.xsd gets priority which is coming under Pagename.aspx.xml
         ''' </summary>
