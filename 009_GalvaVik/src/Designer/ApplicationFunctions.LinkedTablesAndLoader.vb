@@ -216,7 +216,6 @@ Partial Friend Class ApplicationFunctions
 	End Function
 
 	''' <summary>
-	''' issue 10143
 	''' Synchronize this folder to the newest version - if it exists in the system
 	''' </summary>
 	Friend Shared Sub CopyTroubleShootingFolder()
@@ -275,7 +274,7 @@ Partial Friend Class ApplicationFunctions
 				ProjectUtils.RenameLANRODEXVersionInFile(p)
 				' If Troubleshooting doesn't exist the project will copy it from the templates
 				' This avoids problems when the project is built since the file will have been copied
-				' into the build directories already. (issue 10143)
+				' into the build directories already.
 				Return
 			End If
 		End If
