@@ -22,7 +22,6 @@ Friend Class BinderUtils
         Dim attributeGroup As New Cdf.ComponentAttributeGroup(name, type)
 
         ' Add layout attribute for compositor of type button
-        ' This is as per bug 18433 (IAC 58718)
         If BaseClasses.Utils.StringUtils.InvariantEquals(type, "Button", True) Then
             attributeGroup.CreateOrUpdateAttribute("Layout", "..\Shared\ThemeButton" & mobilePostfix & ".ascx")
             attributeGroup.CreateOrUpdatePassthroughAttribute("Button-Text", "Button")
