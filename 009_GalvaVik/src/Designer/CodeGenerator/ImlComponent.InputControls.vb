@@ -590,10 +590,10 @@ Class ImlDateFieldValueFilter
     Private Function IsFieldDateType() As Boolean
         Dim column As BaseColumn = GetColumnObject()
 
-        'Check db datatype as a part of bug 5831 so  
+        'Check db datatype so  
         'dateselector will not be used for rendering the time filed
         If (Not IsNothing(column)) AndAlso (column.IsColumnValueTypeDateTime()) Then
-            If (DataTypes.IsDbTypeTime(column.DbDataType)) Then 'Bug 5831
+            If (DataTypes.IsDbTypeTime(column.DbDataType)) Then
                 Return False
             End If
             Return True
