@@ -132,7 +132,7 @@ Namespace Designer.CodeGenerator
 				' Wrapping happens only when HTML encoding is left on and the device size is not
 				' 0. Only the literal "false", in any case, turns encoding off.
 				If htmlEncodeValue AndAlso (Not masterPageDeviceSize = 0) Then
-					'Bug 27316 - Divs are not needed for mobile layouts
+					'Divs are not needed for mobile layouts
 					'Reason: mobile layouts have only one instance of the field and hecne no
 					'wrapping is neded for any css stylings to be applied
 					Select Case fieldType
@@ -430,7 +430,6 @@ Namespace Designer.CodeGenerator
 			Return dateFormat
 		End Function
 
-		'See Mantis request 26423 for details
 		Private Function IsValidDateFormatForIncDecButtons(ByVal dateFormat As String) As Boolean
 			Dim validDateFormat As Boolean = False
 			If dateFormat.Equals("d") Then
