@@ -574,7 +574,6 @@ Namespace Designer
         ''' from a parent control if none more than the immediate children have the focus then set 
         ''' one enabled/visible one to focus.
         ''' </summary>
-        ''' <remarks>Fixes bug 7382.</remarks>
         Friend Shared Function SetOneChildToFocused(ByVal parentCtrl As Control) As Control
             ' Focuses the first focusable control in depth-first order, searching a child's
             ' descendants only when the child itself can't take focus. The parent itself is never
@@ -867,7 +866,6 @@ Namespace Designer
         ''' <summary>
         ''' Get a specified type of child control of the given parent. Return the control
         ''' </summary>
-        ''' <remarks>Fixes bug 7449.</remarks>
         Friend Shared Function GetFirstChildFromParent(ByVal parent As Control, ByVal childType As String) As Control
             ' Matches on the control's Name, not its type, and tests the parent first, so a parent
             ' with that name is returned as is.
