@@ -21,7 +21,7 @@ Namespace Designer
         ''' <summary>
         ''' This pairs with SignInPageClass, whose value is "SignIn" and not its constant name.
         ''' </summary>
-        Friend Const CSharpSignInPageClassConstructor As String = "CSharpSignInPageClassConstructor" 'TFSBug#834
+        Friend Const CSharpSignInPageClassConstructor As String = "CSharpSignInPageClassConstructor"
     End Class
 
     ''' <summary>
