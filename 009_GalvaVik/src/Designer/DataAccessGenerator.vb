@@ -87,7 +87,7 @@ Namespace Designer
         'Returns the number of files generated.
         Friend Shared Function GenerateAll(ByVal tableNames() As String, ByVal regenerateFilesOlderThan As DateTime, ByVal shouldGenerate As Boolean, ByVal messageDelegate As StatusMessageEventHandler, ByVal incrementDelegate As BuildStatusDialog.IncrementCounterDelegate) As Integer
 
-            ' bug 3542 - added check to skip stuff if the isx version level has gone down
+            ' added check to skip stuff if the isx version level has gone down
             Dim restfulEnabled As Boolean = False
             ' A cutoff of Date.MinValue means no file can be older than it, so nothing is counted
             ' and the project file is not updated.
