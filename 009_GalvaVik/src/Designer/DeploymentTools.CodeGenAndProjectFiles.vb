@@ -470,7 +470,7 @@ Namespace Designer
           ShowMessage(messageDelegate, BUILD_COMPLETE, StatusMessage.MessageLevel.Success, _
                           StatusMessage.MessagePriority.High)
 
-          'TFS#1285: Shutoff tracing after successful build, will help get appdeployment time.
+          'Shutoff tracing after successful build, will help get appdeployment time.
           ShutOffTracing()
         Catch ex As Exception
         End Try
