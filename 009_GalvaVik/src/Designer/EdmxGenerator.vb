@@ -543,7 +543,7 @@ Namespace Designer
 			'
 			Dim aNotNull As Boolean = False
 			If Not Me.tableDef.HasPrimayKey() Then
-				' Bug 59373, EDM file should not generator entities set for the table/views without Keys
+				' EDM file should not generator entities set for the table/views without Keys
 				' by check at least on column which is nullable or not
 				For Each column As ColumnDefinition In Me.tableDef.GetColumns()
 					If column.NotNull Then
@@ -602,7 +602,7 @@ Namespace Designer
 			'
 			aNotNull = False
 			If Not Me.tableDef.HasPrimayKey() Then
-				' Bug 60223, EDM file should not generator entities for the table/views without Keys
+				' EDM file should not generator entities for the table/views without Keys
 				' by check at least on column which is nullable or not
 				For Each column As ColumnDefinition In Me.tableDef.GetColumns()
 					If column.NotNull Then
@@ -852,7 +852,7 @@ Namespace Designer
 			If Not IsNothing(entity.Key) Then
 				entity.Key.Sort(AddressOf PropertyRef1Comparison)
 
-				' Bug 60223. Check for EntityType item count before adding it to schema block
+				' Check for EntityType item count before adding it to schema block
 				' so EF will not load the model file due to empty EntityType per EF validation rule
 				If Not hasEntityType Then
 					Me.tRun.ConceptualModels.Schema.EntityType.Add(entity)
@@ -898,7 +898,7 @@ Namespace Designer
 			' association.
 			associationSetEnd1.EntitySet = EdmNamingPolicy.GetEntitySetName(fk.ParentTable)
 
-			' Bug 53722, must using ChildTableName its self for checking
+			' Must using ChildTableName its self for checking
 			If fk.ChildTableName = fk.ParentTable Then
 				associationSetEnd2.Role = childEntityName & "1"
 			Else
@@ -1214,7 +1214,7 @@ Namespace Designer
 					With condition
 						' This uses the raw fkc.Name even for virtual tables, while ColumnName
 						' above uses the split name.
-						.ColumnName = fkc.Name   ' The easy way, expose the original column name from X-ref, bug 19394
+						.ColumnName = fkc.Name   ' The easy way, expose the original column name from X-ref
 						.IsNull = False
 						.IsNullSpecified = True
 					End With
