@@ -21,7 +21,7 @@ Class ImlLabelComponent
    Protected Overrides Sub RenderPrimaryTag()
       Dim fieldLabelText As String = Nothing
       If Me.cdfAttributes.IsPropertyExists("Text", True) Then
-         ' Bug 4210: If the text comes from cbf, then the text is stored
+         ' If the text comes from cbf, then the text is stored
          ' in the resolved form.  We need to convert it back to the 'interim' form
          ' when rendering out the interim layout file.
          fieldLabelText = CommonUtils.GetResolvedValue(Me.cdfAttributes.GetProperty("Text", True), False)
