@@ -164,7 +164,6 @@ Partial Friend Class MigrationUtils
         If curOptionTable.ContainsKey("NewPageOptions\WebPageOptions\SharePointSpecificOptions\MasterPages\AddScriptManager") Then [Option].MoveOption(optionGroupTable("NewPageOptions\WebPageOptions\SharePointSpecificOptions\MasterPages"), optionGroupTable("NewPageOptions\MasterPages"), curOptionTable("NewPageOptions\WebPageOptions\SharePointSpecificOptions\MasterPages\AddScriptManager"))
 
         If optionGroupTable.ContainsKey("NewPageOptions\WebPageOptions\DataEntryForms\ShowManyToMany_Child\ShowManyToMany_Child") Then
-            'fix for bug 56683 ; CR 56704
             Dim optionsToMove() As String = New String() {"ModernLabelsInRepeaters", "TableFieldsLayout", "PanelFieldOrder", "PanelHeading", "ExpandCollapse", "ColumnHeadings", "PaginationControl", "PageSize", "PanelStyle", "ColumnSorting", "LinkForeignKey", "HideDataUntilSearched", "InitialRowDisplayStyle", "RowDisplayAction"}
             For Each optionName As String In optionsToMove
 
