@@ -495,7 +495,7 @@ Namespace Designer
                 'BEGIN - MigrateWebConfigForRichTextEditor
                 MigrateWebConfigForRichTextEditor()
 
-                ' This change done so that the correct web.config will be copied for theme application. - Bug #16479
+                ' This change done so that the correct web.config will be copied for theme application.
                 MigrateWebConfig_6_2_0()
 
                 'END - MigrateWebConfigForRichTextEditor
