@@ -1462,7 +1462,7 @@ Friend Class PanelTemplateManager
             Throw New ArgumentNullException("The component file [" & componentFilePath & "] does not exist.")
         End If
 
-        ' Mantis 67392: For DB where are no components, if none are specified we have loaded stuff from the "Components\Shared" folder
+        ' For DB where are no components, if none are specified we have loaded stuff from the "Components\Shared" folder
         ' as components.
         ' The file should be an html file in <project>\Compontents\<subdir>\xxx.html
         If componentFilePath.IndexOf("\", 4, StringComparison.InvariantCulture) = componentFilePath.LastIndexOf("\", StringComparison.InvariantCulture) Then
@@ -1567,10 +1567,10 @@ Friend Class PanelTemplateManager
     ''' </summary>
     Friend Shared Function CheckChildDefaultLocation(ByRef childDefaultLocation As PanelsLocationType, ByVal panelCtrl As PanelControl) As PanelsLocationType
 
-        'Bug #101594: Read/Write Fields not getting displayed correctly inside "Table: Single Header Row" Component.
+        'Read/Write Fields not getting displayed correctly inside "Table: Single Header Row" Component.
         ' For OE/cabo, isAltRow (Alt. width for labels/inputs) is not supported. So, changing the panel location to != AltRow
 
-        ' Mantis bug 47132: Layout problem when a component contains tables.
+        ' Layout problem when a component contains tables.
         ' We set the default panel location of TableTable templates from AltRow to InColumn (as one column).
         ' Default panel location of all TableTable templates : StackRow except TableTable_DSepRow_Parent template whose default panel location : AltRow
 
