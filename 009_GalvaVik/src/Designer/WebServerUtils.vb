@@ -1348,7 +1348,6 @@ Namespace Designer
             'We need a 32-bit pool if the connection string contains an 
             'Access DB or if the OS platform is Win32.
 
-            'For CR 18871
             Dim platform As String = HostInfo.Processor
             ' On a host whose processor string contains "32-bit", this returns False without
             ' looking at the connections.
