@@ -369,7 +369,6 @@ Namespace Designer
                         tableProps.GrandTotalVisible = False
                     End If
 
-                    'fix for WEB-1045
                     Select Case col.Type
                         Case "Password"
                             tableProps.Sortable = False
@@ -637,7 +636,6 @@ Namespace Designer
                         tableProps.GrandTotalVisible = False
                     End If
 
-                    'fix for WEB-1045
                     Select Case col.Type
                         ' This runs last, so password columns end with sort, search, categorize
                         ' and filter off whatever was chosen above.
@@ -658,7 +656,7 @@ Namespace Designer
                     Next
                 End If
 
-                'WEB-1246 - For File column, we should not display a file companion field. / 
+                'For File column, we should not display a file companion field. / 
                 'This file companion field contains information about the file that is getting uploaded. 
                 'It is not something that is stored in the table / 
                 'but it is stored with the image field (in case of IIS7 virtual path provider use).
@@ -695,7 +693,7 @@ Namespace Designer
             ' Any exception is swallowed. Hiding happens only in the second pass, so a failure
             ' while collecting hides nothing.
             Try
-                'WEB-1246 - For File column, we should not display a file companion field. / 
+                'For File column, we should not display a file companion field. / 
                 'This file companion field contains information about the file that is getting uploaded. 
                 'It is not something that is stored in the table / 
                 'but it is stored with the image field (in case of IIS7 virtual path provider use).
