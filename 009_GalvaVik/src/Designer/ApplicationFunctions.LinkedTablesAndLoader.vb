@@ -186,7 +186,7 @@ Partial Friend Class ApplicationFunctions
 							tableDefs.Add(tbldef)
 						End If
 					Else
-						' add unlinked tables to result ( Fix for XXX-61199 )
+						' add unlinked tables to result
 						tableDefs.Add(tbldef)
 					End If
 				End If
