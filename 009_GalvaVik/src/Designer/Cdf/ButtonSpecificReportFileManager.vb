@@ -60,7 +60,7 @@ Namespace Designer.Cdf
                 Next
 
                 If Not IsNothing(buttonSpecificReportManager) Then
-                    'WMP-542: remove the manager instance when table is deleted.
+                    'Remove the manager instance when table is deleted.
                     instances.Remove(buttonSpecificReportManager)
 
                     'Don't rename files yet
@@ -152,14 +152,14 @@ Namespace Designer.Cdf
         End Sub
 
 
-        'WMP-3733: generate the file name for each associated .report file.
+        'Generate the file name for each associated .report file.
         Private Function PDFFileName(ByVal buttonName As String) As String
             ' For example, "Orders.cdf" with button "Print" gives "Orders.Print.report". cdfPath
             ' must contain a dot, or Substring throws.
             Return Me.cdfPath.Substring(0, Me.cdfPath.LastIndexOf(".")) & "." & buttonName & ".report"
         End Function
 
-        'WMP-3733: generate the file name for each associated .word file.
+        'Generate the file name for each associated .word file.
         Private Function WordFileName(ByVal buttonName As String) As String
             Return Me.cdfPath.Substring(0, Me.cdfPath.LastIndexOf(".")) & "." & buttonName & ".word"
         End Function
