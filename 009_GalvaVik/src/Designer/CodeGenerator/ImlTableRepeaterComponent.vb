@@ -71,7 +71,6 @@ Namespace Designer.CodeGenerator
 
         'This Function parses the String passed to it by the user and sees if the 
         'the String is white-space
-        ' 04/30/06 WMP-42
         Friend Shared Function IsValidTemplateDelimiter(ByVal text As String) As Boolean
             ' Returns True for an empty or all-whitespace string, for example "  " gives True and
             ' " x " gives False. IsMatch throws if text is Nothing.
