@@ -769,7 +769,7 @@ EndOfCBF:
                 End If
 
                 ' changes to *.report file on Rename.
-                ' Renames all *.report files named like the layout file - for multiple reports per form (FND-12672).
+                ' Renames all *.report files named like the layout file - for multiple reports per form.
                 Dim srcFullPath As String = appPath & "\" & generateDirectory
                 Dim allReportFiles As String() = Directory.GetFiles(srcFullPath)
                 For Each reportFile As String In allReportFiles
@@ -790,7 +790,7 @@ EndOfCBF:
                 Next
 
                 ' changes to *.word file on Rename.
-                ' Renames all *.word files named like the layout file - for multiple reports per form (FND-12672).
+                ' Renames all *.word files named like the layout file - for multiple reports per form.
                 allReportFiles = Directory.GetFiles(srcFullPath)
                 For Each reportFile As String In allReportFiles
                     ' convert full path to relative
