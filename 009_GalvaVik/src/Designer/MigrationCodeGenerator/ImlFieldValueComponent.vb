@@ -665,7 +665,7 @@ datatypeSet:
                 ' no required-field or length validator is emitted next to a rich text editor. The
                 ' HTML, Cute and CK editor paths do the same.
                 cdfAttributes.CreateOrUpdatePassthroughAttribute("GenerateValidator", Boolean.FalseString)
-                ' IT-2787 WorkArround
+                ' WorkArround
                 If (inside = "Record") Then
                     Dim recwidth As String
                     recwidth = Me.cdfAttributes.GetPropertyString("RichTextEditorWidth", False, Nothing).ToString()
@@ -1077,7 +1077,6 @@ datatypeSet:
             ElseIf h1 = "Default" Or _
             Not Double.TryParse(h1, h) Then
             Else
-                ' IT-2904
                 cdfAttributes.CreateOrUpdatePassthroughAttribute("Height", h1)
             End If
         Else
@@ -1776,7 +1775,7 @@ datatypeSet:
                 ' For a FileUpload the required-field validator is emitted only on framework 2.0
                 ' or 3.5. On other frameworks it is skipped entirely.
                 If StringUtils.InvariantUCase(fieldType).Equals(StringUtils.InvariantUCase("FileUpload")) Then
-                    ' Feature BC-559 - Make File Upload control point to another page 
+                    ' Make File Upload control point to another page 
 
                     ' Rendering the required field validator for FileUpload control only if the framework is 2.0 or 3.5
                     If Not (ApplicationFunctions.IsFrameWork20()) AndAlso Not (ApplicationFunctions.IsFrameWork35()) Then
@@ -1938,7 +1937,7 @@ datatypeSet:
                 Dim fk As BaseClasses.Data.ForeignKey = column.TableDefinition.GetForeignKey(column)
                 uiWriter.AddAttribute("Table", TableNamingManager.GetTableCodeNameFromTableUniqueName(fk.PrimaryKeyTableDefinition.Name), False)
                 uiWriter.AddAttribute("Field", fk.GetParentColumn(column).UniqueName, False)
-                ' Added for IT-3992(Handle lengthy expression)
+                ' Handle lengthy expression
                 If fk.PrimaryKeyDisplayColumns.Trim.StartsWith("=") And fk.IsApplyDisplayAs Then
                     uiWriter.AddAttribute("DisplayField", System.Web.HttpUtility.UrlEncode(fk.PrimaryKeyDisplayColumns), False)
                 Else
