@@ -143,7 +143,7 @@ Public Class PageSearchControl
             Me.Fields = ss
         End If
 
-        'EON-7364 List Box values should not be carried over to the dependent ListBox 
+        'List Box values should not be carried over to the dependent ListBox 
         Me.Fields = Nothing 'trigger add in UI
 
         ' Fields is rebuilt as a new array, so the two controls never share one array and later
