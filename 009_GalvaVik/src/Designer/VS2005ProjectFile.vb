@@ -533,7 +533,7 @@ Namespace Designer
             ' Layer projects store paths relative to their own folder. Example: Data Access
             ' Layer\Model.edmx becomes Model.edmx.
             If Me.IsDataLayer() Then
-                'TS-3683 the location of previous data layer data.source.edmx(data.source.vb) is changed to \Data Access Layer\datasource.edmx(datasource.vb)
+                'The location of previous data layer data.source.edmx(data.source.vb) is changed to \Data Access Layer\datasource.edmx(datasource.vb)
                 relFilePath = relFilePath.Substring("Data Access Layer".Length + 1)
             ElseIf Me.IsBusinessLayer Then
                 relFilePath = relFilePath.Substring("Business Layer".Length + 1)
@@ -1099,7 +1099,7 @@ Namespace Designer
                         ' "Images" is tested first, so a theme file under an Images folder counts
                         ' as an image.
                         If tempFile.ToString.Contains("Images") Then
-                            'TS-5398 If gettting the InnerText of the tempFile will contain the /name="image file name" which is not right to generate the copy link. For example <Content Include="Data Access Layer/Images/aboutWidget.gif" />
+                            'If gettting the InnerText of the tempFile will contain the /name="image file name" which is not right to generate the copy link. For example <Content Include="Data Access Layer/Images/aboutWidget.gif" />
                             contentImagesFound.Add(tempFile)
                         ElseIf tempFile.ToString.Contains("App_Themes") Then
                             contentThemesFound.Add(tempFile)
