@@ -233,7 +233,7 @@ Namespace Designer
             If Not PageUtils.IsWriteAllowed(filename, False, True, "saved", False) Then
                 Return False
             End If
-            'IS-713 Standardize encoding on ImplementationMatrixWriter.xml as UTF-8
+            'Standardize encoding on ImplementationMatrixWriter.xml as UTF-8
             WriteXmlFile(filename, Document, Encoding.UTF8)
             Dim xmlTop As XmlNode
 
@@ -365,7 +365,7 @@ Namespace Designer
         '''<exclude/>
         Friend Function CreateOrUpdateMisc(ByRef rootNode As XmlElement, ByVal tag As String, ByVal value As String) As XmlElement
             Dim node As XmlElement
-            'Fixed IS-3000 save these max query value, total, etc
+            'Save these max query value, total, etc
             ' utilize root node as the owner of these misc info, otherwise, when the DataReader call Root(Tag), it will return blank value
             node = Root.Item(tag)
             If IsNothing(node) Then
