@@ -172,19 +172,19 @@ Namespace Designer
             Try
                 'Local Variables
                 Dim process As Process = New Process()
-                Dim str As String
+                Dim frameworkDir As String
 
                 'Setup the options for the Process
-                str = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v2_0, False)
+                frameworkDir = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v2_0, False)
                 If DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0 OrElse _
                 DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_5 Then
-                    str = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v4_0, False)
+                    frameworkDir = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v4_0, False)
                 End If
-                If iisRootFolder <> "" Then str = iisRootFolder '7.5.8 override
+                If iisRootFolder <> "" Then frameworkDir = iisRootFolder '7.5.8 override
 
-                If Not IsNothing(str) Then
-                    process.StartInfo.WorkingDirectory = str
-                    process.StartInfo.FileName = str + "\aspnet_regiis.exe"
+                If Not IsNothing(frameworkDir) Then
+                    process.StartInfo.WorkingDirectory = frameworkDir
+                    process.StartInfo.FileName = frameworkDir + "\aspnet_regiis.exe"
                 Else
                     Return "" 'if there is no Framework Directory then leave.
                 End If
@@ -249,22 +249,22 @@ Namespace Designer
 
                     'Local Variables
                     Dim process2 As Process = New Process()
-                    Dim str2 As String
+                    Dim otherFrameworkDir As String
 
                     'Setup the options for the Process
-                    str2 = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v2_0, use64bitDir)
+                    otherFrameworkDir = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v2_0, use64bitDir)
                     If DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0 Then
-                        str2 = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v4_0, use64bitDir)
+                        otherFrameworkDir = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v4_0, use64bitDir)
                     End If
                     If DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_5 Then
-                        str2 = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v4_5, use64bitDir)
+                        otherFrameworkDir = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v4_5, use64bitDir)
                     End If
 
                     ' If the other-bitness folder is not found, the first run's output and exit
                     ' code stand.
-                    If Not IsNothing(str2) Then
-                        process2.StartInfo.WorkingDirectory = str2
-                        process2.StartInfo.FileName = str2 + "\aspnet_regiis.exe"
+                    If Not IsNothing(otherFrameworkDir) Then
+                        process2.StartInfo.WorkingDirectory = otherFrameworkDir
+                        process2.StartInfo.FileName = otherFrameworkDir + "\aspnet_regiis.exe"
                         process2.EnableRaisingEvents = False
                         process2.StartInfo.UseShellExecute = False
                         process2.StartInfo.RedirectStandardOutput = True
@@ -310,7 +310,7 @@ Namespace Designer
                         StandardError2.Close()
                         process2.Close()
 
-                    End If '"If Not IsNothing(str2)"
+                    End If '"If Not IsNothing(otherFrameworkDir)"
 
                 End If '"If exitCode = 1 OrElse (...)"
 
