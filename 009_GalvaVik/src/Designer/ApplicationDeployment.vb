@@ -375,15 +375,15 @@ Namespace Designer
                     End If
                     ProjectUtils.CreateClientAndServerDir(clientFolder, serverFolder)
                     ProjectUtils.UpdateClientAndServerDirForDeployment(clientFolder, serverFolder)
-                    Dim num1 As Integer = 0
-                    Dim num2 As Integer = 0
+                    Dim clientCompileResult As Integer = 0
+                    Dim serverCompileResult As Integer = 0
                     ' Client and server are compiled only for web application projects;
                     ' CompileApplication returns 0 on success and both must be 0.
                     If (applicationType = SharedUtils.ApplicationProjectType.WebApplicationForDotNet) Then
                         If (DeploymentTools.CanBuildWithVS(framework)) Then
-                            num1 = (DeploymentTools.CompileApplication(False, False, Nothing, False, clientFolder))
-                            num2 = (DeploymentTools.CompileApplication(False, False, Nothing, False, serverFolder))
-                            If Not num1 = 0 OrElse Not num2 = 0 Then
+                            clientCompileResult = (DeploymentTools.CompileApplication(False, False, Nothing, False, clientFolder))
+                            serverCompileResult = (DeploymentTools.CompileApplication(False, False, Nothing, False, serverFolder))
+                            If Not clientCompileResult = 0 OrElse Not serverCompileResult = 0 Then
                                 errMsg = "Unable to compile application. Deployment failed"
                                 Return success
                             End If
