@@ -49,29 +49,29 @@ Namespace Designer
                         ' The same name is used in the inserted markup and in the new compositor,
                         ' so the two must stay in step.
                         Dim toggleName As String = tableName & "ToggleAll"
-                        Dim s1 As String = ""
-                        Dim s2 As String = ""
+                        Dim oldHeaderCell As String = ""
+                        Dim newHeaderCells As String = ""
 
                         ' A replacement range is built only when both the opening and closing
                         ' table tags were found.
                         If tblIndex > -1 AndAlso tblEndIndex > -1 Then
 
-                            s1 = "<th class=""header_cell"" colspan=""3""><img src=""../Images/space.gif"" height=""1"" width=""1"" alt="""" /></th>"
-                            s2 = "<th class=""header_cell"" colspan=""2""><img src=""../Images/space.gif"" height=""1"" width=""1"" alt=""""/></th>" & vbCrLf & _
+                            oldHeaderCell = "<th class=""header_cell"" colspan=""3""><img src=""../Images/space.gif"" height=""1"" width=""1"" alt="""" /></th>"
+                            newHeaderCells = "<th class=""header_cell"" colspan=""2""><img src=""../Images/space.gif"" height=""1"" width=""1"" alt=""""/></th>" & vbCrLf & _
                             "<th class=""header_cell"" style=""padding:0px;vertical-align:middle;""><GEN:SELECTION NAME=""" & toggleName & """></GEN:SELECTION></th>"
 
                             ' This checks the whole page, not just this table. The scope="col"
                             ' header form is used only when the plain form appears nowhere.
-                            If htmlContent.ToString.IndexOf(s1, StringComparison.InvariantCulture) = -1 Then
-                                s1 = "<th class=""header_cell"" scope=""col"" colspan=""3""><img src=""../Images/space.gif"" height=""1"" width=""1"" alt="""" /></th>"
+                            If htmlContent.ToString.IndexOf(oldHeaderCell, StringComparison.InvariantCulture) = -1 Then
+                                oldHeaderCell = "<th class=""header_cell"" scope=""col"" colspan=""3""><img src=""../Images/space.gif"" height=""1"" width=""1"" alt="""" /></th>"
                             End If
 
-                            ' This overload replaces every s1 only inside
+                            ' This overload replaces every oldHeaderCell only inside
                             ' tblIndex..tblIndex+tblLength, so header cells of other tables stay
                             ' untouched. For example, with tblIndex 100 and tblEndIndex 400, only
                             ' characters 100 to 399 are searched, and the closing table tag is
                             ' excluded.
-                            htmlContent.Replace(s1, s2, tblIndex, tblLength)
+                            htmlContent.Replace(oldHeaderCell, newHeaderCells, tblIndex, tblLength)
                             contentLower = StringUtils.InvariantLCase(htmlContent.ToString())
                             tblEndIndex = contentLower.IndexOf(tbEnd, tblIndex, StringComparison.InvariantCulture)
 
