@@ -708,20 +708,20 @@ Friend Class ImlUtils
 	 ByVal clauseField As String _
 	) As String
 		Dim result As String
-		Dim str1 As String
-		Dim str2 As String
-		Dim result1 As String
+		Dim field As String
+		Dim tableName As String
+		Dim columnName As String
 
-		str1 = clauseField
-		Dim valueToCheck As Integer = str1.IndexOf("].[")
-		If str1.IndexOf("].[", valueToCheck + "].[".Length) > 0 Then
-			str1 = str1.Substring(valueToCheck + 2)
-			valueToCheck = str1.IndexOf("].[")
+		field = clauseField
+		Dim valueToCheck As Integer = field.IndexOf("].[")
+		If field.IndexOf("].[", valueToCheck + "].[".Length) > 0 Then
+			field = field.Substring(valueToCheck + 2)
+			valueToCheck = field.IndexOf("].[")
 		End If
-		str2 = str1.Substring(1, valueToCheck - 1)
-		result1 = str1.Substring(valueToCheck + 3)
-		result1 = result1.Substring(0, result1.Length - 1)
-		result = str2 & "." & result1
+		tableName = field.Substring(1, valueToCheck - 1)
+		columnName = field.Substring(valueToCheck + 3)
+		columnName = columnName.Substring(0, columnName.Length - 1)
+		result = tableName & "." & columnName
 
 		Return result
 	End Function
