@@ -686,12 +686,12 @@ Partial Friend Class TableNamingPolicy
         ' The schema is the part before the first "." after the "%". "Database1%dbo.Orders" gives
         ' "dbo", and "Database1%Orders" gives "".
         Dim s() As String = tableUniqueName.Split(New String() {"%"}, 2, StringSplitOptions.RemoveEmptyEntries)
-        Dim s1 As String
+        Dim qualifiedName As String
         If s.Length > 1 Then
-            s1 = s(s.Length - 1)
-            Dim s2 As String() = s1.Split(New Char() {CType(".", Char)})
-            If s2.Length > 1 Then
-                Return s2(0)
+            qualifiedName = s(s.Length - 1)
+            Dim nameParts As String() = qualifiedName.Split(New Char() {CType(".", Char)})
+            If nameParts.Length > 1 Then
+                Return nameParts(0)
             End If
         End If
         Return ""
@@ -717,14 +717,14 @@ Partial Friend Class TableNamingPolicy
         End If
 
         Dim s() As String = tableUniqueName.Split(New String() {"%"}, 2, StringSplitOptions.RemoveEmptyEntries)
-        Dim s1 As String
+        Dim qualifiedName As String
         If s.Length > 1 Then
-            s1 = s(s.Length - 1)
+            qualifiedName = s(s.Length - 1)
             ' At most two parts, so any later dots stay in the table name.
             ' "Database1%dbo.Orders.Archive" gives "Orders.Archive", and "Database1%Orders" gives
             ' "Orders".
-            Dim s2 As String() = s1.Split(New Char() {CType(".", Char)}, 2, StringSplitOptions.RemoveEmptyEntries)
-            Return s2(s2.Length - 1)
+            Dim nameParts As String() = qualifiedName.Split(New Char() {CType(".", Char)}, 2, StringSplitOptions.RemoveEmptyEntries)
+            Return nameParts(nameParts.Length - 1)
         End If
         Return ""
 
@@ -741,11 +741,11 @@ Partial Friend Class TableNamingPolicy
 
 
         Dim s() As String = tableUniqueName.Split(New String() {"%"}, 2, StringSplitOptions.RemoveEmptyEntries)
-        Dim s1 As String
+        Dim qualifiedName As String
         If s.Length > 1 Then
-            s1 = s(s.Length - 1)
-            Dim s2 As String() = s1.Split(New Char() {CType(".", Char)})
-            Return s2(s2.Length - 2) + "." + s2(s2.Length - 1)
+            qualifiedName = s(s.Length - 1)
+            Dim nameParts As String() = qualifiedName.Split(New Char() {CType(".", Char)})
+            Return nameParts(nameParts.Length - 2) + "." + nameParts(nameParts.Length - 1)
         End If
         Return ""
     End Function
