@@ -3317,12 +3317,12 @@ Friend Class PanelBinder
                         ' by the item template record control ID for newName.
                         If Not String.IsNullOrEmpty(button_value) Then
                             ' check for {Record1ItemTemplate:ControlName} format
-                            Dim array1 As String() = Split(button_value, "{")
-                            If array1.Count > 1 Then
-                                If array1(1).Contains(":") Then
-                                    Dim array2 As String() = Split(array1(1), ":")
-                                    If array2.Count > 0 Then
-                                        label_cc = array2(0)
+                            Dim braceParts As String() = Split(button_value, "{")
+                            If braceParts.Count > 1 Then
+                                If braceParts(1).Contains(":") Then
+                                    Dim colonParts As String() = Split(braceParts(1), ":")
+                                    If colonParts.Count > 0 Then
+                                        label_cc = colonParts(0)
                                     End If
                                 End If
                             End If
