@@ -1213,11 +1213,11 @@ Namespace Designer
 											' next IndexOf cannot find the same keyword again.
 											i = i + "sitemapprovider".Length - 1
 										Else
-											Dim str1 As String = layout.Substring(0, j)
+											Dim textBeforeName As String = layout.Substring(0, j)
 											' The + 2 skips both quotes around the old name,
-											' because str1 stops just before the opening quote.
-											Dim str2 As String = layout.Substring(j + provider.Name.Length + 2)
-											layout = str1 + """" + newSitemapProvider.Name + """" + str2
+											' because textBeforeName stops just before the opening quote.
+											Dim textAfterName As String = layout.Substring(j + provider.Name.Length + 2)
+											layout = textBeforeName + """" + newSitemapProvider.Name + """" + textAfterName
 											' Scanning resumes after the inserted name, so the
 											' replacement itself is not matched again.
 											i = j + newSitemapProvider.Name.Length
