@@ -53,20 +53,20 @@ Partial Friend Class DeploymentTools
 
         ' We need to handle renames differently because the copy action did not remove the target files - so file.copy does not work
         ' We do the copy into the new names now 
-        Dim sVar As String = System.IO.Path.Combine(layoutsPath, "default_original.aspx")
-        Dim sVar2 As String = System.IO.Path.Combine(layoutsPath, "default.aspx")
+        Dim originalDefaultPath As String = System.IO.Path.Combine(layoutsPath, "default_original.aspx")
+        Dim defaultPath As String = System.IO.Path.Combine(layoutsPath, "default.aspx")
         Dim altPath As String = System.IO.Path.Combine(layoutsPath, "defaultsp.aspx")
         ' Order matters here. The old default_original.aspx is removed first so File.Move has a
         ' free target. Then default.aspx becomes default_original.aspx, and defaultsp.aspx takes
         ' the name default.aspx.
-        If File.Exists(sVar) Then
-            File.Delete(sVar)
+        If File.Exists(originalDefaultPath) Then
+            File.Delete(originalDefaultPath)
         End If
-        If File.Exists(sVar2) Then
-            File.Move(sVar2, sVar)
+        If File.Exists(defaultPath) Then
+            File.Move(defaultPath, originalDefaultPath)
         End If
         If File.Exists(altPath) Then
-            File.Move(altPath, sVar2)
+            File.Move(altPath, defaultPath)
         End If
 
         ' Masterpages are conditionally named so we pick up those here
