@@ -1281,10 +1281,10 @@ SKIP_TABLE_PROPERTIES:
             'Setting up many to many table properties list            
             If initializeManyToMany AndAlso pageProp.PanelProps.ManyToManyTablePropertiesLists.Count = 0 Then
                 Dim otherParent As New ArrayList
-                Dim foreignKeysReferences123 As ArrayList
+                Dim manyToManyKeyReferences As ArrayList
                 Dim fk As ForeignKey
-                foreignKeysReferences123 = schemaMgr.GetInUseTableLinkedManyToManyKeyReferences(selectedTableDef.Connection.DatabaseServer, selectedTableDef.Connection.DatabaseName, selectedTableDef.TableName, False)
-                For Each fk In foreignKeysReferences123
+                manyToManyKeyReferences = schemaMgr.GetInUseTableLinkedManyToManyKeyReferences(selectedTableDef.Connection.DatabaseServer, selectedTableDef.Connection.DatabaseName, selectedTableDef.TableName, False)
+                For Each fk In manyToManyKeyReferences
                     ' Only foreign keys whose parent is another table give an "other parent" for
                     ' many-to-many.
                     If (Not fk.ParentTable = selectedTableDef.TableName) Then
@@ -1299,7 +1299,7 @@ SKIP_TABLE_PROPERTIES:
                 Dim tempPredefPagesObj As New ArrayList(1)
                 tempPredefPagesObj.Add(pageProp)
 
-                InitializeManyToManyTablePropertiesLists(selectedTableDef, otherParent, tempPredefPagesObj, schemaMgr, foreignKeysReferences123)
+                InitializeManyToManyTablePropertiesLists(selectedTableDef, otherParent, tempPredefPagesObj, schemaMgr, manyToManyKeyReferences)
             End If
 
             If (pageProp.ForceInitialize) OrElse (forceIntialize) Then
