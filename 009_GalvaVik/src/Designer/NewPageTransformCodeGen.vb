@@ -1102,7 +1102,7 @@ Namespace Designer
                 For Each entry As DictionaryEntry In ComDef.subComponentAttributeGroups
                     If CType(entry.Value, Cdf.ComponentAttributeGroup).Type.Equals("OrderSort") Then
                         For Each subentry1 As DictionaryEntry In CType(entry.Value, Cdf.ComponentAttributeGroup).PassthroughList
-                            If CType(subentry1.Key.ToString(), String) = "PriorityNo" Then
+                            If subentry1.Key.ToString() = "PriorityNo" Then
                                 If (SourceTableDef.TableName = CType(entry.Value, Cdf.ComponentAttributeGroup).TableName) Then
                                     PriorityNoList.Add(Convert.ToInt32(CType(subentry1.Value, Cdf.PassthroughValue).Value))
                                 End If
