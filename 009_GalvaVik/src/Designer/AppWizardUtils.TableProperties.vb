@@ -620,7 +620,7 @@ Namespace Designer
                         'For BulkEdit page, Show multiple records page, Gallery grid
                         tableProps.ShowLabelVisible = False
                         tableProps.ShowNullVisible = False
-                    ElseIf (panelType.Equals("Edit One Record") OrElse panelType.Equals("Show One Record")) AndAlso (CType(pnlCtrl, PanelControl).XSLTemplateName.IndexOf("SearchRecord", StringComparison.InvariantCulture) >= 0 OrElse CType(pnlCtrl, PanelControl).XSLTemplateName.IndexOf("SelectRecord", StringComparison.InvariantCulture) >= 0) Then
+                    ElseIf (panelType.Equals("Edit One Record") OrElse panelType.Equals("Show One Record")) AndAlso (pnlCtrl.XSLTemplateName.IndexOf("SearchRecord", StringComparison.InvariantCulture) >= 0 OrElse pnlCtrl.XSLTemplateName.IndexOf("SelectRecord", StringComparison.InvariantCulture) >= 0) Then
                         'Select Record Page, Search Record Page should allow FieldLabel
                         tableProps.ShowLabelVisible = False
                         tableProps.ShowNullVisible = False
