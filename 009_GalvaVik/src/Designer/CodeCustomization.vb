@@ -132,7 +132,7 @@ Class CodeCustomization
     Private _userBindings As New System.Collections.Hashtable
     Friend Property UserBindings() As System.Collections.Hashtable
         Get
-            Return CType(_userBindings, System.Collections.Hashtable)
+            Return _userBindings
         End Get
         Set(ByVal Value As System.Collections.Hashtable)
             _userBindings = Value
