@@ -419,7 +419,7 @@ Namespace Designer
 				End If
 				' The file is written only when Application_Start changed and
 				' PageUtils.IsWriteAllowed permits it.
-				If (appStartHasBeenUpdated AndAlso GalvaVik.DesignerUI.PageBuilder.PageUtils.IsWriteAllowed(CStr(globalFilePath), False, True, "saved", False)) Then
+				If (appStartHasBeenUpdated AndAlso GalvaVik.DesignerUI.PageBuilder.PageUtils.IsWriteAllowed(globalFilePath, False, True, "saved", False)) Then
 					globalCodeParsed.SaveToDisk(Nothing, True)
 				End If
 			End If
