@@ -282,7 +282,7 @@ Class EdmNamingPolicy
     End Function
 
     Public Shared Function GetColumnName(ByVal tableName As String, ByVal columnName As String) As String
-        Dim name As String = NamingPolicy.GetColumnName(CStr(columnName))
+        Dim name As String = NamingPolicy.GetColumnName(columnName)
         ' The raw names are compared before the naming policy runs; table "Order" with column
         ' "Order" gives the column name plus "1".
         If tableName = columnName Then 'Name same as table name is okay in other modules, not okay in Entity Framework
