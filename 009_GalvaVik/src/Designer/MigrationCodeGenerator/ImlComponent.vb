@@ -783,12 +783,12 @@ Namespace Designer.MigrationCodeGenerator
             End If
 
             Dim childComponent As ImlComponent = GetChildByLayoutElement(componentLayout)
-            Return CType(childComponent, ImlComponent)
+            Return childComponent
         End Function
 
         Protected Overridable Function GetChildByLayoutElement(ByVal childNode As XmlElement) As ImlComponent
             Dim childComponent As ImlComponent = ImlComponentCache.GetImlComponent(childNode, Me.InstanceDefinition, False)
-            Return CType(childComponent, ImlComponent)
+            Return childComponent
         End Function
 
         ' Returns the XML element for the child component from the layout
