@@ -97,7 +97,7 @@ Namespace Designer.MigrationCodeGenerator
 								result = col.Name
 								CommonUtils.TruncateLabel(result)
 							End If
-							Return TryCast(result, String)
+							Return result
 						Catch ex As Exception
 							' If the table definition cannot be loaded, the raw column name is
 							' used as the label.
