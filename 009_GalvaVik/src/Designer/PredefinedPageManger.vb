@@ -2915,7 +2915,7 @@ SKIP_TABLE_PROPERTIES:
                 Dim suffix As Integer
                 suffix = AppWizardUtils.GetAppendedUniqueNumber(pageProps.PanelProps.PanelTemplateObj.PanelType, pageTempWithoutSeparator, tableName, pageProps.DestinationLayoutPageDirectory, _
                     usedPageNames, pageProps.DeviceSize)
-                pageProps.DestinationLayoutPageNumberAtTheEnd = CInt(suffix)
+                pageProps.DestinationLayoutPageNumberAtTheEnd = suffix
 
                 Dim templatePageName As String
                 templatePageName = AppWizardUtils.GetTemplatePageName(pageProps.PanelProps.PanelTemplateObj.PanelType, pageTempWithoutSeparator, TableNamingManager.GetTableNameFromTableUniqueName(tableName), pageProps.DestinationLayoutPageDirectory, _
