@@ -236,7 +236,7 @@ Namespace Designer
 			End If
 			_filePath = newFilePath
 			Try
-				_configXML = CreateXmlDocument(AppSettingsEditor.GetFileContent(CStr(_filePath)))
+				_configXML = CreateXmlDocument(AppSettingsEditor.GetFileContent(_filePath))
 			Catch ex As Exception
 				Dim s As String = "The following error happens on web.config [" & newFilePath & "]:" & ControlChars.NewLine & _
 					"  " & ex.Message
