@@ -1002,8 +1002,8 @@ Namespace Designer
             Dim port As String = MainForm.Instance.PortNumber
             ' Port choice goes in this order: the current PortNumber unless it is -1 or 80, then
             ' the configured port, then a free port.
-            If CStr(port) = "-1" _
-            OrElse CStr(port) = "80" _
+            If port = "-1" _
+            OrElse port = "80" _
             Then
                 port = DesignerSettings.Current.DevelopmentServerPort
                 If IsNothing(port) OrElse _
@@ -1055,7 +1055,7 @@ Namespace Designer
 
                         ' Only the configured port prompts. Answering No returns Nothing, which
                         ' the caller treats as a start failure.
-                        If CStr(port) = DesignerSettings.Current.DevelopmentServerPort Then
+                        If port = DesignerSettings.Current.DevelopmentServerPort Then
                             Dim rslt As DialogResult = MessageBox.Show("Can't start web server on designated port " + port + ". Do you want to use another free port?", "WebServer Failed to Start", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
                             If (rslt <> DialogResult.Yes) Then
                                 MainForm.Instance.PortNumber = "-1"
@@ -1142,7 +1142,7 @@ Namespace Designer
                 If IsNothing(webServerProc) OrElse webServerProc.HasExited Then
                     ' The retry happens only for the configured port, on the assumption that it is
                     ' busy. The same Process object is started again with the new arguments.
-                    If CStr(port) = DesignerSettings.Current.DevelopmentServerPort Then
+                    If port = DesignerSettings.Current.DevelopmentServerPort Then
                         ' assume that the port port is being used. pick another port.
                         Dim ipAdr As IPAddress = IPAddress.Parse(HostInfo.GetIPAddress())
                         Dim prt As Integer = 0
