@@ -515,8 +515,7 @@ Partial Public Class XSLTCodeGenFunctions
     End Function
     Public Function ContainsString(ByVal str1 As String, ByVal str2 As String) As Boolean
         ' The match ignores case. An empty str2 is always found, because IndexOf("") returns 0.
-        Dim bool As Boolean = (BaseClasses.Utils.StringUtils.InvariantUCase(str1).IndexOf(BaseClasses.Utils.StringUtils.InvariantUCase(str2)) >= 0)
-        Return bool
+        Return (BaseClasses.Utils.StringUtils.InvariantUCase(str1).IndexOf(BaseClasses.Utils.StringUtils.InvariantUCase(str2)) >= 0)
     End Function
 
     'Note: search is case sensitive
@@ -631,8 +630,7 @@ Partial Public Class XSLTCodeGenFunctions
                 ' Every occurrence of the extension text is replaced, not just the last one. For
                 ' example, "Page.aspx" with index "1" gives "Page1.aspx". With no extension,
                 ' Replace gets an empty search string and throws, so "" is returned.
-                Dim str As String = path.Replace(info.Extension, index + info.Extension)
-                Return str
+                Return path.Replace(info.Extension, index + info.Extension)
             Catch
                 Return ""
             End Try
