@@ -735,22 +735,22 @@ Friend Class ImlUtils
 	) As String
 		Dim result As String
 
-		Dim workStr1 As String
+		Dim field As String
 
-		workStr1 = clauseOperandValue
+		field = clauseOperandValue
 		If IsFromNamedQuery(clauseOperandValue) Then
-			workStr1 = clauseOperandValue.Substring( _
+			field = clauseOperandValue.Substring( _
 			 clauseOperandValue.IndexOf("].[") + 2 _
 			)
 		End If
-		Dim workStr2 As String
-		workStr2 = ""
-		Dim valueToCheck As Integer = workStr1.IndexOf("].[")
+		Dim tableAlias As String
+		tableAlias = ""
+		Dim valueToCheck As Integer = field.IndexOf("].[")
 		If valueToCheck > 0 Then
-			workStr2 = workStr1.Substring(1, valueToCheck - 1)
+			tableAlias = field.Substring(1, valueToCheck - 1)
 		End If
 
-		result = workStr2
+		result = tableAlias
 
 		Return result
 	End Function
