@@ -686,23 +686,23 @@ datatypeSet:
                     If (Me.cdfAttributes.IsPropertyExists("RichTextEditorConfigFile", False)) Then
                         tempConfig = "CustomConfigurationsPath = """ + Me.cdfAttributes.GetPropertyString("RichTextEditorConfigFile", False, Nothing).ToString() + """ "
                     End If
-                    Dim temp1 As Integer = 0
-                    Dim temp2 As Integer = 0
+                    Dim heightValue As Integer = 0
+                    Dim widthValue As Integer = 0
                     Try
-                        temp1 = CInt(Fix(Val(recheight)))
+                        heightValue = CInt(Fix(Val(recheight)))
                     Catch OverEx As OverflowException
-                        temp1 = Int32.MaxValue
+                        heightValue = Int32.MaxValue
                     End Try
                     Try
-                        temp2 = CInt(Fix(Val(recwidth)))
+                        widthValue = CInt(Fix(Val(recwidth)))
                     Catch OverEx As OverflowException
-                        temp2 = Int32.MaxValue
+                        widthValue = Int32.MaxValue
                     End Try
                     ' Height and width are added together to choose the toolbar. Val reads only
                     ' the leading number, so "300px" counts as 300 and "100%" as 100. Example: 200
                     ' + 300 = 500 keeps the reduced "ISTable" toolbar, while 300 + 400 = 700 gets
                     ' the full toolbar.
-                    If temp1 + temp2 > 599 Then
+                    If heightValue + widthValue > 599 Then
                         toolbarSet = ""
                     Else
                         toolbarSet = "ToolbarSet = ""ISTable"" "
@@ -730,19 +730,19 @@ datatypeSet:
                         tempConfig = "CustomConfigurationsPath = """ + Me.cdfAttributes.GetPropertyString("RichTextEditorConfigFile", False, Nothing).ToString() + """ "
                     End If
 
-                    Dim temp1 As Integer = 0
-                    Dim temp2 As Integer = 0
+                    Dim heightValue As Integer = 0
+                    Dim widthValue As Integer = 0
                     Try
-                        temp1 = CInt(Fix(Val(tabheight)))
+                        heightValue = CInt(Fix(Val(tabheight)))
                     Catch OverEx As OverflowException
-                        temp1 = Int32.MaxValue
+                        heightValue = Int32.MaxValue
                     End Try
                     Try
-                        temp2 = CInt(Fix(Val(tabwidth)))
+                        widthValue = CInt(Fix(Val(tabwidth)))
                     Catch OverEx As OverflowException
-                        temp2 = Int32.MaxValue
+                        widthValue = Int32.MaxValue
                     End Try
-                    If temp1 + temp2 > 599 Then
+                    If heightValue + widthValue > 599 Then
                         toolbarSet = ""
                     Else
                         toolbarSet = "ToolbarSet = ""ISTable"" "
