@@ -484,7 +484,7 @@ Friend Class OthersTab
                     inputVal = "My Sample Text"
                   Case "LINKBUTTON"
                     inputVal = "MyLinkButton"
-                  Case "USE" ' SSE-828 We don't want to display USE components in different way than other GEN tags. The USE components are treated differently and displayed in CBF according to their internal code definition
+                  Case "USE" ' We don't want to display USE components in different way than other GEN tags. The USE components are treated differently and displayed in CBF according to their internal code definition
                     GenType = "USERCONTROL"
                     inputVal = "../Shared/IncludeComponent.ascx"
                 End Select
@@ -1035,7 +1035,6 @@ Friend Class OthersTab
         End If
       Next
 
-      'QEOP-7023
       If TableDef.TableName = "Orders" AndAlso selectedColumns.Count = 3 Then
         ' Special case for the Orders table: exactly ShipName, CustomerID, Freight drops
         ' CustomerID, leaving ShipName and Freight.
@@ -1122,7 +1121,7 @@ Friend Class OthersTab
     Dim strFolderPaths As String() = Directory.GetDirectories(folder)
     For Each strFolderPath As String In strFolderPaths
       Dim di As DirectoryInfo = New DirectoryInfo(strFolderPath)
-      'NI-15697 IS should not display Thumbnails panel in "Display Pane"
+      'IS should not display Thumbnails panel in "Display Pane"
       If StringUtils.InvariantEquals(di.Name, "Thumbnails", True) = False Then
         Dim tn As TreeNode = New TreeNode(di.Name)
         Dim trArray1() As TreeNode = GetTreeNodes(di.FullName).ToArray

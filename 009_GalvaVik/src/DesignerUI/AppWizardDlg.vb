@@ -66,7 +66,7 @@ Friend Class AppWizardDlg
         ' registration per dialog type is tracked.
         EntityChangeEventHandler.AddEntityChangeEventDelegate(Me.GetType.ToString, New EntityChangeEventHandler.EntityChangeEventDelegate(AddressOf HandleEntityChange))
 
-        ' BUG# 4962: If user edits app on existing model and chooses 'Rebuild all pages' option,
+        ' If user edits app on existing model and chooses 'Rebuild all pages' option,
         ' then WebControls.xml CDF file must be parsed first to discover all the pages. Then auth tables and main tables 
         ' will be selected in step 2 automatically.
         If (Me.AppWiz.Mode <> AppWizard.EditMode.NewApplication) AndAlso (AppInfoSettings.Current.GetAppType = Designer.SharedUtils.ApplicationProjectType.AutoencodingAppType) AndAlso _
@@ -102,7 +102,7 @@ Friend Class AppWizardDlg
         ' step that was showing.
         If AppWiz.Mode = AppWizard.EditMode.EditAppliction AndAlso Me.InitialVisibleStep = "" Then
             Me.InitialVisibleStep = CurrentStepName()
-            ' BUG# 4962: If user edits app on existing model and chooses 'Rebuild all pages' option,
+            ' If user edits app on existing model and chooses 'Rebuild all pages' option,
             ' then WebControls.xml CDF file must be parsed first to discover all the pages. Then auth tables and main tables 
             ' will be selected in step 2 automatically.
             If (AppWiz.AISettings.GetAppType = Designer.SharedUtils.ApplicationProjectType.AutoencodingAppType) AndAlso _
@@ -183,7 +183,7 @@ Friend Class AppWizardDlg
                 Exit Try
             End If
 
-            ' BUG #8007: No need to refresh the form if user is Editing the existing app.
+            ' No need to refresh the form if user is Editing the existing app.
             If AppWiz.Mode = AppWizard.EditMode.NewApplication Then
                 Exit Try
             End If
@@ -231,7 +231,7 @@ Friend Class AppWizardDlg
                 End If
             End If
 
-            ' BUG# 4962: If user edits app on existing model and chooses 'Rebuild all pages' option,
+            ' If user edits app on existing model and chooses 'Rebuild all pages' option,
             ' then WebControls.xml CDF file must be parsed first to discover all the pages. Then auth tables and main tables 
             ' will be selected in step 2 automatically.
             If (AppWiz.Mode <> AppWizard.EditMode.NewApplication) AndAlso (AppWiz.AISettings.GetAppType = Designer.SharedUtils.ApplicationProjectType.AutoencodingAppType) AndAlso _
@@ -244,7 +244,7 @@ Friend Class AppWizardDlg
 
             ' NOTE: Resetting visibility forces us back to the default step and we don't want that when
             ' the [Back] button is clicked.  We also want to reset this variable in case the form VisibleChanged 
-            ' event is fired again - BUG #9740.
+            ' event is fired again.
             Me.InitialVisibleStep = ""
             ' Cleared so a later VisibleChanged, such as after Back, does not force the wizard
             ' back to this step.

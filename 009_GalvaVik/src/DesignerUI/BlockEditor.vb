@@ -64,7 +64,7 @@ Partial Friend Class BlockEditor
         ' dL is not read, ForceBlockEditorRefresh is not cleared and the previous-state fields are
         ' not updated, so the next normal call still compares against the older panel.
         If NewControlDropping = True Then
-            ' Fix for Feature 84: the selected tables are not added under the master data layout on the Datatsource Tab.     
+            ' Otherwise the selected tables are not added under the master data layout on the Datatsource Tab.     
             ' Refresh the Datasource under the master data layout when new control is dropped
             PopulateSelectedTablesTree()
             RefreshTabs()

@@ -346,7 +346,7 @@ Friend Class ButtonPropertiesPanel
                                     consumerTable.Add(tableConsumerName)
                                 End If
                                 ' record can occur more than once in the event tab in the case when a new singff button 
-                                ' has been added(bug #512). Check if record already exists in the consumerArray.
+                                ' has been added. Check if record already exists in the consumerArray.
                             ElseIf typeOfComponent.Equals("Record") Then
                                 If Not consumerRecord.Contains(tableConsumerName) Then
                                     consumerRecord.Add(tableConsumerName)

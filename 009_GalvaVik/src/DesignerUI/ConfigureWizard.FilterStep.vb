@@ -99,7 +99,7 @@ Friend Class ConfigureWizardFilterStep
                 disableAllSorts = True
                 Me.cbxSortableAll.Enabled = False
             End If
-            'Bug 28580:Sort by and filter by options are disabled for Show Gallery Wizard
+            'Sort by and filter by options are disabled for Show Gallery Wizard
         End If
 
         If ConfigureWizard.CurrentPanelControl.PanelType.Equals("SelectRecord", StringComparison.CurrentCultureIgnoreCase) OrElse
@@ -484,13 +484,12 @@ Friend Class ConfigureWizardFilterStep
 
             If Not Information.IsNothing(panel.FieldLabels) Then
                 Dim fieldLabelControls As New ArrayList
-                'Added For REPGEN-1765 
                 Dim hdFieldLabelControls As New ArrayList
                 Dim fieldLabelOrderSortControl As GalvaVik.Designer.FieldLabelControl
 
                 Dim isApp As Boolean = Designer.SharedUtils.IsModernFamily()
                 For Each fieldLabelCtrl As GalvaVik.Designer.FieldLabelControl In panel.FieldLabels
-                    ' Bug 21602, the FieldLabel for gallery is always empty. However this is a right choice here.
+                    ' The FieldLabel for gallery is always empty. However this is a right choice here.
                     If panel.PanelType <> "Show Gallery" Then
                         ' Outside the modern family every label is kept; in it, hyperlink labels
                         ' are dropped here when header labels are rebuilt in the repeater, and sort
@@ -500,7 +499,7 @@ Friend Class ConfigureWizardFilterStep
                             fieldLabelControls.Add(fieldLabelCtrl)
                         End If
                     End If
-                    ' Bug 15604: We should not generate any orderby link label or sort label for objects
+                    ' We should not generate any orderby link label or sort label for objects
                     'which cannot be filtered or sorted. Previously there was only checks for filters on a column
                     'but none for sorts. So fields like Current_Date which could not be sorted were also given order
                     'by sort option and a corresponding link label. 

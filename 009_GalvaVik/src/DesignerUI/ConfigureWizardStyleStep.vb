@@ -462,7 +462,7 @@ Inherits StyleStep
 
         If (Not (IsNothing(propTbl("PanelHeading")))) Then
             propTbl("PanelHeading").Value = PropertyTable.getYesNoValue(prototypePanel.HasPanelHeader).ToString()
-            'AG-7519-In case of showmanytomany child the default value of panel heading should be set to no instead of yes 
+            'In case of showmanytomany child the default value of panel heading should be set to no instead of yes 
             If (CurrentPanelControl.StyleName = StyleNameEnum.ShowManyToMany_Child) Then
                 ' This checks the current panel's style, not styleName, and sets No even when the
                 ' prototype has a header.

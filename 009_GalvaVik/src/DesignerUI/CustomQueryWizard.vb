@@ -41,7 +41,7 @@ Partial Class CustomQueryWizard
             PageBuilderWizardDialog.Instance.QueryName = qryName
 
             'The Finish button in the PBW doesn't have an accelerator, set it so that we can
-            'finish using the keyboard.  #14861
+            'finish using the keyboard.
             If finish.Text = "Finish" Then
                 finish.Text = "&Finish"
             End If

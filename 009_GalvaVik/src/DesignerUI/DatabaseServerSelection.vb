@@ -915,7 +915,7 @@ Partial Friend Class DatabaseServerSelection
                 If index < 0 Then
                     index = 0
                 End If
-                'Bug 9454: Another weird app-wizard menu bug. When selecting from db server menu list, Step 3 text box random
+                'Another weird app-wizard menu bug. When selecting from db server menu list, Step 3 text box random
                 'is put into edit mode.
                 'Hack: to fix this, had to assign lstConnectedServers.Text to empty string.
                 lstConnectedServers.Text = ""

@@ -1054,7 +1054,7 @@ Friend Class DatabaseTableSelectionAW
             End If
 
             Dim allTables As TableItem() = AppWizardUtils.GetTables(connection, True)
-            'SYSTEMAGNOLIA-4362 Imports view is missing "Is Nothing" check for allTables
+            'Imports view needs the "Is Nothing" check for allTables
 
             If Not allTables Is Nothing Then
                 Dim tableNames As ArrayList = New ArrayList(50)

@@ -1204,13 +1204,11 @@ Namespace DesignerUI
                 Dim selectedNodeVPK As TreeNode = FindNodeByTableUniqueName(trvVPK, tableItem.TableName)
                 ' Existing table nodes are retitled from the current unique name.
                 If selectedNodeVPK IsNot Nothing Then
-                    ' to fix AA00046142
                     Dim node_with_new_unique_name As TreeNode = FindNodeByTableUniqueName(trvVPK, tableItem.TableName)
                     node_with_new_unique_name.Text = TableNamingManager.GetSchemaAndTableDisplayText(tableItem.TableName, False)
                 End If
                 Dim selectedNodeVFK As TreeNode = FindNodeByTableUniqueName(trvVFK, tableItem.TableName)
                 If selectedNodeVFK IsNot Nothing Then
-                    ' to fix AA00046142
                     Dim node_with_new_unique_name As TreeNode = FindNodeByTableUniqueName(trvVFK, tableItem.TableName)
                     node_with_new_unique_name.Text = TableNamingManager.GetSchemaAndTableDisplayText(tableItem.TableName, False)
                 End If
@@ -1469,7 +1467,6 @@ Namespace DesignerUI
             Marshal.FreeHGlobal(lPtr)
         End Sub
 
-        ' This fix AA00055539
         Private Sub SplitContainer1_Resize(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SplitContainer1.Resize
             ' Labels wrap at the tree width (height 0 means no height cap). Each tree starts 3 px
             ' under its label and ends 3 px above its button. E.g. a label bottom of 73 and a

@@ -177,7 +177,6 @@ Namespace DesignerUI
                 ElseIf nodeSelectedImageIndex = 36 Then
                     valueIfSelected = 37
                 ElseIf nodeSelectedImageIndex = 11 Then
-                    ' Issue SPIF-611.
                     valueIfSelected = 13
                     valueIfSelected2 = 14
                 ElseIf nodeSelectedImageIndex = 15 Then

@@ -328,15 +328,15 @@ CssClassHasBeenSet:
             ' the user are kept. Example: with no PopupWindowHeight or PopupWindowWidth set, the
             ' tag gets 200 and 300.
             If (rbtnDSLiteral.Checked = True) Or (rbtnDSLabel.Checked = True) Then
-                ' If the popup threshold option does not exist then populate it with default value. This is done to fix settings file entry error 346453
+                ' If the popup threshold option does not exist then populate it with default value. This is done to fix a settings file entry error.
                 If (Me.CurrentCompositor.IsPropertyExists("PopupThreshold", True) = False) Then
                     Me.SetPassthrough("PopupThreshold", "Default", True)
                 End If
-                ' If the FieldMaxLength option does not exist then populate it with default value. This is done to fix settings file entry error 346452
+                ' If the FieldMaxLength option does not exist then populate it with default value. This is done to fix a settings file entry error.
                 If (Me.CurrentCompositor.IsPropertyExists("FieldMaxLength", True) = False) Then
                     Me.SetPassthrough("FieldMaxLength", "Default", True)
                 End If
-                ' If the PopupDisplay option does not exist then populate it with default value. This is done to fix settings file entry error 346426
+                ' If the PopupDisplay option does not exist then populate it with default value. This is done to fix a settings file entry error.
                 If (Me.CurrentCompositor.IsPropertyExists("PopupDisplay", True) = False) Then
                     Me.SetPassthrough("PopupDisplay", "True", True)
                 End If

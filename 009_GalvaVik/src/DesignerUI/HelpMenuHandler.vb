@@ -281,7 +281,7 @@ Namespace DesignerUI
                   helpTopic = "PDFReportConfigHelp"
                 Case DesignerTreeNode.TreeNodeType.Word
                   helpTopic = "WordReportConfigHelp"
-                Case DesignerTreeNode.TreeNodeType.StyleSheet '#496
+                Case DesignerTreeNode.TreeNodeType.StyleSheet
                   helpTopic = "StyleSheetHelp"
                 Case Else
                   helpTopic = "CreatingLayoutPages"
@@ -528,7 +528,6 @@ Namespace DesignerUI
       Dim codeLang As String = ""
       Dim appType As String = ""
       Dim query As String
-      '#496
       Dim spType As String = ""
       Dim framework As String = ""
       ' Each setting is read in its own Try. One failure leaves only that field empty, and the
@@ -552,7 +551,6 @@ Namespace DesignerUI
       End Try
 
       Try
-        '#496
         If appType <> "" Then
           If Designer.SharedUtils.GetAppTypeNum(appType) = Designer.SharedUtils.ApplicationProjectType.WebApplicationForSharePoint Then
             spType = Designer.SharedUtils.GetSPTypeString(Designer.DesignerSettings.Current.SharePointType)
@@ -565,7 +563,6 @@ Namespace DesignerUI
       End Try
 
       Try
-        '#496
         framework = Designer.DesignerSettings.GetFrameworkString(Designer.DesignerSettings.Current.FrameworkVersion)
         If Not (AppInfoSettings.Current Is Nothing) Then
           framework = Designer.DesignerSettings.GetFrameworkString(AppInfoSettings.Current.GetFrameworkFromString)

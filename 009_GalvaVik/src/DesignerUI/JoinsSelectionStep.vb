@@ -1111,7 +1111,7 @@ Partial Class JoinsSelectionStep
 
         For Each j As BlockEditor.Join In _SelectedModifiedJoinList
 
-            ' bug #0063191 - database path changed after selecting calcs.
+            ' database path changed after selecting calcs.
             ' For fromtable of all joins.
             If _AliasesHT(i) IsNot Nothing AndAlso Not String.Equals(DirectCast(_AliasesHT(i), String), j.FromTable.TableCodeName, _
                 StringComparison.InvariantCultureIgnoreCase) _

@@ -1098,7 +1098,7 @@ Namespace DesignerUI
                     End If
                 End If
 
-                'IGB-679: See if our step is at Fields
+                'See if our step is at Fields
                 If CurrentStep Is _fieldsStep Then
                     ' On the fields step, Next is enabled only if at least one later step is
                     ' enabled.

@@ -343,7 +343,7 @@ Partial Friend Class PageBuilderQueryPanel
         ' A table with no connection name gives False.
         If dbname = "" Then
             'the nopopulatetablepanel.aspx shipped with stu1011 will hit this
-            'bug 20987, need to given a real db
+            'need to given a real db
             Return False
         End If
 

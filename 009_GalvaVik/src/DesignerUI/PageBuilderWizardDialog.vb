@@ -988,7 +988,7 @@ nextcol:
 				ElseIf BaseClasses.Utils.StringUtils.InvariantLCase(colDef.TableDef.TableName) = BaseClasses.Utils.StringUtils.InvariantLCase(tableName) Then
 					GoTo nextcol
 				End If
-				'DR #14795: only keep table which is not te parent table
+				'only keep table which is not te parent table
 				newRequiredButUnselectedColumns.Add(colDef)
 nextcol:
 			Next

@@ -148,7 +148,7 @@ Class PageButtonsTab
             End If
         End If
 
-        'Bug 13579 - Save and New button gets displayed,while going to Add page
+        'Save and New button gets displayed,while going to Add page
         If cag.Name.StartsWith("SaveAndNewButton") Then
             cag.CreateOrUpdatePassthroughAttribute("InternalUse:VisibleFormula", "URL(""SaveAndNewVisible"")")
             cag.CreateOrUpdatePassthroughAttribute("InternalUse:ApplyVisibleFormula", "True")

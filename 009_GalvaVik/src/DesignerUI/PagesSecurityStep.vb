@@ -140,7 +140,6 @@ Namespace DesignerUI
             End Set
         End Property
 
-        'Added for Bug 33055
         Private _ForceInitializeOfRolesTree As Boolean = True
         ''' <summary>
         ''' While True, OnShowPageStep resets the radio buttons and forces a full reload of the
@@ -206,7 +205,7 @@ Namespace DesignerUI
             ' what InitializeRolesList handles.
             csInfoTipPagesSecurity.InfoText = "Set Search  to" & vbCrLf & " - '*' to display all roles" & vbCrLf & " - 'abc*' to display all roles beginning with 'abc'" & vbCrLf & " - '*abc' to display all roles ending with 'abc'" & vbCrLf & " - '*abc*' to display all roles containing 'abc'" & vbCrLf & "Set Max to limit number of non-standard roles displayed"
 
-            'Added menu role sharepoint for bug #3141
+            'Added menu role sharepoint
             If RoleBasedSecurityType.roleType = "ProprietoryRoles" Or _
                                             RoleBasedSecurityType.roleType = "None" Then
 
@@ -237,7 +236,7 @@ Namespace DesignerUI
                 Else
                     tbxQty.Text = GalvaVik.Designer.DesignerSettings.Current.SecurityRolesQty
                 End If
-                ' To copy the default roles textbox setting component definition code for bug #3141
+                ' To copy the default roles textbox setting component definition code
             ElseIf RoleBasedSecurityType.roleType = "AzMan" Then
                 Me.SecuritySettings1 = New GalvaVik.DesignerUI.AzManSecuritySettings(276, 332)
                 If GalvaVik.Designer.DesignerSettings.Current.SecurityRolesSearchPattern = "" Then
@@ -593,7 +592,7 @@ Namespace DesignerUI
             Return dt
         End Function
 
-        'fixes bug 3320. We should not show signin and signout pages
+        'We should not show signin and signout pages
         Friend Function IsSignInOrSignOutPage(ByVal page As String) As Boolean
             ' Compares the page path, made relative to the application directory with "/"
             ' separators, case-insensitively against the sign-in, signed-out, forgot-user and
@@ -610,7 +609,7 @@ Namespace DesignerUI
 
             Dim bSendUserInfoAspx As String = GalvaVik.Designer.ApplicationFunctions.GetSendUserInfoPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
             Dim bSendUserInfoAspx_Upper As String = BaseClasses.Utils.StringUtils.InvariantUCase(bSendUserInfoAspx)
-            ' to fix bug 4279 getting the names for IPhone as well
+            ' getting the names for IPhone as well
             Dim bExcludeMobileAspx As String = GalvaVik.Designer.ApplicationFunctions.GetSignInPage(GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Small)
             Dim bExcludeMobileAspx_upper As String = BaseClasses.Utils.StringUtils.InvariantUCase(bExcludeMobileAspx)
 
@@ -754,10 +753,8 @@ Namespace DesignerUI
 
         ' When Page step is shown, initialize the tree control.
         Friend Sub OnShowPageStep()
-            'Poj #23186
             SecuritySettings1.SetTableDefn(Me.UserRolesTableDefinition, Me.RolesTableDefinition)
 
-            'Bug # 20823
             'Make sure page linking user interface is diabled on roles security wizard
             'if project has proprietary roles and and user does not specify any role table
 
@@ -769,7 +766,6 @@ Namespace DesignerUI
             End If
             'changes ends
 
-            'Bug 34372
             Dim sPWizard As SecurityWizard
             Dim sPStep As SharePointConfigStep
             ' For SharePoint, site groups come from the "Step2sp" step and are assigned before the
@@ -781,15 +777,11 @@ Namespace DesignerUI
                     SPSecuritySettings.SitesGroups = sPStep.SiteGroupsTable
                 End If
             End If
-            ' Bug 34372 end
 
             SecuritySettings1.UserTableDefn = UserTableDefinition
 
-            'Poj #23186 End
 
-            'Bug 35681
             Me.SecuritySettings1.RoleTableDBConnection = Me.RoleTableDBConnection
-            'End Bug 35681
 
             ' Initialize the tree view if the Finish button was not pressed.
             If Me._ForceInitializeOfRolesTree Then
@@ -806,7 +798,6 @@ Namespace DesignerUI
                 InitializeDataGrid()
                 PageTableInitialized = True
             End If
-            'bug 35197
             If RoleBasedSecurityType.secType = "ActiveDirectory" And SecurityWizard.ADEnabled = False Then
                 pnlButtons.Enabled = False
                 pnlPages.Enabled = False
@@ -990,9 +981,7 @@ Namespace DesignerUI
             Else
                 Dim parsedQty As Integer
                 If Not Integer.TryParse(tbxQty.Text.Trim(), parsedQty) OrElse parsedQty < 0 Then
-                    'Bug 34315
                     MessageBox.Show("Please enter a number between 0 and " + Integer.MaxValue.ToString() + ".", "Invalid Maximum Roles", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                    'End Bug 34315
                     Return
                 End If
                 _pageSize = parsedQty

@@ -275,7 +275,6 @@ Partial Friend Class QueryWizard
                 Next
                 joinsListTypes(0) = New Cdf.Generated.JoinsListType
                 joinsListTypes(0).Join = joinList.ToArray()
-                ' Added to handle IS-1124
                 If Me.CurrentControlCBF.Joins Is Nothing Then
                     If _joinStep.SelectedModifiedJoinList.Count > 0 Then
                         joinsListTypes(0).TableToJoin = _joinStep.SelectedModifiedJoinList.Item(_joinStep.SelectedModifiedJoinList.Count - 1).ToTable.TableName
@@ -639,7 +638,7 @@ Partial Friend Class QueryWizard
 
                         d.AddTableName(d.TableDefinition.TableName, table)
 
-                        'As a bug fix to BZ-4272, the panel wizard now gives all a virtual table's fields selected by default.
+                        'The panel wizard now gives all a virtual table's fields selected by default.
                         If Me.CurrentControlIsPanel Then
                             'Pre-check and select all the columns in the table.
                             Dim virtualTableDefinition As SchemaManagement.XmlTableDefinition = Common.SchemaMgr.GetCurrentlyLinkedTableDefinition(d.TableDefinition.TableName)
@@ -716,7 +715,7 @@ Partial Friend Class QueryWizard
                             End If
                         End If
 
-                        'Fixed for BZ-3590 - the following logic will actually make sure we insert a Column into DbTables if it is not already.
+                        'The following logic will actually make sure we insert a Column into DbTables if it is not already.
                         If Not IsNothing(d.TableDefinition) AndAlso d.TableDefinition.Type = Definition.TABLETYPES.VIRTUAL Then
                             'Get the column for the fieldName.  Then, check DBTables to see if the column is already there.
                             Dim column As SchemaManagement.ColumnDefinition = d.TableDefinition.GetColumnByAnyName(fV.FieldName)
@@ -1535,7 +1534,7 @@ Partial Friend Class QueryWizard
         ' This method only disables breadcrumbs and relinks around disabled steps; it never
         ' re-enables them.
         If Not isShowStepEnabled Then
-            'SL-732 - Included "_showStep.NextStep = _orderByStep.Name" since ShowStep may have been disabled earlier
+            'Included "_showStep.NextStep = _orderByStep.Name" since ShowStep may have been disabled earlier
             _fieldsStep.NextStep = Me.QueryStepName
             _queryStep.PreviousStep = Me.FieldStepName
 
@@ -1549,7 +1548,7 @@ Partial Friend Class QueryWizard
                 JumpToStep(_orderByStep)
             End If
 
-            'SL-1087 - order must be changed back when query step is disabled
+            'order must be changed back when query step is disabled
             If isShowStepEnabled Then
                 _showStep.NextStep = Me.OrderByStepName
                 _orderByStep.PreviousStep = Me.ShowStepName

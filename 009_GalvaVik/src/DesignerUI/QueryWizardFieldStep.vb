@@ -135,7 +135,7 @@ Partial Friend Class QueryWizardFieldStep
             tvLeft.SuspendLayout()
 
             lbRight.Focus()
-            'SilverBullet #786 trigger selected index changed to init property grid
+            'trigger selected index changed to init property grid
             lbRight.SelectedIndex = -1
             Dim SelectedNodes As ArrayList = New ArrayList
             For Each node As TreeNode In tvLeft.Nodes
@@ -364,7 +364,7 @@ Partial Friend Class QueryWizardFieldStep
                             End If
 
                             If QueryWizard.CurrentControlCBF.IsPropertyExists("Field", True) Then
-                                'SilverBullet #852:  in case of a Filter, we shouldn't set control's "Field" property
+                                'in case of a Filter, we shouldn't set control's "Field" property
                                 If Not IsFilter() Then
                                     QueryWizard.CurrentControlCBF.AddOrModifyProperty("Field", InternalUseDisplayFieldUniqueName, False)
                                 End If
@@ -485,7 +485,7 @@ Partial Friend Class QueryWizardFieldStep
             ' If a filter displays from another table and its field is not a foreign key to that
             ' table, Field moves to the first binding-table column that is one. If no such column
             ' exists, Field is unchanged.
-            If comp.Type.EndsWith("Filter") Then 'SilverBullet #852 Set NOT SET for the first condition
+            If comp.Type.EndsWith("Filter") Then 'Set NOT SET for the first condition
                 If stringColumnDef.TableDef.TableName <> comp.TableName Then
                     Dim bindingtable As XmlTableDefinition = PageBuilderBaseWizardStep.GetLinkedOrUnlinkedTableDef(comp.TableName, PageBuilderWizardDialog.Instance.CurrentDBConnection)
 

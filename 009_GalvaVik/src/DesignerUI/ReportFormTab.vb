@@ -119,7 +119,7 @@ Partial Friend Class ReportFormTab
 			Dim thirdPartyManager As ThirdPartyTreeObject
             Dim pTN As ThirdPartyTreeObject = TryCast(tn.Tag, ThirdPartyTreeObject)
 
-            Dim cb As CodeBlock = Nothing ' replacing String as per CodeBlock change primarily/only for the fix #17607
+            Dim cb As CodeBlock = Nothing ' replacing String as per CodeBlock change
             Dim htmlCode As String = ""
             Dim myFileInfo As System.IO.FileInfo = pTN.FileInfo
             ' pTN.FileInfo comes from the file node's tag in PopulateThirdParty, and dragging

@@ -176,7 +176,7 @@ Namespace DesignerUI
             Me.ResumeLayout()
         End Sub
 
-        ' GHI 4414 - fixed the problem with left over unchecked controls in the
+        ' Fixed the problem with left over unchecked controls in the
         ' combined string.
         Private Sub CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
             hasChanges = (GetCurrentResetControlInString() <> _prevResetControlsInStr)

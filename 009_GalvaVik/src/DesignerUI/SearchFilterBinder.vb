@@ -66,7 +66,7 @@ Partial Friend Class SearchFilterBinder
             If Not CurrentCompositor.IsAttributePresent("InsideControl") OrElse _
                Not CurrentCompositor.IsPropertyExists("InternalUse:Table", False) Then
 
-                'BUG-24705 need to retrieve the parent node to get the table name
+                'need to retrieve the parent node to get the table name
                 Dim currentNode As BinderTreeNode = DirectCast(Me.Binder.treeBinderMain.SelectedNode, BinderTreeNode)
                 parentNode = FindParentTableOrRecordNode(currentNode)
                 If IsNothing(parentNode) Then
@@ -288,7 +288,7 @@ Partial Friend Class SearchFilterBinder
             SetPassthrough("AutoTypeAheadListSize", "Default", True)
         End If
 
-        'BUG 28841 (changed "Default" to "50")
+        '(changed "Default" to "50")
         If Not compositor.IsPropertyExists("Columns", False) Then
             ' This is the same Columns passthrough that SearchFilterStyleBinder edits.
             SetPassthrough("Columns", "50", True)

@@ -60,9 +60,8 @@ Namespace DesignerUI
 
         Friend Sub New(ByRef chartProperties As SpecialChartProperties)
             Me.StepDescription = "Select properties for a chart"
-            'TFSBug#618
             InitializeComponent()
-            'Bug 8868: Visual Studio does not allow you
+            'Visual Studio does not allow you
             'to modify the stepDescription, so remove it for now.
             Me.Controls.Remove(Me.pnlStepDescription)
             ' The property grid writes each edit straight into the object assigned here.

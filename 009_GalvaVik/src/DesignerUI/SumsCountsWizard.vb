@@ -350,7 +350,6 @@ Partial Public Class SumsCountsWizard
         'save off the name before the dialog is killed
         Me._DSName = Me._step0.tbxDSName.Text.Trim()
 
-        'see bug 17277 
         'all we want to do here is register, we don't actually need the unique name anymore 
         Dim discard As String = GalvaVik.DesignerUI.Main.MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.GetUniqueName(Me._step0.tbxDSName.Text.Trim(), True, True)
     End Sub

@@ -481,7 +481,7 @@ Namespace DesignerUI
                     TabUtils.RaiseEntityChangeEvent2(EntityChangeEventArgs.EntityType.Table, EntityChangeEventArgs.EntityAction.Added, "", True)
                     TabUtils.RaiseEntityChangeEvent2(EntityChangeEventArgs.EntityType.Table, EntityChangeEventArgs.EntityAction.Changed, "", True)
                     TabUtils.RaiseEntityChangeEvent2(EntityChangeEventArgs.EntityType.Table, EntityChangeEventArgs.EntityAction.Deleted, "", False)
-                    ' Fixing bug #31792 and #27334, forcing the selection of Tables folder in tree.
+                    ' Forcing the selection of Tables folder in tree.
 
                     Designer.StatusMessage.Show(Designer.StatusMessage.MessageLevel.Information, msg, Designer.StatusMessage.MessagePriority.Normal, True)
                     ' reset the message queue
@@ -686,7 +686,7 @@ Namespace DesignerUI
                     TabUtils.RaiseEntityChangeEvent2(EntityChangeEventArgs.EntityType.Table, EntityChangeEventArgs.EntityAction.Added, "", True)
                     TabUtils.RaiseEntityChangeEvent2(EntityChangeEventArgs.EntityType.Table, EntityChangeEventArgs.EntityAction.Changed, "", True)
                     TabUtils.RaiseEntityChangeEvent2(EntityChangeEventArgs.EntityType.Table, EntityChangeEventArgs.EntityAction.Deleted, "", False)
-                    ' Fixing bug #31792 and #27334, forcing the selection of Tables folder in tree.
+                    ' Forcing the selection of Tables folder in tree.
                     PagePropertiesPage.NeedToRefresh = True
 
                 End Try
@@ -835,7 +835,7 @@ Namespace DesignerUI
                     TabUtils.RaiseEntityChangeEvent2(EntityChangeEventArgs.EntityType.Table, EntityChangeEventArgs.EntityAction.Added, "", True)
                     TabUtils.RaiseEntityChangeEvent2(EntityChangeEventArgs.EntityType.Table, EntityChangeEventArgs.EntityAction.Changed, "", True)
                     TabUtils.RaiseEntityChangeEvent2(EntityChangeEventArgs.EntityType.Table, EntityChangeEventArgs.EntityAction.Deleted, "", False)
-                    ' Fixing bug #31792 and #27334, forcing the selection of Tables folder in tree.
+                    ' Forcing the selection of Tables folder in tree.
                     PagePropertiesPage.NeedToRefresh = True
                 End Try
             Finally

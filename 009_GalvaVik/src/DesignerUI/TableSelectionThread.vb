@@ -514,7 +514,7 @@ Namespace DesignerUI
         ''' </summary>
         Private Sub ApplyVirtualKeys(ByVal xmltabledefs As System.Collections.Generic.List(Of Designer.SchemaManagement.XmlTableDefinition))
             Try
-                'PAC-4082 virtual keys change
+                'virtual keys change
                 'In the case of a virtual primary key, the xml table definition is 
                 'not updated when the primary key is updated. This will update
                 'the xml table definition for all virtual primary keys
@@ -554,7 +554,6 @@ Namespace DesignerUI
 
                         'setting FK for vk as pk for coulumn if selected for that column from collection
                         'Change to support different FK Column from DK Column
-                        'Fix for PAC-5121
 
                         For Each entry As DictionaryEntry In appwiz.Step4.SelectedVFKeys
                             Dim temp As VFKtoPKPair = entry.Value

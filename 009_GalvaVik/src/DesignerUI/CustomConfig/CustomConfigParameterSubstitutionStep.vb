@@ -227,11 +227,11 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
 
   End Sub
 
-  '4_7 change,bug fix #294 change bcoz table selection,isfirst_time_for_table is true.
+  'change bcoz table selection,isfirst_time_for_table is true.
   'and also while selecting a field,isfirst_time_for server, database, table is true.
   'and also while clicking a radio button.
   Private Sub TableNameSelected(ByVal tableInfo As String, ByVal additionalDesc As String)
-    '4_7 change,bug fix #294 set database combo is enabled only if its first time.
+    'set database combo is enabled only if its first time.
     Dim tableItem As RichListItem = CType(DatabaseTableFieldGroup1.tblDBGroup.cmbTable.SelectedItem, RichListItem)
 
     Dim firstTimeForTable As Boolean = IsNothing(SubstitutionBindings.Item(GetCurrentKey()))
@@ -263,7 +263,7 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
 
   End Sub
 
-  '4_7 change, bug fix #110 ,while selecting field, database table selected index is set to null
+  'while selecting field, database table selected index is set to null
   Private Sub ResetFieldDropDown()
     ' Added the reset logic to reset field drop down from inside
     'reset field . to reset we need to set cmbfield selected index to null,ie called selectfield method here
@@ -274,7 +274,7 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
     End If
   End Sub
 
-  '4_7 change, bug fix #110 ,while selecting field, database table selected index is set to null
+  'while selecting field, database table selected index is set to null
   Private Sub FieldNameSelected(ByVal fieldInfo As String, ByVal additionalDesc As String)
     ' On the first visit of a FieldName variable, the field combo is reset so that a field picked
     ' for another variable does not appear chosen.
@@ -415,7 +415,7 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
 
   Friend Function GetResourceList() As SortedList
 
-    ' Bug #5990 - Cache the resource list so we do not do this computation every time.
+    ' Cache the resource list so we do not do this computation every time.
     If Not IsNothing(_resourceList) Then
       Return _resourceList
     End If
@@ -1142,7 +1142,7 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
     Return t
 
   End Function
-  '4_7 change, bug fix#115, while removing foreign key column , binding is removed from binding therefore throwing error
+  'while removing foreign key column , binding is removed from binding therefore throwing error
 
   Private Sub UpdateSubsitutionBindings(ByRef controlContainingValues As System.Windows.Forms.Control, ByVal currentSubstitution As Designer.CodeSubstitution)
     Dim isSelectionInvalid As Boolean = False

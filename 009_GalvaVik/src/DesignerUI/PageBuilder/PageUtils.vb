@@ -2448,7 +2448,7 @@ Namespace DesignerUI.PageBuilder
             Return _message
         End Function
 
-        'wC-13316: Theme change showing wrong message.
+        'Theme change showing wrong message.
         Friend Shared Function GetTextForMigrationWarning(ByVal filename As String) As String()
             Dim _dialogMessage(1) As String
             _dialogMessage(0) = ""
@@ -2473,7 +2473,7 @@ Namespace DesignerUI.PageBuilder
             Return _dialogMessage
         End Function
 
-        'wC-13316: Theme change showing wrong message.
+        'Theme change showing wrong message.
         Friend Shared Function GetTextForThemeChangeWarning(ByVal filename As String) As String()
             Dim _dialogMessage(1) As String
             _dialogMessage(0) = ""
@@ -2545,7 +2545,7 @@ Namespace DesignerUI.PageBuilder
             Return _message
         End Function
 
-        'Wc-13316, theme change shows wrong message
+        'theme change shows wrong message
         Friend Shared Function GetTextForReadOnlyWarningMultipleFilesOverwriteOption(Optional ByVal action As String = "modify") As String()
             Dim _textForUser(1) As String
             _textForUser(0) = ""
@@ -2591,7 +2591,7 @@ Namespace DesignerUI.PageBuilder
             Return _textForUser
         End Function
 
-        'OwrCA-158, to exclude duplicated error message.
+        'To exclude duplicated error message.
         Friend Shared Sub EliminateDuplicatesAndSort(ByRef sourceList As List(Of String))
             If sourceList Is Nothing Then
                 Return

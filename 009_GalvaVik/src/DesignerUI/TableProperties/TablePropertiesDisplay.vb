@@ -311,7 +311,6 @@ Partial Friend Class TablePropertiesDisplay
 			Else
 				Dim tmpColInDBLengthStr As String
 				tmpColInDBLengthStr = colInDB.LengthSet.Trim()
-				' Bug #7845
 				' The purpose of this line is to revert the decimal part to the original i.e. "1,234.567" might be changed to "1.234.567,
 				tmpColInDBLengthStr = tmpColInDBLengthStr.Replace(",", ".")
 				tmpColInDBLengthStr = tmpColInDBLengthStr.Replace(".", System.Globalization.NumberFormatInfo.CurrentInfo.CurrencyDecimalSeparator)
@@ -328,7 +327,6 @@ Partial Friend Class TablePropertiesDisplay
 					If idx >= 0 Then
 						fieldProperties.DatabaseFieldLength = fieldProperties.DatabaseFieldLength.ToString().Substring(0, idx)
 					End If
-					' Bug #7845
 					' The purpose of this line is to revert the decimal part to the original i.e. "1,234.567" might be changed to "1.234.567,
 					Dim idx1 As Integer = tmpColInDBLengthStr.IndexOf(System.Globalization.NumberFormatInfo.CurrentInfo.CurrencyDecimalSeparator)
 					If idx1 >= 0 Then

@@ -1378,7 +1378,7 @@ Friend Class TablePropertiesPage
         Try
             SharedFunctions.TurnOnCurrentCulture()
 
-            ' bug 14944: changed "Boolean" to "Yes, No" for bool format settings, remove old xtra spaces
+            ' changed "Boolean" to "Yes, No" for bool format settings, remove old xtra spaces
             If Not Information.IsNothing(fieldProperties.ValidationType) AndAlso _
             fieldProperties.ValidationType.ToString.Trim.Equals("Boolean") Then
                 fieldProperties.DisplayFormat = RemoveExtraFormatSpaces(fieldProperties.DisplayFormat.ToString.Trim)
@@ -1404,7 +1404,7 @@ Friend Class TablePropertiesPage
                     fieldProperties.DisplayFormat.ToString.Trim)
                     If index <> -1 Then
                         listEntry = CType(FieldProperties.displayFormatArrayList(index), ListItem)
-                        'Bug 11691: display format should validate property validation type
+                        'display format should validate property validation type
                         If Not ValidateDisplayFormat(listEntry.Text, listEntry, listEntry.Value, False, fieldProperties) Then
                             Return False
                         End If
@@ -1771,7 +1771,7 @@ Friend Class TablePropertiesPage
                     If validInput Then
                         Select Case validationType
                             Case "Credit Card Number"
-                                'bug 18266: these validation types take "#" as a valid number format, to startover from half-way-through entry
+                                'these validation types take "#" as a valid number format, to startover from half-way-through entry
                                 defaultValue = dataCol.FormatValue(value, "################")
                             Case "Country", "Currency", "Email", "File", "Number", "Latitude", "Longitude", "Percentage", "Web Url", "USA Phone Number", "USA State", "USA Zip Code"
                                 Dim format As String = fieldWithInformation.Format
@@ -1891,7 +1891,7 @@ Friend Class TablePropertiesPage
                             If validInput Then
                                 Select Case validationType
                                     Case "Credit Card Number"
-                                        'bug 18266: these validation types take "#" as a valid number format, to startover from half-way-through entry
+                                        'these validation types take "#" as a valid number format, to startover from half-way-through entry
                                         defaultValue = dataCol.FormatValue(value, "################")
                                     Case "Country", "Currency", "Email", "File", "Number", "Latitude", "Longitude", "Percentage", "Web Url", "USA Phone Number", "USA State", "USA Zip Code"
                                         Dim format As String = fieldWithInformation.Format
@@ -2047,7 +2047,7 @@ Friend Class TablePropertiesPage
         Return CInt(-1)
     End Function
 
-    ' bug 14944: changed "Boolean" to "Yes, No" for bool format settings, remove old xtra spaces
+    ' changed "Boolean" to "Yes, No" for bool format settings, remove old xtra spaces
     Friend Shared Function RemoveExtraFormatSpaces(ByVal selectedValue As String) As String
         Dim objectValue As String = selectedValue
         Dim arrValue As [String]() = objectValue.Split(","c)
@@ -2106,7 +2106,7 @@ Friend Class TablePropertiesPage
         Dim MockupDefaultValue As String = tbfColumn.DefaultUiName
         Dim MaxLength_Unlimited As Boolean = False
 
-        ' ISXP-14 High Prec Number Check
+        ' High Prec Number Check
         Dim maxLengthString As String = tbfColumn.LengthSet.Replace(",", ".").Trim
 
         ' Commas are turned into dots first and the length is cut at the first dot, so a LengthSet
