@@ -133,8 +133,8 @@ Public Class SumsCountsNameStep
             e.KeyCode <> Keys.Capital AndAlso _
             e.KeyCode <> Keys.ShiftKey AndAlso _
             e.KeyCode <> Keys.Capital AndAlso _
-            (CInt(e.KeyCode) < CInt(Keys.A) OrElse CInt(e.KeyCode) > CInt(Keys.Z)) AndAlso _
-            ((CInt(e.KeyCode) < CInt(Keys.D0) OrElse CInt(e.KeyCode) > CInt(Keys.D9)) AndAlso (CInt(e.KeyCode) < CInt(Keys.NumPad0) OrElse CInt(e.KeyCode) > CInt(Keys.NumPad9)) OrElse e.Shift) AndAlso _
+            (e.KeyCode < Keys.A OrElse e.KeyCode > Keys.Z) AndAlso _
+            ((e.KeyCode < Keys.D0 OrElse e.KeyCode > Keys.D9) AndAlso (e.KeyCode < Keys.NumPad0 OrElse e.KeyCode > Keys.NumPad9) OrElse e.Shift) AndAlso _
             e.KeyCode <> Keys.Back AndAlso e.KeyCode <> Keys.Delete AndAlso _
             e.KeyCode <> Keys.Right AndAlso _
             e.KeyCode <> Keys.Left AndAlso _
