@@ -1033,9 +1033,9 @@ Namespace DesignerUI
 
     End Sub
     Private Sub LoadStep_Prerequisite()
-      Dim image2 As System.Drawing.Image = MainForm.LoadImageResource("PrerequisitesStep_DWiz.gif")
-      Dim image3 As System.Drawing.Image = MainForm.LoadImageResource("PrerequisitesStepDisabled_DWiz.gif")
-      AddStep("Step0Prerequisite", _step0Prerequisite, image2, image3, "Prerequisites", False)
+      Dim prerequisitesStepBgImage As System.Drawing.Image = MainForm.LoadImageResource("PrerequisitesStep_DWiz.gif")
+      Dim prerequisitesStepBgImageDisabled As System.Drawing.Image = MainForm.LoadImageResource("PrerequisitesStepDisabled_DWiz.gif")
+      AddStep("Step0Prerequisite", _step0Prerequisite, prerequisitesStepBgImage, prerequisitesStepBgImageDisabled, "Prerequisites", False)
       Dim bc As TSWizards.BreadCrumb = CType(Me.BreadCrumbs(_step0Prerequisite.Name), TSWizards.BreadCrumb)
       bc.SetEnabled(True)
     End Sub

@@ -191,15 +191,15 @@ Friend Class CustomConfigWizard
     ''' entered in them. Empty PreviousStep and NextStep values mark the two ends of the chain.
     ''' </summary>
     Friend Sub OnLoadSteps(ByVal sender As Object, ByVal e As EventArgs)
-        Dim image1 As Image = MainForm.LoadImageResource("ThemeSelection.gif")
-        Dim image2 As Image = MainForm.LoadImageResource("ThemeSelectionDisabled.gif")
-        Dim image3 As Image = MainForm.LoadImageResource("text_ok.png")
-        Dim image4 As Image = MainForm.LoadImageResource("text_okDisabled.jpg")
-        Dim image5 As Image = MainForm.LoadImageResource("text_code_colored.png")
-        Dim image6 As Image = MainForm.LoadImageResource("text_code_coloredDisabled.jpg")
+        Dim themeImage As Image = MainForm.LoadImageResource("ThemeSelection.gif")
+        Dim disabledThemeImage As Image = MainForm.LoadImageResource("ThemeSelectionDisabled.gif")
+        Dim okImage As Image = MainForm.LoadImageResource("text_ok.png")
+        Dim disabledOkImage As Image = MainForm.LoadImageResource("text_okDisabled.jpg")
+        Dim configureImage As Image = MainForm.LoadImageResource("text_code_colored.png")
+        Dim disabledConfigureImage As Image = MainForm.LoadImageResource("text_code_coloredDisabled.jpg")
 
-        Dim image7 As Image = MainForm.LoadImageResource("FinishStep.gif")
-        Dim Image8 As Image = MainForm.LoadImageResource("FinishStepDisabled.gif")
+        Dim finishImage As Image = MainForm.LoadImageResource("FinishStep.gif")
+        Dim disabledFinishImage As Image = MainForm.LoadImageResource("FinishStepDisabled.gif")
 
         CustomConfigWizardDialog.Instance.AcceptButton = [next]
         CustomConfigWizardDialog.Instance.CancelButton = cancel
@@ -210,7 +210,7 @@ Friend Class CustomConfigWizard
             _parameterSubstitutionStep = New CustomConfigParameterSubstitutionStep
             _parameterSubstitutionStep.PreviousStep = ""
             _parameterSubstitutionStep.NextStep = CustomConfigWizard.FinishStepName
-            AddStep(CustomConfigWizard.ParameterSubstitutionStepName, _parameterSubstitutionStep, image5, image6, "Configure", True)
+            AddStep(CustomConfigWizard.ParameterSubstitutionStepName, _parameterSubstitutionStep, configureImage, disabledConfigureImage, "Configure", True)
         End If
 
 
@@ -218,7 +218,7 @@ Friend Class CustomConfigWizard
             _finishStep = New CustomConfigFinishStep
             _finishStep.PreviousStep = CustomConfigWizard.ParameterSubstitutionStepName
             _finishStep.NextStep = ""
-            AddStep(CustomConfigWizard.FinishStepName, _finishStep, image7, Image8, "Finish", False)
+            AddStep(CustomConfigWizard.FinishStepName, _finishStep, finishImage, disabledFinishImage, "Finish", False)
         End If
     End Sub
 
