@@ -594,19 +594,19 @@ Inherits StyleStep
                     If Not buttonExistsInCDF Then
                         'case:25945 If a Panel is set a shadow in a page and the Panel contains buttons, 
                         'when the user selects shadow button, the dbbutton.ParentName should be same as  fk.ParentTable
-                        Dim button1 As ButtonControl
+                        Dim newButton As ButtonControl
                         If fk Is Nothing Then
-                            button1 = PopulatebtnFrmProtoType(dbbutton, curPanel, tableDefinition, , "")
+                            newButton = PopulatebtnFrmProtoType(dbbutton, curPanel, tableDefinition, , "")
                         Else
-                            button1 = PopulatebtnFrmProtoType(dbbutton, curPanel, tableDefinition, , fk.ParentTable)
+                            newButton = PopulatebtnFrmProtoType(dbbutton, curPanel, tableDefinition, , fk.ParentTable)
                         End If
-                        If button1.IsShown Then
-                            If PageDefinitionPopulator.IsPanelButton(button1.ButtonActionType.ToString()) Then 'because to enable pagination control panelbutton count should be greater than zero
+                        If newButton.IsShown Then
+                            If PageDefinitionPopulator.IsPanelButton(newButton.ButtonActionType.ToString()) Then 'because to enable pagination control panelbutton count should be greater than zero
                                 panelbuttonCount += 1
-                            ElseIf PageDefinitionPopulator.IsRowButton(button1.ButtonActionType.ToString()) Then
+                            ElseIf PageDefinitionPopulator.IsRowButton(newButton.ButtonActionType.ToString()) Then
                                 rowbuttonCount += 1
                             End If
-                            buttonList.Add(button1)
+                            buttonList.Add(newButton)
                         End If
                     End If
                 End If

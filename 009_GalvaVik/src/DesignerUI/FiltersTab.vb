@@ -676,7 +676,7 @@ Partial Friend Class FiltersTab
         Dim drpDwnList As New List(Of String)
         Dim isJoinList As Boolean = True
         Dim filterTdef As XmlTableDefinition
-        Dim result1 As FiltersWizardDialog
+        Dim wizardDialog As FiltersWizardDialog
 
         ' Only a table other than the layout table, and not already part of a
         ' virtual page table, needs a join path to the page. The wizard dialog is
@@ -688,22 +688,22 @@ Partial Friend Class FiltersTab
             XmlTableDefinition.SetInUse(filterTdef, Nothing, "", True)
 
             If pageTable.Type = TABLETYPES.VIRTUAL Then
-                result1 = New FiltersWizardDialog(filterFKeys, treeObject.TableName, Nothing, True)
+                wizardDialog = New FiltersWizardDialog(filterFKeys, treeObject.TableName, Nothing, True)
             Else
                 drpDwnList.Add(BEditor.CurLayoutTable)
-                result1 = New FiltersWizardDialog(drpDwnList, treeObject.TableName, Nothing, True)
+                wizardDialog = New FiltersWizardDialog(drpDwnList, treeObject.TableName, Nothing, True)
 
             End If
 
-            If result1 IsNot Nothing Then
-                If (result1.wizardControl._IsMultipleJoinsListed = True) Then
-                    Dim dlgReturn As DialogResult = result1.ShowDialog()
+            If wizardDialog IsNot Nothing Then
+                If (wizardDialog.wizardControl._IsMultipleJoinsListed = True) Then
+                    Dim dlgReturn As DialogResult = wizardDialog.ShowDialog()
                     ' Cancel or Abort drops nothing, and no control is added.
                     If dlgReturn = Windows.Forms.DialogResult.Abort OrElse dlgReturn = Windows.Forms.DialogResult.Cancel Then
                         Return False
                     End If
                 End If
-                jList = result1.CurrentWizard.SelectedModifiedJoinList
+                jList = wizardDialog.CurrentWizard.SelectedModifiedJoinList
                 ' With no join list, active is passed as False, which makes
                 ' AddCtrlToCBF store an empty ControlsToFilter on the compositor.
                 If jList Is Nothing Then

@@ -703,8 +703,8 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
         Else
           bindingString = ""
         End If
-        Dim table1 As System.Web.UI.WebControls.ListItem = New System.Web.UI.WebControls.ListItem(componentAttr.GetAttribute("Name", Nothing) & bindingString, componentAttr.GetAttribute("Name", Nothing))
-        Me.lbxSubstitutionValues.Items.Add(table1)
+        Dim fieldLabelItem As System.Web.UI.WebControls.ListItem = New System.Web.UI.WebControls.ListItem(componentAttr.GetAttribute("Name", Nothing) & bindingString, componentAttr.GetAttribute("Name", Nothing))
+        Me.lbxSubstitutionValues.Items.Add(fieldLabelItem)
       End If
     Next
   End Sub
@@ -786,9 +786,9 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
 
         ' next add the table controls.
         Dim tableNodeList As XmlNodeList = FindElements(finalRootElement, "Table", "", NameSpaceMgr)
-        Dim length1 As Integer = tableNodeList.Count
+        Dim tableCount As Integer = tableNodeList.Count
         Dim tblIdx As Integer = 0
-        While tblIdx <= length1 - 1
+        While tblIdx <= tableCount - 1
           Dim singleNode As XmlNode = tableNodeList.Item(tblIdx)
           Dim name As String = singleNode.Attributes("GEN:NAME").Value
           Dim isDefinitionExisting As Boolean = CustomConfigWizardDialog.Instance.ComponentDefinition.IsCompositorExisting(name)
@@ -863,9 +863,9 @@ Partial Friend Class CustomConfigParameterSubstitutionStep
       End If
       ' add for table
       Dim tableNodeList As XmlNodeList = FindElements(finalRootElement, "Table", "", NameSpaceMgr)
-      Dim length3 As Integer = tableNodeList.Count
+      Dim tableCount As Integer = tableNodeList.Count
       Dim tableIdx As Integer = 0
-      While tableIdx <= (length3 - 1)
+      While tableIdx <= (tableCount - 1)
         Dim singleNode As XmlNode = tableNodeList.Item(tableIdx)
         Dim name As String = singleNode.Attributes("GEN:NAME").Value
         Dim isDefinitionExisting As Boolean = CustomConfigWizardDialog.Instance.ComponentDefinition.IsCompositorExisting(name)

@@ -799,7 +799,7 @@ Namespace DesignerUI.Dialogs
         End Sub
 
         Friend Sub UpdateMenu(ByVal action As Actions, ByVal selectedIndex As Integer)
-            Dim temp As Integer
+            Dim insertIndex As Integer
             If (selectedIndex < 0 OrElse selectedIndex >= menuArrayList.Count) AndAlso _
                             action <> Actions.Insert Then
                 Exit Sub
@@ -836,10 +836,10 @@ Namespace DesignerUI.Dialogs
                             ' The item is copied two places ahead before the original is removed,
                             ' which nets a move of one. Example: [A,B,C] with index 0 becomes
                             ' [A,B,A,C] and then [B,A,C].
-                            temp = selectedIndex + 1 + 1
-                            Dim temp2 As Integer = selectedIndex
-                            menuArrayList.Insert(temp, menuItem)
-                            menuArrayList.RemoveAt(temp2)
+                            insertIndex = selectedIndex + 1 + 1
+                            Dim sourceIndex As Integer = selectedIndex
+                            menuArrayList.Insert(insertIndex, menuItem)
+                            menuArrayList.RemoveAt(sourceIndex)
                         End If
                     End If
 
@@ -857,13 +857,13 @@ Namespace DesignerUI.Dialogs
                     If menuArrayList.Count > 0 Then
                         If selectedIndex > 0 Then
                             menuItem = CType(menuArrayList(selectedIndex), ConfigureMenuItem)
-                            temp = 0
-                            Dim temp2 As Integer = selectedIndex
+                            insertIndex = 0
+                            Dim sourceIndex As Integer = selectedIndex
                             ' The copy is inserted first, so the original shifts one place right
-                            ' and is removed at temp2 + 1. Example: [A,B,C] with index 2 becomes
+                            ' and is removed at sourceIndex + 1. Example: [A,B,C] with index 2 becomes
                             ' [C,A,B,C] and then [C,A,B].
-                            menuArrayList.Insert(temp, menuArrayList(temp2))
-                            menuArrayList.RemoveAt(temp2 + 1)
+                            menuArrayList.Insert(insertIndex, menuArrayList(sourceIndex))
+                            menuArrayList.RemoveAt(sourceIndex + 1)
                         End If
                     End If
 
@@ -871,12 +871,12 @@ Namespace DesignerUI.Dialogs
                     If menuArrayList.Count > 0 Then
                         If selectedIndex > 0 Then
                             menuItem = CType(menuArrayList(selectedIndex), ConfigureMenuItem)
-                            temp = selectedIndex - 1
-                            Dim temp2 As Integer = selectedIndex
+                            insertIndex = selectedIndex - 1
+                            Dim sourceIndex As Integer = selectedIndex
                             ' Same insert-then-remove pattern as Top, one slot up. Example:
                             ' [A,B,C] with index 2 becomes [A,C,B,C] and then [A,C,B].
-                            menuArrayList.Insert(temp, menuArrayList(temp2))
-                            menuArrayList.RemoveAt(temp2 + 1)
+                            menuArrayList.Insert(insertIndex, menuArrayList(sourceIndex))
+                            menuArrayList.RemoveAt(sourceIndex + 1)
                         End If
                     End If
             End Select
