@@ -491,11 +491,11 @@ Friend Class tableDatabaseGroup
     ''' matches. Matching ignores case.
     ''' </summary>
     Private Function IsRichListItemPresent(ByVal list As ComboBoxToolTip, ByVal displayText As String, ByRef indexOfFoundItem As Integer) As Boolean
-        indexOfFoundItem = -1 ' PTS35855
+        indexOfFoundItem = -1
         Dim counter As Integer = 0
         For Each item As RichListItem In list.Items
             If StringUtils.InvariantUCase(item.Text).Equals(StringUtils.InvariantUCase(displayText)) Then
-                indexOfFoundItem = counter ' PTS35855
+                indexOfFoundItem = counter
                 Return True
             End If
             counter += 1
@@ -1134,13 +1134,13 @@ Friend Class tableDatabaseGroup
                     ' _currentTable becomes the placeholder's Value here, but "" when nothing is
                     ' selected.
                     _currentTable = CType(cmbTable.SelectedItem, RichListItem).Value
-                    _isSelectedTableLinked = False ' PTS35700
+                    _isSelectedTableLinked = False
                     _fieldsArrayList.Clear()
                     Return False
                 Else
                     SelectTable(please_select_table)
                     _currentTable = ""
-                    _isSelectedTableLinked = False ' PTS35700
+                    _isSelectedTableLinked = False
                     _fieldsArrayList.Clear()
                     Return False
                 End If

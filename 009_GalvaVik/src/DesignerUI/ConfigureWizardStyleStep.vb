@@ -592,7 +592,7 @@ Inherits StyleStep
                     Next
 
                     If Not buttonExistsInCDF Then
-                        'case:25945 If a Panel is set a shadow in a page and the Panel contains buttons, 
+                        'If a Panel is set a shadow in a page and the Panel contains buttons, 
                         'when the user selects shadow button, the dbbutton.ParentName should be same as  fk.ParentTable
                         Dim newButton As ButtonControl
                         If fk Is Nothing Then

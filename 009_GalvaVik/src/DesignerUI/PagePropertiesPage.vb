@@ -825,7 +825,7 @@ Namespace DesignerUI
 
                 'Because the button state is initialized at startup for the view that is
                 'initially loaded.  We need to update the tool enabled state on first selection
-                'of another view.  For more information, see DR011600
+                'of another view.
                 If Not mfTemp.CurrentStateManager Is Nothing Then
                     mfTemp.CurrentStateManager.UpdateButtons(False)
                 End If

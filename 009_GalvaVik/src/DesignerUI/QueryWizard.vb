@@ -779,7 +779,7 @@ Partial Friend Class QueryWizard
                                 Dim href As String = comp.GetPropertyString("FilenameField", True, "")
                                 If href <> "" Then
                                     'Include the href field too, if one is defined (If the field is suppressed in design, pageserver
-                                    ' will have to manually include it (case 43682)
+                                    ' will have to manually include it
                                     key = "tablename=" & tName & ",fieldname=" & href
                                     If Not compsAdded.Contains(key) Then
                                         AddColumnToQuery(tName, href)

@@ -939,7 +939,7 @@ Friend Class TablePropertiesPage
     End Function
 
     ''-------------------------------------------------------------------------
-    ' CR 18684 Did not resize the user controls inside the TabPages
+    ' Resize the user controls inside the TabPages
     Private Sub TablePropertiesPage_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         ' Resize all user controls inside 
         Dim c As Control
@@ -1572,7 +1572,6 @@ Friend Class TablePropertiesPage
                 End If
             End If
 
-            ' CR 12707
             If currentColumn.DefaultValue = "" _
             And Not fieldProperties.DefaultValue = "" _
             And FieldPropertiesDialog.ConvertYesNoToBoolean(fieldProperties.Required) = True Then
