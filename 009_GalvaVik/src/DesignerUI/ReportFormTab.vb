@@ -866,8 +866,8 @@ Partial Friend Class ReportFormTab
 	''' </summary>
 	Private Sub RenameNodeTextRecursively(ByVal parentNode As TreeNode)
 		Dim duplicateNodes As New ArrayList
-		Dim node1 As TreeNode
-		Dim node2 As TreeNode
+		Dim childNode As TreeNode
+		Dim duplicateNode As TreeNode
 
 		'Start with checking for the nodes that mention the parent or child, because those are the most instances.
 		'If nodes have the same description, and also mention child and parent, then the, only the description is kept, and the child/parent identifier has to go.
@@ -890,18 +890,18 @@ Partial Friend Class ReportFormTab
 			Next
 		Next
 
-		For Each node1 In parentNode.Nodes
+		For Each childNode In parentNode.Nodes
 			Dim markForDeletion As Boolean = False
-			For Each node2 In duplicateNodes
+			For Each duplicateNode In duplicateNodes
 				' Marking is by text, so every sibling that shares a duplicate's text keeps its
 				' longer form.
-				If node1.Text = node2.Text Then
+				If childNode.Text = duplicateNode.Text Then
                     markForDeletion = True
                 End If
             Next
             If Not markForDeletion Then
-				Dim tempString As String = node1.Text.Replace(", parent)", ")").Replace(", child)", ")")
-				node1.Text = tempString
+				Dim tempString As String = childNode.Text.Replace(", parent)", ")").Replace(", child)", ")")
+				childNode.Text = tempString
 			End If
 		Next
 		duplicateNodes.Clear()
@@ -925,16 +925,16 @@ Partial Friend Class ReportFormTab
 			Next
 		Next
 
-		For Each node1 In parentNode.Nodes
+		For Each childNode In parentNode.Nodes
 			Dim markForDeletion As Boolean = False
-			For Each node2 In duplicateNodes
-				If node1.Text = node2.Text Then
+			For Each duplicateNode In duplicateNodes
+				If childNode.Text = duplicateNode.Text Then
                     markForDeletion = True
                 End If
             Next
             If Not markForDeletion Then
-				Dim tempString As String = node1.Text.Substring(0, node1.Text.IndexOf(" ("))
-				node1.Text = tempString
+				Dim tempString As String = childNode.Text.Substring(0, childNode.Text.IndexOf(" ("))
+				childNode.Text = tempString
 			End If
 		Next
 	End Sub
