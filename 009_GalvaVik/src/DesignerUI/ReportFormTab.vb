@@ -900,8 +900,7 @@ Partial Friend Class ReportFormTab
                 End If
             Next
             If Not markForDeletion Then
-				Dim tempString As String = childNode.Text.Replace(", parent)", ")").Replace(", child)", ")")
-				childNode.Text = tempString
+				childNode.Text = childNode.Text.Replace(", parent)", ")").Replace(", child)", ")")
 			End If
 		Next
 		duplicateNodes.Clear()
@@ -933,8 +932,7 @@ Partial Friend Class ReportFormTab
                 End If
             Next
             If Not markForDeletion Then
-				Dim tempString As String = childNode.Text.Substring(0, childNode.Text.IndexOf(" ("))
-				childNode.Text = tempString
+				childNode.Text = childNode.Text.Substring(0, childNode.Text.IndexOf(" ("))
 			End If
 		Next
 	End Sub
