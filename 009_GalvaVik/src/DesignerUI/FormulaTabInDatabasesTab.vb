@@ -1265,17 +1265,17 @@ Namespace DesignerUI
             ' no arguments ("()") and templates whose first argument is a quoted literal ("(\"")
             ' are inserted unchanged. Whitespace-only selections are ignored.
             If text IsNot Nothing AndAlso text.Trim() <> "" AndAlso str.Contains("(") AndAlso str.Contains(")") AndAlso Not str.Contains("(""") AndAlso Not str.Contains("()") Then
-                Dim str1 As String = str.Substring(0, (str.IndexOf("(") + 1))
-                Dim str2 As String = ""
+                Dim prefix As String = str.Substring(0, (str.IndexOf("(") + 1))
+                Dim suffix As String = ""
                 If str.Contains(",") Then
                     ' Everything from the first comma onward is kept, so only the first
                     ' placeholder is replaced. For example, "Mid(str, startIndex, length)" with
                     ' "Name" selected becomes "Mid(Name, startIndex, length)".
-                    str2 = str.Substring(str.IndexOf(","))
+                    suffix = str.Substring(str.IndexOf(","))
                 Else
-                    str2 = str.Substring(str.IndexOf(")"))
+                    suffix = str.Substring(str.IndexOf(")"))
                 End If
-                str = str1 + text + str2
+                str = prefix + text + suffix
             End If
 
 

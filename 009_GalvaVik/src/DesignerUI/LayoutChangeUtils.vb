@@ -1120,12 +1120,12 @@ Namespace DesignerUI
 									If cg2.IsPropertyExists("Button-CommandName", False) AndAlso cg2.IsPropertyExists("Button-RedirectURL", False) Then
 										If cg2.IsAttributePresent("Type") Then
 											If cg2.GetPropertyString("Button-CommandName", False, Nothing) = "Redirect" AndAlso cg2.GetAttribute("Type", Nothing) = "Button" Then
-												Dim str As String = BaseClasses.Utils.FileUtils.GetFullPathFromRelativePath(SharedUtils.GetApplicationDirectory() & "\Menu Panels", cg2.GetPropertyString("Button-RedirectURL", False, Nothing))
-												Dim str2 As String = BaseClasses.Utils.FileUtils.GetFullPathFromRelativePath(SharedUtils.GetApplicationDirectory(), oldCBF.GetSelfAttribute("Layout", Nothing))
+												Dim redirectPath As String = BaseClasses.Utils.FileUtils.GetFullPathFromRelativePath(SharedUtils.GetApplicationDirectory() & "\Menu Panels", cg2.GetPropertyString("Button-RedirectURL", False, Nothing))
+												Dim layoutPath As String = BaseClasses.Utils.FileUtils.GetFullPathFromRelativePath(SharedUtils.GetApplicationDirectory(), oldCBF.GetSelfAttribute("Layout", Nothing))
 												' Paths are compared without their extensions, so a
 												' menu button redirecting to this page matches
 												' whatever file type its URL names.
-												If str.Substring(0, str.LastIndexOf("."c)) = str2.Substring(0, str2.LastIndexOf("."c)) Then
+												If redirectPath.Substring(0, redirectPath.LastIndexOf("."c)) = layoutPath.Substring(0, layoutPath.LastIndexOf("."c)) Then
 													buttonsWithRedirectToSamePage.Add(cg2.Name, cg2)
 												End If
 											End If

@@ -210,14 +210,14 @@ CheckDataSource:
             ' The first candidate that matches adds the control and moves on to the next one.
             ' Later candidates are not looked at.
             For Each cd In possibleItems
-                Dim s1 As String = cd.TableDef.TableName
-                Dim s2 As String = cd.UniqueName
+                Dim candidateTableName As String = cd.TableDef.TableName
+                Dim candidateName As String = cd.UniqueName
                 ' In the same table, the payload names the candidate's own table and UniqueName.
-                If s1 = curColumn.TableDef.TableName AndAlso Not s2 = "" Then
-                    Dim payload As New ItemPayload(fcomp.Name, s1, s2, ie.Current.Value)
+                If candidateTableName = curColumn.TableDef.TableName AndAlso Not candidateName = "" Then
+                    Dim payload As New ItemPayload(fcomp.Name, candidateTableName, candidateName, ie.Current.Value)
                     ret.Add(fcomp.Name, payload)
                     Continue While
-                ElseIf Not s1 = curColumn.TableDef.TableName AndAlso Not s2 = "" Then
+                ElseIf Not candidateTableName = curColumn.TableDef.TableName AndAlso Not candidateName = "" Then
                     Dim ary As New ArrayList
                     ' Foreign keys of both curColumn and its table are searched.
                     ary.AddRange(curColumn.GetForeignKeys(False, ForeignKey.ForeignKeyType.Explicit))
@@ -230,7 +230,7 @@ CheckDataSource:
                             ' candidate is Customers.ID, the payload is (Orders, CustomerID). The
                             ' ContainsKey check keeps Dictionary.Add from throwing on a repeated
                             ' name.
-                            If Not ret.ContainsKey(fcomp.Name) AndAlso fk.ParentTable = s1 AndAlso fkc.ParentName = s2 Then
+                            If Not ret.ContainsKey(fcomp.Name) AndAlso fk.ParentTable = candidateTableName AndAlso fkc.ParentName = candidateName Then
                                 'If this relationship came about because our current column is in a different table than the other control's column, we have to pass the name of that current column (the child column in the relationship) into the DependsOn.
                                 Dim payload As New ItemPayload(fcomp.Name, fk.ChildTableName, fkc.Name, ie.Current.Value)
                                 ret.Add(fcomp.Name, payload)
