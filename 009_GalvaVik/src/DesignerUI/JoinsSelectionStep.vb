@@ -1460,7 +1460,7 @@ Partial Class JoinsSelectionStep
         ' Tables with many keys shrink the budget for everything below them. (fkList.Count +
         ' flopList.Length) / 60 is a floating division, so 12 + 18 keys take 0.5 off and 60 keys
         ' take a whole level. nestedLevel is a Double so these fractions accumulate.
-        nestedLevel = nestedLevel - (fkList.Count + CInt(flopList.Length)) / 60
+        nestedLevel = nestedLevel - (fkList.Count + flopList.Length) / 60
         If Not fkList Is Nothing AndAlso fkList.Count > 0 AndAlso Not skipAllToJoins Then
             For Each fk As ForeignKey In fkList
                 ' fromField restricts only the first step, because every recursive call passes "".
@@ -1626,7 +1626,7 @@ Partial Class JoinsSelectionStep
 
         Dim fkList As ArrayList = SchemaMgr.GetCurrentlyLinkedTableDefinition(toTableName).GetForeignKeys(False, ForeignKey.ForeignKeyType.Explicit)
         Dim flopList As ForeignKey() = SchemaMgr.GetTableLinkedForeignKeyReferences(t.Connection.DatabaseServer, t.Connection.DatabaseName, toTableName)
-        nestedLevel = nestedLevel - (fkList.Count + CInt(flopList.Length)) / 60
+        nestedLevel = nestedLevel - (fkList.Count + flopList.Length) / 60
         If Not fkList Is Nothing AndAlso fkList.Count > 0 Then
             For Each fk As ForeignKey In fkList
                 If Not String.IsNullOrEmpty(fromFieldName) Then

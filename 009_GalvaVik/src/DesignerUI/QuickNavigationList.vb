@@ -301,17 +301,17 @@ Friend Class QuickNavigationList
                     sourceTreeNode.Text.Contains("BlankPanelFields") OrElse _
                     sourceTreeNode.Text.Contains("BlankPanelHeader") Then
                     nodeText = sourceTreeNode.Text.Replace("BlankPanel", "")
-                    selectedItemText = CType(sourceTreeNode.Text, String)
+                    selectedItemText = sourceTreeNode.Text
                 ElseIf Not sourceTreeNode.Text.Contains("BlankPanelWithHeader") AndAlso Not sourceTreeNode.Text.Contains("BlankPanelNoHeader") Then
                     nodeText = sourceTreeNode.Text.Replace("Blank", "")
-                    selectedItemText = CType(sourceTreeNode.Text, String)
+                    selectedItemText = sourceTreeNode.Text
                 End If
             ElseIf sourceTreeNode.Text = "PageButtonsPanel" Then
                 nodeText = sourceTreeNode.Text.Replace("PageButtons", "")
-                selectedItemText = CType(sourceTreeNode.Text, String)
+                selectedItemText = sourceTreeNode.Text
             ElseIf sourceTreeNode.Text.Contains("Selector") Then
                 nodeText = nodeText.Replace("Selector", "")
-                selectedItemText = CType(sourceTreeNode.Text, String)
+                selectedItemText = sourceTreeNode.Text
             End If
         End If
         newNode.Text = nodeText
@@ -346,9 +346,9 @@ Friend Class QuickNavigationList
 
         Else
             If Not Me.trvCurrentTree.SelectedNode.Name Is Nothing AndAlso Not Me.trvCurrentTree.SelectedNode.Name = "" Then
-                Me.tbxSelectedItem.Text = CType(Me.trvCurrentTree.SelectedNode.Name, String)
+                Me.tbxSelectedItem.Text = Me.trvCurrentTree.SelectedNode.Name
             Else
-                Me.tbxSelectedItem.Text = CType(Me.trvCurrentTree.SelectedNode.Text, String)
+                Me.tbxSelectedItem.Text = Me.trvCurrentTree.SelectedNode.Text
             End If
 
         End If
