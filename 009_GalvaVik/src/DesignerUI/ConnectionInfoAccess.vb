@@ -189,7 +189,7 @@ Partial Class ConnectionInfoAccess
 
 		Dim MainForm As Main.MainForm = Main.MainForm.Instance
 		MainForm.objMainStatusBar.Text = "Connecting to " + _
-		   CType(dbName, String) + " database server..."
+		   dbName + " database server..."
 		Dim errString As String = ""
 		Dim success As Boolean = SchemaLookup.VerifyConnection(con, errString, True, False)
 		MainForm.objMainStatusBar.Text = ""

@@ -897,7 +897,7 @@ Namespace DesignerUI
             permColumn = New DataGridTextBoxColumn
             If Not (dgPages.TableStyles("Pages") Is Nothing) Then
                 permColumn = CType(dgPages.TableStyles("Pages").GridColumnStyles("Permissions"), DataGridTextBoxColumn)
-                permColumn.Width = CInt(_permissionsColWidth) + SPACE_AFTER
+                permColumn.Width = _permissionsColWidth + SPACE_AFTER
                 If (dgPages.Width > SELECT_COL_WIDTH + _currentPagesColWidth + INITIAL_PERM_WIDTH) And (dgPages.Width > permColumn.Width + _currentPagesColWidth + SELECT_COL_WIDTH) Then
                     permColumn.Width = dgPages.Width - SELECT_COL_WIDTH - _currentPagesColWidth
                 End If

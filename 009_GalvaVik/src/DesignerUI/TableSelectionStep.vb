@@ -303,7 +303,7 @@ Friend Class TableSelectionStep
 
             For Each t As TableToManage In _tableProcessList
                 Dim currentName As String = t.TableName
-                Dim tableName As String = DirectCast(currentName, String)
+                Dim tableName As String = currentName
                 ' Page selections are looked up by table name, so two selected tables with the
                 ' same name share one entry.
                 Dim pages As PanelTemplate() = DirectCast(DatabaseTableSelection.TablePageSelections(tableName), PanelTemplate())
