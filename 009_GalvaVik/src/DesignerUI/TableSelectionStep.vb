@@ -302,8 +302,7 @@ Friend Class TableSelectionStep
             _pageTypesPerTable.Clear()
 
             For Each t As TableToManage In _tableProcessList
-                Dim currentName As String = t.TableName
-                Dim tableName As String = currentName
+                Dim tableName As String = t.TableName
                 ' Page selections are looked up by table name, so two selected tables with the
                 ' same name share one entry.
                 Dim pages As PanelTemplate() = DirectCast(DatabaseTableSelection.TablePageSelections(tableName), PanelTemplate())
