@@ -1642,7 +1642,7 @@ ContOl1:
         If trvAvailableTables Is Nothing OrElse trvAvailableTables.Nodes Is Nothing OrElse trvAvailableTables.Nodes.Count = 0 Then
             Return Nothing
         End If
-        Dim bar As New ArrayList(25)
+        Dim tables As New ArrayList(25)
         For Each tree1 As TreeNode In trvAvailableTables.Nodes
             If tree1 Is Nothing Then
                 Continue For
@@ -1675,13 +1675,13 @@ ContOl1:
                         Dim selectedPages() As PanelTemplate = CType(Me.TablePageSelections(tableName), PanelTemplate())
                         If Not IsNothing(selectedPages) AndAlso selectedPages.Length > 0 Then
                             Dim theTableDefinition As DatabaseTable = CType(tableNode.Tag, DatabaseTable)
-                            bar.Add(theTableDefinition)
+                            tables.Add(theTableDefinition)
                         End If
                     Next
                 Next
             Next
         Next
-        Return CType(bar.ToArray(GetType(DatabaseTable)), DatabaseTable())
+        Return CType(tables.ToArray(GetType(DatabaseTable)), DatabaseTable())
     End Function
 
     Friend Function GetAllTablesFromSelectedDatabaeConnection() As DatabaseTable()
@@ -1692,7 +1692,7 @@ ContOl1:
         ' This is being called after one selected database connection is being selected.
         ' So only one database-db connection should be selected.
 
-        Dim bar As New ArrayList(25)
+        Dim tables As New ArrayList(25)
         For Each tree1 As TreeNode In trvAvailableTables.Nodes
             If tree1 Is Nothing Then
                 Continue For
@@ -1727,18 +1727,18 @@ ContOl1:
                 Next
 
                 If hasSelectedTables Then
-                    bar.AddRange(tableList.ToArray)
+                    tables.AddRange(tableList.ToArray)
                 End If
             Next
         Next
-        Return CType(bar.ToArray(GetType(DatabaseTable)), DatabaseTable())
+        Return CType(tables.ToArray(GetType(DatabaseTable)), DatabaseTable())
     End Function
 
     Friend Function GetTables(ByVal databaseName As String, ByVal severName As String) As DatabaseTable()
         If trvAvailableTables Is Nothing OrElse trvAvailableTables.Nodes Is Nothing OrElse trvAvailableTables.Nodes.Count = 0 Then
             Return Nothing
         End If
-        Dim bar As New ArrayList(25)
+        Dim tables As New ArrayList(25)
         For Each tree1 As TreeNode In trvAvailableTables.Nodes
             If tree1 Is Nothing Then
                 Continue For
@@ -1758,13 +1758,13 @@ ContOl1:
                         Dim currTable As DatabaseTable = CType(tnode.Tag, DatabaseTable)
                         ' This compares DatabaseServer, not the display name, with case.
                         If currTable.DatabaseServer = severName AndAlso currTable.DatabaseName = databaseName Then
-                            bar.Add(currTable)
+                            tables.Add(currTable)
                         End If
                     Next
                 Next
             Next
         Next
-        Return CType(bar.ToArray(GetType(DatabaseTable)), DatabaseTable())
+        Return CType(tables.ToArray(GetType(DatabaseTable)), DatabaseTable())
     End Function
 
     Friend Shared Function FindNode(ByRef nodeList As TreeNodeCollection, ByVal nodeText As String) As TreeNode
@@ -2547,7 +2547,7 @@ ContOl1:
         End Sub
 
         Friend Function GetConnectionsArray(ByVal Connections As DatabaseConnection()) As DatabaseConnection()
-            Dim bar As New List(Of DatabaseConnection)
+            Dim connectionList As New List(Of DatabaseConnection)
             Dim tmpdbConn As DatabaseConnection
             For Each vDbc1 As DbConnPair In dbcl
                 For Each dbc1 As DatabaseConnection In Connections
@@ -2557,11 +2557,11 @@ ContOl1:
                     If InvariantUCase(dbc1.DatabaseServerDisplayName).Equals(InvariantUCase(vDbc1.svName)) Then
                         tmpdbConn = New DatabaseConnection(dbc1)
                         tmpdbConn.DatabaseName = vDbc1.dbName
-                        bar.Add(tmpdbConn)
+                        connectionList.Add(tmpdbConn)
                     End If
                 Next
             Next
-            Return bar.ToArray()
+            Return connectionList.ToArray()
         End Function
 
     End Class
