@@ -708,9 +708,9 @@ Friend Class CustomizationSelectionStep
         ' The flag is never cleared in this class, so filtering stays off for the rest of this
         ' step's life. The rebuild keeps the selection by matching node text.
         _showAllFlag = True
-        Dim temp As TreeNode = tvCustomizationTree.SelectedNode
-        If Not temp Is Nothing Then
-            PopulateCustomizationTree(temp.Text)
+        Dim selectedNode As TreeNode = tvCustomizationTree.SelectedNode
+        If Not selectedNode Is Nothing Then
+            PopulateCustomizationTree(selectedNode.Text)
         Else
             PopulateCustomizationTree(Nothing)
         End If
@@ -728,19 +728,19 @@ Friend Class CustomizationSelectionStep
         Me.SuspendLayout()
         _showAllTree = Not _showAllTree
         If _showAllTree = True Then
-            Dim temp As TreeNode = tvCustomizationTree.SelectedNode
+            Dim selectedNode As TreeNode = tvCustomizationTree.SelectedNode
             tvCustomizationTree.ExpandAll()
             Me.toggleTree.Text = "Collapse Tree"
-            If Not IsNothing(temp) AndAlso Not IsNothing(temp.FirstNode) Then tvCustomizationTree.SelectedNode = temp.FirstNode
+            If Not IsNothing(selectedNode) AndAlso Not IsNothing(selectedNode.FirstNode) Then tvCustomizationTree.SelectedNode = selectedNode.FirstNode
         Else
-            Dim temParent As TreeNode = tvCustomizationTree.SelectedNode
+            Dim selectedNode As TreeNode = tvCustomizationTree.SelectedNode
             tvCustomizationTree.CollapseAll()
             Me.toggleTree.Text = "Expand Tree"
-            If Not IsNothing(temParent) AndAlso Not IsNothing(temParent.Parent) Then
+            If Not IsNothing(selectedNode) AndAlso Not IsNothing(selectedNode.Parent) Then
                 'Hack: changing the selected node picks up the parent node in expanded state.
                 ' This code does something weird to the widths but keeps the selected node at the current parent
                 tvCustomizationTree.SelectedNode = Nothing
-                tvCustomizationTree.SelectedNode = temParent.Parent
+                tvCustomizationTree.SelectedNode = selectedNode.Parent
             End If
         End If
         Me.ResumeLayout()

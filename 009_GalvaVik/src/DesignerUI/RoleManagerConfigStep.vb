@@ -924,8 +924,8 @@ CheckedDuplicateName:
             Return False
         End Try
 
-        Dim x1 As System.Xml.XmlNode = xml.DocumentElement
-        If Not config.SetConfigurationElement("connectionStrings", x1) Then
+        Dim connectionStringsNode As System.Xml.XmlNode = xml.DocumentElement
+        If Not config.SetConfigurationElement("connectionStrings", connectionStringsNode) Then
             _isListUpdating = False
             Return False
         End If
