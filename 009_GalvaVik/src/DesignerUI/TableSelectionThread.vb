@@ -556,12 +556,12 @@ Namespace DesignerUI
                         'Change to support different FK Column from DK Column
 
                         For Each entry As DictionaryEntry In appwiz.Step4.SelectedVFKeys
-                            Dim temp As VFKtoPKPair = entry.Value
+                            Dim vfkPair As VFKtoPKPair = entry.Value
                             ' Empty entries are skipped. A pair applies to this column only when
                             ' display name, table, server, database and server display name all
                             ' match.
-                            If temp Is Nothing Then Continue For
-                            Dim tempFKColumn As Designer.SchemaManagement.ColumnDefinition = temp.ForeignKeyColumn
+                            If vfkPair Is Nothing Then Continue For
+                            Dim tempFKColumn As Designer.SchemaManagement.ColumnDefinition = vfkPair.ForeignKeyColumn
                             If (tempFKColumn.DisplayName = curcolumn.DisplayName AndAlso _
                                tempFKColumn.TableDef.TableName = curcolumn.TableDef.TableName AndAlso _
                                 tempFKColumn.TableDef.Connection.DatabaseServer = curcolumn.TableDef.Connection.DatabaseServer AndAlso _
@@ -569,15 +569,15 @@ Namespace DesignerUI
                                     tempFKColumn.TableDef.Connection.DatabaseServerDisplayName = curcolumn.TableDef.Connection.DatabaseServerDisplayName) Then
 
                                 'Add fkinfo for the column based on info user selcted the virtual key
-                                Dim tableS As Designer.SchemaManagement.TableSchemaManager = schemaMgr.GetCachedTableSchemaManager(temp.ParentFieldColumn.TableDef.Connection.DatabaseServer, temp.ParentFieldColumn.TableDef.Connection.DatabaseName, temp.ParentFieldColumn.TableDef.TableName)
+                                Dim tableS As Designer.SchemaManagement.TableSchemaManager = schemaMgr.GetCachedTableSchemaManager(vfkPair.ParentFieldColumn.TableDef.Connection.DatabaseServer, vfkPair.ParentFieldColumn.TableDef.Connection.DatabaseName, vfkPair.ParentFieldColumn.TableDef.TableName)
                                 ' A cached schema manager is preferred, otherwise one is obtained.
                                 ' No implicit foreign key is added toward a parent table whose
                                 ' migration action is NotSupported.
                                 If (tableS Is Nothing) Then
-                                    tableS = schemaMgr.GetTableSchemaManager(temp.ParentFieldColumn.TableDef.Connection.DatabaseServer, temp.ParentFieldColumn.TableDef.Connection.DatabaseName, temp.ParentFieldColumn.TableDef.TableName)
+                                    tableS = schemaMgr.GetTableSchemaManager(vfkPair.ParentFieldColumn.TableDef.Connection.DatabaseServer, vfkPair.ParentFieldColumn.TableDef.Connection.DatabaseName, vfkPair.ParentFieldColumn.TableDef.TableName)
                                 End If
                                 If (tableS.TableMigrationAction <> Designer.SchemaManagement.TableSchemaManager.MigrationAction.NotSupported) Then
-                                    curcolumn.SetForeignKey(temp.FKInfo.KeyName, temp.ParentFieldColumn.TableDef.TableName, temp.FKInfo.TargetTableOwner, Designer.SchemaManagement.ForeignKey.ForeignKeyType.Implicit, temp.ParentFieldColumn.UniqueName, temp.ParentFieldColumn.DisplayName)
+                                    curcolumn.SetForeignKey(vfkPair.FKInfo.KeyName, vfkPair.ParentFieldColumn.TableDef.TableName, vfkPair.FKInfo.TargetTableOwner, Designer.SchemaManagement.ForeignKey.ForeignKeyType.Implicit, vfkPair.ParentFieldColumn.UniqueName, vfkPair.ParentFieldColumn.DisplayName)
                                 End If
                             End If
                         Next

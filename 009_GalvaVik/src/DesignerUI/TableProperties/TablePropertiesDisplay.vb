@@ -993,11 +993,11 @@ Partial Friend Class TablePropertiesDisplay
 
 					Dim dbcol As ColumnDefinition
 
-					Dim temp2 As XmlTableDefinition = _tableInfo.TableDefintionAccordingToSchema
-					If IsNothing(temp2) Then
-						temp2 = currentTableDef
+					Dim schemaTableDef As XmlTableDefinition = _tableInfo.TableDefintionAccordingToSchema
+					If IsNothing(schemaTableDef) Then
+						schemaTableDef = currentTableDef
 					End If
-					_columnsInDatabase = temp2.GetColumns
+					_columnsInDatabase = schemaTableDef.GetColumns
 
 					dbcol = Nothing
 					numDeleted = 0
