@@ -951,9 +951,7 @@ Partial Friend Class TablePropertiesDisplay
 		Try
 			If TablePropertiesPage.currentSchema IsNot Nothing Then
 
-				Dim temp As XmlTableDefinition
-				temp = TablePropertiesPage.currentSchema
-				Dim currentTableDef As XmlTableDefinition = temp
+				Dim currentTableDef As XmlTableDefinition = TablePropertiesPage.currentSchema
 				Me._isLinked = Not IsNothing(currentTableDef)
 				TableProperties.IncludeInApplication_ReadOnly = TablePropertiesPage.currentSchema.Type = Definition.TABLETYPES.VIRTUAL
 				FieldProperties.MappedField_ReadOnly = True
