@@ -786,20 +786,20 @@ Inherits StyleStep
 
         If Not (IsNothing(propTbl("TableFieldsLayout"))) Then
             Try
-                Dim temp As String = propTbl("TableFieldsLayout").Value
+                Dim layoutName As String = propTbl("TableFieldsLayout").Value
                 ' Turns the grid's digit prefix into a word so the text can parse as an enum name,
                 ' e.g. "3 Columns" becomes "ThreeColumns". Enum.Parse here is case-sensitive, and
                 ' text that still doesn't match leaves TableFieldsLayout unchanged because the
                 ' exception is swallowed.
-                temp = temp.Replace("2 ", "Two")
-                temp = temp.Replace("3 ", "Three")
-                temp = temp.Replace("4 ", "Four")
-                temp = temp.Replace("5 ", "Five")
-                temp = temp.Replace("6 ", "Six")
-                temp = temp.Replace("7 ", "Seven")
-                temp = temp.Replace("8 ", "Eight")
+                layoutName = layoutName.Replace("2 ", "Two")
+                layoutName = layoutName.Replace("3 ", "Three")
+                layoutName = layoutName.Replace("4 ", "Four")
+                layoutName = layoutName.Replace("5 ", "Five")
+                layoutName = layoutName.Replace("6 ", "Six")
+                layoutName = layoutName.Replace("7 ", "Seven")
+                layoutName = layoutName.Replace("8 ", "Eight")
                 'Check if the change is present for column 
-                curPanel.TableFieldsLayout = System.Enum.Parse(GetType(TableFieldsLayoutType), temp)
+                curPanel.TableFieldsLayout = System.Enum.Parse(GetType(TableFieldsLayoutType), layoutName)
             Catch ex As Exception
                 'Going forward if the flow for premoter variable changes this exception would happen.
             End Try

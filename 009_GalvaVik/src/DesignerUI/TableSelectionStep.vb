@@ -309,14 +309,14 @@ Friend Class TableSelectionStep
 
                 ' 3/23/07: During the application wizard, the options listed in the page type menu were not being respected, so force an update here.
                 If (Not SharedUtils.IsModernFamily(ourWizard.SelectedTheme)) AndAlso (pages IsNot Nothing) Then
-                    Dim temp As ArrayList = New ArrayList
+                    Dim enabledPages As ArrayList = New ArrayList
                     For Each pt As PanelTemplate In pages
                         If (ourWizard.IsPageTypeEnabledForTheme(pt.DisplayName)) Then
-                            temp.Add(pt)
+                            enabledPages.Add(pt)
                         End If
                     Next
-                    If (temp.Count <> pages.Length) Then
-                        pages = DirectCast(temp.ToArray(GetType(PanelTemplate)), PanelTemplate())
+                    If (enabledPages.Count <> pages.Length) Then
+                        pages = DirectCast(enabledPages.ToArray(GetType(PanelTemplate)), PanelTemplate())
                     End If
                 End If
 
