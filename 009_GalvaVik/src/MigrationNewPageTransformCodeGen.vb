@@ -442,8 +442,7 @@ Public Class MigrationNewPageTransformCodeGen
     Public Function GetSearchFields() As String
 
         If Not Me.SearchField Is Nothing Then
-            Dim temp As String = Me.SearchField
-            Dim rettemp As String = temp.TrimEnd(New Char() {","c})
+            Dim rettemp As String = Me.SearchField.TrimEnd(New Char() {","c})
             Me.SearchField = ""
             Return rettemp
 
