@@ -138,7 +138,7 @@ Partial Friend Class ReportFormTab
             thirdPartyManager = pTN.Clone()
             thirdPartyManager.HTML = htmlCode.Trim()
             thirdPartyManager.CodeBlock = cb
-            tNode.Tag = CType(thirdPartyManager, ThirdPartyTreeObject)
+            tNode.Tag = thirdPartyManager
 
             Dim tempName As String = BEditor.GetUniqueName(thirdPartyManager.Name, False, True)
             If Not (tempName Is Nothing) Then

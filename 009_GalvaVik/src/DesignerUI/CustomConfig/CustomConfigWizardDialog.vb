@@ -280,7 +280,7 @@ Namespace DesignerUI.CustomConfig
          ' The group name is appended even when empty, giving "Configuration Wizard - ".
          DesignerUI.Text = DesignerUI.Text & " - " & groupName
          If CType(cbf, Object) IsNot Nothing Then
-            DesignerUI.ComponentDefinition = CType(cbf, Designer.Cdf.ComponentDefinition)
+            DesignerUI.ComponentDefinition = cbf
          Else
             ' With no definition passed, one is loaded from an XML file beside the layout file:
             ' "C:\App\Page.aspx" uses "C:\App\Page.xml". If that file is missing,
