@@ -63,18 +63,18 @@ Partial Class CustomQueryWizard
         video.Visible = False
         ' All positions are read before any button moves. This way each button gets its
         ' neighbour's original slot, not one that has already been changed.
-        Dim lc As Point = video.Location
-        Dim hc As Point = help.Location
-        Dim h As Point = cancel.Location
-        Dim c As Point = finish.Location
-        Dim f As Point = [next].Location
-        Dim n As Point = back.Location
+        Dim start As Point = video.Location
+        Dim helpLocation As Point = help.Location
+        Dim cancelLocation As Point = cancel.Location
+        Dim finishLocation As Point = finish.Location
+        Dim nextLocation As Point = [next].Location
+        Dim backLocation As Point = back.Location
 
         help.Location = video.Location
-        cancel.Location = hc
-        finish.Location = h
-        [next].Location = c
-        back.Location = f
+        cancel.Location = helpLocation
+        finish.Location = cancelLocation
+        [next].Location = finishLocation
+        back.Location = nextLocation
 
 
     End Sub

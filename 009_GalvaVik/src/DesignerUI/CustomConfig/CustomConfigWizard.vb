@@ -172,18 +172,18 @@ Friend Class CustomConfigWizard
     ''' </summary>
     Private Sub HideVideoButton()
         video.Visible = False
-        Dim oldLoc As Point = video.Location
-        Dim videoLoc As Point = help.Location
-        Dim helpLoc As Point = cancel.Location
-        Dim cancelLoc As Point = finish.Location
-        Dim finishLoc As Point = [next].Location
-        Dim nextLoc As Point = back.Location
+        Dim start As Point = video.Location
+        Dim helpLocation As Point = help.Location
+        Dim cancelLocation As Point = cancel.Location
+        Dim finishLocation As Point = finish.Location
+        Dim nextLocation As Point = [next].Location
+        Dim backLocation As Point = back.Location
 
         help.Location = video.Location
-        cancel.Location = videoLoc
-        finish.Location = helpLoc
-        [next].Location = cancelLoc
-        back.Location = finishLoc
+        cancel.Location = helpLocation
+        finish.Location = cancelLocation
+        [next].Location = finishLocation
+        back.Location = nextLocation
     End Sub
 
     ''' <summary>
