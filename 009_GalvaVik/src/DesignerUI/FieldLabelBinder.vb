@@ -70,13 +70,13 @@ Namespace DesignerUI
             ' The box starts checked. Only a stored value that Boolean.Parse reads as False
             ' unchecks it. An empty or unparseable value is swallowed and leaves it checked.
             chkEnableViewState.Checked = True
-            Dim temp As String
-            temp = Me.GetPassthrough("EnableViewState")
-            If Not temp Is Nothing AndAlso temp.Trim <> "" Then
+            Dim storedValue As String
+            storedValue = Me.GetPassthrough("EnableViewState")
+            If Not storedValue Is Nothing AndAlso storedValue.Trim <> "" Then
                 Try
-                    Dim bolTemp As Boolean
-                    bolTemp = Boolean.Parse(temp)
-                    If bolTemp = False Then
+                    Dim parsedValue As Boolean
+                    parsedValue = Boolean.Parse(storedValue)
+                    If parsedValue = False Then
                         chkEnableViewState.Checked = False
                     End If
                 Catch ex As Exception

@@ -440,10 +440,10 @@ Namespace DesignerUI
 					' in their original order. For example, inserting C, then B, then A at index 2
 					' gives A, B, C at indexes 2 to 4, with the placeholder moved to 5 and removed
 					' next.
-					Dim temp As Integer = nodeToReplace.Nodes.Count - 1
+					Dim childIndex As Integer = nodeToReplace.Nodes.Count - 1
 					For nCt As Integer = 0 To nodeToReplace.Nodes.Count - 1
-						parentNode.Nodes.Insert(indexToBepicked, nodeToReplace.Nodes(temp))
-						temp -= 1
+						parentNode.Nodes.Insert(indexToBepicked, nodeToReplace.Nodes(childIndex))
+						childIndex -= 1
 					Next
 					parentNode.Nodes.Remove(node)
 					nodeReplaced = True

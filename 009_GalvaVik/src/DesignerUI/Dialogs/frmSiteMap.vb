@@ -305,11 +305,11 @@ Namespace DesignerUI.Dialogs
         Friend imageQuestion As System.Drawing.Image
 
         Private Sub LoadImages()
-            Dim temp As System.Drawing.Image = MainForm.LoadImageResource("Standard16.gif")
-            Me.imageCopy = MainForm.Instance.GetSubImage(temp, 4, New Size(16, 16))
-            Me.imageCut = MainForm.Instance.GetSubImage(temp, 3, New Size(16, 16))
-            Me.imagePaste = MainForm.Instance.GetSubImage(temp, 5, New Size(16, 16))
-            Me.imageDelete = MainForm.Instance.GetSubImage(temp, 6, New Size(16, 16))
+            Dim standardImages As System.Drawing.Image = MainForm.LoadImageResource("Standard16.gif")
+            Me.imageCopy = MainForm.Instance.GetSubImage(standardImages, 4, New Size(16, 16))
+            Me.imageCut = MainForm.Instance.GetSubImage(standardImages, 3, New Size(16, 16))
+            Me.imagePaste = MainForm.Instance.GetSubImage(standardImages, 5, New Size(16, 16))
+            Me.imageDelete = MainForm.Instance.GetSubImage(standardImages, 6, New Size(16, 16))
             Me.imageQuestion = MainForm.LoadImageResource("warning.png")
         End Sub
 
