@@ -440,10 +440,10 @@ Namespace DesignerUI
 					' in their original order. For example, inserting C, then B, then A at index 2
 					' gives A, B, C at indexes 2 to 4, with the placeholder moved to 5 and removed
 					' next.
-					Dim temp As Integer = nodeToReplace.Nodes.Count - 1
+					Dim childIndex As Integer = nodeToReplace.Nodes.Count - 1
 					For nCt As Integer = 0 To nodeToReplace.Nodes.Count - 1
-						parentNode.Nodes.Insert(indexToBepicked, nodeToReplace.Nodes(temp))
-						temp -= 1
+						parentNode.Nodes.Insert(indexToBepicked, nodeToReplace.Nodes(childIndex))
+						childIndex -= 1
 					Next
 					parentNode.Nodes.Remove(node)
 					nodeReplaced = True
@@ -1120,12 +1120,12 @@ Namespace DesignerUI
 									If cg2.IsPropertyExists("Button-CommandName", False) AndAlso cg2.IsPropertyExists("Button-RedirectURL", False) Then
 										If cg2.IsAttributePresent("Type") Then
 											If cg2.GetPropertyString("Button-CommandName", False, Nothing) = "Redirect" AndAlso cg2.GetAttribute("Type", Nothing) = "Button" Then
-												Dim str As String = BaseClasses.Utils.FileUtils.GetFullPathFromRelativePath(SharedUtils.GetApplicationDirectory() & "\Menu Panels", cg2.GetPropertyString("Button-RedirectURL", False, Nothing))
-												Dim str2 As String = BaseClasses.Utils.FileUtils.GetFullPathFromRelativePath(SharedUtils.GetApplicationDirectory(), oldCBF.GetSelfAttribute("Layout", Nothing))
+												Dim redirectPath As String = BaseClasses.Utils.FileUtils.GetFullPathFromRelativePath(SharedUtils.GetApplicationDirectory() & "\Menu Panels", cg2.GetPropertyString("Button-RedirectURL", False, Nothing))
+												Dim layoutPath As String = BaseClasses.Utils.FileUtils.GetFullPathFromRelativePath(SharedUtils.GetApplicationDirectory(), oldCBF.GetSelfAttribute("Layout", Nothing))
 												' Paths are compared without their extensions, so a
 												' menu button redirecting to this page matches
 												' whatever file type its URL names.
-												If str.Substring(0, str.LastIndexOf("."c)) = str2.Substring(0, str2.LastIndexOf("."c)) Then
+												If redirectPath.Substring(0, redirectPath.LastIndexOf("."c)) = layoutPath.Substring(0, layoutPath.LastIndexOf("."c)) Then
 													buttonsWithRedirectToSamePage.Add(cg2.Name, cg2)
 												End If
 											End If

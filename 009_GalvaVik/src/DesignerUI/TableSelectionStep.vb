@@ -302,22 +302,21 @@ Friend Class TableSelectionStep
             _pageTypesPerTable.Clear()
 
             For Each t As TableToManage In _tableProcessList
-                Dim currentName As String = t.TableName
-                Dim tableName As String = DirectCast(currentName, String)
+                Dim tableName As String = t.TableName
                 ' Page selections are looked up by table name, so two selected tables with the
                 ' same name share one entry.
                 Dim pages As PanelTemplate() = DirectCast(DatabaseTableSelection.TablePageSelections(tableName), PanelTemplate())
 
                 ' 3/23/07: During the application wizard, the options listed in the page type menu were not being respected, so force an update here.
                 If (Not SharedUtils.IsModernFamily(ourWizard.SelectedTheme)) AndAlso (pages IsNot Nothing) Then
-                    Dim temp As ArrayList = New ArrayList
+                    Dim enabledPages As ArrayList = New ArrayList
                     For Each pt As PanelTemplate In pages
                         If (ourWizard.IsPageTypeEnabledForTheme(pt.DisplayName)) Then
-                            temp.Add(pt)
+                            enabledPages.Add(pt)
                         End If
                     Next
-                    If (temp.Count <> pages.Length) Then
-                        pages = DirectCast(temp.ToArray(GetType(PanelTemplate)), PanelTemplate())
+                    If (enabledPages.Count <> pages.Length) Then
+                        pages = DirectCast(enabledPages.ToArray(GetType(PanelTemplate)), PanelTemplate())
                     End If
                 End If
 

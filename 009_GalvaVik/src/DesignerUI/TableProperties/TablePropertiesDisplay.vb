@@ -311,7 +311,6 @@ Partial Friend Class TablePropertiesDisplay
 			Else
 				Dim tmpColInDBLengthStr As String
 				tmpColInDBLengthStr = colInDB.LengthSet.Trim()
-				' Bug #7845
 				' The purpose of this line is to revert the decimal part to the original i.e. "1,234.567" might be changed to "1.234.567,
 				tmpColInDBLengthStr = tmpColInDBLengthStr.Replace(",", ".")
 				tmpColInDBLengthStr = tmpColInDBLengthStr.Replace(".", System.Globalization.NumberFormatInfo.CurrentInfo.CurrencyDecimalSeparator)
@@ -328,7 +327,6 @@ Partial Friend Class TablePropertiesDisplay
 					If idx >= 0 Then
 						fieldProperties.DatabaseFieldLength = fieldProperties.DatabaseFieldLength.ToString().Substring(0, idx)
 					End If
-					' Bug #7845
 					' The purpose of this line is to revert the decimal part to the original i.e. "1,234.567" might be changed to "1.234.567,
 					Dim idx1 As Integer = tmpColInDBLengthStr.IndexOf(System.Globalization.NumberFormatInfo.CurrentInfo.CurrencyDecimalSeparator)
 					If idx1 >= 0 Then
@@ -953,9 +951,7 @@ Partial Friend Class TablePropertiesDisplay
 		Try
 			If TablePropertiesPage.currentSchema IsNot Nothing Then
 
-				Dim temp As XmlTableDefinition
-				temp = TablePropertiesPage.currentSchema
-				Dim currentTableDef As XmlTableDefinition = temp
+				Dim currentTableDef As XmlTableDefinition = TablePropertiesPage.currentSchema
 				Me._isLinked = Not IsNothing(currentTableDef)
 				TableProperties.IncludeInApplication_ReadOnly = TablePropertiesPage.currentSchema.Type = Definition.TABLETYPES.VIRTUAL
 				FieldProperties.MappedField_ReadOnly = True
@@ -995,11 +991,11 @@ Partial Friend Class TablePropertiesDisplay
 
 					Dim dbcol As ColumnDefinition
 
-					Dim temp2 As XmlTableDefinition = _tableInfo.TableDefintionAccordingToSchema
-					If IsNothing(temp2) Then
-						temp2 = currentTableDef
+					Dim schemaTableDef As XmlTableDefinition = _tableInfo.TableDefintionAccordingToSchema
+					If IsNothing(schemaTableDef) Then
+						schemaTableDef = currentTableDef
 					End If
-					_columnsInDatabase = temp2.GetColumns
+					_columnsInDatabase = schemaTableDef.GetColumns
 
 					dbcol = Nothing
 					numDeleted = 0
