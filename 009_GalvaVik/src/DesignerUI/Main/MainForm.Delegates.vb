@@ -7,7 +7,8 @@ Partial Friend Class MainForm
 
 #Region " Delegates and event handlers "
     ' Each delegate has the form of the MainForm method it is bound to in the constructor; the
-    ' properties in MainForm.2, .8, .11 and .Designer hand them to Invoke/BeginInvoke.
+    ' properties in MainForm.Members, .DockingAndStatus, .ExitAndAppWizard and .Designer hand them
+    ' to Invoke/BeginInvoke.
     Friend Delegate Sub LockDesignerUIDelegate()
     Friend Delegate Sub UnLockDesignerUIDelegate()
     Friend Delegate Sub RefreshTreeDelegate()
