@@ -134,7 +134,6 @@ Partial Friend Class BindingWizard
     If MainForm.Instance IsNot Nothing AndAlso MainForm.Instance.CurrentDesignAndPreviewPage IsNot Nothing Then
 
       'Build self node (each page gets its own root node)
-      ' Issue # 1564
       Dim selfRootNode As TreeNode = MainForm.Instance.CurrentDesignAndPreviewPage.GetRootNodeWithPrologEpilog()
       If selfRootNode IsNot Nothing Then
 

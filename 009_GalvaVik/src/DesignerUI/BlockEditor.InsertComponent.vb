@@ -155,7 +155,7 @@ Partial Friend Class BlockEditor
                 Dim isGallery As Boolean = False
 
                 If (protoPanel.PanelStyle = "Gallery" AndAlso protoPanel.PanelType = "Show Gallery") Then
-                    isGallery = True    'Defect#28498
+                    isGallery = True
                 End If
 
 

@@ -99,8 +99,8 @@ Partial Class BlockEditor
                 Dim colDefs As SchemaManagement.ColumnDefinition() = layoutTableDef.GetColumns
                 Dim colDef As SchemaManagement.ColumnDefinition
                 For Each colDef In colDefs
-                    ' CR8521 If the current blockeditor has a Norm query, do not display Layout tables
-                    ' Only when the active table is a Virtual table,435378 as well
+                    ' If the current blockeditor has a Norm query, do not display Layout tables
+                    ' Only when the active table is a Virtual table as well
                     If Not TableDefinition Is Nothing AndAlso TableDefinition.Type = Designer.Definition.TABLETYPES.VIRTUAL Then
                         ' For a virtual table, only columns whose alias was registered from the
                         ' query are listed. They are resolved against the real table and keep the
@@ -126,7 +126,7 @@ Partial Class BlockEditor
                     End If
                 Next
 
-                'CR10392 - Set query definition which is used during validating clone in property sheet
+                'Set query definition which is used during validating clone in property sheet
                 Dim queryDefinition As QueryDefinition = TableDefinitionRoutines.GetQueryDefinitionFromXmlStr(Me.TableDefinition.GetQueryDefinition())
                 QueryDef = queryDefinition
             End If
@@ -282,7 +282,7 @@ Partial Class BlockEditor
     End Sub
 
     Private Sub AddTagsToMasterDictionary(tags As Parser.Tag())
-        'CR26982: Using new name tags so we no longer need to add tags to the master dictionary
+        'Using new name tags so we no longer need to add tags to the master dictionary
     End Sub
 
     ''' <summary>

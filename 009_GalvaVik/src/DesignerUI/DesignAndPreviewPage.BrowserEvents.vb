@@ -297,7 +297,6 @@ Namespace DesignerUI
             ' "/myapp/page.aspx".
             If WebServerUtils.UseIIS() Then
 
-                'Fix for No. 51202
                 Dim virtualDirectory As String = InvariantLCase(ApplicationFunctions.GetApplicationVirtualDirectory())
                 If virtualDirectory IsNot Nothing Then
                     virtualDirectory = virtualDirectory.Trim()
@@ -510,14 +509,13 @@ Namespace DesignerUI
 #Region "Hidden Buttons"
 
         Private Sub AxWebBrowser1_PreviewKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.PreviewKeyDownEventArgs) Handles VBrowser.PreviewKeyDown
-            ' Fix for bug 37690
             If e.KeyValue = 116 Then
                 Dim mainFormInstance As MainForm = MainForm.Instance
                 If Not IsNothing(mainFormInstance) Then
                     ' Marking F5 as an input key lets this control receive it.
                     e.IsInputKey = True
                     If e.Control Then
-                        ' Bug 43037: If you go into the Application Properties dialog via "Edit" from the Dialog window designer,
+                        ' If you go into the Application Properties dialog via "Edit" from the Dialog window designer,
                         ' you will be put back into the first tab of the page properties and you hit CTRL + F5, the Run current page does not
                         ' run.
                         If mainFormInstance.miBuild_RunCurrentPage.Visible AndAlso mainFormInstance.miBuild_RunCurrentPage.Enabled Then
@@ -549,7 +547,7 @@ Namespace DesignerUI
 
             LogApplicationEvent("2.1. Before Navigate: " & e.NewUrl, EventLogEntryType.Information, False)
 
-            'Fix for bug 31524 - Another reason=> If the page has compiler errors and all the Live preview is showing is the compile error (and not the error) then Live preview will automatically run again till it figures out the errors are gone. But if the page is dirty (eg. When the page links are all set to an editable control that the page doesn't have) then the error wouldn't go away no matter how many Live preview refreshes are attempted. 
+            'Another reason=> If the page has compiler errors and all the Live preview is showing is the compile error (and not the error) then Live preview will automatically run again till it figures out the errors are gone. But if the page is dirty (eg. When the page links are all set to an editable control that the page doesn't have) then the error wouldn't go away no matter how many Live preview refreshes are attempted. 
             lastPageHadError = False
 
             ' The preview image only gets reinitialized because there is no way to clear the 

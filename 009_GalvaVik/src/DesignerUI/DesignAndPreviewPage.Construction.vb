@@ -37,7 +37,6 @@ Namespace DesignerUI
         Private _originalBackgroundColor As System.Drawing.Color = System.Drawing.Color.Black
         Private _isPortraitMobilePreview As Boolean = True
 
-        'Dev-11008
         Friend Version60 As New System.Version("6.0.0")
         ''' <summary>
         ''' The Version option must hold a parsable version string. System.Version throws on an
@@ -49,7 +48,6 @@ Namespace DesignerUI
 
         Private _URL As String = ""
 
-        'Dev-10861
         Private _isParameterRequired As Boolean = False
         Private _paremeterTableName As String = ""
 

@@ -500,7 +500,7 @@ Partial Class DesignAndPreviewPage
 
         ' If the value is the same as existing, also need to 'refresh' in order to re-sync with java script
         ' need to commit the changes here because 'RefreshBlockEditor' calls UpdateUndoBuffer
-        ' which in turn creates a new createnodebaseline which should have the changes committed.   QC #3502
+        ' which in turn creates a new createnodebaseline which should have the changes committed.
         Me.blockEditor.CommitChanges()
         ' The commit above still runs for the master page and for an empty tree.
         If nodeName = "Master page" Then Return Nothing

@@ -98,7 +98,7 @@ Namespace DesignerUI
 			End If
 			_mainFormInstance = Main.MainForm.Instance
 			If Not IsNothing(_mainFormInstance) Then
-				'Bug 9886: disable shortcuts
+				'disable shortcuts
 				If Not _mainFormInstance.miFile_New_Page.Enabled Then
 					Return
 				End If
@@ -110,10 +110,8 @@ Namespace DesignerUI
 				' creates only one page. This handler sets the flag to 1 but never clears it. A
 				' negative value neither returns nor is changed.
 				If _mainFormInstance.SuppressShortcutRepeat >= 1 Then
-					'   TMS 506
 					Return
 				End If
-				'   TMS 506
 				If _mainFormInstance.SuppressShortcutRepeat = 0 Then
 					_mainFormInstance.SuppressShortcutRepeat = 1
 				End If
@@ -499,7 +497,6 @@ Namespace DesignerUI
 										Dim aspxLayout As ComponentDefinition = New ComponentDefinition(layoutFile)
 										If Not aspxLayout Is Nothing AndAlso aspxLayout.IsSelfAttributeExisting("MasterLayout") Then
 											If aspxLayout.GetSelfAttribute("Type", Nothing).Equals("Page") Then
-												''To fix TMS117670
 												Select Case PageUtils.GetMasterPageSubType(CurrentSelectedNode.Tag.ToString(), True)
 													Case ComponentSubType.TopMasterPage
 														Dim masterName As String = Path.GetFileName(aspxLayout.GetSelfAttribute("TopMasterLayout", Nothing))

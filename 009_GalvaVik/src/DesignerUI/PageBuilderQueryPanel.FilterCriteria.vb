@@ -236,7 +236,7 @@ StringUtils.InvariantUCase("<Please select a database>")) Then
         Dim tdefTable As XmlTableDefinition
         If (PageBuilderWizardDialog.Instance.CurrentWizardType = GalvaVik.DesignerUI.PageBuilderWizardDialog.WizardType.QueryWizard) Then
             Dim qw As QueryWizard = CType(PageBuilderWizardDialog.Instance.CurrentWizard, QueryWizard)
-            ' CR 37942 Get the current table regardless of whether this is a query or a table
+            ' Get the current table regardless of whether this is a query or a table
             ' filter step
             tdefTable = PageBuilderWizardDialog.Instance.SchemaManager.GetCurrentlyLinkedTableDefinition(qw.FromTable())
             isDataSource = qw.IsDataSource()
@@ -267,7 +267,7 @@ StringUtils.InvariantUCase("<Please select a database>")) Then
                     fce.AllowableLeftTables.IndexOf(qw.ToTable()(0)) < 0) Then
                     fce.AllowableLeftTables.Add(qw.ToTable()(0))
                 End If
-                ' fix 31854: the join tables is not list in the filter(left) tables list.
+                ' the join tables is not list in the filter(left) tables list.
                 If (Not IsNothing(qw.CurrentControlCBF.Joins) AndAlso
                         qw.CurrentControlCBF.Joins.Count > 0) Then
                     For Each joinElem As GalvaVik.Designer.Cdf.Generated.JoinsListType In qw.CurrentControlCBF.Joins
@@ -296,12 +296,12 @@ StringUtils.InvariantUCase("<Please select a database>")) Then
                 If (Not (fce.DefaultTablename = "")) Then
                     fce.AllowableLeftTables.Add(qw.FromTable())
                 End If
-                ' fix 24502: all the left-entry list are all the table user selected from the column selection step
+                ' all the left-entry list are all the table user selected from the column selection step
                 If ((isDataSource = False) AndAlso PageBuilderWizardDialog.Instance.MultipleTablesUsed()) OrElse
                     (PageBuilderWizardDialog.Instance.TableDefinition.Type = TABLETYPES.VIRTUAL) Then
                     For Each columnDef As AliasColumnDefinition In PageBuilderWizardDialog.Instance.ColumnDefs
                         Dim leftTableName As String = columnDef.TableDef.TableName
-                        ' fix 27630: in the case of self-join,eg. the same table in the from list and join by some columns, self-join table is added as itself and its alias name
+                        ' in the case of self-join,eg. the same table in the from list and join by some columns, self-join table is added as itself and its alias name
                         ' so it is possible that more than one name occurs in the left-entry list.
                         If (Not (columnDef.TableAliasName = "")) Then
                             leftTableName = columnDef.TableAliasName

@@ -31,7 +31,7 @@ Partial Friend Class MainForm
         ' reset and the success message shown. Only a failed build with StopBuild set shows the
         ' failure message.
         If args.BuildWasSuccessful = True OrElse BuildMenuHandler.StopBuild = False Then
-            'to fix the bug  07585-Designer will not regenerate all files in next build
+            'so that the Designer will not regenerate all files in next build
             AppInfoSettings.Current.SetOptionValue("RegenerateAll", "False", Nothing, GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large)
             AppInfoSettings.Current.SaveAppSettings()
             objMainStatusBar.Text = buildSuccessMsg
@@ -736,7 +736,7 @@ Partial Friend Class MainForm
             If Not Instance.CurrentDesignAndPreviewPage Is Nothing Then
                 ' If user closes the page then do not save the block as it is already
                 ' discarded by the web browser control when the leaving the page
-                'Bug #5938 - updated the boolean logic here, when we have a CustomCode page which is in LivePreview mode, we shouldn't ask the user if the changes need to be saved.
+                'When we have a CustomCode page which is in LivePreview mode, we shouldn't ask the user if the changes need to be saved.
                 If Not Instance.CurrentDesignAndPreviewPage.ShowLivePreview = True Then
                     If Not Instance.CurrentDesignAndPreviewPage.SaveCurrentBlockEditor() Then
                         Return False
@@ -788,7 +788,7 @@ Partial Friend Class MainForm
 			' Refresh Live Preview
 			If TabInterface.IsDesignAndPreviewTabSelected(False) Then
                 If Instance.CurrentDesignAndPreviewPage Is Nothing Then
-                    'Bugfix 33095: We need to do following statement to prevent the nothing reference
+                    'We need to do following statement to prevent the nothing reference
                     Instance.objPagePropertiesTabControl.RefreshDesignAndPreviewTab(False)
                 End If
                 Instance.CurrentDesignAndPreviewPage.RefreshTree(False, True)
