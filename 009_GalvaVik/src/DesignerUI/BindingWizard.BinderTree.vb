@@ -421,7 +421,7 @@ Partial Friend Class BindingWizard
     Dim elt As GalvaVik.Designer.ImlParser.LanrodexRootElement = Nothing
     Dim bSuccess As Boolean
     Dim topElts As IList
-    Dim elt2 As GalvaVik.Designer.ImlParser.LanrodexElement
+    Dim topElement As GalvaVik.Designer.ImlParser.LanrodexElement
     Dim errorsOutput As String = Nothing
     Dim errorCount As Integer
 
@@ -484,11 +484,11 @@ Partial Friend Class BindingWizard
 
     topElts = elt.GetTopLevelElements
     'Iterate the tags now and use the MarkupDeclaration property work to add them to the treeview
-    For Each elt2 In topElts
+    For Each topElement In topElts
       ' The check is on the exact runtime type, so subclasses of LanrodexMarkupElement are not
       ' processed. The result is True even when no element is added.
-      If elt2.GetType Is GetType(GalvaVik.Designer.ImlParser.LanrodexMarkupElement) Then
-        ProcessMarkupElement(CType(elt2, GalvaVik.Designer.ImlParser.LanrodexMarkupElement), Me._selfNode)
+      If topElement.GetType Is GetType(GalvaVik.Designer.ImlParser.LanrodexMarkupElement) Then
+        ProcessMarkupElement(CType(topElement, GalvaVik.Designer.ImlParser.LanrodexMarkupElement), Me._selfNode)
       End If
     Next
     Return True

@@ -426,7 +426,7 @@ Partial Friend Class BlockEditor
         Dim controlName As String
         Dim y As Integer
         Dim nameparts() As String
-        Dim str1 As String
+        Dim dictionaryKey As String
         Dim newNode As TreeNode
         For Each tag As Parser.Tag In tagsToInsert
             ' Tell the data layout about this control (and add to viewstate)
@@ -456,10 +456,10 @@ Partial Friend Class BlockEditor
                     tag.UpdateAttribute("id", controlName)
                 End If
 
-                str1 = InvariantUCase(tag.Identifier)
+                dictionaryKey = InvariantUCase(tag.Identifier)
                 ' Keys are upper-cased, so names that differ only in case share one key;
                 ' Hashtable.Add throws if the key is already there.
-                masterDictionary.Add(str1, "")
+                masterDictionary.Add(dictionaryKey, "")
             End If
 
 
@@ -497,7 +497,7 @@ Partial Friend Class BlockEditor
         Dim tagChildren As ArrayList
         Dim y As Integer
         Dim nameparts() As String
-        Dim str1 As String
+        Dim dictionaryKey As String
 
         For Each myTag As Parser.Tag In tagToUniquify
             tagChildren = myTag.GetAllTagsRecursively
@@ -524,8 +524,8 @@ Partial Friend Class BlockEditor
                         tag.UpdateAttribute("id", controlName)
                     End If
 
-                    str1 = InvariantUCase(tag.Identifier)
-                    masterDictionary.Add(str1, "")
+                    dictionaryKey = InvariantUCase(tag.Identifier)
+                    masterDictionary.Add(dictionaryKey, "")
                 End If
 
 

@@ -649,17 +649,17 @@ Namespace DesignerUI
 			Dim currentURL As String = _URL
 
 			Dim signInURL As String = ""
-			Dim signInURL2 As String = ""
+			Dim mobileSignInURL As String = ""
 			Try
 				signInURL = ApplicationFunctions.GetSignInPage(DeviceSizeEnum.Large)
-				signInURL2 = ApplicationFunctions.GetSignInPage(DeviceSizeEnum.Small)
+				mobileSignInURL = ApplicationFunctions.GetSignInPage(DeviceSizeEnum.Small)
 			Catch ex As Exception
 			End Try
 
 			stripURL(layoutURL)
 			stripURL(currentURL)
 			stripURL(signInURL)
-			stripURL(signInURL2)
+			stripURL(mobileSignInURL)
 
 			' Ignore Default.xml since several things could redirect there
 			If (currentURL.ToLowerInvariant = "default.xml") Then
@@ -671,7 +671,7 @@ Namespace DesignerUI
 			End If
 
 			' Redirected URL.
-			If layoutURL.ToLowerInvariant = signInURL.ToLowerInvariant OrElse layoutURL.ToLowerInvariant = signInURL2.ToLowerInvariant Then
+			If layoutURL.ToLowerInvariant = signInURL.ToLowerInvariant OrElse layoutURL.ToLowerInvariant = mobileSignInURL.ToLowerInvariant Then
 				Return True
 			End If
 
