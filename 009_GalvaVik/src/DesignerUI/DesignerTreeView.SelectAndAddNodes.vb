@@ -625,7 +625,7 @@ Namespace DesignerUI
 
             ' Look for a database table node with that name
             For Each node As DesignerTreeNode In parentNode.Nodes
-                tableNode = CType(node, DesignerTreeNode)
+                tableNode = node
 
                 If tableNode.Text = tableName Then
                     isExistingNode = True
