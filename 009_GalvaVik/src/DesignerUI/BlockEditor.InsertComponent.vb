@@ -424,7 +424,6 @@ Partial Friend Class BlockEditor
     Private Sub InsertAndUniquifyUnboundTag(ByVal ParamArray tagsToInsert() As Parser.Tag)
         Dim currentCell As ColumnControl
         Dim controlName As String
-        Dim y As Integer
         Dim nameparts() As String
         Dim dictionaryKey As String
         Dim newNode As TreeNode
@@ -445,7 +444,6 @@ Partial Friend Class BlockEditor
             End If
 
             If controlName IsNot Nothing Then
-                y = 1
                 controlName = GetUniqueName(controlName, False, False)
 
                 ' The name attribute is checked before id, so when both equal the identifier only
@@ -495,7 +493,6 @@ Partial Friend Class BlockEditor
     Private Sub UniquifyUnboundTag(ByVal ParamArray tagToUniquify() As Parser.Tag)
 
         Dim tagChildren As ArrayList
-        Dim y As Integer
         Dim nameparts() As String
         Dim dictionaryKey As String
 
@@ -516,7 +513,6 @@ Partial Friend Class BlockEditor
                 End If
 
                 If controlName IsNot Nothing Then
-                    y = 1
                     controlName = GetUniqueName(controlName, False, False)
                     If tag.GetAttribute("name") = tag.Identifier Then
                         tag.UpdateAttribute("name", controlName)
