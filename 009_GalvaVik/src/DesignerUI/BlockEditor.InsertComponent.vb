@@ -155,7 +155,7 @@ Partial Friend Class BlockEditor
                 Dim isGallery As Boolean = False
 
                 If (protoPanel.PanelStyle = "Gallery" AndAlso protoPanel.PanelType = "Show Gallery") Then
-                    isGallery = True    'Defect#28498
+                    isGallery = True
                 End If
 
 
@@ -424,9 +424,8 @@ Partial Friend Class BlockEditor
     Private Sub InsertAndUniquifyUnboundTag(ByVal ParamArray tagsToInsert() As Parser.Tag)
         Dim currentCell As ColumnControl
         Dim controlName As String
-        Dim y As Integer
         Dim nameparts() As String
-        Dim str1 As String
+        Dim dictionaryKey As String
         Dim newNode As TreeNode
         For Each tag As Parser.Tag In tagsToInsert
             ' Tell the data layout about this control (and add to viewstate)
@@ -445,7 +444,6 @@ Partial Friend Class BlockEditor
             End If
 
             If controlName IsNot Nothing Then
-                y = 1
                 controlName = GetUniqueName(controlName, False, False)
 
                 ' The name attribute is checked before id, so when both equal the identifier only
@@ -456,10 +454,10 @@ Partial Friend Class BlockEditor
                     tag.UpdateAttribute("id", controlName)
                 End If
 
-                str1 = InvariantUCase(tag.Identifier)
+                dictionaryKey = InvariantUCase(tag.Identifier)
                 ' Keys are upper-cased, so names that differ only in case share one key;
                 ' Hashtable.Add throws if the key is already there.
-                masterDictionary.Add(str1, "")
+                masterDictionary.Add(dictionaryKey, "")
             End If
 
 
@@ -495,9 +493,8 @@ Partial Friend Class BlockEditor
     Private Sub UniquifyUnboundTag(ByVal ParamArray tagToUniquify() As Parser.Tag)
 
         Dim tagChildren As ArrayList
-        Dim y As Integer
         Dim nameparts() As String
-        Dim str1 As String
+        Dim dictionaryKey As String
 
         For Each myTag As Parser.Tag In tagToUniquify
             tagChildren = myTag.GetAllTagsRecursively
@@ -516,7 +513,6 @@ Partial Friend Class BlockEditor
                 End If
 
                 If controlName IsNot Nothing Then
-                    y = 1
                     controlName = GetUniqueName(controlName, False, False)
                     If tag.GetAttribute("name") = tag.Identifier Then
                         tag.UpdateAttribute("name", controlName)
@@ -524,8 +520,8 @@ Partial Friend Class BlockEditor
                         tag.UpdateAttribute("id", controlName)
                     End If
 
-                    str1 = InvariantUCase(tag.Identifier)
-                    masterDictionary.Add(str1, "")
+                    dictionaryKey = InvariantUCase(tag.Identifier)
+                    masterDictionary.Add(dictionaryKey, "")
                 End If
 
 
