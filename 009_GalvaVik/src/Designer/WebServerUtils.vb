@@ -172,19 +172,19 @@ Namespace Designer
             Try
                 'Local Variables
                 Dim process As Process = New Process()
-                Dim str As String
+                Dim frameworkDir As String
 
                 'Setup the options for the Process
-                str = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v2_0, False)
+                frameworkDir = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v2_0, False)
                 If DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0 OrElse _
                 DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_5 Then
-                    str = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v4_0, False)
+                    frameworkDir = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v4_0, False)
                 End If
-                If iisRootFolder <> "" Then str = iisRootFolder '7.5.8 override
+                If iisRootFolder <> "" Then frameworkDir = iisRootFolder '7.5.8 override
 
-                If Not IsNothing(str) Then
-                    process.StartInfo.WorkingDirectory = str
-                    process.StartInfo.FileName = str + "\aspnet_regiis.exe"
+                If Not IsNothing(frameworkDir) Then
+                    process.StartInfo.WorkingDirectory = frameworkDir
+                    process.StartInfo.FileName = frameworkDir + "\aspnet_regiis.exe"
                 Else
                     Return "" 'if there is no Framework Directory then leave.
                 End If
@@ -249,22 +249,22 @@ Namespace Designer
 
                     'Local Variables
                     Dim process2 As Process = New Process()
-                    Dim str2 As String
+                    Dim otherFrameworkDir As String
 
                     'Setup the options for the Process
-                    str2 = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v2_0, use64bitDir)
+                    otherFrameworkDir = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v2_0, use64bitDir)
                     If DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_0 Then
-                        str2 = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v4_0, use64bitDir)
+                        otherFrameworkDir = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v4_0, use64bitDir)
                     End If
                     If DesignerSettings.Current.FrameworkVersion = DesignerSettings.WhichFrameworkVersion.v4_5 Then
-                        str2 = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v4_5, use64bitDir)
+                        otherFrameworkDir = CommonUtils.GetFrameworkDirectory(DesignerSettings.WhichFrameworkVersion.v4_5, use64bitDir)
                     End If
 
                     ' If the other-bitness folder is not found, the first run's output and exit
                     ' code stand.
-                    If Not IsNothing(str2) Then
-                        process2.StartInfo.WorkingDirectory = str2
-                        process2.StartInfo.FileName = str2 + "\aspnet_regiis.exe"
+                    If Not IsNothing(otherFrameworkDir) Then
+                        process2.StartInfo.WorkingDirectory = otherFrameworkDir
+                        process2.StartInfo.FileName = otherFrameworkDir + "\aspnet_regiis.exe"
                         process2.EnableRaisingEvents = False
                         process2.StartInfo.UseShellExecute = False
                         process2.StartInfo.RedirectStandardOutput = True
@@ -310,7 +310,7 @@ Namespace Designer
                         StandardError2.Close()
                         process2.Close()
 
-                    End If '"If Not IsNothing(str2)"
+                    End If '"If Not IsNothing(otherFrameworkDir)"
 
                 End If '"If exitCode = 1 OrElse (...)"
 
@@ -1002,8 +1002,8 @@ Namespace Designer
             Dim port As String = MainForm.Instance.PortNumber
             ' Port choice goes in this order: the current PortNumber unless it is -1 or 80, then
             ' the configured port, then a free port.
-            If CStr(port) = "-1" _
-            OrElse CStr(port) = "80" _
+            If port = "-1" _
+            OrElse port = "80" _
             Then
                 port = DesignerSettings.Current.DevelopmentServerPort
                 If IsNothing(port) OrElse _
@@ -1055,7 +1055,7 @@ Namespace Designer
 
                         ' Only the configured port prompts. Answering No returns Nothing, which
                         ' the caller treats as a start failure.
-                        If CStr(port) = DesignerSettings.Current.DevelopmentServerPort Then
+                        If port = DesignerSettings.Current.DevelopmentServerPort Then
                             Dim rslt As DialogResult = MessageBox.Show("Can't start web server on designated port " + port + ". Do you want to use another free port?", "WebServer Failed to Start", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
                             If (rslt <> DialogResult.Yes) Then
                                 MainForm.Instance.PortNumber = "-1"
@@ -1142,7 +1142,7 @@ Namespace Designer
                 If IsNothing(webServerProc) OrElse webServerProc.HasExited Then
                     ' The retry happens only for the configured port, on the assumption that it is
                     ' busy. The same Process object is started again with the new arguments.
-                    If CStr(port) = DesignerSettings.Current.DevelopmentServerPort Then
+                    If port = DesignerSettings.Current.DevelopmentServerPort Then
                         ' assume that the port port is being used. pick another port.
                         Dim ipAdr As IPAddress = IPAddress.Parse(HostInfo.GetIPAddress())
                         Dim prt As Integer = 0
@@ -1348,7 +1348,6 @@ Namespace Designer
             'We need a 32-bit pool if the connection string contains an 
             'Access DB or if the OS platform is Win32.
 
-            'For CR 18871
             Dim platform As String = HostInfo.Processor
             ' On a host whose processor string contains "32-bit", this returns False without
             ' looking at the connections.

@@ -462,7 +462,7 @@ Inherits StyleStep
 
         If (Not (IsNothing(propTbl("PanelHeading")))) Then
             propTbl("PanelHeading").Value = PropertyTable.getYesNoValue(prototypePanel.HasPanelHeader).ToString()
-            'AG-7519-In case of showmanytomany child the default value of panel heading should be set to no instead of yes 
+            'In case of showmanytomany child the default value of panel heading should be set to no instead of yes 
             If (CurrentPanelControl.StyleName = StyleNameEnum.ShowManyToMany_Child) Then
                 ' This checks the current panel's style, not styleName, and sets No even when the
                 ' prototype has a header.
@@ -592,21 +592,21 @@ Inherits StyleStep
                     Next
 
                     If Not buttonExistsInCDF Then
-                        'case:25945 If a Panel is set a shadow in a page and the Panel contains buttons, 
+                        'If a Panel is set a shadow in a page and the Panel contains buttons, 
                         'when the user selects shadow button, the dbbutton.ParentName should be same as  fk.ParentTable
-                        Dim button1 As ButtonControl
+                        Dim newButton As ButtonControl
                         If fk Is Nothing Then
-                            button1 = PopulatebtnFrmProtoType(dbbutton, curPanel, tableDefinition, , "")
+                            newButton = PopulatebtnFrmProtoType(dbbutton, curPanel, tableDefinition, , "")
                         Else
-                            button1 = PopulatebtnFrmProtoType(dbbutton, curPanel, tableDefinition, , fk.ParentTable)
+                            newButton = PopulatebtnFrmProtoType(dbbutton, curPanel, tableDefinition, , fk.ParentTable)
                         End If
-                        If button1.IsShown Then
-                            If PageDefinitionPopulator.IsPanelButton(button1.ButtonActionType.ToString()) Then 'because to enable pagination control panelbutton count should be greater than zero
+                        If newButton.IsShown Then
+                            If PageDefinitionPopulator.IsPanelButton(newButton.ButtonActionType.ToString()) Then 'because to enable pagination control panelbutton count should be greater than zero
                                 panelbuttonCount += 1
-                            ElseIf PageDefinitionPopulator.IsRowButton(button1.ButtonActionType.ToString()) Then
+                            ElseIf PageDefinitionPopulator.IsRowButton(newButton.ButtonActionType.ToString()) Then
                                 rowbuttonCount += 1
                             End If
-                            buttonList.Add(button1)
+                            buttonList.Add(newButton)
                         End If
                     End If
                 End If
@@ -786,20 +786,20 @@ Inherits StyleStep
 
         If Not (IsNothing(propTbl("TableFieldsLayout"))) Then
             Try
-                Dim temp As String = propTbl("TableFieldsLayout").Value
+                Dim layoutName As String = propTbl("TableFieldsLayout").Value
                 ' Turns the grid's digit prefix into a word so the text can parse as an enum name,
                 ' e.g. "3 Columns" becomes "ThreeColumns". Enum.Parse here is case-sensitive, and
                 ' text that still doesn't match leaves TableFieldsLayout unchanged because the
                 ' exception is swallowed.
-                temp = temp.Replace("2 ", "Two")
-                temp = temp.Replace("3 ", "Three")
-                temp = temp.Replace("4 ", "Four")
-                temp = temp.Replace("5 ", "Five")
-                temp = temp.Replace("6 ", "Six")
-                temp = temp.Replace("7 ", "Seven")
-                temp = temp.Replace("8 ", "Eight")
+                layoutName = layoutName.Replace("2 ", "Two")
+                layoutName = layoutName.Replace("3 ", "Three")
+                layoutName = layoutName.Replace("4 ", "Four")
+                layoutName = layoutName.Replace("5 ", "Five")
+                layoutName = layoutName.Replace("6 ", "Six")
+                layoutName = layoutName.Replace("7 ", "Seven")
+                layoutName = layoutName.Replace("8 ", "Eight")
                 'Check if the change is present for column 
-                curPanel.TableFieldsLayout = System.Enum.Parse(GetType(TableFieldsLayoutType), temp)
+                curPanel.TableFieldsLayout = System.Enum.Parse(GetType(TableFieldsLayoutType), layoutName)
             Catch ex As Exception
                 'Going forward if the flow for premoter variable changes this exception would happen.
             End Try

@@ -219,11 +219,11 @@ Namespace Utils
 			End If
 
 			Dim frm As Control
-			Dim frms As New ArrayList
+			Dim containers As New ArrayList
 
-			FindContainedNamingContainers(container, True, frms)
+			FindContainedNamingContainers(container, True, containers)
 
-			For Each frm In frms
+			For Each frm In containers
 				c = frm.FindControl(id)
 				If Not IsNothing(c) Then
 					list.Add(c)
@@ -312,11 +312,11 @@ Namespace Utils
 			End If
 
 			Dim foundControl, c As Control
-			Dim frms As New ArrayList
+			Dim containers As New ArrayList
 
-			FindContainedNamingContainers(parent, True, frms)
+			FindContainedNamingContainers(parent, True, containers)
 
-			For Each c In frms
+			For Each c In containers
 				control = c.FindControl(id)
 				If Not IsNothing(control) AndAlso StringUtils.InvariantEquals(control.ID, id, True) Then
 					foundControl = control
@@ -348,11 +348,11 @@ Namespace Utils
 			Dim list As New System.Collections.Generic.List(Of Control)
 
 			' Declare ArrayList for frm controls
-			Dim frms As New ArrayList
+			Dim containers As New ArrayList
 			' Find all frm controls in the container
-			FindContainedNamingContainers(parent, False, frms)
+			FindContainedNamingContainers(parent, False, containers)
 
-			For Each obj As System.Object In frms
+			For Each obj As System.Object In containers
 				' Meaning that it is frm Type
 				If (obj.GetType.IsSubclassOf(GetType(System.Web.UI.Control))) Then
 					' Find recursively an add controls
@@ -395,14 +395,14 @@ Namespace Utils
 		Public Function FindControlsRecursively(ByVal parent As System.Web.UI.Control) As Control()
 			If (parent Is Nothing) Then Throw New System.ArgumentNullException
 			Dim container As ControlCollection = parent.Controls
-			Dim frms As ArrayList
+			Dim containers As ArrayList
 
 			Dim list As New System.Collections.Generic.List(Of Control)
 
-			frms = New ArrayList
-			FindContainedNamingContainers(parent, False, frms)
+			containers = New ArrayList
+			FindContainedNamingContainers(parent, False, containers)
 
-			For Each obj As System.Object In frms
+			For Each obj As System.Object In containers
 
 				' Meaning that it is frm Type
 				If (obj.GetType.IsSubclassOf(GetType(System.Web.UI.Control))) Then
@@ -1259,17 +1259,17 @@ Namespace Utils
 				End If
 				itms.Add(itm)
 			Next
-			Dim Items1 As System.Collections.Generic.List(Of ListItem) = New System.Collections.Generic.List(Of ListItem)
+			Dim sortedItems As System.Collections.Generic.List(Of ListItem) = New System.Collections.Generic.List(Of ListItem)
 			Dim entry As System.Collections.Generic.KeyValuePair(Of String, System.Collections.Generic.List(Of ListItem))
-			Dim entry1 As ListItem
+			Dim sortedItem As ListItem
 			' Put all sorted value in items 1 array and retuns it
 			For Each entry In list
-				For Each entry1 In entry.Value
-					Items1.Add(entry1)
+				For Each sortedItem In entry.Value
+					sortedItems.Add(sortedItem)
 				Next
 			Next
 
-			Return Items1.ToArray
+			Return sortedItems.ToArray
 
 		End Function
 
@@ -1473,8 +1473,8 @@ Namespace Utils
 			ByVal list As RadioButtonList, ByVal permittedValues As String)
 
 			Dim val As String
-			Dim list1 As ArrayList = ParsePermittedValues(permittedValues)
-			For Each val In list1
+			Dim permittedList As ArrayList = ParsePermittedValues(permittedValues)
+			For Each val In permittedList
 				Dim item As New ListItem(val, val)
 				list.Items.Add(item)
 			Next
@@ -1494,8 +1494,8 @@ Namespace Utils
 			ByVal list As ListBox, ByVal permittedValues As String)
 
 			Dim val As String
-			Dim list1 As ArrayList = ParsePermittedValues(permittedValues)
-			For Each val In list1
+			Dim permittedList As ArrayList = ParsePermittedValues(permittedValues)
+			For Each val In permittedList
 				Dim item As New ListItem(val, val)
 				list.Items.Add(item)
 			Next
@@ -1515,8 +1515,8 @@ Namespace Utils
 			ByVal list As DropDownList, ByVal permittedValues As String)
 
 			Dim val As String
-			Dim list1 As ArrayList = ParsePermittedValues(permittedValues)
-			For Each val In list1
+			Dim permittedList As ArrayList = ParsePermittedValues(permittedValues)
+			For Each val In permittedList
 				Dim item As New ListItem(val, val)
 				list.Items.Add(item)
 			Next
@@ -1603,9 +1603,7 @@ Namespace Utils
 			Dim bytes(f.ContentLength) As Byte
 			Dim strm As Stream = f.InputStream
 			Dim streamReader As New StreamReader(strm)
-			Dim textString As String = streamReader.ReadToEnd
-
-			Return textString
+			Return streamReader.ReadToEnd
 		End Function
 
 		''' <summary>
@@ -1619,9 +1617,9 @@ Namespace Utils
 			If IsNothing(cache) Then Throw New System.ArgumentNullException("cache")
 
 			Dim c As New ArrayList
-			Dim enum1 As IDictionaryEnumerator = cache.GetEnumerator()
-			While (enum1.MoveNext)
-				Dim cacheKey As String = CStr(enum1.Key)
+			Dim cacheEnumerator As IDictionaryEnumerator = cache.GetEnumerator()
+			While (cacheEnumerator.MoveNext)
+				Dim cacheKey As String = CStr(cacheEnumerator.Key)
 
 				If StringUtils.InvariantStartsWith(cacheKey, keyPrefix, bIgnoreCase) Then c.Add(cacheKey)
 			End While
@@ -2401,18 +2399,18 @@ Namespace Utils
 
 			Dim b As Boolean = False
 			Dim sd As SqlTypes.SqlDecimal
-			Dim sd1 As SqlTypes.SqlDecimal
+			Dim scaledValue As SqlTypes.SqlDecimal
 			Try
 				sd = New SqlTypes.SqlDecimal(Decimal.Round(o, scale))
-				sd1 = SqlTypes.SqlDecimal.ConvertToPrecScale(sd, precision, scale)
+				scaledValue = SqlTypes.SqlDecimal.ConvertToPrecScale(sd, precision, scale)
 			Catch ex As SqlTypes.SqlTruncateException
 				b = True
 			End Try
-			If (b OrElse SqlTypes.SqlDecimal.Equals(sd, sd1).IsFalse) Then
+			If (b OrElse SqlTypes.SqlDecimal.Equals(sd, scaledValue).IsFalse) Then
 				Throw New System.ArgumentOutOfRangeException("o", o, "value cannot be converted without loss of data")
 			End If
 
-			Return sd1
+			Return scaledValue
 
 		End Function
 
@@ -2446,8 +2444,7 @@ Namespace Utils
 				Return SqlTypes.SqlDouble.Null
 			End If
 			Try
-				Dim sd As SqlTypes.SqlDouble = SqlTypes.SqlDouble.Parse(o)
-				Return sd
+				Return SqlTypes.SqlDouble.Parse(o)
 			Catch ex As System.Exception
 				Throw New System.ArgumentOutOfRangeException("o", o, Nothing)
 			End Try
@@ -2693,9 +2690,7 @@ Namespace Utils
 			Try
 
 				Dim _eventLogSource As String = "ASP.NET 1.0.3705.288"
-				Dim el1 As New EventLog(EventLog.LogNameFromSourceName(_eventLogSource, ""), ".", _eventLogSource)
-
-				Return el1
+				Return New EventLog(EventLog.LogNameFromSourceName(_eventLogSource, ""), ".", _eventLogSource)
 
 			Catch ex As Exception
 				Try
@@ -2725,8 +2720,7 @@ Namespace Utils
 
 		Private Function GetApplicationEventLog() As EventLog
 
-			Dim el As EventLog = New EventLog("", ".", _eventLogSource)
-			Return el
+			Return New EventLog("", ".", _eventLogSource)
 
 		End Function
 		''' <summary>
@@ -2770,9 +2764,7 @@ Namespace Utils
 		''' </summary>
 		Public Function GetControlNameSeparator() As String
 			
-			Dim value As String = "$"
-			
-			return value
+			Return "$"
 		End Function			
 		#End Region
 		
@@ -2781,9 +2773,7 @@ Namespace Utils
 		#Region "Control Prefix"
 		
 		Public Function GetControlPrefixInUserControl() As String
-			Dim value As String = "_"
-						
-			Return value
+			Return "_"
 		End Function
 		#End Region
 		
@@ -2863,8 +2853,8 @@ Namespace Utils
 			Try
 			  	Dim ms As MemoryStream
 
-				Dim ms1 As New MemoryStream(binaryData)
-			    Dim newImage As System.Drawing.Image = System.Drawing.Image.FromStream(ms1)
+				Dim inputStream As New MemoryStream(binaryData)
+			    Dim newImage As System.Drawing.Image = System.Drawing.Image.FromStream(inputStream)
 		        Dim height As Integer = newImage.Height
 		        Dim width As Integer = newImage.Width
 				ms = New MemoryStream()
@@ -2874,7 +2864,7 @@ Namespace Utils
 	                Dim returnBytes(ms.Length) As Byte
                 	returnBytes = ms.ToArray
 					newImage.Dispose()
-					ms1.Dispose()
+					inputStream.Dispose()
 					ms.Dispose()
 					Return returnBytes
 				End If
@@ -2895,7 +2885,7 @@ Namespace Utils
 				thumbNailData = returnByte
 				thumbHeightImage.Dispose()
 				newImage.Dispose()
-				ms1.Dispose()
+				inputStream.Dispose()
 				ms.Dispose()
 			Catch ex As Exception
 			End Try
@@ -2909,8 +2899,7 @@ Namespace Utils
 			''' </summary>
 			Public Function GetData(ByVal r as IRecord, ByVal f As BaseColumn) As ColumnValue
 				If Not f.IsColumnValueTypeBinary() Then Return Nothing
-				Dim fieldData As ColumnValue = r.GetValue(f)
-				Return fieldData
+				Return r.GetValue(f)
 			End Function
 
 			''' <summary>
@@ -3099,9 +3088,9 @@ Namespace Utils
 				End If
 			Next
 			listItems.Clear()
-			Dim enum1 As IDictionaryEnumerator = CType(itemsByDisplayText.GetEnumerator(), IDictionaryEnumerator)
-			While (enum1.MoveNext())
-				listItems.Add(DirectCast(enum1.Value, ListItem))
+			Dim itemEnumerator As IDictionaryEnumerator = CType(itemsByDisplayText.GetEnumerator(), IDictionaryEnumerator)
+			While (itemEnumerator.MoveNext())
+				listItems.Add(DirectCast(itemEnumerator.Value, ListItem))
 			End While
 		End Sub
 		#End Region
@@ -3120,9 +3109,9 @@ Namespace Utils
 				sortedList.Add(key, item)
 			Next
 			listItems.Clear()
-			Dim enum1 As IEnumerator = sortedList.GetEnumerator
-			While (enum1.MoveNext())
-				listItems.Add(CType(enum1.Current, KeyValuePair(Of String, ListItem)).Value)
+			Dim itemEnumerator As IEnumerator = sortedList.GetEnumerator
+			While (itemEnumerator.MoveNext())
+				listItems.Add(CType(itemEnumerator.Current, KeyValuePair(Of String, ListItem)).Value)
 			End While
 		End Sub
 		#End Region

@@ -112,7 +112,6 @@ Friend Class WebConfigSettings
         End Set
     End Property
     
-    ' LLPROD-3854
     ' IMPORTANT: If populated, this property may contain entries for
     ' connections to remove from the generated web.config.
     ' It is reset after we update the web.config.
@@ -343,8 +342,7 @@ Friend Class WebConfigSettings
     End Function
     
     Friend Function GetConfigurationElement(ByVal element As String) As XmlNode
-        Dim settingNode As XmlNode = Me._configXML.DocumentElement.Item(element)
-        Return settingNode
+        Return Me._configXML.DocumentElement.Item(element)
     End Function
     
     ''' <summary>
@@ -568,11 +566,11 @@ Friend Class WebConfigSettings
     ''' </summary>
     Public Shared Function CreateFileMap() As System.Web.Configuration.WebConfigurationFileMap
         Dim Config As System.Web.Configuration.WebConfigurationFileMap = New System.Web.Configuration.WebConfigurationFileMap()
-        Dim tmp As String = InstalledPath
-        Dim m_vdm As System.Web.Configuration.VirtualDirectoryMapping = New System.Web.Configuration.VirtualDirectoryMapping(tmp, true)
+        Dim appFolder As String = InstalledPath
+        Dim m_vdm As System.Web.Configuration.VirtualDirectoryMapping = New System.Web.Configuration.VirtualDirectoryMapping(appFolder, true)
         Config.VirtualDirectories.Add(VIRTUAL_DIRECTORY_NAME, m_vdm)
         ' Mono's configuration host maps every parent of the virtual path, "/" too: the folder above the application.
-        Config.VirtualDirectories.Add("/", New System.Web.Configuration.VirtualDirectoryMapping(Path.GetDirectoryName(tmp.TrimEnd("/"c, "\"c)), False))
+        Config.VirtualDirectories.Add("/", New System.Web.Configuration.VirtualDirectoryMapping(Path.GetDirectoryName(appFolder.TrimEnd("/"c, "\"c)), False))
         Return Config
     End Function
     
@@ -630,7 +628,7 @@ Friend Class WebConfigSettings
                         entry.SetAttribute("providerName", cs.ProviderName)
                     Next
                     
-                    ' LLPROD-3854: Remove obsolete connections from generated web.config file.
+                    ' Remove obsolete connections from generated web.config file.
                     For Each cs In ConnectionStringsToRemove.ConnectionStrings
                         Dim entry As XmlNode = section.SelectSingleNode("add[@name='" & cs.Name & "']")
                         If entry IsNot Nothing Then section.RemoveChild(entry)

@@ -376,7 +376,7 @@ Public Class StoredProceduresSQLServerAdapter
             Dim isDistinctParam As IDataParameter
             isDistinctParam = GetParameter("@p_is_distinct", SqlDbType.Int, cn)
             ' The procedure expects the distinct flag as an integer, 1 or 0.
-            isDistinctParam.Value = IIf(selectDistinct, CType(1, Integer), CType(0, Integer))
+            isDistinctParam.Value = IIf(selectDistinct, 1, 0)
             cmd.Parameters.Add(isDistinctParam)
 
             Dim selectStringBParam As IDataParameter
@@ -575,7 +575,7 @@ Public Class StoredProceduresSQLServerAdapter
         Dim startRowNumber As Integer = startIndex + 1
         ' An export may start past the first row only when count is at least 1073741824, which is
         ' treated as unlimited. startIndex 0 is always accepted.
-        If startRowNumber > 1 AndAlso count < 1073741824 Then
+        If startRowNumber > 1 AndAlso count < BaseTable.MAX_BATCH_SIZE Then
             Throw New NotImplementedException("Export does not currently support paging.")
         End If
 
@@ -691,7 +691,6 @@ Public Class StoredProceduresSQLServerAdapter
             cn = SqlTransaction.GetExistingTransaction().GetADOConnectionByName(ConnectionName)
             Dim trans As IDbTransaction = SqlTransaction.GetExistingTransaction().GetADOTransaction(cn, True)
 
-            ' Compensate for Issue 31689
             For Each column In table.ColumnList          'Possibly expensive. We should take the first computed column that Is Not an identity only If holds true for all computed columns - that Is, a computed column In the PK Is enough.
                 If column.IsValuesComputed And Not column.IsIdentity Then
                     Dim cmd0 As IDbCommand = GetCommand(Nothing, cn)
@@ -865,7 +864,6 @@ Public Class StoredProceduresSQLServerAdapter
             cn = SqlTransaction.GetExistingTransaction().GetADOConnectionByName(ConnectionName)
             Dim trans As IDbTransaction = SqlTransaction.GetExistingTransaction().GetADOTransaction(cn, True)
 
-            'Compensate for Issue 31689
             For Each column In table.ColumnList           'Possibly expensive. We should take the first computed column that Is Not an identity only If holds true for all computed columns - that Is, a computed column In the PK Is enough.
                 If column.IsValuesComputed And Not column.IsIdentity Then
                     Dim cmd0 As IDbCommand = GetCommand(Nothing, cn)

@@ -369,7 +369,6 @@ Namespace Designer
                         tableProps.GrandTotalVisible = False
                     End If
 
-                    'fix for WEB-1045
                     Select Case col.Type
                         Case "Password"
                             tableProps.Sortable = False
@@ -621,7 +620,7 @@ Namespace Designer
                         'For BulkEdit page, Show multiple records page, Gallery grid
                         tableProps.ShowLabelVisible = False
                         tableProps.ShowNullVisible = False
-                    ElseIf (panelType.Equals("Edit One Record") OrElse panelType.Equals("Show One Record")) AndAlso (CType(pnlCtrl, PanelControl).XSLTemplateName.IndexOf("SearchRecord", StringComparison.InvariantCulture) >= 0 OrElse CType(pnlCtrl, PanelControl).XSLTemplateName.IndexOf("SelectRecord", StringComparison.InvariantCulture) >= 0) Then
+                    ElseIf (panelType.Equals("Edit One Record") OrElse panelType.Equals("Show One Record")) AndAlso (pnlCtrl.XSLTemplateName.IndexOf("SearchRecord", StringComparison.InvariantCulture) >= 0 OrElse pnlCtrl.XSLTemplateName.IndexOf("SelectRecord", StringComparison.InvariantCulture) >= 0) Then
                         'Select Record Page, Search Record Page should allow FieldLabel
                         tableProps.ShowLabelVisible = False
                         tableProps.ShowNullVisible = False
@@ -637,7 +636,6 @@ Namespace Designer
                         tableProps.GrandTotalVisible = False
                     End If
 
-                    'fix for WEB-1045
                     Select Case col.Type
                         ' This runs last, so password columns end with sort, search, categorize
                         ' and filter off whatever was chosen above.
@@ -658,7 +656,7 @@ Namespace Designer
                     Next
                 End If
 
-                'WEB-1246 - For File column, we should not display a file companion field. / 
+                'For File column, we should not display a file companion field. / 
                 'This file companion field contains information about the file that is getting uploaded. 
                 'It is not something that is stored in the table / 
                 'but it is stored with the image field (in case of IIS7 virtual path provider use).
@@ -695,7 +693,7 @@ Namespace Designer
             ' Any exception is swallowed. Hiding happens only in the second pass, so a failure
             ' while collecting hides nothing.
             Try
-                'WEB-1246 - For File column, we should not display a file companion field. / 
+                'For File column, we should not display a file companion field. / 
                 'This file companion field contains information about the file that is getting uploaded. 
                 'It is not something that is stored in the table / 
                 'but it is stored with the image field (in case of IIS7 virtual path provider use).
