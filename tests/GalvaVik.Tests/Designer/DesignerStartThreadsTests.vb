@@ -53,4 +53,36 @@ Public Class DesignerStartThreadsTests
         End Try
     End Sub
 
+    Private Shared _generationRunning As New Threading.ManualResetEvent(False)
+    Private Shared _generationRelease As New Threading.ManualResetEvent(False)
+    Private Shared _generationWorker As Threading.Thread
+
+    Private Shared Sub HeldGeneration(regenerateFilesOlderThan As Date, messageDelegate As StatusMessageEventHandler, incrementDelegate As BuildStatusDialog.IncrementCounterDelegate, buildCurrentPage As Boolean)
+        _generationWorker = Threading.Thread.CurrentThread
+        _generationRunning.Set()
+        _generationRelease.WaitOne()
+    End Sub
+
+    ' Closing the application (CodeGenThread.Terminate) while a page generation runs: the code-generation worker ends
+    ' once that run is over.
+    <Fact>
+    Public Sub CodeGenThreadEndsAfterTheRunTerminateCameIn()
+        Dim generation As [Delegate] = New Action(Of Date, StatusMessageEventHandler, BuildStatusDialog.IncrementCounterDelegate, Boolean)(AddressOf HeldGeneration)
+        Dim olderThan As Date = Date.MinValue
+        Dim messages As StatusMessageEventHandler = Nothing
+        Dim increments As BuildStatusDialog.IncrementCounterDelegate = Nothing
+        Dim done As New Threading.AutoResetEvent(False)
+        Try
+            CodeGenThread.Instance.StartPagesDeploy(generation, olderThan, messages, increments, done)
+            Assert.True(_generationRunning.WaitOne(10000))
+            CodeGenThread.Terminate()
+            _generationRelease.Set()
+            Assert.True(done.WaitOne(10000))
+            Assert.True(_generationWorker.Join(10000))
+        Finally
+            _generationRelease.Set()
+            CodeGenThread.Terminate()
+        End Try
+    End Sub
+
 End Class

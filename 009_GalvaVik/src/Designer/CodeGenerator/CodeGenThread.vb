@@ -91,8 +91,7 @@ Class CodeGenThread
 				' Reflection wraps the thrown error, so the inner one is kept for Ex.
 				_exception = skippedException.InnerException
 			Finally
-				' A wake-up signalled during the run is discarded.
-				_wait.Reset()
+				' A wake-up signalled during the run is kept, so a Terminate that came in is seen next.
 				_done.Set()
 			End Try
 		End While
