@@ -778,6 +778,7 @@ Namespace Designer.CodeGenerator
                     result.Append(DBDeploymentTools.pFormat(2, "SET @l_query_from = ", 1))
                     result.Append(DBDeploymentTools.pFormat(3, "'FROM @IS_TEMP_T_GETLIST ' +", 1))
                     result.Append(DBDeploymentTools.pFormat(3, "'WHERE IS_ROWNUM_COL >= '+ convert(varchar, @l_start_gen_row_num) ", 2))
+                    result.Append(DBDeploymentTools.pFormat(2, "SET @l_query_where = ' '", 2))
 
                     result.Append(DBDeploymentTools.pFormat(2, "SET @l_final_sort = 'ORDER BY IS_ROWNUM_COL Asc '", 2))
                 End If
@@ -1046,6 +1047,7 @@ Namespace Designer.CodeGenerator
             result.Append(DBDeploymentTools.pFormat(3, "'FROM @IS_TEMP_T_GETLIST ' +", 1))
             result.AppendFormat(DBDeploymentTools.pFormat(3, "'AS [{0}]' +", 1), TableDefinition.TableAliasName)
             result.Append(DBDeploymentTools.pFormat(3, "' WHERE IS_ROWNUM_COL >= '+ convert(varchar, @l_start_gen_row_num) ", 2))
+            result.Append(DBDeploymentTools.pFormat(2, "SET @l_query_where = ' '", 2))
             result.Append(DBDeploymentTools.pFormat(2, "SET @l_final_sort = 'ORDER BY IS_ROWNUM_COL Asc '", 2))
             result.Append(DBDeploymentTools.pFormat(2, "-- Run all the queries as a batch so the temp tables won't lose scope", 1))
             result.Append(DBDeploymentTools.pFormat(2, "EXECUTE (@l_count_query + '     ' + @l_create_temp + '     ' + @l_temp_insert + @l_temp_select + @l_temp_from + ' ' + @l_where_str + ' ' + @l_sort_str + '     ' + @l_query_select + ' __Two ' + @l_query_from + @l_query_where + @l_final_sort)", 2))
