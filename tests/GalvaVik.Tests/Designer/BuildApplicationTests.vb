@@ -336,6 +336,14 @@ Public Class BuildApplicationTests
         Assert.True(result(0) = "Finished with errors." AndAlso result(1).StartsWith("This edition of GalvaVik Designer is limited to 0 builds"), String.Join(Environment.NewLine, result))
     End Sub
 
+    ' Export to Excel of a foreign key shown by a column that is not a string (Orders' Quantity here): the code written
+    ' adds the column's cell when the record has it, as it does for a string column.
+    <Fact>
+    Public Sub ExcelExportOfANonStringForeignKeyAddsItsCell()
+        Dim code As String = DesignerInstall.Run(Function(session As BuildSession) session.ExcelExportOfForeignKey(DesignerFixture.ApplicationFolder(), "Orders", "Quantity"))
+        Assert.True(code.Contains("exportData.AddCellToExcelRow( columnCounter++, DataType.Number, record.Quantity.ToString())"), code)
+    End Sub
+
 End Class
 
 ''' <summary>Opens the application and builds it in the status dialog Build > Rebuild All shows.</summary>
@@ -353,6 +361,17 @@ Public Class BuildSession
         Dim dialog As GalvaVik.Designer.BuildStatusDialog = Build(New GalvaVik.Designer.BuildStatusDialog(False, True, False, False, Nothing, GalvaVik.Designer.DesignerSettings.Current.UsePreCompilation, Nothing, False), cancel)
         If pages.Length = 0 OrElse pages(0) Is Nothing Then Return Shown(dialog)
         Return Shown(dialog).Concat(Serve(pages)).ToArray()
+    End Function
+
+    ''' <summary>The export-to-Excel code the generator writes for a foreign key of the table shown by its column.</summary>
+    Public Function ExcelExportOfForeignKey(folder As String, table As String, column As String) As String
+        Start()
+        OpenApplication(folder)
+        Dim name As String = GalvaVik.Designer.ApplicationFunctions.GetLinkedTables(True, True).Cast(Of GalvaVik.Designer.SchemaManagement.XmlTableDefinition)().First(Function(t) t.TableName.EndsWith(table)).TableName
+        Dim col As BaseClasses.Data.BaseColumn = GalvaVik.Designer.CacheUtils.GetTableDefinitionLoader("primary").GetTableDefinition(name).ColumnList.Cast(Of BaseClasses.Data.BaseColumn)().First(Function(c) c.InternalName = column)
+        Dim code As New Text.StringBuilder()
+        Call New GalvaVik.Designer.CodeGenerator.XSLTCodeGenFunctions().AddForeignKeyDataToExcel(code, col, column, table)
+        Return code.ToString()
     End Function
 
     ''' <summary>What the web server, started anew, answers for each page (or the error).</summary>

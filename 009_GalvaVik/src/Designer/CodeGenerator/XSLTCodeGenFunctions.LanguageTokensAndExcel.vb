@@ -696,6 +696,8 @@ Namespace Designer.CodeGenerator
                 sb.Append("                    " & _If() & "record." & propNameRef & _NotNothing() & _AndAlso & _
                     " record." & propName & ".HasValue" & _Then)
                 fieldString = GetFieldDataString(baseCol, propName)
+                sb.Append("                    exportData.AddCellToExcelRow( " & excelColumnVariableName & ", DataType." & excelDataType & ", " & _
+                    fieldString & ")" & _EndOfLineAndNewLine)
             End If
             ' For string columns the null cell is typed as String; otherwise it takes the column's
             ' Excel type.
