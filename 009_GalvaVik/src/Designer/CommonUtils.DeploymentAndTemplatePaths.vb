@@ -841,7 +841,7 @@ Namespace Designer
                 Return PanelTemplate.ButtonActionTypes.ExportButton.ToString
             ElseIf name.IndexOf(StringUtils.InvariantUCase(PanelTemplate.ButtonActionTypes.ExportCSVButton.ToString()), StringComparison.InvariantCulture) >= 0 Then
                 Return PanelTemplate.ButtonActionTypes.ExportCSVButton.ToString
-            ElseIf name.IndexOf(StringUtils.InvariantUCase(PanelTemplate.ButtonActionTypes.NewButton.ToString()), StringComparison.InvariantCulture) >= 0 Then
+            ElseIf name.IndexOf(StringUtils.InvariantUCase(PanelTemplate.ButtonActionTypes.NewButton.ToString()), StringComparison.InvariantCulture) >= 0 And name.IndexOf(StringUtils.InvariantUCase(PanelTemplate.ButtonActionTypes.SaveAndNewButton.ToString()), StringComparison.InvariantCulture) < 0 Then
                 Return PanelTemplate.ButtonActionTypes.NewButton.ToString
             ElseIf name.IndexOf(StringUtils.InvariantUCase(PanelTemplate.ButtonActionTypes.OKButton.ToString()), StringComparison.InvariantCulture) >= 0 Then
                 Return PanelTemplate.ButtonActionTypes.OKButton.ToString

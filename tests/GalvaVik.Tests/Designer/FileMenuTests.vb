@@ -177,6 +177,17 @@ Public Class FileMenuTests
         Assert.Equal({"wizard:True", "refused:True, open:False, 10.2.1", "wizard:True", "open:True, 11.1.0, page 11.1.0", "migrated:True"}, DesignerInstall.Run(Function(s As MigrationSession) s.OpenOlder(folder)))
     End Sub
 
+    ' The version 5 migration of a table's button group keeps a save-and-new button as a button of its own: it is not
+    ' taken for the designer's New button (whose name it holds), which the migration writes anew in the button bar.
+    <Fact>
+    Public Sub TheVersion5MigrationKeepsASaveAndNewButtonAsItsOwn()
+        Dim table As String = "<GEN:GROUP NAME=""OrdersButtons""><td><GEN:BUTTON NAME=""OrdersSaveAndNewButton""/></td></GEN:GROUP>"
+        Dim designerButtons As New Collections.ArrayList(), customButtons As New Collections.ArrayList()
+        Dim migration As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(MigrationUtils))
+        GetType(MigrationUtils).GetMethod("RemoveButtonTags", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(migration, {table, 0, table.IndexOf("</GEN:GROUP>"), designerButtons, customButtons})
+        Assert.Equal("designer: ; custom: <td><GEN:BUTTON NAME=""OrdersSaveAndNewButton""/></td>", "designer: " & String.Join(",", designerButtons.ToArray()) & "; custom: " & String.Join(",", customButtons.ToArray()))
+    End Sub
+
     ' In the migration wizard, the backup step given the folder that holds the application is refused with its own
     ' message alone; the application is not offered for overwriting.
     <Fact>
