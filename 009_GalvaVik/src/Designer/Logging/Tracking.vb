@@ -14,17 +14,17 @@ Public Module Tracking
     End Sub
 
     ''' <summary>
-    ''' Count is read before taking the lock. Inside, the whole buffer goes out as one trace message
+    ''' Count is read under the lock. Inside, the whole buffer goes out as one trace message
     ''' and is then emptied.
     ''' </summary>
     Public Sub Sendall()
-        If _trackItemList.Count > 0 Then
-            SyncLock _trackItemList
+        SyncLock _trackItemList
+            If _trackItemList.Count > 0 Then
                 Dim s As String = GetAllTracks()
                 TracingUtils.LogTracingMessage(s, True, 2)
                 _trackItemList.Clear()
-            End SyncLock
-        End If
+            End If
+        End SyncLock
     End Sub
 
     'Track Item based
