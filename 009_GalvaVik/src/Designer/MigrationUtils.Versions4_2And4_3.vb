@@ -243,7 +243,7 @@ Namespace Designer
             Dim filterText As String = "<!-- Search & Filter Area -->"
             Dim paginationText As String = "<!-- Pagination Area -->"
             Dim tableTag As String = "<table"
-            Dim IdAttribute As String = "id"
+            Dim IdAttribute As String = " id="
 
             'DO for Filter region Area
             Dim filterRegionId As String = " id=""FilterRegion"" "
@@ -252,7 +252,7 @@ Namespace Designer
             If startIndex >= 0 Then
                 ' The filter table is the last "<table" before the filter comment.
                 Dim tableIndex As Object = upperContent.Substring(0, startIndex).LastIndexOf(StringUtils.InvariantUCase(tableTag), StringComparison.InvariantCulture)
-                ' Any "id" text between that "<table" and the comment, in any case, counts as an
+                ' Any " id=" text between that "<table" and the comment, in any case, counts as an
                 ' existing id and prevents the insert.
                 If tableIndex >= 0 AndAlso upperContent.IndexOf(StringUtils.InvariantUCase(IdAttribute), CInt(tableIndex), CInt(startIndex - tableIndex), StringComparison.InvariantCulture) < 0 Then
                     ' Inserted straight after "<table" (6 characters). Example: "<table class=x>"

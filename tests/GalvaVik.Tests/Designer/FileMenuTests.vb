@@ -187,4 +187,16 @@ Public Class FileMenuTests
                      DesignerInstall.Run(Function(s As MigrationSession) s.BackupIntoTheFolderAbove(folder)))
     End Sub
 
+    ' The migration to 4.3 gives the filter table and the pagination table their region ids; a width on either table
+    ' is no id of its own.
+    <Fact>
+    Public Sub TheMigrationGivesRegionIdsToTablesWithAWidth()
+        Dim html As String = "<table width=""100%""><tr><td><!-- Search & Filter Area --></td></tr></table>" &
+                             "<!-- Pagination Area --><table width=""100%""><tr><td></td></tr></table>"
+        Dim utils As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(MigrationUtils))
+        Dim migrated As String = CStr(GetType(MigrationUtils).GetMethod("addIdsForTriStateButton", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(utils, {html}))
+        Assert.Contains("<table id=""FilterRegion""  width=""100%"">", migrated)
+        Assert.Contains("<table id=""PaginationRegion""  width=""100%"">", migrated)
+    End Sub
+
 End Class
