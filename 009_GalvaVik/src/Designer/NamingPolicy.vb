@@ -676,17 +676,17 @@ Namespace Designer
 
             tableAlias = ""
             'since alias is used at runtime, it needs be 30 characters or fewer
-            If tableName.Length = 30 Then
+            If tableName.Length >= 30 Then
                 Dim className As String = NamingPolicy.GetClassName(tableName)
                 Dim classHash As String = className.GetHashCode().ToString().Replace("-", "_")
-                ' For a 30-character name, the alias is truncated class name plus hash plus "_",
-                ' and comes to 30 characters. For example, hash -12345 becomes "_12345" (6 chars),
-                ' which keeps 30-6-1 = 23 characters of the class name. String.GetHashCode can
-                ' differ between runtime versions and between 32- and 64-bit processes, so the
+                ' For a name of 30 characters or more, the alias is truncated class name plus hash
+                ' plus "_", and comes to 30 characters. For example, hash -12345 becomes "_12345"
+                ' (6 chars), which keeps 30-6-1 = 23 characters of the class name. String.GetHashCode
+                ' can differ between runtime versions and between 32- and 64-bit processes, so the
                 ' alias is only reproducible under the same runtime.
                 tableAlias = className.Substring(0, 30 - classHash.Length - 1) + classHash + "_"
             Else
-                ' Other lengths keep the whole name, with non-alphanumerics turned to underscores
+                ' Shorter names keep the whole name, with non-alphanumerics turned to underscores
                 ' and a trailing "_" added; e.g. "Order Details" gives "Order_Details_".
                 tableAlias = SubstituteNonAlphaNumeric(tableName, "_"c) + "_"
             End If

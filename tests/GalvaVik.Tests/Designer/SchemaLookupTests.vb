@@ -26,6 +26,14 @@ Public Class SchemaLookupTests
             parts.AddRange(table.GetColumns().Select(Function(c) c.DisplayName & ":" & c.DatabaseType & ":" & c.PrimaryKey))
             Return parts.ToArray()
         End Function
+
+        ' The alias the table's definition is given from its name, as Read reads the table.
+        Public Function AliasOf(connectionString As String, tableName As String) As String
+            AppInfoSettings.ReplaceWith(AppInfoSettings.CreateApplicationSettings(New AppwizardOptions()))
+            TableNamingManager.Restart()
+            Dim connection As DatabaseConnection = DatabaseConnection.Parse("Shop", connectionString, "MySql.Data.MySqlClient")
+            Return SchemaLookup.GetTableSchema(tableName, connection).TableAliasName
+        End Function
     End Class
 
     <Fact>
@@ -37,6 +45,22 @@ Public Class SchemaLookupTests
         Try
             Assert.Equal({"SchemaProducts", "SchemaProducts", "True", "ProductID:int:True", "Name:varchar:False", "Price:decimal:False"},
                          scan.Read(ConnectionString, "SchemaProducts"))
+        Finally
+            AppDomain.Unload(domain)
+        End Try
+    End Sub
+
+    ' A table whose name is longer than 30 characters gets an alias of 30 characters at most, as the runtime needs.
+    <Fact>
+    Public Sub ALongTableNameGetsAnAliasOfThirtyCharactersAtMost()
+        BaseClassesDatabaseTests.ExecuteOn(ConnectionString, "DROP TABLE IF EXISTS CustomerOrderLineItemDetailsArchive",
+            "CREATE TABLE CustomerOrderLineItemDetailsArchive (ItemID int NOT NULL PRIMARY KEY)")
+        Dim domain As AppDomain = Nothing
+        Dim scan As TableScan = DesignerInstall.Create(Of TableScan)(domain)
+        Try
+            Dim tableAlias As String = scan.AliasOf(ConnectionString, "CustomerOrderLineItemDetailsArchive")
+            Assert.StartsWith("CustomerOrderLine", tableAlias)
+            Assert.InRange(tableAlias.Length, 1, 30)
         Finally
             AppDomain.Unload(domain)
         End Try
