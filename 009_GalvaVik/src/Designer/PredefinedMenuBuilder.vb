@@ -842,7 +842,8 @@ Namespace Designer
         End Sub
 
         ''' <summary>
-        ''' An out-of-range index makes every action except Insert do nothing.
+        ''' An out-of-range index makes every action except Insert do nothing; Insert then adds the
+        ''' blank item at the end.
         ''' </summary>
         Friend Sub Update(ByVal action As Actions, ByVal selectedIndex As Integer)
             If selectedIndex < 0 OrElse selectedIndex >= Me.MenuPropertiesList.Count Then
@@ -890,7 +891,7 @@ Namespace Designer
                     End If
                 Case Actions.Insert
                     menuProps = New MenuProperties
-                    If Me.MenuPropertiesList.Count > 0 Then
+                    If selectedIndex >= 0 AndAlso selectedIndex < Me.MenuPropertiesList.Count Then
                         Dim selectedMenuProps As MenuProperties = DirectCast(Me.MenuPropertiesList(selectedIndex), MenuProperties)
                         ' The new blank item goes before the selected one.
                         Me.MenuPropertiesList.Insert(selectedIndex, menuProps)

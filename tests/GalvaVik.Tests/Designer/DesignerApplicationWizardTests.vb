@@ -142,6 +142,15 @@ Public Class DesignerApplicationWizardTests
         Assert.All(result.Where(Function(line) line.Contains(": ") AndAlso Not line.StartsWith("Invalid Table Name: ")), Sub(box) Assert.Contains("This edition of GalvaVik Designer is limited to 0", box))
     End Sub
 
+    ' The menu's builder on the application's menu, as the wizard and the menu editor make it: Insert with no item
+    ' selected adds a blank item.
+    <Fact>
+    Public Sub MenuInsertWithNoSelectionAddsAnItem()
+        Dim folder As String = Copy("designer-menu-insert")
+        Dim counts As String() = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.MenuInsertWithNoSelection(folder))
+        Assert.Equal((CInt(counts(0)) + 1).ToString(), counts(1))
+    End Sub
+
 End Class
 
 ''' <summary>The Application Wizard driven on the open application.</summary>
@@ -344,5 +353,16 @@ Public Class ApplicationWizardSession
         Return _log.Where(Function(line) Not line.Contains(" node ")).Concat(Messages).ToArray()
     End Function
 
-End Class
+    ''' <summary>The menu's builder on the open application's menu layout (as MenuInfo makes it): the count of its items,
+    ''' then the count after Insert with no item selected (index -1).</summary>
+    Public Function MenuInsertWithNoSelection(folder As String) As String()
+        Start()
+        OpenApplication(folder)
+        Dim large As GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large
+        Dim builder As New GalvaVik.Designer.PredefinedMenuBuilder(GalvaVik.Designer.AppWizardUtils.GetCurrentMenuLayoutFullPath(large, Nothing), "", "", large)
+        Dim before As Integer = builder.MenuPropertiesList.Count
+        builder.Update(GalvaVik.Designer.PredefinedMenuBuilder.Actions.Insert, -1)
+        Return {before.ToString(), builder.MenuPropertiesList.Count.ToString()}
+    End Function
 
+End Class
