@@ -305,9 +305,9 @@ Friend Class NavigationHistory
         Me._currentElement = Me._navigationHistoryList(Me._currentIndex)
 
         While pageName = Me._currentElement.PageName AndAlso panel = Me._currentElement.PanelName AndAlso CanNavigateForward
-            'remove the element that's not valid
+            'remove the element that's not valid; the entries after it move down one, so the
+            'current index now holds the next entry
             Me._navigationHistoryList.RemoveAt(Me._currentIndex - 1)
-            Me._currentIndex = Me._currentIndex + 1
             Me._currentElement = Me._navigationHistoryList(Me._currentIndex)
         End While
 

@@ -515,6 +515,22 @@ Public Class PageDesignerTests
                     Text.RegularExpressions.Regex.IsMatch(built(built.Length - 3), "<title>\s*Show-Members-Table\s*</title>") AndAlso Text.RegularExpressions.Regex.IsMatch(built.Last(), "<title>\s*Show-Shifts-Table\s*</title>"), shown)
     End Sub
 
+    ' The designer's Back and Forward: panels X, Y, X, Z of a page visited, back to the first, Y deleted from the history
+    ' (its panel removed), so the two X entries meet; Forward passes the equal entry and lands on Z.
+    <Fact>
+    Public Sub ForwardPastEqualEntriesLandsOnTheNextPanel()
+        Dim history As New NavigationHistory()
+        For Each panel As String In {"X", "Y", "X", "Z"}
+            history.Push(panel, "Page")
+        Next
+        history.NavigateBackward()
+        history.NavigateBackward()
+        history.NavigateBackward()
+        history.DeleteHistoryForElement("Page", "Y")
+        Assert.Equal("Z", history.NavigateForward().PanelName)
+        Assert.Equal("X", history.NavigateBackward().PanelName)
+    End Sub
+
     ' The first cell of the panel's layout in the page's file.
     Private Shared Function PanelCell(saved As GalvaVik.Designer.Cdf.ComponentDefinition, panel As String) As String
         Return GalvaVik.Designer.LayoutDefinition.GetLayoutFromString(saved.GetLayoutDefinition()).GetDataLayout(panel, GalvaVik.Designer.LayoutType.PanelLayout).Row(0).Cell(0).Value
