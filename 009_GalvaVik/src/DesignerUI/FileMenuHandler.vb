@@ -323,7 +323,7 @@ Namespace DesignerUI
                     AppInfoSettings.Current.SetOptionValue("DefaultMenuType", menuType)
 
                     Dim mobileMenuStyle As Object = AppInfoSettings.Current.GetOptionString("MenuStyle", "NewAppOptions/MobilePageControls", "")
-                    AppInfoSettings.Current.SetOptionValue("DefaultMenuStyle", mobileMenuStyle)
+                    AppInfoSettings.Current.SetOptionValue("DefaultMobileMenuStyle", mobileMenuStyle)
 
                 Else
                     Dim regenerate As Boolean = AppInfoSettings.Current.GetOptionBoolean("RegenerateAll", Nothing, False)
