@@ -268,12 +268,8 @@ Public Class DeploymentSettingsStep
                 lblServerURL.Visible = True
                 tbxServerURL.Visible = True
 
-                ' Text held from a failed validation takes precedence over the stored host.
-                If Not appURLTempStorage = tempStorageValue Then
-                    tbxServerURL.Text = appURLTempStorage
-                Else
-                    tbxServerURL.Text = BaseClasses.Configuration.ApplicationSettings.Current.RestfulHost
-                End If
+                ' The held text is the app URL box's, so the server box takes the stored host.
+                tbxServerURL.Text = BaseClasses.Configuration.ApplicationSettings.Current.RestfulHost
 
                 lblApplicationURL.Visible = False
                 tbxApplicationURL.Visible = False
