@@ -43,9 +43,9 @@ Partial Friend Class DesignAndPreviewPage
             UpdateSize(True)
         End If
         Try
-            ' None gives a fixed-size preview placed relative to pnlTopLiveControl on a black
+            ' The mobile size gives a fixed-size preview placed relative to pnlTopLiveControl on a black
             ' background. Any other device size lets the browser fill the panel.
-            If GetDeviceSize() = Constants.DeviceSizeEnum.Large Then
+            If GetDeviceSize() = Constants.DeviceSizeEnum.Small Then
                 PreviewPanel.BackColor = Color.Black
                 DockingPanel.BackColor = Color.Black
                 ' The frame image is shown only while the browser is hosted in the panel.

@@ -67,7 +67,7 @@ Namespace DesignerUI
             UpdateSize(False)
             PreviewPanel.Visible = True
             lastDeviceSize = GetDeviceSize()
-            Me.MobilePreviewImage.Visible = (GetDeviceSize() = DeviceSizeEnum.Large) AndAlso PreviewPanel.Contains(Me.VBrowser)
+            Me.MobilePreviewImage.Visible = (GetDeviceSize() = DeviceSizeEnum.Small) AndAlso PreviewPanel.Contains(Me.VBrowser)
 
             ' In trial mode, nopage.html and "blank" return before anything below runs. That
             ' includes the progress bar kill and the browser reveal. Every other completed page is

@@ -474,7 +474,7 @@ Namespace DesignerUI
 				End If
 				Dim deviceSize As Constants.DeviceSizeEnum = GetDeviceSize()
 				' Sizes and places come from the mobile preview helpers relative to the top panel.
-				If Not IsNothing(Me.PreviewPanel.Parent) AndAlso deviceSize = Constants.DeviceSizeEnum.Large Then
+				If Not IsNothing(Me.PreviewPanel.Parent) AndAlso deviceSize = Constants.DeviceSizeEnum.Small Then
 					Dim prl As Panel = CType(sender, Panel)
 					Dim offsetXHorizontal As Integer = (prl.Size.Width - Me.PreviewPanel.Size.Width) / 2
 					Me.MobilePreviewImage.Size = GetMobilePreviewImageSize()

@@ -35,6 +35,14 @@ Public Class PageDesignerTests
         Assert.True(result(1).StartsWith("http://localhost:") AndAlso result(1).EndsWith("/Customers/Show-Customers-Table.aspx"), shown)
     End Sub
 
+    ' View > Live Preview of a page of the desktop size shows it on the panel's own background without the mobile
+    ' device's frame, and so after the preview's top bar is resized.
+    <Fact>
+    Public Sub LivePreviewOfADesktopPageHasNoMobileFrame()
+        Dim folder As String = Copy("PreviewFrame")
+        Assert.Equal({"black False, frame False", "black False, frame False"}, DesignerInstall.Run(Function(session As PageSession) session.LivePreviewFrame(folder, "Customers", "Show-Customers-Table")).Take(2))
+    End Sub
+
     ' The page opens in the layout editor with its grid, toolbox tabs and property sheet (View > Toolbox and Properties);
     ' a row inserted above the page's panel changes the page's layout, and File > Save writes it to the page's file.
     <Fact>
@@ -645,6 +653,25 @@ Public Class PageSession
         Dim html As String = If(browser.AxWebBrowser2.WebView.GetHtml(), "")
         GalvaVik.Designer.WebServerUtils.WebServerStop()
         Return {dialog.lblProgressMessage.Text & built, browser.GetAbsoluteUrl(), If(html.Contains("<html"), "html", "no html")}.Concat(Messages).ToArray()
+    End Function
+
+    ''' <summary>View > Live Preview of the page, then its top bar resized; each time whether the preview panel's background
+    ''' is black and whether the mobile frame shows, then the message boxes.</summary>
+    Public Function LivePreviewFrame(folder As String, pageFolder As String, page As String) As String()
+        Start()
+        If Not OpenApplication(folder) Then Return Messages
+        SelectPage(pageFolder, page)
+        Dim form As MainForm = MainForm.Instance
+        form.miView_LivePreview.PerformClick()
+        DesignerWindow.Pump(2)
+        Dim p As DesignAndPreviewPage = form.CurrentDesignAndPreviewPage
+        Dim shown As Func(Of String) = Function() "black " & (p.PreviewPanel.BackColor = System.Drawing.Color.Black) & ", frame " & p.MobilePreviewImage.Visible
+        Dim steps As New List(Of String) From {shown()}
+        p.pnlTopLiveControl.Width += 20
+        DesignerWindow.Pump(1)
+        steps.Add(shown())
+        GalvaVik.Designer.WebServerUtils.WebServerStop()
+        Return steps.Concat(Messages).ToArray()
     End Function
 
     ''' <summary>The page open in the layout editor (View > Layout Editor, Toolbox, Properties) as it shows, a row inserted
