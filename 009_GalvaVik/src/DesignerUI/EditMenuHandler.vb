@@ -477,7 +477,7 @@ Friend Class EditMenuHandler
             End If
 
             ' Also get a list of other associated files that might exist.
-            Dim dirFiles As FileInfo()
+            Dim dirFiles As FileInfo() = {}
             Dim sFilenameBase As String
             If File.Exists(sLayoutFile) Then
                 dirFiles = Directory.GetParent(sLayoutFile).GetFiles
@@ -610,7 +610,7 @@ Friend Class EditMenuHandler
                             ' This object removes a page and take the highest order page off
                             newArgsPage = New EntityChangeEventArgs(EntityChangeEventArgs.EntityType.PageBindings, EntityChangeEventArgs.EntityAction.Deleted, sCurrentPage, False)
                             mainFrm.MainEntityChangeHandler.RaiseEntityChangeEvent(mainFrm, newArgsPage)
-                            If Not mainFrm.CurrentDesignAndPreviewPage Is Nothing Then
+                            If Not mainFrm.CurrentDesignAndPreviewPage Is Nothing AndAlso Not IsNothing(sGenFile) Then
                                 ' Navigation history is keyed by bare file name, so any folder
                                 ' part is stripped before the entry is removed.
                                 If sGenFile.Contains("\") OrElse sGenFile.Contains("/") Then

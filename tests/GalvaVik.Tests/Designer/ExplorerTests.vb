@@ -67,6 +67,20 @@ Public Class ExplorerTests
             log.AddRange(ExplorerNodes().Where(Function(n) n.StartsWith("Presentation Layer (Pages)/Customers/")))
             Return log.ToArray()
         End Function
+
+        ' Delete of a page whose files are gone from disk (the explorer not refreshed since), confirmed.
+        Public Function DeleteMissingPage(folder As String) As String()
+            Dim tree As DesignerTreeView = MainForm.Instance.objTreeView
+            tree.SelectedNode = tree.FindNodeByNodePath("Presentation Layer (Pages)\Customers\Edit-Customers.aspx")
+            DesignerWindow.Pump(1)
+            File.Delete(Path.Combine(folder, "Customers", "Edit-Customers.xml"))
+            Answer("Are you sure you want to delete", DialogResult.Yes)
+            tree.miDelete.PerformClick()
+            DesignerWindow.Pump(1)
+            Dim log As New List(Of String) From {"asked " & Messages.Any(Function(m) m.Contains("Are you sure you want to delete"))}
+            log.AddRange(ExplorerNodes().Where(Function(n) n.StartsWith("Presentation Layer (Pages)/Customers/")))
+            Return log.ToArray()
+        End Function
     End Class
 
     <Fact>
@@ -76,6 +90,15 @@ Public Class ExplorerTests
         Assert.Equal({"start Customers/Show-Customers.aspx", "copy Copy-of-Show-Customers.aspx True", "renamed Renamed-Customers.aspx True", "deleted True",
                       pages & "Add-Customers.aspx", pages & "Edit-Customers.aspx", pages & "Show-Customers.aspx", pages & "Show-Customers-Table.aspx"},
                      DesignerFixture.Run(Function(s As PagesSession) s.StartCopyRenameDelete(folder), folder))
+    End Sub
+
+    ' Delete of a page whose file is gone from disk asks as ever and takes the page out of Application Explorer.
+    <Fact>
+    Public Sub DeleteOfAPageWhoseFilesAreGone()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app-gone", DesignerFixture.AppName))
+        Dim pages As String = "Presentation Layer (Pages)/Customers/"
+        Assert.Equal({"asked True", pages & "Add-Customers.aspx", pages & "Show-Customers.aspx", pages & "Show-Customers-Table.aspx"},
+                     DesignerFixture.Run(Function(s As PagesSession) s.DeleteMissingPage(folder), folder))
     End Sub
 
     ' On a copy of the application fixture: Copy (Create a Duplicate) of one page, Rename of others ("page|new name",
