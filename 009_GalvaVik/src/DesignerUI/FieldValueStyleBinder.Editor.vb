@@ -216,7 +216,7 @@ Namespace DesignerUI
             Select Case etype
                 Case "HTML Editor"
 
-                Case "FCKEditor"
+                Case "FCKEditor", "Cute Editor", "CKEditor"
                     lblTextBoxRows.Enabled = False
                     txtTextBoxRows.Enabled = False
                     lblASPRows.Enabled = False
