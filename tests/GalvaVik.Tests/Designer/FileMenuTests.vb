@@ -177,6 +177,17 @@ Public Class FileMenuTests
         Assert.Equal({"wizard:True", "refused:True, open:False, 10.2.1", "wizard:True", "open:True, 11.1.0, page 11.1.0", "migrated:True"}, DesignerInstall.Run(Function(s As MigrationSession) s.OpenOlder(folder)))
     End Sub
 
+    ' The version 5 migration of a table's button group keeps a save-and-new button as a button of its own: it is not
+    ' taken for the designer's New button (whose name it holds), which the migration writes anew in the button bar.
+    <Fact>
+    Public Sub TheVersion5MigrationKeepsASaveAndNewButtonAsItsOwn()
+        Dim table As String = "<GEN:GROUP NAME=""OrdersButtons""><td><GEN:BUTTON NAME=""OrdersSaveAndNewButton""/></td></GEN:GROUP>"
+        Dim designerButtons As New Collections.ArrayList(), customButtons As New Collections.ArrayList()
+        Dim migration As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(MigrationUtils))
+        GetType(MigrationUtils).GetMethod("RemoveButtonTags", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(migration, {table, 0, table.IndexOf("</GEN:GROUP>"), designerButtons, customButtons})
+        Assert.Equal("designer: ; custom: <td><GEN:BUTTON NAME=""OrdersSaveAndNewButton""/></td>", "designer: " & String.Join(",", designerButtons.ToArray()) & "; custom: " & String.Join(",", customButtons.ToArray()))
+    End Sub
+
     ' In the migration wizard, the backup step given the folder that holds the application is refused with its own
     ' message alone; the application is not offered for overwriting.
     <Fact>
@@ -185,6 +196,18 @@ Public Class FileMenuTests
         File.WriteAllText(Path.Combine(folder, "AppInfo.xml"), Text.RegularExpressions.Regex.Replace(File.ReadAllText(Path.Combine(folder, "AppInfo.xml")), "(<option name=""Version"">\s*<value>)11\.1\.0<", "${1}10.2.1<"))
         Assert.Equal({"refused:True, kept:True", "Select Folder: Your application already exists under " & Path.GetDirectoryName(folder) & " . Please select another folder."},
                      DesignerInstall.Run(Function(s As MigrationSession) s.BackupIntoTheFolderAbove(folder)))
+    End Sub
+
+    ' The migration to 4.3 gives the filter table and the pagination table their region ids; a width on either table
+    ' is no id of its own.
+    <Fact>
+    Public Sub TheMigrationGivesRegionIdsToTablesWithAWidth()
+        Dim html As String = "<table width=""100%""><tr><td><!-- Search & Filter Area --></td></tr></table>" &
+                             "<!-- Pagination Area --><table width=""100%""><tr><td></td></tr></table>"
+        Dim utils As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(MigrationUtils))
+        Dim migrated As String = CStr(GetType(MigrationUtils).GetMethod("addIdsForTriStateButton", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(utils, {html}))
+        Assert.Contains("<table id=""FilterRegion""  width=""100%"">", migrated)
+        Assert.Contains("<table id=""PaginationRegion""  width=""100%"">", migrated)
     End Sub
 
 End Class

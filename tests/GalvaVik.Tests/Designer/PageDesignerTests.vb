@@ -35,6 +35,14 @@ Public Class PageDesignerTests
         Assert.True(result(1).StartsWith("http://localhost:") AndAlso result(1).EndsWith("/Customers/Show-Customers-Table.aspx"), shown)
     End Sub
 
+    ' View > Live Preview of a page of the desktop size shows it on the panel's own background without the mobile
+    ' device's frame, and so after the preview's top bar is resized.
+    <Fact>
+    Public Sub LivePreviewOfADesktopPageHasNoMobileFrame()
+        Dim folder As String = Copy("PreviewFrame")
+        Assert.Equal({"black False, frame False", "black False, frame False"}, DesignerInstall.Run(Function(session As PageSession) session.LivePreviewFrame(folder, "Customers", "Show-Customers-Table")).Take(2))
+    End Sub
+
     ' The page opens in the layout editor with its grid, toolbox tabs and property sheet (View > Toolbox and Properties);
     ' a row inserted above the page's panel changes the page's layout, and File > Save writes it to the page's file.
     <Fact>
@@ -515,6 +523,22 @@ Public Class PageDesignerTests
                     Text.RegularExpressions.Regex.IsMatch(built(built.Length - 3), "<title>\s*Show-Members-Table\s*</title>") AndAlso Text.RegularExpressions.Regex.IsMatch(built.Last(), "<title>\s*Show-Shifts-Table\s*</title>"), shown)
     End Sub
 
+    ' The designer's Back and Forward: panels X, Y, X, Z of a page visited, back to the first, Y deleted from the history
+    ' (its panel removed), so the two X entries meet; Forward passes the equal entry and lands on Z.
+    <Fact>
+    Public Sub ForwardPastEqualEntriesLandsOnTheNextPanel()
+        Dim history As New NavigationHistory()
+        For Each panel As String In {"X", "Y", "X", "Z"}
+            history.Push(panel, "Page")
+        Next
+        history.NavigateBackward()
+        history.NavigateBackward()
+        history.NavigateBackward()
+        history.DeleteHistoryForElement("Page", "Y")
+        Assert.Equal("Z", history.NavigateForward().PanelName)
+        Assert.Equal("X", history.NavigateBackward().PanelName)
+    End Sub
+
     ' The first cell of the panel's layout in the page's file.
     Private Shared Function PanelCell(saved As GalvaVik.Designer.Cdf.ComponentDefinition, panel As String) As String
         Return GalvaVik.Designer.LayoutDefinition.GetLayoutFromString(saved.GetLayoutDefinition()).GetDataLayout(panel, GalvaVik.Designer.LayoutType.PanelLayout).Row(0).Cell(0).Value
@@ -645,6 +669,25 @@ Public Class PageSession
         Dim html As String = If(browser.AxWebBrowser2.WebView.GetHtml(), "")
         GalvaVik.Designer.WebServerUtils.WebServerStop()
         Return {dialog.lblProgressMessage.Text & built, browser.GetAbsoluteUrl(), If(html.Contains("<html"), "html", "no html")}.Concat(Messages).ToArray()
+    End Function
+
+    ''' <summary>View > Live Preview of the page, then its top bar resized; each time whether the preview panel's background
+    ''' is black and whether the mobile frame shows, then the message boxes.</summary>
+    Public Function LivePreviewFrame(folder As String, pageFolder As String, page As String) As String()
+        Start()
+        If Not OpenApplication(folder) Then Return Messages
+        SelectPage(pageFolder, page)
+        Dim form As MainForm = MainForm.Instance
+        form.miView_LivePreview.PerformClick()
+        DesignerWindow.Pump(2)
+        Dim p As DesignAndPreviewPage = form.CurrentDesignAndPreviewPage
+        Dim shown As Func(Of String) = Function() "black " & (p.PreviewPanel.BackColor = System.Drawing.Color.Black) & ", frame " & p.MobilePreviewImage.Visible
+        Dim steps As New List(Of String) From {shown()}
+        p.pnlTopLiveControl.Width += 20
+        DesignerWindow.Pump(1)
+        steps.Add(shown())
+        GalvaVik.Designer.WebServerUtils.WebServerStop()
+        Return steps.Concat(Messages).ToArray()
     End Function
 
     ''' <summary>The page open in the layout editor (View > Layout Editor, Toolbox, Properties) as it shows, a row inserted
