@@ -91,7 +91,8 @@ Class CodeGenThread
 				' Reflection wraps the thrown error, so the inner one is kept for Ex.
 				_exception = skippedException.InnerException
 			Finally
-				' A wake-up signalled during the run is kept, so a Terminate that came in is seen next.
+				' A wake-up signalled during the run is discarded, unless a Terminate came in.
+				If Not _terminationRequired Then _wait.Reset()
 				_done.Set()
 			End Try
 		End While
