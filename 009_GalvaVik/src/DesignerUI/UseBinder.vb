@@ -348,11 +348,14 @@ Partial Friend Class UseBinder
 
         ' Remove/delete the old compositor. We'll create a new one below.
         Dim srcList As ArrayList = ComponentDef.GetEventBindingsForSelf()
-        ' Self event bindings are replaced by this list, which stays empty, so every existing one
-        ' is dropped.
+        ' Self event bindings are replaced by this list, which keeps every one that does not name
+        ' the compositor (alone or with a '.' member, ignoring case).
         Dim list As New ArrayList
         Dim source As ComponentDefinitionTypes.ProducerConsumerPair
         For Each source In srcList
+            If Not (StringUtils.InvariantUCase(source.Producer & ".").StartsWith(StringUtils.InvariantUCase(compName & ".")) OrElse StringUtils.InvariantUCase(source.Consumer & ".").StartsWith(StringUtils.InvariantUCase(compName & "."))) Then
+                list.Add(source)
+            End If
         Next source
         ComponentDef.setEventBindingsInSelf(list)
         ' The new group is added under the same name, so the old one must be removed first.

@@ -342,9 +342,11 @@ Namespace DesignerUI
             Dim selfEventBindings As New ArrayList()
             Dim eb As GalvaVik.Designer.Cdf.ComponentDefinitionTypes.ProducerConsumerPair
             For Each eb In parentEventBindings
-                'NoOp
+                If Not (StringUtils.InvariantUCase(eb.Producer & ".").StartsWith(StringUtils.InvariantUCase(compName & ".")) OrElse StringUtils.InvariantUCase(eb.Consumer & ".").StartsWith(StringUtils.InvariantUCase(compName & "."))) Then
+                    selfEventBindings.Add(eb)
+                End If
             Next
-            ' Self event bindings are always set to an empty list, whatever the parent held.
+            ' Self event bindings keep every one that does not name the compositor.
             ComponentDef.setEventBindingsInSelf(selfEventBindings)
 
             'Delete CurrentCompositor from parent and create new one and set props.

@@ -140,6 +140,20 @@ Public Class CodeCustomizationAndBindingTests
             Return Messages.Concat(_log).ToArray()
         End Function
 
+        ' The table page's panel opened, its Use control's Security row's "..." pressed (View > Properties): in the binding
+        ' wizard, its Control Type tab clicked, the type chosen there, then OK; File > Save. Returns the message boxes.
+        Friend Function UseTypeAndSave(folder As String, table As String, control As String, type As String) As String()
+            OpenPanel(folder, table, "Show-" & table & "-Table", table & "TableControl")
+            PropertyDialogAndSave(control, "Security",
+                Sub(d)
+                    d.tabctrlBinderMain.SelectedTab = d.tabpageControlType
+                    GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(d.tabctrlBinderMain, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+                    GalvaVik.Designer.BinderUtils.SetSelectedItemValue(DesignerWindow.AllControls(d).OfType(Of UseBinder)().First().cmbType, type, False)
+                    d.btnOK.PerformClick()
+                End Sub)
+            Return Messages.ToArray()
+        End Function
+
         ' One drop (with a group) and Configure of ConfigureDropped (OK for the first control, Cancel for the next); whether
         ' the wizard opened.
         Private Function Configure(group As String, field As String, control As String, act As Func(Of BindingWizard, String), steps As List(Of String)) As Boolean
@@ -190,6 +204,21 @@ Public Class CodeCustomizationAndBindingTests
         Assert.Equal({"list CityLabel|Filters|PAGE", "selected CityLabel, configure True", "Display: City"}, result.Where(Function(m) Not m.StartsWith("Trial Edition build limit reached")))
         Assert.Equal({"Label", "Customers", "City", "%LANRODEX_DEFAULT%Customers%City"},
                      {label.Type, label.GetPropertyString("InternalUse:Table"), label.GetPropertyString("InternalUse:Field"), label.GetPropertyString("Text")})
+    End Sub
+
+    ' A Use control of any type (GEN:USE, a Header) on the table panel, made a Footer on the binding wizard's Control Type
+    ' tab (UseTypeAndSave): after OK and File > Save the page's file keeps its event binding that does not name it (New button to table).
+    <Fact>
+    Public Sub UseControlsNewTypeKeepsThePagesOtherEventBindings()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tools-apps", "use-type", DesignerFixture.AppName))
+        Dim pageFile As String = Path.Combine(folder, "Customers", "Show-Customers-Table.xml")
+        File.WriteAllText(pageFile, New Text.RegularExpressions.Regex("&lt;Cell /&gt;").Replace(File.ReadAllText(pageFile).Replace("</ComposedOf>", "<ContainedComponent><Name>Banner</Name><Type>Header</Type></ContainedComponent></ComposedOf>"), "&lt;Cell&gt;&lt;Value&gt;&amp;lt;GEN:USE NAME=""Banner"" TYPE=""Any"" /&amp;gt;&lt;/Value&gt;&lt;/Cell&gt;", 1))
+        Dim page As New GalvaVik.Designer.Cdf.ComponentDefinition(pageFile)
+        page.setEventBindingsInSelf(New Collections.ArrayList From {New GalvaVik.Designer.Cdf.ComponentDefinitionTypes.ProducerConsumerPair("NewButton", "CustomersTableControl")})
+        File.WriteAllText(pageFile, page.ToStrXml())
+        Dim steps As String() = DesignerInstall.Run(Function(session As BindingSession) session.UseTypeAndSave(folder, "Customers", "Banner", "Footer"))
+        page = New GalvaVik.Designer.Cdf.ComponentDefinition(pageFile)
+        Assert.True(page.GetCompositor("Banner", False).GetAttribute("Type") = "Footer" AndAlso page.GetEventBindingsForSelf().Count = 1, String.Join(Environment.NewLine, steps) & Environment.NewLine & page.ToStrXml())
     End Sub
 
     ' After the binding wizard opened from the property sheet has closed, another control of the panel (a field's
