@@ -490,7 +490,7 @@ Partial Friend Class ReportFormTab
         MarkForDeviceCompatibility(Nothing, manyToManyNode, deviceSize)
 
         ' populate the related tables
-        If Not MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor Is Nothing AndAlso Not MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.CompDef Is Nothing Then
+        If Not MainForm.Instance.CurrentDesignAndPreviewPage Is Nothing AndAlso Not MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor Is Nothing AndAlso Not MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.CompDef Is Nothing Then
             If MainForm.Instance.CurrentDesignAndPreviewPage.blockEditor.CompDef.GetSelfAttribute("Type", Nothing) <> "Master" Then
                 For Each entry As DictionaryEntry In BEditor.DBTables
                     Dim table As DatabaseTable = CType(entry.Value, DatabaseTable)

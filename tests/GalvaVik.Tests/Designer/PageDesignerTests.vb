@@ -422,6 +422,12 @@ Public Class PageDesignerTests
         Assert.True(built(0) = "Finished." AndAlso points = "1 10, 2 5, 3 20" AndAlso Text.RegularExpressions.Regex.Match(built(built.Length - 2), "<tr><td>\s*(\d+)\s*</td></tr>").Groups(1).Value = "35", String.Join(Environment.NewLine, built))
     End Sub
 
+    ' The Reports & Forms tab clicked while no page is open lists its blank panels.
+    <Fact>
+    Public Sub ReportsTabClickedWithNoPageOpenListsTheBlankPanels()
+        Assert.Equal({"Blank Panel without Header", "Blank Panel with Header"}, DesignerInstall.Run(Function(session As PageSession) session.ReportsTabWithNoPage()))
+    End Sub
+
     ' The block editor's ASPX & Other Controls tab lists the GEN tags and the ASPX controls' folders (its
     ' install data, Design Themes/Common/Controls, was missing: one empty GEN node); a button dropped on the empty row inserted
     ' above the Loans table page's panel and a check box on the panel's cell, File > Save and Rebuild All: the served page holds
@@ -748,6 +754,14 @@ Public Class PageSession
         DesignerWindow.GiveInputFocus(MainForm.Instance)
         grid.Focus()
     End Sub
+
+    ''' <summary>A Reports & Forms tab clicked with no page open: its nodes, then the message boxes.</summary>
+    Public Function ReportsTabWithNoPage() As String()
+        Start()
+        Dim tab As New ReportFormTab()
+        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tab, {EventArgs.Empty})
+        Return tab.trFields.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).Concat(Boxes()).ToArray()
+    End Function
 
     ''' <summary>The page open in the layout editor with the toolbox shown, its ASPX & Other Controls tab's nodes (each
     ''' folder with its children), then a row inserted above the page's first row and each node at the end of a path
