@@ -510,8 +510,8 @@ Partial Friend Class ReportFormTab
 
 
                     Dim tableProcessed As New ArrayList
-                    ' With more than two keys, each junction table goes to the first parent that
-                    ' reaches it, and that parent's node gets only the keys of that junction. For
+                    ' With more than two keys, each parent key goes to its own parent's node, which
+                    ' gets only the keys of that key's junction. For
                     ' example, keys (parent→child) A→J1, T→J1, B→J2, T→J2 for table T give A the
                     ' keys {A→J1, T→J1} and B the keys {B→J2, T→J2}. With two keys or fewer, each
                     ' parent gets the whole list.
@@ -523,10 +523,10 @@ Partial Friend Class ReportFormTab
                             Dim traversedArrList As New ArrayList
                             For Each fk As ForeignKey In listOfLinkedFKsPointingTOTbl
                                 If fk.ParentTable = xtbDef.TableName Then
-                                    If tableProcessed.Contains(fk.ChildTableName) Then
+                                    If tableProcessed.Contains(fk) Then
                                         Continue For
                                     Else
-                                        tableProcessed.Add(fk.ChildTableName)
+                                        tableProcessed.Add(fk)
                                         tbProcessed = fk.ChildTableName
                                         Exit For
                                     End If
