@@ -47,21 +47,22 @@ Namespace Designer
 #Region " Design-time Utilities "
         ''' <summary>
         ''' Returns the "SP" value of the first subkey under the edition's servicing key that has
-        ''' one. Subkeys are read in registry enumeration order. The result is -1 when VS2010 is not
-        ''' installed or no such value exists.
+        ''' one. Subkeys are read in registry enumeration order. The version names the servicing key
+        ''' (11.0 for VS2012, 12.0 for VS2013). The result is -1 when VS2010 is asked for and not
+        ''' installed, or no such value exists.
         ''' </summary>
-        Friend Shared Function GetSPOfVS2010(ByVal edition As String) As Integer
+        Friend Shared Function GetSPOfVS2010(ByVal edition As String, Optional ByVal version As String = "10.0") As Integer
             Dim vs2010ComponentsRegKey, vs2010RegKey As RegistryKey
             Dim JustTheKey As String
             Dim subKeyName, VSKey As String
             Dim SPInt As Integer
             Dim VSKeyList As List(Of String)
 
-            JustTheKey = "SOFTWARE\Microsoft\DevDiv\VS\Servicing\10.0"
+            JustTheKey = "SOFTWARE\Microsoft\DevDiv\VS\Servicing\" & version
             vs2010ComponentsRegKey = Registry.LocalMachine.OpenSubKey(JustTheKey)
             VSKeyList = New List(Of String)()
 
-            If Not SharedUtils.IsVS2010Installed(0) Then
+            If version = "10.0" AndAlso Not SharedUtils.IsVS2010Installed(0) Then
                 Return -1
             End If
 

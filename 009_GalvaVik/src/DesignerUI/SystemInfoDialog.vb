@@ -96,7 +96,7 @@ Partial Friend Class SystemInfoDialog
         Next
         For Each vsProduct As String In vs2012Set
             s += GetNameOfVS2012(vsProduct)
-            Dim spVersion As Integer = GalvaVik.Designer.CommonUtils.GetSPOfVS2010("VS2010")
+            Dim spVersion As Integer = GalvaVik.Designer.CommonUtils.GetSPOfVS2010(vsProduct, "11.0")
             If spVersion > 0 Then
                 s += " with SP" & CType(spVersion, String)
             End If
