@@ -104,7 +104,7 @@ Partial Friend Class SystemInfoDialog
         Next
         For Each vsProduct As String In vs2013Set
             s += GetNameOfVS2013(vsProduct)
-            Dim spVersion As Integer = GalvaVik.Designer.CommonUtils.GetSPOfVS2010("VS2010")
+            Dim spVersion As Integer = GalvaVik.Designer.CommonUtils.GetSPOfVS2010(vsProduct, "12.0")
             If spVersion > 0 Then
                 s += " with SP" & CType(spVersion, String)
             End If
