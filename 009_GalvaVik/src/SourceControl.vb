@@ -34,7 +34,7 @@ Friend Class SourceControl
     ''' KeyPreview lets F1 reach this handler whatever control has focus. F1 with a modifier is
     ''' ignored.
     ''' </summary>
-    Private Sub Dialog_KeyPress(ByVal sender As Object, ByVal e As KeyEventArgs) Handles MyBase.KeyDown, Me.KeyDown
+    Private Sub Dialog_KeyPress(ByVal sender As Object, ByVal e As KeyEventArgs) Handles MyBase.KeyDown
         Select Case e.KeyData
             Case Keys.F1
                 If Not e.Shift AndAlso Not e.Control AndAlso Not e.Alt Then btnHelp.PerformClick()

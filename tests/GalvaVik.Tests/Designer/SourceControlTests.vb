@@ -46,6 +46,22 @@ Public Class SourceControlTests
             Return parts.ToArray()
         End Function
 
+        ' F1 pressed in the open dialog (its KeyDown), then Cancel: the message boxes shown.
+        Public Function PressF1() As String()
+            Dim form As MainForm = DesignerWindow.Show()
+            Try
+                Return ModalDialogs.Drive(Of SourceControl)(
+                    Sub() form.miBuild_OverrideReadOnly.PerformClick(),
+                    Sub(d)
+                        GetType(Windows.Forms.Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(d, {New Windows.Forms.KeyEventArgs(Windows.Forms.Keys.F1)})
+                        DesignerWindow.Pump(1)
+                        d.bntCancel.PerformClick()
+                    End Sub).ToArray()
+            Finally
+                form.Dispose()
+            End Try
+        End Function
+
         ' The folders named read-only in a folder whose .svn folder holds a read-only file, then that file's flag.
         Public Function CheckFolder(folder As String, file As String) As String()
             Dim form As MainForm = DesignerWindow.Show()
@@ -70,6 +86,19 @@ Public Class SourceControlTests
         Finally
             AppDomain.Unload(domain)
             info.IsReadOnly = False
+        End Try
+    End Sub
+
+    ' F1 in the dialog opens its help page once.
+    <Fact>
+    Public Sub F1OpensTheHelpPageOnce()
+        Dim domain As AppDomain = Nothing
+        Dim menu As SourceControlMenu = DesignerInstall.Create(Of SourceControlMenu)(domain)
+        Try
+            Dim browsed As String() = HelpMenuTests.BrowsedBy(Sub() Assert.Empty(menu.PressF1()))
+            Assert.True(browsed.Length = 1 AndAlso browsed(0).EndsWith("/SourceControl.htm"), String.Join(Environment.NewLine, browsed))
+        Finally
+            AppDomain.Unload(domain)
         End Try
     End Sub
 
