@@ -115,6 +115,16 @@ Public Class DesignerLibrarySettingsTests
     End Sub
 
     <Fact>
+    Public Sub ADateFilterHasItsCalendarWhenNoCalendarOptionIsSet()
+        AppInfoSettings.ReplaceWith(AppInfoSettings.CreateApplicationSettings(New AppwizardOptions()))
+        Dim definition As New Cdf.ComponentDefinition()
+        definition.AddCompositor("OrderDateFilter", New Cdf.ComponentAttributeGroup("OrderDateFilter", "DateFilter"))
+        Dim tag As GalvaVik.Parser.Tag = New GalvaVik.Parser.ASPXParser().ConvertToTag("<GEN:FIELDFILTER NAME=""OrderDateFilter""/>")
+        Dim filter = CType(CodeGenerator.ImlComponentFactory.GetImlNonPanelComponent(tag, definition), CodeGenerator.ImlDateFieldValueFilter)
+        Assert.True(filter.IsRendersWithDateSelectorLink())
+    End Sub
+
+    <Fact>
     Public Sub OptionsAreSetAddedCopiedAndRemoved()
         Dim dir As String = NewApplication()
         Dim settings As AppInfoSettings = OpenApplication(dir)

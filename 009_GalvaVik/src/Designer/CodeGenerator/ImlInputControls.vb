@@ -500,7 +500,7 @@ Class ImlDateFieldValueFilter
 
             End If
         End If
-        If dateSelector.Equals("None") Then
+        If dateSelector IsNot Nothing AndAlso StringUtils.InvariantLCase(dateSelector) = "none" Then
             Return False
         Else
             Return True
