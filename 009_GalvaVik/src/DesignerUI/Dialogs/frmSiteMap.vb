@@ -533,16 +533,16 @@ Namespace DesignerUI.Dialogs
         End Function
 
         ''' <summary>
-        ''' Attributes are read one by one. An absent attribute returns Nothing and its Value
-        ''' throws, so the grid keeps its defaults for that attribute and every later one.
+        ''' Attributes are read one by one. An absent attribute leaves the grid's empty default for
+        ''' that attribute alone.
         ''' </summary>
         Private Sub SetPropertyGridValues(ByVal node As XmlNode, ByRef sitemapPropertyGrid As SitemapPropertyGrid)
             Try
-                sitemapPropertyGrid.NodeTitle = PredefinedMenuBuilder.TruncateMenuIfNeeded(node.Attributes("title").Value, menuBuilder.DeviceSize)
-                sitemapPropertyGrid.Description = node.Attributes("description").Value
-                sitemapPropertyGrid.Url = node.Attributes("url").Value
-                sitemapPropertyGrid.Imageurl = node.Attributes("imageUrl").Value
-                sitemapPropertyGrid.Roles = node.Attributes("roles").Value
+                sitemapPropertyGrid.NodeTitle = PredefinedMenuBuilder.TruncateMenuIfNeeded(If(node.Attributes("title")?.Value, ""), menuBuilder.DeviceSize)
+                sitemapPropertyGrid.Description = If(node.Attributes("description")?.Value, "")
+                sitemapPropertyGrid.Url = If(node.Attributes("url")?.Value, "")
+                sitemapPropertyGrid.Imageurl = If(node.Attributes("imageUrl")?.Value, "")
+                sitemapPropertyGrid.Roles = If(node.Attributes("roles")?.Value, "")
             Catch ex As Exception
             End Try
         End Sub
