@@ -113,4 +113,12 @@ Public Class PageMergeParserCdfTests
         Assert.Equal("SalesChart", definition.GetCompositors("")(0).Name)
     End Sub
 
+    <Fact>
+    Public Sub AFieldFilterWithNoTypeIsGeneratedAsAFieldValueFilter()
+        Dim definition As New ComponentDefinition()
+        definition.AddCompositor("StatusFilter", New ComponentAttributeGroup("StatusFilter", ""))
+        Dim tag As Tag = New ASPXParser().ConvertToTag("<GEN:FIELDFILTER NAME=""StatusFilter""/>")
+        Assert.IsType(Of GalvaVik.Designer.CodeGenerator.ImlFieldValueFilter)(GalvaVik.Designer.CodeGenerator.ImlComponentFactory.GetImlNonPanelComponent(tag, definition))
+    End Sub
+
 End Class

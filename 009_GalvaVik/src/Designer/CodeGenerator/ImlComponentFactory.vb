@@ -236,9 +236,8 @@ Namespace Designer.CodeGenerator
                                         " Click on the Binding tab and set the field.")
                         End Select
                     Else
-                        ' A FIELDFILTER with no configured type defaults to a date filter, not a
-                        ' value filter.
-                        ImlNonPanel = New ImlDateFieldValueFilter
+                        ' A FIELDFILTER with no configured type defaults to a value filter.
+                        ImlNonPanel = New ImlFieldValueFilter
                     End If
                 Case "IMAGEBUTTON" : ImlNonPanel = New ImlImageButton
                 Case "SELECTION" : ImlNonPanel = New ImlSelection

@@ -143,9 +143,8 @@ Namespace Designer.MigrationCodeGenerator
                                 Throw New ArgumentException("The " + ctrlName + " control’s type in File '" + cdfPath + "' is currently set to '" + compType + "'. It must be set to either FieldFilter, or DateFilter.Select Tools, Properties, select the " + ctrlName + " control from the tree on the left. Click Remove Properties to reset the properties of this control. Reselect the control, and click on the Display tab. Select the type as Hyperlink, Label or Literal. Click on the Binding tab and set the field.")
                         End Select
                     Else
-                        ' With no Type in the cdf, a field filter defaults to the date variant,
-                        ' not to ImlFieldValueFilter.
-                        imlComponent = New ImlDateFieldValueFilter
+                        ' With no Type in the cdf, a field filter defaults to ImlFieldValueFilter.
+                        imlComponent = New ImlFieldValueFilter
                     End If
                 Case "FIELDLABEL"
                     If compType.Length > 0 Then
