@@ -196,15 +196,15 @@ Class ReservedWords
                 End If
 
                 Dim prefixName As XmlNode = xn.SelectSingleNode("./Prefix")
-                ' A word without its own Prefix or Suffix takes the global value current at parse
-                ' time.
-                Dim localPrefix As String = GlobalPrefix
+                ' A word without its own Prefix or Suffix keeps Nothing and takes the global value
+                ' when its final name is made.
+                Dim localPrefix As String = Nothing
                 If Not prefixName Is Nothing Then
                     localPrefix = prefixName.InnerText
                 End If
 
                 Dim suffixName As XmlNode = xn.SelectSingleNode("./Suffix")
-                Dim localSuffix As String = GlobalSuffix
+                Dim localSuffix As String = Nothing
                 If Not suffixName Is Nothing Then
                     localSuffix = suffixName.InnerText
                 End If
@@ -233,8 +233,9 @@ Class ReservedWords
     End Function
 
     ''' <summary>
-    ''' The prefix and suffix are added to every name, reserved or not. For example, with prefix "x"
-    ''' and suffix "_", "class" mapped to "Cls" gives "xCls_", and unmapped "Total" gives "xTotal_".
+    ''' The prefix and suffix are added to every name, reserved or not: a word's own Prefix and Suffix,
+    ''' else the global ones. For example, with global prefix "x" and suffix "_", "class" mapped to
+    ''' "Cls" gives "xCls_", and unmapped "Total" gives "xTotal_".
     ''' </summary>
     Friend Function GetFinalName(ByVal wordName As String) As String
         Dim newWordName As String = wordName
@@ -244,6 +245,7 @@ Class ReservedWords
             If (Not foundWord.MapTo Is Nothing AndAlso foundWord.MapTo.Trim() <> "") Then
                 newWordName = foundWord.MapTo
             End If
+            Return If(foundWord.Prefix, GlobalPrefix) & newWordName & If(foundWord.Suffix, GlobalSuffix)
         End If
         Return GlobalPrefix & newWordName & GlobalSuffix
     End Function

@@ -277,6 +277,15 @@ Public Class BuildApplicationTests
         End Using
     End Sub
 
+    ' A word of the application's own ReservedWords.XML with a Prefix and Suffix of its own is named with them (they were
+    ' read into the word and left unused: the global ones, here none, were put around it).
+    <Fact>
+    Public Sub AReservedWordTakesItsOwnPrefixAndSuffix()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "build-apps", "reserved-prefix", DesignerFixture.AppName))
+        File.WriteAllText(Path.Combine(folder, "ReservedWords.XML"), "<ReservedWords><Word><Name>Total</Name><Prefix>x</Prefix><Suffix>_</Suffix></Word></ReservedWords>")
+        Assert.Equal("xTotal_", DesignerFixture.Run(Function(s As BuildSession) s.FinalName("Total"), folder))
+    End Sub
+
     ''' <summary>Runs work while the fixture's Customers table holds a row (in Narvik) of the name work is given.</summary>
     Friend Shared Sub WithCustomer(work As Action(Of String))
         Dim name As String = "Row" & Guid.NewGuid().ToString("N").Substring(0, 8)
@@ -372,6 +381,12 @@ Public Class BuildSession
         Dim code As New Text.StringBuilder()
         Call New GalvaVik.Designer.CodeGenerator.XSLTCodeGenFunctions().AddForeignKeyDataToExcel(code, col, column, table)
         Return code.ToString()
+    End Function
+
+    ''' <summary>The name the reserved words (read anew) make of the word.</summary>
+    Public Function FinalName(word As String) As String
+        GalvaVik.Designer.ReservedWords.Instance.RefreshList()
+        Return GalvaVik.Designer.ReservedWords.Instance.GetFinalName(word)
     End Function
 
     ''' <summary>What the web server, started anew, answers for each page (or the error).</summary>
