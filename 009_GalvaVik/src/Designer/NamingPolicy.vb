@@ -238,7 +238,7 @@ Namespace Designer
                     Return NamingPolicy.GetClassName(New String() {"base", tableNameToUse, tablePostFix})
                 End If
             Else
-                Return NamingPolicy.GetClassName(New String() {tableNameToUse, accessPostFix})
+                Return NamingPolicy.GetClassName(New String() {"base", tableNameToUse, accessPostFix})
             End If
 
         End Function

@@ -286,6 +286,14 @@ Public Class BuildApplicationTests
         Assert.Equal("xTotal_", DesignerFixture.Run(Function(s As BuildSession) s.FinalName("Total"), folder))
     End Sub
 
+    ' The base access class of a table with no definition (OrderNotes: in the database, not in the application) is
+    ' named apart from its access class (both had one name, so their generated classes and files collided).
+    <Fact>
+    Public Sub TheBaseAccessClassOfATableWithNoDefinitionHasItsOwnName()
+        Dim names As String() = DesignerFixture.Run(Function(s As BuildSession) s.AccessClassNames("OrderNotes"))
+        Assert.True(names(0) <> names(1), String.Join(" ", names))
+    End Sub
+
     ''' <summary>Runs work while the fixture's Customers table holds a row (in Narvik) of the name work is given.</summary>
     Friend Shared Sub WithCustomer(work As Action(Of String))
         Dim name As String = "Row" & Guid.NewGuid().ToString("N").Substring(0, 8)
@@ -387,6 +395,11 @@ Public Class BuildSession
     Public Function FinalName(word As String) As String
         GalvaVik.Designer.ReservedWords.Instance.RefreshList()
         Return GalvaVik.Designer.ReservedWords.Instance.GetFinalName(word)
+    End Function
+
+    ''' <summary>The names of the table's access class and of its base access class.</summary>
+    Public Function AccessClassNames(table As String) As String()
+        Return {GalvaVik.Designer.NamingPolicy.GetTableAccessClassName(table), GalvaVik.Designer.NamingPolicy.GetTableAccessBaseClassName(table)}
     End Function
 
     ''' <summary>What the web server, started anew, answers for each page (or the error).</summary>
