@@ -423,7 +423,7 @@ Friend Class PanelTemplateManager
                 If InvariantUCase(pageNoMenu).Equals(InvariantUCase(panel.FilePath)) Then
                     selectedTemplate = panel
                     Exit For
-                ElseIf Not IsNothing(selectedTemplate) Then
+                ElseIf IsNothing(selectedTemplate) Then
                     selectedTemplate = panel
                 End If
             End If
@@ -462,7 +462,7 @@ Friend Class PanelTemplateManager
                 If PanelTemplateManager.IsPagePanelThemeDefault(panel, theme) Then
                     selectedTemplate = panel
                     Exit For
-                ElseIf Not IsNothing(selectedTemplate) Then
+                ElseIf IsNothing(selectedTemplate) Then
                     selectedTemplate = panel
                 End If
             End If
@@ -799,7 +799,7 @@ Friend Class PanelTemplateManager
                 If PanelTemplateManager.IsMenuPanelThemeDefault(panel, theme, deviceSize) Then
                     selectedTemplate = panel
                     Exit For
-                ElseIf Not IsNothing(selectedTemplate) Then
+                ElseIf IsNothing(selectedTemplate) Then
                     selectedTemplate = panel
                 End If
             End If
