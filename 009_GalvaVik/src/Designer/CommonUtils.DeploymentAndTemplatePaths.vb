@@ -403,9 +403,8 @@ Namespace Designer
 
         Friend Shared Sub RemoveAppDirectory(ByVal fullDirName As String)
             If Directory.Exists(fullDirName) Then
-                ' Without the recursive flag, Directory.Delete removes only an empty folder and
-                ' throws IOException otherwise.
-                Directory.Delete(fullDirName)
+                ' The recursive flag removes the folder with the files and subfolders it holds.
+                Directory.Delete(fullDirName, True)
             End If
             Return
         End Sub
