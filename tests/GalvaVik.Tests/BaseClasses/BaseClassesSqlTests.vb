@@ -85,4 +85,12 @@ Public Class BaseClassesSqlTests
         Assert.Equal(deleteSql, RDbAdapterUtils.EncodeDeleteQuery(orders, NoteAndAmountFilter(orders), g))
     End Sub
 
+    ''' <summary>
+    ''' The minimum date goes to SQL Server as the earliest date its datetime holds.
+    ''' </summary>
+    <Fact>
+    Public Sub MinimumDateForSqlServer()
+        Assert.Equal("CONVERT(DateTime, '1753-01-01 00:00:00.000', 21)", RDbAdapterUtils.Encode(Date.MinValue, AdapterMetaData.SQLAdapterType.SQLServer))
+    End Sub
+
 End Class

@@ -684,7 +684,7 @@ Namespace Data.SqlProvider
 		Public Shared Function Encode(ByVal operand As Date, ByVal adapterType As AdapterMetaData.SQLAdapterType, Optional ByVal timeOnly As Boolean = False) As String
 
 			Const OLE_MIN_DATE_STRING As String = "0001-01-01 00:00:00.000"
-			Const OLE_MINDATE_VAR As String = "9999-01-01 00:00:00.000"
+			Const OLE_MINDATE_VAR As String = "1753-01-01 00:00:00.000"
 
 			Dim finalValue As String
 			Dim canonicalDateFormat As String = GetOdbcCanonicalDateFormatSpecifier(adapterType)
