@@ -67,6 +67,25 @@ Public Class InstallerTests
         Assert.Equal("Menu.sitemap", doc.SelectSingleNode("configuration/system.web/siteMap/providers/add[@name='Menu']/@siteMapFile")?.Value)
     End Sub
 
+    ''' <summary>
+    ''' An Access connection with workgroup security and no database password is shown and saved as it was.
+    ''' </summary>
+    <Fact>
+    Public Sub AccessWorkgroupConnectionIsSavedAsItWas()
+        Dim access As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Path.Combine(_app, "Shop.mdb") & ";User Id=admin;Password=secret;Jet OLEDB:System Database=" & Path.Combine(_app, "Shop.mdw") & ";"
+        File.WriteAllText(Path.Combine(_app, "Web.config"),
+            "<configuration><appSettings><add key=""ApplicationName"" value=""Shop"" /></appSettings><connectionStrings>" &
+            "<add name=""DatabaseShop1"" providerName=""System.Data.OleDb"" connectionString=""" & access & """ /></connectionStrings></configuration>")
+
+        Assert.Equal(0, RunInstaller(New Queue(Of Action(Of Form))(New Action(Of Form)() {Sub(f) Click(f, "btnOK")}), New List(Of String), "/Dir=" & _app, "/Vdir=Store", "/Framework=v4_0"))
+
+        Dim doc As New Xml.XmlDocument()
+        doc.Load(Path.Combine(_app, "Web.config"))
+        Dim saved As String = doc.SelectSingleNode("configuration/connectionStrings/add[@name='DatabaseShop1']/@connectionString").Value
+        Assert.Contains("Jet OLEDB:System Database=" & Path.Combine(_app, "Shop.mdw"), saved)
+        Assert.Contains("secret", saved)
+    End Sub
+
     Private Function ShopConnectionWithWrongPassword(ByVal name As String) As String
         Return "<add name=""" & name & """ providerName=""MySql.Data.MySqlClient"" connectionString=""Server=" & _db("server").ToString() &
             ";Port=" & _db("port").ToString() & ";Database=" & _db("database").ToString() & ";Uid=" & _db("uid").ToString() & ";Pwd=wrong"" />"

@@ -373,10 +373,12 @@ Namespace GalvaVik.Installer
 					rbtnAuth2.Checked = False
 					rbtnAuth3.Checked = False
 					btnTestConnection.Visible = True
-					' Only DatabasePassword decides the preselection: Nothing selects None, and
-					' workgroup security is never preselected.
+					' A database password selects it, else a workgroup information file selects
+					' workgroup security, else None is selected.
 					If (Not IsNothing(conn.DatabasePassword)) Then
 						rbtnAuth2.Checked = True
+					ElseIf (Not IsNothing(conn.SystemDatabase)) Then
+						rbtnAuth3.Checked = True
 					Else
 						rbtnAuth1.Checked = True
 					End If
