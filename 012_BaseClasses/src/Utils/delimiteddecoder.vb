@@ -65,8 +65,7 @@ Namespace Utils
 						list.Add(Me.GetNextQuotedCell(totalLeft, data))
 						nextStart = totalLeft
 					Case ControlChars.Lf
-					' Rows end only on CR and LF is skipped, so a last row without CR is kept only
-					' when no earlier row ended.
+					' Rows end on CR and LF is skipped; a last row without CR is added after the loop.
 					Case ControlChars.Cr
                         If nextStart > 0 AndAlso data.Chars(nextStart - 1) = separatorChar Then
                             list.Add("")
@@ -113,7 +112,7 @@ Namespace Utils
 				nextStart += 1
 				nest -= 1
 			Loop
-			If firstRow Then
+			If firstRow OrElse list.Count > 0 Then
 				If maxColumns < list.Count Then
 					maxColumns = list.Count
 				End If

@@ -144,6 +144,16 @@ Public Class BaseClassesStandaloneTests
     End Sub
 
     ''' <summary>
+    ''' A last row without a line break is read like the rows before it.
+    ''' </summary>
+    <Fact>
+    Public Sub DelimitedLastRowWithoutLineBreak()
+        Dim rows As Collections.ArrayList = New DelimitedDecoder(DelimitedDecoder.SEPARATOR_COMMA).Decode("a,b" & vbCrLf & "c,d", -1, 0)
+        Assert.Equal(2, rows.Count)
+        Assert.Equal("d", CType(rows(1), Collections.ArrayList)(1))
+    End Sub
+
+    ''' <summary>
     ''' With no mobile default page in the settings, the mobile default page is the default page.
     ''' </summary>
     <Fact>
