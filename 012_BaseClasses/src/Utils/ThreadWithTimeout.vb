@@ -43,14 +43,19 @@ Public Class ThreadWithTimeout
         t.Priority = fPriority
         t.Name = "Timeout Thread - 1st-"
         
-        'Set security principal on the thread.
+        'Set security principal on the thread; the caller's own is put back once it has started.
+        Dim callerPrincipal As System.Security.Principal.IPrincipal = Nothing
         If (Not IsNothing(fPrincipal)) Then
+            callerPrincipal = Threading.Thread.CurrentPrincipal
             Threading.Thread.CurrentPrincipal = fPrincipal
         End If
         
         ' Run returns as soon as the outer thread starts; it waits neither for the method nor for
         ' the timeout.
         t.Start()
+        If (Not IsNothing(fPrincipal)) Then
+            Threading.Thread.CurrentPrincipal = callerPrincipal
+        End If
     End Sub
 
     Public Sub SetPrincipalOnThread(ByVal p As System.Security.Principal.IPrincipal)

@@ -154,6 +154,25 @@ Public Class BaseClassesStandaloneTests
     End Sub
 
     ''' <summary>
+    ''' A principal set for the thread that runs the method stays off the caller's thread.
+    ''' </summary>
+    <Fact>
+    Public Sub ThreadWithTimeoutLeavesTheCallersPrincipal()
+        Dim caller As System.Security.Principal.IPrincipal = Thread.CurrentPrincipal
+        Dim runner As New ThreadWithTimeout()
+        runner.SetPrincipalOnThread(New System.Security.Principal.GenericPrincipal(New System.Security.Principal.GenericIdentity("worker"), Nothing))
+        Dim seen As String = Nothing
+        Dim done As New ManualResetEvent(False)
+        runner.Run(Sub()
+                       seen = Thread.CurrentPrincipal.Identity.Name
+                       done.Set()
+                   End Sub, 30)
+        Assert.True(done.WaitOne(TimeSpan.FromSeconds(30)))
+        Assert.Equal("worker", seen)
+        Assert.Same(caller, Thread.CurrentPrincipal)
+    End Sub
+
+    ''' <summary>
     ''' With no mobile default page in the settings, the mobile default page is the default page.
     ''' </summary>
     <Fact>
