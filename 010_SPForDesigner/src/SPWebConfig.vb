@@ -211,6 +211,8 @@ Friend Class SPWebConfig
 			webApp.WebConfigModifications.Remove(CreateModification(entry.Name, entry.XPath, entry.Value, SP.SPWebConfigModification.SPWebConfigModificationType.EnsureChildNode))
 		Next
 
+		' Update stores the changed collection before ApplyWebConfigModifications writes it.
+		webApp.Update()
 		SP.SPFarm.Local.Services.GetValue(Of SP.SPWebService)().ApplyWebConfigModifications()
 
 		Return
