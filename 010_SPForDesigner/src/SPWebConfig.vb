@@ -205,10 +205,10 @@ Friend Class SPWebConfig
 	Public Sub Remove(ByVal webApp As SP.SPWebApplication)
 		' Section entries are left in place; only attribute and child-node entries are taken back.
 		For Each entry As ModificationEntry In AttributeEntries
-			webApp.WebConfigModifications.Remove(CreateModification(entry.Name, entry.XPath, entry.Value, SP.SPWebConfigModification.SPWebConfigModificationType.EnsureAttribute))
+			webApp.WebConfigModifications.Remove(StoredModification(webApp, CreateModification(entry.Name, entry.XPath, entry.Value, SP.SPWebConfigModification.SPWebConfigModificationType.EnsureAttribute)))
 		Next
 		For Each entry As ModificationEntry In ChildNodeEntries
-			webApp.WebConfigModifications.Remove(CreateModification(entry.Name, entry.XPath, entry.Value, SP.SPWebConfigModification.SPWebConfigModificationType.EnsureChildNode))
+			webApp.WebConfigModifications.Remove(StoredModification(webApp, CreateModification(entry.Name, entry.XPath, entry.Value, SP.SPWebConfigModification.SPWebConfigModificationType.EnsureChildNode)))
 		Next
 
 		' Update stores the changed collection before ApplyWebConfigModifications writes it.
@@ -244,6 +244,19 @@ Friend Class SPWebConfig
 		webMod.Value = val              ' Set the value of the modification
 		CreateModification = webMod
 
+	End Function
+
+	''' <summary>
+	''' The modification in the web application's collection with the same owner, name, path, type
+	''' and value as webMod, or Nothing. Remove takes back this stored instance.
+	''' </summary>
+	Private Shared Function StoredModification(ByVal webApp As SP.SPWebApplication, ByVal webMod As SP.SPWebConfigModification) As SP.SPWebConfigModification
+		For Each stored As SP.SPWebConfigModification In webApp.WebConfigModifications
+			If stored.Owner = webMod.Owner AndAlso stored.Name = webMod.Name AndAlso stored.Path = webMod.Path AndAlso stored.Type = webMod.Type AndAlso stored.Value = webMod.Value Then
+				Return stored
+			End If
+		Next
+		Return Nothing
 	End Function
 
 	''' <summary>
@@ -286,9 +299,9 @@ Friend Class SPWebConfig
 		' Only the collection changes here; the caller must update the web application and apply
 		' the modifications.
 		If removeFlg Then
-			webApp.WebConfigModifications.Remove(webMod)
-			webApp.WebConfigModifications.Remove(webMod2)
-			webApp.WebConfigModifications.Remove(webMod3)
+			webApp.WebConfigModifications.Remove(StoredModification(webApp, webMod))
+			webApp.WebConfigModifications.Remove(StoredModification(webApp, webMod2))
+			webApp.WebConfigModifications.Remove(StoredModification(webApp, webMod3))
 		Else
 			webApp.WebConfigModifications.Add(webMod)
 			webApp.WebConfigModifications.Add(webMod2)
