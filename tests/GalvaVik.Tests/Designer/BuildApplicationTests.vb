@@ -277,6 +277,23 @@ Public Class BuildApplicationTests
         End Using
     End Sub
 
+    ' A word of the application's own ReservedWords.XML with a Prefix and Suffix of its own is named with them (they were
+    ' read into the word and left unused: the global ones, here none, were put around it).
+    <Fact>
+    Public Sub AReservedWordTakesItsOwnPrefixAndSuffix()
+        Dim folder As String = DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "build-apps", "reserved-prefix", DesignerFixture.AppName))
+        File.WriteAllText(Path.Combine(folder, "ReservedWords.XML"), "<ReservedWords><Word><Name>Total</Name><Prefix>x</Prefix><Suffix>_</Suffix></Word></ReservedWords>")
+        Assert.Equal("xTotal_", DesignerFixture.Run(Function(s As BuildSession) s.FinalName("Total"), folder))
+    End Sub
+
+    ' The base access class of a table with no definition (OrderNotes: in the database, not in the application) is
+    ' named apart from its access class (both had one name, so their generated classes and files collided).
+    <Fact>
+    Public Sub TheBaseAccessClassOfATableWithNoDefinitionHasItsOwnName()
+        Dim names As String() = DesignerFixture.Run(Function(s As BuildSession) s.AccessClassNames("OrderNotes"))
+        Assert.True(names(0) <> names(1), String.Join(" ", names))
+    End Sub
+
     ''' <summary>Runs work while the fixture's Customers table holds a row (in Narvik) of the name work is given.</summary>
     Friend Shared Sub WithCustomer(work As Action(Of String))
         Dim name As String = "Row" & Guid.NewGuid().ToString("N").Substring(0, 8)
@@ -372,6 +389,17 @@ Public Class BuildSession
         Dim code As New Text.StringBuilder()
         Call New GalvaVik.Designer.CodeGenerator.XSLTCodeGenFunctions().AddForeignKeyDataToExcel(code, col, column, table)
         Return code.ToString()
+    End Function
+
+    ''' <summary>The name the reserved words (read anew) make of the word.</summary>
+    Public Function FinalName(word As String) As String
+        GalvaVik.Designer.ReservedWords.Instance.RefreshList()
+        Return GalvaVik.Designer.ReservedWords.Instance.GetFinalName(word)
+    End Function
+
+    ''' <summary>The names of the table's access class and of its base access class.</summary>
+    Public Function AccessClassNames(table As String) As String()
+        Return {GalvaVik.Designer.NamingPolicy.GetTableAccessClassName(table), GalvaVik.Designer.NamingPolicy.GetTableAccessBaseClassName(table)}
     End Function
 
     ''' <summary>What the web server, started anew, answers for each page (or the error).</summary>
