@@ -219,10 +219,10 @@ Namespace Data
                     Return Convert.ChangeType(localValue.Value, Me.DbDataSystemType)
                 End If
 
-                ' String database types get the formatted text, so a nine-digit value is stored
-                ' with its hyphen.
+                ' String database types get the formatted text in its native form, so a nine-digit
+                ' value is stored as its nine digits, without the hyphen.
                 If DataTypes.IsTypeCodeString(Me.DbDataSystemType) Then
-                    Return Me.FormatValue(localValue, Me.DbFormat)
+                    Return Me.ConvertToNativeFormat(New ColumnValue(Me.FormatValue(localValue, Me.DbFormat))).Value
                 End If
 
             Catch

@@ -115,6 +115,16 @@ Public Class BaseClassesStandaloneTests
     End Sub
 
     ''' <summary>
+    ''' A nine-digit zip code goes to a text column as its nine digits, without the divider.
+    ''' </summary>
+    <Fact>
+    Public Sub ZipCodeStoredWithoutTheDivider()
+        Dim zip As New UsaZipCodeColumn(1, "Zip", "Zip", Orders, 9, Nothing, StringColumn.StringOperators.None, "Zip")
+        zip.DbDataSystemType = TypeCode.String
+        Assert.Equal("123456789", zip.ToDatabaseValue(zip.ParseValue("12345-6789", Nothing)))
+    End Sub
+
+    ''' <summary>
     ''' Connection strings of each provider are read into server type, server, database and user.
     ''' </summary>
     <Fact>
