@@ -198,8 +198,9 @@ Namespace Data
 						ConjunctionTypes.Near)
 						result = Me.AddNode(result, node, conjunction)
 						termComplete = True
-					ElseIf (parser.Peek() = "-"c) Then
-						' N.B. The term following MINUS sign is excluded.
+					ElseIf (parser.Peek() = "-"c) AndAlso (parser.Position = 0 OrElse Not Char.IsLetterOrDigit(query(parser.Position - 1))) Then
+						' N.B. The term following MINUS sign is excluded. A hyphen inside a word, as in
+						' "well-known", only divides it.
 						termExclude = True
 					ElseIf (parser.Peek() = "+"c) Then
 						' N.B. The term following QUALIFIED sign is matched literally.

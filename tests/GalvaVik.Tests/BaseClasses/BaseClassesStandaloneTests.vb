@@ -64,6 +64,14 @@ Public Class BaseClassesStandaloneTests
     End Sub
 
     ''' <summary>
+    ''' A hyphen inside a word divides it and excludes nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub FreeTextSearchHyphenatedWord()
+        Assert.Equal("(FORMSOF(INFLECTIONAL, well) AND FORMSOF(INFLECTIONAL, known))", New FullTextExpression().ToFullTextExpression("well-known"))
+    End Sub
+
+    ''' <summary>
     ''' Table metadata as the definition gives it: the key, the foreign key with the table
     ''' and column it shows, the column rules, the rights, the table's SQL name and its class.
     ''' </summary>
