@@ -64,6 +64,14 @@ Public Class BaseClassesStandaloneTests
     End Sub
 
     ''' <summary>
+    ''' A hyphen inside a word divides it and excludes nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub FreeTextSearchHyphenatedWord()
+        Assert.Equal("(FORMSOF(INFLECTIONAL, well) AND FORMSOF(INFLECTIONAL, known))", New FullTextExpression().ToFullTextExpression("well-known"))
+    End Sub
+
+    ''' <summary>
     ''' Table metadata as the definition gives it: the key, the foreign key with the table
     ''' and column it shows, the column rules, the rights, the table's SQL name and its class.
     ''' </summary>
@@ -112,6 +120,16 @@ Public Class BaseClassesStandaloneTests
         Dim value As ColumnValue = zip.ParseValue("12345-6789", Nothing)
         Assert.True(zip.IsValidValue(value))
         Assert.Equal("12345-6789", zip.FormatValue(value, Nothing))
+    End Sub
+
+    ''' <summary>
+    ''' A nine-digit zip code goes to a text column as its nine digits, without the divider.
+    ''' </summary>
+    <Fact>
+    Public Sub ZipCodeStoredWithoutTheDivider()
+        Dim zip As New UsaZipCodeColumn(1, "Zip", "Zip", Orders, 9, Nothing, StringColumn.StringOperators.None, "Zip")
+        zip.DbDataSystemType = TypeCode.String
+        Assert.Equal("123456789", zip.ToDatabaseValue(zip.ParseValue("12345-6789", Nothing)))
     End Sub
 
     ''' <summary>
