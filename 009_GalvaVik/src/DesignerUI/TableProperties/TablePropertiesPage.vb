@@ -1390,7 +1390,8 @@ Friend Class TablePropertiesPage
                 Return False
             End If
 
-            ' currentColumn must be set. The new column receives the grid values, and its Type is
+            ' currentColumn is not set for a new field that is not saved yet; the Catch below then
+            ' fails the validation. The new column receives the grid values, and its Type is
             ' what the validation type check below uses.
             Dim column As New ColumnDefinition(currentColumn.InternalName, currentSchema)
             FieldPropertiesDialog.SaveDataFromScreen(column, currentColumn, fieldProperties, currentKeysInfo, currentSchema)
@@ -1587,6 +1588,9 @@ Friend Class TablePropertiesPage
 
             Return True
 
+        Catch ex As Exception
+            MessageBox.Show("Unable to save table settings due to exception: " & ex.Message, "Unable to Save", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Return False
         Finally
             Try
                 System.Threading.Thread.CurrentThread.CurrentCulture = oldCultureInfo
