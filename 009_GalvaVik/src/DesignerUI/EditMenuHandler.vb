@@ -238,7 +238,7 @@ Friend Class EditMenuHandler
                 Dim objNode As DesignerTreeNode = CType(mainFrm.objTreeView.CurrentSelectedNode, DesignerTreeNode)
                 ' Only Delete is acted on, and never while the node label is being edited.
                 ' Database connections and other node types are not deleted from here.
-                If Not objNode.IsEditing AndAlso CType(sender, MenuItem) Is mainFrm.miEdit_Delete Then
+                If objNode IsNot Nothing AndAlso Not objNode.IsEditing AndAlso CType(sender, MenuItem) Is mainFrm.miEdit_Delete Then
                     Select Case objNode.NodeType
                         Case DesignerTreeNode.TreeNodeType.Ascx, _
                              DesignerTreeNode.TreeNodeType.Aspx, _

@@ -65,4 +65,29 @@ Public Class EditMenuTests
         Assert.Equal({"public string Title = """";", "public string Title = ""first"";", "public string Title = """";", "Title", "public string Heading = """";"}, texts.Take(5))
     End Sub
 
+    Public Class NoSelectionSession
+        Inherits DesignerSession
+
+        ''' <summary>Application Explorer's tree given the focus with no node selected (Business Layer selected, the tree
+        ''' focused, then the selection cleared), and Edit > Delete; Application Explorer's nodes before and after it.</summary>
+        Public Function DeleteWithNoNodeSelected() As String()
+            Dim tree As DesignerTreeView = MainForm.Instance.objTreeView
+            tree.SelectedNode = tree.FindNodeByNodePath("Business Layer")
+            DesignerWindow.Pump(1)
+            DesignerWindow.GiveInputFocus(MainForm.Instance)
+            DesignerWindow.AllControls(tree).OfType(Of TreeView)().First(Function(t) t.Visible).Focus()
+            tree.SelectedNode = Nothing
+            Dim before As String = String.Join("|", ExplorerNodes())
+            MainForm.Instance.miEdit_Delete.PerformClick()
+            DesignerWindow.Pump(1)
+            Return {before, String.Join("|", ExplorerNodes())}
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub DeleteWithNoNodeSelectedInTheExplorerDeletesNothing()
+        Dim nodes As String() = DesignerFixture.Run(Function(s As NoSelectionSession) s.DeleteWithNoNodeSelected())
+        Assert.Equal(nodes(0), nodes(1))
+    End Sub
+
 End Class
