@@ -422,8 +422,10 @@ Public Class PropertyTable
 
     End Sub
     Private Sub FilterEntireHierarchy(ByVal pt As PropertyTable, ByVal list As ArrayList)
+        Dim pslist(pt.Properties.Count - 1) As PropertySpec
+        pt.Properties.CopyTo(pslist)
 
-        For Each prospec As PropertySpec In pt.Properties
+        For Each prospec As PropertySpec In pslist
             If list.Contains(prospec.Name) Then
                 pt.Remove(prospec.Name)
             Else

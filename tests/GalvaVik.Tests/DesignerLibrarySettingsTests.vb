@@ -167,6 +167,19 @@ Public Class DesignerLibrarySettingsTests
         Assert.Equal("25", New AppSettingsEditor(webConfig).Item("PageSize").Value)
     End Sub
 
+    Public Class Frame
+        Public Property Area As System.Drawing.Size = New System.Drawing.Size(10, 20)
+        Public Property Title As String = "t"
+    End Class
+
+    <Fact>
+    Public Sub ANameFilteredFromTheHierarchyIsRemoved()
+        Dim table As New PropertyTable(New Frame())
+        table.FilterEntireHierarchy(New ArrayList({"Area"}))
+        Assert.Null(table("Area"))
+        Assert.NotNull(table("Title"))
+    End Sub
+
 End Class
 
 ' The designer's own settings (Designer.config) and install paths, in an install folder laid out as

@@ -287,7 +287,9 @@ Friend Class AppWizardOptionsDialog
     ''' name is dropped rather than searched.
     ''' </summary>
     Private Sub FilterEntireHierarchy(ByVal pt As PropertyTable, ByVal list As ArrayList)
-        For Each ps As PropertySpec In pt.Properties
+        Dim pslist(pt.Properties.Count - 1) As PropertySpec
+        pt.Properties.CopyTo(pslist)
+        For Each ps As PropertySpec In pslist
             If list.Contains(ps.Name) Then
                 pt.Remove(ps.Name)
             ElseIf TypeOf ps.Value Is PropertyTable Then
