@@ -400,10 +400,10 @@ Public Class PropertyTable
 
                     Dim index As Integer = 0
                     For Each objValue As Object In CType(propvalue, IEnumerable)
-                        ' The name must match the one GetPropertyFromArray built from the
-                        ' runtime type name plus the index, for example "Column[0]". If no
+                        ' The name must match the one GetPropertyFromArray built from element
+                        ' 0's runtime type name plus the index, for example "Column[0]". If no
                         ' entry has that name, this line throws.
-                        Dim ptname As String = objValue.GetType.Name & "[" & index & "]"
+                        Dim ptname As String = propvalue(0).GetType.Name & "[" & index & "]"
                         Dim ptitem As PropertyTable = CType(CType(ptValue, PropertyTable).Item(ptname).Value, PropertyTable)
                         UpdateRefectedObject(objValue, ptitem)
                         index += 1

@@ -180,6 +180,28 @@ Public Class DesignerLibrarySettingsTests
         Assert.NotNull(table("Title"))
     End Sub
 
+    Public Class Shape
+        Public Property Label As String
+    End Class
+    Public Class Circle
+        Inherits Shape
+    End Class
+    Public Class Square
+        Inherits Shape
+    End Class
+    Public Class Sketch
+        Public Property Shapes As Shape() = New Shape() {New Circle With {.Label = "c"}, New Square With {.Label = "s"}}
+    End Class
+
+    <Fact>
+    Public Sub AnArrayOfMixedTypesIsWrittenBack()
+        Dim obj As New Sketch()
+        Dim table As New PropertyTable(obj)
+        CType(CType(table("Shapes").Value, PropertyTable)("Circle[1]").Value, PropertyTable)("Label").Value = "t"
+        table.UpdateReflectObject(obj)
+        Assert.Equal("t", obj.Shapes(1).Label)
+    End Sub
+
 End Class
 
 ' The designer's own settings (Designer.config) and install paths, in an install folder laid out as
