@@ -410,11 +410,17 @@ Public Class PropertyTable
                     Next
                 Else
                     If propDesc.PropertyType.IsEnum OrElse propDesc.PropertyType.IsPrimitive OrElse propDesc.PropertyType Is GetType(String) Then
-                        propDesc.SetValue(obj, ptValue)
+                        If TypeOf obj Is ValueType Then propDesc.SetValue(CType(obj, ValueType), ptValue) Else propDesc.SetValue(obj, ptValue)
                     Else
-                        ' Other types are updated in place through their current instance, and
-                        ' the property itself is never reassigned.
-                        UpdateRefectedObject(propvalue, CType(ptValue, PropertyTable))
+                        ' Other types are updated in place through their current instance. A
+                        ' structure's instance is a boxed copy, which Visual Basic copies again
+                        ' when it is passed as Object, so it goes as ValueType and is set back.
+                        If propDesc.PropertyType.IsValueType Then
+                            UpdateRefectedObject(CType(propvalue, ValueType), CType(ptValue, PropertyTable))
+                            propDesc.SetValue(obj, propvalue)
+                        Else
+                            UpdateRefectedObject(propvalue, CType(ptValue, PropertyTable))
+                        End If
                     End If
                 End If
             End If

@@ -202,6 +202,15 @@ Public Class DesignerLibrarySettingsTests
         Assert.Equal("t", obj.Shapes(1).Label)
     End Sub
 
+    <Fact>
+    Public Sub AStructPropertyEditedInTheTableIsWrittenBack()
+        Dim obj As New Frame()
+        Dim table As New PropertyTable(obj)
+        CType(table("Area").Value, PropertyTable)("Width").Value = 30
+        table.UpdateReflectObject(obj)
+        Assert.Equal(New System.Drawing.Size(30, 20), obj.Area)
+    End Sub
+
 End Class
 
 ' The designer's own settings (Designer.config) and install paths, in an install folder laid out as
