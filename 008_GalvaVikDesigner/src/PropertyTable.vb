@@ -252,6 +252,7 @@ Public Class PropertyTable
         Dim defaultvalue As Object = Nothing
         Dim datatype As String = ""
         Dim converter As String = ""
+        Dim value As Object = Nothing
 
         ' The name attribute is required; without it this line throws.
         propname = cn.Attributes.GetNamedItem("name").InnerText
@@ -268,7 +269,7 @@ Public Class PropertyTable
         End If
 
         If Not IsNothing(cn("value")) Then
-            Dim val As Object = cn("value").InnerText
+            value = cn("value").InnerText
         End If
         If Not IsNothing(cn("datatype")) Then
             datatype = cn("datatype").InnerText
@@ -287,7 +288,7 @@ Public Class PropertyTable
             description = cn("description").InnerText
         End If
 
-        Dim ps As New PropertySpec(propname, datatype, category, description, defaultvalue, defaultvalue, , converter, displayorder)
+        Dim ps As New PropertySpec(propname, datatype, category, description, defaultvalue, value, , converter, displayorder)
         ps.displayname = displayname
 
         Return ps

@@ -211,6 +211,14 @@ Public Class DesignerLibrarySettingsTests
         Assert.Equal(New System.Drawing.Size(30, 20), obj.Area)
     End Sub
 
+    <Fact>
+    Public Sub AnOptionReadFromXmlHasItsValueNotItsDefault()
+        Dim doc As New XmlDocument()
+        doc.LoadXml("<options><option name=""PageSize""><value>25</value><defaultvalue>10</defaultvalue></option></options>")
+        Dim table As New PropertyTable(doc)
+        Assert.Equal("25", table("PageSize").Value)
+    End Sub
+
 End Class
 
 ' The designer's own settings (Designer.config) and install paths, in an install folder laid out as
