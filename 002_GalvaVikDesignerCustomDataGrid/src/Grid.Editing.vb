@@ -567,9 +567,9 @@ Partial Public Class Grid
         Dim row As GridRow = CType(rows(0), GridRow)
         Dim cell As GridCell
         For Each cell In row.Cells
-            ' Merges downward across rows.Count rows from each cell of the first row, keeping the
-            ' cell's own CellSpan. The rows are assumed to be contiguous from rows(0).
-            If cell.IsSectionHeader = False AndAlso cell.SpannedBy Is cell.SpannedBy Then
+            ' Merges downward across rows.Count rows from each cell of the first row that owns its
+            ' block, keeping the cell's own CellSpan. The rows are assumed to be contiguous from rows(0).
+            If cell.IsSectionHeader = False AndAlso cell.SpannedBy Is cell Then
                 Dim cells As ArrayList = GetSpannedCells(cell.ColumnIndex, cell.RowIndex, cell.CellSpan, rows.Count)
                 MergeCells(cells)
             End If

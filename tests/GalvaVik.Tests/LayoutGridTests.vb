@@ -299,4 +299,18 @@ Public Class LayoutGridTests
         Assert.Equal("border-width:5px 2px 3px 4px;border-style:solid;text-align:center;vertical-align:middle;", _editor.GetDataLayout().Row(0).Cell(0).GetAttributeValue("style"))
     End Sub
 
+    <Fact>
+    Public Sub RowsMergedFromTheirOwnCellsOnly()
+        Dim dl As New DataLayout
+        dl.Name = "Panel1"
+        dl.Type = LayoutType.RecordPanel
+        dl.Row = {Row(RowSectionType.None, Cell("A", "rowspan", "2"), Cell("B")),
+                  Row(RowSectionType.None, Cell("C")),
+                  Row(RowSectionType.None, Cell("D"), Cell("E"))}
+        _editor.Initialize(New BaseLayout(dl, Cdf.Constants.DeviceSizeEnum.Large), Nothing)
+        Dim g As Grid = _editor.CurrentGrid
+        g.MergeRows(New ArrayList({g.GetRow(1), g.GetRow(2)}))
+        Assert.Equal("A^2|B / C" & vbCrLf & "E^2 / D", Values(_editor.GetDataLayout()).Replace(" " & vbCrLf, vbCrLf))
+    End Sub
+
 End Class
