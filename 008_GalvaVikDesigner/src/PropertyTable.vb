@@ -252,6 +252,7 @@ Public Class PropertyTable
         Dim defaultvalue As Object = Nothing
         Dim datatype As String = ""
         Dim converter As String = ""
+        Dim value As Object = Nothing
 
         ' The name attribute is required; without it this line throws.
         propname = cn.Attributes.GetNamedItem("name").InnerText
@@ -268,7 +269,7 @@ Public Class PropertyTable
         End If
 
         If Not IsNothing(cn("value")) Then
-            Dim val As Object = cn("value").InnerText
+            value = cn("value").InnerText
         End If
         If Not IsNothing(cn("datatype")) Then
             datatype = cn("datatype").InnerText
@@ -287,7 +288,7 @@ Public Class PropertyTable
             description = cn("description").InnerText
         End If
 
-        Dim ps As New PropertySpec(propname, datatype, category, description, defaultvalue, defaultvalue, , converter, displayorder)
+        Dim ps As New PropertySpec(propname, datatype, category, description, defaultvalue, value, , converter, displayorder)
         ps.displayname = displayname
 
         Return ps
@@ -400,21 +401,27 @@ Public Class PropertyTable
 
                     Dim index As Integer = 0
                     For Each objValue As Object In CType(propvalue, IEnumerable)
-                        ' The name must match the one GetPropertyFromArray built from the
-                        ' runtime type name plus the index, for example "Column[0]". If no
+                        ' The name must match the one GetPropertyFromArray built from element
+                        ' 0's runtime type name plus the index, for example "Column[0]". If no
                         ' entry has that name, this line throws.
-                        Dim ptname As String = objValue.GetType.Name & "[" & index & "]"
+                        Dim ptname As String = propvalue(0).GetType.Name & "[" & index & "]"
                         Dim ptitem As PropertyTable = CType(CType(ptValue, PropertyTable).Item(ptname).Value, PropertyTable)
                         UpdateRefectedObject(objValue, ptitem)
                         index += 1
                     Next
                 Else
                     If propDesc.PropertyType.IsEnum OrElse propDesc.PropertyType.IsPrimitive OrElse propDesc.PropertyType Is GetType(String) Then
-                        propDesc.SetValue(obj, ptValue)
+                        If TypeOf obj Is ValueType Then propDesc.SetValue(CType(obj, ValueType), ptValue) Else propDesc.SetValue(obj, ptValue)
                     Else
-                        ' Other types are updated in place through their current instance, and
-                        ' the property itself is never reassigned.
-                        UpdateRefectedObject(propvalue, CType(ptValue, PropertyTable))
+                        ' Other types are updated in place through their current instance. A
+                        ' structure's instance is a boxed copy, which Visual Basic copies again
+                        ' when it is passed as Object, so it goes as ValueType and is set back.
+                        If propDesc.PropertyType.IsValueType Then
+                            UpdateRefectedObject(CType(propvalue, ValueType), CType(ptValue, PropertyTable))
+                            propDesc.SetValue(obj, propvalue)
+                        Else
+                            UpdateRefectedObject(propvalue, CType(ptValue, PropertyTable))
+                        End If
                     End If
                 End If
             End If
@@ -422,8 +429,10 @@ Public Class PropertyTable
 
     End Sub
     Private Sub FilterEntireHierarchy(ByVal pt As PropertyTable, ByVal list As ArrayList)
+        Dim pslist(pt.Properties.Count - 1) As PropertySpec
+        pt.Properties.CopyTo(pslist)
 
-        For Each prospec As PropertySpec In pt.Properties
+        For Each prospec As PropertySpec In pslist
             If list.Contains(prospec.Name) Then
                 pt.Remove(prospec.Name)
             Else

@@ -167,6 +167,58 @@ Public Class DesignerLibrarySettingsTests
         Assert.Equal("25", New AppSettingsEditor(webConfig).Item("PageSize").Value)
     End Sub
 
+    Public Class Frame
+        Public Property Area As System.Drawing.Size = New System.Drawing.Size(10, 20)
+        Public Property Title As String = "t"
+    End Class
+
+    <Fact>
+    Public Sub ANameFilteredFromTheHierarchyIsRemoved()
+        Dim table As New PropertyTable(New Frame())
+        table.FilterEntireHierarchy(New ArrayList({"Area"}))
+        Assert.Null(table("Area"))
+        Assert.NotNull(table("Title"))
+    End Sub
+
+    Public Class Shape
+        Public Property Label As String
+    End Class
+    Public Class Circle
+        Inherits Shape
+    End Class
+    Public Class Square
+        Inherits Shape
+    End Class
+    Public Class Sketch
+        Public Property Shapes As Shape() = New Shape() {New Circle With {.Label = "c"}, New Square With {.Label = "s"}}
+    End Class
+
+    <Fact>
+    Public Sub AnArrayOfMixedTypesIsWrittenBack()
+        Dim obj As New Sketch()
+        Dim table As New PropertyTable(obj)
+        CType(CType(table("Shapes").Value, PropertyTable)("Circle[1]").Value, PropertyTable)("Label").Value = "t"
+        table.UpdateReflectObject(obj)
+        Assert.Equal("t", obj.Shapes(1).Label)
+    End Sub
+
+    <Fact>
+    Public Sub AStructPropertyEditedInTheTableIsWrittenBack()
+        Dim obj As New Frame()
+        Dim table As New PropertyTable(obj)
+        CType(table("Area").Value, PropertyTable)("Width").Value = 30
+        table.UpdateReflectObject(obj)
+        Assert.Equal(New System.Drawing.Size(30, 20), obj.Area)
+    End Sub
+
+    <Fact>
+    Public Sub AnOptionReadFromXmlHasItsValueNotItsDefault()
+        Dim doc As New XmlDocument()
+        doc.LoadXml("<options><option name=""PageSize""><value>25</value><defaultvalue>10</defaultvalue></option></options>")
+        Dim table As New PropertyTable(doc)
+        Assert.Equal("25", table("PageSize").Value)
+    End Sub
+
 End Class
 
 ' The designer's own settings (Designer.config) and install paths, in an install folder laid out as
