@@ -292,6 +292,7 @@ Namespace Designer
                             suppliedIsMultilevelMenu = True
                         End If
                     Else
+                        currMenuTemplate = PanelTemplateManager.GetTemplateByRelativePath(themeName, menuLayoutFullPath, False)
                         suppliedIsMultilevelMenu = True
                     End If
                     layoutTemplate = currMenuTemplate

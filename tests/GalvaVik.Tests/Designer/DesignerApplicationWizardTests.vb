@@ -151,6 +151,21 @@ Public Class DesignerApplicationWizardTests
         Assert.Equal((CInt(counts(0)) + 1).ToString(), counts(1))
     End Sub
 
+    ' The menu's builder for a menu layout not made yet, on an application whose default menu is an html layout (as
+    ' the menus were before .xml layouts): the builder takes that layout and its template.
+    <Fact>
+    Public Sub MenuBuilderForANewLayoutTakesTheDefaultHtmlMenu()
+        Dim folder As String = Copy("designer-menu-html")
+        Dim menu As String = Path.Combine(folder, "Menu Panels", "Menu.html")
+        File.Copy(Path.Combine(DesignerInstall.Root(), "Design Themes", "Common", "Menu Panels", "Horizontal Menu.html"), menu)
+        Dim info As New XmlDocument()
+        info.Load(Path.Combine(folder, "AppInfo.xml"))
+        info.SelectSingleNode("/*/option[@name='DefaultMenuLocation']/value").InnerText = "Menu Panels\Menu.html"
+        info.Save(Path.Combine(folder, "AppInfo.xml"))
+        Dim paths As String() = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.MenuBuilderPaths(folder, Path.Combine(folder, "Menu Panels", "New Menu.xml")))
+        Assert.Equal({menu, menu}, paths)
+    End Sub
+
 End Class
 
 ''' <summary>The Application Wizard driven on the open application.</summary>
@@ -363,6 +378,16 @@ Public Class ApplicationWizardSession
         Dim before As Integer = builder.MenuPropertiesList.Count
         builder.Update(GalvaVik.Designer.PredefinedMenuBuilder.Actions.Insert, -1)
         Return {before.ToString(), builder.MenuPropertiesList.Count.ToString()}
+    End Function
+
+    ''' <summary>The menu's builder for the layout given: the layout it works on and its template's file.</summary>
+    Public Function MenuBuilderPaths(folder As String, layout As String) As String()
+        Start()
+        OpenApplication(folder)
+        Dim large As GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large
+        Dim builder As New GalvaVik.Designer.PredefinedMenuBuilder(layout, "", "", large)
+        ' The default menu location is joined to the folder with a Windows separator (as it is stored).
+        Return {builder.MenuDestinationFullPathName.Replace("\"c, "/"c), builder.MenuTemplate.FilePath.Replace("\"c, "/"c)}
     End Function
 
 End Class
