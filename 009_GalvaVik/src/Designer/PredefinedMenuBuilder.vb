@@ -1007,7 +1007,7 @@ Namespace Designer
             Dim startSubDir As Integer = 0
             If Not (appPath Is Nothing OrElse appPath.Trim = "") Then
                 startSubDir = appPath.Length + 1
-                If appPath.EndsWith("/") OrElse appPath.EndsWith("\") Then startSubDir += 1
+                If appPath.EndsWith("/") OrElse appPath.EndsWith("\") Then startSubDir -= 1
             End If
             If startSubDir > (destinationFullPath.Length - 1) Then Return destinationFullPath
             Return destinationFullPath.Substring(startSubDir)

@@ -151,6 +151,15 @@ Public Class DesignerApplicationWizardTests
         Assert.Equal((CInt(counts(0)) + 1).ToString(), counts(1))
     End Sub
 
+    ' The menu's builder on an application opened by its folder with a trailing separator: the menu layout's place in
+    ' the application (the folder a new bindings file is made for) keeps its first letter.
+    <Fact>
+    Public Sub MenuBuilderOnAFolderWithATrailingSeparatorKeepsTheSubDirectory()
+        Dim folder As String = Copy("designer-menu-separator")
+        Dim names As String() = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.MenuDirectoryName(folder & Path.DirectorySeparatorChar))
+        Assert.Equal(Path.Combine("Menu Panels", "Menu.xml"), names(0))
+    End Sub
+
     ' The menu's builder for a menu layout not made yet, on an application whose default menu is an html layout (as
     ' the menus were before .xml layouts): the builder takes that layout and its template.
     <Fact>
@@ -378,6 +387,16 @@ Public Class ApplicationWizardSession
         Dim before As Integer = builder.MenuPropertiesList.Count
         builder.Update(GalvaVik.Designer.PredefinedMenuBuilder.Actions.Insert, -1)
         Return {before.ToString(), builder.MenuPropertiesList.Count.ToString()}
+    End Function
+
+    ''' <summary>The menu's builder on the application opened by the folder given: the place of its menu layout
+    ''' ("Menu Panels/Menu.xml") in the application.</summary>
+    Public Function MenuDirectoryName(folder As String) As String()
+        Start()
+        OpenApplication(folder)
+        Dim large As GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large
+        Dim builder As New GalvaVik.Designer.PredefinedMenuBuilder(GalvaVik.Designer.AppWizardUtils.GetCurrentMenuLayoutFullPath(large, Nothing), "", "", large)
+        Return {builder.ExtractDirectoryName(Path.Combine(folder, "Menu Panels", "Menu.xml"))}
     End Function
 
     ''' <summary>The menu's builder for the layout given: the layout it works on and its template's file.</summary>
