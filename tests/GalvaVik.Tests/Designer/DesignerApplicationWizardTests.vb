@@ -151,6 +151,30 @@ Public Class DesignerApplicationWizardTests
         Assert.Equal((CInt(counts(0)) + 1).ToString(), counts(1))
     End Sub
 
+    ' The menu's builder on an application opened by its folder with a trailing separator: the menu layout's place in
+    ' the application (the folder a new bindings file is made for) keeps its first letter.
+    <Fact>
+    Public Sub MenuBuilderOnAFolderWithATrailingSeparatorKeepsTheSubDirectory()
+        Dim folder As String = Copy("designer-menu-separator")
+        Dim names As String() = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.MenuDirectoryName(folder & Path.DirectorySeparatorChar))
+        Assert.Equal(Path.Combine("Menu Panels", "Menu.xml"), names(0))
+    End Sub
+
+    ' The menu's builder for a menu layout not made yet, on an application whose default menu is an html layout (as
+    ' the menus were before .xml layouts): the builder takes that layout and its template.
+    <Fact>
+    Public Sub MenuBuilderForANewLayoutTakesTheDefaultHtmlMenu()
+        Dim folder As String = Copy("designer-menu-html")
+        Dim menu As String = Path.Combine(folder, "Menu Panels", "Menu.html")
+        File.Copy(Path.Combine(DesignerInstall.Root(), "Design Themes", "Common", "Menu Panels", "Horizontal Menu.html"), menu)
+        Dim info As New XmlDocument()
+        info.Load(Path.Combine(folder, "AppInfo.xml"))
+        info.SelectSingleNode("/*/option[@name='DefaultMenuLocation']/value").InnerText = "Menu Panels\Menu.html"
+        info.Save(Path.Combine(folder, "AppInfo.xml"))
+        Dim paths As String() = DesignerInstall.Run(Function(session As ApplicationWizardSession) session.MenuBuilderPaths(folder, Path.Combine(folder, "Menu Panels", "New Menu.xml")))
+        Assert.Equal({menu, menu}, paths)
+    End Sub
+
 End Class
 
 ''' <summary>The Application Wizard driven on the open application.</summary>
@@ -363,6 +387,26 @@ Public Class ApplicationWizardSession
         Dim before As Integer = builder.MenuPropertiesList.Count
         builder.Update(GalvaVik.Designer.PredefinedMenuBuilder.Actions.Insert, -1)
         Return {before.ToString(), builder.MenuPropertiesList.Count.ToString()}
+    End Function
+
+    ''' <summary>The menu's builder on the application opened by the folder given: the place of its menu layout
+    ''' ("Menu Panels/Menu.xml") in the application.</summary>
+    Public Function MenuDirectoryName(folder As String) As String()
+        Start()
+        OpenApplication(folder)
+        Dim large As GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large
+        Dim builder As New GalvaVik.Designer.PredefinedMenuBuilder(GalvaVik.Designer.AppWizardUtils.GetCurrentMenuLayoutFullPath(large, Nothing), "", "", large)
+        Return {builder.ExtractDirectoryName(Path.Combine(folder, "Menu Panels", "Menu.xml"))}
+    End Function
+
+    ''' <summary>The menu's builder for the layout given: the layout it works on and its template's file.</summary>
+    Public Function MenuBuilderPaths(folder As String, layout As String) As String()
+        Start()
+        OpenApplication(folder)
+        Dim large As GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum = GalvaVik.Designer.Cdf.Constants.DeviceSizeEnum.Large
+        Dim builder As New GalvaVik.Designer.PredefinedMenuBuilder(layout, "", "", large)
+        ' The default menu location is joined to the folder with a Windows separator (as it is stored).
+        Return {builder.MenuDestinationFullPathName.Replace("\"c, "/"c), builder.MenuTemplate.FilePath.Replace("\"c, "/"c)}
     End Function
 
 End Class
