@@ -76,6 +76,10 @@ Namespace Designer
                             ' Only tags the parser does not recognise are read, and their names
                             ' are matched case-insensitively against spdb and spws.
                             If tg.TagType = Parser.TagType.UnknownTag Then
+                                ' Save writes each value encoded, so a quote in it cannot end the attribute.
+                                For Each a As Parser.Attribute In tg.Attributes
+                                    a.Value = Net.WebUtility.HtmlDecode(a.Value)
+                                Next
                                 'SPDB
                                 If Not tg.Name Is Nothing AndAlso tg.Name.Trim <> "" AndAlso tg.Name.ToLower(System.Globalization.CultureInfo.InvariantCulture) = _tagDB Then
                                     Dim spconn As New SPConnection
@@ -187,8 +191,8 @@ Namespace Designer
                     If spconn.Selected Then
                         sselected = Boolean.TrueString
                     End If
-                    ss = ss & "<spdb name=""" & spconn.ConnStringName & """" & " connectionString=""" & spconn.ConnectionString & """" & " providerName=""" & spconn.Providername & """" & " websName=""" & spconn.WebsTableName & """" &
-                    " groupsName=""" & spconn.GroupsTableName & """" & " webAppName=""" & spconn.WebAppName & """" & " selected=""" & sselected & """" & " />"
+                    ss = ss & "<spdb name=""" & Net.WebUtility.HtmlEncode(spconn.ConnStringName) & """" & " connectionString=""" & Net.WebUtility.HtmlEncode(spconn.ConnectionString) & """" & " providerName=""" & Net.WebUtility.HtmlEncode(spconn.Providername) & """" & " websName=""" & Net.WebUtility.HtmlEncode(spconn.WebsTableName) & """" &
+                    " groupsName=""" & Net.WebUtility.HtmlEncode(spconn.GroupsTableName) & """" & " webAppName=""" & Net.WebUtility.HtmlEncode(spconn.WebAppName) & """" & " selected=""" & sselected & """" & " />"
                 Next
             End If
             If Not _WebServices Is Nothing Then
@@ -208,9 +212,9 @@ Namespace Designer
                 ' With default credentials the stored user, password and domain are empty, so the
                 ' constructor reads them back as default credentials.
                 If _WebServices.DefaultCredentials Then
-                    ss = ss & "<spws" & " userName=""" & un & """" & " password=""" & un & """" & " domain=""" & un & """" & " webApp=""" & _WebServices.WebApp & """" & " urls=""" & us & """" & " />"
+                    ss = ss & "<spws" & " userName=""" & un & """" & " password=""" & un & """" & " domain=""" & un & """" & " webApp=""" & Net.WebUtility.HtmlEncode(_WebServices.WebApp) & """" & " urls=""" & Net.WebUtility.HtmlEncode(us) & """" & " />"
                 Else
-                    ss = ss & "<spws" & " userName=""" & _WebServices.Credentials.UserName & """" & " password=""" & _WebServices.Credentials.Password & """" & " domain=""" & _WebServices.Credentials.Domain & """" & " webApp=""" & _WebServices.WebApp & """" & " urls=""" & us & """" & " />"
+                    ss = ss & "<spws" & " userName=""" & Net.WebUtility.HtmlEncode(_WebServices.Credentials.UserName) & """" & " password=""" & Net.WebUtility.HtmlEncode(_WebServices.Credentials.Password) & """" & " domain=""" & Net.WebUtility.HtmlEncode(_WebServices.Credentials.Domain) & """" & " webApp=""" & Net.WebUtility.HtmlEncode(_WebServices.WebApp) & """" & " urls=""" & Net.WebUtility.HtmlEncode(us) & """" & " />"
                 End If
             End If
             ' An empty result is stored unencrypted as an empty string, which the constructor
