@@ -73,9 +73,9 @@ Namespace Designer
                     Dim root As Parser.Document = aspxParser.GetRoot()
                     If Not root Is Nothing AndAlso Not root.ChildTags Is Nothing AndAlso root.ChildTags.Count > 0 Then
                         For Each tg As Parser.Tag In root.ChildTags
-                            ' Only tags the parser does not recognise are read, and their names
-                            ' are matched case-insensitively against spdb and spws.
-                            If tg.TagType = Parser.TagType.UnknownTag Then
+                            ' Only elements are read, and their names are matched
+                            ' case-insensitively against spdb and spws.
+                            If tg.TagType = Parser.TagType.Element Then
                                 ' Save writes each value encoded, so a quote in it cannot end the attribute.
                                 For Each a As Parser.Attribute In tg.Attributes
                                     a.Value = Net.WebUtility.HtmlDecode(a.Value)
