@@ -361,6 +361,34 @@ Public Class BuildApplicationTests
         Assert.True(code.Contains("exportData.AddCellToExcelRow( columnCounter++, DataType.Number, record.Quantity.ToString())"), code)
     End Sub
 
+    ''' <summary>The ASP generator in the install folder, with no application open.</summary>
+    Public Class Generators
+        Inherits MarshalByRefObject
+
+        ' The ASP template missing when the start loads it (the install folder not found), found again when a page is
+        ' built: whether the build has it loaded.
+        Public Function AspTemplateLoadedAfterAFailedStart() As Boolean
+            Dim codePath As Reflection.FieldInfo = GetType(GalvaVik.Designer.SharedUtils).GetField("_codePath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+            codePath.SetValue(Nothing, Path.Combine(Path.GetTempPath(), "no-designer-" & Guid.NewGuid().ToString("N")))
+            GalvaVik.Designer.CodeGenerator.ASPGenerator.InitializeASPTemplates()
+            codePath.SetValue(Nothing, Nothing)
+            Dim aspGenerator As Type = GetType(GalvaVik.Designer.CodeGenerator.ASPGenerator)
+            Try
+                aspGenerator.GetMethod("BuildFromXSL", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, {Path.Combine(Path.GetTempPath(), "no-layout.xml"), Nothing, "Page.aspx"})
+            Catch ex As Reflection.TargetInvocationException
+            End Try
+            Dim xsl As Xml.Xsl.XslCompiledTransform = CType(aspGenerator.GetField("_ASP_XSLTransform", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), Xml.Xsl.XslCompiledTransform)
+            Return xsl IsNot Nothing AndAlso xsl.OutputSettings IsNot Nothing
+        End Function
+    End Class
+
+    ' A page built after the start failed to load the ASP template (which was found again since) has it loaded: the
+    ' failed load left it unloaded for good, and every page built came out empty.
+    <Fact>
+    Public Sub APageBuildLoadsTheAspTemplateAStartFailedToLoad()
+        Assert.True(DesignerInstall.Run(Function(g As Generators) g.AspTemplateLoadedAfterAFailedStart()))
+    End Sub
+
 End Class
 
 ''' <summary>Opens the application and builds it in the status dialog Build > Rebuild All shows.</summary>

@@ -39,7 +39,7 @@ Namespace Designer.CodeGenerator
 
 		''' <summary>
 		''' Page.xsl is loaded only while the shared transform is unset. Any load exception is
-		''' swallowed here.
+		''' swallowed here and the transform is unset again, so a later call loads it anew.
 		''' </summary>
 		Friend Shared Sub InitializeASPTemplates()
 			Try
@@ -51,6 +51,7 @@ Namespace Designer.CodeGenerator
 					_ASP_XSLTransform.Load(SharedUtils.GetDesignerPath("\CodeGenerator\ASP Templates", "Page.xsl"), _XSLSettings, _XSLResolver)
 				End If
 			Catch ex As Exception
+				_ASP_XSLTransform = Nothing
 			End Try
 		End Sub
 
@@ -92,6 +93,7 @@ Namespace Designer.CodeGenerator
 
 		Private Shared Function BuildFromXSL(ByVal layoutDefFilename As String,
 				ByVal helperFns As ASPCodeGenFunctions, ByVal fileName As String) As String
+			InitializeASPTemplates()
 			Dim buf As New StringWriter()
 			' A new argument list per call keeps parameters from an earlier run out of this one.
 			_XslArgs = New XsltArgumentList()
