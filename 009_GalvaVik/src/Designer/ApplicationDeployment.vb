@@ -353,10 +353,10 @@ Namespace Designer
                 Dim applicationType As SharedUtils.ApplicationProjectType = ApplicationFunctions.GetApplicationType
                 Dim deploymentFolder As String = SharedUtils.GetApplicationDirectory
                 Dim ApplicationName As String = ApplicationFunctions.GetApplicationName
-                ' Replace removes every occurrence of the application name. If the directory is
+                ' responseFolder is the folder above the application's. If the directory is
                 ' X\Shop and the name Shop, responseFolder is X\ and the folders are X\Shop_Client
                 ' and X\Shop_Server.
-                Dim responseFolder As String = deploymentFolder.Replace((ApplicationName), "")
+                Dim responseFolder As String = Path.GetDirectoryName(deploymentFolder) & Path.DirectorySeparatorChar
                 Dim applicationNameClient As String = ApplicationName + "_Client"
                 Dim applicationNameServer As String = ApplicationName + "_Server"
                 Dim clientFolder As String = responseFolder + applicationNameClient
