@@ -389,6 +389,16 @@ Public Class BuildApplicationTests
         Assert.True(DesignerInstall.Run(Function(g As Generators) g.AspTemplateLoadedAfterAFailedStart()))
     End Sub
 
+    ' The export procedure of a table with more exportable columns than one select chunk holds: the caller's select
+    ' string takes the first chunk alone, the others are empty (each took it, so the export repeated the columns).
+    <Fact>
+    Public Sub TheExportProcedureTakesTheCallersSelectStringOnce()
+        BaseClassesDatabaseTests.ExecuteOn(BaseClassesDatabaseTests.ConnectionString, "DROP TABLE IF EXISTS ExportWide",
+            "CREATE TABLE ExportWide (ExportID int NOT NULL PRIMARY KEY, " & String.Join(", ", Enumerable.Range(1, 60).Select(Function(i) "ExportedColumnNumber" & i & " varchar(20)")) & ")")
+        Dim sql As String = DesignerInstall.Run(Function(s As BuildSession) s.ExportProcedure(DesignerFixture.ApplicationFolder(), BaseClassesDatabaseTests.ConnectionString, "ExportWide"))
+        Assert.True(sql.Contains("SET @l_select_str1 = @p_select_str") AndAlso sql.Contains("SET @l_select_str2 = ''") AndAlso Not sql.Contains("SET @l_select_str2 = @p_select_str"), sql)
+    End Sub
+
 End Class
 
 ''' <summary>Opens the application and builds it in the status dialog Build > Rebuild All shows.</summary>
@@ -417,6 +427,14 @@ Public Class BuildSession
         Dim code As New Text.StringBuilder()
         Call New GalvaVik.Designer.CodeGenerator.XSLTCodeGenFunctions().AddForeignKeyDataToExcel(code, col, column, table)
         Return code.ToString()
+    End Function
+
+    ''' <summary>The SQL Server export procedure the generator writes for the table as the database has it.</summary>
+    Public Function ExportProcedure(folder As String, connectionString As String, tableName As String) As String
+        Start()
+        OpenApplication(folder)
+        Dim table As GalvaVik.Designer.SchemaManagement.XmlTableDefinition = GalvaVik.Designer.SchemaLookup.GetTableSchema(tableName, BaseClasses.Configuration.DatabaseConnection.Parse("Shop", connectionString, "MySql.Data.MySqlClient"))
+        Return New GalvaVik.Designer.CodeGenerator.SQLStoredProcedureGenerator(table).GenerateExport(False)
     End Function
 
     ''' <summary>The name the reserved words (read anew) make of the word.</summary>

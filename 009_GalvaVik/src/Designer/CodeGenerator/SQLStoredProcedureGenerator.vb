@@ -1936,10 +1936,10 @@ Namespace Designer.CodeGenerator
             has_selectcol = False
             For Each item As String In selectNames
                 If has_selectcol Then
-                    result.Append(DBDeploymentTools.pFormat(2, "SET " & item & " = @p_select_str + ' + char(13)';", 1))
-                    has_selectcol = False
+                    result.Append(DBDeploymentTools.pFormat(2, "SET " & item & " = ''", 1))
                 Else
                     result.Append(DBDeploymentTools.pFormat(2, "SET " & item & " = @p_select_str", 1))
+                    has_selectcol = True
                 End If
             Next
 
