@@ -186,8 +186,8 @@ Namespace Designer
                             upperContent = StringUtils.InvariantUCase(fileContent)
                         End If
 
-                        ' Is there an old collapsible button to remove?
-                        indexBeginSearchTableTag = upperContent.IndexOf(StringUtils.InvariantUCase(searchTableBeginTag), indexBeginScrollTableTag, StringComparison.InvariantCulture)
+                        ' Is there an old collapsible button to remove? Only this table's own is searched.
+                        indexBeginSearchTableTag = upperContent.IndexOf(StringUtils.InvariantUCase(searchTableBeginTag), indexBeginScrollTableTag, GetGenTableContents(fileContent, indexBeginScrollTableTag).Length, StringComparison.InvariantCulture)
                         If upperScrollTable.Length > 0 AndAlso indexBeginSearchTableTag >= 0 Then
                             'There is an old collapsible button. Remove it
                             Dim indexEndSearchTableTag As Integer = upperContent.IndexOf(StringUtils.InvariantUCase(scrollTableEndTag), indexBeginSearchTableTag, StringComparison.InvariantCulture)

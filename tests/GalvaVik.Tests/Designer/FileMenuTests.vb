@@ -210,4 +210,17 @@ Public Class FileMenuTests
         Assert.Contains("<table id=""PaginationRegion""  width=""100%"">", migrated)
     End Sub
 
+    ' The migration to 4.3 gives a table after a scrolling table (which has no old collapsible button) the toggle link in
+    ' place of its own button (the scrolling table's pass took the button away).
+    <Fact>
+    Public Sub TheMigrationGivesTheToggleLinkToATableAfterAScrollingTable()
+        Dim page As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "migration-toggle.html")
+        File.WriteAllText(page, "<GEN:Table NAME=""Notes"" FILE=""../Shared/Scrolling.html""><table><tr><td></td></tr></table></GEN:Table>" &
+                                "<GEN:Table NAME=""Orders"" FILE=""../Shared/Table.html""><table><tr><td class=""dialogHeaderExpandCollapseIcon""><img/></td></tr></table></GEN:Table>")
+        Dim utils As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(MigrationUtils))
+        GetType(MigrationUtils).GetMethod("RemoveCollapsibleButton", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(utils, {page})
+        Dim migrated As String = File.ReadAllText(page)
+        Assert.True(migrated.Contains("toggleRegions(this);") AndAlso Not migrated.Contains("dialogHeaderExpandCollapseIcon"), migrated)
+    End Sub
+
 End Class
