@@ -356,7 +356,7 @@ Namespace Designer
                 ' responseFolder is the folder above the application's. If the directory is
                 ' X\Shop and the name Shop, responseFolder is X\ and the folders are X\Shop_Client
                 ' and X\Shop_Server.
-                Dim responseFolder As String = Path.GetDirectoryName(deploymentFolder) & Path.DirectorySeparatorChar
+                Dim responseFolder As String = Path.GetDirectoryName(deploymentFolder.TrimEnd("\"c, "/"c)) & Path.DirectorySeparatorChar
                 Dim applicationNameClient As String = ApplicationName + "_Client"
                 Dim applicationNameServer As String = ApplicationName + "_Server"
                 Dim clientFolder As String = responseFolder + applicationNameClient
