@@ -846,7 +846,11 @@ Friend Class VirtualForeignKeyDialog
             Dim columnTarget As ColumnDefinition = mytbl.GetColumnByAnyName(saveFieldName1)
 
             If columnSource Is Nothing Or columnTarget Is Nothing Then
-                DialogResult = System.Windows.Forms.DialogResult.OK
+                DialogResult = System.Windows.Forms.DialogResult.None
+                errorMessage = "The selected fields could not be found in their tables.  Please select another field."
+                Tracking.SaveTrack(myLocation, TrackItem.UserAction.Error, errorMessage)
+                MessageBox.Show(errorMessage, "Missing Field", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                cmbFieldName.Focus()
                 Exit Sub
             End If
 
