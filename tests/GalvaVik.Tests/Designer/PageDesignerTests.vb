@@ -571,6 +571,17 @@ Public Class PageDesignerTests
         End Try
     End Function
 
+    ' A component renamed with no type given, in a panel with no buttons and no pagination (as a panel read from a page
+    ' without them is), is renamed among the panel's field values.
+    <Fact>
+    Public Sub RenameWithNoTypeReachesAFieldValueOfAPanelWithoutButtonsOrPagination()
+        Dim panel As New GalvaVik.Designer.PanelControl()
+        panel.LayoutDef = New GalvaVik.Designer.LayoutDefinition()
+        panel.FieldValues = {New GalvaVik.Designer.FieldValueControl("CityText", "Customers", "City")}
+        GalvaVik.DesignerUI.PageBuilder.PageUtils.RenameComponentInPanelControl(Nothing, "CityText", "TownText", "", panel)
+        Assert.Equal("TownText", panel.FieldValues(0).Name)
+    End Sub
+
     ' A copy of the application fixture of the test's own.
     Private Shared Function Copy(name As String) As String
         Return DesignerFixture.CopyApplication(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "designer-app", name, DesignerFixture.AppName))

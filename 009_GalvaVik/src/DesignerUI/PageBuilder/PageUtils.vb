@@ -1275,7 +1275,7 @@ Namespace DesignerUI.PageBuilder
 
                 'check if pagination
                 If compType = "" OrElse compType.Equals("Pagination", StringComparison.InvariantCultureIgnoreCase) Then
-                    If currPanel.Pagination.Equals(oldName, StringComparison.InvariantCultureIgnoreCase) Then
+                    If String.Equals(currPanel.Pagination, oldName, StringComparison.InvariantCultureIgnoreCase) Then
                         currPanel.Pagination = newName
                     End If
                 End If
@@ -1297,8 +1297,8 @@ Namespace DesignerUI.PageBuilder
                     End If
                 End If
 
-                If compType = "" _
-                OrElse (compType.Equals("ImageButton", StringComparison.InvariantCultureIgnoreCase) AndAlso currPanel.Buttons IsNot Nothing) Then
+                If (compType = "" _
+                OrElse compType.Equals("ImageButton", StringComparison.InvariantCultureIgnoreCase)) AndAlso currPanel.Buttons IsNot Nothing Then
                     For Each ButtonGrp As ButtonControl In currPanel.Buttons
                         If ButtonGrp.Name.Equals(oldName, StringComparison.InvariantCultureIgnoreCase) Then
                             ButtonGrp.Name = newName
@@ -1314,10 +1314,10 @@ Namespace DesignerUI.PageBuilder
                     End If
                 End If
 
-                If compType = "" _
+                If (compType = "" _
                 OrElse (compType.Equals("SearchFilter", StringComparison.InvariantCultureIgnoreCase) OrElse _
                     compType.Equals("Text", StringComparison.InvariantCultureIgnoreCase) OrElse _
-                    compType.Equals("Button", StringComparison.InvariantCultureIgnoreCase)) _
+                    compType.Equals("Button", StringComparison.InvariantCultureIgnoreCase))) _
                 AndAlso currPanel.SearchControls IsNot Nothing Then
                     For Each searchControl As PageSearchControl In currPanel.SearchControls
                         If searchControl.Name.Equals(oldName, StringComparison.InvariantCultureIgnoreCase) Then
@@ -1334,8 +1334,8 @@ Namespace DesignerUI.PageBuilder
                 End If
 
 
-                If compType = "" _
-                OrElse (compType.Equals("FieldValue", StringComparison.InvariantCultureIgnoreCase) AndAlso currPanel.FieldValues IsNot Nothing) Then
+                If (compType = "" _
+                OrElse compType.Equals("FieldValue", StringComparison.InvariantCultureIgnoreCase)) AndAlso currPanel.FieldValues IsNot Nothing Then
                     For Each fieldValCotNtrl As FieldValueControl In currPanel.FieldValues
                         If fieldValCotNtrl.Name.Equals(oldName, StringComparison.InvariantCultureIgnoreCase) Then
                             fieldValCotNtrl.Name = newName
@@ -1346,12 +1346,12 @@ Namespace DesignerUI.PageBuilder
 
                 End If
 
-                If compType = "" _
+                If (compType = "" _
                 OrElse (compType.Equals("FieldFilter", StringComparison.InvariantCultureIgnoreCase) OrElse _
                     compType.Equals("DateFilter", StringComparison.InvariantCultureIgnoreCase) OrElse _
                     compType.Equals("Literal", StringComparison.InvariantCultureIgnoreCase) OrElse _
                     compType.Equals("Button", StringComparison.InvariantCultureIgnoreCase) OrElse _
-                    compType.Equals("Selection", StringComparison.InvariantCultureIgnoreCase)) _
+                    compType.Equals("Selection", StringComparison.InvariantCultureIgnoreCase))) _
                 AndAlso currPanel.Filters IsNot Nothing Then
                     For Each filterCtrl As FilterControl In currPanel.Filters
                         If filterCtrl.Name.Equals(oldName, StringComparison.InvariantCultureIgnoreCase) Then
@@ -1381,9 +1381,9 @@ Namespace DesignerUI.PageBuilder
                 End If
 
 
-                If compType = "" _
-                OrElse ((compType.Equals("FieldSort", StringComparison.InvariantCultureIgnoreCase) OrElse _
-                     compType.Equals("Literal", StringComparison.InvariantCultureIgnoreCase)) AndAlso currPanel.FieldLabels IsNot Nothing) Then
+                If (compType = "" _
+                OrElse (compType.Equals("FieldSort", StringComparison.InvariantCultureIgnoreCase) OrElse _
+                     compType.Equals("Literal", StringComparison.InvariantCultureIgnoreCase))) AndAlso currPanel.FieldLabels IsNot Nothing Then
                     For Each fieldLbl As FieldLabelControl In currPanel.FieldLabels
                         If fieldLbl.Name.Equals(oldName, StringComparison.InvariantCultureIgnoreCase) Then
                             fieldLbl.Name = newName
@@ -1392,8 +1392,8 @@ Namespace DesignerUI.PageBuilder
                     Next
                 End If
 
-                If compType = "" _
-                OrElse (compType.Equals("FieldStatistic", StringComparison.InvariantCultureIgnoreCase) AndAlso currPanel.GrandTotals IsNot Nothing) Then
+                If (compType = "" _
+                OrElse compType.Equals("FieldStatistic", StringComparison.InvariantCultureIgnoreCase)) AndAlso currPanel.GrandTotals IsNot Nothing Then
                     For Each grndTotal As GrandTotalControl In currPanel.GrandTotals
                         If grndTotal.Name.Equals(oldName, StringComparison.InvariantCultureIgnoreCase) Then
                             grndTotal.Name = newName
@@ -1402,8 +1402,8 @@ Namespace DesignerUI.PageBuilder
                     Next
                 End If
 
-                If compType = "" _
-                OrElse (compType.Equals("FieldStatistic", StringComparison.InvariantCultureIgnoreCase) AndAlso currPanel.PageTotals IsNot Nothing) Then
+                If (compType = "" _
+                OrElse compType.Equals("FieldStatistic", StringComparison.InvariantCultureIgnoreCase)) AndAlso currPanel.PageTotals IsNot Nothing Then
 
                     For Each pagTotal As PageTotalControl In currPanel.PageTotals
                         If pagTotal.Name.Equals(oldName, StringComparison.InvariantCultureIgnoreCase) Then
@@ -1414,8 +1414,8 @@ Namespace DesignerUI.PageBuilder
 
                 End If
 
-                If compType = "" _
-                OrElse (compType.Equals("TabContainer", StringComparison.InvariantCultureIgnoreCase) AndAlso currPanel.TabContainersList IsNot Nothing) Then
+                If (compType = "" _
+                OrElse compType.Equals("TabContainer", StringComparison.InvariantCultureIgnoreCase)) AndAlso currPanel.TabContainersList IsNot Nothing Then
                     For Each tabCont As TabContainer In currPanel.TabContainersList
                         If tabCont.Name.Equals(oldName, StringComparison.InvariantCultureIgnoreCase) Then
                             tabCont.Name = newName
@@ -1435,8 +1435,8 @@ Namespace DesignerUI.PageBuilder
 
                 End If
 
-                If compType = "" _
-                OrElse (compType.Equals("TabPanel", StringComparison.InvariantCultureIgnoreCase) AndAlso currPanel.TabPanelsList IsNot Nothing) Then
+                If (compType = "" _
+                OrElse compType.Equals("TabPanel", StringComparison.InvariantCultureIgnoreCase)) AndAlso currPanel.TabPanelsList IsNot Nothing Then
                     For Each tabPnl As TabPanel In currPanel.TabPanelsList
                         If tabPnl.Name.Equals(oldName, StringComparison.InvariantCultureIgnoreCase) Then
                             tabPnl.Name = newName
