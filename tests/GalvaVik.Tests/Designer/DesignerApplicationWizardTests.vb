@@ -142,6 +142,21 @@ Public Class DesignerApplicationWizardTests
         Assert.All(result.Where(Function(line) line.Contains(": ") AndAlso Not line.StartsWith("Invalid Table Name: ")), Sub(box) Assert.Contains("This edition of GalvaVik Designer is limited to 0", box))
     End Sub
 
+    ' Database > New Virtual Foreign Key's dialog previews the keys pressed in it: an arrow, Delete or Home key pressed in
+    ' one of its lists is left to the list.
+    <Fact>
+    Public Sub VirtualForeignKeyDialogLeavesEditingKeysToItsLists()
+        Using dlg As New GalvaVik.DesignerUI.Dialogs.VirtualForeignKeyDialog(New GalvaVik.Designer.SchemaManagement.SchemaManager(), New BaseClasses.Configuration.DatabaseConnection() {}, New Collections.Hashtable())
+            Dim keys As New List(Of String)
+            For Each key As System.Windows.Forms.Keys In {System.Windows.Forms.Keys.Down, System.Windows.Forms.Keys.Delete, System.Windows.Forms.Keys.Home}
+                Dim pressed As New System.Windows.Forms.KeyEventArgs(key)
+                GetType(System.Windows.Forms.Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dlg, {pressed})
+                If pressed.Handled Then keys.Add(key.ToString())
+            Next
+            Assert.Empty(keys)
+        End Using
+    End Sub
+
     ' The menu's builder on the application's menu, as the wizard and the menu editor make it: Insert with no item
     ' selected adds a blank item.
     <Fact>

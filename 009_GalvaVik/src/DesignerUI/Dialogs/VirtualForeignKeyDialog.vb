@@ -1066,9 +1066,9 @@ Friend Class VirtualForeignKeyDialog
     End Sub
 
     Private Sub VirtualForeignKeyDialog_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
-        ' Every key reaching the form is marked handled. Only F1 with no modifier opens help.
-        e.Handled = True
+        ' Only F1 with no modifier opens help, and only that key is marked handled.
         If e.KeyData = Keys.F1 AndAlso Not e.Shift AndAlso Not e.Control AndAlso Not e.Alt Then
+            e.Handled = True
             Me.btnHelp.PerformClick()
         End If
     End Sub
