@@ -1,4 +1,5 @@
 Imports System.Windows.Forms
+Imports GalvaVik.Designer
 Imports GalvaVik.DesignerUI
 Imports GalvaVik.DesignerUI.Main
 
@@ -67,6 +68,16 @@ Public Class EditMenuTests
 
     Public Class NoSelectionSession
         Inherits DesignerSession
+
+        ' The designer starts with the docking layouts the install ships (none), Application Explorer in view, whatever
+        ' an earlier test's File > Exit saved: an exit with no application open saves the Explorer hidden.
+        Public Overrides Sub Start()
+            For Each layout As String In {"\Docking.config", "\Docking2.config"}
+                File.Delete(SharedUtils.GetDesignerPath("", "") & layout)
+            Next
+            DesignerSettings.Current.ViewAppExplorer = True
+            MyBase.Start()
+        End Sub
 
         ''' <summary>Application Explorer's tree given the focus with no node selected (Business Layer selected, the tree
         ''' focused, then the selection cleared), and Edit > Delete; Application Explorer's nodes before and after it.</summary>
